@@ -1,0 +1,259 @@
+Partial Public Class AdvInvRepModule
+
+    ''' <summary>
+    ''' Lists pending entries (VchItemRef Method 1) dated in the range, each followed in blue by its
+    ''' adjustments (Method 2 rows with the same RefCode) from the same range. ReportFilters: 0-2
+    ''' party mode, group and name; 3-5 item mode, group and name; 6-7 from and to dates; 8 "Y"
+    ''' hides entries that have any adjustment.
+    ''' </summary>
+    Public Sub ReportOfSaleView_f(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        ' A second call while the refresh box is checked only raises the abort flag and hides the
+        ' bar, which stops a run still in its row loop.
+        If RefreshReport.Checked And ReportReload = True Then
+            ReportGlobals.reportAbort = True
+            PrgressBar.Visible = False
+            Application.DoEvents()
+            GoTo ReportEnd
+        End If
+        ReportReload = True
+        LableHading.Text = "Pending Recurring / Subscription Billing"
+
+        MastList.Items.Clear()
+        MastList.Columns.Clear()
+        MastList.Refresh()
+
+        InitializeColumns(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+
+        MastList.Columns.Add("Date", 100, HorizontalAlignment.Left)
+        MastList.Columns.Add("Vch. No", 80, HorizontalAlignment.Left)
+        MastList.Columns.Add("Type", 50, HorizontalAlignment.Left)
+        MastList.Columns.Add("Party Name", 150, HorizontalAlignment.Left)
+        MastList.Columns.Add("Item Name", 150, HorizontalAlignment.Left)
+        MastList.Columns.Add("Quantity", 70, HorizontalAlignment.Right)
+        ' Column order must match the counter steps below. With "N": 0-5 as listed, 6 Clear
+        ' Quantity, 7 Amount, 8 Due/Adj. Date, 9 Ammount. With "Y": 6 Amount, 7 Due Date.
+        If ReportFilters(8) = "N" Then MastList.Columns.Add("Clear Quantity", 120, HorizontalAlignment.Right)
+        MastList.Columns.Add("Amount", 100, HorizontalAlignment.Right)
+
+        If ReportFilters(8) = "Y" Then
+            MastList.Columns.Add("Due Date", 130, HorizontalAlignment.Right)
+        Else
+            MastList.Columns.Add("Due/Adj. Date", 130, HorizontalAlignment.Right)
+        End If
+
+        If ReportFilters(8) = "N" Then MastList.Columns.Add("Ammount", 100, HorizontalAlignment.Right)
+        Lbl_Header5.Text = "From : " + DateToString(ReportFilters(6)) + " To " + DateToString(ReportFilters(7))
+
+
+        ApplyGridSettings("ReportOfSaleViewID", MastList)
+        AddSortingColumns(MastList)
+
+        MastList.View = View.Details
+        MastList.GridLines = True
+        MastList.FullRowSelect = True
+        Dim Boldline As Boolean = False
+        Dim SqlQueryString As String
+
+        SqlQueryString = " select * from ("
+        SqlQueryString += " select  vir.Dated,  vir.VchNo,  vir.ItemCode,  vir.DueDate, "
+        SqlQueryString += " (select m1.Name from master1 as m1 where m1.code =  vir.ItemCode) as item_name,  vir.PartyCode,"
+        ' A voucher can have several tran2 rows, so only one series code is taken.
+        SqlQueryString += "  (select top 1 t2.SeriesCode from tran2 as t2 where t2.vchcode = vir.VchCode) as seriesCode,vir.VchCode, "
+        SqlQueryString += " (select m1.ParentGrp from master1 as m1 where m1.code =  vir.PartyCode) as parent_code,"
+        SqlQueryString += " (select m1.Name from master1 as m1 where m1.code =  vir.PartyCode) as party_name,  vir.RefNo,"
+        SqlQueryString += " vir.RefCode,  vir.Amount,  vir.VchType,  vir.MainQty "
+        SqlQueryString = SqlQueryString & " from VchItemRef as vir where vir.Method = 1 and vir.Dated  between   " & GetSQLDateCheckString(CDate(ReportFilters(6)), 0, False) & " and " & GetSQLDateCheckString(CDate(ReportFilters(7)), 0, False) & " "
+
+        If ReportFilters(0) = "ALL" Then
+
+        ElseIf ReportFilters(0) = "ONE" Then
+            SqlQueryString = SqlQueryString & "  and  vir.PartyCode  = " & objMasterService.MasterName2Code(ReportFilters(2), 2, 0)
+        ElseIf ReportFilters(0) = "GROUP" Then
+            ' The trailing -1 closes the group list. With no child groups the clause becomes in (
+            ' -1 ).
+            SqlQueryString = SqlQueryString & "  and   (select m1.ParentGrp from master1 as m1 where m1.code =  vir.PartyCode) in ( " & GetGroupChildListFromParent(ReportFilters(1), False) & " -1 ) "
+        ElseIf ReportFilters(0) = "SELECTED" Then
+            SqlQueryString = SqlQueryString + " and  vir.PartyCode in (" + ReportGlobals.TempSelectedAccount + ")"
+        End If
+
+        If ReportFilters(3) = "ALL" Then
+
+        ElseIf ReportFilters(3) = "ONE" Then
+            SqlQueryString = SqlQueryString & "  and  vir.ItemCode  = " & objMasterService.MasterName2Code(ReportFilters(5), 6, 0)
+        ElseIf ReportFilters(3) = "GROUP" Then
+            SqlQueryString = SqlQueryString & "  and   (select m1.ParentGrp from master1 as m1 where m1.code =  vir.ItemCode) in ( " & GetChildGroup(ReportFilters(4)) & " -1 ) "
+        ElseIf ReportFilters(3) = "SELECTED" Then
+            SqlQueryString = SqlQueryString + " and  vir.ItemCode in (" + ReportGlobals.TempSelectedItem + ")"
+        End If
+        ' The derived table lets the outer ORDER BY use the party_name alias.
+        SqlQueryString += "  ) as vv order by vv.Dated, vv.party_name"
+
+        Dim report_array(20) As String
+
+
+        MastList.BeginUpdate()
+        Dim mrsToReport As New ADODB.Recordset
+        mrsToReport = objExecuteQuery.RunSqlQueryReturn(SqlQueryString, 1)
+        ReportRowCounter = 1
+        Dim prvVchType As Integer = -1
+        Dim VchName As String = ""
+        Dim counter As Integer = 0
+
+        Dim mrsAdj As New ADODB.Recordset
+
+        ' This list is not limited to the date range, so an entry adjusted outside the range is
+        ' still hidden.
+        If ReportFilters(8) = "Y" Then
+            SqlQueryString = " select vv.RefCode from VchItemRef as vv where vv.method =2 "
+            mrsAdj = objExecuteQuery.RunSqlQueryReturn(SqlQueryString, 1)
+        End If
+
+
+        ' This guard also keeps RecordCount from being zero in the progress division.
+        If mrsToReport.RecordCount > 0 Then
+            Do Until mrsToReport.EOF
+                If ReportGlobals.reportAbort = True Then
+                    Exit Do
+                End If
+
+                ' Runs before the skip check, so hidden entries still advance the bar. With 40
+                ' rows, row 10 shows 25.
+                PrgressBar.Value = ((ReportRowCounter / mrsToReport.RecordCount) * 100)
+                ReportRowCounter += 1
+
+
+                ' With "Y", an entry whose RefCode appears among any adjustments is skipped along
+                ' with its adjustment lines. Because of this, adjustment rows only appear in the
+                ' "N" layout.
+                If ReportFilters(8) = "Y" Then
+                    If mrsAdj.RecordCount > 0 Then
+                        mrsAdj.MoveFirst()
+                    End If
+                    Do Until mrsAdj.EOF
+                        If mrsAdj.Fields("RefCode").Value = mrsToReport.Fields("RefCode").Value Then
+                            GoTo nevg
+                        End If
+                        mrsAdj.MoveNext()
+                    Loop
+                End If
+
+                ReDim report_array(20)
+                counter = 0
+                report_array(counter) = DateToString(mrsToReport.Fields("Dated").Value)
+                counter = counter + 1
+
+                report_array(counter) = mrsToReport.Fields("VchNo").Value.ToString.Trim
+                counter = counter + 1
+                ' The short name is looked up only when the type changes from the previous row.
+                ' Starting prvVchType at -1 forces a lookup on the first row.
+                If prvVchType <> mrsToReport.Fields("VchType").Value Then
+                    VchName = objMasterService.Vchtype2ShortName(mrsToReport.Fields("VchType").Value).ToString.Trim()
+                End If
+                prvVchType = mrsToReport.Fields("VchType").Value
+                report_array(counter) = VchName
+                counter = counter + 1
+                report_array(counter) = mrsToReport.Fields("party_name").Value
+                counter = counter + 1
+                report_array(counter) = mrsToReport.Fields("item_name").Value
+
+                counter = counter + 1
+                report_array(counter) = mrsToReport.Fields("MainQty").Value
+
+                ' Quantity is formatted with the currency decimal places.
+                report_array(counter) = FormatNumeric(report_array(counter), ClientMasterTable.CurrencyDecimalPlace)
+                counter = counter + 1
+
+                ' Leaves index 6 (Clear Quantity) blank on the entry row, so Amount lands at 7.
+                If ReportFilters(8) = "N" Then
+                    counter = counter + 1
+                End If
+
+                report_array(counter) = mrsToReport.Fields("Amount").Value
+                ' Footer totals are kept per column index and start from a blank slot. Entry
+                ' amounts add to index 6 or 7, adjustment amounts to index 9.
+                If Len(Trim(Throw_Total_Footer(counter))) = 0 Then
+                    Throw_Total_Footer(counter) = 0
+                End If
+
+                Throw_Total_Footer(counter) = FormatNumeric(CDbl(Throw_Total_Footer(counter)) + CDbl(report_array(counter)), ClientMasterTable.CurrencyDecimalPlace)
+                report_array(counter) = FormatNumeric(report_array(counter), ClientMasterTable.CurrencyDecimalPlace)
+                counter = counter + 1
+                report_array(counter) = DateToString(mrsToReport.Fields("DueDate").Value)
+
+                SqlQueryString = " select * from ("
+                SqlQueryString += " select  vir.Dated,  vir.VchNo,  vir.ItemCode,"
+                SqlQueryString += " (select m1.Name from master1 as m1 where m1.code =  vir.ItemCode) as item_name,  vir.PartyCode,"
+                SqlQueryString += "  (select top 1 t2.SeriesCode from tran2 as t2 where t2.vchcode = vir.VchCode) as seriesCode,vir.VchCode, "
+                SqlQueryString += " (select m1.Name from master1 as m1 where m1.code =  vir.PartyCode) as party_name,  vir.RefNo,"
+                SqlQueryString += " vir.RefCode,  vir.Amount,  vir.VchType,  vir.MainQty "
+                SqlQueryString = SqlQueryString & " from VchItemRef as vir where vir.Method = 2 and vir.Dated  between   " & GetSQLDateCheckString(CDate(ReportFilters(6)), 0, False) & " and " & GetSQLDateCheckString(CDate(ReportFilters(7)), 0, False) & " and  vir.RefCode = " & mrsToReport.Fields("RefCode").Value & "  ) as vv"
+                SqlQueryString += " order by vv.Dated, vv.party_name"
+                AddRowIntoListView(MastList, report_array, mrsToReport.Fields.Item("Vchcode").Value, 1, 1, 1, mrsToReport.Fields.Item("seriesCode").Value)
+                Dim LvItem As New ListViewItem(report_array)
+                ' Tag is "VchCode;VchType;seriesCode". Adjustment rows below reuse the pending
+                ' entry's values, so they point to the same voucher.
+                LvItem.Tag = mrsToReport.Fields("VchCode").Value & ";" & mrsToReport.Fields("VchType").Value & ";" & mrsToReport.Fields("seriesCode").Value
+                MastList.Items.Add(LvItem)
+
+                Dim mrsAttribute As New ADODB.Recordset
+                mrsAttribute = objExecuteQuery.RunSqlQueryReturn(SqlQueryString, 1)
+                If mrsAttribute.RecordCount > 0 Then
+                    Do Until mrsAttribute.EOF
+                        ' Adjustment row in the "N" layout: index 1 is VchNo, 6 is Clear Quantity,
+                        ' 8 is Due/Adj. Date and 9 is Ammount. Date, type, party and item stay
+                        ' blank.
+                        ReDim report_array(20)
+                        counter = 0
+                        counter = counter + 1
+                        report_array(counter) = mrsAttribute.Fields("VchNo").Value.ToString.Trim
+                        counter = counter + 1
+                        counter = counter + 1
+                        counter = counter + 1
+                        counter = counter + 1
+                        counter = counter + 1
+
+
+                        ' Shown negated, so a cleared quantity stored as -3 appears as 3.
+                        report_array(counter) = mrsAttribute.Fields("MainQty").Value * -1
+
+                        report_array(counter) = FormatNumeric(report_array(counter), ClientMasterTable.CurrencyDecimalPlace)
+                        counter = counter + 1
+                        counter = counter + 1
+                        report_array(counter) = DateToString(mrsAttribute.Fields("Dated").Value)
+                        counter = counter + 1
+                        report_array(counter) = mrsAttribute.Fields("Amount").Value
+                        ' Adjustment amounts are totalled as positive values. For example, -250
+                        ' and 100 add 350 to the footer.
+                        If CDbl(report_array(counter)) < 0 Then
+                            report_array(counter) = CDbl(report_array(counter)) * -1
+                        End If
+                        If Len(Trim(Throw_Total_Footer(counter))) = 0 Then
+                            Throw_Total_Footer(counter) = 0
+                        End If
+
+                        Throw_Total_Footer(counter) = FormatNumeric(CDbl(Throw_Total_Footer(counter)) + CDbl(report_array(counter)), ClientMasterTable.CurrencyDecimalPlace)
+                        report_array(counter) = FormatNumeric(report_array(counter), ClientMasterTable.CurrencyDecimalPlace)
+                        counter = counter + 1
+
+                        AddRowIntoListView(MastList, report_array, mrsToReport.Fields.Item("Vchcode").Value, 1, 1, 1, mrsToReport.Fields.Item("seriesCode").Value)
+                        Dim LvItem1 As New ListViewItem(report_array)
+                        LvItem1.Tag = mrsToReport.Fields("VchCode").Value & ";" & mrsToReport.Fields("VchType").Value & ";" & mrsToReport.Fields("seriesCode").Value
+                        LvItem1.ForeColor = Color.Blue
+                        MastList.Items.Add(LvItem1)
+                        mrsAttribute.MoveNext()
+                    Loop
+                End If
+nevg:
+                mrsToReport.MoveNext()
+            Loop
+        End If
+
+ReportEnd:
+        MastList.EndUpdate()
+        ReportGlobals.reportAbort = True
+        PrgressBar.Visible = False
+
+        Application.DoEvents()
+    End Sub
+
+End Class

@@ -1,0 +1,323 @@
+Module AppGlobals
+    Public SequenceNumber As Integer
+    Public IsReadyFlag As Boolean
+    ''' <summary>
+    ''' Code01 to Code36 all hold different values: 2 to 19, 26 to 36, then 39 to 44 and 700. The
+    ''' values 20 to 25, 37 and 38 do not occur in this group.
+    ''' </summary>
+    Public Const Code01 As Integer = 12
+
+    '------------------------------------------
+    ' MODULE CONSTANTS
+    '------------------------------------------
+    Public Const Code02 As Integer = 18
+    Public Const Code03 As Integer = 34
+    Public Const Code04 As Integer = 33
+    Public Const Code05 As Integer = 32
+    Public Const Code06 As Integer = 31
+    Public Const Code07 As Integer = 30
+    Public Const Code08 As Integer = 29
+    Public Const Code09 As Integer = 28
+    Public Const Code10 As Integer = 27
+    Public Const Code11 As Integer = 26
+    Public Const Code12 As Integer = 19
+    Public Const Code13 As Integer = 35
+    Public Const Code14 As Integer = 9
+    Public Const Code15 As Integer = 2
+    Public Const Code16 As Integer = 3
+    Public Const Code17 As Integer = 4
+    Public Const Code18 As Integer = 5
+    Public Const Code19 As Integer = 6
+    Public Const Code20 As Integer = 14
+    Public Const Code21 As Integer = 8
+    Public Const Code22 As Integer = 17
+    Public Const Code23 As Integer = 10
+    Public Const Code24 As Integer = 11
+    Public Const Code25 As Integer = 36
+    Public Const Code26 As Integer = 13
+    Public Const Code27 As Integer = 15
+    Public Const Code28 As Integer = 16
+    Public Const Code29 As Integer = 7
+    Public Const Code30 As Integer = 39
+    Public Const Code31 As Integer = 40
+    Public Const Code32 As Integer = 41
+    Public Const Code33 As Integer = 42
+    Public Const Code34 As Integer = 43
+    Public Const Code35 As Integer = 44
+    Public Const Code36 As Integer = 700
+
+    '------------------------------------------
+    ' MODULE VARIABLES
+    '------------------------------------------
+    'Hold the major version number
+    Public MajorVersion As Long = My.Application.Info.Version.Major
+
+    'Hold the minor version number
+    Public MinorVersion As Long = My.Application.Info.Version.Minor
+
+    'Hold the build number
+    Public BuildVersion As Long = My.Application.Info.Version.Build
+
+    'Hold the revision number
+    Public RevisionVersion As Long = My.Application.Info.Version.Revision
+
+    ''' <summary>
+    ''' These New objects are built once, on the module's first use, and every caller reads the same
+    ''' module-level field.
+    ''' </summary>
+    Public Configuration As New GALRAZO.ConfigurationInfo()
+    Public MasterData As New GALRAZO.MasterService
+    Public Company As New GALRAZO.CompanyInfo
+    Public Const DefaultSecret As String = "YOUR_SECRET_HERE"
+    ''' <summary>
+    ''' UserPermissions is a class instance shared by reference. UserRights below is a structure, so
+    ''' it is never Nothing, and assigning it copies every flag.
+    ''' </summary>
+    Public UserPermissions As New GALRAZO.UserControl()
+    Public MasterSettings As New GALRAZO.MasterConfig
+    Public NewMasterData As New GALRAZO.NewMasterService()
+    Public VoucherSeries As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+    Public AccountSettings As New GALRAZO.ConfigurationInfo.udtAccountConfiguration
+    Public DefaultInfoSettings As New GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+    Public GeneralSettings As New GALRAZO.ConfigurationInfo.udtGeneralConfiguration
+    Public GstInfoSettings As New GALRAZO.ConfigurationInfo.udtGSTInfoConfiguration
+    Public TdsTcsSettings As New GALRAZO.ConfigurationInfo.udtTDSTCSConfiguration
+    Public InventorySettings As New GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+    Public WarningAlarmSettings As New GALRAZO.ConfigurationInfo.udtWarningAlarm
+    Public AccountMasterFieldConfig As New GALRAZO.ConfigurationInfo.udtAccountMasterOpFldConfig
+    Public ItemMasterFieldConfig As New GALRAZO.ConfigurationInfo.udtItemMasterOpFldConfig
+    Public McMasterFieldConfig As New GALRAZO.ConfigurationInfo.udtMCMasterOpFldConfig
+    Public ContactMasterFieldConfig As New GALRAZO.ConfigurationInfo.udtContactMasterOpFldConfig
+    Public HardwareSettings As New GALRAZO.ConfigurationInfo.udtHardwareConfig
+    Public AccountSlabSettings As New GALRAZO.ConfigurationInfo.udtConfigAccountSlab
+    Public ItemSlabSettings As New GALRAZO.ConfigurationInfo.udtConfigItemSlab
+    Public ReportFontSizeSettings As New GALRAZO.ConfigurationInfo.udtConfigReportFontSize
+    Public LoyaltyPointsSettings As New GALRAZO.ConfigurationInfo.udtLoyalityPoints
+    ''' <summary>
+    ''' Starts with every transaction flag False. A local copy of it does not change this field
+    ''' until it is assigned back.
+    ''' </summary>
+    Public UserRights As GALRAZO.UserControl.udtUserControl
+    Public CompanyDbCreator As New GALRAZO.CreateCompDB()
+    Public QueryExecutor As New GALRAZO.ExecuteQuery
+    Public BalanceRecalculator As New GALRAZO.RecalculateBalance()
+    Public LongValueE As Long
+
+    ''' <summary>
+    ''' Code38 to Code51 run from 1 to 15 in steps of one, except that 12 is skipped between Code48
+    ''' and Code49.
+    ''' </summary>
+    Public Const Code38 As Integer = 1
+    Public Const Code39 As Integer = 2
+    Public Const Code40 As Integer = 3
+    Public Const Code41 As Integer = 4
+    Public Const Code42 As Integer = 5
+    Public Const Code43 As Integer = 6
+    Public Const Code44 As Integer = 7
+    Public Const Code45 As Integer = 8
+    Public Const Code46 As Integer = 9
+    Public Const Code47 As Integer = 10
+    Public Const Code48 As Integer = 11
+    Public Const Code49 As Integer = 13
+    Public Const Code50 As Integer = 14
+    Public Const Code51 As Integer = 15
+
+    Public Const Code52 As Integer = 19
+    Public Const Code53 As Integer = 23
+    Public Const Code54 As Integer = 24
+    Public Const Code55 As Integer = 25
+    Public Const Code56 As Integer = 26
+
+    Public Const Code57 As Integer = 30
+    Public Const Code58 As Integer = 31
+    Public Const Code59 As Integer = 32
+
+    Public Const Code60 As Integer = 51
+    ''' <summary>
+    ''' Code61 and Code62 are both 55, and Code63 and Code64 are both 56. Comparisons cannot tell
+    ''' either pair apart, and a Select Case takes the first branch that matches.
+    ''' </summary>
+    Public Const Code61 As Integer = 55
+    Public Const Code62 As Integer = 55
+    Public Const Code63 As Integer = 56
+    Public Const Code64 As Integer = 56
+    Public Const Code65 As Integer = 70
+    Public Const Code66 As Integer = 101
+    Public Const Code67 As Integer = 109
+    Public Const Code68 As Integer = 110
+    Public Const Code69 As Integer = 111
+    Public Const Code70 As Integer = 112
+    Public Const Code71 As Integer = 113
+    Public Const Code72 As Integer = 114
+    Public Const Code73 As Integer = 115
+    Public Const Code74 As Integer = 116
+    Public Const Code75 As Integer = 117
+    Public Const Code76 As Integer = 118
+    Public Const Code77 As Integer = 119
+    Public Const Code78 As Integer = 121
+    Public Const Code79 As Integer = 130
+    Public Const Code80 As Integer = 131
+    Public Const Code81 As Integer = 172
+    Public Const Code82 As Integer = 173
+    Public Const Code83 As Integer = 174
+
+    Public Const Code84 As Integer = 201
+    Public Const Code85 As Integer = 206
+    Public Const Code86 As Integer = 207
+    Public Const Code87 As Integer = 208
+    Public Const Code88 As Integer = 209
+    Public Const Code89 As Integer = 210
+    Public Const Code90 As Integer = 211
+    Public Const Code91 As Integer = 212
+    Public Const Code92 As Integer = 213
+    Public Const Code93 As Integer = 214
+    Public Const Code94 As Integer = 215
+    Public Const Code95 As Integer = 216
+    Public Const Code96 As Integer = 217
+    Public Const Code97 As Integer = 218
+    Public Const Code98 As Integer = 219
+    Public Const Code99 As Integer = 220
+    Public Const Code100 As Integer = 221
+
+    Public Const Code101 As Integer = -123
+
+    Public Const Code102 As Integer = 1000
+
+    ''' <summary>
+    ''' Values repeat in this run. 0 appears for Code103, Code105, Code117 and Code121. 1 appears
+    ''' for Code104, Code106, Code118 to Code120 and Code122.
+    ''' </summary>
+    Public Const Code103 As Integer = 0
+    Public Const Code104 As Integer = 1
+    Public Const Code105 As Integer = 0
+    Public Const Code106 As Integer = 1
+    Public Const Code107 As Integer = 2
+    Public Const Code108 As Integer = 3
+    Public Const Code109 As Integer = 4
+    Public Const Code110 As Integer = 5
+    ''' <summary>
+    ''' Code110 and Code111 are both 5, and Code112 and Code113 are both 6.
+    ''' </summary>
+    Public Const Code111 As Integer = 5
+    Public Const Code112 As Integer = 6
+    Public Const Code113 As Integer = 6
+    Public Const Code114 As Integer = 7
+    Public Const Code115 As Integer = 8
+    Public Const Code116 As Integer = 9
+    Public Const Code117 As Integer = 0
+    Public Const Code118 As Integer = 1
+    Public Const Code119 As Integer = 1
+    Public Const Code120 As Integer = 1
+    Public Const Code121 As Integer = 0
+    Public Const Code122 As Integer = 1
+    Public Const Code123 As Integer = 2
+    Public Const Code124 As Integer = 3
+    Public Const Code125 As Integer = 4
+    Public Const Code126 As Integer = 5
+
+    Public Const Code127 As Integer = 0
+    Public Const Code128 As Integer = 1
+    Public Const Code129 As Integer = 2
+    Public Const Code130 As Integer = 3
+    Public Const Code131 As Integer = 4
+    Public Const Code132 As Integer = 5
+    Public Const Code133 As Integer = 6
+    Public DefaultText As String
+    ''' <summary>
+    ''' These are variables, not Const, so any code can reassign them. Index01 to Index03 run from 0
+    ''' to 2, and Index04 to Index25 run from 0 to 21.
+    ''' </summary>
+    Public Index01 As Integer = 0
+    Public Index02 As Integer = 1
+    Public Index03 As Integer = 2
+    Public Index04 As Integer = 0
+    Public Index05 As Integer = 1
+    Public Index06 As Integer = 2
+    Public Index07 As Integer = 3
+    Public Index08 As Integer = 4
+    Public Index09 As Integer = 5
+    Public Index10 As Integer = 6
+    Public Index11 As Integer = 7
+    Public Index12 As Integer = 8
+    Public Index13 As Integer = 9
+    Public Index14 As Integer = 10
+    Public Index15 As Integer = 11
+    Public Index16 As Integer = 12
+    Public Index17 As Integer = 13
+    Public Index18 As Integer = 14
+    Public Index19 As Integer = 15
+    Public Index20 As Integer = 16
+    Public Index21 As Integer = 17
+    Public Index22 As Integer = 18
+    Public Index23 As Integer = 19
+    Public Index24 As Integer = 20
+    Public Index25 As Integer = 21
+
+
+    ''' <summary>
+    ''' Index26 to Index33 run from 0 to 7, and Index34 restarts at 0.
+    ''' </summary>
+    Public Index26 As Integer = 0
+    Public Index27 As Integer = 1
+    Public Index28 As Integer = 2
+    Public Index29 As Integer = 3
+    Public Index30 As Integer = 4
+    Public Index31 As Integer = 5
+    Public Index32 As Integer = 6
+    Public Index33 As Integer = 7
+    Public Index34 As Integer = 0
+
+    '------------------------------------------
+    ' MODULE FUNCTIONS
+    '------------------------------------------
+    'Convert a string into any numeric data type
+    Public Function ParseDoubleSafe(ByVal text As String, Optional ByVal decimalPlaces As Integer = 0) As Double
+        ' Returns 0 for empty text, Nothing, "NaN" or anything CDbl cannot convert, so a bad entry
+        ' looks the same as a real zero. For example, "1234.567" with decimalPlaces 2 gives
+        ' 1234.57.
+        Try
+            ' Nothing also passes this test, because VB string comparison treats Nothing as an
+            ' empty string.
+            If (text = "" _
+             Or text = "NaN" Or Len(text) = 0) Then
+                text = CStr(0)
+            End If
+            If decimalPlaces = 0 Then
+                Return CDbl(text)
+            Else
+                ' FormatNumber rounds and adds the current culture's digit grouping, for example
+                ' "1,234.57", which CDbl then reads back under the same culture.
+                Return CDbl(FormatNumber(text, decimalPlaces))
+            End If
+        Catch ex As Exception
+            Return 0
+        End Try
+    End Function
+
+    Public Function ParseLongSafe(ByVal text As String) As Long
+        ' Nothing and empty text both become 0. Any exception, including a value outside the Long
+        ' range, also returns 0.
+        Try
+            If (text = "" Or Len(text) = 0) Then
+                text = CStr(0)
+            End If
+            ' Val reads only the leading number and always uses "." as the decimal point: "12abc"
+            ' gives 12, "1,234" gives 1, and "abc" gives 0. CLng then rounds halves to even, so
+            ' "2.5" gives 2 and "3.5" gives 4.
+            Return CLng(Val(text))
+        Catch ex As Exception
+            Return 0
+        End Try
+    End Function
+
+    Public Function ParseYesFlag(ByVal text As String) As Integer
+        ' Only "y" or "Y" gives -1, the integer value of True in VB. "Yes", empty text and Nothing
+        ' give 0.
+        If UCase(text) = "Y" Then
+            Return -1
+        Else
+            Return 0
+        End If
+    End Function
+
+End Module

@@ -1,0 +1,233 @@
+Imports System.Globalization
+
+Module NumberToWords
+    Public CurrencyFormatIndian As Integer = 0
+    Public CurrencyFormatBritish As Integer = 1
+
+    Public Function Repeat(ByVal text As String, ByVal count As Integer) As String
+        Dim result As String = ""
+        For index As Integer = 1 To count
+            result = result & text
+        Next
+        Return result
+    End Function
+
+    Public Function ToCurrencyWords(ByVal amount As Decimal, ByVal currencyName As String, ByVal fractionName As String) As String
+        Dim result As String
+        Dim whole As String = CStr(amount)
+        Dim fraction As String
+        Dim words As String
+        ' The amount text is split at the decimal point. For example, 1250.5 is worded One
+        ' Thousand Two Hundred Fifty, and then Fifty for the fraction.
+        If InStr(1, whole, ".") Then
+            fraction = Mid(whole, InStr(1, whole, ".") + 1)
+            ' The fraction is kept to two digits: .5 becomes 50, and .567 is cut to 56 without
+            ' rounding. A zero fraction adds no words.
+            If Len(fraction) = 1 Then
+                fraction = fraction & "0"
+            End If
+            If Len(fraction) > 2 Then
+                fraction = Mid(fraction, 1, 2)
+            End If
+            whole = Mid(whole, 1, InStr(1, whole, ".") - 1)
+            words = IIf(whole = 1, currencyName, currencyName) & " " & ToWordsWithThousands(CDbl(whole)) & IIf(fraction > 0, " and " & fractionName & " " & ToWordsHundreds(CDbl(fraction)), "")
+        Else
+            words = IIf(whole = 1, currencyName, currencyName) & " " & Trim(ToWordsWithThousands(CDbl(whole)))
+        End If
+        result = words & " Only"
+        Return result
+    End Function
+
+    ''' <summary>
+    ''' The last three digits are worded as hundreds and the rest in Indian groups, so 1234567 is
+    ''' Twelve Lakh Thirty Four Thousand Five Hundred Sixty Seven.
+    ''' </summary>
+    Public Function ToWordsWithThousands(ByVal amount As Decimal) As String
+        Dim digits As String = CStr(amount)
+        If Len(digits) <= 3 Then
+            Return ToWordsHundreds(CDbl(digits))
+        Else
+            Return ToWordsPairs(CDbl(Mid(digits, 1, Len(digits) - 3))) & " " & ToWordsHundreds(CDbl(Mid(digits, Len(digits) - 2)))
+        End If
+    End Function
+
+    ''' <summary>
+    ''' amount counts thousands and is read from the left in pairs, with a lone leading digit first
+    ''' when the digit count is odd. Zero groups add nothing.
+    ''' </summary>
+    Public Function ToWordsPairs(ByVal amount As Decimal) As String
+        Dim result As String
+        Dim part As String = ""
+        Dim words As String = ""
+        Dim digits As String = CStr(amount)
+        If Len(digits) Mod 2 <> 0 Then
+            part = CDbl(Mid(digits, 1, 1))
+            If part <> "0" Then
+                words = LookupWord(CDec(part))
+                ' The scale is 1, then one zero per remaining digit, then 000. In 123 the leading
+                ' 1 gets 100000 (Lakh) and 23 gets 1000 (Thousand).
+                part = CDbl("1" & Repeat("0", Len(digits) - 1) & "000")
+                words = words & " " & LookupWord(CDec(part))
+            End If
+            digits = Mid(digits, 2)
+        End If
+        While Len(digits)
+            part = CDbl(Mid(digits, 1, 2))
+            If part <> "0" Then
+                words = words & " " & ToWordsHundreds(CDec(part))
+                part = CDbl("1" & Repeat("0", Len(digits) - 2) & "000")
+                words = words & " " & LookupWord(CDec(part))
+            End If
+            digits = Mid(digits, 3)
+        End While
+        result = words
+        Return result
+    End Function
+
+    ''' <summary>
+    ''' Handles up to three digits. A negative amount is worded as its absolute value.
+    ''' </summary>
+    Public Function ToWordsHundreds(ByVal amount As Decimal) As String
+        Const HundredWord As String = "Hundred"
+        Dim result As String
+        Dim words As String = ""
+        Dim digit As String = ""
+        Dim digits As String
+        If amount < 0 Then
+            amount = amount * -1
+        End If
+        digits = CStr(amount)
+        If Len(digits) = 3 Then
+            digit = CDbl(Mid(digits, 1, 1))
+            words = LookupWord(CDec(digit)) & " " & HundredWord
+            digits = Mid(digits, 2, Len(digits))
+        End If
+        ' CDbl drops a leading zero, so 305 gives Three Hundred Five. Values up to 20 are one
+        ' table word; above that, tens and units are joined.
+        If Len(digits) <= 2 Then
+            If CDbl(digits) >= 0 And CDbl(digits) <= 20 Then
+                words = words & " " & LookupWord(CDbl(digits))
+            Else
+                words = words & " " & LookupWord(CDbl(Mid(digits, 1, 1) & "0")) & " " & LookupWord(CDbl(Mid(digits, 2, 1)))
+            End If
+        End If
+        result = words
+        Return result
+    End Function
+
+    ''' <summary>
+    ''' Matches exact table values only and returns an empty string otherwise. 0 maps to an empty
+    ''' word, so zero units add nothing.
+    ''' </summary>
+    Public Function LookupWord(ByVal amount As Decimal) As String
+        Dim table(31, 1) As Object
+        Dim index As Integer
+        Dim result As String = ""
+        table(0, 0) = 0
+        table(0, 1) = ""
+        table(1, 0) = 1
+        table(1, 1) = "One"
+        table(2, 0) = 2
+        table(2, 1) = "Two"
+        table(3, 0) = 3
+        table(3, 1) = "Three"
+        table(4, 0) = 4
+        table(4, 1) = "Four"
+        table(5, 0) = 5
+        table(5, 1) = "Five"
+        table(6, 0) = 6
+        table(6, 1) = "Six"
+        table(7, 0) = 7
+        table(7, 1) = "Seven"
+        table(8, 0) = 8
+        table(8, 1) = "Eight"
+        table(9, 0) = 9
+        table(9, 1) = "Nine"
+        table(10, 0) = 10
+        table(10, 1) = "Ten"
+        table(11, 0) = 11
+        table(11, 1) = "Eleven"
+        table(12, 0) = 12
+        table(12, 1) = "Twelve"
+        table(13, 0) = 13
+        table(13, 1) = "Thirteen"
+        table(14, 0) = 14
+        table(14, 1) = "Fourteen"
+        table(15, 0) = 15
+        table(15, 1) = "Fifteen"
+        table(16, 0) = 16
+        table(16, 1) = "Sixteen"
+        table(17, 0) = 17
+        table(17, 1) = "Seventeen"
+        table(18, 0) = 18
+        table(18, 1) = "Eighteen"
+        table(19, 0) = 19
+        table(19, 1) = "Nineteen"
+        table(20, 0) = 20
+        table(20, 1) = "Twenty"
+        table(21, 0) = 30
+        table(21, 1) = "Thirty"
+        table(22, 0) = 40
+        table(22, 1) = "Forty"
+        table(23, 0) = 50
+        table(23, 1) = "Fifty"
+        table(24, 0) = 60
+        table(24, 1) = "Sixty"
+        table(25, 0) = 70
+        table(25, 1) = "Seventy"
+        table(26, 0) = 80
+        table(26, 1) = "Eighty"
+        table(27, 0) = 90
+        table(27, 1) = "Ninety"
+        table(28, 0) = 100
+        table(28, 1) = "Hundred"
+        table(29, 0) = 1000
+        table(29, 1) = "Thousand"
+        table(30, 0) = 100000
+        table(30, 1) = "Lakh"
+        table(31, 0) = 10000000
+        table(31, 1) = "Crore"
+        For index = 0 To UBound(table)
+            If amount = table(index, 0) Then
+                result = table(index, 1)
+                Exit For
+            End If
+        Next
+        Return result
+    End Function
+
+    Public Function FormatAmount(ByVal amount As Double, Optional ByVal decimals As Double = 2.0R) As String
+        Dim text As String = CStr(amount)
+        text = CStr(amount)
+        ' NaN, and any text that reads as zero, becomes 0.00.
+        If text = "NaN" Or text = "-1.#IND" Then
+            text = "0.00"
+        End If
+        If Val(text) = 0 Then
+            text = "0.00"
+        End If
+        amount = CDbl(text)
+        Dim zeros As String = ""
+        ' decimals sets the count of fraction zeros. Zero or less still puts one zero in the
+        ' pattern, and FormatNumber later rounds it away.
+        If decimals > 0 Then
+            For index As Double = 1.0R To decimals
+                zeros = zeros + "0"
+            Next
+        Else
+            zeros = "0"
+        End If
+        ' Grouping comes from the culture's group sizes, not the comma positions in the pattern,
+        ' so hi-IN writes 1234567 as 12,34,567.00 and en-GB as 1,234,567.00. Other settings keep
+        ' the CStr text.
+        If AppGlobals.DefaultInfoSettings.FormatCurrency = CurrencyFormatIndian Then
+            text = amount.ToString("##,##,##,##,##,##,##,##0." & zeros, CultureInfo.CreateSpecificCulture("hi-IN"))
+        ElseIf AppGlobals.DefaultInfoSettings.FormatCurrency = CurrencyFormatBritish Then
+            text = amount.ToString("##,##,##,##,##,##,##,##0." & zeros, CultureInfo.CreateSpecificCulture("en-GB"))
+        End If
+        If decimals = 0 Then
+            text = FormatNumber(text, CInt(decimals))
+        End If
+        Return text
+    End Function
+End Module

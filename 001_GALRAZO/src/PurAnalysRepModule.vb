@@ -1,0 +1,423 @@
+Imports ADODB
+
+Partial Public Class PurAnalysRepModule
+
+    ''' <summary>
+    ''' Fills MastList with one row per purchased item from tran2. Each row shows name, HSN code,
+    ''' unit and quantity, and optionally price/amount, GST and voucher count. Running totals are
+    ''' kept in Throw_Total_Footer at the same index as each cell.
+    ''' </summary>
+    Public Sub loadPurchaseItemWiseStandardDateVoucherWise(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ValueType As String
+        Dim Account As Object
+        Dim SqlQuery As String
+        Dim Dsr As Recordset
+        Dim Colm_Value14 As Object
+        Dim Item As ListViewItem, ArrVal() As String
+        Dim Fields As Object = 0
+        Dim I As Integer
+        Dim AllAccountList As String
+
+        ' A second call while refresh is checked and a load has already begun only raises the
+        ' abort flags and returns. The running loop sees reportAbort and stops. Any other call
+        ' marks the report as loaded.
+        If RefreshReport.Checked And ReportReload Then
+            GlobalVars.tmpentercnt = True
+            GlobalVars.reportAbort = True
+            PrgressBar.Visible = False
+            Application.DoEvents()
+            Exit Sub
+        Else
+            ReportReload = True
+        End If
+
+        LableHading.Text = "Standard - Date/Voucher - Wise"
+
+        AllAccountList = ""
+        ' This list is only built for group selection. The queries append "-1" after it, so it
+        ' must be empty or end in a separator for the IN list to parse.
+        If ReportFilters(3) = "GROUP" Then AllAccountList = gbLedgerGroupList(ReportFilters(4), False)
+
+        MastList.Items.Clear()
+        MastList.Columns.Clear()
+        MastList.Refresh()
+
+        Call BlankHeaderFooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+
+        Dsr = New Recordset
+
+        MastList.Columns.Add("Item Name", 280, HorizontalAlignment.Left)
+        MastList.Columns.Add("Hsncode", 150, HorizontalAlignment.Left)
+        MastList.Columns.Add("Unit", 140, HorizontalAlignment.Left)
+        MastList.Columns.Add("Qty", 140, HorizontalAlignment.Right)
+        ' Columns are added in the same order as the cells are filled in the loop. When a flag is
+        ' changed here, the matching cell block must change with it.
+        If ReportFilters(16) = "Y" Then
+            MastList.Columns.Add("Price", 140, HorizontalAlignment.Right)
+            MastList.Columns.Add("Amount", 140, HorizontalAlignment.Right)
+        End If
+        If GlobalVars.Comp_GSTType <> "VAT" Then
+            MastList.Columns.Add("GST amt", 140, HorizontalAlignment.Left)
+        Else
+            MastList.Columns.Add("Vat amt ", 140, HorizontalAlignment.Left)
+        End If
+
+        If ReportFilters(18) = "Y" Then MastList.Columns.Add("No. of Vch", 140, HorizontalAlignment.Right)
+
+        setListViewColWidth(MastList)
+
+        MastList.View = View.Details
+        MastList.GridLines = True
+        MastList.FullRowSelect = True
+
+        addReportListName("PurchaseItemWiseStandardDateVoucherWise", MastList)
+
+        ' There are sixteen slots, and at most eight cells are used per row. Slots 0 to 12 are
+        ' cleared for each record.
+        ReDim ArrVal(15)
+
+        Call BlankHeaderFooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+
+
+        MastList.BeginUpdate()
+
+        If ReportFilters(0) = "ONE" Then
+            Lbl_Header2.Text = "Item Name : " & ReportFilters(2)
+        ElseIf ReportFilters(0) = "GROUP" Then
+            Lbl_Header2.Text = "Item Group : " & ReportFilters(1)
+        ElseIf ReportFilters(0) = "ALL" Then
+            Lbl_Header2.Text = "Item : All Items "
+        ElseIf ReportFilters(0) = "SELECTED" Then
+            Lbl_Header2.Text = "Item : Selected "
+        ElseIf ReportFilters(0) = "CATEGORY" Then
+            Lbl_Header2.Text = "Item Category : " & ReportFilters(2)
+        End If
+
+        If ReportFilters(3) = "ONE" Then
+            Lbl_Header4.Text = "Account Name : " & ReportFilters(5)
+            ' Account is a bare "in (...)" fragment. It goes after "PartyCode " in the GSTSummary
+            ' subqueries only. The tran2 rows get their account filter from the block further
+            ' down.
+            Account = " in (select code from master1 where Name ='" & Replace(ReportFilters(5) & "", "'", "''") & "' and mastertype = 2)"
+        ElseIf ReportFilters(3) = "GROUP" Then
+            Lbl_Header4.Text = "Account Group : " & ReportFilters(4)
+            Account = " in (select code from master1 where mastertype=2 and parentgrp in (" & AllAccountList & " -1 ))"
+        ElseIf ReportFilters(3) = "ALL" Then
+            Lbl_Header4.Text = "Account : All Accounts "
+            Account = " in (select code from master1 where  mastertype = 2)"
+        ElseIf ReportFilters(3) = "SELECTED" Then
+            Lbl_Header4.Text = "Account : Selected "
+            Account = "in (" & GlobalVars.TempSelectedAccount & ")"
+        End If
+
+
+        If ReportFilters(6) = "ONE" Then
+            Lbl_Header3.Text = "MC Name : " & ReportFilters(8)
+        ElseIf ReportFilters(6) = "GROUP" Then
+            Lbl_Header3.Text = "MC Group : " & ReportFilters(7)
+        ElseIf ReportFilters(6) = "ALL" Then
+            Lbl_Header3.Text = "MC : All MCs "
+        ElseIf ReportFilters(6) = "SELECTED" Then
+            Lbl_Header3.Text = "MC : Selected "
+        End If
+
+        If ReportFilters(9) = "Date-Wise" Then
+            If GlobalVars.Comp_CompanyDateType = DateForm Then
+                Lbl_Header5.Text = "Date From : " & Show_Date(CDate(ReportFilters(11))) & " To : " & Show_Date(CDate(ReportFilters(13)))
+            Else
+                Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(11)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(13)), "dd-MM-yyyy")
+            End If
+        Else
+            If GlobalVars.Comp_CompanyDateType = DateForm Then
+                Lbl_Header5.Text = "Vch No. From : " & ReportFilters(10) & " To : " & ReportFilters(12)
+            Else
+                Lbl_Header5.Text = "Vch No. From : " & Format(ReportFilters(10), "") & " To : " & Format(ReportFilters(12), "")
+            End If
+        End If
+        ' Picks the column summed into amt. That amt feeds both the Amount cell and the derived
+        ' price.
+        If ReportFilters(14) = "Item Basic Amount" Then
+            ValueType = "v45"
+        Else
+            ValueType = "v151"
+        End If
+
+        Dim ItemIGST As Double
+        Dim ItemCGST As Double
+        Dim ItemSGST As Double
+        Dim VchIGST As Double
+        Dim VchCGST As Double
+        Dim VchSGST As Double
+        Dim ItemTotalGST As Double
+
+        ItemIGST = 0
+        ItemCGST = 0
+        ItemSGST = 0
+        VchIGST = 0
+        VchCGST = 0
+        VchSGST = 0
+        ItemTotalGST = 0
+
+        ' The correlated GSTSummary sums always use the date range from filters 11 and 13, even
+        ' when the rows are limited by voucher number. Their party filter comes from Account.
+        SqlQuery = " SELECT   mastercode1,sum(" & ValueType & ") as amt , count(vchcode) as vchcount  , sum(v15) as igst , sum(v16) as cgst  , sum(v17) as sgst, sum(v45) as itembasicamt,sum(v151) as Cogs,  "
+        SqlQuery = SqlQuery & "  (select T5 from master1 as m where m.code=tran2.mastercode1) as hsncode,"
+        SqlQuery = SqlQuery & "(select sum(IGSTAMT)  from  GSTSummary where GSTSummary.Itemcode= tran2.mastercode1 and dated >= " & Save_Date(CDate(ReportFilters(11)), 0, False) & "  and dated <= " & Save_Date(CDate(ReportFilters(13)), 0, False) & " and PartyCode " & Account & "  ) as VIgst,"
+        SqlQuery = SqlQuery & "(select sum(CGSTAMT)  from  GSTSummary where GSTSummary.Itemcode= tran2.mastercode1 and dated >= " & Save_Date(CDate(ReportFilters(11)), 0, False) & "  and dated <= " & Save_Date(CDate(ReportFilters(13)), 0, False) & " and PartyCode " & Account & "  ) as VCgst,"
+        SqlQuery = SqlQuery & "(select sum(SGSTAMT)  from  GSTSummary where GSTSummary.Itemcode= tran2.mastercode1 and dated >= " & Save_Date(CDate(ReportFilters(11)), 0, False) & "  and dated <= " & Save_Date(CDate(ReportFilters(13)), 0, False) & " and PartyCode " & Account & "  ) as VSgst"
+
+        ' The unit option picks both the quantity column and where the unit name comes from.
+        ' "Main" uses v145 with tran2.v4, "Sub" uses v147 with the item's v8, and anything else
+        ' uses v146 with the item's v4.
+        If ReportFilters(15) = "Main" Then
+            SqlQuery = SqlQuery & " ,sum(v145) as qty , (select m.name from master1 as m where m.code in(tran2.v4))as unit "
+        ElseIf ReportFilters(15) = "Sub" Then
+            SqlQuery = SqlQuery & " ,sum(v147) as qty , (select name from master1 where code in  (select v8 from master1 where code=tran2.mastercode1))as unit "
+        Else
+            SqlQuery = SqlQuery & " ,sum(v146) as qty , (select name from master1 where code in  (select v4 from master1 as m1 where m1.code=tran2.mastercode1)) as unit "
+        End If
+        ' A "]" inside the bracketed column name is doubled so that the identifier stays closed.
+        SqlQuery = SqlQuery & " ,(select [" & Replace(ReportFilters(14) & "", "]", "]]") & "] from master1 where code in(tran2.mastercode1)) as itemname  "
+
+        ' Only rows with trantype 1 and vchtype 2 or 10 are counted.
+        SqlQuery = SqlQuery & " from tran2 where trantype=1  and vchtype in(2,10) "
+
+        If ReportFilters(9) = "Date-Wise" Then
+            SqlQuery = SqlQuery & " and dated >= " & Save_Date(CDate(ReportFilters(11)), 0, False) & "  and dated <= " & Save_Date(CDate(ReportFilters(13)), 0, False) & " "
+        Else
+            ' Voucher numbers are compared as text after trimming leading spaces, so "10" sorts
+            ' before "9". A range of "1" to "9" therefore also takes in "10" through "89".
+            SqlQuery = SqlQuery & " and ltrim(vchno)>='" & Replace(ReportFilters(10) & "", "'", "''") & "'  and  ltrim(vchno) <='" & Replace(ReportFilters(12) & "", "'", "''") & "' "
+        End If
+
+        If ReportFilters(0) = "ONE" Then
+            ' Single quotes are doubled so that names containing an apostrophe stay inside the SQL
+            ' literal.
+            SqlQuery = SqlQuery & " and mastercode1 in (select code from master1 where  mastertype=6  and (name='" & Replace(ReportFilters(2) & "", "'", "''") & "' or alias='" & Replace(ReportFilters(2) & "", "'", "''") & "') ) "
+        ElseIf ReportFilters(0) = "GROUP" Then
+            ' As with the account groups, "-1" closes the list, so the list returned here must be
+            ' empty or end in a separator.
+            SqlQuery = SqlQuery & " and mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & gbInventoryGroupList(ReportFilters(1)) & "-1)) "
+        ElseIf ReportFilters(0) = "ALL" Then
+            SqlQuery = SqlQuery & ""
+        ElseIf ReportFilters(0) = "SELECTED" Then
+            SqlQuery = SqlQuery & " and mastercode1 in (" & GlobalVars.TempSelectedItem & ") "
+        ElseIf ReportFilters(0) = "CATEGORY" Then
+            SqlQuery = SqlQuery & " and mastercode1 in (select mastercode from mastercategory where  catecode = " & MasterNo.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+        End If
+
+
+        ' "ALL" adds no account condition. Only "ONE" also limits the tran1 vouchers to vchtype 2.
+        If ReportFilters(3) = "ONE" Then
+            SqlQuery = SqlQuery & " and  vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and  (name='" & Replace(ReportFilters(5) & "", "'", "''") & "' or alias='" & Replace(ReportFilters(5) & "", "'", "''") & "')) and vchtype=2  )  "
+
+        ElseIf ReportFilters(3) = "GROUP" Then
+            SqlQuery = SqlQuery & " and  vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & AllAccountList & " -1 ) )) "
+        ElseIf ReportFilters(3) = "SELECTED" Then
+            SqlQuery = SqlQuery & " and  vchcode in (select vchcode  from tran1 where v1 in (" & GlobalVars.TempSelectedAccount & ")) "
+        End If
+        If ReportFilters(6) = "ONE" Then
+            SqlQuery = SqlQuery & " and  mastercode2 in (select code from master1 where  mastertype=11  and (name='" & Replace(ReportFilters(8) & "", "'", "''") & "' or alias='" & Replace(ReportFilters(8) & "", "'", "''") & "') ) "
+        ElseIf ReportFilters(6) = "GROUP" Then
+            SqlQuery = SqlQuery & "  and mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & gbMiscGroupList(ReportFilters(7)) & "-1)) "
+        ElseIf ReportFilters(6) = "ALL" Then
+            SqlQuery = SqlQuery & ""
+        ElseIf ReportFilters(6) = "SELECTED" Then
+            SqlQuery = SqlQuery & "  and mastercode2 in (" & GlobalVars.TempSelectedMC & ") "
+        End If
+        ' Grouping by v4 as well as by the item code gives an item one row for each distinct v4.
+        ' This grouping is also what lets the "Main" unit subquery refer to tran2.v4.
+        SqlQuery = SqlQuery & " group by mastercode1,v4 "
+        SqlQuery = SqlQuery & "  "
+        SqlQuery = SqlQuery & "  "
+        SqlQuery = SqlQuery & "  "
+
+        Dim IgstAmt As Double
+        Dim CgstAmt As Double
+
+        Dsr = ExecQuery.RunSqlQueryReturn(SqlQuery, 1)
+
+        Dim SGT As String
+        Dim VIT As String
+        IgstAmt = 0
+        CgstAmt = 0
+        SGT = ""
+        VIT = ""
+        TotalRecs = 1
+        While Dsr.EOF = False
+            ' Set by the re-entrant call above. Leaving here keeps the rows already added.
+            If GlobalVars.reportAbort = True Then Exit Sub
+            ' TotalRecs starts at 1, so the last record reaches 100. Record 3 of 40 gives 7.5,
+            ' which is stored as 8 in the Integer Value.
+            PrgressBar.Value = (TotalRecs / Dsr.RecordCount) * 100
+            TotalRecs = TotalRecs + 1
+
+            ArrVal(0) = ""
+            ArrVal(1) = ""
+            ArrVal(2) = ""
+            ArrVal(3) = ""
+            ArrVal(4) = ""
+            ArrVal(5) = ""
+            ArrVal(6) = ""
+            ArrVal(7) = ""
+            ArrVal(8) = ""
+            ArrVal(9) = ""
+            ArrVal(10) = ""
+            ArrVal(11) = ""
+            ArrVal(12) = ""
+            SGT = ""
+            ItemTotalGST = 0
+            ItemIGST = 0
+            ItemCGST = 0
+            ItemSGST = 0
+            VchIGST = 0
+            VchCGST = 0
+            VchSGST = 0
+            SGT = ""
+
+            IgstAmt = 0
+            CgstAmt = 0
+
+
+            Fields = 0
+
+            If IsDBNull(Dsr.Fields("Hsncode").Value) = False Then
+                SGT = Dsr.Fields("Hsncode").Value
+            End If
+            ArrVal(Fields) = Dsr.Fields("itemname").Value
+
+            Fields = Fields + 1
+            ArrVal(Fields) = SGT
+
+
+
+            Fields = Fields + 1
+            ArrVal(Fields) = Dsr.Fields("unit").Value
+
+            Fields = Fields + 1
+            ArrVal(Fields) = gbFormatValue(Dsr.Fields("qty").Value, 2)
+            ' A blank footer slot is seeded with 0 because CDbl fails on an empty string. The
+            ' running total is kept as text and parsed again on every row.
+            If Len(Trim(Throw_Total_Footer(Fields))) = 0 Then Throw_Total_Footer((Fields)) = 0
+
+            Throw_Total_Footer(Fields) = gbFormatValue(CDbl(Throw_Total_Footer(Fields)) + (Dsr.Fields("qty").Value), 2)
+
+            Fields = Fields + 1
+
+            If ReportFilters(16) = "Y" Then
+                ' Zero quantity shows a price of 0 instead of dividing by zero. Otherwise the
+                ' price is amt / qty, so 1500 / 12 gives 125. The price footer adds up the per-row
+                ' prices; it is not an average.
+                If Dsr.Fields("qty").Value <> 0 Then
+                    Colm_Value14 = (Dsr.Fields("amt").Value / Dsr.Fields("qty").Value)
+                    ArrVal(Fields) = gbFormatValue(Colm_Value14, 2)
+                    If Len(Trim(Throw_Total_Footer(Fields))) = 0 Then
+                        Throw_Total_Footer(Fields) = 0
+                    End If
+                    Throw_Total_Footer(Fields) = gbFormatValue(CDbl(Throw_Total_Footer(Fields)) + Colm_Value14, 2)
+                    Fields = Fields + 1
+                Else
+                    Colm_Value14 = 0
+                    ArrVal(Fields) = gbFormatValue(Colm_Value14, 2)
+                    If Len(Trim(Throw_Total_Footer(Fields))) = 0 Then
+                        Throw_Total_Footer(Fields) = 0
+                    End If
+                    Throw_Total_Footer(Fields) = gbFormatValue(CDbl(Throw_Total_Footer(Fields)) + Colm_Value14, 2)
+                    Fields = Fields + 1
+                End If
+                ArrVal(Fields) = gbFormatValue(Dsr.Fields("amt").Value, 2)
+                If Len(Trim(Throw_Total_Footer(Fields))) = 0 Then Throw_Total_Footer((Fields)) = 0
+
+                Throw_Total_Footer(Fields) = gbFormatValue(CDbl(Throw_Total_Footer(Fields)) + Dsr.Fields("amt").Value, 2)
+                Fields = Fields + 1
+
+            End If
+
+
+            If ReportFilters(17) = "Y" Then
+                ItemTotalGST = 0
+                ItemIGST = 0
+                ItemCGST = 0
+                ItemSGST = 0
+                VchIGST = 0
+                VchCGST = 0
+                VchSGST = 0
+
+                If IsDBNull(Dsr.Fields("igst").Value) = False Then
+                    ItemIGST = Dsr.Fields("igst").Value
+                End If
+
+                If IsDBNull(Dsr.Fields("cgst").Value) = False Then
+                    ItemCGST = Dsr.Fields("cgst").Value
+                End If
+
+                If IsDBNull(Dsr.Fields("sgst").Value) = False Then
+                    ItemSGST = Dsr.Fields("sgst").Value
+                End If
+
+                If IsDBNull(Dsr.Fields("VIgst").Value) = False Then
+                    VchIGST = Dsr.Fields("VIgst").Value
+                End If
+
+
+                If IsDBNull(Dsr.Fields("VCgst").Value) = False Then
+                    VchCGST = Dsr.Fields("VCgst").Value
+                End If
+                If IsDBNull(Dsr.Fields("VSgst").Value) = False Then
+                    VchSGST = Dsr.Fields("VSgst").Value
+                End If
+                ItemTotalGST = ItemIGST + ItemCGST + ItemSGST + VchIGST + VchCGST + VchSGST
+
+                ' A negative GST total is shown as positive, and the footer adds that positive
+                ' value. For example, -18.40 is shown as 18.40 and adds 18.40 to the total.
+                If ItemTotalGST < 0 Then
+                    ArrVal(Fields) = gbFormatValue(ItemTotalGST * -1, 2)
+                    If Len(Trim(Throw_Total_Footer(Fields))) = 0 Then Throw_Total_Footer((Fields)) = 0
+
+                    Throw_Total_Footer(Fields) = gbFormatValue(CDbl(Throw_Total_Footer(Fields)) + (ItemTotalGST * -1), 2)
+                    Fields = Fields + 1
+                Else
+                    ArrVal(Fields) = gbFormatValue(ItemTotalGST, 2)
+                    If Len(Trim(Throw_Total_Footer(Fields))) = 0 Then Throw_Total_Footer((Fields)) = 0
+
+                    Throw_Total_Footer(Fields) = gbFormatValue(CDbl(Throw_Total_Footer(Fields)) + ItemTotalGST, 2)
+                    Fields = Fields + 1
+                End If
+            End If
+
+            If ReportFilters(18) = "Y" Then
+                ArrVal(Fields) = gbFormatValue(Dsr.Fields("vchcount").Value, 2)
+                If Len(Trim(Throw_Total_Footer(Fields))) = 0 Then Throw_Total_Footer((Fields)) = 0
+
+                Throw_Total_Footer(Fields) = gbFormatValue(CDbl(Throw_Total_Footer(Fields)) + (Dsr.Fields("vchcount").Value), 2)
+                Fields = Fields + 1
+            End If
+
+
+            PostListViewValueArrange(MastList, ArrVal, 0, 1, 1, 1, Dsr.Fields("mastercode1").Value)
+
+
+            Item = New ListViewItem(ArrVal)
+            ' Tag format: "DateVchItemTransPurc;<item name>;" followed by filters 3 through
+            ' Count-2, each ending in ";". The last filter is not included.
+            Item.Tag = "DateVchItemTransPurc" & ";" & MasterNo.MasterCode2Name(Dsr.Fields("mastercode1").Value) & ";"
+            For I = 3 To ReportFilters.Count - 2
+                Item.Tag = Item.Tag & ReportFilters(I) & ";"
+            Next
+            MastList.Items.Add(Item)
+
+            Dsr.MoveNext()
+        End While
+
+        MastList.EndUpdate()
+
+        ' A completed load ends with the same flags as the abort path: reportAbort is True and the
+        ' progress bar is hidden.
+        GlobalVars.tmpentercnt = True
+        GlobalVars.reportAbort = True
+        PrgressBar.Visible = False
+        Application.DoEvents()
+
+    End Sub
+
+End Class

@@ -1,0 +1,285 @@
+Imports GALRAZO
+Imports ADODB
+Imports System.Data.OleDb
+Imports System.Data.SqlClient
+Imports System.Management
+Imports System.Runtime.InteropServices
+
+Imports Microsoft
+Imports Microsoft.Win32
+
+Namespace Global.SalesmanReports
+Partial Public Class CompanyInfo
+    ''' <summary>
+    ''' Company record. The BranchComp_ fields repeat the main company fields for the branch, so a
+    ''' field added on one side usually needs its twin.
+    ''' </summary>
+    Public Structure udtCompanyInfo
+        Dim Name As String
+        Dim PrintName As String
+        Dim ShortName As String
+        Dim Country As String
+        Dim State As String
+        Dim StateCode As Long
+        Dim CountryCode As Long
+        Dim FYBegin As Date
+        Dim BooksFrom As Date
+        Dim FirstFYDate As Date
+        Dim FirstFYDate_Roman As Date
+        Dim FYBegin_Roman As Date
+        Dim BooksFrom_Roman As Date
+        Dim NepaliCompany As Boolean
+        Dim CompanyDateType As String
+        Dim CurrSymbol As String
+        Dim CurrString As String
+        Dim CurrSubString As String
+        Dim CurrFont As String
+        Dim CurrChar As String
+        Dim Add1 As String
+        Dim Add2 As String
+        Dim Add3 As String
+        Dim Add4 As String
+        Dim CIN As String
+        Dim PAN As String
+        Dim TelNo As String
+        Dim Email As String
+        Dim Fax As String
+        Dim EnableGST As Boolean
+        Dim EnableCess As Boolean
+        Dim EnableACess As Boolean
+        Dim GSTIN As String
+        Dim TIN As String
+        Dim GSTType As String
+        Dim CessCaption As String
+        Dim ACessCaption As String
+        Dim TypeDealer As String
+        Dim TaxRate1 As Double
+        Dim TaxRate2 As Double
+        Dim EnableTDS As Boolean
+        Dim EnableTCS As Boolean
+        Dim EnableTANNo As Boolean
+        Dim EnableTDSTCS As Boolean
+        Dim EnableSheCess As Boolean
+        Dim PayCategry As String
+        Dim CurrFormat As String
+        Dim TANNo As String
+        Dim TDSCircle As String
+        Dim UTState As Boolean
+        Dim FYSrNo As Integer
+        Dim BranchComp_Name As String
+        Dim BranchComp_PrintName As String
+        Dim BranchComp_ShortName As String
+        Dim BranchComp_Country As String
+        Dim BranchComp_State As String
+        Dim BranchComp_StateCode As Long
+        Dim BranchComp_CountryCode As Long
+        Dim BranchComp_Add1 As String
+        Dim BranchComp_Add2 As String
+        Dim BranchComp_Add3 As String
+        Dim BranchComp_Add4 As String
+        Dim BranchComp_CIN As String
+        Dim BranchComp_PAN As String
+        Dim BranchComp_TelNo As String
+        Dim BranchComp_Email As String
+        Dim BranchComp_Fax As String
+        Dim BranchComp_EnableGST As Boolean
+        Dim BranchComp_EnableCess As Boolean
+        Dim BranchComp_EnableACess As Boolean
+        Dim BranchComp_GSTIN As String
+        Dim BranchComp_TIN As String
+        Dim BranchComp_GSTType As String
+        Dim BranchComp_CessCaption As String
+        Dim BranchComp_ACessCaption As String
+        Dim BranchComp_TypeDealer As String
+        Dim BranchComp_TANNo As String
+    End Structure
+
+    ''' <summary>
+    ''' Any failure is silently skipped. The two values go to separate globals, and srno lands in
+    ''' glPrintCopyNoCode, which CurrentPrintCopyNumber also writes; whichever runs last wins.
+    ''' </summary>
+    Public Function SetPrintFormatCode(ByRef mastercode As Long, ByRef srno As Long)
+        On Error Resume Next
+        Database.glPrintCopyNoCode = srno
+        Database.glPrintMasterCode = mastercode
+    End Function
+
+    Public Function ActiveMasterSYSDatabase(ByRef CurrentDBPath As String) As Boolean
+        On Error GoTo Err_Active
+        ActiveMasterSYSDatabase = False
+
+        ' State 1 means open. ADO will not take a new ConnectionString while the connection is
+        ' open, so it must be closed first.
+        If Database.CompanyConnection.State = 1 Then Database.CompanyConnection.Close()
+        Database.CompanyConnection.ConnectionString = CurrentDBPath
+        Database.CompanyConnection.Open()
+        ActiveMasterSYSDatabase = True
+        Exit Function
+Err_Active:
+        ActiveMasterSYSDatabase = False
+    End Function
+
+    ''' <summary>
+    ''' Returns its argument unchanged. With no argument, the copy number resets to 0.
+    ''' </summary>
+    Public Function CurrentPrintCopyNumber(Optional ByRef CopyNumber As Integer = 0) As Integer
+        CurrentPrintCopyNumber = CopyNumber
+        Database.glPrintCopyNoCode = CopyNumber
+    End Function
+
+    Public Function CurrentPageNumber(Optional ByRef PageNumber As Integer = 0) As Integer
+        CurrentPageNumber = PageNumber
+        Database.giclassPageNo = PageNumber
+    End Function
+
+    ''' <summary>
+    ''' The String is converted implicitly to Integer. Non-numeric text raises an error, and there
+    ''' is no handler here to catch it.
+    ''' </summary>
+    Public Function CurrentPrintPageNumber(ByRef PageNumber As String) As Integer
+        CurrentPrintPageNumber = PageNumber
+        Database.CurrentPage = PageNumber
+    End Function
+    Public Function PrintTotalPagestoPrint(ByRef PageNumber As String) As Integer
+        PrintTotalPagestoPrint = PageNumber
+        'Total No. Pages To Print
+        Database.TotalPages = PageNumber
+    End Function
+
+    ''' <summary>
+    ''' Returns True only after both ADO connections and the recordset setup succeed. Any error
+    ''' shows a message and returns False, and connections opened before the error stay as they are.
+    ''' </summary>
+    Public Function ActiveDatase(ByRef CurrentDBPath As String, ByRef CurrentDBFYPath As String, Optional ByRef KPModel As String = "Acc_Model", Optional ByRef IDMSql As String = "") As Boolean
+        On Error GoTo ConnectErr
+
+        Dim myRegModel As String
+        Dim ConX As OleDbConnection
+        Dim ConXA As SqlConnection
+        Dim myRegKey As Guid
+
+        ActiveDatase = False
+        'server connection
+        myRegKey = New Guid("00000514-0000-0010-8000-00AA006D2EA4")
+        ' Each call replaces both connection objects with new ones created from the CLSID, so the
+        ' State checks below test the new objects.
+        Database.CompanyConnection = Activator.CreateInstance(System.Runtime.InteropServices.Marshal.GetTypeFromCLSID(myRegKey))
+        myRegKey = New Guid("00000514-0000-0010-8000-00AA006D2EA4")
+        Database.Connection2 = Activator.CreateInstance(System.Runtime.InteropServices.Marshal.GetTypeFromCLSID(myRegKey))
+
+        If Database.CompanyConnection.State = 1 Then Database.CompanyConnection.Close()
+        If Database.Connection2.State = 1 Then Database.Connection2.Close()
+
+        Database.ActiveModel = KPModel
+
+        ' If the key is missing, GetValue returns Nothing and CStr gives "", which takes the
+        ' non-Acc_Model branches below. KPModel is stored above but does not choose the branch.
+        myRegModel = CStr(Registry.GetValue("HKEY_CURRENT_USER\DollarERP\", "StringModel", vbNullString))
+
+        Call FormatDatabaseOpenString(CurrentDBPath)
+        Database.CompanyConnection.ConnectionString = CurrentDBPath
+        Call FormatDatabaseOpenString(Database.CompanyConnection.ConnectionString)
+        ' ADO counts this timeout in seconds.
+        Database.CompanyConnection.ConnectionTimeout = 100000
+        Database.CompanyConnection.Open()
+
+        Call FormatDatabaseOpenString(CurrentDBFYPath)
+        Database.Connection2.ConnectionString = CurrentDBFYPath
+        Call FormatDatabaseOpenString(Database.Connection2.ConnectionString)
+        Database.Connection2.ConnectionTimeout = 100000
+        Database.Connection2.Open()
+
+        ' Under Acc_Model, cnxx reuses the financial-year connection string through OleDb.
+        If myRegModel = "Acc_Model" Then
+            ConX = New System.Data.OleDb.OleDbConnection
+            Database.cnxx = ConX
+            If Database.cnxx.State = ConnectionState.Open Then Database.cnxx.Close()
+            Database.cnxx.ConnectionString = Database.Connection2.ConnectionString
+            Database.cnxx.Open()
+        Else
+            ' With an empty IDMSql, cnxx is neither replaced nor opened.
+            If IDMSql <> "" Then
+                ConXA = New System.Data.SqlClient.SqlConnection
+                Database.cnxx = ConXA
+                If Database.cnxx.State = ConnectionState.Open Then Database.cnxx.Close()
+                Database.cnxx.ConnectionString = IDMSql
+                Database.cnxx.Open()
+            End If
+        End If
+
+        If myRegModel = "Acc_Model" Then
+            ' The path must end in a 4-digit year followed by 4 more characters. For example,
+            ' "...2023.mdb" gives "2023" and then "23"+1, which yields "2023-24". Non-numeric text
+            ' raises and goes to ConnectErr.
+            Database.gstrFYEAR = Left(Right(CurrentDBFYPath, 8), 4) & "-" & CStr(Right(Left(Right(CurrentDBFYPath, 8), 4), 2) + 1)
+        Else
+            ' The path must end in the year itself. For example, "...2023" gives "2023-" plus
+            ' Val("23")+1, which yields "2023-24".
+            Database.gstrFYEAR = Right(CurrentDBFYPath, 4) & "-" & Val(Right(CurrentDBFYPath, 2)) + 1
+        End If
+
+        Call FormatDatabaseOpenString(Database.gstrFYEAR)
+        Database.Recordset2.CursorLocation = CursorLocationEnum.adUseClient
+        Database.rsCompInfo.CursorLocation = CursorLocationEnum.adUseClient
+        Database.rsSysRptHeading.CursorLocation = CursorLocationEnum.adUseClient
+        Database.rsSysFYCompInfo.CursorLocation = CursorLocationEnum.adUseClient
+        Call FormatDatabaseOpenString("Done")
+        ActiveDatase = True
+        Exit Function
+ConnectErr:
+        ActiveDatase = False
+        MsgBox(Err.Description, MsgBoxStyle.OkOnly, 445)
+    End Function
+
+    ''' <summary>
+    ''' Only records the two paths. It opens nothing and never sets its result, so it returns False.
+    ''' </summary>
+    Public Function Sql_ConnectionString(ByRef CurrentDBPath As String, ByRef CurrentDBFYPath As String, Optional ByRef KPModel As String = "Acc_Model") As Boolean
+        Database.gstrCurrentDBPath = CurrentDBPath
+        Database.gstrCurrentDBFYPath = CurrentDBFYPath
+    End Function
+
+    Public Function DeActiveDatase() As Boolean
+        On Error GoTo Err_Active
+        DeActiveDatase = False
+
+        ' The connections are closed in this order. The first failure jumps to Err_Active, which
+        ' leaves the later ones untouched and returns False.
+        If Database.CompanyConnection.State = 1 Then Database.CompanyConnection.Close()
+        If Database.Connection2.State = 1 Then Database.Connection2.Close()
+        If Database.cnSysSqlFYMasterV21.State = 1 Then Database.cnSysSqlFYMasterV21.Close()
+        If Database.cnSysSql_GenSysMasterV21.State = 1 Then Database.cnSysSql_GenSysMasterV21.Close()
+        If Database.cnxx.State = ConnectionState.Open Then Database.cnxx.Close()
+
+        DeActiveDatase = True
+        Exit Function
+Err_Active:
+        DeActiveDatase = False
+    End Function
+
+    Public Function DeActiveTempDatase() As Boolean
+        On Error GoTo Err_Active
+        DeActiveTempDatase = False
+
+        If Database.cnSysSql_GenSysMasterV21.State = 1 Then Database.cnSysSql_GenSysMasterV21.Close()
+
+        DeActiveTempDatase = True
+        Exit Function
+Err_Active:
+        DeActiveTempDatase = False
+    End Function
+
+    Public Function DeActiveTemLicence() As Boolean
+        On Error GoTo Err_Active
+        DeActiveTemLicence = False
+
+        If Database.cnSysGenLic_SqlMasterV21.State = 1 Then Database.cnSysGenLic_SqlMasterV21.Close()
+
+        DeActiveTemLicence = True
+        Exit Function
+Err_Active:
+        DeActiveTemLicence = False
+    End Function
+
+End Class
+End Namespace
