@@ -8,7 +8,6 @@ Imports System.Runtime.InteropServices
 Imports Microsoft
 Imports Microsoft.Win32
 
-Namespace Global.SalesmanReports
 Partial Public Class CompanyInfo
     ''' <summary>
     ''' Company record. The BranchComp_ fields repeat the main company fields for the branch, so a
@@ -282,4 +281,4 @@ Err_Active:
     End Function
 
 End Class
-End Namespace
+

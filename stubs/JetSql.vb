@@ -1,0 +1,190 @@
+' Part of the ADODB stand-in: maps the Jet (Access) SQL that the program sends onto SQLite.
+' The program's SQL stays as written; what SQLite lacks is supplied here: Jet's functions as
+' SQLite functions, TOP n as LIMIT n, #date# and 'dd-MMM-yyyy' literals as ISO text, True/False
+' as Jet's -1/0, and the * and ? wildcards of LIKE.
+Imports System.Collections.Generic
+Imports System.Text
+Imports System.Text.RegularExpressions
+Imports Mono.Data.Sqlite
+
+Namespace ADODB
+
+    Public Module JetSql
+        Private _registered As Boolean
+
+        ''' <summary>The file a Jet (or SQLite) connection string names in its Data Source.</summary>
+        Public Function DataSource(ByVal connectionString As String) As String
+            For Each part As String In connectionString.Split(";"c)
+                Dim kv() As String = part.Split(New Char() {"="c}, 2)
+                If kv.Length = 2 AndAlso String.Equals(kv(0).Trim(), "Data Source", StringComparison.OrdinalIgnoreCase) Then
+                    Return kv(1).Trim().Trim(""""c).Replace("\"c, "/"c)
+                End If
+            Next
+            Throw New ArgumentException("The connection string names no Data Source: " & connectionString)
+        End Function
+
+        Friend Function OpenFile(ByVal file As String) As SqliteConnection
+            If Not _registered Then
+                For Each t As Type In GetType(JetSql).Assembly.GetTypes()
+                    If t.IsSubclassOf(GetType(SqliteFunction)) Then SqliteFunction.RegisterFunction(t)
+                Next
+                _registered = True
+            End If
+            Dim cn As New SqliteConnection("Data Source=" & file & ";Version=3;DateTimeFormat=ISO8601")
+            cn.Open()
+            Return cn
+        End Function
+
+        Friend Function ReturnsRows(ByVal sql As String) As Boolean
+            Dim s As String = sql.TrimStart(" "c, "("c, vbTab(0), vbCr(0), vbLf(0)).ToUpperInvariant()
+            Return s.StartsWith("SELECT") AndAlso Not Regex.IsMatch(sql, "\bINTO\s+\[?\w+\]?\s+FROM\b", RegexOptions.IgnoreCase)
+        End Function
+
+        ''' <summary>Replaces each ? placeholder outside quotes by @p0, @p1, ...</summary>
+        Friend Function BindPositional(ByVal sql As String, ByVal params As List(Of Parameter)) As String
+            If params Is Nothing OrElse params.Count = 0 Then Return sql
+            Dim sb As New StringBuilder, n As Integer = 0, inQuote As Boolean
+            For Each c As Char In sql
+                If c = "'"c Then inQuote = Not inQuote
+                If c = "?"c AndAlso Not inQuote Then
+                    sb.Append("@p" & n) : n += 1
+                Else
+                    sb.Append(c)
+                End If
+            Next
+            Return sb.ToString()
+        End Function
+
+        Private ReadOnly MonthDate As New Regex("^(\d{1,2})[-/ ]([A-Za-z]{3})[-/ ](\d{4})(?:\s+(\d{1,2}):(\d{2})(?::(\d{2}))?\s*([AP]M)?)?$", RegexOptions.IgnoreCase)
+
+        ''' <summary>A Jet date text (dd-MMM-yyyy, with or without a time) as SQLite's ISO text, else Nothing.</summary>
+        Public Function IsoDate(ByVal text As String) As String
+            Dim t As String = text.Trim()
+            Dim d As DateTime
+            Dim m As Match = MonthDate.Match(t)
+            If m.Success Then
+                If Not DateTime.TryParseExact(m.Groups(1).Value & "-" & m.Groups(2).Value & "-" & m.Groups(3).Value, "d-MMM-yyyy", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, d) Then Return Nothing
+                If m.Groups(4).Success Then
+                    Dim h As Integer = CInt(m.Groups(4).Value) Mod 24
+                    If m.Groups(7).Success AndAlso m.Groups(7).Value.ToUpperInvariant() = "PM" AndAlso h < 12 Then h += 12
+                    If m.Groups(7).Success AndAlso m.Groups(7).Value.ToUpperInvariant() = "AM" AndAlso h = 12 Then h = 0
+                    d = d.AddHours(h).AddMinutes(CInt(m.Groups(5).Value))
+                    If m.Groups(6).Success Then d = d.AddSeconds(CInt(m.Groups(6).Value))
+                End If
+                Return d.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
+            End If
+            Return Nothing
+        End Function
+
+        ''' <summary>Maps one Jet statement onto SQLite.</summary>
+        Public Function Translate(ByVal sql As String) As String
+            Dim sb As New StringBuilder
+            Dim i As Integer = 0
+            Dim top As String = Nothing
+            While i < sql.Length
+                Dim c As Char = sql(i)
+                If c = "'"c OrElse c = """"c Then
+                    ' a quoted text: copy it, turning a date literal into ISO text
+                    Dim j As Integer = i + 1
+                    Dim lit As New StringBuilder
+                    While j < sql.Length
+                        If sql(j) = c Then
+                            If j + 1 < sql.Length AndAlso sql(j + 1) = c Then
+                                lit.Append(c) : j += 2 : Continue While
+                            End If
+                            Exit While
+                        End If
+                        lit.Append(sql(j)) : j += 1
+                    End While
+                    Dim iso As String = IsoDate(lit.ToString())
+                    If iso IsNot Nothing Then
+                        sb.Append("'" & iso & "'")
+                    Else
+                        sb.Append("'" & lit.ToString().Replace("'", "''") & "'")
+                    End If
+                    i = j + 1
+                ElseIf c = "#"c Then
+                    Dim j As Integer = sql.IndexOf("#"c, i + 1)
+                    Dim iso As String = If(j > i, IsoDate(sql.Substring(i + 1, j - i - 1)), Nothing)
+                    If iso Is Nothing AndAlso j > i Then
+                        Dim d As DateTime
+                        If DateTime.TryParse(sql.Substring(i + 1, j - i - 1), Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, d) Then iso = d.ToString("yyyy-MM-dd HH:mm:ss")
+                    End If
+                    If iso Is Nothing Then
+                        sb.Append(c) : i += 1
+                    Else
+                        sb.Append("'" & iso & "'") : i = j + 1
+                    End If
+                ElseIf c = "["c Then
+                    Dim j As Integer = sql.IndexOf("]"c, i + 1)
+                    If j < 0 Then j = sql.Length - 1
+                    sb.Append(sql, i, j - i + 1) : i = j + 1
+                Else
+                    sb.Append(c) : i += 1
+                End If
+            End While
+            Dim s As String = sb.ToString()
+            s = MapWords(s)
+            Return s
+        End Function
+
+        Private ReadOnly TopN As New Regex("\bSELECT(\s+DISTINCT)?\s+TOP\s+(\d+)\s", RegexOptions.IgnoreCase)
+
+        ''' <summary>Keyword-level mappings, applied outside quoted text and [names].</summary>
+        Private Function MapWords(ByVal s As String) As String
+            ' split into pieces that are quoted text or [names], and plain SQL between them
+            Dim parts As New List(Of String)
+            Dim plain As New List(Of Boolean)
+            Dim i As Integer = 0, startPlain As Integer = 0
+            While i < s.Length
+                Dim c As Char = s(i)
+                If c = "'"c OrElse c = "["c Then
+                    If i > startPlain Then parts.Add(s.Substring(startPlain, i - startPlain)) : plain.Add(True)
+                    Dim j As Integer = i + 1
+                    If c = "'"c Then
+                        While j < s.Length
+                            If s(j) = "'"c Then
+                                If j + 1 < s.Length AndAlso s(j + 1) = "'"c Then j += 2 : Continue While
+                                Exit While
+                            End If
+                            j += 1
+                        End While
+                    Else
+                        j = s.IndexOf("]"c, i + 1)
+                        If j < 0 Then j = s.Length - 1
+                    End If
+                    parts.Add(s.Substring(i, Math.Min(j, s.Length - 1) - i + 1)) : plain.Add(False)
+                    i = j + 1 : startPlain = i
+                Else
+                    i += 1
+                End If
+            End While
+            If startPlain < s.Length Then parts.Add(s.Substring(startPlain)) : plain.Add(True)
+
+            For k As Integer = 0 To parts.Count - 1
+                If Not plain(k) Then
+                    ' LIKE patterns: Jet's * and ? wildcards
+                    If parts(k).StartsWith("'") AndAlso k > 0 AndAlso plain(k - 1) AndAlso Regex.IsMatch(parts(k - 1), "\bLIKE\s*$", RegexOptions.IgnoreCase) Then
+                        parts(k) = parts(k).Replace("*", "%").Replace("?", "_")
+                    End If
+                    Continue For
+                End If
+                Dim p As String = parts(k)
+                p = Regex.Replace(p, "\bTrue\b", "-1", RegexOptions.IgnoreCase)
+                p = Regex.Replace(p, "\bFalse\b", "0", RegexOptions.IgnoreCase)
+                p = Regex.Replace(p, "\bDISTINCTROW\b", "DISTINCT", RegexOptions.IgnoreCase)
+                p = Regex.Replace(p, "\bCOUNTER\b", "INTEGER PRIMARY KEY AUTOINCREMENT", RegexOptions.IgnoreCase)
+                p = Regex.Replace(p, "(?<![<>!])&(?!&)", "||")
+                parts(k) = p
+            Next
+            Dim r As String = String.Concat(parts)
+            ' SELECT TOP n ... -> SELECT ... LIMIT n (the outer statement only)
+            Dim m As Match = TopN.Match(r)
+            If m.Success AndAlso r.TrimStart().StartsWith("SELECT", StringComparison.OrdinalIgnoreCase) AndAlso m.Index = r.IndexOf(r.TrimStart()) Then
+                r = r.Substring(0, m.Index) & "SELECT" & m.Groups(1).Value & " " & r.Substring(m.Index + m.Length) & " LIMIT " & m.Groups(2).Value
+            End If
+            Return r
+        End Function
+    End Module
+
+End Namespace
