@@ -763,11 +763,4 @@ ReportEnd:
         Return CStr(value).Replace("'", "''")
     End Function
 
-    ''' <summary>
-    ''' The name is bracketed and any closing bracket is doubled, so a]b becomes [a]]b] and stays a
-    ''' single identifier.
-    ''' </summary>
-    Private Function SqlColumnName(ByVal value As Object) As String
-        Return "[" & CStr(value).Replace("]", "]]") & "]"
-    End Function
 End Class

@@ -556,12 +556,4 @@ SkipStart:
         System.Windows.Forms.Application.DoEvents()
     End Sub
 
-    ''' <summary>
-    ''' Doubles single quotes so the value can sit inside a '...' SQL literal. Nothing and DBNull
-    ''' become an empty string through Convert.ToString.
-    ''' </summary>
-    Private Function QuoteSqlText(ByVal value As Object) As String
-        Return Replace(Convert.ToString(value), "'", "''")
-    End Function
-
 End Class

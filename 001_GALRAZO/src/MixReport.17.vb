@@ -1047,14 +1047,6 @@ EndReport:
     End Sub
 
     ''' <summary>
-    ''' Converts to Double and prints it with the invariant culture, so the decimal separator is
-    ''' always ".". For example, 1234.5 becomes "1234.5" on any locale.
-    ''' </summary>
-    Private Function SqlNumber(ByVal value As Object) As String
-        Return CDbl(value).ToString(System.Globalization.CultureInfo.InvariantCulture)
-    End Function
-
-    ''' <summary>
     ''' Wraps a column name in brackets and doubles any closing bracket inside it. For example,
     ''' "Name" becomes "[Name]" and "a]b" becomes "[a]]b]". Surrounding spaces are trimmed first.
     ''' </summary>

@@ -703,11 +703,4 @@ Partial Public Class MixReport3
         Return Replace(value & "", "'", "''")
     End Function
 
-    ''' <summary>
-    ''' Val reads leading digits without regard to culture and stops at the first character it
-    ''' cannot parse: "12abc" gives 12, "abc" gives 0.
-    ''' </summary>
-    Private Function SqlNumber(ByVal value As Object) As Double
-        Return Val(value)
-    End Function
 End Class

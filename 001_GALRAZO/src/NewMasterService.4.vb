@@ -1,26 +1,5 @@
 Partial Public Class NewMasterService
 
-    Public Const SALE_ORDER As Int32 = 12
-    Public Const CR_NOTE As Int32 = 18
-    Public Const QCMaterial_Out As Int32 = 34
-    Public Const QCMaterial_In As Int32 = 33
-    Public Const Purchase_Requisition As Int32 = 32
-    Public Const Indent As Int32 = 31
-    Public Const Work_Order As Int32 = 30
-    Public Const Gate_Pass_Out As Int32 = 29
-    Public Const Gate_Pass_IN As Int32 = 28
-    Public Const PURCHASE_QUOTATION As Int32 = 27
-    Public Const SALE_QUOTATION As Int32 = 26
-    Public Const PAYMENT As Int32 = 19
-    Public Const Packing_List As Int32 = 35
-    Public Const RECEIPT As Int32 = 14
-    Public Const DR_NOTE As Int32 = 17
-    Public Const PURCHASE_RETURN As Int32 = 10
-    Public Const MATERIAL_ISSUE As Int32 = 11
-    Public Const PStk_Verification As Int32 = 36
-    Public Const PURCHASE_ORDER As Int32 = 13
-    Public Const CONTRA As Int32 = 15
-    Public Const JOURNAL As Int32 = 16
 
 
     Private Sub LoadItemBatches(ByVal mCompType As Integer, ByRef mOpnItemMCBin As udtMasterOpnItemMCBin, _

@@ -771,18 +771,4 @@ Partial Public Class PurAnalysRepModule
 
     End Sub
 
-    ''' <summary>
-    ''' Matches a requested column name against master1's own columns. They are read from the empty
-    ''' result of "where 1=0", so no data rows are fetched. Matching trims the input and ignores
-    ''' case, and the table's own spelling is returned. An unknown name throws ArgumentException
-    ''' instead of being placed into SQL.
-    ''' </summary>
-    Private Function MasterColumnName(ByVal requested As String) As String
-        Dim RSCols As ADODB.Recordset = gconn.RunSqlQueryReturn("select * from master1 where 1=0", 1)
-        For i As Integer = 0 To RSCols.Fields.Count - 1
-            If String.Equals(RSCols.Fields(i).Name, Trim(requested), StringComparison.OrdinalIgnoreCase) Then Return RSCols.Fields(i).Name
-        Next
-        Throw New ArgumentException("Unknown master column: " & requested)
-    End Function
-
 End Class

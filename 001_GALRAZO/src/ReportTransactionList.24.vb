@@ -242,11 +242,4 @@ Partial Public Class ReportTransactionList
         System.Windows.Forms.Application.DoEvents()
     End Sub
 
-    ''' <summary>
-    ''' Wraps the name in brackets and doubles any "]", so a]b becomes [a]]b].
-    ''' </summary>
-    Private Shared Function QuoteColumnName(ByVal columnName As Object) As String
-        Return "[" & Replace(Trim(CStr(columnName)), "]", "]]") & "]"
-    End Function
-
 End Class

@@ -965,12 +965,4 @@ Partial Public Class ReportTransactionList
 
     End Sub
 
-    ''' <summary>
-    ''' This wraps the column name in brackets and doubles any "]" inside it, so a name such as
-    ''' "Name]x" becomes "[Name]]x]". Surrounding spaces are trimmed first.
-    ''' </summary>
-    Private Shared Function QuoteColumnName(ByVal columnName As Object) As String
-        Return "[" & Trim(CStr(columnName)).Replace("]", "]]") & "]"
-    End Function
-
 End Class
