@@ -125,8 +125,14 @@ Namespace ADODB
             End While
             Dim s As String = sb.ToString()
             s = MapWords(s)
+            ' Jet names an index within its table, SQLite within the file: CREATE INDEX x ON t
+            ' becomes index t_x, so tables may share an index name as they do in Jet.
+            s = IndexName.Replace(s, "CREATE ${u}INDEX [${t}_${n}] ON ${on}")
             Return s
         End Function
+
+        Private ReadOnly IndexName As New Regex("^\s*CREATE\s+(?<u>UNIQUE\s+)?INDEX\s+\[?(?<n>[^\]\s]+)\]?\s+ON\s+(?<on>\[?(?<t>[^\]\s(]+)\]?)", RegexOptions.IgnoreCase)
+        Private ReadOnly TableDdl As New Regex("^\s*(CREATE|ALTER)\s+TABLE\b", RegexOptions.IgnoreCase)
 
         Private ReadOnly TopN As New Regex("\bSELECT(\s+DISTINCT)?\s+TOP\s+(\d+)\s", RegexOptions.IgnoreCase)
 
@@ -160,6 +166,7 @@ Namespace ADODB
                 End If
             End While
             If startPlain < s.Length Then parts.Add(s.Substring(startPlain)) : plain.Add(True)
+            Dim ddl As Boolean = TableDdl.IsMatch(s)
 
             For k As Integer = 0 To parts.Count - 1
                 If Not plain(k) Then
@@ -174,6 +181,12 @@ Namespace ADODB
                 p = Regex.Replace(p, "\bFalse\b", "0", RegexOptions.IgnoreCase)
                 p = Regex.Replace(p, "\bDISTINCTROW\b", "DISTINCT", RegexOptions.IgnoreCase)
                 p = Regex.Replace(p, "\bCOUNTER\b", "INTEGER PRIMARY KEY AUTOINCREMENT", RegexOptions.IgnoreCase)
+                If ddl Then
+                    ' column types: Jet's MEMO and String hold text (SQLite would give them numeric
+                    ' affinity), and a Yes/No column is never Null: it reads False until written.
+                    p = Regex.Replace(p, "\b(MEMO|STRING)\b", "TEXT", RegexOptions.IgnoreCase)
+                    p = Regex.Replace(p, "\b(BIT|YESNO)\b(?=\s*[,)])", "$1 DEFAULT 0", RegexOptions.IgnoreCase)
+                End If
                 p = Regex.Replace(p, "(?<![<>!])&(?!&)", "||")
                 parts(k) = p
             Next

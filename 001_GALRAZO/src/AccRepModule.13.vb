@@ -1,5 +1,4 @@
 Imports ADODB
-Imports System
 Imports System.Data.OleDb
 Partial Public Class AccRepModule
     ''' <summary>

@@ -10,6 +10,7 @@ Partial Public Class AccRepModule
     ''' Throw_Total_Footer collects running totals at the same index as each list column.
     ''' </summary>
     Public Sub loadSattelmentSummary_old(ByRef LableHading As Label, ByVal PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ToOffsetLed As Long
         Dim ItmVal() As String
         Dim MastItm As ListViewItem
         Dim rs As ADODB.Recordset

@@ -9,6 +9,7 @@ Partial Public Class AccRepModule
     ''' Column totals are accumulated into Throw_Total_Footer by column position.
     ''' </summary>
     Public Sub LoadSattelmentDetailsUser(ByRef LableHading As Label, ByVal PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ro As Long
         Dim ReportText() As String
         Dim ListItm As ListViewItem
         Dim SNo As Integer

@@ -4,6 +4,7 @@ Imports VB = Microsoft.VisualBasic
 Imports System.Math
 Partial Public Class AccRepModule
     Public Sub loadDebitNoteReg(ByRef LableHading As Label, ByVal PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim i As Long
         Dim Vchcode As Long, JVvalue As Double, SeriesCode As Long
         Dim FetchLedger As String, VchCodeTemp As Double, RowCount As Integer, RowCountBeforDateRange As Integer
         Dim Dbtype As String

@@ -62,6 +62,7 @@ Partial Public Class AccRepModule
 
         ' Holds up to 29 cells, more than the widest row of 14. Slots 0 to 27 are cleared before
         ' each row so no text carries over from the previous one.
+        Dim PrgressCnt As Long
         Dim RowItmStr(28) As String
         CreateColumn("SalemanVoucherWise", MastList)
 

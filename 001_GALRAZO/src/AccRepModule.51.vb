@@ -21,6 +21,7 @@ Partial Public Class AccRepModule
         MastList.Refresh()
         ReSetHeader(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
+        Dim ProgressCount As Long
         Dim saleman1 As Boolean = False
         Dim saleman2 As Boolean = False
         Dim saleman3 As Boolean = False

@@ -12,6 +12,7 @@ Partial Public Class AccRepModule
         Else
             ReportReload = True
         End If
+        Dim tmpcnt As Long
         Dim arrReportData() As String, Qr As String
         Dim OpeningBal As Double, CurrentCrBal As Double, ClsoeBal As Double, CurrentDrBal As Double
         Dim i As Integer, FromDate As Date, ToDate As Date
@@ -62,18 +63,18 @@ Partial Public Class AccRepModule
         End If
 
         If Len(Trim(newmastertype)) > 0 Then
-            Qr = " select code,parentgrp,mastertype, name,(select name from master1 where code = m1.parentgrp) as parentName from master1 as m1 where mastertype " & Qr & " and parentgrp = " & MasterService.MasterName2Code(ReportFilters(10), 1, 0) & "  order by mastertype,name"
+            Qr = " select code,parentgrp,mastertype, name,(select name from master1 where code = m1.parentgrp) as parentName from master1 as m1 where mastertype " & Qr & " and parentgrp = " & AppGlobals.MasterService.MasterName2Code(ReportFilters(10), 1, 0) & "  order by mastertype,name"
         Else
             If ReportFilters(5) = "Only Primary Group" Then
                 Qr = " select code,parentgrp,mastertype, name,(select name from master1 where code = m1.parentgrp) as parentName from master1  as m1  where mastertype=1 and parentgrp=0 order by name"
             ElseIf ReportFilters(5) = "GROUP" Then
-                Qr = " select code,parentgrp,mastertype, name,(select name from master1 where code = m1.parentgrp) as parentName from master1  as m1  where mastertype=1  and parentgrp = " & MasterService.MasterName2Code(ReportFilters(6), 1, 0) & " order by name"
+                Qr = " select code,parentgrp,mastertype, name,(select name from master1 where code = m1.parentgrp) as parentName from master1  as m1  where mastertype=1  and parentgrp = " & AppGlobals.MasterService.MasterName2Code(ReportFilters(6), 1, 0) & " order by name"
             Else
                 Qr = " select code,parentgrp,mastertype, name,(select name from master1 where code = m1.parentgrp) as parentName from master1  as m1  where mastertype=1  order by name"
             End If
         End If
 
-        MasterDet = ExecuteQuery.RunSqlQueryReturn(Qr, 1)
+        MasterDet = AppGlobals.QueryExecutor.RunSqlQueryReturn(Qr, 1)
         tmpcnt = 1
         If ReportFilters(0) = "Date-Wise" Then
             FromDate = CDate(ReportFilters(2)) : ToDate = CDate(ReportFilters(4))

@@ -485,6 +485,66 @@ Public Class AccountingVoucherUDT
 
     End Function
 
+    ''' <summary>
+    ''' Saves a whole accounting voucher and returns its Vchcode: the header through
+    ''' SetReGeneratevchDetails, each line of UdtTranBodyDetails as a ledger posting in tran2
+    ''' (TranType 0, v3 and v8 credit positive) and each bill of udtMasterOpnDetails into
+    ''' MasterOpening. A Vchcode above zero replaces that voucher, unless MasterService.RistrictRefModify
+    ''' refuses it (thrown with its message); zero takes the next free code.
+    ''' An adjusting bill with no RefCode takes the code of the account's new reference of that RefNo.
+    ''' </summary>
+    Public Function SetAccvchDetails(ByVal AccVch As udtAccountingVch, ByVal Vchtype As Integer, ByVal CurrentUser As String, Optional ByRef BooksFrom_Roman As Date = Nothing, Optional ByRef CurrentFinYear As Date = Nothing) As Long
+        Dim Amt As Double
+        Dim RefCode As Long
+        Dim rs As Recordset
+        Dim RefusedMsg As String
+
+        If AccVch.Vchcode > 0 Then
+            ' A voucher whose references another voucher has adjusted stays as it is.
+            RefusedMsg = AppGlobals.MasterData.RistrictRefModify(AccVch.Vchcode)
+            If RefusedMsg <> "" Then Throw New InvalidOperationException(RefusedMsg)
+            For Each Tbl As String In New String() {"Tran1", "Tran2", "MasterOpening"}
+                RunParamQuery("DELETE FROM " & Tbl & " WHERE VchCode = ?", New Object() {AccVch.Vchcode})
+            Next
+        Else
+            AccVch.Vchcode = TranMaxCode()
+        End If
+        SetReGeneratevchDetails(AccVch, Vchtype, CurrentUser, BooksFrom_Roman, CurrentFinYear)
+
+        If Not AccVch.UdtTranBodyDetails Is Nothing Then
+            For Each Line As udtPaymentGrid In AccVch.UdtTranBodyDetails
+                If Line.Mastercode1 > 0 Then
+                    Amt = Line.CreditAmt - Line.DebitAmt
+                    SaveRow("Tran2", New Object() {"SeriesCode", AccVch.SeriesCode, "Dated", ParamDate(AccVch.VchDate), "ClrVch", Line.ClrVch, "ClrDated", ParamDate(Line.ClrDate), "VchType", Vchtype, "VchCode", AccVch.Vchcode,
+                            "TranType", 0, "SrNo", Line.SrNo, "VchNo", "" & AccVch.VchNo, "Mastercode1", Line.Mastercode1, "Mastercode2", Line.Mastercode2, "Narration1", "" & Line.Narration,
+                            "V3", Amt, "V4", Line.InstType, "V8", Amt, "V9", Line.Saleman1, "V10", Line.Saleman2, "V11", Line.Saleman3, "V17", Line.SubAccount,
+                            "T1", "" & Line.TransactionType, "T2", "" & Line.InstNo, "NepaliDate", "" & Line.NepaliDate, "NepaliFY", "" & Line.NepaliFY})
+                End If
+            Next
+        End If
+
+        If Not AccVch.udtMasterOpnDetails Is Nothing Then
+            For Each Bill As udtMasterOpn In AccVch.udtMasterOpnDetails
+                If Bill.MasterCode > 0 Then
+                    RefCode = Bill.RefCode
+                    If RefCode = 0 And Bill.Method = "Adj. Ref." Then
+                        rs = RunParamQuery("SELECT RefCode FROM MasterOpening WHERE MasterCode = ? AND Refno = ? AND Method = 'New Ref.'", New Object() {Bill.MasterCode, "" & Bill.RefNo})
+                        If Not rs.EOF Then RefCode = rs.Fields("RefCode").Value
+                    End If
+                    If RefCode = 0 Then RefCode = GetMax_RefCode()
+                    SaveRow("MasterOpening", New Object() {"MasterCode", Bill.MasterCode, "Method", "" & Bill.Method, "MasterType", 2, "VchCode", AccVch.Vchcode, "RefCode", RefCode, "VchType", Vchtype,
+                            "SrNo", Bill.SrNo, "ItemSrNo", Bill.AccountRow, "Refno", "" & Bill.RefNo, "Dated", ParamDate(Bill.Dated), "DebitAmt", Bill.DebitAmt, "CreditAmount", Bill.CreditAmt,
+                            "Amount", Bill.Amount, "DC", Bill.DC_Nature, "DueDate", ParamDate(Bill.DueDate), "MultiAmount", Bill.MiltiCurrAmt, "Narration", "" & Bill.Narration, "RefGrp", Bill.RefGrp,
+                            "Saleman1", Bill.SaleMan1, "Saleman2", Bill.SaleMan2, "Saleman3", Bill.SaleMan3, "MultiCurSymbol", Bill.MultiCur, "OrginalBillAmt", Bill.OrgnalBillAmt,
+                            "EnableSaleman1", Bill.SaleManEnable1, "EnableSaleman2", Bill.SaleManEnable2, "EnableSaleman3", Bill.SaleManEnable3, "DefCurrAmt", Bill.DefCurrencyAmt,
+                            "CurrCode", Bill.CurrencyCode, "CurrRate", Bill.CurrencyRate, "NepaliDate", "" & Bill.NepaliDate, "NepaliFY", "" & Bill.NepaliFY})
+                End If
+            Next
+        End If
+        SaveAfterVchcode = AccVch.Vchcode
+        Return AccVch.Vchcode
+    End Function
+
 
     ''' <summary>
     ''' Purpose Re Genrate Transaction is Save Only 
@@ -586,6 +646,55 @@ Public Class AccountingVoucherUDT
         Next
         Sqltext += " )"
         AppGlobals.QueryExecutor.RunSqlQueryExecute(Sqltext, 1, 0, "", False, False)
+    End Function
+
+    ''' <summary>
+    ''' Inserts one row; NameValues holds column name, value, column name, value... and the values
+    ''' go as parameters.
+    ''' </summary>
+    Friend Shared Sub SaveRow(ByVal TableName As String, ByVal NameValues() As Object)
+        Dim Cols As String = "", Marks As String = ""
+        Dim Values As New List(Of Object)
+        For I As Integer = 0 To NameValues.Length - 1 Step 2
+            If I > 0 Then Cols += "," : Marks += ","
+            Cols += "[" & NameValues(I) & "]"
+            Marks += "?"
+            Values.Add(NameValues(I + 1))
+        Next
+        RunParamQuery("INSERT INTO " & TableName & " (" & Cols & ") VALUES (" & Marks & ")", Values.ToArray())
+    End Sub
+
+    ''' <summary>
+    ''' Runs one statement on the company connection with its ? marks bound to Values in order, and
+    ''' returns what it reads. Booleans go as -1 and 0.
+    ''' </summary>
+    Friend Shared Function RunParamQuery(ByVal SqlText As String, ByVal Values() As Object) As Recordset
+        Dim cmd As New Command
+        Dim rs As New Recordset
+        cmd.ActiveConnection = DatabaseHandles.Connection2
+        cmd.CommandText = SqlText
+        cmd.CommandType = CommandTypeEnum.adCmdText
+        For Each Value As Object In Values
+            If TypeOf Value Is Boolean Then Value = IIf(Value, -1, 0)
+            If TypeOf Value Is String Then
+                cmd.Parameters.Append(cmd.CreateParameter("", DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, Math.Max(Len(Value), 1), Value))
+            ElseIf TypeOf Value Is Date Then
+                cmd.Parameters.Append(cmd.CreateParameter("", DataTypeEnum.adDate, ParameterDirectionEnum.adParamInput, 0, Value))
+            Else
+                cmd.Parameters.Append(cmd.CreateParameter("", DataTypeEnum.adDouble, ParameterDirectionEnum.adParamInput, 0, CDbl(Value)))
+            End If
+        Next
+        rs.CursorLocation = CursorLocationEnum.adUseClient
+        rs.Open(cmd)
+        Return rs
+    End Function
+
+    ''' <summary>
+    ''' An unset date is stored as 01-Apr-1900, as SqlFormatter.FormatDateLiteral does.
+    ''' </summary>
+    Friend Shared Function ParamDate(ByVal Value As Date) As Date
+        If Value = Nothing Then Return CDate("01-Apr-1900")
+        Return Value
     End Function
 
 

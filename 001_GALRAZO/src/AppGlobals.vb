@@ -1,4 +1,4 @@
-Module AppGlobals
+Public Module AppGlobals
     Public SequenceNumber As Integer
     Public IsReadyFlag As Boolean
     ''' <summary>
@@ -62,6 +62,51 @@ Module AppGlobals
     Public RevisionVersion As Long = My.Application.Info.Version.Revision
 
     ''' <summary>
+    ''' The report state and the open company's values every report reads; ReportUDT's
+    ''' udtReportUDT saves and restores them.
+    ''' </summary>
+    Public tmpentercnt As Boolean
+    Public reportAbort As Boolean
+    Public TempSelectedAccount As String
+    Public TempSelectedItem As String
+    Public TempSelectedMC As String
+    Public Comp_BooksFrom As Date
+    Public Comp_FirstFYDate As Date
+    Public Comp_FYBegin As Date
+    Public Comp_FYBegin_Roman As Date
+    Public Comp_BooksFrom_Roman As Date
+    Public Comp_CompanyDateType As String
+    Public Comp_Country As String
+    Public Comp_GSTType As String
+    Public Comp_EnableCess As Boolean
+    Public Comp_EnableACess As Boolean
+    Public Comp_UTState As Boolean
+    Public Comp_NepaliCompany As Boolean
+    Public CurrentCompOpen As Boolean
+    Public LastCheckDate As String
+    Public Comp_EnableGST As Boolean
+    Public CurrentEdition As Integer
+    Public Comp_GSTIN As String
+    Public Comp_Name As String
+    Public Comp_State As String
+    Public Comp_Add1 As String
+    Public Comp_Add2 As String
+    Public Comp_Add3 As String
+    Public Comp_Add4 As String
+    Public Comp_StateCode As String
+    Public EwayEinvDet_Vchcode As String
+    Public LastReportsColumns As Integer
+    Public LastOpenReportFormatName As String
+    Public LastOpenReportID As String
+    Public Comp_PAN As String
+    Public UdtGenerateEwayCount As Long
+    Public DateSettingRomanout As Boolean
+    Public ReportBranchName As String
+    Public ReportBranchGroup As String
+    ''' <summary>The row count every report's progress bar is driven by.</summary>
+    Public ProgressCounter As Long
+
+    ''' <summary>
     ''' These New objects are built once, on the module's first use, and every caller reads the same
     ''' module-level field.
     ''' </summary>
@@ -101,6 +146,344 @@ Module AppGlobals
     Public CompanyDbCreator As New GALRAZO.CreateCompDB()
     Public QueryExecutor As New GALRAZO.ExecuteQuery
     Public BalanceRecalculator As New GALRAZO.RecalculateBalance()
+    ''' <summary>
+    ''' The other names callers reach these instances by, each the same object as the one above.
+    ''' </summary>
+    Public objMasterService As GALRAZO.MasterService = MasterData
+    Public MasterSvc As GALRAZO.MasterService = MasterData
+    Public MasterSrv As GALRAZO.MasterService = MasterData
+    Public MasterServ As GALRAZO.MasterService = MasterData
+    Public objMaster As GALRAZO.MasterService = MasterData
+    Public gMasterService As GALRAZO.MasterService = MasterData
+    Public MasterServiceObj As GALRAZO.MasterService = MasterData
+    Public ClsMaster As GALRAZO.MasterService = MasterData
+    Public Masters As GALRAZO.MasterService = MasterData
+    Public Master As GALRAZO.MasterService = MasterData
+    Public MasterFun As GALRAZO.MasterService = MasterData
+    Public MasterFunc As GALRAZO.MasterService = MasterData
+    Public mas As GALRAZO.MasterService = MasterData
+    Public master2 As GALRAZO.MasterService = MasterData
+    Public MastService As GALRAZO.MasterService = MasterData
+    Public gMaster As GALRAZO.MasterService = MasterData
+    Public MasterServices As GALRAZO.MasterService = MasterData
+    Public MasterLookup As GALRAZO.MasterService = MasterData
+    Public MasterNames As GALRAZO.MasterService = MasterData
+    Public MasterHelper As GALRAZO.MasterService = MasterData
+    Public MasterFuncs As GALRAZO.MasterService = MasterData
+    Public MasterFn As GALRAZO.MasterService = MasterData
+    Public MasterNo As GALRAZO.MasterService = MasterData
+    Public GetMasterConfig As GALRAZO.MasterService = MasterData
+    Public cmp As GALRAZO.MasterService = MasterData
+    Public as1 As GALRAZO.MasterService = MasterData
+    Public EN As GALRAZO.MasterService = MasterData
+    Public mymaster As GALRAZO.MasterService = MasterData
+    Public CommonFunc As GALRAZO.MasterService = MasterData
+    Public VchFunctions As GALRAZO.MasterService = MasterData
+    Public VoucherHelper As GALRAZO.MasterService = MasterData
+    Public MasterService As GALRAZO.MasterService = MasterData
+    Public objExecuteQuery As GALRAZO.ExecuteQuery = QueryExecutor
+    Public QueryExec As GALRAZO.ExecuteQuery = QueryExecutor
+    Public ExecQuery As GALRAZO.ExecuteQuery = QueryExecutor
+    Public QueryExecutor2 As GALRAZO.ExecuteQuery = QueryExecutor
+    Public QueryRunner As GALRAZO.ExecuteQuery = QueryExecutor
+    Public DbQuery As GALRAZO.ExecuteQuery = QueryExecutor
+    Public gExecuteQuery As GALRAZO.ExecuteQuery = QueryExecutor
+    Public ExecQry As GALRAZO.ExecuteQuery = QueryExecutor
+    Public QuerySrv As GALRAZO.ExecuteQuery = QueryExecutor
+    Public SqlExec As GALRAZO.ExecuteQuery = QueryExecutor
+    Public ExeQuery As GALRAZO.ExecuteQuery = QueryExecutor
+    Public gExecQuery As GALRAZO.ExecuteQuery = QueryExecutor
+    Public objQuery As GALRAZO.ExecuteQuery = QueryExecutor
+    Public ExecuteQueryObj As GALRAZO.ExecuteQuery = QueryExecutor
+    Public SqlExecutor As GALRAZO.ExecuteQuery = QueryExecutor
+    Public ExeQry As GALRAZO.ExecuteQuery = QueryExecutor
+    Public ExQuery As GALRAZO.ExecuteQuery = QueryExecutor
+    Public QuerySvc As GALRAZO.ExecuteQuery = QueryExecutor
+    Public ClsExecQuery As GALRAZO.ExecuteQuery = QueryExecutor
+    Public objExecQuery As GALRAZO.ExecuteQuery = QueryExecutor
+    Public gDbTrans As GALRAZO.ExecuteQuery = QueryExecutor
+    Public gDbTran As GALRAZO.ExecuteQuery = QueryExecutor
+    Public gDbTransaction As GALRAZO.ExecuteQuery = QueryExecutor
+    Public queryService As GALRAZO.ExecuteQuery = QueryExecutor
+    Public QueryObj As GALRAZO.ExecuteQuery = QueryExecutor
+    Public cn As GALRAZO.ExecuteQuery = QueryExecutor
+    Public db As GALRAZO.ExecuteQuery = QueryExecutor
+    Public gconn As GALRAZO.ExecuteQuery = QueryExecutor
+    Public gconnection As GALRAZO.ExecuteQuery = QueryExecutor
+    Public gCon As GALRAZO.ExecuteQuery = QueryExecutor
+    Public MainDb As GALRAZO.ExecuteQuery = QueryExecutor
+    Public SqlConnectionclass As GALRAZO.ExecuteQuery = QueryExecutor
+    Public bq As GALRAZO.ExecuteQuery = QueryExecutor
+    Public cExecuteQuery As GALRAZO.ExecuteQuery = QueryExecutor
+    Public cmd As GALRAZO.ExecuteQuery = QueryExecutor
+    Public EQ As GALRAZO.ExecuteQuery = QueryExecutor
+    Public g_ExecuteQuery As GALRAZO.ExecuteQuery = QueryExecutor
+    Public gDBW As GALRAZO.ExecuteQuery = QueryExecutor
+    Public gQuery As GALRAZO.ExecuteQuery = QueryExecutor
+    Public RunSQL As GALRAZO.ExecuteQuery = QueryExecutor
+    Public XQuery As GALRAZO.ExecuteQuery = QueryExecutor
+    Public CoreSqlProcedures As GALRAZO.ExecuteQuery = QueryExecutor
+    Public g_dbRoutines As GALRAZO.ExecuteQuery = QueryExecutor
+    Public Query As GALRAZO.ExecuteQuery = QueryExecutor
+    Public VoucherConfig As GALRAZO.ConfigurationInfo = Configuration
+    Public objVoucherConfig As GALRAZO.ConfigurationInfo = Configuration
+    Public objVchSeriesConfig As GALRAZO.ConfigurationInfo = Configuration
+    Public ConfigSrv As GALRAZO.ConfigurationInfo = Configuration
+    Public ConfigRepository As GALRAZO.ConfigurationInfo = Configuration
+    Public MasterCfg As GALRAZO.MasterConfig = MasterSettings
+    Public objMasterConfig As GALRAZO.MasterConfig = MasterSettings
+    Public gMasterConfig As GALRAZO.MasterConfig = MasterSettings
+    Public MasterConfigObj As GALRAZO.MasterConfig = MasterSettings
+    Public g_MasterConfig As GALRAZO.MasterConfig = MasterSettings
+    Public MasterCnfg As GALRAZO.MasterConfig = MasterSettings
+    ''' <summary>
+    ''' The settings are structures, so their other names read the loaded one each time.
+    ''' </summary>
+    Public ReadOnly Property CompanySettings As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Public ReadOnly Property CurrencySettings As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Public ReadOnly Property objCompanyConfig As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Public ReadOnly Property CurrencySetting As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Public ReadOnly Property CurrencySetup As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Public ReadOnly Property CurrencyConfig As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Public ReadOnly Property CurrencyInfo As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Public ReadOnly Property gCurrencyInfo As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Public ReadOnly Property gcurrency As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Public ReadOnly Property objCurrencySetting As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Public ReadOnly Property objCurrencySettings As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Public ReadOnly Property gCurrencySettings As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Public ReadOnly Property CompCurrency As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Public ReadOnly Property CompanyCurrency As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Public ReadOnly Property CompanySetting As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Public ReadOnly Property _CompanySetting As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Public ReadOnly Property CompanyInfo2 As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Public ReadOnly Property objCompany As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Public ReadOnly Property Comp As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Public ReadOnly Property InvSettings As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property AppSettings As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property CompanySetup As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property InvConfig As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property CompSettings As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property gConfig As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property CompSetting As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property CompanyConfig As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property InventoryConfig As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property ItemSettings As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property InvSetup As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property InvSetting As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property gSettings As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property CompConfig As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property gInvSetting As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property UnitSetup As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property QtySettings As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property ItemConfig As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property objItemSetting As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property objItemConfig As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property objCompanySetting As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property Settings As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property ItemSetup As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property BranchSettings As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property Config As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property QtySetup As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property Curr_Company As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property bcfg As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property AccountConfig As GALRAZO.ConfigurationInfo.udtAccountConfiguration
+        Get
+            Return AccountSettings
+        End Get
+    End Property
+    Public ReadOnly Property CompanyOptions As GALRAZO.ConfigurationInfo.udtGSTInfoConfiguration
+        Get
+            Return GstInfoSettings
+        End Get
+    End Property
     Public LongValueE As Long
 
     ''' <summary>
@@ -270,6 +653,28 @@ Module AppGlobals
     '------------------------------------------
     ' MODULE FUNCTIONS
     '------------------------------------------
+    ''' <summary>
+    ''' The query and master lookups as reports call them without naming the instance.
+    ''' </summary>
+    Public Function RunSqlQueryReturn(ByRef SQLQuery As String, Optional ByRef DB As Integer = 1) As ADODB.Recordset
+        Return QueryExecutor.RunSqlQueryReturn(SQLQuery, DB)
+    End Function
+    Public Function MasterName2Code(ByVal MasterName As String, ByVal MasterType As Integer, Optional ByRef Vchtype As Long = 0) As Long
+        Return MasterData.MasterName2Code(MasterName, MasterType, Vchtype)
+    End Function
+    Public Function MasterSeriesName2Code(ByVal MasterName As String, ByVal VchType As Integer) As Long
+        Return MasterData.MasterSeriesName2Code(MasterName, VchType)
+    End Function
+    Public Function MasterParameterCode2Name(ByVal Master_Code As String) As String
+        Return MasterData.MasterParameterCode2Name(Master_Code)
+    End Function
+    Public Function MasterCode2Name(ByVal Master_Code As Long) As String
+        Return MasterData.MasterCode2Name(Master_Code)
+    End Function
+    Public Function Vchtype2ShortName(ByVal Vchtype_Code As Long) As String
+        Return MasterData.Vchtype2ShortName(Vchtype_Code)
+    End Function
+
     'Convert a string into any numeric data type
     Public Function ParseDoubleSafe(ByVal text As String, Optional ByVal decimalPlaces As Integer = 0) As Double
         ' Returns 0 for empty text, Nothing, "NaN" or anything CDbl cannot convert, so a bad entry

@@ -153,18 +153,18 @@ Err_Active:
         On Error GoTo ConnectErr
 
         Dim myRegModel As String
-        Dim ConX As OleDbConnection
+        Dim ConX As OleDb.OleDbConnection
         Dim ConXA As SqlConnection
         Dim myRegKey As Guid
 
         ActiveDatase = False
         'server connection
         myRegKey = New Guid("00000514-0000-0010-8000-00AA006D2EA4")
-        ' Each call replaces both connection objects with new ones created from the CLSID, so the
-        ' State checks below test the new objects.
-        Database.CompanyConnection = Activator.CreateInstance(System.Runtime.InteropServices.Marshal.GetTypeFromCLSID(myRegKey))
+        ' Each call replaces both connection objects with new ones, so the State checks below test
+        ' the new objects.
+        Database.CompanyConnection = New ADODB.Connection
         myRegKey = New Guid("00000514-0000-0010-8000-00AA006D2EA4")
-        Database.Connection2 = Activator.CreateInstance(System.Runtime.InteropServices.Marshal.GetTypeFromCLSID(myRegKey))
+        Database.Connection2 = New ADODB.Connection
 
         If Database.CompanyConnection.State = 1 Then Database.CompanyConnection.Close()
         If Database.Connection2.State = 1 Then Database.Connection2.Close()
@@ -190,7 +190,7 @@ Err_Active:
 
         ' Under Acc_Model, cnxx reuses the financial-year connection string through OleDb.
         If myRegModel = "Acc_Model" Then
-            ConX = New System.Data.OleDb.OleDbConnection
+            ConX = New OleDb.OleDbConnection
             Database.cnxx = ConX
             If Database.cnxx.State = ConnectionState.Open Then Database.cnxx.Close()
             Database.cnxx.ConnectionString = Database.Connection2.ConnectionString
@@ -236,6 +236,72 @@ ConnectErr:
     Public Function Sql_ConnectionString(ByRef CurrentDBPath As String, ByRef CurrentDBFYPath As String, Optional ByRef KPModel As String = "Acc_Model") As Boolean
         Database.gstrCurrentDBPath = CurrentDBPath
         Database.gstrCurrentDBFYPath = CurrentDBFYPath
+    End Function
+
+    ''' <summary>
+    ''' Reads the open company's record from the CompanyInfo table of the company file. Callers
+    ''' pass "" for Branch, so the BranchComp_ fields stay empty. The stored dates are the Roman
+    ''' ones; a DateType of "Nepali Date" marks a Nepali company. With no record every field keeps
+    ''' its default.
+    ''' </summary>
+    Public Function LoadCompanyInfo(ByVal Branch As String) As udtCompanyInfo
+        Dim rs As ADODB.Recordset = Database.rsCompInfo
+        If rs.State = 1 Then rs.Close()
+        rs.Open("SELECT * FROM CompanyInfo", Database.CompanyConnection, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
+        If rs.RecordCount > 0 Then
+            With LoadCompanyInfo
+                .Name = rs.Fields("Name").Value & ""
+                .PrintName = rs.Fields("PrintName").Value & ""
+                .ShortName = rs.Fields("ShortName").Value & ""
+                .Country = rs.Fields("Country").Value & ""
+                .State = rs.Fields("State").Value & ""
+                If Not IsDBNull(rs.Fields("FYBegin").Value) Then .FYBegin = rs.Fields("FYBegin").Value
+                If Not IsDBNull(rs.Fields("BooksFrom").Value) Then .BooksFrom = rs.Fields("BooksFrom").Value
+                .FYBegin_Roman = .FYBegin
+                .BooksFrom_Roman = .BooksFrom
+                .FirstFYDate = .FYBegin
+                .FirstFYDate_Roman = .FYBegin
+                .CompanyDateType = rs.Fields("DateType").Value & ""
+                .NepaliCompany = (.CompanyDateType = "Nepali Date")
+                .CurrSymbol = rs.Fields("CurrSymbol").Value & ""
+                .CurrString = rs.Fields("CurrString").Value & ""
+                .CurrSubString = rs.Fields("CurrSubString").Value & ""
+                .CurrFont = rs.Fields("CurrFont").Value & ""
+                .CurrChar = rs.Fields("CurrChar").Value & ""
+                .Add1 = rs.Fields("Add1").Value & ""
+                .Add2 = rs.Fields("Add2").Value & ""
+                .Add3 = rs.Fields("Add3").Value & ""
+                .Add4 = rs.Fields("Add4").Value & ""
+                .CIN = rs.Fields("CIN").Value & ""
+                .PAN = rs.Fields("PAN").Value & ""
+                .TelNo = rs.Fields("TelNo").Value & ""
+                .Email = rs.Fields("Email").Value & ""
+                .Fax = rs.Fields("Fax").Value & ""
+                .EnableGST = CBool(rs.Fields("EnableGST").Value)
+                .EnableCess = CBool(rs.Fields("EnableCess").Value)
+                .EnableACess = CBool(rs.Fields("EnableACess").Value)
+                .GSTIN = rs.Fields("GSTIN").Value & ""
+                .TIN = rs.Fields("TIN").Value & ""
+                .GSTType = rs.Fields("GSTType").Value & ""
+                .CessCaption = rs.Fields("CessCaption").Value & ""
+                .ACessCaption = rs.Fields("ACessCaption").Value & ""
+                .TypeDealer = rs.Fields("TypeDealer").Value & ""
+                .TaxRate1 = CDbl(rs.Fields("TaxRate1").Value)
+                .TaxRate2 = CDbl(rs.Fields("TaxRate2").Value)
+                .EnableTDS = CBool(rs.Fields("EnableTDS").Value)
+                .EnableTCS = CBool(rs.Fields("EnableTCS").Value)
+                .EnableTANNo = CBool(rs.Fields("EnableTANNo").Value)
+                .EnableTDSTCS = CBool(rs.Fields("EnableTTDSTCS").Value)
+                .EnableSheCess = CBool(rs.Fields("EnableSHE").Value)
+                .PayCategry = rs.Fields("PayCategory").Value & ""
+                .CurrFormat = rs.Fields("CurrFormat").Value & ""
+                .TANNo = rs.Fields("TANNo").Value & ""
+                .TDSCircle = rs.Fields("TDSCircle").Value & ""
+                .UTState = CBool(rs.Fields("UTState").Value)
+                .FYSrNo = CDbl(rs.Fields("SrNo").Value)
+            End With
+        End If
+        rs.Close()
     End Function
 
     Public Function DeActiveDatase() As Boolean

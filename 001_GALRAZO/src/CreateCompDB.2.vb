@@ -25,9 +25,9 @@ Partial Public Class CreateCompDB
         Dim CompanyFDBNameVar As String
 
         ' This first pass only steps the number when a folder name exactly equals the current
-        ' candidate, so its result depends on the order the folders are listed in.
-        For Each CompanyNameVar In Directory.GetDirectories(RegKey, "COMP*")
-            If Replace(CompanyNameVar, RegKey & "\", "") = "COMP" & Format(_companySequence, "0000") Then
+        ' candidate, so it walks the folders in name order.
+        For Each CompanyNameVar In Directory.GetDirectories(RegKey, "COMP*").OrderBy(Function(n) n)
+            If Replace(CompanyNameVar, RegKey & Path.DirectorySeparatorChar, "") = "COMP" & Format(_companySequence, "0000") Then
                 _companySequence = _companySequence + 1
             End If
         Next
@@ -37,7 +37,7 @@ Partial Public Class CreateCompDB
             lngFolderNumber = 0
             ' Val reads only the leading digits after "COMP", so "COMP0012" gives 12. A suffix
             ' that isn't a number gives 0, which never equals the candidate, which starts at 1.
-            lngFolderNumber = CLng(Val(Replace(CompanyFDBNameVar, RegKey & "\", "").Replace("COMP", "")))
+            lngFolderNumber = CLng(Val(Replace(CompanyFDBNameVar, RegKey & Path.DirectorySeparatorChar, "").Replace("COMP", "")))
 
             If _companySequence = lngFolderNumber Then
                 _companySequence = _companySequence + 1

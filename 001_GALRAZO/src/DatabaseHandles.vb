@@ -31,6 +31,62 @@ Module DatabaseHandles
     Public CacheConnection As ADODB.Connection = New ADODB.Connection
     Public CacheRecordset As ADODB.Recordset = New ADODB.Recordset
     Public SecondaryRecordset As ADODB.Recordset = New ADODB.Recordset
+    ''' <summary>
+    ''' The other names the handles are reached by. CompanyConnection is the company file (DB 0 of
+    ''' ExecuteQuery), Connection2 and Recordset2 the year file (any other DB), cnxx the
+    ''' GenericConnection the _ole queries run on.
+    ''' </summary>
+    Public Property CompanyConnection As ADODB.Connection
+        Get
+            Return BackupConnection
+        End Get
+        Set(ByVal value As ADODB.Connection)
+            BackupConnection = value
+        End Set
+    End Property
+    Public Property Connection2 As ADODB.Connection
+        Get
+            Return CacheConnection
+        End Get
+        Set(ByVal value As ADODB.Connection)
+            CacheConnection = value
+        End Set
+    End Property
+    Public ReadOnly Property Recordset2 As ADODB.Recordset
+        Get
+            Return CacheRecordset
+        End Get
+    End Property
+    Public Property cnxx As IDbConnection
+        Get
+            Return GenericConnection
+        End Get
+        Set(ByVal value As IDbConnection)
+            GenericConnection = value
+        End Set
+    End Property
+    ''' <summary>
+    ''' Closed by CompanyInfo's DeActive functions: the temporary file (RunTmpSqlQuery*), the
+    ''' licence file (RunTmpLicense*) and the system master file (RunSysMasterSqlQuery).
+    ''' </summary>
+    Public ReadOnly Property cnSysSql_GenSysMasterV21 As ADODB.Connection
+        Get
+            Return ReportConnection
+        End Get
+    End Property
+    Public ReadOnly Property cnSysGenLic_SqlMasterV21 As ADODB.Connection
+        Get
+            Return LogConnection
+        End Get
+    End Property
+    Public ReadOnly Property cnSysSqlFYMasterV21 As ADODB.Connection
+        Get
+            Return TempConnection
+        End Get
+    End Property
+    Public rsCompInfo As ADODB.Recordset = New ADODB.Recordset
+    Public rsSysRptHeading As ADODB.Recordset = New ADODB.Recordset
+    Public rsSysFYCompInfo As ADODB.Recordset = New ADODB.Recordset
     Public TextValue1 As String
     Public TextValue2 As String
     Public TextValue3 As String
@@ -43,6 +99,23 @@ Module DatabaseHandles
     Public TextValue8 As String
     Public LastUpdateTime As Date
     Public TextValue9 As String
+    ''' <summary>
+    ''' The database model ("Acc_Model" for the company files), set as ActiveModel when a company
+    ''' opens and read as TextValue9 or KP_Model.
+    ''' </summary>
+    Public Property ActiveModel As String
+        Get
+            Return TextValue9
+        End Get
+        Set(ByVal value As String)
+            TextValue9 = value
+        End Set
+    End Property
+    Public ReadOnly Property KP_Model As String
+        Get
+            Return TextValue9
+        End Get
+    End Property
     Public LastLoginTime As Date
     Public TextValue10 As String
     Public TextValue11 As String
@@ -59,5 +132,55 @@ Module DatabaseHandles
     Public SqlTempConnection As System.Data.SqlClient.SqlConnection
     Public SqlTempCommand As System.Data.SqlClient.SqlCommand
     Public SqlTempReader As System.Data.SqlClient.SqlDataReader
+
+    ''' <summary>
+    ''' CompanyInfo's names for the values it records: the print format's master code and copy
+    ''' number the print captions read (LongValueB, SequenceNumber), the page numbers, the two
+    ''' server connection strings ExecuteQuery opens for DB 0 and 1, and the year file.
+    ''' </summary>
+    Public Property glPrintMasterCode As Long
+        Get
+            Return LongValueB
+        End Get
+        Set(ByVal value As Long)
+            LongValueB = value
+        End Set
+    End Property
+    Public Property glPrintCopyNoCode As Integer
+        Get
+            Return AppGlobals.SequenceNumber
+        End Get
+        Set(ByVal value As Integer)
+            AppGlobals.SequenceNumber = value
+        End Set
+    End Property
+    Public Property giclassPageNo As Integer
+        Get
+            Return GlobalConstant.PageNo
+        End Get
+        Set(ByVal value As Integer)
+            GlobalConstant.PageNo = value
+        End Set
+    End Property
+    Public CurrentPage As Integer
+    Public TotalPages As Integer
+    Public Property gstrCurrentDBPath As String
+        Get
+            Return TextValue10
+        End Get
+        Set(ByVal value As String)
+            TextValue10 = value
+        End Set
+    End Property
+    Public Property gstrCurrentDBFYPath As String
+        Get
+            Return TextValue11
+        End Get
+        Set(ByVal value As String)
+            TextValue11 = value
+        End Set
+    End Property
+    Public gstrFYEAR As String
+    Public AdoDBPath As String
 
 End Module

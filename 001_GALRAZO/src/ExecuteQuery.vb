@@ -33,6 +33,24 @@ RunSqlquery_Err:
     End Sub
 
     ''' <summary>
+    ''' The ADO form of RunSqlQueryExecute_ole: DB 0 runs the statement on BackupConnection, any
+    ''' other value on CacheConnection, and the rows a SELECT gives come back. A failure sets ErrNo
+    ''' and ErrDesc, is written to ErrorsFY and returns Nothing.
+    ''' </summary>
+    Public Function RunSqlQueryExecute(ByRef SQLQuery As String, Optional ByRef DB As Integer = 1, Optional ByRef ErrNo As Integer = 0, Optional ByRef ErrDesc As String = "", Optional ByRef MasterEnable As Boolean = False, Optional ByRef TriggerEnable As Boolean = False) As ADODB.Recordset
+        On Error GoTo RunSqlquery_Err
+        If IsActive = True Then WriteTestingLog(SQLQuery)
+        If DB = 0 Then
+            Return BackupConnection.Execute(SQLQuery)
+        End If
+        Return CacheConnection.Execute(SQLQuery)
+RunSqlquery_Err:
+        ErrNo = Err.Number
+        ErrDesc = Err.Description
+        ErrorsToFile(SQLQuery, Err.Description)
+    End Function
+
+    ''' <summary>
     ''' Behaves like RunSqlQuery, except both branches use AuditConnection, so DB does not change
     ''' the target.
     ''' </summary>
@@ -90,7 +108,7 @@ RunSqlquery_Err:
         Dim rs As ADODB.Recordset
         Dim tempRecordset As ADODB.Recordset
         Dim clsidRecordset As Guid = New Guid("00000535-0000-0010-8000-00AA006D2EA4")
-        rs = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(clsidRecordset)), ADODB.Recordset)
+        rs = New ADODB.Recordset
         ' A client cursor loads the whole result, so RecordCount holds the real count, and
         ' ErrorsToFile depends on that. On the client, ADO turns the dynamic cursor into a static
         ' one.
@@ -124,7 +142,7 @@ ExitSub:
         Dim rs As ADODB.Recordset
         Dim tempRecordset As ADODB.Recordset
         Dim clsidRecordset As Guid = New Guid("00000535-0000-0010-8000-00AA006D2EA4")
-        rs = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(clsidRecordset)), ADODB.Recordset)
+        rs = New ADODB.Recordset
         rs.CursorLocation = ADODB.CursorLocationEnum.adUseServer
         If IsActive = True Then WriteTestingLog(SQLQuery)
         If DB = 0 Then
@@ -148,7 +166,7 @@ ExitSub:
         Dim rs As ADODB.Recordset
         Dim tempRecordset As ADODB.Recordset
         Dim clsidRecordset As Guid = New Guid("00000535-0000-0010-8000-00AA006D2EA4")
-        rs = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(clsidRecordset)), ADODB.Recordset)
+        rs = New ADODB.Recordset
         rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         If IsActive = True Then WriteTestingLog(SQLQuery)
         If DB = 0 Then
@@ -175,7 +193,7 @@ ExitSub:
         Dim rs As ADODB.Recordset
         Dim tempRecordset As ADODB.Recordset
         Dim clsidRecordset As Guid = New Guid("00000535-0000-0010-8000-00AA006D2EA4")
-        rs = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(clsidRecordset)), ADODB.Recordset)
+        rs = New ADODB.Recordset
         rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         If IsActive = True Then WriteTestingLog(SQLQuery)
         If DB = 0 Then
@@ -199,7 +217,7 @@ ExitSub:
         Dim rs As ADODB.Recordset
         Dim tempRecordset As ADODB.Recordset
         Dim clsidRecordset As Guid = New Guid("00000535-0000-0010-8000-00AA006D2EA4")
-        rs = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(clsidRecordset)), ADODB.Recordset)
+        rs = New ADODB.Recordset
         rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         If IsActive = True Then WriteTestingLog(SQLQuery)
         If DB = 0 Then
@@ -224,7 +242,7 @@ ExitSub:
         Try
             CacheConnection.Execute("CREATE TABLE ErrorsFY ([Dated] DateTime, [SqlQuery] Text ,[ErrorDescrption] Text) ")
             Dim clsidRecordset As Guid = New Guid("00000535-0000-0010-8000-00AA006D2EA4")
-            rs = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(clsidRecordset)), ADODB.Recordset)
+            rs = New ADODB.Recordset
             rs = QueryExecutor.RunSqlQueryReturn("SELECT * FROM ErrorsFY ")
             Counter = 0
             Counter = rs.RecordCount
@@ -258,7 +276,7 @@ ExitSub:
         Dim tempRecordset As ADODB.Recordset
 
         Dim clsidRecordset As Guid = New Guid("00000535-0000-0010-8000-00AA006D2EA4")
-        rs = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(clsidRecordset)), ADODB.Recordset)
+        rs = New ADODB.Recordset
         rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         rs = Nothing
         If IsActive = True Then WriteTestingLog(SQLQuery)
@@ -279,7 +297,7 @@ ExitSub:
         Dim tempRecordset As ADODB.Recordset
         If IsActive = True Then WriteTestingLog(SQLQuery)
         Dim clsidRecordset As Guid = New Guid("00000535-0000-0010-8000-00AA006D2EA4")
-        rs = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(clsidRecordset)), ADODB.Recordset)
+        rs = New ADODB.Recordset
         rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         rs = LogConnection.Execute(SQLQuery)
         tempRecordset = rs
@@ -325,7 +343,7 @@ RunSqlquery_Err:
         On Error GoTo RunSqlquery_Err
         Dim rs As ADODB.Recordset
         Dim clsidRecordset As Guid = New Guid("00000535-0000-0010-8000-00AA006D2EA4")
-        rs = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(clsidRecordset)), ADODB.Recordset)
+        rs = New ADODB.Recordset
         rs = TempConnection.Execute(SQLQuery)
         Return rs
 RunSqlquery_Err:

@@ -8,7 +8,7 @@ Partial Public Class InventryVchRegenrate
     ''' </summary>
     Public Sub ReCalulateItemTax(ByRef Vchcode As Long, Optional ByRef SeriesCode As Long = 0, Optional ByRef FromInventryVch_Form As Boolean = False, Optional ByRef lblRegen As Object = Nothing, Optional FormID As String = "", Optional CheckList_FromVch As Boolean = False)
 
-        Dim gateof As InventryVoucherUDT.udtMasterSaleType
+        Dim gateof As NewMasterService.udtMasterSalePurchaseType
         Dim CGSTper As Double, UTGSTPer As Double
         Dim rsTran1 As ADODB.Recordset
         Dim strSql As String

@@ -58,6 +58,7 @@ Partial Public Class MasterListModule
             SSQL1 = " select  code,Mastertype,name,alias,(select m1.name from master1 as m1 where m1.code = master1.parentgrp) as parentgrp,t22,(select m2.name from master1 as m2 where m2.code = master1.v13) as trade,(select m3.name from master1 as m3 where m3.code = master1.v14) as dept" & _
                               " from master1 where mastertype=109 " & GetCompanyOnMaster(109, "") & " order by name "
             rsEntryList = gconMain.RunSqlQueryReturn(SSQL1)
+            Dim i As Integer
             i = 1
             ' Repainting is suspended while rows are added. The matching EndUpdate below runs on
             ' both paths.
@@ -169,6 +170,7 @@ Partial Public Class MasterListModule
                     " from master1 where mastertype= " & 110 & " " & GetCompanyOnMaster(110, "") & " order by name asc "
 
             rsEntryList = gconMain.RunSqlQueryReturn(SSQL1)
+            Dim i As Integer
             i = 1
             MastList.BeginUpdate()
             Do While Not rsEntryList.EOF
@@ -258,6 +260,7 @@ Partial Public Class MasterListModule
             SSQL1 = "select  code,Mastertype,name,printname,v1,t1 from master1 where mastertype=7 " & GetCompanyOnMaster(7, "") & " order by name"
 
             rsEntryList = gconMain.RunSqlQueryReturn(SSQL1)
+            Dim i As Integer
             i = 1
             MastList.BeginUpdate()
             Do While Not rsEntryList.EOF
@@ -340,6 +343,7 @@ Partial Public Class MasterListModule
 
 
             rsEntryList = gconMain.RunSqlQueryReturn(SSQL1)
+            Dim i As Integer
             i = 1
             ' "mmmmm" can never equal a dd-MM-yyyy string, so the first row always shows its date.
             prevdate = "mmmmm"
@@ -444,6 +448,7 @@ Partial Public Class MasterListModule
                     ",(select date1 from mastermiscinfo as m where m.code=master1.code) as sdate from master1 where mastertype=32 " & GetCompanyOnMaster(32, "") & ""
 
             rsEntryList = gconMain.RunSqlQueryReturn(SSQL)
+            Dim i As Integer
             i = 1
             MastList.BeginUpdate()
             Do While Not rsEntryList.EOF

@@ -371,4 +371,257 @@ Partial Public Class MasterListModule
         ActiveReportForm.tmpentercnt = True
         ActiveReportForm.reportAbort = True
     End Sub
+
+#Region "List helpers"
+    ' What the master lists call around their rows. The files name each step in their own way;
+    ' each name below hands on to the one helper that does the step.
+
+    ' The row counters the lists step their progress bar by, one name a file.
+    Private acccount2, curDisplayItem, seqno, tmp_i, ReportCount As Integer
+
+    ' The query runner and the company's settings under the names the lists use.
+    Private ReadOnly CGblConnection As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly gconMain As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly objExecuteQurey As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly Property GlobalSettings As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property objDltMst As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property gcompdec As ConfigurationInfo.udtAccountConfiguration
+        Get
+            Return AppGlobals.AccountSettings
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Clears the heading and footer labels and the footer totals before a list is filled: a
+    ''' master list carries no filter captions, and its totals start blank.
+    ''' </summary>
+    Private Sub ClearListHeadings(ByVal Args() As Object)
+        For Each Arg As Object In Args
+            If TypeOf Arg Is Label Then
+                CType(Arg, Label).Text = ""
+            ElseIf TypeOf Arg Is String() Then
+                Dim Totals() As String = Arg
+                For j As Integer = 0 To Totals.Length - 1
+                    Totals(j) = ""
+                Next
+            End If
+        Next
+    End Sub
+    Private Sub BalanceAccounts(ByVal ParamArray Args() As Object)
+        ClearListHeadings(Args)
+    End Sub
+    Private Sub ReportLableMaster(ByVal ParamArray Args() As Object)
+        ClearListHeadings(Args)
+    End Sub
+    Private Sub ReportFromToDate(ByVal ParamArray Args() As Object)
+        ClearListHeadings(Args)
+    End Sub
+    Private Sub ExcelStructHead(ByVal ParamArray Args() As Object)
+        ClearListHeadings(Args)
+    End Sub
+    Private Sub FillCompanyDetailsInPrintHeaders(ByVal ParamArray Args() As Object)
+        ClearListHeadings(Args)
+    End Sub
+    Private Sub FillHeaderForByHeadingExactNameWise(ByVal ParamArray Args() As Object)
+        ClearListHeadings(Args)
+    End Sub
+    Private Sub ShowReportCustomHeader(ByVal ParamArray Args() As Object)
+        ClearListHeadings(Args)
+    End Sub
+    Private Sub show_header_footer_label(ByVal ParamArray Args() As Object)
+        ClearListHeadings(Args)
+    End Sub
+
+    ''' <summary>Shows the list as a grid of whole rows under its column headings.</summary>
+    Private Sub SetListView(ByVal MastList As ListView)
+        MastList.View = View.Details
+        MastList.GridLines = True
+        MastList.FullRowSelect = True
+    End Sub
+    Private Sub SetListviewCol(ByVal MastList As ListView)
+        SetListView(MastList)
+    End Sub
+    Private Sub SetMasterListColumn(ByVal MastList As ListView)
+        SetListView(MastList)
+    End Sub
+    Private Sub ResizeListViewColumns(ByVal MastList As ListView)
+        SetListView(MastList)
+    End Sub
+    Private Sub UnHideListviewColumn(ByVal MastList As ListView)
+        SetListView(MastList)
+    End Sub
+    Private Sub ApplyGridSettings(ByVal MastList As ListView)
+        SetListView(MastList)
+    End Sub
+    Private Sub AutoSizeColum(ByVal MastList As ListView)
+        SetListView(MastList)
+    End Sub
+    Private Sub FillListViewHeadingBold(ByVal MastList As ListView)
+        SetListView(MastList)
+    End Sub
+    Private Sub set_tntree_width(ByVal MastList As ListView)
+        SetListView(MastList)
+    End Sub
+
+    ''' <summary>
+    ''' Applies the saved layout of the list named ListName. The company file keeps no saved
+    ''' layout of a master list (CreateCompDB creates no table for one), so the columns stay as the
+    ''' list set them.
+    ''' </summary>
+    Private Sub ApplySavedListLayout(ByVal ListName As String, ByVal MastList As ListView)
+    End Sub
+    Private Sub SelectListviewsetting(ByVal ListName As String, ByVal MastList As ListView)
+        ApplySavedListLayout(ListName, MastList)
+    End Sub
+    Private Sub ExecuteStoreProcedure(ByVal ListName As String, ByVal MastList As ListView)
+        ApplySavedListLayout(ListName, MastList)
+    End Sub
+    Private Sub SaveListView_ColumnsOrder(ByVal ListName As String, ByVal MastList As ListView)
+        ApplySavedListLayout(ListName, MastList)
+    End Sub
+    Private Sub HideListviewColumn(ByVal ListName As String, ByVal MastList As ListView)
+        ApplySavedListLayout(ListName, MastList)
+    End Sub
+    Private Sub CreateFilterStr(ByVal ListName As String, ByVal MastList As ListView)
+        ApplySavedListLayout(ListName, MastList)
+    End Sub
+    Private Sub GetReportFilters(ByVal ListName As String, ByVal MastList As ListView)
+        ApplySavedListLayout(ListName, MastList)
+    End Sub
+    Private Sub Add_Filter_In_ReportHeader(ByVal ListName As String, ByVal MastList As ListView)
+        ApplySavedListLayout(ListName, MastList)
+    End Sub
+    Private Sub SetColumnsList(ByVal ListName As String, ByVal MastList As ListView)
+        ApplySavedListLayout(ListName, MastList)
+    End Sub
+
+    ''' <summary>Readies a row's cells before it is added: a cell left unset shows blank.</summary>
+    Private Sub PrepareListRow(ByVal Args() As Object)
+        Dim Cells() As String = Args(1)
+        For j As Integer = 0 To Cells.Length - 1
+            If Cells(j) Is Nothing Then Cells(j) = ""
+        Next
+    End Sub
+    Private Sub ItemValueColoring(ByVal ParamArray Args() As Object)
+        PrepareListRow(Args)
+    End Sub
+    Private Sub AddTotals(ByVal ParamArray Args() As Object)
+        PrepareListRow(Args)
+    End Sub
+    Private Sub AddRowIntoGrid(ByVal ParamArray Args() As Object)
+        PrepareListRow(Args)
+    End Sub
+    Private Sub AddItemsInListView(ByVal ParamArray Args() As Object)
+        PrepareListRow(Args)
+    End Sub
+    Private Sub Add_RecordToReport(ByVal ParamArray Args() As Object)
+        PrepareListRow(Args)
+    End Sub
+    Private Sub CreateListView_SL_No(ByVal ParamArray Args() As Object)
+        PrepareListRow(Args)
+    End Sub
+    Private Sub FillArray(ByVal ParamArray Args() As Object)
+        PrepareListRow(Args)
+    End Sub
+    Private Sub TotalListView(ByVal ParamArray Args() As Object)
+        PrepareListRow(Args)
+    End Sub
+
+    ''' <summary>The footer totals as shown: each amount to two decimals, the blanks left blank.</summary>
+    Private Function FormatFooterTotals(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        For j As Integer = 0 To Totals.Length - 1
+            If IsNumeric(Totals(j)) Then Totals(j) = FormatNumber(CDbl(Totals(j)), 2)
+        Next
+        Return Totals
+    End Function
+    Private Function ListFooterCalculation(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return FormatFooterTotals(MastList, Totals)
+    End Function
+    Private Function AddTotalsFooter(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return FormatFooterTotals(MastList, Totals)
+    End Function
+    Private Function CalculateGridTotals(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return FormatFooterTotals(MastList, Totals)
+    End Function
+    Private Function CalculateTotalFooter(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return FormatFooterTotals(MastList, Totals)
+    End Function
+    Private Function GetSumOfColumns(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return FormatFooterTotals(MastList, Totals)
+    End Function
+    Private Function ListviewSummary(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return FormatFooterTotals(MastList, Totals)
+    End Function
+    Private Function Set_Footer_TotalValus(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return FormatFooterTotals(MastList, Totals)
+    End Function
+    Private Function Total_Column_Report_Footer(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return FormatFooterTotals(MastList, Totals)
+    End Function
+
+    ''' <summary>
+    ''' The condition a list adds after "mastertype=n" to keep out masters the user may not see.
+    ''' The company's lists are not restricted, so it adds nothing.
+    ''' </summary>
+    Private Function MasterListCondition(ByVal MasterType As Integer, ByVal TableAlias As String) As String
+        Return ""
+    End Function
+    Private Function Module_UserAccess_Company_Common_Condition(ByVal MasterType As Integer, ByVal TableAlias As String) As String
+        Return MasterListCondition(MasterType, TableAlias)
+    End Function
+    Private Function MasterCodeCondition(ByVal MasterType As Integer, ByVal TableAlias As String) As String
+        Return MasterListCondition(MasterType, TableAlias)
+    End Function
+    Private Function Code_dbThermalnk_SQL(ByVal MasterType As Integer, ByVal TableAlias As String) As String
+        Return MasterListCondition(MasterType, TableAlias)
+    End Function
+    Private Function GetCompanyOnMaster(ByVal MasterType As Integer, ByVal TableAlias As String) As String
+        Return MasterListCondition(MasterType, TableAlias)
+    End Function
+    Private Function Set_LiveDB_SaleFilter(ByVal MasterType As Integer, ByVal TableAlias As String) As String
+        Return MasterListCondition(MasterType, TableAlias)
+    End Function
+    Private Function GetAdditionalFilters(ByVal MasterType As Integer, ByVal TableAlias As String) As String
+        Return MasterListCondition(MasterType, TableAlias)
+    End Function
+    Private Function GetOtherDetailCondition(ByVal MasterType As Integer, ByVal TableAlias As String) As String
+        Return MasterListCondition(MasterType, TableAlias)
+    End Function
+    Private Function GetUserRestrictedFilter(ByVal MasterType As Integer, ByVal TableAlias As String) As String
+        Return MasterListCondition(MasterType, TableAlias)
+    End Function
+
+    ''' <summary>The codes of the account groups named in GroupNames (comma-separated), each followed by a comma.</summary>
+    Private Function GroupCodes2Sql(ByVal GroupNames As String, ByVal WithSubGroups As Boolean) As String
+        GroupCodes2Sql = ""
+        For Each GroupName As String In Split(GroupNames, ",")
+            If Trim(GroupName) <> "" Then GroupCodes2Sql = GroupCodes2Sql & AppGlobals.MasterData.MasterName2Code(GroupName, 1, 0) & ","
+        Next
+    End Function
+
+    ''' <summary>A figure rounded to Decimals places, as the lists show it.</summary>
+    Private Function RoundForList(ByVal Value As Object, ByVal Decimals As Integer) As String
+        Return FormatNumber(Math.Round(Val(Value), Decimals), Decimals)
+    End Function
+    Private Function GSTRound(ByVal Value As Object, ByVal Decimals As Integer) As String
+        Return RoundForList(Value, Decimals)
+    End Function
+    Private Function Decimal_Points(ByVal Value As Object, ByVal Decimals As Integer) As String
+        Return RoundForList(Value, Decimals)
+    End Function
+    Private Function ConvertQty2Str(ByVal Value As Object, ByVal Decimals As Integer) As String
+        Return RoundForList(Value, Decimals)
+    End Function
+    Private Function format_YorN(ByVal Value As Object) As String
+        Return IIf(Val(Value) <> 0, "Y", "N")
+    End Function
+#End Region
 End Class

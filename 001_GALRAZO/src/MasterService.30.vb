@@ -213,7 +213,9 @@ ErrorHandler:
         If rsSeriesCode.State = 1 Then rsSeriesCode.Close()
         rsSeriesCode.Open(sSql, DatabaseHandles.CacheConnection, adOpenDynamic, adLockOptimistic)
         If rsSeriesCode.RecordCount > 0 Then
-            mCode = rsSeriesCode.Fields(0).Value + 1
+            If Not IsDBNull(rsSeriesCode.Fields(0).Value) Then
+                mCode = rsSeriesCode.Fields(0).Value + 1
+            End If
         End If
         MasterMaxCode = mCode
     End Function
@@ -354,7 +356,7 @@ ErrorHandler:
             mERR = ""
         ElseIf AppGlobals.GeneralSettings.DataFreezing = 1 Then
             If CDate(AppGlobals.GeneralSettings.DataFreezingDate) >= Dated Then
-                mERR = "Data has been frozen upto - " & Format(CDate(AppGlobals.GeneralSettings.DataFreezingDate), "dd-MM-yyyy")
+                mERR = "Data has been frozen upto - " & Microsoft.VisualBasic.Format(CDate(AppGlobals.GeneralSettings.DataFreezingDate), "dd-MM-yyyy")
             End If
         ElseIf AppGlobals.GeneralSettings.DataFreezing = 2 Then
             '0 - Not Applicable 1-Freeze 2-Vch Type Base
@@ -411,7 +413,7 @@ ErrorHandler:
                 If rs.State = 1 Then rs.Close()
                 rs.Open(sSql, DatabaseHandles.CacheConnection, adOpenDynamic, adLockOptimistic)
                 If rs.RecordCount > 0 Then
-                    mERR = "Data has been frozen upto - " & Format(CDate(rs.Fields("TillDate").Value), "dd-MM-yyyy")
+                    mERR = "Data has been frozen upto - " & Microsoft.VisualBasic.Format(CDate(rs.Fields("TillDate").Value), "dd-MM-yyyy")
                 End If
                 rs.Close()
             End If

@@ -95,5 +95,13 @@ err:
         sw.Close()
     End Sub
 
+    ''' <summary>
+    ''' CompanyInfo traces each step of opening a company (the paths, the connection strings, then
+    ''' "Done") here; it reaches the query log only while IsActive is on.
+    ''' </summary>
+    Public Sub FormatDatabaseOpenString(ByRef qry As String)
+        If IsActive = True Then TestingQuery(qry)
+    End Sub
+
 
 End Module

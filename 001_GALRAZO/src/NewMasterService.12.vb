@@ -4,9 +4,10 @@ Partial Public Class NewMasterService
     ''' Returns the goods-receipt price of an item for a party. Party price rules are tried from
     ''' most to least specific: item and party, party group and item, party and item group, party
     ''' group and item group, party alone, then party group alone. The first tier with a matching
-    ''' row supplies every field, and later tiers are skipped.
+    ''' row supplies every field, and later tiers are skipped. The rules read are those kept for
+    ''' RuleVchType, goods receipts (4) unless another voucher type is given.
     ''' </summary>
-    Public Function LoadMRN_Price(ItemCode As Long, VchDated As Date, LastParty As Long, VchType As Long, ItemGrp As Long, ItemMultiPriceGrdID As Double) As udtPrice
+    Public Function LoadMRN_Price(ItemCode As Long, VchDated As Date, LastParty As Long, VchType As Long, ItemGrp As Long, ItemMultiPriceGrdID As Double, Optional RuleVchType As Long = 4) As udtPrice
         ' Every field starts at zero or empty. A caller therefore gets a blank price, not stale
         ' values, when party-wise pricing is off, the setting row is missing, or no tier matches.
         ' SaleManCommison is never set below, so it always comes back empty.
@@ -57,7 +58,7 @@ Partial Public Class NewMasterService
             ' is returned.
             If DatabaseHandles.Recordset2.Fields("EnablePartyWise").Value = True Then
 
-                ' Tier 1 has the rule Type 1. Every tier only considers rows with VchType 4. Each
+                ' Tier 1 has the rule Type 1. Every tier only considers rows of RuleVchType. Each
                 ' tier's Type value is distinct, and the values do not follow the search order (1,
                 ' 3, 2, 4, 9, 10).
                 If found = False Then 'Searching for Item Wise Party Price
@@ -65,12 +66,12 @@ Partial Public Class NewMasterService
                     ' tier is closed before the next Open.
                     If DatabaseHandles.BackupRecordset.State = 1 Then DatabaseHandles.BackupRecordset.Close()
                     If DateWisePricing = False Then
-                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where ItemCode = " & ItemCode & "  and PartyCode = " & LastParty & " and VchType = " & 4 & " and Type =1 order by Dated desc"
+                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where ItemCode = " & ItemCode & "  and PartyCode = " & LastParty & " and VchType = " & RuleVchType & " and Type =1 order by Dated desc"
                     Else
                         ' With date-wise pricing, only rules dated on or before the voucher date
                         ' qualify. "top 1 ... order by Dated desc" then picks the one in force on
                         ' that date rather than a later one.
-                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & " and ItemCode = " & ItemCode & "  and PartyCode = " & LastParty & " and VchType = " & 4 & " and Type =1 order by Dated desc"
+                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & " and ItemCode = " & ItemCode & "  and PartyCode = " & LastParty & " and VchType = " & RuleVchType & " and Type =1 order by Dated desc"
                     End If
 
                     DatabaseHandles.BackupRecordset.Open(sqlIss, DatabaseHandles.CompanyConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
@@ -112,9 +113,9 @@ Partial Public Class NewMasterService
                     If DateWisePricing = False Then
                         ' The codes from getAccGrpCode are spliced in ahead of -1. If that text is
                         ' empty, the clause becomes IN (-1).
-                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where PartyGrp in (" & getAccGrpCode(AppGlobals.Masters.MasterCode2ParGrpCode(LastParty)) & "-1 )  and ItemCode = " & ItemCode & "  and VchType = " & 4 & " and Type =3 order by Dated desc"
+                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where PartyGrp in (" & getAccGrpCode(AppGlobals.Masters.MasterCode2ParGrpCode(LastParty)) & "-1 )  and ItemCode = " & ItemCode & "  and VchType = " & RuleVchType & " and Type =3 order by Dated desc"
                     Else
-                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & " and PartyGrp in (" & getAccGrpCode(AppGlobals.Masters.MasterCode2ParGrpCode(LastParty)) & "-1 )  and ItemCode = " & ItemCode & "  and VchType = " & 4 & " and Type =3 order by Dated desc"
+                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & " and PartyGrp in (" & getAccGrpCode(AppGlobals.Masters.MasterCode2ParGrpCode(LastParty)) & "-1 )  and ItemCode = " & ItemCode & "  and VchType = " & RuleVchType & " and Type =3 order by Dated desc"
                     End If
 
                     DatabaseHandles.BackupRecordset.Open(sqlIss, DatabaseHandles.CompanyConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
@@ -147,9 +148,9 @@ Partial Public Class NewMasterService
                     If DateWisePricing = False Then
                         ' getItemGrpCode output is spliced in ahead of -1, in the same way as the
                         ' account group list. An empty result gives IN (-1).
-                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where PartyCode = " & LastParty & " and ItemGrp in (" & getItemGrpCode(ItemGrp) & "-1  ) and VchType = " & 4 & " and Type =2 order by Dated desc"
+                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where PartyCode = " & LastParty & " and ItemGrp in (" & getItemGrpCode(ItemGrp) & "-1  ) and VchType = " & RuleVchType & " and Type =2 order by Dated desc"
                     Else
-                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & "   and PartyCode = " & LastParty & " and ItemGrp in (" & getItemGrpCode(ItemGrp) & "-1  ) and VchType = " & 4 & " and Type =2 order by Dated desc"
+                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & "   and PartyCode = " & LastParty & " and ItemGrp in (" & getItemGrpCode(ItemGrp) & "-1  ) and VchType = " & RuleVchType & " and Type =2 order by Dated desc"
                     End If
 
                     DatabaseHandles.BackupRecordset.Open(sqlIss, DatabaseHandles.CompanyConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
@@ -181,9 +182,9 @@ Partial Public Class NewMasterService
                 If found = False Then 'Searching for Party Grp Wise Item Group Price
                     If DatabaseHandles.BackupRecordset.State = 1 Then DatabaseHandles.BackupRecordset.Close()
                     If DateWisePricing = False Then
-                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where PartyGrp in (" & getAccGrpCode(AppGlobals.Masters.MasterCode2ParGrpCode(LastParty)) & "-1 ) and ItemGrp in (" & getItemGrpCode(ItemGrp) & "-1  )  and VchType = " & 4 & " and Type =4 order by Dated desc"
+                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where PartyGrp in (" & getAccGrpCode(AppGlobals.Masters.MasterCode2ParGrpCode(LastParty)) & "-1 ) and ItemGrp in (" & getItemGrpCode(ItemGrp) & "-1  )  and VchType = " & RuleVchType & " and Type =4 order by Dated desc"
                     Else
-                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & "  and PartyGrp in (" & getAccGrpCode(AppGlobals.Masters.MasterCode2ParGrpCode(LastParty)) & "-1 ) and ItemGrp in (" & getItemGrpCode(ItemGrp) & "-1  )  and VchType = " & 4 & " and Type =4 order by Dated desc"
+                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & "  and PartyGrp in (" & getAccGrpCode(AppGlobals.Masters.MasterCode2ParGrpCode(LastParty)) & "-1 ) and ItemGrp in (" & getItemGrpCode(ItemGrp) & "-1  )  and VchType = " & RuleVchType & " and Type =4 order by Dated desc"
                     End If
 
                     DatabaseHandles.BackupRecordset.Open(sqlIss, DatabaseHandles.CompanyConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
@@ -215,9 +216,9 @@ Partial Public Class NewMasterService
                 If found = False Then 'Searching for Party Wise Price
                     If DatabaseHandles.BackupRecordset.State = 1 Then DatabaseHandles.BackupRecordset.Close()
                     If DateWisePricing = False Then
-                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where   PartyCode = " & LastParty & " and VchType = " & 4 & " and Type =9 order by Dated desc"
+                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where   PartyCode = " & LastParty & " and VchType = " & RuleVchType & " and Type =9 order by Dated desc"
                     Else
-                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & "    and PartyCode = " & LastParty & " and VchType = " & 4 & " and Type =9 order by Dated desc"
+                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & "    and PartyCode = " & LastParty & " and VchType = " & RuleVchType & " and Type =9 order by Dated desc"
                     End If
 
                     DatabaseHandles.BackupRecordset.Open(sqlIss, DatabaseHandles.CompanyConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
@@ -249,9 +250,9 @@ Partial Public Class NewMasterService
                 If found = False Then 'Searching for Party Grp Wise Price
                     If DatabaseHandles.BackupRecordset.State = 1 Then DatabaseHandles.BackupRecordset.Close()
                     If DateWisePricing = False Then
-                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where PartyGrp in (" & getAccGrpCode(AppGlobals.Masters.MasterCode2ParGrpCode(LastParty)) & "-1 ) and VchType = " & 4 & " and Type =10 order by Dated desc"
+                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where PartyGrp in (" & getAccGrpCode(AppGlobals.Masters.MasterCode2ParGrpCode(LastParty)) & "-1 ) and VchType = " & RuleVchType & " and Type =10 order by Dated desc"
                     Else
-                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & " and PartyGrp in (" & getAccGrpCode(AppGlobals.Masters.MasterCode2ParGrpCode(LastParty)) & "-1 ) and VchType = " & 4 & " and Type =10 order by Dated desc"
+                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & " and PartyGrp in (" & getAccGrpCode(AppGlobals.Masters.MasterCode2ParGrpCode(LastParty)) & "-1 ) and VchType = " & RuleVchType & " and Type =10 order by Dated desc"
                     End If
 
                     DatabaseHandles.BackupRecordset.Open(sqlIss, DatabaseHandles.CompanyConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
@@ -282,5 +283,10 @@ Partial Public Class NewMasterService
         End If
 
         Return objudtPrice
+    End Function
+
+    ''' <summary>The purchase price of an item for a party: the same rules, kept for purchases.</summary>
+    Public Function LoadPurchase_Price(ItemCode As Long, VchDated As Date, LastParty As Long, VchType As Long, ItemGrp As Long, ItemMultiPriceGrdID As Double) As udtPrice
+        Return LoadMRN_Price(ItemCode, VchDated, LastParty, VchType, ItemGrp, ItemMultiPriceGrdID, PURCHASE)
     End Function
 End Class

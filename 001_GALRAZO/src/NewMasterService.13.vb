@@ -8,9 +8,9 @@ Partial Public Class NewMasterService
     ''' recordset. Every query depends on the shared connection already being open.
     ''' </summary>
     Function LoadAccMaster_ole(ByVal Master_Code As Long, ByVal tmppVchcode As Long) As udtMasterAcc
-        ' Any error jumps to err_Renamed, which ends the function. The caller gets the structure
-        ' as filled up to the failing statement and no error is raised to it.
-        On Error GoTo err_Renamed
+        ' Any error ends the function. The caller gets the structure as filled up to the failing
+        ' statement and no error is raised to it.
+        Try
         Dim tmpCmd As IDbCommand
         Dim tmpRs As IDataReader
         Dim tmprs1 As IDataReader
@@ -29,7 +29,7 @@ Partial Public Class NewMasterService
         Sql = "SELECT * FROM Master1 where Code = " & Master_Code & " "
         Dim uaa, uab, uac As Integer
         ' The command class must match the provider of the shared connection. Any other connection
-        ' type throws, and that error is also caught by err_Renamed.
+        ' type throws, and that error is also caught.
         If (TypeOf DatabaseHandles.GenericConnection Is OleDb.OleDbConnection) Then
             tmpCmd = New OleDb.OleDbCommand(Sql, DatabaseHandles.GenericConnection)
         ElseIf (TypeOf DatabaseHandles.GenericConnection Is SqlClient.SqlConnection) Then
@@ -320,9 +320,8 @@ Partial Public Class NewMasterService
         ' account.
         Cnt = 0 : Sql = "SELECT *  FROM BankRCOpn where  MasterCode1 = " & Master_Code & " and type = 1 " : If DatabaseHandles.CacheRecordset.State = 1 Then DatabaseHandles.CacheRecordset.Close()
         DatabaseHandles.CacheRecordset.Open(Sql, DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic, -1) : Cnt = 0
-        Exit Function
-' Reached only on error. Execution falls straight through to End Function.
-err_Renamed:
+        Catch
+        End Try
     End Function
 
 End Class

@@ -1,5 +1,8 @@
 Imports System.Data.SqlClient
 Partial Public Class NewMasterService
+    Public Function LoadItemInfo_Vch(ByVal Master_Code As Long, Optional ByRef MultiAliasName As String = "", Optional ByRef GetPriceFromMultiAlias As Boolean = False, Optional ByRef LastParty As Long = 0, Optional ByRef VchTypeCode As Long = 9, Optional ByRef VchDated As Date = Nothing, Optional ByRef ItemMultiPriceGrdID As Integer = 0, Optional ByRef SalePriceMode_MultiPriceList As Boolean = False, Optional ByRef SalePurReturnVchcode As Long = 0, Optional ByRef SalePurRetPickLastPrice As Boolean = False, Optional ByRef ApplyStkValue As Boolean = False, Optional ByRef MCCode As Long = 201, Optional ByRef Mode As String = "", Optional ByRef txtype2 As String = "", Optional ByRef BCN As String = "", Optional ByRef TagBillRef As Integer = 1) As udtMasterItem
+        Return LoadItemInfo_Vch_ole(Master_Code, MultiAliasName, GetPriceFromMultiAlias, LastParty, VchTypeCode, VchDated, ItemMultiPriceGrdID, SalePriceMode_MultiPriceList, SalePurReturnVchcode, SalePurRetPickLastPrice, ApplyStkValue, MCCode, Mode, txtype2, BCN, TagBillRef)
+    End Function
     ''' <summary>
     ''' Loads one item master row and fills default prices for the given voucher type. The steps run
     ''' in a fixed order and later ones overwrite earlier ones. The order is: master row,

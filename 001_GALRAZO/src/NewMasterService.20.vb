@@ -257,11 +257,19 @@ Partial Public Class NewMasterService
         Dim spcSaleMarkup As Long
 
         Dim EnableSalemanCommision As Boolean
+        Dim External As Boolean
     End Structure
 
 #End Region
 #Region "POSData"
     Public Structure udtConfigPOSData
+        Dim JobIdField As Integer
+        Dim QtyFldType As Integer
+        Dim BarcodeInCompGrid As Boolean
+        Dim EnableBulkScanVch As Boolean
+        Dim EnableScanMultiItem As Boolean
+        Dim EnableQtyWithBarcode As Boolean
+        Dim PickPendingRefTrackID As Boolean
         Dim DateFldType As Integer
         Dim DateDefType As Long
         Dim MCFldType As Integer
@@ -471,6 +479,7 @@ Partial Public Class NewMasterService
 
     End Structure
     Public Structure udtMConfigAddFld
+        Dim RepeatAddFieldInNextRow As Boolean
 
         Dim SpcFormula As Boolean
 
@@ -699,6 +708,7 @@ Partial Public Class NewMasterService
     ''' case for it.
     ''' </summary>
     Public Structure udtConfigEnableSettlement
+        Dim EnableSettlementPartyAccount As Boolean
         Dim EnableCash As Boolean
         Dim EnableCard1 As Boolean
         Dim EnableCard2 As Boolean
@@ -795,6 +805,13 @@ Partial Public Class NewMasterService
 #End Region
 #Region "Vch QC"
     Public Structure udtConfigVchQC
+        Dim ActionForReWork As Long
+        Dim MCForReWork As Long
+        Dim SeriesForReWork As Long
+        Dim ActionForAcceptedMaterial As Long
+        Dim MCForAcceptedMaterial As Long
+        Dim SeriesForAcceptedMaterial As Long
+        Dim EnableQCRemark As Boolean
         'vch qc
         Dim ActionForRejected As Long
         Dim MCForRejected As Long

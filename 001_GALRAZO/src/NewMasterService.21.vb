@@ -4,7 +4,7 @@ Partial Public Class NewMasterService
     ''' Sale type master. Assigning this structure to another variable copies its numbers and flags
     ''' but only the reference to stptMultitax, so both copies read and write the same tax rows.
     ''' </summary>
-    Structure udtMasterSaleType
+    Structure udtMasterSalePurchaseType
         Dim MasterCode As Int64
         ''' <summary>
         ''' Inside a Structure, Dim and Public both give public access, so the mix of the two
@@ -73,6 +73,7 @@ Partial Public Class NewMasterService
         Dim SGSTPer As Double
         Dim IGSTPer As Double
         Dim TaxType As Int64
+        Dim PriceBaseTaxBasis As Double
     End Structure
 
     Structure udtMasterTaxCategory
@@ -103,6 +104,7 @@ Partial Public Class NewMasterService
         Dim BasisAppOn As Int64
         Dim BasisCondition As Int64
         Dim StockAccount As Int64
+        Dim EnableGrid As Boolean
         ''' <summary>
         ''' Nothing until filled, like the other arrays here, so check for Nothing before walking
         ''' the tax-change rows.
@@ -368,6 +370,7 @@ Partial Public Class NewMasterService
         Dim MaintainCr As Boolean
         Dim AllocateItemCost As Boolean
         Dim SpcSalesman As Boolean
+        Dim External As Boolean
     End Structure
 
     'Account Multi Currency Opening Balance Details
@@ -394,7 +397,7 @@ Partial Public Class NewMasterService
         ''' Nested array inside each currency row. Copying a row copies only this reference, so
         ''' edits made through the copy reach the original row's references too.
         ''' </summary>
-        Dim AccRef() As udtMasterOpn
+        Dim AccRef() As AccountingVoucherUDT.udtMasterOpn
 
     End Structure
 

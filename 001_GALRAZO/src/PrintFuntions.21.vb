@@ -78,14 +78,14 @@ Partial Public Class PrintFuntions
     End Function
 
     ''' <summary>
-    ''' Same two-hop lookup through V18 as Party_City. The starting master is TRAN1.mastercode1 on
+    ''' Same two-hop lookup through V18 as Party_City. The starting master is TRAN2.mastercode1 on
     ''' the line with this srno and trantype 0, so TMPSRNO matters in both branches.
     ''' </summary>
     Function Account_City(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
         Dim TMPval As String = ""
         Dim TMPSRNOSTring As String
         If TMPVCHCODE <> 0 Then
-            TMPSRNOSTring = "SELECT m1.NAME FROM MASTER1 as m1 WHERE m1.CODE IN (SELECT V18 FROM MASTER1 WHERE CODE IN (SELECT mastercode1 FROM TRAN1 WHERE srno=" & TMPSRNO & " and trantype=0 and VCHCODE=" & TMPVCHCODE & ")) "
+            TMPSRNOSTring = "SELECT m1.NAME FROM MASTER1 as m1 WHERE m1.CODE IN (SELECT V18 FROM MASTER1 WHERE CODE IN (SELECT mastercode1 FROM TRAN2 WHERE srno=" & TMPSRNO & " and trantype=0 and VCHCODE=" & TMPVCHCODE & ")) "
             If DatabaseHandles.CacheRecordset.State = ADODB.ObjectStateEnum.adStateOpen Then DatabaseHandles.CacheRecordset.Close()
             DatabaseHandles.CacheRecordset.Open(TMPSRNOSTring, DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             Dim Tmp As String = ""

@@ -172,7 +172,7 @@ Partial Public Class PrintFuntions
         Single_Serial_Number = ""
         ' gridsn = 1 limits the lookup to the first serial of the line; only the first row
         ' returned is read.
-        STR = "select SerialNo from vchitemserialnumer where vchcode=" & TMPVCHCODE & " and gridsn=1 and itemcode = (select mastercode1 where vchcode=" & TMPVCHCODE & " and trantype= 1 and srno=" & TMPSRNO & ")  "
+        STR = "select SerialNo from vchitemserialnumer where vchcode=" & TMPVCHCODE & " and gridsn=1 and itemcode = (select mastercode1 from tran2 where vchcode=" & TMPVCHCODE & " and trantype= 1 and srno=" & TMPSRNO & ")  "
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(STR, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         TmpStr = ""
@@ -187,7 +187,7 @@ Partial Public Class PrintFuntions
     Function Single_Serial_Number_MRP_SP(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long, Optional ByVal TMPDESCNO As Long = 0) As String
         Dim STR, TmpStr As String
         Single_Serial_Number_MRP_SP = ""
-        STR = "select SerialNo,mrp,saleprice1 from vchitemserialnumer where vchcode=" & TMPVCHCODE & " and gridsn=1 and itemcode = (select mastercode1 where vchcode=" & TMPVCHCODE & " and trantype= 1 and srno=" & TMPSRNO & ")  "
+        STR = "select SerialNo,mrp,saleprice1 from vchitemserialnumer where vchcode=" & TMPVCHCODE & " and gridsn=1 and itemcode = (select mastercode1 from tran2 where vchcode=" & TMPVCHCODE & " and trantype= 1 and srno=" & TMPSRNO & ")  "
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(STR, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         TmpStr = ""
@@ -203,7 +203,7 @@ Partial Public Class PrintFuntions
     Function Single_Serial_Number_MRP(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long, Optional ByVal TMPDESCNO As Long = 0) As String
         Dim STR, TmpStr As String
         Single_Serial_Number_MRP = ""
-        STR = "select SerialNo,mrp from vchitemserialnumer where vchcode=" & TMPVCHCODE & " and gridsn=1 and itemcode = (select mastercode1 where vchcode=" & TMPVCHCODE & " and trantype= 1 and srno=" & TMPSRNO & ")  "
+        STR = "select SerialNo,mrp from vchitemserialnumer where vchcode=" & TMPVCHCODE & " and gridsn=1 and itemcode = (select mastercode1 from tran2 where vchcode=" & TMPVCHCODE & " and trantype= 1 and srno=" & TMPSRNO & ")  "
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(STR, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         TmpStr = ""
@@ -221,7 +221,7 @@ Partial Public Class PrintFuntions
         Serial_Number_Continuous = ""
         Str1 = ""
         ' Rows come in gridsn order, which sets the order of the serials in the printed list.
-        STR = "select SerialNo from vchitemserialnumer where vchcode=" & TMPVCHCODE & " and itemcode = (select mastercode1 where vchcode=" & TMPVCHCODE & " and trantype= 1 and srno=" & TMPSRNO & ")  order by gridsn"
+        STR = "select SerialNo from vchitemserialnumer where vchcode=" & TMPVCHCODE & " and itemcode = (select mastercode1 from tran2 where vchcode=" & TMPVCHCODE & " and trantype= 1 and srno=" & TMPSRNO & ")  order by gridsn"
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(STR, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         TmpStr = ""
@@ -244,7 +244,7 @@ Partial Public Class PrintFuntions
         Dim STR, TmpStr, Str1 As String
         Serial_Number_Continuous_MRP = ""
         Str1 = ""
-        STR = "select SerialNo,mrp from vchitemserialnumer where vchcode=" & TMPVCHCODE & "  and itemcode = (select mastercode1 where vchcode=" & TMPVCHCODE & " and trantype= 1 and srno=" & TMPSRNO & ")  order by gridsn"
+        STR = "select SerialNo,mrp from vchitemserialnumer where vchcode=" & TMPVCHCODE & "  and itemcode = (select mastercode1 from tran2 where vchcode=" & TMPVCHCODE & " and trantype= 1 and srno=" & TMPSRNO & ")  order by gridsn"
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(STR, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         TmpStr = ""
@@ -266,7 +266,7 @@ Partial Public Class PrintFuntions
         Dim STR, TmpStr, Str1 As String
         Serial_Number_Continuous_MRP_SP = ""
         Str1 = ""
-        STR = "select SerialNo,mrp,saleprice1 from vchitemserialnumer where vchcode=" & TMPVCHCODE & "  and itemcode = (select mastercode1 where vchcode=" & TMPVCHCODE & " and trantype= 1 and srno=" & TMPSRNO & ")  order by gridsn "
+        STR = "select SerialNo,mrp,saleprice1 from vchitemserialnumer where vchcode=" & TMPVCHCODE & "  and itemcode = (select mastercode1 from tran2 where vchcode=" & TMPVCHCODE & " and trantype= 1 and srno=" & TMPSRNO & ")  order by gridsn "
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(STR, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         TmpStr = ""

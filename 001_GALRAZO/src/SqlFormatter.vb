@@ -54,6 +54,433 @@ Module SqlFormatter
         Return result
     End Function
 
+    ' The names the report files call FormatDateLiteral by. Those also called with the date alone
+    ' show it, as FormatCompanyDate does.
+    Public Function as_date(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function as_date(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function BuildDate(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function BuildDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function CDate1(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function CDate1(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function CDate2(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function CDate2(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function CDateFld(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function CDateFmt(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function CDateToString(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function ConvDateDMY(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function ConvDateDMY(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ConvDateValue(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function ConvDateValue(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ConvertDate(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function ConvertDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ConvertDateForSql(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function ConvertDateToString(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function ConvertDateToString(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function Date2Str(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function Date2Str(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function Date2String(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function Date2String(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function Date2StrQ(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function Date2StrQuery(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function DateConversion(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function DateConversion(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function DateConvert(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function DateConvert(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function DateForSql(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function DateSetting(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function DateToSql(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function DateToSqlString(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function DateToSqlText(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function DateToSqlValue(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function DateToString(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function DateToString(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function DateToStringFormat(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function DateToStringFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function Format2SqlDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function Format_Date(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function Format_Date(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function FormatDate(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function FormatDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function FormatDateField(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function FormatDateForDatabase(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function FormatDateForQuery(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function FormatDateForSql(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function FormatDateReport(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function FormatDateReport(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function FormatDateSql(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function FormatDateValue(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function FormatDBDateTime(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function FormatedDate(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function FormatedDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function FormatSqlDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function FromDateFormat(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function funcDate(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function funcDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function funcDateValue(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function funcFormatDate(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function funcFormatDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function funcGetDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function funcGetStartDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function funGetDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function getDateForDB(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function GetDateFormat(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function getDateStr(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function getDateStr(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function GetDateString(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function GetDateString(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function GetSQLDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function GetSqlDate1(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function GetSQLDateString(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function GetSysFormatDate(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function GetSysFormatDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function LocalDate(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function LocalDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function MyDateFormat(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function MyDateFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function Save_Date(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function SqlDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function SqlDateFormat(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function SqlDateString(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function SqlDateText(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function SqlDateValue(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+
+    ''' <summary>
+    ''' A date as the company shows it: a Nepali company gets the Nepali date that NepaliDate.dds
+    ''' holds for the day; other companies, and days it holds none for, get dd-MM-yyyy.
+    ''' </summary>
+    Public Function FormatCompanyDate(ByVal value As Date) As String
+        Dim result As String = ""
+        If AppGlobals.Comp_NepaliCompany Then
+            result = New RecalculateBalance().GetNepaliDate(value)
+        End If
+        If result = "" Then
+            result = Format(value, "dd-MM-yyyy")
+        End If
+        Return result
+    End Function
+
+    Public Function GetMonthName(ByVal month As Integer, Optional ByVal abbreviate As Boolean = False) As String
+        Return MonthName(month, abbreviate)
+    End Function
+
+    ''' <summary>
+    ''' The number of a month given by its name, full or short ("April" or "Apr"); 0 for any other
+    ''' text.
+    ''' </summary>
+    Public Function GetMonthNo(ByVal name As String) As Integer
+        For index As Integer = 1 To 12
+            If StrComp(name, MonthName(index), CompareMethod.Text) = 0 Or StrComp(name, MonthName(index, True), CompareMethod.Text) = 0 Then
+                Return index
+            End If
+        Next
+        Return 0
+    End Function
+
+    ' The names the report files call FormatCompanyDate by.
+    Public Function AD2BS(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function AD_date(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ADDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function AltDateString(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function as_bs(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function BritishDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ChangeDateFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function CompDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ConvertADToBS(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ConvertDisplayDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function DateAD(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function DateToText(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function DisplayDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function EngToDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function fd(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function FinancialDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function FormatAltDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function FormatCustomDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function FormatDateEnglish(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function FormatDisplayDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function FormatEnglishDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function FormatLongDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function FormatReportDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function GetAD(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function GetAdDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function GetBSdate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function GetDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function getDateForReport(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function GetDateText(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function GetDisplayDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function GetEnglishDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function GetNepaliDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function GetReportDateFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function Mydate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function NepaliDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function PrintDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ProperDateFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ToAltDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ToAltDateString(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ToAltDateText(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ToAlternateDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ToCompanyDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ToLocalDateString(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+
     Public Function QuoteSqlString(ByVal text As String) As String
         On Error GoTo ErrorHandler
 

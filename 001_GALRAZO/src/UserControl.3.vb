@@ -509,4 +509,47 @@ Partial Public Class UserControl
         Public BulkPrintDetails As udtBulkPrint
     End Structure
 
+    ''' <summary>
+    ''' Loads a user's rights from the UserControl table of the company file. C1 lists the rights
+    ''' granted as Details.Field names (MasterDetails.Account, GeneralDetails.Backup, ...) separated
+    ''' by commas; every right it does not name stays False. The SuperUser, VchSeriesGrp, MasterGrp
+    ''' and MultiBranch columns give the GeneralDetails of the same names. An unknown user gets no
+    ''' rights.
+    ''' </summary>
+    Public Function loadUserControlSetting(ByVal UserName As String) As udtUserControl
+        Dim cmd As New ADODB.Command
+        Dim rs As New ADODB.Recordset
+        Dim Rights As ValueType = loadUserControlSetting
+        Dim Details As Reflection.FieldInfo
+        Dim Flag As Reflection.FieldInfo
+        Dim DetailsValue As ValueType
+        Dim Names() As String
+
+        cmd.ActiveConnection = Database.CompanyConnection
+        cmd.CommandText = "SELECT * FROM UserControl WHERE Name = ?"
+        cmd.Parameters.Append(cmd.CreateParameter("Name", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 50, UserName))
+        rs.Open(cmd)
+        If rs.RecordCount > 0 Then
+            For Each Granted As String In Split(rs.Fields("C1").Value & "", ",")
+                Names = Split(Trim(Granted), ".")
+                If UBound(Names) <> 1 Then Continue For
+                Details = GetType(udtUserControl).GetField(Names(0))
+                If Details Is Nothing Then Continue For
+                Flag = Details.FieldType.GetField(Names(1))
+                If Flag Is Nothing OrElse Flag.FieldType IsNot GetType(Boolean) Then Continue For
+                DetailsValue = Details.GetValue(Rights)
+                Flag.SetValue(DetailsValue, True)
+                Details.SetValue(Rights, DetailsValue)
+            Next
+            loadUserControlSetting = Rights
+            With loadUserControlSetting.GeneralDetails
+                .SuperUser = CBool(rs.Fields("SuperUser").Value)
+                .TagSeriesGroup = CLng(rs.Fields("VchSeriesGrp").Value)
+                .TagMasterGroup = CLng(rs.Fields("MasterGrp").Value)
+                .TagMultiBranch = CLng(rs.Fields("MultiBranch").Value)
+            End With
+        End If
+        rs.Close()
+    End Function
+
 End Class

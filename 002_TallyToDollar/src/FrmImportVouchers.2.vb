@@ -10,7 +10,7 @@ Partial Public Class FrmImportVouchers
     Dim InValMSG As String
     Dim SeriesCodeAllowed As String
     Dim CompInfo As CompanyInfo.udtCompanyInfo
-    Dim C_CI As CompanyInfo
+    Dim C_CI As New CompanyInfo
     Dim M_Quit As Boolean
     Dim IsFocused As Boolean
     Dim M_DirectQuit As Boolean
@@ -471,6 +471,33 @@ ImportFinished:
             ' Any code not listed, including the inventory/accounting split of notes, falls back
             ' to "Others" except where listed above.
             Case Else : Return "Others"
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' The voucher type a series parent stands for, under the names CmdSave imports by (those
+    ''' FrmSeriesConfigure offers); any other name, such as the 'Blank' placeholder, gives 0. Debit
+    ''' and Credit Note give the inventory codes, though the accounting ones are read under them too.
+    ''' </summary>
+    Private Function VchName2Type(ByVal P_VchName As String) As Integer
+        Select Case P_VchName
+            Case "Sales", "Sale" : Return 9
+            Case "Purchase" : Return 2
+            Case "Credit Note" : Return 3
+            Case "Debit Note" : Return 10
+            Case "Delivery Challan" : Return 11
+            Case "Receipt Note" : Return 4
+            Case "Stock Journal" : Return 8
+            Case "Stock Transfer" : Return 5
+            Case "Receipt" : Return 14
+            Case "Payment" : Return 19
+            Case "Journal" : Return 16
+            Case "Contra" : Return 15
+            Case "Purchase Order" : Return 13
+            Case "Sales Order" : Return 12
+            Case "Purchase Quotation" : Return 27
+            Case "Sales Quotation" : Return 26
+            Case Else : Return 0
         End Select
     End Function
 End Class

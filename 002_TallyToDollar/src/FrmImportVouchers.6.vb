@@ -67,7 +67,7 @@ Partial Public Class FrmImportVouchers
             udtPVSC.VchDate = VoucherDate
             udtPVSC.VchDualDate = udtPVSC.VchDate
             udtPVSC.VchCode = VchCode
-            udtPVSC.Vchno = Left(udtPVSC.Vchno, 20)
+            udtPVSC.Vchno = Strings.Left(udtPVSC.Vchno, 20)
             SaveTextFile("Progress", vbNewLine & Now & vbTab & "Start Voucher " & VchType & vbTab & "VchNo " & udtPVSC.Vchno & vbTab & "Date " & udtPVSC.VchDate)
             ' A cancelled voucher is logged as an error and nothing is saved. By this point the
             ' tax staging rows have already been cleared.
@@ -265,7 +265,7 @@ Partial Public Class FrmImportVouchers
 
 
             ' Narration is cut to 80 characters.
-            udtPVSC.Narr1 = Left(XML.GetChildContent("NARRATION"), 80)
+            udtPVSC.Narr1 = Strings.Left(XML.GetChildContent("NARRATION"), 80)
             udtPVSC.Narr2 = ""
             If IsDirect = True Then udtPVSC.Narr2 = "Voucher Saved as Direct As Partialy Adjusted in Busy"
 

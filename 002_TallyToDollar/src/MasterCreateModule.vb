@@ -6,11 +6,11 @@ Imports GALRAZO
 ''' </summary>
 Module MasterCreateModule
     Dim C_MC As New MasterConfig
-    Dim C_EQ As New ExecuteQuery
+    Public C_EQ As New ExecuteQuery
     Dim InValMSG As String
-    Dim C_MS As New MasterService
-    Dim C_NMS As New NewMasterService
-    Dim C_Addon As New ExternalVoucherUDT
+    Public C_MS As New MasterService
+    Public C_NMS As New NewMasterService
+    Public C_Addon As New ExternalVoucherUDT
     ''' <summary>
     ''' This is the code returned by the last save through InitMasterUdt or InitMasterGeneralUdt. It
     ''' is reset to 0 at the start of each call.
@@ -36,6 +36,27 @@ Module MasterCreateModule
     Public LastMasterName As String
     Public TallyMasterArary() As Chilkat_v9_5_0.ChilkatXml
     Public TallyMasterCount As Long
+
+    ''' <summary>The MasterType a company's Master1 gives each kind of master.</summary>
+    Public Enum MasTerType
+        Account_Group = 1
+        Account = 2
+        Item_Group = 5
+        Item = 6
+        Item_Unit = 8
+        Bill_Sundry = 9
+        Material_Center_Group = 10
+        Material_Center = 11
+        Sale_Type = 13
+        Purchase_Type = 14
+        Item_BOM = 15
+        SalesMan = 19
+        Voucher_Type = 21
+        Tax_Category = 25
+        Countries = 55
+        States = 56
+        Bill_Reference_Group = 115
+    End Enum
 
     ''' <summary>
     ''' Returns the target code for a source master code. If a target master with the same name
@@ -77,7 +98,7 @@ Module MasterCreateModule
     ''' Dispatches one record to its Add handler by master type. Last_Master_Created is zeroed first
     ''' and then set from C_MC.AfterSaveMasterCode, so callers read it immediately after this call.
     ''' </summary>
-    Public Sub InitMasterUdt(ByVal P_MasterType As String, ByVal RS As Chilkat_v9_5_0.ChilkatXml, Optional ByVal Skip_MastOpng As Boolean = False)
+    Public Sub InitMasterUdt(ByVal P_MasterType As String, ByVal RS As Object, Optional ByVal Skip_MastOpng As Boolean = False)
         On Error Resume Next
         Last_Master_Created = 0
  
@@ -1295,7 +1316,7 @@ L2:
             VouXml = Xml.GetSelf
             ChildXml = Xml.SearchForTag(VouXml, MasterTagName)
  
-            pos = 1
+            pos = Xml.LastMethodSuccess
             ' There is room for 10,000 matches, indices 0 to 9999.
             ReDim TallyMasterArary(0 To 9999)
             ' Each search continues from the previous match. The loop ends when LastMethodSuccess

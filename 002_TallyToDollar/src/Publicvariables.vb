@@ -57,6 +57,11 @@ Module Publicvariables
     Public ErrorLogFileName As String = ""
     Public DollarCountryName As String = ""
     Public DollarGSTVat As String = ""
+    ' KPListDefault's Enter and Tab handling; a form's handlers may set them for the next key.
+    Public EnterKey_NotValid As Boolean
+    Public EnterKey_GridList As Boolean
+    Public EnterKey_ValidateSendKey As Boolean
+    Public tmptestEnter_ProcessComplete As Boolean
 
     ''' <summary>
     ''' Jet wraps date literals in "#" and other providers take quoted strings. The month is spelled

@@ -1,6 +1,5 @@
 Imports GALRAZO
 Imports ADODB
-Namespace Global.SalesmanReports
 Partial Public Class MasterService
 
     ''' <summary>
@@ -363,4 +362,3 @@ next1:
     End Function
 
 End Class
-End Namespace

@@ -1,7 +1,6 @@
 Imports GALRAZO
 Imports VB = Microsoft.VisualBasic
 Imports ADODB
-Namespace Global.SalesmanReports
 Partial Public Class MasterService
 
     ''' <summary>
@@ -347,4 +346,3 @@ Err_Handler:
 Err_Handler:
     End Function
 End Class
-End Namespace

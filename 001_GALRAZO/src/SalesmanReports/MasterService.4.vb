@@ -1,5 +1,4 @@
 Imports GALRAZO
-Namespace Global.SalesmanReports
 Partial Public Class MasterService
 
 
@@ -290,4 +289,3 @@ Partial Public Class MasterService
     End Function
 
 End Class
-End Namespace

@@ -3,7 +3,6 @@ Imports VB = Microsoft.VisualBasic
 Imports System.Math
 Imports System.Management
 Imports ADODB
-Namespace Global.SalesmanReports
 Partial Public Class MasterService
     ''' <summary>
     ''' Returns CurrentAmt plus the account's opening balance plus its summed tran2 v3 amounts. When
@@ -107,4 +106,3 @@ Partial Public Class MasterService
         Return MyArray
     End Function
 End Class
-End Namespace

@@ -1,7 +1,6 @@
 Imports GALRAZO
 Imports ADODB
 
-Namespace Global.SalesmanReports
 Partial Public Class MasterService
 
     ''' <summary>
@@ -403,4 +402,3 @@ Partial Public Class MasterService
     End Function
 
 End Class
-End Namespace

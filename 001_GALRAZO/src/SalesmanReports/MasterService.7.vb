@@ -2,7 +2,6 @@ Option Strict Off
 Option Explicit On
 Imports GALRAZO
 Imports ADODB
-Namespace Global.SalesmanReports
 Partial Public Class MasterService
 	
 	''' <summary>
@@ -253,4 +252,3 @@ ERR1:
 		End If
 	End Function
 End Class
-End Namespace

@@ -3,11 +3,7 @@ Imports VB = Microsoft.VisualBasic
 Imports System.Management
 Imports [VARIANT] = System.Object
 Imports ADODB
-Namespace Global.SalesmanReports
 Partial Public Class MasterService
-    Dim _pendingCount As Integer
-    Dim _lastItemCode As Long
-    Dim _voucherSetting As udtVchSetting
 
     ''' <summary>
     ''' Returns the unit cost of ItemCode as of Dated. StkValueMethod 1 uses the last purchase rate,
@@ -360,4 +356,3 @@ DecPla:
     End Function
 
 End Class
-End Namespace

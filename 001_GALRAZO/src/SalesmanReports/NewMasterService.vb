@@ -6,7 +6,6 @@ Imports System.Reflection.Emit
 Imports System.Collections.Generic
 Imports System.Globalization
 
-Namespace Global.SalesmanReports
 Partial  Public Class NewMasterService
     ''' <summary>
     ''' Empties MasterSerialNumer on the cache connection and then copies back each row that the
@@ -343,4 +342,3 @@ Partial  Public Class NewMasterService
 
 
 End Class
-End Namespace

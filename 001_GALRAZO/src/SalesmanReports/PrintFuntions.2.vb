@@ -2,7 +2,6 @@ Imports GALRAZO
 Imports System.Data.OleDb
 Imports ADODB
 Imports Microsoft.VisualBasic.DateAndTime
-Namespace Global.SalesmanReports
 Partial Public Class PrintFuntions
 
     ''' <summary>
@@ -491,4 +490,3 @@ Partial Public Class PrintFuntions
         End If
     End Function
 End Class
-End Namespace

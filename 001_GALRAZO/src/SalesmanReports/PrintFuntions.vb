@@ -1,5 +1,4 @@
 Imports GALRAZO
-Namespace Global.SalesmanReports
 Partial Public Class PrintFuntions
 
 
@@ -476,4 +475,3 @@ Partial Public Class PrintFuntions
     End Function
 
 End Class
-End Namespace

@@ -1,6 +1,5 @@
 Imports GALRAZO
 Imports BL
-Namespace Global.SalesmanReports
 
 Partial Public Class PrintFuntions
 
@@ -495,4 +494,3 @@ Partial Public Class PrintFuntions
     End Function
 
 End Class
-End Namespace

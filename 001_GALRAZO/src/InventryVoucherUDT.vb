@@ -1,0 +1,452 @@
+Imports ADODB
+
+''' <summary>
+''' Voucher type codes as the voucher classes name them. Each stands for the code of the same
+''' voucher in GlobalConstant; the service, excise and challan kinds are the sale, sale return and
+''' material issue vouchers of this program.
+''' </summary>
+Public Enum ECVochTypes
+    Sales = SALE
+    SalesReturn = SALE_RETURN
+    DeliveryNote = MATERIAL_ISSUE
+    SalesChallan = MATERIAL_ISSUE
+    ServiceSale = SALE
+    SalesReturnService = SALE_RETURN
+    ExciseSaleQty = SALE
+    JobWorkChallan = JOB_WORK_TRANSFER
+End Enum
+
+''' <summary>
+''' Sale/purchase type TaxType. GST is charged item-wise (STPTTaxationType_MultiTaxItemWise).
+''' </summary>
+Public Enum ECTaxType
+    GSTTax = STPTTaxationType_MultiTaxItemWise
+End Enum
+
+''' <summary>
+''' Tax category BasisAppOn: the amount the basis threshold is compared with, as the masters store
+''' it (16 basic price, 17 basic after trade discount, 18 calculable amount).
+''' </summary>
+Public Enum TaxAppOn
+    Basic = 16
+    BasicTDisc = 17
+    CalAbleamt = 18
+End Enum
+
+''' <summary>
+''' Tax category BasisCondition, as the masters store it (19 equal or less, 20 greater or equal).
+''' </summary>
+Public Enum ECTaxCondition
+    EqualLess = 19
+    GreaterEqual = 20
+End Enum
+
+''' <summary>
+''' Inventory voucher as callers hand it in, and SaveInvVoucher, which writes it into the voucher
+''' tables: tran1 (header), tran2 (TranType 1 item lines, 2 bill sundries, 0 ledger postings),
+''' MasterBinItem (stock per bin), GSTSummary, MasterOpening (party reference), BillSettlement and
+''' VchTransport.
+''' </summary>
+Public Class InventryVoucherUDT
+
+    Public Structure udtVchItemMCBinRefDetails
+        Dim SrNo As Integer
+        Dim GridSrNo As Integer
+        Dim MCCode As Long
+        Dim TargetBin As Long
+        Dim Bin As Long
+        Dim MainQty As Double
+        Dim AltQty As Double
+        Dim SubQty As Double
+        Dim Amount As Double
+        Dim Discount As Double
+        Dim NetAmt As Double
+    End Structure
+
+    ''' <summary>
+    ''' One item line. Quantities and amounts carry the sign the caller gives; the bin references
+    ''' carry the stock sign (negative out, positive in).
+    ''' </summary>
+    Public Structure TranSaleVchBodyDetails
+        Dim SrNo As Integer
+        Dim ItemCode As Long
+        Dim ItemName As String
+        Dim VchType As Long
+        Dim VchDate As Date
+        Dim VchDualDate As Date
+        Dim Vchno As String
+        Dim MatCentCode As Long
+        Dim MatCentName As String
+        Dim PartyCode As Long
+        Dim MainUnit As Long
+        Dim AltUnit As Long
+        Dim SubUnit As Long
+        Dim ConFAU As Double
+        Dim ConFTypeAU As Long
+        Dim ConFSU As Double
+        Dim ConFTypeSU As Long
+        Dim PerUnitSelection As Long
+        Dim PerUnitSelectionName As String
+        Dim GrdTag_UnitName As Long
+        Dim MainQty As Double
+        Dim AltQty As Double
+        Dim SubQty As Double
+        Dim MainQtyPlusFreeQty As Double
+        Dim AltQtyPlusFreeQty As Double
+        Dim SubQtyPlusFreeQty As Double
+        Dim BillMainQty As Double
+        Dim BillAltQty As Double
+        Dim BillSubQty As Double
+        Dim ListPrice As Double
+        Dim ListPriceMU As Double
+        Dim ListPriceAU As Double
+        Dim ListPriceSU As Double
+        Dim ListPriceAllUnit As Double
+        Dim RatePerUnit As Double
+        Dim Price As Double
+        Dim NetPriceMU As Double
+        Dim NetPriceAU As Double
+        Dim NetPriceSU As Double
+        Dim NetPriceAllUnit As Double
+        Dim Amount As Double
+        Dim TotalDiscount As Double
+        Dim AmtBeforeTax As Double
+        Dim ItemCostPriceBSundryAdjustment As Double
+        Dim NetAmt As Double
+        Dim NetAmt_MultiCurr As Double
+        Dim TaxAmt As Double
+        Dim IGSTPer As Double
+        Dim CGSTPer As Double
+        Dim SGSTPer As Double
+        Dim GSTIGST As Double
+        Dim GSTCGST As Double
+        Dim GSTSGST As Double
+        Dim GSTIGST_AMT As Double
+        Dim GSTCGST_AMT As Double
+        Dim GSTSGST_AMT As Double
+        Dim IGSTAmt As Double
+        Dim CGSTAmt As Double
+        Dim SGSTAmt As Double
+        Dim IGSTAmt_MultiCurr As Double
+        Dim CGSTAmt_MultiCurr As Double
+        Dim SGSTAmt_MultiCurr As Double
+        Dim CurrencyCode As Long
+        Dim CurrencyRate As Double
+        Dim udtVchItemMCBinRef() As udtVchItemMCBinRefDetails
+    End Structure
+
+    ''' <summary>
+    ''' One bill sundry. Amount is unsigned; BSType 0 adds it to the bill and 1 takes it off.
+    ''' </summary>
+    Public Structure TranSaleVchBSDetails
+        Dim SrNo As Integer
+        Dim BSCode As Long
+        Dim BSundryName As String
+        Dim BSType As Long
+        Dim BSPerRs As Long
+        Dim Percentage As Double
+        Dim Calculate As String
+        Dim Amount As Double
+        Dim V1 As Double
+        Dim V2 As Double
+        Dim BS_MultiCurrency As Double
+        Dim BS_CurrCode As Long
+        Dim BS_CurrRate As Double
+        Dim AccountPost As Long
+        Dim AccountPartyPost As Long
+        Dim BS_NonAffectiveNature As Long
+    End Structure
+
+    Public Structure udtBillingDetails
+        Dim TypeDealer As Long
+        Dim GSTReportBasis As Long
+        Dim PartyName As String
+        Dim Add1 As String
+        Dim Add2 As String
+        Dim Add3 As String
+        Dim Add4 As String
+        Dim StateName As Long
+        Dim MobileNo As String
+        Dim EmailName As String
+        Dim ITPan As String
+        Dim GSTTin As String
+        Dim AadharNo As String
+    End Structure
+
+    Public Structure udtVchPurchaseGstDetails
+        Dim PurchaseBillNo As String
+        Dim Dated As Date
+    End Structure
+
+    Public Structure TranSaleVchHeaderDetails
+        Dim SeriesCode As Long
+        Dim VchType As Long
+        Dim VchDate As Date
+        Dim VchDualDate As Date
+        Dim VchCode As Long
+        Dim AutoVchNo As Long
+        Dim Vchno As String
+        Dim ExternalVchId As String
+        Dim Party As Long
+        Dim PartyName As String
+        Dim MatCent As Long
+        Dim MatCentName As String
+        Dim SalePurType As Long
+        Dim VchNetAmt As Double
+        Dim Narr1 As String
+        Dim Narr2 As String
+        Dim OFld() As String
+        Dim Currency As Long
+        Dim CurrencyFact As Double
+        Dim CurrencySymbol As Long
+        Dim CurrencyCode As Long
+        Dim CurrencyRate As Double
+        Dim VchWiseMC As Boolean
+        Dim JobCardProcess As Long
+        Dim ITCEligility As String
+        Dim Rectype As Long
+        Dim RectypeAdjustID As Long
+        Dim MatIssRecType As Long
+        Dim NepaliDate As String
+        Dim NepaliFY As String
+        Dim UserName As String
+        Dim CreationTime As String
+        Dim CreationDate As Date
+        Dim PrintingTime As String
+        Dim PrintingDate As Date
+        Dim PreparationTime As String
+        Dim PreparationDate As Date
+        Dim ApprovedBy As String
+        Dim AuditBy As String
+        Dim EnableBillingDetail As Boolean
+        Dim udtBillingDetail As udtBillingDetails
+        Dim udtTranport As AccountingVoucherUDT.udtTransportDetails
+        Dim udtVchPurchaseGst As udtVchPurchaseGstDetails
+        Dim GridInfo() As TranSaleVchBodyDetails
+        Dim GridInfoConsumed() As TranSaleVchBodyDetails
+        Dim GridInfoWorkOrder() As TranSaleVchBodyDetails
+        Dim GridBSInfo() As TranSaleVchBSDetails
+        Dim GridAccInfo() As AccountingVoucherUDT.TranBodyDetails
+    End Structure
+
+    ''' <summary>
+    ''' Writes the voucher and returns its VchCode. A VchCode above zero replaces that voucher, unless
+    ''' MasterService.RistrictRefModify refuses it (thrown with its message); zero takes the next
+    ''' free code. Item lines with no item are left out; consumed lines (stock
+    ''' journal) are stored from SrNo 1001. Sale, purchase and their returns also post to the
+    ''' ledgers (party, the sale/purchase type's accounts and the bill sundries' accounts) and open
+    ''' a reference for the party.
+    ''' </summary>
+    Public Function SaveInvVoucher(ByVal VchHead As TranSaleVchHeaderDetails, ByVal VchType As Long, Optional ByVal myProgress As System.IProgress(Of Integer) = Nothing, Optional ByVal VchCode As Long = 0, Optional ByVal FormID As String = "", Optional ByRef BooksFrom_Roman As Date = Nothing, Optional ByVal ModifyVch As Boolean = False, Optional ByVal SkipStockSetting As Boolean = False, Optional ByRef CurrentFinYear As Date = Nothing, Optional ByVal FromExe As Boolean = False) As Long
+        Dim C_AccVch As New AccountingVoucherUDT
+        Dim C_Regen As New InventryVchRegenrate
+        Dim Head As AccountingVoucherUDT.TranHeaderDetails
+        Dim STPT As NewMasterService.udtMasterSalePurchaseType
+        Dim Lines As New List(Of TranSaleVchBodyDetails)
+        Dim PostList As New List(Of KeyValuePair(Of Long, Double))
+        Dim Side As Double
+        Dim ItemTotal As Double, BSTotal As Double, BSAmt As Double
+        Dim i As Integer, j As Integer
+        Dim RefusedMsg As String
+
+        If Not myProgress Is Nothing Then myProgress.Report(10)
+        VchHead.VchType = VchType
+        If VchCode > 0 Then
+            ' A voucher whose references another voucher has adjusted stays as it is.
+            RefusedMsg = AppGlobals.MasterData.RistrictRefModify(VchCode)
+            If RefusedMsg <> "" Then Throw New InvalidOperationException(RefusedMsg)
+            For Each Tbl As String In New String() {"Tran1", "Tran2", "MasterBinItem", "MasterOpening", "GSTSummary", "GSTSummaryOtherVch", "BillSettlement", "VchTransport"}
+                AccountingVoucherUDT.RunParamQuery("DELETE FROM " & Tbl & " WHERE VchCode = ?", New Object() {VchCode})
+            Next
+        Else
+            VchCode = C_AccVch.TranMaxCode()
+        End If
+        VchHead.VchCode = VchCode
+        If VchHead.VchDualDate = Nothing Then VchHead.VchDualDate = VchHead.VchDate
+
+        ' Item lines first, consumed lines after them from SrNo 1001.
+        If Not VchHead.GridInfo Is Nothing Then
+            For i = 0 To VchHead.GridInfo.Length - 1
+                If VchHead.GridInfo(i).ItemCode > 0 Then Lines.Add(VchHead.GridInfo(i))
+            Next
+        End If
+        If Not VchHead.GridInfoConsumed Is Nothing Then
+            j = 0
+            For i = 0 To VchHead.GridInfoConsumed.Length - 1
+                If VchHead.GridInfoConsumed(i).ItemCode > 0 Then
+                    j = j + 1
+                    VchHead.GridInfoConsumed(i).SrNo = 1000 + j
+                    Lines.Add(VchHead.GridInfoConsumed(i))
+                End If
+            Next
+        End If
+
+        ' Sale and purchase return credit the sale/purchase account, purchase and sale return debit
+        ' it. Other vouchers move stock only.
+        Side = 0
+        If VchType = SALE Or VchType = PURCHASE_RETURN Then Side = 1
+        If VchType = PURCHASE Or VchType = SALE_RETURN Then Side = -1
+        If VchHead.SalePurType > 0 Then STPT = C_Regen.LoadSaleTypeMaster(VchHead.SalePurType, 0)
+
+        ItemTotal = 0
+        For Each Line As TranSaleVchBodyDetails In Lines
+            If Line.SrNo < 1000 Then ItemTotal = ItemTotal + Math.Abs(Line.NetAmt)
+        Next
+        BSTotal = 0
+        If Not VchHead.GridBSInfo Is Nothing Then
+            For i = 0 To VchHead.GridBSInfo.Length - 1
+                If VchHead.GridBSInfo(i).BSCode > 0 Then
+                    If VchHead.GridBSInfo(i).BSType = 1 Then BSTotal = BSTotal - VchHead.GridBSInfo(i).Amount Else BSTotal = BSTotal + VchHead.GridBSInfo(i).Amount
+                End If
+            Next
+        End If
+        VchHead.VchNetAmt = ItemTotal + BSTotal
+
+        ' Header into tran1 through the accounting voucher's own save, then the inventory columns.
+        Head.VchCode = VchCode
+        Head.SeriesCode = VchHead.SeriesCode
+        Head.VchType = VchType
+        Head.VchDate = VchHead.VchDate
+        Head.PDCDate = VchHead.VchDate
+        Head.AutoVchNo = VchHead.AutoVchNo
+        Head.Vchno = VchHead.Vchno
+        Head.Narr1 = VchHead.Narr1
+        Head.Narr2 = VchHead.Narr2
+        Head.Amount = VchHead.VchNetAmt
+        Head.V1 = VchHead.Party
+        Head.V2 = VchHead.MatCent
+        Head.V3 = VchHead.SalePurType
+        Head.CurrencyCode = VchHead.CurrencyCode
+        Head.CurrencyRate = VchHead.CurrencyRate
+        Head.NepaliDate = VchHead.NepaliDate
+        Head.NepaliFY = VchHead.NepaliFY
+        Head.ExternalVchId = VchHead.ExternalVchId
+        Head.UserName = VchHead.UserName
+        Head.CreationTime = VchHead.CreationTime
+        Head.CreationDate = VchHead.CreationDate
+        Head.PrintingTime = VchHead.PrintingTime
+        Head.PrintingDate = VchHead.PrintingDate
+        Head.ApprovedBy = VchHead.ApprovedBy
+        Head.AuditBy = VchHead.AuditBy
+        If Head.CreationTime = Nothing Then Head.CreationTime = Now
+        If Head.PrintingTime = Nothing Then Head.PrintingTime = Now
+        If Head.CreationDate = Nothing Then Head.CreationDate = Now
+        If Head.PrintingDate = Nothing Then Head.PrintingDate = Now
+        C_AccVch.SaveRegenrateTransaction(Head, VchType, VchHead.UserName, BooksFrom_Roman, CurrentFinYear)
+        AccountingVoucherUDT.RunParamQuery("UPDATE Tran1 SET StkUpdateDated = ?, MatIssRecType = ?, RecType = ?, AdjRecType = ?, PurcBillNo = ?, PurcBillDate = ?, [Currency] = ?, CurrencyFact = ?, CurrencySymbol = ? WHERE VchCode = ?",
+                   New Object() {AccountingVoucherUDT.ParamDate(VchHead.VchDualDate), VchHead.MatIssRecType, VchHead.Rectype, VchHead.RectypeAdjustID, "" & VchHead.udtVchPurchaseGst.PurchaseBillNo, AccountingVoucherUDT.ParamDate(VchHead.udtVchPurchaseGst.Dated), VchHead.Currency, VchHead.CurrencyFact, VchHead.CurrencySymbol, VchCode})
+        If Not myProgress Is Nothing Then myProgress.Report(30)
+
+        For Each Line As TranSaleVchBodyDetails In Lines
+            SaveItemLine(VchHead, Line, STPT)
+            If Side <> 0 And Line.SrNo < 1000 Then
+                PostList.Add(New KeyValuePair(Of Long, Double)(STPT.GoodsAcc, Side * (Math.Abs(Line.NetAmt) - Math.Abs(Line.IGSTAmt) - Math.Abs(Line.CGSTAmt) - Math.Abs(Line.SGSTAmt))))
+                PostList.Add(New KeyValuePair(Of Long, Double)(STPT.TaxAccIGST, Side * Math.Abs(Line.IGSTAmt)))
+                PostList.Add(New KeyValuePair(Of Long, Double)(STPT.TaxAccCGST, Side * Math.Abs(Line.CGSTAmt)))
+                PostList.Add(New KeyValuePair(Of Long, Double)(STPT.TaxAccSGST, Side * Math.Abs(Line.SGSTAmt)))
+            End If
+        Next
+        If Not myProgress Is Nothing Then myProgress.Report(50)
+
+        If Not VchHead.GridBSInfo Is Nothing Then
+            For i = 0 To VchHead.GridBSInfo.Length - 1
+                With VchHead.GridBSInfo(i)
+                    If .BSCode > 0 Then
+                        If .BSType = 1 Then BSAmt = -.Amount Else BSAmt = .Amount
+                        AccountingVoucherUDT.SaveRow("Tran2", New Object() {"SeriesCode", VchHead.SeriesCode, "Dated", AccountingVoucherUDT.ParamDate(VchHead.VchDate), "VchType", VchType, "VchCode", VchCode, "TranType", 2, "SrNo", .SrNo, "VchNo", "" & VchHead.Vchno,
+                                "Mastercode1", .BSCode, "Mastercode2", .AccountPost, "V1", .V1, "V2", .V2, "V3", BSAmt, "V7", .Percentage, "V13", Val(.Calculate), "V26", .BS_NonAffectiveNature,
+                                "NepaliDate", "" & VchHead.NepaliDate, "NepaliFY", "" & VchHead.NepaliFY})
+                        If Side <> 0 Then PostList.Add(New KeyValuePair(Of Long, Double)(.AccountPost, Side * BSAmt))
+                    End If
+                End With
+            Next
+        End If
+
+        ' Ledger postings (credit positive in v3 and v8); the party takes the other side.
+        If Side <> 0 Then
+            PostList.Insert(0, New KeyValuePair(Of Long, Double)(VchHead.Party, -Side * VchHead.VchNetAmt))
+            j = 0
+            For Each Post As KeyValuePair(Of Long, Double) In PostList
+                If Post.Key > 0 And Post.Value <> 0 Then
+                    j = j + 1
+                    AccountingVoucherUDT.SaveRow("Tran2", New Object() {"SeriesCode", VchHead.SeriesCode, "Dated", AccountingVoucherUDT.ParamDate(VchHead.VchDate), "VchType", VchType, "VchCode", VchCode, "TranType", 0, "SrNo", j, "VchNo", "" & VchHead.Vchno,
+                            "Mastercode1", Post.Key, "Mastercode2", IIf(Post.Key = VchHead.Party, 0, VchHead.Party), "Narration1", "" & VchHead.Narr1, "V3", Post.Value, "V8", Post.Value,
+                            "NepaliDate", "" & VchHead.NepaliDate, "NepaliFY", "" & VchHead.NepaliFY})
+                End If
+            Next
+            ' The bill stays open against the party as a new reference (debit positive).
+            AccountingVoucherUDT.SaveRow("MasterOpening", New Object() {"MasterCode", VchHead.Party, "Method", "New Ref.", "MasterType", 2, "VchCode", VchCode, "RefCode", C_AccVch.GetMax_RefCode(), "VchType", VchType, "SrNo", 1,
+                    "Refno", Trim("" & VchHead.Vchno), "Dated", AccountingVoucherUDT.ParamDate(VchHead.VchDate), "DebitAmt", IIf(Side > 0, VchHead.VchNetAmt, 0), "CreditAmount", IIf(Side < 0, VchHead.VchNetAmt, 0),
+                    "Amount", Side * VchHead.VchNetAmt, "DC", IIf(Side > 0, 1, 2), "DueDate", AccountingVoucherUDT.ParamDate(VchHead.VchDate), "OrginalBillAmt", VchHead.VchNetAmt, "DefCurrAmt", VchHead.VchNetAmt,
+                    "CurrCode", VchHead.CurrencyCode, "CurrRate", VchHead.CurrencyRate, "NepaliDate", "" & VchHead.NepaliDate, "NepaliFY", "" & VchHead.NepaliFY})
+        End If
+
+        If VchHead.EnableBillingDetail Then
+            With VchHead.udtBillingDetail
+                AccountingVoucherUDT.SaveRow("BillSettlement", New Object() {"VchCode", VchCode, "GSTReport", .GSTReportBasis, "DealerType", .TypeDealer, "PartyName", "" & .PartyName, "Add1", "" & .Add1, "Add2", "" & .Add2, "Add3", "" & .Add3, "Add4", "" & .Add4,
+                        "StateName", .StateName, "MobileNo", "" & .MobileNo, "EmailID", "" & .EmailName, "ITPAN", "" & .ITPan, "GSTTIN", "" & .GSTTin, "AadharNo", "" & .AadharNo})
+            End With
+        End If
+        If VchHead.udtTranport.EnableTransport Then
+            With VchHead.udtTranport
+                AccountingVoucherUDT.SaveRow("VchTransport", New Object() {"VchCode", VchCode, "VchType", VchType, "VchNo", "" & VchHead.Vchno, "Transport", "" & .TransportName, "TransportID", "" & .TransportID, "GRNo", "" & .GrNo,
+                        "Station", "" & .Transportstation, "Dated", AccountingVoucherUDT.ParamDate(.Dated), "Vechile", "" & .Vechile, "PinNo", "" & .PinNo, "EwayRequire", .EwayRequire, "EwayInvRequire", .EwayInvRequire,
+                        "ModeTransport", "" & .ModeTransport, "DisInKm", .DisInKM, "EWayBillNo", "" & .EWayBillNo, "EWayBillDate", AccountingVoucherUDT.ParamDate(.EWayBillDate), "EInvAckNo", "" & .EInvAckNo,
+                        "EInvAckDate", AccountingVoucherUDT.ParamDate(.EInvAckDate), "EInvIRN", "" & .EInvIRN, "NepaliDate", "" & VchHead.NepaliDate, "NepaliFY", "" & VchHead.NepaliFY})
+            End With
+        End If
+
+        ' Marks whether the voucher's lines count in stock (v65), from the voucher type and mode.
+        If Not SkipStockSetting Then C_Regen.isStockSetting(VchType, VchCode, VchHead.MatIssRecType, VchHead.SeriesCode)
+        C_AccVch.SaveAfterVchcode = VchCode
+        If Not myProgress Is Nothing Then myProgress.Report(100)
+        Return VchCode
+    End Function
+
+    ''' <summary>
+    ''' One item line into tran2 (TranType 1), its bin references into MasterBinItem and its tax into
+    ''' the GST summary (GSTSummary for sale, purchase and returns, GSTSummaryOtherVch otherwise).
+    ''' v145 to v147 hold the line's stock quantities, summed over its bins.
+    ''' </summary>
+    Private Sub SaveItemLine(ByRef VchHead As TranSaleVchHeaderDetails, ByVal Line As TranSaleVchBodyDetails, ByRef STPT As NewMasterService.udtMasterSalePurchaseType)
+        Dim StkMain As Double, StkAlt As Double, StkSub As Double
+        Dim TaxRate As Double
+        Dim k As Integer
+
+        StkMain = 0 : StkAlt = 0 : StkSub = 0
+        If Not Line.udtVchItemMCBinRef Is Nothing Then
+            For k = 0 To Line.udtVchItemMCBinRef.Length - 1
+                With Line.udtVchItemMCBinRef(k)
+                    If .MCCode = 0 Then .MCCode = Line.MatCentCode
+                    StkMain = StkMain + .MainQty
+                    StkAlt = StkAlt + .AltQty
+                    StkSub = StkSub + .SubQty
+                    AccountingVoucherUDT.SaveRow("MasterBinItem", New Object() {"VchCode", VchHead.VchCode, "VchType", VchHead.VchType, "VchNo", "" & VchHead.Vchno, "Dated", AccountingVoucherUDT.ParamDate(VchHead.VchDate), "MasterCode", Line.ItemCode,
+                            "MCSrNo", Line.SrNo, "SrNo", k + 1, "MasterCode1", .MCCode, "MasterCode2", .Bin, "TargetBin", .TargetBin, "V1", .MainQty, "V2", .AltQty, "V3", .SubQty, "V4", .Discount, "V5", .NetAmt, "V6", .Amount,
+                            "Rectype", VchHead.Rectype, "NepaliDate", "" & VchHead.NepaliDate, "NepaliFY", "" & VchHead.NepaliFY})
+                End With
+            Next
+        End If
+
+        AccountingVoucherUDT.SaveRow("Tran2", New Object() {"SeriesCode", VchHead.SeriesCode, "Dated", AccountingVoucherUDT.ParamDate(VchHead.VchDate), "StkUpdateDated", AccountingVoucherUDT.ParamDate(VchHead.VchDualDate), "VchType", VchHead.VchType, "VchCode", VchHead.VchCode, "TranType", 1,
+                "SrNo", Line.SrNo, "VchNo", "" & VchHead.Vchno, "Mastercode1", Line.ItemCode, "Mastercode2", Line.MatCentCode,
+                "V1", Line.MainQty, "V2", Line.ListPriceMU, "V3", Line.AmtBeforeTax, "V4", Line.MainUnit, "V5", Line.AltQty, "V6", Line.ListPriceAU, "V7", Line.AltUnit, "V8", Line.SubQty, "V9", Line.ListPriceSU, "V10", Line.SubUnit,
+                "V11", Line.NetAmt, "V12", Line.IGSTPer, "V13", Line.CGSTPer, "V14", Line.SGSTPer, "V15", Line.IGSTAmt, "V16", Line.CGSTAmt, "V17", Line.SGSTAmt, "V19", Line.Amount,
+                "V21", Line.NetPriceAllUnit, "V22", Line.TotalDiscount, "V43", Line.Price, "V45", Line.AmtBeforeTax, "V46", Line.IGSTPer, "V47", Line.CGSTPer, "V48", Line.SGSTPer,
+                "V49", Line.IGSTAmt, "V50", Line.CGSTAmt, "V51", Line.SGSTAmt, "V73", Line.ListPrice, "V105", Line.IGSTAmt + Line.CGSTAmt + Line.SGSTAmt, "V106", Line.Amount,
+                "V129", Line.IGSTPer, "V130", Line.CGSTPer, "V131", Line.SGSTPer, "V138", Line.IGSTAmt, "V139", Line.CGSTAmt, "V140", Line.SGSTAmt, "V141", Line.PerUnitSelection,
+                "V145", StkMain, "V146", StkAlt, "V147", StkSub, "V151", Line.ItemCostPriceBSundryAdjustment,
+                "MatIssRecType", VchHead.MatIssRecType, "RecType", VchHead.Rectype, "AdjRecType", VchHead.RectypeAdjustID, "NepaliDate", "" & VchHead.NepaliDate, "NepaliFY", "" & VchHead.NepaliFY})
+
+        If Line.SrNo > 1000 Then Exit Sub
+        TaxRate = Line.IGSTPer
+        If TaxRate = 0 Then TaxRate = Line.CGSTPer + Line.SGSTPer
+        AccountingVoucherUDT.SaveRow(IIf(VchHead.VchType = SALE Or VchHead.VchType = PURCHASE Or VchHead.VchType = SALE_RETURN Or VchHead.VchType = PURCHASE_RETURN, "GSTSummary", "GSTSummaryOtherVch"),
+                New Object() {"VchCode", VchHead.VchCode, "Dated", AccountingVoucherUDT.ParamDate(VchHead.VchDate), "SeriesCode", VchHead.SeriesCode, "VchType", VchHead.VchType, "RecType", VchHead.Rectype, "SrNo", Line.SrNo, "VchNo", "" & VchHead.Vchno,
+                "ItemCode", Line.ItemCode, "STPTCode", VchHead.SalePurType, "ItmMainQty", Line.MainQty, "ItmAltQty", Line.AltQty, "ItmSubQty", Line.SubQty, "PartyCode", VchHead.Party,
+                "PartyState", VchHead.udtBillingDetail.StateName, "LocalInterstate", STPT.Region, "GSTRepBasis", VchHead.udtBillingDetail.GSTReportBasis, "TypeOfDealear", VchHead.udtBillingDetail.TypeDealer,
+                "ActualAmt", Math.Abs(Line.NetAmt), "TaxAmt", Math.Abs(Line.AmtBeforeTax), "TaxRate", TaxRate, "IGSTPer", Line.IGSTPer, "CGSTPer", Line.CGSTPer, "SGSTPer", Line.SGSTPer,
+                "IGSTAmt", Math.Abs(Line.IGSTAmt), "CGSTAmt", Math.Abs(Line.CGSTAmt), "SGSTAmt", Math.Abs(Line.SGSTAmt), "NepaliDate", "" & VchHead.NepaliDate, "NepaliFY", "" & VchHead.NepaliFY})
+    End Sub
+
+End Class

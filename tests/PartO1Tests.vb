@@ -1,0 +1,223 @@
+Imports GALRAZO
+
+''' <summary>
+''' VoucherFixture's company plus what a printed voucher reads that the fixture leaves out: the
+''' company's record (CompanyInfo; nothing in the program writes it), a currency Rupees (fraction
+''' Paise), a city Delhi, a party Gupta Stores in Delhi with a website and a shipping address, and
+''' a sale S/2 to it in Rupees: Shirt 3 x 333.50 and Trouser 1 x 1000 at 6% CGST and 6% SGST.
+''' </summary>
+Public Class PartO1Company
+    Public ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New()
+        Co = VoucherFixture.NewCompanyWithVouchers()
+        DatabaseHandles.CompanyConnection.Execute("INSERT INTO CompanyInfo (Name, PrintName, ShortName, Country, State, Add1, Add2, GSTIN, PAN, CurrSymbol, CurrString, CurrSubString) " &
+            "VALUES ('Galaxy Traders', 'Galaxy Traders Pvt. Ltd.', 'GT', 'India', 'Delhi', '4 Ring Road', 'New Delhi', '07AAACG1234B1Z2', 'AAACG1234B', 'Rs.', 'Rupees', 'Paise')")
+        For Each G As Object() In {New Object() {"Rupees", MasterConfig.eMasterType.Currency}, New Object() {"Delhi", MasterConfig.eMasterType.City}}
+            Dim M As New MasterConfig.udtMasterGeneral
+            M.Name = G(0) : M.PrintName = G(0) : M.MasterType = G(1)
+            Save(M.Name, Co.Config.SetGeneralMaster(M, "Admin"))
+        Next
+        ' The fraction's name: no master form of the program writes it.
+        DatabaseHandles.Connection2.Execute("UPDATE Master1 SET T1 = 'Paise' WHERE Code = " & Co.Code("Rupees"))
+        Dim Acc As New MasterConfig.udtMasterAcc
+        Acc.Name = "Gupta Stores" : Acc.PrintName = Acc.Name : Acc.UnderGrp = Co.Code("Local Debtors") : Acc.Add1 = "5 Mall Road"
+        Acc.City = Co.Code("Delhi") : Acc.Website = "guptastores.in" : Acc.AddAlt1 = "Plot 7 Industrial Area"
+        Save(Acc.Name, Co.Config.SetAccountMaster(Acc, "Admin"))
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, SALE, "S/2", VoucherFixture.JunDate.AddDays(9), Co.Code("Gupta Stores"),
+            Co.Code("GST Sale"), {New Object() {Co.Code("Shirt"), 3.0, 333.5}, New Object() {Co.Code("Trouser"), 1.0, 1000.0}}, Nothing)
+        H.CurrencyCode = Co.Code("Rupees")
+        Co.Code("S/2") = New InventryVoucherUDT().SaveInvVoucher(H, SALE, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+    End Sub
+
+    Private Sub Save(ByVal Name As String, ByVal Ack As String)
+        Assert.Equal("Saved", Ack)
+        Co.Code(Name) = Co.Config.AfterSaveMasterCode
+    End Sub
+End Class
+
+''' <summary>
+''' The print field functions of PrintFuntions, called as a voucher's print layout calls them: the
+''' voucher code and the line number. Figures follow from VoucherFixture's vouchers.
+''' </summary>
+Public Class PartO1Tests
+    Implements IClassFixture(Of PartO1Company)
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly P As New PrintFuntions
+
+    Public Sub New(ByVal Company As PartO1Company)
+        Co = Company.Co
+    End Sub
+
+    Private Function V(ByVal VchNo As String) As Long
+        Return Co.Code(VchNo)
+    End Function
+
+    <Fact>
+    Public Sub CompanyFieldsComeFromTheCompanyRecord()
+        Dim S1 As Long = V("S/1")
+        Assert.Equal("Galaxy Traders", P.Company_Name(S1, 1))
+        Assert.Equal("Galaxy Traders Pvt. Ltd.", P.Company_Print_Name(S1, 1))
+        Assert.Equal("GT", P.Company_Short_Name(S1, 1))
+        Assert.Equal("4 Ring Road New Delhi", P.Company_Add_2Line_Line1(S1, 1))
+        Assert.Equal("Delhi", P.Company_State(S1, 1))
+        Assert.Equal("07AAACG1234B1Z2", P.Company_GST_Number(S1, 1))
+        Assert.Equal("AAACG1234B", P.Company_PAN(S1, 1))
+        Assert.Equal("Rs.", P.Company_Currency_Symbol(S1, 1))
+        Assert.Equal("Paise", P.Company_Currency_Sub_String(S1, 1))
+    End Sub
+
+    <Fact>
+    Public Sub VoucherHeaderFields()
+        Dim S1 As Long = V("S/1")
+        Assert.Equal("S/1", P.Voucher_Number(S1, 1))
+        Assert.Equal("16-06-2024", P.Voucher_Date(S1, 1))
+        Assert.Equal("Voucher S/1", P.Narration(S1, 1))
+        Assert.Equal("GST Sale", P.Sale_Purchase_Type(S1, 1))
+        Assert.Equal("GST Purchase", P.Sale_Purchase_Type(V("P/1"), 1))
+        Assert.Equal("Main Store", P.Location_Name(S1, 1))
+        Assert.Equal("Admin", P.User_Name(S1, 1))
+        Assert.Equal("Billing S/1", P.Billed_Party_Name(S1, 1))
+        Assert.Equal("Speed Cargo", P.Transport(S1, 1))
+        Assert.Equal("GR-S/1", P.GR_No(S1, 1))
+        Assert.Equal("GR-S/1 And 16-06-2024", P.GR_No_And_Date(S1, 1))
+        Assert.Equal("GST INVOICE", P.GST_Invoice_Type(S1, 1))
+        Assert.Equal("Not Required", P.Vch_Approval_Status(S1, 1))
+    End Sub
+
+    <Fact>
+    Public Sub PartyFieldsAndBalances()
+        Dim S1 As Long = V("S/1"), P1 As Long = V("P/1"), S2 As Long = V("S/2")
+        Assert.Equal("Ram Traders", P.Party_Name(S1, 1))
+        Assert.Equal("RT", P.Party_Alias(S1, 1))
+        Assert.Equal("12 Main Road", P.Party_Add_Line1(S1, 1))
+        Assert.Equal("07AAACR1234A1Z5", P.Party_GSTNo(S1, 1))
+        Assert.Equal("Local Debtors", P.Party_Group(S1, 1))
+        ' Before the sale only the opening 1500 Dr; with it 1500 + 5700.
+        Assert.Equal("1,500.00 Dr", P.Party_Previous_Balance(S1, 1))
+        Assert.Equal("7,200.00 Dr.", P.Party_Balance(S1, 1))
+        ' The purchase: opening 700 Cr, then 19240 Cr (17000 + 2040 tax + 200 packing).
+        Assert.Equal("Shyam and Sons", P.Party_Name(P1, 1))
+        Assert.Equal("700.00 Cr", P.Party_Previous_Balance(P1, 1))
+        Assert.Equal("19,940.00 Cr.", P.Party_Balance(P1, 1))
+        ' The party's city, website and shipping address.
+        Assert.Equal("Delhi", P.Party_City(S2, 1))
+        Assert.Equal("Delhi", P.Account_City(S2, 1))
+        Assert.Equal("guptastores.in", P.Party_Website(S2, 1))
+        Assert.Equal("Plot 7 Industrial Area", P.Party_Shipping_Add_Line1(S2, 1))
+        ' By master code, as a master's print calls them.
+        Assert.Equal("Ram Traders", P.Party_Name_Master(Co.Code("Ram Traders")))
+        Assert.Equal("07AAACR1234A1Z5", P.Party_GSTIN_Master(Co.Code("Ram Traders")))
+    End Sub
+
+    <Fact>
+    Public Sub AccountLinesOfAReceiptAndTheBillItSettles()
+        Dim R1 As Long = V("R/1")
+        Assert.Equal("Cash", P.Account_Name(R1, 1))
+        Assert.Equal("Ram Traders", P.Account_Name(R1, 2))
+        Assert.Equal("4,000.00", P.Amount_Dr(R1, 1))
+        Assert.Equal(" ", P.Amount_Cr(R1, 1))
+        Assert.Equal("4,000.00", P.Amount_Cr(R1, 2))
+        Assert.Equal("Dr.", P.Account_Type_Dr_Cr(R1, 1))
+        Assert.Equal("Cr.", P.Account_Type_Dr_Cr(R1, 2))
+        ' Ram Traders on the receipt's date: 1500 + 5700 (S/1) - 672 (SR/1) - 4000.
+        Assert.Equal("(Cur. Balance. 2,528.00 Dr)", P.Account_Balance(R1, 2))
+        Assert.Equal("4,000.00", P.Amount_Grand_Total(R1, 1))
+        Assert.Equal("S/1", P.Ref_No_Acc(R1, 1))
+        Assert.Equal("Adj. Ref.", P.Ref_Method_Acc(R1, 1))
+        Assert.Equal("4,000.00", P.Ref_Amount_Acc(R1, 1))
+    End Sub
+
+    <Fact>
+    Public Sub ItemLines()
+        Dim P1 As Long = V("P/1")
+        Assert.Equal({"Shirt", "Trouser"}, {P.Item_Name(P1, 1), P.Item_Name(P1, 2)})
+        Assert.Equal({"1", "2"}, {P.Sr_No(P1, 1), P.Sr_No(P1, 2)})
+        Assert.Equal("6205", P.Item_HSN(P1, 1))
+        Assert.Equal("Pcs", P.Item_Main_Unit(P1, 1))
+        Assert.Equal({"20", "10"}, {P.Quantity_Main_Unit(P1, 1), P.Quantity_Main_Unit(P1, 2)})
+        Assert.Equal({"450.00", "800.00"}, {P.List_Price(P1, 1), P.List_Price(P1, 2)})
+        Assert.Equal({"9,000.00", "8,000.00"}, {P.Amount_Before_GST_Tax(P1, 1), P.Amount_Before_GST_Tax(P1, 2)})
+        Assert.Equal("6", P.CGST_Perc(P1, 1))
+        Assert.Equal("12 %", P.GST_Perc(P1, 1))
+        Assert.Equal({"540.00", "480.00"}, {P.CGST_Amount(P1, 1), P.CGST_Amount(P1, 2)})
+        Assert.Equal({"10,080.00", "8,960.00"}, {P.Amount(P1, 1), P.Amount(P1, 2)})
+        ' Running totals up to the line.
+        Assert.Equal({"9,000.00", "17,000.00"}, {P.Amount_Before_GST_Tax_Sub_Total(P1, 1), P.Amount_Before_GST_Tax_Sub_Total(P1, 2)})
+        Assert.Equal("Trouser", P.Item_Name_Second(V("S/1"), 1))
+        ' By master code.
+        Dim Shirt As Long = Co.Code("Shirt")
+        Assert.Equal("Shirt", P.Item_Name_Master(Shirt))
+        Assert.Equal("6205", P.Item_HSN_Code_Master(Shirt))
+        Assert.Equal("Pcs", P.Item_Main_Unit_Master(Shirt))
+        Assert.Equal("Box", P.Item_Alt_Unit_Master(Shirt))
+    End Sub
+
+    <Fact>
+    Public Sub TotalsAndTaxSummary()
+        Dim S1 As Long = V("S/1")
+        Assert.Equal("5,000.00", P.Amount_Before_Tax_Total(S1, 1))
+        Assert.Equal("300.00", P.CGST_Grand_Total(S1, 1))
+        Assert.Equal("300.00", P.SGST_Grand_Total(S1, 1))
+        Assert.Equal("600.00", P.GST_Grand_Total(S1, 1))
+        Assert.Equal("5,600.00", P.Amount_Sub_Total(S1, 1))
+        Assert.Equal("5,700.00", P.Amount_Grand_Total(S1, 1))
+        Assert.Equal("2.00", P.Total_No_of_Items(S1, 1))
+        Assert.Equal("30", P.Quantity_Grand_Total(V("P/1"), 1))
+        ' Line 1 of the summary in the local layout (1) and the interstate layout (2).
+        Assert.Equal("{TEXT,12.00%,9,L}{TEXT,5,000.00,10,R}{TEXT,300.00,10,R}{TEXT,300.00,10,R}{TEXT,600.00,10,R}", P.Tax_Summary_Line1(S1, 1))
+        Assert.Equal("{TEXT,12.00%,9,L}{TEXT,5,000.00,10,R}{TEXT,0.00,10,R}{TEXT,600.00,10,R}", P.Tax_Summary_Line1(S1, 2))
+        Assert.Equal("{BOLD_ON}{TEXT,Total,9,L}{TEXT,5,000.00,10,R}{TEXT,300.00,10,R}{TEXT,300.00,10,R}{TEXT,600.00,10,R}{BOLD_OFF}{HLINE2,10,50}", P.Tax_Summary_Total(S1, 1))
+    End Sub
+
+    <Fact>
+    Public Sub BillSundries()
+        Dim S1 As Long = V("S/1")
+        Assert.Equal("Packing Charges", P.Bill_Sundry1_Name(S1, 1))
+        Assert.Equal("Packing", P.Bill_Sundry1_Print_Name(S1, 1))
+        Assert.Equal("100.00", P.Bill_Sundry1_Amount(S1, 1))
+        Assert.Equal("ADD", P.Bill_Sundry1_Type_Add_Less(S1, 1))
+        Assert.Equal("Total", P.BS_SubTotal_Heading(S1, 1))
+        ' The sub-total the first sundry is worked on: the items with their tax.
+        Assert.Equal("5,600.00", P.Bill_Sundry1_Subtotal(S1, 1))
+        Assert.Equal("", P.Bill_Sundry2_Name(S1, 1))
+    End Sub
+
+    <Fact>
+    Public Sub AmountsInWordsInTheVouchersCurrency()
+        ' S/2: 1000.50 + 1000 before tax, 60.03 + 60 CGST and as much SGST: 2240.56 in all.
+        Dim S2 As Long = V("S/2")
+        Assert.Equal("2,240.56", P.Amount_Grand_Total(S2, 1))
+        ' The fraction's words are not trimmed as the whole's are, hence the double spaces.
+        Dim Words As String = "Rupees Two Thousand Two Hundred Forty  and Paise  Fifty Six Only"
+        Assert.Equal(Words, P.Amount_In_Words(S2, 1))
+        Assert.Equal(Words.Substring(0, 20), P.Amount_In_Words_Line1(S2, 1, 20))
+        Assert.Equal(Words.Substring(20), P.Amount_In_Words_Line2(S2, 1, 20))
+        Assert.Equal("Rupees One Hundred Twenty and Paise  Three Only", P.CGST_In_Words(S2, 1))
+    End Sub
+
+    <Fact>
+    Public Sub PageAndCopyNumbers()
+        Dim Info As New CompanyInfo
+        Info.CurrentPrintPageNumber("2")
+        Info.PrintTotalPagestoPrint("3")
+        Dim S1 As Long = V("S/1")
+        Assert.Equal({"2", "1", "3", "3"}, {P.Page_No(S1, 1), P.Previous_Page_No(S1, 1), P.Next_Page_No(S1, 1), P.Total_Page_Nos(S1, 1)})
+    End Sub
+
+    <Fact>
+    Public Sub AVoucherCodeThatDoesNotExistPrintsBlanks()
+        Const None As Long = 999999
+        Assert.Equal("", P.Voucher_Number(None, 1))
+        Assert.Equal("", P.Voucher_Date(None, 1))
+        Assert.Equal("", P.Party_Name(None, 1))
+        Assert.Equal("", P.Item_Name(None, 1))
+        Assert.Equal("", P.Amount_Grand_Total(None, 1))
+        Assert.Equal("", P.Tax_Summary_Line1(None, 1))
+        Assert.Equal("", P.Amount_In_Words(None, 1))
+        ' Some answer with a single space.
+        Assert.Equal(" ", P.Voucher_Type(None, 1))
+        Assert.Equal(" ", P.Item_Current_Stock(None, 1))
+    End Sub
+End Class

@@ -1,0 +1,322 @@
+Imports GALRAZO
+
+''' <summary>
+''' Vouchers saved through AccountingVoucherUDT.SetAccvchDetails and InventryVoucherUDT.SaveInvVoucher
+''' on a company with masters (MastersFixture). NewCompanyWithVouchers gives the report parts a
+''' company with a few vouchers of each kind.
+''' </summary>
+Public Module VoucherFixture
+    Public ReadOnly JunDate As Date = #6/15/2024#
+
+    ''' <summary>
+    ''' MastersFixture's company plus: account group General Ledgers with Sales, Purchase, Cash,
+    ''' Bank, CGST, SGST, IGST and Packing; bill sundries CGST Tax, SGST Tax and Packing Charges
+    ''' posting to those accounts; sale type
+    ''' GST Sale and purchase type GST Purchase (GST, local, posting to Sales/Purchase and the tax
+    ''' accounts); material centre Shop.
+    ''' </summary>
+    Public Function NewCompanyWithVoucherMasters() As MastersFixture.MastersCompany
+        Dim Co As MastersFixture.MastersCompany = MastersFixture.NewCompanyWithMasters()
+        Dim C As MasterConfig = Co.Config
+        Dim Grp As New MasterConfig.udtMasterAccGrp
+        Grp.Name = "General Ledgers" : Grp.PrimaryGrp = True
+        Save(Co, Grp.Name, C.SetAccountGrpMaster(Grp, "Admin"))
+        For Each Name As String In {"Sales", "Purchase", "Cash", "Bank", "CGST", "SGST", "IGST", "Packing"}
+            Dim Acc As New MasterConfig.udtMasterAcc
+            Acc.Name = Name : Acc.PrintName = Name : Acc.UnderGrp = Co.Code("General Ledgers")
+            Save(Co, Name, C.SetAccountMaster(Acc, "Admin"))
+        Next
+        For Each Name As String In {"CGST", "SGST", "Packing"}
+            Dim BS As New MasterConfig.udtMasterBillSundry
+            BS.Name = Name & If(Name = "Packing", " Charges", " Tax") : BS.PrintName = Name : BS.Type = 0 : BS.SubTotalHeading = "Total"
+            BS.SaleSpcAccHere = True : BS.SaleAccHeadPost = Co.Code(Name) : BS.PurSpcAccHere = True : BS.PurAccHeadPost = Co.Code(Name)
+            Save(Co, BS.Name, C.SetBillSundryMaster(BS, "Admin"))
+        Next
+        For Each T As Object() In {New Object() {"GST Sale", "Sales", True}, New Object() {"GST Purchase", "Purchase", False}}
+            Dim ST As New MasterConfig.udtMasterSalePurchaseType
+            ST.Name = T(0) : ST.AccInfo = 1 : ST.GoodsAcc = Co.Code(T(1)) : ST.TaxType = ECTaxType.GSTTax : ST.Region = STPTTypesRegion_Local
+            ST.TypeTrans = STPTTypeTrans_Others : ST.CGST = 6 : ST.SGST = 6 : ST.IGST = 12
+            ST.TaxAccCGST = Co.Code("CGST") : ST.TaxAccSGST = Co.Code("SGST") : ST.TaxAccIGST = Co.Code("IGST")
+            If T(2) Then Save(Co, ST.Name, C.SetSaleTypeMaster(ST, "Admin")) Else Save(Co, ST.Name, C.SetPurchaseTypeMaster(ST, "Admin"))
+        Next
+        Dim MC As New MasterConfig.udtMasterMC
+        MC.Name = "Shop" : MC.PrintName = MC.Name : MC.Group = Co.Code("Stores")
+        Save(Co, MC.Name, C.SetMCMaster(MC, "Admin"))
+        Return Co
+    End Function
+
+    ''' <summary>
+    ''' NewCompanyWithVoucherMasters plus, in June 2024: a purchase and a sale (with Packing
+    ''' Charges), a sales return, a purchase return, a delivery note, a material receipt, a
+    ''' stock transfer to Shop, a stock journal, a sales and a purchase order; a receipt settling part
+    ''' of the sale bill, a payment, a journal, a contra, a debit and a credit note. Co.Code holds
+    ''' each voucher's code under its number.
+    ''' </summary>
+    Public Function NewCompanyWithVouchers() As MastersFixture.MastersCompany
+        Dim Co As MastersFixture.MastersCompany = NewCompanyWithVoucherMasters()
+        Dim Shirt As Long = Co.Code("Shirt"), Trouser As Long = Co.Code("Trouser")
+        Dim Ram As Long = Co.Code("Ram Traders"), Shyam As Long = Co.Code("Shyam and Sons")
+        Dim Items As Object() = {New Object() {Shirt, 20.0, 450.0}, New Object() {Trouser, 10.0, 800.0}}
+
+        Co.Code("P/1") = SaveInv(Co, PURCHASE, "P/1", JunDate, Shyam, Co.Code("GST Purchase"), Items, {New Object() {Co.Code("Packing Charges"), 200.0}})
+        Co.Code("S/1") = SaveInv(Co, SALE, "S/1", JunDate.AddDays(1), Ram, Co.Code("GST Sale"), {New Object() {Shirt, 5.0, 600.0}, New Object() {Trouser, 2.0, 1000.0}},
+                                 {New Object() {Co.Code("Packing Charges"), 100.0}})
+        Co.Code("SR/1") = SaveInv(Co, SALE_RETURN, "SR/1", JunDate.AddDays(2), Ram, Co.Code("GST Sale"), {New Object() {Shirt, 1.0, 600.0}}, Nothing)
+        Co.Code("PR/1") = SaveInv(Co, PURCHASE_RETURN, "PR/1", JunDate.AddDays(2), Shyam, Co.Code("GST Purchase"), {New Object() {Trouser, 1.0, 800.0}}, Nothing)
+        Co.Code("DN/1") = SaveInv(Co, MATERIAL_ISSUE, "DN/1", JunDate.AddDays(3), Ram, 0, {New Object() {Shirt, 2.0, 600.0}, New Object() {Trouser, 1.0, 1000.0}}, Nothing)
+        Co.Code("MR/1") = SaveInv(Co, MATERIAL_RECEIPT, "MR/1", JunDate.AddDays(3), Shyam, 0, {New Object() {Shirt, 3.0, 450.0}, New Object() {Trouser, 3.0, 800.0}}, Nothing)
+        Co.Code("ST/1") = SaveInv(Co, STOCK_TRANSFER, "ST/1", JunDate.AddDays(4), 0, 0, {New Object() {Shirt, 4.0, 450.0}, New Object() {Trouser, 2.0, 800.0}}, Nothing, Co.Code("Shop"))
+        Co.Code("SJ/1") = SaveInv(Co, STOCK_JOURNAL, "SJ/1", JunDate.AddDays(4), 0, 0, {New Object() {Shirt, 1.0, 1600.0}}, Nothing, 0, {New Object() {Trouser, 2.0, 800.0}})
+        Co.Code("SO/1") = SaveInv(Co, SALE_ORDER, "SO/1", JunDate.AddDays(5), Ram, Co.Code("GST Sale"), Items, Nothing)
+        Co.Code("PO/1") = SaveInv(Co, PURCHASE_ORDER, "PO/1", JunDate.AddDays(5), Shyam, Co.Code("GST Purchase"), Items, Nothing)
+
+        Co.Code("R/1") = SaveAcc(Co, RECEIPT, "R/1", JunDate.AddDays(6), {New Object() {Co.Code("Cash"), -4000.0}, New Object() {Ram, 4000.0}}, {NewBill(Ram, "Adj. Ref.", "S/1", 2, 4000.0)})
+        Co.Code("PY/1") = SaveAcc(Co, PAYMENT, "PY/1", JunDate.AddDays(6), {New Object() {Shyam, -5000.0}, New Object() {Co.Code("Bank"), 5000.0}}, Nothing)
+        Co.Code("J/1") = SaveAcc(Co, JOURNAL, "J/1", JunDate.AddDays(7), {New Object() {Co.Code("Purchase"), -300.0}, New Object() {Co.Code("Cash"), 200.0}, New Object() {Co.Code("Bank"), 100.0}}, Nothing)
+        Co.Code("C/1") = SaveAcc(Co, CONTRA, "C/1", JunDate.AddDays(7), {New Object() {Co.Code("Bank"), -1000.0}, New Object() {Co.Code("Cash"), 1000.0}}, Nothing)
+        Co.Code("DR/1") = SaveAcc(Co, DR_NOTE, "DR/1", JunDate.AddDays(8), {New Object() {Shyam, -250.0}, New Object() {Co.Code("Purchase"), 250.0}}, Nothing)
+        Co.Code("CR/1") = SaveAcc(Co, CR_NOTE, "CR/1", JunDate.AddDays(8), {New Object() {Co.Code("Sales"), -150.0}, New Object() {Ram, 150.0}}, Nothing)
+        Return Co
+    End Function
+
+    ''' <summary>
+    ''' Saves an accounting voucher. Each line is {account, amount}: negative debits, positive
+    ''' credits. Returns its code.
+    ''' </summary>
+    Public Function SaveAcc(ByVal Co As MastersFixture.MastersCompany, ByVal VchType As Integer, ByVal VchNo As String, ByVal Dated As Date, ByVal Lines As Object(), ByVal Bills As AccountingVoucherUDT.udtMasterOpn(), Optional ByVal VchCode As Long = 0) As Long
+        Dim V As New AccountingVoucherUDT.udtAccountingVch
+        V.Vchcode = VchCode : V.VchType = VchType : V.VchNo = VchNo : V.VchDate = Dated : V.PDCDate = Dated
+        V.Narr1 = "Voucher " & VchNo : V.GstNature = "Not Applicable" : V.CurrencyRate = 1
+        ReDim V.UdtTranBodyDetails(Lines.Length - 1)
+        For I As Integer = 0 To Lines.Length - 1
+            With V.UdtTranBodyDetails(I)
+                .SrNo = I + 1 : .VchType = VchType : .VchDate = Dated : .VchNo = VchNo : .Mastercode1 = Lines(I)(0) : .Amount = Lines(I)(1)
+                If .Amount < 0 Then .DebitAmt = -.Amount Else .CreditAmt = .Amount : V.VchAmt += .Amount
+            End With
+        Next
+        V.PartyCode = V.UdtTranBodyDetails(0).Mastercode1
+        V.udtMasterOpnDetails = Bills
+        Return New AccountingVoucherUDT().SetAccvchDetails(V, VchType, "Admin", #4/1/2024#, Date.MinValue)
+    End Function
+
+    ''' <summary>A bill of an accounting voucher; Amount is debit positive, on voucher line AccountRow.</summary>
+    Public Function NewBill(ByVal Account As Long, ByVal Method As String, ByVal RefNo As String, ByVal AccountRow As Integer, ByVal CreditAmt As Double) As AccountingVoucherUDT.udtMasterOpn
+        Dim B As New AccountingVoucherUDT.udtMasterOpn
+        B.SrNo = 1 : B.MasterCode = Account : B.Method = Method : B.RefNo = RefNo : B.AccountRow = AccountRow
+        B.CreditAmt = CreditAmt : B.Amount = -CreditAmt : B.DC_Nature = 2 : B.OrgnalBillAmt = CreditAmt
+        Return B
+    End Function
+
+    ''' <summary>
+    ''' Builds an inventory voucher in Main Store: Items are {item, qty, price}, charged CGST and SGST
+    ''' at the item's tax category; BillSundries are {sundry, amount}; Consumed (stock journal) are
+    ''' {item, qty, price}. A TargetMC moves the items there (stock transfer).
+    ''' </summary>
+    Public Function NewInvVoucher(ByVal Co As MastersFixture.MastersCompany, ByVal VchType As Integer, ByVal VchNo As String, ByVal Dated As Date, ByVal Party As Long, ByVal SalePurType As Long,
+                                  ByVal Items As Object(), ByVal BillSundries As Object(), Optional ByVal TargetMC As Long = 0, Optional ByVal Consumed As Object() = Nothing) As InventryVoucherUDT.TranSaleVchHeaderDetails
+        Dim H As New InventryVoucherUDT.TranSaleVchHeaderDetails
+        Dim Outward As Boolean = VchType = SALE Or VchType = PURCHASE_RETURN Or VchType = MATERIAL_ISSUE
+        H.VchType = VchType : H.Vchno = VchNo : H.VchDate = Dated : H.Party = Party : H.SalePurType = SalePurType
+        H.MatCent = Co.Code("Main Store") : H.Narr1 = "Voucher " & VchNo : H.CurrencyRate = 1 : H.UserName = "Admin"
+        H.EnableBillingDetail = Party > 0
+        H.udtBillingDetail.PartyName = "Billing " & VchNo : H.udtBillingDetail.GSTReportBasis = 1
+        H.udtTranport.EnableTransport = True : H.udtTranport.TransportName = "Speed Cargo" : H.udtTranport.GrNo = "GR-" & VchNo : H.udtTranport.Dated = Dated
+        H.GridInfo = Lines(Co, Items, Dated, If(Outward, -1, 1), TargetMC)
+        If Consumed IsNot Nothing Then H.GridInfoConsumed = Lines(Co, Consumed, Dated, -1, 0)
+        If BillSundries IsNot Nothing Then
+            ReDim H.GridBSInfo(BillSundries.Length - 1)
+            For I As Integer = 0 To BillSundries.Length - 1
+                Dim BS As MasterConfig.udtMasterBillSundry = New ExternalVoucherUDT().LoadBSundryMaster(BillSundries(I)(0))
+                With H.GridBSInfo(I)
+                    .SrNo = I + 1 : .BSCode = BillSundries(I)(0) : .BSundryName = BS.Name : .Amount = BillSundries(I)(1) : .V1 = .Amount
+                    .BSType = BS.Type : .BS_NonAffectiveNature = 1
+                    If VchType = SALE Or VchType = SALE_RETURN Then .AccountPost = BS.SaleAccHeadPost Else .AccountPost = BS.PurAccHeadPost
+                End With
+            Next
+        End If
+        Return H
+    End Function
+
+    Private Function Lines(ByVal Co As MastersFixture.MastersCompany, ByVal Items As Object(), ByVal Dated As Date, ByVal StockSign As Integer, ByVal TargetMC As Long) As InventryVoucherUDT.TranSaleVchBodyDetails()
+        Dim Grid(Items.Length - 1) As InventryVoucherUDT.TranSaleVchBodyDetails
+        For I As Integer = 0 To Items.Length - 1
+            Dim Tax As MasterConfig.udtMasterTaxCategory = Co.Config.LoadTaxCategory(Co.Code("GST 12%"), Dated)
+            With Grid(I)
+                .SrNo = I + 1 : .ItemCode = Items(I)(0) : .MatCentCode = Co.Code("Main Store") : .MainUnit = Co.Code("Pcs") : .PerUnitSelection = .MainUnit
+                .MainQty = Items(I)(1) : .BillMainQty = .MainQty : .MainQtyPlusFreeQty = .MainQty
+                .ListPrice = Items(I)(2) : .ListPriceMU = .ListPrice : .Price = .ListPrice : .NetPriceAllUnit = .Price
+                .Amount = .MainQty * .Price : .AmtBeforeTax = .Amount
+                .CGSTPer = Tax.TaxCGST : .SGSTPer = Tax.TaxSGST
+                .CGSTAmt = Math.Round(.Amount * .CGSTPer / 100, 2) : .SGSTAmt = Math.Round(.Amount * .SGSTPer / 100, 2)
+                .NetAmt = .AmtBeforeTax + .CGSTAmt + .SGSTAmt
+                ReDim .udtVchItemMCBinRef(If(TargetMC > 0, 1, 0))
+                .udtVchItemMCBinRef(0).SrNo = 1 : .udtVchItemMCBinRef(0).GridSrNo = I + 1 : .udtVchItemMCBinRef(0).MCCode = .MatCentCode
+                .udtVchItemMCBinRef(0).MainQty = If(TargetMC > 0, -1, StockSign) * .MainQty : .udtVchItemMCBinRef(0).Amount = .udtVchItemMCBinRef(0).MainQty * .Price
+                If TargetMC > 0 Then
+                    .udtVchItemMCBinRef(1) = .udtVchItemMCBinRef(0)
+                    .udtVchItemMCBinRef(1).SrNo = 2 : .udtVchItemMCBinRef(1).MCCode = TargetMC
+                    .udtVchItemMCBinRef(1).MainQty = .MainQty : .udtVchItemMCBinRef(1).Amount = .MainQty * .Price
+                End If
+            End With
+        Next
+        Return Grid
+    End Function
+
+    Public Function SaveInv(ByVal Co As MastersFixture.MastersCompany, ByVal VchType As Integer, ByVal VchNo As String, ByVal Dated As Date, ByVal Party As Long, ByVal SalePurType As Long,
+                            ByVal Items As Object(), ByVal BillSundries As Object(), Optional ByVal TargetMC As Long = 0, Optional ByVal Consumed As Object() = Nothing) As Long
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = NewInvVoucher(Co, VchType, VchNo, Dated, Party, SalePurType, Items, BillSundries, TargetMC, Consumed)
+        Return New InventryVoucherUDT().SaveInvVoucher(H, VchType, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+    End Function
+
+    Private Sub Save(ByVal Co As MastersFixture.MastersCompany, ByVal Name As String, ByVal Ack As String)
+        Assert.Equal("Saved", Ack)
+        Co.Code(Name) = Co.Config.AfterSaveMasterCode
+    End Sub
+
+    ''' <summary>An account's ledger movement: the sum of v8 over its tran2 postings (credit positive).</summary>
+    Public Function Movement(ByVal Account As Long) As Double
+        Return Val("" & MastersFixture.ReadValue("SELECT SUM(v8) FROM Tran2 WHERE TranType = 0 AND Mastercode1 = " & Account))
+    End Function
+
+    ''' <summary>An item's stock in a material centre, over the vouchers whose lines count in stock.</summary>
+    Public Function Stock(ByVal Item As Long, ByVal MC As Long) As Double
+        Return Val("" & MastersFixture.ReadValue("SELECT SUM(V1) FROM MasterBinItem WHERE MasterCode = " & Item & " AND MasterCode1 = " & MC &
+                                                " AND VchCode IN (SELECT VchCode FROM Tran2 WHERE TranType = 1 AND V65 <> 0)"))
+    End Function
+End Module
+
+Public Class VoucherTests
+    Implements IDisposable
+
+    Private ReadOnly Co As MastersFixture.MastersCompany = VoucherFixture.NewCompanyWithVoucherMasters()
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Co.Config.DeActivateAddOn()
+    End Sub
+
+    Private Function Count(ByVal Sql As String) As Long
+        Return CLng(MastersFixture.ReadValue("SELECT COUNT(*) FROM " & Sql))
+    End Function
+
+    <Fact>
+    Public Sub ReceiptWithThreeLinesPostsEachLineToItsLedger()
+        Dim Cash As Long = Co.Code("Cash"), Ram As Long = Co.Code("Ram Traders"), Shyam As Long = Co.Code("Shyam and Sons")
+        Dim Code As Long = VoucherFixture.SaveAcc(Co, RECEIPT, "R/7", VoucherFixture.JunDate,
+                                                  {New Object() {Cash, -1000.0}, New Object() {Ram, 600.0}, New Object() {Shyam, 400.0}}, Nothing)
+
+        Assert.Equal(-1000.0, VoucherFixture.Movement(Cash))
+        Assert.Equal(600.0, VoucherFixture.Movement(Ram))
+        Assert.Equal(400.0, VoucherFixture.Movement(Shyam))
+        Dim Rs As ADODB.Recordset = AppGlobals.BalanceRecalculator.RunSqlQueryReturn("SELECT VchType, VchNo, Amount, V1 FROM Tran1 WHERE VchCode = " & Code, 1)
+        Assert.Equal(CDbl(RECEIPT), CDbl(Rs.Fields("VchType").Value))
+        Assert.Equal("R/7", Rs.Fields("VchNo").Value)
+        Assert.Equal(1000.0, CDbl(Rs.Fields("Amount").Value))
+        Assert.Equal(CDbl(Cash), CDbl(Rs.Fields("V1").Value))
+        Assert.Equal(3L, Count("Tran2 WHERE TranType = 0 AND VchCode = " & Code))
+    End Sub
+
+    <Fact>
+    Public Sub SavingAgainUnderItsCodeReplacesTheVoucherAndAnAdjustingBillSettlesTheSaleBill()
+        Dim Ram As Long = Co.Code("Ram Traders")
+        Dim Sale As Long = VoucherFixture.SaveInv(Co, SALE, "S/9", VoucherFixture.JunDate, Ram, Co.Code("GST Sale"), {New Object() {Co.Code("Shirt"), 2.0, 500.0}}, Nothing)
+        Dim Bill As Double = CDbl(MastersFixture.ReadValue("SELECT Amount FROM MasterOpening WHERE VchCode = " & Sale))
+        Assert.Equal(1120.0, Bill)
+
+        Dim Lines As Object() = {New Object() {Co.Code("Cash"), -1120.0}, New Object() {Ram, 1120.0}}
+        Dim Receipt As Long = VoucherFixture.SaveAcc(Co, RECEIPT, "R/9", VoucherFixture.JunDate.AddDays(1), Lines, {VoucherFixture.NewBill(Ram, "Adj. Ref.", "S/9", 2, 1120.0)})
+        Assert.Equal(Receipt, VoucherFixture.SaveAcc(Co, RECEIPT, "R/9", VoucherFixture.JunDate.AddDays(1), Lines, {VoucherFixture.NewBill(Ram, "Adj. Ref.", "S/9", 2, 1120.0)}, Receipt))
+
+        Assert.Equal(1L, Count("Tran1 WHERE VchNo = 'R/9'"))
+        Assert.Equal(2L, Count("Tran2 WHERE VchCode = " & Receipt))
+        Assert.Equal(0.0, VoucherFixture.Movement(Ram))
+        Assert.Equal(0.0, CDbl(MastersFixture.ReadValue("SELECT SUM(Amount) FROM MasterOpening WHERE RefCode = (SELECT RefCode FROM MasterOpening WHERE VchCode = " & Sale & ")")))
+    End Sub
+
+    <Fact>
+    Public Sub SaleWithTwoItemsAndBillSundriesTakesStockOutAndPostsTheTax()
+        Dim Shirt As Long = Co.Code("Shirt"), Trouser As Long = Co.Code("Trouser"), Store As Long = Co.Code("Main Store")
+        Dim ShirtBefore As Double = VoucherFixture.Stock(Shirt, Store), TrouserBefore As Double = VoucherFixture.Stock(Trouser, Store)
+        Dim Code As Long = VoucherFixture.SaveInv(Co, SALE, "S/2", VoucherFixture.JunDate, Co.Code("Ram Traders"), Co.Code("GST Sale"),
+                                                  {New Object() {Shirt, 3.0, 500.0}, New Object() {Trouser, 2.0, 1000.0}}, {New Object() {Co.Code("Packing Charges"), 50.0}})
+
+        Assert.Equal(ShirtBefore - 3, VoucherFixture.Stock(Shirt, Store))
+        Assert.Equal(TrouserBefore - 2, VoucherFixture.Stock(Trouser, Store))
+        ' 1500 + 2000 at 6% CGST and 6% SGST, plus 50 packing.
+        Assert.Equal(-3970.0, VoucherFixture.Movement(Co.Code("Ram Traders")))
+        Assert.Equal(3500.0, VoucherFixture.Movement(Co.Code("Sales")))
+        Assert.Equal(210.0, VoucherFixture.Movement(Co.Code("CGST")))
+        Assert.Equal(210.0, VoucherFixture.Movement(Co.Code("SGST")))
+        Assert.Equal(50.0, VoucherFixture.Movement(Co.Code("Packing")))
+        Assert.Equal(0.0, CDbl(MastersFixture.ReadValue("SELECT SUM(v8) FROM Tran2 WHERE TranType = 0 AND VchCode = " & Code)))
+        Assert.Equal(2L, Count("Tran2 WHERE TranType = 1 AND VchCode = " & Code))
+        Assert.Equal(50.0, CDbl(MastersFixture.ReadValue("SELECT V3 FROM Tran2 WHERE TranType = 2 AND VchCode = " & Code)))
+        Assert.Equal(210.0, CDbl(MastersFixture.ReadValue("SELECT SUM(CGSTAmt) FROM GSTSummary WHERE VchCode = " & Code)))
+        Assert.Equal(3970.0, CDbl(MastersFixture.ReadValue("SELECT Amount FROM Tran1 WHERE VchCode = " & Code)))
+        Assert.Equal("Billing S/2", MastersFixture.ReadValue("SELECT PartyName FROM BillSettlement WHERE VchCode = " & Code))
+        Assert.Equal("GR-S/2", MastersFixture.ReadValue("SELECT GRNo FROM VchTransport WHERE VchCode = " & Code))
+    End Sub
+
+    <Fact>
+    Public Sub StockJournalAndTransferMoveStockWithoutPostingAndOrdersLeaveStockAlone()
+        Dim Shirt As Long = Co.Code("Shirt"), Trouser As Long = Co.Code("Trouser"), Store As Long = Co.Code("Main Store"), Shop As Long = Co.Code("Shop")
+        Dim ShirtBefore As Double = VoucherFixture.Stock(Shirt, Store), TrouserBefore As Double = VoucherFixture.Stock(Trouser, Store)
+        Dim Journal As Long = VoucherFixture.SaveInv(Co, STOCK_JOURNAL, "SJ/2", VoucherFixture.JunDate, 0, 0, {New Object() {Shirt, 1.0, 1600.0}}, Nothing, 0, {New Object() {Trouser, 2.0, 800.0}})
+        VoucherFixture.SaveInv(Co, STOCK_TRANSFER, "ST/2", VoucherFixture.JunDate, 0, 0, {New Object() {Shirt, 4.0, 450.0}}, Nothing, Shop)
+        VoucherFixture.SaveInv(Co, SALE_ORDER, "SO/2", VoucherFixture.JunDate, Co.Code("Ram Traders"), Co.Code("GST Sale"), {New Object() {Shirt, 7.0, 450.0}}, Nothing)
+
+        Assert.Equal(ShirtBefore + 1 - 4, VoucherFixture.Stock(Shirt, Store))
+        Assert.Equal(4.0, VoucherFixture.Stock(Shirt, Shop))
+        Assert.Equal(TrouserBefore - 2, VoucherFixture.Stock(Trouser, Store))
+        Assert.Equal(1001.0, CDbl(MastersFixture.ReadValue("SELECT SrNo FROM Tran2 WHERE TranType = 1 AND Mastercode1 = " & Trouser & " AND VchCode = " & Journal)))
+        Assert.Equal(0L, Count("Tran2 WHERE TranType = 0"))
+        Assert.Equal(0L, Count("MasterOpening WHERE VchCode > 0"))
+    End Sub
+
+    <Fact>
+    Public Sub RegenerationRecomputesItemTaxCostAndApproval()
+        ' As the importer saves it: item lines without tax, the tax in CGST/SGST bill sundries.
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, PURCHASE, "P/8", #10/15/2024#, Co.Code("Shyam and Sons"), Co.Code("GST Purchase"),
+                                                                                            {New Object() {Co.Code("Shirt"), 10.0, 590.0}, New Object() {Co.Code("Trouser"), 5.0, 1180.0}},
+                                                                                            {New Object() {Co.Code("CGST Tax"), 855.0}, New Object() {Co.Code("SGST Tax"), 855.0}})
+        For I As Integer = 0 To 1
+            H.GridInfo(I).CGSTPer = 0 : H.GridInfo(I).SGSTPer = 0 : H.GridInfo(I).CGSTAmt = 0 : H.GridInfo(I).SGSTAmt = 0 : H.GridInfo(I).NetAmt = H.GridInfo(I).Amount
+        Next
+        Dim Code As Long = New InventryVoucherUDT().SaveInvVoucher(H, PURCHASE, Nothing, 0)
+        ' Approval is on for purchases (2) and the user may not post an unapproved voucher.
+        AppGlobals.GeneralSettings.EnableVoucherApproval = True
+        DatabaseHandles.CompanyConnection.Execute("INSERT INTO UserApproval (V1, V3, V4, V5, V8, V9, V10) VALUES (2, 2, 0, 0, 0, 0, 0)")
+        Try
+            New ExternalVoucherUDT().AfterSaveRegenerate(Code, PURCHASE, H)
+        Finally
+            AppGlobals.GeneralSettings.EnableVoucherApproval = False
+        End Try
+
+        ' From 1-Oct-2024 the category charges 9% CGST and 9% SGST, taken out of the price: 5900 / 1.18.
+        Dim Rs As ADODB.Recordset = AppGlobals.BalanceRecalculator.RunSqlQueryReturn("SELECT V13, V14, V16, V17, V3, V151 FROM Tran2 WHERE TranType = 1 AND SrNo = 1 AND VchCode = " & Code, 1)
+        Assert.Equal(9.0, CDbl(Rs.Fields("V13").Value))
+        Assert.Equal(9.0, CDbl(Rs.Fields("V14").Value))
+        Assert.Equal(450.0, CDbl(Rs.Fields("V16").Value))
+        Assert.Equal(450.0, CDbl(Rs.Fields("V17").Value))
+        Assert.Equal(5000.0, CDbl(Rs.Fields("V3").Value))
+        Assert.Equal(5000.0, CDbl(Rs.Fields("V151").Value))
+        Assert.Equal(0L, Count("MasterBinItem WHERE PostApprovalStatus = 1 AND VchCode = " & Code))
+        Assert.Equal(2L, Count("GSTSummary WHERE PostApprovalStatus = 0 AND VchCode = " & Code))
+    End Sub
+
+    <Fact>
+    Public Sub ChangingAnOrderOtherVouchersHaveAdjustedIsRefusedWithTheReason()
+        Dim Order As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, SALE_ORDER, "SO/3", VoucherFixture.JunDate, Co.Code("Ram Traders"), Co.Code("GST Sale"),
+                                                                                                {New Object() {Co.Code("Shirt"), 5.0, 450.0}, New Object() {Co.Code("Trouser"), 1.0, 800.0}}, Nothing)
+        Dim Code As Long = New InventryVoucherUDT().SaveInvVoucher(Order, SALE_ORDER)
+        ' The order raises a reference that a sale (SI/3) adjusts; nothing in the program writes VchItemRef yet.
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO VchItemRef (VchCode, VchType, VchNo, Dated, RefCode, Method) VALUES (?, ?, 'SO/3', ?, 7, 1)", New Object() {Code, SALE_ORDER, VoucherFixture.JunDate})
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO VchItemRef (VchCode, VchType, VchNo, Dated, RefCode, Method) VALUES (?, ?, 'SI/3', ?, 7, 2)", New Object() {Code + 100, SALE, VoucherFixture.JunDate.AddDays(2)})
+
+        Order.GridInfo(0).MainQty = 6
+        Dim Saver As New InventryVoucherUDT
+        Dim Refused As InvalidOperationException = Assert.Throws(Of InvalidOperationException)(Sub() Saver.SaveInvVoucher(Order, SALE_ORDER, Nothing, Code))
+        Assert.StartsWith("References are Adjusted in Vchtype : ", Refused.Message)
+        Assert.Contains("Vchno: SI/3  Dated : 17-06-2024 .Can't Allow to Modify.", Refused.Message)
+        Assert.Equal(5.0, CDbl(MastersFixture.ReadValue("SELECT V1 FROM Tran2 WHERE TranType = 1 AND SrNo = 1 AND VchCode = " & Code)))
+    End Sub
+End Class
