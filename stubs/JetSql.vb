@@ -191,11 +191,25 @@ Namespace ADODB
                 parts(k) = p
             Next
             Dim r As String = String.Concat(parts)
-            ' SELECT TOP n ... -> SELECT ... LIMIT n (the outer statement only)
+            ' SELECT TOP n ... -> SELECT ... LIMIT n, for the statement and for each subquery: the
+            ' LIMIT goes where that SELECT ends (its closing bracket, or the end of the text).
             Dim m As Match = TopN.Match(r)
-            If m.Success AndAlso r.TrimStart().StartsWith("SELECT", StringComparison.OrdinalIgnoreCase) AndAlso m.Index = r.IndexOf(r.TrimStart()) Then
-                r = r.Substring(0, m.Index) & "SELECT" & m.Groups(1).Value & " " & r.Substring(m.Index + m.Length) & " LIMIT " & m.Groups(2).Value
-            End If
+            While m.Success
+                Dim depth As Integer = 0, j As Integer = m.Index, q As Boolean = False
+                While j < r.Length
+                    If r(j) = "'"c Then q = Not q
+                    If Not q AndAlso r(j) = "("c Then depth += 1
+                    If Not q AndAlso r(j) = ")"c Then
+                        If depth = 0 Then Exit While
+                        depth -= 1
+                    End If
+                    j += 1
+                End While
+                Dim body As String = r.Substring(m.Index + m.Length, j - m.Index - m.Length).TrimEnd()
+                If body.EndsWith(";") Then body = body.Substring(0, body.Length - 1)
+                r = r.Substring(0, m.Index) & "SELECT" & m.Groups(1).Value & " " & body & " LIMIT " & m.Groups(2).Value & r.Substring(j)
+                m = TopN.Match(r)
+            End While
             Return r
         End Function
     End Module

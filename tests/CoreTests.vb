@@ -153,3 +153,50 @@ Public Class CoreTests
         Next
     End Sub
 End Class
+
+''' <summary>Opening a company made by CreateCompDB the way TallyToDollar opens one (MasterConfig.ActivateAddOn,
+''' year file first, under Acc_Model with its OleDb connection) loads its record and settings.</summary>
+Public Class CompanyOpenTests
+    <Fact>
+    Public Sub OpeningACompanyLoadsItsRecordAndSettings()
+        Dim DataDir As String = CompanyFile.NewFolder()
+        Registry.SetValue("HKEY_CURRENT_USER\DollarERP", "SetDataDir", DataDir)
+        Registry.SetValue("HKEY_CURRENT_USER\DollarERP", "StringModel", "Acc_Model")
+        Dim Creator As New CreateCompDB
+        Assert.True(Creator.ACCDatabase("2024"))
+        Creator.InsertDefaultMaster_Configuration2()
+        DatabaseHandles.CompanyConnection.Execute("INSERT INTO CompanyInfo (Name, Country, State, FYBegin, BooksFrom, CurrSymbol, CurrFormat, EnableGST, EnableTDS, DateType) VALUES ('Himal Traders', 'Nepal', 'Bagmati', #16-Jul-2024#, #01-Aug-2024#, 'Rs.', '##,##,##0.000', -1, -1, 'Nepali Date')")
+        Dim Folder As String = DataDir & "\" & Creator.CompanyCode
+        Dim Config As New MasterConfig
+
+        Assert.Equal("Sucess", Config.ActivateAddOn(CompanyFile.JetString(Folder & "\db2024.dds"), CompanyFile.JetString(Folder & "\db.dds"), "Acc_Model"))
+        Assert.Equal(ConnectionState.Open, DatabaseHandles.cnxx.State)
+        Assert.Equal("2024-25", DatabaseHandles.gstrFYEAR)
+        Assert.Equal("Himal Traders", AppGlobals.Comp_Name)
+        Assert.Equal("Bagmati", AppGlobals.Comp_State)
+        Assert.Equal(#8/1/2024#, AppGlobals.Comp_BooksFrom_Roman)
+        Assert.Equal(AppGlobals.CompanyDateTypeAD, AppGlobals.Comp_CompanyDateType)
+        Assert.True(AppGlobals.Comp_NepaliCompany)
+        Assert.True(AppGlobals.GstInfoSettings.EnableGST)
+        Assert.True(AppGlobals.TdsTcsSettings.EnableTDS)
+        Assert.False(AppGlobals.TdsTcsSettings.EnableTCS)
+        Assert.Equal(2, AppGlobals.InventorySettings.QtyDecimal)
+        Assert.Equal(1387L, AppGlobals.AccountSettings.udtAccountSalesManConfigDet.SalesManCaption1)
+        Assert.Equal(65, AppGlobals.HardwareSettings.LinesPerPage_Normal)
+        Assert.Equal("Rs.", CompanyInfo.CurrencySymbol)
+        Assert.Equal(3, CompanyInfo.CurrencyDecimalPlace)
+        Assert.Equal("12,34,567.891", NumberToWords.FormatAmount(1234567.891, CompanyInfo.CurrencyDecimalPlace))
+
+        ' A company keeping British amounts in two decimals, reopened, shows them so.
+        DatabaseHandles.CompanyConnection.Execute("UPDATE CompanyInfo SET CurrFormat = '###,###,##0.00', DateType = '', EnableTDS = 0, EnableTCS = -1")
+        Config.DeActivateAddOn()
+        Assert.Equal(0, DatabaseHandles.CompanyConnection.State)
+        Assert.Equal(ConnectionState.Closed, DatabaseHandles.cnxx.State)
+        Assert.Equal("Sucess", Config.ActivateAddOn(CompanyFile.JetString(Folder & "\db2024.dds"), CompanyFile.JetString(Folder & "\db.dds"), "Acc_Model"))
+        Assert.False(AppGlobals.Comp_NepaliCompany)
+        Assert.False(AppGlobals.TdsTcsSettings.EnableTDS)
+        Assert.True(AppGlobals.TdsTcsSettings.EnableTCS)
+        Assert.Equal("1,234,567.89", NumberToWords.FormatAmount(1234567.891, CompanyInfo.CurrencyDecimalPlace))
+        Config.DeActivateAddOn()
+    End Sub
+End Class

@@ -155,6 +155,19 @@ Public Class PartO1Tests
     End Sub
 
     <Fact>
+    Public Sub SerialNumbersOfALine()
+        ' Nothing in the program writes VchItemSerialNumer: two serials of S/1's Shirt line.
+        Dim S1 As Long = V("S/1")
+        For Each Sn As Object() In {New Object() {1, "SN-001", 650}, New Object() {2, "SN-002", 700}}
+            DatabaseHandles.Connection2.Execute("INSERT INTO VchItemSerialNumer (VchCode, VchType, VchItemSN, ItemCode, GridSN, SerialNo, MRP) VALUES (" &
+                S1 & ", 9, 1, " & Co.Code("Shirt") & ", " & Sn(0) & ", '" & Sn(1) & "', " & Sn(2) & ")")
+        Next
+        Assert.Equal("SN-001", P.Single_Serial_Number(S1, 1))
+        Assert.Equal(" SN-001, SN-002,", P.Serial_Number_Continuous(S1, 1))
+        Assert.Equal("", P.Serial_Number_Continuous(S1, 2))
+    End Sub
+
+    <Fact>
     Public Sub TotalsAndTaxSummary()
         Dim S1 As Long = V("S/1")
         Assert.Equal("5,000.00", P.Amount_Before_Tax_Total(S1, 1))

@@ -18,6 +18,8 @@ Public Module VoucherFixture
     Public Function NewCompanyWithVoucherMasters() As MastersFixture.MastersCompany
         Dim Co As MastersFixture.MastersCompany = MastersFixture.NewCompanyWithMasters()
         Dim C As MasterConfig = Co.Config
+        ' Opened again as the program opens a company, which also opens the item loader's connection.
+        Assert.True(AppGlobals.Company.ActiveDatase(Co.CompanyConn, Co.YearConn, "Acc_Model"))
         Dim Grp As New MasterConfig.udtMasterAccGrp
         Grp.Name = "General Ledgers" : Grp.PrimaryGrp = True
         Save(Co, Grp.Name, C.SetAccountGrpMaster(Grp, "Admin"))
@@ -218,8 +220,8 @@ Public Class VoucherTests
     <Fact>
     Public Sub SavingAgainUnderItsCodeReplacesTheVoucherAndAnAdjustingBillSettlesTheSaleBill()
         Dim Ram As Long = Co.Code("Ram Traders")
-        Dim Sale As Long = VoucherFixture.SaveInv(Co, SALE, "S/9", VoucherFixture.JunDate, Ram, Co.Code("GST Sale"), {New Object() {Co.Code("Shirt"), 2.0, 500.0}}, Nothing)
-        Dim Bill As Double = CDbl(MastersFixture.ReadValue("SELECT Amount FROM MasterOpening WHERE VchCode = " & Sale))
+        Dim SaleCode As Long = VoucherFixture.SaveInv(Co, SALE, "S/9", VoucherFixture.JunDate, Ram, Co.Code("GST Sale"), {New Object() {Co.Code("Shirt"), 2.0, 500.0}}, Nothing)
+        Dim Bill As Double = CDbl(MastersFixture.ReadValue("SELECT Amount FROM MasterOpening WHERE VchCode = " & SaleCode))
         Assert.Equal(1120.0, Bill)
 
         Dim Lines As Object() = {New Object() {Co.Code("Cash"), -1120.0}, New Object() {Ram, 1120.0}}
@@ -229,7 +231,7 @@ Public Class VoucherTests
         Assert.Equal(1L, Count("Tran1 WHERE VchNo = 'R/9'"))
         Assert.Equal(2L, Count("Tran2 WHERE VchCode = " & Receipt))
         Assert.Equal(0.0, VoucherFixture.Movement(Ram))
-        Assert.Equal(0.0, CDbl(MastersFixture.ReadValue("SELECT SUM(Amount) FROM MasterOpening WHERE RefCode = (SELECT RefCode FROM MasterOpening WHERE VchCode = " & Sale & ")")))
+        Assert.Equal(0.0, CDbl(MastersFixture.ReadValue("SELECT SUM(Amount) FROM MasterOpening WHERE RefCode = (SELECT RefCode FROM MasterOpening WHERE VchCode = " & SaleCode & ")")))
     End Sub
 
     <Fact>
@@ -286,7 +288,7 @@ Public Class VoucherTests
         AppGlobals.GeneralSettings.EnableVoucherApproval = True
         DatabaseHandles.CompanyConnection.Execute("INSERT INTO UserApproval (V1, V3, V4, V5, V8, V9, V10) VALUES (2, 2, 0, 0, 0, 0, 0)")
         Try
-            New ExternalVoucherUDT().AfterSaveRegenerate(Code, PURCHASE, H)
+            Call New ExternalVoucherUDT().AfterSaveRegenerate(Code, PURCHASE, H)
         Finally
             AppGlobals.GeneralSettings.EnableVoucherApproval = False
         End Try
@@ -301,6 +303,35 @@ Public Class VoucherTests
         Assert.Equal(5000.0, CDbl(Rs.Fields("V151").Value))
         Assert.Equal(0L, Count("MasterBinItem WHERE PostApprovalStatus = 1 AND VchCode = " & Code))
         Assert.Equal(2L, Count("GSTSummary WHERE PostApprovalStatus = 0 AND VchCode = " & Code))
+    End Sub
+
+    <Fact>
+    Public Sub RegeneratingAJobWorkIssueFillsItsGSTSummaryFromTheItemRates()
+        Dim State As New MasterConfig.udtMasterGeneral
+        State.Name = "Punjab" : State.PrintName = State.Name : State.MasterType = MasterConfig.eMasterType.State
+        Assert.Equal("Saved", Co.Config.SetGeneralMaster(State, "Admin"))
+        ' Issued for job work (mode 3) to a party in another state, saved without tax on its lines.
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, MATERIAL_ISSUE, "JW/1", #10/15/2024#, Co.Code("Ram Traders"), 0,
+                                                                                            {New Object() {Co.Code("Shirt"), 10.0, 590.0}, New Object() {Co.Code("Trouser"), 2.0, 1000.0}}, Nothing)
+        H.MatIssRecType = 3 : H.udtBillingDetail.StateName = Co.Config.AfterSaveMasterCode
+        For I As Integer = 0 To 1
+            H.GridInfo(I).CGSTPer = 0 : H.GridInfo(I).SGSTPer = 0 : H.GridInfo(I).CGSTAmt = 0 : H.GridInfo(I).SGSTAmt = 0 : H.GridInfo(I).NetAmt = H.GridInfo(I).Amount
+        Next
+        Dim Code As Long = New InventryVoucherUDT().SaveInvVoucher(H, MATERIAL_ISSUE)
+        Assert.Equal(0.0, CDbl(MastersFixture.ReadValue("SELECT SUM(CGSTAmt) FROM GSTSummaryOtherVch WHERE VchCode = " & Code)))
+
+        Call New ExternalVoucherUDT().AfterSaveRegenerate(Code, MATERIAL_ISSUE, H)
+
+        ' 9% CGST and SGST on the summary's taxable 5900 and 2000; no IGST.
+        Dim Rs As ADODB.Recordset = AppGlobals.BalanceRecalculator.RunSqlQueryReturn("SELECT CGSTPer, SGSTPer, CGSTAmt, SGSTAmt, IGSTAmt, PartyState, ZeroTaxType FROM GSTSummaryOtherVch WHERE VchCode = " & Code & " ORDER BY SrNo", 1)
+        Assert.Equal(9.0, CDbl(Rs.Fields("CGSTPer").Value))
+        Assert.Equal(531.0, CDbl(Rs.Fields("CGSTAmt").Value))
+        Assert.Equal(531.0, CDbl(Rs.Fields("SGSTAmt").Value))
+        Assert.Equal(0.0, CDbl(Rs.Fields("IGSTAmt").Value))
+        Assert.Equal(CDbl(H.udtBillingDetail.StateName), CDbl(Rs.Fields("PartyState").Value))
+        Assert.Equal(4.0, CDbl(Rs.Fields("ZeroTaxType").Value))
+        Rs.MoveNext()
+        Assert.Equal(180.0, CDbl(Rs.Fields("CGSTAmt").Value))
     End Sub
 
     <Fact>

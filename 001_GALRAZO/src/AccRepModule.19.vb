@@ -151,7 +151,7 @@ Partial Public Class AccRepModule
             ' When the company date setting matches DateFormatTag, the company's own date
             ' formatter is used. Otherwise the dates are shown as dd-MM-yyyy.
             If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                Lbl_Header3.Text = "From : " & StockValuationReport.FormatCompanyDate(CDate(ReportFilters(1))) & " To : " & StockValuationReport.FormatCompanyDate(CDate(ReportFilters(2)))
+                Lbl_Header3.Text = "From : " & FormatCompanyDate(CDate(ReportFilters(1))) & " To : " & FormatCompanyDate(CDate(ReportFilters(2)))
             Else
                 Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
             End If
@@ -188,14 +188,14 @@ Partial Public Class AccRepModule
             ' The counter starts at 1 and is bumped after the percentage is computed, so the last
             ' row reaches 100. With 4 rows the bar shows 25, 50, 75 and 100. With no rows the loop
             ' never runs, so there is no division by RecordCount.
-            StockValuationReport.ProgressCounter = 1
+            ProgressCounter = 1
             Mrecptnocol = 1
             While Not Mrs.EOF
                 ' On abort the rows added so far stay in the grid. The finishing steps after the
                 ' loop are skipped, so the progress bar stays visible.
                 If StockValuationReport.ReportOptions.reportAbort Then Exit Sub
-                PrgressBar.Value = CInt(StockValuationReport.ProgressCounter / Mrs.RecordCount * 100)
-                StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+                PrgressBar.Value = CInt(ProgressCounter / Mrs.RecordCount * 100)
+                ProgressCounter = ProgressCounter + 1
                 ' The array is reused for every row, so all slots are blanked before the row is
                 ' filled.
                 MasterListItems(0) = ""

@@ -517,7 +517,7 @@ Partial Public Class AccRepModule
             ' Both values are reset per use: ArrPos is set to 0 for each row, and the counter
             ' feeds the progress bar.
             ArrPos = 1
-            StockValuationReport.ProgressCounter = 1
+            ProgressCounter = 1
 
             Do While VchRs.EOF = False
 
@@ -527,8 +527,8 @@ Partial Public Class AccRepModule
 
                 ' Example: row 50 of 200 gives 50 / 200 * 100 = 25. The counter starts at 1 and is
                 ' raised after use, so the last row reaches 100.
-                PrgressBar.Value = StockValuationReport.ProgressCounter / VchRs.RecordCount * 100
-                StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+                PrgressBar.Value = ProgressCounter / VchRs.RecordCount * 100
+                ProgressCounter = ProgressCounter + 1
 
                 ' ColHead is reused for every row, and null or zero amounts skip their assignment,
                 ' so each slot is blanked first. Without this a skipped cell would show the

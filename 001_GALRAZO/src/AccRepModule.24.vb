@@ -379,7 +379,7 @@ Partial Public Class AccRepModule
         RsLed1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(sqlstring, 1)
 
         columncount = 1
-        StockValuationReport.ProgressCounter = 1
+        ProgressCounter = 1
 
         While Not RsLed1.EOF
 
@@ -393,9 +393,9 @@ Partial Public Class AccRepModule
             ' ProgressCounter starts at 1 and is incremented after each update, so the bar reads
             ' the share of rows reached so far. With 4 records it shows 25, 50, 75 and then 100.
             ' An empty result never enters the loop, so no division by a zero count happens here.
-            PrgressBar.Value = CInt((StockValuationReport.ProgressCounter / RsLed1.RecordCount) * 100)
+            PrgressBar.Value = CInt((ProgressCounter / RsLed1.RecordCount) * 100)
 
-            StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+            ProgressCounter = ProgressCounter + 1
 
             ' Footer is reused for every row, and the party, user and GSTIN cells are skipped
             ' rather than blanked when their value is NULL. Clearing slots 0 to 26 keeps the

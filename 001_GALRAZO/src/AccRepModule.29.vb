@@ -148,7 +148,7 @@ Partial Public Class AccRepModule
             Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(5)
             If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
                 ' CDate parses the filter text with the current culture.
-                Lbl_Header5.Text = "From : " & StockValuationReport.FormatCompanyDate(CDate(ReportFilters.Item(6))) & " To : " & StockValuationReport.FormatCompanyDate(CDate(ReportFilters.Item(7)))
+                Lbl_Header5.Text = "From : " & FormatCompanyDate(CDate(ReportFilters.Item(6))) & " To : " & FormatCompanyDate(CDate(ReportFilters.Item(7)))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(6)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(7)), "dd-MM-yyyy")
             End If
@@ -245,7 +245,7 @@ Partial Public Class AccRepModule
 
             Rs_Data = New ADODB.Recordset
             Rs_Data = AppGlobals.QueryExecutor.RunSqlQueryReturn(CmpName, 1)
-            StockValuationReport.ProgressCounter = 1
+            ProgressCounter = 1
             ' The loop runs only when RecordCount is a positive count. A result reporting 0 or -1
             ' adds no rows.
             If Rs_Data.RecordCount > 0 Then
@@ -258,8 +258,8 @@ Partial Public Class AccRepModule
 
                     ' ProgressCounter starts at 1, so the bar ends at exactly 100. With 3 vouchers
                     ' the values are 33.3, 66.7 and 100, which become 33, 67 and 100 when stored.
-                    PrgressBar.Value = (StockValuationReport.ProgressCounter / Rs_Data.RecordCount) * 100
-                    StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+                    PrgressBar.Value = (ProgressCounter / Rs_Data.RecordCount) * 100
+                    ProgressCounter = ProgressCounter + 1
 
                     ' Throw_row is shared by all rows. Each row starts from empty cells so values
                     ' from the previous row do not show under unused columns.
@@ -419,7 +419,7 @@ Partial Public Class AccRepModule
                                     End If
 
                                     If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                                        Throw_row(Col1) = StockValuationReport.FormatCompanyDate(Rs_Data.Fields("dated").Value)
+                                        Throw_row(Col1) = FormatCompanyDate(Rs_Data.Fields("dated").Value)
                                     Else
                                         Throw_row(Col1) = Format(Rs_Data.Fields("dated").Value, "dd-MM-yyyy")
                                     End If
@@ -650,7 +650,7 @@ Partial Public Class AccRepModule
                                             LINEAMOUNT = Rs_Data.Fields("OtherAmt").Value
                                         End If
                                         If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                                            Throw_row(Col1) = StockValuationReport.FormatCompanyDate(Rs_Data.Fields("dated").Value)
+                                            Throw_row(Col1) = FormatCompanyDate(Rs_Data.Fields("dated").Value)
                                         Else
                                             Throw_row(Col1) = Format(Rs_Data.Fields("dated").Value, "dd-MM-yyyy")
                                         End If
@@ -924,7 +924,7 @@ Partial Public Class AccRepModule
                         ' under Party Name, and adds nothing to any footer total.
                         If Rs_Data.Fields("Cancelled").Value <> 0 Then
                             If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                                Throw_row(0) = StockValuationReport.FormatCompanyDate(Rs_Data.Fields("dated").Value)
+                                Throw_row(0) = FormatCompanyDate(Rs_Data.Fields("dated").Value)
                             Else
                                 Throw_row(0) = Format(Rs_Data.Fields("dated").Value, "dd-MM-yyyy")
                             End If
@@ -937,7 +937,7 @@ Partial Public Class AccRepModule
                                 LINEAMOUNT = Rs_Data.Fields("OtherAmt").Value
                             End If
                             If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                                Throw_row(Col1) = StockValuationReport.FormatCompanyDate(Rs_Data.Fields("dated").Value)
+                                Throw_row(Col1) = FormatCompanyDate(Rs_Data.Fields("dated").Value)
                             Else
                                 Throw_row(Col1) = Format(Rs_Data.Fields("dated").Value, "dd-MM-yyyy")
                             End If
@@ -1102,7 +1102,7 @@ Partial Public Class AccRepModule
                     If ReportFilters.Item(12) = "Y" Then
                         If Rs_Data.Fields("Cancelled").Value <> 0 Then
                             If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                                Throw_row(0) = StockValuationReport.FormatCompanyDate(Rs_Data.Fields("dated").Value)
+                                Throw_row(0) = FormatCompanyDate(Rs_Data.Fields("dated").Value)
                             Else
                                 Throw_row(0) = Format(Rs_Data.Fields("dated").Value, "dd-MM-yyyy")
                             End If

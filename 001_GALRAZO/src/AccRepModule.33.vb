@@ -124,7 +124,7 @@ Partial Public Class AccRepModule
         ' The company date setting decides the date format for this heading and for every row.
         ' Otherwise dates use dd-MM-yyyy.
         If StockValuationReport.ReportState.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-            Lbl_Header5.Text = "From : " & StockValuationReport.FormatCompanyDate(CDate(ReportFilters(6))) & " To : " & StockValuationReport.FormatCompanyDate(CDate(ReportFilters(7)))
+            Lbl_Header5.Text = "From : " & FormatCompanyDate(CDate(ReportFilters(6))) & " To : " & FormatCompanyDate(CDate(ReportFilters(7)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy")
         End If
@@ -217,7 +217,7 @@ Partial Public Class AccRepModule
             ' The code list is closed with -1, so a group with no members still gives a valid IN
             ' (-1) that matches nothing. A non-empty list from GetGroupMemberCodes must end with a
             ' comma, or its last code and the -1 would read as a subtraction.
-            SqlStr = SqlStr & " and v1 in (" & StockValuationReport.GetGroupMemberCodes(ReportFilters(2), False) & "-1)"
+            SqlStr = SqlStr & " and v1 in (" & GetGroupMemberCodes(ReportFilters(2), False) & "-1)"
             If ReportFilters(3) = "ONE" Then
                 SqlStr = SqlStr & " and v3 in (" & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 13, 0) & ")"
             End If
@@ -252,7 +252,7 @@ Partial Public Class AccRepModule
         ' Progress runs from 1 to RecordCount. For example, the 3rd of 12 vouchers gives 3 / 12 *
         ' 100 = 25, and the last gives 100. The result is converted to Integer on assignment and
         ' must lie within the bar's Minimum and Maximum.
-        StockValuationReport.ProgressCounter = 1
+        ProgressCounter = 1
 
         ' Rows are read only when RecordCount is positive. ADO returns -1 when the cursor cannot
         ' report a count, which would leave the list empty, so the recordset must come back with a
@@ -267,8 +267,8 @@ Partial Public Class AccRepModule
                 If StockValuationReport.ReportState.reportAbort = True Then
                     Exit Sub
                 Else
-                    PrgressBar.Value = (StockValuationReport.ProgressCounter / RsMasterMain.RecordCount) * 100
-                    StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+                    PrgressBar.Value = (ProgressCounter / RsMasterMain.RecordCount) * 100
+                    ProgressCounter = ProgressCounter + 1
                 End If
 
 
@@ -352,7 +352,7 @@ Partial Public Class AccRepModule
                                 tmpOtherAmt = NumberToWords.FormatAmount(RsMasterMain.Fields("OtherAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
 
                                 If StockValuationReport.ReportState.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                                    TmpStrArr(0 + TmpCurCol) = StockValuationReport.FormatCompanyDate(RsMasterMain.Fields("dated").Value)
+                                    TmpStrArr(0 + TmpCurCol) = FormatCompanyDate(RsMasterMain.Fields("dated").Value)
                                 Else
                                     TmpStrArr(0 + TmpCurCol) = Format(RsMasterMain.Fields("dated").Value, "dd-MM-yyyy")
                                 End If
@@ -565,7 +565,7 @@ Partial Public Class AccRepModule
                                     tmpOtherAmt = RsMasterMain.Fields("OtherAmt").Value
 
                                     If StockValuationReport.ReportState.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                                        TmpStrArr(0 + TmpCurCol) = StockValuationReport.FormatCompanyDate(RsMasterMain.Fields("dated").Value)
+                                        TmpStrArr(0 + TmpCurCol) = FormatCompanyDate(RsMasterMain.Fields("dated").Value)
                                     Else
                                         TmpStrArr(0 + TmpCurCol) = Format(RsMasterMain.Fields("dated").Value, "dd-MM-yyyy")
                                     End If
@@ -803,7 +803,7 @@ Partial Public Class AccRepModule
                     ' the party column. No footer total is touched.
                     If RsMasterMain.Fields("Cancelled").Value <> 0 Then
                         If StockValuationReport.ReportState.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                            TmpStrArr(0) = StockValuationReport.FormatCompanyDate(RsMasterMain.Fields("dated").Value)
+                            TmpStrArr(0) = FormatCompanyDate(RsMasterMain.Fields("dated").Value)
                         Else
                             TmpStrArr(0) = Format(RsMasterMain.Fields("dated").Value, "dd-MM-yyyy")
                         End If
@@ -820,7 +820,7 @@ Partial Public Class AccRepModule
                         End If
 
                         If StockValuationReport.ReportState.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                            TmpStrArr(0 + TmpCurCol) = StockValuationReport.FormatCompanyDate(RsMasterMain.Fields("dated").Value)
+                            TmpStrArr(0 + TmpCurCol) = FormatCompanyDate(RsMasterMain.Fields("dated").Value)
                         Else
                             TmpStrArr(0 + TmpCurCol) = Format(RsMasterMain.Fields("dated").Value, "dd-MM-yyyy")
                         End If
@@ -981,7 +981,7 @@ Partial Public Class AccRepModule
                 If ReportFilters(12) = "Y" Then
                     If RsMasterMain.Fields("Cancelled").Value <> 0 Then
                         If StockValuationReport.ReportState.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                            TmpStrArr(0) = StockValuationReport.FormatCompanyDate(RsMasterMain.Fields("dated").Value)
+                            TmpStrArr(0) = FormatCompanyDate(RsMasterMain.Fields("dated").Value)
                         Else
                             TmpStrArr(0) = Format(RsMasterMain.Fields("dated").Value, "dd-MM-yyyy")
                         End If

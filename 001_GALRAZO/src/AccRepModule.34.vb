@@ -332,7 +332,7 @@ Partial Public Class AccRepModule
 
             ' The counter starts at 1 and grows after each use, so the bar reaches 100 on the last
             ' voucher. Example: 3 vouchers give 33, 67 and 100 after rounding to Integer.
-            StockValuationReport.ProgressCounter = 1
+            ProgressCounter = 1
 
             ' RecordCount serves both as this guard and as the progress divisor. An ADO cursor
             ' that cannot count reports -1, and then nothing is listed.
@@ -347,9 +347,9 @@ Partial Public Class AccRepModule
                         Exit Sub
                     End If
 
-                    PrgressBar.Value = ((StockValuationReport.ProgressCounter / Rsmain.RecordCount) * 100)
+                    PrgressBar.Value = ((ProgressCounter / Rsmain.RecordCount) * 100)
 
-                    StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+                    ProgressCounter = ProgressCounter + 1
 
                     ' Header_Value is reused for every row. Any slot not blanked here would show
                     ' the previous voucher's text in a column this row does not fill.

@@ -103,7 +103,7 @@ Partial Public Class AccRepModule
 
             Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
             If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                Lbl_Header5.Text = "From : " & StockValuationReport.FormatCompanyDate(CDate(ReportFilters(1))) & " To : " & StockValuationReport.FormatCompanyDate(CDate(ReportFilters(2)))
+                Lbl_Header5.Text = "From : " & FormatCompanyDate(CDate(ReportFilters(1))) & " To : " & FormatCompanyDate(CDate(ReportFilters(2)))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
             End If
@@ -112,14 +112,14 @@ Partial Public Class AccRepModule
             Dim ItemNarration As String
             Dim ItemSNarration As String
 
-            StockValuationReport.ProgressCounter = 1
+            ProgressCounter = 1
             While rsetLedger.EOF = False
                 ' An abort leaves the grid part-filled and skips the last voucher's narrations and
                 ' the closing flag settings.
                 If StockValuationReport.ReportOptions.reportAbort = True Then Exit Sub
                 ' The bar shows the share of rows read, for example row 50 of 200 gives 25.
-                PrgressBar.Value = (StockValuationReport.ProgressCounter / rsetLedger.RecordCount) * 100
-                StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+                PrgressBar.Value = (ProgressCounter / rsetLedger.RecordCount) * 100
+                ProgressCounter = ProgressCounter + 1
                 itmCollection(0) = ""
                 itmCollection(1) = ""
                 itmCollection(2) = ""
@@ -170,7 +170,7 @@ Partial Public Class AccRepModule
                 If tag <> rsetLedger.Fields("vchcode").Value Then
 
                     If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                        itmCollection(LECol) = StockValuationReport.FormatCompanyDate(CDate(rsetLedger.Fields("dated").Value))
+                        itmCollection(LECol) = FormatCompanyDate(CDate(rsetLedger.Fields("dated").Value))
                         LECol = LECol + 1
                     Else
                         itmCollection(LECol) = Format(rsetLedger.Fields("dated").Value, "dd-MM-yyyy")

@@ -27,7 +27,7 @@ Partial Public Class AccRepModule
             MastList.Items.Clear()
             MastList.Columns.Clear()
             MastList.Refresh()
-            StockValuationReport.ResetReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+            ResetReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             If ReportFilters.Item(6) = "All Entries" Then
             ElseIf ReportFilters.Item(6) = "Cleared Entries" Then
                 LoadBankClearEntries(LableHading, PrgressBar, MastList, ReportFilters, Throw_Total_Footer, Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, SelectedMaster, RefreshReport, ReportReload)
@@ -60,7 +60,7 @@ Partial Public Class AccRepModule
             MastList.GridLines = True
             MastList.FullRowSelect = True
             If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                Lbl_Header3.Text = "From : " & StockValuationReport.FormatCompanyDate(CDate(ReportFilters.Item(1))) & " To : " & StockValuationReport.FormatCompanyDate(CDate(ReportFilters.Item(2)))
+                Lbl_Header3.Text = "From : " & FormatCompanyDate(CDate(ReportFilters.Item(1))) & " To : " & FormatCompanyDate(CDate(ReportFilters.Item(2)))
             Else
                 Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy")
             End If
@@ -92,7 +92,7 @@ Partial Public Class AccRepModule
                     t(10) = ""
 
                     If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                        t(0) = StockValuationReport.FormatCompanyDate(CDate(RS1("entrydate").Value))
+                        t(0) = FormatCompanyDate(CDate(RS1("entrydate").Value))
                     Else
                         t(0) = Format(RS1("entrydate").Value, "dd-MM-yyyy")
                     End If
@@ -118,7 +118,7 @@ Partial Public Class AccRepModule
                     If Not IsDBNull(RS1("status").Value) Then
                         If RS1("status").Value = -1 Then 'cleared
                             If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                                t(6) = StockValuationReport.FormatCompanyDate(CDate(RS1("cleardate").Value))
+                                t(6) = FormatCompanyDate(CDate(RS1("cleardate").Value))
                             Else
                                 t(6) = Format(RS1("cleardate").Value, "dd-MM-yyyy")
                             End If
@@ -192,7 +192,7 @@ Partial Public Class AccRepModule
             RS = New ADODB.Recordset
             RS = AppGlobals.QueryExecutor.RunSqlQueryReturn(strSql, 1)
 
-            StockValuationReport.ProgressCounter = 1
+            ProgressCounter = 1
             tmp_result = 0
             cnt = 0
             If RS.RecordCount > 0 Then
@@ -201,8 +201,8 @@ Partial Public Class AccRepModule
                         MastList.EndUpdate()
                         Exit Sub
                     End If
-                    PrgressBar.Value = (StockValuationReport.ProgressCounter / RS.RecordCount) * 100
-                    StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+                    PrgressBar.Value = (ProgressCounter / RS.RecordCount) * 100
+                    ProgressCounter = ProgressCounter + 1
                     t(0) = ""
                     t(1) = ""
                     t(2) = ""
@@ -218,7 +218,7 @@ Partial Public Class AccRepModule
                     If tmp_result <> RS("vchcode").Value Then
 
                         If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                            t(0) = StockValuationReport.FormatCompanyDate(CDate(RS("dated").Value))
+                            t(0) = FormatCompanyDate(CDate(RS("dated").Value))
                         Else
                             t(0) = Format(RS("dated").Value, "dd-MM-yyyy")
                         End If
@@ -249,7 +249,7 @@ Partial Public Class AccRepModule
                         If RS("clrvch").Value = -1 Then
                             If Not IsDBNull(RS("clrdated").Value) Then
                                 If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                                    t(6) = StockValuationReport.FormatCompanyDate(CDate(RS("clrdated").Value))
+                                    t(6) = FormatCompanyDate(CDate(RS("clrdated").Value))
                                 Else
                                     t(6) = Format(RS("clrdated").Value, "dd-MM-yyyy")
                                 End If
@@ -325,7 +325,7 @@ Partial Public Class AccRepModule
                         If RS("clrvch").Value = -1 Then
                             If Not IsDBNull(RS("clrdated").Value) Then
                                 If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                                    t(6) = StockValuationReport.FormatCompanyDate(CDate(RS("clrdated").Value))
+                                    t(6) = FormatCompanyDate(CDate(RS("clrdated").Value))
                                 Else
                                     t(6) = Format(RS("clrdated").Value, "dd-MM-yyyy")
                                 End If

@@ -62,7 +62,7 @@ Partial Public Class AccRepModule
 
         Lbl_Header4.Text = "Entries : " & ReportFilters.Item(6)
         Call StockValuationReport.frx(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
-        If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.ENG Then
+        If StockValuationReport.ReportOptions.Comp_CompanyDateType = ENG Then
             Lbl_Header3.Text = "From : " & StockValuationReport.Chng_Date_Form(ReportFilters.Item(1)) & " To : " & StockValuationReport.Chng_Date_Form(ReportFilters.Item(2))
         Else
             Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy")
@@ -93,7 +93,7 @@ Partial Public Class AccRepModule
                 TotalHeader(8) = ""
                 TotalHeader(9) = ""
                 TotalHeader(10) = ""
-                If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.ENG Then
+                If StockValuationReport.ReportOptions.Comp_CompanyDateType = ENG Then
                     TotalHeader(0) = StockValuationReport.Chng_Date_Form(CSet1.Fields("entrydate").Value)
                 Else
                     TotalHeader(0) = Format(CSet1.Fields("entrydate").Value, "dd-MM-yyyy")
@@ -120,7 +120,7 @@ Partial Public Class AccRepModule
                 End If
                 If Not IsDBNull(CSet1.Fields("status").Value) Then
                     If CSet1.Fields("status").Value = -1 Then
-                        If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.ENG Then
+                        If StockValuationReport.ReportOptions.Comp_CompanyDateType = ENG Then
                             TotalHeader(6) = StockValuationReport.Chng_Date_Form(CSet1.Fields("cleardate").Value)
                         Else
                             TotalHeader(6) = Format(CSet1.Fields("cleardate").Value, "dd-MM-yyyy")
@@ -236,7 +236,7 @@ Partial Public Class AccRepModule
                 ' Later lines of the same vchcode leave those blank and show the name looked up
                 ' from the pname code.
                 If TranAmount <> CSet3.Fields("vchcode").Value Then
-                    If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.ENG Then
+                    If StockValuationReport.ReportOptions.Comp_CompanyDateType = ENG Then
                         TotalHeader(0) = StockValuationReport.Chng_Date_Form(CSet3.Fields("dated").Value)
                     Else
                         TotalHeader(0) = Format(CSet3.Fields("dated").Value, "dd-MM-yyyy")
@@ -265,7 +265,7 @@ Partial Public Class AccRepModule
                     ' The clearing date needs both clrvch = -1 and a non-null clrdated.
                     If CSet3.Fields("clrvch").Value = -1 Then
                         If Not IsDBNull(CSet3.Fields("clrdated").Value) Then
-                            If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.ENG Then
+                            If StockValuationReport.ReportOptions.Comp_CompanyDateType = ENG Then
                                 TotalHeader(6) = StockValuationReport.Chng_Date_Form(CSet3.Fields("clrdated").Value)
                             Else
                                 TotalHeader(6) = Format(CSet3.Fields("clrdated").Value, "dd-MM-yyyy")
@@ -342,7 +342,7 @@ Partial Public Class AccRepModule
                     End If
                     If CSet3.Fields("clrvch").Value = -1 Then
                         If Not IsDBNull(CSet3.Fields("clrdated").Value) Then
-                            If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.ENG Then
+                            If StockValuationReport.ReportOptions.Comp_CompanyDateType = ENG Then
                                 TotalHeader(6) = StockValuationReport.Chng_Date_Form(CSet3.Fields("clrdated").Value)
                             Else
                                 TotalHeader(6) = Format(CSet3.Fields("clrdated").Value, "dd-MM-yyyy")

@@ -334,7 +334,7 @@ Partial Public Class AccRepModule
             rsTran = New ADODB.Recordset
             rsTran = AppGlobals.QueryExecutor.RunSqlQueryReturn(StockItemField, 1)
 
-            StockValuationReport.ProgressCounter = 1
+            ProgressCounter = 1
             AppSM1 = False
             AppSM2 = False
             AppSM3 = False
@@ -403,10 +403,10 @@ Partial Public Class AccRepModule
                     ' processed. For example, the 3rd of 8 vouchers gives 37.5, and CInt rounds
                     ' half to even, giving 38. The last voucher gives exactly 100, so the bar's
                     ' Maximum must be at least 100.
-                    PrgressBar.Value = (CInt(StockValuationReport.ProgressCounter / rsTran.RecordCount * 100))
+                    PrgressBar.Value = (CInt(ProgressCounter / rsTran.RecordCount * 100))
                     ' The counter lives on StockValuationReport and is set back to 1 before each
                     ' load.
-                    StockValuationReport.ProgressCounter += 1
+                    ProgressCounter += 1
 
                     p(0) = ""
                     p(1) = ""
@@ -806,43 +806,43 @@ Partial Public Class AccRepModule
                             If ReportFilters(6) = "Y" Then
                                 If ReportFilters(7) = "Main" Then
                                     If rsTran!VCHTYPE = 3 Or rsTran!VCHTYPE = 10 Then
-                                        p(ColCount1) = StockValuationReport.GetQtyDecimalFormat(rsTran!mainqty * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                        p(ColCount1) = GetQtyDecimalFormat(rsTran!mainqty * -1, AppGlobals.InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(ColCount1))) = 0 Then Throw_Total_Footer(ColCount1) = CStr(0)
                                         Throw_Total_Footer(ColCount1) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(ColCount1)) + (rsTran!mainqty * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf rsTran!mainqty > 0 Then
-                                        p(ColCount1) = StockValuationReport.GetQtyDecimalFormat(rsTran!mainqty, AppGlobals.InventorySettings.QtyDecimal)
+                                        p(ColCount1) = GetQtyDecimalFormat(rsTran!mainqty, AppGlobals.InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(ColCount1))) = 0 Then Throw_Total_Footer(ColCount1) = CStr(0)
                                         Throw_Total_Footer(ColCount1) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(ColCount1)) + rsTran!mainqty, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     Else
-                                        p(ColCount1) = StockValuationReport.GetQtyDecimalFormat(rsTran!mainqty * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                        p(ColCount1) = GetQtyDecimalFormat(rsTran!mainqty * -1, AppGlobals.InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(ColCount1))) = 0 Then Throw_Total_Footer(ColCount1) = CStr(0)
                                         Throw_Total_Footer(ColCount1) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(ColCount1)) + (rsTran!mainqty * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
                                 ElseIf ReportFilters(7) = "Sub" Then
                                     If rsTran!VCHTYPE = 3 Or rsTran!VCHTYPE = 10 Then
-                                        p(ColCount1) = StockValuationReport.GetQtyDecimalFormat(rsTran!subqty * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                        p(ColCount1) = GetQtyDecimalFormat(rsTran!subqty * -1, AppGlobals.InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(ColCount1))) = 0 Then Throw_Total_Footer(ColCount1) = CStr(0)
                                         Throw_Total_Footer(ColCount1) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(ColCount1)) + (rsTran!subqty * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf rsTran!subqty > 0 Then
-                                        p(ColCount1) = StockValuationReport.GetQtyDecimalFormat(rsTran!subqty, AppGlobals.InventorySettings.QtyDecimal)
+                                        p(ColCount1) = GetQtyDecimalFormat(rsTran!subqty, AppGlobals.InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(ColCount1))) = 0 Then Throw_Total_Footer(ColCount1) = CStr(0)
                                         Throw_Total_Footer(ColCount1) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(ColCount1)) + rsTran!subqty, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     Else
-                                        p(ColCount1) = StockValuationReport.GetQtyDecimalFormat(rsTran!subqty * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                        p(ColCount1) = GetQtyDecimalFormat(rsTran!subqty * -1, AppGlobals.InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(ColCount1))) = 0 Then Throw_Total_Footer(ColCount1) = CStr(0)
                                         Throw_Total_Footer(ColCount1) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(ColCount1)) + (rsTran!subqty * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
                                 Else
                                     If rsTran!VCHTYPE = 3 Or rsTran!VCHTYPE = 10 Then
-                                        p(ColCount1) = StockValuationReport.GetQtyDecimalFormat(rsTran!altqty * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                        p(ColCount1) = GetQtyDecimalFormat(rsTran!altqty * -1, AppGlobals.InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(ColCount1))) = 0 Then Throw_Total_Footer(ColCount1) = CStr(0)
                                         Throw_Total_Footer(ColCount1) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(ColCount1)) + (rsTran!altqty * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf rsTran!altqty > 0 Then
-                                        p(ColCount1) = StockValuationReport.GetQtyDecimalFormat(rsTran!altqty, AppGlobals.InventorySettings.QtyDecimal)
+                                        p(ColCount1) = GetQtyDecimalFormat(rsTran!altqty, AppGlobals.InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(ColCount1))) = 0 Then Throw_Total_Footer(ColCount1) = CStr(0)
                                         Throw_Total_Footer(ColCount1) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(ColCount1)) + rsTran!altqty, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     Else
-                                        p(ColCount1) = StockValuationReport.GetQtyDecimalFormat(rsTran!altqty * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                        p(ColCount1) = GetQtyDecimalFormat(rsTran!altqty * -1, AppGlobals.InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(ColCount1))) = 0 Then Throw_Total_Footer(ColCount1) = CStr(0)
                                         Throw_Total_Footer(ColCount1) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(ColCount1)) + (rsTran!altqty * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If

@@ -245,7 +245,7 @@ Partial Public Class AccRepModule
     RecMaster = New Recordset
 
     RecMaster = AppGlobals.QueryExecutor.RunSqlQueryReturn(qrytran, 1)
-    StockValuationReport.ProgressCounter = 1
+    ProgressCounter = 1
     CommAppLevel1 = False
     CommAppLevel2 = False
     CommAppLevel3 = False
@@ -285,8 +285,8 @@ Partial Public Class AccRepModule
 
         ' ProgressCounter starts at 1, so with 200 vouchers the first row shows CInt(0.5) = 0 and
         ' the last shows 100. The value never goes past 100.
-        PrgressBar.Value = CInt(StockValuationReport.ProgressCounter / RecMaster.RecordCount * 100)
-        StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+        PrgressBar.Value = CInt(ProgressCounter / RecMaster.RecordCount * 100)
+        ProgressCounter = ProgressCounter + 1
         EntryLine(0) = ""
         EntryLine(1) = ""
         EntryLine(2) = ""
@@ -626,7 +626,7 @@ Partial Public Class AccRepModule
                   ' example, -5 on type 9 shows 5, -5 on type 3 shows 5, and 5 on type 3 shows -5.
                   ' The footer adds the value as shown.
                   If RecMaster.Fields("vchtype").Value = 3 Or RecMaster.Fields("vchtype").Value = 10 Then
-                    EntryLine(4) = StockValuationReport.FormatQty(CStr(RecMaster.Fields("mainqty").Value * (-1)), AppGlobals.InventorySettings.QtyDecimal)
+                    EntryLine(4) = FormatQty(CStr(RecMaster.Fields("mainqty").Value * (-1)), AppGlobals.InventorySettings.QtyDecimal)
                     ' A footer cell starts blank and is seeded with 0 first, because CDbl of an
                     ' empty string throws.
                     If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
@@ -634,41 +634,41 @@ Partial Public Class AccRepModule
                     Throw_Total_Footer(4) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(4)) + CDbl(RecMaster.Fields("mainqty").Value * (-1)), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                   ElseIf RecMaster.Fields("mainqty").Value > 0 Then
-                    EntryLine(4) = StockValuationReport.FormatQty(CStr(RecMaster.Fields("mainqty").Value), AppGlobals.InventorySettings.QtyDecimal)
+                    EntryLine(4) = FormatQty(CStr(RecMaster.Fields("mainqty").Value), AppGlobals.InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                     Throw_Total_Footer(4) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(4)) + CDbl(RecMaster.Fields("mainqty").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                   Else
-                    EntryLine(4) = StockValuationReport.FormatQty(CStr(RecMaster.Fields("mainqty").Value * (-1)), AppGlobals.InventorySettings.QtyDecimal)
+                    EntryLine(4) = FormatQty(CStr(RecMaster.Fields("mainqty").Value * (-1)), AppGlobals.InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                     Throw_Total_Footer(4) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(4)) + CDbl(RecMaster.Fields("mainqty").Value * (-1)), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                   End If
                 ElseIf ReportFilters(7) = "Sub" Then
                   If RecMaster.Fields("vchtype").Value = 3 Or RecMaster.Fields("vchtype").Value = 10 Then
-                    EntryLine(4) = StockValuationReport.FormatQty(CStr(RecMaster.Fields("subqty").Value * (-1)), AppGlobals.InventorySettings.QtyDecimal)
+                    EntryLine(4) = FormatQty(CStr(RecMaster.Fields("subqty").Value * (-1)), AppGlobals.InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                     Throw_Total_Footer(4) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(4)) + CDbl(RecMaster.Fields("subqty").Value * (-1)), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                   ElseIf RecMaster.Fields("subqty").Value > 0 Then
-                    EntryLine(4) = StockValuationReport.FormatQty(CStr(RecMaster.Fields("subqty").Value), AppGlobals.InventorySettings.QtyDecimal)
+                    EntryLine(4) = FormatQty(CStr(RecMaster.Fields("subqty").Value), AppGlobals.InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                     Throw_Total_Footer(4) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(4)) + CDbl(RecMaster.Fields("subqty").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                   Else
-                    EntryLine(4) = StockValuationReport.FormatQty(CStr(RecMaster.Fields("subqty").Value * (-1)), AppGlobals.InventorySettings.QtyDecimal)
+                    EntryLine(4) = FormatQty(CStr(RecMaster.Fields("subqty").Value * (-1)), AppGlobals.InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                     Throw_Total_Footer(4) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(4)) + CDbl(RecMaster.Fields("subqty").Value * (-1)), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                   End If
                 Else
                   If RecMaster.Fields("vchtype").Value = 3 Or RecMaster.Fields("vchtype").Value = 10 Then
-                    EntryLine(4) = StockValuationReport.FormatQty(CStr(RecMaster.Fields("altqty").Value * (-1)), AppGlobals.InventorySettings.QtyDecimal)
+                    EntryLine(4) = FormatQty(CStr(RecMaster.Fields("altqty").Value * (-1)), AppGlobals.InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                     Throw_Total_Footer(4) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(4)) + CDbl(RecMaster.Fields("altqty").Value * (-1)), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                   ElseIf RecMaster.Fields("altqty").Value > 0 Then
-                    EntryLine(4) = StockValuationReport.FormatQty(CStr(RecMaster.Fields("altqty").Value), AppGlobals.InventorySettings.QtyDecimal)
+                    EntryLine(4) = FormatQty(CStr(RecMaster.Fields("altqty").Value), AppGlobals.InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                     Throw_Total_Footer(4) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(4)) + CDbl(RecMaster.Fields("altqty").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                   Else
-                    EntryLine(4) = StockValuationReport.FormatQty(CStr(RecMaster.Fields("altqty").Value * (-1)), AppGlobals.InventorySettings.QtyDecimal)
+                    EntryLine(4) = FormatQty(CStr(RecMaster.Fields("altqty").Value * (-1)), AppGlobals.InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                     Throw_Total_Footer(4) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(4)) + CDbl(RecMaster.Fields("altqty").Value * (-1)), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                   End If

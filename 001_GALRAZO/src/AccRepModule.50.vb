@@ -50,7 +50,7 @@ Partial Public Class AccRepModule
             MastList.Columns.Clear()
             MastList.Refresh()
 
-            StockValuationReport.ResetReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+            ResetReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
             boolSaleman1 = False
             boolSaleman2 = False
@@ -157,7 +157,7 @@ Partial Public Class AccRepModule
             ' The period header uses AD2BS when the company date type matches DateFormatTag, and
             ' dd-MM-yyyy otherwise.
             If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                Lbl_Header5.Text = "From : " & StockValuationReport.AD2BS(CDate(ReportFilters.Item(2))) & " To : " & StockValuationReport.AD2BS(CDate(ReportFilters.Item(3)))
+                Lbl_Header5.Text = "From : " & AD2BS(CDate(ReportFilters.Item(2))) & " To : " & AD2BS(CDate(ReportFilters.Item(3)))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy")
             End If
@@ -305,8 +305,8 @@ Partial Public Class AccRepModule
                     ' Percent is ProgressCounter over RecordCount. For example, counter 5 of 20
                     ' rows gives 25. The counter is shared with StockValuationReport and is not
                     ' reset here.
-                    PrgressBar.Value = CInt((StockValuationReport.ProgressCounter / adoRs.RecordCount) * 100)
-                    StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+                    PrgressBar.Value = CInt((ProgressCounter / adoRs.RecordCount) * 100)
+                    ProgressCounter = ProgressCounter + 1
                     colcount = 0
 
                     ' Cleared for every record so that header text and values from the previous

@@ -226,7 +226,7 @@ Partial Public Class AccRepModule
             ' The counter starts at 1 and is raised after each update, so with 4 items the bar
             ' shows 25, 50, 75 and 100. The value never passes 100 because the counter never
             ' exceeds RecordCount inside the loop.
-            StockValuationReport.ProgressCounter = 1
+            ProgressCounter = 1
             i = 0
             itemindex = 0
             If tmpRs.RecordCount > 0 Then
@@ -234,8 +234,8 @@ Partial Public Class AccRepModule
                     ' Leaving here skips the flag reset and progress bar hiding done at the end of
                     ' the method.
                     If StockValuationReport.ReportOptions.reportAbort = True Then Exit Sub
-                    PrgressBar.Value = (StockValuationReport.ProgressCounter / tmpRs.RecordCount) * 100
-                    StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+                    PrgressBar.Value = (ProgressCounter / tmpRs.RecordCount) * 100
+                    ProgressCounter = ProgressCounter + 1
                     curmastercode = tmpRs.Fields("mastercode1").Value
 
                     tmpcode = 0

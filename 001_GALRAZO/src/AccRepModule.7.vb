@@ -106,7 +106,7 @@ Partial Public Class AccRepModule
         BalRs = New ADODB.Recordset
         Rs1 = New ADODB.Recordset
         Rs1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(DailySummaryStr, 1)
-        StockValuationReport.ProgressCounter = 1
+        ProgressCounter = 1
         Do While Not Rs1.EOF
             If StockValuationReport.ReportOptions.reportAbort = True Then
                 Exit Sub
@@ -114,8 +114,8 @@ Partial Public Class AccRepModule
 
             ' The counter starts at 1, so the last row reaches 100. With 4 rows the bar shows 25,
             ' 50, 75 and 100.
-            PrgressBar.Value = (StockValuationReport.ProgressCounter / Rs1.RecordCount) * 100
-            StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+            PrgressBar.Value = (ProgressCounter / Rs1.RecordCount) * 100
+            ProgressCounter = ProgressCounter + 1
 
             ' The opening balance is a union of four branches, each matching a different set of
             ' parent groups. Groups outside every listed set take all movements before the row

@@ -77,7 +77,7 @@ ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Win
             Call StockValuationReport.Add_Fields_Of_ListTag("ConsolidatesummaryGroup", MastList)
 
             If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                Lbl_Header5.Text = "From : " & StockValuationReport.FormatReportDate(CDate(ReportFilters(2))) & " To : " & StockValuationReport.FormatReportDate(CDate(ReportFilters(3)))
+                Lbl_Header5.Text = "From : " & FormatReportDate(CDate(ReportFilters(2))) & " To : " & FormatReportDate(CDate(ReportFilters(3)))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
             End If
@@ -139,18 +139,18 @@ ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Win
 
             Rs = New ADODB.Recordset()
             Rs = AppGlobals.QueryExecutor.RunSqlQueryReturn(SQL, 1)
-            StockValuationReport.ProgressCounter = 1
+            ProgressCounter = 1
 
             ' The lists are joined back to back and closed with "-1", so an empty list adds
             ' nothing and each IN clause still has a value. CLSQL covers all eight lists.
-            str23 = "" & StockValuationReport.GetGroupCodeList(122) & ""
-            str24 = "" & StockValuationReport.GetGroupCodeList(123) & ""
-            str25 = "" & StockValuationReport.GetGroupCodeList(124) & ""
-            str = "" & StockValuationReport.GetGroupCodeList(126) & ""
-            str1 = "" & StockValuationReport.GetGroupCodeList(125) & ""
-            str2 = "" & StockValuationReport.GetGroupCodeList(127) & ""
-            str3 = "" & StockValuationReport.GetGroupCodeList(115) & ""
-            str4 = "" & StockValuationReport.GetGroupCodeList(108) & ""
+            str23 = "" & GetGroupCodeList(122) & ""
+            str24 = "" & GetGroupCodeList(123) & ""
+            str25 = "" & GetGroupCodeList(124) & ""
+            str = "" & GetGroupCodeList(126) & ""
+            str1 = "" & GetGroupCodeList(125) & ""
+            str2 = "" & GetGroupCodeList(127) & ""
+            str3 = "" & GetGroupCodeList(115) & ""
+            str4 = "" & GetGroupCodeList(108) & ""
 
             CLSQL = ""
             CLSQL = CLSQL & "" & str23 & "" & str24 & "" & str25 & "" & str & "" & str1 & "" & str2 & "" & str3 & "" & str4 & "-1"
@@ -166,8 +166,8 @@ ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Win
                 If StockValuationReport.ReportOptions.reportAbort = True Then
                     Exit Sub
                 End If
-                PrgressBar.Value = (StockValuationReport.ProgressCounter / Rs.RecordCount) * 100
-                StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+                PrgressBar.Value = (ProgressCounter / Rs.RecordCount) * 100
+                ProgressCounter = ProgressCounter + 1
 
                 SelectedMasterlist(0) = ""
                 SelectedMasterlist(1) = ""

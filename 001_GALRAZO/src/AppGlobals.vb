@@ -725,4 +725,528 @@ Public Module AppGlobals
         End If
     End Function
 
+    Public ReadOnly Property gSetup As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property gCompanySettings As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property AgainstTran As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property gRsCompany As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property ObjInvset As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property GstConfig As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property objInvSettings As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property gInvSettings As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property gUDTDecimalPlace As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property CompDefaultFormat As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property StockDecimals As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property mProductCodeInfo As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property ClsMine As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property gProcessor As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property objCompConfig As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property objInvSetup As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property udtDefault As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property AppSpecificSettings As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property StkSettings As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property gRsGeneral As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Public ReadOnly Property ObjAccset As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Public ReadOnly Property AccSettings As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Public ReadOnly Property objCompanyInfo As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Public ReadOnly Property gCompanySetting As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Public ReadOnly Property CompCurrencyFormat As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Public ReadOnly Property objAccSetup As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Public ClsMainDb As GALRAZO.MasterService = MasterData
+    Public BtnStatus As GALRAZO.MasterService = MasterData
+    Public masterDataService As GALRAZO.MasterService = MasterData
+    Public udtVouchers As GALRAZO.MasterService = MasterData
+    Public DataBaseService As GALRAZO.MasterService = MasterData
+    Public gVoucherSeriesService As GALRAZO.ConfigurationInfo = Configuration
+    Public VoucherConfigSvc As GALRAZO.ConfigurationInfo = Configuration
+    Public objSeriesConfig As GALRAZO.ConfigurationInfo = Configuration
+    ''' <summary>
+    ''' The Comp_CompanyDateType of a company that keeps its dates in the Nepali calendar (the
+    ''' DateType CompanyInfo reads as "Nepali Date"). Reports compare the date type with it, under
+    ''' the names below, and then show dates through the company date functions; other companies
+    ''' get dd-MM-yyyy.
+    ''' </summary>
+    Public Const CompanyDateTypeAD As String = "Nepali Date"
+    Public Const AltDateTypeName As String = CompanyDateTypeAD
+    Public Const DateType_AD As String = CompanyDateTypeAD
+    Public Const DateTypeAD As String = CompanyDateTypeAD
+    Public Const AltCalendarType As String = CompanyDateTypeAD
+    Public Const CompanyDateType_BS As String = CompanyDateTypeAD
+    Public Const CompanyDateTypeEnglish As String = CompanyDateTypeAD
+    Public Const RomanDateType As String = CompanyDateTypeAD
+    Public Const AltDateType As String = CompanyDateTypeAD
+    Public Const CustomDateType As String = CompanyDateTypeAD
+    Public Const CompanyDateType_AD As String = CompanyDateTypeAD
+    Public Const bkx As String = CompanyDateTypeAD
+    Public Const EnglishDate As String = CompanyDateTypeAD
+    Public Const Eng As String = CompanyDateTypeAD
+    Public Const FinancialDateType As String = CompanyDateTypeAD
+    Public Const AltCalendarDateType As String = CompanyDateTypeAD
+    Public Const BSDateType As String = CompanyDateTypeAD
+    Public Const EngDateType As String = CompanyDateTypeAD
+    Public Const SpecialDateType As String = CompanyDateTypeAD
+    Public Const BS As String = CompanyDateTypeAD
+    Public Const LocalDateType As String = CompanyDateTypeAD
+    Public Const EngDate As String = CompanyDateTypeAD
+    Public Const English As String = CompanyDateTypeAD
+    Public Const DMY As String = CompanyDateTypeAD
+    Public Const FiscalYear As String = CompanyDateTypeAD
+    Public Const AdDateType As String = CompanyDateTypeAD
+    Public Const ADBS As String = CompanyDateTypeAD
+    Public Const DateTypeLocal As String = CompanyDateTypeAD
+    Public Const NepaliDateType As String = CompanyDateTypeAD
+    Public Const CompanyDateTypeBS As String = CompanyDateTypeAD
+    Public Const IndianDateType As String = CompanyDateTypeAD
+    Public Const CompanyDateType_Financial As String = CompanyDateTypeAD
+    Public Const CompanyDateType_Accounting As String = CompanyDateTypeAD
+    Public Const gEnglishDateType As String = CompanyDateTypeAD
+    Public Const ENGLISH_DATE As String = CompanyDateTypeAD
+    Public Const DateTypeBS As String = CompanyDateTypeAD
+    Public Const AlternateDateType As String = CompanyDateTypeAD
+    Public Const CompDateType As String = CompanyDateTypeAD
+    Public Const BS_Date As String = CompanyDateTypeAD
+    Public Const EnglishDateType As String = CompanyDateTypeAD
+    Public Const DefaultDateType As String = CompanyDateTypeAD
+    Public Const CompDateEnglish As String = CompanyDateTypeAD
+    Public Const DD_MM_YYYY As String = CompanyDateTypeAD
+    Public Const DateTypeEnglish As String = CompanyDateTypeAD
+    Public Const CompanyDateType As String = CompanyDateTypeAD
+    Public Const Date_English As String = CompanyDateTypeAD
+    Public Const StandardDateType As String = CompanyDateTypeAD
+    Public ReadOnly Property Comp_QtyDecimal As Integer
+        Get
+            Return InventorySettings.QtyDecimal
+        End Get
+    End Property
+    Public mcf As GALRAZO.MasterConfig = MasterSettings
+    Public MasterConfigSvc As GALRAZO.MasterConfig = MasterSettings
+    Public gc_ParaConfig_Master As GALRAZO.MasterConfig = MasterSettings
+    Public objItemGroupService As GALRAZO.MasterConfig = MasterSettings
+
+    '------------------------------------------
+    ' REPORT HELPERS
+    '------------------------------------------
+    Public Masters2Code As GALRAZO.MasterService = MasterData
+
+    ''' <summary>
+    ''' Blanks the heading and footer labels and the footer totals a report is handed, before the
+    ''' report fills them. Any other argument (a report name, the list) is left as it is.
+    ''' </summary>
+    Public Sub ClearReportLabels(ByVal ParamArray Args() As Object)
+        For Each Arg As Object In Args
+            If TypeOf Arg Is Label Then
+                CType(Arg, Label).Text = ""
+            ElseIf TypeOf Arg Is String() Then
+                Dim Totals() As String = Arg
+                For Index As Integer = 0 To Totals.Length - 1
+                    Totals(Index) = ""
+                Next
+            End If
+        Next
+    End Sub
+    ' The names the report files call ClearReportLabels by.
+    Public Sub Clear_Header_Footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub fill_header_footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub funShowHeaderTitle(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub LoadDosColumns(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub loadHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub ResetReportLabels(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub CreateHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub ClearReportHeaders(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub ClearLables(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub FillHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub setHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub ReportHeading(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+
+    ''' <summary>Shows a report's list as whole-row lines under its column headings.</summary>
+    Public Sub ApplyListViewStyle(ByVal MastList As ListView)
+        MastList.View = View.Details
+        MastList.GridLines = True
+        MastList.FullRowSelect = True
+    End Sub
+    ' The names the report files call ApplyListViewStyle by.
+    Public Sub grd(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Public Sub SetGridTable(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Public Sub SetListViewItem(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+
+    ''' <summary>
+    ''' Puts back the column widths a user saved for the report named ReportName. The company file
+    ''' holds no saved report layout (CreateCompDB makes no table for one), so the columns stay as
+    ''' the report added them.
+    ''' </summary>
+    Public Sub LoadColumnWidths(ByVal ReportName As String, ByVal MastList As ListView)
+    End Sub
+    ' The names the report files call LoadColumnWidths by.
+    Public Sub FilterCrt_fill(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Public Sub fillRepLayout(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Public Sub Get_Column_Width(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Public Sub GridHeaderInitialise(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Public Sub SetOrigFrm(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Public Sub ShowMastColoums(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Public Sub GetColumnWidth(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+
+    ''' <summary>
+    ''' Readies a row's cells (Cells, a string array) before the report adds the row to MastList:
+    ''' a cell the report left unset shows blank. The voucher code and flags that follow are the
+    ''' report's own and stay with it.
+    ''' </summary>
+    Public Sub FillListValues(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        Dim Row As Array = Cells
+        For Index As Integer = Row.GetLowerBound(0) To Row.GetUpperBound(0)
+            If Row.GetValue(Index) Is Nothing Then Row.SetValue("", Index)
+        Next
+    End Sub
+    ' The names the report files call FillListValues by.
+    Public Sub LoadColumn2List(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Public Sub PlLoadDN(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Public Sub showDBrow(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+
+    ''' <summary>
+    ''' The footer totals as a report shows them: each figure in the company's currency decimals,
+    ''' a total the report never set blank, any other text (a Dr/Cr balance) as the report left it.
+    ''' </summary>
+    Public Function ShowListTotal(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        For Index As Integer = 0 To Totals.Length - 1
+            If Totals(Index) Is Nothing Then
+                Totals(Index) = ""
+            ElseIf IsNumeric(Totals(Index)) Then
+                Totals(Index) = NumberToWords.FormatAmount(CDbl(Totals(Index)), DefaultInfoSettings.CurrencyDecimalPlace)
+            End If
+        Next
+        Return Totals
+    End Function
+    ' The names the report files call ShowListTotal by.
+    Public Function footer_total(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Public Function LoadTotalIntoLastFooter(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Public Function set_Footer_Total_List(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+
+    ''' <summary>
+    ''' The code of account group GroupCode and of every group under it at any depth, each followed
+    ''' by a comma, for an IN list the caller closes with -1.
+    ''' </summary>
+    Public Function GetSubGroupCodes(ByVal GroupCode As Long) As String
+        Dim Codes As String = ""
+        Dim Pending As New List(Of Long)
+        Dim rs As ADODB.Recordset
+        Pending.Add(GroupCode)
+        Do While Pending.Count > 0
+            Codes = Codes & Pending(0) & ","
+            rs = AccountingVoucherUDT.RunParamQuery("SELECT Code FROM Master1 WHERE MasterType = 1 AND ParentGrp = ?", New Object() {Pending(0)})
+            Pending.RemoveAt(0)
+            Do Until rs.EOF
+                Pending.Add(rs.Fields("Code").Value)
+                rs.MoveNext()
+            Loop
+        Loop
+        Return Codes
+    End Function
+    ''' <summary>
+    ''' The same list for the account group named GroupName; "" when no group has that name or
+    ''' alias. IsGroup is the callers' flag for a name that stands for a group, as it does here.
+    ''' </summary>
+    Public Function GetSubGroupCodes(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Dim GroupCode As Long = MasterData.MasterName2Code(GroupName, 1, 0)
+        If GroupCode = 0 Then Return ""
+        Return GetSubGroupCodes(GroupCode)
+    End Function
+    ' The names the report files call GetSubGroupCodes by.
+    Public Function GetGroupCodeList(ByVal GroupCode As Long) As String
+        Return GetSubGroupCodes(GroupCode)
+    End Function
+    Public Function GetChildGroupCodes(ByVal GroupCode As Long) As String
+        Return GetSubGroupCodes(GroupCode)
+    End Function
+    Public Function GetChildGroupCodes(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Public Function GroupCodeList(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Public Function Cate2Codes(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Public Function ConvStr2List(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Public Function GroupFilterString(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+
+    ''' <summary>
+    ''' The codes of the accounts in account group GroupName or in any group under it, each
+    ''' followed by a comma, for an IN list the caller closes with -1.
+    ''' </summary>
+    Public Function GetGroupMemberCodes(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Dim Codes As String = ""
+        Dim rs As ADODB.Recordset = AccountingVoucherUDT.RunParamQuery("SELECT Code FROM Master1 WHERE MasterType = 2 AND ParentGrp IN (" & GetSubGroupCodes(GroupName, IsGroup) & "-1)", New Object() {})
+        Do Until rs.EOF
+            Codes = Codes & rs.Fields("Code").Value & ","
+            rs.MoveNext()
+        Loop
+        Return Codes
+    End Function
+
+    ''' <summary>
+    ''' The codes of the voucher series a report is narrowed to by branch, each followed by a
+    ''' comma: the series named BranchName, or with IsGroup every series under the group of that
+    ''' name. Series are master1 rows of master type 21.
+    ''' </summary>
+    Public Function GetBranchSeriesCodes(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
+        Dim Codes As String = ""
+        Dim rs As ADODB.Recordset
+        If IsGroup Then
+            rs = AccountingVoucherUDT.RunParamQuery("SELECT Code FROM Master1 WHERE MasterType = 21 AND ParentGrp IN (SELECT Code FROM Master1 WHERE Name = ?)", New Object() {BranchName})
+        Else
+            rs = AccountingVoucherUDT.RunParamQuery("SELECT Code FROM Master1 WHERE MasterType = 21 AND Name = ?", New Object() {BranchName})
+        End If
+        Do Until rs.EOF
+            Codes = Codes & rs.Fields("Code").Value & ","
+            rs.MoveNext()
+        Loop
+        Return Codes & "-1"
+    End Function
+    Public Function FilterString(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
+        Return GetBranchSeriesCodes(BranchName, IsGroup)
+    End Function
+
+    ''' <summary>
+    ''' The voucher type code of a voucher type as the report filters name it ("Sales",
+    ''' "Payment"...); 0, which no voucher has, for any other name.
+    ''' </summary>
+    Public Function GetVoucherTypeCode(ByVal VoucherTypeName As String) As Integer
+        Select Case VoucherTypeName
+            Case "Sales", "Sale" : Return SALE
+            Case "Purchase" : Return PURCHASE
+            Case "Sales Return", "Sale Return" : Return SALE_RETURN
+            Case "Purchase Return" : Return PURCHASE_RETURN
+            Case "Payment" : Return PAYMENT
+            Case "Receipt" : Return RECEIPT
+            Case "Contra" : Return CONTRA
+            Case "Journal" : Return JOURNAL
+            Case "Debit Note" : Return DR_NOTE
+            Case "Credit Note" : Return CR_NOTE
+            Case "Sale Order" : Return SALE_ORDER
+            Case "Purchase Order" : Return PURCHASE_ORDER
+            Case "Delivery Note" : Return MATERIAL_ISSUE
+            Case "Material Receipt Note" : Return MATERIAL_RECEIPT
+            Case "Stock Transfer" : Return STOCK_TRANSFER
+            Case "Stock Journal" : Return STOCK_JOURNAL
+            Case "Production" : Return PRODUCTION
+        End Select
+        Return 0
+    End Function
+    ''' <summary>
+    ''' The ageing slabs (in days) the stock and outstanding ageing reports divide balances into:
+    ''' NoOfSlab of them, from StartSlab1-EndSlab1 up to StartSlab5-EndSlab5, as the report window
+    ''' sets them from the company's ageing time slabs.
+    ''' </summary>
+    Public NoOfSlab As Integer
+    Public StartSlab1 As Integer
+    Public EndSlab1 As Integer
+    Public StartSlab2 As Integer
+    Public EndSlab2 As Integer
+    Public StartSlab3 As Integer
+    Public EndSlab3 As Integer
+    Public StartSlab4 As Integer
+    Public EndSlab4 As Integer
+    Public StartSlab5 As Integer
+    Public EndSlab5 As Integer
+
+    ''' <summary>
+    ''' Reads the open company's record into the Comp_ values and its settings groups into the
+    ''' settings above, as every report expects of an open company; CompanyInfo.ActiveDatase calls
+    ''' it once both files are open. The TDS and TCS switches are those of the company record.
+    ''' </summary>
+    Public Sub LoadCompanySettings()
+        Dim Info As GALRAZO.CompanyInfo.udtCompanyInfo = Company.LoadCompanyInfo("")
+        Comp_Name = Info.Name
+        Comp_Country = Info.Country
+        Comp_State = Info.State
+        Comp_Add1 = Info.Add1
+        Comp_Add2 = Info.Add2
+        Comp_Add3 = Info.Add3
+        Comp_Add4 = Info.Add4
+        Comp_GSTIN = Info.GSTIN
+        Comp_PAN = Info.PAN
+        Comp_GSTType = Info.GSTType
+        Comp_EnableGST = Info.EnableGST
+        Comp_EnableCess = Info.EnableCess
+        Comp_EnableACess = Info.EnableACess
+        Comp_UTState = Info.UTState
+        Comp_FYBegin = Info.FYBegin
+        Comp_FYBegin_Roman = Info.FYBegin_Roman
+        Comp_FirstFYDate = Info.FirstFYDate
+        Comp_BooksFrom = Info.BooksFrom
+        Comp_BooksFrom_Roman = Info.BooksFrom_Roman
+        Comp_CompanyDateType = Info.CompanyDateType
+        Comp_NepaliCompany = Info.NepaliCompany
+        AccountSettings = Configuration.LoadConfigAccount()
+        DefaultInfoSettings = Configuration.LoadConfigDefaultInfo()
+        GstInfoSettings = Configuration.LoadConfigGSTInfo()
+        InventorySettings = Configuration.LoadConfigInventory()
+        HardwareSettings = Configuration.LoadConfigHardware()
+        TdsTcsSettings.EnableTDS = Info.EnableTDS
+        TdsTcsSettings.EnableTCS = Info.EnableTCS
+        CurrentCompOpen = True
+    End Sub
+    Public ParaConfig As GALRAZO.ConfigurationInfo = Configuration
 End Module

@@ -11,6 +11,8 @@ Partial Public Class BatchRepModule
     ''' array, so totals build on whatever it holds on entry.
     ''' </summary>
     Public Sub loadItemBatchNoStk1(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim VchTypeFilter As String
+        Dim tmpI As Long
         Dim CrDr() As String
         Dim objRow As ListViewItem
 

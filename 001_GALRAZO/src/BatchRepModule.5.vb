@@ -6,6 +6,7 @@ Partial Public Class BatchRepModule
     ''' totals into Throw_Total_Footer.
     ''' </summary>
     Public Sub loadOnAccBatchEntry(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim Tvch As String
 
         ' When the refresh box is checked and the report was already loaded, it is left as it is.
         ' ReportReload is set to True further down, so only the first call with the box checked

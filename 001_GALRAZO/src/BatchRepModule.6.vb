@@ -23,6 +23,8 @@ Partial Public Class BatchRepModule
                                ByRef SelectedMaster() As String, _
                                ByRef RefreshReport As CheckBox, _
                                ByRef ReportReload As Boolean)
+        Dim MasterNo As Long
+        Dim pEntryNatureFilter As String
 
 
         Dim RepCol() As String

@@ -146,8 +146,9 @@ Err_Active:
     End Function
 
     ''' <summary>
-    ''' Returns True only after both ADO connections and the recordset setup succeed. Any error
-    ''' shows a message and returns False, and connections opened before the error stay as they are.
+    ''' Returns True only after both ADO connections and the recordset setup succeed and the
+    ''' company's record and settings are loaded (AppGlobals.LoadCompanySettings). Any error shows a
+    ''' message and returns False, and connections opened before the error stay as they are.
     ''' </summary>
     Public Function ActiveDatase(ByRef CurrentDBPath As String, ByRef CurrentDBFYPath As String, Optional ByRef KPModel As String = "Acc_Model", Optional ByRef IDMSql As String = "") As Boolean
         On Error GoTo ConnectErr
@@ -223,6 +224,7 @@ Err_Active:
         Database.rsSysRptHeading.CursorLocation = CursorLocationEnum.adUseClient
         Database.rsSysFYCompInfo.CursorLocation = CursorLocationEnum.adUseClient
         Call FormatDatabaseOpenString("Done")
+        AppGlobals.LoadCompanySettings()
         ActiveDatase = True
         Exit Function
 ConnectErr:
@@ -345,6 +347,67 @@ Err_Active:
 Err_Active:
         DeActiveTemLicence = False
     End Function
+
+    ''' <summary>
+    ''' The open company's state as the reports read it through CompanyInfo (or AppGlobals.Company):
+    ''' each hands on to the global or the loaded setting of that name.
+    ''' </summary>
+    Public Shared Property reportAbort As Boolean
+        Get
+            Return AppGlobals.reportAbort
+        End Get
+        Set(ByVal value As Boolean)
+            AppGlobals.reportAbort = value
+        End Set
+    End Property
+    Public Shared Property tmpentercnt As Boolean
+        Get
+            Return AppGlobals.tmpentercnt
+        End Get
+        Set(ByVal value As Boolean)
+            AppGlobals.tmpentercnt = value
+        End Set
+    End Property
+    Public Shared ReadOnly Property Comp_CompanyDateType As String
+        Get
+            Return AppGlobals.Comp_CompanyDateType
+        End Get
+    End Property
+    Public Shared ReadOnly Property CurrencyDecimalPlace As Integer
+        Get
+            Return AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace
+        End Get
+    End Property
+    Public Shared ReadOnly Property CurrencySymbol As String
+        Get
+            Return AppGlobals.DefaultInfoSettings.CurrencySymbol
+        End Get
+    End Property
+    Public Shared ReadOnly Property QtyDecimal As Integer
+        Get
+            Return AppGlobals.InventorySettings.QtyDecimal
+        End Get
+    End Property
+    Public Shared ReadOnly Property AltQtyDecimal As Integer
+        Get
+            Return AppGlobals.InventorySettings.AltQtyDecimal
+        End Get
+    End Property
+    Public Shared ReadOnly Property SubUnitDecimal As Integer
+        Get
+            Return AppGlobals.InventorySettings.SubUnitDecimal
+        End Get
+    End Property
+    Public Shared ReadOnly Property AltUnit As Boolean
+        Get
+            Return AppGlobals.InventorySettings.AltUnit
+        End Get
+    End Property
+    Public Shared ReadOnly Property SubUnit As Boolean
+        Get
+            Return AppGlobals.InventorySettings.SubUnit
+        End Get
+    End Property
 
 End Class
 

@@ -263,6 +263,7 @@ Public Class ConfigurationInfo
 #Region "Default Info, General, GST, TDS/TCS"
     Public Structure udtDefaultInfoConfiguration
         Dim Country As Long
+        Dim IRD_Normal As Integer
         Dim CurrencySymbol As String
         Dim CurrencyDecimalPlace As Integer
         ''' <summary>NumberToWords.CurrencyFormatIndian or CurrencyFormatBritish.</summary>
@@ -1270,12 +1271,20 @@ Public Class ConfigurationInfo
         Return ReturnVal
     End Function
 
-    ''' <summary>The currency symbol of the company record (CompanyInfo on the company file).</summary>
+    ''' <summary>
+    ''' The currency of the company record (CompanyInfo on the company file): its symbol, and from
+    ''' its currency format, a number pattern such as ##,##,##0.00, the currency decimal places (the
+    ''' digits after the point) and the grouping: Indian where the pattern groups digits in twos,
+    ''' British where it groups them otherwise.
+    ''' </summary>
     Public Function LoadConfigDefaultInfo() As udtDefaultInfoConfiguration
         Dim ReturnVal As New udtDefaultInfoConfiguration
-        Dim rs As ADODB.Recordset = AppGlobals.QueryExecutor.RunSqlQueryReturn("SELECT CurrSymbol FROM CompanyInfo", 0)
+        Dim rs As ADODB.Recordset = AppGlobals.QueryExecutor.RunSqlQueryReturn("SELECT CurrSymbol, CurrFormat FROM CompanyInfo", 0)
         If rs Is Nothing OrElse rs.EOF Then Return ReturnVal
         ReturnVal.CurrencySymbol = rs("CurrSymbol").Value & ""
+        Dim CurrFormat As String = rs("CurrFormat").Value & ""
+        If InStr(CurrFormat, ".") > 0 Then ReturnVal.CurrencyDecimalPlace = Len(Mid(CurrFormat, InStr(CurrFormat, ".") + 1))
+        If InStr(CurrFormat, ",") > 0 And InStr(CurrFormat, ",##,") = 0 Then ReturnVal.FormatCurrency = NumberToWords.CurrencyFormatBritish
         Return ReturnVal
     End Function
 

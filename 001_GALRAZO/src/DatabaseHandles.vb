@@ -183,4 +183,8 @@ Module DatabaseHandles
     Public gstrFYEAR As String
     Public AdoDBPath As String
 
+    ''' <summary>The style the stock reports hand the date literal functions: 0, a plain date.</summary>
+    Public Enum DateFunction
+        DateVariable = 0
+    End Enum
 End Module

@@ -53,6 +53,119 @@ Module GlobalConstant
     Public Const Weigh_Bridge As Integer = 43
     Public Const Test_Certificate As Integer = 44
 
+    ''' <summary>
+    ''' The voucher type codes above under the names the reports and the item loader give them.
+    ''' Delivery Note, Sales Challan and Challan are the material issue; Material Receipt Note,
+    ''' Purchase Challan and BChallan the material receipt; the service and proforma kinds are the
+    ''' sale and purchase of this program. The last names stand for what one report's list holds in
+    ''' their place: the excluded types of a ledger (26, 27, 31), the adjustment rectypes (25, 8),
+    ''' the order and job order rectypes (801, 41) and the stock vouchers ItemCosting_Main values.
+    ''' </summary>
+    Public Enum VchType
+        Sales = GlobalConstant.SALE
+        Sale = GlobalConstant.SALE
+        SaleInvoice = GlobalConstant.SALE
+        Service = GlobalConstant.SALE
+        Purchase = GlobalConstant.PURCHASE
+        ServicePurchase = GlobalConstant.PURCHASE
+        ProformaPurchase = GlobalConstant.PURCHASE
+        SalesReturn = GlobalConstant.SALE_RETURN
+        PurchaseReturn = GlobalConstant.PURCHASE_RETURN
+        MatrialIssue = GlobalConstant.MATERIAL_ISSUE
+        Material_Issue = GlobalConstant.MATERIAL_ISSUE
+        Stock_MatIssue = GlobalConstant.MATERIAL_ISSUE
+        Delivery_Note = GlobalConstant.MATERIAL_ISSUE
+        DeliveryNote = GlobalConstant.MATERIAL_ISSUE
+        SalesChallan = GlobalConstant.MATERIAL_ISSUE
+        Challan = GlobalConstant.MATERIAL_ISSUE
+        BChallan = GlobalConstant.MATERIAL_RECEIPT
+        Mat_Receipt_Note = GlobalConstant.MATERIAL_RECEIPT
+        MaterialReceipt = GlobalConstant.MATERIAL_RECEIPT
+        Material_Receipt = GlobalConstant.MATERIAL_RECEIPT
+        Material_Receipts = GlobalConstant.MATERIAL_RECEIPT
+        Stock_MatReceipt = GlobalConstant.MATERIAL_RECEIPT
+        PurchaseChallan = GlobalConstant.MATERIAL_RECEIPT
+        StockTransfer = GlobalConstant.STOCK_TRANSFER
+        Production = GlobalConstant.PRODUCTION
+        Manufacturing = GlobalConstant.PRODUCTION
+        UnAssemble = GlobalConstant.UNASSEMBLE
+        StockJournal = GlobalConstant.STOCK_JOURNAL
+        SalesOrder = GlobalConstant.SALE_ORDER
+        SaleOrder = GlobalConstant.SALE_ORDER
+        PurchaseOrder = GlobalConstant.PURCHASE_ORDER
+        Receipt = GlobalConstant.RECEIPT
+        Contra = GlobalConstant.CONTRA
+        Journal = GlobalConstant.JOURNAL
+        DebitNote = GlobalConstant.DR_NOTE
+        CreditNote = GlobalConstant.CR_NOTE
+        Payment = GlobalConstant.PAYMENT
+        Sale_Quotation = GlobalConstant.SALE_QUOTATION
+        SaleQuotation = GlobalConstant.SALE_QUOTATION
+        Purchase_Quotation = GlobalConstant.PURCHASE_QUOTATION
+        PurchaseQuotation = GlobalConstant.PURCHASE_QUOTATION
+        Gate_Pass_IN = GlobalConstant.GATE_PASS_IN
+        GatePassIn = GlobalConstant.GATE_PASS_IN
+        Gate_Pass_OUT = GlobalConstant.GATE_PASS_OUT
+        GatePassOut = GlobalConstant.GATE_PASS_OUT
+        Work_Order = GlobalConstant.WORK_ORDER
+        WorkOrder = GlobalConstant.WORK_ORDER
+        Indent = GlobalConstant.INDENT
+        PurchaseRequisition = GlobalConstant.PURCHASE_REQUISITION
+        QC_Material_IN = GlobalConstant.QCMATERIAL_IN
+        QCMaterialIn = GlobalConstant.QCMATERIAL_IN
+        QC_Material_OUT = GlobalConstant.QCMATERIAL_OUT
+        QCMaterialOut = GlobalConstant.QCMATERIAL_OUT
+        PackingList = GlobalConstant.PACKING_LIST
+        Stock_Verification = GlobalConstant.PSTK_VERIFICATION
+        StockVerification = GlobalConstant.PSTK_VERIFICATION
+        Job_Processing = GlobalConstant.JOB_WORK_TRANSFER
+        JobWorkTransfer = GlobalConstant.JOB_WORK_TRANSFER
+        InternalChallanOut = GlobalConstant.INTERNAL_CHALLAN_OUT
+        InterStockTransfer = GlobalConstant.INTERNAL_CHALLAN_IN
+        Job_Worker_Challan_New = GlobalConstant.Job_Card_No
+        JobCard = GlobalConstant.Job_Card_No
+        debitNoteStM = GlobalConstant.RECEIPT
+        OP_Receipt = GlobalConstant.SALE_QUOTATION
+        OP_Bill = GlobalConstant.PURCHASE_QUOTATION
+        Stock_Journal = GlobalConstant.INDENT
+        GST_TDS = GlobalConstant.SALE_QUOTATION
+        J = GlobalConstant.PURCHASE_QUOTATION
+        Material_Receipts_Note = GlobalConstant.INDENT
+        ItemLocTransfer = 25
+        BomAdj = 8
+        OrderForm = 801
+        JobOrderCreateMemo = 41
+        RawMaterialsInward = GlobalConstant.STOCK_TRANSFER
+        ItemReceipt = GlobalConstant.STOCK_JOURNAL
+        RawMaterialsReturn = GlobalConstant.PRODUCTION
+        ItemIssue = GlobalConstant.INDENT
+        P_and_L = GlobalConstant.INTERNAL_CHALLAN_OUT
+        LessProduction = GlobalConstant.UNASSEMBLE
+    End Enum
+
+    ''' <summary>
+    ''' The voucher types the outstanding reports and the debit note list name this way. Pay, Rec,
+    ''' Journal, Contra and OpeningBalance (like ReversingJournal and WriteOff) are the types a
+    ''' ledger leaves out: orders, quotations and indents.
+    ''' </summary>
+    Public Enum EnumVoucherType
+        DebitNote = GlobalConstant.DR_NOTE
+        CreditNote = GlobalConstant.CR_NOTE
+        Pay = GlobalConstant.SALE_ORDER
+        Rec = GlobalConstant.PURCHASE_ORDER
+        Journal = GlobalConstant.PURCHASE_QUOTATION
+        Contra = GlobalConstant.SALE_QUOTATION
+        OpeningBalance = GlobalConstant.INDENT
+        ReversingJournal = GlobalConstant.PURCHASE_QUOTATION
+        WriteOff = GlobalConstant.INDENT
+        MatIssue = GlobalConstant.MATERIAL_ISSUE
+        MatRec = GlobalConstant.MATERIAL_RECEIPT
+        StockTransfer = GlobalConstant.STOCK_TRANSFER
+        PureInventoryMatIssue = GlobalConstant.MATERIAL_ISSUE
+        PureInventoryMatReceipt = GlobalConstant.MATERIAL_RECEIPT
+        PureInventoryStockTransfer = GlobalConstant.STOCK_TRANSFER
+    End Enum
+
 
     ''' <summary>
     ''' Set far above the voucher codes, so it never equals one of them.

@@ -28,6 +28,10 @@ Partial Public Class InvRepModule
                                            ByRef Lbl_Footer3 As Label,
                                            ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String,
                                            ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim Comp_ProductType As String = DatabaseHandles.ActiveModel
+        Dim Comp_StkValueMethod As Integer = AppGlobals.InventorySettings.StkValueMethod
+        Dim Currency_Decimal As Integer = AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace
+        Dim cntToProcess As Long
         If RefreshReport.Checked = True And ReportReload = True Then
             tmpentercnt = True
             reportAbort = True

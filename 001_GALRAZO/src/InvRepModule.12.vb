@@ -8,6 +8,7 @@ Partial Public Class InvRepModule
     ''' main, alt, sub and amount columns on with "Y".
     ''' </summary>
     Public Sub loadClosingStockMCWise(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim icnt As Long
 
         ' If the refresh box is ticked and a load has already started, a second call only raises
         ' the abort flag and hides the progress bar. The running loop sees reportAbort at its next

@@ -14,6 +14,11 @@ Partial Public Class InvRepModule
     ''' amounts and 14 the lot IDs.
     ''' </summary>
     Public Sub loadBundlingItems(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ExecuteQuery As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim MasterService As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim Common_Procedures As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Const englishDate As String = CompanyDateTypeAD
+        Dim ChildId As Long
         Dim QryString As String
         Dim VchFilterQuery As String
         Dim MainQty As Double

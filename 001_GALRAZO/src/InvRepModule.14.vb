@@ -23,6 +23,8 @@ Partial Public Class InvRepModule
    ByRef SelectedMaster() As String, _
    ByRef RefreshReport As CheckBox, _
    ByRef ReportReload As Boolean)
+        Dim AcConfigMode As String = DatabaseHandles.ActiveModel
+        Dim TempStateBkProgress As Long
 
 
         ' A call made while the reload flag is set and RefreshReport is checked does not start

@@ -13,6 +13,8 @@ Partial Public Class InvRepModule
     ''' row loop stops at the first row when it is set.
     ''' </summary>
     Public Sub loadInventoryDayBook(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim OptFieldConfig As ConfigurationInfo.udtVoucherSeriesConfig
+        Dim tmpPrgBarCnt As Long
         ' Next free column index in subitemarr while a row is built.
         Dim tmpFieldcnt As Integer
         ' 1 when the approval marker column leads the list, else 0. Added to the fixed starting

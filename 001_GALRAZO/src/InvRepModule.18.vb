@@ -18,6 +18,7 @@ Partial Public Class InvRepModule
                                  ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label,
                                  ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String,
                                  ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim counter As Long
         ' vchtype=Mru is not excluded because mru has branch transfer
         Dim rs As ADODB.Recordset
 

@@ -15,6 +15,8 @@ Partial Public Class InvRepModule
     ''' the queries reads up to index 17, and index 18 once a row is read, so a shorter list throws.
     ''' </summary>
     Public Sub loadInvRegStdSalesRegister(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim RecordCounter As Long
+        Dim tmpSeriesConfig As ConfigurationInfo.udtVoucherSeriesConfig
         Dim IsOneSelect, IsTwoSelect, IsThreeSelect, IsFourSelect, IsFiveSelect, IsSixSelect, IsSevenSelect, IsEightSelect, IsNineSelect, IsTenSelect, IsElevenSelect, IsTwelveSelect, IsThirteenSelect, IsFourteenSelect, IsFifteenSelect, IsSixteenSelect, IsSeventeenSelect, IsEighteenSelect, IsNineteenSelect, IsTwentySelect As Boolean
         Dim Opfield_one, Opfield_two, Opfield_three, Opfield_four, Opfield_five, Opfield_six, Opfield_seven, Opfield_eight, Opfield_nine, Opfield_ten, Opfield_eleven, Opfield_twelve, Opfield_thirteen, Opfield_fourteen, Opfield_fifteen, Opfield_sixteen, Opfield_seventeen, Opfield_eighteen, Opfield_nineteen, Opfield_twenty As String
         Dim qry As String

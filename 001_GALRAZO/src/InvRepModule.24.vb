@@ -17,6 +17,8 @@ Partial Public Class InvRepModule
     ''' collects the running totals.
     ''' </summary>
     Sub loadInvRegStdSalesReturnRegister(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer As String(), ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster As String(), ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim recCnt As Long
+        Dim udtOptional As ConfigurationInfo.udtVoucherSeriesConfig
         ' A second call while the box is ticked and ReportReload is already True is a stop
         ' request. It raises reportAbort and skips the build below. The row loop checks
         ' reportAbort before each voucher row and jumps to ReportEnd when it is set.

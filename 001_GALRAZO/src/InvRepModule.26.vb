@@ -5,6 +5,9 @@ Partial Public Class InvRepModule
     ''' Builds the purchase register into MastList from ReportFilters. The slots used are:
     ''' </summary>
     Sub loadInvRegStdPurchaseRegister(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim MainClass As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim OneWinOptionalFld As ConfigurationInfo.udtVoucherSeriesConfig
+        Dim PrgCnt As Long
         Dim WhereStr As String
         Dim ParaRec As ADODB.Recordset
         Dim g() As String

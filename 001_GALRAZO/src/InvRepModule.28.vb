@@ -22,6 +22,8 @@ Partial Public Class InvRepModule
     ''' path, finished or aborted, ends at ExitFn.
     ''' </summary>
     Public Sub loadIndentRegister(ByRef LableHading As Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim CLS As ConfigurationInfo.udtVoucherSeriesConfig
+        Dim RptRecordCnt As Long
         Dim Optionalfld1 As Boolean
         Dim OptionalFld2 As Boolean
         Dim OptionalFld3 As Boolean

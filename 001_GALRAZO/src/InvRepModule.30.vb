@@ -14,6 +14,8 @@ Partial Public Class InvRepModule
     ''' "Y" keeps vouchers whose tran1.v40 is 0.
     ''' </summary>
     Public Sub loadInvRegStdStockTransferRegister(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const SystemDateFormat As String = CompanyDateTypeAD
+        Dim SeriesConfig As ConfigurationInfo.udtVoucherSeriesConfig
         ' A call with RefreshReport checked, made after a load has already set ReportReload, does
         ' not rebuild the list. It only runs the same reset steps as the end of a normal run: the
         ' flags are set, the progress bar is hidden and pending UI messages are processed.

@@ -12,6 +12,8 @@ Partial Public Class InvRepModule
     ''' order and row-fill order must change together.
     ''' </summary>
     Public Sub loadInvRegStdStockJournalRegister(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpslcnt As Long
+        Dim udtVchSeriesConfig As ConfigurationInfo.udtVoucherSeriesConfig
 
         ' optNfld decides whether optional field N gets a column, a subquery in the select and a
         ' cell in each row. opfN is only its column caption. The SQL aliases opf1 to opf20 are

@@ -16,6 +16,9 @@ Partial Public Class InvRepModule
                                ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, _
                                ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, _
                                ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const EnglishDate As String = CompanyDateTypeAD
+        Dim ReportProgressCnt As Long
+        Dim udtMasterConfig As ConfigurationInfo.udtVoucherSeriesConfig
 
 
         ' With refresh checked, a load that has already run once is not repeated. The method goes

@@ -14,6 +14,9 @@ Partial Public Class InvRepModule
                              ByRef Lbl_Footer4 As System.Windows.Forms.Label, _
                              ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, _
                              ByRef ReportReload As Boolean)
+        Dim MasterCode2Name As MasterService = AppGlobals.MasterData
+        Dim udtCompany As ConfigurationInfo.udtDefaultInfoConfiguration = AppGlobals.DefaultInfoSettings
+        Dim rowentertitle As Long
 
 
         Dim SQLQuery As String

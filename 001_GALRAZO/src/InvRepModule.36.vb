@@ -23,6 +23,9 @@ Partial Public Class InvRepModule
                             ByRef Lbl_Footer4 As System.Windows.Forms.Label, _
                             ByRef SelectedMaster() As String, _
                             ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const gc As String = CompanyDateTypeAD
+        Dim f As MasterService = AppGlobals.MasterData
+        Dim Counter As Long
 
         Dim WithMain As Boolean
         Dim WithAlt As Boolean

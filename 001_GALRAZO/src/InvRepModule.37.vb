@@ -9,6 +9,9 @@ Partial Public Class InvRepModule
     ''' unit summed from MasterOpnItem, and optionally price and amount.
     ''' </summary>
     Public Sub loadUnmovedItems(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const Me_Item As Integer = 6
+        Const Me_Mc As Integer = 11
+        Dim tmpLoopCnt As Long
         ' When the refresh box is ticked and the report has already loaded once, nothing is
         ' rebuilt and only the exit flags are set.
         If RefreshReport.Checked = True And ReportReload = True Then

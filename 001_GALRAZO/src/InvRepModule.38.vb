@@ -6,6 +6,7 @@ Imports System.Math
 Partial Public Class InvRepModule
 
     Public Sub loadItemWiseDiscount(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const NEPALI As String = CompanyDateTypeAD
         ' A reload that is already marked with Refresh ticked does not rebuild the list. It only
         ' raises the abort flags and hides the progress bar. The other branch sets ReportReload,
         ' so the next call made with Refresh ticked takes this path.

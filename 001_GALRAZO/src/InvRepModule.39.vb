@@ -3,6 +3,11 @@ Imports ADODB
 Partial Public Class InvRepModule
 
     Public Sub LoadStockAgeingFIFOBasis(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Windows.Forms.Label, ByRef Lbl_Header3 As Windows.Forms.Label, ByRef Lbl_Header4 As Windows.Forms.Label, ByRef Lbl_Header5 As Windows.Forms.Label, ByRef Lbl_Footer1 As Windows.Forms.Label, ByRef Lbl_Footer2 As Windows.Forms.Label, ByRef Lbl_Footer3 As Windows.Forms.Label, ByRef Lbl_Footer4 As Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim EnableBatch As Boolean = AppGlobals.InventorySettings.EnableBatch
+        Dim MRPWiseDetails As Boolean = AppGlobals.InventorySettings.MRPWiseDetails
+        Dim ParameterDetails As Boolean = AppGlobals.InventorySettings.ParameterDetails
+        Dim SerialNoWiseDetails As Boolean = AppGlobals.InventorySettings.SerialNoWiseDetails
+        Dim udtInvJobworkOutDet As ConfigurationInfo.udtInvJobworkOut = AppGlobals.InventorySettings.udtInvJobworkOutDet
         If (RefreshReport.Checked = True And ReportReload = True) Then
             tmpentercnt = True
             reportAbort = True

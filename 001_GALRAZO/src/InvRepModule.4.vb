@@ -10,6 +10,7 @@ Partial Public Class InvRepModule
     ''' 8 and 15 only pass into the row Tag.
     ''' </summary>
     Public Sub loadStockStatusDetailes(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean, ByRef NewMasterType As String)
+        Dim ReportProgressCount As Long
         Dim Op_Bal_Qty As Double
         Dim Op_Bal_Qty_Alt As Double
         Dim Op_Bal_Qty_Sub As Double

@@ -26,6 +26,7 @@ Partial Public Class InvRepModule
                   ByRef SelectedMaster() As String, _
                   ByRef RefreshReport As CheckBox, _
                   ByRef ReportReload As Boolean)
+        Dim gReportRowIndex As Long
 
         Dim Mastercode As Integer
         Dim TmpValus() As String

@@ -24,6 +24,7 @@ Partial Public Class InvRepModule
                                             ByRef RefreshReport As CheckBox,
                                             ByRef ReportReload As Boolean,
                                             ByRef NewMasterType As String)
+        Dim ReportRowCounter As Long
 
 
         Dim ShowParentGrp As Boolean

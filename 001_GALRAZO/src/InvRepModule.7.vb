@@ -14,6 +14,8 @@ Partial Public Class InvRepModule
     ''' adds the item breakdown.
     ''' </summary>
     Public Sub loadBinWiseItemWise(ByRef LableHading As Windows.Forms.Label, ByRef PrgressBar As Windows.Forms.ProgressBar, ByRef MastList As Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Windows.Forms.Label, ByRef Lbl_Header3 As Windows.Forms.Label, ByRef Lbl_Header4 As Windows.Forms.Label, ByRef Lbl_Header5 As Windows.Forms.Label, ByRef Lbl_Footer1 As Windows.Forms.Label, ByRef Lbl_Footer2 As Windows.Forms.Label, ByRef Lbl_Footer3 As Windows.Forms.Label, ByRef Lbl_Footer4 As Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Const BSDate As String = CompanyDateTypeAD
+        Dim llgStkReportItemI As Long
         Dim mQry As String
         ' A call made while refresh is checked and a load has already run acts as a stop request.
         ' It only raises the abort flags and hides the progress bar, then ends through the common

@@ -10,6 +10,7 @@ Partial Public Class InvRepModule
         ''' Amount columns, and ReportFilters(8) and (9) are only passed on to drill-down tags.
         ''' </summary>
         Public Sub loadStock_Status_Grouped(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean, Optional ByVal Reptype As Integer = 0)
+            Dim bkEnterCntCurrRecord As Long
             ' Once a load has set ReportReload, a call with Refresh checked rebuilds nothing. It
             ' only resets the flags, hides the progress bar and returns.
             If RefreshReport.Checked = True And ReportReload = True Then

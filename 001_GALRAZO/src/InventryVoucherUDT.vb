@@ -232,12 +232,13 @@ Public Class InventryVoucherUDT
     ''' <summary>
     ''' Writes the voucher and returns its VchCode. A VchCode above zero replaces that voucher, unless
     ''' MasterService.RistrictRefModify refuses it (thrown with its message); zero takes the next
-    ''' free code. Item lines with no item are left out; consumed lines (stock
-    ''' journal) are stored from SrNo 1001. Sale, purchase and their returns also post to the
+    ''' free code. Item lines with no item are left out; consumed lines (stock journal) are stored
+    ''' from SrNo 1001. Sale, purchase and their returns also post to the
     ''' ledgers (party, the sale/purchase type's accounts and the bill sundries' accounts) and open
-    ''' a reference for the party.
+    ''' a reference for the party. FormID, ModifyVch, RegenerateVch (the caller regenerates through
+    ''' ExternalVoucherUDT.AfterSaveRegenerate), CurrentFinYear and FromExe change nothing here.
     ''' </summary>
-    Public Function SaveInvVoucher(ByVal VchHead As TranSaleVchHeaderDetails, ByVal VchType As Long, Optional ByVal myProgress As System.IProgress(Of Integer) = Nothing, Optional ByVal VchCode As Long = 0, Optional ByVal FormID As String = "", Optional ByRef BooksFrom_Roman As Date = Nothing, Optional ByVal ModifyVch As Boolean = False, Optional ByVal SkipStockSetting As Boolean = False, Optional ByRef CurrentFinYear As Date = Nothing, Optional ByVal FromExe As Boolean = False) As Long
+    Public Function SaveInvVoucher(ByVal VchHead As TranSaleVchHeaderDetails, ByVal VchType As Long, Optional ByVal myProgress As System.IProgress(Of Integer) = Nothing, Optional ByVal VchCode As Long = 0, Optional ByVal FormID As String = "", Optional ByRef BooksFrom_Roman As Date = Nothing, Optional ByVal ModifyVch As Boolean = False, Optional ByVal RegenerateVch As Boolean = False, Optional ByRef CurrentFinYear As Date = Nothing, Optional ByVal FromExe As Boolean = False) As Long
         Dim C_AccVch As New AccountingVoucherUDT
         Dim C_Regen As New InventryVchRegenrate
         Dim Head As AccountingVoucherUDT.TranHeaderDetails
@@ -397,7 +398,7 @@ Public Class InventryVoucherUDT
         End If
 
         ' Marks whether the voucher's lines count in stock (v65), from the voucher type and mode.
-        If Not SkipStockSetting Then C_Regen.isStockSetting(VchType, VchCode, VchHead.MatIssRecType, VchHead.SeriesCode)
+        C_Regen.isStockSetting(VchType, VchCode, VchHead.MatIssRecType, VchHead.SeriesCode)
         C_AccVch.SaveAfterVchcode = VchCode
         If Not myProgress Is Nothing Then myProgress.Report(100)
         Return VchCode

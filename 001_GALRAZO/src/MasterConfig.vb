@@ -283,29 +283,19 @@ Public Class MasterConfig
 
 #Region "Company"
     ''' <summary>
-    ''' Opens the company file and the year file under the two connection strings, for the model
-    ''' named ("Acc_Model" or "SQL_Model"). Returns "Sucess", or the reason the company could not be
-    ''' opened.
+    ''' Opens a company for an add-on as the program opens one (CompanyInfo.ActiveDatase, which
+    ''' also loads the company's record and settings): the year file under the first connection
+    ''' string (TallyToDollar's DollarConn, where Master1 is), the company file under the second, for
+    ''' the model named ("Acc_Model" or "SQL_Model"). Returns "Sucess"; when the files cannot be
+    ''' opened ActiveDatase has shown the error, and this says so.
     ''' </summary>
-    Public Function ActivateAddOn(ByVal CompanyConnectionString As String, ByVal FYConnectionString As String, ByVal Model As String) As String
-        Try
-            If DatabaseHandles.CompanyConnection.State = 1 Then DatabaseHandles.CompanyConnection.Close()
-            If DatabaseHandles.Connection2.State = 1 Then DatabaseHandles.Connection2.Close()
-            DatabaseHandles.ActiveModel = Model
-            DatabaseHandles.CompanyConnection.ConnectionString = CompanyConnectionString
-            DatabaseHandles.CompanyConnection.Open()
-            DatabaseHandles.Connection2.ConnectionString = FYConnectionString
-            DatabaseHandles.Connection2.Open()
-            Return "Sucess"
-        Catch ex As Exception
-            If DatabaseHandles.CompanyConnection.State = 1 Then DatabaseHandles.CompanyConnection.Close()
-            Return ex.Message
-        End Try
+    Public Function ActivateAddOn(ByVal FYConnectionString As String, ByVal CompanyConnectionString As String, ByVal Model As String) As String
+        If AppGlobals.Company.ActiveDatase(CompanyConnectionString, FYConnectionString, Model) Then Return "Sucess"
+        Return "The company files could not be opened."
     End Function
 
     Public Sub DeActivateAddOn()
-        If DatabaseHandles.CompanyConnection.State = 1 Then DatabaseHandles.CompanyConnection.Close()
-        If DatabaseHandles.Connection2.State = 1 Then DatabaseHandles.Connection2.Close()
+        AppGlobals.Company.DeActiveDatase()
     End Sub
 
     ''' <summary>Compacts the Jet file SourceDB through TempDB, which then replaces it.</summary>

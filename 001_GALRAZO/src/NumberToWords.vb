@@ -509,4 +509,170 @@ Module NumberToWords
     Public Function GetDoubleRoundDB(ByVal amount As Double, ByVal decimals As Double) As String
         Return FormatAmount(amount, decimals)
     End Function
+    Public Function ConvertNumberToAmountFormated(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function Roundnew(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function format_s(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function Qty2Str(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function NumberRoundStr(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function FormatIndianNumber(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function Dis_Amount(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function g_RoundDecimal(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function QtyDP(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function Showpricedecimal(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function QtyToStr(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function g_RoundDecValue(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function GetFormat(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function CommaCut(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function GetDisplayFormatCurrency(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function Get_Rounded_Qty(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function CurrDisplay(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function NumberFormating(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function fmtNumber(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function GetDisplayFormatQty(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function ReturnDecimalPointQtyDisplayStr(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function Fn_Decimal_Currency(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function GetLineTotalformonlist(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function ConvDouble(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function ToDouble(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function ActualQty(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function Rounding(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    ''' <summary>
+    ''' A balance as the account reports show it: the amount without its sign in the company's
+    ''' currency decimals, then " Dr" for a debit (below zero, as master1 and tran2 keep debits) or
+    ''' " Cr" for a credit; zero shows as the amount alone. Caption is the amount label the
+    ''' reports hand over with it, and keeps its text.
+    ''' </summary>
+    Public Function FormatBalanceDrCr(ByVal amount As Double, ByVal Caption As System.Windows.Forms.Label) As String
+        Dim text As String = FormatAmount(Math.Abs(amount), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+        If amount < 0 Then Return text & " Dr"
+        If amount > 0 Then Return text & " Cr"
+        Return text
+    End Function
+    ' The names the account reports call FormatBalanceDrCr by.
+    Public Function ToCurrentFormat2(ByVal amount As Double, ByVal Caption As System.Windows.Forms.Label) As String
+        Return FormatBalanceDrCr(amount, Caption)
+    End Function
+    Public Function Value2Rupees(ByVal amount As Double, ByVal Caption As System.Windows.Forms.Label) As String
+        Return FormatBalanceDrCr(amount, Caption)
+    End Function
+    Public Function ChangeNumericData(ByVal amount As Double, ByVal Caption As System.Windows.Forms.Label) As String
+        Return FormatBalanceDrCr(amount, Caption)
+    End Function
+    Public Function convAmt2FstDispFormat(ByVal amount As Double, ByVal Caption As System.Windows.Forms.Label) As String
+        Return FormatBalanceDrCr(amount, Caption)
+    End Function
+    Public Function GetObjVal(ByVal amount As Double, ByVal Caption As System.Windows.Forms.Label) As String
+        Return FormatBalanceDrCr(amount, Caption)
+    End Function
+    Public Function Fn_Add_Amt_Format_Report(ByVal amount As Double, ByVal Caption As System.Windows.Forms.Label) As String
+        Return FormatBalanceDrCr(amount, Caption)
+    End Function
+    Public Function FIND_LBLM(ByVal amount As Double, ByVal Caption As System.Windows.Forms.Label) As String
+        Return FormatBalanceDrCr(amount, Caption)
+    End Function
+    Public Function DispAmnt(ByVal amount As Double, ByVal Caption As System.Windows.Forms.Label) As String
+        Return FormatBalanceDrCr(amount, Caption)
+    End Function
+    Public Function ChangeNumericFormat(ByVal amount As Double, ByVal Caption As System.Windows.Forms.Label) As String
+        Return FormatBalanceDrCr(amount, Caption)
+    End Function
+    Public Function Amount2StringDr_Cr(ByVal amount As Double, ByVal Caption As System.Windows.Forms.Label) As String
+        Return FormatBalanceDrCr(amount, Caption)
+    End Function
+
+    ' More names the account reports call FormatAmount by.
+    Public Function toamount(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function FormatingDecimal(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function Format_Unknown_Unit_To_String(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function convAmt2StdFormat(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function FormatFromQtyDecimal(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function adjDblStrin(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function RoundQty2String(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function NewNewFormat(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function changeNumericFormat(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function LRset(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Public Function numFldProcess(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    ''' <summary>
+    ''' FormatNumber reached as NumberFormatter.FormatNumber: Visual Basic's own, unchanged (a module
+    ''' member stands for every unqualified call too, so it keeps VB's signature and result).
+    ''' </summary>
+    Public Function FormatNumber(ByVal Expression As Object, Optional ByVal NumDigitsAfterDecimal As Integer = -1, Optional ByVal IncludeLeadingDigit As TriState = TriState.UseDefault, Optional ByVal UseParensForNegativeNumbers As TriState = TriState.UseDefault, Optional ByVal GroupDigits As TriState = TriState.UseDefault) As String
+        Return Microsoft.VisualBasic.Strings.FormatNumber(Expression, NumDigitsAfterDecimal, IncludeLeadingDigit, UseParensForNegativeNumbers, GroupDigits)
+    End Function
 End Module

@@ -9,6 +9,8 @@ Partial Public Class SerialNoRepModule
     ''' are accumulated into Throw_Total_Footer by column position.
     ''' </summary>
     Public Sub loadItemSerialNoStk(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim RowCounter As Long
+        Dim VchTypeFilter As String
         ' With Refresh checked, a call made after a load has already flagged ReportReload only
         ' raises the abort flags and hides the progress bar. Otherwise the flag is set, so the
         ' next such call takes this branch.

@@ -11,6 +11,8 @@ Partial Public Class SerialNoRepModule
     ''' "Y" turns the matching part on.
     ''' </summary>
     Public Sub loadItemSerialNoHis(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim RowCounter As Long
+        Dim VchCondition As String
         Dim i As Integer
         Dim CrPartyCode As Double
         ' When Refresh is ticked and a load has already run (ReportReload True), the call only

@@ -9,6 +9,8 @@ Partial Public Class SerialNoRepModule
                 ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, _
                 ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, _
                 ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim AppConfig As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim StockFlag As String
 
         ' A call made while auto-refresh is checked and the report is already loaded stops the
         ' run. It flags an abort and returns without reloading.

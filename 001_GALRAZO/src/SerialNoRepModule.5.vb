@@ -12,6 +12,9 @@ Partial Public Class SerialNoRepModule
     ''' True, and this method only ever sets it to True.
     ''' </summary>
     Public Sub loadItemSerialNoDuplicate(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim bc As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim GetSlNo As Long
+        Dim filtersql As String
         ' A call made while RefreshReport is ticked and ReportReload is already True loads
         ' nothing. It only resets the two global flags and hides the progress bar, and the list
         ' stays as it was. ReportReload is set to True on every full run just below, so the caller

@@ -10,6 +10,9 @@ Partial Public Class SerialNoRepModule
     ''' the serial-number quantity; rows that match are skipped.
     ''' </summary>
     Public Sub loadOnAccSrNoEntry(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim bc As New ReportOptions
+        Dim VchTypeFilter As String
+        Dim i As Long
 
         Dim RcSOSrNoRep As ADODB.Recordset
         Dim smQry As String
@@ -34,7 +37,7 @@ Partial Public Class SerialNoRepModule
 
         Call ReportFooterClear(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
         ' Voucher type 39 is left in the report only when job-work transfer quantity is enabled.
-        If g.comp.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
+        If AppGlobals.InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
             VchTypeFilter = "vchtype not in(12,13,26,27,30,31,32,36)"
         Else
             VchTypeFilter = "vchtype not in(12,13,26,27,30,31,32,39,36)"
@@ -113,13 +116,13 @@ Partial Public Class SerialNoRepModule
             smQry = smQry & " and parentgrp in (" & funcMasterGrpValueStore(ReportFilters.Item(3)) & "-1) "
         End If
         If ReportFilters.Item(2) = "ONE" Then
-            smQry = smQry & " and code = " & g.MasterService.MasterName2Code(ReportFilters.Item(4), 6, 0) & " "
+            smQry = smQry & " and code = " & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(4), 6, 0) & " "
         End If
         If ReportFilters.Item(2) = "SELECTED" Then
             smQry = smQry & " and code in ( " & bc.TempSelectedItem & ") "
         End If
         If ReportFilters.Item(2) = "CATEGORY" Then
-            smQry = smQry & " and code in (select mastercode from mastercategory where catecode = " & g.MasterService.MasterName2Code(ReportFilters.Item(4), 121, 0) & ")"
+            smQry = smQry & " and code in (select mastercode from mastercategory where catecode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(4), 121, 0) & ")"
         End If
         smQry = smQry & " )"
 
@@ -154,13 +157,13 @@ Partial Public Class SerialNoRepModule
             smQry = smQry & " and parentgrp in (" & funcMasterGrpValueStore(ReportFilters.Item(3)) & "-1) "
         End If
         If ReportFilters.Item(2) = "ONE" Then
-            smQry = smQry & " and code = " & g.MasterService.MasterName2Code(ReportFilters.Item(4), 6, 0) & " "
+            smQry = smQry & " and code = " & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(4), 6, 0) & " "
         End If
         If ReportFilters.Item(2) = "SELECTED" Then
             smQry = smQry & " and code in ( " & bc.TempSelectedItem & ") "
         End If
         If ReportFilters.Item(2) = "CATEGORY" Then
-            smQry = smQry & " and code in (select mastercode from mastercategory where catecode = " & g.MasterService.MasterName2Code(ReportFilters.Item(4), 121, 0) & ")"
+            smQry = smQry & " and code in (select mastercode from mastercategory where catecode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(4), 121, 0) & ")"
         End If
         smQry = smQry & " )"
 
@@ -171,7 +174,7 @@ Partial Public Class SerialNoRepModule
         ' Opening rows have dated 0, so they sort first.
         smQry = smQry & " ) as v order by dated,vchno,vchcode"
         RcSOSrNoRep = New ADODB.Recordset
-        RcSOSrNoRep = g.dbQueries.RunSqlQueryReturn(smQry, 1)
+        RcSOSrNoRep = AppGlobals.QueryExecutor.RunSqlQueryReturn(smQry, 1)
         i = 1
         Dim qtyqty, refqty As Double
         ' Progress is i of RecordCount in percent, e.g. the 3rd of 12 records shows 25.
@@ -226,7 +229,7 @@ Partial Public Class SerialNoRepModule
                         End If
                         colCnt = colCnt + 1
                     End If
-                    rowdata(colCnt) = g.MasterService.Vchtype2ShortName(RcSOSrNoRep.Fields("VchType").Value)
+                    rowdata(colCnt) = AppGlobals.MasterData.Vchtype2ShortName(RcSOSrNoRep.Fields("VchType").Value)
                     colCnt = colCnt + 1
 
                     If Not (IsDBNull(RcSOSrNoRep.Fields("VchNo").Value)) Then

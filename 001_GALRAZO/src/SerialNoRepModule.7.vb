@@ -9,6 +9,8 @@ Partial Public Class SerialNoRepModule
     ''' column index.
     ''' </summary>
     Public Sub loadSupplierSerialNoStk(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpInvCheck As Long
+        Dim vchtypecon As String
         ' When refresh is ticked and the report is already loaded, the list is kept as it is. The
         ' end-of-run flags are still set and the progress bar is hidden.
         If RefreshReport.Checked = True And ReportReload = True Then

@@ -519,4 +519,264 @@ ErrorHandler:
             Value = valueText
         End Sub
     End Class
+    Public Function funDateConvert(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function DateToDbFormat(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function funcDateForQuery(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function FormatDateForReports(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function trndate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function ConvDateForSql(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function FromDateSel(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function QueryDateString(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function FormatDateTimeSerial(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function SQLFormatDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function ConvertDateStringFormat(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function EntryDateString(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function FormatDateConvert(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function FromDateConversion(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function Getdate4Master(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function FormatedSysDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function GetSQLDateTime(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function CDateToStrQuote(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function pGetDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function CDATEFUNC(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function funEncloseDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function ConvDateValForSQL(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function FromDateForDB(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function Datesave(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function funcDateValueStore(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function DateToLongString(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function ToSqlDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function FromDateQuote(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function FB_HashSign(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    ' More names the account reports call FormatCompanyDate by.
+    Public Function FormatDateFN(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function Uae2IndDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function tmTrnDtTime(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function GetReportCentreDateFormate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function DateForDisp(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function Format_Financial_Year(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function FinancialYear(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function AccountingFinDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function DateDMY2MDY(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function CalDateMask(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function appDspl(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function FinYearDateFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function Date2Text(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function FormatViewDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ap(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function GetDateInFullStringFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function FormatIndianDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ConvertTextDateToFromDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function CalenderDateToString(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function DateFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ConvForeignDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function Date1ToString(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function GetSmallDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ShDsp(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ReportFormatDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function getdatefrom(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function Date_Rsource(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function getDateinStrBS(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function DateToString2(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function funcGetCompanyStartDateFY(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ConvertFormatDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ConvertstringtoDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function FormatDateAsShortDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function EntryDateDisplay(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function Convert_AD_2_BS(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function funcConvertSysDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function FFD(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function funcDateasperFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function DateFromate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function MonthEndDate_Text(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function DateText(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function EN21AD2BS(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ToRomanDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function GetDateInAccountDisplayFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ConvertToBSDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ConvDateddmmyyyy2Human(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function VB6ADDateFormater(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function presentationAD(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function as_old(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function AsOnDatePickers(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    ''' <summary>
+    ''' FormatCompanyDate as the reports call it to show a date. The date type they compare
+    ''' Comp_CompanyDateType with under this name is AppGlobals.CompanyDateTypeAD, declared in the
+    ''' procedure that compares (Const BSDate As String = CompanyDateTypeAD).
+    ''' </summary>
+    Public Function BSDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    ''' <summary>
+    ''' FormatDateLiteral under the names the reports build their date conditions with; being in
+    ''' this module, FormatDateTime and [Date] are found before Visual Basic's own FormatDateTime and
+    ''' the Date type.
+    ''' </summary>
+    Public Function FormatDateTime(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function [Date](ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function ASDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
 End Module

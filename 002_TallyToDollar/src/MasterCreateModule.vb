@@ -37,25 +37,24 @@ Module MasterCreateModule
     Public TallyMasterArary() As Chilkat_v9_5_0.ChilkatXml
     Public TallyMasterCount As Long
 
-    ''' <summary>The MasterType a company's Master1 gives each kind of master.</summary>
-    Public Enum MasTerType
-        Account_Group = 1
-        Account = 2
-        Item_Group = 5
-        Item = 6
-        Item_Unit = 8
-        Bill_Sundry = 9
-        Material_Center_Group = 10
-        Material_Center = 11
-        Sale_Type = 13
-        Purchase_Type = 14
-        Item_BOM = 15
-        SalesMan = 19
-        Voucher_Type = 21
-        Tax_Category = 25
-        Countries = 55
-        States = 56
-        Bill_Reference_Group = 115
+    ''' <summary>
+    ''' Codes of the account groups whose accounts keep bill-by-bill references: those every company
+    ''' gives Sundry Debtors and Sundry Creditors, as GALRAZO's reports read them. No Retailer group
+    ''' code is named anywhere in GALRAZO, so Retailer matches no group.
+    ''' </summary>
+    Public Enum CommonMasterCode
+        SundryDebtors = 116
+        SundryCreditors = 117
+        Retailer = -1
+    End Enum
+
+    ''' <summary>
+    ''' The Master1 types of the general masters InitMasterGeneralUdt saves by name. GALRAZO names no
+    ''' type for banks, so Bank stays -1.
+    ''' </summary>
+    Public Enum MasTerType_General
+        Bank = -1
+        Transporter = MasterConfig.eMasterType.Transport
     End Enum
 
     ''' <summary>
