@@ -138,6 +138,7 @@ Namespace ADODB
     End Class
 
     Public Class Field
+        Implements IConvertible, IFormattable
         Private ReadOnly _rs As Recordset
         Private ReadOnly _index As Integer
         Friend Sub New(ByVal rs As Recordset, ByVal index As Integer)
@@ -157,9 +158,198 @@ Namespace ADODB
                 _rs.CurrentRow()(_index) = v
             End Set
         End Property
+
+        ' Operators on a field work on its value: rs!Amount * -1, rs!Code = 0, "x" & rs!Name.
+        Public Shared Operator =(ByVal a As Field, ByVal b As Object) As Object
+            Return a.Value = b
+        End Operator
+        Public Shared Operator =(ByVal a As Object, ByVal b As Field) As Object
+            Return a = b.Value
+        End Operator
+        Public Shared Operator =(ByVal a As Field, ByVal b As Field) As Object
+            Return a.Value = b.Value
+        End Operator
+        Public Shared Operator <>(ByVal a As Field, ByVal b As Object) As Object
+            Return a.Value <> b
+        End Operator
+        Public Shared Operator <>(ByVal a As Object, ByVal b As Field) As Object
+            Return a <> b.Value
+        End Operator
+        Public Shared Operator <>(ByVal a As Field, ByVal b As Field) As Object
+            Return a.Value <> b.Value
+        End Operator
+        Public Shared Operator <(ByVal a As Field, ByVal b As Object) As Object
+            Return a.Value < b
+        End Operator
+        Public Shared Operator <(ByVal a As Object, ByVal b As Field) As Object
+            Return a < b.Value
+        End Operator
+        Public Shared Operator <(ByVal a As Field, ByVal b As Field) As Object
+            Return a.Value < b.Value
+        End Operator
+        Public Shared Operator >(ByVal a As Field, ByVal b As Object) As Object
+            Return a.Value > b
+        End Operator
+        Public Shared Operator >(ByVal a As Object, ByVal b As Field) As Object
+            Return a > b.Value
+        End Operator
+        Public Shared Operator >(ByVal a As Field, ByVal b As Field) As Object
+            Return a.Value > b.Value
+        End Operator
+        Public Shared Operator <=(ByVal a As Field, ByVal b As Object) As Object
+            Return a.Value <= b
+        End Operator
+        Public Shared Operator <=(ByVal a As Object, ByVal b As Field) As Object
+            Return a <= b.Value
+        End Operator
+        Public Shared Operator <=(ByVal a As Field, ByVal b As Field) As Object
+            Return a.Value <= b.Value
+        End Operator
+        Public Shared Operator >=(ByVal a As Field, ByVal b As Object) As Object
+            Return a.Value >= b
+        End Operator
+        Public Shared Operator >=(ByVal a As Object, ByVal b As Field) As Object
+            Return a >= b.Value
+        End Operator
+        Public Shared Operator >=(ByVal a As Field, ByVal b As Field) As Object
+            Return a.Value >= b.Value
+        End Operator
+        Public Shared Operator +(ByVal a As Field, ByVal b As Object) As Object
+            Return a.Value + b
+        End Operator
+        Public Shared Operator +(ByVal a As Object, ByVal b As Field) As Object
+            Return a + b.Value
+        End Operator
+        Public Shared Operator +(ByVal a As Field, ByVal b As Field) As Object
+            Return a.Value + b.Value
+        End Operator
+        Public Shared Operator -(ByVal a As Field, ByVal b As Object) As Object
+            Return a.Value - b
+        End Operator
+        Public Shared Operator -(ByVal a As Object, ByVal b As Field) As Object
+            Return a - b.Value
+        End Operator
+        Public Shared Operator -(ByVal a As Field, ByVal b As Field) As Object
+            Return a.Value - b.Value
+        End Operator
+        Public Shared Operator *(ByVal a As Field, ByVal b As Object) As Object
+            Return a.Value * b
+        End Operator
+        Public Shared Operator *(ByVal a As Object, ByVal b As Field) As Object
+            Return a * b.Value
+        End Operator
+        Public Shared Operator *(ByVal a As Field, ByVal b As Field) As Object
+            Return a.Value * b.Value
+        End Operator
+        Public Shared Operator /(ByVal a As Field, ByVal b As Object) As Object
+            Return a.Value / b
+        End Operator
+        Public Shared Operator /(ByVal a As Object, ByVal b As Field) As Object
+            Return a / b.Value
+        End Operator
+        Public Shared Operator /(ByVal a As Field, ByVal b As Field) As Object
+            Return a.Value / b.Value
+        End Operator
+        Public Shared Operator &(ByVal a As Field, ByVal b As Object) As Object
+            Return a.Value & b
+        End Operator
+        Public Shared Operator &(ByVal a As Object, ByVal b As Field) As Object
+            Return a & b.Value
+        End Operator
+        Public Shared Operator &(ByVal a As Field, ByVal b As Field) As Object
+            Return a.Value & b.Value
+        End Operator
+        Public Shared Operator \(ByVal a As Field, ByVal b As Object) As Object
+            Return a.Value \ b
+        End Operator
+        Public Shared Operator \(ByVal a As Object, ByVal b As Field) As Object
+            Return a \ b.Value
+        End Operator
+        Public Shared Operator \(ByVal a As Field, ByVal b As Field) As Object
+            Return a.Value \ b.Value
+        End Operator
+        Public Shared Operator Mod(ByVal a As Field, ByVal b As Object) As Object
+            Return a.Value Mod b
+        End Operator
+        Public Shared Operator Mod(ByVal a As Object, ByVal b As Field) As Object
+            Return a Mod b.Value
+        End Operator
+        Public Shared Operator Mod(ByVal a As Field, ByVal b As Field) As Object
+            Return a.Value Mod b.Value
+        End Operator
+        Public Shared Operator ^(ByVal a As Field, ByVal b As Object) As Object
+            Return a.Value ^ b
+        End Operator
+        Public Shared Operator ^(ByVal a As Object, ByVal b As Field) As Object
+            Return a ^ b.Value
+        End Operator
+        Public Shared Operator ^(ByVal a As Field, ByVal b As Field) As Object
+            Return a.Value ^ b.Value
+        End Operator
+        ' A field used where a value is wanted converts as its Value does (ADO's default member).
+        Public Overloads Function ToString(ByVal format As String, ByVal p As IFormatProvider) As String Implements IFormattable.ToString
+            Return Microsoft.VisualBasic.Strings.Format(Value, format)
+        End Function
+        Private Function V() As IConvertible
+            Dim o As Object = Value
+            If o Is Nothing OrElse TypeOf o Is DBNull Then Return DBNull.Value
+            Return DirectCast(o, IConvertible)
+        End Function
+        Public Function GetTypeCode() As TypeCode Implements IConvertible.GetTypeCode
+            Return V().GetTypeCode()
+        End Function
+        Public Function ToBoolean(ByVal p As IFormatProvider) As Boolean Implements IConvertible.ToBoolean
+            Return V().ToBoolean(p)
+        End Function
+        Public Function ToByte(ByVal p As IFormatProvider) As Byte Implements IConvertible.ToByte
+            Return V().ToByte(p)
+        End Function
+        Public Function ToChar(ByVal p As IFormatProvider) As Char Implements IConvertible.ToChar
+            Return V().ToChar(p)
+        End Function
+        Public Function ToDateTime(ByVal p As IFormatProvider) As Date Implements IConvertible.ToDateTime
+            Return V().ToDateTime(p)
+        End Function
+        Public Function ToDecimal(ByVal p As IFormatProvider) As Decimal Implements IConvertible.ToDecimal
+            Return V().ToDecimal(p)
+        End Function
+        Public Function ToDouble(ByVal p As IFormatProvider) As Double Implements IConvertible.ToDouble
+            Return V().ToDouble(p)
+        End Function
+        Public Function ToInt16(ByVal p As IFormatProvider) As Short Implements IConvertible.ToInt16
+            Return V().ToInt16(p)
+        End Function
+        Public Function ToInt32(ByVal p As IFormatProvider) As Integer Implements IConvertible.ToInt32
+            Return V().ToInt32(p)
+        End Function
+        Public Function ToInt64(ByVal p As IFormatProvider) As Long Implements IConvertible.ToInt64
+            Return V().ToInt64(p)
+        End Function
+        Public Function ToSByte(ByVal p As IFormatProvider) As SByte Implements IConvertible.ToSByte
+            Return V().ToSByte(p)
+        End Function
+        Public Function ToSingle(ByVal p As IFormatProvider) As Single Implements IConvertible.ToSingle
+            Return V().ToSingle(p)
+        End Function
+        Public Function ToUInt16(ByVal p As IFormatProvider) As UShort Implements IConvertible.ToUInt16
+            Return V().ToUInt16(p)
+        End Function
+        Public Function ToUInt32(ByVal p As IFormatProvider) As UInteger Implements IConvertible.ToUInt32
+            Return V().ToUInt32(p)
+        End Function
+        Public Function ToUInt64(ByVal p As IFormatProvider) As ULong Implements IConvertible.ToUInt64
+            Return V().ToUInt64(p)
+        End Function
+        Public Overloads Function ToString(ByVal p As IFormatProvider) As String Implements IConvertible.ToString
+            Return V().ToString(p)
+        End Function
+        Public Function ToType(ByVal t As Type, ByVal p As IFormatProvider) As Object Implements IConvertible.ToType
+            Return V().ToType(t, p)
+        End Function
     End Class
 
     Public Class Fields
+
         Private ReadOnly _rs As Recordset
         Friend Sub New(ByVal rs As Recordset)
             _rs = rs
@@ -206,7 +396,9 @@ Namespace ADODB
             End Get
         End Property
 
-        Default Public ReadOnly Property Item(ByVal Index As Object) As Field
+        ' rs("Name") and rs!Name give the field typed Object, as COM's late binding does, so that
+        ' rs!Name.Value works and so does rs!Name * 2 (the field standing for its value).
+        Default Public ReadOnly Property Item(ByVal Index As Object) As Object
             Get
                 Return Fields(Index)
             End Get

@@ -214,4 +214,13 @@ Namespace ADODB
         End Function
     End Class
 
+    <SqliteFunction(Name:="DateDiff", Arguments:=-1, FuncType:=FunctionType.Scalar)>
+    Public Class JetDateDiff : Inherits SqliteFunction
+        Public Overrides Function Invoke(ByVal args() As Object) As Object
+            Dim d1 As Object = JetValue.AsDate(args(1)), d2 As Object = JetValue.AsDate(args(2))
+            If d1 Is Nothing OrElse d2 Is Nothing Then Return Nothing
+            Return Microsoft.VisualBasic.DateAndTime.DateDiff(JetValue.Text(args(0)), DirectCast(d1, DateTime), DirectCast(d2, DateTime))
+        End Function
+    End Class
+
 End Namespace

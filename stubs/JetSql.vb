@@ -128,9 +128,18 @@ Namespace ADODB
             ' Jet names an index within its table, SQLite within the file: CREATE INDEX x ON t
             ' becomes index t_x, so tables may share an index name as they do in Jet.
             s = IndexName.Replace(s, "CREATE ${u}INDEX [${t}_${n}] ON ${on}")
+            ' Jet's UPDATE over two tables (UPDATE a x, b y SET x.c = ... WHERE ...) becomes SQLite's
+            ' UPDATE a AS x SET c = ... FROM b AS y WHERE ...
+            Dim m As Match = JoinUpdate.Match(s)
+            If m.Success Then
+                s = "UPDATE " & m.Groups("t1").Value & " AS " & m.Groups("a1").Value & " SET " &
+                    Regex.Replace(m.Groups("set").Value, "(^|,)\s*" & m.Groups("a1").Value & "\.(\w+)\s*=", "$1 $2 =", RegexOptions.IgnoreCase) &
+                    " FROM " & m.Groups("t2").Value & " AS " & m.Groups("a2").Value & " WHERE " & m.Groups("where").Value
+            End If
             Return s
         End Function
 
+        Private ReadOnly JoinUpdate As New Regex("^\s*UPDATE\s+(?<t1>\w+)\s+(?<a1>\w+)\s*,\s*(?<t2>\w+)\s+(?<a2>\w+)\s+SET\s+(?<set>.*?)\s+WHERE\s+(?<where>.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
         Private ReadOnly IndexName As New Regex("^\s*CREATE\s+(?<u>UNIQUE\s+)?INDEX\s+\[?(?<n>[^\]\s]+)\]?\s+ON\s+(?<on>\[?(?<t>[^\]\s(]+)\]?)", RegexOptions.IgnoreCase)
         Private ReadOnly TableDdl As New Regex("^\s*(CREATE|ALTER)\s+TABLE\b", RegexOptions.IgnoreCase)
 
@@ -186,6 +195,8 @@ Namespace ADODB
                     ' affinity), and a Yes/No column is never Null: it reads False until written.
                     p = Regex.Replace(p, "\b(MEMO|STRING)\b", "TEXT", RegexOptions.IgnoreCase)
                     p = Regex.Replace(p, "\b(BIT|YESNO)\b(?=\s*[,)])", "$1 DEFAULT 0", RegexOptions.IgnoreCase)
+                    ' Jet compares and sorts text without regard to case.
+                    p = Regex.Replace(p, "\b((N?VARCHAR|N?CHAR)\s*\(\s*\d+\s*\)|N?TEXT)", "$1 COLLATE NOCASE", RegexOptions.IgnoreCase)
                 End If
                 p = Regex.Replace(p, "(?<![<>!])&(?!&)", "||")
                 parts(k) = p

@@ -34,7 +34,7 @@ Public Class CompanyFixture
     ''' <summary>Opens this company again as the program's company (after a test opened another).</summary>
     Public Sub Activate()
         SetDataDir(DataDir)
-        Dim Ack As String = Config.ActivateAddOn(CompanyConn, YearConn, "Acc_Model")
+        Dim Ack As String = Config.ActivateAddOn(YearConn, CompanyConn, "Acc_Model")
         If Ack <> "Sucess" Then Throw New InvalidOperationException(Ack)
     End Sub
 

@@ -13,8 +13,8 @@ Public Class CoreTests
 
     ''' <summary>A company's two files with the tables CreateCompDB gives them (CompanyInfo and
     ''' UserControl on db.dds, GSTUnit on the year file), opened the way the program opens them.
-    ''' StringModel is left unset: under Acc_Model ActiveDatase also opens an OleDb connection,
-    ''' which Mono does not have.</summary>
+    ''' StringModel is left unset, so ActiveDatase opens no OleDb connection here; CompanyOpenTests
+    ''' opens a company under Acc_Model.</summary>
     Public Sub New()
         For Each file As String In {CompanyPath, YearPath}
             Dim catalog As New ADOX.Catalog

@@ -27,7 +27,7 @@ Public Module MastersFixture
         Assert.True(Creator.ACCDatabase("2024"))
         Co.CompanyConn = CompanyFile.JetString(Co.DataDir & "\" & Creator.CompanyCode & "\db.dds")
         Co.YearConn = CompanyFile.JetString(Co.DataDir & "\" & Creator.CompanyCode & "\db2024.dds")
-        Assert.Equal("Sucess", Co.Config.ActivateAddOn(Co.CompanyConn, Co.YearConn, "Acc_Model"))
+        Assert.Equal("Sucess", Co.Config.ActivateAddOn(Co.YearConn, Co.CompanyConn, "Acc_Model"))
         AppGlobals.ReportBranchName = "ALL"
         Return Co
     End Function
@@ -154,15 +154,18 @@ Public Class MastersTests
         Assert.Equal(0, DatabaseHandles.Connection2.State)
         Assert.Equal(0, DatabaseHandles.CompanyConnection.State)
 
-        Assert.Equal("Sucess", Co.Config.ActivateAddOn(Co.CompanyConn, Co.YearConn, "Acc_Model"))
+        Assert.Equal("Sucess", Co.Config.ActivateAddOn(Co.YearConn, Co.CompanyConn, "Acc_Model"))
         Assert.Equal(1, DatabaseHandles.CompanyConnection.State)
         Assert.Equal("Acc_Model", DatabaseHandles.ActiveModel)
         Assert.Equal(Co.Code("Ram Traders"), MS.MasterName2Code("Ram Traders", 2, 0))
 
-        ' A company that isn't there says so and leaves nothing open.
-        Dim Ack As String = Co.Config.ActivateAddOn(CompanyFile.JetString(Co.DataDir & "\COMP0099\db.dds"), Co.YearConn, "Acc_Model")
+        ' A company that isn't there says so (ActiveDatase's own message) and leaves nothing open.
+        Dim Ack As String
+        Using A As New Answerer
+            Ack = Co.Config.ActivateAddOn(Co.YearConn, CompanyFile.JetString(Co.DataDir & "\COMP0099\db.dds"), "Acc_Model")
+            Assert.Contains(A.Messages, Function(M) M.Contains("COMP0099"))
+        End Using
         Assert.NotEqual("Sucess", Ack)
-        Assert.Contains("COMP0099", Ack)
         Assert.Equal(0, DatabaseHandles.CompanyConnection.State)
         Assert.Equal(0, DatabaseHandles.Connection2.State)
     End Sub

@@ -111,8 +111,9 @@ Public Module VoucherFixture
 
     ''' <summary>
     ''' Builds an inventory voucher in Main Store: Items are {item, qty, price}, charged CGST and SGST
-    ''' at the item's tax category; BillSundries are {sundry, amount}; Consumed (stock journal) are
-    ''' {item, qty, price}. A TargetMC moves the items there (stock transfer).
+    ''' at the item's tax category, costed at their amount; BillSundries are {sundry, amount};
+    ''' Consumed (stock journal) are {item, qty, price}, taken out of Main Store. A TargetMC brings
+    ''' the items in there and takes them out of Main Store (stock transfer).
     ''' </summary>
     Public Function NewInvVoucher(ByVal Co As MastersFixture.MastersCompany, ByVal VchType As Integer, ByVal VchNo As String, ByVal Dated As Date, ByVal Party As Long, ByVal SalePurType As Long,
                                   ByVal Items As Object(), ByVal BillSundries As Object(), Optional ByVal TargetMC As Long = 0, Optional ByVal Consumed As Object() = Nothing) As InventryVoucherUDT.TranSaleVchHeaderDetails
@@ -123,8 +124,9 @@ Public Module VoucherFixture
         H.EnableBillingDetail = Party > 0
         H.udtBillingDetail.PartyName = "Billing " & VchNo : H.udtBillingDetail.GSTReportBasis = 1
         H.udtTranport.EnableTransport = True : H.udtTranport.TransportName = "Speed Cargo" : H.udtTranport.GrNo = "GR-" & VchNo : H.udtTranport.Dated = Dated
-        H.GridInfo = Lines(Co, Items, Dated, If(Outward, -1, 1), TargetMC)
-        If Consumed IsNot Nothing Then H.GridInfoConsumed = Lines(Co, Consumed, Dated, -1, 0)
+        H.GridInfo = Lines(Co, Items, Dated, If(Outward, -1, 1), If(TargetMC > 0, TargetMC, H.MatCent))
+        If TargetMC > 0 Then Consumed = Items
+        If Consumed IsNot Nothing Then H.GridInfoConsumed = Lines(Co, Consumed, Dated, -1, H.MatCent)
         If BillSundries IsNot Nothing Then
             ReDim H.GridBSInfo(BillSundries.Length - 1)
             For I As Integer = 0 To BillSundries.Length - 1
@@ -139,26 +141,21 @@ Public Module VoucherFixture
         Return H
     End Function
 
-    Private Function Lines(ByVal Co As MastersFixture.MastersCompany, ByVal Items As Object(), ByVal Dated As Date, ByVal StockSign As Integer, ByVal TargetMC As Long) As InventryVoucherUDT.TranSaleVchBodyDetails()
+    Private Function Lines(ByVal Co As MastersFixture.MastersCompany, ByVal Items As Object(), ByVal Dated As Date, ByVal StockSign As Integer, ByVal MC As Long) As InventryVoucherUDT.TranSaleVchBodyDetails()
         Dim Grid(Items.Length - 1) As InventryVoucherUDT.TranSaleVchBodyDetails
         For I As Integer = 0 To Items.Length - 1
             Dim Tax As MasterConfig.udtMasterTaxCategory = Co.Config.LoadTaxCategory(Co.Code("GST 12%"), Dated)
             With Grid(I)
-                .SrNo = I + 1 : .ItemCode = Items(I)(0) : .MatCentCode = Co.Code("Main Store") : .MainUnit = Co.Code("Pcs") : .PerUnitSelection = .MainUnit
+                .SrNo = I + 1 : .ItemCode = Items(I)(0) : .MatCentCode = MC : .MainUnit = Co.Code("Pcs") : .PerUnitSelection = .MainUnit
                 .MainQty = Items(I)(1) : .BillMainQty = .MainQty : .MainQtyPlusFreeQty = .MainQty
                 .ListPrice = Items(I)(2) : .ListPriceMU = .ListPrice : .Price = .ListPrice : .NetPriceAllUnit = .Price
-                .Amount = .MainQty * .Price : .AmtBeforeTax = .Amount
+                .Amount = .MainQty * .Price : .AmtBeforeTax = .Amount : .ItemCostPriceBSundryAdjustment = .Amount
                 .CGSTPer = Tax.TaxCGST : .SGSTPer = Tax.TaxSGST
                 .CGSTAmt = Math.Round(.Amount * .CGSTPer / 100, 2) : .SGSTAmt = Math.Round(.Amount * .SGSTPer / 100, 2)
                 .NetAmt = .AmtBeforeTax + .CGSTAmt + .SGSTAmt
-                ReDim .udtVchItemMCBinRef(If(TargetMC > 0, 1, 0))
-                .udtVchItemMCBinRef(0).SrNo = 1 : .udtVchItemMCBinRef(0).GridSrNo = I + 1 : .udtVchItemMCBinRef(0).MCCode = .MatCentCode
-                .udtVchItemMCBinRef(0).MainQty = If(TargetMC > 0, -1, StockSign) * .MainQty : .udtVchItemMCBinRef(0).Amount = .udtVchItemMCBinRef(0).MainQty * .Price
-                If TargetMC > 0 Then
-                    .udtVchItemMCBinRef(1) = .udtVchItemMCBinRef(0)
-                    .udtVchItemMCBinRef(1).SrNo = 2 : .udtVchItemMCBinRef(1).MCCode = TargetMC
-                    .udtVchItemMCBinRef(1).MainQty = .MainQty : .udtVchItemMCBinRef(1).Amount = .MainQty * .Price
-                End If
+                ReDim .udtVchItemMCBinRef(0)
+                .udtVchItemMCBinRef(0).SrNo = 1 : .udtVchItemMCBinRef(0).GridSrNo = I + 1 : .udtVchItemMCBinRef(0).MCCode = MC
+                .udtVchItemMCBinRef(0).MainQty = StockSign * .MainQty : .udtVchItemMCBinRef(0).Amount = .udtVchItemMCBinRef(0).MainQty * .Price
             End With
         Next
         Return Grid
@@ -215,6 +212,61 @@ Public Class VoucherTests
         Assert.Equal(1000.0, CDbl(Rs.Fields("Amount").Value))
         Assert.Equal(CDbl(Cash), CDbl(Rs.Fields("V1").Value))
         Assert.Equal(3L, Count("Tran2 WHERE TranType = 0 AND VchCode = " & Code))
+        ' As the PDC register reads them: the debit in v1 and the credit in v2; the monthly summary
+        ' sums v6 and v7 the same way.
+        Rs = AppGlobals.BalanceRecalculator.RunSqlQueryReturn("SELECT v1 AS deb, v2 AS cre, v6, v7 FROM Tran2 WHERE VchCode = " & Code & " ORDER BY SrNo", 1)
+        Assert.Equal({1000.0, 0.0, 1000.0, 0.0}, {CDbl(Rs.Fields("deb").Value), CDbl(Rs.Fields("cre").Value), CDbl(Rs.Fields("v6").Value), CDbl(Rs.Fields("v7").Value)})
+        Rs.MoveNext()
+        Assert.Equal({0.0, 600.0, 0.0, 600.0}, {CDbl(Rs.Fields("deb").Value), CDbl(Rs.Fields("cre").Value), CDbl(Rs.Fields("v6").Value), CDbl(Rs.Fields("v7").Value)})
+    End Sub
+
+    <Fact>
+    Public Sub TheLedgerBalancesTheReportsReadFollowEachSaveAndItsReplacement()
+        Dim Shirt As Long = Co.Code("Shirt"), Store As Long = Co.Code("Main Store"), Ram As Long = Co.Code("Ram Traders")
+        Dim MS As New MasterService
+        ' The company's default settings, valuing its stock from the stock ledger (costing method 3)
+        ' as its settings screen sets it.
+        Call New CreateCompDB().InsertDefaultMaster_Configuration2()
+        DatabaseHandles.Connection2.Execute("UPDATE Configuration2 SET V1 = 3 WHERE MasterCode = 6 AND MasterType = 6")
+        Dim Bought As Long = VoucherFixture.SaveInv(Co, PURCHASE, "P/5", VoucherFixture.JunDate, Co.Code("Shyam and Sons"), Co.Code("GST Purchase"), {New Object() {Shirt, 10.0, 500.0}}, Nothing)
+        VoucherFixture.SaveInv(Co, SALE, "S/5", VoucherFixture.JunDate.AddDays(1), Ram, Co.Code("GST Sale"), {New Object() {Shirt, 4.0, 600.0}}, Nothing)
+
+        ' 10 came in at 500 and 4 went out at that average.
+        Assert.Equal(5000.0, MS.ItemCostingValue(Shirt, Store, VoucherFixture.JunDate))
+        Assert.Equal(3000.0, MS.ItemCostingValue(Shirt, Store, VoucherFixture.JunDate.AddDays(1)))
+        Assert.Equal(6.0, CDbl(MastersFixture.ReadValue("SELECT TOP 1 tb.BalQty FROM TB_StockLedger AS tb WHERE tb.MasterCode1 = " & Shirt & " AND tb.MasterCode2 = 0 ORDER BY tb.Date DESC")))
+        ' Ram Traders: 1500 Dr at the opening and the sale's 2400 + 12% on 16-Jun.
+        Assert.StartsWith("(Cur Bal : Rs. -1,500.00 Dr.)", MS.AccountClBal2(Ram, VoucherFixture.JunDate))
+        Assert.StartsWith("(Cur Bal : Rs. -4,188.00 Dr.)", MS.AccountClBal2(Ram, VoucherFixture.JunDate.AddDays(1)))
+
+        ' Saved again with 12 bought, the days after it follow.
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, PURCHASE, "P/5", VoucherFixture.JunDate, Co.Code("Shyam and Sons"), Co.Code("GST Purchase"), {New Object() {Shirt, 12.0, 500.0}}, Nothing)
+        Call New InventryVoucherUDT().SaveInvVoucher(H, PURCHASE, Nothing, Bought)
+        Assert.Equal(4000.0, MS.ItemCostingValue(Shirt, Store, VoucherFixture.JunDate.AddDays(1)))
+        Assert.Equal(8.0, CDbl(MastersFixture.ReadValue("SELECT TOP 1 tb.BalQty FROM TB_StockLedger AS tb WHERE tb.MasterCode1 = " & Shirt & " AND tb.MasterCode2 = 0 ORDER BY tb.Date DESC")))
+    End Sub
+
+    <Fact>
+    Public Sub SaleLinesCarryWhatThePrintAndTheRegistersRead()
+        Dim Acc As New MasterConfig.udtMasterAcc
+        Acc.Name = "Hari Stores" : Acc.PrintName = Acc.Name : Acc.UnderGrp = Co.Code("Local Debtors")
+        Acc.udtSalemanDetails.SpecifySalesman1 = True : Acc.udtSalemanDetails.SalesmanName1 = Co.Code("Mohan") : Acc.udtSalemanDetails.Commission1 = 2.5
+        Assert.Equal("Saved", Co.Config.SetAccountMaster(Acc, "Admin"))
+        Dim Hari As Long = Co.Config.AfterSaveMasterCode
+        Dim Invoice As Long = VoucherFixture.SaveInv(Co, SALE, "S/6", VoucherFixture.JunDate, Hari, Co.Code("GST Sale"), {New Object() {Co.Code("Shirt"), 3.0, 500.0}}, Nothing)
+        Dim P As New PrintFuntions
+
+        ' A sale's quantity is stored going out: the invoice prints 3, the stock after it -3.
+        Assert.Equal("3", P.Quantity_Main_Unit(Invoice, 1))
+        Assert.Equal("-3", P.Item_Current_Stock(Invoice, 1))
+        Assert.Contains("{TEXT,S/6,14,L}{TEXT,15-06-2024,12,L}{TEXT,6205,12,L}", P.Tax_Summary_With_HSN_OrgVchno(Invoice, 1))
+        ' The registers find the party on the line, its salesman (as the item-wise salesman print
+        ' reads it) and his 2.5% of 1500.
+        Assert.Equal("Mohan", MastersFixture.ReadValue("SELECT Name FROM MASTER1 WHERE CODE IN (SELECT V84 FROM TRAN2 WHERE srno=1 and VCHCODE=" & Invoice & ")"))
+        Dim Rs As ADODB.Recordset = AppGlobals.BalanceRecalculator.RunSqlQueryReturn("SELECT V80, V90, V93 FROM Tran2 WHERE TranType = 1 AND VchCode = " & Invoice, 1)
+        Assert.Equal(CDbl(Hari), CDbl(Rs.Fields("V80").Value))
+        Assert.Equal(2.5, CDbl(Rs.Fields("V90").Value))
+        Assert.Equal(37.5, CDbl(Rs.Fields("V93").Value))
     End Sub
 
     <Fact>
@@ -263,7 +315,7 @@ Public Class VoucherTests
         Dim Shirt As Long = Co.Code("Shirt"), Trouser As Long = Co.Code("Trouser"), Store As Long = Co.Code("Main Store"), Shop As Long = Co.Code("Shop")
         Dim ShirtBefore As Double = VoucherFixture.Stock(Shirt, Store), TrouserBefore As Double = VoucherFixture.Stock(Trouser, Store)
         Dim Journal As Long = VoucherFixture.SaveInv(Co, STOCK_JOURNAL, "SJ/2", VoucherFixture.JunDate, 0, 0, {New Object() {Shirt, 1.0, 1600.0}}, Nothing, 0, {New Object() {Trouser, 2.0, 800.0}})
-        VoucherFixture.SaveInv(Co, STOCK_TRANSFER, "ST/2", VoucherFixture.JunDate, 0, 0, {New Object() {Shirt, 4.0, 450.0}}, Nothing, Shop)
+        Dim Transfer As Long = VoucherFixture.SaveInv(Co, STOCK_TRANSFER, "ST/2", VoucherFixture.JunDate, 0, 0, {New Object() {Shirt, 4.0, 450.0}}, Nothing, Shop)
         VoucherFixture.SaveInv(Co, SALE_ORDER, "SO/2", VoucherFixture.JunDate, Co.Code("Ram Traders"), Co.Code("GST Sale"), {New Object() {Shirt, 7.0, 450.0}}, Nothing)
 
         Assert.Equal(ShirtBefore + 1 - 4, VoucherFixture.Stock(Shirt, Store))
@@ -272,6 +324,7 @@ Public Class VoucherTests
         Assert.Equal(1001.0, CDbl(MastersFixture.ReadValue("SELECT SrNo FROM Tran2 WHERE TranType = 1 AND Mastercode1 = " & Trouser & " AND VchCode = " & Journal)))
         Assert.Equal(0L, Count("Tran2 WHERE TranType = 0"))
         Assert.Equal(0L, Count("MasterOpening WHERE VchCode > 0"))
+        Assert.Equal("Shop", New PrintFuntions().Target_Location_Name(Transfer, 1))
     End Sub
 
     <Fact>

@@ -167,7 +167,7 @@ Partial Public Class AccRepModule
         If ReportFilters.Item(0) = "ALL" Then
             strsql = strsql & ""
         ElseIf ReportFilters.Item(0) = "GROUP" Then
-            strsql = strsql & " and vchcode in (select vchcode from tran1 where vchtype=9 and v1 in (select code from master1 where mastertype=2 and parentgrp in (" & StockValuationReport.MasterNo(ReportFilters.Item(1), False) & "-1)) )  "
+            strsql = strsql & " and vchcode in (select vchcode from tran1 where vchtype=9 and v1 in (select code from master1 where mastertype=2 and parentgrp in (" & GetSubGroupCodes(ReportFilters.Item(1), False) & "-1)) )  "
         ElseIf ReportFilters.Item(0) = "ONE" Then
             ' The account is matched on either its name or its alias, among masters of type 2
             ' only.

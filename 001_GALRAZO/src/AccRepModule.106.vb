@@ -38,7 +38,7 @@ Partial Public Class AccRepModule
         MastList.Columns.Add("Particular", 200, HorizontalAlignment.Left)
         MastList.Columns.Add("Action", 400, HorizontalAlignment.Left)
         MastList.Columns.Add("BasisOf", 400, HorizontalAlignment.Left)
-        Dim mastrows(3) As String : Dim itmx As ListViewItem
+        Dim mastrows(3) As String : Dim itmx As ListViewItem : Dim ctr As Integer
         Dim S As String = " select menuinfo,keycombination,basis from ShortcutKeys order by keycombination "
         Dim rs As ADODB.Recordset = New ADODB.Recordset
         rs = cmd.RunSqlQueryReturn(S, 1)

@@ -260,7 +260,7 @@ Partial Public Class AccRepModule
                 If ReportHelper.ReportOptions.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
                     listarr(0) = ReportHelper.GetSmallDate(CDate(RdoBal!dated))
                 Else
-                    listarr(0) = Format(RdoBal!dated, "dd-MM-yyyy")
+                    listarr(0) = Format(RdoBal!dated.Value, "dd-MM-yyyy")
                 End If
                 ' Only the first line of a voucher shows date, number, GST nature and mobile
                 ' number.

@@ -738,7 +738,7 @@ Partial Public Class AccRepModule
                                 If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
                                     p(ColCount1) = StockValuationReport.GetEntryDate(rsTran!Dated)
                                 Else
-                                    p(ColCount1) = Format(rsTran!Dated, "dd-MM-yyyy")
+                                    p(ColCount1) = Format(rsTran!Dated.Value, "dd-MM-yyyy")
                                 End If
 
                                 ColCount1 += 1

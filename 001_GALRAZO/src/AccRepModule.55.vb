@@ -144,15 +144,15 @@ Partial Public Class AccRepModule
             rssublevel2 = AppGlobals.QueryExecutor.RunSqlQueryReturn(sqlstring1, 1)
 
             m1 = ""
-            StockValuationReport.ProgressCounter = 1
+            ProgressCounter = 1
             Do While Not rssublevel2.EOF
                 ' Leaving here keeps the rows already added but skips the closing balance, the
                 ' footer alignment and the end-of-report flags.
                 If StockValuationReport.ReportOptions.reportAbort = True Then Exit Sub
                 ' ProgressCounter starts at 1, so the bar reaches 100 on the last row. With 4 rows
                 ' it shows 25, 50, 75 and 100.
-                PrgressBar.Value = CInt(StockValuationReport.ProgressCounter / rssublevel2.RecordCount * 100)
-                StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+                PrgressBar.Value = CInt(ProgressCounter / rssublevel2.RecordCount * 100)
+                ProgressCounter = ProgressCounter + 1
 
                 eachaccarry(0) = ""
                 eachaccarry(1) = ""
@@ -239,7 +239,7 @@ Partial Public Class AccRepModule
             End If
             ' A counter still at 1 means no voucher rows were read, so the closing balance equals
             ' the opening balance.
-            If StockValuationReport.ProgressCounter = 1 Then
+            If ProgressCounter = 1 Then
                 If OpeningBalance < 0 Then
                     bal = OpeningBalance * (-1)
                 Else

@@ -82,7 +82,7 @@ Partial Public Class AccRepModule
             ' current culture. The same values feed the SQL date literals and every drill-down
             ' tag.
             If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                Lbl_Header4.Text = "From : " & StockValuationReport.DateToString(ReportFilters(6)) & " To : " & StockValuationReport.DateToString(ReportFilters(7))
+                Lbl_Header4.Text = "From : " & DateToString(ReportFilters(6)) & " To : " & DateToString(ReportFilters(7))
             Else
                 Lbl_Header4.Text = "From : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy")
             End If
@@ -202,7 +202,7 @@ Partial Public Class AccRepModule
                         ' The counter restarts for every period query, so the bar shows progress
                         ' through the current account's groups rather than the whole report. With
                         ' 4 groups it steps 25, 50, 75, 100.
-                        StockValuationReport.ProgressCounter = 1
+                        ProgressCounter = 1
                         While rs4.EOF = False
                             ' Exiting here leaves the rows and footer totals added so far in
                             ' place. It also skips the closing steps at the end of the method, so
@@ -212,8 +212,8 @@ Partial Public Class AccRepModule
                             End If
                             ' The result is a Double assigned to an Integer property, so it is
                             ' rounded. For example, 1 of 3 gives 33.33, which becomes 33.
-                            PrgressBar.Value = (StockValuationReport.ProgressCounter / rs4.RecordCount) * 100
-                            StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+                            PrgressBar.Value = (ProgressCounter / rs4.RecordCount) * 100
+                            ProgressCounter = ProgressCounter + 1
 
                             ' A NULL sum counts as zero.
                             If IsDBNull(rs4.Fields("amount").Value) Then
@@ -681,13 +681,13 @@ Partial Public Class AccRepModule
                     rs2 = New ADODB.Recordset
                     rs2 = AppGlobals.QueryExecutor.RunSqlQueryReturn(sb, 1)
                     lal = ""
-                    StockValuationReport.ProgressCounter = 1
+                    ProgressCounter = 1
                     While rs2.EOF = False
                         If StockValuationReport.ReportOptions.reportAbort = True Then
                             Exit Sub
                         End If
-                        PrgressBar.Value = (StockValuationReport.ProgressCounter / rs2.RecordCount) * 100
-                        StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+                        PrgressBar.Value = (ProgressCounter / rs2.RecordCount) * 100
+                        ProgressCounter = ProgressCounter + 1
 
                         If IsDBNull(rs2.Fields("amount").Value) Then
                             Figr = 0

@@ -104,7 +104,7 @@ Partial Public Class AccRepModule
 			
 			' Progress restarts for each voucher type. Because the counter starts at 1, four rows
 			' show 25, 50, 75 and 100.
-			StockValuationReport.ProgressCounter = 1
+			ProgressCounter = 1
 			
 			If Rs_Master.RecordCount > 0 Then
 				While Not Rs_Master.EOF
@@ -112,8 +112,8 @@ Partial Public Class AccRepModule
 					' in the list, and no total row is written for the current voucher type.
 					If StockValuationReport.ReportOptions.reportAbort Then Exit Sub
 					
-					PrgressBar.Value = CInt(StockValuationReport.ProgressCounter / Rs_Master.RecordCount * 100)
-					StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+					PrgressBar.Value = CInt(ProgressCounter / Rs_Master.RecordCount * 100)
+					ProgressCounter = ProgressCounter + 1
 					display(0) = ""
 					display(1) = ""
 					display(2) = ""

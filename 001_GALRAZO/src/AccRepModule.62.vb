@@ -51,7 +51,7 @@ Partial Public Class AccRepModule
         Call StockValuationReport.LoadColumnSettings("InterestLedgerBills", MastList)
         Lbl_Header2.Text = "Account Name : " & ReportFilters.Item(0)
         If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-            Lbl_Header3.Text = "From : " & StockValuationReport.FormatCompanyDate(ReportFilters.Item(1)) & " To : " & StockValuationReport.FormatCompanyDate(ReportFilters.Item(2))
+            Lbl_Header3.Text = "From : " & FormatCompanyDate(ReportFilters.Item(1)) & " To : " & FormatCompanyDate(ReportFilters.Item(2))
         Else
             Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy")
         End If
@@ -95,7 +95,7 @@ Partial Public Class AccRepModule
 
         Dim INITdate As Date
         Dim CurDate1 As String
-        StockValuationReport.ProgressCounter = 1
+        ProgressCounter = 1
         While rsTemp.EOF = False
 
             If StockValuationReport.ReportOptions.reportAbort = True Then
@@ -103,8 +103,8 @@ Partial Public Class AccRepModule
             End If
             ' The counter starts at 1, so the first row already shows progress; row 5 of 20 gives
             ' 25.
-            PrgressBar.Value = (StockValuationReport.ProgressCounter / rsTemp.RecordCount) * 100
-            StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+            PrgressBar.Value = (ProgressCounter / rsTemp.RecordCount) * 100
+            ProgressCounter = ProgressCounter + 1
             TmpQuery2 = "select vchcode,vchtype,dated,narration,amount "
             TmpQuery2 = TmpQuery2 & " ,(select seriescode from tran1 where vchcode=masteropening.vchcode ) as seriescode "
             ' The refno value is quote-doubled before it is placed in the SQL text; the numeric
@@ -128,7 +128,7 @@ Partial Public Class AccRepModule
             If rsTmpDate1.RecordCount > 0 Then
                 If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
 
-                    curDate = StockValuationReport.FormatCompanyDate(rsTmpDate1.Fields("dated").Value)
+                    curDate = FormatCompanyDate(rsTmpDate1.Fields("dated").Value)
                 Else
                     curDate = Format(rsTmpDate1.Fields("dated").Value, "dd-MM-yyyy")
                 End If
@@ -138,7 +138,7 @@ Partial Public Class AccRepModule
             End If
             TempDiff = 0
             If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                BillDate = StockValuationReport.FormatCompanyDate(rsTemp.Fields("dated").Value)
+                BillDate = FormatCompanyDate(rsTemp.Fields("dated").Value)
             Else
                 BillDate = Format(rsTemp.Fields("dated").Value, "dd-MM-yyyy")
             End If
@@ -181,7 +181,7 @@ Partial Public Class AccRepModule
             ReDueValue(ItemCount) = AppGlobals.MasterData.Vchtype2ShortName(rsTemp.Fields("vchtype").Value)
             ItemCount = ItemCount + 1
             If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                ReDueValue(ItemCount) = StockValuationReport.FormatCompanyDate(rsTemp.Fields("dated").Value)
+                ReDueValue(ItemCount) = FormatCompanyDate(rsTemp.Fields("dated").Value)
             Else
                 ReDueValue(ItemCount) = Format(rsTemp.Fields("dated").Value, "dd-MM-yyyy")
             End If
@@ -189,7 +189,7 @@ Partial Public Class AccRepModule
             ItemCount = ItemCount + 1
 
             If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                ReDueValue(ItemCount) = StockValuationReport.FormatCompanyDate(rsTemp.Fields("duedate").Value)
+                ReDueValue(ItemCount) = FormatCompanyDate(rsTemp.Fields("duedate").Value)
             Else
                 ReDueValue(ItemCount) = Format(rsTemp.Fields("duedate").Value, "dd-MM-yyyy")
             End If

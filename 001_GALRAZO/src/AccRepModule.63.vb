@@ -239,7 +239,7 @@ Partial Public Class AccRepModule
 
                     ' Only the AD date type goes through ConvDate. Otherwise the books start date
                     ' is shown as dd-MM-yyyy.
-                    If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.CompanyDateTypeAD Then
+                    If StockValuationReport.ReportOptions.Comp_CompanyDateType = CompanyDateTypeAD Then
                         Temp(0) = StockValuationReport.ConvDate(CDate(ClsBooksFrm))
                     Else
                         Temp(0) = Format(CDate(ClsBooksFrm), "dd-MM-yyyy")

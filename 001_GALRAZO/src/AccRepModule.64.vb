@@ -39,7 +39,7 @@ Partial Public Class AccRepModule
             MastList.Columns.Clear()
             MastList.Refresh()
             'Changes for Print for Days
-            StockValuationReport.ResetReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+            ResetReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             'Changes for Print for Days
             MastList.Columns.Add("Date", 100, HorizontalAlignment.Left)
             MastList.Columns.Add("Type", 80, HorizontalAlignment.Left)
@@ -415,13 +415,13 @@ Partial Public Class AccRepModule
             ' The counter starts at 1 and is bumped after each use, so the bar reads 100 on the
             ' last row. With 4 rows it shows 25, 50, 75, 100. An empty result never enters the
             ' loop, so the division never meets a zero count.
-            StockValuationReport.ProgressCounter = 1
+            ProgressCounter = 1
             Do While Not (Rst_Report.EOF = True)
                 ' Polled on every row so the abort branch above can stop a build that is running.
                 ' Leaving here skips the footers and the final flag and bar reset.
                 If StockValuationReport.ReportOptions.reportAbort = True Then Exit Sub
-                PrgressBar.Value = (StockValuationReport.ProgressCounter / Rst_Report.RecordCount) * 100
-                StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+                PrgressBar.Value = (ProgressCounter / Rst_Report.RecordCount) * 100
+                ProgressCounter = ProgressCounter + 1
                 ' One array serves every row, so all nine cells are blanked first. Some branches
                 ' below set neither days nor interest, for example a negative credit interest in
                 ' Credit mode. Those cells must not show the previous row's text.

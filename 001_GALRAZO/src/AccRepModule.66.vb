@@ -76,7 +76,7 @@ Partial Public Class AccRepModule
         StockValuationReport.tableformat("InterestLedger", MastList)
         Lbl_Header2.Text = "Account Name : " & ReportFilters(0)
         If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-            Lbl_Header3.Text = "From : " + StockValuationReport.ADDate(CDate(ReportFilters(1))) + " To : " + StockValuationReport.ADDate(CDate(ReportFilters(2)))
+            Lbl_Header3.Text = "From : " + ADDate(CDate(ReportFilters(1))) + " To : " + ADDate(CDate(ReportFilters(2)))
         Else
             Lbl_Header3.Text = "From : " + Format(CDate(ReportFilters(1)), "dd-MM-yyyy") + " To : " + Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
         End If
@@ -159,7 +159,7 @@ Partial Public Class AccRepModule
 
                     If ReportFilters(6) = "All" Then
                         If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                            Colindex(0) = StockValuationReport.ADDate(CDate(Recvcpyfrom))
+                            Colindex(0) = ADDate(CDate(Recvcpyfrom))
 
                         Else
                             Colindex(0) = Format(CDate(Recvcpyfrom), "dd-MM-yyyy")
@@ -284,7 +284,7 @@ Partial Public Class AccRepModule
                     ElseIf ReportFilters(6) = "Credit" Then
 
                         If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                            Colindex(0) = StockValuationReport.ADDate(CDate(Recvcpyfrom))
+                            Colindex(0) = ADDate(CDate(Recvcpyfrom))
 
                         Else
                             Colindex(0) = Format(CDate(Recvcpyfrom), "dd-MM-yyyy")
@@ -354,7 +354,7 @@ Partial Public Class AccRepModule
 
                     ElseIf ReportFilters(6) = "Debit" Then
                         If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                            Colindex(0) = StockValuationReport.ADDate(CDate(Recvcpyfrom))
+                            Colindex(0) = ADDate(CDate(Recvcpyfrom))
 
                         Else
                             Colindex(0) = Format(CDate(Recvcpyfrom), "dd-MM-yyyy")
@@ -556,7 +556,7 @@ Partial Public Class AccRepModule
                 '-----------------Start. Logic to add records to report---------------------
                 If ReportFilters(6) = "All" Then
                     If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                        Colindex(0) = StockValuationReport.ADDate(CDate(AllEntriesRS.Fields("dated").Value))
+                        Colindex(0) = ADDate(CDate(AllEntriesRS.Fields("dated").Value))
 
                     Else
                         ' Format is applied to the raw field value here. The opening section
@@ -664,7 +664,7 @@ Partial Public Class AccRepModule
                 ElseIf ReportFilters(6) = "Credit" Then
 
                     If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                        Colindex(0) = StockValuationReport.ADDate(CDate(AllEntriesRS.Fields("dated").Value))
+                        Colindex(0) = ADDate(CDate(AllEntriesRS.Fields("dated").Value))
 
                     Else
                         Colindex(0) = Format(AllEntriesRS.Fields("dated").Value, "dd-MM-yyyy")
@@ -726,7 +726,7 @@ Partial Public Class AccRepModule
                 ElseIf ReportFilters(6) = "Debit" Then
 
                     If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                        Colindex(0) = StockValuationReport.ADDate(CDate(AllEntriesRS.Fields("dated").Value))
+                        Colindex(0) = ADDate(CDate(AllEntriesRS.Fields("dated").Value))
 
                     Else
                         Colindex(0) = Format(AllEntriesRS.Fields("dated").Value, "dd-MM-yyyy")

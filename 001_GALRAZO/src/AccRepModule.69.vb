@@ -52,7 +52,7 @@ Partial Public Class AccRepModule
             Lbl_Header2.Text = "Account Name : " & ReportFilters(2)
             ' Headers use the company date style when it matches DateFormatTag, and dd-MM-yyyy
             ' otherwise. Row dates follow the same rule.
-            If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then Lbl_Header3.Text = "From : " + StockValuationReport.DatetoString(ReportFilters(3)) + " To : " + StockValuationReport.DatetoString(ReportFilters(4)) Else Lbl_Header3.Text = "From : " + Format(CDate(ReportFilters(3)), "dd-MM-yyyy") + " To : " + Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
+            If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then Lbl_Header3.Text = "From : " + DatetoString(ReportFilters(3)) + " To : " + DatetoString(ReportFilters(4)) Else Lbl_Header3.Text = "From : " + Format(CDate(ReportFilters(3)), "dd-MM-yyyy") + " To : " + Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
             Lbl_Header4.Text = "Interest Rate : " & ReportFilters(5) & " %"
             ' The grace-days header is set only when grace days are non-zero.
             ' FlushHeadingsandFooters has already run, so a zero leaves that header as it left it.
@@ -93,7 +93,7 @@ Partial Public Class AccRepModule
                     rsBal = New ADODB.Recordset
                     rsBal = AppGlobals.QueryExecutor.RunSqlQueryReturn(sqlstr, 1)
                     ''' For using the correct OPB ...
-                    StockValuationReport.ProgressCounter = 1
+                    ProgressCounter = 1
                     While Not rsBal.EOF
                         ' Every loop checks reportAbort, and this method sets it True at the end.
                         ' It must therefore be False on entry for any row to be built. Leaving
@@ -103,8 +103,8 @@ Partial Public Class AccRepModule
                         ' The balance query is a single aggregate row. The counter resets for each
                         ' entry date, so the bar reaches 100 on every date instead of tracking the
                         ' date loop.
-                        PrgressBar.Value = (StockValuationReport.ProgressCounter / rsBal.RecordCount) * 100
-                        StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+                        PrgressBar.Value = (ProgressCounter / rsBal.RecordCount) * 100
+                        ProgressCounter = ProgressCounter + 1
                         ReDim ColumnList(4)
                         ColumnList(0) = ""
                         ColumnList(1) = ""
@@ -131,7 +131,7 @@ Partial Public Class AccRepModule
                             ' With "Y", a row is added for every entry date even when the interest
                             ' is zero. Without it, the branch below drops zero-interest rows.
                             If ReportFilters(10) = "Y" Then
-                                If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then ColumnList(0) = StockValuationReport.DatetoString(rsMast.Fields("dated").Value) Else ColumnList(0) = Format(rsMast.Fields("dated").Value, "dd-MM-yyyy")
+                                If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then ColumnList(0) = DatetoString(rsMast.Fields("dated").Value) Else ColumnList(0) = Format(rsMast.Fields("dated").Value, "dd-MM-yyyy")
                                 ColumnList(1) = StockValuationReport.FFub(rsBal.Fields("partybal").Value, Label11)
                                 ColumnList(2) = Days
                                 ' Positive interest goes to the credit column, index 4; anything
@@ -216,7 +216,7 @@ Partial Public Class AccRepModule
                                 ' Zero-interest dates are left out when ReportFilters(10) is not
                                 ' "Y".
                                 If NewInt <> 0 Then
-                                    If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then ColumnList(0) = StockValuationReport.DatetoString(rsMast.Fields("dated").Value) Else ColumnList(0) = Format(rsMast.Fields("dated").Value, "dd-MM-yyyy")
+                                    If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then ColumnList(0) = DatetoString(rsMast.Fields("dated").Value) Else ColumnList(0) = Format(rsMast.Fields("dated").Value, "dd-MM-yyyy")
                                     ColumnList(1) = StockValuationReport.FFub(rsBal.Fields("partybal").Value, Label11)
                                     ColumnList(2) = Days
                                     If NewInt > 0 Then
@@ -276,7 +276,7 @@ Partial Public Class AccRepModule
                             ' both.
                             If ReportFilters(10) = "Y" Then
                                 If NewInt > 0 Then
-                                    If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then ColumnList(0) = StockValuationReport.DatetoString(rsMast.Fields("dated").Value) Else ColumnList(0) = Format(rsMast.Fields("dated").Value, "dd-MM-yyyy")
+                                    If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then ColumnList(0) = DatetoString(rsMast.Fields("dated").Value) Else ColumnList(0) = Format(rsMast.Fields("dated").Value, "dd-MM-yyyy")
                                     ColumnList(1) = StockValuationReport.FFub(rsBal.Fields("partybal").Value, Label11)
                                     ColumnList(2) = Days
                                     If ReportFilters(9) = "Not Reqd" Then
@@ -308,7 +308,7 @@ Partial Public Class AccRepModule
                             Else
                                 If NewInt <> 0 Then
                                     If NewInt > 0 Then
-                                        If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then ColumnList(0) = StockValuationReport.DatetoString(rsMast.Fields("dated").Value) Else ColumnList(0) = Format(rsMast.Fields("dated").Value, "dd-MM-yyyy")
+                                        If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then ColumnList(0) = DatetoString(rsMast.Fields("dated").Value) Else ColumnList(0) = Format(rsMast.Fields("dated").Value, "dd-MM-yyyy")
                                         ColumnList(1) = StockValuationReport.FFub(rsBal.Fields("partybal").Value, Label11)
                                         ColumnList(2) = Days
                                         If ReportFilters(9) = "Not Reqd" Then
@@ -344,7 +344,7 @@ Partial Public Class AccRepModule
                                 ' The Debit filter keeps only negative interest. The amount shows
                                 ' negated, as a positive figure in column 3.
                                 If NewInt < 0 Then
-                                    If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then ColumnList(0) = StockValuationReport.DatetoString(rsMast.Fields("dated").Value) Else ColumnList(0) = Format(rsMast.Fields("dated").Value, "dd-MM-yyyy")
+                                    If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then ColumnList(0) = DatetoString(rsMast.Fields("dated").Value) Else ColumnList(0) = Format(rsMast.Fields("dated").Value, "dd-MM-yyyy")
                                     ColumnList(1) = StockValuationReport.FFub(rsBal.Fields("partybal").Value, Label11)
                                     ColumnList(2) = Days
                                     If ReportFilters(9) = "Not Reqd" Then
@@ -376,7 +376,7 @@ Partial Public Class AccRepModule
                             Else
                                 If NewInt <> 0 Then
                                     If NewInt < 0 Then
-                                        If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then ColumnList(0) = StockValuationReport.DatetoString(rsMast.Fields("dated").Value) Else ColumnList(0) = Format(rsMast.Fields("dated").Value, "dd-MM-yyyy")
+                                        If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then ColumnList(0) = DatetoString(rsMast.Fields("dated").Value) Else ColumnList(0) = Format(rsMast.Fields("dated").Value, "dd-MM-yyyy")
                                         ColumnList(1) = StockValuationReport.FFub(rsBal.Fields("partybal").Value, Label11)
                                         ColumnList(2) = Days
                                         If ReportFilters(9) = "Not Reqd" Then
@@ -424,11 +424,11 @@ Partial Public Class AccRepModule
                 sqlstr = " select v12 as partybal  from master1 where code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 2, 0) & " "
                 rsBal = New ADODB.Recordset
                 rsBal = AppGlobals.QueryExecutor.RunSqlQueryReturn(sqlstr, 1)
-                StockValuationReport.ProgressCounter = 1
+                ProgressCounter = 1
                 While Not rsBal.EOF
                     If StockValuationReport.ReportOptions.reportAbort = True Then Exit Sub
-                    PrgressBar.Value = (StockValuationReport.ProgressCounter / rsBal.RecordCount) * 100
-                    StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+                    PrgressBar.Value = (ProgressCounter / rsBal.RecordCount) * 100
+                    ProgressCounter = ProgressCounter + 1
                     ReDim ColumnList(4)
                     ColumnList(0) = ""
                     ColumnList(1) = ""
@@ -445,7 +445,7 @@ Partial Public Class AccRepModule
                     If ReportFilters(6) = "All" Then
                         ' The only row here is dated at the From date, since the opening balance
                         ' covers the whole period.
-                        If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then ColumnList(0) = StockValuationReport.DatetoString(ReportFilters(3)) Else ColumnList(0) = Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
+                        If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then ColumnList(0) = DatetoString(ReportFilters(3)) Else ColumnList(0) = Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
                         ColumnList(1) = StockValuationReport.FFub(rsBal.Fields("partybal").Value, Label11)
                         ColumnList(2) = Days
                         ' A zero or negative result goes to the debit column, index 3, as in the
@@ -503,7 +503,7 @@ Partial Public Class AccRepModule
                     ElseIf ReportFilters(6) = "Credit" Then
                         ' Only a positive result is listed under the Credit filter.
                         If partyBal > 0 Then
-                            If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then ColumnList(0) = StockValuationReport.DatetoString(ReportFilters(3)) Else ColumnList(0) = Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
+                            If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then ColumnList(0) = DatetoString(ReportFilters(3)) Else ColumnList(0) = Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
                             ColumnList(1) = StockValuationReport.FFub(rsBal.Fields("partybal").Value, Label11)
                             ColumnList(2) = Days
                             If ReportFilters(9) = "Not Reqd" Then
@@ -533,7 +533,7 @@ Partial Public Class AccRepModule
                     ElseIf ReportFilters(6) = "Debit" Then
                         ' Only a negative result is listed under the Debit filter, shown negated.
                         If partyBal < 0 Then
-                            If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then ColumnList(0) = StockValuationReport.DatetoString(ReportFilters(3)) Else ColumnList(0) = Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
+                            If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then ColumnList(0) = DatetoString(ReportFilters(3)) Else ColumnList(0) = Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
                             ColumnList(1) = StockValuationReport.FFub(rsBal.Fields("partybal").Value, Label11)
                             ColumnList(2) = Days
                             If ReportFilters(9) = "Not Reqd" Then
@@ -582,7 +582,7 @@ Partial Public Class AccRepModule
                 Lbl_Header2.Text = "Account Category : " & ReportFilters(2)
             End If
 
-            If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then Lbl_Header3.Text = "From : " + StockValuationReport.DatetoString(ReportFilters(3)) + " To : " + StockValuationReport.DatetoString(ReportFilters(4)) Else Lbl_Header3.Text = "From : " + Format(CDate(ReportFilters(3)), "dd-MM-yyyy") + " To : " + Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
+            If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then Lbl_Header3.Text = "From : " + DatetoString(ReportFilters(3)) + " To : " + DatetoString(ReportFilters(4)) Else Lbl_Header3.Text = "From : " + Format(CDate(ReportFilters(3)), "dd-MM-yyyy") + " To : " + Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
             Lbl_Header4.Text = "Interest Rate : " & ReportFilters(5) & " %"
             If ReportFilters(7) <> 0 Then Lbl_Header5.Text = "Grace Days : " & ReportFilters(7)
             ' Columns depend on ReportFilters(6). Any other value adds no columns and, below, no
@@ -622,12 +622,12 @@ Partial Public Class AccRepModule
             rsMast = New ADODB.Recordset
             rsMast = AppGlobals.QueryExecutor.RunSqlQueryReturn(sqlstr, 1)
             SumInterest = 0
-            StockValuationReport.ProgressCounter = 1
+            ProgressCounter = 1
             While Not rsMast.EOF
                 If StockValuationReport.ReportOptions.reportAbort = True Then Exit Sub
                 ' The bar tracks accounts here, one step per account row from rsMast.
-                PrgressBar.Value = (StockValuationReport.ProgressCounter / rsMast.RecordCount) * 100
-                StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+                PrgressBar.Value = (ProgressCounter / rsMast.RecordCount) * 100
+                ProgressCounter = ProgressCounter + 1
                 ReDim ColumnList(4)
                 ColumnList(0) = ""
                 ColumnList(1) = ""

@@ -62,21 +62,21 @@ Partial Public Class AccRepModule
         ' The results are joined with no separator and a closing -1, so each GetSubGroupCodes
         ' string must be empty or end with a comma. The -1 keeps the IN list valid when every set
         ' is empty.
-        AllAcGroup = "" & StockValuationReport.GetSubGroupCodes(122) & ""
+        AllAcGroup = "" & GetSubGroupCodes(122) & ""
         Dim AllAcGroup1 As String
-        AllAcGroup1 = "" & StockValuationReport.GetSubGroupCodes(123) & ""
+        AllAcGroup1 = "" & GetSubGroupCodes(123) & ""
         Dim AllAcGroup2 As String
-        AllAcGroup2 = "" & StockValuationReport.GetSubGroupCodes(124) & ""
+        AllAcGroup2 = "" & GetSubGroupCodes(124) & ""
         Dim AllAcGroup3 As String
-        AllAcGroup3 = "" & StockValuationReport.GetSubGroupCodes(126) & ""
+        AllAcGroup3 = "" & GetSubGroupCodes(126) & ""
         Dim AllAcGroup4 As String
-        AllAcGroup4 = "" & StockValuationReport.GetSubGroupCodes(125) & ""
+        AllAcGroup4 = "" & GetSubGroupCodes(125) & ""
         Dim AllAcGroup5 As String
-        AllAcGroup5 = "" & StockValuationReport.GetSubGroupCodes(127) & ""
+        AllAcGroup5 = "" & GetSubGroupCodes(127) & ""
         Dim AllAcGroup6 As String
-        AllAcGroup6 = "" & StockValuationReport.GetSubGroupCodes(115) & ""
+        AllAcGroup6 = "" & GetSubGroupCodes(115) & ""
         Dim AllAcGroup7 As String
-        AllAcGroup7 = "" & StockValuationReport.GetSubGroupCodes(108) & ""
+        AllAcGroup7 = "" & GetSubGroupCodes(108) & ""
 
         Dim AllGrpString As String
         AllGrpString = ""
@@ -284,7 +284,7 @@ Partial Public Class AccRepModule
         End If
 
 
-        StockValuationReport.ProgressCounter = 1
+        ProgressCounter = 1
         Dim colcnt As Integer = 0
         Dim ShowthisRow As Boolean = False
         Dim BranchAcc As String
@@ -295,8 +295,8 @@ Partial Public Class AccRepModule
             If StockValuationReport.ReportOptions.reportAbort = True Then Exit Sub
             ' The counter is used before it is raised and starts at 1, so the bar reaches 100 on
             ' the last row. For 4 rows it shows 25, 50, 75, 100.
-            PrgressBar.Value = StockValuationReport.ProgressCounter / rsGrpOpBal.RecordCount * 100
-            StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+            PrgressBar.Value = ProgressCounter / rsGrpOpBal.RecordCount * 100
+            ProgressCounter = ProgressCounter + 1
             Dim OpVal2 As Double = 0
 
             OpVal2 = rsGrpOpBal.Fields("v12").Value

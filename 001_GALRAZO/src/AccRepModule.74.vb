@@ -159,8 +159,8 @@ Partial Public Class AccRepModule
                 dblClosBal = 0
 
                 ' For groups 108 and 109, matched by v55 or by code, the balance runs from
-                ' books start to dtDate. Subgroups are included only when all groups are
-                ' listed.
+                ' books start to dtDate. Subgroups are included only in a primary group's
+                ' balance; when all groups are listed, each shows its own accounts.
                 If (Rs.Fields("v55").Value = 109 Or Rs.Fields("v55").Value = 108) Or (Rs.Fields("code").Value = 109 Or Rs.Fields("code").Value = 108) Then
                     If ReportFilters(3) = "Only Primary Group" Then
                         ' Adding zero days leaves the date unchanged.

@@ -162,7 +162,7 @@ Partial Public Class AccRepModule
         mastrecset = AppGlobals.QueryExecutor.RunSqlQueryReturn(selectcommand, 1)
 
         MastListTotal = 0
-        StockValuationReport.ProgressCounter = 1
+        ProgressCounter = 1
 
         temprecset = New ADODB.Recordset
         secondrecset = New ADODB.Recordset
@@ -244,9 +244,9 @@ Partial Public Class AccRepModule
             ' The counter starts at 1 and advances after use, so the first group reports
             ' 1/RecordCount. An empty group list never enters the loop, so this never divides by
             ' zero.
-            PrgressBar.Value = (CInt((StockValuationReport.ProgressCounter / mastrecset.RecordCount) * 100))
+            PrgressBar.Value = (CInt((ProgressCounter / mastrecset.RecordCount) * 100))
 
-            StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+            ProgressCounter = ProgressCounter + 1
 
             List_Entries(0) = ""
             List_Entries(1) = ""

@@ -125,7 +125,7 @@ Partial Public Class AccRepModule
         Dim RecordCnt As Double
         Dim J As Integer
         RecordCnt = 0
-        StockValuationReport.ProgressCounter = 1
+        ProgressCounter = 1
 
         Dim PrevMasterGrp As New ADODB.Recordset
         Dim PrevMasterAc As New ADODB.Recordset
@@ -154,8 +154,8 @@ Partial Public Class AccRepModule
                 Exit Sub
             End If
             ' ProgressCounter starts at 1, so with 4 top groups the bar reads 25, 50, 75 and 100.
-            PrgressBar.Value = (StockValuationReport.ProgressCounter / TmpRcWork.RecordCount) * 100
-            StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+            PrgressBar.Value = (ProgressCounter / TmpRcWork.RecordCount) * 100
+            ProgressCounter = ProgressCounter + 1
 
             A1(CntMasterVal) = TmpRcWork.Fields("Name").Value
             A(CntMasterVal) = TmpRcWork.Fields("Code").Value
@@ -392,7 +392,7 @@ Partial Public Class AccRepModule
         IsLedger4 = False
         Dim BalanceVal As Double
         BalanceVal = 0
-        StockValuationReport.ProgressCounter = 1
+        ProgressCounter = 1
         Dim IsLedgerbal As Boolean
         IsLedgerbal = False
 
@@ -400,8 +400,8 @@ Partial Public Class AccRepModule
             If StockValuationReport.ReportOptions.reportAbort = True Then
                 Exit Sub
             End If
-            PrgressBar.Value = (StockValuationReport.ProgressCounter / TmpRcWork.RecordCount) * 100
-            StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+            PrgressBar.Value = (ProgressCounter / TmpRcWork.RecordCount) * 100
+            ProgressCounter = ProgressCounter + 1
             IsLedger1 = False
             IsLedger2 = False
             IsLedger3 = False

@@ -107,7 +107,7 @@ Partial Public Class AccRepModule
             End If
 
             Dim Tblstockval As Double = 0
-            StockValuationReport.ProgressCounter = 1
+            ProgressCounter = 1
             ' This must be cleared before any loop starts; otherwise the abort check would end the
             ' load on its first row.
             StockValuationReport.ReportOptions.reportAbort = False
@@ -136,8 +136,8 @@ Partial Public Class AccRepModule
                                 End If
                                 ' Progress is counter over row count. ProgressCounter starts at 1,
                                 ' so with 40 rows the 10th row shows 25 and the last shows 100.
-                                PrgressBar.Value = (StockValuationReport.ProgressCounter / (rsMast.RecordCount)) * 100
-                                StockValuationReport.ProgressCounter += 1
+                                PrgressBar.Value = (ProgressCounter / (rsMast.RecordCount)) * 100
+                                ProgressCounter += 1
                                 TempRow(0) = "" : TempRow(1) = "" : TempRow(2) = "" : TempRow(3) = ""
                                 If rsMast.Fields("mastertype").Value = 1 Then
                                     ' A sub-group with code 115 is not summed from tran2. Each
@@ -322,8 +322,8 @@ Partial Public Class AccRepModule
                                 If StockValuationReport.ReportOptions.reportAbort = True Then
                                     Exit Sub
                                 End If
-                                PrgressBar.Value = (StockValuationReport.ProgressCounter / (rsMast.RecordCount)) * 100
-                                StockValuationReport.ProgressCounter += 1
+                                PrgressBar.Value = (ProgressCounter / (rsMast.RecordCount)) * 100
+                                ProgressCounter += 1
                                 TempRow(0) = "" : TempRow(1) = "" : TempRow(2) = "" : TempRow(3) = ""
                                 If rsMast.Fields("mastertype").Value = 1 Then
                                     sql1 = " select  sum(V12) as OpnVal,sum(tval) as TranVal  from  ( "

@@ -91,12 +91,12 @@ Partial Public Class AccRepModule
         End If
         rsGrp = AppGlobals.QueryExecutor.RunSqlQueryReturn(SQLGroup, 1)
         Dim groupBal As Object = 0
-        StockValuationReport.ProgressCounter = 1
+        ProgressCounter = 1
 
         Do While Not rsGrp.EOF
             If StockValuationReport.ReportOptions.reportAbort Then Exit Sub
-            PrgressBar.Value = CInt((StockValuationReport.ProgressCounter / rsGrp.RecordCount) * 100)
-            StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+            PrgressBar.Value = CInt((ProgressCounter / rsGrp.RecordCount) * 100)
+            ProgressCounter = ProgressCounter + 1
 
             side2(0) = ""
             side2(1) = ""

@@ -144,7 +144,7 @@ Partial Public Class AccRepModule
             CurrentSeriesCode = 9999999
             CurrentVchDate = ""
             CurrentSeriesType = 9999999
-            StockValuationReport.ProgressCounter = 1
+            ProgressCounter = 1
 
             MastList.BeginUpdate()
             Do While TmpTran2.EOF = False
@@ -154,8 +154,8 @@ Partial Public Class AccRepModule
                 ' The counter starts at 1, so the last row gives exactly 100. Row 50 of 200 sets
                 ' 25, and row 1 of 200 gives 0.5, which rounds to 0. With no rows the loop is
                 ' never entered, so a RecordCount of zero is never divided by.
-                PrgressBar.Value = StockValuationReport.ProgressCounter / TmpTran2.RecordCount * 100
-                StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+                PrgressBar.Value = ProgressCounter / TmpTran2.RecordCount * 100
+                ProgressCounter = ProgressCounter + 1
                 ' Clears the columns before each entry. LineValue(0) is the marker column when
                 ' KeyCode is 1 and the date column otherwise.
                 LineValue(0) = ""

@@ -139,7 +139,7 @@ Partial Public Class AccRepModule
         ' Header dates use the company date display when its date type matches DateFormatTag,
         ' otherwise a fixed day-month-year format.
         If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-            Lbl_Header3.Text = "From : " & StockValuationReport.DisplayDate(CDate(ReportFilters(3))) & " To : " & StockValuationReport.DisplayDate(CDate(ReportFilters(4)))
+            Lbl_Header3.Text = "From : " & DisplayDate(CDate(ReportFilters(3))) & " To : " & DisplayDate(CDate(ReportFilters(4)))
         Else
             Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
         End If
@@ -188,7 +188,7 @@ Partial Public Class AccRepModule
         LedRec = New ADODB.Recordset
         ' Starts at 1, so the first row already shows progress and the last row reaches exactly
         ' 100 percent.
-        StockValuationReport.ProgressCounter = 1
+        ProgressCounter = 1
 
         If ReportFilters(6) = "Single Account (Auto)" Then
 
@@ -268,8 +268,8 @@ Partial Public Class AccRepModule
                     End If
                     ' Example with 200 rows: the first row gives 0.5 percent and the last gives
                     ' 100, so the bar must accept values from 0 to 100.
-                    PrgressBar.Value = (StockValuationReport.ProgressCounter / LedRec.RecordCount) * 100
-                    StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+                    PrgressBar.Value = (ProgressCounter / LedRec.RecordCount) * 100
+                    ProgressCounter = ProgressCounter + 1
 
                     ' Reset for each row, so values from the previous voucher never carry into
                     ' this one when the contra query finds nothing.
@@ -610,7 +610,7 @@ Partial Public Class AccRepModule
                     If VchAmt <> 0 Then
                         If Not IsDBNull(LedRec.Fields("dated").Value) Then
                             If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                                lastrowSno(0) = StockValuationReport.DisplayDate(LedRec.Fields("dated").Value)
+                                lastrowSno(0) = DisplayDate(LedRec.Fields("dated").Value)
                             Else
                                 lastrowSno(0) = Format(LedRec.Fields("dated").Value, "dd-MM-yyyy")
                             End If
@@ -1002,8 +1002,8 @@ Partial Public Class AccRepModule
                         If StockValuationReport.ReportOptions.reportAbort = True Then
                             Exit Sub
                         End If
-                        PrgressBar.Value = (StockValuationReport.ProgressCounter / LedRec.RecordCount) * 100
-                        StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+                        PrgressBar.Value = (ProgressCounter / LedRec.RecordCount) * 100
+                        ProgressCounter = ProgressCounter + 1
 
 
                         ' Same deferred-detail rule as the single-account layout: VchCode still
@@ -1280,7 +1280,7 @@ Partial Public Class AccRepModule
                         If VchCode <> LedRec.Fields("vchcode").Value Then
                             If Not IsDBNull(LedRec.Fields("dated").Value) Then
                                 If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                                    lastrowSno(0) = StockValuationReport.DisplayDate(LedRec.Fields("dated").Value)
+                                    lastrowSno(0) = DisplayDate(LedRec.Fields("dated").Value)
                                 Else
                                     lastrowSno(0) = Format(LedRec.Fields("dated").Value, "dd-MM-yyyy")
                                 End If
@@ -1690,4 +1690,855 @@ Partial Public Class AccRepModule
         Debug.Print("End : " & Now)
     End Sub
 
+#Region "Report helpers (trial balances, interest, cost centre and depreciation reports)"
+    ' What these reports call around their rows, each name handing on to the one helper that does
+    ' the step: AppGlobals' ClearReportLabels, ApplyListViewStyle, LoadColumnWidths, FillListValues,
+    ' ShowListTotal, GetSubGroupCodes and GetBranchSeriesCodes, SqlFormatter's FormatCompanyDate,
+    ' NumberToWords' FormatAmount and FormatBalanceDrCr, or the month and balance helpers of
+    ' AccRepModule.vb.
+
+    ''' <summary>
+    ''' The voucher types a report's "Vchtype not in (...)" list names, as OnePartyAccountLedger2
+    ''' lists them by number: the quotations (27, 26) and the indent (31), then the material issue
+    ''' (11), material receipt (4) and stock transfer (5) that the pure-inventory settings leave out.
+    ''' </summary>
+    Private Enum TranType
+        Cr_Debtors = GlobalConstant.PURCHASE_QUOTATION
+        Dr_Creditors = GlobalConstant.SALE_QUOTATION
+        Opening_Stock = GlobalConstant.MATERIAL_ISSUE
+        Closing_Stock = GlobalConstant.MATERIAL_RECEIPT
+        Stk_Transfer = GlobalConstant.STOCK_TRANSFER
+    End Enum
+    Private Enum EnumAcVchType
+        StockHeader = GlobalConstant.PURCHASE_QUOTATION
+        Stock = GlobalConstant.SALE_QUOTATION
+        MaterialIssue = GlobalConstant.MATERIAL_ISSUE
+        MaterialReceipt = GlobalConstant.MATERIAL_RECEIPT
+        StockJournal = GlobalConstant.STOCK_TRANSFER
+    End Enum
+    Private Enum VoucherPostings
+        Sales = GlobalConstant.PURCHASE_QUOTATION
+        StockJournal = GlobalConstant.SALE_QUOTATION
+    End Enum
+    Private Enum InvVoucherPostings
+        MaterialIssue = GlobalConstant.MATERIAL_ISSUE
+        MaterialReceipt = GlobalConstant.MATERIAL_RECEIPT
+        Stock_Transfer = GlobalConstant.STOCK_TRANSFER
+    End Enum
+    ''' <summary>What the trial balance joins its group code lists with: nothing, as "" elsewhere.</summary>
+    Private NotInheritable Class L
+        Public Const RepV As String = ""
+    End Class
+
+    Private Sub makeBlank(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Select_To_Print(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ResetAllLable(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearAllHeaderFooterText(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub stockHeadings(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub InitializeLabels(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Clear_Report_Header_Footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub BlankLables(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Populate_Header_Footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Init_ReportCaption(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub remheadings(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub DefineReportHDFRLabels(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub DisplayFixedHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub resetTotalFooters(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub initHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ShowReportHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Clear_ReportHead(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub AccReport_ShowHide_Footer_Headers_MainForm(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub FooterLableVisible(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Refresh_all_Btn_in_Report(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearFooterHeadLbl(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Heading_All_Done_old(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub FillReportHeading(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub RepDesign(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub AssignFooterValues(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ReportLableUpdate(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub intialise_Header_Footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub BlankTotalFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub AddReportHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub AddHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearHeaderFooterLables(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+
+    Private Sub SetColumnsTextAlignmentBasedOnFormatType(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub FitColumnsToSize(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub CheckBoxAdd(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub AutoColumnWidth(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub AddCodeColumn(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub ChkForTrialView(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub ReportRangeColumnCenter(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub List_Formatting(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub setSortableColumns(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+
+    Private Sub SetColumnSizeToViewPort(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SetListViewLayout(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadMaster_Grp_Trial(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub reportregularmast(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub PrepareReportTemplate(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub AccountprvRefresh(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub setheaderdetailsSavedBalFormat(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub AdjustReportListView(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SetColumnVisibilty(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub AccReportView(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SearchListView(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub AddColumnHeadingsOrder(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub CreateReportMenuHeader(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub Chk_Active_RepView(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub report_Formating(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub rptsetReportView(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub funcListViewHeader_Ended(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadListviewHeadingPositions(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadSettings(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub save1stcolumn(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub RefreshGridFromXMLConfig(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadSettings_Header_SplitWidth(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub Load_Grid_Filters(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadListView(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub VISIBLE_FALSE_COLUMNS(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub Fill_TrialBalList(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub MastList_Define(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub fillGST_Segment(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub OpenCustomLayoutA2(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadUserSettings(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub CFOpenRecordReportColumns(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+
+    Private Sub List_EntryItems(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub PutToList(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub AccReport_Add_Acc_List_Difference(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub AddToMastList(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub DisplayInGrid(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub AddRowToList(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub AddItemsToGrid(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub Add2LstV(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub DrillDown_Field_Removal(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+
+    Private Function SetGroup(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function CalculateFooterTotals(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function AccReportFooterTotal(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function AutoalignSubTotals(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function ChkFooter_Values(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function Calculate_Total(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function Get_EnterList(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function ThrowTotalToListview(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function CF_TotalFooter(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+
+    Private Function SubGroupCodes(ByVal GroupCode As Long) As String
+        Return GetSubGroupCodes(GroupCode)
+    End Function
+    Private Function GrpCloseGrpBal(ByVal GroupCode As Long) As String
+        Return GetSubGroupCodes(GroupCode)
+    End Function
+    Private Function CodeToString(ByVal GroupCode As Long) As String
+        Return GetSubGroupCodes(GroupCode)
+    End Function
+    Private Function Get_MastName_Alias(ByVal GroupCode As Long) As String
+        Return GetSubGroupCodes(GroupCode)
+    End Function
+    Private Function getpid(ByVal GroupCode As Long) As String
+        Return GetSubGroupCodes(GroupCode)
+    End Function
+    Private Function getAcName(ByVal GroupCode As Long) As String
+        Return GetSubGroupCodes(GroupCode)
+    End Function
+    Private Function GetGroupCodes(ByVal GroupCode As Long) As String
+        Return GetSubGroupCodes(GroupCode)
+    End Function
+    Private Function MasterNameToCode(ByVal GroupCode As Long) As String
+        Return GetSubGroupCodes(GroupCode)
+    End Function
+    Private Function Get_All_SubParentCodes(ByVal GroupCode As Long) As String
+        Return GetSubGroupCodes(GroupCode)
+    End Function
+    Private Function GroupShowReportF4(ByVal GroupCode As Long) As String
+        Return GetSubGroupCodes(GroupCode)
+    End Function
+    Private Function GetTReportTitleName(ByVal GroupCode As Long) As String
+        Return GetSubGroupCodes(GroupCode)
+    End Function
+    Private Function cl(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function funGetAccountGroupCode(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function Disp_Data3(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function MasterList(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function getAllParentgroups(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function getGrpName(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function CompTxt(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function GroupList(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function GetGrpMasterCode(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function GetChildGrpQueryFromParents(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function BranchMultiSelect(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
+        Return GetBranchSeriesCodes(BranchName, IsGroup)
+    End Function
+    ' Material centre and item groups by name, as the stock reports take them.
+    Private Function GroupNameMCList(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function MaterialCenter(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function StockGroup(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetGroupStockValuation(ByVal GroupCode As Double, ByVal ChkFrom As Integer, ByRef ReportFilters As ArrayList) As String
+        Return GetStockValuation(GroupCode, ChkFrom, ReportFilters)
+    End Function
+
+    Private Function Dec2(ByVal Amount As Double, ByVal Caption As Label) As String
+        Return FormatBalanceDrCr(Amount, Caption)
+    End Function
+    Private Function GetAmntWithSymb(ByVal Amount As Double, ByVal Caption As Label) As String
+        Return FormatBalanceDrCr(Amount, Caption)
+    End Function
+    Private Function curreny(ByVal Amount As Double, ByVal Caption As Label) As String
+        Return FormatBalanceDrCr(Amount, Caption)
+    End Function
+    Private Function FormatBalance(ByVal Amount As Double, ByVal Caption As Label) As String
+        Return FormatBalanceDrCr(Amount, Caption)
+    End Function
+    Private Function FCur(ByVal Amount As Double, ByVal Caption As Label) As String
+        Return FormatBalanceDrCr(Amount, Caption)
+    End Function
+    Private Function DisplayDrCr(ByVal Amount As Double, ByVal Caption As Label) As String
+        Return FormatBalanceDrCr(Amount, Caption)
+    End Function
+    Private Function UpdateDoubleValues(ByVal Amount As Double, ByVal Caption As Label) As String
+        Return FormatBalanceDrCr(Amount, Caption)
+    End Function
+    Private Function CheckForNegativeBalance(ByVal Amount As Double, ByVal Caption As Label) As String
+        Return FormatBalanceDrCr(Amount, Caption)
+    End Function
+    Private Function AmtDisplay(ByVal Amount As Double, ByVal Decimals As Double) As String
+        Return FormatAmount(Amount, Decimals)
+    End Function
+    Private Function ConvQty2Others(ByVal Amount As Double, ByVal Decimals As Double) As String
+        Return FormatAmount(Amount, Decimals)
+    End Function
+    Private Function updateDateField(ByVal Value As Date) As String
+        Return FormatCompanyDate(Value)
+    End Function
+    Private Function BritishDatedisplay(ByVal Value As Date) As String
+        Return FormatCompanyDate(Value)
+    End Function
+    Private Function indian_date(ByVal Value As Date) As String
+        Return FormatCompanyDate(Value)
+    End Function
+    Private Function convDateEnglish(ByVal Value As Date) As String
+        Return FormatCompanyDate(Value)
+    End Function
+    Private Function convertToOtherCal(ByVal Value As Date) As String
+        Return FormatCompanyDate(Value)
+    End Function
+    Private Function Datetoproduction(ByVal Value As Date) As String
+        Return FormatCompanyDate(Value)
+    End Function
+    Private Function DateToStringBs(ByVal Value As Date) As String
+        Return FormatCompanyDate(Value)
+    End Function
+    Private Function getFreeNonReservedDate(ByVal Value As Date) As String
+        Return FormatCompanyDate(Value)
+    End Function
+    Private Function ConvOrgDate2Others(ByVal Value As Date) As String
+        Return FormatCompanyDate(Value)
+    End Function
+    Private Function GetSsaDate(ByVal Value As Date) As String
+        Return FormatCompanyDate(Value)
+    End Function
+    Private Function dtos(ByVal Value As Date) As String
+        Return FormatCompanyDate(Value)
+    End Function
+    Private Function ConvDateEngtoDES(ByVal Value As Date) As String
+        Return FormatCompanyDate(Value)
+    End Function
+    Private Function cvror(ByVal Value As Date) As String
+        Return FormatCompanyDate(Value)
+    End Function
+    Private Function Date2Sitdet(ByVal Value As Date) As String
+        Return FormatCompanyDate(Value)
+    End Function
+    Private Function ConvDateToMN1(ByVal Value As Date) As String
+        Return FormatCompanyDate(Value)
+    End Function
+    Private Function ConvRomanDateToNepali(ByVal Value As Date) As String
+        Return FormatCompanyDate(Value)
+    End Function
+    Private Function isToDate(ByVal Value As Date) As String
+        Return FormatCompanyDate(Value)
+    End Function
+    Private Function BSDateString(ByVal Value As Date) As String
+        Return FormatCompanyDate(Value)
+    End Function
+    Private Function MIS_Date(ByVal Value As Date) As String
+        Return FormatCompanyDate(Value)
+    End Function
+    Private Function FormatShortDateString(ByVal Value As Date) As String
+        Return FormatCompanyDate(Value)
+    End Function
+
+    ' The financial year's first day as dd-MM-yyyy (ReportFromDateText): the reports count the
+    ' accounts' opening balances only when the books start on it, the depreciation charts count
+    ' their days from it, and a drill-down to a ledger starts there.
+    Private Function GetYearStartDateText() As String
+        Return ReportFromDateText()
+    End Function
+    Private Function GetSQLformat() As String
+        Return ReportFromDateText()
+    End Function
+    Private Function GetBooksFromDateText() As String
+        Return ReportFromDateText()
+    End Function
+    Private Function getFinFromDt() As String
+        Return ReportFromDateText()
+    End Function
+    Private Function GetReportFromDateText() As String
+        Return ReportFromDateText()
+    End Function
+    Private Function GetFinancialYearFrom() As String
+        Return ReportFromDateText()
+    End Function
+    Private Function GetTodayDate() As String
+        Return ReportFromDateText()
+    End Function
+    Private Function CompDate() As String
+        Return ReportFromDateText()
+    End Function
+    Private Function fn_FindOpeningDate() As String
+        Return ReportFromDateText()
+    End Function
+    Private Function GetStartDate_old(ByVal Value As String) As String
+        Return ReportFromDateText()
+    End Function
+    Private Function stod(ByVal Value As String) As String
+        Return ReportFromDateText()
+    End Function
+    Private Function LoadOtherCurrencyLedger(ByVal Value As String) As String
+        Return ReportFromDateText()
+    End Function
+
+    ' A month of the financial year named in the filters (FyMonthStart): the day before its first
+    ' day, its first day, its last day and the first day of the month after it.
+    Private Function MonthFromDate(ByVal Month As Object) As Date
+        Return AccInt_Format(Month)
+    End Function
+    Private Function ToMonthStartDate(ByVal Month As Object) As Date
+        Return AccInt_Format(Month)
+    End Function
+    Private Function GetMonthOpeningDate(ByVal Month As Object) As Date
+        Return AccInt_Format(Month)
+    End Function
+    Private Function MthCsFrom(ByVal Month As Object) As Date
+        Return AccInt_Format(Month)
+    End Function
+    Private Function MthCsPLFrom(ByVal Month As Object) As Date
+        Return AccInt_Format(Month)
+    End Function
+    Private Function GetMonthFirstDate(ByVal Month As Object) As Date
+        Return FyMonthStart(Month)
+    End Function
+    Private Function Mn1ToDate(ByVal Month As Object) As Date
+        Return FyMonthStart(Month)
+    End Function
+    Private Function DD_MM_YYYY(ByVal Month As Object) As Date
+        Return FyMonthStart(Month)
+    End Function
+    Private Function MonthToDate(ByVal Month As Object) As Date
+        Return ReportIndStringtoDateFormat(Month)
+    End Function
+    Private Function ToMonthEndDate(ByVal Month As Object) As Date
+        Return ReportIndStringtoDateFormat(Month)
+    End Function
+    Private Function GetMonthClosingDate(ByVal Month As Object) As Date
+        Return ReportIndStringtoDateFormat(Month)
+    End Function
+    Private Function GetMonthLastDate(ByVal Month As Object) As Date
+        Return ReportIndStringtoDateFormat(Month)
+    End Function
+    Private Function Mn1ToClosingDate(ByVal Month As Object) As Date
+        Return ReportIndStringtoDateFormat(Month)
+    End Function
+    Private Function MthCePLTo(ByVal Month As Object) As Date
+        Return ReportIndStringtoDateFormat(Month)
+    End Function
+    Private Function MM_DD_YYYY(ByVal Month As Object) As Date
+        Return ReportStringtoDateFormat(Month)
+    End Function
+    Private Function MthCEFrombck(ByVal Month As Object) As Date
+        Return ReportStringtoDateFormat(Month)
+    End Function
+    Private Function BS2AD(ByVal Value As Date) As Date
+        Return CalenderStringToDate(Value)
+    End Function
+    Private Function ConvertCharDateToMonth_Numerical_DDMMYY(ByVal Month As Object) As Integer
+        Return DateMonth(Month)
+    End Function
+    Private Function ConvertCharDatToMonth_Numerical_YYYYMMDD(ByVal Month As Object) As Integer
+        Return DateMonth(Month)
+    End Function
+    Private Function Get_FCMonthName(ByVal Month As Object) As Integer
+        Return DateMonth(Month)
+    End Function
+    Private Function MonthToNepali(ByVal Month As Object) As Integer
+        Return DateMonth(Month)
+    End Function
+    Private Function MonthNameIntLatterConvert(ByVal MonthNo As Integer, Optional ByVal Abbreviate As Boolean = False) As String
+        Return Full_date_month(MonthNo, Abbreviate)
+    End Function
+    Private Function DtmToCharMonthfiltr(ByVal MonthNo As Integer, Optional ByVal Abbreviate As Boolean = False) As String
+        Return Full_date_month(MonthNo, Abbreviate)
+    End Function
+    Private Function NepaliMonthName(ByVal MonthNo As Integer) As String
+        Return Full_Month(MonthNo)
+    End Function
+    Private Function Format_Month(ByVal MonthNo As Integer) As String
+        Return Full_Month(MonthNo)
+    End Function
+    ''' <summary>The month at position Index of the financial year's month numbers.</summary>
+    Private Function GetMonthFromArray(ByVal Months() As Integer, ByVal Index As Integer) As Integer
+        Return Months(Index)
+    End Function
+    Private Function ConvertOpposte_CharToDate_DDMMYY(ByVal Month As Object) As Date
+        Return FyMonthStart(Month)
+    End Function
+    Private Function ConvertOpposte_CharToDateOther(ByVal Month As Object) As Date
+        Return ReportStringtoDateFormat(Month)
+    End Function
+    Private Function ConvertCharToDate_FromText(ByVal Month As Object) As String
+        Return Full_Date(Month)
+    End Function
+    Private Function ConvertCharToDate_ToText(ByVal Month As Object) As String
+        Return Full_EndDate(Month)
+    End Function
+    Private Function GetDateRangeFilter(ByVal FromMonth As Object, ByVal ToMonth As Object) As String
+        Return Full_DateFilter(FromMonth, ToMonth)
+    End Function
+
+    ' The balances of an account or of an account group with every group under it, as
+    ' "closing;opening;credit;debit" (AccountBalances).
+    Private Function OpenClose(ByVal Code As Long, ByVal ToDate As Date, ByVal ParentGrp As Long, ByVal WithOpening As Boolean, ByVal FromDate As Date) As String
+        Return AccountBalances(Code, ToDate, WithOpening, FromDate, False)
+    End Function
+    Private Function AccountValue(ByVal Code As Long, ByVal ToDate As Date, ByVal ParentGrp As Long, ByVal WithOpening As Boolean, ByVal FromDate As Date) As String
+        Return AccountBalances(Code, ToDate, WithOpening, FromDate, False)
+    End Function
+    Private Function Groupvalue(ByVal Code As Long, ByVal ToDate As Date, ByVal ParentGrp As Long, ByVal WithOpening As Boolean, ByVal FromDate As Date) As String
+        Return AccountBalances(Code, ToDate, WithOpening, FromDate, True)
+    End Function
+    ''' <summary>
+    ''' The balances as on AsOn of group Code (CheckBalance) or of account Code (CheckBalance_Group),
+    ''' the opening balance in: the tree trial balance lists closing balances.
+    ''' </summary>
+    Private Function CheckBalance(ByVal Code As Long, ByVal AsOn As Date, ByVal WithOpening As Boolean, ByVal FromDate As Date) As String
+        Return AccountBalances(Code, AsOn, True, AsOn, True)
+    End Function
+    Private Function CheckBalance_Group(ByVal Code As Long, ByVal AsOn As Date, ByVal ParentGrp As Long, ByVal WithOpening As Boolean, ByVal FromDate As Date) As String
+        Return AccountBalances(Code, AsOn, True, AsOn, False)
+    End Function
+    ''' <summary>
+    ''' The balance of account Code, or with IsGroup of group Code: as on ToDate when FromDate is
+    ''' Nothing, else the movement from FromDate to ToDate alone (credit less debit), as the profit
+    ''' and loss groups (v55 108, 109) count theirs. Credit balances are above zero.
+    ''' </summary>
+    Friend Shared Function LedgerBalance(ByVal Code As Long, ByVal FromDate As Date, ByVal ToDate As Date, ByVal IsGroup As Boolean) As Double
+        Dim Parts() As String
+        If FromDate = Nothing Then
+            Parts = Split(New AccRepModule().AccountBalances(Code, ToDate, True, ToDate, IsGroup), ";")
+            Return CDbl(Parts(0))
+        End If
+        Parts = Split(New AccRepModule().AccountBalances(Code, ToDate, False, FromDate, IsGroup), ";")
+        Return CDbl(Parts(2)) - CDbl(Parts(3))
+    End Function
+    Friend Shared Function LedgerBalances(ByVal Code As Long, ByVal ToDate As Date, ByVal WithOpening As Boolean, ByVal FromDate As Date, ByVal IsGroup As Boolean) As String
+        Return New AccRepModule().AccountBalances(Code, ToDate, WithOpening, FromDate, IsGroup)
+    End Function
+    ''' <summary>
+    ''' The balance of the accounts directly under group Code, each as LedgerBalance counts it:
+    ''' the grouped trial balance listing every group shows each group's own accounts only, so
+    ''' that no account is counted under two rows.
+    ''' </summary>
+    Private Function GroupOwnAccountsBalance(ByVal Code As Long, ByVal FromDate As Date, ByVal ToDate As Date) As Double
+        Dim Total As Double = 0
+        Dim rs As ADODB.Recordset = AccountingVoucherUDT.RunParamQuery("SELECT Code FROM Master1 WHERE MasterType = 2 AND ParentGrp = ?", New Object() {Code})
+        Do Until rs.EOF
+            Total = Total + LedgerBalance(rs.Fields("Code").Value, FromDate, ToDate, False)
+            rs.MoveNext()
+        Loop
+        Return Total
+    End Function
+    ' A primary group's balance takes in the groups under it (GetGrpTotalBal, GetAsOnBalGroups);
+    ' a group listed with all the others takes its own accounts.
+    Private Function GetGrpTotalBal(ByVal Code As Long, ByVal FromDate As Date, ByVal ToDate As Date) As Double
+        Return LedgerBalance(Code, FromDate, ToDate, True)
+    End Function
+    Private Function GetGrpTotalBalWithSubGrp(ByVal Code As Long, ByVal FromDate As Date, ByVal ToDate As Date) As Double
+        Return GroupOwnAccountsBalance(Code, FromDate, ToDate)
+    End Function
+    Private Function GetAsOnBalGroups(ByVal Code As Long, ByVal AsOn As Date) As Double
+        Return LedgerBalance(Code, Nothing, AsOn, True)
+    End Function
+    Private Function GetClosingDrCrBalWithInSubGroup(ByVal Code As Long, ByVal AsOn As Date) As Double
+        Return GroupOwnAccountsBalance(Code, Nothing, AsOn)
+    End Function
+
+    ''' <summary>The ledger of the account the ledger window names in another way than "ONE".</summary>
+    Private Sub FillLedgerReport(ByRef LableHading As Label, ByRef Label11 As Label, ByVal PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        OnePartyAccountLedger2(LableHading, Label11, PrgressBar, MastList, ReportFilters, Throw_Total_Footer, Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, SelectedMaster, RefreshReport, ReportReload)
+    End Sub
+#End Region
+
 End Class
+
+''' <summary>
+''' The names the account reports above reach through ReportHelper (GALRAZO). Each hands on to the
+''' helper that does the step, as in AccRepModule.vb.
+''' </summary>
+Partial Module StockValuationReport
+    ''' <summary>The report globals (ReportOptions) under the name the cash and bank book uses.</summary>
+    Public ReadOnly tp As New ReportOptions
+    ''' <summary>The row counter a report steps its progress bar by, under another name.</summary>
+    Public Property tmpCntr As Long
+        Get
+            Return AppGlobals.ProgressCounter
+        End Get
+        Set(ByVal Value As Long)
+            AppGlobals.ProgressCounter = Value
+        End Set
+    End Property
+    Public Sub ReportFormatCreator(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub aa(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub FilterHead(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub DisplayDateType(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub FrameVisibility(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub assignheading(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub envelopline(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub ClearAllReportHeaders(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub List_DoFrmting(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Public Sub SetDoubleBuffers(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Public Sub ApplyColumnWidths(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Public Sub SetColumHeaderText(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Public Sub af(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Public Sub LBreportlayout(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Public Sub ReportLayoutAppliedOrder(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Public Sub resetList(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Public Sub FetchFromDB(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Public Sub FormatListview(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Public Sub AddSubTotalRow(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Public Function setFooterValue(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Public Function AccountDrCrTotDiff(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Public Function mastercode1(ByVal GroupCode As Long) As String
+        Return GetSubGroupCodes(GroupCode)
+    End Function
+    Public Function AG(ByVal GroupCode As Long) As String
+        Return GetSubGroupCodes(GroupCode)
+    End Function
+    Public Function FetchIndirectExpGrp(ByVal GroupCode As Long) As String
+        Return GetSubGroupCodes(GroupCode)
+    End Function
+    Public Function Remove_Last_Character_Pass_Departmentcode(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Public Function removeGrpc_SundryDb(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Public Function GetSeriesCodeList(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
+        Return GetBranchSeriesCodes(BranchName, IsGroup)
+    End Function
+    Public Function ah(ByVal Amount As Double, ByVal Caption As Label) As String
+        Return FormatBalanceDrCr(Amount, Caption)
+    End Function
+    Public Function AccountRepLoadCrDr(ByVal Amount As Double, ByVal Caption As Label) As String
+        Return FormatBalanceDrCr(Amount, Caption)
+    End Function
+    Public Function ReportBalance(ByVal Amount As Double, ByVal Caption As Label) As String
+        Return FormatBalanceDrCr(Amount, Caption)
+    End Function
+    Public Function dspDate1(ByVal Value As Date) As String
+        Return FormatCompanyDate(Value)
+    End Function
+    Public Function ReportDateFormat(ByVal Value As Date) As String
+        Return FormatCompanyDate(Value)
+    End Function
+    Public Function StrDate(ByVal Value As Date) As String
+        Return FormatCompanyDate(Value)
+    End Function
+    Public Function CalDateLabeling(ByVal Value As Date) As String
+        Return FormatCompanyDate(Value)
+    End Function
+    Public Function ShortDateText(ByVal Value As Date) As String
+        Return FormatCompanyDate(Value)
+    End Function
+    Public Function TodayDateText() As String
+        Return CurrentDateString()
+    End Function
+    ''' <summary>The first day of a month of the financial year, and of the month after it (conDate).</summary>
+    Public Function CheckDateFormate(ByVal Month As Object) As Date
+        Return conDate(Month)
+    End Function
+    Public Function CheckEndDateFormate(ByVal Month As Object) As Date
+        Return conDate(Month).AddMonths(1)
+    End Function
+    ''' <summary>
+    ''' The balances of group Code (ClosingAmount) or account Code (GroupClosing) as
+    ''' "closing;opening;credit;debit", and one balance of a group (Trialbalance as on a date,
+    ''' closingAmt its movement over a period) or of an account (Trialbalancegroup,
+    ''' closingAmtgroupsearch): AccRepModule.LedgerBalance.
+    ''' </summary>
+    Public Function ClosingAmount(ByVal Code As Long, ByVal ToDate As Date, ByVal WithOpening As Boolean, ByVal FromDate As Date) As String
+        Return AccRepModule.LedgerBalances(Code, ToDate, WithOpening, FromDate, True)
+    End Function
+    Public Function GroupClosing(ByVal Code As Long, ByVal ToDate As Date, ByVal ParentGrp As Long, ByVal WithOpening As Boolean, ByVal FromDate As Date) As String
+        Return AccRepModule.LedgerBalances(Code, ToDate, WithOpening, FromDate, False)
+    End Function
+    Public Function closingAmt(ByVal Code As Long, ByVal FromDate As Date, ByVal ToDate As Date) As Double
+        Return AccRepModule.LedgerBalance(Code, FromDate, ToDate, True)
+    End Function
+    Public Function Trialbalance(ByVal Code As Long, ByVal AsOn As Date) As Double
+        Return AccRepModule.LedgerBalance(Code, Nothing, AsOn, True)
+    End Function
+    Public Function closingAmtgroupsearch(ByVal Code As Long, ByVal FromDate As Date, ByVal ToDate As Date) As Double
+        Return AccRepModule.LedgerBalance(Code, FromDate, ToDate, False)
+    End Function
+    Public Function Trialbalancegroup(ByVal Code As Long, ByVal AsOn As Date) As Double
+        Return AccRepModule.LedgerBalance(Code, Nothing, AsOn, False)
+    End Function
+End Module
+

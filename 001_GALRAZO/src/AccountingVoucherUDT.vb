@@ -488,21 +488,24 @@ Public Class AccountingVoucherUDT
     ''' <summary>
     ''' Saves a whole accounting voucher and returns its Vchcode: the header through
     ''' SetReGeneratevchDetails, each line of UdtTranBodyDetails as a ledger posting in tran2
-    ''' (TranType 0, v3 and v8 credit positive) and each bill of udtMasterOpnDetails into
-    ''' MasterOpening. A Vchcode above zero replaces that voucher, unless MasterService.RistrictRefModify
+    ''' (TranType 0, v3 and v8 credit positive, the debit in v1 and v6, the credit in v2 and v7)
+    ''' and each bill of udtMasterOpnDetails into MasterOpening. A Vchcode above zero replaces that voucher, unless MasterService.RistrictRefModify
     ''' refuses it (thrown with its message); zero takes the next free code.
     ''' An adjusting bill with no RefCode takes the code of the account's new reference of that RefNo.
+    ''' The ledger balances follow (RecalculateBalance.UpdateLedgers).
     ''' </summary>
     Public Function SetAccvchDetails(ByVal AccVch As udtAccountingVch, ByVal Vchtype As Integer, ByVal CurrentUser As String, Optional ByRef BooksFrom_Roman As Date = Nothing, Optional ByRef CurrentFinYear As Date = Nothing) As Long
         Dim Amt As Double
         Dim RefCode As Long
         Dim rs As Recordset
         Dim RefusedMsg As String
+        Dim Touched As New Dictionary(Of Long, Date)
 
         If AccVch.Vchcode > 0 Then
             ' A voucher whose references another voucher has adjusted stays as it is.
             RefusedMsg = AppGlobals.MasterData.RistrictRefModify(AccVch.Vchcode)
             If RefusedMsg <> "" Then Throw New InvalidOperationException(RefusedMsg)
+            AppGlobals.BalanceRecalculator.LedgerMasters(AccVch.Vchcode, Touched)
             For Each Tbl As String In New String() {"Tran1", "Tran2", "MasterOpening"}
                 RunParamQuery("DELETE FROM " & Tbl & " WHERE VchCode = ?", New Object() {AccVch.Vchcode})
             Next
@@ -517,7 +520,7 @@ Public Class AccountingVoucherUDT
                     Amt = Line.CreditAmt - Line.DebitAmt
                     SaveRow("Tran2", New Object() {"SeriesCode", AccVch.SeriesCode, "Dated", ParamDate(AccVch.VchDate), "ClrVch", Line.ClrVch, "ClrDated", ParamDate(Line.ClrDate), "VchType", Vchtype, "VchCode", AccVch.Vchcode,
                             "TranType", 0, "SrNo", Line.SrNo, "VchNo", "" & AccVch.VchNo, "Mastercode1", Line.Mastercode1, "Mastercode2", Line.Mastercode2, "Narration1", "" & Line.Narration,
-                            "V3", Amt, "V4", Line.InstType, "V8", Amt, "V9", Line.Saleman1, "V10", Line.Saleman2, "V11", Line.Saleman3, "V17", Line.SubAccount,
+                            "V1", Math.Max(-Amt, 0), "V2", Math.Max(Amt, 0), "V6", Math.Max(-Amt, 0), "V7", Math.Max(Amt, 0), "V3", Amt, "V4", Line.InstType, "V8", Amt, "V9", Line.Saleman1, "V10", Line.Saleman2, "V11", Line.Saleman3, "V17", Line.SubAccount,
                             "T1", "" & Line.TransactionType, "T2", "" & Line.InstNo, "NepaliDate", "" & Line.NepaliDate, "NepaliFY", "" & Line.NepaliFY})
                 End If
             Next
@@ -541,6 +544,7 @@ Public Class AccountingVoucherUDT
                 End If
             Next
         End If
+        AppGlobals.BalanceRecalculator.UpdateLedgers(AppGlobals.BalanceRecalculator.LedgerMasters(AccVch.Vchcode, Touched))
         SaveAfterVchcode = AccVch.Vchcode
         Return AccVch.Vchcode
     End Function

@@ -13,6 +13,8 @@ Partial Public Class AdvInvRepModule
     ''' rows and parameters. Throw_Total_Footer is indexed by column position.
     ''' </summary>
     Public Sub loadGatePassStatement(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim CurrentParameterGroup As ConfigurationInfo.udtInvParameterSetting
+        Dim ReportProgressCount As Long
         Dim para1EnableFlag As Boolean, para2EnableFlag As Boolean, para3EnableFlag As Boolean, para4EnableFlag As Boolean, para5EnableFlag As Boolean, para6EnableFlag As Boolean, para7EnableFlag As Boolean, para8EnableFlag As Boolean, para9EnableFlag As Boolean, para10EnableFlag As Boolean, para11EnableFlag As Boolean, para12EnableFlag As Boolean
 
         ' A second call with RefreshReport checked and ReportReload already set skips the rebuild

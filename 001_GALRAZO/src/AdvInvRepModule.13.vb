@@ -15,6 +15,7 @@ Partial Public Class AdvInvRepModule
     ''' reference numbers. Throw_Total_Footer is indexed by column position.
     ''' </summary>
     Sub loadIndentwiseStatementReport(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpcnt As Long
         ' When RefreshReport is checked and a report has already been loaded, nothing is loaded.
         ' The call only sets the same flags as the end of a normal run and hides the progress bar.
         ' ReportReload stays True, so the caller must reset it to force a reload.
@@ -35,6 +36,7 @@ Partial Public Class AdvInvRepModule
         Dim Paraapplicable9 As Boolean, Paraapplicable10 As Boolean
         Dim Paraapplicable11 As Boolean, Paraapplicable12 As Boolean
         Dim parentMgrpCode As Long, ParamConfigDetails As MasterConfig.udtMasterItemGrp
+        Dim ParaConfig As ConfigurationInfo.udtInvParameterSetting
         LableHading.Text = "Indent Statement"
         MastList.Items.Clear()
         MastList.Columns.Clear()

@@ -17,6 +17,7 @@ Partial Public Class AdvInvRepModule
                                         ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, _
                                         ByRef SelectedMaster() As String, _
                                         ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim templecnt As Long
 
         ' A second call while a load is marked in progress only requests an abort. The row loops
         ' check reportAbort on every record and stop. DoEvents lets the form process pending

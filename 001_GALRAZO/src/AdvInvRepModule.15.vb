@@ -3,6 +3,7 @@ Imports BL
 
 Partial Public Class AdvInvRepModule
     Public Sub loadVoucherWisePackingStatus(ByRef LableHading As Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As System.String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As System.String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim LedCnt As Long
         ' When refresh is ticked and a load has already run, this call acts as a stop: it raises
         ' the abort flag and hides the progress bar instead of querying again.
         If RefreshReport.Checked = True And ReportReload = True Then

@@ -9,6 +9,7 @@ Partial Public Class AdvInvRepModule
     ''' Throw_Total_Footer collects running totals by column index.
     ''' </summary>
     Sub loadVoucherWisePackingStatement(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim TotRecords As Long
         Dim OldVchCode As Long
         ' When Refresh is ticked and a report has already been loaded, this call stops the
         ' running build instead of starting a new one. It raises the abort flag that the row

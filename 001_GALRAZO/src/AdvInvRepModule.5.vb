@@ -8,6 +8,7 @@ Partial Public Class AdvInvRepModule
     ''' as "Y", "ONE" or "Alternate".
     ''' </summary>
     Public Sub Loadjob_work_statementfg(ByRef LableHading As Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportRowNo As Long
         Dim M1 As MasterConfig.udtMasterItemGrp
         Dim Sqlstring As String
         Dim FinishedVar As Integer

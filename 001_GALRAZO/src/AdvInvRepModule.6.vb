@@ -7,6 +7,7 @@ Partial Public Class AdvInvRepModule
     ''' to Throw_Total_Footer(5) and the Adj. Qty total to Throw_Total_Footer(6).
     ''' </summary>
     Public Sub loadWeighBridgeInlist_OnEnter(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim count As Long
         ' The first call sets ReportReload. A later call with Refresh checked skips the rebuild
         ' and only runs the closing steps at extractInList.
         If RefreshReport.Checked And ReportReload = True Then

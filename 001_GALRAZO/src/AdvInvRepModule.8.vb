@@ -4,6 +4,7 @@ Partial Public Class AdvInvRepModule
     '* [Local] Sub LoadPendingGatePassIn List
     '* [Purpose] To Load Gate Pass Statement  
     Public Sub loadPendingGatePassInlist_OnEnter(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer As String(), ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster As String(), ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim rowcnt As Long
 
         ' A second entry while the refresh box is ticked and a load has already started does not
         ' reload. It sets the abort flag so a running load stops, and jumps straight to the

@@ -11,6 +11,7 @@ Partial Public Class AdvInvRepModule
     ''' flag, 11 item display.
     ''' </summary>
     Public Sub loadPendingGatePassInlist(ByRef LableHading As Windows.Forms.Label, ByRef PrgressBar As ProgressBar, ByRef MastList As Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer As String(), ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster As String(), ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportRowCounter As Long
 
         ' When refresh is ticked and a load has already run, nothing is rebuilt; only the abort
         ' flags and progress bar are reset. The other branch sets ReportReload so the next such
@@ -86,8 +87,8 @@ Partial Public Class AdvInvRepModule
             ' null adj fields.
             qstr = qstr & "  from (VchItemRef_GatePass as vch1 left join  VchItemRef_GatePass as vch2 on vch2.RefCode = vch1.RefCode  AND  vch1.Method<>vch2.Method)"
             qstr = qstr & "  where vch1.Method = 1 and vch1.VchType = " & 28
-            qstr = qstr & " and vch1.dated >= " & FormatDateTime(CDate(ReportFilters(4)), DateFormat.GeneralDate, False) & ""
-            qstr = qstr & "  and vch1.dated <= " & FormatDateTime(CDate(ReportFilters(5)), DateFormat.GeneralDate, False) & "  "
+            qstr = qstr & " and vch1.dated >= " & FormatDateTime(CDate(ReportFilters(4)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & ""
+            qstr = qstr & "  and vch1.dated <= " & FormatDateTime(CDate(ReportFilters(5)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & "  "
             If ReportFilters(0) = "ALL" Then
                 qstr = qstr & ""
             ElseIf ReportFilters(0) = "GROUP" Then

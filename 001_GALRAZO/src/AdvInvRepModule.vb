@@ -1,4 +1,331 @@
 Partial Public Class AdvInvRepModule
+#Region "Report helpers"
+    ' What the gate pass, packing, indent, quality check and job work reports call around their
+    ' rows. The files name each step in their own way; each name below hands on to the one helper
+    ' that does the step (AppGlobals, SqlFormatter, NumberToWords, StockValuationReport).
+
+    ' The company date type that shows Nepali dates, under the names the reports compare with.
+    Private Const BSDate As String = CompanyDateTypeAD
+    Private Const ADEY As String = CompanyDateTypeAD
+    Private Const COMPDATE_ENGLISH As String = CompanyDateTypeAD
+    Private Const CalMonth As String = CompanyDateTypeAD
+    Private Const CmbValApp As String = CompanyDateTypeAD
+    Private Const CompanyDateTypeCP As String = CompanyDateTypeAD
+    Private Const CompanyDateTypeLong As String = CompanyDateTypeAD
+    Private Const G_EngCData As String = CompanyDateTypeAD
+    Private Const SeasonDate As String = CompanyDateTypeAD
+
+    ''' <summary>The style StrWrap hands to FormatDateLiteral: 0, a date literal.</summary>
+    Private Enum enumObjectType
+        DtType = 0
+    End Enum
+
+    ''' <summary>
+    ''' The parameter configuration (captions P1 to P12, SrNo of them in use) of the item group the
+    ''' indent statement for production orders is run on, read before its columns are built.
+    ''' </summary>
+    Private udtPcfg As ConfigurationInfo.udtInvParameterSetting
+
+    ' The company settings the reports read under other names.
+    Private ReadOnly Property ClientMasterTable As ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Private ReadOnly Property Curr_Settings As ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Private ReadOnly Property VouchersCalc As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property gCompanyInfo As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+
+    ' The master lookups, master and parameter loaders and queries under the reports' names.
+    Private ReadOnly MastFunctions As MasterService = AppGlobals.MasterData
+    Private ReadOnly MasterFunctions As MasterService = AppGlobals.MasterData
+    Private ReadOnly gfOpenRecordSet As MasterService = AppGlobals.MasterData
+    Private ReadOnly oMs1 As MasterService = AppGlobals.MasterData
+    Private ReadOnly ItemGroupConfigSrv As MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly ItemGroupSrv As MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly enttmaster As MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly itemGrpConfig As MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly ParameterConfigSrv As ConfigurationInfo = AppGlobals.Configuration
+    Private ReadOnly ParameterSrv As ConfigurationInfo = AppGlobals.Configuration
+    Private ReadOnly SqlQuery As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly ExecuteQuery As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly gRunSQLQuery As ExecuteQuery = AppGlobals.QueryExecutor
+
+    Private Sub AssignHeadingFooterLabel(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub FillHeading(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub InitializeColumns(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetGridHeadingVariable(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetHeadings(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetHeadingsOfReport(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub clearExtra_Header_Footer_lbl(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub fillheader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub reportHeading_footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub setHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub setheading(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+
+    Private Sub AddSortingColumns(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub AutoFitAllColumn(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub ChangeColumnName(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub FillColumnHeaders(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub ShowReportFilter(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+
+    Private Sub AdjustColumnAlignment(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ApplyColumnSettings(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ApplyGridSettings(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub CheckAccountsListUserAccessRight(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub DrawReportHeader(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub GetGridHeader(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub GetLvColumnsCondition(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub GetSettingFromFile(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ListView_Settings(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadListViewLayout(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ReportColumn(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SortListview(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub UpdateListViewColumnWidth(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub gettotalColumnSpace(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub loadMasterlisting(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub resetpg(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+
+    Private Sub AddFieldsToList(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub AddItemInList(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub AddRowIntoListView(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub FindDrCrToDisplay(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub PopulateLvEntries(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub UpdateLastRowIndex(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+
+    Private Function GetColumnTotal(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function GetListviewColumnTotal(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+
+    ' Quantities and amounts in the decimals given.
+    Private Function Compress_Qty3(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ConvDBNull2Val(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ConvertFromMySqlNumeric(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function DblDecFix(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function Disp_Amt(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function MyDecimalString(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ReturnAmtString(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ToReal(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ToTwoDigitRounded(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ValueFormattedForReports(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function gfun_Round_Funcation(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+
+    ' Dates as SQL literals, and dates as the company shows them.
+    Private Function FormatDateSave(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function FromDate2OleDate(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function GetSQLDateCheckString(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function LTDate(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function SDate(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function StrWrap(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function funcDatePickerString(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function g_Date(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function ConvDateForApp(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ConvertDateType(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ConvertFromMySqlDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function Convert_AC_Date(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ConvsDateToBsMonth(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function Disp_Date(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function GetSeasonCode(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ToIndianDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function dateshow(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function dtlSimpleDBDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+
+    ' The codes of an account group and the groups under it, and of an item or material centre
+    ' group and the groups under it.
+    Private Function AccountGroupCodes(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function BuildAccountGroupCodes(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function FilterLormeren(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function GetGroupChildListFromParent(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function GetLevelwise_Account_Groupcodes(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function GetParent_Group_Code(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function g_varget_GroupName_SubGroupName_Under_Selected_Group(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function getGroupNameString(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function ItemGroupCodes(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetChildGroup(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetItemGroup(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetLedgerGroup(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+
+    ''' <summary>The print name of master Code; "" when no master has that code.</summary>
+    Private Function GetMasterPrintName(ByVal Code As Long) As String
+        Dim rs As ADODB.Recordset = AccountingVoucherUDT.RunParamQuery("SELECT PrintName FROM Master1 WHERE Code = ?", New Object() {Code})
+        If rs.EOF Then Return ""
+        Return "" & rs.Fields("PrintName").Value
+    End Function
+#End Region
+
 
     ''' <summary>
     ''' Lists pending entries (VchItemRef Method 1) dated in the range, each followed in blue by its
@@ -7,6 +334,7 @@ Partial Public Class AdvInvRepModule
     ''' hides entries that have any adjustment.
     ''' </summary>
     Public Sub ReportOfSaleView_f(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportRowCounter As Long
         ' A second call while the refresh box is checked only raises the abort flag and hides the
         ' bar, which stops a run still in its row loop.
         If RefreshReport.Checked And ReportReload = True Then

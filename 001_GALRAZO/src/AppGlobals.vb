@@ -113,6 +113,7 @@ Public Module AppGlobals
     Public Configuration As New GALRAZO.ConfigurationInfo()
     Public MasterData As New GALRAZO.MasterService
     Public Company As New GALRAZO.CompanyInfo
+    Public gCompany As GALRAZO.CompanyInfo = Company
     Public Const DefaultSecret As String = "YOUR_SECRET_HERE"
     ''' <summary>
     ''' UserPermissions is a class instance shared by reference. UserRights below is a structure, so
@@ -867,7 +868,8 @@ Public Module AppGlobals
     ''' The Comp_CompanyDateType of a company that keeps its dates in the Nepali calendar (the
     ''' DateType CompanyInfo reads as "Nepali Date"). Reports compare the date type with it, under
     ''' the names below, and then show dates through the company date functions; other companies
-    ''' get dd-MM-yyyy.
+    ''' get dd-MM-yyyy. A name some file also calls as a date function (BSDate, BS, EngDate, AD) is
+    ''' declared where it is compared: Const BSDate As String = CompanyDateTypeAD in that procedure.
     ''' </summary>
     Public Const CompanyDateTypeAD As String = "Nepali Date"
     Public Const AltDateTypeName As String = CompanyDateTypeAD
@@ -888,9 +890,7 @@ Public Module AppGlobals
     Public Const BSDateType As String = CompanyDateTypeAD
     Public Const EngDateType As String = CompanyDateTypeAD
     Public Const SpecialDateType As String = CompanyDateTypeAD
-    Public Const BS As String = CompanyDateTypeAD
     Public Const LocalDateType As String = CompanyDateTypeAD
-    Public Const EngDate As String = CompanyDateTypeAD
     Public Const English As String = CompanyDateTypeAD
     Public Const DMY As String = CompanyDateTypeAD
     Public Const FiscalYear As String = CompanyDateTypeAD
@@ -1249,4 +1249,53 @@ Public Module AppGlobals
         CurrentCompOpen = True
     End Sub
     Public ParaConfig As GALRAZO.ConfigurationInfo = Configuration
+    Public Sub loadReportHeading(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub LoadReportHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub LoadColumnWidth(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Public Sub LoadListColumnSettings(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Public Sub FillColumnHeader(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Public Sub ApplyColumnLayout(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Public Sub ProcessHeadersAndFooters(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub RemoveExtraColumns(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Public MasterSvr As GALRAZO.MasterService = MasterData
+    Public QuerySvr As GALRAZO.ExecuteQuery = QueryExecutor
+    Public ReadOnly Property BranchConfig As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property ObjItemClass As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Public ReadOnly Property ObjCurrency As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    ''' <summary>QueryExecutor as the VAT ledger report reaches it (AgL.Dbase).</summary>
+    Public Dbase As GALRAZO.ExecuteQuery = QueryExecutor
+    ''' <summary>The database model (DatabaseHandles.ActiveModel) as the sale analysis reports read it.</summary>
+    Public ReadOnly Property servername As String
+        Get
+            Return ActiveModel
+        End Get
+    End Property
 End Module

@@ -9,6 +9,7 @@ Partial Public Class AuditApproveRepModule
     ''' to dates at 2 and 3. Items 2 and 3 must convert with CDate.
     ''' </summary>
     Public Sub LoadDuplicateVoucherNos(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpCnt As Long
         ' When Refresh is checked and a load has already run, the method leaves without
         ' rebuilding, and the list keeps its previous rows. It sets the same end flags as a
         ' finished load. Application.DoEvents lets the hidden progress bar repaint before

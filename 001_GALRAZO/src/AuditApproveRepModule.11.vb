@@ -21,11 +21,12 @@ Partial Public Class AuditApproveRepModule
                                        ByRef Lbl_Footer3 As Label, _
                                        ByRef Lbl_Footer4 As Label, _
                                        ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim reccnt As Long
         ' When refresh is ticked and the report is already loaded, the grid is left as it is and
         ' only the closing steps run.
         If RefreshReport.Checked = True And ReportReload = True Then
-            iCore.iBase.tmpentercnt = True
-            iCore.iBase.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
 
@@ -38,7 +39,7 @@ Partial Public Class AuditApproveRepModule
         MastList.Items.Clear()
         MastList.Columns.Clear()
         MastList.Refresh()
-        iCore.ResetGridHeaderFooterLabels(Lbl_Header2, _
+        ResetGridHeaderFooterLabels(Lbl_Header2, _
                                                      Lbl_Header3, _
                                                      Lbl_Header4, _
                                                      Lbl_Header5, _
@@ -62,7 +63,7 @@ Partial Public Class AuditApproveRepModule
         End If
 
         Dim MasterNames(8) As String
-        iCore.AddTitleFieldsToView("MissingVoucherNos", MastList)
+        AddTitleFieldsToView("MissingVoucherNos", MastList)
 
         Dim newlist As New ListViewItem
         MastList.View = View.Details
@@ -71,8 +72,8 @@ Partial Public Class AuditApproveRepModule
 
         Lbl_Header4.Text = "Voucher Type : " & ReportFilters(0) & " ;Series : " & ReportFilters(1)
 
-        If iCore.iBase.Comp_CompanyDateType = iCore.iENG Then
-            Lbl_Header5.Text = "From : " & iCore.FormatDisplayDate(ReportFilters(4)) + " To : " & iCore.FormatDisplayDate(ReportFilters(5))
+        If AppGlobals.Comp_CompanyDateType = iENG Then
+            Lbl_Header5.Text = "From : " & FormatDisplayDate(ReportFilters(4)) + " To : " & FormatDisplayDate(ReportFilters(5))
         Else : Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") + " To : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
         End If
 
@@ -82,8 +83,8 @@ Partial Public Class AuditApproveRepModule
                                 & "(select   max(vchno) from tran1  where dated<= " & DbFormat.DTFormat(CDate(ReportFilters(5)), 0, False) & "   and vchtype = t.vchtype   and seriescode = t.seriescode ) as LastVch,(select name from master1 as m where m.code=t.seriescode) as series,seriescode,vchtype   "
         strsql = strsql + " from tran1 as t where "
         If ReportFilters(1) = "--All Series--" Then
-            strsql = strsql + "   vchtype = " & iCore.AddSingleQuotes(ReportFilters(0))
-        Else : strsql = strsql + "   seriescode = " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters(1), iCore.AddSingleQuotes(ReportFilters(0)))
+            strsql = strsql + "   vchtype = " & AddSingleQuotes(ReportFilters(0))
+        Else : strsql = strsql + "   seriescode = " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters(1), AddSingleQuotes(ReportFilters(0)))
         End If
 
         strsql = strsql + " group by seriescode,vchtype "
@@ -116,13 +117,13 @@ Partial Public Class AuditApproveRepModule
         Dim Rs2 As New ADODB.Recordset
         Dim RsBank As New ADODB.Recordset
         Rs2 = AppGlobals.CoreSqlProcedures.RunSqlQueryReturn(strsql, 1)
-        iCore.reccnt = 1
+        reccnt = 1
         Do Until Rs2.EOF
 
             ' Computed before the counter is raised. Example: the first of 4 rows shows 25.
-            PrgressBar.Value = ((iCore.reccnt / Rs2.RecordCount) * 100)
+            PrgressBar.Value = ((reccnt / Rs2.RecordCount) * 100)
 
-            iCore.reccnt = iCore.reccnt + 1
+            reccnt = reccnt + 1
 
             FromVchno = Rs2.Fields("Firstvch").Value
             ToVchno = Rs2.Fields("Lastvch").Value
@@ -191,7 +192,7 @@ Partial Public Class AuditApproveRepModule
                         ColCount = ColCount + 1
                         If VoucherDt = "" Then
                             MasterNames(ColCount) = "Voucher No is Missing " & MissingVchno & " Previous Vch Date : Not Found"
-                        Else : MasterNames(ColCount) = "Voucher No is Missing " & MissingVchno & " Previous Vch Date : " + iCore.FormatDisplayDate(VoucherDt)
+                        Else : MasterNames(ColCount) = "Voucher No is Missing " & MissingVchno & " Previous Vch Date : " + FormatDisplayDate(VoucherDt)
                         End If
 
                         ColCount = ColCount + 1
@@ -207,8 +208,8 @@ Partial Public Class AuditApproveRepModule
 
 ' Both paths end here, which hides the progress bar and sets the shared report flags.
 nullvalue:
-        iCore.iBase.tmpentercnt = True
-        iCore.iBase.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

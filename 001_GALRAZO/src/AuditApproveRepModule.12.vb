@@ -11,6 +11,7 @@ Partial Public Class AuditApproveRepModule
                                        , ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label _
                                        , ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String _
                                        , ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tranCnt As Long
 
         ' When the refresh box is checked and a load has already started, this call only asks for
         ' a stop and does not rebuild the list. Otherwise it sets ReportReload and loads, so the

@@ -11,6 +11,7 @@ Partial Public Class AuditApproveRepModule
     ''' = 1 are included.
     ''' </summary>
     Public Sub loadMasterApproval1(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer As String(), ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster As String(), ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmplngcnt As Long
         ' ReportReload is set True on every load. A later call with RefreshReport ticked therefore
         ' skips the query and only resets the flags and the progress bar, until the caller sets
         ' ReportReload back to False.
@@ -164,6 +165,7 @@ abc:
     ''' Remarks column taken from the latest approval row with v2 = 1.
     ''' </summary>
     Public Sub loadMasterApproval2(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer As String(), ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster As String(), ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmplngcnt As Long
         If RefreshReport.Checked = True And ReportReload = True Then
             tmpentercnt = True
             reportAbort = True

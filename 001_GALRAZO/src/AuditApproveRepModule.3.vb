@@ -11,6 +11,7 @@ Partial Public Class AuditApproveRepModule
     ''' verification entry for the master's current status.
     ''' </summary>
     Public Sub loadMasterApproval5(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim rowcnt As Long
 
         ' A checked refresh box on a second call, after ReportReload was set True below, skips the
         ' rebuild. It only runs the ReportEnd cleanup and leaves the current list as it is.
@@ -225,6 +226,7 @@ ReportEnd:
     ''' add rejected verifications.
     ''' </summary>
     Public Sub loadMasterApproval3(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim rowcnt As Long
 
         If RefreshReport.Checked = True And ReportReload = True Then
             GlobalVars.tmpentercnt = True

@@ -47,7 +47,7 @@ Partial Public Class AuditApproveRepModule
         tmpsql = tmpsql & " , (select name from master1 where code = tran1.v1 ) as partyname  "
         ' The remark is the top row among v2 = 2 entries sorted by t2 descending. In the second
         ' form t2 is sorted as text of up to 30 characters, so "latest" follows string order.
-        If [redim].DBType = "Acc_Model" Then
+        If DatabaseHandles.ActiveModel = "Acc_Model" Then
             tmpsql = tmpsql & " , (select  top 1 cstr(t4) from MastervchApproval where code = tran1.vchcode and v2 = 2 order by t2 desc ) as remark   "
         Else
             tmpsql = tmpsql & " , (select  top 1 t4 from MastervchApproval where code = tran1.vchcode and v2 = 2 order by convert( varchar(30) , t2) desc ) as remark   "

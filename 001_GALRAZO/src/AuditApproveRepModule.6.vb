@@ -1,6 +1,7 @@
 Partial Public Class AuditApproveRepModule
 
     Public Sub loadMasterStatistic(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim gintStockCounter As Long
         ' When Refresh is ticked and a report has already been built, this call does not rebuild;
         ' it only raises the abort flag that the row loop checks, so a second press acts as a stop
         ' rather than a reload.

@@ -11,6 +11,7 @@ Partial Public Class AuditApproveRepModule
                                       ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label,
                                       ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label,
                                       ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpentercnt As Long
 
 
         ' ReportReload is ByRef and set True on the build path, so the next call with

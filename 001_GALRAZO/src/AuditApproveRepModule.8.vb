@@ -8,6 +8,7 @@ Partial Public Class AuditApproveRepModule
 	
 	
 	Public Sub loadListofBlockedMasters(ByRef LableHading As Label, Byref PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportRowCount As Long
 		Dim vchtypes() As String
 		Dim vchname As String
 		' When RefreshReport is checked and a load has already run, this call only stops the
@@ -105,6 +106,7 @@ Partial Public Class AuditApproveRepModule
 		System.Windows.Forms.Application.DoEvents()
 	End Sub
 	Public Sub loadListofDeActivatedMasters(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportRowCount As Long
 		Dim MCGID As Long
 		' When RefreshReport is checked and a load has already run, this call only stops the
 		' running load.

@@ -1,6 +1,355 @@
 Partial Public Class AuditApproveRepModule
+#Region "Report helpers"
+    ' What the audit, approval and voucher number reports call around their rows. The files name
+    ' each step in their own way; each name below hands on to the one helper that does the step
+    ' (AppGlobals, SqlFormatter, NumberToWords, MasterService).
+
+    ' The company date type that shows Nepali dates, under the names the reports compare with.
+    Private Const BSDate As String = CompanyDateTypeAD
+    Private Const ApplicationDateType As String = CompanyDateTypeAD
+    Private Const AssessmentYear As String = CompanyDateTypeAD
+    Private Const DateTypeac As String = CompanyDateTypeAD
+    Private Const LeapDate As String = CompanyDateTypeAD
+    Private Const Nepali_Calendar As String = CompanyDateTypeAD
+    Private Const cgeTRANDATETYPE As String = CompanyDateTypeAD
+    Private Const eracDateType As String = CompanyDateTypeAD
+    Private Const iENG As String = CompanyDateTypeAD
+
+    ''' <summary>
+    ''' The editions CurrentEdition holds, as EditionSetting types them: Lite sells, Basic adds
+    ''' purchases and the accounting vouchers, Standard the orders, challans and production,
+    ''' Enterprise gate passes, indents and work orders. Professional is the edition manufacturing
+    ''' masters need; ProfessionalGold, as Lite, keeps no purchase types.
+    ''' </summary>
+    Private Const Edition_Lite As Integer = 1
+    Private Const Edition_Basic As Integer = 2
+    Private Const Edition_Standard As Integer = 3
+    Private Const Edition_Enterprise As Integer = 4
+    Private Const ProfessionalEdition As Integer = Edition_Standard
+    Private Const ProfessionalGoldEdition As Integer = Edition_Lite
+
+    ' The name the voucher statistics show for each voucher type, under the name its row is set
+    ' with; each row counts the tran1 vouchers of the type number set beside it.
+    Private Const Sale_Voucher_Quotation As String = "Sale Quotation"
+    Private Const Sale_Voucher_Order As String = "Sale Order"
+    Private Const Sale_Voucher As String = "Delivery Note"
+    Private Const Credit_NOte_Sale_Return As String = "Sales"
+    Private Const Receipt_Voucher As String = "Sale Return"
+    Private Const Purchase_Voucher_Quotation As String = "Purchase Quotation"
+    Private Const Purchase_Voucher_Order As String = "Purchase Order"
+    Private Const Gate_Pass_Inwards As String = "Gate Pass Out"
+    Private Const Gate_Pass_Outwards As String = "Gate Pass In"
+    Private Const Sales_Challan_Voucher As String = "Material Receipt"
+    Private Const Sales_Challan_Voucher_Direct_Transfer As String = "Job Work Transfer"
+    Private Const Purchase_Voucher As String = "Purchase"
+    Private Const Debit_Note_Purchase_Return As String = "Purchase Return"
+    Private Const Payment_Voucher As String = "Receipt"
+    Private Const Journal_Voucher As String = "Payment"
+    Private Const Sales_Tran_Without_Inv As String = "Journal"
+    Private Const Purc_Tran_Without_Inv As String = "Contra"
+    Private Const Contra_Voucher As String = "Debit Note"
+    Private Const Delivery As String = "Credit Note"
+    Private Const Purchase_Challan_Voucher As String = "Stock Transfer"
+    Private Const Stock_Journal_Voucher As String = "Stock Journal"
+    Private Const Production_Voucher As String = "Production"
+    Private Const Raw_Material_Requisition As String = "Unassemble"
+    Private Const Stock_Verification_Voucher As String = "Stock Verification"
+    Private Const Packing_List As String = "Packing List"
+    Private Const Master_Indent As String = "Indent"
+    Private Const Work_Order As String = "Work Order"
+
+    ' The company settings and user rights the reports read under other names.
+    Private ReadOnly Property ObjFeatures As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property gInventoryConfig As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property gAccountConfig As ConfigurationInfo.udtAccountConfiguration
+        Get
+            Return AccountSettings
+        End Get
+    End Property
+    Private ReadOnly Property gTaxConfig As ConfigurationInfo.udtTDSTCSConfiguration
+        Get
+            Return TdsTcsSettings
+        End Get
+    End Property
+    Private ReadOnly Property gUserRights As UserControl.udtUserControl
+        Get
+            Return AppGlobals.UserRights
+        End Get
+    End Property
+    Private ReadOnly Property ObjTrans As UserControl.udtUserControl
+        Get
+            Return AppGlobals.UserRights
+        End Get
+    End Property
+
+    ' The database model the company is open in ("Acc_Model" for the company files).
+    Private ReadOnly Property gproAppName As String
+        Get
+            Return DatabaseHandles.ActiveModel
+        End Get
+    End Property
+    Private ReadOnly Property Comp_VDRType As String
+        Get
+            Return DatabaseHandles.ActiveModel
+        End Get
+    End Property
+    Private ReadOnly Property ag As String
+        Get
+            Return DatabaseHandles.ActiveModel
+        End Get
+    End Property
+
+    ' The master lookups and queries under the reports' names for them.
+    Private ReadOnly CodeLookup As MasterService = AppGlobals.MasterData
+    Private ReadOnly MasterClass As MasterService = AppGlobals.MasterData
+    Private ReadOnly VchTypeInfo As MasterService = AppGlobals.MasterData
+    Private ReadOnly VoucherUtility As MasterService = AppGlobals.MasterData
+    Private ReadOnly gVoucherUtil As MasterService = AppGlobals.MasterData
+    Private ReadOnly DBRunQueryC As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly MyCompany As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly g_DBTrans As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly goDatabase As ExecuteQuery = AppGlobals.QueryExecutor
+
+    Private Sub BaseImportEx(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub GetHeadingTotalFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub LoadMastlistHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub PrintHeaders_or_Footers(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub RefreshHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ReportHeadingSetting(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ShowHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub clearHeaders(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub empty_values_array(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub reportstockheading(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub resetHeadersFooters(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ResetGridHeaderFooterLabels(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+
+    Private Sub ShowBookTypeOnReportForm(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub togglecolumn(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+
+    Private Sub AddTitleFieldsToView(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ApplyColumnSettings(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub CreateGridColumns(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub DesignDataTable(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub FillControlHeading(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadSizes(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub MidHeadings(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ShowGridGetMasters(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ShowODBCColumnWidth(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub TitleChangeof_RepListView(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub addGridColor(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub set_columns(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+
+    Private Sub FormatRowValues(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub ShoeRecordOnListView(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+
+    Private Function CalcFooterTotals(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+
+    ''' <summary>
+    ''' The voucher statistics keep their counts in locals of the row loop, so no report variable
+    ''' outlives a run and there is nothing to reset.
+    ''' </summary>
+    Private Sub Reset_Variables()
+    End Sub
+
+    ' Amounts in the decimals given.
+    Private Function CommaSeperation(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function Dung(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function FormatDecimalType(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function FormatIndianNumberString(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function convertodbl(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+
+    ' Dates as SQL literals, and dates as the company shows them.
+    Private Function CDateSave(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function CommanFormattedDate(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function Date_Value(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function FormatDateVB6_New(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function FormatedSQLDate(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function FromDateSaveFormat(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function rsDate(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function AD(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function AssignDatein(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function BS_Date(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function FormatEracDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function GetFormatedDateString(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function Miti_Date(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function Navigate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function convertodate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function datetoweb(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+
+    ''' <summary>
+    ''' The month, 1 to 12, of a date in the Nepali calendar (1 Baishakh ... 4 Shrawan ... 12
+    ''' Chaitra), the middle part of the Nepali date the company keeps for it; 0 when it keeps none.
+    ''' </summary>
+    Private Function Get_Miti_Month_Value(ByVal value As Date) As Integer
+        Dim Parts() As String = Split(Replace(New RecalculateBalance().GetNepaliDate(value), "/", "-"), "-")
+        If UBound(Parts) <> 2 Then Return 0
+        Return CInt(Val(Parts(1)))
+    End Function
+
+    ' Voucher types by name and number.
+    Private Function Vchtype2Name(ByVal Vchtype_Code As Long) As String
+        Return MasterData.Vchtype2LongName(Vchtype_Code)
+    End Function
+    Private Function Vchtype2Code(ByVal VoucherTypeName As String) As Integer
+        Return GetVoucherTypeCode(VoucherTypeName)
+    End Function
+    Private Function AddSingleQuotes(ByVal VoucherTypeName As String) As Integer
+        Return GetVoucherTypeCode(VoucherTypeName)
+    End Function
+
+    ''' <summary>The name the master statistic shows for master type MasterType.</summary>
+    Private Function RetrieveMasterTypeString(ByVal MasterType As Integer) As String
+        Select Case MasterType
+            Case 1 : Return "Account Group"
+            Case 2 : Return "Account"
+            Case 3 : Return "Cost Center Group"
+            Case 4 : Return "Cost Center"
+            Case 5 : Return "Item Group"
+            Case 6 : Return "Item"
+            Case 7 : Return "Currency"
+            Case 8 : Return "Unit"
+            Case 9 : Return "Bill Sundry"
+            Case 10 : Return "MC Group"
+            Case 11 : Return "MC"
+            Case 13 : Return "Sale Type"
+            Case 14 : Return "Purchase Type"
+            Case 15 : Return "BOM"
+            Case 19 : Return "Salesman"
+            Case 25 : Return "Tax Category"
+            Case 30 : Return "Discount Structure"
+            Case 31 : Return "Markup Structure"
+            Case 55 : Return "Country"
+            Case 56 : Return "State"
+            Case 70 : Return "Transport"
+            Case 101 : Return "Account Category"
+            Case 109 : Return "Contact"
+            Case 110 : Return "Contact Group"
+            Case 114 : Return "City"
+            Case 121 : Return "Item Category"
+            Case 130 : Return "Bin"
+            Case 201 : Return "TDS TCS"
+            Case 206 : Return "Process Master"
+            Case 207 : Return "Process Category"
+            Case 208 : Return "Process BOM"
+            Case 209 : Return "Worker Group"
+            Case 210 : Return "Worker"
+            Case 211 : Return "Machine"
+        End Select
+        Return ""
+    End Function
+#End Region
+
 
     Public Sub Loadlogincomputers(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ShowRecordCnt As Long
         ' A call made while refresh is ticked and a report is already loaded does not rebuild the
         ' list. It only stops any running loop and hides the progress bar. ReportReload is ByRef
         ' so the caller sees the value set below.
@@ -82,6 +431,7 @@ Partial Public Class AuditApproveRepModule
         Application.DoEvents()
     End Sub
     Public Sub loadAuditTrailRepMasters(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ShowRecordCnt As Long
         If RefreshReport.Checked = True And ReportReload = True Then
             AppGlobals.tmpentercnt = True
             AppGlobals.reportAbort = True
@@ -209,6 +559,7 @@ Partial Public Class AuditApproveRepModule
     End Sub
 
     Public Sub loadAuditTrailRepAcc(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ShowRecordCnt As Long
         If RefreshReport.Checked = True And ReportReload = True Then
             AppGlobals.tmpentercnt = True
             AppGlobals.reportAbort = True

@@ -810,7 +810,7 @@ Partial Public Class BatchRepModule
                                         ' The total value cell is rounded to CurrencyDecimalPlace
                                         ' places for display, while its footer slot is rounded to
                                         ' 2.
-                                        CrDr(Store1) = GF2DBRND(CostValue, CompanySetup.CurrencyDecimalPlace)
+                                        CrDr(Store1) = GF2DBRND(CostValue, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -870,7 +870,7 @@ Partial Public Class BatchRepModule
                                         Store1 = Store1 + 1
                                     End If
                                     If (ReportFilters.Item(6) = "Y" Or ReportFilters.Item(7) = "Y" Or ReportFilters.Item(8) = "Y") And ReportFilters.Item(11) = "Y" Then
-                                        CrDr(Store1) = GF2DBRND(CostValue, CompanySetup.CurrencyDecimalPlace)
+                                        CrDr(Store1) = GF2DBRND(CostValue, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -928,7 +928,7 @@ Partial Public Class BatchRepModule
                                     Store1 = Store1 + 1
                                 End If
                                 If (ReportFilters.Item(6) = "Y" Or ReportFilters.Item(7) = "Y" Or ReportFilters.Item(8) = "Y") And ReportFilters.Item(11) = "Y" Then
-                                    CrDr(Store1) = GF2DBRND(CostValue, CompanySetup.CurrencyDecimalPlace)
+                                    CrDr(Store1) = GF2DBRND(CostValue, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                         Throw_Total_Footer(Store1) = 0
                                     End If
@@ -990,7 +990,7 @@ Partial Public Class BatchRepModule
                                     Store1 = Store1 + 1
                                 End If
                                 If (ReportFilters.Item(6) = "Y" Or ReportFilters.Item(7) = "Y" Or ReportFilters.Item(8) = "Y") And ReportFilters.Item(11) = "Y" Then
-                                    CrDr(Store1) = GF2DBRND(CostValue, CompanySetup.CurrencyDecimalPlace)
+                                    CrDr(Store1) = GF2DBRND(CostValue, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                         Throw_Total_Footer(Store1) = 0
                                     End If
@@ -1028,7 +1028,7 @@ Partial Public Class BatchRepModule
                                         Store1 = Store1 + 1
                                     End If
                                     If (ReportFilters.Item(6) = "Y" Or ReportFilters.Item(7) = "Y" Or ReportFilters.Item(8) = "Y") And ReportFilters.Item(11) = "Y" Then
-                                        CrDr(Store1) = GF2DBRND(CostValue, CompanySetup.CurrencyDecimalPlace)
+                                        CrDr(Store1) = GF2DBRND(CostValue, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -1090,7 +1090,7 @@ Partial Public Class BatchRepModule
                                     Store1 = Store1 + 1
                                 End If
                                 If (ReportFilters.Item(6) = "Y" Or ReportFilters.Item(7) = "Y" Or ReportFilters.Item(8) = "Y") And ReportFilters.Item(11) = "Y" Then
-                                    CrDr(Store1) = GF2DBRND(CostValue, CompanySetup.CurrencyDecimalPlace)
+                                    CrDr(Store1) = GF2DBRND(CostValue, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                         Throw_Total_Footer(Store1) = 0
                                     End If
@@ -1128,7 +1128,7 @@ Partial Public Class BatchRepModule
                                         Store1 = Store1 + 1
                                     End If
                                     If (ReportFilters.Item(6) = "Y" Or ReportFilters.Item(7) = "Y" Or ReportFilters.Item(8) = "Y") And ReportFilters.Item(11) = "Y" Then
-                                        CrDr(Store1) = GF2DBRND(CostValue, CompanySetup.CurrencyDecimalPlace)
+                                        CrDr(Store1) = GF2DBRND(CostValue, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -1380,7 +1380,7 @@ Partial Public Class BatchRepModule
                                         Store1 = Store1 + 1
                                     End If
                                     If (ReportFilters.Item(6) = "Y" Or ReportFilters.Item(7) = "Y" Or ReportFilters.Item(8) = "Y") And ReportFilters.Item(11) = "Y" Then
-                                        CrDr(Store1) = GF2DBRND(CostValue, CompanySetup.CurrencyDecimalPlace)
+                                        CrDr(Store1) = GF2DBRND(CostValue, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -1438,7 +1438,7 @@ Partial Public Class BatchRepModule
                                         Store1 = Store1 + 1
                                     End If
                                     If (ReportFilters.Item(6) = "Y" Or ReportFilters.Item(7) = "Y" Or ReportFilters.Item(8) = "Y") And ReportFilters.Item(11) = "Y" Then
-                                        CrDr(Store1) = GF2DBRND(CostValue, CompanySetup.CurrencyDecimalPlace)
+                                        CrDr(Store1) = GF2DBRND(CostValue, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -1496,7 +1496,7 @@ Partial Public Class BatchRepModule
                                     Store1 = Store1 + 1
                                 End If
                                 If (ReportFilters.Item(6) = "Y" Or ReportFilters.Item(7) = "Y" Or ReportFilters.Item(8) = "Y") And ReportFilters.Item(11) = "Y" Then
-                                    CrDr(Store1) = GF2DBRND(CostValue, CompanySetup.CurrencyDecimalPlace)
+                                    CrDr(Store1) = GF2DBRND(CostValue, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                         Throw_Total_Footer(Store1) = 0
                                     End If
@@ -1554,7 +1554,7 @@ Partial Public Class BatchRepModule
                                     Store1 = Store1 + 1
                                 End If
                                 If (ReportFilters.Item(6) = "Y" Or ReportFilters.Item(7) = "Y" Or ReportFilters.Item(8) = "Y") And ReportFilters.Item(11) = "Y" Then
-                                    CrDr(Store1) = GF2DBRND(CostValue, CompanySetup.CurrencyDecimalPlace)
+                                    CrDr(Store1) = GF2DBRND(CostValue, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                         Throw_Total_Footer(Store1) = 0
                                     End If
@@ -1595,7 +1595,7 @@ Partial Public Class BatchRepModule
                                         Store1 = Store1 + 1
                                     End If
                                     If (ReportFilters.Item(6) = "Y" Or ReportFilters.Item(7) = "Y" Or ReportFilters.Item(8) = "Y") And ReportFilters.Item(11) = "Y" Then
-                                        CrDr(Store1) = GF2DBRND(CostValue, CompanySetup.CurrencyDecimalPlace)
+                                        CrDr(Store1) = GF2DBRND(CostValue, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -1657,7 +1657,7 @@ Partial Public Class BatchRepModule
                                     Store1 = Store1 + 1
                                 End If
                                 If (ReportFilters.Item(6) = "Y" Or ReportFilters.Item(7) = "Y" Or ReportFilters.Item(8) = "Y") And ReportFilters.Item(11) = "Y" Then
-                                    CrDr(Store1) = GF2DBRND(CostValue, CompanySetup.CurrencyDecimalPlace)
+                                    CrDr(Store1) = GF2DBRND(CostValue, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                         Throw_Total_Footer(Store1) = 0
                                     End If
@@ -1695,7 +1695,7 @@ Partial Public Class BatchRepModule
                                         Store1 = Store1 + 1
                                     End If
                                     If (ReportFilters.Item(6) = "Y" Or ReportFilters.Item(7) = "Y" Or ReportFilters.Item(8) = "Y") And ReportFilters.Item(11) = "Y" Then
-                                        CrDr(Store1) = GF2DBRND(CostValue, CompanySetup.CurrencyDecimalPlace)
+                                        CrDr(Store1) = GF2DBRND(CostValue, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If

@@ -23,7 +23,7 @@ Partial Public Class BatchRepModule
 
             Call FooterSettings(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
-            If CompanyInfo.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+            If AppGlobals.InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
                 invtyp = "vchtype not in(12,13,26,27,30,31,32,36)"
             Else
                 invtyp = "vchtype not in(12,13,26,27,30,31,32,39,36)"

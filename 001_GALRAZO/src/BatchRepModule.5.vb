@@ -36,7 +36,7 @@ Partial Public Class BatchRepModule
         FF3(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
         ' With the job-work option on, voucher type 39 is left out of the exclusion list and so
         ' appears in the report.
-        If CompanyInfo.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
+        If AppGlobals.InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
             Tvch = "vchtype not in(12,13,26,27,30,31,32,36)"
         Else
             Tvch = "vchtype not in(12,13,26,27,30,31,32,39,36)"

@@ -183,7 +183,7 @@ Partial Public Class BatchRepModule
         ElseIf ReportFilters(3) = "GROUP" Then
             Str1 = Str1 & " and  mastercode1 in (select code from master1 where parentgrp in (" & ConvertMCArrayIntoString(ReportFilters(4)) & "-1))"
         ElseIf ReportFilters(3) = "ONE" Then
-            Str1 = Str1 & " and mastercode1 = " & masterDataService.MasterName2Code(ReportFilters(5), MasterType.MasterHead, 0) & " "
+            Str1 = Str1 & " and mastercode1 = " & masterDataService.MasterName2Code(ReportFilters(5), MasterType.Material_Center, 0) & " "
         ElseIf ReportFilters(3) = "SELECTED" Then
             Str1 = Str1 & " and mastercode1 in ( " & ReportVars.TempSelectedMC & ") "
         End If
@@ -191,7 +191,7 @@ Partial Public Class BatchRepModule
         If ReportFilters(6) = "ALL" Then
             Str1 = Str1 + ""
         ElseIf ReportFilters(6) = "Under MC" Then
-            Str1 = Str1 & " and mastercode1 = " & masterDataService.MasterName2Code(ReportFilters(7), MasterType.MasterHead, 0) & " "
+            Str1 = Str1 & " and mastercode1 = " & masterDataService.MasterName2Code(ReportFilters(7), MasterType.Material_Center, 0) & " "
         ElseIf ReportFilters(6) = "ONE" Then
             Str1 = Str1 & " and bincode = " & masterDataService.MasterName2Code(ReportFilters(8), MasterType.Bin, 0) & " "
         End If

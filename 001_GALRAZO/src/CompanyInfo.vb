@@ -373,6 +373,11 @@ Err_Active:
             Return AppGlobals.Comp_CompanyDateType
         End Get
     End Property
+    Public Shared ReadOnly Property Comp_Country As String
+        Get
+            Return AppGlobals.Comp_Country
+        End Get
+    End Property
     Public Shared ReadOnly Property CurrencyDecimalPlace As Integer
         Get
             Return AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace

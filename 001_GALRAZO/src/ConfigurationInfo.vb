@@ -370,6 +370,7 @@ Public Class ConfigurationInfo
         Dim EnableWorkOrder As Boolean
         Dim EnableInternalChalanSystem As Boolean
         Dim EnableWeighBridge As Boolean
+        Dim EnableJobCardNo As Boolean
         Dim ImgItmFolder As String
         Dim ItemImageBasis As Integer
         Dim udtInvParameterDet As udtInvParameter

@@ -58,7 +58,7 @@ Public Class ExternalVoucherUDT
     ''' items' cost over the bill sundries, the GST summary of a job work issue (mode 3, "Issued for
     ''' Job Work") and its approval status from MasterService.LoadMasterVchApproval. A voucher left
     ''' unapproved has its detail rows posted (PostApprovalStatus 1) only where the user may post
-    ''' unapproved vouchers, else 0.
+    ''' unapproved vouchers, else 0. The ledger balances follow the recomputed costs.
     ''' </summary>
     Public Sub AfterSaveRegenerate(ByVal Vchcode As Long, ByVal VchType As Long, ByRef VchHead As InventryVoucherUDT.TranSaleVchHeaderDetails)
         Dim C_Regen As New InventryVchRegenrate
@@ -80,6 +80,7 @@ Public Class ExternalVoucherUDT
         If Approval.MasterApprovalStatus = 0 And Not Approval.PostUnApprovedVch Then PostStatus = 0 Else PostStatus = 1
         AccountingVoucherUDT.RunParamQuery("UPDATE Tran1 SET ApprovalStatus = ? WHERE VchCode = ?", New Object() {Approval.MasterApprovalStatus, Vchcode})
         C_Regen.VchPostApprovalStatus(Vchcode, PostStatus)
+        AppGlobals.BalanceRecalculator.UpdateLedgers(AppGlobals.BalanceRecalculator.LedgerMasters(Vchcode))
     End Sub
 
 End Class

@@ -114,7 +114,7 @@ Partial Public Class GSTRepModule
         sql1 = sql1 & " group by PartyCode,vchno,Dated,vchcode,taxrate"
         sql1 = sql1 & " ) as v " & cond2bGSTIN & ""
         rsRep = AppGlobals.QueryExecutor.RunSqlQueryReturn(sql1, 1)
-        StockValuationReport.ProgressCounter = 1
+        ProgressCounter = 1
 
 
         vchno = "" : vtype = "" : taxtype = "" : GSTIN = "" : pname = ""
@@ -128,8 +128,8 @@ Partial Public Class GSTRepModule
             If Not StockValuationReport.ReportState.reportAbort Then
                 ' The counter starts at 1 and is bumped after use. With 4 rows the bar shows 25,
                 ' 50, 75, 100.
-                PrgressBar.Value = (StockValuationReport.ProgressCounter / rsRep.RecordCount) * 100
-                StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+                PrgressBar.Value = (ProgressCounter / rsRep.RecordCount) * 100
+                ProgressCounter = ProgressCounter + 1
 
                 pname = "" : vchno = "" : taxtype = "" : GSTIN = "" : vtype = ""
                 rtype = 0 : Amount1 = 0 : Taxable1 = 0 : taxrate1 = 0 : IGST1 = 0 : SGST1 = 0 : CGST1 = 0 : CESS1 = 0
@@ -216,12 +216,12 @@ Partial Public Class GSTRepModule
         sql1 = sql1 & " from GST2ASummary  where RecType =2  and " & cond & " group by  vchno,Dated,GSTIN,taxrate"
         sql1 = sql1 & " ) as v " & cond2bGSTIN & ""
         rsRep = AppGlobals.QueryExecutor.RunSqlQueryReturn(sql1, 1)
-        StockValuationReport.ProgressCounter = 1
+        ProgressCounter = 1
 
         Do While Not rsRep.EOF
             If Not StockValuationReport.ReportState.reportAbort Then
-                PrgressBar.Value = (StockValuationReport.ProgressCounter / rsRep.RecordCount) * 100
-                StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+                PrgressBar.Value = (ProgressCounter / rsRep.RecordCount) * 100
+                ProgressCounter = ProgressCounter + 1
 
                 pname = "" : vchno = "" : taxtype = "" : GSTIN = "" : vtype = ""
                 rtype = 0 : Amount1 = 0 : Taxable1 = 0 : taxrate1 = 0 : IGST1 = 0 : SGST1 = 0 : CGST1 = 0 : CESS1 = 0

@@ -111,7 +111,7 @@ Partial Public Class GSTRepModule
         rs = AppGlobals.QueryExecutor.RunSqlQueryReturn(TmpStr, 1)
 
 
-        StockValuationReport.ProgressCounter = 1
+        ProgressCounter = 1
         PartyName = ""
         BillNo = ""
         invtype = ""
@@ -140,8 +140,8 @@ Partial Public Class GSTRepModule
             End If
             ' Progress is a percentage of this pass, e.g. row 5 of 20 gives 25. An empty recordset
             ' never enters the loop, so RecordCount is never a zero divisor.
-            PrgressBar.Value = CInt(StockValuationReport.ProgressCounter / rs.RecordCount * 100)
-            StockValuationReport.ProgressCounter += 1
+            PrgressBar.Value = CInt(ProgressCounter / rs.RecordCount * 100)
+            ProgressCounter += 1
             ' Per-row reset so a null column falls back to an empty or zero value instead of
             ' repeating the previous row's value.
             PartyName = ""
@@ -280,13 +280,13 @@ Partial Public Class GSTRepModule
         TmpStr &= " ) as v " & memcode & ""
         rs = AppGlobals.QueryExecutor.RunSqlQueryReturn(TmpStr, 1)
         ' The counter restarts so the bar runs from 0 to 100 again for this pass.
-        StockValuationReport.ProgressCounter = 1
+        ProgressCounter = 1
         Do While Not rs.EOF
             If StockValuationReport.ReportOptions.reportAbort Then
                 Exit Sub
             End If
-            PrgressBar.Value = CInt(StockValuationReport.ProgressCounter / rs.RecordCount * 100)
-            StockValuationReport.ProgressCounter += 1
+            PrgressBar.Value = CInt(ProgressCounter / rs.RecordCount * 100)
+            ProgressCounter += 1
 
             PartyName = ""
             BillNo = ""

@@ -53,7 +53,7 @@ Partial Public Class GSTRepModule
         End Select
 
 
-        vch_where = "  [MONTH] BETWEEN " & StockValuationReport.ToSqlDate(ReportFilters(2)) & " AND " & StockValuationReport.ToSqlDate(ReportFilters(3))
+        vch_where = "  [MONTH] BETWEEN " & ToSqlDate(ReportFilters(2)) & " AND " & ToSqlDate(ReportFilters(3))
 
         ' Also admits vouchers outside the date range whose trimmed number appears in the period's
         ' statement, so those bookings still show against it.
@@ -106,7 +106,7 @@ Partial Public Class GSTRepModule
         sSql += " ) as v " & party_where & ""
 
         rs = AppGlobals.QueryExecutor.RunSqlQueryReturn(sSql, 1)
-        StockValuationReport.ProgressCounter = 1
+        ProgressCounter = 1
         vch_type = ""
         supplytype = ""
         GSTINNo = ""
@@ -123,8 +123,8 @@ Partial Public Class GSTRepModule
         While Not rs.EOF
             If StockValuationReport.ReportOptions.reportAbort = True Then Exit Sub
             ' The counter starts at 1, so with 4 rows the bar shows 25, 50, 75 and then 100.
-            PrgressBar.Value = ((StockValuationReport.ProgressCounter) / rs.RecordCount) * 100
-            StockValuationReport.ProgressCounter += 1
+            PrgressBar.Value = ((ProgressCounter) / rs.RecordCount) * 100
+            ProgressCounter += 1
 
 
             vch_type = ""
@@ -215,12 +215,12 @@ Partial Public Class GSTRepModule
         rs1.CursorLocation = CursorLocationEnum.adUseClient
         rs1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(sSql, 1)
         ' The bar restarts from the beginning for the second pass.
-        StockValuationReport.ProgressCounter = 1
+        ProgressCounter = 1
         If rs1.RecordCount > 0 Then
             While Not rs1.EOF
                 If StockValuationReport.ReportOptions.reportAbort = True Then Exit Sub
-                PrgressBar.Value = ((StockValuationReport.ProgressCounter) / rs1.RecordCount) * 100
-                StockValuationReport.ProgressCounter += 1
+                PrgressBar.Value = ((ProgressCounter) / rs1.RecordCount) * 100
+                ProgressCounter += 1
 
                 vch_type = ""
                 supplytype = ""

@@ -50,7 +50,7 @@ Partial Public Class GSTRepModule
         ' ReportLoadData is emptied once, before the three passes. Rows from all three passes then
         ' build up in the same table.
         AppGlobals.QueryExecutor.RunTmpSqlQueryExecute("delete from ReportLoadData", 1)
-        StockValuationReport.ProgressCounter = 1
+        ProgressCounter = 1
 
         Dim billamt As Double = 0
         Dim totalamt As Double = 0
@@ -86,8 +86,8 @@ Partial Public Class GSTRepModule
                 ' The counter starts at 1, so the bar reaches 100 on the last row. For example,
                 ' with 3 rows it shows 33, 67 and 100. The RecordCount check above keeps this from
                 ' dividing by zero.
-                PrgressBar.Value = StockValuationReport.ProgressCounter / Rs.RecordCount * 100
-                StockValuationReport.ProgressCounter += 1
+                PrgressBar.Value = ProgressCounter / Rs.RecordCount * 100
+                ProgressCounter += 1
 
                 region = ""
                 b2c = False
@@ -957,11 +957,11 @@ Partial Public Class GSTRepModule
         s = s & ",TaxableAmt,CGST,SGST,IGST,Cess"
         s = s & " from GSTR1Summary  where " & wFilter & " and RecType=2  and trantype  in (1,2) "
         Rs = AppGlobals.QueryExecutor.RunSqlQueryReturn(s, 1)
-        StockValuationReport.ProgressCounter = 1
+        ProgressCounter = 1
         If Rs.RecordCount > 0 Then
             Do While Not Rs.EOF
-                PrgressBar.Value = StockValuationReport.ProgressCounter / Rs.RecordCount * 100
-                StockValuationReport.ProgressCounter += 1
+                PrgressBar.Value = ProgressCounter / Rs.RecordCount * 100
+                ProgressCounter += 1
                 gstnno = ""
                 pname = ""
                 POS = ""
@@ -1104,12 +1104,12 @@ Partial Public Class GSTRepModule
         s = s & " from GSTR1Summary where RecType =2 and TranType =6 and  Month >= " & fromMonth & " and  Month <= " & toMonth & " "
 
         Rs = AppGlobals.QueryExecutor.RunSqlQueryReturn(s, 1)
-        StockValuationReport.ProgressCounter = 1
+        ProgressCounter = 1
         Dim pcode1 As Long = 0
         If Rs.RecordCount > 0 Then
             Do While Not Rs.EOF
-                PrgressBar.Value = StockValuationReport.ProgressCounter / Rs.RecordCount * 100
-                StockValuationReport.ProgressCounter += 1
+                PrgressBar.Value = ProgressCounter / Rs.RecordCount * 100
+                ProgressCounter += 1
                 gstnno = ""
                 pname = ""
                 POS = ""

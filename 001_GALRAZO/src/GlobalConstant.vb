@@ -58,8 +58,9 @@ Module GlobalConstant
     ''' Delivery Note, Sales Challan and Challan are the material issue; Material Receipt Note,
     ''' Purchase Challan and BChallan the material receipt; the service and proforma kinds are the
     ''' sale and purchase of this program. The last names stand for what one report's list holds in
-    ''' their place: the excluded types of a ledger (26, 27, 31), the adjustment rectypes (25, 8),
-    ''' the order and job order rectypes (801, 41) and the stock vouchers ItemCosting_Main values.
+    ''' their place: the types a ledger leaves out (12, 13, 26, 27, 31), the adjustment rectypes
+    ''' (25, 8), the order and job order rectypes (801, 41) and the stock vouchers ItemCosting_Main
+    ''' values.
     ''' </summary>
     Public Enum VchType
         Sales = GlobalConstant.SALE
@@ -70,8 +71,11 @@ Module GlobalConstant
         ServicePurchase = GlobalConstant.PURCHASE
         ProformaPurchase = GlobalConstant.PURCHASE
         SalesReturn = GlobalConstant.SALE_RETURN
+        Sales_Return = GlobalConstant.SALE_RETURN
         PurchaseReturn = GlobalConstant.PURCHASE_RETURN
+        Purchase_Return = GlobalConstant.PURCHASE_RETURN
         MatrialIssue = GlobalConstant.MATERIAL_ISSUE
+        MaterialIssue = GlobalConstant.MATERIAL_ISSUE
         Material_Issue = GlobalConstant.MATERIAL_ISSUE
         Stock_MatIssue = GlobalConstant.MATERIAL_ISSUE
         Delivery_Note = GlobalConstant.MATERIAL_ISSUE
@@ -86,13 +90,16 @@ Module GlobalConstant
         Stock_MatReceipt = GlobalConstant.MATERIAL_RECEIPT
         PurchaseChallan = GlobalConstant.MATERIAL_RECEIPT
         StockTransfer = GlobalConstant.STOCK_TRANSFER
+        Stock_Transfer = GlobalConstant.STOCK_TRANSFER
         Production = GlobalConstant.PRODUCTION
         Manufacturing = GlobalConstant.PRODUCTION
         UnAssemble = GlobalConstant.UNASSEMBLE
         StockJournal = GlobalConstant.STOCK_JOURNAL
         SalesOrder = GlobalConstant.SALE_ORDER
         SaleOrder = GlobalConstant.SALE_ORDER
+        Sales_Order = GlobalConstant.SALE_ORDER
         PurchaseOrder = GlobalConstant.PURCHASE_ORDER
+        Purchase_Order = GlobalConstant.PURCHASE_ORDER
         Receipt = GlobalConstant.RECEIPT
         Contra = GlobalConstant.CONTRA
         Journal = GlobalConstant.JOURNAL
@@ -131,6 +138,11 @@ Module GlobalConstant
         GST_TDS = GlobalConstant.SALE_QUOTATION
         J = GlobalConstant.PURCHASE_QUOTATION
         Material_Receipts_Note = GlobalConstant.INDENT
+        Osn = GlobalConstant.SALE_ORDER
+        Ctr = GlobalConstant.PURCHASE_ORDER
+        WagesProcessing = GlobalConstant.PURCHASE_QUOTATION
+        WagesReceipt = GlobalConstant.SALE_QUOTATION
+        WagesPayment = GlobalConstant.INDENT
         ItemLocTransfer = 25
         BomAdj = 8
         OrderForm = 801
@@ -144,9 +156,9 @@ Module GlobalConstant
     End Enum
 
     ''' <summary>
-    ''' The voucher types the outstanding reports and the debit note list name this way. Pay, Rec,
-    ''' Journal, Contra and OpeningBalance (like ReversingJournal and WriteOff) are the types a
-    ''' ledger leaves out: orders, quotations and indents.
+    ''' The voucher types the outstanding reports, the trial balance and the debit note list name
+    ''' this way. Pay, Rec, Journal, Contra and OpeningBalance (like ReversingJournal, WriteOff, PCash,
+    ''' RCash and DC) are the types a ledger leaves out: orders, quotations and indents.
     ''' </summary>
     Public Enum EnumVoucherType
         DebitNote = GlobalConstant.DR_NOTE
@@ -158,12 +170,18 @@ Module GlobalConstant
         OpeningBalance = GlobalConstant.INDENT
         ReversingJournal = GlobalConstant.PURCHASE_QUOTATION
         WriteOff = GlobalConstant.INDENT
+        PCash = GlobalConstant.PURCHASE_QUOTATION
+        RCash = GlobalConstant.SALE_QUOTATION
+        DC = GlobalConstant.INDENT
         MatIssue = GlobalConstant.MATERIAL_ISSUE
         MatRec = GlobalConstant.MATERIAL_RECEIPT
         StockTransfer = GlobalConstant.STOCK_TRANSFER
         PureInventoryMatIssue = GlobalConstant.MATERIAL_ISSUE
         PureInventoryMatReceipt = GlobalConstant.MATERIAL_RECEIPT
         PureInventoryStockTransfer = GlobalConstant.STOCK_TRANSFER
+        MaterialI = GlobalConstant.MATERIAL_ISSUE
+        MaterialR = GlobalConstant.MATERIAL_RECEIPT
+        Trans = GlobalConstant.STOCK_TRANSFER
     End Enum
 
 
@@ -412,4 +430,24 @@ err:
         End If
     End Function
 
+
+    ''' <summary>
+    ''' The voucher types the interest ledger, the inventory and the production reports name this
+    ''' way. Sales is the sale, ProductionVariance the production (its series). The names in a
+    ''' report's "Vchtype not in (...)" list stand for what that list holds in their place: the
+    ''' orders (12, 13), quotations (27, 26) and indent (31), then the material issue, material
+    ''' receipt and stock transfer.
+    ''' </summary>
+    Public Enum VoucherType
+        Sales = GlobalConstant.SALE
+        ProductionVariance = GlobalConstant.PRODUCTION
+        Journal = GlobalConstant.SALE_ORDER
+        Payment = GlobalConstant.PURCHASE_ORDER
+        receipt = GlobalConstant.PURCHASE_QUOTATION
+        Contra = GlobalConstant.SALE_QUOTATION
+        FundTransfer = GlobalConstant.INDENT
+        MaterialIssue = GlobalConstant.MATERIAL_ISSUE
+        MaterialReceipt = GlobalConstant.MATERIAL_RECEIPT
+        Stktransfer = GlobalConstant.STOCK_TRANSFER
+    End Enum
 End Module

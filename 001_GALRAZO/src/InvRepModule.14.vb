@@ -633,7 +633,7 @@ Partial Public Class InvRepModule
                                         If ReportFilters.Item(13) = "Y" Then
                                             ' Detail amounts use the company's currency decimals,
                                             ' while item and opening rows use 2.
-                                            Report(multiunit) = f8(grmamtqty, AppGlobals.CompanyConfig.CurrencyDecimalPlace)
+                                            Report(multiunit) = f8(grmamtqty, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             multiunit = multiunit + 1
 
 
@@ -924,7 +924,7 @@ Partial Public Class InvRepModule
                                     End If
 
                                     If ReportFilters.Item(13) = "Y" Then
-                                        Report(multiunit) = f8(grmamtqty, AppGlobals.CompanyConfig.CurrencyDecimalPlace)
+                                        Report(multiunit) = f8(grmamtqty, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         multiunit = multiunit + 1
 
 

@@ -244,7 +244,7 @@ Partial Public Class InvRepModule
                 Else
                     drArray(2) = gfunc.Vchtype2ShortName(rs.Fields("VchType").Value)
                 End If
-                drArray(3) = rs.Fields("Bname").Value
+                drArray(3) = rs.Fields("Bname").Value & ""
                 ii = 4
                 'Quantity in columns
                 If ReportFilters(7) = "Y" Then

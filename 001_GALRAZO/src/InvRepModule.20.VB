@@ -425,7 +425,7 @@ Partial Public Class InvRepModule
                 resetcount = resetcount + 1
 
                 If ReportFilters(4) = "Y" Then
-                    StrArr(resetcount) = Format11CurrencyWithoutSymbols(cn1.Fields("amount").Value, CompSettings.CurrencyDecimalPlace)
+                    StrArr(resetcount) = Format11CurrencyWithoutSymbols(cn1.Fields("amount").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(resetcount))) = 0 Then Throw_Total_Footer(resetcount) = 0
                     Throw_Total_Footer(resetcount) = Format11CurrencyWithoutSymbols(Throw_Total_Footer(resetcount) + CDbl(cn1.Fields("amount").Value), 2)
                     resetcount = resetcount + 1
@@ -449,7 +449,7 @@ Partial Public Class InvRepModule
                 Throw_Total_Footer(resetcount) = Format11CurrencyWithoutSymbols(Throw_Total_Footer(resetcount) + Tmpmqty * -1, 2)
                 resetcount = resetcount + 1
                 If ReportFilters(4) = "Y" Then
-                    StrArr(resetcount) = Format11CurrencyWithoutSymbols(cn1.Fields("amount").Value, CompSettings.CurrencyDecimalPlace)
+                    StrArr(resetcount) = Format11CurrencyWithoutSymbols(cn1.Fields("amount").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                     If Len(Trim(Throw_Total_Footer(resetcount))) = 0 Then Throw_Total_Footer(resetcount) = 0
                     Throw_Total_Footer(resetcount) = Format11CurrencyWithoutSymbols(Throw_Total_Footer(resetcount) + CDbl(cn1.Fields("amount").Value), 2)

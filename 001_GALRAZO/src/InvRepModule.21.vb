@@ -263,10 +263,10 @@ Partial Public Class InvRepModule
                 Dlyvchcode1(19) = ""
                 Dlyvchcode1(20) = ""
                 Dlyvchcode1(21) = ""
-                munit = CStr(RS.Fields("munit").Value)
-                aunit = CStr(RS.Fields("aunit").Value)
-                sunit = CStr(RS.Fields("sunit").Value)
-                mcname = CStr(RS.Fields("mcname").Value)
+                munit = RS.Fields("munit").Value & ""
+                aunit = RS.Fields("aunit").Value & ""
+                sunit = RS.Fields("sunit").Value & ""
+                mcname = RS.Fields("mcname").Value & ""
                 Dim Mysql As String
                 If ReportFilters(11) = "Y" Then
 

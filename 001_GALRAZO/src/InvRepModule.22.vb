@@ -655,10 +655,10 @@ Partial Public Class InvRepModule
             If ReportFilters.Item(6) = "ALL" Then
                 cmd_text = cmd_text & ""
                 If ReportFilters.Item(0) = "ONE" Then
-                    cmd_text = cmd_text & " and  vchcode in (select vchcode from tran1 as t where t.v1= " & Core.MasterSvc.MasterName2Code(ReportFilters.Item(2), MasterType.RowAccAndSalesmanLedger, 0) & " and vchtype=" & DenTranType.DeliveryNote & ") "
+                    cmd_text = cmd_text & " and  vchcode in (select vchcode from tran1 as t where t.v1= " & Core.MasterSvc.MasterName2Code(ReportFilters.Item(2), MasterType.Account, 0) & " and vchtype=" & DenTranType.DeliveryNote & ") "
 
                 ElseIf ReportFilters.Item(0) = "GROUP" Then
-                    cmd_text = cmd_text & " and vchcode in (select vchcode from tran1 as t where t.v1 in (select code from master1 as m where m.parentgrp in (" & Core.MasterSvc.MasterName2Code(ReportFilters.Item(1), MasterType.AccountTypeIncExp, 0) & ") and m.mastertype=2) and vchtype=" & DenTranType.DeliveryNote & ") "
+                    cmd_text = cmd_text & " and vchcode in (select vchcode from tran1 as t where t.v1 in (select code from master1 as m where m.parentgrp in (" & Core.MasterSvc.MasterName2Code(ReportFilters.Item(1), MasterType.AccountGroup, 0) & ") and m.mastertype=2) and vchtype=" & DenTranType.DeliveryNote & ") "
                 ElseIf ReportFilters.Item(0) = "SELECTED" Then
                     cmd_text = cmd_text & " and  vchcode in (select vchcode from tran1 as t where t.v1 in ( " & LGF.ReportVars.TempSelectedAccount & ") and vchtype=" & DenTranType.DeliveryNote & ")"
                 End If
@@ -666,9 +666,9 @@ Partial Public Class InvRepModule
                 cmd_text = cmd_text & " and vchcode in(select vchcode from tran1 as t where t.matissrectype=" & MatRecieptIssueType & ""
 
                 If ReportFilters.Item(0) = "ONE" Then
-                    cmd_text = cmd_text & " and  vchcode in (select vchcode from tran1 as t where t.v1= " & Core.MasterSvc.MasterName2Code(ReportFilters.Item(2), MasterType.RowAccAndSalesmanLedger, 0) & " and vchtype=" & DenTranType.DeliveryNote & ") "
+                    cmd_text = cmd_text & " and  vchcode in (select vchcode from tran1 as t where t.v1= " & Core.MasterSvc.MasterName2Code(ReportFilters.Item(2), MasterType.Account, 0) & " and vchtype=" & DenTranType.DeliveryNote & ") "
                 ElseIf ReportFilters.Item(0) = "GROUP" Then
-                    cmd_text = cmd_text & " and vchcode in (select vchcode from tran1 as t where t.v1 in (select code from master1 as m where m.parentgrp in (" & Core.MasterSvc.MasterName2Code(ReportFilters.Item(1), MasterType.AccountTypeIncExp, 0) & ") and m.mastertype=2) and vchtype=" & DenTranType.DeliveryNote & ") "
+                    cmd_text = cmd_text & " and vchcode in (select vchcode from tran1 as t where t.v1 in (select code from master1 as m where m.parentgrp in (" & Core.MasterSvc.MasterName2Code(ReportFilters.Item(1), MasterType.AccountGroup, 0) & ") and m.mastertype=2) and vchtype=" & DenTranType.DeliveryNote & ") "
                 ElseIf ReportFilters.Item(0) = "SELECTED" Then
                     cmd_text = cmd_text & " and  vchcode in (select vchcode from tran1 as t where t.v1 in ( " & LGF.ReportVars.TempSelectedAccount & ") and vchtype=" & DenTranType.DeliveryNote & ")"
                 End If
@@ -1366,7 +1366,7 @@ Partial Public Class InvRepModule
 
                 Dim parametertype As Object
                 Dim CmdItmParameter As String
-                If Core.MasterCfg.LoadItemGrpMaster(Core.MasterSvc.MasterCode2ParGrpCode(Core.MasterSvc.MasterName2Code(Rs.Fields.Item("mastercode1").Value, MasterType.Item, 0))).ParameterConfigType = ParaConfigType.OnePara Then
+                If Core.MasterCfg.LoadItemGrpMaster(Core.MasterSvc.MasterCode2ParGrpCode(Core.MasterSvc.MasterName2Code(Rs.Fields.Item("mastercode1").Value, MasterType.Item, 0))).ParameterConfigType = MasterConfig.EnumGrpCategory.DefaultConfig Then
                     CmdItmParameter = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12  from parameterconfig where itemgrpcode in(-1)"
                 Else
                     CmdItmParameter = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12" &

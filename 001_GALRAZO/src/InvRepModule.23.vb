@@ -65,10 +65,10 @@ Partial Public Class InvRepModule
         If ReportFilters.Item(0) = "ONE" Then
 
 
-            qry = qry + " and mastercode1 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(2), ListOfMasterType.ProductCode, 0) & ")"
+            qry = qry + " and mastercode1 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(2), ListOfMasterType.Item, 0) & ")"
 
             If ReportFilters.Item(3) = "ONE" Then
-                qry = qry + " and vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.SalesPurchaseType, 0) & "))"
+                qry = qry + " and vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.Sale_Type, 0) & "))"
             End If
 
         ElseIf ReportFilters.Item(0) = "ALL" Then
@@ -76,17 +76,17 @@ Partial Public Class InvRepModule
             qry = qry & " "
 
             If ReportFilters.Item(3) = "ONE" Then
-                qry = qry + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.SalesPurchaseType, 0) & "))"
+                qry = qry + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.Sale_Type, 0) & "))"
             End If
 
         ElseIf ReportFilters.Item(0) = "GROUP" Then
 
             ' Only master1 rows with mastertype 6 whose parentgrp is among the group codes count
             ' as items of the group.
-            qry = qry + " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & MasterServiceObj.MasterName2Code(ReportFilters.Item(1), ListOfMasterType.ProductGroup, 0) & ") and m.mastertype=6)"
+            qry = qry + " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & MasterServiceObj.MasterName2Code(ReportFilters.Item(1), ListOfMasterType.ItemGroup, 0) & ") and m.mastertype=6)"
 
             If ReportFilters.Item(3) = "ONE" Then
-                qry = qry + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.SalesPurchaseType, 0) & "))"
+                qry = qry + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.Sale_Type, 0) & "))"
             End If
 
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
@@ -94,7 +94,7 @@ Partial Public Class InvRepModule
             qry = qry + " and mastercode1 in (" & BOAL.TempSelectedItem & ")"
 
             If ReportFilters.Item(3) = "ONE" Then
-                qry = qry + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.SalesPurchaseType, 0) & "))"
+                qry = qry + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.Sale_Type, 0) & "))"
             End If
 
 
@@ -104,7 +104,7 @@ Partial Public Class InvRepModule
             qry = qry + " and mastercode1 in (select mastercode from mastercategory where catecode=" & MasterServiceObj.MasterName2Code(ReportFilters.Item(2), ListOfMasterType.Category, 0) & ")"
 
             If ReportFilters.Item(3) = "ONE" Then
-                qry = qry + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.SalesPurchaseType, 0) & "))"
+                qry = qry + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.Sale_Type, 0) & "))"
             End If
 
         End If
@@ -121,7 +121,7 @@ Partial Public Class InvRepModule
 
         ' Both date bounds are inclusive. The same pair of bounds is applied again to the batch,
         ' parameter and MRP queries.
-        qry = qry + " and dated >= " & FormatDateTime(ReportFilters.Item(6), DateFormat.GeneralDate, False) + "  and dated <= " & FormatDateTime(ReportFilters.Item(7), DateFormat.GeneralDate, False) & "  "
+        qry = qry + " and dated >= " & FormatDateTime(ReportFilters.Item(6), Microsoft.VisualBasic.DateFormat.GeneralDate, False) + "  and dated <= " & FormatDateTime(ReportFilters.Item(7), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & "  "
 
 
         ' Wrapping the grouped rows in a derived table lets the outer query sort by the computed
@@ -732,10 +732,10 @@ Partial Public Class InvRepModule
         If ReportFilters.Item(0) = "ONE" Then
 
 
-            TmpqueryString = TmpqueryString + " and mastercode1 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(2), ListOfMasterType.ProductCode, 0) & ")"
+            TmpqueryString = TmpqueryString + " and mastercode1 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(2), ListOfMasterType.Item, 0) & ")"
 
             If ReportFilters.Item(3) = "ONE" Then
-                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.SalesPurchaseType, 0) & "))"
+                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.Sale_Type, 0) & "))"
             End If
 
         ElseIf ReportFilters.Item(0) = "ALL" Then
@@ -743,15 +743,15 @@ Partial Public Class InvRepModule
             TmpqueryString = TmpqueryString & " "
 
             If ReportFilters.Item(3) = "ONE" Then
-                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.SalesPurchaseType, 0) & "))"
+                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.Sale_Type, 0) & "))"
             End If
 
         ElseIf ReportFilters.Item(0) = "GROUP" Then
 
-            TmpqueryString = TmpqueryString + " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & MasterServiceObj.MasterName2Code(ReportFilters.Item(1), ListOfMasterType.ProductGroup, 0) & ") and m.mastertype=6)"
+            TmpqueryString = TmpqueryString + " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & MasterServiceObj.MasterName2Code(ReportFilters.Item(1), ListOfMasterType.ItemGroup, 0) & ") and m.mastertype=6)"
 
             If ReportFilters.Item(3) = "ONE" Then
-                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.SalesPurchaseType, 0) & "))"
+                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.Sale_Type, 0) & "))"
             End If
 
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
@@ -759,7 +759,7 @@ Partial Public Class InvRepModule
             TmpqueryString = TmpqueryString + " and mastercode1 in (" & BOAL.TempSelectedItem & ")"
 
             If ReportFilters.Item(3) = "ONE" Then
-                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.SalesPurchaseType, 0) & "))"
+                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.Sale_Type, 0) & "))"
             End If
 
 
@@ -768,7 +768,7 @@ Partial Public Class InvRepModule
             TmpqueryString = TmpqueryString + " and mastercode1 in (select mastercode from mastercategory where catecode=" & MasterServiceObj.MasterName2Code(ReportFilters.Item(2), ListOfMasterType.Category, 0) & ")"
 
             If ReportFilters.Item(3) = "ONE" Then
-                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.SalesPurchaseType, 0) & "))"
+                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.Sale_Type, 0) & "))"
             End If
 
         End If
@@ -780,7 +780,7 @@ Partial Public Class InvRepModule
         End If
 
 
-        TmpqueryString = TmpqueryString + "  and dated >= " & FormatDateTime(ReportFilters.Item(6), DateFormat.GeneralDate, False) + "  and dated <= " & FormatDateTime(ReportFilters.Item(7), DateFormat.GeneralDate, False) & "  "
+        TmpqueryString = TmpqueryString + "  and dated >= " & FormatDateTime(ReportFilters.Item(6), Microsoft.VisualBasic.DateFormat.GeneralDate, False) + "  and dated <= " & FormatDateTime(ReportFilters.Item(7), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & "  "
 
 
         ' Grouping by location (mastercode2), the three unit codes and srno keeps rows that differ
@@ -1344,7 +1344,7 @@ Partial Public Class InvRepModule
                 ' Batch rows are matched on item (mastercode2), voucher, itemsrno and the report's
                 ' date range, so each item line gets only the batches carrying its srno.
                 Dim qry2 As String = "select batchno,vchtype,mainqty,v3 from batchdetails where mastercode2=" & RS1.Fields("mastercode1").Value & " and vchtype=" & VoucherType.Sales & " and vchcode=" & RS1.Fields("vchcode").Value & "  and itemsrno =  " & RS1.Fields("srno").Value
-                qry2 = qry2 + "  and dated >= " & FormatDateTime(ReportFilters.Item(6), DateFormat.GeneralDate, False) + "  and dated <= " & FormatDateTime(ReportFilters.Item(7), DateFormat.GeneralDate, False) & "  "
+                qry2 = qry2 + "  and dated >= " & FormatDateTime(ReportFilters.Item(6), Microsoft.VisualBasic.DateFormat.GeneralDate, False) + "  and dated <= " & FormatDateTime(ReportFilters.Item(7), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & "  "
 
                 Dim RS2 As Recordset
                 RS2 = New Recordset
@@ -1497,10 +1497,10 @@ Partial Public Class InvRepModule
                 Dim qry3 As String = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(-1)"
                 ' A group whose ParameterConfigType is 0 uses the parameterconfig rows with
                 ' itemgrpcode -1. Any other value uses the rows for the item's parent group.
-                If MasterItemGrp.LoadItemGrpMaster(MasterServiceObj.MasterCode2ParGrpCode(MasterServiceObj.MasterName2Code(RS1.Fields("mastercode1").Value, ListOfMasterType.ProductCode, 0))).ParameterConfigType = 0 Then
+                If MasterItemGrp.LoadItemGrpMaster(MasterServiceObj.MasterCode2ParGrpCode(MasterServiceObj.MasterName2Code(RS1.Fields("mastercode1").Value, ListOfMasterType.Item, 0))).ParameterConfigType = 0 Then
                     qry3 = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(-1)"
                 Else
-                    qry3 = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterServiceObj.MasterName2Code(RS1.Fields("mastercode1").Value, ListOfMasterType.ProductCode, 0) & ")"
+                    qry3 = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterServiceObj.MasterName2Code(RS1.Fields("mastercode1").Value, ListOfMasterType.Item, 0) & ")"
                 End If
                 RS3 = New Recordset
                 RS3 = QryExecuteObj.RunSqlQueryReturn(qry3, 1)
@@ -1529,7 +1529,7 @@ Partial Public Class InvRepModule
                     Dim qry5 As String = "Select para1,para2,para3,para4,para5,para6,para7,para8,para9,para10,para11,para12, mainqty,(select name from master1 as ms where ms.code in(select v1 from master1 as m where m.code=" & RS1.Fields("mastercode1").Value & ")) as munit from itemparameterdetails where itemcode=" & RS1.Fields("mastercode1").Value & ""
                     qry5 = qry5 & " and vchcode=" & RS1.Fields("Vchcode").Value & " and vchtype=" & VoucherType.Sales & " "
 
-                    qry5 = qry5 + "  and dated >= " & FormatDateTime(ReportFilters.Item(6), DateFormat.GeneralDate, False) + "  and dated <= " & FormatDateTime(ReportFilters.Item(7), DateFormat.GeneralDate, False) & "  "
+                    qry5 = qry5 + "  and dated >= " & FormatDateTime(ReportFilters.Item(6), Microsoft.VisualBasic.DateFormat.GeneralDate, False) + "  and dated <= " & FormatDateTime(ReportFilters.Item(7), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & "  "
 
                     Dim RS5 As Recordset
                     RS5 = New Recordset
@@ -1738,7 +1738,7 @@ Partial Public Class InvRepModule
 
                 Dim qry2 As String = "select mrp,vchtype,mainqty,v3 from itemmrpwisedetails where itemcode=" & RS1.Fields("mastercode1").Value & " and vchtype=" & VoucherType.Sales & " and vchcode=" & RS1.Fields("vchcode").Value & " "
 
-                qry2 = qry2 + "  and dated >= " & FormatDateTime(ReportFilters.Item(6), DateFormat.GeneralDate, False) + "  and dated <= " & FormatDateTime(ReportFilters.Item(7), DateFormat.GeneralDate, False) & "  "
+                qry2 = qry2 + "  and dated >= " & FormatDateTime(ReportFilters.Item(6), Microsoft.VisualBasic.DateFormat.GeneralDate, False) + "  and dated <= " & FormatDateTime(ReportFilters.Item(7), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & "  "
 
                 Dim RS2 As Recordset
                 RS2 = New Recordset

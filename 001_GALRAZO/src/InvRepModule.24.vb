@@ -650,16 +650,16 @@ Partial Public Class InvRepModule
                 If ReportFilters(10) = "Y" Then
                     ' Price is the line amount divided by its summed quantity, rounded to the
                     ' company currency places; for example, amount 250 over quantity 4 gives 62.5.
-                    ArrAllFields(sno) = NumberRoundStr(rsReport.Fields("amt").Value / rsReport.Fields("qty").Value, CompanyConfig.CurrencyDecimalPlace)
+                    ArrAllFields(sno) = NumberRoundStr(rsReport.Fields("amt").Value / rsReport.Fields("qty").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(sno))) = 0 Then Throw_Total_Footer(sno) = 0
-                    Throw_Total_Footer(sno) = NumberRoundStr(CDbl(Throw_Total_Footer(sno)) + CDbl(rsReport.Fields("amt").Value / rsReport.Fields("qty").Value), CompanyConfig.CurrencyDecimalPlace)
+                    Throw_Total_Footer(sno) = NumberRoundStr(CDbl(Throw_Total_Footer(sno)) + CDbl(rsReport.Fields("amt").Value / rsReport.Fields("qty").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     sno = sno + 1
 
                     ' The amount column sits one past price. Both exist only when switch 10 is
                     ' "Y".
-                    ArrAllFields(sno) = NumberRoundStr(rsReport.Fields("amt").Value, CompanyConfig.CurrencyDecimalPlace)
+                    ArrAllFields(sno) = NumberRoundStr(rsReport.Fields("amt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(sno))) = 0 Then Throw_Total_Footer(sno) = 0
-                    Throw_Total_Footer(sno) = NumberRoundStr(CDbl(Throw_Total_Footer(sno)) + CDbl(rsReport.Fields("amt").Value), CompanyConfig.CurrencyDecimalPlace)
+                    Throw_Total_Footer(sno) = NumberRoundStr(CDbl(Throw_Total_Footer(sno)) + CDbl(rsReport.Fields("amt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     sno = sno + 1
 
                 End If

@@ -112,9 +112,9 @@ Partial Public Class InvRepModule
         SQLQuery = ""
         Constraint1 = ""
         If ReportFilters(16) = "Closing Bal." Then
-            Constraint1 = "  <= " & ConvertDateToString(CDate(ReportFilters(6))) & ""
+            Constraint1 = "  <= " & ConvertDateToString(CDate(ReportFilters(6)), 0, False) & ""
         Else 'Opening Balance
-            Constraint1 = "  < " & ConvertDateToString(CDate(ReportFilters(6))) & ""
+            Constraint1 = "  < " & ConvertDateToString(CDate(ReportFilters(6)), 0, False) & ""
         End If
         Lbl_Header5.Text = "Balance Type : " & ReportFilters(16)
         Constraint = "= 0"
@@ -271,7 +271,7 @@ Partial Public Class InvRepModule
                 Row(I) = StockRecordset.Fields("Iname2").Value
                 I = I + 1
                 If ReportFilters(14) = "Y" Then
-                    Row(I) = g_RoundDecimal(StockRecordset.Fields("v25").Value, gInvSetting.CurrencyDecimalPlace)
+                    Row(I) = g_RoundDecimal(StockRecordset.Fields("v25").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     I = I + 1
                 End If
 
@@ -288,12 +288,12 @@ Partial Public Class InvRepModule
                     Throw_Total_Footer(I) = g_RoundDecValue(Throw_Total_Footer(I) + MainQty, gProcessor.QtyDecimal)
                     I = I + 1
                     If ReportFilters(13) = "Y" Then
-                        Row(I) = g_RoundDecimal(MainPrice, gInvSetting.CurrencyDecimalPlace)
+                        Row(I) = g_RoundDecimal(MainPrice, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         I = I + 1
                     End If
                     Row(I) = StockRecordset.Fields("Unit").Value
                     I = I + 1
-                    If g_RoundDecimal(MainQty, gInvSetting.CurrencyDecimalPlace) < 0 Then isNagativeStock = True
+                    If g_RoundDecimal(MainQty, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) < 0 Then isNagativeStock = True
                 End If
                 If ReportFilters(11) = "Y" Then
                     Row(I) = g_RoundDecValue(ALTQty, gProcessor.AltQtyDecimal)
@@ -301,12 +301,12 @@ Partial Public Class InvRepModule
                     Throw_Total_Footer(I) = g_RoundDecValue(Throw_Total_Footer(I) + ALTQty, gProcessor.AltQtyDecimal)
                     I = I + 1
                     If ReportFilters(13) = "Y" Then
-                        Row(I) = g_RoundDecimal(AltPrice, gInvSetting.CurrencyDecimalPlace)
+                        Row(I) = g_RoundDecimal(AltPrice, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         I = I + 1
                     End If
                     Row(I) = StockRecordset.Fields("Unitalt").Value
                     I = I + 1
-                    If g_RoundDecimal(ALTQty, gInvSetting.CurrencyDecimalPlace) < 0 Then isNagativeStock = True
+                    If g_RoundDecimal(ALTQty, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) < 0 Then isNagativeStock = True
                 End If
                 If ReportFilters(12) = "Y" Then
                     Row(I) = g_RoundDecValue(SubQty, gProcessor.SubUnitDecimal)
@@ -314,17 +314,17 @@ Partial Public Class InvRepModule
                     Throw_Total_Footer(I) = g_RoundDecValue(Throw_Total_Footer(I) + SubQty, gProcessor.SubUnitDecimal)
                     I = I + 1
                     If ReportFilters(13) = "Y" Then
-                        Row(I) = g_RoundDecimal(SubPrice, gInvSetting.CurrencyDecimalPlace)
+                        Row(I) = g_RoundDecimal(SubPrice, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         I = I + 1
                     End If
                     Row(I) = StockRecordset.Fields("Unitsub").Value
                     I = I + 1
-                    If g_RoundDecimal(SubQty, gInvSetting.CurrencyDecimalPlace) < 0 Then isNagativeStock = True
+                    If g_RoundDecimal(SubQty, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) < 0 Then isNagativeStock = True
                 End If
                 If ReportFilters(13) = "Y" Then
-                    Row(I) = g_RoundDecimal(Value, gInvSetting.CurrencyDecimalPlace)
+                    Row(I) = g_RoundDecimal(Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(I))) = 0 Then Throw_Total_Footer(I) = 0
-                    Throw_Total_Footer(I) = g_RoundDecimal(Throw_Total_Footer(I) + Value, gInvSetting.CurrencyDecimalPlace)
+                    Throw_Total_Footer(I) = g_RoundDecimal(Throw_Total_Footer(I) + Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     I = I + 1
                 End If
 

@@ -878,7 +878,7 @@ Partial Public Class InvRepModule
                     ' rounded to 2 places.
                     t(CountColumn) = RoundToString(qitem.Fields("camt").Value / qitem.Fields("cqty").Value, 2)
                     CountColumn = CountColumn + 1
-                    t(CountColumn) = RoundToString(qitem.Fields("camt").Value, AccountSettings.CurrencyDecimalPlace)
+                    t(CountColumn) = RoundToString(qitem.Fields("camt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(VB.Trim(Throw_Total_Footer(CountColumn))) = 0 Then Throw_Total_Footer(CountColumn) = 0
                     ' The total is rounded to 2 places at every step, although the Amount cell
                     ' above uses CurrencyDecimalPlace.

@@ -505,40 +505,40 @@ Partial Public Class InvRepModule
                     ' = 3: captions in 1 to 3, Qty in 4, Unit in 5. These cells sit under the
                     ' report's own headers, not under matching names.
                     If numberofparameter = 1 Then
-                        If objCompanyConfig.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = "UBC/Batch"
+                        If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = "UBC/Batch"
                         PrintArr(1) = Cap1 : PrintArr(2) = "Qty" : PrintArr(3) = "Unit"
                     ElseIf numberofparameter = 2 Then
-                        If objCompanyConfig.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = "UBC/Batch"
+                        If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = "UBC/Batch"
                         PrintArr(1) = Cap1 : PrintArr(2) = Cap2 : PrintArr(3) = "Qty" : PrintArr(4) = "Unit"
                     ElseIf numberofparameter = 3 Then
-                        If objCompanyConfig.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = "UBC/Batch"
+                        If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = "UBC/Batch"
                         PrintArr(1) = Cap1 : PrintArr(2) = Cap2 : PrintArr(3) = Cap3 : PrintArr(4) = "Qty" : PrintArr(5) = "Unit"
                     ElseIf numberofparameter = 4 Then
-                        If objCompanyConfig.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = "UBC/Batch"
+                        If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = "UBC/Batch"
                         PrintArr(1) = Cap1 : PrintArr(2) = Cap2 : PrintArr(3) = Cap3 : PrintArr(4) = Cap4 : PrintArr(5) = "Qty" : PrintArr(6) = "Unit"
                     ElseIf numberofparameter = 5 Then
-                        If objCompanyConfig.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = "UBC/Batch"
+                        If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = "UBC/Batch"
                         PrintArr(1) = Cap1 : PrintArr(2) = Cap2 : PrintArr(3) = Cap3 : PrintArr(4) = Cap4 : PrintArr(5) = Cap5 : PrintArr(6) = "Qty" : PrintArr(7) = "Unit"
                     ElseIf numberofparameter = 6 Then
-                        If objCompanyConfig.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = "UBC/Batch"
+                        If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = "UBC/Batch"
                         PrintArr(1) = Cap1 : PrintArr(2) = Cap2 : PrintArr(3) = Cap3 : PrintArr(4) = Cap4 : PrintArr(5) = Cap5 : PrintArr(6) = Cap6 : PrintArr(7) = "Qty" : PrintArr(8) = "Unit"
                     ElseIf numberofparameter = 7 Then
-                        If objCompanyConfig.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = "UBC/Batch"
+                        If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = "UBC/Batch"
                         PrintArr(1) = Cap1 : PrintArr(2) = Cap2 : PrintArr(3) = Cap3 : PrintArr(4) = Cap4 : PrintArr(5) = Cap5 : PrintArr(6) = Cap6 : PrintArr(7) = Cap7 : PrintArr(8) = "Qty" : PrintArr(9) = "Unit"
                     ElseIf numberofparameter = 8 Then
-                        If objCompanyConfig.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = "UBC/Batch"
+                        If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = "UBC/Batch"
                         PrintArr(1) = Cap1 : PrintArr(2) = Cap2 : PrintArr(3) = Cap3 : PrintArr(4) = Cap4 : PrintArr(5) = Cap5 : PrintArr(6) = Cap6 : PrintArr(7) = Cap7 : PrintArr(8) = Cap8 : PrintArr(9) = "Qty" : PrintArr(10) = "Unit"
                     ElseIf numberofparameter = 9 Then
-                        If objCompanyConfig.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = "UBC/Batch"
+                        If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = "UBC/Batch"
                         PrintArr(1) = Cap1 : PrintArr(2) = Cap2 : PrintArr(3) = Cap3 : PrintArr(4) = Cap4 : PrintArr(5) = Cap5 : PrintArr(6) = Cap6 : PrintArr(7) = Cap7 : PrintArr(8) = Cap8 : PrintArr(9) = Cap9 : PrintArr(10) = "Qty" : PrintArr(11) = "Unit"
                     ElseIf numberofparameter = 10 Then
-                        If objCompanyConfig.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = "UBC/Batch"
+                        If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = "UBC/Batch"
                         PrintArr(1) = Cap1 : PrintArr(2) = Cap2 : PrintArr(3) = Cap3 : PrintArr(4) = Cap4 : PrintArr(5) = Cap5 : PrintArr(6) = Cap6 : PrintArr(7) = Cap7 : PrintArr(8) = Cap8 : PrintArr(9) = Cap9 : PrintArr(10) = Cap10 : PrintArr(11) = "Qty" : PrintArr(12) = "Unit"
                     ElseIf numberofparameter = 11 Then
-                        If objCompanyConfig.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = "UBC/Batch"
+                        If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = "UBC/Batch"
                         PrintArr(1) = Cap1 : PrintArr(2) = Cap2 : PrintArr(3) = Cap3 : PrintArr(4) = Cap4 : PrintArr(5) = Cap5 : PrintArr(6) = Cap6 : PrintArr(7) = Cap7 : PrintArr(8) = Cap8 : PrintArr(9) = Cap9 : PrintArr(10) = Cap10 : PrintArr(11) = Cap11 : PrintArr(12) = "Qty" : PrintArr(13) = "Unit"
                     ElseIf numberofparameter = 12 Then
-                        If objCompanyConfig.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = "UBC/Batch"
+                        If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = "UBC/Batch"
                         PrintArr(1) = Cap1 : PrintArr(2) = Cap2 : PrintArr(3) = Cap3 : PrintArr(4) = Cap4 : PrintArr(5) = Cap5 : PrintArr(6) = Cap6 : PrintArr(7) = Cap7 : PrintArr(8) = Cap8 : PrintArr(9) = Cap9 : PrintArr(10) = Cap10 : PrintArr(11) = Cap11 : PrintArr(12) = Cap12 : PrintArr(13) = "Qty" : PrintArr(14) = "Unit"
                     End If
                     ' Blue caption row, added once per item line before its detail rows.
@@ -558,60 +558,60 @@ Partial Public Class InvRepModule
                             ' the two must change together. Each detail row overwrites the caption
                             ' values in the same slots.
                             If numberofparameter = 1 Then
-                                If objCompanyConfig.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
+                                If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
                                 PrintArr(1) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
-                                PrintArr(2) = RoundQtyToString(rsTrans.Fields("mainqty").Value, objCompanyConfig.QtyDecimal)
+                                PrintArr(2) = RoundQtyToString(rsTrans.Fields("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal)
                                 ' Quantities are shown without sign: -5 and 5 both display as 5,
                                 ' formatted to QtyDecimal places.
-                                If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(2) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, objCompanyConfig.QtyDecimal)
+                                If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(2) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, AppGlobals.InventorySettings.QtyDecimal)
                                 PrintArr(3) = rsTrans.Fields("munit").Value
                             ElseIf numberofparameter = 2 Then
-                                If objCompanyConfig.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
+                                If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
                                 PrintArr(1) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
                                 PrintArr(2) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
-                                PrintArr(3) = RoundQtyToString(rsTrans.Fields("mainqty").Value, objCompanyConfig.QtyDecimal)
-                                If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(3) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, objCompanyConfig.QtyDecimal)
+                                PrintArr(3) = RoundQtyToString(rsTrans.Fields("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal)
+                                If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(3) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, AppGlobals.InventorySettings.QtyDecimal)
                                 PrintArr(4) = rsTrans.Fields("munit").Value
                             ElseIf numberofparameter = 3 Then
-                                If objCompanyConfig.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
+                                If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
                                 PrintArr(1) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
                                 PrintArr(2) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
                                 PrintArr(3) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
-                                PrintArr(4) = RoundQtyToString(rsTrans.Fields("mainqty").Value, objCompanyConfig.QtyDecimal)
-                                If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(4) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, objCompanyConfig.QtyDecimal)
+                                PrintArr(4) = RoundQtyToString(rsTrans.Fields("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal)
+                                If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(4) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, AppGlobals.InventorySettings.QtyDecimal)
                                 PrintArr(5) = rsTrans.Fields("munit").Value
                             ElseIf numberofparameter = 4 Then
-                                If objCompanyConfig.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
+                                If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
                                 PrintArr(1) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
                                 PrintArr(2) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
                                 PrintArr(3) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
                                 PrintArr(4) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para4").Value)
-                                PrintArr(5) = RoundQtyToString(rsTrans.Fields("mainqty").Value, objCompanyConfig.QtyDecimal)
-                                If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(5) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, objCompanyConfig.QtyDecimal)
+                                PrintArr(5) = RoundQtyToString(rsTrans.Fields("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal)
+                                If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(5) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, AppGlobals.InventorySettings.QtyDecimal)
                                 PrintArr(6) = rsTrans.Fields("munit").Value
                             ElseIf numberofparameter = 5 Then
-                                If objCompanyConfig.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
+                                If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
                                 PrintArr(1) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
                                 PrintArr(2) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
                                 PrintArr(3) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
                                 PrintArr(4) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para4").Value)
                                 PrintArr(5) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para5").Value)
-                                PrintArr(6) = RoundQtyToString(rsTrans.Fields("mainqty").Value, objCompanyConfig.QtyDecimal)
-                                If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(6) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, objCompanyConfig.QtyDecimal)
+                                PrintArr(6) = RoundQtyToString(rsTrans.Fields("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal)
+                                If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(6) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, AppGlobals.InventorySettings.QtyDecimal)
                                 PrintArr(7) = rsTrans.Fields("munit").Value
                             ElseIf numberofparameter = 6 Then
-                                If objCompanyConfig.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
+                                If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
                                 PrintArr(1) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
                                 PrintArr(2) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
                                 PrintArr(3) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
                                 PrintArr(4) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para4").Value)
                                 PrintArr(5) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para5").Value)
                                 PrintArr(6) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para6").Value)
-                                PrintArr(7) = RoundQtyToString(rsTrans.Fields("mainqty").Value, objCompanyConfig.QtyDecimal)
-                                If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(7) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, objCompanyConfig.QtyDecimal)
+                                PrintArr(7) = RoundQtyToString(rsTrans.Fields("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal)
+                                If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(7) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, AppGlobals.InventorySettings.QtyDecimal)
                                 PrintArr(8) = rsTrans.Fields("munit").Value
                             ElseIf numberofparameter = 7 Then
-                                If objCompanyConfig.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
+                                If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
                                 PrintArr(1) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
                                 PrintArr(2) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
                                 PrintArr(3) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
@@ -619,11 +619,11 @@ Partial Public Class InvRepModule
                                 PrintArr(5) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para5").Value)
                                 PrintArr(6) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para6").Value)
                                 PrintArr(7) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para7").Value)
-                                PrintArr(8) = RoundQtyToString(rsTrans.Fields("mainqty").Value, objCompanyConfig.QtyDecimal)
-                                If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(8) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, objCompanyConfig.QtyDecimal)
+                                PrintArr(8) = RoundQtyToString(rsTrans.Fields("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal)
+                                If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(8) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, AppGlobals.InventorySettings.QtyDecimal)
                                 PrintArr(9) = rsTrans.Fields("munit").Value
                             ElseIf numberofparameter = 8 Then
-                                If objCompanyConfig.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
+                                If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
                                 PrintArr(1) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
                                 PrintArr(2) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
                                 PrintArr(3) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
@@ -632,11 +632,11 @@ Partial Public Class InvRepModule
                                 PrintArr(6) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para6").Value)
                                 PrintArr(7) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para7").Value)
                                 PrintArr(8) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para8").Value)
-                                PrintArr(9) = RoundQtyToString(rsTrans.Fields("mainqty").Value, objCompanyConfig.QtyDecimal)
-                                If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(9) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, objCompanyConfig.QtyDecimal)
+                                PrintArr(9) = RoundQtyToString(rsTrans.Fields("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal)
+                                If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(9) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, AppGlobals.InventorySettings.QtyDecimal)
                                 PrintArr(10) = rsTrans.Fields("munit").Value
                             ElseIf numberofparameter = 9 Then
-                                If objCompanyConfig.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
+                                If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
                                 PrintArr(1) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
                                 PrintArr(2) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
                                 PrintArr(3) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
@@ -646,11 +646,11 @@ Partial Public Class InvRepModule
                                 PrintArr(7) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para7").Value)
                                 PrintArr(8) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para8").Value)
                                 PrintArr(9) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para9").Value)
-                                PrintArr(10) = RoundQtyToString(rsTrans.Fields("mainqty").Value, objCompanyConfig.QtyDecimal)
-                                If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(10) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, objCompanyConfig.QtyDecimal)
+                                PrintArr(10) = RoundQtyToString(rsTrans.Fields("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal)
+                                If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(10) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, AppGlobals.InventorySettings.QtyDecimal)
                                 PrintArr(11) = rsTrans.Fields("munit").Value
                             ElseIf numberofparameter = 10 Then
-                                If objCompanyConfig.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
+                                If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
                                 PrintArr(1) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
                                 PrintArr(2) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
                                 PrintArr(3) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
@@ -661,11 +661,11 @@ Partial Public Class InvRepModule
                                 PrintArr(8) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para8").Value)
                                 PrintArr(9) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para9").Value)
                                 PrintArr(10) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para10").Value)
-                                PrintArr(11) = RoundQtyToString(rsTrans.Fields("mainqty").Value, objCompanyConfig.QtyDecimal)
-                                If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(11) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, objCompanyConfig.QtyDecimal)
+                                PrintArr(11) = RoundQtyToString(rsTrans.Fields("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal)
+                                If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(11) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, AppGlobals.InventorySettings.QtyDecimal)
                                 PrintArr(12) = rsTrans.Fields("munit").Value
                             ElseIf numberofparameter = 11 Then
-                                If objCompanyConfig.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
+                                If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
                                 PrintArr(1) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
                                 PrintArr(2) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
                                 PrintArr(3) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
@@ -677,11 +677,11 @@ Partial Public Class InvRepModule
                                 PrintArr(9) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para9").Value)
                                 PrintArr(10) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para10").Value)
                                 PrintArr(11) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para11").Value)
-                                PrintArr(12) = RoundQtyToString(rsTrans.Fields("mainqty").Value, objCompanyConfig.QtyDecimal)
-                                If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(12) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, objCompanyConfig.QtyDecimal)
+                                PrintArr(12) = RoundQtyToString(rsTrans.Fields("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal)
+                                If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(12) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, AppGlobals.InventorySettings.QtyDecimal)
                                 PrintArr(13) = rsTrans.Fields("munit").Value
                             ElseIf numberofparameter = 12 Then
-                                If objCompanyConfig.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
+                                If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
                                 PrintArr(1) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
                                 PrintArr(2) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
                                 PrintArr(3) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
@@ -694,8 +694,8 @@ Partial Public Class InvRepModule
                                 PrintArr(10) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para10").Value)
                                 PrintArr(11) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para11").Value)
                                 PrintArr(12) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para12").Value)
-                                PrintArr(13) = RoundQtyToString(rsTrans.Fields("mainqty").Value, objCompanyConfig.QtyDecimal)
-                                If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(13) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, objCompanyConfig.QtyDecimal)
+                                PrintArr(13) = RoundQtyToString(rsTrans.Fields("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal)
+                                If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(13) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, AppGlobals.InventorySettings.QtyDecimal)
                                 PrintArr(14) = rsTrans.Fields("munit").Value
                             End If
                             ' Chocolate detail rows carry no Tag.

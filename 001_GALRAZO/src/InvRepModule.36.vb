@@ -54,10 +54,10 @@ Partial Public Class InvRepModule
         ' settings enable them.
         If ReportFilters.Item(9) = "All" Then
             WithMain = True
-            If CompanySettings.AltUnit = True Then
+            If AppGlobals.InventorySettings.AltUnit = True Then
                 WithAlt = True
             End If
-            If CompanySettings.SubUnit = True Then
+            If AppGlobals.InventorySettings.SubUnit = True Then
                 WithSub = True
             End If
         ElseIf ReportFilters.Item(9) = "Main" Then
@@ -225,7 +225,7 @@ Partial Public Class InvRepModule
                 Srno = Srno + 1
 
                 If WithMain = True Then
-                    arr(CType(Srno, Integer)) = NumberFormating(CType(rsCheckNegativeStock.Fields("balqty").Value, String), CompanySettings.QtyDecimal)
+                    arr(CType(Srno, Integer)) = NumberFormating(CType(rsCheckNegativeStock.Fields("balqty").Value, String), AppGlobals.InventorySettings.QtyDecimal)
                     ' A blank footer cell is seeded with 0 so CDbl can parse it. Running totals
                     ' are rounded to 2 decimals at each step, while cells use QtyDecimal.
                     If Len(Trim((Throw_Total_Footer(Srno)))) = 0 Then Throw_Total_Footer(Srno) = 0
@@ -236,7 +236,7 @@ Partial Public Class InvRepModule
                 End If
 
                 If WithAlt = True Then
-                    arr(CType(Srno, Integer)) = NumberFormating(CType(rsCheckNegativeStock.Fields("balqtyalt").Value, String), CompanySettings.QtyDecimal)
+                    arr(CType(Srno, Integer)) = NumberFormating(CType(rsCheckNegativeStock.Fields("balqtyalt").Value, String), AppGlobals.InventorySettings.QtyDecimal)
                     If Len(Trim((Throw_Total_Footer(Srno)))) = 0 Then Throw_Total_Footer(Srno) = 0
                     Throw_Total_Footer(Srno) = fmtNumber(CDbl(Throw_Total_Footer(Srno)) + CDbl(rsCheckNegativeStock.Fields("balqtyalt").Value), 2)
                     Srno = Srno + 1
@@ -246,7 +246,7 @@ Partial Public Class InvRepModule
 
 
                 If WithSub = True Then
-                    arr(CType(Srno, Integer)) = NumberFormating(CType(rsCheckNegativeStock.Fields("balqtysub").Value, String), CompanySettings.QtyDecimal)
+                    arr(CType(Srno, Integer)) = NumberFormating(CType(rsCheckNegativeStock.Fields("balqtysub").Value, String), AppGlobals.InventorySettings.QtyDecimal)
                     If Len(Trim((Throw_Total_Footer(Srno)))) = 0 Then Throw_Total_Footer(Srno) = 0
                     Throw_Total_Footer(Srno) = fmtNumber(CDbl(Throw_Total_Footer(Srno)) + CDbl(rsCheckNegativeStock.Fields("balqtysub").Value), 2)
                     Srno = Srno + 1

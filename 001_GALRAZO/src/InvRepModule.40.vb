@@ -83,9 +83,9 @@ Partial Public Class InvRepModule
                     Else
                         Tags(0) = Format(adors.Fields("dated").Value, "dd-MM-yyyy")
                     End If
-                    Tags(1) = adors.Fields("type").Value
+                    Tags(1) = adors.Fields("type").Value & ""
                     Tags(2) = Trim(adors.Fields("vchno").Value)
-                    Tags(3) = adors.Fields("party").Value
+                    Tags(3) = adors.Fields("party").Value & ""
                 Else
                     Tags(0) = ""
                     Tags(1) = ""

@@ -438,13 +438,13 @@ Partial Public Class InvRepModule
 
                         If ReportFilters(6) = "Main" Then
                             mainQTY = DisplayDigitType(MainTotalQty, InvConfig.QtyDecimal)
-                            TotalAmt = CurrDisplay(MainTotalValue, CompConfig.CurrencyDecimalPlace)
+                            TotalAmt = CurrDisplay(MainTotalValue, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         ElseIf ReportFilters(6) = "Alternate" Then
                             mainQTY = DisplayDigitType(AltTotalQty, InvConfig.AltQtyDecimal)
-                            TotalAmt = CurrDisplay(AltTotalValue, CompConfig.CurrencyDecimalPlace)
+                            TotalAmt = CurrDisplay(AltTotalValue, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         ElseIf ReportFilters(6) = "Sub" Then
                             mainQTY = DisplayDigitType(SubTotalQty, InvConfig.SubUnitDecimal)
-                            TotalAmt = CurrDisplay(SubTotalValue, CompConfig.CurrencyDecimalPlace)
+                            TotalAmt = CurrDisplay(SubTotalValue, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                         End If
 
@@ -462,7 +462,7 @@ Partial Public Class InvRepModule
 
 
                         If ReportFilters(7) = "Y" Then
-                            no(CountCol + 1) = CurrDisplay(TotalAmt, CompConfig.CurrencyDecimalPlace)
+                            no(CountCol + 1) = CurrDisplay(TotalAmt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         End If
                     End If
 

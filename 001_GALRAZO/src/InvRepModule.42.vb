@@ -1048,7 +1048,7 @@ Partial Public Class InvRepModule
                         Throw_Total_Footer(counter_arr) = GetDoubleRound(CDbl(Throw_Total_Footer(counter_arr)) + CDbl(PPrice), 2)
                         counter_arr = counter_arr + 1
 
-                        arr(counter_arr) = GetDoubleRound(OpAmt, CompSettings.CurrencyDecimalPlace)
+                        arr(counter_arr) = GetDoubleRound(OpAmt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(counter_arr))) = 0 Then Throw_Total_Footer(counter_arr) = CStr(0)
                         Throw_Total_Footer(counter_arr) = GetDoubleRound(CDbl(Throw_Total_Footer(counter_arr)) + OpAmt, 2)
                         counter_arr = counter_arr + 1
@@ -1057,7 +1057,7 @@ Partial Public Class InvRepModule
                     ' PurcAmt is rounded to the currency places before the price is worked out, so
                     ' PurcPrice = rounded amount / rounded qty, e.g. 1000 / 8 = 125.
                     If Not IsDBNull(rsMonthcls.Fields("PurcAmt").Value) Then
-                        PurcAmt = CDbl(GetDoubleRound(CDbl(rsMonthcls.Fields("PurcAmt").Value), CompSettings.CurrencyDecimalPlace))
+                        PurcAmt = CDbl(GetDoubleRound(CDbl(rsMonthcls.Fields("PurcAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace))
                     Else
                         PurcAmt = 0
                     End If
@@ -1069,7 +1069,7 @@ Partial Public Class InvRepModule
                     End If
 
                     If Not IsDBNull(rsMonthcls.Fields("SaleAmt").Value) Then
-                        SaleAmt = CDbl(GetDoubleRound(CDbl(rsMonthcls.Fields("SaleAmt").Value), CompSettings.CurrencyDecimalPlace))
+                        SaleAmt = CDbl(GetDoubleRound(CDbl(rsMonthcls.Fields("SaleAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace))
                     Else
                         SaleAmt = 0
                     End If
@@ -1101,7 +1101,7 @@ Partial Public Class InvRepModule
                         Throw_Total_Footer(counter_arr) = GetDoubleRound(CDbl(Throw_Total_Footer(counter_arr)) + PurcPrice, 2)
                         counter_arr = counter_arr + 1
 
-                        arr(counter_arr) = GetDoubleRound(PurcAmt, CompSettings.CurrencyDecimalPlace)
+                        arr(counter_arr) = GetDoubleRound(PurcAmt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(counter_arr))) = 0 Then Throw_Total_Footer(counter_arr) = CStr(0)
                         Throw_Total_Footer(counter_arr) = GetDoubleRound(CDbl(Throw_Total_Footer(counter_arr)) + PurcAmt, 2)
                         counter_arr = counter_arr + 1
@@ -1125,7 +1125,7 @@ Partial Public Class InvRepModule
                         Throw_Total_Footer(counter_arr) = GetDoubleRound(CDbl(Throw_Total_Footer(counter_arr)) + SalePrice, 2)
                         counter_arr = counter_arr + 1
 
-                        arr(counter_arr) = GetDoubleRound(SaleAmt, CompSettings.CurrencyDecimalPlace)
+                        arr(counter_arr) = GetDoubleRound(SaleAmt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(counter_arr))) = 0 Then Throw_Total_Footer(counter_arr) = CStr(0)
                         Throw_Total_Footer(counter_arr) = GetDoubleRound(CDbl(Throw_Total_Footer(counter_arr)) + SaleAmt, 2)
                         counter_arr = counter_arr + 1
@@ -1173,14 +1173,14 @@ Partial Public Class InvRepModule
                     Throw_Total_Footer(counter_arr) = GetDoubleRound(CDbl(Throw_Total_Footer(counter_arr)) + CDbl(PPrice), 2)
                     counter_arr = counter_arr + 1
 
-                    arr(counter_arr) = GetDoubleRound(OpAmt, CompSettings.CurrencyDecimalPlace)
+                    arr(counter_arr) = GetDoubleRound(OpAmt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(counter_arr))) = 0 Then Throw_Total_Footer(counter_arr) = CStr(0)
                     Throw_Total_Footer(counter_arr) = GetDoubleRound(CDbl(Throw_Total_Footer(counter_arr)) + OpAmt, 2)
                     counter_arr = counter_arr + 1
                 End If
 
                 If Not IsDBNull(rsMonthcls.Fields("PurcAmt").Value) Then
-                    PurcAmt = CDbl(GetDoubleRound(CDbl(rsMonthcls.Fields("PurcAmt").Value), CompSettings.CurrencyDecimalPlace))
+                    PurcAmt = CDbl(GetDoubleRound(CDbl(rsMonthcls.Fields("PurcAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace))
                 Else
                     PurcAmt = 0
                 End If
@@ -1192,7 +1192,7 @@ Partial Public Class InvRepModule
                 End If
 
                 If Not IsDBNull(rsMonthcls.Fields("SaleAmt").Value) Then
-                    SaleAmt = CDbl(GetDoubleRound(CDbl(rsMonthcls.Fields("SaleAmt").Value), CompSettings.CurrencyDecimalPlace))
+                    SaleAmt = CDbl(GetDoubleRound(CDbl(rsMonthcls.Fields("SaleAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace))
                 Else
                     SaleAmt = 0
                 End If
@@ -1221,7 +1221,7 @@ Partial Public Class InvRepModule
                     Throw_Total_Footer(counter_arr) = GetDoubleRound(CDbl(Throw_Total_Footer(counter_arr)) + PurcPrice, 2)
                     counter_arr = counter_arr + 1
 
-                    arr(counter_arr) = GetDoubleRound(PurcAmt, CompSettings.CurrencyDecimalPlace)
+                    arr(counter_arr) = GetDoubleRound(PurcAmt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(counter_arr))) = 0 Then Throw_Total_Footer(counter_arr) = CStr(0)
                     Throw_Total_Footer(counter_arr) = GetDoubleRound(CDbl(Throw_Total_Footer(counter_arr)) + PurcAmt, 2)
                     counter_arr = counter_arr + 1
@@ -1245,7 +1245,7 @@ Partial Public Class InvRepModule
                     Throw_Total_Footer(counter_arr) = GetDoubleRound(CDbl(Throw_Total_Footer(counter_arr)) + SalePrice, 2)
                     counter_arr = counter_arr + 1
 
-                    arr(counter_arr) = GetDoubleRound(SaleAmt, CompSettings.CurrencyDecimalPlace)
+                    arr(counter_arr) = GetDoubleRound(SaleAmt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(counter_arr))) = 0 Then Throw_Total_Footer(counter_arr) = CStr(0)
                     Throw_Total_Footer(counter_arr) = GetDoubleRound(CDbl(Throw_Total_Footer(counter_arr)) + SaleAmt, 2)
                     counter_arr = counter_arr + 1

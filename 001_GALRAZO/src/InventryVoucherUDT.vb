@@ -235,8 +235,11 @@ Public Class InventryVoucherUDT
     ''' free code. Item lines with no item are left out; consumed lines (stock journal) are stored
     ''' from SrNo 1001. Sale, purchase and their returns also post to the
     ''' ledgers (party, the sale/purchase type's accounts and the bill sundries' accounts) and open
-    ''' a reference for the party. FormID, ModifyVch, RegenerateVch (the caller regenerates through
-    ''' ExternalVoucherUDT.AfterSaveRegenerate), CurrentFinYear and FromExe change nothing here.
+    ''' a reference for the party. A stock transfer brings its items in at their centre (GridInfo)
+    ''' from the centre of its consumed lines, and keeps the centre they go to in tran1.V1. The
+    ''' ledger balances follow (RecalculateBalance.UpdateLedgers). FormID, ModifyVch, RegenerateVch
+    ''' (the caller regenerates through ExternalVoucherUDT.AfterSaveRegenerate), CurrentFinYear and
+    ''' FromExe change nothing here.
     ''' </summary>
     Public Function SaveInvVoucher(ByVal VchHead As TranSaleVchHeaderDetails, ByVal VchType As Long, Optional ByVal myProgress As System.IProgress(Of Integer) = Nothing, Optional ByVal VchCode As Long = 0, Optional ByVal FormID As String = "", Optional ByRef BooksFrom_Roman As Date = Nothing, Optional ByVal ModifyVch As Boolean = False, Optional ByVal RegenerateVch As Boolean = False, Optional ByRef CurrentFinYear As Date = Nothing, Optional ByVal FromExe As Boolean = False) As Long
         Dim C_AccVch As New AccountingVoucherUDT
@@ -249,6 +252,9 @@ Public Class InventryVoucherUDT
         Dim ItemTotal As Double, BSTotal As Double, BSAmt As Double
         Dim i As Integer, j As Integer
         Dim RefusedMsg As String
+        Dim Touched As New Dictionary(Of Long, Date)
+        Dim Salesmen(5) As Double
+        Dim rs As Recordset
 
         If Not myProgress Is Nothing Then myProgress.Report(10)
         VchHead.VchType = VchType
@@ -256,6 +262,7 @@ Public Class InventryVoucherUDT
             ' A voucher whose references another voucher has adjusted stays as it is.
             RefusedMsg = AppGlobals.MasterData.RistrictRefModify(VchCode)
             If RefusedMsg <> "" Then Throw New InvalidOperationException(RefusedMsg)
+            AppGlobals.BalanceRecalculator.LedgerMasters(VchCode, Touched)
             For Each Tbl As String In New String() {"Tran1", "Tran2", "MasterBinItem", "MasterOpening", "GSTSummary", "GSTSummaryOtherVch", "BillSettlement", "VchTransport"}
                 AccountingVoucherUDT.RunParamQuery("DELETE FROM " & Tbl & " WHERE VchCode = ?", New Object() {VchCode})
             Next
@@ -315,6 +322,7 @@ Public Class InventryVoucherUDT
         Head.Narr2 = VchHead.Narr2
         Head.Amount = VchHead.VchNetAmt
         Head.V1 = VchHead.Party
+        If VchType = STOCK_TRANSFER And Lines.Count > 0 Then Head.V1 = Lines(0).MatCentCode
         Head.V2 = VchHead.MatCent
         Head.V3 = VchHead.SalePurType
         Head.CurrencyCode = VchHead.CurrencyCode
@@ -338,8 +346,13 @@ Public Class InventryVoucherUDT
                    New Object() {AccountingVoucherUDT.ParamDate(VchHead.VchDualDate), VchHead.MatIssRecType, VchHead.Rectype, VchHead.RectypeAdjustID, "" & VchHead.udtVchPurchaseGst.PurchaseBillNo, AccountingVoucherUDT.ParamDate(VchHead.udtVchPurchaseGst.Dated), VchHead.Currency, VchHead.CurrencyFact, VchHead.CurrencySymbol, VchCode})
         If Not myProgress Is Nothing Then myProgress.Report(30)
 
+        ' The party's salesmen (its master's V38, V41, V44) and their commission (V40, V43, V46).
+        rs = AccountingVoucherUDT.RunParamQuery("SELECT V38, V41, V44, V40, V43, V46 FROM Master1 WHERE Code = ?", New Object() {VchHead.Party})
+        For i = 0 To 5
+            If Not rs.EOF Then Salesmen(i) = RecalculateBalance.Num(rs.Fields(i).Value)
+        Next
         For Each Line As TranSaleVchBodyDetails In Lines
-            SaveItemLine(VchHead, Line, STPT)
+            SaveItemLine(VchHead, Line, STPT, Salesmen)
             If Side <> 0 And Line.SrNo < 1000 Then
                 PostList.Add(New KeyValuePair(Of Long, Double)(STPT.GoodsAcc, Side * (Math.Abs(Line.NetAmt) - Math.Abs(Line.IGSTAmt) - Math.Abs(Line.CGSTAmt) - Math.Abs(Line.SGSTAmt))))
                 PostList.Add(New KeyValuePair(Of Long, Double)(STPT.TaxAccIGST, Side * Math.Abs(Line.IGSTAmt)))
@@ -363,7 +376,8 @@ Public Class InventryVoucherUDT
             Next
         End If
 
-        ' Ledger postings (credit positive in v3 and v8); the party takes the other side.
+        ' Ledger postings (credit positive in v3 and v8, the debit in v1 and v6, the credit in v2
+        ' and v7); the party takes the other side.
         If Side <> 0 Then
             PostList.Insert(0, New KeyValuePair(Of Long, Double)(VchHead.Party, -Side * VchHead.VchNetAmt))
             j = 0
@@ -372,6 +386,7 @@ Public Class InventryVoucherUDT
                     j = j + 1
                     AccountingVoucherUDT.SaveRow("Tran2", New Object() {"SeriesCode", VchHead.SeriesCode, "Dated", AccountingVoucherUDT.ParamDate(VchHead.VchDate), "VchType", VchType, "VchCode", VchCode, "TranType", 0, "SrNo", j, "VchNo", "" & VchHead.Vchno,
                             "Mastercode1", Post.Key, "Mastercode2", IIf(Post.Key = VchHead.Party, 0, VchHead.Party), "Narration1", "" & VchHead.Narr1, "V3", Post.Value, "V8", Post.Value,
+                            "V1", Math.Max(-Post.Value, 0), "V2", Math.Max(Post.Value, 0), "V6", Math.Max(-Post.Value, 0), "V7", Math.Max(Post.Value, 0),
                             "NepaliDate", "" & VchHead.NepaliDate, "NepaliFY", "" & VchHead.NepaliFY})
                 End If
             Next
@@ -399,6 +414,7 @@ Public Class InventryVoucherUDT
 
         ' Marks whether the voucher's lines count in stock (v65), from the voucher type and mode.
         C_Regen.isStockSetting(VchType, VchCode, VchHead.MatIssRecType, VchHead.SeriesCode)
+        AppGlobals.BalanceRecalculator.UpdateLedgers(AppGlobals.BalanceRecalculator.LedgerMasters(VchCode, Touched))
         C_AccVch.SaveAfterVchcode = VchCode
         If Not myProgress Is Nothing Then myProgress.Report(100)
         Return VchCode
@@ -407,11 +423,17 @@ Public Class InventryVoucherUDT
     ''' <summary>
     ''' One item line into tran2 (TranType 1), its bin references into MasterBinItem and its tax into
     ''' the GST summary (GSTSummary for sale, purchase and returns, GSTSummaryOtherVch otherwise).
-    ''' v145 to v147 hold the line's stock quantities, summed over its bins.
+    ''' v145 to v147 hold the line's stock quantities, summed over its bins; the quantities (v1, v5,
+    ''' v8) and the stock value (v19) carry the same sign (out negative), as the stock balance
+    ''' functions, the stock reports and the print sum them; the amounts (v3, v11...) keep the
+    ''' caller's. The line also carries the party (v80), the party's salesmen (v84 to v86), their
+    ''' commission rate (v90 to v92) and its amount on the line's amount before tax (v93 to v95);
+    ''' its GST summary the item's HSN code and the bill it stands on (the supplier's, where given).
     ''' </summary>
-    Private Sub SaveItemLine(ByRef VchHead As TranSaleVchHeaderDetails, ByVal Line As TranSaleVchBodyDetails, ByRef STPT As NewMasterService.udtMasterSalePurchaseType)
+    Private Sub SaveItemLine(ByRef VchHead As TranSaleVchHeaderDetails, ByVal Line As TranSaleVchBodyDetails, ByRef STPT As NewMasterService.udtMasterSalePurchaseType, ByVal Salesmen() As Double)
         Dim StkMain As Double, StkAlt As Double, StkSub As Double
-        Dim TaxRate As Double
+        Dim TaxRate As Double, Sgn As Double
+        Dim OrgNo As String, OrgDate As Date
         Dim k As Integer
 
         StkMain = 0 : StkAlt = 0 : StkSub = 0
@@ -428,13 +450,16 @@ Public Class InventryVoucherUDT
                 End With
             Next
         End If
+        Sgn = IIf(StkMain < 0, -1, 1)
 
         AccountingVoucherUDT.SaveRow("Tran2", New Object() {"SeriesCode", VchHead.SeriesCode, "Dated", AccountingVoucherUDT.ParamDate(VchHead.VchDate), "StkUpdateDated", AccountingVoucherUDT.ParamDate(VchHead.VchDualDate), "VchType", VchHead.VchType, "VchCode", VchHead.VchCode, "TranType", 1,
                 "SrNo", Line.SrNo, "VchNo", "" & VchHead.Vchno, "Mastercode1", Line.ItemCode, "Mastercode2", Line.MatCentCode,
-                "V1", Line.MainQty, "V2", Line.ListPriceMU, "V3", Line.AmtBeforeTax, "V4", Line.MainUnit, "V5", Line.AltQty, "V6", Line.ListPriceAU, "V7", Line.AltUnit, "V8", Line.SubQty, "V9", Line.ListPriceSU, "V10", Line.SubUnit,
-                "V11", Line.NetAmt, "V12", Line.IGSTPer, "V13", Line.CGSTPer, "V14", Line.SGSTPer, "V15", Line.IGSTAmt, "V16", Line.CGSTAmt, "V17", Line.SGSTAmt, "V19", Line.Amount,
+                "V1", Sgn * Math.Abs(Line.MainQty), "V2", Line.ListPriceMU, "V3", Line.AmtBeforeTax, "V4", Line.MainUnit, "V5", Sgn * Math.Abs(Line.AltQty), "V6", Line.ListPriceAU, "V7", Line.AltUnit, "V8", Sgn * Math.Abs(Line.SubQty), "V9", Line.ListPriceSU, "V10", Line.SubUnit,
+                "V11", Line.NetAmt, "V12", Line.IGSTPer, "V13", Line.CGSTPer, "V14", Line.SGSTPer, "V15", Line.IGSTAmt, "V16", Line.CGSTAmt, "V17", Line.SGSTAmt, "V19", Sgn * Math.Abs(Line.Amount),
                 "V21", Line.NetPriceAllUnit, "V22", Line.TotalDiscount, "V43", Line.Price, "V45", Line.AmtBeforeTax, "V46", Line.IGSTPer, "V47", Line.CGSTPer, "V48", Line.SGSTPer,
-                "V49", Line.IGSTAmt, "V50", Line.CGSTAmt, "V51", Line.SGSTAmt, "V73", Line.ListPrice, "V105", Line.IGSTAmt + Line.CGSTAmt + Line.SGSTAmt, "V106", Line.Amount,
+                "V49", Line.IGSTAmt, "V50", Line.CGSTAmt, "V51", Line.SGSTAmt, "V73", Line.ListPrice, "V80", VchHead.Party, "V84", Salesmen(0), "V85", Salesmen(1), "V86", Salesmen(2),
+                "V90", Salesmen(3), "V91", Salesmen(4), "V92", Salesmen(5), "V93", Math.Round(Math.Abs(Line.AmtBeforeTax) * Salesmen(3) / 100, 2),
+                "V94", Math.Round(Math.Abs(Line.AmtBeforeTax) * Salesmen(4) / 100, 2), "V95", Math.Round(Math.Abs(Line.AmtBeforeTax) * Salesmen(5) / 100, 2), "V105", Line.IGSTAmt + Line.CGSTAmt + Line.SGSTAmt, "V106", Line.Amount,
                 "V129", Line.IGSTPer, "V130", Line.CGSTPer, "V131", Line.SGSTPer, "V138", Line.IGSTAmt, "V139", Line.CGSTAmt, "V140", Line.SGSTAmt, "V141", Line.PerUnitSelection,
                 "V145", StkMain, "V146", StkAlt, "V147", StkSub, "V151", Line.ItemCostPriceBSundryAdjustment,
                 "MatIssRecType", VchHead.MatIssRecType, "RecType", VchHead.Rectype, "AdjRecType", VchHead.RectypeAdjustID, "NepaliDate", "" & VchHead.NepaliDate, "NepaliFY", "" & VchHead.NepaliFY})
@@ -442,9 +467,13 @@ Public Class InventryVoucherUDT
         If Line.SrNo > 1000 Then Exit Sub
         TaxRate = Line.IGSTPer
         If TaxRate = 0 Then TaxRate = Line.CGSTPer + Line.SGSTPer
+        OrgNo = VchHead.udtVchPurchaseGst.PurchaseBillNo : OrgDate = VchHead.udtVchPurchaseGst.Dated
+        If Trim("" & OrgNo) = "" Then OrgNo = VchHead.Vchno : OrgDate = VchHead.VchDate
         AccountingVoucherUDT.SaveRow(IIf(VchHead.VchType = SALE Or VchHead.VchType = PURCHASE Or VchHead.VchType = SALE_RETURN Or VchHead.VchType = PURCHASE_RETURN, "GSTSummary", "GSTSummaryOtherVch"),
                 New Object() {"VchCode", VchHead.VchCode, "Dated", AccountingVoucherUDT.ParamDate(VchHead.VchDate), "SeriesCode", VchHead.SeriesCode, "VchType", VchHead.VchType, "RecType", VchHead.Rectype, "SrNo", Line.SrNo, "VchNo", "" & VchHead.Vchno,
-                "ItemCode", Line.ItemCode, "STPTCode", VchHead.SalePurType, "ItmMainQty", Line.MainQty, "ItmAltQty", Line.AltQty, "ItmSubQty", Line.SubQty, "PartyCode", VchHead.Party,
+                "ItemCode", Line.ItemCode, "HSNCode", "" & AccountingVoucherUDT.RunParamQuery("SELECT T5 FROM Master1 WHERE Code = ?", New Object() {Line.ItemCode}).Fields(0).Value,
+                "OrgVchNo", "" & OrgNo, "OrgVchDate", AccountingVoucherUDT.ParamDate(OrgDate), "STPTCode", VchHead.SalePurType,
+                "ItmMainQty", Line.MainQty, "ItmAltQty", Line.AltQty, "ItmSubQty", Line.SubQty, "PartyCode", VchHead.Party,
                 "PartyState", VchHead.udtBillingDetail.StateName, "LocalInterstate", STPT.Region, "GSTRepBasis", VchHead.udtBillingDetail.GSTReportBasis, "TypeOfDealear", VchHead.udtBillingDetail.TypeDealer,
                 "ActualAmt", Math.Abs(Line.NetAmt), "TaxAmt", Math.Abs(Line.AmtBeforeTax), "TaxRate", TaxRate, "IGSTPer", Line.IGSTPer, "CGSTPer", Line.CGSTPer, "SGSTPer", Line.SGSTPer,
                 "IGSTAmt", Math.Abs(Line.IGSTAmt), "CGSTAmt", Math.Abs(Line.CGSTAmt), "SGSTAmt", Math.Abs(Line.SGSTAmt), "NepaliDate", "" & VchHead.NepaliDate, "NepaliFY", "" & VchHead.NepaliFY})

@@ -45,6 +45,9 @@ Public Class MasterConfig
         Item_BOM = 15
         SalesMan = 19
         Voucher_Type = 21
+        ''' <summary>The master type of a voucher series, and the voucher type of a sales series.</summary>
+        VoucherSeries = 21
+        SaleSeries = GlobalConstant.SALE
         Tax_Category = 25
         Country = GlobalConstant.ConstMasterCountry
         Countries = GlobalConstant.ConstMasterCountry
@@ -62,6 +65,7 @@ Public Class MasterConfig
         ProcessBOM = 208
         MasterTestCertificate = GlobalConstant.ConstMasterTestCertificate
         PaymentReminder = GlobalConstant.ConstMasterPaymentReminder
+        Bill_Reference_Group = 115
     End Enum
 
     ' An item group's ParameterConfigType: 0 reads the common parameter configuration (the
@@ -613,7 +617,8 @@ Public Class MasterConfig
 
     ''' <summary>
     ''' A tax category as SetTaxCategoryMaster saves it, its dated rates in Info; the rates of the
-    ''' last row dated on or before Dated stand in TaxIGST, TaxCGST and TaxSGST.
+    ''' last row dated on or before Dated stand in TaxIGST, TaxCGST and TaxSGST, and again in the
+    ''' Basis*_ForVch rates the voucher regeneration charges.
     ''' </summary>
     Public Function LoadTaxCategory(ByVal Master_Code As Long, ByVal Dated As Date) As udtMasterTaxCategory
         Dim Tax As New udtMasterTaxCategory
@@ -642,9 +647,6 @@ Public Class MasterConfig
         Tax.TaxOnMRP = Rs.Fields("B1").Value <> 0
         Tax.TaxChange = Rs.Fields("B2").Value <> 0
         Tax.EnableGrid = Rs.Fields("B3").Value <> 0
-        Tax.BasisIGST_ForVch = Tax.BasisIGST
-        Tax.BasisCGST_ForVch = Tax.BasisCGST
-        Tax.BasisSGST_ForVch = Tax.BasisSGST
         Rs = RunSql("SELECT * FROM TaxCateChangeTax WHERE MasterCode = ? ORDER BY WEF", Master_Code)
         Dim Info As New List(Of udtMasterCateTaxChange)
         While Not Rs.EOF
@@ -665,6 +667,10 @@ Public Class MasterConfig
             End If
             Rs.MoveNext()
         End While
+        ' The rates of the voucher's date, which the regeneration charges.
+        Tax.BasisIGST_ForVch = Tax.TaxIGST
+        Tax.BasisCGST_ForVch = Tax.TaxCGST
+        Tax.BasisSGST_ForVch = Tax.TaxSGST
         Tax.Info = Info.ToArray
         Return Tax
     End Function
@@ -677,4 +683,18 @@ Public Class MasterConfig
         Return MasterSrv.MasterSeriesName2Code(MasterName, VchType)
     End Function
 #End Region
+    ''' <summary>
+    ''' The payment reminder master Master_Code (master type PaymentReminder): which balances the
+    ''' payment reminder lists, in V1. An unknown code gives an empty one (PaymentReminderFor 0,
+    ''' the ledger balance alone).
+    ''' </summary>
+    Public Function LoadPaymentReminderMaster(ByVal Master_Code As Long) As udtMasterPaymentReminder
+        Dim Reminder As New udtMasterPaymentReminder
+        Dim Rs As ADODB.Recordset = RunSql("SELECT Code, V1 FROM Master1 WHERE Code = ? AND MasterType = ?", Master_Code, eMasterType.PaymentReminder)
+        If Not Rs.EOF Then
+            Reminder.MasterCode = Rs.Fields("Code").Value
+            Reminder.PaymentReminderFor = Rs.Fields("V1").Value
+        End If
+        Return Reminder
+    End Function
 End Class

@@ -17,7 +17,7 @@ Partial Public Class MasterService
         If BooksFromDate = #12:00:00 AM# Then
             Dim tmpDttp As System.Guid
             tmpDttp = System.Guid.Parse("00000535-0000-0010-8000-00AA006D2EA4")
-            tmpRs = Activator.CreateInstance(System.Type.GetTypeFromCLSID(tmpDttp))
+            tmpRs = New ADODB.Recordset
             ' A client-side cursor keeps RecordCount filled in, which the check below depends on.
             tmpRs.CursorLocation = CursorLocationEnum.adUseClient
             ' Quotes in VchNo are doubled so the number stays inside the SQL string literal. With
@@ -80,7 +80,7 @@ Partial Public Class MasterService
             ' 31-03-2024.
             BooksEndDate = DateAdd("d", -1, DateAdd("yyyy", 1, BooksFromDate))
             tmpDttp = System.Guid.Parse("00000535-0000-0010-8000-00AA006D2EA4")
-            tmpRs = Activator.CreateInstance(System.Type.GetTypeFromCLSID(tmpDttp))
+            tmpRs = New ADODB.Recordset
             tmpRs.CursorLocation = CursorLocationEnum.adUseClient
             tmpQry = "Select top 1 dated ,NepaliDate  from tran1 where [VchType] = " & MasterVchType & " and  [SeriesCode] = " & SeriesCode & "  and VchNo = '" & Replace(VchNo, "'", "''") & "'  and Dated >= " & SqlFormatter.FormatDateLiteral(BooksFromDate, 0, False) & " and Dated <= " & SqlFormatter.FormatDateLiteral(BooksEndDate, 0, False) & " order by vchcode desc"
             If tmpRs.State = 1 Then tmpRs.Close()
@@ -112,7 +112,7 @@ Partial Public Class MasterService
 
         Dim tmpDttp As System.Guid
         tmpDttp = System.Guid.Parse("00000535-0000-0010-8000-00AA006D2EA4")
-        tmpRs = Activator.CreateInstance(System.Type.GetTypeFromCLSID(tmpDttp))
+        tmpRs = New ADODB.Recordset
         tmpRs.CursorLocation = CursorLocationEnum.adUseClient
         tmpQry = "Select top 1 dated ,NepaliDate  from tran1 where [VchType] = " & MasterVchType & " and  [SeriesCode] = " & SeriesCode & "  and VchNo = '" & Replace(VchNo, "'", "''") & "' and Dated = " & SqlFormatter.FormatDateLiteral(tmpDate, 0, False) & "  order by vchcode desc"
         If tmpRs.State = 1 Then tmpRs.Close()
@@ -141,7 +141,7 @@ Partial Public Class MasterService
         Dim BooksEndDate As Date
         Dim tmpDttp As System.Guid
         tmpDttp = System.Guid.Parse("00000535-0000-0010-8000-00AA006D2EA4")
-        tmpRs = Activator.CreateInstance(System.Type.GetTypeFromCLSID(tmpDttp))
+        tmpRs = New ADODB.Recordset
         tmpRs.CursorLocation = CursorLocationEnum.adUseClient
         ' A default zero BooksFromDate makes the window cover only the year after that date.
         BooksEndDate = DateAdd("d", -1, DateAdd("yyyy", 1, BooksFromDate))

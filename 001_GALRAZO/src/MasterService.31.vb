@@ -3,30 +3,29 @@ Imports ADODB
 Partial Public Class MasterService
 
     ' The voucher types the stock balances sum over, under the names the bin and batch balances
-    ' use. Stock rows carry their own sign, so each balance adds its lists together; between
-    ' them they cover the vouchers that move stock (2 to 11).
+    ' use; each value is the one the same query's literal copy (MasterService.17) gives.
     Public Enum eVchType
         Purchase = 2
-        CreditNote = 3
-        Receipt = 4
-        StockTransferInward = 5
+        DeliveryChallan = 3
+        Payment = 4
+        DebitNote = 5
         PurchaseReturn = 6
         SalesReturn = 7
-        Payment = 8
-        Sales = 9
-        DebitNote = 10
-        DeliveryChallan = 11
+        CreditNote = 8
+        Receipt = 9
+        StockTransferInward = 10
+        Sales = 11
     End Enum
     Public Enum enuVoucherType
         Purchase = 2
-        SaleReturn = 3
-        Adjustment = 4
-        VATTaDiTDSCredit = 5
-        OpStock = 6
-        StockJournal = 8
-        Sales = 9
-        PurchaseReturn = 10
-        AdditionalCost = 11
+        OpStock = 3
+        StockJournal = 4
+        Sales = 5
+        AdditionalCost = 6
+        PurchaseReturn = 8
+        Adjustment = 9
+        SaleReturn = 10
+        VATTaDiTDSCredit = 11
     End Enum
 
     Structure udtMasterBarcodePriority

@@ -2,6 +2,20 @@ Imports VB6 = Microsoft.VisualBasic
 
 Public Class MisRepModule
 
+#Region "Report helpers"
+    ' What the mismatch report calls around its rows, handing on to the helpers in AppGlobals and
+    ' SqlFormatter.
+    Private Sub BlankLabelCaption(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetColumnFormofListview(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Function StartDatePicker(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+#End Region
+
     Public Sub Load_MisMatchAccVch_FullVoucher(ByRef LableHading As Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef _
    MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, _
    ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef _

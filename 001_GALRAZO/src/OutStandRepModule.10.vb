@@ -7,6 +7,7 @@ Partial Public Class OutStandRepModule
                                  ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label,
                                  ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String,
                                  ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tcnt As Long
 
 
         Dim ListItmX As ListViewItem

@@ -17,6 +17,7 @@ Partial Public Class OutStandRepModule
                    ByRef SelectedMaster() As String,
                    ByRef RefreshReport As CheckBox,
                    ByRef ReportReload As Boolean)
+        Dim ReportProgressCount As Long
 
         If RefreshReport.Checked = True And ReportReload = True Then
             tmpentercnt = True
@@ -130,7 +131,7 @@ Partial Public Class OutStandRepModule
         Dim rsMaster As ADODB.Recordset
         Dim FilterListStr As String
         If ReportFilters.Item(0) = "ONE" Then
-            FilterListStr = " = " & MasterService.MasterName2Code(ReportFilters.Item(2), 2, 0)
+            FilterListStr = " = " & AppGlobals.MasterService.MasterName2Code(ReportFilters.Item(2), 2, 0)
         ElseIf ReportFilters.Item(0) = "GROUP" Then
             FilterListStr = " in (select m1.code from master1 as m1 where m1.parentgrp in ( " & MultiUserField(ReportFilters.Item(1), False) & "-1 )) "
         ElseIf ReportFilters.Item(0) = "ALL" Then
@@ -138,7 +139,7 @@ Partial Public Class OutStandRepModule
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
             FilterListStr = " in (" & TempSelectedAccount & ") "
         ElseIf ReportFilters.Item(0) = "CATEGORY" Then
-            FilterListStr = " in (select mastercode from mastercategory where catecode=" & MasterService.MasterName2Code(ReportFilters.Item(2), 101, 0) & ") "
+            FilterListStr = " in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters.Item(2), 101, 0) & ") "
         End If
         Dim qry As String
         qry = "select " & ReportFilters.Item(7) & " as PartyName ,name,code,t18 from master1 where parentgrp in (" & MultiUserField("116, 117", True) & "-1) and   code " & FilterListStr & " order by " & ReportFilters.Item(7) & " "
@@ -369,7 +370,7 @@ Partial Public Class OutStandRepModule
                     Dim DefaultDate1 As Date
                     qrypro1 = "select mastercode,vchcode,vchtype,refno,dated,duedate,creditamount,(select name from master1 as m where m.code=masteropening.vchcode) as name,(select seriescode from tran1 where vchcode=masteropening.vchcode) as seri"
                     qrypro2 = ",(select sum(m.amount*-1) from masteropening as m where m.refno=masteropening.refno and m.mastercode=masteropening.mastercode and m.refcode=masteropening.refcode) as pending"
-                    qrypro3 = " from masteropening where CreditAmount>0 and method in('new ref.','Adj. Ref.','Append Ref.','Advance') and mastercode=" & MasterService.MasterName2Code(rsMaster.Fields("PartyName").Value, 2, 0) & " "
+                    qrypro3 = " from masteropening where CreditAmount>0 and method in('new ref.','Adj. Ref.','Append Ref.','Advance') and mastercode=" & AppGlobals.MasterService.MasterName2Code(rsMaster.Fields("PartyName").Value, 2, 0) & " "
                     Where2 = qrypro1 & qrypro2 & qrypro3 & "  and dated >= " & DateDelimit(CDate(ReportFilters.Item(4)), 0, False) & " and dated <= " & DateDelimit(CDate(ReportFilters.Item(5)), 0, False) & "" & ""
                     Where2 = Where2 & " order by dated,vchcode"
                     rspro = New ADODB.Recordset

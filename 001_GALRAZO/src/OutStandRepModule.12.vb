@@ -10,6 +10,7 @@ Partial Public Class OutStandRepModule
     Sub AgeingPayableOne(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList _
                          , ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label _
                          , ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportProgressCount As Long
 
         ' When the refresh box is ticked and a load has already started, this call does not
         ' rebuild the report. It sets the abort flag, which stops a running loop at its next row,

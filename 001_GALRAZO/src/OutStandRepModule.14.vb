@@ -4,6 +4,7 @@ Partial Public Class OutStandRepModule
 
 
     Sub loadBillRefernceDetails(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim SNo As Long
 
 		' With Refresh ticked, a second call after a completed load exits here without rebuilding
 		' the list. The flags and progress bar are reset the same way as at the end of a full
@@ -161,36 +162,36 @@ Partial Public Class OutStandRepModule
 				If RSet.Fields("method").Value = "New Ref." Or RSet.Fields("method").Value = "Append Ref." Then
 
 					If RSet.Fields("amount").Value < 0 Then
-						DumArr(5) = FormatHelper.FormatAmount(RSet.Fields("amount").Value * -1, AppGlobals.GeneralSettings.CurrencyDecimalPlace)
+						DumArr(5) = FormatHelper.FormatAmount(RSet.Fields("amount").Value * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
 						' The footer total is kept as formatted text. An empty cell is treated as
 						' 0 before it is parsed and added to.
 						If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
 
-						Throw_Total_Footer(5) = FormatHelper.FormatAmount(CDbl(Throw_Total_Footer(5)) + CDbl(RSet.Fields("amount").Value * -1), AppGlobals.GeneralSettings.CurrencyDecimalPlace)
+						Throw_Total_Footer(5) = FormatHelper.FormatAmount(CDbl(Throw_Total_Footer(5)) + CDbl(RSet.Fields("amount").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 					Else
-						DumArr(5) = FormatHelper.FormatAmount(RSet.Fields("amount").Value, AppGlobals.GeneralSettings.CurrencyDecimalPlace)
+						DumArr(5) = FormatHelper.FormatAmount(RSet.Fields("amount").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
 						If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
 
-						Throw_Total_Footer(5) = FormatHelper.FormatAmount(CDbl(Throw_Total_Footer(5)) + CDbl(RSet.Fields("amount").Value), AppGlobals.GeneralSettings.CurrencyDecimalPlace)
+						Throw_Total_Footer(5) = FormatHelper.FormatAmount(CDbl(Throw_Total_Footer(5)) + CDbl(RSet.Fields("amount").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 					End If
 				Else
 					If RSet.Fields("amount").Value < 0 Then
 
-						DumArr(6) = FormatHelper.FormatAmount(RSet.Fields("amount").Value * -1, AppGlobals.GeneralSettings.CurrencyDecimalPlace)
+						DumArr(6) = FormatHelper.FormatAmount(RSet.Fields("amount").Value * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
 						If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
 
-						Throw_Total_Footer(6) = FormatHelper.FormatAmount(CDbl(Throw_Total_Footer(6)) + CDbl(RSet.Fields("amount").Value * -1), AppGlobals.GeneralSettings.CurrencyDecimalPlace)
+						Throw_Total_Footer(6) = FormatHelper.FormatAmount(CDbl(Throw_Total_Footer(6)) + CDbl(RSet.Fields("amount").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
 
 					Else
-						DumArr(6) = FormatHelper.FormatAmount(RSet.Fields("amount").Value, AppGlobals.GeneralSettings.CurrencyDecimalPlace)
+						DumArr(6) = FormatHelper.FormatAmount(RSet.Fields("amount").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
 						If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
 
-						Throw_Total_Footer(6) = FormatHelper.FormatAmount(CDbl(Throw_Total_Footer(6)) + CDbl(RSet.Fields("amount").Value), AppGlobals.GeneralSettings.CurrencyDecimalPlace)
+						Throw_Total_Footer(6) = FormatHelper.FormatAmount(CDbl(Throw_Total_Footer(6)) + CDbl(RSet.Fields("amount").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 					End If
 				End If
 
@@ -251,36 +252,36 @@ Partial Public Class OutStandRepModule
 				If RSet.Fields("method").Value = "New Ref." Or RSet.Fields("method").Value = "Append Ref." Then
 
 					If RSet.Fields("amount").Value < 0 Then
-						DumArr(4) = FormatHelper.FormatAmount(RSet.Fields("amount").Value * -1, AppGlobals.GeneralSettings.CurrencyDecimalPlace)
+						DumArr(4) = FormatHelper.FormatAmount(RSet.Fields("amount").Value * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
 						If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
 
-						Throw_Total_Footer(4) = FormatHelper.FormatAmount(CDbl(Throw_Total_Footer(4)) + CDbl(RSet.Fields("amount").Value * -1), AppGlobals.GeneralSettings.CurrencyDecimalPlace)
+						Throw_Total_Footer(4) = FormatHelper.FormatAmount(CDbl(Throw_Total_Footer(4)) + CDbl(RSet.Fields("amount").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
 					Else
 
-						DumArr(4) = FormatHelper.FormatAmount(RSet.Fields("amount").Value, AppGlobals.GeneralSettings.CurrencyDecimalPlace)
+						DumArr(4) = FormatHelper.FormatAmount(RSet.Fields("amount").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
 						If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
 
-						Throw_Total_Footer(4) = FormatHelper.FormatAmount(CDbl(Throw_Total_Footer(4)) + CDbl(RSet.Fields("amount").Value), AppGlobals.GeneralSettings.CurrencyDecimalPlace)
+						Throw_Total_Footer(4) = FormatHelper.FormatAmount(CDbl(Throw_Total_Footer(4)) + CDbl(RSet.Fields("amount").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 					End If
 				Else
 					If RSet.Fields("amount").Value < 0 Then
 
-						DumArr(5) = FormatHelper.FormatAmount(RSet.Fields("amount").Value * -1, AppGlobals.GeneralSettings.CurrencyDecimalPlace)
+						DumArr(5) = FormatHelper.FormatAmount(RSet.Fields("amount").Value * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
 						If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
 
-						Throw_Total_Footer(5) = FormatHelper.FormatAmount(CDbl(Throw_Total_Footer(5)) + CDbl(RSet.Fields("amount").Value * -1), AppGlobals.GeneralSettings.CurrencyDecimalPlace)
+						Throw_Total_Footer(5) = FormatHelper.FormatAmount(CDbl(Throw_Total_Footer(5)) + CDbl(RSet.Fields("amount").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
 
 					Else
-						DumArr(5) = FormatHelper.FormatAmount(RSet.Fields("amount").Value, AppGlobals.GeneralSettings.CurrencyDecimalPlace)
+						DumArr(5) = FormatHelper.FormatAmount(RSet.Fields("amount").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
 						If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
 
-						Throw_Total_Footer(5) = FormatHelper.FormatAmount(CDbl(Throw_Total_Footer(5)) + CDbl(RSet.Fields("amount").Value), AppGlobals.GeneralSettings.CurrencyDecimalPlace)
+						Throw_Total_Footer(5) = FormatHelper.FormatAmount(CDbl(Throw_Total_Footer(5)) + CDbl(RSet.Fields("amount").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 					End If
 				End If
 
@@ -318,11 +319,11 @@ Partial Public Class OutStandRepModule
 					Lbl_Footer4.Text = " Closing Balance  :  Rs. "
 				Else
 
-					Lbl_Footer4.Text = " Closing Balance  :  Rs. " & FormatHelper.FormatAmount(RSet2.Fields("closing").Value, AppGlobals.GeneralSettings.CurrencyDecimalPlace)
+					Lbl_Footer4.Text = " Closing Balance  :  Rs. " & FormatHelper.FormatAmount(RSet2.Fields("closing").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 					' A negative closing is shown without its sign, so the label does not show
 					' which side the balance is on.
 					If RSet2.Fields("closing").Value < 0 Then
-						Lbl_Footer4.Text = " Closing Balance  :  Rs. " & FormatHelper.FormatAmount(RSet2.Fields("closing").Value * -1, AppGlobals.GeneralSettings.CurrencyDecimalPlace)
+						Lbl_Footer4.Text = " Closing Balance  :  Rs. " & FormatHelper.FormatAmount(RSet2.Fields("closing").Value * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 					End If
 
 				End If

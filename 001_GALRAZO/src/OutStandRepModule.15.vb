@@ -10,6 +10,7 @@ Partial Public Class OutStandRepModule
     ''' rows by tran1.v21.
     ''' </summary>
     Public Sub loadBillWiseStatement(ByRef LableHading As System.Windows.Forms.Label, ByRef Lable11 As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer As String(), ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster As String(), ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpxcnt As Long
 
         ' A call made while the refresh box is ticked and ReportReload is already set does not
         ' rebuild the list. It only raises the stop flags so that a running load leaves its row
@@ -37,7 +38,7 @@ Partial Public Class OutStandRepModule
         ' branch group is neither ONE nor GROUP. In those cases no branch condition is added to
         ' the query.
         Dim BranchCon As String = ""
-        If CompanyInfo.EnableMultiBranch Then
+        If InventorySettings.EnableMultiBranch Then
             If StockReportEntry.ReportBranchName <> "ALL" Then
                 If StockReportEntry.ReportBranchGroup = "ONE" Then
                     BranchCon = " and MultiBranch = " & AcMaster.MasterName2Code(StockReportEntry.ReportBranchName, 24, 0)

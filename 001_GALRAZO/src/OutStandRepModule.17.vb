@@ -1,6 +1,7 @@
 Partial Public Class OutStandRepModule
 
     Public Sub LoadOnAccountEntries(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim hppp As Long
 
         If RefreshReport.Checked = True And ReportReload = True Then
             ReportGlobals.tmpentercnt = True
@@ -19,7 +20,7 @@ Partial Public Class OutStandRepModule
             MastList.Refresh()
             fillReportHeadings(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             Dim branchcode As String = ""
-            If myBase.EnableMultiBranch Then
+            If InventorySettings.EnableMultiBranch Then
                 If Not ReportGlobals.ReportBranchName = "ALL" Then
                     If ReportGlobals.ReportBranchGroup = "ONE" Then
                         branchcode = " and MultiBranch = " & XMasters.MasterName2Code(ReportGlobals.ReportBranchName, 24, 0)

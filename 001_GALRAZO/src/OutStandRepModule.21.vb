@@ -7,6 +7,7 @@ Partial Public Class OutStandRepModule
     ''' are multiplied by -1 for display.
     ''' </summary>
     Public Sub loadBillsReceivableFIFO(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim tmprepTBalrow As Long
         ' A call made while ReportReload is already True and Refresh is checked only stops the
         ' report and returns. Only the first such call goes on to build the list.
         If RefreshReport.Checked = True And ReportReload = True Then

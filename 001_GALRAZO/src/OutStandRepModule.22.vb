@@ -3,6 +3,7 @@ Imports ADODB
 Partial Public Class OutStandRepModule
 
     Public Sub loadBillsPayableFIFO(ByRef LableHading As Windows.Forms.Label, ByRef PrgressBar As Windows.Forms.ProgressBar, ByRef MastList As Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Windows.Forms.Label, ByRef Lbl_Header3 As Windows.Forms.Label, ByRef Lbl_Header4 As Windows.Forms.Label, ByRef Lbl_Header5 As Windows.Forms.Label, ByRef Lbl_Footer1 As Windows.Forms.Label, ByRef Lbl_Footer2 As Windows.Forms.Label, ByRef Lbl_Footer3 As Windows.Forms.Label, ByRef Lbl_Footer4 As Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim tmp_counter As Long
         Dim lst As Windows.Forms.ListViewItem
         ' When refresh is checked and the report is already loaded, this call only stops the
         ' running load by setting the abort flag and hiding the progress bar. It does not rebuild
@@ -54,7 +55,7 @@ Partial Public Class OutStandRepModule
 
         ' Voucher types listed here are left out of both balance sums. The list is closed with " )
         ' " further down, so every type appended in between must start with a comma.
-        FilterVchtypeStr = " Vchtype not in (" & VchType.CreditNote & "," & VchType.DebitNote & "," & VchType.OP_Bill & "," & VchType.OP_Receipt & "," & VchType.Stock_Journal & ",36 "
+        FilterVchtypeStr = " Vchtype not in (" & 12 & "," & 13 & "," & VchType.OP_Bill & "," & VchType.OP_Receipt & "," & VchType.Stock_Journal & ",36 "
         ' Material issue, material receipt and stock transfer vouchers count towards balances only
         ' when pure inventory vouchers are on and that kind is enabled.
         If InvSetup.AccountingPureInventoryVch = True Then

@@ -9,6 +9,7 @@ Partial Public Class OutStandRepModule
     ''' Throw_Total_Footer.
     ''' </summary>
     Public Sub loadAgeingReceivableFIFO(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpRecordCnt As Long
         Dim cnt As Integer, BranchCond As String
         Dim MastItem As ListViewItem
         Dim CurBillAmt As Double, VchAmt As Double, Slab1Amt As Double, Slab2Amt As Double, Slab3Amt As Double, Slab4Amt As Double, Slab5Amt As Double
@@ -122,7 +123,7 @@ Partial Public Class OutStandRepModule
 
         ' The listed voucher types are kept out of both balance queries. The list opens with "("
         ' and is closed further down, so every addition in between must start with a comma.
-        Schedule3ConditionStr = " Vchtype not in (" & EnumVoucherType.CreditNote & "," & EnumVoucherType.DebitNote & "," & EnumVoucherType.ReversingJournal & "," & EnumVoucherType.WriteOff & "," & EnumVoucherType.CONTRA & ",36 "
+        Schedule3ConditionStr = " Vchtype not in (" & EnumVoucherType.Pay & "," & EnumVoucherType.Rec & "," & EnumVoucherType.ReversingJournal & "," & EnumVoucherType.WriteOff & "," & EnumVoucherType.CONTRA & ",36 "
         ' Pure inventory voucher types are excluded unless their matching setting is enabled. When
         ' AccountingPureInventoryVch is off, all three are always excluded.
         If AccountingPureInventoryVch = True Then

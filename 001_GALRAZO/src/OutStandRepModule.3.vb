@@ -26,6 +26,8 @@ Partial Public Class OutStandRepModule
                                           ByRef SelectedMaster() As String, _
                                           ByRef RefreshReport As System.Windows.Forms.CheckBox, _
                                           ByRef ReportReload As Boolean)
+        Const BSDate As String = CompanyDateTypeAD
+        Dim zz As Long
 
         ' With Refresh ticked, a call that arrives while ReportReload is already True stops the
         ' running load instead of starting another. Otherwise the flag is set, so the next such

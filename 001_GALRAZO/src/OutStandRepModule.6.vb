@@ -17,6 +17,7 @@ Partial Public Class OutStandRepModule
                                      ByRef SelectedMaster() As String, _
                                      ByRef RefreshReport As CheckBox, _
                                      ByRef ReportReload As Boolean)
+        Dim tmpcnt As Long
         If RefreshReport.Checked = True And ReportReload = True Then
             GlobalVariable.tmpentercnt = True
             GlobalVariable.reportAbort = True
@@ -170,6 +171,7 @@ Partial Public Class OutStandRepModule
                                      ByRef SelectedMaster() As String, _
                                      ByRef RefreshReport As CheckBox, _
                                      ByRef ReportReload As Boolean)
+        Dim tmpcnt As Long
         If RefreshReport.Checked = True And ReportReload = True Then
             GlobalVariable.tmpentercnt = True
             GlobalVariable.reportAbort = True

@@ -15,6 +15,8 @@ Partial Public Class OutStandRepModule
     ''' one slot per column.
     ''' </summary>
     Public Sub AgeingReceivablesOne(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpentercnt As Long
+        Const BSDate As String = CompanyDateTypeAD
         ' A second call made while RefreshReport is ticked does not rebuild the table. It only
         ' raises the stop flags and hides the progress bar. Any other call sets ReportReload, so
         ' the next ticked call takes this stop path.
@@ -130,7 +132,7 @@ Partial Public Class OutStandRepModule
             ' A reference whose net rounds to zero is settled. It is skipped and adds nothing to
             ' any total. MoveNext must come before Continue Do, or the loop would read the same
             ' row forever.
-            If dr2no(MasterRel.Fields("Pending").Value, CompSetting.CurrencyDecimalPlace) = 0 Then
+            If dr2no(MasterRel.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then
                 MasterRel.MoveNext() : Continue Do
             End If
             ' The row array is reused for every record, so it is blanked each time. Band cells
@@ -156,13 +158,13 @@ Partial Public Class OutStandRepModule
             Else
                 GrpStr1(3) = Format(MasterRel.Fields("duedate").Value, "dd-MM-yyyy")
             End If
-            GrpStr1(4) = dr2no(MasterRel.Fields("debitamt").Value, CompSetting.CurrencyDecimalPlace)
+            GrpStr1(4) = dr2no(MasterRel.Fields("debitamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
             ' Footer totals are kept as strings. A blank slot counts as 0 before the add. Each
             ' running sum is rounded to 2 places whatever CurrencyDecimalPlace is set to.
             If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
             Throw_Total_Footer(4) = dr2no(CDbl(Throw_Total_Footer(4)) + CDbl(MasterRel.Fields("debitamt").Value), 2)
 
-            GrpStr1(5) = dr2no(MasterRel.Fields("pending").Value, CompSetting.CurrencyDecimalPlace)
+            GrpStr1(5) = dr2no(MasterRel.Fields("pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
             If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
             Throw_Total_Footer(5) = dr2no(CDbl(Throw_Total_Footer(5)) + CDbl(MasterRel.Fields("pending").Value), 2)
             ' Formatting to dd-MM-yyyy and reading the result back drops any time of day. DateDiff
@@ -183,91 +185,91 @@ Partial Public Class OutStandRepModule
             ' gap between one band's end and the next band's start fill no column.
             If SlabSetting.NoOfSlab = 1 Then
                 If (DayDiff >= clmstx(0)) And (DayDiff <= clmstx(1)) Then
-                    GrpStr1(6) = dr2no(MasterRel.Fields("Pending").Value, CompSetting.CurrencyDecimalPlace)
+                    GrpStr1(6) = dr2no(MasterRel.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
                     Throw_Total_Footer(6) = dr2no(CDbl(Throw_Total_Footer(6)) + CDbl(MasterRel.Fields("Pending").Value), 2)
                 ElseIf (DayDiff >= clmstx(1) + 1) Then
-                    GrpStr1(7) = dr2no(MasterRel.Fields("Pending").Value, CompSetting.CurrencyDecimalPlace)
+                    GrpStr1(7) = dr2no(MasterRel.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
                     Throw_Total_Footer(7) = dr2no(CDbl(Throw_Total_Footer(7)) + CDbl(MasterRel.Fields("Pending").Value), 2)
                 End If
             ElseIf SlabSetting.NoOfSlab = 2 Then
                 If (DayDiff >= clmstx(0)) And (DayDiff <= clmstx(1)) Then
-                    GrpStr1(6) = dr2no(MasterRel.Fields("Pending").Value, CompSetting.CurrencyDecimalPlace)
+                    GrpStr1(6) = dr2no(MasterRel.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
                     Throw_Total_Footer(6) = dr2no(CDbl(Throw_Total_Footer(6)) + CDbl(MasterRel.Fields("Pending").Value), 2)
                 ElseIf (DayDiff >= clmstx(2)) And (DayDiff <= clmstx(3)) Then
-                    GrpStr1(7) = dr2no(MasterRel.Fields("Pending").Value, CompSetting.CurrencyDecimalPlace)
+                    GrpStr1(7) = dr2no(MasterRel.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
                     Throw_Total_Footer(7) = dr2no(CDbl(Throw_Total_Footer(7)) + CDbl(MasterRel.Fields("Pending").Value), 2)
                 ElseIf (DayDiff >= clmstx(3) + 1) Then
-                    GrpStr1(8) = dr2no(MasterRel.Fields("Pending").Value, CompSetting.CurrencyDecimalPlace)
+                    GrpStr1(8) = dr2no(MasterRel.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
                     Throw_Total_Footer(8) = dr2no(CDbl(Throw_Total_Footer(8)) + CDbl(MasterRel.Fields("Pending").Value), 2)
                 End If
             ElseIf SlabSetting.NoOfSlab = 3 Then
                 If (DayDiff >= clmstx(0)) And (DayDiff <= clmstx(1)) Then
-                    GrpStr1(6) = dr2no(MasterRel.Fields("Pending").Value, CompSetting.CurrencyDecimalPlace)
+                    GrpStr1(6) = dr2no(MasterRel.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
                     Throw_Total_Footer(6) = dr2no(CDbl(Throw_Total_Footer(6)) + CDbl(MasterRel.Fields("Pending").Value), 2)
                 ElseIf (DayDiff >= clmstx(2)) And (DayDiff <= clmstx(3)) Then
-                    GrpStr1(7) = dr2no(MasterRel.Fields("Pending").Value, CompSetting.CurrencyDecimalPlace)
+                    GrpStr1(7) = dr2no(MasterRel.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
                     Throw_Total_Footer(7) = dr2no(CDbl(Throw_Total_Footer(7)) + CDbl(MasterRel.Fields("Pending").Value), 2)
                 ElseIf (DayDiff >= clmstx(4)) And (DayDiff <= clmstx(5)) Then
-                    GrpStr1(8) = dr2no(MasterRel.Fields("Pending").Value, CompSetting.CurrencyDecimalPlace)
+                    GrpStr1(8) = dr2no(MasterRel.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
                     Throw_Total_Footer(8) = dr2no(CDbl(Throw_Total_Footer(8)) + CDbl(MasterRel.Fields("Pending").Value), 2)
                 ElseIf (DayDiff >= clmstx(5) + 1) Then
-                    GrpStr1(9) = dr2no(MasterRel.Fields("Pending").Value, CompSetting.CurrencyDecimalPlace)
+                    GrpStr1(9) = dr2no(MasterRel.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
                     Throw_Total_Footer(9) = dr2no(CDbl(Throw_Total_Footer(9)) + CDbl(MasterRel.Fields("Pending").Value), 2)
                 End If
             ElseIf SlabSetting.NoOfSlab = 4 Then
                 If (DayDiff >= clmstx(0)) And (DayDiff <= clmstx(1)) Then
-                    GrpStr1(6) = dr2no(MasterRel.Fields("Pending").Value, CompSetting.CurrencyDecimalPlace)
+                    GrpStr1(6) = dr2no(MasterRel.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
                     Throw_Total_Footer(6) = dr2no(CDbl(Throw_Total_Footer(6)) + CDbl(MasterRel.Fields("Pending").Value), 2)
                 ElseIf (DayDiff >= clmstx(2)) And (DayDiff <= clmstx(3)) Then
-                    GrpStr1(7) = dr2no(MasterRel.Fields("Pending").Value, CompSetting.CurrencyDecimalPlace)
+                    GrpStr1(7) = dr2no(MasterRel.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
                     Throw_Total_Footer(7) = dr2no(CDbl(Throw_Total_Footer(7)) + CDbl(MasterRel.Fields("Pending").Value), 2)
                 ElseIf (DayDiff >= clmstx(4)) And (DayDiff <= clmstx(5)) Then
-                    GrpStr1(8) = dr2no(MasterRel.Fields("Pending").Value, CompSetting.CurrencyDecimalPlace)
+                    GrpStr1(8) = dr2no(MasterRel.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
                     Throw_Total_Footer(8) = dr2no(CDbl(Throw_Total_Footer(8)) + CDbl(MasterRel.Fields("Pending").Value), 2)
                 ElseIf (DayDiff >= clmstx(6)) And (DayDiff <= clmstx(7)) Then
-                    GrpStr1(9) = dr2no(MasterRel.Fields("Pending").Value, CompSetting.CurrencyDecimalPlace)
+                    GrpStr1(9) = dr2no(MasterRel.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
                     Throw_Total_Footer(9) = dr2no(CDbl(Throw_Total_Footer(9)) + CDbl(MasterRel.Fields("Pending").Value), 2)
                 ElseIf (DayDiff >= clmstx(7) + 1) Then
-                    GrpStr1(10) = dr2no(MasterRel.Fields("Pending").Value, CompSetting.CurrencyDecimalPlace)
+                    GrpStr1(10) = dr2no(MasterRel.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(10))) = 0 Then Throw_Total_Footer(10) = 0
                     Throw_Total_Footer(10) = dr2no(CDbl(Throw_Total_Footer(10)) + CDbl(MasterRel.Fields("Pending").Value), 2)
                 End If
             ElseIf SlabSetting.NoOfSlab = 5 Then
                 If (DayDiff >= clmstx(0)) And (DayDiff <= clmstx(1)) Then
-                    GrpStr1(6) = dr2no(MasterRel.Fields("Pending").Value, CompSetting.CurrencyDecimalPlace)
+                    GrpStr1(6) = dr2no(MasterRel.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
                     Throw_Total_Footer(6) = dr2no(CDbl(Throw_Total_Footer(6)) + CDbl(MasterRel.Fields("Pending").Value), 2)
                 ElseIf (DayDiff >= clmstx(2)) And (DayDiff <= clmstx(3)) Then
-                    GrpStr1(7) = dr2no(MasterRel.Fields("Pending").Value, CompSetting.CurrencyDecimalPlace)
+                    GrpStr1(7) = dr2no(MasterRel.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
                     Throw_Total_Footer(7) = dr2no(CDbl(Throw_Total_Footer(7)) + CDbl(MasterRel.Fields("Pending").Value), 2)
                 ElseIf (DayDiff >= clmstx(4)) And (DayDiff <= clmstx(5)) Then
-                    GrpStr1(8) = dr2no(MasterRel.Fields("Pending").Value, CompSetting.CurrencyDecimalPlace)
+                    GrpStr1(8) = dr2no(MasterRel.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
                     Throw_Total_Footer(8) = dr2no(CDbl(Throw_Total_Footer(8)) + CDbl(MasterRel.Fields("Pending").Value), 2)
                 ElseIf (DayDiff >= clmstx(6)) And (DayDiff <= clmstx(7)) Then
-                    GrpStr1(9) = dr2no(MasterRel.Fields("Pending").Value, CompSetting.CurrencyDecimalPlace)
+                    GrpStr1(9) = dr2no(MasterRel.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
                     Throw_Total_Footer(9) = dr2no(CDbl(Throw_Total_Footer(9)) + CDbl(MasterRel.Fields("Pending").Value), 2)
                 ElseIf (DayDiff >= clmstx(8)) And (DayDiff <= clmstx(9)) Then
-                    GrpStr1(10) = dr2no(MasterRel.Fields("Pending").Value, CompSetting.CurrencyDecimalPlace)
+                    GrpStr1(10) = dr2no(MasterRel.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(10))) = 0 Then Throw_Total_Footer(10) = 0
                     Throw_Total_Footer(10) = dr2no(CDbl(Throw_Total_Footer(10)) + CDbl(MasterRel.Fields("Pending").Value), 2)
                 ElseIf (DayDiff >= clmstx(9) + 1) Then
-                    GrpStr1(11) = dr2no(MasterRel.Fields("Pending").Value, CompSetting.CurrencyDecimalPlace)
+                    GrpStr1(11) = dr2no(MasterRel.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(11))) = 0 Then Throw_Total_Footer(11) = 0
                     Throw_Total_Footer(11) = dr2no(CDbl(Throw_Total_Footer(11)) + CDbl(MasterRel.Fields("Pending").Value), 2)
                 End If

@@ -8,6 +8,7 @@ Partial Public Class OutStandRepModule
     ''' </summary>
     Public Sub LoadOnEnterAgeingReceivables(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, _
                                              ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim gRecNo As Long
         ' With refresh checked and a load already begun, this call does not rebuild anything. It
         ' only raises the stop flags, which the row loop polls, hides the progress bar and
         ' returns.

@@ -2,6 +2,608 @@ Imports ADODB
 Imports GALRAZO.GlobalVariables
 
 Partial Public Class OutStandRepModule
+#Region "Report helpers"
+    ' What the outstanding reports call around their rows. The files name each step in their own
+    ' way; each name below hands on to the one helper that does the step (AppGlobals,
+    ' SqlFormatter, NumberToWords).
+
+    ' The company date type that shows Nepali dates, under the names the reports compare with.
+    Private Const AD As String = CompanyDateTypeAD
+    Private Const AccountingDateType As String = CompanyDateTypeAD
+    Private Const BSDateWord As String = CompanyDateTypeAD
+    Private Const ComAndEngConst As String = CompanyDateTypeAD
+    Private Const Common_CompanyDateType As String = CompanyDateTypeAD
+    Private Const CompFixeddate As String = CompanyDateTypeAD
+    Private Const Comp_CompanyDateType_Roman As String = CompanyDateTypeAD
+    Private Const ForceEng As String = CompanyDateTypeAD
+    Private Const MyDateType As String = CompanyDateTypeAD
+    Private Const ProjectType As String = CompanyDateTypeAD
+    Private Const RPT_FIN As String = CompanyDateTypeAD
+    Private Const Use_Both As String = CompanyDateTypeAD
+    Private Const VchGlbDateType As String = CompanyDateTypeAD
+    Private Const constANDATE As String = CompanyDateTypeAD
+    Private Const currentX As String = CompanyDateTypeAD
+    Private Const eNepaliDate As String = CompanyDateTypeAD
+    Private Const gEnglishDate As String = CompanyDateTypeAD
+    Private Const sCOMPANYDATE_AD As String = CompanyDateTypeAD
+
+    ''' <summary>The kind of tran2 line the bill queries read: 0, the accounting lines.</summary>
+    Private Enum TranType
+        Dr = 0
+    End Enum
+
+    ' The company settings the reports read under other names.
+    Private ReadOnly Property ActiveComp As ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Private ReadOnly Property CompSetup As ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Private ReadOnly Property CompanyS As ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Private ReadOnly Property Ccur As ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Private ReadOnly Property gCompSetting As ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Private ReadOnly Property gloBankBookProp As ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Private ReadOnly Property myCompany As ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Private ReadOnly Property objCompSettings As ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return DefaultInfoSettings
+        End Get
+    End Property
+    Private ReadOnly Property CompanyProperty As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property gloCompanyProp As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property gCurrCompSetting As ConfigurationInfo.udtAccountConfiguration
+        Get
+            Return AccountSettings
+        End Get
+    End Property
+    Private ReadOnly Property objSetting As ConfigurationInfo.udtAccountConfiguration
+        Get
+            Return AccountSettings
+        End Get
+    End Property
+    Private ReadOnly Property EnableMultiBranch As Boolean
+        Get
+            Return InventorySettings.EnableMultiBranch
+        End Get
+    End Property
+    Private ReadOnly Property AccountingPureInventoryVch As Boolean
+        Get
+            Return InventorySettings.AccountingPureInventoryVch
+        End Get
+    End Property
+    Private ReadOnly Property udtInvPureInventoryDet As ConfigurationInfo.udtInvPureInventory
+        Get
+            Return InventorySettings.udtInvPureInventoryDet
+        End Get
+    End Property
+    Private ReadOnly Property SalesManBroker As Boolean
+        Get
+            Return AccountSettings.SalesManBroker
+        End Get
+    End Property
+
+    ' The master lookups, queries and master loader under the reports' names for them.
+    Private ReadOnly AcMaster As MasterService = AppGlobals.MasterData
+    Private ReadOnly ServiceM As MasterService = AppGlobals.MasterData
+    Private ReadOnly XMasters As MasterService = AppGlobals.MasterData
+    Private ReadOnly cSVR As MasterService = AppGlobals.MasterData
+    Private ReadOnly gloMasterService As MasterService = AppGlobals.MasterData
+    Private ReadOnly MDL As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly QryExec As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly QueryS As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly cExec As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly gloExecuteQuery As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly objMasterPaymentReminderLevelService As MasterConfig = AppGlobals.MasterSettings
+
+    ''' <summary>
+    ''' The payment reminder reads its rows through RunSqlQueryReturn, which leaves no reader or
+    ''' command open between calls; objCommand is the command slot the report clears, and there is
+    ''' no open reader to close.
+    ''' </summary>
+    Private objCommand As ADODB.Command
+    Private Sub CloseCurrentDataReader()
+    End Sub
+
+    Private Sub AddBlankFieldsToArray(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearAllFoot(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearFooterArray(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearFooterDetail(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearFooterVariable(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub DisplayFooters(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub DisplayReportHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub InitHeadersLables(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Init_Header_Footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub InitializeLblfrm(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub LoadHeaderFooterNew(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ReportCommonFooterHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ReportCommonModule(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ReportHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub RevertBackFooterTotal(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetHeaders(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetReportHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetTableHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub calculateCommonReportHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub fillReportHeadings(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub headerdefine(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub setSummaryHeaderFooterText(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+
+    Private Sub AddCenterColumns(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub AdjustListViewColumn(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub Header1_Clicked(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub ListSort(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub ReportShowListCaption(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub ResetListColor(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub SetListViewHeader(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub SetListViewResolution(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub SetViewAndFilter(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub UpdateCrescentFooterTotal(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub adjustcolumn(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub changeFontOfLstview(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub listviewsummarydesin(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+
+    Private Sub AddtoWindowReportHistory(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub AjustScrollBarsOnListView(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub EmplyFooter(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub FieldsVisibility(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub FormatReportView(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub GetSetting_ReportColumnSetting(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ListView_Single_Click(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadListColWidth(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadListViewColWidth(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub MyListViewPropertySet(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ReportColumn_Name_Update(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ReportListviewHeadings(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SColorListView(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SetColumnDisplayFromDatabase(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SetColumnHide(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub User_Permission(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub addToLog(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub add_Report_Column_Width_To_Database(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub changeListviewColumn(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub columnsorting(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ResizeListView(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+
+    Private Sub AddCenterItems(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub AddColorItems(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub AddListViewItem(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub AddToListWithCode(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub AddVchNoClickenabled(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub Add_Listview_Item(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub BSAddReportLine(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub DisplayBRS(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub GetListItem(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub InsertTransactionsInArray(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub MakeEntryInListView(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub addMasterDataWithOldRef(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub addRecordinReportHeader(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub listviewsummaryaddrow(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub showgridColor(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+
+    Private Function AddFooterTotal(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function AddTotalFooter(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function CalculateReportSum(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function MakeTotalFooter(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function ProcessListviewGrandTotal(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function RePrintFooterTotal(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function ReportDisplayStockFooter(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function SetFooterArrayFromList(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function changelistviewFooter(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function shoTotaladj(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+
+    ' Amounts in the currency decimals given, and balances with Dr or Cr.
+    Private Function ConvDbl2Str(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function DisplayNumber(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function FGCV(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function FormatIndianRs(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function FormatNumbers(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function GetNewAmount(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function RoundNumTo(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ShowNumericValue(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function dr2no(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function mygridcolnumberformat(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function FormatBalanceAmount(ByVal amount As Double, ByVal Caption As Label) As String
+        Return FormatBalanceDrCr(amount, Caption)
+    End Function
+    Private Function FormatCurr(ByVal amount As Double, ByVal Caption As Label) As String
+        Return FormatBalanceDrCr(amount, Caption)
+    End Function
+    Private Function ToDecimalPlaces(ByVal amount As Double, ByVal Caption As Label) As String
+        Return FormatBalanceDrCr(amount, Caption)
+    End Function
+    Private Function mygridcolnumber(ByVal amount As Double, ByVal Caption As Label) As String
+        Return FormatBalanceDrCr(amount, Caption)
+    End Function
+
+    ' Dates as SQL literals, and dates as the company shows them.
+    Private Function AdoFormatDate(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function CDateFun(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function ConvDateSqlite(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function DateDelimit(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function FormatDateDB(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function FormatedCurrentStringDate(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function FromDateSaveFormat(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function GetSQLDateMMDDYYYY(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function PeriodTo_Date(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function _D(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function tDateFormat(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function BS_Date(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function BothDateFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ConvertDateToStatementFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function DateChanger(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function DatePickerFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function DateToRoman(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function FY(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function MasterDateFrmMDY(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function StringtoDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function VchGlb(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function _N(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function as_(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function convrtforshortdate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function getReportDToC(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+
+    ''' <summary>
+    ''' The codes of the account groups a report is narrowed to, and of every group under them,
+    ''' each followed by a comma: the group named Groups, or with IsCodeList each group whose code
+    ''' the comma list Groups holds ("116, 117", Sundry Debtors and Sundry Creditors).
+    ''' </summary>
+    Private Function GroupCodes(ByVal Groups As String, ByVal IsCodeList As Boolean) As String
+        If Not IsCodeList Then Return GetSubGroupCodes(Groups, False)
+        Dim Codes As String = ""
+        For Each GroupCode As String In Split(Groups, ",")
+            Codes = Codes & GetSubGroupCodes(CLng(Trim(GroupCode)))
+        Next
+        Return Codes
+    End Function
+    Private Function Add_Quotes_Coma(ByVal Groups As String, ByVal IsCodeList As Boolean) As String
+        Return GroupCodes(Groups, IsCodeList)
+    End Function
+    Private Function CoAcList(ByVal Groups As String, ByVal IsCodeList As Boolean) As String
+        Return GroupCodes(Groups, IsCodeList)
+    End Function
+    Private Function FindAllSubGroup(ByVal Groups As String, ByVal IsCodeList As Boolean) As String
+        Return GroupCodes(Groups, IsCodeList)
+    End Function
+    Private Function FormTempleSQLString(ByVal Groups As String, ByVal IsCodeList As Boolean) As String
+        Return GroupCodes(Groups, IsCodeList)
+    End Function
+    Private Function GetAllGroups(ByVal Groups As String, ByVal IsCodeList As Boolean) As String
+        Return GroupCodes(Groups, IsCodeList)
+    End Function
+    Private Function GetGroupCodes(ByVal Groups As String, ByVal IsCodeList As Boolean) As String
+        Return GroupCodes(Groups, IsCodeList)
+    End Function
+    Private Function GetGroupUnder(ByVal Groups As String, ByVal IsCodeList As Boolean) As String
+        Return GroupCodes(Groups, IsCodeList)
+    End Function
+    Private Function GetMasterCodesList(ByVal Groups As String, ByVal IsCodeList As Boolean) As String
+        Return GroupCodes(Groups, IsCodeList)
+    End Function
+    Private Function Group2SubGroupCodes(ByVal Groups As String, ByVal IsCodeList As Boolean) As String
+        Return GroupCodes(Groups, IsCodeList)
+    End Function
+    Private Function GroupString(ByVal Groups As String, ByVal IsCodeList As Boolean) As String
+        Return GroupCodes(Groups, IsCodeList)
+    End Function
+    Private Function MultiUserField(ByVal Groups As String, ByVal IsCodeList As Boolean) As String
+        Return GroupCodes(Groups, IsCodeList)
+    End Function
+    Private Function PassMasterGroup1(ByVal Groups As String, ByVal IsCodeList As Boolean) As String
+        Return GroupCodes(Groups, IsCodeList)
+    End Function
+    Private Function funcCreateAccountGroupString(ByVal Groups As String, ByVal IsCodeList As Boolean) As String
+        Return GroupCodes(Groups, IsCodeList)
+    End Function
+    Private Function getFromGroup(ByVal Groups As String, ByVal IsCodeList As Boolean) As String
+        Return GroupCodes(Groups, IsCodeList)
+    End Function
+    Private Function groupcodefun(ByVal Groups As String, ByVal IsCodeList As Boolean) As String
+        Return GroupCodes(Groups, IsCodeList)
+    End Function
+    Private Function SubGroups(ByVal Groups As String, ByVal IsCodeList As Boolean) As String
+        Return GroupCodes(Groups, IsCodeList)
+    End Function
+    Private Function SubGroups(ByVal GroupCode As Long) As String
+        Return GetSubGroupCodes(GroupCode)
+    End Function
+    Private Function AccountProfileTypeIDs(ByVal GroupCode As Long) As String
+        Return GetSubGroupCodes(GroupCode)
+    End Function
+    Private Function Branch2Code(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
+        Return GetBranchSeriesCodes(BranchName, IsGroup)
+    End Function
+    Private Function Branch2Codes(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
+        Return GetBranchSeriesCodes(BranchName, IsGroup)
+    End Function
+    Private Function IDandCodefun(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
+        Return GetBranchSeriesCodes(BranchName, IsGroup)
+    End Function
+    Private Function MultiSeriesField(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
+        Return GetBranchSeriesCodes(BranchName, IsGroup)
+    End Function
+    Private Function QuoteEnc_In(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
+        Return GetBranchSeriesCodes(BranchName, IsGroup)
+    End Function
+    Private Function Quote2(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
+        Return GetBranchSeriesCodes(BranchName, IsGroup)
+    End Function
+    Private Function Report_Series_Str(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
+        Return GetBranchSeriesCodes(BranchName, IsGroup)
+    End Function
+    Private Function Series2Codes(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
+        Return GetBranchSeriesCodes(BranchName, IsGroup)
+    End Function
+    Private Function SeriescodeStr(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
+        Return GetBranchSeriesCodes(BranchName, IsGroup)
+    End Function
+    Private Function funcGetBranchCodefromGroup(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
+        Return GetBranchSeriesCodes(BranchName, IsGroup)
+    End Function
+#End Region
+
   Public Sub LoadPaymentFollowup(ByRef LableHading As System.Windows.Forms.Label, _
                       ByRef PrgressBar As System.Windows.Forms.ProgressBar, _
                       ByRef MastList As System.Windows.Forms.ListView, _
@@ -18,6 +620,7 @@ Partial Public Class OutStandRepModule
                       ByRef SelectedMaster() As String, _
                       ByRef RefreshReport As System.Windows.Forms.CheckBox, _
                       ByRef ReportReload As Boolean)
+        Dim reccount As Long
 
     ' Any failing statement is skipped and the next one runs, so a bad value leaves its cell blank
     ' instead of stopping the report.

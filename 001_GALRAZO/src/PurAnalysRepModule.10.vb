@@ -18,6 +18,7 @@ Partial Public Class PurAnalysRepModule
     ''' quantity columns, "N" for amounts only.
     ''' </summary>
     Public Sub loadPurchasePartyWiseStandardQuarterly(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim RecordCounter As Long
 
         ' With the refresh box ticked and a load already flagged, this call does not rebuild
         ' anything: it raises reportAbort, which the row loop below polls, hides the progress bar

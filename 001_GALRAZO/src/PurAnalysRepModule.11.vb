@@ -7,6 +7,7 @@ Partial Public Class PurAnalysRepModule
 
     Public Sub loadPurchasePartyGroupWiseStandardDateRange(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label,
                                                                     ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim J As Long
         ' A call made while RefreshReport is checked and ReportReload is set does not rebuild the
         ' report. Instead it raises the abort flag that the group loop checks and hides the
         ' progress bar.

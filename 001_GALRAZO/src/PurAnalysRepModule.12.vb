@@ -12,6 +12,7 @@ Partial Public Class PurAnalysRepModule
     ''' </summary>
     Public Sub loadPurchasePartyGroupWiseStandardMonthly(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, _
                                     ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim cnt As Long
         ' With Refresh checked and ReportReload already True, this call only raises the abort and
         ' done flags, hides the progress bar and returns, leaving the grid as it is. Any other
         ' call sets ReportReload so that the next checked call takes this branch.

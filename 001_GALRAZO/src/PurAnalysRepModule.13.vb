@@ -20,6 +20,7 @@ Partial Public Class PurAnalysRepModule
                                                     , ByRef SelectedMaster() As String _
                                                     , ByRef RefreshReport As System.Windows.Forms.CheckBox _
                                                     , ByRef ReportReload As Boolean)
+        Dim tmpReportRowCounter As Long
 
         ' When Refresh is ticked and a report has already been loaded, this call only stops the
         ' running build. It sets the abort flag and hides the progress bar. Any other call builds

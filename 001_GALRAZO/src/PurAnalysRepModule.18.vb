@@ -5,6 +5,7 @@ Partial Public Class PurAnalysRepModule
     '-----------------------------------------------------------------------
 
     Sub loadPurchaseOnePartyGroupofItems(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportRowIndex As Long
         If RefreshReport.Checked And ReportReload = True Then
             CompanyInfo.tmpentercnt = True
             CompanyInfo.reportAbort = True
@@ -71,7 +72,7 @@ Partial Public Class PurAnalysRepModule
             End If
         End If
         If ReportFilters(10) = "Y" Then
-            If CompanyInfo.Comp_GSTType <> "VAT" Then
+            If AppGlobals.Comp_GSTType <> "VAT" Then
                 If ReportFilters(6) = "Nett Purchase" Then
                     MastList.Columns.Add("GST Amt (Purchase)", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("GST Amt (Purchase Return)", 100, HorizontalAlignment.Right)

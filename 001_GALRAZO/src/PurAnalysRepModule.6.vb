@@ -11,6 +11,7 @@ Partial Public Class PurAnalysRepModule
     ''' are only copied into each row's Tag.
     ''' </summary>
     Sub loadPurchaseItemGroupWiseStandardMonthly(ByRef LableHading As Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpI As Long
 
         ' When Refresh is ticked and a load has already run, this call only ends the run: it sets
         ' the abort flags and hides the progress bar. ReportReload is set to True just below on

@@ -16,6 +16,7 @@ Partial Public Class PurAnalysRepModule
                                               ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, _
                                               ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, _
                                               ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportSrNo As Long
 
         ' Guards against a second load while one is flagged as running. If refresh is ticked and
         ' ReportReload is already set, this call raises reportAbort, which stops the row loop of

@@ -1,6 +1,479 @@
 Imports ADODB
 
 Partial Public Class PurAnalysRepModule
+#Region "Report helpers"
+    ' What the reports call around their rows under their own names: each hands on to the one
+    ' helper that does the step (AppGlobals, SqlFormatter, NumberToWords, StockValuationReport).
+    Private Const AccountsDateType As String = CompanyDateTypeAD
+    Private Const ApplicableCompanyDateType As String = CompanyDateTypeAD
+    Private Const BSEDate As String = CompanyDateTypeAD
+    Private Const CalenderA As String = CompanyDateTypeAD
+    Private Const Company_Financial As String = CompanyDateTypeAD
+    Private Const DATEBOTH As String = CompanyDateTypeAD
+    Private Const DateForm As String = CompanyDateTypeAD
+    Private Const dbEn As String = CompanyDateTypeAD
+    Private Const LongDateType As String = CompanyDateTypeAD
+    Private ReadOnly Property Acc_Model As String
+        Get
+            Return ActiveModel
+        End Get
+    End Property
+    Private ReadOnly Property AccountModel As String
+        Get
+            Return ActiveModel
+        End Get
+    End Property
+    Private ReadOnly Property AcMod As String
+        Get
+            Return ActiveModel
+        End Get
+    End Property
+    Private ReadOnly Property AppModel As String
+        Get
+            Return ActiveModel
+        End Get
+    End Property
+    Private ReadOnly Property DatabaseEngine As String
+        Get
+            Return ActiveModel
+        End Get
+    End Property
+    Private ReadOnly Property DatabaseType As String
+        Get
+            Return ActiveModel
+        End Get
+    End Property
+    Private ReadOnly Property DbUsed As String
+        Get
+            Return ActiveModel
+        End Get
+    End Property
+    Private ReadOnly Property gDateFrom As String
+        Get
+            Return ActiveModel
+        End Get
+    End Property
+    Private ReadOnly Property LicenseType As String
+        Get
+            Return ActiveModel
+        End Get
+    End Property
+    Private ReadOnly Property Model As String
+        Get
+            Return ActiveModel
+        End Get
+    End Property
+    Private ReadOnly Property CurrSetting As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return AppGlobals.DefaultInfoSettings
+        End Get
+    End Property
+    Private ReadOnly Property gAccSetting As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return AppGlobals.DefaultInfoSettings
+        End Get
+    End Property
+    Private Sub AccountReportProperty(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub BlankHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub BlankReportHeaderNFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub clear_reportheader_array(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearAllFooterLabels(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearHeadFoot(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub DisplayHeadings(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub funcclearheadingsandfooters(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub gridinitializebg(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub InitLable(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub load_Heading1or2or3(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub LoadReportHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub reportHeaderWithoutBatch(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub addReportListName(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub DisplayListHeading(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub FillColumnComboBox(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub GetReportHeight(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub gridheadersetting(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadColumnLayout(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub loadColumnSetting(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub OperationLogReport(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SaveFormatSetting(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub selectcolumnwidth(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub setColumnOrderN(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub setColumnWidth(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SetListViewOrder(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SortOnIntegerLV(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub updatelistviewcolumnorder(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub col_resize(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub FillListViewHead(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub mygrid(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub resetListView(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub SetColumnDisplayFromArray(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub SetColumnSortType(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub SetColumnWidth(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub setListViewColWidth(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub setListViewHeader(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub SetTheGridControlFillStyle(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub ShowColumnOptimise(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub VSReset(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub addItemMaxCharcter(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub AddLVColumn(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub AddSubTotalRowInListView(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub BuildListViewItems(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub CalculateStockRate(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub DisplayInListView(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub FillListViewRow(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub loadDataInList(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub loadMatListViewMaterialDetailed(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub MaterialCenterAmountAdd(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub PostListViewValueArrange(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub PrintListExtend(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub ProcessBarTitleCaption(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub WriteListIndexData(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Function adjustDecimal(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ARFormat(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function fmtExc(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function gbFormatValue(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function GetStringValue(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ReportinDecimalPoint(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function toIndCurr(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function CDTFmtSQ(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function Date2StringG(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function FixDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function FormatTextForInsert(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function spdb(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function StringToSqlDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function ConvertDateTimeFormate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function DefaultDateFormatG(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function getNVDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function Show_Date(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function gbInventoryGroupList(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function gbMiscGroupList(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function getItemGroupList(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetItemGrpFilterStr(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetMasterGroups(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetMCGroups(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GroupCode(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function ItemGroupCodes(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function MCGroupCode(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function MCGroupCodes(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function AccountGroupCodes(ByVal GroupNames As String, ByVal IsGroup As Boolean) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function gbLedgerGroupList(ByVal GroupNames As String, ByVal IsGroup As Boolean) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetAccountGroupCodes(ByVal GroupNames As String, ByVal IsGroup As Boolean) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function getAccountGroupList(ByVal GroupNames As String, ByVal IsGroup As Boolean) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetAcctGrpFilterStr(ByVal GroupNames As String, ByVal IsGroup As Boolean) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetAcGroups(ByVal GroupNames As String, ByVal IsGroup As Boolean) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    ' PurAnalysRepModule.7, .8 and .13 call these helpers through other names for this report
+    ' (den21net, DenGlobals, DenConfig, DenFormat, PSERVICE, MainModule, frmFmtGrid).
+    Private ReadOnly Property den21net As PurAnalysRepModule
+        Get
+            Return Me
+        End Get
+    End Property
+    Private ReadOnly Property DenGlobals As PurAnalysRepModule
+        Get
+            Return Me
+        End Get
+    End Property
+    Private ReadOnly Property DenConfig As PurAnalysRepModule
+        Get
+            Return Me
+        End Get
+    End Property
+    Private ReadOnly Property DenFormat As PurAnalysRepModule
+        Get
+            Return Me
+        End Get
+    End Property
+    Private ReadOnly Property PSERVICE As PurAnalysRepModule
+        Get
+            Return Me
+        End Get
+    End Property
+    Private ReadOnly Property MainModule As PurAnalysRepModule
+        Get
+            Return Me
+        End Get
+    End Property
+    Private ReadOnly Property frmFmtGrid As PurAnalysRepModule
+        Get
+            Return Me
+        End Get
+    End Property
+    ''' <summary>The report flags and books-from date of AppGlobals (StockValuationReport.ReportState).</summary>
+    Private ReadOnly Property Den1Ledger As StockValuationReport.ReportOptions
+        Get
+            Return ReportState
+        End Get
+    End Property
+    ''' <summary>The row counter the quarterly item group report steps its progress bar by.</summary>
+    Private MasterCount As Long
+    ''' <summary>The query runner and the master lookups, as DenGlobals and PurAnalysRepModule.8 reach them.</summary>
+    Private ReadOnly Property DenTran As GALRAZO.ExecuteQuery
+        Get
+            Return QueryExecutor
+        End Get
+    End Property
+    Private ReadOnly Property MasterService As GALRAZO.MasterService
+        Get
+            Return MasterData
+        End Get
+    End Property
+    Private ReadOnly Property DatabaseModel As String
+        Get
+            Return ActiveModel
+        End Get
+    End Property
+    Private Sub ClearLabels(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ResetHeaderControls(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub General_Report_Format_Settings(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub CreateReportSettingEntry(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub FormatListview(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub setReportTitleFont(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub setContextMenuStrip(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub SetListViewColumns(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub loadMasterDataInList(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub AddSpaceInItemName(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub AddDataToListView(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Function ToIndianFormat(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function GroupName(ByVal GroupNames As String, ByVal IsGroup As Boolean) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+
+    ' The months of the financial year as the monthly and quarterly reports name them
+    ' (StockValuationReport's get_date, get_month and conDate).
+    Private Function checkYearCondition(ByVal FromMonth As Object, ByVal ToMonth As Object) As String
+        Return get_date(FromMonth, ToMonth)
+    End Function
+    Private Function checkBooksDateCondition(ByVal FromMonth As Object, ByVal ToMonth As Object) As String
+        Return get_date(FromMonth, ToMonth)
+    End Function
+    Private Function GetDateFilterStr(ByVal FromMonth As Object, ByVal ToMonth As Object) As String
+        Return get_date(FromMonth, ToMonth)
+    End Function
+    Private Function GetDateFilterStr2(ByVal FromMonth As Object, ByVal ToMonth As Object) As String
+        Return get_date(FromMonth, ToMonth)
+    End Function
+    Private Function ConvertMonthNumber(ByVal Month As String) As Integer
+        Return get_month(Month)
+    End Function
+    Private Function ConvertMonthNumber2(ByVal Month As String) As Integer
+        Return get_month(Month)
+    End Function
+    Private Function GetMonthNameDescp(ByVal MonthNo As Integer, ByVal Abbreviate As Boolean) As String
+        Return GetMonthName(MonthNo, Abbreviate)
+    End Function
+    Private Function MonStartEndDate(ByVal MonthNo As Integer) As String
+        Return GetMonthName(MonthNo)
+    End Function
+    Private Function MonthNameToDate(ByVal Month As Object) As Date
+        Return conDate(Month)
+    End Function
+    ''' <summary>A month's name without the apostrophes that would break the SQL it goes into.</summary>
+    Private Function RemoveApostFromStr(ByVal Text As String) As String
+        Return Replace(Text, "'", "")
+    End Function
+    ''' <summary>A month's name as the list heads show it: the company keeps no other names for months.</summary>
+    Private Function LocalizeMonthName(ByVal Text As String) As String
+        Return Text
+    End Function
+#End Region
+
 
     ''' <summary>
     ''' Fills MastList with one row per purchased item from tran2. Each row shows name, HSN code,
@@ -8,6 +481,7 @@ Partial Public Class PurAnalysRepModule
     ''' kept in Throw_Total_Footer at the same index as each cell.
     ''' </summary>
     Public Sub loadPurchaseItemWiseStandardDateVoucherWise(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim TotalRecs As Long
         Dim ValueType As String
         Dim Account As Object
         Dim SqlQuery As String

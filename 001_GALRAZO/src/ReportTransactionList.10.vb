@@ -11,6 +11,15 @@ Partial Public Class ReportTransactionList
     ''' Any value other than "Y" counts as off.
     ''' </summary>
     Public Sub LoadSalesReturn(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ar As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+        Dim [as] As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim ig As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+        Dim bo As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim bc As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim cy As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration = AppGlobals.DefaultInfoSettings
+        Const UserDateType As String = CompanyDateTypeAD
+        Dim tmpvchsercfg1 As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+        Dim tmpcnt As Long
         ' When the refresh box is ticked and ReportReload is already True, the list is left as it
         ' is. The method only sets the end flags, hides the progress bar and exits. Every full
         ' load sets ReportReload to True, so a repeat call with refresh ticked returns here.

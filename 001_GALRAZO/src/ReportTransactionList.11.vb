@@ -20,6 +20,13 @@ Partial Public Class ReportTransactionList
 	ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, _
 	ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean _
 	)
+        Dim VocherOptBox As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+        Dim MasterService As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim SetObj As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+        Dim ConfigSettings As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Const PxFinCr As String = CompanyDateTypeAD
+        Dim udtVchOptionalFld As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+        Dim ReportRowNo As Long
 
 		Dim CurrEntryNo As Long
 

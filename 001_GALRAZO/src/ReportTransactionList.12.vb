@@ -7,6 +7,10 @@ Partial Public Class ReportTransactionList
     ''' Throw_Total_Footer at the index of their column.
     ''' </summary>
     Sub loadPurchQuotationListOpen(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpentercnt As Long
+        Dim objGeneralConfig As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim objInventoryConfig As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Const CompanyDateType_AC As String = CompanyDateTypeAD
         ' Once a load has set ReportReload, a call with RefreshReport checked does not rebuild the
         ' list. It only ends the run the same way the normal finish does.
         If RefreshReport.Checked And ReportReload = True Then

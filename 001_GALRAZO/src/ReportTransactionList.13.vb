@@ -5,6 +5,14 @@ Imports ADODB
 Imports VB = Microsoft.VisualBasic
 Partial Public Class ReportTransactionList
     Public Sub loadPurchOrderList(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim VchConfig As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+        Dim RsCompany As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim Comp_Version As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim Comp_Decimal As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim Comp_Currency As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration = AppGlobals.DefaultInfoSettings
+        Const DateCyr As String = CompanyDateTypeAD
+        Dim OptionalFields As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+        Dim rowcnt As Long
         If RefreshReport.Checked = True And ReportReload = True Then
             AppVars.tmpentercnt = True
             AppVars.reportAbort = True

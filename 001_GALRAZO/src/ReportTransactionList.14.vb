@@ -3,6 +3,12 @@ Imports System.Windows.Forms
 Partial Public Class ReportTransactionList
 
     Public Sub loadPurchOrderListOpen(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim MasterService1 As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim f As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim GeneralDetails As GALRAZO.UserControl.udtGeneral = AppGlobals.UserRights.GeneralDetails
+        Dim ItemPriceDecimal As Integer = AppGlobals.InventorySettings.ItemPriceDecimal
+        Const CompDateType_AD As String = CompanyDateTypeAD
+        Dim st1 As Long
         ' A second call with the refresh box ticked does not rebuild the list. It only marks the
         ' report finished and hides the progress bar. ReportReload is set to True further down, on
         ' every full build.

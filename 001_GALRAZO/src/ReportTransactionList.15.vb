@@ -10,6 +10,13 @@ Partial Public Class ReportTransactionList
 
     Sub LoadGatePassOutList(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label,
                               ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim GeneralDetails As GALRAZO.UserControl.udtGeneral = AppGlobals.UserRights.GeneralDetails
+        Dim cmpCurrencyDecimal As Integer = AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace
+        Dim CompanyAltUnit As Boolean = AppGlobals.InventorySettings.AltUnit
+        Dim CompanySubUnit As Boolean = AppGlobals.InventorySettings.SubUnit
+        Const DateType As String = CompanyDateTypeAD
+        Dim udtVchSeriesSelected As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+        Dim tmpLineCnt As Long
 
         ' This runs when refresh is checked and the report has already loaded once (ReportReload
         ' is set to True further down). The existing list is then kept and not rebuilt. The flags

@@ -2,6 +2,9 @@ Imports VB = Microsoft.VisualBasic
 
 Partial Public Class ReportTransactionList
     Public Sub LoadGatePassOutListOpen(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim AppSettings As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Const CmpDteCommercial As String = CompanyDateTypeAD
+        Dim acntgoup As Long
         Dim Datas() As String
         Dim Lvitm As System.Windows.Forms.ListViewItem
         Dim I, K As Long

@@ -1,6 +1,14 @@
 Partial Public Class ReportTransactionList
 
     Public Sub LoadGatePassInList(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim dbproFields As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+        Dim dbmaster As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim dbprocess As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim Dataprocess As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim TempData As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim CurrencyFormat As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration = AppGlobals.DefaultInfoSettings
+        Dim ReportTempVchSeriesConfig As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+        Dim tmpentercnt1 As Long
         ' When the refresh box is ticked and this report has already been loaded once, the list is
         ' left as it is, and only the flags are set and the progress bar hidden.
         If RefreshReport.Checked = True And ReportReload = True Then

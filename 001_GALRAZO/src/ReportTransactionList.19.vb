@@ -12,6 +12,12 @@ Partial Public Class ReportTransactionList
                                                                      ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, _
                                                                      ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, _
                                                                      ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim objothers As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+        Dim objgeneral As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim objcurrencyconfig As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration = AppGlobals.DefaultInfoSettings
+        Const UserDateType As String = CompanyDateTypeAD
+        Dim tmpvoucherseriesconfig As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+        Dim vchlastentryno As Long
 
         ' With RefreshReport checked, a call after ReportReload has been set to True returns at
         ' once. It marks the report as aborted and hides the progress bar, so the list is built

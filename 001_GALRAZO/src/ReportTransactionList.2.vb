@@ -14,6 +14,13 @@ Partial Public Class ReportTransactionList
     ''' indexed by the same column position as the cells.
     ''' </summary>
     Sub loadInvReportList(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean, ByRef ReportID As String)
+        Dim ObjVoucherSeriesConfigService As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+        Dim MasterService As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim Master1 As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim CalcConfig As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim ObjCurrencyType As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration = AppGlobals.DefaultInfoSettings
+        Const ForienDateType As String = CompanyDateTypeAD
+        Dim ReportStatus As Long
 
         ' Once an earlier run has set ReportReload, a call with RefreshReport checked leaves
         ' MastList as it is. It only sets the two Cloud flags and hides the progress bar.

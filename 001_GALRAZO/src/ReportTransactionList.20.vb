@@ -7,6 +7,11 @@ Partial Public Class ReportTransactionList
     ''' details, and 11 is the work order columns. Each flag is compared with "Y" or "N".
     ''' </summary>
     Sub loadMatRetListOpen(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim SysCompanyObj As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim SysItemObj As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim SysCurrentCurrencies As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration = AppGlobals.DefaultInfoSettings
+        Const DateTypeGregorian As String = CompanyDateTypeAD
+        Dim tmpcount As Long
         ' After one full load ReportReload stays True. A later call with RefreshReport checked
         ' then keeps the current list and only resets the progress state. The list is rebuilt only
         ' when refresh is off or ReportReload is False.

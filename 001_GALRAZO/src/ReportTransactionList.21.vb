@@ -4,6 +4,9 @@ Partial Public Class ReportTransactionList
 
 
     Public Sub loadQCMatRetList(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim CompanyConfig As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim DecimalSettings As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim rpCnt As Long
 
         ' When a refresh is requested and the list is already loaded, this only resets the flags
         ' and hides the progress bar, leaving the current rows as they are.

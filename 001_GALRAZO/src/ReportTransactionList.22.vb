@@ -7,6 +7,13 @@ Imports System.Math
 Partial Public Class ReportTransactionList
 
     Public Sub loadJobWrkTranList(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim myMasters As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim EmpReportCntrl As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim myMasterConfig As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+        Dim myCompanyDetails As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim myCurrDBInfo As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration = AppGlobals.DefaultInfoSettings
+        Const LetCompFormat As String = CompanyDateTypeAD
+        Dim entercnt As Long
         ' When Refresh is ticked and the report has already been loaded once, the list is kept as
         ' it is. Only the end-of-run flags are set and the progress bar is hidden.
         If RefreshReport.Checked And ReportReload = True Then

@@ -18,6 +18,12 @@ Partial Public Class ReportTransactionList
                                                   ByRef Lbl_Footer2 As Windows.Forms.Label, ByRef Lbl_Footer3 As Windows.Forms.Label, _
                                                   ByRef Lbl_Footer4 As Windows.Forms.Label, ByRef SelectedMaster() As String, _
                                          ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim RsCompany As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim Company As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim DecimalSettings As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Const DTypeBS As String = CompanyDateTypeAD
+        Dim MasterOptionalFieldTermDispatchChargeTerm As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+        Dim PStatusCount As Long
 
         ' With Refresh checked, a report that is already loaded is kept. The method only marks the
         ' run finished and hides the progress bar.

@@ -11,6 +11,10 @@ Partial Public Class ReportTransactionList
     ''' 6 "Y" lists item rows, 8 "Y" includes unapproved vouchers.
     ''' </summary>
     Public Sub LoadQCPurchaseList(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim CompanyData As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim CompanyOptions As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Const Comp_CompanyDateType_English As String = CompanyDateTypeAD
+        Dim ProcRecordCnt As Long
 
         ' Once a load has run, ReportReload stays True, so with the refresh box checked the list
         ' is kept as is and nothing is queried again.

@@ -8,6 +8,11 @@ Partial Public Class ReportTransactionList
     ''' optional fields. Flags are compared to "Y" or "N".
     ''' </summary>
     Public Sub loadPurchaseReturn(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim objVoucherSeriesConfig As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+        Dim objGeneralSetting As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Const strADDateType As String = CompanyDateTypeAD
+        Dim udtVchSeriesConfig As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+        Dim pbrCnt As Long
         ' With Refresh checked and ReportReload already True, nothing is rebuilt. The flags are
         ' set as at the normal end, and the current list stays as it is.
         If RefreshReport.Checked = True And ReportReload = True Then

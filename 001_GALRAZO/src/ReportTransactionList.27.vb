@@ -8,6 +8,11 @@ Partial Public Class ReportTransactionList
     ''' status 0, while "N" adds the approval clause to the queries.
     ''' </summary>
     Public Sub loadRecList(ByRef LableHading As Windows.Forms.Label, ByRef PrgressBar As Windows.Forms.ProgressBar, ByRef MastList As Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Windows.Forms.Label, ByRef Lbl_Header3 As Windows.Forms.Label, ByRef Lbl_Header4 As Windows.Forms.Label, ByRef Lbl_Header5 As Windows.Forms.Label, ByRef Lbl_Footer1 As Windows.Forms.Label, ByRef Lbl_Footer2 As Windows.Forms.Label, ByRef Lbl_Footer3 As Windows.Forms.Label, ByRef Lbl_Footer4 As Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim SeriesConfigService As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+        Dim SeriesMaster As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim CompanyConfig As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim VocherSeriesConfig As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+        Dim ReportRowCount As Long
 
         ' When refresh is checked and a load has already run, only the end-of-report state is set
         ' and the current list is kept.

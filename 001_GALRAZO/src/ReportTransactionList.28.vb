@@ -11,6 +11,11 @@ Partial Public Class ReportTransactionList
     ''' or "N".
     ''' </summary>
     Public Sub loadPayList(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim SeriesConfig As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+        Dim MasterCodes As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim CompanyConfig As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Const DisplayDate As String = CompanyDateTypeAD
+        Dim tmpOption As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
         ' A second call with Refresh checked and ReportReload already True only stops the load: it
         ' raises the abort flags and hides the bar, leaving the list as it is.
         If RefreshReport.Checked = True And ReportReload = True Then

@@ -1,6 +1,10 @@
 Partial Public Class ReportTransactionList
 
     Public Sub loadJournalList(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim SeriesMaster As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim CompanyConfig As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim SeriesConfig As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+        Dim ReportRowCounter As Long
         ' When the refresh box is ticked and a load has already run, this call only closes out the
         ' report state and returns without reloading.
         If RefreshReport.Checked = True And ReportReload = True Then

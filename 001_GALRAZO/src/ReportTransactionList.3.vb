@@ -9,6 +9,11 @@ Partial Public Class ReportTransactionList
     ''' receives totals by column index.
     ''' </summary>
     Public Sub LoadInvReport_Rec_CrnoteList(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean, ByRef ReportID As String)
+        Dim tmpentercnt As Long
+        Dim modVoucherConfig As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+        Dim CompanySetup As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Const F_F As String = CompanyDateTypeAD
+        Dim tmpOptionalName As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
 
         ' ReportReload is set True once the list has been built. A later call with Refresh checked
         ' therefore keeps the current list and only does the end-of-report cleanup.

@@ -8,6 +8,11 @@ Partial Public Class ReportTransactionList
     ''' includes pending vouchers and colours them.
     ''' </summary>
     Sub loadContralList(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim SeriesDetails As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim AdoConnExecuteQuery As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim CompanySettings As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim OptionalFields As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+        Dim ReportRowCounter As Long
         Dim retval As Boolean
         Dim rsreportcrtra As ADODB.Recordset
         Dim rsreportcrtr2 As ADODB.Recordset

@@ -19,6 +19,12 @@ Partial Public Class ReportTransactionList
     Public Sub loadDebitNoteList(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList,
                                   ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label,
                                   ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim mDb As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+        Dim strsqlstring As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim ObjGcomp As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration = AppGlobals.DefaultInfoSettings
+        Const DBDATE As String = CompanyDateTypeAD
+        Dim LoadVchOptionalItems As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+        Dim tmpCnt As Long
 
         Dim Isltemcurrency, IsOptional1, IsOptional2, IsOptional3, IsOptional4, IsOptional5, IsOptional6, IsOptional7, IsOptional8 As Boolean
         Dim IsOptional9, IsOptional10, IsOptional11, IsOptional12, IsOptional13, IsOptional14, IsOptional15, IsOptional16, IsOptional17, IsOptional18, IsOptional19, IsOptional20 As Boolean
@@ -55,12 +61,12 @@ Partial Public Class ReportTransactionList
         ' Stays -1 when no tag group row is found, so the "seriescode in (-1)" filters below then
         ' match only a series code of -1.
         Dim TagSeries As String = -1
-        If BusinessObjects.CompGeneral.Instance.GeneralDetails.EnableTagSeriesGroup = True Then
+        If UserRights.GeneralDetails.EnableTagSeriesGroup = True Then
             Dim rs As New ADODB.Recordset
             rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
             ' The p1 value is pasted inside "seriescode in (...)" in every query below, so it must
             ' be a comma-separated list of series codes.
-            Dim query As String = "select top 1 p1 from master1  where mastertype=51 and code =" & BusinessObjects.CompGeneral.Instance.GeneralDetails.TagSeriesGroup & " "
+            Dim query As String = "select top 1 p1 from master1  where mastertype=51 and code =" & UserRights.GeneralDetails.TagSeriesGroup & " "
             rs = db.RunSqlQueryReturn(query, 1)
             If rs.RecordCount > 0 Then
                 TagSeries = rs.Fields("p1").Value
@@ -187,7 +193,7 @@ Partial Public Class ReportTransactionList
         ' approvalstatus = 0 in tran1. The same rule is repeated in every query branch below.
         If ReportFilters(9) = "N" Then strTotalentry = strTotalentry & " and vchcode in (select vchcode from tran1 where (v40 <> 0 or approvalstatus=0) and vchtype=" & EnumVoucherType.DebitNote & " )  "
         If ReportFilters(0) = "--All Series--" Then
-            If BusinessObjects.CompGeneral.Instance.GeneralDetails.EnableTagSeriesGroup = True Then strTotalentry = strTotalentry & " and seriescode in (" & TagSeries & ") "
+            If UserRights.GeneralDetails.EnableTagSeriesGroup = True Then strTotalentry = strTotalentry & " and seriescode in (" & TagSeries & ") "
         Else
             strTotalentry &= " and seriescode = " & strsqlstring.MasterSeriesName2Code(ReportFilters(0), EnumVoucherType.DebitNote) & "  "
         End If
@@ -198,7 +204,7 @@ Partial Public Class ReportTransactionList
         strTotalentry = strTotalentry & " select vchcode from tran1 where vchtype=" & EnumVoucherType.DebitNote & " and cancelled<>0"
         If ReportFilters(9) = "N" Then strTotalentry = strTotalentry & " and (v40 <> 0 or approvalstatus=0) "
         If ReportFilters(0) = "--All Series--" Then
-            If BusinessObjects.CompGeneral.Instance.GeneralDetails.EnableTagSeriesGroup = True Then strTotalentry = strTotalentry & " and seriescode in (" & TagSeries & ") "
+            If UserRights.GeneralDetails.EnableTagSeriesGroup = True Then strTotalentry = strTotalentry & " and seriescode in (" & TagSeries & ") "
         Else
             strTotalentry &= " and seriescode = " & strsqlstring.MasterSeriesName2Code(ReportFilters(0), EnumVoucherType.DebitNote) & "  "
         End If
@@ -225,7 +231,7 @@ Partial Public Class ReportTransactionList
 
 
         If ReportFilters(0) = "--All Series--" Then
-            If BusinessObjects.CompGeneral.Instance.GeneralDetails.EnableTagSeriesGroup = True Then strsqlquery = strsqlquery & "" & " and seriescode in (" & TagSeries & ") "
+            If UserRights.GeneralDetails.EnableTagSeriesGroup = True Then strsqlquery = strsqlquery & "" & " and seriescode in (" & TagSeries & ") "
         Else
             strsqlquery = strsqlquery & "" & " and seriescode = " & strsqlstring.MasterSeriesName2Code(ReportFilters(0), EnumVoucherType.DebitNote) & "  "
         End If
@@ -251,7 +257,7 @@ Partial Public Class ReportTransactionList
         strsqlquery = strsqlquery & "" & " and dated >= " & GetSQLDateString(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & GetSQLDateString(CDate(ReportFilters(2)), 0, False) & " "
 
         If ReportFilters(0) = "--All Series--" Then
-            If BusinessObjects.CompGeneral.Instance.GeneralDetails.EnableTagSeriesGroup = True Then strsqlquery = strsqlquery & "" & " and seriescode in (" & TagSeries & ") "
+            If UserRights.GeneralDetails.EnableTagSeriesGroup = True Then strsqlquery = strsqlquery & "" & " and seriescode in (" & TagSeries & ") "
         Else
             strsqlquery = strsqlquery & "" & " and seriescode = " & strsqlstring.MasterSeriesName2Code(ReportFilters(0), EnumVoucherType.DebitNote) & "  "
         End If

@@ -5,6 +5,14 @@ Imports ADODB
 Partial Public Class ReportTransactionList
 
     Public Sub loadCreditNoteList(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer As String(), ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster As String(), ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim myPlaningCharts As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+        Dim SelectMaster As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim myExecuteQuery As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim myCompany As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim myChqRegConfig As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration = AppGlobals.DefaultInfoSettings
+        Const FinYearTypeFS As String = CompanyDateTypeAD
+        Dim cntLoadOptional As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+        Dim tmpenterrec As Long
 
 
         ' A second call with Refresh ticked returns without reloading, because ReportReload was

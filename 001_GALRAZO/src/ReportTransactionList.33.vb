@@ -4,6 +4,11 @@ Imports System.Data.SQLite
 Partial Public Class ReportTransactionList
     ' Sub to load reporting data
     Sub loadStkTransList(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim objCompany As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim objInventorySettings As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Const vbBSInEn As String = CompanyDateTypeAD
+        Dim tmpvchseriesoptionalfld As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+        Dim tmpcounter As Long
         ' This Case means for refreshing Master data
         If RefreshReport.Checked And ReportReload = True Then
             ' When refresh is checked and the report is already loaded (ReportReload is set True

@@ -10,6 +10,10 @@ Partial Public Class ReportTransactionList
     ''' ReportFilters(6) is "Y". ReportFilters(3) and (4) are column names of master1, not values.
     ''' </summary>
     Public Sub loadQCStkTransList(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim CompanySettings As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim DecimalSettings As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Const BSDate As String = CompanyDateTypeAD
+        Dim rowindex As Long
 
         ' When the report is already loaded and refresh is checked, the list is left as it is.
         ' Only the end-of-run cleanup is repeated.

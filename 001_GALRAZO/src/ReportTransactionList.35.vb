@@ -1,5 +1,10 @@
 Partial Public Class ReportTransactionList
     Public Sub loadBlendProdList(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim gCurrConAcName As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim gCompProfile As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim gCompConfig As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Const gDtfyyyymmdd As String = CompanyDateTypeAD
+        Dim gTmpEnterCnt As Long
         ' ReportReload is set True once a load starts. A later call with the refresh box checked
         ' only raises the abort flags, hides the progress bar and returns without rebuilding the
         ' list.

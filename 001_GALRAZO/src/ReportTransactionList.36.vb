@@ -10,6 +10,16 @@ Partial Public Class ReportTransactionList
     ''' compared with the exact strings "Y" or "N".
     ''' </summary>
     Public Sub loadStkJournalList(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim _vc As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+        Dim _as As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim _g As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim _mc As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+        Dim master1 As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim _gc As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim _cur As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration = AppGlobals.DefaultInfoSettings
+        Const EntryScreen As String = CompanyDateTypeAD
+        Dim STKJOptionalSeriesConfig As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+        Dim pcnt As Long
 
         Dim lastvchcode As Double
         Dim lastitemcode As Double

@@ -8,6 +8,12 @@ Partial Public Class ReportTransactionList
     ''' and colours them.
     ''' </summary>
     Sub loadQCStkJournalList(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim lMS As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim lMC As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+        Dim CompanySettings As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim DecimalSettings As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Const CommaDateType As String = CompanyDateTypeAD
+        Dim ReportCounter As Long
         ' When refresh is ticked and the report has already loaded once, nothing is re-queried.
         ' The flags and progress bar are left in the same state as after a normal finish.
         If RefreshReport.Checked = True And ReportReload = True Then

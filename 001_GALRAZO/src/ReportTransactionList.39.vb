@@ -11,6 +11,12 @@ Partial Public Class ReportTransactionList
     ''' columns. Totals go into Throw_Total_Footer, indexed by column position.
     ''' </summary>
     Sub LoadProductionList1(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim VchSeries As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+        Dim Master1 As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim ExecuteQueryObject As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim BusinessLogics As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Const EngMonths As String = CompanyDateTypeAD
+        Dim tmpVchSeriesConfig As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
         ' A second load with Refresh ticked returns without querying. It runs the same closing
         ' steps as the end of a full load: set both flags, hide the progress bar, and pump
         ' messages.

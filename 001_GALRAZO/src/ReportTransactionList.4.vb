@@ -1,4 +1,5 @@
 Partial Public Class ReportTransactionList
+    Private TmpSrNo As Long
     ''' <summary>
     ''' This fills MastList with internal challan issue or receipt vouchers for the chosen series
     ''' and dates. ReportFilters holds the settings: 0 is the series name or "--All Series--", 1 and
@@ -7,6 +8,12 @@ Partial Public Class ReportTransactionList
     ''' cancelled vouchers, optional fields, and unapproved vouchers.
     ''' </summary>
     Sub loadIntChallanList(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean, ByRef ReportID As String)
+        Dim SVRREPOBJ As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+        Dim MASPOBJ As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim REPTRANQREYOBJ As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim AllItemGrpMst As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+        Dim REPGRPOBJ As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim tmpCustomOptionalFld As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
         If RefreshReport.Checked = True And ReportReload = True Then
             GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True
             PrgressBar.Visible = False

@@ -15,6 +15,11 @@ Partial Public Class ReportTransactionList
     ''' 11 controls the approval filter and colouring.
     ''' </summary>
     Public Sub LoadPStkVerificationList(ByRef LableHading As Windows.Forms.Label, ByRef PrgressBar As Windows.Forms.ProgressBar, ByRef MastList As Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Windows.Forms.Label, ByRef Lbl_Header3 As Windows.Forms.Label, ByRef Lbl_Header4 As Windows.Forms.Label, ByRef Lbl_Header5 As Windows.Forms.Label, ByRef Lbl_Footer1 As Windows.Forms.Label, ByRef Lbl_Footer2 As Windows.Forms.Label, ByRef Lbl_Footer3 As Windows.Forms.Label, ByRef Lbl_Footer4 As Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim GetMasterSeries As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+        Dim COMPANY As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim Inv As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim RFDET As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+        Dim TotReportLineItems As Long
         Dim Flag1 As Boolean, Flag2 As Boolean, Flag3 As Boolean, Flag4 As Boolean, _
             Flag5 As Boolean, Flag6 As Boolean, Flag7 As Boolean, Flag8 As Boolean, _
             Flag9 As Boolean, Flag10 As Boolean, Flag11 As Boolean, Flag12 As Boolean, _

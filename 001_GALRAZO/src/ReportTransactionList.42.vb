@@ -9,6 +9,11 @@ Partial Public Class ReportTransactionList
     ''' column position.
     ''' </summary>
     Sub LoadPackingListList(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const BS As String = CompanyDateTypeAD
+        Dim ExecuteQuery As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim bp As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim GroupSeriesCode As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+        Dim CurrentReportRowCount As Long
 
         ' When the refresh box is checked and a load has already run, the flags are set and the
         ' method returns without reloading. ReportReload becomes True at 275, so only the first

@@ -6,6 +6,13 @@ Imports ADODB
 Partial Public Class ReportTransactionList
 
     Public Sub loadIndentList(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim MasterConfig As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+        Dim MasterService As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim ExecuteQuery As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim CompanyConfig As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Const ApplicationDateFormat As String = CompanyDateTypeAD
+        Dim tmpbackend As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+        Dim cntrw As Long
         Dim tmpcnt As Double
         Dim tmpcnt1 As Integer
         Dim MyRow As System.Windows.Forms.ListViewItem

@@ -11,6 +11,15 @@ Partial Public Class ReportTransactionList
     ''' running totals by column position.
     ''' </summary>
     Public Sub loadIndentList_Old(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim g_VoucherSeriesTable As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+        Dim g_Master As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim g_General As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim g_GeneralSettings As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim g_VoucherConfig As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim g_Company As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration = AppGlobals.DefaultInfoSettings
+        Const NepaliCalendarType As String = CompanyDateTypeAD
+        Dim g_VoucherSeries As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+        Dim i As Long
         ' When the refresh box is ticked and ReportReload is already True, the list is left as it
         ' is. ReportReload is set True further down, so only the first call after it is cleared
         ' rebuilds the list.

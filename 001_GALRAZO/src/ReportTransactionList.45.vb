@@ -9,6 +9,11 @@ Partial Public Class ReportTransactionList
     ''' MRP detail lines. Throw_Total_Footer collects running totals indexed by column position.
     ''' </summary>
     Public Sub loadIndentListOpen(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim Master1 As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim systeminfo As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim DecimalConfig As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Const FomatII_BackDate As String = CompanyDateTypeAD
+        Dim CurIndex As Long
         Dim TotalFetchEntries As Integer, i As Integer, LoadFlag As Boolean
         Dim MasterGroup As String, CurMasterName As String, RecCnt As Double, TotalCnt As Double
         Dim cmd As ADODB.Command, rsTrans As ADODB.Recordset, rsItem As ADODB.Recordset, rsTax As ADODB.Recordset

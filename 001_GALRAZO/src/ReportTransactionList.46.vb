@@ -11,6 +11,12 @@ Partial Public Class ReportTransactionList
     ''' "N".
     ''' </summary>
     Public Sub loadWorkOrderList(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim objVSC As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+        Dim gCompany As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim gInvParameterSetting As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Const BSDATEBSMONTH As String = CompanyDateTypeAD
+        Dim rsVSC As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+        Dim ReportRowNo As Long
 
         ' A second call with Refresh checked returns here, because ReportReload was set True by
         ' the first call. The abort flags and hidden progress bar match the end-of-run state.

@@ -2,12 +2,16 @@ Imports ADODB
 
 Partial Public Class ReportTransactionList
     Public Sub loadWorkOrderListOpen(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim CompanyConfig As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim InvParameters As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Const ConvertedDateType As String = CompanyDateTypeAD
+        Dim rptLine As Long
 
         ' A second call while the refresh box is ticked leaves the list as it is. It only raises
         ' the session flags and hides the progress bar.
         If RefreshReport.Checked = True And ReportReload = True Then
-            MainModule.CurrentSession.tmpentercnt = True
-            MainModule.CurrentSession.reportAbort = True
+            CurrentSession.tmpentercnt = True
+            CurrentSession.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -15,7 +19,7 @@ Partial Public Class ReportTransactionList
 
 
         Dim tagseriesgroupCode As String = -1
-        If mod1.CompanyConfig.GeneralDetails.EnableTagSeriesGroup = True Then
+        If CompanyConfig.GeneralDetails.EnableTagSeriesGroup = True Then
             Dim RecTagGroup As Recordset = New Recordset
             RecTagGroup.CursorLocation = CursorLocationEnum.adUseClient
             Dim StTagGroup As String = "select top 1 p1 from master1 " & _
@@ -85,7 +89,7 @@ Partial Public Class ReportTransactionList
 
 
         Call ClearLabelsField(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
-        If MainModule.CurrentSession.Comp_CompanyDateType = ConvertedDateType Then
+        If CurrentSession.Comp_CompanyDateType = ConvertedDateType Then
             Lbl_Header5.Text = "From : " & ConvertDate(CDate(ReportFilters(0))) & " To : " & ConvertDate(CDate(ReportFilters(1)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -95,7 +99,7 @@ Partial Public Class ReportTransactionList
         Dim localCount As Integer = 1
         Do While RsWork.EOF = False
             ' An abort leaves the rows loaded so far in the list.
-            If MainModule.CurrentSession.reportAbort = True Then
+            If CurrentSession.reportAbort = True Then
                 Exit Sub
             End If
             ' rptLine starts at 1, so with 4 records the bar reads 25, 50, 75 and 100. An empty
@@ -134,7 +138,7 @@ Partial Public Class ReportTransactionList
                 ' and party fills slot 8 only when that column exists.
                 Header_Array(LineNo) = localCount
                 LineNo = LineNo + 1
-                If MainModule.CurrentSession.Comp_CompanyDateType = ConvertedDateType Then
+                If CurrentSession.Comp_CompanyDateType = ConvertedDateType Then
                     Header_Array(LineNo) = ConvertDate(CDate(RsWork.Fields("dated").Value))
                 Else
                     Header_Array(LineNo) = Format(RsWork.Fields("dated").Value, "dd-MM-yyyy")
@@ -176,7 +180,7 @@ Partial Public Class ReportTransactionList
             Else
                 If ReportFilters(10) = "Y" Then
                     Header_Array(0) = localCount
-                    If MainModule.CurrentSession.Comp_CompanyDateType = ConvertedDateType Then
+                    If CurrentSession.Comp_CompanyDateType = ConvertedDateType Then
                         Header_Array(1) = ConvertDate(CDate(RsWork.Fields("dated").Value))
                     Else
                         Header_Array(1) = Format(RsWork.Fields("dated").Value, "dd-MM-yyyy")
@@ -211,8 +215,8 @@ Partial Public Class ReportTransactionList
 
         ' These are the same flags the early exit sets, so both paths leave the session in one
         ' state.
-        MainModule.CurrentSession.tmpentercnt = True
-        MainModule.CurrentSession.reportAbort = True
+        CurrentSession.tmpentercnt = True
+        CurrentSession.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

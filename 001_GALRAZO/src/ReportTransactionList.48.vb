@@ -10,6 +10,11 @@ Partial Public Class ReportTransactionList
     ''' before a fresh run or the totals carry over.
     ''' </summary>
     Sub LoadJobCardCreationList(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ObjVoucherSeries As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+        Dim ObjMasterFunctions As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim ObjItemGroupMaster As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+        Dim Comp_Master_Details As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim VchSeriesConfig As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
         Dim SeriesGroupCodes As String
         Dim Display_OPABC_1 As Boolean
         Dim Display_OPABC_2 As Boolean

@@ -1,6 +1,10 @@
 Imports ADODB
 Partial Public Class ReportTransactionList
     Sub LoadJobCardCreationListOpen(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim gobjMasterLookup As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim gobjMasterLoader As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+        Dim gobjSoftwareSettings As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim gobjInventorySettings As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
         Dim Itm As ListViewItem
         Dim MainLoop, SubLoop As Integer
         Dim RowValues() As String

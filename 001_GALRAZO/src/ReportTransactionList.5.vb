@@ -27,6 +27,15 @@ Partial Public Class ReportTransactionList
                               ByRef SelectedMaster() As String, _
                               ByRef RefreshReport As CheckBox, _
                               ByRef ReportReload As Boolean)
+        Dim vchcfg As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+        Dim mastsrv As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim bql As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim mastcfg As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+        Dim btscfg As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim invcfg As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim curcfg As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration = AppGlobals.DefaultInfoSettings
+        Dim pubSeriesConfig As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+        Dim reportCurRow As Long
 
         ' ReportReload is set True further down on every full build. While RefreshReport is
         ' checked, a second call only raises the abort flags and hides the progress bar; it does

@@ -2,6 +2,10 @@ Imports ADODB
 Partial Public Class ReportTransactionList
   
     Public Sub loadIntChallanOutList(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim EnableTagSeriesGroup As Boolean = AppGlobals.UserRights.GeneralDetails.EnableTagSeriesGroup
+        Dim TagSeriesGroup As Long = AppGlobals.UserRights.GeneralDetails.TagSeriesGroup
+        Const PublicDateFormatID As String = CompanyDateTypeAD
+        Dim udtMasterOptionsalFld As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
         If RefreshReport.Checked = True And ReportReload = True Then
             tmpentercnt = True
             reportAbort = True

@@ -7,6 +7,12 @@ Partial Public Class ReportTransactionList
     ''' serial, batch, parameter and MRP details, and (8) shows cancelled vouchers.
     ''' </summary>
     Sub loadIntChallanOutListOpen(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer As String(), ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster As String(), ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim objDataSearch As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim CompanyInfo As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim CompDessFormat As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim CurrDesignFormat As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration = AppGlobals.DefaultInfoSettings
+        Const Comp_ShowDateAs_Financial As String = CompanyDateTypeAD
+        Dim entercnt As Long
         If RefreshReport.Checked = True And ReportReload = True Then
             ReportStatus.tmpentercnt = True
             ReportStatus.reportAbort = True

@@ -7,6 +7,11 @@ Partial Public Class ReportTransactionList
     ''' optional fields. Slot 11 controls the approval filter.
     ''' </summary>
     Public Sub loadIntChallanInList(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim gVoucherConfig As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+        Dim gConfig As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim gQtySettings As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim VchSeriesCfg As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+        Dim cnt As Long
         Dim SearchFlds, k As String
         Dim showfld41 As Boolean
         Dim showfldop1 As Boolean

@@ -3,6 +3,10 @@ Imports ADODB
 Partial Public Class ReportTransactionList
 
     Public Sub LoadQCProductionList(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim General As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim CompanySettings As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Const CompanyDateTypeNone As String = CompanyDateTypeAD
+        Dim tmpcnt As Long
         Dim D1 As Double, D2 As Double, D3 As Double
         Dim StrArr(200) As String
         Dim NoOfEntries As Long

@@ -1,5 +1,10 @@
 Partial Public Class ReportTransactionList
     Public Sub loadSaleQuotationList(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim GeneralDetails As GALRAZO.UserControl.udtGeneral = AppGlobals.UserRights.GeneralDetails
+        Dim ItemPriceDecimal As Integer = AppGlobals.InventorySettings.ItemPriceDecimal
+        Const paramCompanyDateTypeENG As String = CompanyDateTypeAD
+        Dim VchConfig As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+        Dim tmpcnt As Long
         If RefreshReport.Checked And ReportReload = True Then
             tmpentercnt = True
             reportAbort = True

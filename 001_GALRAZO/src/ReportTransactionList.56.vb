@@ -9,6 +9,12 @@ Partial Public Class ReportTransactionList
     ''' 15 narration. Each flag is switched on by "Y".
     ''' </summary>
     Public Sub LoadListOfVch(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim VoucherCnfg As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+        Dim GeneralDetails As GALRAZO.UserControl.udtGeneral = AppGlobals.UserRights.GeneralDetails
+        Dim ItemPriceDecimal As Integer = AppGlobals.InventorySettings.ItemPriceDecimal
+        Const MONTHCLOSE As String = CompanyDateTypeAD
+        Dim udtmasterOptionalDesc As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+        Dim ctr As Long
         Dim SerList As ListViewItem
         ' With the refresh box ticked and ReportReload already True, the call only resets the
         ' flags, hides the progress bar and returns, leaving the current list untouched.

@@ -5,6 +5,12 @@ Imports VB = Microsoft.VisualBasic
 Partial Public Class ReportTransactionList
 
     Public Sub PaymentAdvice(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer As String(), ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster As String(), ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean, ByRef ReportID As String)
+        Dim SeriesConfigLoader As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+        Dim CompanySetup As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim ARLNTotalId As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration = AppGlobals.DefaultInfoSettings
+        Const DateType_International As String = CompanyDateTypeAD
+        Dim VoucherSeriesSetup As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+        Dim ReportRowCount As Long
 
         ' Once a report has been built, ReportReload is True. With the refresh box checked, a
         ' later call only sets the flags and hides the progress bar, and returns before touching

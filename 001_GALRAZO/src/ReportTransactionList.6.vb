@@ -9,6 +9,14 @@ Partial Public Class ReportTransactionList
                                ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, _
                                ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, _
                                ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim gcMasterService As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim SQLConn As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim gcMasterConfig As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+        Dim MainDb As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim gcCompSettings As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim gcBAL As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration = AppGlobals.DefaultInfoSettings
+        Const ENGLISH_CONSTANT As String = CompanyDateTypeAD
+        Dim TItem As Long
                 ' When the refresh box is checked and this report was already loaded, the list is
                 ' left as it is and no query is run. The flags are set as on a normal finish.
                 If RefreshReport.Checked And ReportReload = True Then

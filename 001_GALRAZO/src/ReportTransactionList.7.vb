@@ -28,6 +28,14 @@ Partial Public Class ReportTransactionList
                               ByRef SelectedMaster() As String, _
                             ByRef RefreshReport As CheckBox, _
             ByRef ReportReload As Boolean)
+        Dim MasterConfig As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+        Dim MasterService As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim ExecuteQuery As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim bo As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim ItemPriceDecimal As Integer = AppGlobals.InventorySettings.ItemPriceDecimal
+        Const CompanyDateType2 As String = CompanyDateTypeAD
+        Dim tmpSIDetailReport As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+        Dim tmpPerformCalc As Long
 
         ' With Refresh checked and a report already loaded, this call does not build anything. It
         ' sets reportAbort, which the row loop checks on every record, and hides the progress bar.

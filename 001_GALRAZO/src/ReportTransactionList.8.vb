@@ -26,6 +26,10 @@ Partial Public Class ReportTransactionList
                              ByRef SelectedMaster() As String, _
                              ByRef RefreshReport As CheckBox, _
                              ByRef ReportReload As Boolean)
+        Dim ConfigMaster As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+        Dim bo As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim DecimalConfig As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim arrayIndex As Long
 
 
         ' With Refresh ticked and a load already started, this call only raises the abort flags

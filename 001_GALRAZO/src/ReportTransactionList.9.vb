@@ -12,6 +12,10 @@ Partial Public Class ReportTransactionList
     ''' with "Y". Throw_Total_Footer is indexed by column position, and this method only adds to it.
     ''' </summary>
     Public Sub LoadSalesList(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As Collections.ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim VoucherSettings As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+        Dim GeneralSettings As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim SeriesConfig As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+        Dim EntryCounter As Long
         Dim Batch As Boolean
         Dim mfg As Boolean
         Dim Expiry As Boolean

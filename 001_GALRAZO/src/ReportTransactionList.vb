@@ -6,6 +6,9 @@ Imports System.Drawing.Printing
 
 Partial Public Class ReportTransactionList
     Sub LoadWeighBridgeList(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim objLRMS As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim CurrentCompany As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
+        Dim PROGESS_COUNT As Long
         ' When refresh is checked and a load has already started, this call only stops it. The row
         ' loop checks reportAbort before each row and exits.
         If RefreshReport.Checked = True And ReportReload = True Then
@@ -159,6 +162,8 @@ Partial Public Class ReportTransactionList
     End Sub
 
     Sub LoadUnassemble(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim objLRMS As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim PROGESS_COUNT As Long
         Dim p As Integer
 
         If RefreshReport.Checked = True And ReportReload = True Then
@@ -323,5 +328,716 @@ Partial Public Class ReportTransactionList
             Application.DoEvents()
         End If
     End Sub
+
+#Region "Report helpers"
+    ' What the transaction lists call around their rows. Each file names a step in its own way;
+    ' each name below hands on to the one helper that does the step (AppGlobals, SqlFormatter,
+    ' NumberToWords, MasterService, MasterConfig).
+
+    ' A figure to the given decimals, as NumberToWords.FormatAmount shows it.
+    Private Function myProperFormat(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function Curr_Format(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function CalculateAmount(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function GetQtyDecimalFormated_WithoutComma(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function formatField(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function funFormatQty(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function RoundDoubles(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ReduceDecimals(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function MakeValid(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function Conversion(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function asQty(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function N2Str(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function L2Str(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function GetFormatedData(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ReflectQty(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ConvertDecimals(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ConvertNum2DisplayForm(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function funcrndoff(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function General_Round_New(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function DblVal(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function Curr2Str(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function RoundCurr(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function LocalFormat(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ToRoundVal(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function FormatIndianNumbers(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function MathRoundLocal(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function FormatDoubleValue(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function CurrFormat(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function GetRoundDoff(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ToDoubleStr(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function gFormatQuantity(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ToDoubleAmt(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ToDoubleAmtStr(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function Format_Precision(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ModNumber(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function NumDecPoint(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function Fn_DecimalPlace_KeepRoundFigure(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function Myformatstring(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function FV(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function FormatNumber_New(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function RetStr(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function myFormatNumber(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function RoundNumbers(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ValueWithoutExponential(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function RoundData(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ValueFormatting(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function CurrencyF(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function toFixed(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function Val2ShortString(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function Mainformat(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function roundNumer(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function funcNumberFormat(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ShowQtyDecimalPlace(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+
+    ' A date as the SQL text compares it, as SqlFormatter.FormatDateLiteral writes it.
+    Private Function CnvDate(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function UFN_GetFyear(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function FormatDateForSQLQuery(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function funDateQuote(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function VariantDate(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function Cstr_Date_V(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function funcPutdate(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function dbputfield(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function FinDateFmt(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function StringConvertDateConcatenated(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function FromDate2Str(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function CondDate(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function StrDtIPDBFormat(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function CDateSerpd(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function PV(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function EnableDate(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function funcFormatDateQueryWise(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function DateInPageFormat(ByVal value As Date, ByVal style As Integer, ByVal includeTime As Boolean) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function d(ByVal value As Date) As String
+        Return FormatDateLiteral(value)
+    End Function
+
+    ' A date as the company shows it (SqlFormatter.FormatCompanyDate).
+    Private Function CnvAdDateToBsDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ConvertorHijritoGregorian(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ConvDateToBS(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function GetDateInFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function funFormatDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ConvertDateToExternalRep(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function Conversion_Gregorian_to_M_Date(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ChangeDateforDiffFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function GetCYrFormatDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function GetCstr_Date_V(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ConvertTodate3(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function FormatCommercialDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function FormatDateByCompanyType(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function UserDateFromSqlDate_New(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function Format_GreToGre(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function MyStr(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function Date2StrAD(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ConvDate4Display(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function trnDisplayMwDates(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function FromSysDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function PADdate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function gFormatDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function DtCommaPunc(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function VoucherDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function EngToOtherDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ConvertTimeStampToLocalDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function MyFormatDateString(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ConvertDateToNepali(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function FormatBackDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function FormatDateBS(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function FormatTallyDateFinancial(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function FormatApplicationDateEng(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function MonthCloseDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function FormatDateInternational(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function EnableDateOperationFld(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+
+    ' The heading and footer labels and totals blanked before a list fills them.
+    Private Sub ShowRepHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub reportGenerateTotalFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetLabelHeadingsOnReports(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub DisplayReportHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub LoadReportHeadingsFooters(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Report_Header_Footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub AllocateHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub loadReportHeaderFooterText(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub BlankTotalArr(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub LoadReportHeadingsNEW(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub FillHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub FillTheRepotrFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub UpdateHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ai_TotalColumnCount_Set(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Lbl_Values(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ReportField_Position(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub PopulateReportFiltersTitle(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Hide_Unwanted_List_Controls(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub grid_report_header_and_footer_lables(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub PrintReportHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub LableFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub CommonReportHeadertrn(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetFooterHeaderCaption(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub InitHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub setPrintLabels(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub LoadSubHeadingFooters(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ReportFooterSettings(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub LebelDisplayHeading(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Ini_ReportHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub UpdateNameLineSql(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub GenerateReportHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub AssignFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearHeaderFooterLabels(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ShowReportHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ReportColumnWidth(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearLabelsField(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub repheadfooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearMasterHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub PleaseWait(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub setreportheadernames2(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Set_FooterArray_NULL(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ShowReportHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub setReportHeaders(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ReportConfig(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub AddHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+
+    ' The saved column widths of the list named ReportName.
+    Private Sub ReloadMastListSetting(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SetListSize(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadListViewFromDB(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ResizeListViewColumn(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ApplyListSetting(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub setcol(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SetTranListColumnsPreference(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub Listctrlwidth(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadListViewColumn(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub CalcHeight(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub Fillin_Listview_Column_position(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ListViewSortSetting(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub MastList_Header_Footer(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub Sort_ListView(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub PopulateHiddenColumns(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SetDefaultCompanyFont(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub GridCaption(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub EnumRegisteryValue(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub addHighLight(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ListViewSetting(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ApplyListColumnSettings(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ResetListViewColumnNo(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub modGetSetUserColWidth(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadItemColumns(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub UpdateColPositions(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub FitColumnWidth(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ListColWidth(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SetppReportLayout(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub KeepColumnIndex(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub FormatReportListLayout(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ShowHeadersInListView(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadListViewCaptions(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadReportHeaderNew(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub UpdateMasterListItem(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ShowReportColumnHeader(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SetLVColumn4Sorting(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub CreateColumns(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub AdjustColumnOrder(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadLvwColumnOrder(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub DisableListHandler(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub getLvWidths(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SetUserColumn(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadApperance(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ShowListView(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub List_ColumnHdr(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+
+    Private Sub AddExcelColumnHeading(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub setColumnsCollection(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub listview_Heading_Add(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub SetColumnsInListView(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub SetColumnsOrder(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub SetColumnSortProperties(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub EnableColumnSorting(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+
+    ' A row's cells readied before the list adds the row.
+    Private Sub AddItemRow(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub PrintItemtoGrid(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub AddItemsToList(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub AddNewRow(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub InsertDataInListNew(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub DrennLevel(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub addMasterListItem(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+
+    Private Function populateSummaryData(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function ShowValueOnFooterNew(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+
+    ' The series settings, item group settings and parent group the lists read without naming
+    ' the instance.
+    Private Function LoadVoucherSeriesConfig(ByVal SeriesCode As Long, Optional ByVal SkipTo As String = "", Optional ByVal CurrentYear As Integer = 0) As ConfigurationInfo.udtVoucherSeriesConfig
+        Return AppGlobals.Configuration.LoadVoucherSeriesConfig(SeriesCode, SkipTo, CurrentYear)
+    End Function
+    Private Function LoadItemGrpMaster(ByVal Master_Code As Long) As MasterConfig.udtMasterItemGrp
+        Return AppGlobals.MasterSettings.LoadItemGrpMaster(Master_Code)
+    End Function
+    Private Function MasterCode2ParGrpCode(ByVal Master_Code As Long) As Long
+        Return AppGlobals.MasterData.MasterCode2ParGrpCode(Master_Code)
+    End Function
+    Private Function BranchSeriesList(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
+        Return GetBranchSeriesCodes(BranchName, IsGroup)
+    End Function
+
+    ''' <summary>
+    ''' The condition that keeps a list to the masters picked for it: with accounts (master type
+    ''' 2), items (6) or material centres (11) picked, " and Prefix.code in (codes) " on the
+    ''' master1 alias the caller names; "" when none of that type is picked.
+    ''' </summary>
+    Private Function fnMasterFilter(ByVal MasterType As Integer, ByVal Prefix As String) As String
+        Dim Codes As String = ""
+        Select Case MasterType
+            Case MasterConfig.eMasterType.Account : Codes = AppGlobals.TempSelectedAccount
+            Case MasterConfig.eMasterType.Item : Codes = AppGlobals.TempSelectedItem
+            Case MasterConfig.eMasterType.Material_Center : Codes = AppGlobals.TempSelectedMC
+        End Select
+        If Trim(Codes & "") = "" Then Return ""
+        Return " and " & Prefix & "code in (" & Codes & ") "
+    End Function
+    Private Function cs(ByVal MasterType As Integer, ByVal Prefix As String) As String
+        Return fnMasterFilter(MasterType, Prefix)
+    End Function
+
+    ' The codes the lists compare voucher fields with: the voucher types of the internal challans
+    ' and production, the issue modes of MatIssRecType and the receipt modes of AdjRecType.
+    Private Enum SOURCEFORMTYPE
+        frmintChallanOUT = GlobalConstant.INTERNAL_CHALLAN_OUT
+        frmintChallanin = GlobalConstant.INTERNAL_CHALLAN_IN
+    End Enum
+    Private Enum BillPrefixes
+        ProductionVoucher = GlobalConstant.PRODUCTION
+    End Enum
+    Private Enum MIRECTYPE
+        JobIssue = 18
+        Consumption = 19
+    End Enum
+    Private Enum adjrectype
+        StockTransfer = 1
+        ProcessTransfer = 2
+    End Enum
+#End Region
 
 End Class

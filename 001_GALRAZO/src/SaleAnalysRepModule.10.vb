@@ -1,6 +1,7 @@
 Partial Public Class SaleAnalysRepModule
 
     Public Sub loadSale_Analysis_PartyWise_Month(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim irow As Long
 
         ' With Refresh checked, any call after the first returns at once and leaves the list as
         ' built. ReportReload is ByRef and is set True below, so the caller keeps that state.

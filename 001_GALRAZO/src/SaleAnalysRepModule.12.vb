@@ -6,6 +6,7 @@ Partial Public Class SaleAnalysRepModule
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
 #Disable Warning BC42106 ' Function doesn't return a value on all code paths. Are you missing a 'Return' statement?
     Sub loadSale_Analysis_PartyWise_Quater(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportRowCounter As Long
         Dim StrGrpCodes As String
         Dim StrGrp As String
         Dim MonthNames() As Object

@@ -8,6 +8,7 @@ Partial Public Class SaleAnalysRepModule
     ''' keeps one running total per column, at the column's index.
     ''' </summary>
     Public Sub loadItemWise_PartyWise12(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpCntr1 As Long
 
         ' With RefreshReport checked, only the first call after ReportReload has been reset to
         ' False builds the report. Later calls set the abort flags, hide the progress bar and

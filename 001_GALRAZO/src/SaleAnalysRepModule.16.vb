@@ -8,6 +8,8 @@ Partial Public Class SaleAnalysRepModule
                             ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, _
                             ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, _
                             ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const BSDate As String = CompanyDateTypeAD
+        Dim tmpcnt As Long
         If RefreshReport.Checked And ReportReload = True Then
             GlobalVars.tmpentercnt = True
             GlobalVars.reportAbort = True

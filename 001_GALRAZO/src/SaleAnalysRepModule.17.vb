@@ -13,6 +13,7 @@ Partial Public Class SaleAnalysRepModule
                            ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, _
                            ByRef SelectedMaster() As String, _
                            ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpRecordCnt As Long
         Dim Descracc As ListViewItem
         Dim Descr(0 To 10) As String
         Dim rsTemp As ADODB.Recordset

@@ -31,6 +31,7 @@ Partial Public Class SaleAnalysRepModule
             , ByRef RefreshReport As CheckBox _
             , ByRef ReportReload As Boolean _
         )
+        Dim PrgCounter As Long
 
         Dim ItemPartyTranItm As ListViewItem
 

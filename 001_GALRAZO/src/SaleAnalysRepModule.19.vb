@@ -6,6 +6,7 @@ Partial Public Class SaleAnalysRepModule
     ''' Otherwise it sets ReportReload so that the next such call stops it.
     ''' </summary>
     Public Sub loadPartyWise_ItemWise_21062024(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim srno As Long
         ' This is the stop path. It sets the same flags and hides the bar as the normal ending
         ' does, then returns without touching the list.
         If RefreshReport.Checked = True And ReportReload = True Then

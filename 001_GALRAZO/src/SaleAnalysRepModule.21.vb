@@ -9,6 +9,7 @@ Partial Public Class SaleAnalysRepModule
     ''' adding a row and updating the running footer totals for each.
     ''' </summary>
     Public Sub loadSalesOnePartyGroupGroupItems(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ProgressIndex As Long
         ' When RefreshReport is checked and a load has already run, this call only sets the
         ' completion flags, hides the progress bar and returns, leaving the current list as it is.
         ' Otherwise ReportReload is set, so the next such call takes this early exit. DoEvents

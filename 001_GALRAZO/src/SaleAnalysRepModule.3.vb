@@ -7,6 +7,7 @@ Imports ADODB
 
 Partial Public Class SaleAnalysRepModule
     Public Sub loadSale_Analysis_ItemWise_Quaterly(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportRowCounter As Long
         '*** COUNTRY SPECIFIC REPORT PART START ***
         If CompInfo.Comp_CompanyDateType = NepaliDateSystem And CompInfo.Comp_Country = "Nepal" Then
             loadSale_Analysis_ItemWise_Quaterly_Nepal(LableHading, PrgressBar, MastList, ReportFilters, Throw_Total_Footer, Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, SelectedMaster, RefreshReport, ReportReload)

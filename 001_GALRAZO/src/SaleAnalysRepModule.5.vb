@@ -13,6 +13,7 @@ Partial Public Class SaleAnalysRepModule
     ''' the row tag.
     ''' </summary>
     Public Sub loadSalesItemGroupWiseStandardDateRange1(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim rno As Long
         ' Once a load has run, a call with Refresh checked acts as a stop request instead of a
         ' reload. It sets the abort flag that the group loop checks and hides the progress bar.
         If RefreshReport.Checked = True And ReportReload = True Then

@@ -5,6 +5,7 @@ Partial Public Class SaleAnalysRepModule
     ''' ReportReload is left set to True.
     ''' </summary>
     Public Sub loadSalesItemGroupWiseStandardMonthly(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpcntr As Long
 
         ' A call made while ReportReload is already True and RefreshReport is checked acts as a
         ' cancel rather than a load. It raises reportAbort so the loop of a running load stops at

@@ -12,6 +12,7 @@ Partial Public Class SaleAnalysRepModule
     ''' narrow the list to one top-level group.
     ''' </summary>
     Public Sub loadSalesItemGroupWiseStandardQuarterly(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim rsCnt As Long
 
         ' With the refresh box ticked, a call made after a completed load returns at once and
         ' leaves the list as it is. The first call sets ReportReload so that the next one takes

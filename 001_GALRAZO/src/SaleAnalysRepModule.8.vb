@@ -23,6 +23,7 @@ Partial Public Class SaleAnalysRepModule
                                                        ByRef SelectedMaster() As String,
                                                        ByRef RefreshReport As CheckBox,
                                                        ByRef ReportReload As Boolean)
+        Dim TotalCnt As Long
 
 
         Dim Qry As String

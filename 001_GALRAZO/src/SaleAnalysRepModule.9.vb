@@ -6,6 +6,7 @@ Partial Public Class SaleAnalysRepModule
     ''' totals accumulate in Throw_Total_Footer, using the same indexes as the columns.
     ''' </summary>
     Public Sub loadSalesPartyGroupWiseStandardMonthly1(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ProgressStep As Long
         ' A call made while Refresh is ticked and ReportReload is already True acts as a stop
         ' request. It raises the abort flag, hides the bar and returns without touching the list.
         ' ReportReload is ByRef and is only ever set to True here, so with Refresh ticked every

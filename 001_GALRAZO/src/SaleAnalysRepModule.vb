@@ -2,6 +2,455 @@ Imports System.Data.SQLite
 Imports VB = Microsoft.VisualBasic
 
 Partial Public Class SaleAnalysRepModule
+#Region "Report helpers"
+    ' What the reports call around their rows under their own names: each hands on to the one
+    ' helper that does the step (AppGlobals, SqlFormatter, NumberToWords, StockValuationReport).
+    Private Const CDateTypeAD As String = CompanyDateTypeAD
+    Private Const CDTAC As String = CompanyDateTypeAD
+    Private Const CompanyDateARM As String = CompanyDateTypeAD
+    Private Const ConstDatetypeAD As String = CompanyDateTypeAD
+    Private Const MDY As String = CompanyDateTypeAD
+    Private Const Mints_DateType As String = CompanyDateTypeAD
+    Private Const NepaliDateSystem As String = CompanyDateTypeAD
+    Private Const PanDateType As String = CompanyDateTypeAD
+    Private Const PERIOD As String = CompanyDateTypeAD
+    Private ReadOnly Property Acc_Model As String
+        Get
+            Return ActiveModel
+        End Get
+    End Property
+    Private ReadOnly Property AccountingModel As String
+        Get
+            Return ActiveModel
+        End Get
+    End Property
+    Private ReadOnly Property AppModel As String
+        Get
+            Return ActiveModel
+        End Get
+    End Property
+    Private ReadOnly Property AppName As String
+        Get
+            Return ActiveModel
+        End Get
+    End Property
+    Private ReadOnly Property Company_Model As String
+        Get
+            Return ActiveModel
+        End Get
+    End Property
+    Private ReadOnly Property DatabaseModel As String
+        Get
+            Return ActiveModel
+        End Get
+    End Property
+    Private ReadOnly Property DbModelName As String
+        Get
+            Return ActiveModel
+        End Get
+    End Property
+    Private ReadOnly Property ScreenTag As String
+        Get
+            Return ActiveModel
+        End Get
+    End Property
+    Private Sub AssignPeriodLabels(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearFooterAndHeaders(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub clearLabels1(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub clearMasterHeadFootLabels(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub DSRN_refresh(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub FilterHeaders(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub formatheader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub GenericHederFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub GetFilterText(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub headeralign(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub headerfooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub initializeLable(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub loadBlankLastGenFooterControl(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub loadHeadingHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub pub_reportheaders(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ReportFiltersName(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ResetHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ResetLables3(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SaleAnalysis_FillEmptyHeaders(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetReportHeaderFooterLabels(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetReportName_sChangeColumns(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub AddHeader(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub AllSettings(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub BottomStatus(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub changeViewHeading(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub FieldNameSetup(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub FillMasterListViewColumnWise(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub FormFilterDescription(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub FurnishViewCols(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ListviewColumnAlign(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadColSetup(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadDisplayLayout(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub loadGridCol(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadListViewColWidth(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub loadMastListSettings(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadReportColumns(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LVSmallColum(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub passlistview(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub pub_applylistviewsetting(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub setRptColumnsWidth(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub adjlistview(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub FitWindowsCol(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub FormatReportList(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub funcForListViewClear(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub ListviewSnap(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub loadRptColumnSetup(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub SetColumnWidth(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub setListViewColumnWidth(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub SetReportListStyle(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub AddBlankSpaceToColumns2(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub addRowValues(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub enterlistparent(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub FillSalesPartyProductWiseAmount(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub getSubTotalRow(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub InsR(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub LoadListViewData(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub ManualAddItemsToListNewMod(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub setFooter(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Function FooterTotal(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function UpdateFooterTotals(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function AmtFormat(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ConvDoubleToStr(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function FormatNumberLength(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function funRoundDisplay(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function GetDblUpto(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function MaxDWNumFormat(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function rndamt(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function Roundit(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function _CDT(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function Add_Date_Quote(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function FromDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function funcddmmyyyy(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function GetDateForQuery(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function pub_CDateFromat(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function SQuote(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function xDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function _FD(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function AD(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function convADDateToString(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ConvertDateToYMD(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function DataBaseDateToDisplayDate2(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function pub_DateConvert_AD2BS(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ConvertToOREquallist(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function FindInHierarchy(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function FindMCHierarchy(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetItem_GroupCode(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetMasterCodes(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetMasterCodesMC(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function getMasterGroup1(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetMC_GroupCode(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetMCGroup(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetSubGroups(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function gPlaceOfSupplyGroupCode(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function groupstr1(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function groupstr2(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function ItemGroup2List(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function ItemGroupCodes(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function MastGrpNameCode(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function MCGroup2List(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function MCGroupCode(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function McGroupCodes(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function ShowItemGroupCode(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function AccountGroupCodes(ByVal GroupNames As String, ByVal IsGroup As Boolean) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function ACGroupCode(ByVal GroupNames As String, ByVal IsGroup As Boolean) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function FindUnder(ByVal GroupNames As String, ByVal IsGroup As Boolean) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetAccountGroupCodes(ByVal GroupNames As String, ByVal IsGroup As Boolean) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetGodown_GroupCode(ByVal GroupNames As String, ByVal IsGroup As Boolean) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetMasterCodes2(ByVal GroupNames As String, ByVal IsGroup As Boolean) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetMasterGroup(ByVal GroupNames As String, ByVal IsGroup As Boolean) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GroupsStr(ByVal GroupNames As String, ByVal IsGroup As Boolean) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function MasterGroup2List(ByVal GroupNames As String, ByVal IsGroup As Boolean) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function BranchSeriesCodes(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
+        Return GetBranchSeriesCodes(BranchName, IsGroup)
+    End Function
+    Private Function GetBranchCodes(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
+        Return GetBranchSeriesCodes(BranchName, IsGroup)
+    End Function
+    ' SaleAnalysRepModule.10 calls these helpers through modMain, another name for this report.
+    Private ReadOnly Property modMain As SaleAnalysRepModule
+        Get
+            Return Me
+        End Get
+    End Property
+    Private Sub Clear_Label(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub setheader(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub FormatListview(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Function gMasterGroupCode(ByVal GroupNames As String, ByVal IsGroup As Boolean) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    ' The months FromMonth to ToMonth of the financial year as a condition on dated
+    ' (StockValuationReport.get_date).
+    Private Function ADDFilters(ByVal FromMonth As Object, ByVal ToMonth As Object) As String
+        Return get_date(FromMonth, ToMonth)
+    End Function
+    Private Function ADDFiltersByDate(ByVal FromMonth As Object, ByVal ToMonth As Object) As String
+        Return get_date(FromMonth, ToMonth)
+    End Function
+    Private Function PeriodFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+
+    ''' <summary>
+    ''' The Nepali months FromMonth to ToMonth (by name: Baishakh, Jestha, Asar, Shrawan, ...
+    ''' Chaitra) of the financial year the company is open in, as a condition on dated. The year
+    ''' runs Shrawan to Asar; its Nepali year is the one Nepalidate gives the first day of the
+    ''' financial year, and each month's first and last days are read back from Nepalidate.
+    ''' </summary>
+    Private Function RangeCaption(ByVal FromMonth As String, ByVal ToMonth As String) As String
+        Dim MonthNames() As String = {"", "Baishakh", "Jestha", "Asar", "Shrawan", "Bhadra", "Aswin", "Kartik", "Mansir", "Paush", "Magh", "Falgun", "Chaitra"}
+        Dim FromNo As Integer = Array.IndexOf(MonthNames, FromMonth)
+        Dim ToNo As Integer = Array.IndexOf(MonthNames, ToMonth)
+        ' The Nepali date is kept as yyyy-mm-dd; the year of the financial year's first day is the
+        ' year of its Shrawan, and Baishakh to Asar fall in the year after.
+        Dim FYYear As Integer = Val(Split(BalanceRecalculator.GetNepaliDate(AppGlobals.Comp_FYBegin_Roman) & "-", "-")(0))
+        Dim FromYear As Integer = FYYear + If(FromNo < 4, 1, 0)
+        Dim ToYear As Integer = FYYear + If(ToNo < 4, 1, 0)
+        Dim FirstDay As Date = CDate(BalanceRecalculator.SetNepaliDate_2_RomanDate("1/" & FromNo & "/" & FromYear))
+        Dim LastDay As Date = CDate(BalanceRecalculator.SetNepaliDate_2_RomanDate("32/" & ToNo & "/" & ToYear))
+        Return "dated >= " & FormatDateLiteral(FirstDay, 0, False) & " and dated <= " & FormatDateLiteral(LastDay, 0, False)
+    End Function
+
+    ''' <summary>NumberToWords.FormatAmount as SaleAnalysRepModule.9 reaches it (NumberFormat.treatcurvalue).</summary>
+    Private NotInheritable Class NumberFormat
+        Public Shared Function treatcurvalue(ByVal amount As Double, ByVal decimals As Double) As String
+            Return FormatAmount(amount, decimals)
+        End Function
+    End Class
+#End Region
+
 
     ''' <summary>
     ''' Fills MastList with one row per item, grouped by v4 and voucher type, for vouchers of type 9
@@ -15,6 +464,7 @@ Partial Public Class SaleAnalysRepModule
                                   ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label,
                                   ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label,
                                   ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim i As Long
 
         ' Acts as a reload guard. When RefreshReport is checked and a load has already been
         ' flagged, the call only stops the current run and hides the progress bar. Otherwise it

@@ -36,7 +36,7 @@ Partial Public Class SerialNoRepModule
         Else
             ' The two lists differ only in vchtype 39. It is counted when job-work-out transfer
             ' quantity is enabled.
-            If CompanySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+            If AppGlobals.InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
                 VchTypeFilter = "vchtype not in(12,13,26,27,28,29,30,31,32,36)"
             Else
                 VchTypeFilter = "vchtype not in(12,13,26,27,28,29,30,31,32,39,36)"
@@ -64,18 +64,18 @@ Partial Public Class SerialNoRepModule
         If ReportFilters.Item(7) = "Y" Then MaintainMainItemQty = True
         ' The supplier column needs both the report filter and the company setting. MRP below
         ' follows the same rule.
-        If ReportFilters.Item(15) = "Y" And CompanySettings.udtInvSerialNoDet.MaintainNameofSupplier Then MaintainSupplierName = True
+        If ReportFilters.Item(15) = "Y" And AppGlobals.InventorySettings.udtInvSerialNoDet.MaintainNameofSupplier Then MaintainSupplierName = True
         ' The Value column needs filter 13 and at least one quantity column. Without a quantity
         ' column, no costing is done.
         If ReportFilters.Item(13) = "Y" And (MaintainMainItemQty Or MaintainAltItemQty Or MaintainSubItemQty) Then MaintainSupplierwise = True
 
-        If ReportFilters.Item(10) = "Y" And CompanySettings.udtInvSerialNoDet.MaintainMRP Then MaintainMRP = True
+        If ReportFilters.Item(10) = "Y" And AppGlobals.InventorySettings.udtInvSerialNoDet.MaintainMRP Then MaintainMRP = True
         If ReportFilters.Item(11) = "Y" Then
             ' A price count of 1 gives one sale-price column and 2 gives two. Any other value,
             ' including 0, gives three.
-            If CompanySettings.udtInvSerialNoDet.NumberofPriceFld = 1 Then
+            If AppGlobals.InventorySettings.udtInvSerialNoDet.NumberofPriceFld = 1 Then
                 MaintainSalePrice1 = True
-            ElseIf CompanySettings.udtInvSerialNoDet.NumberofPriceFld = 2 Then
+            ElseIf AppGlobals.InventorySettings.udtInvSerialNoDet.NumberofPriceFld = 2 Then
                 MaintainSalePrice1 = True
                 MaintainSalePrice2 = True
             Else
@@ -111,8 +111,8 @@ Partial Public Class SerialNoRepModule
         Dim MaintainDesc20 As Boolean = False
         ' Only the first DescriptionNumber descriptions are shown. A count of 0 or less gives
         ' none, and values above 20 add nothing beyond Desc 20.
-        If CompanySettings.udtInvSerialNoDet.MaintainDescription And ReportFilters.Item(12) = "Y" Then
-            Dim DescCount As Integer = CompanySettings.udtInvSerialNoDet.DescriptionNumber
+        If AppGlobals.InventorySettings.udtInvSerialNoDet.MaintainDescription And ReportFilters.Item(12) = "Y" Then
+            Dim DescCount As Integer = AppGlobals.InventorySettings.udtInvSerialNoDet.DescriptionNumber
             For i As Integer = 1 To DescCount
                 If i = 1 Then
                     MaintainDesc1 = True
@@ -198,9 +198,9 @@ Partial Public Class SerialNoRepModule
         If MaintainMRP Then MastList.Columns.Add("MRP", 100, HorizontalAlignment.Right)
         ' Sale-price headers come from the company's own field names, so they can differ between
         ' companies.
-        If MaintainSalePrice1 Then MastList.Columns.Add(CompanySettings.udtInvSerialNoDet.SerialNoSalePriceName1, 100, HorizontalAlignment.Right)
-        If MaintainSalePrice2 Then MastList.Columns.Add(CompanySettings.udtInvSerialNoDet.SerialNoSalePriceName2, 100, HorizontalAlignment.Right)
-        If MaintainSalePrice3 Then MastList.Columns.Add(CompanySettings.udtInvSerialNoDet.SerialNoSalePriceName3, 100, HorizontalAlignment.Right)
+        If MaintainSalePrice1 Then MastList.Columns.Add(AppGlobals.InventorySettings.udtInvSerialNoDet.SerialNoSalePriceName1, 100, HorizontalAlignment.Right)
+        If MaintainSalePrice2 Then MastList.Columns.Add(AppGlobals.InventorySettings.udtInvSerialNoDet.SerialNoSalePriceName2, 100, HorizontalAlignment.Right)
+        If MaintainSalePrice3 Then MastList.Columns.Add(AppGlobals.InventorySettings.udtInvSerialNoDet.SerialNoSalePriceName3, 100, HorizontalAlignment.Right)
         If ShowWarrantyDate = True Then MastList.Columns.Add("Warranty date", 200, HorizontalAlignment.Left)
 
         If MaintainDesc1 Then MastList.Columns.Add("Desc 1", 200, HorizontalAlignment.Left)

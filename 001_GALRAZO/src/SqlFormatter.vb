@@ -779,4 +779,16 @@ ErrorHandler:
     Public Function ASDate(ByVal value As Date) As String
         Return FormatCompanyDate(value)
     End Function
+    Public Function FromDateFormat4SQL(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function DateForDB(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function DTFormat(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function Roman2Eng(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
 End Module

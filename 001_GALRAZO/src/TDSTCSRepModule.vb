@@ -4,6 +4,45 @@
 ''' totals go in Throw_Total_Footer, where slot n holds the total of column n as formatted text.
 ''' </summary>
 Public Class TDSTCSRepModule
+#Region "Report helpers"
+    ' What the reports call around their rows under their own names: each hands on to the one
+    ' helper that does the step (AppGlobals, SqlFormatter, NumberToWords, StockValuationReport).
+    Private Const Date_Mode_1 As String = CompanyDateTypeAD
+    Private ReadOnly Property AppConfig As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return AppGlobals.DefaultInfoSettings
+        End Get
+    End Property
+    Private Sub changeValueCaption(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Function ReplaceNumeric(ByVal amount As Double, Optional ByVal decimals As Double = 2.0R) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Sub FillUserControl24(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Function convertBackDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function getGroupCode(ByVal GroupNames As String, ByVal IsGroup As Boolean) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    ''' <summary>
+    ''' The quarters a filter names ("1", "Q2", "Quarter 3", several separated by "," or ";") as the
+    ''' numbers tds.Quater holds, for an IN list; -1, which no quarter has, when it names none.
+    ''' </summary>
+    Private Function convertreportFilterToCheck(ByVal Quarters As String) As String
+        Dim Numbers As New List(Of String)
+        For Each Quarter As String In Split(Replace(Quarters & "", ";", ","), ",")
+            Dim Digits As String = New String(Quarter.Where(Function(C) Char.IsDigit(C)).ToArray())
+            If Digits <> "" Then Numbers.Add(CStr(CInt(Digits)))
+        Next
+        If Numbers.Count = 0 Then Return "-1"
+        Return String.Join(",", Numbers)
+    End Function
+#End Region
+
 
     ''' <summary>
     ''' Wraps a trimmed column name in square brackets and doubles any ']' inside, so the text is
@@ -18,6 +57,7 @@ Public Class TDSTCSRepModule
     ''' drill-down Tag into the annexure.
     ''' </summary>
     Sub loadForm26Q(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpcntr As Long
         ' If Refresh Report is ticked and ReportReload is already True, the call returns without
         ' touching the grid. It still sets the finish flags and hides the progress bar. Otherwise
         ' ReportReload is set True, so the next call with the box ticked takes this early exit.
@@ -193,6 +233,7 @@ Public Class TDSTCSRepModule
     ''' ReportFilters(1).
     ''' </summary>
     Sub loadForm26QAnnexure(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpcntr As Long
         If RefreshReport.Checked = True And ReportReload = True Then
             co.tmpentercnt = True
             co.reportAbort = True
@@ -352,6 +393,7 @@ Public Class TDSTCSRepModule
     ''' choose the category, (2) chooses pending-only or all, and (6) adds PAN lines.
     ''' </summary>
     Sub loadTDSDeductionNS(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpcntr As Long
         If RefreshReport.Checked = True And ReportReload = True Then
             co.tmpentercnt = True
             co.reportAbort = True
@@ -710,6 +752,7 @@ Public Class TDSTCSRepModule
     ''' Audit rows for every method=1 record between ReportFilters(0) and (1).
     ''' </summary>
     Sub loadAuditReport(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpcntr As Long
         If RefreshReport.Checked = True And ReportReload = True Then
             co.tmpentercnt = True
             co.reportAbort = True
@@ -978,6 +1021,7 @@ Public Class TDSTCSRepModule
     ''' (7) names the party-name column.
     ''' </summary>
     Sub loadTCSCollectionDetails(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpcntr As Long
         If RefreshReport.Checked = True And ReportReload = True Then
             co.tmpentercnt = True
             co.reportAbort = True
@@ -1131,6 +1175,7 @@ Public Class TDSTCSRepModule
     ''' voucher list for that party.
     ''' </summary>
     Sub loadRecieptsEligibleForTCS(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpcntr As Long
         If RefreshReport.Checked = True And ReportReload = True Then
             co.tmpentercnt = True
             co.reportAbort = True
@@ -1259,6 +1304,7 @@ Public Class TDSTCSRepModule
     End Sub
 
     Sub loadTDSDeductionS(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpcntr As Long
         If RefreshReport.Checked = True And ReportReload = True Then
             co.tmpentercnt = True
             co.reportAbort = True
@@ -1342,6 +1388,7 @@ Public Class TDSTCSRepModule
     ''' loadRecieptsEligibleForTCS.
     ''' </summary>
     Sub loadRecieptsEligibleForTCS3(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpcntr As Long
         If RefreshReport.Checked = True And ReportReload = True Then
             co.tmpentercnt = True
             co.reportAbort = True
@@ -1430,6 +1477,7 @@ Public Class TDSTCSRepModule
     ''' that party and range.
     ''' </summary>
     Sub loadTDSOnPayment(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpcntr As Long
         If RefreshReport.Checked = True And ReportReload = True Then
             co.tmpentercnt = True
             co.reportAbort = True
@@ -1657,6 +1705,7 @@ Public Class TDSTCSRepModule
     End Sub
 
     Sub loadTDSOnPayment2(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpcntr As Long
         If RefreshReport.Checked = True And ReportReload = True Then
             co.tmpentercnt = True
             co.reportAbort = True

@@ -8,6 +8,7 @@ Partial Public Class VATReportModule
     ''' 6 and 7.
     ''' </summary>
     Public Sub LoadVATReports_InvalidTaxRateSaleLocal(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim Entries As Long
 
 
         ' When RefreshReport is checked and a load has already run, nothing reloads. Setting
@@ -168,6 +169,7 @@ Partial Public Class VATReportModule
     ''' Itemtax_rate is only displayed and takes no part in the filter.
     ''' </summary>
     Public Sub LoadVATReports_InvalidTaxRateSaleExport(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim Entries As Long
 
         ' Same early-exit rule as the local report: a checked RefreshReport with a load already
         ' done stops any running loop instead of reloading.

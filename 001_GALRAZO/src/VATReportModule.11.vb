@@ -26,6 +26,7 @@ Partial Public Class VATReportModule
                                 ByRef SelectedMaster() As String,
                                 ByRef RefreshReport As CheckBox,
                                ByRef ReportReload As Boolean)
+        Dim tmprowindex As Long
 
         ' ReportReload is passed ByRef. The first call sets it to True and builds the report. A
         ' later call with Refresh checked only raises the abort flag, hides the bar and returns,

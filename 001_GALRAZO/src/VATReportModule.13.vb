@@ -15,6 +15,7 @@ Partial Public Class VATReportModule
     Public Sub LoadVATReports_ReconcileAccountPurchaseTax(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, _
                                                          ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, _
                                                          ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim pub_rptSrno As Long
         '//---Check Report is ready to refresh
         If RefreshReport.Checked = True And ReportReload = True Then
             pub.tmpentercnt = True
@@ -291,6 +292,7 @@ Partial Public Class VATReportModule
     Public Sub LoadVATReports_ReconcileAccountSaleTax(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, _
                                                          ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, _
                                                          ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim pub_rptSrno As Long
         '//---Check Report is ready to refresh
         If RefreshReport.Checked = True And ReportReload = True Then
             pub.tmpentercnt = True

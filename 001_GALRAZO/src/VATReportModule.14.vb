@@ -11,6 +11,7 @@ Partial Public Class VATReportModule
                                         ByRef Lbl_Footer1 As Label, _
                                         ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label,
                                         ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ProgressIndex As Long
         ' A refresh while a load is already marked as loaded only raises reportAbort, which stops
         ' any loop still running, and then returns. Any other call flags the report as loaded and
         ' rebuilds it.
@@ -281,7 +282,7 @@ Partial Public Class VATReportModule
             End If
             ' Cells use CurrencyDecimalPlace, but the running footer totals are always rounded to
             ' 2 places.
-            ArrListStr(Col) = (FormatDecimal(diffexempted, AccountConfig.CurrencyDecimalPlace))
+            ArrListStr(Col) = (FormatDecimal(diffexempted, DefaultInfoSettings.CurrencyDecimalPlace))
             If Len(Trim(Throw_Total_Footer(Col))) = 0 Then Throw_Total_Footer(Col) = 0
             Throw_Total_Footer(Col) = FormatDecimal(Throw_Total_Footer(Col) + diffexempted, 2)
             Col += 1
@@ -293,22 +294,22 @@ Partial Public Class VATReportModule
             Throw_Total_Footer(Col) = FormatDecimal(Throw_Total_Footer(Col) + (iSalesRetVatAmt * -1), 2)
             Col += 1
 
-            ArrListStr(Col) = (FormatDecimal(iSalesRetVatAmt2 * -1, AccountConfig.CurrencyDecimalPlace))
+            ArrListStr(Col) = (FormatDecimal(iSalesRetVatAmt2 * -1, DefaultInfoSettings.CurrencyDecimalPlace))
             If Len(Trim(Throw_Total_Footer(Col))) = 0 Then Throw_Total_Footer(Col) = 0
             Throw_Total_Footer(Col) = FormatDecimal(Throw_Total_Footer(Col) + (iSalesRetVatAmt2 * -1), 2)
             Col += 1
 
-            ArrListStr(Col) = (FormatDecimal(iSalesRetVatAmt3 * -1, AccountConfig.CurrencyDecimalPlace))
+            ArrListStr(Col) = (FormatDecimal(iSalesRetVatAmt3 * -1, DefaultInfoSettings.CurrencyDecimalPlace))
             If Len(Trim(Throw_Total_Footer(Col))) = 0 Then Throw_Total_Footer(Col) = 0
             Throw_Total_Footer(Col) = FormatDecimal(Throw_Total_Footer(Col) + (iSalesRetVatAmt3 * -1), 2)
             Col += 1
 
-            ArrListStr(Col) = (FormatDecimal(iSalesRetTaxAble * -1, AccountConfig.CurrencyDecimalPlace))
+            ArrListStr(Col) = (FormatDecimal(iSalesRetTaxAble * -1, DefaultInfoSettings.CurrencyDecimalPlace))
             If Len(Trim(Throw_Total_Footer(Col))) = 0 Then Throw_Total_Footer(Col) = 0
             Throw_Total_Footer(Col) = FormatDecimal(Throw_Total_Footer(Col) + (iSalesRetTaxAble * -1), 2)
             Col += 1
 
-            ArrListStr(Col) = (FormatDecimal(iSalesRetAmt * -1, AccountConfig.CurrencyDecimalPlace))
+            ArrListStr(Col) = (FormatDecimal(iSalesRetAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace))
             If Len(Trim(Throw_Total_Footer(Col))) = 0 Then Throw_Total_Footer(Col) = 0
             Throw_Total_Footer(Col) = FormatDecimal(Throw_Total_Footer(Col) + (iSalesRetAmt * -1), 2)
             Col += 1
@@ -318,7 +319,7 @@ Partial Public Class VATReportModule
             Throw_Total_Footer(Col) = FormatDecimal(Throw_Total_Footer(Col) + (diffexempted2 * -1), 2)
             Col += 1
 
-            ArrListStr(Col) = (FormatDecimal(diffexempted3 * -1, AccountConfig.CurrencyDecimalPlace))
+            ArrListStr(Col) = (FormatDecimal(diffexempted3 * -1, DefaultInfoSettings.CurrencyDecimalPlace))
             If Len(Trim(Throw_Total_Footer(Col))) = 0 Then Throw_Total_Footer(Col) = 0
             Throw_Total_Footer(Col) = FormatDecimal(Throw_Total_Footer(Col) + (diffexempted3 * -1), 2)
             Col += 1

@@ -6,6 +6,7 @@ Partial Public Class VATReportModule
     ''' It also adds every amount column into Throw_Total_Footer.
     ''' </summary>
     Sub LoadVATRegister_PurchaseBillWise(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim rscnt As Long
 
         Dim Cnt As Double
         Dim DispArr() As String
@@ -17,8 +18,8 @@ Partial Public Class VATReportModule
         ' When the refresh box is ticked and the report has already loaded, this call only sets
         ' the abort flag and hides the progress bar, without reloading.
         If RefreshReport.Checked = True And ReportReload = True Then
-            CompSettings.tmpentercnt = True
-            CompSettings.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -70,14 +71,14 @@ Partial Public Class VATReportModule
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        Lbl_Header2.Text = "TaxPayer's Name: " & CompSettings.Comp_Name
-        If CompSettings.Comp_CompanyDateType = LocalDateType And CompSettings.DateSettingRomanout = False Then
+        Lbl_Header2.Text = "TaxPayer's Name: " & AppGlobals.Comp_Name
+        If AppGlobals.Comp_CompanyDateType = LocalDateType And AppGlobals.DateSettingRomanout = False Then
             Lbl_Header3.Text = "TaxPeriod:  From: " & LocalDateString(CType(ReportFilters(0), Date)) & " To : " & LocalDateString(CType(ReportFilters(1), Date))
         Else
             Lbl_Header3.Text = "TaxPeriod:  From: " & Format(CType(ReportFilters(0), Date), "dd-MM-yyyy") & " To : " & Format(CType(ReportFilters(1), Date), "dd-MM-yyyy")
         End If
 
-        Lbl_Header5.Text = "TaxPayer's No.: " & CompSettings.Comp_PAN
+        Lbl_Header5.Text = "TaxPayer's No.: " & AppGlobals.Comp_PAN
 
         rs = New Recordset
         Dim vchType As String = "2"
@@ -144,7 +145,7 @@ Partial Public Class VATReportModule
         Do While rs.EOF = False
 
             ' Leaving here skips the footer totals and leaves the progress bar showing.
-            If CompSettings.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
             ' rscnt starts at 1, so with 4 records the bar reads 25, 50, 75 and then 100.
             PrgressBar.Value = ((rscnt / rs.RecordCount) * 100)
             rscnt = rscnt + 1
@@ -223,7 +224,7 @@ Partial Public Class VATReportModule
             ' The total leaves VAT out. For example, 100 non-VAT plus 500 taxable local gives 600.
             TotalTaxableAmt = sumPur1 + sumPur2 + sumImp2 + AssetTaxableAmt
             ' Row dates use the same display rule as the period header.
-            If CompSettings.Comp_CompanyDateType = LocalDateType And CompSettings.DateSettingRomanout = False Then
+            If AppGlobals.Comp_CompanyDateType = LocalDateType And AppGlobals.DateSettingRomanout = False Then
                 DispArr(Cnt) = LocalDateString(CType(rs.Fields("dated").Value, Date))
             Else
                 DispArr(Cnt) = Format(CType(rs.Fields("dated").Value, Date), "dd-MM-yyyy")
@@ -302,7 +303,7 @@ Partial Public Class VATReportModule
         MastList.FullRowSelect = True
         Call ColumnWidthFromBase("VATRegister_PurchaseBillWise", MastList)
         ' This leaves reportAbort set, the same state the early exit at the top sets.
-        CompSettings.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
         Exit Sub

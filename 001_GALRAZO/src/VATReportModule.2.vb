@@ -10,6 +10,7 @@ Partial Public Class VATReportModule
     ''' column index.
     ''' </summary>
     Sub LoadAnnaxure13_OnEnter1(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportCounter As Long
         ' If the report is already loaded and Refresh is ticked, this entry only raises the abort
         ' flags and leaves the list as it is.
         If RefreshReport.Checked = True And ReportReload = True Then

@@ -10,6 +10,7 @@ Partial Public Class VATReportModule
     ''' the net VAT across all sections.
     ''' </summary>
     Public Sub LoadVATSummaries_VATSummary(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim cnt As Long
         ' A refresh request on a report that has already loaded only raises the abort flags and
         ' returns, so a second call stops the current load instead of starting another one.
         If RefreshReport.Checked = True And ReportReload = True Then

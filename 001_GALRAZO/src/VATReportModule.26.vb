@@ -2,6 +2,8 @@ Imports ADODB
 
 Partial Public Class VATReportModule
     Public Sub LoadVATSummaries_VATSummaryOnEnter(ByRef LableHading As Windows.Forms.Label, ByRef PrgressBar As Windows.Forms.ProgressBar, ByRef MastList As Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Windows.Forms.Label, ByRef Lbl_Header3 As Windows.Forms.Label, ByRef Lbl_Header4 As Windows.Forms.Label, ByRef Lbl_Header5 As Windows.Forms.Label, ByRef Lbl_Footer1 As Windows.Forms.Label, ByRef Lbl_Footer2 As Windows.Forms.Label, ByRef Lbl_Footer3 As Windows.Forms.Label, ByRef Lbl_Footer4 As Windows.Forms.Label, ByRef SelectedMaster As String(), ByRef RefreshReport As Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Const DateAD As String = CompanyDateTypeAD
+        Dim RowIndex As Long
 
         ' A second entry while Refresh is ticked and a load has already run acts as a cancel. It
         ' raises the abort flag that the row loop polls, then returns without reloading.

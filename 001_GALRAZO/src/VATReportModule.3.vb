@@ -8,6 +8,7 @@ Partial Public Class VATReportModule
     ''' register name at 0, the from and to dates at 1 and 2, and "Y" at 3 to include returns.
     ''' </summary>
     Public Sub LoadMonthlyVATRegister(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim VCounter As Long
         Dim VatPostingCondition As String
         Dim ConvertedFromDate As Date, ConvertedToDate As Date
         Dim FoundColumnHeadings() As Integer

@@ -1,6 +1,7 @@
 Partial Public Class VATReportModule
 
     Public Sub LoadVATReports_VATAnnaxure13creditor(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportRowNo As Long
 
         ' When refresh is checked and the report has already loaded once, the rebuild is skipped.
         ' The same end flags are set as after a full load. Otherwise ReportReload is set, so the

@@ -19,6 +19,7 @@ Partial Public Class VATReportModule
                               ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label,
                               ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label,
                               ByRef Lbl_Footer4 As Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim loop1 As Long
         Dim newitem As ListViewItem
         ' Indexes 0 to 11 match the twelve columns added below.
         Dim rowarray(50) As String

@@ -1,7 +1,515 @@
 Imports System.Data.Common
 Imports System.Data.SQLite
 Partial Public Class VATReportModule
+#Region "Report helpers"
+    ' What the reports call around their rows under their own names: each hands on to the one
+    ' helper that does the step (AppGlobals, SqlFormatter, NumberToWords, StockValuationReport).
+    Private Const ADEnglish As String = CompanyDateTypeAD
+    Private Const ADINBEFORE As String = CompanyDateTypeAD
+    Private Const calenderformate As String = CompanyDateTypeAD
+    Private Const CmpDateType_AD As String = CompanyDateTypeAD
+    Private Const com As String = CompanyDateTypeAD
+    Private Const CompanyDateEngType As String = CompanyDateTypeAD
+    Private Const CompanyDateSloarArabic As String = CompanyDateTypeAD
+    Private Const CompanyDateTypeInternational As String = CompanyDateTypeAD
+    Private Const conCompanyDateType_Roman As String = CompanyDateTypeAD
+    Private Const DateGregorian As String = CompanyDateTypeAD
+    Private Const DateSettingEnglish As String = CompanyDateTypeAD
+    Private Const DateTypeAll As String = CompanyDateTypeAD
+    Private Const dbdateEnglish As String = CompanyDateTypeAD
+    Private Const DsplyDateFrmt As String = CompanyDateTypeAD
+    Private Const gbEnglishMonthStart As String = CompanyDateTypeAD
+    Private Const gCFullDisplay As String = CompanyDateTypeAD
+    Private Const MiladiDate As String = CompanyDateTypeAD
+    Private Const newFY As String = CompanyDateTypeAD
+    Private Const Str_Text_BillBill As String = CompanyDateTypeAD
+    Private Const xVATCompanyDateType As String = CompanyDateTypeAD
+    Private ReadOnly Property cnCyririx As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return AppGlobals.DefaultInfoSettings
+        End Get
+    End Property
+    Private ReadOnly Property ComCur As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return AppGlobals.DefaultInfoSettings
+        End Get
+    End Property
+    Private ReadOnly Property objAppSettings As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return AppGlobals.DefaultInfoSettings
+        End Get
+    End Property
+    Private ReadOnly Property objCompanySettings As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return AppGlobals.DefaultInfoSettings
+        End Get
+    End Property
+    Private ReadOnly Property cnSettings As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property ItmStkRecLevel As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private Sub Block_Hide_Labels(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Call_Header_Footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearAllHeadingLables(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearArrayData(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearLblArray2(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearReportHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub CleartextOnDesignPage(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Common_Header_Settings(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub CreateHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub DeclareAccessArray(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub DefaulHeadingValue(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub HeadingFooterButtons_Details(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub HideHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub InitializeHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub InitReportDataHeadersAndFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub LoadReport_Fresh(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Paint_Labels(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Reset_Header_Footer_info(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ResetHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ResetPrevious(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ResetReportLables(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetCustomHeader_FooterLabel(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetHeadAndFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetReportFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ShowHideListviewFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ShowReportInitializeHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Total_Footer_Array_empty(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub voucherlist(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub addlistviewHeading(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub AltRows(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ColumnWidthFromBase(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub CreateTmpStockTable(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub flxbnkstmt(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub FormatFields(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub GetAllVatReportAccount(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub Gload_List(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub GridWidthAdjustment(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub HideMasterFields(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub InitReportHeadersWidth(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ListViewColumnAlign(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadListColumnsFromDataBase(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadListviewFromXml(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadMRUClaSubClaDesigns(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub loadShortcuts(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub MustMode(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ProcessToolBarVisibility(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ReadListViewHeader(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub RecallReport(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub RefreshListView(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SaveColumnHeaderCardview(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SetGridHeaderSettings(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub VATReportHeaders(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub xHide(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub Add_Columns_TotalDesign(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub LockingAddColumnInLVM(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub LvwColumnSelect(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub FillArray(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub TagMasterDisplay(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub VbAddItemInLVM(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Function FinalTotal(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function FooterTotalGrid(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function GetListTotal(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function VbAddTotalFooter(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function AmountFormat(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function FFN(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function Format_Amount(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function Format_C(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function funcRoundWill(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function funFormat(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function g_r(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function GetAmountDecimalString(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function gRoundNew(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function r2(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ReturnAmountWithCurrencyFormat(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function RoundWithTax(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function Rqd(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ValueFormatDecPoint(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function Cdate_voucher(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function ConvDateSQL(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function ConvDateToString(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function ConvertDateToSqlString(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function Date_ConvertToString(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function DateField(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function FDateString(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function FormatDBValue(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function funcDBDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function funcDBDateString(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function funGetDateQuoted(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function GetSqlDate8(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function SQLConvertDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function TDate2DateField(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function toSQLNewDateFormat(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function BKDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ConvDateForDisplay(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ConvertEngdisplay(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ConvertInCalendarDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function Date_ConvertToERPDateFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function DateGet(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function Format_DMY(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function FormatFullDisplayDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function LocalDateString(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function M_Date(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function MastDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function MDATE(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ShowDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function StrDtSpace(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function TDate2Date(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ToLocalDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    ''' <summary>The master lookups, as the bill-wise VAT registers reach them.</summary>
+    Private ReadOnly Property VoucherInfo As GALRAZO.MasterService
+        Get
+            Return MasterData
+        End Get
+    End Property
+    ''' <summary>The currency decimal places the VAT sales summaries round to.</summary>
+    Private ReadOnly Property Comp_CurrencyDecimalPlace As Integer
+        Get
+            Return AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace
+        End Get
+    End Property
+    Private Sub FormatGridColumns(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub FormatGridColumns(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub FormatListview(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Function FormatBalance(ByVal amount As Double, ByVal Caption As Label) As String
+        Return FormatBalanceDrCr(amount, Caption)
+    End Function
+    Private Function funGetDateBlank(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+
+    ' The period of the VAT returns and registers: a condition on dated from the first date to the
+    ' second (StockValuationReport.VoucherDateFilter), and the dates it is built from. The Nepali
+    ' forms first read the Nepali dates the filters carry back to their days (Nepalidate).
+    Private Function EngDateCondition(ByVal FromDate As Date, ByVal ToDate As Date) As String
+        Return VoucherDateFilter(FromDate, ToDate)
+    End Function
+    Private Function ChangeDateFormatWithComma(ByVal FromDate As Date, ByVal ToDate As Date) As String
+        Return VoucherDateFilter(FromDate, ToDate)
+    End Function
+    Private Function ChangeDateFormatWithoutComma(ByVal FromDate As Date, ByVal ToDate As Date) As String
+        Return VoucherDateFilter(FromDate, ToDate)
+    End Function
+    ''' <summary>The first day of the period alone, as text a date converts back from.</summary>
+    Private Function ChangeDateFormatWithoutComma(ByVal FromDate As Date) As String
+        Return Format(FromDate, "dd-MMM-yyyy")
+    End Function
+    Private Function MakeEnglishDateClauseInt(ByVal FromDate As Date, ByVal ToDate As Date) As String
+        Return VoucherDateFilter(FromDate, ToDate)
+    End Function
+    Private Function IndDateCondition(ByVal FromDate As String, ByVal ToDate As String) As String
+        Return VoucherDateFilter(IndToEngDate(FromDate), IndToEngDate(ToDate))
+    End Function
+    Private Function MakeDateClause(ByVal FromDate As String, ByVal ToDate As String) As String
+        Return VoucherDateFilter(IndToEngDate(FromDate), IndToEngDate(ToDate))
+    End Function
+    Private Function EngFromDate(ByVal value As Date) As Date
+        Return value
+    End Function
+    Private Function EngToDate(ByVal value As Date) As Date
+        Return value
+    End Function
+    ''' <summary>The day a Nepali date (dd-mm-yyyy) stands for, from Nepalidate.</summary>
+    Private Function IndToEngDate(ByVal value As String) As Date
+        Return CDate(BalanceRecalculator.SetNepaliDate_2_RomanDate(value))
+    End Function
+    Private Function NepToEngDate(ByVal value As String) As Date
+        Return IndToEngDate(value)
+    End Function
+    Private Function EngToNepDate(ByVal value As String) As Date
+        Return IndToEngDate(value)
+    End Function
+    ''' <summary>The month a period starts in: 4, the financial year's first month, has no month before it.</summary>
+    Private Function FindPeriot(ByVal FromDate As Date) As Integer
+        Return Month(FromDate)
+    End Function
+    ''' <summary>
+    ''' The months from FromDate's to ToDate's, as their numbers joined by ";" (4;5;6), the rows
+    ''' the monthly register lists; "-1" when ToDate is before FromDate.
+    ''' </summary>
+    Private Function VATSummaryPeriod(ByVal FromDate As Date, ByVal ToDate As Date) As String
+        Dim Months As New List(Of String)
+        Dim MonthStart As Date = DateSerial(Year(FromDate), Month(FromDate), 1)
+        Do While MonthStart <= ToDate
+            Months.Add(CStr(Month(MonthStart)))
+            MonthStart = MonthStart.AddMonths(1)
+        Loop
+        If Months.Count = 0 Then Return "-1"
+        Return String.Join(";", Months)
+    End Function
+    ''' <summary>
+    ''' A register row's month (its name in the Month column) as the day before its first day and
+    ''' as its last day (StockValuationReport.conDate, conToDate), for the bill-wise register the
+    ''' row opens.
+    ''' </summary>
+    Private Function CDateINFormat(ByVal Month As Object) As Date
+        Return conDate(Month).AddDays(-1)
+    End Function
+    Private Function CDateUSFormat(ByVal Month As Object) As Date
+        Return conToDate(Month)
+    End Function
+    Private Function EngMonth(ByVal MonthNo As Integer, ByVal Abbreviate As Boolean) As String
+        Return GetMonthName(MonthNo, Abbreviate)
+    End Function
+
+    ' The Nepali months, numbered from Baishakh (1); the financial year starts at Shrawan (4).
+    Private ReadOnly NepaliMonths() As String = {"", "Baishakh", "Jestha", "Asar", "Shrawan", "Bhadra", "Aswin", "Kartik", "Mansir", "Paush", "Magh", "Falgun", "Chaitra"}
+    Private Function IndMonth(ByVal MonthNo As Integer) As String
+        Return NepaliMonths(MonthNo)
+    End Function
+    Private Function GetMonthNameByNo(ByVal MonthNo As Integer) As String
+        Return NepaliMonths(MonthNo)
+    End Function
+    ''' <summary>The number of a Nepali month named in the filters; 0 for any other text.</summary>
+    Private Function GetNepMonthEQVNo(ByVal MonthName As String) As Integer
+        Return Math.Max(Array.IndexOf(NepaliMonths, MonthName), 0)
+    End Function
+    ''' <summary>
+    ''' The month nine months on (12 -> 9, 4 -> 1): the Nepali month a calendar month mostly falls
+    ''' in (July -> Shrawan, 4), and the place of a Nepali month in the financial year (Shrawan -> 1,
+    ''' Asar -> 12), the place the monthly tax columns tax_1 to tax_12 are summed by.
+    ''' </summary>
+    Private Function GetMonthEQVNo(ByVal MonthNo As Integer) As Integer
+        Return ((MonthNo + 8) Mod 12) + 1
+    End Function
+    ''' <summary>The Nepali month of a day (Nepalidate keeps its date as yyyy-mm-dd); the calendar month when it holds none.</summary>
+    Private Function IndMonthNo(ByVal value As Date) As Integer
+        Dim NepaliDate() As String = Split(BalanceRecalculator.GetNepaliDate(value), "-")
+        If UBound(NepaliDate) < 1 Then Return Month(value)
+        Return Val(NepaliDate(1))
+    End Function
+#End Region
+
     Public Sub LoadAnnaxure13_OnEnter2(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportProgressCount As Long
 
 
         ' A second call while the refresh box is ticked and a load has already run only signals

@@ -294,7 +294,6 @@ SkipEveryThing:
             AcRs1.MoveNext()
 
         Loop
-        PXML.Clear()
         PXML = Nothing
 
         GC.Collect()

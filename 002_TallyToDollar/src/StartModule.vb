@@ -18,7 +18,7 @@ Module StartModule
             MsgBox("Usage : TallyToDollar TallyXmlFile CompanyCode Masters|Vouchers|TaxCat|SalePurcType", MsgBoxStyle.Information, "Tally To Dollar")
             Exit Sub
         End If
-        If OpenDollarCompany(Args(0), Args(1)) = False Then Exit Sub
+        If OpenDollarCompany(Args(1)) = False Then Exit Sub
         Select Case UCase(Args(2))
             Case "MASTERS"
                 ImportMasters(Args(0))
@@ -38,7 +38,7 @@ Module StartModule
     ''' own file (MyAtConn), activates the company in GALRAZO and reads its name, first date and
     ''' tax kind. Says why and returns False when the company cannot be opened.
     ''' </summary>
-    Public Function OpenDollarCompany(ByVal TallyXmlFile As String, ByVal CompanyCode As String) As Boolean
+    Public Function OpenDollarCompany(ByVal CompanyCode As String) As Boolean
         Dim DataDir As String = Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\DollarERP\", "SetDataDir", Nothing)
         Dim CompFolder As String = DataDir & "\" & CompanyCode
         Dim YearFiles() As String = {}

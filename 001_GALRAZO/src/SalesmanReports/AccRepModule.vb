@@ -1,5 +1,4 @@
 Imports GALRAZO
-Namespace Global.SalesmanReports
 
     Partial Public Class AccRepModule
 
@@ -693,4 +692,3 @@ Namespace Global.SalesmanReports
         End Sub
 
     End Class
-End Namespace
