@@ -6,7 +6,7 @@ Imports GALRAZO
 ''' vouchers. Costed as the program costs a saved voucher (ExternalVoucherUDT.AfterSaveRegenerate).
 ''' What screens outside this project write is inserted: the company record (books from
 ''' 1-Apr-2024), the items' opening stock in Main Store (Shirt 10 at 450, Trouser 5.5 at 800), and
-''' the batch (Shirt B-1 on P/1 and S/1) and serial numbers (Trouser T-1, T-2 on P/1, T-1 on S/1)
+''' the batch (Shirt B-1 from Shyam and Sons, on P/1 and S/1) and serial numbers (Trouser T-1, T-2 on P/1, T-1 on S/1)
 ''' the voucher screen keeps, and the vouchers' approval mark. Dates show as the program's users see them (en-IN, dd-MM-yyyy).
 ''' </summary>
 Public Class PartFCompany
@@ -46,8 +46,8 @@ Public Class PartFCompany
     End Sub
 
     Private Sub Batch(ByVal VchNo As String, ByVal VchType As Integer, ByVal Dated As Date, ByVal Item As Long, ByVal Qty As Double, ByVal Price As Double)
-        AccountingVoucherUDT.RunParamQuery("INSERT INTO BatchDetails (Vchcode, Vchtype, VchNo, Dated, MfgDated, ExpDated, BatchNo, MasterCode1, MasterCode2, ItemSrno, Srno, MainQty, MainPrice, V3, PostApprovalStatus) VALUES (?, ?, ?, ?, ?, ?, 'B-1', ?, ?, 1, 1, ?, ?, ?, 1)",
-            New Object() {Co.Code(VchNo), VchType, VchNo, Dated, #5/1/2024#, #4/30/2025#, Co.Code("Main Store"), Item, Qty, Price, Qty * Price})
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO BatchDetails (Vchcode, Vchtype, VchNo, Dated, MfgDated, ExpDated, BatchNo, SupplierName, MasterCode1, MasterCode2, ItemSrno, Srno, MainQty, MainPrice, V3, PostApprovalStatus) VALUES (?, ?, ?, ?, ?, ?, 'B-1', ?, ?, ?, 1, 1, ?, ?, ?, 1)",
+            New Object() {Co.Code(VchNo), VchType, VchNo, Dated, #5/1/2024#, #4/30/2025#, Co.Code("Shyam and Sons"), Co.Code("Main Store"), Item, Qty, Price, Qty * Price})
     End Sub
 
     Private Sub Serial(ByVal VchNo As String, ByVal VchType As Integer, ByVal Dated As Date, ByVal Item As Long, ByVal SerialNo As String, ByVal Qty As Double, ByVal Price As Double)
@@ -136,99 +136,244 @@ Public Class PartFTests
         Return String.Join("|", List.Columns.Cast(Of Windows.Forms.ColumnHeader).Select(Function(C) C.Text))
     End Function
 
-#If DUMP Then
-    Private Shared Log As New IO.StreamWriter("/tmp/pf/dump.txt", True)
-    Private Sub Dump(ByVal Name As String, ByVal List As Windows.Forms.ListView)
-        Log.WriteLine("== " & Name & " | " & String.Join(" / ", Labels.Select(Function(K) K.Key & "=" & K.Value.Text)))
-        Log.WriteLine("   cols: " & Columns(List))
-        For i As Integer = 0 To List.Items.Count - 1 : Log.WriteLine("   " & Row(List, i)) : Next
-        Log.WriteLine("   footer: " & String.Join("|", Footer.Take(List.Columns.Count)))
-        Log.Flush()
+    ''' <summary>All the rows, each as Row gives it.</summary>
+    Private Shared Function Rows(ByVal List As Windows.Forms.ListView) As String()
+        Return Enumerable.Range(0, List.Items.Count).Select(Function(i) Row(List, i)).ToArray()
+    End Function
+
+    ''' <summary>The footer's cells up to the list's last column, joined by "|".</summary>
+    Private Function Totals(ByVal List As Windows.Forms.ListView) As String
+        Return String.Join("|", Footer.Take(List.Columns.Count))
+    End Function
+
+    Private Shared ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
+
+    <Fact>
+    Public Sub StockStatusShowsTheClosingStock()
+        ' Shirt: 10 opening, +20 P/1, -5 S/1, +1 SR/1, -2 DN/1, +3 MR/1, +1 SJ/1 = 28, 4 of them moved
+        ' to Shop by ST/1. Trouser: 5.5 opening, +10, -2, -1 PR/1, -1, +3, -2 used by SJ/1 = 12.5, 2 in Shop.
+        Dim L = Run("InvRepModule", "loadBalanceOnly", 0, "ALL", 3, "ALL", 6, T, 9, "Name", 10, "Y", 13, "Y", 16, "Closing Bal.")
+        Assert.Equal("Item Details|Main Qty|Price|Main Unit|Amount", Columns(L))
+        Assert.Equal({"Shirt|28.00|465.05|Pcs|13,021.45", "Trouser|12.50|760.81|Pcs|9,510.12"}, Rows(L))
+        Assert.Equal("Report as on : 30-06-2024", Labels("Lbl_Header3").Text)
+        L = Run("InvRepModule", "loadStock_Status_Grouped", 0, "ALL", 2, "ALL", 5, T, 6, "Name")
+        Assert.Equal({"Garments|40.50", "General|0.00"}, Rows(L))
+        L = Run("InvRepModule", "loadStock_Hierarchical_balance", 0, "ALL", 2, "ALL", 4, T, 5, "Name", 6, "Y", 7, "Y", 9, "Closing Bal.")
+        Assert.Equal(" Garments||40.50|556.66|22,544.59", Row(L, 0))
+        Assert.Equal({"  Shirt|Pcs|28.00|464.74|13,012.85", "  Trouser|Pcs|12.50|762.54|9,531.74"}, Rows(L).Skip(2).ToArray())
+        L = Run("InvRepModule", "loadStockStatusColumnar", 0, "ALL", 3, T, 5, "Name", 6, "Main")
+        Assert.Equal("Item Detail|Main Unit|Main Store|Shop|Total Stock", Columns(L))
+        Assert.Equal({"Shirt|Pcs|24.00|4.00|28.00", "Trouser|Pcs|10.50|2.00|12.50"}, Rows(L))
+        Assert.Equal("||34.50|6.00|40.50", Totals(L))
+        L = Run("InvRepModule", "loadOpeningStockAlphabeticalColumnar", 0, "ALL", 3, T, 5, "Name", 6, "Main")
+        Assert.Equal({"Shirt|Pcs|24.00|4.00|28.00", "Trouser|Pcs|10.50|2.00|12.50"}, Rows(L))
+        L = Run("InvRepModule", "loadClosingStockMCWise", 0, "ALL", 3, "ALL", 6, T, 7, "Name", 9, "Y")
+        Assert.Equal({"Main Store|34.50", "Shop|6.00"}, Rows(L))
+        L = Run("InvRepModule", "loadStockStatusHSNCodeWise", 0, "ALL", 3, "ALL", 6, F, 7, T, 8, "Name", 10, "ALL")
+        Assert.Equal({"6205|15.50|44.00|19.00|40.50"}, Rows(L))
+        ' Before the books begin the stock is the opening stock.
+        L = Run("InvRepModule", "loadBalanceOnly", 0, "ALL", 3, "ALL", 6, #3/31/2024#, 9, "Name", 10, "Y", 16, "Closing Bal.")
+        Assert.Equal({"Shirt|10.00|Pcs", "Trouser|5.50|Pcs"}, Rows(L))
     End Sub
 
     <Fact>
-    Public Sub DumpAll()
-        Dim F As Date = #6/1/2024#, T As Date = #6/30/2024#
-        For Each Cn As ADODB.Connection In {DatabaseHandles.Connection2, DatabaseHandles.CompanyConnection}
-            Try
-                Dim Rq As New ADODB.Recordset
-                Rq.Open("SELECT MasterCode, MasterType, V7 FROM Configuration2", Cn)
-                Dim L As New List(Of String)
-                While Not Rq.EOF : L.Add(Rq.Fields(0).Value & "/" & Rq.Fields(1).Value & "=" & Rq.Fields(2).Value) : Rq.MoveNext() : End While
-                Log.WriteLine("cfg: " & String.Join(" ", L))
-            Catch Ex As Exception
-                Log.WriteLine("cfg ex " & Ex.Message)
-            End Try
-        Next
-        Log.WriteLine("QtyDecimal=" & AppGlobals.InventorySettings.QtyDecimal & " Cur=" & AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace & " Fmt=" & AppGlobals.DefaultInfoSettings.FormatCurrency)
+    Public Sub StockStatusDetailedSplitsTheMovements()
+        ' In: SR/1, MR/1, SJ/1 and ST/1's arrival in Shop; out: DN/1, PR/1, SJ/1's consumption and
+        ' ST/1's departure from Main Store. Amounts are the lines' stock values (tran2.v151).
+        Dim L = Run("InvRepModule", "loadStockStatusDetailes", 0, "ALL", 3, "ALL", 6, F, 7, T, 8, "Name", 9, "ALL", 10, "Y", 11, "Y", 16, "Main", "NewMasterType", "StockStatusDetailed")
+        Assert.Equal("Item Details|Unit|Op. Qty|Price|Op. Amt.|Qty. Purc|Price|Purc. Amt.|Qty. In|Price|Qty. In Amt.|Qty. Sale|Price|Sale. Amt.|Qty. Out|Price|Qty. Out Amt.|Cl. Qty|Price|Cl. Amt.", Columns(L))
+        Assert.StartsWith("Shirt|Pcs|10.00|450.00|4,500.00|20.00|401.79|8,035.72|9.00|587.30|5,285.72|5.00|535.72|2,678.58|6.00|", Row(L, 0))
+        Assert.StartsWith("Trouser|Pcs|5.50|800.00|4,400.00|10.00|714.29|7,142.86|5.00|800.00|4,000.00|2.00|892.86|1,785.72|6.00|", Row(L, 1))
+        Assert.StartsWith("||15.50||8,900.00|30.00||15,178.58|14.00||9,285.72|7.00||4,464.30|12.00||", Totals(L))
+        Assert.EndsWith("|40.50||22,531.57", Totals(L))
+        Assert.Equal("Stock Status (Detailed)", Labels("LableHading").Text)
+        Run("InvRepModule", "loadStockStatusDetailes", 0, "ALL", 3, "ALL", 6, F, 7, T, 8, "Name", 9, "ALL", 16, "Main", "NewMasterType", "ConsolidatedSummaryItemWise")
+        Assert.Equal("Consolidated Summary Item Wise", Labels("LableHading").Text)
+        L = Run("InvRepModule", "loadStockStatusDetaileslocationwise", 0, "ALL", 3, "ALL", 6, F, 7, T, 8, "Name", 9, "ALL", 10, "Y", 11, "Y", 14, "0", 16, "Main", "NewMasterType", "StockStatusDetailed")
+        Assert.Equal(4, L.Items.Count)
+        Assert.StartsWith("Shirt|Main Store|Pcs|10.00|450.00|4,500.00|20.00|", Row(L, 0))
+        Assert.Equal("|Shop|Pcs|0.00|0.00|0.00|0.00|0.00|0.00|4.00|450.00|1,800.00|0.00|0.00|0.00|0.00|0.00|0.00|4.00|450.00|1,800.00", Row(L, 1))
+        L = Run("InvRepModule", "loadClosingStockHierarchicalDetailed", 0, "ALL", 2, "ALL", 4, T, 5, F, 6, "Name", 7, "Y", 8, "Y")
+        Assert.Equal("  Shirt|Pcs|10.00|450.00|4,500.00|29.00|459.36|13,321.44|11.00|516.23|5,678.58|28.00|464.74|13,012.85", Row(L, 2))
+        ' Each amount column totals its own rows.
+        Assert.Equal("||15.50||8,900.00|44.00||24,464.30|19.00||12,378.58|40.50||22,544.59", Totals(L))
+    End Sub
+
+    <Fact>
+    Public Sub ItemLedgersRunTheBalanceVoucherByVoucher()
+        Dim L = Run("InvRepModule", "loadItemWise", 0, "Shirt", 1, "ALL", 4, F, 5, T, 7, "Y", 10, "Y")
+        Assert.Equal("Date|Type|Vch No|Particular|Pcs (In)|Pcs (Amt. In)|Pcs (Out)|Pcs (Amt. Out)|Pcs (Balance)", Columns(L))
+        Assert.Equal({"15-06-2024||P/1|Shyam and Sons|20.00|8,035.72|||30.00", "16-06-2024||S/1|Ram Traders|||5.00|2,678.58|25.00",
+                      "17-06-2024||SR/1|Ram Traders|1.00|535.72|||26.00", "18-06-2024||MR/1|Shyam and Sons|3.00|1,350.00|||29.00",
+                      "18-06-2024||DN/1|Ram Traders|||2.00|1,200.00|27.00", "19-06-2024||ST/1|Shop|4.00|1,800.00|||31.00",
+                      "19-06-2024||SJ/1|Main Store|1.00|1,600.00|||32.00", "19-06-2024||ST/1|Main Store|||4.00|1,800.00|28.00"}, Rows(L))
+        Assert.Equal("Opn Bal : 10.00(Pcs) , Amt : 4,500.00 /- ", Labels("Lbl_Header5").Text)
+        Assert.Contains("28.00(Pcs)", Labels("Lbl_Footer4").Text)
+        ' The day book leaves the transfer, which moves nothing over all centres, out.
+        L = Run("InvRepModule", "loadItemDayBook", 0, "Shirt", 1, F, 2, T, 3, "Name")
+        Assert.Equal({"30.00", "25.00", "26.00", "24.00", "27.00", "28.00"}, L.Items.Cast(Of Windows.Forms.ListViewItem).Select(Function(I) I.SubItems(6).Text).ToArray())
+        Assert.Equal("||||25.00|7.00|", Totals(L))
+        L = Run("InvRepModule", "loadItemMCLedger", 0, "Shirt", 1, F, 2, T, 3, "ALL", 6, "Name", 7, "Y")
+        Assert.Equal(8, L.Items.Count)
+        Assert.Equal("19-06-2024||SJ/1|Main Store|1.00|1,600.00|||28.00", Row(L, 7))
+        Assert.Equal("||||29.00|13,321.44|11.00|5,678.58|", Totals(L))
+        ' The bin ledgers: these lines have no bin.
+        L = Run("InvRepModule", "loadStockLedgerBinWiseItem", 1, T, 2, "Shirt", 3, "ALL", 7, "Y")
+        Assert.Equal("19-06-2024|SJ/1|||1.00||18.00", Row(L, 7))
+        L = Run("InvRepModule", "loadStockLedgerItemWiseBin", 0, F, 1, T, 3, "ALL", 7, "Y")
+        Assert.Equal("||||44.00|19.00|", Totals(L))
+        ' A period with no vouchers.
+        L = Run("InvRepModule", "loadItemWise", 0, "Shirt", 1, "ALL", 4, #7/1/2024#, 5, #7/31/2024#, 7, "Y", 10, "Y")
+        Assert.Empty(Rows(L))
+    End Sub
+
+    <Fact>
+    Public Sub DayBookAndRegistersListTheVouchers()
+        Dim L = Run("InvRepModule", "loadInventoryDayBook", 0, F, 1, T, 2, "Name", 3, "Name", 14, "Main")
+        Assert.Equal("15-06-2024|PUR|P/1|Shyam and Sons|Shirt|20.00|Pcs", Row(L, 0))
+        Assert.Equal("19-06-2024||SJ/1|Item Generated|Shirt|1.00|Pcs", Row(L, 10))
+        ' The net movement: 40.5 closing less 15.5 opening.
+        Assert.Equal("|||||25.00|", Totals(L))
+        L = Run("InvRepModule", "loadInvRegStdSalesRegister", 0, "ALL", 3, "ALL", 5, "--All Series--", 6, F, 7, T, 8, "Name")
+        Assert.Equal({"16-06-2024|S/1|Ram Traders|Shirt|GST Sale|5.00|Pcs|0.00||0.00|", "16-06-2024|S/1|Ram Traders|Trouser|GST Sale|2.00|Pcs|0.00||0.00|"}, Rows(L))
+        L = Run("InvRepModule", "loadInvRegStdSalesReturnRegister", 0, "ALL", 3, "ALL", 5, "--All Series--", 6, F, 7, T, 8, "Name")
+        Assert.Equal({"17-06-2024|SR/1|Ram Traders|Shirt|GST Sale|1.00|Pcs"}, Rows(L))
+        L = Run("InvRepModule", "loadInvRegStdPurchaseRegister", 0, "ALL", 3, "ALL", 5, "--All Series--", 6, F, 7, T, 8, "Name")
+        Assert.Equal({"15-06-2024|P/1|Shyam and Sons|Shirt|GST Purchase|20.00|Pcs", "15-06-2024|P/1|Shyam and Sons|Trouser|GST Purchase|10.00|Pcs"}, Rows(L))
+        L = Run("InvRepModule", "loadInvRegStdPurchaseReturnRegister", 0, "ALL", 3, "ALL", 5, "--All Series--", 6, F, 7, T, 8, "Name")
+        Assert.Equal({"17-06-2024|PR/1|Shyam and Sons|Trouser|GST Purchase|1.00|Pcs"}, Rows(L))
+        L = Run("InvRepModule", "loadInvRegStdStockDeliveryNoteRegister", 0, "ALL", 3, "ALL", 6, "ALL", 7, "--All Series--", 8, F, 9, T, 10, "Name", 19, "Main")
+        Assert.Equal({"18-06-2024|DN/1|Ram Traders|Shirt|2.00|Pcs", "|||Trouser|1.00|Pcs"}, Rows(L))
+        L = Run("InvRepModule", "loadInvRegStdStockTransferRegister", 0, "--All Series--", 1, F, 2, T, 3, "Name", 4, "Y")
+        Assert.Equal({"19-06-2024|ST/1|Main Store / Shop|Shirt|4.00|Pcs", "|||Trouser|2.00|Pcs"}, Rows(L))
+        L = Run("InvRepModule", "loadInvRegStdStockJournalRegister", 0, "--All Series--", 1, F, 2, T, 3, "Name", 4, "Y")
+        Assert.Equal({"19-06-2024|SJ/1|Shirt|Pcs|Main Store|1.00|", "||Trouser|Pcs|Main Store||2.00"}, Rows(L))
+        ' All registers: the stock vouchers and the orders (SO/1, PO/1), quantities signed.
+        L = Run("InvRepModule", "loadInventoryALLRegisters", 0, "ALL", 3, "ALL", 5, "--All Series--", 6, F, 7, T, 8, "Name", 20, "Main")
+        Assert.Equal(20, L.Items.Count)
+        Assert.Equal("16-06-2024|S/1|Ram Traders|Shirt|GST Sale|-5.00|Pcs", Row(L, 2))
+        ' The material centre register, Main Store: every line of the centre, orders included.
+        L = Run("InvRepModule", "loadMCRegister", 0, "Main Store", 1, F, 2, T, 3, "Name", 4, "Name")
+        Assert.Equal("19-06-2024||ST/1||Shirt|||4.00|Pcs", Row(L, 10))
+        Assert.Equal("|||||98.00||19.00|", Totals(L))
+        ' The bill sundry ledger: packing charges of P/1 and S/1.
+        L = Run("InvRepModule", "loadBillSundryLedger", 0, "Packing Charges", 1, F, 2, T, 3, "Name", 5, "All")
+        Assert.Equal({"15-06-2024|P/1|Shyam and Sons|0.00 %|0.00|||200.00|", "16-06-2024|S/1|Ram Traders|0.00 %|0.00|100.00|||"}, Rows(L))
+        ' A month with no vouchers.
+        L = Run("InvRepModule", "loadInvRegStdSalesRegister", 0, "ALL", 3, "ALL", 5, "--All Series--", 6, #5/1/2024#, 7, #5/31/2024#, 8, "Name")
+        Assert.Empty(Rows(L))
+    End Sub
+
+    <Fact>
+    Public Sub ReportsOfVouchersTheCompanyHasNoneOfListNothing()
+        ' Gate passes, indents, weigh bridge and job work slips, stock taking, bundles, bins, negative
+        ' or unmoved stock, on-account batch and serial entries, duplicate serials: none in the fixture.
         For Each R As Object() In {
-            New Object() {"InvRepModule", "loadBalanceOnly", 0, "ALL", 3, "ALL", 6, T, 9, "Name", 16, "Closing Bal."},
-            New Object() {"InvRepModule", "loadStockStatusDetailes", 0, "ALL", 3, "ALL", 6, F, 7, T, 8, "Name", 9, "ALL", 10, "Y", 11, "Y", 16, "Main", 17, "N", "NewMasterType", "StockStatusDetailed"},
-            New Object() {"InvRepModule", "loadStockStatusDetaileslocationwise", 0, "ALL", 3, "ALL", 6, F, 7, T, 8, "Name", 9, "ALL", 10, "Y", 11, "Y", 14, "0", 16, "Main", 17, "N", "NewMasterType", "StockStatusDetailed"},
-            New Object() {"InvRepModule", "loadItemWiseBinWise", 0, T, 1, "ALL", 4, "ALL", 7, "Y"},
-            New Object() {"InvRepModule", "loadBinWiseItemWise", 0, T, 1, "ALL", 4, "ALL", 7, "Y"},
-            New Object() {"InvRepModule", "loadStock_Status_Grouped", 0, "ALL", 2, "ALL", 5, T, 6, "Name"},
-            New Object() {"InvRepModule", "loadStockStatusColumnar", 0, "ALL", 3, T, 5, "Name", 6, "Main"},
-            New Object() {"InvRepModule", "loadStock_Hierarchical_balance", 0, "ALL", 2, "ALL", 4, T, 5, "Name", 6, "Y", 7, "Y", 9, "Closing Bal."},
-            New Object() {"InvRepModule", "loadClosingStockHierarchicalDetailed", 0, "ALL", 2, "ALL", 4, T, 5, F, 6, "Name", 7, "Y", 8, "Y"},
-            New Object() {"InvRepModule", "loadClosingStockMCWise", 0, "ALL", 3, "ALL", 6, T, 7, "Name", 9, "Y"},
-            New Object() {"InvRepModule", "loadBundlingItems", 0, "ALL", 3, "ALL", 6, "ALL", 9, F, 10, T, 11, "Name", 12, "Main"},
-            New Object() {"InvRepModule", "loadClosingStockSupplierwise", 0, "ALL", 3, "ALL", 6, T, 7, "N", 9, "Name", 10, "Y"},
-            New Object() {"InvRepModule", "loadInventoryDayBook", 0, F, 1, T, 2, "Name", 3, "Name", 14, "Main"},
-            New Object() {"InvRepModule", "loadItemWise", 0, "Shirt", 1, "ALL", 4, F, 5, T, 10, "Y"},
-            New Object() {"InvRepModule", "loadStockLedgerItemWiseBin", 0, F, 1, T, 3, "ALL", 7, "Y"},
-            New Object() {"InvRepModule", "loadStockLedgerBinWiseItem", 1, T, 2, "Shirt", 3, "ALL", 7, "Y"},
-            New Object() {"InvRepModule", "loadBillSundryLedger", 0, "Packing Charges", 1, F, 2, T, 3, "Name", 5, "All"},
-            New Object() {"InvRepModule", "loadInventoryALLRegisters", 0, "ALL", 3, "ALL", 5, "--All Series--", 6, F, 7, T, 8, "Name", 20, "Main"},
-            New Object() {"InvRepModule", "loadItemDayBook", 0, "Shirt", 1, F, 2, T, 3, "Name"},
-            New Object() {"InvRepModule", "loadItemMCLedger", 0, "Shirt", 1, F, 2, T, 3, "ALL", 6, "Name", 7, "Y"},
-            New Object() {"InvRepModule", "loadInvRegStdStockDeliveryNoteRegister", 0, "ALL", 3, "ALL", 6, "ALL", 7, "--All Series--", 8, F, 9, T, 10, "Name", 19, "Main"},
-            New Object() {"InvRepModule", "loadInvRegStdSalesRegister", 0, "ALL", 3, "ALL", 5, "--All Series--", 6, F, 7, T, 8, "Name"},
-            New Object() {"InvRepModule", "loadInvRegStdSalesReturnRegister", 0, "ALL", 3, "ALL", 5, "--All Series--", 6, F, 7, T, 8, "Name"},
-            New Object() {"InvRepModule", "loadInvRegStdPurchaseRegister", 0, "ALL", 3, "ALL", 5, "--All Series--", 6, F, 7, T, 8, "Name"},
-            New Object() {"InvRepModule", "loadInvRegStdPurchaseReturnRegister", 0, "ALL", 3, "ALL", 5, "--All Series--", 6, F, 7, T, 8, "Name"},
             New Object() {"InvRepModule", "loadGatePassOutRegister", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 8, "Y"},
             New Object() {"InvRepModule", "loadGatePassRegister", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 8, "Y"},
             New Object() {"InvRepModule", "loadIndentRegister", 0, "--All Series--", 1, F, 2, T, 3, "Name", 5, "ALL"},
             New Object() {"InvRepModule", "loadInvRegStdWeighBridgeReg", 0, "ALL", 3, "ALL", 6, "--All Series--", 7, F, 8, T, 9, "Name", 10, "Name"},
-            New Object() {"InvRepModule", "loadInvRegStdStockTransferRegister", 0, "--All Series--", 1, F, 2, T, 3, "Name", 4, "Y"},
-            New Object() {"InvRepModule", "loadInvRegStdStockJournalRegister", 0, "--All Series--", 1, F, 2, T, 3, "Name", 4, "Y"},
             New Object() {"InvRepModule", "loadInvRegStdJobWorkTransferRegister", 0, "--All Series--", 1, F, 2, T, 3, "Name", 4, "Y"},
             New Object() {"InvRepModule", "LoadPSTRegister", 0, "--All Series--", 1, F, 2, T, 4, "Name"},
-            New Object() {"InvRepModule", "loadMonthlySummaryHorizontal", 0, "ALL", 3, "ALL", 6, "June", 7, "June", 8, "Name", 9, "Main"},
-            New Object() {"InvRepModule", "loadTransactionSummary", 0, "ALL", 4, "Name", 5, F, 6, T, 7, "ALL"},
+            New Object() {"InvRepModule", "loadBundlingItems", 0, "ALL", 3, "ALL", 6, "ALL", 9, F, 10, T, 11, "Name", 12, "Main"},
             New Object() {"InvRepModule", "loadCheckNegativeStock", 0, F, 1, T, 2, "ALL", 5, "ALL", 8, "Name", 9, "Main"},
             New Object() {"InvRepModule", "loadUnmovedItems", 0, F, 1, T, 2, "ALL", 5, "ALL", 8, "Name"},
-            New Object() {"InvRepModule", "loadItemWiseDiscount", 0, F, 1, T, 2, "ALL", 5, "ALL", 8, "Name"},
-            New Object() {"InvRepModule", "LoadStockAgeingFIFOBasis", 0, "ALL", 3, "ALL", 6, T, 8, "Name", 9, "Main"},
-            New Object() {"InvRepModule", "loadMCRegister", 0, "Main Store", 1, F, 2, T, 3, "Name", 4, "Name"},
-            New Object() {"InvRepModule", "loadOpeningStockAlphabeticalColumnar", 0, "ALL", 3, T, 5, "Name", 6, "Main"},
-            New Object() {"InvRepModule", "loadStockStatusHSNCodeWise", 0, "ALL", 3, "ALL", 6, F, 7, T, 8, "Name", 10, "ALL"},
-            New Object() {"InvRepModule", "Testing_report", 0, F, 1, T},
-            New Object() {"InvRepModule", "Testing_report2", 0, F, 1, T},
-            New Object() {"BatchRepModule", "loadItemBatchNoStk1", 0, T, 1, "ALL", 6, "Y"},
-            New Object() {"BatchRepModule", "loadBatchExp", 2, "ALL", 5, "Name", 6, T},
-            New Object() {"BatchRepModule", "LoadBatchAgeing", 0, "ALL", 3, "ALL", 6, "ALL", 7, F, 8, T, 9, T, 11, "Name"},
+            New Object() {"InvRepModule", "loadBinWiseItemWise", 0, T, 1, "ALL", 4, "ALL", 7, "Y"},
             New Object() {"BatchRepModule", "loadOnAccBatchEntry", 0, F, 1, T, 2, "ALL"},
-            New Object() {"BatchRepModule", "loadSupplierBatchNoStk", 0, T, 1, "ALL", 4, "ALL", 9, "Y"},
-            New Object() {"BatchRepModule", "LoadBatchAgeingmfgdated", 0, "ALL", 3, "ALL", 6, "ALL", 7, F, 8, T, 9, T, 11, "Name"},
-            New Object() {"BatchRepModule", "loadBatchRefDtl", 0, F, 1, T, 2, "Y", 3, "Shirt", 5, "B-1"},
-            New Object() {"SerialNoRepModule", "loadItemSerialNoStk", 0, "ALL", 3, T, 4, "ALL", 7, "Y"},
-            New Object() {"SerialNoRepModule", "loadItemSerialNoHis", 0, F, 1, T, 4, "ALL"},
-            New Object() {"SerialNoRepModule", "LoadSerialAgeing", 0, "ALL", 3, "ALL", 6, F, 7, T, 8, T},
-            New Object() {"SerialNoRepModule", "loadItemSerialNoDuplicate", 0, "ALL", 3, T},
             New Object() {"SerialNoRepModule", "loadOnAccSrNoEntry", 0, F, 1, T, 2, "ALL"},
-            New Object() {"SerialNoRepModule", "loadSupplierSerialNoStk", 0, "ALL", 3, "ALL", 6, T, 7, "Y"}}
-            SqlFormatter.IsActive = True
-            SqlFormatter.WriteTestingLog("---- " & CStr(R(1)))
-            Try
-                Dump(CStr(R(1)), Run(CStr(R(0)), CStr(R(1)), R.Skip(2).ToArray()))
-            Catch Ex As Exception
-                Dim E As Exception = If(Ex.InnerException, Ex)
-                Log.WriteLine("== " & R(1) & " FAIL " & E.GetType().Name & ": " & E.Message & " @ " & String.Join(" < ", (E.StackTrace & "").Split(CChar(vbLf)).Where(Function(L) L.Contains(".vb")).Take(3).Select(Function(L) L.Trim())))
-                Log.Flush()
-            End Try
+            New Object() {"SerialNoRepModule", "loadItemSerialNoDuplicate", 0, "ALL", 3, T}}
+            Dim L = Run(CStr(R(0)), CStr(R(1)), R.Skip(2).ToArray())
+            Assert.True(L.Columns.Count > 0, CStr(R(1)))
+            Assert.Empty(Rows(L))
         Next
     End Sub
-#End If
+
+    <Fact>
+    Public Sub SummariesCountEachKindOfMovement()
+        Dim L = Run("InvRepModule", "loadMonthlySummaryHorizontal", 0, "ALL", 3, "ALL", 6, "June", 7, "June", 8, "Name", 9, "Main")
+        Assert.Equal({"Shirt|Main|Pcs|10.00|29.00|11.00|28.00", "Trouser|Main|Pcs|5.50|15.00|8.00|12.50"}, Rows(L))
+        L = Run("InvRepModule", "loadTransactionSummary", 0, "ALL", 4, "Name", 5, F, 6, T, 7, "ALL")
+        Assert.StartsWith("Item Details|Unit|Opening Bal.|Sale|Sale Rt.|Purchase|Purc. Rt.|Mat. Iss.|Mat. Rt.|Stk. Trs.(In)|Stk. Trs.(Out)|Journal (In)|Journal (Out)|", Columns(L))
+        Assert.Equal({"Shirt|Pcs|10.00|5.00|1.00|20.00||2.00|3.00|4.00|4.00|1.00||||||28.00", "Trouser|Pcs|5.50|2.00||10.00|1.00|1.00|3.00|2.00|2.00||2.00|||||12.50"}, Rows(L))
+        ' Item wise discount leaves sales and purchases out, as its query says; no line has a discount.
+        L = Run("InvRepModule", "loadItemWiseDiscount", 0, F, 1, T, 2, "ALL", 5, "ALL", 8, "Name")
+        Assert.Equal("18-06-2024|DN/1|Ram Traders|Shirt|2.00|0+0+0+0+0|0.00%|1,200.00|0.00", Row(L, 0))
+        Assert.DoesNotContain(Rows(L), Function(R) R.Contains("|S/1|") OrElse R.Contains("|P/1|"))
+    End Sub
+
+    <Fact>
+    Public Sub AgeingReportsBucketTheStockByDays()
+        ' The slabs a report window sets: 0-12 and 13-30 days.
+        AppGlobals.NoOfSlab = 2 : AppGlobals.StartSlab1 = 0 : AppGlobals.EndSlab1 = 12 : AppGlobals.StartSlab2 = 13 : AppGlobals.EndSlab2 = 30
+        ' First in, first out: Shirt's 28 are the 8 received on 18 and 19 June and 20 of P/1 (15 June).
+        Dim L = Run("InvRepModule", "LoadStockAgeingFIFOBasis", 0, "ALL", 3, "ALL", 6, T, 8, "Name", 9, "Main")
+        Assert.Equal("Item Details|Closing Qty|Unit|(0-12) Days|(13-30) Days|(>= 31) Days", Columns(L))
+        Assert.Equal({"Shirt|28.00|Pcs|8.00|20.00| ", "Trouser|12.50|Pcs|5.00|7.50| "}, Rows(L))
+        L = Run("InvRepModule", "loadClosingStockSupplierwise", 0, "ALL", 3, "ALL", 6, T, 7, "N", 9, "Name", 10, "Y")
+        Assert.Equal({"||Trouser|12.50|Pcs|", "19-06-2024|ST/1|Trouser|2.00||11", "18-06-2024|MR/1|Trouser|3.00||12", "15-06-2024|P/1|Trouser|7.50||15"}, Rows(L).Skip(6).ToArray())
+        L = Run("BatchRepModule", "LoadBatchAgeing", 0, "ALL", 3, "ALL", 6, "ALL", 7, F, 8, T, 9, T, 11, "Name")
+        Assert.Equal({"Shirt|Main Store|B-1|15.00|Pcs|15.00|15.00|0.00|0.00|0.00|0.00|0.00"}, Rows(L))
+        ' Serial ageing: a row for each day a serial's running quantity is not nil (T-1 came and went).
+        L = Run("SerialNoRepModule", "LoadSerialAgeing", 0, "ALL", 3, "ALL", 6, F, 7, T, 8, T, 10, "Name")
+        Assert.Equal({"Trouser|T-1|15-06-2024|1.00|Pcs|1.00|0.00|0.00|0.00|0.00|0.00", "|T-2|15-06-2024|1.00|Pcs|1.00|0.00|0.00|0.00|0.00|0.00"}, Rows(L))
+    End Sub
+
+    <Fact>
+    Public Sub BatchReportsFollowBatchB1()
+        Dim L = Run("BatchRepModule", "loadItemBatchNoStk1", 0, T, 1, "ALL", 6, "Y")
+        Assert.Equal({"Shirt|15.00|B-1|15.00"}, Rows(L))
+        L = Run("BatchRepModule", "loadBatchRefDtl", 0, F, 1, T, 2, "Y", 3, "Shirt", 5, "B-1")
+        Assert.Equal({"15-06-2024|P/1||Shyam and Sons|20.00", "16-06-2024|S/1||Ram Traders|15.00"}, Rows(L))
+        Assert.StartsWith("Closing Bal. : 15.00 (Pcs)", Labels("Lbl_Footer2").Text)
+        ' It expires on 30 April 2025: nothing expired at the end of June, the receipt of P/1 after.
+        L = Run("BatchRepModule", "loadBatchExp", 2, "ALL", 5, "Name", 6, T)
+        Assert.Empty(Rows(L))
+        L = Run("BatchRepModule", "loadBatchExp", 2, "ALL", 5, "Name", 6, #5/1/2025#)
+        Assert.Equal({"Shirt|Pcs|B-1|01-05-2024|30-04-2025||15-06-2024|20.00|0.00|20.00"}, Rows(L))
+        ' One row per voucher of the batch, each with the supplier's balance of it.
+        L = Run("BatchRepModule", "loadSupplierBatchNoStk", 0, T, 1, "ALL", 4, "ALL", 9, "Y")
+        Assert.Equal({"Shyam and Sons|Shirt|Main Store|B-1|15.00", "|||B-1|15.00"}, Rows(L))
+    End Sub
+
+    <Fact>
+    Public Sub SerialReportsShowTheSerialInStock()
+        Dim L = Run("SerialNoRepModule", "loadItemSerialNoStk", 0, "ALL", 3, T, 4, "ALL", 7, "Y")
+        Assert.Equal({"Trouser|Main Store|1.00|T-2|1.00"}, Rows(L))
+        L = Run("SerialNoRepModule", "loadSupplierSerialNoStk", 0, "ALL", 3, "ALL", 6, T, 7, "Y")
+        Assert.Equal({"|Trouser|Main Store|T-2"}, Rows(L))
+        ' Before the purchase no serial is in stock.
+        L = Run("SerialNoRepModule", "loadItemSerialNoStk", 0, "ALL", 3, #6/14/2024#, 4, "ALL", 7, "Y")
+        Assert.Empty(Rows(L))
+    End Sub
+
+    <Fact>
+    Public Sub StockValuationReportHandsOnToTheCoreReportGlobals()
+        ' The report globals live in AppGlobals; StockValuationReport.ReportOptions reads and writes them.
+        Dim Svr As Type = GetType(AppGlobals).Assembly.GetType("GALRAZO.StockValuationReport", True)
+        Dim Options As Type = Svr.GetNestedType("ReportOptions")
+        AppGlobals.reportAbort = True
+        Assert.True(Options.GetProperty("reportAbort").GetValue(Nothing))
+        Options.GetProperty("reportAbort").SetValue(Nothing, False)
+        Assert.False(AppGlobals.reportAbort)
+        Assert.Equal(AppGlobals.Comp_BooksFrom_Roman, Options.GetProperty("Comp_BooksFrom_Roman").GetValue(Nothing))
+        ' The group codes the reports filter on: a group and every group under it.
+        Dim Codes As String = Svr.GetMethod("GroupCodeWithUnderGroup").Invoke(Nothing, New Object() {"Garments"})
+        Assert.StartsWith(Co.Code("Garments") & ",", Codes)
+    End Sub
+
+    <Fact>
+    Public Sub RefreshWhileLoadingOnlyStopsTheLoad()
+        ' A second call with Refresh checked while a load is flagged raises the stop flags and returns.
+        Dim Reports As Type = GetType(AppGlobals).Assembly.GetType("GALRAZO.InvRepModule", True)
+        Dim L As New Windows.Forms.ListView
+        L.Columns.Add("kept")
+        Dim Args As Object() = {New Windows.Forms.Label, New Windows.Forms.ProgressBar, L, New ArrayList, New String(49) {}, New Windows.Forms.Label, New Windows.Forms.Label, New Windows.Forms.Label,
+                                New Windows.Forms.Label, New Windows.Forms.Label, New Windows.Forms.Label, New Windows.Forms.Label, New Windows.Forms.Label, New String() {},
+                                New Windows.Forms.CheckBox With {.Checked = True}, True, "StockStatusDetailed"}
+        AppGlobals.reportAbort = False
+        Reports.GetMethod("loadStockStatusDetailes").Invoke(Activator.CreateInstance(Reports), Args)
+        Assert.True(AppGlobals.reportAbort)
+        Assert.Equal("kept", L.Columns(0).Text)
+        AppGlobals.reportAbort = False
+    End Sub
 End Class

@@ -5,24 +5,30 @@ Imports GALRAZO
 ''' VoucherFixture's company with June 2024 vouchers, plus the company record (financial year
 ''' and books from 1-Apr-2024, currency Rs. with two decimals, English dates), which screens
 ''' outside this project write and so is inserted, as PartE1Tests does; the outstanding reports'
-''' own party groups under their fixed codes, Debtors (116, holding Local Debtors) and
-''' Creditors (117); and under Creditors, Gopal Suppliers with purchase P/2 of 10-Jun-2024 (1120) and payment PY/2 of 25-Jun-2024 settling 400 of it.
+''' own party groups under their fixed codes, Debtors (116, holding Sundry Debtors) and
+''' Sundry Creditors (117); under Sundry Creditors, Gopal Suppliers (bill by bill, credit limit
+''' 5000) with purchase P/2 of 10-Jun-2024 (1120) and payment PY/2 of 25-Jun-2024 settling 400
+''' of it; under Sundry Debtors, Hari Stores (bill by bill, credit limit 900) with sale S/2 of
+''' 5-Jun-2024 (1680), receipt R/2 of 20-Jun-2024 settling 500 of it and receipt R/3 of
+''' 28-Jun-2024 of 200 on account; journals J/2 (12-Jun, Hari owes 300) and J/3 (14-Jun, 150
+''' owed to Gopal), their bills carrying salesman Mohan; and the parties' Master2 rows.
 ''' </summary>
 Public Module PartIFixture
     Public Function NewCompany() As MastersFixture.MastersCompany
         Dim Co As MastersFixture.MastersCompany = VoucherFixture.NewCompanyWithVouchers()
         DatabaseHandles.CompanyConnection.Execute("INSERT INTO CompanyInfo (Name, Country, State, FYBegin, BooksFrom, CurrSymbol, CurrFormat, DateType) VALUES ('Asha Traders', 'India', 'Delhi', #01-Apr-2024#, #01-Apr-2024#, 'Rs.', '##,##,##0.00', '')")
         AppGlobals.LoadCompanySettings()
-        For Each G As Object() In {New Object() {116L, "Debtors"}, New Object() {117L, "Creditors"}}
+        For Each G As Object() In {New Object() {116L, "Debtors"}, New Object() {117L, "Sundry Creditors"}}
             Dim Grp As New MasterConfig.udtMasterAccGrp
             Grp.MasterCode = G(0) : Grp.Name = G(1) : Grp.PrimaryGrp = True
             Save(Co, Grp.Name, Co.Config.SetAccountGrpMaster(Grp, "Admin"))
         Next
-        Dim Local As New MasterConfig.udtMasterAccGrp
-        Local.MasterCode = Co.Code("Local Debtors") : Local.Name = "Local Debtors" : Local.AliasName = "LD" : Local.UnderGrp = 116
-        Save(Co, Local.Name, Co.Config.SetAccountGrpMaster(Local, "Admin"))
+        Dim Debtors As New MasterConfig.udtMasterAccGrp
+        Debtors.MasterCode = Co.Code("Sundry Debtors") : Debtors.Name = "Sundry Debtors" : Debtors.UnderGrp = 116
+        Save(Co, Debtors.Name, Co.Config.SetAccountGrpMaster(Debtors, "Admin"))
         Dim Acc As New MasterConfig.udtMasterAcc
-        Acc.Name = "Gopal Suppliers" : Acc.PrintName = Acc.Name : Acc.UnderGrp = 117
+        Acc.Name = "Gopal Suppliers" : Acc.PrintName = Acc.Name : Acc.UnderGrp = 117 : Acc.MobileNo = "9811100022"
+        Acc.BillByBill = True : Acc.MaintainCr = True : Acc.MaxCrLmt = 5000
         Save(Co, Acc.Name, Co.Config.SetAccountMaster(Acc, "Admin"))
         Dim Gopal As Long = Co.Code("Gopal Suppliers")
 
@@ -31,6 +37,33 @@ Public Module PartIFixture
         Dim Bill As AccountingVoucherUDT.udtMasterOpn = VoucherFixture.NewBill(Gopal, "Adj. Ref.", "P/2", 1, 400.0)
         Bill.DebitAmt = 400 : Bill.CreditAmt = 0 : Bill.Amount = 400 : Bill.DC_Nature = 1 : Bill.Dated = #6/25/2024# : Bill.DueDate = #6/25/2024#
         Co.Code("PY/2") = VoucherFixture.SaveAcc(Co, PAYMENT, "PY/2", #6/25/2024#, {New Object() {Gopal, -400.0}, New Object() {Co.Code("Bank"), 400.0}}, {Bill})
+
+        Acc = New MasterConfig.udtMasterAcc
+        Acc.Name = "Hari Stores" : Acc.PrintName = "Hari Stores Pvt" : Acc.UnderGrp = Co.Code("Sundry Debtors") : Acc.MobileNo = "9822200033"
+        Acc.BillByBill = True : Acc.MaintainCr = True : Acc.MaxCrLmt = 900
+        Save(Co, Acc.Name, Co.Config.SetAccountMaster(Acc, "Admin"))
+        Dim Hari As Long = Co.Code("Hari Stores")
+        Co.Code("S/2") = VoucherFixture.SaveInv(Co, SALE, "S/2", #6/5/2024#, Hari, Co.Code("GST Sale"), {New Object() {Co.Code("Shirt"), 1.0, 1500.0}}, Nothing)
+        Bill = VoucherFixture.NewBill(Hari, "Adj. Ref.", "S/2", 2, 500.0)
+        Bill.Dated = #6/20/2024# : Bill.DueDate = #6/20/2024#
+        Co.Code("R/2") = VoucherFixture.SaveAcc(Co, RECEIPT, "R/2", #6/20/2024#, {New Object() {Co.Code("Cash"), -500.0}, New Object() {Hari, 500.0}}, {Bill})
+        Co.Code("R/3") = VoucherFixture.SaveAcc(Co, RECEIPT, "R/3", #6/28/2024#, {New Object() {Co.Code("Cash"), -200.0}, New Object() {Hari, 200.0}}, Nothing)
+
+        ' Bills raised by journal, with salesman Mohan on them: 300 due from Hari, 150 due to Gopal.
+        For Each J As Object() In {New Object() {"J/2", #6/12/2024#, Hari, Co.Code("Sales"), 300.0}, New Object() {"J/3", #6/14/2024#, Co.Code("Purchase"), Gopal, 150.0}}
+            Dim Party As Long = If(J(2) = Hari, Hari, Gopal)
+            Bill = VoucherFixture.NewBill(Party, "New Ref.", J(0), If(Party = Hari, 1, 2), J(4))
+            If Party = Hari Then Bill.DebitAmt = J(4) : Bill.CreditAmt = 0 : Bill.Amount = J(4) : Bill.DC_Nature = 1
+            Bill.Dated = J(1) : Bill.DueDate = J(1) : Bill.SaleMan1 = Co.Code("Mohan") : Bill.SaleManEnable1 = True
+            Co.Code(J(0)) = VoucherFixture.SaveAcc(Co, JOURNAL, J(0), J(1), {New Object() {J(2), -J(4)}, New Object() {J(3), J(4)}}, {Bill})
+        Next
+
+        ' The parties' further details, kept in Master2 by the account screen outside this project
+        ' (nothing here writes that table): V12 the enterprise size, 1 (MSME) for Gopal, 0 (other)
+        ' for the rest.
+        For Each Name As String In {"Ram Traders", "Shyam and Sons", "Gopal Suppliers", "Hari Stores"}
+            DatabaseHandles.Connection2.Execute("INSERT INTO Master2 (Code, MasterType, V12) VALUES (" & Co.Code(Name) & ", 2, " & If(Name = "Gopal Suppliers", 1, 0) & ")")
+        Next
         Return Co
     End Function
 
@@ -81,4 +114,295 @@ Public Class PartIRun
         R.Footer = Args(Array.FindIndex(Ps, Function(P) P.Name = "Throw_Total_Footer"))
         Return R
     End Function
+End Class
+
+''' <summary>The fixture company, shared by the tests of a class and closed after them.</summary>
+Public Class PartICompany
+    Implements IDisposable
+    Public ReadOnly Co As MastersFixture.MastersCompany = PartIFixture.NewCompany()
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Co.Config.DeActivateAddOn()
+    End Sub
+End Class
+
+''' <summary>
+''' Shared by the part I test classes: runs a report of class Cls with dates shown as the
+''' program's users see them (en-IN, dd-MM-yyyy) and the ageing slabs a report window sets from
+''' the company's time slabs (0-10, 11-20, 21-30 days and over).
+''' </summary>
+Public MustInherit Class PartIReportTests
+    Implements IDisposable
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Protected ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
+    Protected R As PartIRun
+
+    Public Sub New()
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        AppGlobals.NoOfSlab = 3
+        AppGlobals.StartSlab1 = 0 : AppGlobals.EndSlab1 = 10
+        AppGlobals.StartSlab2 = 11 : AppGlobals.EndSlab2 = 20
+        AppGlobals.StartSlab3 = 21 : AppGlobals.EndSlab3 = 30
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    Protected MustOverride ReadOnly Property Cls As String
+
+    ''' <summary>Runs report Proc with the filters given by index; returns its list.</summary>
+    Protected Function Run(ByVal Proc As String, ByVal ParamArray Filters() As Object) As Windows.Forms.ListView
+        R = PartIRun.Run(Cls, Proc, Filters)
+        Return R.List
+    End Function
+
+    Protected Function Label(ByVal Name As String) As String
+        Return R.Labels(Name).Text
+    End Function
+
+    ''' <summary>A row's cells up to the list's last column, joined by "|".</summary>
+    Protected Shared Function Row(ByVal List As Windows.Forms.ListView, ByVal Index As Integer) As String
+        Return String.Join("|", List.Items(Index).SubItems.Cast(Of Windows.Forms.ListViewItem.ListViewSubItem).Take(List.Columns.Count).Select(Function(S) S.Text))
+    End Function
+
+    ''' <summary>The row whose first cell is Text, or Nothing.</summary>
+    Protected Shared Function RowOf(ByVal List As Windows.Forms.ListView, ByVal Text As String) As String
+        For i As Integer = 0 To List.Items.Count - 1
+            If List.Items(i).Text = Text Then Return Row(List, i)
+        Next
+        Return Nothing
+    End Function
+
+    Protected Shared Function Columns(ByVal List As Windows.Forms.ListView) As String
+        Return String.Join("|", List.Columns.Cast(Of Windows.Forms.ColumnHeader).Select(Function(C) C.Text))
+    End Function
+
+    ''' <summary>The footer totals from index First to Last, joined by "|".</summary>
+    Protected Function Footer(ByVal First As Integer, ByVal Last As Integer) As String
+        Return String.Join("|", R.Footer.Skip(First).Take(Last - First + 1))
+    End Function
+End Class
+
+''' <summary>
+''' The outstanding reports (OutStandRepModule) on the fixture: as on 30-Jun-2024, Gopal owes 720
+''' on P/2 and 150 on J/3 (ledger 870 Cr), Hari 1180 on S/2 and 300 on J/2 with 200 paid on
+''' account (ledger 1280 Dr, over its limit of 900), Shyam and Sons 19240 on P/1 (ledger 13794
+''' Cr) and Ram Traders 1700 on S/1 (ledger 2378 Dr).
+''' </summary>
+Public Class PartIOutstandingTests
+    Inherits PartIReportTests
+    Implements IClassFixture(Of PartICompany)
+
+    Public Sub New(ByVal Fixture As PartICompany)
+    End Sub
+
+    Protected Overrides ReadOnly Property Cls As String
+        Get
+            Return "OutStandRepModule"
+        End Get
+    End Property
+
+    <Fact>
+    Public Sub AmountPayableListsCreditBalancesOfTheCreditorGroups()
+        Dim List As Windows.Forms.ListView = Run("LoadAmountPayable", 0, "ALL", 3, T, 4, "name", 5, "Y", 6, "Y", 9, "N")
+        Assert.Equal("AccountName|Account Group|Balance|Mob. No.", Columns(List))
+        Assert.Equal("Gopal Suppliers|Sundry Creditors|870.00|9811100022", Row(List, 0))
+        Assert.Equal("Shyam and Sons|Local Debtors|13,794.00|", Row(List, 1))
+        Assert.Equal("14,664.00", R.Footer(2))
+
+        List = Run("LoadAmountPayable", 0, "ONE", 2, "Nobody", 3, T, 4, "name", 5, "N", 6, "N", 9, "N")
+        Assert.Equal("AccountName : Nobody", Label("Lbl_Header3"))
+        Assert.Equal(0, List.Items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub AmountReceivableListsDebitBalances()
+        Dim List As Windows.Forms.ListView = Run("LoadAmountReceivables", 0, "ALL", 3, T, 4, "name", 5, "Y", 6, "Y", 9, "N")
+        Assert.Equal("Hari Stores|Sundry Debtors|1,280.00|9822200033", Row(List, 0))
+        Assert.Equal("Ram Traders|Local Debtors|2,378.00|", Row(List, 1))
+        Assert.Equal("3,658.00", R.Footer(2))
+
+        List = Run("LoadAmountReceivables", 0, "GROUP", 1, "Local Debtors", 3, T, 4, "name", 5, "N", 6, "N", 9, "N")
+        Assert.Equal({"Ram Traders|2,378.00"}, {Row(List, 0)})
+        Assert.Equal(1, List.Items.Count)
+
+        ' The older form works from master1 and tran2.
+        List = Run("LoadAmountReceivables_69", 0, "ONE", 2, "Hari Stores", 3, T, 4, "name", 5, "Y", 6, "Y", 7, "N")
+        Assert.Equal("Hari Stores|Sundry Debtors|1,280.00|9822200033", Row(List, 0))
+    End Sub
+
+    <Fact>
+    Public Sub AgeingPayableSpreadsPendingCreditBillsOverTheSlabs()
+        ' All accounts, aged from the bill date, with each account's bills under it.
+        Dim List As Windows.Forms.ListView = Run("LoadAgeingPayable", 0, "ALL", 3, "B", 4, F, 5, T, 6, T, 7, "name", 8, "Y", 9, "N", 10, "Y")
+        Assert.Equal("Account|Mobile No|Ref No.|Date|Total Amt.|(0-10) Days|(11-20) Days|(21-30) Days|(>= 31) Days", Columns(List))
+        Assert.Equal("Gopal Suppliers|9811100022|||870.00|0.00|870.00|0.00|0.00", Row(List, 0))
+        Assert.Equal("||P/2|10-06-2024|||720.00||", Row(List, 1))
+        Assert.Equal("||J/3|14-06-2024|||150.00||", Row(List, 2))
+        Assert.Equal("Shyam and Sons||||19,240.00|0.00|19,240.00|0.00|0.00", RowOf(List, "Shyam and Sons"))
+
+        ' One account, aged from the due date.
+        List = Run("LoadAgeingPayable", 0, "ONE", 2, "Gopal Suppliers", 3, "D", 4, F, 5, T, 6, T)
+        Assert.Equal("P/2||10-06-2024|10-06-2024|1,120.00|720.00||720.00||", Row(List, 0))
+        Assert.Equal("J/3||14-06-2024|14-06-2024|150.00|150.00||150.00||", Row(List, 1))
+        Assert.Equal("1,270.00|870.00||870.00", Footer(4, 7))
+
+        ' Opened from an account row, with the row's filters (name, basis, from, to, as on).
+        List = Run("LoadOnEnterAgeingPayable", 0, "Gopal Suppliers", 1, "B", 2, "01-06-2024", 3, "30-06-2024", 4, "30-06-2024", 5, "name", 6, "Y")
+        Assert.Equal("P/2||10-06-2024|10-06-2024|1,120.00|720.00| |720.00| | ", Row(List, 0))
+        Assert.Equal(2, List.Items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub AgeingReceivablesSpreadsPendingDebitBillsOverTheSlabs()
+        Dim List As Windows.Forms.ListView = Run("LoadAgeingReceivables", 0, "ALL", 3, "D", 4, F, 5, T, 6, T, 7, "name", 8, "N", 9, "N", 10, "N")
+        Assert.Equal("Account|Total Amt.|(0-10) Days|(11-20) Days|(21-30) Days|(>= 31) Days", Columns(List))
+        Assert.Equal("Hari Stores|1,480.00|0.00|300.00|1,180.00|0.00", Row(List, 0))
+        Assert.Equal("Shyam and Sons|896.00|0.00|896.00|0.00|0.00", RowOf(List, "Shyam and Sons"))
+
+        List = Run("LoadAgeingReceivables", 0, "ONE", 2, "Hari Stores", 3, "B", 4, F, 5, T, 6, T)
+        Assert.Equal("S/2||05-06-2024|05-06-2024|1,680.00|1,180.00|||1,180.00|", Row(List, 0))
+        Assert.Equal("J/2||12-06-2024|12-06-2024|300.00|300.00||300.00||", Row(List, 1))
+
+        List = Run("LoadOnEnterAgeingReceivables", 0, "Hari Stores", 1, "B", 2, "01-06-2024", 3, "30-06-2024", 4, "30-06-2024", 5, "name", 6, "Y")
+        Assert.Equal("S/2||05-06-2024|05-06-2024|1,680.00|1,180.00| | |1,180.00| ", Row(List, 0))
+        Assert.Equal("1,980.00|1,480.00||300.00|1,180.00", Footer(4, 8))
+    End Sub
+
+    <Fact>
+    Public Sub BillReferenceDetailsListsABillAndWhatSettledIt()
+        Dim List As Windows.Forms.ListView = Run("loadBillRefernceDetails", 0, "N", 2, "S/2", 3, "Y")
+        Assert.Equal("Bill Reference Number : S/2", Label("Lbl_Header2"))
+        Assert.Equal("Hari Stores|S/2||05-06-2024|05-06-2024|1,680.00||Voucher S/2", Row(List, 0))
+        Assert.Equal(" |R/2||20-06-2024|20-06-2024||500.00|Voucher R/2", Row(List, 1))
+
+        ' For one account: its closing on the bill.
+        List = Run("loadBillRefernceDetails", 0, "Y", 1, "Hari Stores", 2, "S/2", 3, "N")
+        Assert.Equal("Vch No.|Type|Dated|Due Date|Total Amt.|Amt. Adjusted", Columns(List))
+        Assert.Equal(" Closing Balance  :  Rs. 1,180.00", Label("Lbl_Footer4"))
+        Assert.Equal("1,680.00|500.00", Footer(4, 5))
+    End Sub
+
+    <Fact>
+    Public Sub BillWiseStatementShowsEachBillsPendingAndAge()
+        Dim List As Windows.Forms.ListView = Run("loadBillWiseStatement", 0, "ONE", 2, "Hari Stores", 3, F, 4, T, 5, T, 6, "Y", 7, "N", 8, "Y", 9, "N", 10, "N")
+        Assert.Equal("S/2||05-06-2024|1,680.00|1,180.00||05-06-2024|25", Row(List, 0))
+        Assert.Equal("J/2||12-06-2024|300.00|300.00||12-06-2024|18", Row(List, 1))
+        Assert.Equal("(Ledger Balance : 1,280.00 Dr)", Label("Lbl_Footer3"))
+        Assert.Equal("1,980.00|1,480.00", Footer(3, 4))
+    End Sub
+
+    <Fact>
+    Public Sub BillsSummaryNetsBillsAgainstOnAccountAmounts()
+        ' Only accounts kept bill by bill.
+        Dim List As Windows.Forms.ListView = Run("loadBillsSummary", 0, "ALL", 3, T, 4, "name", 5, "Y")
+        Assert.Equal(2, List.Items.Count)
+        Assert.Equal("Gopal Suppliers|9811100022|0.00|870.00|870.00 Cr|0.00|870.00 Cr", Row(List, 0))
+        Assert.Equal("Hari Stores|9822200033|1,480.00|0.00|1,480.00 Dr|200.00 Cr|1,280.00 Dr", Row(List, 1))
+    End Sub
+
+    <Fact>
+    Public Sub OnAccountEntriesListsWhatNoBillHolds()
+        Dim List As Windows.Forms.ListView = Run("LoadOnAccountEntries", 0, "ALL", 3, F, 4, T, 5, "name")
+        Assert.Equal(1, List.Items.Count)
+        Assert.Equal("Hari Stores|0.00|200.00", Row(List, 0))
+        Assert.Equal("0.00|200.00", Footer(1, 2))
+    End Sub
+
+    <Fact>
+    Public Sub PartyWiseCreditLimitComparesBalancesWithLimits()
+        Dim List As Windows.Forms.ListView = Run("LoadPartyWiseCreditLimit", 0, "ALL", 3, T, 4, "N")
+        Assert.Equal("Gopal Suppliers|5,000.00|870.00 Cr|5,870.00", Row(List, 0))
+        Assert.Equal("Hari Stores|900.00|1,280.00 Dr|-380.00", Row(List, 1))
+
+        ' Only the accounts over their limit.
+        List = Run("LoadPartyWiseCreditLimit", 0, "ALL", 3, T, 4, "Y")
+        Assert.Equal(1, List.Items.Count)
+        Assert.Equal("Hari Stores", List.Items(0).Text)
+    End Sub
+
+    ''' <summary>
+    ''' The in-period movement these two read counts approved vouchers only (tran1.v40 not 0), so
+    ''' here the overdue bills are what they show.
+    ''' </summary>
+    <Fact>
+    Public Sub PaymentFollowupAndReminderShowOverdueBills()
+        Dim List As Windows.Forms.ListView = Run("LoadPaymentFollowup", 0, "ALL", 3, F, 4, T, 5, T, 6, "Name", 7, "Y", 8, "Y", 9, "Normal", 10, "N")
+        Assert.Equal("Name|Group|Mobile No.|Acc Ledger Bal.|Over Due Bal.|Followup Date|Remarks|Last Followup Date", Columns(List))
+        Assert.StartsWith("Ram Traders|Local Debtors|", RowOf(List, "Ram Traders"))
+        Assert.EndsWith("|1,700.00 Dr.|||", RowOf(List, "Ram Traders"))
+        Assert.EndsWith("|896.00 Dr.|||", RowOf(List, "Shyam and Sons"))
+
+        List = Run("LoadPaymentReminder", 0, "ONE", 2, "Ram Traders", 3, F, 4, T, 5, "Name", 6, "Y")
+        Assert.Equal("Name|Group|Mobile No.|Acc Ledger Bal.", Columns(List))
+        Assert.StartsWith("Ram Traders|Local Debtors||", Row(List, 0))
+    End Sub
+
+    <Fact>
+    Public Sub BillsReceivableSummaryTotalsEachPartysDebitBills()
+        Dim List As Windows.Forms.ListView = Run("LoadBillsReceivableSummary", 0, "ALL", 3, F, 4, T, 5, T, 6, "name", 7, "Y", 8, "Y", 9, "N", 10, "N", 11, "N", 12, "N")
+        Assert.Equal("Party|Reference Amt.|Pending Amt.|Over Due Amt.|Undue  Amt.", Columns(List))
+        Assert.Equal("Hari Stores|1,980.00|1,480.00|1,480.00|0.00", Row(List, 0))
+        Assert.Equal("Shyam and Sons|896.00|896.00|896.00|0.00", RowOf(List, "Shyam and Sons"))
+
+        ' The earlier form, for one account.
+        List = Run("LoadBillsReceivableSummary_070224", 0, "ONE", 2, "Hari Stores", 3, F, 4, T, 5, T, 6, "name", 7, "Y", 8, "Y", 9, "N", 10, "N", 11, "N")
+        Assert.Equal(1, List.Items.Count)
+        Assert.Equal("Hari Stores|1,980.00|1,480.00|1,480.00|0.00", Row(List, 0))
+    End Sub
+
+    <Fact>
+    Public Sub BillsPayableSummaryTotalsEachPartysCreditBills()
+        Dim List As Windows.Forms.ListView = Run("LoadBillsPayableSummary", 0, "ALL", 3, F, 4, T, 5, T, 6, "name", 7, "Y", 8, "Y", 9, "N", 10, "N", 11, "N")
+        Assert.Equal("Gopal Suppliers|1,270.00|870.00|870.00|0.00", RowOf(List, "Gopal Suppliers"))
+        Assert.Equal("Shyam and Sons|19,240.00|19,240.00|19,240.00|0.00", RowOf(List, "Shyam and Sons"))
+        Assert.Equal("Ram Traders|672.00|672.00|672.00|0.00", RowOf(List, "Ram Traders"))
+        Assert.Equal("21,182.00|20,782.00", Footer(1, 2))
+    End Sub
+
+    <Fact>
+    Public Sub BillsReceivableFifoMatchesTheBalanceWithTheLatestBills()
+        ' Accounts whose oldest open bill is at least 16 days old.
+        Dim List As Windows.Forms.ListView = Run("loadBillsReceivableFIFO", 0, "ALL", 3, F, 4, T, 5, "All", 6, 16)
+        Assert.Equal("Account|Vch. No.|Type|Date|Bill Amt.|Pending Amt.|Days", Columns(List))
+        Assert.Equal("Hari Stores|S/2||05-06-2024|1,680.00|980.00|25", Row(List, 0))
+        Assert.Equal("|J/2||12-06-2024|300.00|300.00|18", Row(List, 1))
+        Assert.Equal("|||      Total|1,980.00|1,280.00|", Row(List, 2))
+        Assert.Equal("1,980.00|1,280.00", Footer(4, 5))
+    End Sub
+
+    <Fact>
+    Public Sub BillsPayableFifoTakesTheSizeFilterFromMaster2()
+        Dim List As Windows.Forms.ListView = Run("loadBillsPayableFIFO", 0, "ALL", 3, F, 4, T, 5, "MSME", 6, 0)
+        Assert.Equal("Gopal Suppliers|P/2||10-06-2024|1,120.00|720.00|20", Row(List, 0))
+        Assert.Equal("|J/3||14-06-2024|150.00|150.00|16", Row(List, 1))
+        Assert.Equal(4, List.Items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub AgeingFifoReportsSpreadEachClosingBalance()
+        Dim List As Windows.Forms.ListView = Run("loadAgeingReceivableFIFO", 0, "ALL", 3, F, 4, T, 5, "All")
+        Assert.Equal("Account|Closing Amt.|(0-10) Days|(11-20) Days|(21-30) Days|(>= 31) Days", Columns(List))
+        Assert.Equal("Hari Stores|1,280.00|0.00|300.00|980.00|0.00", Row(List, 0))
+        Assert.Equal("Ram Traders|2,378.00|0.00|2,378.00|0.00|0.00", Row(List, 1))
+
+        List = Run("loadAgeingPayableFIFO", 0, "ALL", 3, F, 4, T, 5, "All")
+        Assert.Equal("Gopal Suppliers|870.00|0.00|870.00|0.00|0.00", Row(List, 0))
+        Assert.Equal("Shyam and Sons|13,794.00|0.00|13,794.00|0.00|0.00", Row(List, 1))
+        Assert.Equal("14,664.00|0.00|14,664.00", Footer(1, 3))
+    End Sub
+
+    <Fact>
+    Public Sub SalesmanReportsTotalTheBillsOfEachSalesman()
+        Dim List As Windows.Forms.ListView = Run("loadSalesmanReceivables", 0, "ALL", 2, F, 3, T, 4, T, 5, "Due", 7, "Y", 8, "SaleMan 1", 9, "N")
+        Assert.Equal("Salesman|Mobile No.|Pending Amt.", Columns(List))
+        Assert.Equal("Mohan||300.00", Row(List, 0))
+
+        List = Run("loadSalesmanPayable", 0, "ALL", 2, F, 3, T, 4, T, 5, "Due", 7, "Y", 8, "SaleMan 1", 9, "N")
+        Assert.Equal("Mohan||150.00", Row(List, 0))
+        Assert.Equal("150.00", R.Footer(2))
+
+        Assert.Equal(0, Run("loadSalesmanReceivables", 0, "ONE", 1, "Nobody", 2, F, 3, T, 4, T, 5, "Due", 7, "N", 8, "SaleMan 1", 9, "N").Items.Count)
+    End Sub
 End Class

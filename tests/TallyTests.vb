@@ -21,7 +21,7 @@ Public Class TallyTests
     ''' </summary>
     Public Sub New()
         Year.Open(Fx.YearConn)
-        For Each G As Object() In {New Object() {"Sundry Debtors", 116}, New Object() {"Sundry Creditors", 117}, New Object() {"Cash-in-Hand", 0}, New Object() {"Duties & Taxes", 0}}
+        For Each G As Object() In {New Object() {"Sundry Debtors", 116}, New Object() {"Sundry Creditors", 117}, New Object() {"Cash-in-Hand", 0}, New Object() {"Bank Accounts", 0}, New Object() {"Duties & Taxes", 0}}
             Dim Grp As New MasterConfig.udtMasterAccGrp
             Grp.Name = G(0) : Grp.MasterCode = G(1) : Grp.PrimaryGrp = True
             Assert.Equal("Saved", Fx.Config.SetAccountGrpMaster(Grp, "Admin"))
@@ -41,9 +41,9 @@ Public Class TallyTests
             ST.Name = T.Replace("Sale", "Purchase")
             Assert.Equal("Saved", Fx.Config.SetPurchaseTypeMaster(ST, "Admin"))
         Next
-        ' Nothing in the code writes voucher series: one for each kind imported.
-        For Each S As Object() In {New Object() {"Main Sales", 9}, New Object() {"Main Challan", 11}, New Object() {"Main Receipt", 14}, New Object() {"Main Payment", 19}}
-            Run(Year, "INSERT INTO Master1 (Code, MasterType, Name, V1) VALUES (?, 21, ?, ?)", 100 + S(1), S(0), S(1))
+        ' Nothing in the code writes voucher series: one for each kind the screen imports.
+        For Each VchType As Integer In {2, 3, 4, 5, 8, 9, 10, 11, 12, 13, 14, 15, 16, 17, 18, 19, 26, 27}
+            Run(Year, "INSERT INTO Master1 (Code, MasterType, Name, V1) VALUES (?, 21, ?, ?)", 4000 + VchType, "Main " & VchType, VchType)
         Next
         Dim Company As New ADODB.Connection
         Company.Open(Fx.CompanyConn)
@@ -120,8 +120,11 @@ Public Class TallyTests
         Assert.Equal(Master(5, "Lighting").Fields("Code").Value, Bulb.Fields("ParentGrp").Value)
         Assert.Equal(Master(8, "Nos").Fields("Code").Value, Bulb.Fields("V1").Value)
         Assert.Equal(Master(25, "GST 18%").Fields("Code").Value, Bulb.Fields("V40").Value)
-        Assert.NotNull(Master(11, "Warehouse"))
-        Assert.Equal(4, CInt(Run(MyAtConn, "SELECT COUNT(*) AS N FROM DollarTbSeriesMast").Fields("N").Value))
+        ' The godown's stock goes to the default bin saved with it.
+        Dim Bin As ADODB.Recordset = Master(130, "Warehouse")
+        Assert.Equal(Master(11, "Warehouse").Fields("Code").Value, Bin.Fields("V1").Value)
+        Assert.Equal(CLng(Bin.Fields("Code").Value), New MasterService().MasterMC2BinDefCode(Bin.Fields("V1").Value))
+        Assert.Equal(16, CInt(Run(MyAtConn, "SELECT COUNT(*) AS N FROM DollarTbSeriesMast").Fields("N").Value))
 
         ' A ledger under a group Dollar lacks, and an item whose rate has no category, are logged, not saved.
         Assert.Null(Master(2, "Petty Cash"))
@@ -171,11 +174,10 @@ Public Class TallyTests
         Return F
     End Function
 
-    ''' <summary>The masters of TallyMasters.xml imported, and the default bin of their godown (nothing in the code writes bins).</summary>
+    ''' <summary>The masters of TallyMasters.xml imported.</summary>
     Private Sub ImportMastersWithBin()
         SaveTaxCategories()
         ImportMasters()
-        Run(Year, "INSERT INTO Master1 (Code, MasterType, Name, V1, B2) VALUES (9001, 130, 'Rack 1', ?, -1)", Master(11, "Warehouse").Fields("Code").Value)
     End Sub
 
     <Fact>
@@ -204,14 +206,8 @@ Public Class TallyTests
         Assert.Equal({"Delivery Note"}, Series)
         Assert.Equal("Delivery Challan", Run(MyAtConn, "SELECT SeriesParent FROM DollarTbSeriesMast WHERE SeriesName = 'Delivery Note'").Fields(0).Value)
 
-        Dim Saved As New List(Of String)
-        Dim Rs As ADODB.Recordset = Run(Year, "SELECT VchType, VchNo, ExternalVchId FROM Tran1 ORDER BY ExternalVchId")
-        Do While Not Rs.EOF
-            Saved.Add(Rs.Fields("ExternalVchId").Value & ":" & CInt(Rs.Fields("VchType").Value) & ":" & Trim(Rs.Fields("VchNo").Value))
-            Rs.MoveNext()
-        Loop
-        ' S-0 lies before the dates; S-2 names an item that is not there.
-        Assert.Equal({"D-1:11:D/1", "P-1:19:P/1", "R-1:14:R/1", "S-1:9:S/1"}, Saved)
+        ' Only the ticked kinds; S-0 lies before the dates; S-2 names an item that is not there.
+        Assert.Equal({"D-1:11:D/1", "P-1:19:P/1", "R-1:14:R/1", "S-1:9:S/1"}, SavedVouchers())
         Assert.Contains(A.ErrorList, Function(L) L.Contains("S/2") AndAlso L.Contains("Item Master Not Found At SrNo 1 (Name : Table Lamp)"))
         Assert.Contains(A.ErrorList, Function(L) L.Contains("S/1") AndAlso L.Contains("Voucher Save Successfully !"))
         Assert.DoesNotContain(A.ErrorList, Function(L) L.Contains("S/0"))
@@ -228,6 +224,46 @@ Public Class TallyTests
         Assert.DoesNotContain(F.ListBox1.Items.Cast(Of String), Function(L) L.Contains("S/1"))
         Assert.Contains(F.ListBox1.Items.Cast(Of String), Function(L) L.Contains("S/2"))
         Assert.Equal(4, Run(Year, "SELECT VchCode FROM Tran1").RecordCount)
+    End Sub
+
+    ''' <summary>Each voucher in Tran1, as its Tally key, Dollar voucher type and number.</summary>
+    Private Function SavedVouchers() As List(Of String)
+        Dim Saved As New List(Of String)
+        Dim Rs As ADODB.Recordset = Run(Year, "SELECT VchType, VchNo, ExternalVchId FROM Tran1 ORDER BY ExternalVchId")
+        Do While Not Rs.EOF
+            Saved.Add(Rs.Fields("ExternalVchId").Value & ":" & CInt(Rs.Fields("VchType").Value) & ":" & Trim(Rs.Fields("VchNo").Value))
+            Rs.MoveNext()
+        Loop
+        Return Saved
+    End Function
+
+    <Fact>
+    Public Sub ImportVouchersSavesEachKindOnTheScreen()
+        ImportMastersWithBin()
+        SaveSalePurchaseTypes()
+        Dim A As New Answerer
+        A.OnDialog = Function(D)
+                         If Not TypeOf D Is FrmSeriesConfigure Then Return False
+                         CType(D.Controls("txtVchType1"), KPListDefault).TextControl = "Delivery Challan"
+                         CType(D, FrmSeriesConfigure).CmdSave.PerformClick()
+                         Return True
+                     End Function
+        ImportVouchers(A, Data("TallyVouchers.xml"), Sub(V) V.CmdSelectAll.Checked = True)
+        ' Every kind but the stock journal and stock transfer, which the import reads and has no save for.
+        Assert.Equal({"C-1:15:C/1", "CA-1:18:CA/1", "CN-1:3:CN/1", "D-1:11:D/1", "DA-1:17:DA/1", "DN-1:10:DN/1", "J-1:16:J/1", "P-1:19:P/1",
+                      "PO-1:13:PO/1", "PQ-1:27:PQ/1", "PU-1:2:PU/1", "R-1:14:R/1", "RN-1:4:RN/1", "S-1:9:S/1", "SO-1:12:SO/1", "SQ-1:26:SQ/1"}, SavedVouchers())
+        ' Orders and quotations take the rec type of their kind in Fixed Mode; the challans are NRGP.
+        Dim Rs As ADODB.Recordset = Run(Year, "SELECT ExternalVchId, RecType, AdjRecType, MatIssRecType FROM Tran1 WHERE RecType <> 0 OR MatIssRecType <> 0 ORDER BY ExternalVchId")
+        Dim Kinds As New List(Of String)
+        Do While Not Rs.EOF
+            Kinds.Add(Rs.Fields(0).Value & ":" & CInt(Rs.Fields(1).Value) & ":" & CInt(Rs.Fields(2).Value) & ":" & CInt(Rs.Fields(3).Value))
+            Rs.MoveNext()
+        Loop
+        Assert.Equal({"D-1:0:0:5", "PO-1:18:0:0", "PQ-1:16:0:0", "RN-1:0:0:5", "SO-1:3:0:0", "SQ-1:1:0:0"}, Kinds)
+        ' The purchase brings 20 bulbs into the godown's default bin, the sale takes 10 out.
+        Dim Stock As ADODB.Recordset = Run(Year, "SELECT V1 FROM MasterBinItem WHERE VchNo = ? AND MasterCode2 = ?", "PU/1", Master(130, "Warehouse").Fields("Code").Value)
+        Assert.Equal(20.0, CDbl(Stock.Fields(0).Value))
+        Assert.Equal(-10.0, CDbl(Run(Year, "SELECT V1 FROM MasterBinItem WHERE VchNo = ?", "S/1").Fields(0).Value))
     End Sub
 
     <Fact>

@@ -188,11 +188,11 @@ Partial Public Class AccRepModule
 
         icnt = 0
         GuidValue = New System.Guid("00000535-0000-0010-8000-00AA006D2EA4")
-        rsEntry = Activator.CreateInstance(System.Runtime.InteropServices.Marshal.GetTypeFromCLSID(GuidValue))
+        rsEntry = New ADODB.Recordset
 
 
         GuidValue = New System.Guid("00000535-0000-0010-8000-00AA006D2EA4")
-        rsTemp = Activator.CreateInstance(System.Runtime.InteropServices.Marshal.GetTypeFromCLSID(GuidValue))
+        rsTemp = New ADODB.Recordset
         rsEntry = AppGlobals.QueryExecutor.RunSqlQueryReturn(strsql, 1)
         If rsEntry.RecordCount > 0 Then
             While (rsEntry.EOF = False)

@@ -122,9 +122,9 @@ Partial Public Class AccRepModule
                         singleitem = RsVouchers.Fields("opb").Value
                     End If
                     If YearCnt <= 180 Then
-                        totaddbefore180 = totaddbefore180 + rs.Fields("opb").Value
+                        totaddbefore180 = totaddbefore180 + RsVouchers.Fields("opb").Value
                     Else
-                        totaddafter180 = totaddafter180 + rs.Fields("opb").Value
+                        totaddafter180 = totaddafter180 + RsVouchers.Fields("opb").Value
                     End If
 
                     RsVouchers.MoveNext()

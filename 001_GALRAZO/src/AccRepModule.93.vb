@@ -169,9 +169,10 @@ Partial Public Class AccRepModule
             Else
                 Days = 365
             End If
-            ' The exponent is 1 over the remaining life measured in periods of Days. For example,
-            ' 1425 / 365 ≈ 3.9 periods.
-            j = 1 - (((rstpk.Fields("v69").Value + TDSAmount) * 0.05) ^ (1 / (Value_Opb / Days)))
+            ' The rate is 1 less the residual value's share of the cost (5% of the cost) raised to 1
+            ' over the remaining life measured in periods of Days. For example, 1425 / 365 ≈ 3.9
+            ' periods.
+            j = 1 - ((((rstpk.Fields("v69").Value + TDSAmount) * 0.05) / (rstpk.Fields("v69").Value + TDSAmount)) ^ (1 / (Value_Opb / Days)))
             strArr(9) = FormatAmount(j, 2)
             ' Depreciation = (WDV + additions) × rate × Balance_Life / Days. For example, 10000 ×
             ' 0.2 × 365 / 365 = 2000.

@@ -2290,6 +2290,13 @@ Partial Public Class AccRepModule
     Private Function Format_Month(ByVal MonthNo As Integer) As String
         Return Full_Month(MonthNo)
     End Function
+    ''' <summary>
+    ''' A date as the SQL date literal, as the monthly summary of SalesmanReports' version takes
+    ''' FormatDate(date) (the other reports here pass the style and time as well).
+    ''' </summary>
+    Private Function FormatDate(ByVal Value As Date, Optional ByVal Style As Integer = 0, Optional ByVal IncludeTime As Boolean = False) As String
+        Return FormatDateLiteral(Value, Style, IncludeTime)
+    End Function
     ''' <summary>The month at position Index of the financial year's month numbers.</summary>
     Private Function GetMonthFromArray(ByVal Months() As Integer, ByVal Index As Integer) As Integer
         Return Months(Index)

@@ -51,10 +51,10 @@ Partial Public Class AdvInvRepModule
             ' Both ends of the date range are inclusive.
             sqlStr += " dated >= " + funcFormatDate(CDate(ReportFilters(0)), 0, False) + "  and dated <= " + funcFormatDate(CDate(ReportFilters(1)), 0, False) + ""
 
-            ' A filter value not listed here adds no condition, which has the same effect as BOTH
-            ' or ALL.
+            ' BOTH takes the sales and the sale challans together. A filter value not listed here
+            ' adds no condition.
             If ReportFilters(2) = "BOTH" Then
-                sqlStr += " "
+                sqlStr += " and (vchtype=" & 9 & " or (vchtype=" & 11 & " AND RECTYPE=8)) "
             ElseIf ReportFilters(2) = "SALE" Then
                 sqlStr += " and vchtype=" & 9 & " "
             ElseIf ReportFilters(2) = "SALE CHALLAN" Then

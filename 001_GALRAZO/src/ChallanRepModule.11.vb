@@ -8,6 +8,7 @@ Imports ADODB
 Partial Public Class ChallanRepModule
 
     Public Sub loadDeliveryRentOutItem(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim bytProgCount As Long
         ' When refresh is checked and a report is already loaded, this call only stops the running
         ' report. It sets the abort flag and hides the progress bar instead of building again.
         If RefreshReport.Checked = True And ReportReload = True Then

@@ -8,6 +8,9 @@ Imports System.Drawing.Printing
 Partial Public Class ChallanRepModule
     '/////////////////////////////////////////////////////////////////////////// SALE CHALLEN REPORTS ///////////////////////////////////////////////////////////////////////////////
     Public Sub loadSaleChallan(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const Comp_CurrentAccDate As String = CompanyDateTypeAD
+        Dim ConfigPara As ConfigurationInfo.udtInvParameterSetting
+        Dim tmpRecCnt As Long
 
         Dim Para1, Para2, Para3, Para4, Para5, Para6, Para7, Para8, Para9, Para10, Para11, Para12 As Boolean
 

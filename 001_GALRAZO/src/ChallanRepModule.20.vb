@@ -7,6 +7,8 @@ Partial Public Class ChallanRepModule
          ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, _
          ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, _
          ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const will As String = CompanyDateTypeAD
+        Dim BackgrndReportCount As Long
 
         ' When Refresh is ticked and a report is already loaded, this call only raises the abort
         ' flag and hides the progress bar. A loop still running from an earlier call stops at its

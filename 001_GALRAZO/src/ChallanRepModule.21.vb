@@ -11,6 +11,8 @@ Partial Public Class ChallanRepModule
     Public Sub loadPurcReturnChallanPartywisedet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String _
                                                  , ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label _
                                                  , ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const ad As String = CompanyDateTypeAD
+        Dim RecCount As Long
         Dim Col1() As String
         Dim Coln As ListViewItem
         Dim I As Integer

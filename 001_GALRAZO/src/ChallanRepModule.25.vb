@@ -4,6 +4,8 @@ Partial Public Class ChallanRepModule
                              ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, _
                              ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, _
                              ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmp_PCommon As Long
+        Dim udtParameter As ConfigurationInfo.udtInvParameterSetting
         ' When refresh is ticked and a report is already loaded, this call only stops a run: it
         ' raises reportAbort, hides the bar and leaves the list as it is. ReportReload is ByRef,
         ' so setting it True below makes the next such call take this branch.

@@ -1,5 +1,7 @@
 Partial Public Class ChallanRepModule
     Sub loadIntChallanParaStatementdet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const CmpType_AD As String = CompanyDateTypeAD
+        Dim SrNo As Long
         Dim Jobcndtn As String
         ' With the refresh box checked after a load has already run, this call only cancels: it
         ' raises the abort flag and hides the progress bar, and it does not rebuild the list.

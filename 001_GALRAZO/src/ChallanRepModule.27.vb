@@ -21,6 +21,8 @@ Partial Public Class ChallanRepModule
     ''' written back into Throw_Total_Footer by column index.
     ''' </summary>
     Public Sub loadInternalChallanStatement(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const CalenderType_AD As String = CompanyDateTypeAD
+        Dim tmpcnt As Long
 
         ' A call made while RefreshReport is checked and a report is already loaded (ReportReload
         ' True) does not reload. It sets the abort flags and hides the bar instead. The record

@@ -2,6 +2,8 @@ Imports ADODB
 Imports System.Data.SQLite
 Partial Public Class ChallanRepModule
     Public Sub LoadNRGPsummaryIssue(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const CmpFy As String = CompanyDateTypeAD
+        Dim tmpCnt As Long
 
         If RefreshReport.Checked = True And ReportReload = True Then
             GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()

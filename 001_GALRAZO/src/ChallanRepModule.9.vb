@@ -6,6 +6,7 @@ Imports VB = Microsoft.VisualBasic
 Partial Public Class ChallanRepModule
 
     Public Sub loadDeliveryRentOut(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster As String(), ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim CntRec As Long
         Dim SqlQry As String
         ' When a refresh is requested while a load is already marked in progress, this call only
         ' raises the abort flags and jumps to the shared tail. The running loop sees reportAbort

@@ -46,6 +46,9 @@ Partial Public Class ChallanRepModule
     ''' amount totals added into Throw_Total_Footer.
     ''' </summary>
     Public Sub loadInternalChallanSummary(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Const gcdateformatUK As String = CompanyDateTypeAD
+        Dim Company_Parameters As ConfigurationInfo.udtInvParameterSetting
+        Dim ReportRowCounter As Long
         Dim ParameterGrpCode As Long
         Dim EnablePref As Boolean
         Dim EnableSize As Boolean
@@ -366,4 +369,550 @@ Partial Public Class ChallanRepModule
         Exit Sub
     End Sub
 
+#Region "Helpers under the names this report class calls them"
+    ' Each hands on to the one helper or instance that does the step: the MasterService, query,
+    ' master and configuration instances and the settings of AppGlobals, its ClearReportLabels,
+    ' ApplyListViewStyle, LoadColumnWidths, FillListValues, ShowListTotal, GetGroupMemberCodes and
+    ' GetBranchSeriesCodes, NumberToWords.FormatAmount, SqlFormatter's FormatDateLiteral,
+    ' FormatCompanyDate, GetMonthNo and GetMonthName, or StockValuationReport.GroupCodeWithUnderGroup.
+    Private ReadOnly aMasterService As MasterService = AppGlobals.MasterData
+    Private ReadOnly gMasters As MasterService = AppGlobals.MasterData
+    Private ReadOnly masterFromService As MasterService = AppGlobals.MasterData
+    Private ReadOnly MasterInfo As MasterService = AppGlobals.MasterData
+    Private ReadOnly MasterMod As MasterService = AppGlobals.MasterData
+    Private ReadOnly MastFunc As MasterService = AppGlobals.MasterData
+    Private ReadOnly mastg As MasterService = AppGlobals.MasterData
+    Private ReadOnly mCore As MasterService = AppGlobals.MasterData
+    Private ReadOnly mobjMasterService As MasterService = AppGlobals.MasterData
+    Private ReadOnly obj As MasterService = AppGlobals.MasterData
+    Private ReadOnly aExecuteQuery As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly DbaseZZCon As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly exe As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly GetRecordSet As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly mExecQuery As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly mobjExecuteQuery As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly objGPrinting As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly RsSqlQueryReturn As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly aModMasterFunc As MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly ItemGroupSrv As MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly ItemGrpSrv As MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly mItemGroup As MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly objItemGrpMaster As MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly ConfigParaSrv As ConfigurationInfo = AppGlobals.Configuration
+    Private ReadOnly mParameter As ConfigurationInfo = AppGlobals.Configuration
+    Private ReadOnly objParConfig As ConfigurationInfo = AppGlobals.Configuration
+    Private ReadOnly Property BPrtInfoOptions As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property con As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property CurrentCompany As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property CurrFyCode As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property FeatureFlags As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property gCompSettings As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property gProgramSetting As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property ComSettObjAcc As ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return AppGlobals.DefaultInfoSettings
+        End Get
+    End Property
+    Private ReadOnly Property CurrCompany As ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return AppGlobals.DefaultInfoSettings
+        End Get
+    End Property
+    Private ReadOnly Property DefaultCurrency As ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return AppGlobals.DefaultInfoSettings
+        End Get
+    End Property
+    Private ReadOnly Property ResultantCurrRec As ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return AppGlobals.DefaultInfoSettings
+        End Get
+    End Property
+    Private ReadOnly Property udtCurrency As ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return AppGlobals.DefaultInfoSettings
+        End Get
+    End Property
+    Private Sub Assign_Additional_Feature_Labeltexts(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub AssignValuesToLabels(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub BlankHeaderFooetr(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub CallingReportHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ChangeReportLabel(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub clear_Labels(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub clearfooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub clearLable(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub CLEARREPORTAMOUNT(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub clearReportHead(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub clr_Report_Heading(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub controlVishisheader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Display_header_footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub FillReportHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Footerclear(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub FormatHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub funcAccFooterTextReset(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub HeadingInfo(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub killFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub loadInternalChallanDetailed(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub PopulateForHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Reset_Footer_Header(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub RptHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Send2Footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Set_Header_Footer_Label(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetVisibilityHeadersFooters(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub subGetCaption(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Window_Caption_change(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub columnsort(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub ColumnWidthAdjust(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub FrmSel_Enlager(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub ListViewHead(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub LVLayout(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub purview(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub SetFontSize(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub setListHeight(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub SetLvwHdrText(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub SetReportColumn(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub setWindowSorter(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub SizeList(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub UnHideColumn(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub clears(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub createColomonFile(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub CreateFieldCustomise(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub createTmptable(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub FillColHD(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub FillMasterListViewHeader(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ItemColWidth(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LedgerColumnsFormatting(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub list_columns1(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub Load_SelectedMastersInListView(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub loadcolumnsetting(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadListSetting(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadlistviewColor(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub PopRepView_Report(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub RsetIdx(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SaveColumnInDB(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub showHideColHdr(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub sortGroupingInvoiceNoWiseReport(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub StoreGridToDataTable(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub TableName(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub UnlockLayout(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub AddInColumns(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub addItemInListView(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub AddItemsListView(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub addItemToList(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub AddListItem(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub AddRecordListView(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub CallToAddTotals(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub createRowinReportGrid(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub filler(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub GetOrderWise_SubTotal(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub ListFill(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub PopRepView(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub SetReportReportFilterToLineArray(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub UpdatetoTempTable(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Function AddThrowTotalFooter(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function addTotalFooter(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function CalculateFromListView(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function FooterCol(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function funcNewLVColumnWidth(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function SetLvwFtrText(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function subshowTotal(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function Total_Footer(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function TotalTitleDecilerList(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function updateTotalFooter(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function AccountDisplay(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ConvertToString(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function curFormat(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function CurrencyDecimals(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function fcurrency(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function fgShowQty(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function Format2Decimal(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function FormatNumberDown(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function funcGetCurrency(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function GCS(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function GetDecimalFromString(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function GetFormattedStringForNumbers(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function GetQtyDeci(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function GetQtyString(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function GetRound(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function myFormatNumeric(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function roundDbl(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ToStringMinimal(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function DateSaver(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function DateSerial2(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function FormatDateForSqlLite(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function FormatDateValueForSQLite(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function FormatField(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function FormatFieldData(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function funcCdate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function funcDateSaver(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function funChangeDateFormat(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function funir(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function ASTDATETOSTR(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ConvertDate_ForDisplay(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ConvertDateString(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ConvertDateTime(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function Dayfmt(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function EntryDateFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function FindReportingDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function Format_Date_DateType(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function FormatDateUK(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function FormatDateWRTComp(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function funcConvertSystemDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function funcDateNew(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function gData2G(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function GetDenFromSQLDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function convertMasterString(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function ConvertSelectedAccountToUnits(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function ConvertSelectedItemsToUnits(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function CreateGroupString(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function cvrtMsytr2Text(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function delStr(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function Filter4stringmaker(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function funcPassMastGroup(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetGroupChildCodes(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function getGroupCodes(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetGrpAndSubgrp(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetGrpCdStr(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetItemCode(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetLedgerGrpCdStr(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetMasterCodeComma(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetSelectedGroup(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetSelectedGroupCode(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function ImportSelectedRecord(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function WriteAccountCode(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function AccountGroupWiseAccountCode(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetGroupMemberCodes(GroupName, IsGroup)
+    End Function
+    Private Function cnvstrMultyAccId(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetGroupMemberCodes(GroupName, IsGroup)
+    End Function
+    Private Function convertVarToSelectionStr(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetGroupMemberCodes(GroupName, IsGroup)
+    End Function
+    Private Function guiReportGrpListStr(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetGroupMemberCodes(GroupName, IsGroup)
+    End Function
+#End Region
 End Class

@@ -346,10 +346,10 @@ Partial Public Class InvRepModule
                     PresentIndex = PresentIndex + 1
                     If (SubRec.Fields("mastertype").Value = 5 And (IsDBNull(SubRec.Fields("Parentgrp").Value) OrElse _
                      SubRec.Fields("Parentgrp").Value = 0)) Then
-                        If Len(Trim(Throw_Total_Footer(4))) = 0 Then
-                            Throw_Total_Footer(4) = 0
+                        If Len(Trim(Throw_Total_Footer(PresentIndex - 1))) = 0 Then
+                            Throw_Total_Footer(PresentIndex - 1) = 0
                         End If
-                        Throw_Total_Footer(4) = g(CDbl(Throw_Total_Footer(4)) + Opn_Amount, Currency_Decimal)
+                        Throw_Total_Footer(PresentIndex - 1) = g(CDbl(Throw_Total_Footer(PresentIndex - 1)) + Opn_Amount, Currency_Decimal)
                     End If
                 End If
 
@@ -373,11 +373,11 @@ Partial Public Class InvRepModule
                     If (SubRec.Fields("mastertype").Value = 5 And (IsDBNull(SubRec.Fields("Parentgrp").Value) OrElse _
                              SubRec.Fields("Parentgrp").Value = 0)) Then
 
-                        If Len(Trim(Throw_Total_Footer(4))) = 0 Then
-                            Throw_Total_Footer(4) = 0
+                        If Len(Trim(Throw_Total_Footer(PresentIndex - 1))) = 0 Then
+                            Throw_Total_Footer(PresentIndex - 1) = 0
                         End If
 
-                        Throw_Total_Footer(4) = g(CDbl(Throw_Total_Footer(4)) + Inwd_Amount, Currency_Decimal)
+                        Throw_Total_Footer(PresentIndex - 1) = g(CDbl(Throw_Total_Footer(PresentIndex - 1)) + Inwd_Amount, Currency_Decimal)
                     End If
                 End If
 
@@ -400,10 +400,10 @@ Partial Public Class InvRepModule
                     PresentIndex = PresentIndex + 1
                     If (SubRec.Fields("mastertype").Value = 5 And (IsDBNull(SubRec.Fields("Parentgrp").Value) OrElse _
                      SubRec.Fields("Parentgrp").Value = 0)) Then
-                        If Len(Trim(Throw_Total_Footer(4))) = 0 Then
-                            Throw_Total_Footer(4) = 0
+                        If Len(Trim(Throw_Total_Footer(PresentIndex - 1))) = 0 Then
+                            Throw_Total_Footer(PresentIndex - 1) = 0
                         End If
-                        Throw_Total_Footer(4) = g(CDbl(Throw_Total_Footer(4)) + Outd_Amount, Currency_Decimal)
+                        Throw_Total_Footer(PresentIndex - 1) = g(CDbl(Throw_Total_Footer(PresentIndex - 1)) + Outd_Amount, Currency_Decimal)
                     End If
                 End If
 
@@ -428,11 +428,11 @@ Partial Public Class InvRepModule
                     If (SubRec.Fields("mastertype").Value = 5 And (IsDBNull(SubRec.Fields("Parentgrp").Value) OrElse _
                      SubRec.Fields("Parentgrp").Value = 0)) Then
 
-                        If Len(Trim(Throw_Total_Footer(4))) = 0 Then
-                            Throw_Total_Footer(4) = 0
+                        If Len(Trim(Throw_Total_Footer(PresentIndex - 1))) = 0 Then
+                            Throw_Total_Footer(PresentIndex - 1) = 0
                         End If
 
-                        Throw_Total_Footer(4) = g(CDbl(Throw_Total_Footer(4)) + Cls_Amount, Currency_Decimal)
+                        Throw_Total_Footer(PresentIndex - 1) = g(CDbl(Throw_Total_Footer(PresentIndex - 1)) + Cls_Amount, Currency_Decimal)
                     End If
                 End If
 

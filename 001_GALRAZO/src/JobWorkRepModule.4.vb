@@ -1,6 +1,9 @@
 Partial Public Class JobWorkRepModule
 
     Public Sub loadPendingfinishgoodsoutItemwise(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Const CompFinDate As String = CompanyDateTypeAD
+        Dim SrNo As Long
+        Dim tparaConfig As ConfigurationInfo.udtInvParameterSetting
         Dim Str, vchcode As String
         Dim newitem As System.Windows.Forms.ListViewItem
         Dim lLen As Integer

@@ -8,6 +8,9 @@ Partial Public Class JobWorkRepModule
     ''' Throw_Total_Footer.
     ''' </summary>
     Public Sub JobWorkInParaStatement(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const compFinicialYear As String = CompanyDateTypeAD
+        Dim ReportRowCounter As Long
+        Dim udtConfigPara As ConfigurationInfo.udtInvParameterSetting
 
 
         'No Abort loop and reload Report if Report is called Again

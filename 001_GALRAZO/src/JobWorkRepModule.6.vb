@@ -9,6 +9,9 @@ Partial Public Class JobWorkRepModule
     ''' 16 to 18 process mode and names, 19 optional fields.
     ''' </summary>
     Public Sub JobWorkOutParaStatement(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const EntryDateType As String = CompanyDateTypeAD
+        Dim ConfigParameters As ConfigurationInfo.udtInvParameterSetting
+        Dim tmpctr1 As Long
         ' When auto-refresh is ticked and a report has already been loaded, the list is left as it
         ' stands and only the end-of-report flags are set. The first call, with ReportReload
         ' False, sets it True through ByRef, so a later ticked call skips the rebuild.

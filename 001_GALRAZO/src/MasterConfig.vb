@@ -329,9 +329,19 @@ Public Class MasterConfig
         Return SaveMaster(Grp.MasterCode, eMasterType.MCGroup, Grp.Name, Grp.AliasName, Grp.Name, Grp.UnderGrp, Nothing, "V1", Grp.PrimaryGrp)
     End Function
 
-    ''' <summary>Material centre: ParentGrp its group, V1 stock account, B1 reflected in the balance sheet.</summary>
+    ''' <summary>
+    ''' Material centre: ParentGrp its group, V1 stock account, B1 reflected in the balance sheet. A
+    ''' centre without a default bin (a bin master, V1 its centre, B2 True: the one a voucher line's
+    ''' stock goes to, MasterService.MasterMC2BinDefCode) gets one under its own name.
+    ''' </summary>
     Public Function SetMCMaster(ByVal MC As udtMasterMC, ByVal UserName As String) As String
-        Return SaveMaster(MC.MasterCode, eMasterType.MC, MC.Name, MC.AliasName, MC.PrintName, MC.Group, Nothing, "V1", MC.StockAccount, "B1", MC.ReflectBSheet)
+        Dim Result As String = SaveMaster(MC.MasterCode, eMasterType.MC, MC.Name, MC.AliasName, MC.PrintName, MC.Group, Nothing, "V1", MC.StockAccount, "B1", MC.ReflectBSheet)
+        Dim MCCode As Long = AfterSaveMasterCode
+        If Result = "Saved" AndAlso MasterSrv.MasterMC2BinDefCode(MCCode) = 0 Then
+            Result = SaveMaster(0, eMasterType.Bin, MC.Name, "", MC.Name, 0, Nothing, "V1", MCCode, "B2", True)
+            AfterSaveMasterCode = MCCode
+        End If
+        Return Result
     End Function
 
     ''' <summary>Unit: T1 its GST unit (UQC), T2 e-way bill unit, T3 e-invoice unit.</summary>

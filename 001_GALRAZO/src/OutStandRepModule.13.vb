@@ -165,9 +165,9 @@ Partial Public Class OutStandRepModule
             If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
             Throw_Total_Footer(5) = myFormat(CDbl(Throw_Total_Footer(5)) + CDbl(MastRecordSet1.Fields("pending").Value), 2)
             Dim DueDate As Date
-            ' When ReportFilters(3) is "B", ageing runs from the bill date; otherwise it runs from
+            ' When ReportFilters(1) is "B", ageing runs from the bill date; otherwise it runs from
             ' the due date.
-            If ReportFilters(3) = "B" Then
+            If ReportFilters(1) = "B" Then
                 ' Going through a dd-MM-yyyy string and back with CDate removes the time of day.
                 ' CDate reads that string using the current culture.
                 DueDate = CDate(Format(MastRecordSet1.Fields("dated").Value, "dd-MM-yyyy"))

@@ -306,7 +306,9 @@ Partial Public Class OutStandRepModule
             totalLen = 0
             sizlist = 0
             sizlist2 = 0
-            result2 = 0
+            ' The bills of a payable are credits (amount below zero); their pending total shows
+            ' as a positive amount, as the other payable reports show it.
+            result2 = rs.Fields("pending").Value * -1
             ' Salesmen whose pending total is zero get no row.
             If rs.Fields("pending").Value <> 0 Then
                 If IsDBNull(rs.Fields("sname").Value) = False Then

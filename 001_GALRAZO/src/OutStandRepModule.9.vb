@@ -177,7 +177,7 @@ Partial Public Class OutStandRepModule
             Throw_Total_Footer(5) = MiscFunctions.FormatThePaise(CDbl(Throw_Total_Footer(5)) + CDbl(AgeingRS.Fields("pending").Value), 2)
             Dim ReportAsOnDate As DateTime
 
-            If ReportFilters(3) = "B" Then
+            If ReportFilters(1) = "B" Then
                 ReportAsOnDate = Format(AgeingRS.Fields("dated").Value, "dd-MM-yyyy")
             Else
                 ReportAsOnDate = Format(AgeingRS.Fields("Duedate").Value, "dd-MM-yyyy")

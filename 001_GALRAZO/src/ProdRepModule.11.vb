@@ -8,6 +8,9 @@ Partial Public Class ProdRepModule
     ' Changes Query from ProductionRefrence to VCHITEMREF
     ' As On 07 Jan 2010
     Sub loadTrackingnowiseStatement(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const CTY As String = CompanyDateTypeAD
+        Dim gblPara As ConfigurationInfo.udtInvParameterSetting
+        Dim gblProgValue As Long
         ' Fills MastList with one row per grouped entry for the tracking number. ReportFilters is
         ' read by position: 0 tracking no., 1 item filter mode, 2 item group name, 3 item or
         ' category name, 4 process filter mode, 5 process group name, 6 process name, 7 and 8 from

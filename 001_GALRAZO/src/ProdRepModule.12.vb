@@ -13,6 +13,9 @@ Partial Public Class ProdRepModule
                         ByRef Throw_Total_Footer As String(), ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, _
                          ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, _
                          ByRef SelectedMaster As String(), ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const CompanyDateType_E As String = CompanyDateTypeAD
+        Dim ConfigParameter As ConfigurationInfo.udtInvParameterSetting
+        Dim tCnt As Long
         ' A second call while the refresh box is checked and a load has already started acts as a
         ' stop request. It raises the abort flag that the row loops poll, hides the bar and
         ' returns without touching the grid.

@@ -9,6 +9,8 @@ Partial Public Class ProdRepModule
     ''' 12/13.
     ''' </summary>
     Sub loadProcessWisePendency(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const ADStr As String = CompanyDateTypeAD
+        Dim tempCount As Long
 
         ' With refresh checked, only the first call after ReportReload is cleared does any work.
         ' Later calls set the abort flags and hide the progress bar, the same state a finished

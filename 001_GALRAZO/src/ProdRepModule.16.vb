@@ -3,6 +3,8 @@ Option Explicit On
 Partial Public Class ProdRepModule
 
     Public Sub loadLabourChargesReport(ByRef LableHading As Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const BaseDateWA As String = CompanyDateTypeAD
+        Dim tmpCnt As Long
 
         Dim Qry As String
         Dim LastGodown As Long

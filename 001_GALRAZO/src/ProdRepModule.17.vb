@@ -12,6 +12,7 @@ Partial Public Class ProdRepModule
     ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, _
     ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, _
     ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportProgressCount As Long
         Dim TmpSql As String
         Dim K, L, M2 As Long
         Dim TRANRs, TmpRs1, TmpRs2 As ADODB.Recordset

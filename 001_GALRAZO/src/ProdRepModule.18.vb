@@ -1,6 +1,8 @@
 Partial Public Class ProdRepModule
 
     Public Sub loadOpenJobCardSatusReport1(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const F2014 As String = CompanyDateTypeAD
+        Dim reccount As Long
         Dim criteria As String
         Dim rsPlan As ADODB.Recordset
         Dim FieldCnt As Integer

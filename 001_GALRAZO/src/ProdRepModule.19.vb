@@ -9,6 +9,8 @@ Partial Public Class ProdRepModule
     ''' compared with "Y" except where noted.
     ''' </summary>
     Public Sub loadOpenJobCardSatusReport(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const ReverseDateFormat As String = CompanyDateTypeAD
+        Dim m_gudtParameterConfig As ConfigurationInfo.udtInvParameterSetting
         Dim udtParaGrp As New MasterConfig.udtMasterItemGrp
         Dim Paravisible As Boolean
         Dim para2visible As Boolean

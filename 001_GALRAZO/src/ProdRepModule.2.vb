@@ -4,6 +4,8 @@ Imports ADODB
 
 Partial Public Class ProdRepModule
     Public Sub LoadProductionVariance_Summary(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const AD As String = CompanyDateTypeAD
+        Dim nextrow As Long
         ' A pass with Refresh checked and ReportReload already set only sets tmpentercnt and
         ' reportAbort, hides the progress bar and leaves the list untouched. Any other pass sets
         ' ReportReload, so the next refresh with the box checked is the one that gets skipped.

@@ -3,6 +3,8 @@ Option Explicit On
 
 Partial Public Class ProdRepModule
     Public Sub loadOpenJobCardSatusReport12(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Const IndianFiscalDateType As String = CompanyDateTypeAD
+        Dim ReportRowCount As Long
         ' A second call while the refresh box is checked and a load has already been flagged does
         ' not rebuild the list. It raises reportAbort, which the row loops below check, so a load
         ' still running stops at its next row. ReportReload is set to True below and never cleared

@@ -12,6 +12,9 @@ Partial Public Class ProdRepModule
                                     ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label,
                                     ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label,
                                     ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const ArabicDateType As String = CompanyDateTypeAD
+        Dim PrintingSerialNumber As Long
+        Dim udtMasterItemParaConfigMain As ConfigurationInfo.udtInvParameterSetting
 
         ' If Refresh is ticked and the report has already loaded, this only raises the abort flag
         ' so a running load stops at its next row, then leaves. ReportReload is set below so the

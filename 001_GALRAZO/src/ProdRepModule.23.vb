@@ -12,6 +12,8 @@ Partial Public Class ProdRepModule
     ''' Quantity totals for the chosen measure are added into Throw_Total_Footer.
     ''' </summary>
     Public Sub loadOpenJobCardDetailed(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const strLongDateType As String = CompanyDateTypeAD
+        Dim tmprcnt As Long
         ' A call made after a load, with RefreshReport ticked, only sets the finishing flags and
         ' hides the progress bar, so the rows already shown are left in place.
         If RefreshReport.Checked = True And ReportReload = True Then 'Save Report

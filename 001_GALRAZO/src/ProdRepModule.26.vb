@@ -15,6 +15,7 @@ Partial Public Class ProdRepModule
                                     , ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label _
                                     , ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label _
                                     , ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const CalCompDateType As String = CompanyDateTypeAD
 
         Dim p1, p2, p3, p4, p5, p6, p7, p8, p9, p10, p11, p12 As Boolean
         Dim PageNameStr As String, pari As Integer

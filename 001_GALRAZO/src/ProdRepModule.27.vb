@@ -11,6 +11,8 @@ Partial Public Class ProdRepModule
     ''' location (4).
     ''' </summary>
     Public Sub loadCostSheet(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Const Comp_CompanyDateTypeBS As String = CompanyDateTypeAD
+        Dim rCnt As Long
         ' A second call while Refresh is checked and ReportReload is already set does not rebuild
         ' the list. It only sets the stop flags and hides the progress bar.
         If RefreshReport.Checked = True And ReportReload = True Then

@@ -23,6 +23,7 @@ Partial Public Class ProdRepModule
 , ByRef SelectedMaster() As String _
 , ByRef RefreshReport As Windows.Forms.CheckBox _
 , ByRef ReportReload As Boolean)
+        Dim ReportRowNo As Long
 
         Dim tttime As String
         Dim rs4p As Recordset

@@ -11,6 +11,8 @@ Partial Public Class ProdRepModule
     ''' the percentage, the price and amount, and the custom fields.
     ''' </summary>
     Public Sub LoadProductionVariance(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportRowCounter As Long
+        Dim udtOptionalWindows As ConfigurationInfo.udtVoucherSeriesConfig
         ' A second call while the refresh box is checked and a report is already loaded only sets
         ' the abort flags. The loops below test reportAbort, so a run still in progress stops and
         ' the list is not rebuilt.

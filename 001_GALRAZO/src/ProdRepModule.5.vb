@@ -12,6 +12,7 @@ Partial Public Class ProdRepModule
     ''' column.
     ''' </summary>
     Sub LoadPending_job_charges_statement2(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim REcCount As Long
         ' A call made with Refresh ticked after a load has happened only stops the fill. It sets
         ' the flags and hides the progress bar without querying again.
         If RefreshReport.Checked = True And ReportReload = True Then

@@ -11,6 +11,7 @@ Partial Public Class ProdRepModule
     ''' MainDet and keeps running totals across both passes.
     ''' </summary>
     Public Sub LoadPending_job_charges_statement3(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const CompDateEngDate As String = CompanyDateTypeAD
         Dim dw1, dw2, dw3, dw4, dw5 As String
         ' With Refresh ticked and a report already loaded, this call only stops the run. It sets
         ' the abort flags, hides the progress bar and returns without rebuilding the list.

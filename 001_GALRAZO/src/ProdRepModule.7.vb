@@ -12,6 +12,8 @@ Partial Public Class ProdRepModule
     ''' as formatted strings.
     ''' </summary>
     Public Sub LoadPending_job_charges_statement_sale1(ByRef LableHading As Windows.Forms.Label, ByRef PrgressBar As Windows.Forms.ProgressBar, ByRef MastList As Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Windows.Forms.Label, ByRef Lbl_Header3 As Windows.Forms.Label, ByRef Lbl_Header4 As Windows.Forms.Label, ByRef Lbl_Header5 As Windows.Forms.Label, ByRef Lbl_Footer1 As Windows.Forms.Label, ByRef Lbl_Footer2 As Windows.Forms.Label, ByRef Lbl_Footer3 As Windows.Forms.Label, ByRef Lbl_Footer4 As Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Const vbYrCnt As String = CompanyDateTypeAD
+        Dim RowCount As Long
         Dim query, query1, query2 As String
         Dim RS, RS1 As ADODB.Recordset
         Dim RecordUpdated As Long

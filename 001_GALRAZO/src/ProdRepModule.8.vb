@@ -7,6 +7,8 @@ Imports ClsMasterCreationDB
 Partial Public Class ProdRepModule
 
     Public Sub LoadPending_job_charges_statement_sale(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const CalendarType_AD As String = CompanyDateTypeAD
+        Dim tmpcnt As Long
 
         If RefreshReport.Checked = True And ReportReload = True Then
             tmpentercnt = True

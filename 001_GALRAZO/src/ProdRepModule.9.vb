@@ -19,6 +19,9 @@ Partial Public Class ProdRepModule
     ''' under the wrong heading.
     ''' </summary>
     Public Sub loadWorkOrderStatement(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const OtherCalendar As String = CompanyDateTypeAD
+        Dim tempConfigParameter As ConfigurationInfo.udtInvParameterSetting
+        Dim tmprowcnt As Long
 
         ' The same call also acts as stop. When a load has already run (ReportReload True) and
         ' RefreshReport is ticked, this branch only raises the abort flags and hides the progress

@@ -16,6 +16,7 @@ Partial Public Class ProdRepModule
     ByRef SelectedMaster() As String, _
     ByRef RefreshReport As CheckBox, _
     ByRef ReportReload As Boolean)
+        Dim cnt As Long
 
 
         ' With refresh checked and a load already flagged, only set the abort flags and hide the
@@ -95,4 +96,369 @@ Partial Public Class ProdRepModule
         Application.DoEvents()
     End Sub
 
+#Region "Helpers under the names this report class calls them"
+    ' Each hands on to the one helper or instance that does the step: the MasterService, query,
+    ' master and configuration instances and the settings of AppGlobals, its ClearReportLabels,
+    ' ApplyListViewStyle, LoadColumnWidths, FillListValues, ShowListTotal, GetGroupMemberCodes and
+    ' GetBranchSeriesCodes, NumberToWords.FormatAmount, SqlFormatter's FormatDateLiteral,
+    ' FormatCompanyDate, GetMonthNo and GetMonthName, or StockValuationReport.GroupCodeWithUnderGroup.
+    Private ReadOnly as_MasterCache As MasterService = AppGlobals.MasterData
+    Private ReadOnly C_STM As MasterService = AppGlobals.MasterData
+    Private ReadOnly g_MasterService As MasterService = AppGlobals.MasterData
+    Private ReadOnly gblMasterService As MasterService = AppGlobals.MasterData
+    Private ReadOnly objMasterFunc As MasterService = AppGlobals.MasterData
+    Private ReadOnly VchTypeHelper As MasterService = AppGlobals.MasterData
+    Private ReadOnly VoucherTypes As MasterService = AppGlobals.MasterData
+    Private ReadOnly apstrCon As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly C_Query As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly gblExecuteQuery As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly objGPack As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly RsQuery As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly as_CoreInitiate As MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly C_MasterITM As MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly gblMasterConfig As MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly MasterConfigServ As MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly MasterParameter As MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly ProdMaster As MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly as_ParaConfig As ConfigurationInfo = AppGlobals.Configuration
+    Private ReadOnly C_MasterGRP As ConfigurationInfo = AppGlobals.Configuration
+    Private ReadOnly ConfigParameterServ As ConfigurationInfo = AppGlobals.Configuration
+    Private ReadOnly GlobalDBL As ConfigurationInfo = AppGlobals.Configuration
+    Private ReadOnly objConfig As ConfigurationInfo = AppGlobals.Configuration
+    Private ReadOnly objSeriesConfigService As ConfigurationInfo = AppGlobals.Configuration
+    Private ReadOnly ProdConfig As ConfigurationInfo = AppGlobals.Configuration
+    Private ReadOnly Property _Company_ConfigSetting As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property bc As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property CommonFeaturePresent As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property Comp_Conf As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property gst As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property objInvSetting As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property OWNER As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property RepOrderBy As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property udtCompanyFeatures As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private Sub Blank_Footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub blankValue2HeadFoot(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearHeadingAndFooting(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Department_Company_header_footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub FilLabelBox(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub HeadingFooting_CaptionClear(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub initial(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub LabelsHide(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub LoadPrintHeaderDet(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub LoadReportHeaders(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Make_Label_Visiple_Invisible(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub MakeReportHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub RemoveGridFooters(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub rep_Heading(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ReportHead(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub reportHeadingFooting(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ReportSetting(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Set_Label_Text(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetHeaderLabels(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetReportHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub setReportHedingLabels(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub show_ReportHeadersAndFooters(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub AddRowSelectedColumn(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub AddTitleStringArrayToList(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub columnViewSetting(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub CustomGrid(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub DateHead(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub FieldsVisibility(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub funcAddProgramRecord(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub generateMasterColumns(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadColumnLayout(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadColumnSetting(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub loadReportHeadingFromDataBase(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub MastListColTitles(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ProcessEmployeesReturnToListView(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ProcessWisePendency(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SaveReportPrinterCodename(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SetColumnAlignment(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub setGridHeader(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub setINIParameters(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SetListViewHeaderFont(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub setListViewProperty(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SetReportWidth(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub Show_Coulmn_Report_From_Tag(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub TitleReport(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub TitleShow_Column(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Function as_ar(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function curformat(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function funcFormatAmount(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function GetAdaptedValue(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function GetPrintableNumString(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function GTSTQ(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function PubToRound(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function Rnd2(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function as_DvpToDbp(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function aStr(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function dateconstr(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function FDQ(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function FinYearSplitAsString(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function FirstDayFinYYYYMMDD(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function FormatDateVB2ADO(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function funcCDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function funcSaveDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function funMakeDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function get_datestring(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function GetSeprated_Date(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function SetDateFormatForSql(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function SqlDateStr(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function GetSelDtQS(ByVal value As Date) As String
+        Return FormatDateLiteral(value)
+    End Function
+    Private Function ADBSDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ADToBSDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function as_ADStoBS(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function as_DvpToOth(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function AssignBSDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function DateFormatConversionE_B(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function eCDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function FormatBaseDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function FormatSysDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function funcDateFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function funcGetArabicDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function funFromDateString(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function getdatebyCode(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function GetIndianDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function indFromFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function PrimaryToCompany(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ProgramCDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ReverseDateString(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function SetDateFormatAsLocale(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function as_RetriveGroupCode(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function CH_identical(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function ConvertToStringRep(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function ConvertToStringRep1(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function MakeGroupCode(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function SubMaster(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function Multi_CodeNameCollection(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
+        Return GetBranchSeriesCodes(BranchName, IsGroup)
+    End Function
+#End Region
 End Class

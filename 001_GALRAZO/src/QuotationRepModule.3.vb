@@ -13,6 +13,8 @@ Partial Public Class QuotationRepModule
     ''' contract.
     ''' </summary>
     Public Sub loadSalesQuotation(ByRef LableHading As Windows.Forms.Label, ByRef PrgressBar As Windows.Forms.ProgressBar, ByRef MastList As Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Windows.Forms.Label, ByRef Lbl_Header3 As Windows.Forms.Label, ByRef Lbl_Header4 As Windows.Forms.Label, ByRef Lbl_Header5 As Windows.Forms.Label, ByRef Lbl_Footer1 As Windows.Forms.Label, ByRef Lbl_Footer2 As Windows.Forms.Label, ByRef Lbl_Footer3 As Windows.Forms.Label, ByRef Lbl_Footer4 As Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim RecordCount As Long
+        Dim udtConfigParameter As ConfigurationInfo.udtInvParameterSetting
 
         ' A second call while the refresh box is checked and a load has started does not reload.
         ' Instead it sets reportAbort, which every row loop checks, and hides the progress bar.

@@ -9,6 +9,8 @@ Partial Public Class QuotationRepModule
     ''' slot for every column added here.
     ''' </summary>
     Public Sub loadSalesQuotationpara(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const AD_DATE_TYPE As String = CompanyDateTypeAD
+        Dim udtParameterConfigMaster As ConfigurationInfo.udtInvParameterSetting
 
         Dim Prevvoucherno, Prevparty, Prevdate As String
         Dim pendingAmount, AdjAmount As Double

@@ -9,6 +9,7 @@ Partial Public Class QuotationRepModule
                                            ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, _
                                            ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, _
                                            ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const RepDateBS As String = CompanyDateTypeAD
         ' When refresh is ticked and the report is already loaded, this call only sets the abort
         ' flags and hides the progress bar instead of rebuilding.
         If RefreshReport.Checked = True And ReportReload = True Then

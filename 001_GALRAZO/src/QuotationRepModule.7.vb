@@ -18,6 +18,8 @@ Partial Public Class QuotationRepModule
     ByRef Lbl_Footer4 As System.Windows.Forms.Label, _
     ByRef SelectedMaster() As String, _
     ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpProgressCnt As Long
+        Dim udtVchSeries As ConfigurationInfo.udtVoucherSeriesConfig
 
         Dim mtmpSQl As String
         Dim TmprsMast As ADODB.Recordset

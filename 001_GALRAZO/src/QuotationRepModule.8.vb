@@ -15,6 +15,9 @@ Partial Public Class QuotationRepModule
     ''' tmpentercnt, reccount and optFld.
     ''' </summary>
     Sub LoadPQ_Register(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer As String(), ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster As String(), ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const FinFromTo As String = CompanyDateTypeAD
+        Dim optFld As ConfigurationInfo.udtVoucherSeriesConfig
+        Dim reccount As Long
         '===================PURCHASE QUOTATION REGISTER==================
         If RefreshReport.Checked = True And ReportReload = True Then
             ' These are the same three flag and progress-bar steps the normal end of the method

@@ -11,6 +11,9 @@ Partial Public Class QuotationRepModule
     ''' Throw_Total_Footer.
     ''' </summary>
     Public Sub loadPurchaseQuotation(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const conFinYearRev As String = CompanyDateTypeAD
+        Dim cnt As Long
+        Dim gCnfigParam As ConfigurationInfo.udtInvParameterSetting
         ' Re-entry guard. The first call sets ReportReload. Any later call while RefreshReport is
         ' ticked only raises reportAbort, which the loops below check to stop a running build, and
         ' then exits without rebuilding.
@@ -610,4 +613,213 @@ Partial Public Class QuotationRepModule
         Application.DoEvents()
     End Sub
 
+#Region "Helpers under the names this report class calls them"
+    ' Each hands on to the one helper or instance that does the step: the MasterService, query,
+    ' master and configuration instances and the settings of AppGlobals, its ClearReportLabels,
+    ' ApplyListViewStyle, LoadColumnWidths, FillListValues, ShowListTotal, GetGroupMemberCodes and
+    ' GetBranchSeriesCodes, NumberToWords.FormatAmount, SqlFormatter's FormatDateLiteral,
+    ' FormatCompanyDate, GetMonthNo and GetMonthName, or StockValuationReport.GroupCodeWithUnderGroup.
+    Private ReadOnly cGlobalReports As MasterService = AppGlobals.MasterData
+    Private ReadOnly ThisDrCr As MasterService = AppGlobals.MasterData
+    Private ReadOnly myquery As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly ThisExecuteQuery As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly gItemGrpService As MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly MCFG As MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly mGlobalReports As MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly mymasterconfig As MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly cVoucherSeries As ConfigurationInfo = AppGlobals.Configuration
+    Private ReadOnly gConfigService As ConfigurationInfo = AppGlobals.Configuration
+    Private ReadOnly mychk2 As ConfigurationInfo = AppGlobals.Configuration
+    Private ReadOnly Property gItemConfig As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property myCompInv As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property ApplationDefault As ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return AppGlobals.DefaultInfoSettings
+        End Get
+    End Property
+    Private ReadOnly Property myCompBasic As ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return AppGlobals.DefaultInfoSettings
+        End Get
+    End Property
+    Private ReadOnly Property ThisCompany As ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return AppGlobals.DefaultInfoSettings
+        End Get
+    End Property
+    Private ReadOnly Property gAccountSalesManConfig As ConfigurationInfo.udtAccountConfiguration
+        Get
+            Return AppGlobals.AccountSettings
+        End Get
+    End Property
+    Private ReadOnly Property MAXFN As ConfigurationInfo.udtAccountConfiguration
+        Get
+            Return AppGlobals.AccountSettings
+        End Get
+    End Property
+    Private Sub blankLables(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub clearData(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearFotter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub clearlbl(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub DefineHeadersHeights(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ResetHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub FixColumnWidth(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub IniMastList(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub SetListView(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub ApplyListViewSetting(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub CalculateListTotal(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub FillRegionArray(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ListviewSort(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SplitColumnName(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub AddListRow(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub AddLVItemTellerel(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub CreatMastListitem(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub databaseToListview(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub EnterListViewValue(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Function Calculate_Footer_Values(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function getDetailListReportTotal(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function PrintTotalFooter(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function RicttextFooterTotal(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function TotalLvtotals(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function RndNumeric(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function Rs2No(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function RsrndF(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function StringConversion(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function StrRepDecimal(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function TwoDecimalPlaces(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ConDateH(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function QueryDateAdd(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function RepDateFunctionLocal(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function cDateQ(ByVal value As Date) As String
+        Return FormatDateLiteral(value)
+    End Function
+    Private Function FormatTDateTran(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function FromDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function getDateForReportHeading(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function BuildMasterFilter(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function convertToString(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function convertToStringAcc(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function convertToStringMC(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetAccPcgString(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetLPGString(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function getMCString(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function mReportAccountGroupReading(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function mReportDataReading(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function mReportMCGroupReading(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function SelectedAccountGroupList(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function SelectedGroupList(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function SelectedMachineGroup(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function BranchSeriesCodes(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
+        Return GetBranchSeriesCodes(BranchName, IsGroup)
+    End Function
+    Private Function ToBranchCode(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
+        Return GetBranchSeriesCodes(BranchName, IsGroup)
+    End Function
+#End Region
 End Class

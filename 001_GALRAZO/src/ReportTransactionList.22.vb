@@ -195,9 +195,8 @@ Partial Public Class ReportTransactionList
                 Dim LastCode As String = ""
                 ' Declared per voucher, so it starts at 0 for each one.
                 Dim LastVchCode As Double
-                ' The header labels are reset and filled again for every active voucher, with the
-                ' same filter values each time.
-                Hide_Unwanted_List_Controls(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+                ' The header labels are filled again for every active voucher, with the same
+                ' filter values each time.
                 Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
                 If mdlDbase.Comp_CompanyDateType = LetCompFormat Then
                     Lbl_Header5.Text = "From : " & LocalDate(ReportFilters(1)) & " To : " & LocalDate(ReportFilters(2))

@@ -1,4 +1,5 @@
 Partial Public Class ReportTransactionList
+    ' The row counter the progress bar of the internal challan list is driven by.
     Private TmpSrNo As Long
     ''' <summary>
     ''' This fills MastList with internal challan issue or receipt vouchers for the chosen series
@@ -249,10 +250,8 @@ Partial Public Class ReportTransactionList
                     TransSQLQuery = TransSQLQuery & "  group by vchcode ,SeriesCode ,dated ,vchcode ,MatIssRecType,AdjRecType, vchno,mastercode1 order by dated,vchno,vchcode "
                     Dim Rs2 As New ADODB.Recordset
                     Rs2 = REPTRANQREYOBJ.RunSqlQueryReturn(TransSQLQuery, 1)
-                    ' Headers and footers are reloaded for every voucher that is not cancelled.
-                    ' The labels set after this are therefore rewritten with the same values each
-                    ' time.
-                    Call LoadReportHeaderFooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+                    ' The labels are rewritten with the same values for every voucher that is not
+                    ' cancelled.
                     If ReportFilters(11) = "Y" Then Lbl_Footer3.Text = " * Unapproved Vouchers" : Lbl_Footer3.ForeColor = Color.Maroon
                     Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
                     If GlobalVars.Comp_CompanyDateType = EnglishDate Then

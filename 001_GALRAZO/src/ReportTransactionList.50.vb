@@ -484,7 +484,6 @@ Partial Public Class ReportTransactionList
                     rsTemp4 = New ADODB.Recordset
                     rsTemp4 = RunSqlQueryReturn(SqlQuery1, 1)
                     Dim NewDate1 As String = ""
-                    ReportConfig(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
                     Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
                     If Comp_CompanyDateType = PublicDateFormatID Then
                         Lbl_Header5.Text = "From : " & EnableDateOperationFld(CDate(ReportFilters(1))) & " To : " & EnableDateOperationFld(CDate(ReportFilters(2)))

@@ -149,9 +149,7 @@ Partial Public Class ReportTransactionList
                 ' date, number and mode cells, and later items of the same voucher leave them
                 ' blank.
                 Dim tmpint As Double
-                repheadfooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
-                ' The date-range header is written only after the repheadfooter call on the line
-                ' above, and that call is repeated for every open voucher.
+                ' The date-range header is written again for every open voucher.
                 If ReportStatus.Comp_CompanyDateType = Comp_ShowDateAs_Financial Then
                     Lbl_Header5.Text = "From : " & getDateText(ReportFilters(0)) & " To : " & getDateText(ReportFilters(1))
                 Else

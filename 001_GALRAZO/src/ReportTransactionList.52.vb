@@ -515,7 +515,6 @@ Partial Public Class ReportTransactionList
                     gssql = gssql & "  group by vchcode ,SeriesCode ,dated ,vchcode ,rectype, vchno,mastercode1 order by dated,vchno,vchcode "
                     gen = New Recordset
                     gen = gQuery.RunSqlQueryReturn(gssql, 1)
-                    Call ClearMasterHeaderFooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
                     ' Header labels are rewritten with the same values for every non-cancelled
                     ' voucher.
                     Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(0)

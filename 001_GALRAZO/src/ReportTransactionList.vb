@@ -1022,7 +1022,8 @@ Partial Public Class ReportTransactionList
     End Function
 
     ' The codes the lists compare voucher fields with: the voucher types of the internal challans
-    ' and production, the issue modes of MatIssRecType and the receipt modes of AdjRecType.
+    ' and production, the issue modes of MatIssRecType and the receipt modes of AdjRecType (46 is
+    ' the stock transfer mode loadIntChallanInList names; the process transfer mode follows it).
     Private Enum SOURCEFORMTYPE
         frmintChallanOUT = GlobalConstant.INTERNAL_CHALLAN_OUT
         frmintChallanin = GlobalConstant.INTERNAL_CHALLAN_IN
@@ -1035,8 +1036,8 @@ Partial Public Class ReportTransactionList
         Consumption = 19
     End Enum
     Private Enum adjrectype
-        StockTransfer = 1
-        ProcessTransfer = 2
+        StockTransfer = 46
+        ProcessTransfer = 47
     End Enum
 #End Region
 

@@ -15,7 +15,7 @@ Partial Public Class SaleAnalysRepModule
                            ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Dim tmpRecordCnt As Long
         Dim Descracc As ListViewItem
-        Dim Descr(0 To 10) As String
+        Dim Descr(0 To 12) As String
         Dim rsTemp As ADODB.Recordset
         Dim BillAmt As Double
         Dim PrevVchCode As Long

@@ -102,7 +102,7 @@ Partial Public Class SaleAnalysRepModule
             tmpsql = tmpsql & "  ,  (select name from master1 where code=tran2.v4) as mainunit "
             tmpsql = tmpsql & "  , (select name from master1 where code in  (select v4 from master1 where code=tran2.mastercode1)) as altunit "
             tmpsql = tmpsql & "  , (select name from master1 where code in  (select v8 from master1 where code=tran2.mastercode1)) as subunit "
-            tmpsql = tmpsql & "   from tran2 where vchtype in(9,3)  "
+            tmpsql = tmpsql & "   from tran2 where vchtype in(9,3) and trantype=1  "
             If ReportFilters(0) = "ONE" Then
                 ' Quotes are doubled so a name with an apostrophe stays inside the SQL literal.
                 ' The party is matched on either name or alias.
@@ -338,7 +338,7 @@ Partial Public Class SaleAnalysRepModule
                 tmpsql = tmpsql & "   from tran2 where "
                 ' The party code is inserted straight from the outer recordset, limiting items to
                 ' that party's vouchers.
-                tmpsql = tmpsql & "   vchcode in (select vchcode  from tran1 where v1 in (" & rset.Fields("v1").Value & "))   "
+                tmpsql = tmpsql & "   vchcode in (select vchcode  from tran1 where v1 in (" & rset.Fields("v1").Value & ")) and vchtype in(9,3) and trantype=1   "
                 If ReportFilters(3) = "ONE" Then
                     tmpsql = tmpsql & " and  mastercode1 in (select code from master1 where  mastertype=6  and (name='" & Replace(CStr(ReportFilters(5)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(5)), "'", "''") & "') )  "
                 ElseIf ReportFilters(3) = "GROUP" Then

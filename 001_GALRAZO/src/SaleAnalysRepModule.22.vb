@@ -86,7 +86,7 @@ Partial Public Class SaleAnalysRepModule
             Sql_Filters = Sql_Filters & "  ,  (select name from master1 where code=tran2.v4) as mainunit "
             Sql_Filters = Sql_Filters & "  , (select name from master1 where code in  (select v4 from master1 where code=tran2.mastercode1)) as altunit "
             Sql_Filters = Sql_Filters & "  , (select name from master1 where code in  (select v8 from master1 where code=tran2.mastercode1)) as subunit "
-            Sql_Filters = Sql_Filters & "   from tran2 where "
+            Sql_Filters = Sql_Filters & "   from tran2 where vchtype in (9,3) and trantype=1 and "
             If ReportFilters.Item(0) = "ONE" Then
                 ' The party matches by name or alias. Quotes are doubled so the name cannot break
                 ' the SQL literal.
@@ -266,9 +266,7 @@ Partial Public Class SaleAnalysRepModule
                 ElseIf ReportFilters.Item(0) = "SELECTED" Then
                     Sql_Filters = Sql_Filters & "  mastercode2 in (" & SysVars.TempSelectedMC & ") and "
                 End If
-                ' Only the detailed layout restricts to trantype 1. Summarized totals take every
-                ' trantype in the range.
-                Sql_Filters = Sql_Filters & "  trantype=1 "
+                Sql_Filters = Sql_Filters & "  vchtype in (9,3) and trantype=1 "
                 Sql_Filters = Sql_Filters & " and dated >= " & _CDT(CDate(ReportFilters.Item(3)), 0, False) & "  and dated <= " & _CDT(CDate(ReportFilters.Item(4)), 0, False) & "  "
                 Sql_Filters = Sql_Filters & "  group by mastercode1 ,v4"
                 RsTemp3 = ExeQry.RunSqlQueryReturn(Sql_Filters, 1)

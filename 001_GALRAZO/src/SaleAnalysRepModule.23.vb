@@ -248,7 +248,6 @@ Partial Public Class SaleAnalysRepModule
                 rs.MoveNext()
             End While
         ElseIf ReportFilters(8) = "Summarized" Then
-            ' Unlike the item-wise branch, this query filters on trantype only, not vchtype.
             qrystr = " select  sum(v145) as qty ,sum(v146) as altqty , sum(v147) as subqty , mastercode1 , sum(v19) as amt , sum(v6) as altprice , sum(v9) as subprice"
             qrystr = qrystr & ",(select name from master1 where code=tran2.mastercode1) as itemname "
             qrystr = qrystr & ",(select name from master1 where code=tran2.v4) as mainunit "
@@ -264,7 +263,7 @@ Partial Public Class SaleAnalysRepModule
             ElseIf ReportFilters(0) = "SELECTED" Then
                 qrystr = qrystr & "  mastercode2 in (" & TempSelectedMC & ") and "
             End If
-            qrystr = qrystr & "  trantype=1 "
+            qrystr = qrystr & "  vchtype in (9,3) and trantype=1 "
             qrystr = qrystr & "  and dated >= " & FromDate(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FromDate(CDate(ReportFilters(4)), 0, False) & "  "
             ' Grouping by item and main unit means one item can fill several rows, one per unit.
             qrystr = qrystr & "  group by mastercode1 ,v4"

@@ -10,6 +10,8 @@ Partial Public Class SalePurchaseModule
     ''' caller must clear it before a run, or the first row exits.
     ''' </summary>
     Public Sub loadPartyWiseSalesDetails(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const newdate As String = CompanyDateTypeAD
+        Dim tmpcnt As Long
 
         ' A second call while ReportReload is still True and Refresh is checked does not rebuild
         ' anything; it only raises the abort flag that the row loops check and hides the progress

@@ -6,6 +6,7 @@ Partial Public Class SalePurchaseModule
     ''' only raises the abort flags that the row loop checks.
     ''' </summary>
     Sub loadSale_Analysis_Party_Date_VchNo_Wise11(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportRowCounter As Long
 
         Dim CntCol As Double
         Dim cols As String

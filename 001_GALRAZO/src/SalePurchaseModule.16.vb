@@ -17,6 +17,8 @@ Partial Public Class SalePurchaseModule
                                ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, _
                                ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, _
                                ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const ToBS As String = CompanyDateTypeAD
+        Dim tmpcntr As Long
 
         Dim mm As Integer
         Dim ttmp() As String

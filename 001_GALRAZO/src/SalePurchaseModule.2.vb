@@ -11,6 +11,8 @@ Imports System.ComponentModel
 Partial Public Class SalePurchaseModule
 
     Public Sub LoadSale_Analysis_Item_Date_VchNo_Wise_old(ByRef LableHading As Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const CompDateIN As String = CompanyDateTypeAD
+        Dim cntr As Long
 
         ' A second request while the refresh box is checked and a load has already run only resets
         ' the flags and hides the progress bar. Nothing reloads until the caller clears

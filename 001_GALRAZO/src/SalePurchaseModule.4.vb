@@ -20,6 +20,7 @@ Partial Public Class SalePurchaseModule
     ''' column index and needs an entry for every column.
     ''' </summary>
     Public Sub loadSalesItemWiseStandardMonthly(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster As [String](), ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const Comp_CompanyDateType_BS As String = CompanyDateTypeAD
 
         ' The Nepali variant takes over only when the company uses BS dates and the country is
         ' Nepal. A BS company elsewhere is handled here, with BS column titles.

@@ -14,6 +14,8 @@ Partial Public Class SalePurchaseModule
     ''' flags.
     ''' </summary>
     Sub loadSalesItemWiseStandardMonthly1(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const CompanyDateType_NepaliDate As String = CompanyDateTypeAD
+        Dim ReportRowCounter As Long
         ' With Refresh ticked, a second call after a load only sets the abort flags and hides the
         ' bar, so the existing rows stay.
         If RefreshReport.Checked = True And ReportReload = True Then

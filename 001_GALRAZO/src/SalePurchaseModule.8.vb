@@ -8,6 +8,8 @@ Partial Public Class SalePurchaseModule
     ''' Throw_Total_Footer, which needs a slot for every totalled column.
     ''' </summary>
     Public Sub loadSalesPartyGroupWiseStandardDateRange(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const ADCode As String = CompanyDateTypeAD
+        Dim ReportRowNo As Long
         ' With refresh checked, a call made while ReportReload is already set stops the report
         ' (abort flag set, bar hidden) instead of rebuilding it. ReportReload is ByRef, so setting
         ' it below marks the report as loaded for the caller.

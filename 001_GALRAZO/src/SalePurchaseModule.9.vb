@@ -12,6 +12,7 @@ Partial Public Class SalePurchaseModule
     ''' call while it is True stops the load instead of starting one.
     ''' </summary>
     Public Sub loadSalesPartyGroupWiseStandardDateRange_69(ByRef LableHading As Windows.Forms.Label, ByRef PrgressBar As Windows.Forms.ProgressBar, ByRef MastList As Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Windows.Forms.Label, ByRef Lbl_Header3 As Windows.Forms.Label, ByRef Lbl_Header4 As Windows.Forms.Label, ByRef Lbl_Header5 As Windows.Forms.Label, ByRef Lbl_Footer1 As Windows.Forms.Label, ByRef Lbl_Footer2 As Windows.Forms.Label, ByRef Lbl_Footer3 As Windows.Forms.Label, ByRef Lbl_Footer4 As Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpcnt As Long
         ' With refresh checked and a load already under way, this call only stops it. It sets
         ' reportAbort, which the loops below check before each account and each result row.
         If RefreshReport.Checked = True And ReportReload = True Then

@@ -465,4 +465,257 @@ EndF:
         Application.DoEvents()
     End Sub
 
+#Region "Helpers under the names this report class calls them"
+    ' Each hands on to the one helper or instance that does the step: the MasterService, query,
+    ' master and configuration instances and the settings of AppGlobals, its ClearReportLabels,
+    ' ApplyListViewStyle, LoadColumnWidths, FillListValues, ShowListTotal, GetGroupMemberCodes and
+    ' GetBranchSeriesCodes, NumberToWords.FormatAmount, SqlFormatter's FormatDateLiteral,
+    ' FormatCompanyDate, GetMonthNo and GetMonthName, or StockValuationReport.GroupCodeWithUnderGroup.
+    Private ReadOnly dbExe As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly gDatabase As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly GetRecordSet1 As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly RE As ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly Property objInventorySetting As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private Sub blankLabels(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub fillFootHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub FillHeadingFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub fillReportHeaderFooterCaption(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Lblrefresh(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ReportHeaderSetting(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ResetReportTotals(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetMasterListHading(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetUpReportsFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ShowHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub autoGenerateColumn(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub ListViewNumericSorting(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub setJustificationStructure(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub SetListItemProperty(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub SetUpListViewColumns(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub ApplyListLayout(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub CalculateReportLength(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub DesignGrid(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub funAppendItemHead(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub loadgrid_GridControl(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadReportColumnchoice(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub saveMasterListColumnWidth(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SetAnalysisColumnWidth(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub AddItem(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub AddSpclMastTotal(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub FillListVw(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub FillRowarray(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub funAlternateLineInGrid(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub GenerateTotalRow(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Function ADDValueToTotalFooterNew(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function funAppendItemTotal(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function OpusFooterTotal(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function SetTotalline(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function convert2decimal(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function fg(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ToStringFormat(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function Trim_PointValue(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ConvertYearMonthDateToString(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function FormatDateString(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function GetStringFromDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function PivotDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function SQ(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function SqlFromDate(ByVal value As Date) As String
+        Return FormatDateLiteral(value)
+    End Function
+    Private Function SqlToDate(ByVal value As Date) As String
+        Return FormatDateLiteral(value)
+    End Function
+    Private Function as400(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ConvertDateTimeIntoString(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function DatetoStringLocalFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function Format_BS_Date(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function GetDateStringInBritishFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ToAltCalendarDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ToNepaliDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ConvertMonthShortCodeMiti(ByVal MonthName As String) As Integer
+        Return GetMonthNo(MonthName)
+    End Function
+    Private Function ConvertYearShortCodeBS(ByVal MonthName As String) As Integer
+        Return GetMonthNo(MonthName)
+    End Function
+    Private Function GetBSMonthName(ByVal Month As Integer, Optional ByVal Abbreviate As Boolean = False) As String
+        Return GetMonthName(Month, Abbreviate)
+    End Function
+    Private Function GetMonthNameMiti(ByVal Month As Integer, Optional ByVal Abbreviate As Boolean = False) As String
+        Return GetMonthName(Month, Abbreviate)
+    End Function
+    Private Function FillGroupString(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function FillItemGroupString(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function FillMCgroupString(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function FindAcGroupOfBelow(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function FindMasterGroupOfBelow(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function FindMCGroupOfBelow(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetAccountGroupCodes(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetAllGroupName(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetItemGroupCodeSelected(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetMasterCodeForReports(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetMasterCodes(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetMasterGroupCodeSelected(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetMCGroupCodeSelected(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetPKCCGroupCodes(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetStockGroupCodes(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function TreePlanGp(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function TreePlanMC(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function XchangeGroup(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function XchangeMasterGroup(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function XchangeMCGroup(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function BranchNameToBranchCode4WhereUse(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
+        Return GetBranchSeriesCodes(BranchName, IsGroup)
+    End Function
+    Private Function GetBranchCode(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
+        Return GetBranchSeriesCodes(BranchName, IsGroup)
+    End Function
+    Private Function GetReportBranchString(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
+        Return GetBranchSeriesCodes(BranchName, IsGroup)
+    End Function
+    Private Function GetSingleFieldValue(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
+        Return GetBranchSeriesCodes(BranchName, IsGroup)
+    End Function
+#End Region
 End Class

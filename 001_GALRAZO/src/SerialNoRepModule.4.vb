@@ -11,6 +11,7 @@ Partial Public Class SerialNoRepModule
                 ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Dim AppConfig As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
         Dim StockFlag As String
+        Dim tmpentercnt As Long
 
         ' A call made while auto-refresh is checked and the report is already loaded stops the
         ' run. It flags an abort and returns without reloading.

@@ -450,7 +450,7 @@ Partial Module StockValuationReport
             Result = Result & ";" & StockMovement(ItemCode, MCCodes, Nothing, Dated.AddDays(-1), 0, Amt) & ";" &
                 StockMovement(ItemCode, MCCodes, Dated, ClosingDate, 1, InAmt) & ";" & -StockMovement(ItemCode, MCCodes, Dated, ClosingDate, -1, OutAmt)
             OpnAmt = StockValue(ItemCode, MCCodes, Dated.AddDays(-1))
-            If WithAmount = "Y" Then Result = Result & ";" & OpnAmt & ";" & InAmt & ";" & -OutAmt
+            If WithAmount = "Y" Then Result = Result & ";" & OpnAmt & ";" & InAmt & ";" & Math.Abs(OutAmt)
         End If
         Return Result
     End Function

@@ -1,0 +1,277 @@
+Imports GALRAZO
+
+''' <summary>
+''' The transaction lists of ReportTransactionList (part J), run as a report window runs them, on
+''' VoucherFixture's company with June 2024 vouchers, plus, saved through InventryVoucherUDT: on
+''' 20-Jun-2024 one voucher of each kind the fixture has none of (quotations, gate passes, work
+''' order, indent, packing list, stock taking, job work, internal challans, job card, weighbridge,
+''' production, unassemble), each with Shirt 6 and Trouser 4 or as noted below; on 21-Jun-2024 an
+''' open (pending) voucher of each kind, Trouser 3, in the program's fixed series of open
+''' vouchers; on 10-Jul-2024 vouchers of series QC Main, whose settings ask for QC (SeriesConfig,
+''' which no screen of this project writes), Trouser 3 each, purchase P/QC marked checked
+''' (VchQCItems, written by the QC screen outside this project). The company record is inserted as
+''' PartE1Tests does. Dates show as the program's users see them (en-IN, dd-MM-yyyy).
+''' </summary>
+Public Class JListsCompany
+    Implements IDisposable
+    Public ReadOnly Co As MastersFixture.MastersCompany = VoucherFixture.NewCompanyWithVouchers()
+
+    Public Sub New()
+        DatabaseHandles.CompanyConnection.Execute("INSERT INTO CompanyInfo (Name, Country, State, FYBegin, BooksFrom, CurrSymbol, CurrFormat, DateType) VALUES ('Asha Traders', 'India', 'Delhi', #01-Apr-2024#, #01-Apr-2024#, 'Rs.', '##,##,##0.00', '')")
+        AppGlobals.LoadCompanySettings()
+        Dim Shirt As Long = Co.Code("Shirt"), Trouser As Long = Co.Code("Trouser"), Store As Long = Co.Code("Main Store")
+        Dim Ram As Long = Co.Code("Ram Traders"), Shyam As Long = Co.Code("Shyam and Sons"), Shop As Long = Co.Code("Shop")
+        Dim Two As Object() = {New Object() {Shirt, 6.0, 500.0}, New Object() {Trouser, 4.0, 900.0}}
+        Dim One As Object() = {New Object() {Trouser, 3.0, 850.0}}
+        For Each T As Object() In {New Object() {SALE_QUOTATION, "SQ/1", Ram}, New Object() {PURCHASE_QUOTATION, "PQ/1", Shyam}, New Object() {GATE_PASS_IN, "GPI/1", Shyam},
+                                   New Object() {GATE_PASS_OUT, "GPO/1", Ram}, New Object() {WORK_ORDER, "WO/1", Ram}, New Object() {PACKING_LIST, "PL/1", Ram},
+                                   New Object() {PSTK_VERIFICATION, "PS/1", 0L}, New Object() {Job_Card_No, "JC/1", Ram}, New Object() {Weigh_Bridge, "WB/1", Ram}}
+            Save(T(0), T(1), #6/20/2024#, T(2), Two)
+        Next
+        ' An in-house requisition from the consumed lines' centre; job work moving Trouser 3 out.
+        Save(INDENT, "IN/1", #6/20/2024#, 0, Two, 0, One, 37)
+        Save(JOB_WORK_TRANSFER, "JW/1", #6/20/2024#, Shyam, Two, 0, One)
+        ' Internal challans from Main Store to Shop (kept in the party field): issued for
+        ' consumption (issue mode 19), received against a stock transfer (receipt mode 46).
+        Save(INTERNAL_CHALLAN_OUT, "ICO/1", #6/20/2024#, Shop, Two, 0, Nothing, 0, 19)
+        Save(INTERNAL_CHALLAN_IN, "ICI/1", #6/20/2024#, Shop, Two, 0, Nothing, 46, 0, 46)
+        ' Production of Shirt 2 from Trouser 4 in Main Store, and the reverse unassembled.
+        Save(PRODUCTION, "PD/1", #6/20/2024#, Store, {New Object() {Shirt, 2.0, 1700.0}}, 0, {New Object() {Trouser, 4.0, 850.0}})
+        Save(UNASSEMBLE, "UA/1", #6/20/2024#, 0, {New Object() {Trouser, 4.0, 850.0}}, 0, {New Object() {Shirt, 2.0, 1700.0}})
+        For Each T As Object() In {New Object() {SALE_ORDER, "SO/O", Ram, 1289}, New Object() {PURCHASE_ORDER, "PO/O", Shyam, 1290}, New Object() {MATERIAL_ISSUE, "DN/O", Ram, 1291},
+                                   New Object() {MATERIAL_RECEIPT, "MR/O", Shyam, 1374}, New Object() {SALE_QUOTATION, "SQ/O", Ram, 1375}, New Object() {PURCHASE_QUOTATION, "PQ/O", Shyam, 1485},
+                                   New Object() {GATE_PASS_IN, "GPI/O", Shyam, 1486}, New Object() {GATE_PASS_OUT, "GPO/O", Ram, 1487}, New Object() {Job_Card_No, "JC/O", Ram, 1489}}
+            Save(T(0), T(1), #6/21/2024#, T(2), One, T(3))
+        Next
+        Save(INDENT, "IN/O", #6/21/2024#, 0, One, 1488, One, 37)
+        Save(INTERNAL_CHALLAN_OUT, "ICO/O", #6/21/2024#, Shop, One, 1491, Nothing, 0, 19)
+
+        Dim Series As New MasterConfig.udtMasterGeneral
+        Series.Name = "QC Main" : Series.PrintName = Series.Name : Series.MasterType = MasterConfig.eMasterType.Voucher_Type
+        Assert.Equal("Saved", Co.Config.SetGeneralMaster(Series, "Admin"))
+        Dim QC As Long = Co.Config.AfterSaveMasterCode
+        DatabaseHandles.Connection2.Execute("INSERT INTO SeriesConfig (Code, B87) VALUES (" & QC & ", -1)")
+        For Each T As Object() In {New Object() {PURCHASE, "P/QC", Shyam}, New Object() {MATERIAL_RECEIPT, "MR/QC", Shyam}, New Object() {STOCK_TRANSFER, "ST/QC", 0L}, New Object() {INTERNAL_CHALLAN_IN, "ICI/QC", Shop}}
+            Save(T(0), T(1), #7/10/2024#, T(2), One, QC)
+        Next
+        Save(STOCK_JOURNAL, "SJ/QC", #7/10/2024#, 0, One, QC, {New Object() {Shirt, 1.0, 500.0}})
+        Save(PRODUCTION, "PD/QC", #7/10/2024#, Store, One, QC, {New Object() {Shirt, 1.0, 500.0}})
+        DatabaseHandles.Connection2.Execute("INSERT INTO VchQCItems (SrNo, ItemCode, MCCode, Vchcode) VALUES (1, " & Trouser & ", " & Store & ", " & Co.Code("P/QC") & ")")
+    End Sub
+
+    ''' <summary>An inventory voucher of Main Store in series Series; RecType and the issue and receipt modes as given.</summary>
+    Private Sub Save(ByVal VchType As Integer, ByVal VchNo As String, ByVal Dated As Date, ByVal Party As Long, ByVal Items As Object(), Optional ByVal Series As Long = 0,
+                     Optional ByVal Consumed As Object() = Nothing, Optional ByVal RecType As Long = 0, Optional ByVal IssueMode As Long = 0, Optional ByVal ReceiptMode As Long = 0)
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, VchType, VchNo, Dated, Party, 0, Items, Nothing, 0, Consumed)
+        H.SeriesCode = Series : H.Rectype = RecType : H.MatIssRecType = IssueMode : H.RectypeAdjustID = ReceiptMode
+        Co.Code(VchNo) = New InventryVoucherUDT().SaveInvVoucher(H, VchType, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Co.Config.DeActivateAddOn()
+    End Sub
+End Class
+
+Public Class PartJTests
+    Implements IClassFixture(Of JListsCompany), IDisposable
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private Labels As Dictionary(Of String, Windows.Forms.Label)
+    Private Footer() As String
+
+    Public Sub New(ByVal Fixture As JListsCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    ''' <summary>
+    ''' Runs list Proc as a report window does: fresh labels, list, progress bar and footer, the
+    ''' filters of Spec ("index=value;..." over all "N"; "S" stands for all series, the dates
+    ''' From and To and the name columns 3 and 4, "O" for the open lists' dates and name columns
+    ''' 2 and 3), the report's ReportID, the items picked (codes), the stop flag cleared. Returns
+    ''' the filled list.
+    ''' </summary>
+    Private Function Run(ByVal Proc As String, ByVal ReportID As String, ByVal Spec As String, ByVal From As Date, ByVal [To] As Date,
+                         Optional ByVal Refresh As Boolean = False, Optional ByVal List As Windows.Forms.ListView = Nothing, Optional ByVal PickedItems As String = "") As Windows.Forms.ListView
+        ' Named rather than typed, so this file builds while part J's files are still out of the build.
+        Dim Reports As Type = GetType(AppGlobals).Assembly.GetType("GALRAZO.ReportTransactionList", True)
+        Dim M As Reflection.MethodInfo = Reports.GetMethod(Proc)
+        Dim RF As New ArrayList(Enumerable.Repeat(Of Object)("N", 30).ToArray())
+        For Each Part As String In Spec.Split(";"c)
+            If Part = "S" Then
+                RF(0) = "--All Series--" : RF(1) = From : RF(2) = [To] : RF(3) = "Name" : RF(4) = "Name"
+            ElseIf Part = "O" Then
+                RF(0) = From : RF(1) = [To] : RF(2) = "Name" : RF(3) = "Name"
+            ElseIf Part <> "" Then
+                RF(CInt(Part.Split("="c)(0))) = Part.Split("="c)(1)
+            End If
+        Next
+        If List Is Nothing Then List = New Windows.Forms.ListView
+        Dim Ps() As Reflection.ParameterInfo = M.GetParameters()
+        Dim Args(Ps.Length - 1) As Object
+        Labels = New Dictionary(Of String, Windows.Forms.Label)
+        For i As Integer = 0 To Ps.Length - 1
+            Select Case Ps(i).Name
+                Case "MastList" : Args(i) = List
+                Case "PrgressBar" : Args(i) = New Windows.Forms.ProgressBar
+                Case "ReportFilters" : Args(i) = RF
+                Case "Throw_Total_Footer" : Args(i) = New String(49) {}
+                Case "SelectedMaster" : Args(i) = New String() {}
+                Case "RefreshReport" : Args(i) = New Windows.Forms.CheckBox With {.Checked = Refresh}
+                Case "ReportReload" : Args(i) = Refresh
+                Case "ReportID" : Args(i) = ReportID
+                Case Else
+                    Labels(Ps(i).Name) = New Windows.Forms.Label With {.Text = "old"}
+                    Args(i) = Labels(Ps(i).Name)
+            End Select
+        Next
+        AppGlobals.TempSelectedItem = PickedItems : AppGlobals.TempSelectedAccount = "" : AppGlobals.TempSelectedMC = ""
+        AppGlobals.reportAbort = False
+        M.Invoke(Activator.CreateInstance(Reports), Args)
+        Footer = Args(Array.FindIndex(Ps, Function(P) P.Name = "Throw_Total_Footer"))
+        Return List
+    End Function
+
+    ''' <summary>A row's cells up to the list's last column, joined by "|".</summary>
+    Private Shared Function Row(ByVal List As Windows.Forms.ListView, ByVal Index As Integer) As String
+        Return String.Join("|", List.Items(Index).SubItems.Cast(Of Windows.Forms.ListViewItem.ListViewSubItem).Take(List.Columns.Count).Select(Function(S) S.Text))
+    End Function
+
+    ''' <summary>
+    ''' Each list, run over June 2024 (July for the QC lists), shows the lines of the fixture's
+    ''' vouchers of its kind: Rows are its rows joined by " / " (a row ending in "*" is matched by
+    ''' its start: columns the fixture's vouchers leave empty follow), Totals its footer totals
+    ''' as "column=total;..." ("*" where the fixture leaves them unknown), Heading its heading.
+    ''' </summary>
+    <Theory>
+    <InlineData("LoadWeighBridgeList", "", "S;5=Y;6=Y", "List of Weighing Bridge Vouchers", "20-06-2024|WB/1|Ram Traders||0.00| / 20-06-2024|WB/1|Ram Traders|Shirt|6.00|Pcs / 20-06-2024|WB/1|Ram Traders|Trouser|4.00|Pcs", "4=10.00")>
+    <InlineData("LoadUnassemble", "", "S", "List of Production Decompose Vouncher", "20-06-2024|UA/1|Main Store|Trouser|||4.00|Pcs / |||Shirt|2.00|Pcs||", "")>
+    <InlineData("loadInvReportList", "SalesList", "S;16=All;18=ITEM AMOUNT", "Sales List", "16-06-2024|S/1|Ram Traders|Shirt|5|Pcs / |||Trouser|2|Pcs", "4=7.00")>
+    <InlineData("loadInvReportList", "SaleOrderList", "S;16=All;18=ITEM AMOUNT", "Sale Order List", "20-06-2024|SO/1|Ram Traders|Shirt|20|Pcs / |||Trouser|10|Pcs / 21-06-2024|SO/O|Ram Traders|Trouser|3|Pcs", "4=33.00")>
+    <InlineData("loadInvReportList", "PurchReturnList", "S;16=All;18=ITEM AMOUNT", "Purchase Return List", "17-06-2024|PR/1|Shyam and Sons|Trouser|1|Pcs", "4=1.00")>
+    <InlineData("LoadInvReport_Rec_CrnoteList", "RecList", "S;5=All", "List of Receipt Vouchers", "21-06-2024|R/1|Cash|4,000.00|| / ||Ram Traders||4,000.00|", "3=4,000.00;4=4,000.00")>
+    <InlineData("LoadInvReport_Rec_CrnoteList", "DrNoteList", "S;5=All", "List of Debit Note", "23-06-2024|DR/1|Shyam and Sons|250.00| / ||Purchase|-250.00|", "3=0.00")>
+    <InlineData("loadIntChallanList", "IntChallanOutList", "S", "List of Internal Challan Issue Vouchers", "20-06-2024|ICO/1|Consumption|Main Store|Shop|Shirt|6| / |||Main Store|Shop|Trouser|4|", "6=10.00")>
+    <InlineData("loadIntChallanList", "IntChallanInList", "S", "List of Internal Challan Receipt Vouchers", "20-06-2024|ICI/1|Against Stock Transfer|Main Store|Shop|Shirt|6| / |||Main Store|Shop|Trouser|4|", "6=10.00")>
+    <InlineData("loadSaleOrderList", "", "S", "List of Sale Order Vouchers", "20-06-2024|SO/1|Ram Traders|Shirt|20|Pcs / |||Trouser|10|Pcs", "4=30.00")>
+    <InlineData("loadSaleOrderListOpen", "", "O", "List of Sale Order Vouchers Open", "21-06-2024|SO/O|Ram Traders|Trouser|3|Pcs", "4=3.00")>
+    <InlineData("loadMatIssueList", "", "S", "List of Delivery Note Vouchers", "18-06-2024|DN/1|Ram Traders|Shirt|2|Pcs / || |Trouser|1|Pcs", "4=3.00")>
+    <InlineData("loadMatIssueListOpen", "", "O", "List of Delivery Note Vouchers Open", "21-06-2024|DN/O|Ram Traders|Trouser|3|Pcs", "4=3.00")>
+    <InlineData("LoadSalesList", "", "S", "List of Sales Vouchers", "16-06-2024|S/1|Ram Traders|Shirt|5|Pcs / |||Trouser|2|Pcs", "4=7.00")>
+    <InlineData("LoadSalesReturn", "", "S", "List of Sales Return Vouchers", "17-06-2024|SR/1|Ram Traders|Shirt|1|Pcs", "4=1.00")>
+    <InlineData("loadPurchQuotationList", "", "S", "List of Purchase Quotation Vouchers", "20-06-2024|PQ/1|Shyam and Sons|Shirt|6|Pcs / |||Trouser|4|Pcs", "4=10.00")>
+    <InlineData("loadPurchQuotationListOpen", "", "O", "List of Purchase Quotation Vouchers Open", "21-06-2024|PQ/O|Shyam and Sons|Trouser|3|Pcs", "4=3.00")>
+    <InlineData("loadPurchOrderList", "", "S", "List of Purchase Order Vouchers", "20-06-2024|PO/1|Shyam and Sons|Shirt|20|Pcs / |||Trouser|10|Pcs", "4=30.00")>
+    <InlineData("loadPurchOrderListOpen", "", "O", "List of Purchase Order Vouchers Open", "21-06-2024|PO/O|Shyam and Sons|Trouser|3|Pcs", "4=3.00")>
+    <InlineData("LoadGatePassOutList", "", "S", "List of Gate Pass Out Vouchers", "20-06-2024|GPO/1|Ram Traders|Shirt / |||Trouser", "")>
+    <InlineData("LoadGatePassOutListOpen", "", "O", "List of Gate Pass Out Vouchers Open", "21-06-2024|GPO/O|Ram Traders|*", "4=3.00")>
+    <InlineData("LoadGatePassInList", "", "S", "List of Gate Pass In Vouchers", "20-06-2024|GPI/1|Shyam and Sons|Shirt / |||Trouser", "")>
+    <InlineData("LoadGatePassInListOpen", "", "O", "List of Gate Pass In Vouchers Open", "21-06-2024|GPI/O|Shyam and Sons|*", "4=3.00")>
+    <InlineData("loadMatRetList", "", "S", "List of Material Receipt Vouchers", "18-06-2024|MR/1|Shyam and Sons|Shirt|3|Pcs / |||Trouser|3|Pcs", "4=6.00")>
+    <InlineData("loadMatRetListOpen", "", "O", "List of Material Receipt Vouchers Open", "21-06-2024|MR/O|Shyam and Sons|Trouser|3|Pcs", "4=3.00")>
+    <InlineData("loadJobWrkTranList", "", "S", "List of Job Work Transfer Vouchers", "20-06-2024|JW/1|Main Store|Main Store|Shirt|6| / ||||||", "5=6.00")>
+    <InlineData("LoadPurchaseList", "", "S", "List of Purchase Vouchers", "15-06-2024|P/1|Shyam and Sons|Shirt|20|Pcs / |||Trouser|10|Pcs", "4=30.00")>
+    <InlineData("loadPurchaseReturn", "", "S", "List of Purchase Return Vouchers", "17-06-2024|PR/1|Shyam and Sons|Trouser|1|Pcs", "4=1.00")>
+    <InlineData("loadRecList", "", "S;5=All", "List of Receipt Vouchers", "21-06-2024|R/1|Cash|4,000.00|| / ||Ram Traders||4,000.00|", "3=4,000.00;4=4,000.00")>
+    <InlineData("loadPayList", "", "S;5=All", "List of Payment Voucher", "21-06-2024|PY/1|Shyam and Sons|5,000.00|| / ||Bank||5,000.00|", "3=5,000.00;4=5,000.00")>
+    <InlineData("loadJournalList", "", "S;5=All", "List of Journal Vouchers", "22-06-2024|J/1|Purchase|300.00| | / ||Cash| |200.00| / ||Bank| |100.00|", "3=300.00;4=300.00")>
+    <InlineData("loadContralList", "", "S", "List of Contra Vouchers", "22-06-2024|C/1|Bank|1,000.00| | / ||Cash| |1,000.00|", "3=1,000.00;4=1,000.00")>
+    <InlineData("loadDebitNoteList", "", "S;5=All", "List of Debit Note", "23-06-2024|DR/1|Shyam and Sons|250.00|", "3=250.00")>
+    <InlineData("loadCreditNoteList", "", "S;5=All", "List of Credit Note", "23-06-2024|CR/1|Sales|-150.00|", "3=-150.00")>
+    <InlineData("loadStkTransList", "", "S", "List of Stock Transfer Vouchers", "19-06-2024|ST/1|Main Store|Shop|Shirt|4| / ||Main Store|Shop|Trouser|2|", "5=6.00")>
+    <InlineData("loadStkJournalList", "", "S", "List of Stock Journal Vouchers", "19-06-2024|SJ/1|Shirt|Pcs|1| / ||Trouser|Pcs||2", "4=1.00;5=2.00")>
+    <InlineData("loadBlendProdList", "", "O", "List of Blend Production Vouchers", "19-06-2024|SJ/1|Shirt|Pcs|1| / ||Trouser|Pcs||2", "4=1.00;5=2.00")>
+    <InlineData("LoadProductionList", "", "S", "List of Production Vouchers", "20-06-2024|PD/1|Generated|Main Store|Shirt|2.00|Pcs|| / ||||Trouser|||4.00|Pcs", "5=2.00;7=4.00")>
+    <InlineData("LoadProductionList1", "", "S", "List of Production Vouchers", "20-06-2024|PD/1|Generated MC|Main Store|Shirt|2|Pcs / 20-06-2024|PD/1|Consumed MC|Main Store|Trouser|4|Pcs", "5=6.00")>
+    <InlineData("LoadPStkVerificationList", "", "S", "List of Physical Stock Taking", "20-06-2024|PS/1|Main Store|Item", "")>
+    <InlineData("loadIndentList", "", "S", "List of Indent Vouchers", "20-06-2024|IN/1|Main Store|Main Store|Shirt|6| / ||||Trouser|4|", "5=10.00")>
+    <InlineData("loadIndentList_Old", "", "S", "List of Indent Vouchers", "20-06-2024|IN/1|Main Store|Main Store|Shirt|6| / ||||Trouser|4|", "5=10.00")>
+    <InlineData("loadIndentListOpen", "", "O", "List of Indent Vouchers Open", "21-06-2024|IN/O|Main Store|Main Store|Trouser|3|", "5=3.00")>
+    <InlineData("LoadJobCardCreationList", "", "S;3=All", "Job Card No List", "20-06-2024|JC/1|*", "*")>
+    <InlineData("LoadJobCardCreationListOpen", "", "O", "Job Card No List Open", "21-06-2024|JC/O|*", "")>
+    <InlineData("loadIntChallanOutList", "", "S", "List of Internal Challan Out Vouchers", "20-06-2024|ICO/1|Consumption|Main Store|Shop|Shirt|6| / |||Main Store|Shop|Trouser|4|", "6=10.00")>
+    <InlineData("loadIntChallanOutListOpen", "", "O", "List of Internal Challan Out Vouchers Open", "21-06-2024|ICO/O|Consumption|Main Store|Shop|Trouser|3|", "6=3.00")>
+    <InlineData("loadIntChallanInList", "", "S", "List of Internal Challan In Vouchers", "20-06-2024|ICI/1|Stock Transfer|Main Store|Shop|Shirt|6| / |||Main Store|Shop|Trouser|4|", "6=10.00")>
+    <InlineData("loadSaleQuotationList", "", "S", "List of Sale Quotation Vouchers", "20-06-2024|SQ/1|Ram Traders|Shirt|6|Pcs / |||Trouser|4|Pcs", "4=10.00")>
+    <InlineData("loadSaleQuotationListOpen", "", "O", "List of Sale Quotation Vouchers Open", "21-06-2024|SQ/O|Ram Traders|Trouser|3|Pcs", "4=3.00")>
+    <InlineData("LoadListOfVch", "", "S;5=Sales", "Sales List", "16-06-2024|S/1|Ram Traders|Shirt|5|Pcs / |||Trouser|2|Pcs", "4=7.00")>
+    <InlineData("LoadListOfVch", "", "S;5=Sale Order", "Sale Order List", "20-06-2024|SO/1|Ram Traders|Shirt|20|Pcs / |||Trouser|10|Pcs / 21-06-2024|SO/O|Ram Traders|Trouser|3|Pcs", "4=33.00")>
+    <InlineData("PaymentAdvice", "paymentreport", "S;5=All", "List of Payment Voucher", "21-06-2024|PY/1|Shyam and Sons|5,000.00|| / ||Bank||5,000.00|", "3=5,000.00;4=5,000.00")>
+    <InlineData("loadQCMatRetList", "", "S;Q", "List of Material Receipt for QC", "10-07-2024|QC Main|MR/QC|Shyam and Sons|Pending", "")>
+    <InlineData("LoadQCPurchaseList", "", "S;Q", "List of Purchase for QC", "10-07-2024|QC Main|P/QC|Shyam and Sons|Done", "")>
+    <InlineData("LoadQCPurchaseList", "", "S;Q;6=Y", "List of Purchase for QC", "10-07-2024|QC Main|P/QC|Shyam and Sons|Trouser|3|Pcs|Done", "5=3.00")>
+    <InlineData("LoadQCICRList", "", "S;Q;6=Y", "List of Internal Challan Receipt for QC", "10-07-2024|QC Main|ICI/QC|Main Store|Trouser|3|Pcs|Pending", "5=3.00")>
+    <InlineData("loadQCStkTransList", "", "S;Q", "List of Stock Transfer for QC", "10-07-2024|QC Main|ST/QC|Main Store|Pending", "")>
+    <InlineData("loadQCStkJournalList", "", "S;Q;6=Y", "List of Stock Journal for QC", "10-07-2024|QC Main|SJ/QC||Trouser|3|Pcs|Pending", "5=3.00")>
+    <InlineData("LoadQCProductionList", "", "S;Q", "List of Production for QC", "10-07-2024|QC Main|PD/QC|Generated MC|Trouser|Main Store|Pending / |||Consumed MC|Shirt|Main Store|Pending", "")>
+    Public Sub ListShowsTheLinesOfItsVouchers(ByVal Proc As String, ByVal ReportID As String, ByVal Spec As String, ByVal Heading As String, ByVal Rows As String, ByVal Totals As String)
+        Dim QC As Boolean = Spec.Contains("Q")
+        Dim List As Windows.Forms.ListView = Run(Proc, ReportID, Spec.Replace(";Q", ""), If(QC, #7/1/2024#, #6/1/2024#), If(QC, #7/31/2024#, #6/30/2024#))
+        Assert.Equal(Heading, Labels("LableHading").Text)
+        Dim Expected() As String = Rows.Split(New String() {" / "}, StringSplitOptions.None)
+        Assert.Equal(Expected.Length, List.Items.Count)
+        For i As Integer = 0 To Expected.Length - 1
+            If Expected(i).EndsWith("*") Then
+                Assert.StartsWith(Expected(i).TrimEnd("*"c), Row(List, i))
+            Else
+                Assert.Equal(Expected(i), Row(List, i))
+            End If
+        Next
+        Dim Shown As String = String.Join(";", Footer.Select(Function(T, i) If(T = "", "", i & "=" & T)).Where(Function(T) T <> ""))
+        If Totals <> "*" Then Assert.Equal(Totals, Shown)
+    End Sub
+
+    ''' <summary>
+    ''' Over May 2024, when no voucher was made, each kind of list shows its columns and no row,
+    ''' heads itself with the range asked for and leaves its totals blank.
+    ''' </summary>
+    <Theory>
+    <InlineData("LoadWeighBridgeList", "", "S;5=Y;6=Y")>
+    <InlineData("loadInvReportList", "SalesList", "S;16=All;18=ITEM AMOUNT")>
+    <InlineData("LoadInvReport_Rec_CrnoteList", "RecList", "S;5=All")>
+    <InlineData("LoadSalesList", "", "S")>
+    <InlineData("loadSaleOrderListOpen", "", "O")>
+    <InlineData("loadRecList", "", "S;5=All")>
+    <InlineData("loadStkTransList", "", "S")>
+    <InlineData("LoadProductionList", "", "S")>
+    <InlineData("loadMatRetListOpen", "", "O")>
+    <InlineData("LoadQCPurchaseList", "", "S")>
+    Public Sub ListOfAMonthWithoutVouchersIsEmpty(ByVal Proc As String, ByVal ReportID As String, ByVal Spec As String)
+        Dim List As Windows.Forms.ListView = Run(Proc, ReportID, Spec, #5/1/2024#, #5/31/2024#)
+        Assert.True(List.Columns.Count > 0)
+        Assert.Empty(List.Items)
+        Assert.Equal("From : 01-05-2024 To : 31-05-2024", Labels("Lbl_Header5").Text)
+        Assert.All(Footer, Sub(T) Assert.True(T = "" OrElse T Is Nothing))
+    End Sub
+
+    ''' <summary>The register of a voucher kind keeps to the items picked for it.</summary>
+    <Fact>
+    Public Sub RegisterKeepsToThePickedItems()
+        Dim List As Windows.Forms.ListView = Run("loadInvReportList", "SalesList", "S;16=All;18=ITEM AMOUNT", #6/1/2024#, #6/30/2024#, False, Nothing, CStr(Co.Code("Trouser")))
+        Assert.Equal(1, List.Items.Count)
+        Assert.Equal("16-06-2024|S/1|Ram Traders|Trouser|2|Pcs", Row(List, 0))
+        Assert.Equal("2.00", Footer(4))
+    End Sub
+
+    ''' <summary>
+    ''' A list run again with the refresh box ticked while a load is on only stops that load: the
+    ''' rows already shown stay. The unassembled list's window only clears its list.
+    ''' </summary>
+    <Fact>
+    Public Sub RefreshWhileLoadingStopsTheLoad()
+        Dim List As Windows.Forms.ListView = Run("LoadSalesList", "", "S", #6/1/2024#, #6/30/2024#)
+        Assert.Equal(2, List.Items.Count)
+        Run("LoadSalesList", "", "S", #5/1/2024#, #5/31/2024#, True, List)
+        Assert.True(AppGlobals.reportAbort)
+        Assert.Equal(2, List.Items.Count)
+
+        Run("LoadUnassembleList", "", "S", #6/1/2024#, #6/30/2024#, False, List)
+        Assert.Empty(List.Items)
+        Assert.Empty(List.Columns)
+    End Sub
+End Class
