@@ -108,7 +108,8 @@ Namespace ADODB
                     Dim iso As String = If(j > i, IsoDate(sql.Substring(i + 1, j - i - 1)), Nothing)
                     If iso Is Nothing AndAlso j > i Then
                         Dim d As DateTime
-                        If DateTime.TryParse(sql.Substring(i + 1, j - i - 1), Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, d) Then iso = d.ToString("yyyy-MM-dd HH:mm:ss")
+                        If DateTime.TryParse(sql.Substring(i + 1, j - i - 1), Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, d) _
+                            OrElse DateTime.TryParse(sql.Substring(i + 1, j - i - 1), Globalization.CultureInfo.CurrentCulture, Globalization.DateTimeStyles.None, d) Then iso = d.ToString("yyyy-MM-dd HH:mm:ss")
                     End If
                     If iso Is Nothing Then
                         sb.Append(c) : i += 1
@@ -189,6 +190,8 @@ Namespace ADODB
                 p = Regex.Replace(p, "\bTrue\b", "-1", RegexOptions.IgnoreCase)
                 p = Regex.Replace(p, "\bFalse\b", "0", RegexOptions.IgnoreCase)
                 p = Regex.Replace(p, "\bDISTINCTROW\b", "DISTINCT", RegexOptions.IgnoreCase)
+                ' Jet reads 29and as 29 and; SQLite needs the space.
+                p = Regex.Replace(p, "(?<![\w.])(\d+(?:\.\d+)?)(and|or)\b", "$1 $2", RegexOptions.IgnoreCase)
                 p = Regex.Replace(p, "\bCOUNTER\b", "INTEGER PRIMARY KEY AUTOINCREMENT", RegexOptions.IgnoreCase)
                 If ddl Then
                     ' column types: Jet's MEMO and String hold text (SQLite would give them numeric

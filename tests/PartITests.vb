@@ -64,6 +64,57 @@ Public Module PartIFixture
         For Each Name As String In {"Ram Traders", "Shyam and Sons", "Gopal Suppliers", "Hari Stores"}
             DatabaseHandles.Connection2.Execute("INSERT INTO Master2 (Code, MasterType, V12) VALUES (" & Co.Code(Name) & ", 2, " & If(Name = "Gopal Suppliers", 1, 0) & ")")
         Next
+
+        ' Contra 1001 (27-Jun, 30 from Bank to Cash), numbered in figures.
+        VoucherFixture.SaveAcc(Co, CONTRA, "1001", #6/27/2024#, {New Object() {Co.Code("Cash"), -30.0}, New Object() {Co.Code("Bank"), 30.0}}, Nothing)
+
+        ' The audit trail, the user log and the blocked masters, which the program's screens write
+        ' and nothing here does: Hari Stores added, S/2 added then modified, two log entries of
+        ' Admin, and Gopal Suppliers blocked for payments.
+        For Each C As String In {"1, 2, " & Hari & ", '', 1, NULL, '05-06-2024 10:15', #05-Jun-2024#", "2, 9, " & Co.Code("S/2") & ", 'S/2', 1, #05-Jun-2024#, '05-06-2024 10:20', #05-Jun-2024#",
+                                 "2, 9, " & Co.Code("S/2") & ", 'S/2', 2, #05-Jun-2024#, '07-06-2024 16:40', #07-Jun-2024#"}
+            DatabaseHandles.Connection2.Execute("INSERT INTO CheckList (Type, TranMastType, Vchcode, Vchno, Method, VchDate, EntryDate, EntryDate1, UserName, ComputerName, VchAmount) VALUES (" & C & ", 'Admin', 'DESK-1', 1680)")
+        Next
+        For Each L As String In {"#10-Jun-2024#, '10:05', 'DESK-1', 'Login', 'Company Opened'", "#12-Jun-2024#, '18:30', 'DESK-1', 'Report', 'Bills Payable'"}
+            DatabaseHandles.Connection2.Execute("INSERT INTO UserLog (UserName, Dated, C1, C2, C3, C4) VALUES ('Admin', " & L & ")")
+        Next
+        DatabaseHandles.Connection2.Execute("INSERT INTO MasterHelp (Mastercode, Mastertype, BlockMaster, BlockNotes, BlockVchType) VALUES (" & Gopal & ", 2, -1, 'Bills in dispute', '19')")
+
+        ' Gate passes in, series Gate Pass: GP/1 (8-Jun, 5 Trouser) and GP/4 (12-Jun, 3), with
+        ' GP/2 numbered twice (9 and 11-Jun) and one left without a number (13-Jun, for the voucher
+        ' number reports). An indent IN/1 (7-Jun, 10 Shirt) and weighment WB/1 (9-Jun, 500 Trouser).
+        Dim Series As New MasterConfig.udtMasterGeneral
+        Series.Name = "Gate Pass" : Series.PrintName = Series.Name : Series.MasterType = MasterConfig.eMasterType.Voucher_Type
+        Save(Co, Series.Name, Co.Config.SetGeneralMaster(Series, "Admin"))
+        Dim Trouser As Long = Co.Code("Trouser"), Shirt As Long = Co.Code("Shirt"), Store As Long = Co.Code("Main Store")
+        For Each G As Object() In {New Object() {"GP/1", #6/8/2024#, 5.0}, New Object() {"GP/2", #6/9/2024#, 2.0}, New Object() {"GP/2", #6/11/2024#, 1.0},
+                                   New Object() {"GP/4", #6/12/2024#, 3.0}, New Object() {"", #6/13/2024#, 1.0}}
+            Dim GP As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, GATE_PASS_IN, G(0), G(1), Gopal, 0, {New Object() {Trouser, G(2), 500.0}}, Nothing)
+            GP.SeriesCode = Co.Code("Gate Pass")
+            Co.Code(G(0) & "@" & Format(G(1), "dd")) = New InventryVoucherUDT().SaveInvVoucher(GP, GATE_PASS_IN, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        Next
+        Co.Code("IN/1") = VoucherFixture.SaveInv(Co, INDENT, "IN/1", #6/7/2024#, 0, 0, {New Object() {Shirt, 10.0, 450.0}}, Nothing)
+        Co.Code("WB/1") = VoucherFixture.SaveInv(Co, Weigh_Bridge, "WB/1", #6/9/2024#, Gopal, 0, {New Object() {Trouser, 500.0, 2.0}}, Nothing)
+
+        ' Their references, which the gate pass, indent and weighment screens keep outside this
+        ' project: GP/1 partly cleared by P/2 (2 of 5), GP/4 open; IN/1 partly cleared by MR/1 (3
+        ' of 10); WB/1 open.
+        Dim GP1 As Long = Co.Code("GP/1@08"), GP4 As Long = Co.Code("GP/4@12"), P2Code As Long = Co.Code("P/2")
+        For Each R As String In {GP1 & ", 1, 'GP/1', 'GP/1', 28, 1, " & Gopal & ", " & Store & ", #08-Jun-2024#, 'Trouser 5 Pcs'",
+                                 P2Code & ", 1, 'GP/1', 'P/2', 2, 2, " & Gopal & ", " & Store & ", #10-Jun-2024#, ''",
+                                 GP4 & ", 2, 'GP/4', 'GP/4', 28, 1, " & Gopal & ", " & Store & ", #12-Jun-2024#, 'Trouser 3 Pcs'"}
+            DatabaseHandles.Connection2.Execute("INSERT INTO VchGatePassRef (Vchcode, RefCode, RefNo, VchNo, VchType, Method, PartyCode, MCCode, Dated, ItemDesc) VALUES (" & R & ")")
+        Next
+        For Each R As String In {"1, 14, 1, " & GP1 & ", 'GP/1', 28, " & Gopal & ", " & Trouser & ", #08-Jun-2024#, 'GP/1', 5, 2500",
+                                 "1, 14, 2, " & P2Code & ", 'P/2', 2, " & Gopal & ", " & Trouser & ", #10-Jun-2024#, 'GP/1', -2, -1000",
+                                 "2, 14, 1, " & GP4 & ", 'GP/4', 28, " & Gopal & ", " & Trouser & ", #12-Jun-2024#, 'GP/4', 3, 1500"}
+            DatabaseHandles.Connection2.Execute("INSERT INTO VchItemRef_GatePass (RefCode, RecType, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, Dated, RefNo, MainQty, Amount, MCCode) VALUES (" & R & ", " & Store & ")")
+        Next
+        For Each R As String In {"1, 39, 1, " & Co.Code("IN/1") & ", 'IN/1', 31, " & Shirt & ", #07-Jun-2024#, #17-Jun-2024#, 'IN/1', 10, 4500",
+                                 "1, 39, 2, " & Co.Code("MR/1") & ", 'MR/1', 4, " & Shirt & ", #18-Jun-2024#, #18-Jun-2024#, 'IN/1', -3, -1350"}
+            DatabaseHandles.Connection2.Execute("INSERT INTO VchItemRef (RefCode, RecType, Method, VchCode, VchNo, VchType, ItemCode, Dated, DueDate, RefNo, MainQty, Amount, MCCode, PartyCode) VALUES (" & R & ", " & Store & ", " & Co.Code("Shop") & ")")
+        Next
+        DatabaseHandles.Connection2.Execute("INSERT INTO VchWeighBridgeRef (RefCode, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, Dated, RefNo, MainQty) VALUES (1, 1, " & Co.Code("WB/1") & ", 'WB/1', 43, " & Gopal & ", " & Trouser & ", #09-Jun-2024#, 'WB/1', 500)")
         Return Co
     End Function
 

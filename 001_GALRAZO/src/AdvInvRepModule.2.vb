@@ -1,6 +1,7 @@
 Partial Public Class AdvInvRepModule
 
     Public Sub LoadQualityCheckStatus(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpentercnt As Long
         ' A second call while the Refresh box is ticked and a reload is already flagged does not
         ' rebuild the list. It sets both flags, hides the bar and jumps straight to the exit
         ' block. The first call only flags the reload and builds normally.

@@ -1298,4 +1298,5 @@ Public Module AppGlobals
             Return ActiveModel
         End Get
     End Property
+    Public Const Comp_CompDateType_AD As String = CompanyDateTypeAD
 End Module

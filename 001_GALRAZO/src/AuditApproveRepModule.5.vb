@@ -7,6 +7,7 @@ Partial Public Class AuditApproveRepModule
     ''' with "ONE".
     ''' </summary>
     Public Sub loadMasterApproval6(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpentercnt As Long
         ' If refresh is checked and a report has already loaded, this call stops the running load
         ' by raising the abort flag instead of loading again.
         If RefreshReport.Checked = True And ReportReload = True Then

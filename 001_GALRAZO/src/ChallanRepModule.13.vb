@@ -442,14 +442,14 @@ Partial Public Class ChallanRepModule
                 If Len(Trim(Throw_Total_Footer(Cnt))) = 0 Then
                     Throw_Total_Footer(Cnt) = 0
                 End If
-                Throw_Total_Footer(Cnt) = CurrencyDecimals(CDbl(Throw_Total_Footer(Cnt)) + CDbl(RsTmp.Fields("Pending1").Value), CompConfig.CurrencyDecimalPlace)
+                Throw_Total_Footer(Cnt) = CurrencyDecimals(CDbl(Throw_Total_Footer(Cnt)) + CDbl(RsTmp.Fields("Pending1").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                 Cnt = Cnt + 1
                 If Alter_Unit = True Then
                     Tmpstr(Cnt) = GetQtyDeci(RsTmp.Fields("Alt_Pending1").Value, InvConfig.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(Cnt))) = 0 Then
                         Throw_Total_Footer(Cnt) = 0
                     End If
-                    Throw_Total_Footer(Cnt) = CurrencyDecimals(CDbl(Throw_Total_Footer(Cnt)) + CDbl(RsTmp.Fields("Alt_Pending1").Value), CompConfig.CurrencyDecimalPlace)
+                    Throw_Total_Footer(Cnt) = CurrencyDecimals(CDbl(Throw_Total_Footer(Cnt)) + CDbl(RsTmp.Fields("Alt_Pending1").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                     Cnt = Cnt + 1
                 End If
                 If Sub_Unit = True Then
@@ -457,7 +457,7 @@ Partial Public Class ChallanRepModule
                     If Len(Trim(Throw_Total_Footer(Cnt))) = 0 Then
                         Throw_Total_Footer(Cnt) = 0
                     End If
-                    Throw_Total_Footer(Cnt) = CurrencyDecimals(CDbl(Throw_Total_Footer(Cnt)) + CDbl(RsTmp.Fields("Sub_Pending1").Value), CompConfig.CurrencyDecimalPlace)
+                    Throw_Total_Footer(Cnt) = CurrencyDecimals(CDbl(Throw_Total_Footer(Cnt)) + CDbl(RsTmp.Fields("Sub_Pending1").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                     Cnt = Cnt + 1
                 End If
             Else
@@ -465,7 +465,7 @@ Partial Public Class ChallanRepModule
                 If Len(Trim(Throw_Total_Footer(Cnt))) = 0 Then
                     Throw_Total_Footer(Cnt) = 0
                 End If
-                Throw_Total_Footer(Cnt) = CurrencyDecimals(CDbl(Throw_Total_Footer(Cnt)) + CDbl(RsTmp.Fields("Pending1").Value), CompConfig.CurrencyDecimalPlace)
+                Throw_Total_Footer(Cnt) = CurrencyDecimals(CDbl(Throw_Total_Footer(Cnt)) + CDbl(RsTmp.Fields("Pending1").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                 Cnt = Cnt + 1
             End If
 
@@ -488,13 +488,13 @@ Partial Public Class ChallanRepModule
                 If ReportFilters(8) = "Y" Then
                     ' The displayed price is the grouped per-line price. Only the amount is summed
                     ' and totalled.
-                    Tmpstr(Cnt) = CurrencyDecimals(RsTmp.Fields("price").Value, CompConfig.CurrencyDecimalPlace)
+                    Tmpstr(Cnt) = CurrencyDecimals(RsTmp.Fields("price").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     Cnt = Cnt + 1
-                    Tmpstr(Cnt) = CurrencyDecimals(RsTmp.Fields("Amountt1").Value, CompConfig.CurrencyDecimalPlace)
+                    Tmpstr(Cnt) = CurrencyDecimals(RsTmp.Fields("Amountt1").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(Cnt))) = 0 Then
                         Throw_Total_Footer(Cnt) = 0
                     End If
-                    Throw_Total_Footer(Cnt) = CurrencyDecimals(CDbl(Throw_Total_Footer(Cnt)) + CDbl(RsTmp.Fields("Amountt1").Value), CompConfig.CurrencyDecimalPlace)
+                    Throw_Total_Footer(Cnt) = CurrencyDecimals(CDbl(Throw_Total_Footer(Cnt)) + CDbl(RsTmp.Fields("Amountt1").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                     Cnt = Cnt + 1
                 End If
             End If

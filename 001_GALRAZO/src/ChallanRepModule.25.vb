@@ -130,7 +130,7 @@ Partial Public Class ChallanRepModule
             End If
             ' The issue and adjustment rows test the same flag, so the process cell lines up with
             ' this column.
-            If Comp.EnableProcessManagement = True Then MastList.Columns.Add("Process", 240, HorizontalAlignment.Left)
+            If InventorySettings.EnableProcessManagement = True Then MastList.Columns.Add("Process", 240, HorizontalAlignment.Left)
             ' Filter 18 adds the adjustment section. When filter 17 is also Y, that section
             ' carries its own price and amount.
             If ReportFilters.Item(18) = "Y" Then
@@ -706,7 +706,7 @@ Partial Public Class ChallanRepModule
                             Throw_Total_Footer(m) = GetRound(CDbl(Throw_Total_Footer(m)) + CDbl(MActRate), 2)
                             m = m + 1
                         End If
-                        If Comp.EnableProcessManagement = True Then
+                        If InventorySettings.EnableProcessManagement = True Then
                             If Not IsDBNull(GridRs.Fields("Processname").Value) Then MastString1(m) = GridRs.Fields("Processname").Value
                             m = m + 1
                         End If
@@ -901,7 +901,7 @@ Partial Public Class ChallanRepModule
                                     MastString1(m) = ""
                                     m = m + 1
                                 End If
-                                If Comp.EnableProcessManagement = True Then
+                                If InventorySettings.EnableProcessManagement = True Then
                                     MastString1(m) = ""
                                     m = m + 1
                                 End If

@@ -1516,14 +1516,12 @@ Partial Public Class CreateCompDB
         Database.Connection2.Execute("CREATE TABLE FavourtMenu ([NodeKey] varchar(150) DEFAULT '',[NodeType] varchar(150) DEFAULT '',[Menuinfo] varchar(150) DEFAULT '',[MenuCaption] varchar(150) DEFAULT ''  )")
 
         strSqlQuery = "CREATE TABLE Tran2 ([SeriesCode] float DEFAULT 0,[Dated] DateTime,[StkUpdateDated] DateTime,[ClrVch] Bit DEFAULT 0, [ClrDated] DateTime,[VchType] float DEFAULT 0,[vchcode] float DEFAULT 0,[TranType] float DEFAULT 0,[SrNo] float DEFAULT 0,[VchNo] varchar(20) DEFAULT '',[Mastercode1] float DEFAULT 0,[Mastercode2] float DEFAULT 0,Narration1 varchar(80) DEFAULT '' "
-        ' Tran2 has 13 fixed columns, 136 V columns, T1–T50 and the 9 columns appended below, for
-        ' 208 columns in all.
-        For i As Integer = 1 To 28 Step 1
+        ' Tran2 has 13 fixed columns, V1–V170, T1–T50 and the 9 columns appended below, for
+        ' 242 columns in all.
+        For i As Integer = 1 To 42 Step 1
             strSqlQuery += " ,[V" & i & "] FLOAT DEFAULT 0 "
         Next
-        ' Tran2 has only V1–V28, V43–V108 and V129–V170, which is 28 + 66 + 42 = 136 V columns.
-        ' V29–V42 and V109–V128 do not exist, so a query naming them fails.
-        For i As Integer = 43 To 108 Step 1
+        For i As Integer = 43 To 128 Step 1
             strSqlQuery += " ,[V" & i & "] FLOAT DEFAULT 0 "
         Next
         For i As Integer = 129 To 170 Step 1

@@ -37,7 +37,7 @@ Partial Public Class JobWorkRepModule
                 MastList.Columns.Add("Price", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Amount", 100, HorizontalAlignment.Right)
             End If
-            If CompanyOptions.EnableProcessManagement = True Then
+            If InventorySettings.EnableProcessManagement = True Then
                 MastList.Columns.Add("Process", 330, HorizontalAlignment.Left)
             End If
             If ReportFilters(11) = "Y" Then    'Adj Detail
@@ -270,7 +270,7 @@ Partial Public Class JobWorkRepModule
                         tmpdsplvarq = tmpdsplvarq + 1
                     End If
 
-                    If CompanyOptions.EnableProcessManagement = True Then
+                    If InventorySettings.EnableProcessManagement = True Then
                         If IsDBNull(MasterJW("Processname").Value) = False Then
                             array(tmpdsplvarq) = MasterJW("Processname").Value
                         End If
@@ -306,7 +306,7 @@ Partial Public Class JobWorkRepModule
                                 array(tmpdsplvarq) = "" : tmpdsplvarq = tmpdsplvarq + 1
                                 array(tmpdsplvarq) = "" : tmpdsplvarq = tmpdsplvarq + 1
                             End If
-                            If CompanyOptions.EnableProcessManagement = True Then
+                            If InventorySettings.EnableProcessManagement = True Then
                                 array(tmpdsplvarq) = "" : tmpdsplvarq = tmpdsplvarq + 1
                             End If
                             If CurrentSession.Comp_CompanyDateType = AltDateType Then

@@ -29,6 +29,8 @@ Public Class MasterConfig
         ItemGroup = 5
         Item_Group = 5
         Item = 6
+        Items = 6
+        ItemName = 6
         Currency = 7
         Item_Unit = 8
         Unit = 8
@@ -62,6 +64,9 @@ Public Class MasterConfig
         StandardNarration = GlobalConstant.Master_StdNarr
         Bin = GlobalConstant.ConstMasterBin
         ProcessMaster = 206
+        ''' <summary>The process and its category as the process-wise reports pass them.</summary>
+        Parameter2 = 206
+        Parameter1 = 207
         ProcessBOM = 208
         MasterTestCertificate = GlobalConstant.ConstMasterTestCertificate
         PaymentReminder = GlobalConstant.ConstMasterPaymentReminder

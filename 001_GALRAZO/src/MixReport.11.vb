@@ -381,9 +381,9 @@ Partial Public Class MixReport
                         MaxColumn = MaxColumn + 1
 
                         If IsAmtPresent = True Then
-                            ArrFirstLine(MaxColumn) = FormatAmount(FirstOpeningAmt, AccountConfig.CurrencyDecimalPlace)
+                            ArrFirstLine(MaxColumn) = FormatAmount(FirstOpeningAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(MaxColumn))) = 0 Then Throw_Total_Footer(MaxColumn) = 0
-                            Throw_Total_Footer(MaxColumn) = FormatAmount(CDbl(Throw_Total_Footer(MaxColumn)) + FirstOpeningAmt, AccountConfig.CurrencyDecimalPlace)
+                            Throw_Total_Footer(MaxColumn) = FormatAmount(CDbl(Throw_Total_Footer(MaxColumn)) + FirstOpeningAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                             MaxColumn = MaxColumn + 1
                         End If
 
@@ -393,9 +393,9 @@ Partial Public Class MixReport
                         MaxColumn = MaxColumn + 1
 
                         If IsAmtPresent = True Then
-                            ArrFirstLine(MaxColumn) = FormatAmount(CDbl(TempRec1.Fields("inamt_1").Value), AccountConfig.CurrencyDecimalPlace)
+                            ArrFirstLine(MaxColumn) = FormatAmount(CDbl(TempRec1.Fields("inamt_1").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(MaxColumn))) = 0 Then Throw_Total_Footer(MaxColumn) = 0
-                            Throw_Total_Footer(MaxColumn) = FormatAmount(CDbl(Throw_Total_Footer(MaxColumn)) + CDbl(TempRec1.Fields("inamt_1").Value), AccountConfig.CurrencyDecimalPlace)
+                            Throw_Total_Footer(MaxColumn) = FormatAmount(CDbl(Throw_Total_Footer(MaxColumn)) + CDbl(TempRec1.Fields("inamt_1").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                             MaxColumn = MaxColumn + 1
                         End If
 
@@ -405,9 +405,9 @@ Partial Public Class MixReport
                         MaxColumn = MaxColumn + 1
 
                         If IsAmtPresent = True Then
-                            ArrFirstLine(MaxColumn) = FormatAmount(CDbl(TempRec1.Fields("OutAmt_1").Value), AccountConfig.CurrencyDecimalPlace)
+                            ArrFirstLine(MaxColumn) = FormatAmount(CDbl(TempRec1.Fields("OutAmt_1").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(MaxColumn))) = 0 Then Throw_Total_Footer(MaxColumn) = 0
-                            Throw_Total_Footer(MaxColumn) = FormatAmount(CDbl(Throw_Total_Footer(MaxColumn)) + (CDbl(TempRec1.Fields("OutAmt_1").Value)), AccountConfig.CurrencyDecimalPlace)
+                            Throw_Total_Footer(MaxColumn) = FormatAmount(CDbl(Throw_Total_Footer(MaxColumn)) + (CDbl(TempRec1.Fields("OutAmt_1").Value)), DefaultInfoSettings.CurrencyDecimalPlace)
                             MaxColumn = MaxColumn + 1
                         End If
 
@@ -419,9 +419,9 @@ Partial Public Class MixReport
                         MaxColumn = MaxColumn + 1
 
                         If IsAmtPresent = True Then
-                            ArrFirstLine(MaxColumn) = FormatAmount(AsOnDateBalAmt, AccountConfig.CurrencyDecimalPlace)
+                            ArrFirstLine(MaxColumn) = FormatAmount(AsOnDateBalAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(MaxColumn))) = 0 Then Throw_Total_Footer(MaxColumn) = 0
-                            Throw_Total_Footer(MaxColumn) = FormatAmount(CDbl(Throw_Total_Footer(MaxColumn)) + AsOnDateBalAmt, AccountConfig.CurrencyDecimalPlace)
+                            Throw_Total_Footer(MaxColumn) = FormatAmount(CDbl(Throw_Total_Footer(MaxColumn)) + AsOnDateBalAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                             MaxColumn = MaxColumn + 1
                         End If
 
@@ -437,9 +437,9 @@ Partial Public Class MixReport
                         If IsAmtPresent = True Then
                             ' The query yields one amount set per group, so the alternate and sub
                             ' amount cells repeat the main unit amounts.
-                            ArrFirstLine(MaxColumn) = FormatAmount(FirstOpeningAmt, AccountConfig.CurrencyDecimalPlace)
+                            ArrFirstLine(MaxColumn) = FormatAmount(FirstOpeningAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(MaxColumn))) = 0 Then Throw_Total_Footer(MaxColumn) = 0
-                            Throw_Total_Footer(MaxColumn) = FormatAmount(CDbl(Throw_Total_Footer(MaxColumn)) + FirstOpeningAmt, AccountConfig.CurrencyDecimalPlace)
+                            Throw_Total_Footer(MaxColumn) = FormatAmount(CDbl(Throw_Total_Footer(MaxColumn)) + FirstOpeningAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                             MaxColumn = MaxColumn + 1
                         End If
 
@@ -449,9 +449,9 @@ Partial Public Class MixReport
                         MaxColumn = MaxColumn + 1
 
                         If IsAmtPresent = True Then
-                            ArrFirstLine(MaxColumn) = FormatAmount(CDbl(TempRec1.Fields("inamt_1").Value), AccountConfig.CurrencyDecimalPlace)
+                            ArrFirstLine(MaxColumn) = FormatAmount(CDbl(TempRec1.Fields("inamt_1").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(MaxColumn))) = 0 Then Throw_Total_Footer(MaxColumn) = 0
-                            Throw_Total_Footer(MaxColumn) = FormatAmount(CDbl(Throw_Total_Footer(MaxColumn)) + (CDbl(TempRec1.Fields("inamt_1").Value)), AccountConfig.CurrencyDecimalPlace)
+                            Throw_Total_Footer(MaxColumn) = FormatAmount(CDbl(Throw_Total_Footer(MaxColumn)) + (CDbl(TempRec1.Fields("inamt_1").Value)), DefaultInfoSettings.CurrencyDecimalPlace)
                             MaxColumn = MaxColumn + 1
                         End If
 
@@ -461,9 +461,9 @@ Partial Public Class MixReport
                         MaxColumn = MaxColumn + 1
 
                         If IsAmtPresent = True Then
-                            ArrFirstLine(MaxColumn) = FormatAmount(CDbl(TempRec1.Fields("OutAmt_1").Value), AccountConfig.CurrencyDecimalPlace)
+                            ArrFirstLine(MaxColumn) = FormatAmount(CDbl(TempRec1.Fields("OutAmt_1").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(MaxColumn))) = 0 Then Throw_Total_Footer(MaxColumn) = 0
-                            Throw_Total_Footer(MaxColumn) = FormatAmount(CDbl(Throw_Total_Footer(MaxColumn)) + (CDbl(TempRec1.Fields("OutAmt_1").Value)), AccountConfig.CurrencyDecimalPlace)
+                            Throw_Total_Footer(MaxColumn) = FormatAmount(CDbl(Throw_Total_Footer(MaxColumn)) + (CDbl(TempRec1.Fields("OutAmt_1").Value)), DefaultInfoSettings.CurrencyDecimalPlace)
                             MaxColumn = MaxColumn + 1
                         End If
 
@@ -473,9 +473,9 @@ Partial Public Class MixReport
                         MaxColumn = MaxColumn + 1
 
                         If IsAmtPresent = True Then
-                            ArrFirstLine(MaxColumn) = FormatAmount(AsOnDateBalAmt, AccountConfig.CurrencyDecimalPlace)
+                            ArrFirstLine(MaxColumn) = FormatAmount(AsOnDateBalAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(MaxColumn))) = 0 Then Throw_Total_Footer(MaxColumn) = 0
-                            Throw_Total_Footer(MaxColumn) = FormatAmount(CDbl(Throw_Total_Footer(MaxColumn)) + AsOnDateBalAmt, AccountConfig.CurrencyDecimalPlace)
+                            Throw_Total_Footer(MaxColumn) = FormatAmount(CDbl(Throw_Total_Footer(MaxColumn)) + AsOnDateBalAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                             MaxColumn = MaxColumn + 1
                         End If
 
@@ -489,9 +489,9 @@ Partial Public Class MixReport
                         MaxColumn = MaxColumn + 1
 
                         If IsAmtPresent = True Then
-                            ArrFirstLine(MaxColumn) = FormatAmount(FirstOpeningAmt, AccountConfig.CurrencyDecimalPlace)
+                            ArrFirstLine(MaxColumn) = FormatAmount(FirstOpeningAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(MaxColumn))) = 0 Then Throw_Total_Footer(MaxColumn) = 0
-                            Throw_Total_Footer(MaxColumn) = FormatAmount(CDbl(Throw_Total_Footer(MaxColumn)) + FirstOpeningAmt, AccountConfig.CurrencyDecimalPlace)
+                            Throw_Total_Footer(MaxColumn) = FormatAmount(CDbl(Throw_Total_Footer(MaxColumn)) + FirstOpeningAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                             MaxColumn = MaxColumn + 1
                         End If
 
@@ -501,9 +501,9 @@ Partial Public Class MixReport
                         MaxColumn = MaxColumn + 1
 
                         If IsAmtPresent = True Then
-                            ArrFirstLine(MaxColumn) = FormatAmount(CDbl(TempRec1.Fields("inamt_1").Value), AccountConfig.CurrencyDecimalPlace)
+                            ArrFirstLine(MaxColumn) = FormatAmount(CDbl(TempRec1.Fields("inamt_1").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(MaxColumn))) = 0 Then Throw_Total_Footer(MaxColumn) = 0
-                            Throw_Total_Footer(MaxColumn) = FormatAmount(CDbl(Throw_Total_Footer(MaxColumn)) + (CDbl(TempRec1.Fields("inamt_1").Value)), AccountConfig.CurrencyDecimalPlace)
+                            Throw_Total_Footer(MaxColumn) = FormatAmount(CDbl(Throw_Total_Footer(MaxColumn)) + (CDbl(TempRec1.Fields("inamt_1").Value)), DefaultInfoSettings.CurrencyDecimalPlace)
                             MaxColumn = MaxColumn + 1
                         End If
 
@@ -513,9 +513,9 @@ Partial Public Class MixReport
                         MaxColumn = MaxColumn + 1
 
                         If IsAmtPresent = True Then
-                            ArrFirstLine(MaxColumn) = FormatAmount(CDbl(TempRec1.Fields("OutAmt_1").Value), AccountConfig.CurrencyDecimalPlace)
+                            ArrFirstLine(MaxColumn) = FormatAmount(CDbl(TempRec1.Fields("OutAmt_1").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(MaxColumn))) = 0 Then Throw_Total_Footer(MaxColumn) = 0
-                            Throw_Total_Footer(MaxColumn) = FormatAmount(CDbl(Throw_Total_Footer(MaxColumn)) + (CDbl(TempRec1.Fields("OutAmt_1").Value)), AccountConfig.CurrencyDecimalPlace)
+                            Throw_Total_Footer(MaxColumn) = FormatAmount(CDbl(Throw_Total_Footer(MaxColumn)) + (CDbl(TempRec1.Fields("OutAmt_1").Value)), DefaultInfoSettings.CurrencyDecimalPlace)
                             MaxColumn = MaxColumn + 1
                         End If
 
@@ -525,9 +525,9 @@ Partial Public Class MixReport
                         MaxColumn = MaxColumn + 1
 
                         If IsAmtPresent = True Then
-                            ArrFirstLine(MaxColumn) = FormatAmount(AsOnDateBalAmt, AccountConfig.CurrencyDecimalPlace)
+                            ArrFirstLine(MaxColumn) = FormatAmount(AsOnDateBalAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(MaxColumn))) = 0 Then Throw_Total_Footer(MaxColumn) = 0
-                            Throw_Total_Footer(MaxColumn) = FormatAmount(CDbl(Throw_Total_Footer(MaxColumn)) + AsOnDateBalAmt, AccountConfig.CurrencyDecimalPlace)
+                            Throw_Total_Footer(MaxColumn) = FormatAmount(CDbl(Throw_Total_Footer(MaxColumn)) + AsOnDateBalAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                             MaxColumn = MaxColumn + 1
                         End If
 

@@ -96,21 +96,21 @@ Partial Public Class MixReport
                 MastList.Columns.Add("Process", 150, HorizontalAlignment.Left)
                 MastList.Columns.Add("Unit", 100, HorizontalAlignment.Left)
                 MastList.Columns.Add("Type", 150, HorizontalAlignment.Left)
-                If Comp.udtInvParameterDet.NumberofParameter = 1 Then
+                If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
                     MastList.Columns.Add("P1(" & recset.Fields("p1").Value & ")", 100, HorizontalAlignment.Left)
-                ElseIf Comp.udtInvParameterDet.NumberofParameter = 2 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
                     MastList.Columns.Add("P1(" & recset.Fields("p1").Value & ")", 100, HorizontalAlignment.Left)
                     MastList.Columns.Add("P2(" & recset.Fields("p2").Value & ")", 100, HorizontalAlignment.Left)
-                ElseIf Comp.udtInvParameterDet.NumberofParameter = 3 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
                     MastList.Columns.Add("P1(" & recset.Fields("p1").Value & ")", 100, HorizontalAlignment.Left)
                     MastList.Columns.Add("P2(" & recset.Fields("p2").Value & ")", 100, HorizontalAlignment.Left)
                     MastList.Columns.Add("P3(" & recset.Fields("p3").Value & ")", 100, HorizontalAlignment.Left)
-                ElseIf Comp.udtInvParameterDet.NumberofParameter = 4 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
                     MastList.Columns.Add("P1(" & recset.Fields("p1").Value & ")", 100, HorizontalAlignment.Left)
                     MastList.Columns.Add("P2(" & recset.Fields("p2").Value & ")", 100, HorizontalAlignment.Left)
                     MastList.Columns.Add("P3(" & recset.Fields("p3").Value & ")", 100, HorizontalAlignment.Left)
                     MastList.Columns.Add("P4(" & recset.Fields("p4").Value & ")", 100, HorizontalAlignment.Left)
-                ElseIf Comp.udtInvParameterDet.NumberofParameter = 5 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
                     MastList.Columns.Add("P1(" & recset.Fields("p1").Value & ")", 100, HorizontalAlignment.Left)
                     MastList.Columns.Add("P2(" & recset.Fields("p2").Value & ")", 100, HorizontalAlignment.Left)
                     MastList.Columns.Add("P3(" & recset.Fields("p3").Value & ")", 100, HorizontalAlignment.Left)
@@ -143,7 +143,7 @@ Partial Public Class MixReport
 
                 Lbl_Header3.Text = "Item Name : " & ReportFilters(0) & ""
                 Lbl_Header4.Text = "Work Order No. : " & ReportFilters(1)
-                If Comp.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+                If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
                     OpeningString1 = "vchtype not in(12,13,26,27,30,31,32,36)"
                 Else
                     OpeningString1 = "vchtype not in(12,13,26,27,30,31,32,39,36)"
@@ -370,22 +370,22 @@ Partial Public Class MixReport
                             ColCnt = ColCnt + 1
 
                         End If
-                        If Comp.udtInvParameterDet.NumberofParameter = 1 Then
+                        If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
                             ItemDetails(ColCnt) = as1.MasterParameterCode2Name(rst.Fields("para1").Value)
                             ColCnt = ColCnt + 1
-                        ElseIf Comp.udtInvParameterDet.NumberofParameter = 2 Then
+                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
                             ItemDetails(ColCnt) = as1.MasterParameterCode2Name(rst.Fields("para1").Value)
                             ColCnt = ColCnt + 1
                             ItemDetails(ColCnt) = as1.MasterParameterCode2Name(rst.Fields("para2").Value)
                             ColCnt = ColCnt + 1
-                        ElseIf Comp.udtInvParameterDet.NumberofParameter = 3 Then
+                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
                             ItemDetails(ColCnt) = as1.MasterParameterCode2Name(rst.Fields("para1").Value)
                             ColCnt = ColCnt + 1
                             ItemDetails(ColCnt) = as1.MasterParameterCode2Name(rst.Fields("para2").Value)
                             ColCnt = ColCnt + 1
                             ItemDetails(ColCnt) = as1.MasterParameterCode2Name(rst.Fields("para3").Value)
                             ColCnt = ColCnt + 1
-                        ElseIf Comp.udtInvParameterDet.NumberofParameter = 4 Then
+                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
                             ItemDetails(ColCnt) = as1.MasterParameterCode2Name(rst.Fields("para1").Value)
                             ColCnt = ColCnt + 1
                             ItemDetails(ColCnt) = as1.MasterParameterCode2Name(rst.Fields("para2").Value)
@@ -394,7 +394,7 @@ Partial Public Class MixReport
                             ColCnt = ColCnt + 1
                             ItemDetails(ColCnt) = as1.MasterParameterCode2Name(rst.Fields("para4").Value)
                             ColCnt = ColCnt + 1
-                        ElseIf Comp.udtInvParameterDet.NumberofParameter = 5 Then
+                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
                             ItemDetails(ColCnt) = as1.MasterParameterCode2Name(rst.Fields("para1").Value)
                             ColCnt = ColCnt + 1
                             ItemDetails(ColCnt) = as1.MasterParameterCode2Name(rst.Fields("para2").Value)
@@ -502,7 +502,7 @@ Partial Public Class MixReport
 
             Lbl_Header3.Text = "Item Name : " & ReportFilters(0) & ""
             Lbl_Header4.Text = "Work Order No. : " & ReportFilters(1)
-            If Comp.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+            If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
                 OpeningString1 = "vchtype not in(12,13,26,27,30,31,32,36)"
             Else
                 OpeningString1 = "vchtype not in(12,13,26,27,30,31,32,39,36)"

@@ -7,8 +7,8 @@ Partial Public Class MixReport
         ' When Refresh is ticked and a load has already run, the list is left as it is and only
         ' the abort flags and progress bar are reset.
         If RefreshReport.Checked = True And ReportReload = True Then
-            CompanySetup.tmpentercnt = True
-            CompanySetup.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -52,7 +52,7 @@ Partial Public Class MixReport
             Else
                 CheckJobworkVchtype = " and vchtype not in( 26,27,30,31,32,39,36) and vchcode not in(select vchcode from tran1 as t where t.adjrectype in(25,8) and t.vchtype in(2,9))"
             End If
-            If CompanySetup.Comp_CompanyDateType = LocalDateType Then
+            If AppGlobals.Comp_CompanyDateType = LocalDateType Then
                 Lbl_Header4.Text = "Date From : " & ToLocalDateString(CDate(ReportFilters(1))) & " To : " & ToLocalDateString(CDate(ReportFilters(2)))
             Else
                 Lbl_Header4.Text = "Date From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -121,16 +121,16 @@ Partial Public Class MixReport
 
         ' Runs on both branches, so the flags are set and the progress bar hidden whether or not
         ' the list was reloaded.
-        CompanySetup.tmpentercnt = True
-        CompanySetup.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
     Public Sub loadCashFlowLedger(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            CompanySetup.tmpentercnt = True
-            CompanySetup.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -173,7 +173,7 @@ Partial Public Class MixReport
             Else
                 CheckJobworkVchtype = " and vchtype not in(12,13,26,27,30,31,32,39,36) and vchcode not in(select vchcode from tran1 as t where t.adjrectype in(25,8) and t.vchtype in(2,9))"
             End If
-            If CompanySetup.Comp_CompanyDateType = LocalDateType Then
+            If AppGlobals.Comp_CompanyDateType = LocalDateType Then
                 Lbl_Header4.Text = "Date From : " & ToLocalDateString(CDate(ReportFilters(1))) & " To : " & ToLocalDateString(CDate(ReportFilters(2)))
             Else
                 Lbl_Header4.Text = "Date From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -215,7 +215,7 @@ Partial Public Class MixReport
                 i = 0
                 ' Outflow amounts are flipped to positive, as in the details list.
                 If inflowbal < 0 Then inflowbal *= -1
-                If CompanySetup.Comp_CompanyDateType = LocalDateType Then
+                If AppGlobals.Comp_CompanyDateType = LocalDateType Then
                     SubItem(i) = ToLocalDateString(CDate(Rs3.Fields("dated").Value))
                 Else
                     SubItem(i) = Format(Rs3.Fields("dated").Value, "dd-MM-yyyy")
@@ -241,8 +241,8 @@ Partial Public Class MixReport
             Loop
         End If
 
-        CompanySetup.tmpentercnt = True
-        CompanySetup.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

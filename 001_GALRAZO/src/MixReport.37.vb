@@ -39,8 +39,8 @@ Partial Public Class MixReport
         ' columns are added.
         If ReportFilters.Item(11) = "All" Then
             blnMainUnit = True
-            If CompanySetting.AltUnit = True Then blnAltUnit = True
-            If CompanySetting.SubUnit = True Then blnSubUnit = True
+            If InventorySettings.AltUnit = True Then blnAltUnit = True
+            If InventorySettings.SubUnit = True Then blnSubUnit = True
         ElseIf ReportFilters.Item(11) = "Main" Then
             blnMainUnit = True
         ElseIf ReportFilters.Item(11) = "Alternate" Then

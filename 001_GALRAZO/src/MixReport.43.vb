@@ -24,10 +24,10 @@ Partial Public Class MixReport
             Dim AlterStockOn As Boolean = False
             Dim SubStockOn As Boolean = False
             If ReportFilters.Item(7) = "All" Then
-                If CompanySettings.AltUnit = True Then
+                If InventorySettings.AltUnit = True Then
                     AlterStockOn = True
                 End If
-                If CompanySettings.SubUnit = True Then
+                If InventorySettings.SubUnit = True Then
                     SubStockOn = True
                 End If
             ElseIf ReportFilters.Item(7) = "Main" Then
@@ -54,26 +54,26 @@ Partial Public Class MixReport
             MastList.Columns.Add("UBC", 100, HorizontalAlignment.Left)
             ' Parameter columns exist only for counts 1 to 5. Any other count adds none here and
             ' writes none in the loop, so the columns stay aligned.
-            If CompanySettings.udtInvParameterDet.NumberofParameter = 1 Then
-                MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-            ElseIf CompanySettings.udtInvParameterDet.NumberofParameter = 2 Then
-                MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
-            ElseIf CompanySettings.udtInvParameterDet.NumberofParameter = 3 Then
-                MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
-            ElseIf CompanySettings.udtInvParameterDet.NumberofParameter = 4 Then
-                MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 100, HorizontalAlignment.Left)
-            ElseIf CompanySettings.udtInvParameterDet.NumberofParameter = 5 Then
-                MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption5, 100, HorizontalAlignment.Left)
+            If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 100, HorizontalAlignment.Left)
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption5, 100, HorizontalAlignment.Left)
             End If
             If SplitStockQty = True Then
                 MastList.Columns.Add("Book Stock (Main)", 100, HorizontalAlignment.Right)
@@ -305,7 +305,7 @@ Partial Public Class MixReport
                         UBcode = Rsrep.Fields("bcn").Value
                     End If
                     RwCnt = RwCnt + 1
-                    If CompanySettings.udtInvParameterDet.NumberofParameter = 1 Then
+                    If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
                         If IsDBNull(Rsrep.Fields("para1").Value) = False Then
                             ' The cell shows the parameter name from ParamMaster, while the raw
                             ' code is kept in Param1 for the tag.
@@ -315,7 +315,7 @@ Partial Public Class MixReport
                             Param1 = Rsrep.Fields("para1").Value
                         End If
                         RwCnt = RwCnt + 1
-                    ElseIf CompanySettings.udtInvParameterDet.NumberofParameter = 2 Then
+                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
                         If IsDBNull(Rsrep.Fields("para1").Value) = False Then
                             NewRow(RwCnt) = ParamMaster.MasterParameterCode2Name(Rsrep.Fields("para1").Value)
                         End If
@@ -330,7 +330,7 @@ Partial Public Class MixReport
                             Param2 = Rsrep.Fields("para2").Value
                         End If
                         RwCnt = RwCnt + 1
-                    ElseIf CompanySettings.udtInvParameterDet.NumberofParameter = 3 Then
+                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
                         If IsDBNull(Rsrep.Fields("para1").Value) = False Then
                             NewRow(RwCnt) = ParamMaster.MasterParameterCode2Name(Rsrep.Fields("para1").Value)
                         End If
@@ -352,7 +352,7 @@ Partial Public Class MixReport
                             Param3 = Rsrep.Fields("para3").Value
                         End If
                         RwCnt = RwCnt + 1
-                    ElseIf CompanySettings.udtInvParameterDet.NumberofParameter = 4 Then
+                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
                         If IsDBNull(Rsrep.Fields("para1").Value) = False Then
                             NewRow(RwCnt) = ParamMaster.MasterParameterCode2Name(Rsrep.Fields("para1").Value)
                         End If
@@ -381,7 +381,7 @@ Partial Public Class MixReport
                             Param4 = Rsrep.Fields("para4").Value
                         End If
                         RwCnt = RwCnt + 1
-                    ElseIf CompanySettings.udtInvParameterDet.NumberofParameter = 5 Then
+                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
                         If IsDBNull(Rsrep.Fields("para1").Value) = False Then
                             NewRow(RwCnt) = ParamMaster.MasterParameterCode2Name(Rsrep.Fields("para1").Value)
                         End If
@@ -481,8 +481,8 @@ Partial Public Class MixReport
 
                     ' Both tag dates are the company books-from date, not the report dates.
                     Dim AsOnDate1, AsOnDate2 As Date
-                    AsOnDate1 = Company.Comp_BooksFrom
-                    AsOnDate2 = Company.Comp_BooksFrom
+                    AsOnDate1 = AppGlobals.Comp_BooksFrom
+                    AsOnDate2 = AppGlobals.Comp_BooksFrom
 
                     ' The tag is the prefix "ParameterItemWise;" followed by 23 fields, each
                     ' ending in ';', at fixed positions: item, group, location, main qty, main

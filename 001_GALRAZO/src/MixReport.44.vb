@@ -17,8 +17,8 @@ Partial Public Class MixReport
         ' Filter 7 picks the stock units. "All" adds alt and sub only when the company enables
         ' them. Any unlisted value leaves main stock alone.
         If ReportFilters.Item(7) = "All" Then
-            If CompanySettings.AltUnit = True Then ShowAltStock = True
-            If CompanySettings.SubUnit = True Then ShowSubStock = True
+            If InventorySettings.AltUnit = True Then ShowAltStock = True
+            If InventorySettings.SubUnit = True Then ShowSubStock = True
         ElseIf ReportFilters.Item(7) = "Main" Then
             ShowMainStock = True
         ElseIf ReportFilters.Item(7) = "Alternate" Then
@@ -36,26 +36,26 @@ Partial Public Class MixReport
             MastList.Columns.Add("Location", 150, HorizontalAlignment.Left)
         End If
         MastList.Columns.Add("Batch", 100, HorizontalAlignment.Left)
-        If CompanySettings.udtInvParameterDet.NumberofParameter = 1 Then
-            MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-        ElseIf CompanySettings.udtInvParameterDet.NumberofParameter = 2 Then
-            MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-            MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
-        ElseIf CompanySettings.udtInvParameterDet.NumberofParameter = 3 Then
-            MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-            MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
-            MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
-        ElseIf CompanySettings.udtInvParameterDet.NumberofParameter = 4 Then
-            MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-            MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
-            MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
-            MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 100, HorizontalAlignment.Left)
-        ElseIf CompanySettings.udtInvParameterDet.NumberofParameter = 5 Then
-            MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-            MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
-            MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
-            MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 100, HorizontalAlignment.Left)
-            MastList.Columns.Add(CompanySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption5, 100, HorizontalAlignment.Left)
+        If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
+        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
+        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 100, HorizontalAlignment.Left)
+        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 100, HorizontalAlignment.Left)
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption5, 100, HorizontalAlignment.Left)
         End If
         If ShowMainStock = True Then MastList.Columns.Add("Book Stock (Main)", 100, HorizontalAlignment.Right)
         If ShowAltStock = True Then MastList.Columns.Add("Book Stock (Alt)", 100, HorizontalAlignment.Right)
@@ -204,20 +204,20 @@ Partial Public Class MixReport
             If Not IsDBNull(MRS1.Fields("batchno").Value) Then arrColWidth(j) = MRS1.Fields("batchno").Value
             If Not IsDBNull(MRS1.Fields("batchno").Value) Then BatchNameEx = MRS1.Fields("batchno").Value
             j = j + 1
-            If CompanySettings.udtInvParameterDet.NumberofParameter = 1 Then
+            If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
                 ' The cell shows the parameter name, while the raw code goes into the Tag through
                 ' para1Code.
                 If Not IsDBNull(MRS1.Fields("para1").Value) Then arrColWidth(j) = InvParameter.MasterParameterCode2Name(MRS1.Fields("para1").Value)
                 If Not IsDBNull(MRS1.Fields("para1").Value) Then para1Code = MRS1.Fields("para1").Value
                 j = j + 1
-            ElseIf CompanySettings.udtInvParameterDet.NumberofParameter = 2 Then
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
                 If Not IsDBNull(MRS1.Fields("para1").Value) Then arrColWidth(j) = InvParameter.MasterParameterCode2Name(MRS1.Fields("para1").Value)
                 If Not IsDBNull(MRS1.Fields("para1").Value) Then para1Code = MRS1.Fields("para1").Value
                 j = j + 1
                 If Not IsDBNull(MRS1.Fields("para2").Value) Then arrColWidth(j) = InvParameter.MasterParameterCode2Name(MRS1.Fields("para2").Value)
                 If Not IsDBNull(MRS1.Fields("para2").Value) Then para2Code = MRS1.Fields("para2").Value
                 j = j + 1
-            ElseIf CompanySettings.udtInvParameterDet.NumberofParameter = 3 Then
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
                 If Not IsDBNull(MRS1.Fields("para1").Value) Then arrColWidth(j) = InvParameter.MasterParameterCode2Name(MRS1.Fields("para1").Value)
                 If Not IsDBNull(MRS1.Fields("para1").Value) Then para1Code = MRS1.Fields("para1").Value
                 j = j + 1
@@ -227,7 +227,7 @@ Partial Public Class MixReport
                 If Not IsDBNull(MRS1.Fields("para3").Value) Then arrColWidth(j) = InvParameter.MasterParameterCode2Name(MRS1.Fields("para3").Value)
                 If Not IsDBNull(MRS1.Fields("para3").Value) Then para3Code = MRS1.Fields("para3").Value
                 j = j + 1
-            ElseIf CompanySettings.udtInvParameterDet.NumberofParameter = 4 Then
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
                 If Not IsDBNull(MRS1.Fields("para1").Value) Then arrColWidth(j) = InvParameter.MasterParameterCode2Name(MRS1.Fields("para1").Value)
                 If Not IsDBNull(MRS1.Fields("para1").Value) Then para1Code = MRS1.Fields("para1").Value
                 j = j + 1
@@ -240,7 +240,7 @@ Partial Public Class MixReport
                 If Not IsDBNull(MRS1.Fields("para4").Value) Then arrColWidth(j) = InvParameter.MasterParameterCode2Name(MRS1.Fields("para4").Value)
                 If Not IsDBNull(MRS1.Fields("para4").Value) Then para4Code = MRS1.Fields("para4").Value
                 j = j + 1
-            ElseIf CompanySettings.udtInvParameterDet.NumberofParameter = 5 Then
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
                 If Not IsDBNull(MRS1.Fields("para1").Value) Then arrColWidth(j) = InvParameter.MasterParameterCode2Name(MRS1.Fields("para1").Value)
                 If Not IsDBNull(MRS1.Fields("para1").Value) Then para1Code = MRS1.Fields("para1").Value
                 j = j + 1

@@ -26,7 +26,7 @@ Partial Public Class MixReport
         ReDim nummonth(12)
         ReDim nummonth2(12)
         'Month names and numbers of the financial year
-        Dim mft As Date = CompanyInfo.Comp_BooksFrom
+        Dim mft As Date = AppGlobals.Comp_BooksFrom
         ' nummonth2 holds month numbers in financial-year order, starting at the books-from month.
         ' For example, books from April gives 4,5,...,12,1,2,3, so Q1 is April to June.
         For i = 0 To 11

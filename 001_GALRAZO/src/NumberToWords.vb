@@ -685,4 +685,7 @@ Module NumberToWords
     Public Function db2(ByVal amount As Double, ByVal decimals As Double) As String
         Return FormatAmount(amount, decimals)
     End Function
+    Public Function ConvDBLtoSTR(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
 End Module

@@ -171,7 +171,7 @@ Partial Public Class ProdRepModule
             Dim Addstring As String = " "
             Lbl_Header3.Text = ""
             If ReportFilters(14) = "Y" Then
-                If Company.udtInvParameterDet.udtInvParameterSettingDet.Predefine1 = 0 Then
+                If InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.Predefine1 = 0 Then
                     ' For free-text parameters the typed value is compared as is, with single
                     ' quotes doubled for the SQL literal.
                     Addstring = Addstring & " and para1 = '" & Replace(CStr(ReportFilters(15)), "'", "''") & "' "
@@ -195,7 +195,7 @@ Partial Public Class ProdRepModule
                 End If
             End If
             If ReportFilters(16) = "Y" Then
-                If Company.udtInvParameterDet.udtInvParameterSettingDet.Predefine2 = 0 Then
+                If InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.Predefine2 = 0 Then
                     Addstring = Addstring & " and para2 = '" & Replace(CStr(ReportFilters(17)), "'", "''") & "' "
                     Lbl_Header3.Text = Lbl_Header3.Text & "P2" & " : " & ReportFilters(17) & ","
                 Else
@@ -212,7 +212,7 @@ Partial Public Class ProdRepModule
                 End If
             End If
             If ReportFilters(18) = "Y" Then
-                If Company.udtInvParameterDet.udtInvParameterSettingDet.Predefine3 = 0 Then
+                If InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.Predefine3 = 0 Then
                     Addstring = Addstring & " and para3 = '" & Replace(CStr(ReportFilters(19)), "'", "''") & "' "
                     Lbl_Header3.Text = Lbl_Header3.Text & "P3" & " : " & ReportFilters(19) & ","
                 Else
@@ -229,7 +229,7 @@ Partial Public Class ProdRepModule
                 End If
             End If
             If ReportFilters(20) = "Y" Then
-                If Company.udtInvParameterDet.udtInvParameterSettingDet.Predefine4 = 0 Then
+                If InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.Predefine4 = 0 Then
                     Addstring = Addstring & " and para4 = '" & Replace(CStr(ReportFilters(21)), "'", "''") & "' "
                     Lbl_Header3.Text = Lbl_Header3.Text & "P4" & " : " & ReportFilters(21) & ","
                 Else
@@ -246,7 +246,7 @@ Partial Public Class ProdRepModule
                 End If
             End If
             If ReportFilters(22) = "Y" Then
-                If Company.udtInvParameterDet.udtInvParameterSettingDet.Predefine5 = 0 Then
+                If InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.Predefine5 = 0 Then
                     Addstring = Addstring & " and para5 = '" & Replace(CStr(ReportFilters(23)), "'", "''") & "' "
                     Lbl_Header3.Text = Lbl_Header3.Text & "P5" & " : " & ReportFilters(23) & ","
                 Else
@@ -950,7 +950,7 @@ Partial Public Class ProdRepModule
             Dim Addstring As String = " "
             Lbl_Header3.Text = ""
             If ReportFilters(14) = "Y" Then
-                If Company.udtInvParameterDet.udtInvParameterSettingDet.Predefine1 = 0 Then
+                If InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.Predefine1 = 0 Then
                     Addstring = Addstring & " and para1 = '" & Replace(CStr(ReportFilters(15)), "'", "''") & "' "
                     Lbl_Header3.Text = Lbl_Header3.Text & "P1" & " : " & ReportFilters(15) & ","
                 Else
@@ -967,7 +967,7 @@ Partial Public Class ProdRepModule
                 End If
             End If
             If ReportFilters(16) = "Y" Then
-                If Company.udtInvParameterDet.udtInvParameterSettingDet.Predefine2 = 0 Then
+                If InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.Predefine2 = 0 Then
                     Addstring = Addstring & " and para2 = '" & Replace(CStr(ReportFilters(17)), "'", "''") & "' "
                     Lbl_Header3.Text = Lbl_Header3.Text & "P2" & " : " & ReportFilters(17) & ","
                 Else
@@ -984,7 +984,7 @@ Partial Public Class ProdRepModule
                 End If
             End If
             If ReportFilters(18) = "Y" Then
-                If Company.udtInvParameterDet.udtInvParameterSettingDet.Predefine3 = 0 Then
+                If InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.Predefine3 = 0 Then
                     Addstring = Addstring & " and para3 = '" & Replace(CStr(ReportFilters(19)), "'", "''") & "' "
                     Lbl_Header3.Text = Lbl_Header3.Text & "P3" & " : " & ReportFilters(19) & ","
                 Else
@@ -1001,7 +1001,7 @@ Partial Public Class ProdRepModule
                 End If
             End If
             If ReportFilters(20) = "Y" Then
-                If Company.udtInvParameterDet.udtInvParameterSettingDet.Predefine4 = 0 Then
+                If InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.Predefine4 = 0 Then
                     Addstring = Addstring & " and para4 = '" & Replace(CStr(ReportFilters(21)), "'", "''") & "' "
                     Lbl_Header3.Text = Lbl_Header3.Text & "P4" & " : " & ReportFilters(21) & ","
                 Else
@@ -1018,7 +1018,7 @@ Partial Public Class ProdRepModule
                 End If
             End If
             If ReportFilters(22) = "Y" Then
-                If Company.udtInvParameterDet.udtInvParameterSettingDet.Predefine5 = 0 Then
+                If InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.Predefine5 = 0 Then
                     Addstring = Addstring & " and para5 = '" & Replace(CStr(ReportFilters(23)), "'", "''") & "' "
                     Lbl_Header3.Text = Lbl_Header3.Text & "P5" & " : " & ReportFilters(23) & ","
                 Else

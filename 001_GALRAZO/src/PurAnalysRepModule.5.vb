@@ -316,7 +316,7 @@ Partial Public Class PurAnalysRepModule
                 fldcnt = fldcnt + 1
                 Rowdata(fldcnt) = Hsncode
                 fldcnt = fldcnt + 1
-                Rowdata(fldcnt) = ItemFld.Fields("unit").Value
+                Rowdata(fldcnt) = "" & ItemFld.Fields("unit").Value
                 fldcnt = fldcnt + 1
                 If ReportFilters(9) = "Nett Purchase" Then
                     Rowdata(fldcnt) = ConvDecimal(NetPurchqty, CompCurrency.CurrencyDecimalPlace)
@@ -490,7 +490,7 @@ Partial Public Class PurAnalysRepModule
                 fldcnt = fldcnt + 1
                 Rowdata(fldcnt) = Hsncode
                 fldcnt = fldcnt + 1
-                Rowdata(fldcnt) = ItemFld.Fields("unit").Value
+                Rowdata(fldcnt) = "" & ItemFld.Fields("unit").Value
                 fldcnt = fldcnt + 1
                 If ReportFilters(9) = "Nett Purchase" Then
                     Rowdata(fldcnt) = ConvDecimal(NetPurchqty, 2)

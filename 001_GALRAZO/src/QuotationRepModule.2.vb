@@ -19,6 +19,7 @@ Partial Public Class QuotationRepModule
                                        , ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label _
                                        , ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String _
                                        , ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim i As Long
         Const MiddleDistYear As String = CompanyDateTypeAD
         Dim GrpPara As ConfigurationInfo.udtInvParameterSetting
         Dim tString As String

@@ -14,6 +14,7 @@ Partial Public Class SalePurchaseModule
                                               ByRef Lbl_Footer1 As Label, _
                                               ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, _
                                               ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const BSDate As String = CompanyDateTypeAD
         Dim ReportRowCount As Long
 
         ' With refresh checked, a report that is already loaded is not rebuilt. Only the

@@ -7,6 +7,7 @@ Partial Public Class SalePurchaseModule
     ''' column positions as the list.
     ''' </summary>
     Public Sub loadSalesItemWiseStandardDateVoucherWise1(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const BRITISHDATE As String = CompanyDateTypeAD
         Dim Report_Count As Long
 
         ' A call made while the refresh box is checked and ReportReload is already True only sets

@@ -791,4 +791,9 @@ ErrorHandler:
     Public Function Roman2Eng(ByVal value As Date) As String
         Return FormatCompanyDate(value)
     End Function
+    ''' <summary>FormatDateLiteral called on the date itself (d.ToSqlDateString(0, False)).</summary>
+    <System.Runtime.CompilerServices.Extension()>
+    Public Function ToSqlDateString(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
 End Module
