@@ -155,6 +155,13 @@ Namespace ADODB
                 Return _rs.CurrentRow()(_index)
             End Get
             Set(ByVal v As Object)
+                ' As ADO does, a value written into a field takes the field's type.
+                Dim t As String = _rs.ColumnTypes(_index).ToUpperInvariant()
+                If TypeOf v Is String AndAlso (t.Contains("DATE") OrElse t.Contains("TIME")) AndAlso IsDate(v) Then
+                    v = CDate(v)
+                ElseIf TypeOf v Is String AndAlso (t.Contains("FLOAT") OrElse t.Contains("DOUBLE") OrElse t.Contains("INT") OrElse t.Contains("LONG") OrElse t.Contains("NUM")) AndAlso IsNumeric(v) Then
+                    v = CDbl(v)
+                End If
                 _rs.CurrentRow()(_index) = v
             End Set
         End Property
@@ -375,6 +382,7 @@ Namespace ADODB
 
     Public Class Recordset
         Friend ColumnNames As New List(Of String)
+        Friend ColumnTypes As New List(Of String)
         Private _rows As New List(Of Object())
         Private _pos As Integer
         Private _open As Boolean
@@ -442,6 +450,7 @@ Namespace ADODB
 
         Friend Sub Load(ByVal cn As SqliteConnection, ByVal sql As String, ByVal params As List(Of Parameter))
             ColumnNames = New List(Of String)
+            ColumnTypes = New List(Of String)
             _rows = New List(Of Object())
             Using cmd As New SqliteCommand(JetSql.BindPositional(sql, params), cn)
                 If params IsNot Nothing Then
@@ -452,6 +461,7 @@ Namespace ADODB
                 Using rd As SqliteDataReader = cmd.ExecuteReader()
                     For i As Integer = 0 To rd.FieldCount - 1
                         ColumnNames.Add(rd.GetName(i))
+                        ColumnTypes.Add(If(rd.GetDataTypeName(i), ""))
                     Next
                     While rd.Read()
                         Dim row(rd.FieldCount - 1) As Object

@@ -12,10 +12,13 @@ Imports GALRAZO
 ''' 800 from Hari Stores into Cash, 600 of it against H/1. What the reports read and screens
 ''' outside this project write is inserted, as ConfigurationTests and PartE1Tests do: the
 ''' company record (financial year and books from 1-Apr-2024, two decimals, English dates), each
-''' account's Master2 row (V16 0: an account of its own), a cost centre's group, the cost centre
-''' allocations (J/2... see CostCentres) and the opening allocation of Ram Traders' 1500 Dr to
-''' Delhi Office, the shortcut keys list and a counter settlement of S/1. The report working file
-''' is made by CreateCompDB.TmpDatabase, as the program makes it.
+''' account's Master2 row (V16 0: an account of its own), the Company Act figures of Machinery,
+''' Ram Traders' own cost centre (Delhi Office), the cost centres' group, the cost centre
+''' allocations (J/1's Purchase 200 to Delhi and 100 to Mumbai, S/1's Sales 3000 and R/1's Ram
+''' Traders 4000 to Delhi) and the opening allocation of Ram Traders' 1500 Dr to Delhi Office, two
+''' saved shortcut keys and a counter settlement of S/1. The vouchers of this fixture are in
+''' series Main. The report working file is made by CreateCompDB.TmpDatabase, as the program
+''' makes it.
 ''' </summary>
 Public Class E2ReportsCompany
     Implements IDisposable
@@ -120,5 +123,489 @@ Public Class E2ReportsCompany
         If ReportConnection.State = 1 Then ReportConnection.Close()
         If AuditConnection.State = 1 Then AuditConnection.Close()
         IO.File.Delete(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(CreateCompDB).Assembly.Location), TmpName & ".dds"))
+    End Sub
+End Class
+
+Public Class PartE2Tests
+    Implements IClassFixture(Of E2ReportsCompany), IDisposable
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private Labels As Dictionary(Of String, Windows.Forms.Label)
+    Private Footer() As String
+
+    Public Sub New(ByVal Fixture As E2ReportsCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    ''' <summary>
+    ''' Runs report Proc as a report window does: fresh labels, list, progress bar and footer, the
+    ''' filters given as index, value pairs (the others "N"), "Kind" for a grouped report's
+    ''' master type, the stop flag cleared. Returns the filled list.
+    ''' </summary>
+    Private Function Run(ByVal Proc As String, ByVal ParamArray Filters() As Object) As Windows.Forms.ListView
+        Dim Reports As Type = GetType(AppGlobals).Assembly.GetType("GALRAZO.AccRepModule", True)
+        Dim M As Reflection.MethodInfo = Reports.GetMethod(Proc)
+        Dim RF As New ArrayList(Enumerable.Repeat(Of Object)("N", 30).ToArray())
+        Dim Kind As String = ""
+        For i As Integer = 0 To Filters.Length - 1 Step 2
+            If Filters(i) Is "Kind" Then Kind = Filters(i + 1) Else RF(Filters(i)) = Filters(i + 1)
+        Next
+        Dim List As New Windows.Forms.ListView
+        Dim Ps() As Reflection.ParameterInfo = M.GetParameters()
+        Dim Args(Ps.Length - 1) As Object
+        Labels = New Dictionary(Of String, Windows.Forms.Label)
+        For i As Integer = 0 To Ps.Length - 1
+            Select Case Ps(i).Name
+                Case "MastList" : Args(i) = List
+                Case "PrgressBar" : Args(i) = New Windows.Forms.ProgressBar
+                Case "ReportFilters" : Args(i) = RF
+                Case "Throw_Total_Footer" : Args(i) = New String(49) {}
+                Case "SelectedMaster" : Args(i) = New String() {}
+                Case "RefreshReport" : Args(i) = New Windows.Forms.CheckBox
+                Case "ReportReload" : Args(i) = False
+                Case "NewMasterType", "newmastertype" : Args(i) = Kind
+                Case Else
+                    If Ps(i).ParameterType.GetElementType() Is GetType(Windows.Forms.Label) Then
+                        Labels(Ps(i).Name) = New Windows.Forms.Label With {.Text = "old"}
+                        Args(i) = Labels(Ps(i).Name)
+                    ElseIf Ps(i).ParameterType.IsValueType Then
+                        Args(i) = Activator.CreateInstance(Ps(i).ParameterType)
+                    End If
+            End Select
+        Next
+        AppGlobals.reportAbort = False
+        M.Invoke(Activator.CreateInstance(Reports), Args)
+        Footer = Args(Array.FindIndex(Ps, Function(P) P.Name = "Throw_Total_Footer"))
+        Return List
+    End Function
+
+    ''' <summary>A row's cells up to the list's last column, joined by "|".</summary>
+    Private Shared Function Row(ByVal List As Windows.Forms.ListView, ByVal Index As Integer) As String
+        Return String.Join("|", List.Items(Index).SubItems.Cast(Of Windows.Forms.ListViewItem.ListViewSubItem).Take(List.Columns.Count).Select(Function(S) S.Text))
+    End Function
+
+    ''' <summary>The first row whose first cell, trimmed, is Text, without the cell's indent.</summary>
+    Private Shared Function RowOf(ByVal List As Windows.Forms.ListView, ByVal Text As String) As String
+        For i As Integer = 0 To List.Items.Count - 1
+            If List.Items(i).Text.Trim() = Text Then Return Row(List, i).TrimStart()
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>The footer totals from index From on, joined by "|".</summary>
+    Private Function Totals(ByVal From As Integer, ByVal Count As Integer) As String
+        Return String.Join("|", Footer.Skip(From).Take(Count))
+    End Function
+    <Fact>
+    Public Sub TrialBalancesOnlyGivesEachAccountsBalanceAsOnTheDate()
+        Dim List As Windows.Forms.ListView = Run("loadTrialBalance", 0, "ALL", 3, #6/30/2024#, 4, "name", 5, "N", 6, "N", 9, "Closing Balance", 11, "N")
+        Assert.Equal("Trial Balances Only", Labels("LableHading").Text)
+        Assert.Equal("Ram Traders|2,378.00|", RowOf(List, "Ram Traders"))
+        Assert.Equal("Shyam and Sons||13,794.00", RowOf(List, "Shyam and Sons"))
+        Assert.Equal("City Bank||10,500.00", RowOf(List, "City Bank"))
+        Assert.Null(RowOf(List, "IGST"))
+        Assert.Equal("1,44,444.00|33,644.00", Totals(1, 2))
+        ' The companies' opening balances differ by 1500 + 100000 + 10000 Dr less 700 Cr.
+        Assert.Equal("Difference In Trial : 1,10,800.00", Labels("Lbl_Footer2").Text)
+
+        ' A group's accounts with their parent group, as on the day before.
+        List = Run("loadTrialBalance", 0, "GROUP", 1, "Sundry Debtors", 3, #6/30/2024#, 4, "name", 5, "Y", 6, "Y", 9, "Opening Balance", 11, "N")
+        Assert.Equal("Hari Stores|Local Debtors|200.00|", RowOf(List, "Hari Stores"))
+        Assert.Equal("2,578.00|13,794.00", Totals(2, 2))
+
+        List = Run("loadTrialBalance_Old", 0, "ALL", 3, #6/30/2024#, 4, "name", 9, "Closing Balance", 10, "Y")
+        Assert.Equal("Machinery|1,20,000.00|", RowOf(List, "Machinery"))
+        Assert.Equal("1,44,444.00|33,644.00", Totals(1, 2))
+
+        Assert.Equal(0, Run("loadTrialBalance", 0, "GROUP", 1, "Nobody", 3, #6/30/2024#, 4, "name", 5, "N", 6, "N", 9, "Closing Balance", 11, "N").Items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub TrialBalanceDetailedGivesOpeningMovementAndClosingOfEachAccount()
+        Dim List As Windows.Forms.ListView = Run("LoadDetailed_alpha_trial", 0, "GROUP", 1, "Local Debtors", 3, #6/1/2024#, 4, #6/30/2024#, 5, "name", 6, "ALL", 12, "Y")
+        Assert.Equal("Trial Balance - Detailed", Labels("LableHading").Text)
+        Assert.Equal("Ram Traders|1,500.00 Dr.|5,700.00|4,822.00|2,378.00 Dr.", RowOf(List, "Ram Traders"))
+        Assert.Equal("Shyam and Sons|700.00 Cr.|6,146.00|19,240.00|13,794.00 Cr.", RowOf(List, "Shyam and Sons"))
+        Assert.Equal(3, List.Items.Count)
+
+        ' The older form signs the balances: debit below zero.
+        List = Run("LoadDetailed_alpha_trial_old", 0, "GROUP", 1, "Local Debtors", 3, #6/1/2024#, 4, #6/30/2024#, 5, "name", 6, "ALL", 11, "Closing Balance", 12, "Y")
+        Assert.Equal("Ram Traders|-1,500.00|5,700.00|4,822.00|-2,378.00|", RowOf(List, "Ram Traders"))
+        Assert.Equal("12,846.00|24,862.00", Totals(2, 2))
+    End Sub
+
+    <Fact>
+    Public Sub GroupedTrialBalanceTotalsEachGroup()
+        ' Every group with its own accounts; only the primary groups, each with those under it.
+        Dim List As Windows.Forms.ListView = Run("LoadBal_Grp_trial", 0, "As On Date", 2, #6/30/2024#, 3, "All Groups", 4, "N", 7, "Closing Balance")
+        Assert.Equal("Trial Balance (Grouped)", Labels("LableHading").Text)
+        Assert.Equal("Local Debtors||11,216.00", RowOf(List, "Local Debtors"))
+        Assert.Null(RowOf(List, "Sundry Debtors"))
+        List = Run("LoadBal_Grp_trial", 0, "As On Date", 2, #6/30/2024#, 3, "Only Primary Group", 4, "N", 7, "Closing Balance")
+        Assert.Equal("Sundry Debtors||11,216.00", RowOf(List, "Sundry Debtors"))
+        Assert.Equal("General Ledgers|12,166.00|", RowOf(List, "General Ledgers"))
+        Assert.Equal("1,32,516.00|21,716.00", Totals(1, 2))
+        ' The opening balances of a month are those of the day before its first day.
+        List = Run("LoadBal_Grp_trial", 0, "Month", 1, "June", 3, "Only Primary Group", 4, "N", 7, "Opening Balance")
+        Assert.Equal("Sundry Debtors|800.00|", RowOf(List, "Sundry Debtors"))
+
+        List = Run("LoadBal_Grp_trial_old", 0, "As On Date", 2, #6/30/2024#, 3, "Only Primary Group", 4, "N", 7, "Closing Balance")
+        Assert.Equal("Sundry Debtors||11,216.00", RowOf(List, "Sundry Debtors"))
+        Assert.Equal("1,32,516.00|21,716.00", Totals(1, 2))
+    End Sub
+
+    <Fact>
+    Public Sub GroupedDetailedTrialBalanceGivesEachGroupsMovement()
+        Dim List As Windows.Forms.ListView = Run("LoadDetailed_Grp_trial", 0, "Date-Wise", 2, #6/1/2024#, 4, #6/30/2024#, 5, "Only Primary Group")
+        Assert.Equal("Trial Balance (Grouped Detailed)", Labels("LableHading").Text)
+        Assert.Equal("Sundry Debtors|800.00 Dr|12,846.00|24,862.00|11,216.00 Cr", RowOf(List, "Sundry Debtors"))
+        Assert.Equal("Bank Accounts|10,000.00 Dr|0.00|20,500.00|10,500.00 Cr", RowOf(List, "Bank Accounts"))
+
+        List = Run("LoadDetailed_Grp_trial_old", 0, "Date-Wise", 2, #6/1/2024#, 4, #6/30/2024#, 5, "Only Primary Group", 6, "N")
+        Assert.Equal("Sundry Debtors|800.00 Dr|12,846.00|24,862.00|11,216.00 Cr", RowOf(List, "Sundry Debtors"))
+        Assert.Equal("59,658.00|59,658.00", Totals(2, 2))
+    End Sub
+
+    <Fact>
+    Public Sub TreeViewTrialBalanceShowsGroupsAboveTheirAccounts()
+        Dim List As Windows.Forms.ListView = Run("loadTrial_Hierarchical_balance", 0, "GROUP", 1, "Sundry Debtors", 2, #6/30/2024#, 3, "name", 4, "Y", 5, "Y", 8, "N", 12, "N")
+        Assert.Equal("Trial Balance (Tree View)", Labels("LableHading").Text)
+        Assert.Equal("Sundry Debtors|||11,216.00|", RowOf(List, "Sundry Debtors"))
+        Assert.Equal("Hari Stores||200.00||", RowOf(List, "Hari Stores"))
+        Assert.Equal("2,578.00||13,794.00", Totals(2, 3))
+
+        List = Run("loadTrial_Hierarchical_balance_old", 0, "ALL", 2, #6/30/2024#, 3, "name", 4, "Y", 5, "Y", 8, "N", 11, "Closing Balance")
+        Assert.Equal("Fixed Assets|1,20,000.00|||", RowOf(List, "Fixed Assets"))
+        Assert.Equal("1,32,516.00|1,44,444.00|21,716.00|33,644.00", Totals(1, 4))
+
+        List = Run("loadTrial_Hierarchical_balance_0362024", 0, "ALL", 2, #6/30/2024#, 3, "name", 4, "Y", 5, "Y", 8, "N", 11, "Closing Balance")
+        Assert.Equal("General Ledgers|12,166.00|||", RowOf(List, "General Ledgers"))
+        Assert.Equal("1,44,444.00||33,644.00", Totals(2, 3))
+    End Sub
+
+    <Fact>
+    Public Sub TreeViewDetailedTrialBalanceGivesEachGroupsAndAccountsMovement()
+        Dim List As Windows.Forms.ListView = Run("LoadDetail_Hierar_Trial", 0, "GROUP", 1, "Sundry Debtors", 2, #6/1/2024#, 3, #6/30/2024#, 4, "name", 5, "N", 6, "Y", 7, "Y", 11, "N", 12, "N")
+        Assert.Equal("Trial Bal. (Tree View Detailed)", Labels("LableHading").Text)
+        Assert.Equal("Local Debtors|800.00 Dr|12,846.00|24,862.00|11,216.00 Cr", RowOf(List, "Local Debtors"))
+        Assert.Equal("Ram Traders|1,500.00 Dr|5,700.00|4,822.00|2,378.00 Dr", RowOf(List, "Ram Traders"))
+
+        List = Run("LoadDetail_Hierar_Trial_old", 0, "ALL", 2, #6/1/2024#, 3, #6/30/2024#, 4, "name", 5, "N", 7, "Y")
+        Assert.Equal("Cash-in-Hand|0.00|500.00|150.00|350.00 Dr", RowOf(List, "Cash-in-Hand"))
+        Assert.Equal("1,10,800.00 Dr|59,658.00|59,658.00|1,10,800.00 Dr", Totals(1, 4))
+
+        List = Run("LoadDetail_Hierar_Trial_04062024", 0, "ALL", 2, #6/1/2024#, 3, #6/30/2024#, 4, "name", 5, "N", 6, "Y", 7, "Y")
+        Assert.Equal(" Trial Balance - Details", Labels("LableHading").Text)
+        Assert.Equal("Fixed Assets|1,00,000.00 Dr|20,000.00||1,20,000.00 Dr", RowOf(List, "Fixed Assets"))
+    End Sub
+
+    <Fact>
+    Public Sub OpeningTrialsGiveTheBalancesBeforeTheDate()
+        ' On 16 June the purchase of the 15th is in, the sale of the 16th is not.
+        Dim List As Windows.Forms.ListView = Run("LoadOpening_Alpha_Trial", 0, "GROUP", 1, "Local Debtors", 3, #6/16/2024#, 4, "name", 5, "N", 6, "N")
+        Assert.Equal("Opening Trial - Alphabetical", Labels("LableHading").Text)
+        Assert.Equal("Ram Traders|1,500.00|", RowOf(List, "Ram Traders"))
+        Assert.Equal("Shyam and Sons||19,940.00", RowOf(List, "Shyam and Sons"))
+        Assert.Equal(2, List.Items.Count)
+
+        List = Run("LoadOpening_Grp_Trial", 0, "as on Date", 2, #6/16/2024#, 3, "Only Primary Group", 4, "Y")
+        Assert.Equal("Trial Balance - Grouped", Labels("LableHading").Text)
+        Assert.Equal("Sundry Debtors||18,440.00", RowOf(List, "Sundry Debtors"))
+        Assert.Equal("1,29,240.00|18,440.00", Totals(1, 2))
+
+        List = Run("LoadOpening_Hierar_Trial", 0, "ALL", 2, #6/16/2024#, 3, "name", 4, "Y", 5, "Y")
+        Assert.Equal("Trial Balance - Hierarchical", Labels("LableHading").Text)
+        Assert.Equal("General Ledgers|13,540.00|||", RowOf(List, "General Ledgers"))
+        Assert.Equal("1,35,740.00||24,940.00", Totals(2, 3))
+    End Sub
+
+    <Fact>
+    Public Sub GroupTrialBalancesListTheGroupsAccounts()
+        Dim List As Windows.Forms.ListView = Run("LoadGroup_Opening_Hierar_Bal", 0, "Local Debtors", 1, #6/30/2024#, 2, "name", 3, "Y")
+        Assert.Equal("Trial Balance", Labels("LableHading").Text)
+        Assert.Equal("Ram Traders|Acc|2,378.00|", RowOf(List, "Ram Traders"))
+        Assert.Equal("2,578.00|13,794.00", Totals(2, 2))
+
+        List = Run("LoadGroup_Opening_Grp_Bal", 0, "Local Debtors", 1, "as on Date", 3, #6/17/2024#, 4, "All Groups", 5, "Y")
+        Assert.Equal("Ram Traders|Acc|7,200.00|", RowOf(List, "Ram Traders"))
+        Assert.Equal("7,200.00|19,940.00", Totals(2, 2))
+
+        List = Run("LoadGroup_Closing_Grp_Bal", 0, "Local Debtors", 1, "As On Date", 3, #6/30/2024#, 4, "All", 5, "Y", 8, "Closing Balance")
+        Assert.Equal("Shyam and Sons|Acc||13,794.00", RowOf(List, "Shyam and Sons"))
+        Assert.Equal("2,578.00|13,794.00", Totals(2, 2))
+
+        List = Run("LoadGroup_Detailed_Grp_Trial", 0, "Local Debtors", 1, "Date-Wise", 3, #6/1/2024#, 5, #6/30/2024#, 6, "All Groups", 7, "Y")
+        Assert.Equal("Hari Stores|Acc|0.00|1,000.00|800.00|200.00 Dr", RowOf(List, "Hari Stores"))
+        Assert.Equal("12,846.00|24,862.00", Totals(3, 2))
+    End Sub
+
+    <Fact>
+    Public Sub CostCentreLedgerListsTheAllocatedLines()
+        Dim List As Windows.Forms.ListView = Run("loadcostcentreledger", 0, "ALL Cost Centres", 1, "ALL", 4, #6/1/2024#, 5, #6/30/2024#)
+        Assert.Equal("Cost Centre Ledger", Labels("LableHading").Text)
+        Assert.Equal("Opening Bal. = 1,500.00 Dr", Labels("Lbl_Header5").Text)
+        Assert.Equal("16-06-2024||S/1|Sales||3,000.00|1,500.00|", Row(List, 0))
+        Assert.Equal("22-06-2024||J/1|Purchase|300.00||5,200.00|", Row(List, 2))
+        Assert.Equal("Closing Bal. = 5,200.00 Cr", Labels("Lbl_Footer4").Text)
+
+        List = Run("loadcostcentreledger", 0, "One Cost Centre", 1, "ONE", 3, "Purchase", 4, #6/1/2024#, 5, #6/30/2024#, 7, "Mumbai Office")
+        Assert.Equal("22-06-2024||J/1|Purchase|100.00||100.00|", Row(List, 0))
+        Assert.Equal(1, List.Items.Count)
+
+        Assert.Equal(0, Run("loadcostcentreledger", 0, "One Cost Centre", 1, "ALL", 4, #6/1/2024#, 5, #6/30/2024#, 7, "Nowhere").Items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub CostCentreTrialsGiveTheBalanceOfEachAllocation()
+        ' A cost centre with opening allocations lists those accounts; one without lists its total.
+        Dim List As Windows.Forms.ListView = Run("loadcostcentretrialalpha", 0, "ALL Cost Centres", 3, "ALL", 6, #6/30/2024#, 7, "N")
+        Assert.Equal("Cost Center Wise Trial - Alphabetically", Labels("LableHading").Text)
+        Assert.Equal("Ram Traders||2,500.00", Row(List, 0))
+        Assert.Equal("Mumbai Office|100.00|", Row(List, 1))
+
+        List = Run("loadcostcentretrialdet", 0, "ALL Cost Centres", 3, "ALL", 6, #6/1/2024#, 7, #6/30/2024#)
+        Assert.Equal("Cost Center Wise Trial - Detailed", Labels("LableHading").Text)
+        Assert.Equal("Ram Traders|1,500.00 Dr|0.00|4,000.00|2,500.00 Cr", RowOf(List, "Ram Traders"))
+        Assert.Equal("Purchase|0.00 Cr|300.00|0.00|300.00 Dr", RowOf(List, "Purchase"))
+    End Sub
+
+    <Fact>
+    Public Sub CostCentreSummariesTotalEachCentreAndAccount()
+        Dim List As Windows.Forms.ListView = Run("loadcostcentreaccsumry", 0, "ALL Cost Centres", 3, "ALL", 6, #6/1/2024#, 7, #6/30/2024#, 8, "name")
+        Assert.Equal("Cost Centre - Account Summary", Labels("LableHading").Text)
+        Assert.Equal("Delhi Office|Ram Traders|1,500.00||4,000.00|2,500.00 Cr", Row(List, 0))
+        Assert.Equal("Mumbai Office|Purchase|0.00|100.00||100.00 Dr", RowOf(List, "Mumbai Office"))
+        Assert.Equal("300.00|7,000.00", Totals(3, 2))
+
+        List = Run("loadcostcentreacc", 0, "ALL", 3, "ALL Cost Centres", 6, #6/1/2024#, 7, #6/30/2024#, 8, "name")
+        Assert.Equal("Account- Cost Centre Summary", Labels("LableHading").Text)
+        Assert.Equal("Ram Traders|Delhi Office|1,500.00||4,000.00|2,500.00 Cr", Row(List, 0))
+        Assert.Equal("Purchase|Delhi Office|0.00|200.00||200.00 Dr", RowOf(List, "Purchase"))
+
+        ' By voucher type, within each cost centre and across them.
+        List = Run("loadcostcentrevchsumry", 0, "ALL Cost Centres", 3, #6/1/2024#, 4, #6/30/2024#)
+        Assert.Equal("Cost Centre - Voucher Type Summary", Labels("LableHading").Text)
+        Assert.Equal("|**** Total ****|200.00|7,000.00|6,800.00 Cr", Row(List, 3))
+        Assert.Equal("Mumbai Office||100.00||100.00 Dr", RowOf(List, "Mumbai Office"))
+
+        List = Run("loadcostcentrevch", 0, #6/1/2024#, 1, #6/30/2024#)
+        Assert.Equal("Voucher Type - Cost Centre Summary", Labels("LableHading").Text)
+        Assert.Equal("|Mumbai Office|100.00||300.00 Dr", Row(List, 9))
+        Assert.Equal("300.00|7,000.00", Totals(2, 2))
+    End Sub
+
+    <Fact>
+    Public Sub InterestLedgerOnEntriesChargesEachEntryToTheDate()
+        Dim List As Windows.Forms.ListView = Run("loadInterestLedgerEntry", 0, "Ram Traders", 1, #6/1/2024#, 2, #6/30/2024#, 3, 12, 4, 0, 5, 12, 6, 0, 7, "Annually", 8, 365, 9, "All", 11, "Not Reqd", 13, "N")
+        Assert.Equal("Interest Ledger (Entry Basis)", Labels("LableHading").Text)
+        ' 1500 for 91 days at 12% a year is 44.88, 5700 for 15 days 28.11, 4000 for 10 days 13.15.
+        Assert.Equal("01-04-2024|Opng||Opening Bal.|1,500.00||91|44.88|", Row(List, 0))
+        Assert.Equal("16-06-2024||S/1|Sales|5,700.00||15|28.11|", Row(List, 1))
+        Assert.Equal("21-06-2024||R/1|Cash||4,000.00|10||13.15", Row(List, 3))
+        Assert.Equal("Closing Account Bal. : 2,378.00 Dr", Labels("Lbl_Footer1").Text)
+        Assert.Equal("Closing Interest Bal. : 56.36 Dr", Labels("Lbl_Footer2").Text)
+
+        List = Run("loadInterestLedgerEntry_OLD", 0, "Ram Traders", 1, #6/1/2024#, 2, #6/30/2024#, 3, 12, 4, 0, 5, 12, 6, 0, 7, "Annually", 8, 365, 9, "All", 11, "Not Reqd")
+        Assert.Equal("16-06-2024||S/1|Sales|5,700.00||15 Dr|28.11|", Row(List, 1))
+        Assert.Equal("Closing Interest Bal. : 56.36 Dr", Labels("Lbl_Footer2").Text)
+    End Sub
+
+    <Fact>
+    Public Sub InterestLedgerOnProductsChargesEachBalanceForItsDays()
+        ' 1500 from 1 April to the sale of 16 June (76 days), 7200 for a day, 6528 for four...
+        Dim List As Windows.Forms.ListView = Run("loadInterestLedger", 0, "Ram Traders", 1, #6/1/2024#, 2, #6/30/2024#, 3, 12, 4, "Annually", 5, 365, 6, "All", 7, 0, 9, "Not Reqd", 11, "N")
+        Assert.Equal("Interest Ledger (Product Basis)", Labels("LableHading").Text)
+        Assert.Equal("1,500.00 Dr|76|37.48", String.Join("|", Row(List, 0).Split("|"c).Skip(1).Take(3)))
+        Assert.Equal("6,528.00 Dr|4|8.58", String.Join("|", Row(List, 2).Split("|"c).Skip(1).Take(3)))
+        Assert.Equal("55.56", Footer(3))
+
+        List = Run("loadInterestLedger_OLD", 0, "Ram Traders", 1, #6/1/2024#, 2, #6/30/2024#, 3, 12, 4, "Annually", 5, 365, 6, "All", 7, 0, 9, "Not Reqd", 11, "N")
+        Assert.Equal("2,378.00 Dr|7|5.47", String.Join("|", Row(List, 4).Split("|"c).Skip(1).Take(3)))
+        Assert.Equal("55.56", Footer(3))
+
+        List = Run("loadInterestSummary", 0, "ONE", 2, "Ram Traders", 3, #6/1/2024#, 4, #6/30/2024#, 5, 12, 6, "All", 7, 0, 9, "Not Reqd", 10, "N", 11, 365)
+        Assert.Equal("Interest Summary", Labels("LableHading").Text)
+        Assert.Equal("16-06-2024|7,200.00 Dr|1|2.37|", Row(List, 1))
+        Assert.Equal("Nett. Interest : 56.35 (Debit)", Labels("Lbl_Footer3").Text)
+    End Sub
+
+    <Fact>
+    Public Sub OpeningStockGivesEachItemsStockBeforeTheDate()
+        ' The purchase of 15 June brings 20 shirts and 10 trousers; the sale of the 16th is after.
+        Dim List As Windows.Forms.ListView = Run("loadOpeningStockHierarchical", 0, "ALL", 2, "ALL", 4, #6/16/2024#, 5, "name", 6, "Y", 7, "N", 8, "N")
+        Assert.Equal("Opening Stock Hierarchical", Labels("LableHading").Text)
+        Assert.Equal("Garments|30.00|Units", Row(List, 0))
+        Assert.Equal("->   Shirt|20.00|Pcs", Row(List, 2))
+
+        List = Run("loadOpeningStockAlphabeticalBalancesOnly", 0, #6/16/2024#, 1, "ALL", 4, "ALL", 6, #6/16/2024#, 7, "Y", 8, "N", 9, "name", 10, "Y", 13, "Y")
+        Assert.Equal("Opening Stock Alphabetical Balances Only", Labels("LableHading").Text)
+        Assert.Equal("Trouser|10.00|Pcs|800.00|8,000.00", RowOf(List, "Trouser"))
+        Assert.Equal("17,000.00", Footer(4))
+        ' Before the purchase there is no stock, and zero rows are left out.
+        Assert.Equal(0, Run("loadOpeningStockAlphabeticalBalancesOnly", 0, #6/15/2024#, 1, "ALL", 4, "ALL", 6, #6/15/2024#, 7, "N", 8, "N", 9, "name", 10, "Y", 13, "Y").Items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub GroupDetailListsTheGroupsAccountsWithTheirBalances()
+        Dim List As Windows.Forms.ListView = Run("LoadOnenterGrpTradingProfitLoss", 0, "General Ledgers", 1, #6/1/2024#, 2, #6/30/2024#)
+        Assert.Equal("Group Detail", Labels("LableHading").Text)
+        Assert.Equal("Sales|Account||5,250.00", RowOf(List, "Sales"))
+        Assert.Equal("21,516.00|9,350.00", Totals(2, 2))
+
+        List = Run("LoadOnenterGrpTradingProfitLossbal", 0, "General Ledgers", 1, #6/1/2024#, 2, #6/30/2024#, 3, "N", 4, "ProfitLoss", 5, "Y", 6, "N")
+        Assert.Equal("Cash|Account|3,600.00|", RowOf(List, "Cash"))
+        Assert.Equal("Closing Bal : 12,166.00", Labels("Lbl_Footer2").Text)
+
+        List = Run("LoadOnenterGrpTradingProfitLossbal_Old", 0, "General Ledgers", 1, #6/1/2024#, 2, #6/30/2024#, 3, "N", 4, "ProfitLoss")
+        Assert.Equal("Packing|Account|250.00|", RowOf(List, "Packing"))
+
+        ' A group no master has is code 0: the primary groups are listed.
+        List = Run("LoadOnenterGrpTradingProfitLoss", 0, "Nobody", 1, #6/1/2024#, 2, #6/30/2024#)
+        Assert.Equal("Sundry Debtors|Group||12,016.00", RowOf(List, "Sundry Debtors"))
+    End Sub
+
+    <Fact>
+    Public Sub OnAccountEntriesShowWhatABillByBillAccountLeftUnadjusted()
+        Dim List As Windows.Forms.ListView = Run("LoadOnEnterOnAccountEntries", 0, "Hari Stores", 1, #6/1/2024#, 2, #6/30/2024#)
+        Assert.Equal("On AccountEntries", Labels("LableHading").Text)
+        Assert.Equal("28-06-2024||R/3|800.00 Cr.|600.00 Cr.", Row(List, 0))
+        Assert.Equal(1, List.Items.Count)
+        ' An account kept without bills has none.
+        Assert.Equal(0, Run("LoadOnEnterOnAccountEntries", 0, "Ram Traders", 1, #6/1/2024#, 2, #6/30/2024#).Items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub DepreciationChartsChargeEachFixedAsset()
+        ' Machinery: 100000 at the start, 20000 added in June (first half): 15% of 120000.
+        Dim List As Windows.Forms.ListView = Run("loadDepreciationReport", 0, "Depreciation")
+        Assert.Equal("Depreciation Chart as per IT Act", Labels("LableHading").Text)
+        Assert.Equal("1|Machinery|15.00 %|1,00,000.00|20,000.00|0.00|0.00|1,20,000.00|18,000.00|0.00|1,02,000.00", Row(List, 0))
+
+        List = Run("loadDepreciationReport_16052024", 1, #4/1/2024#, 2, #3/31/2025#, 3, "Depreciation", 4, "Not Reqd")
+        Assert.Equal("1|Machinery|1,00,000.00|20,000.00|0.00|0.00|1,20,000.00|15.00 %|18,000.00|20,000.00|1,02,000.00", Row(List, 0))
+
+        List = Run("loadDepreciationReport2", 1, #4/1/2024#, 2, #3/31/2025#, 3, "Depreciation", 4, "Not Reqd")
+        Assert.Equal("1|Machinery|1,00,000.00|20,000.00|0.00|0.00|1,20,000.00|15.00 %|18,000.00|1,02,000.00", Row(List, 0))
+        ' A year with no additions charges the opening alone.
+        List = Run("loadDepreciationReport2", 1, #4/1/2025#, 2, #3/31/2026#, 3, "Depreciation", 4, "Not Reqd")
+        Assert.Equal("1|Machinery|1,00,000.00|0.00|0.00|0.00|1,00,000.00|15.00 %|15,000.00|85,000.00", Row(List, 0))
+
+        ' Company Act: written down value 90000, 15 years' life from 1-Apr-2022, residual 5%:
+        ' rate 1 - 0.05 ^ (365 / 4744 days left) = 20.59%.
+        List = Run("loadDepreciationReportCompAct", 1, #4/1/2024#, 2, #3/31/2025#, 3, "Depreciation", 4, "Not Reqd")
+        Assert.Equal("Depreciation Chart as per Company Act", Labels("LableHading").Text)
+        Assert.Equal("Machinery|Plant|01-04-2022|1,20,000.00|90,000.00|0.00|15.00|4,744.00|365.00|0.21|18,526.97|71,473.03", Row(List, 0))
+    End Sub
+
+    <Fact>
+    Public Sub PTFileListsTheSaleItemLines()
+        Dim List As Windows.Forms.ListView = Run("loadPTfile2", 0, "ALL", 3, "Date-Wise", 5, #6/1/2024#, 7, #6/30/2024#)
+        Assert.Equal("PT File", Labels("LableHading").Text)
+        Assert.Equal(2, List.Items.Count)
+        Assert.Equal("S/1|16-06-2024|Ram Traders|07AAACR1234A1Z5|5,700.00|1|Shirt", String.Join("|", Row(List, 0).Split("|"c).Take(7)))
+        Assert.Equal("5.00", List.Items(0).SubItems(9).Text)
+        Assert.Equal("3,000.00", List.Items(0).SubItems(21).Text)
+        Assert.Equal(0, Run("loadPTfile2", 0, "ALL", 3, "Date-Wise", 5, #7/1/2024#, 7, #7/31/2024#).Items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub CashAndBankBookGivesEachCashAndBankAccountsColumns()
+        Dim List As Windows.Forms.ListView = Run("loadCashAndBankBook", 0, "ALL", 1, #6/1/2024#, 2, #6/30/2024#, 3, "Y", 4, "N")
+        Assert.Equal("Cash And Bank Book Columnar", Labels("LableHading").Text)
+        Assert.Equal("Date|Type|Vch No.|Particulars|City Bank Rcpt.|City Bank Pymt.|Petty Cash Rcpt.|Petty Cash Pymt.|Short Narration",
+                     String.Join("|", List.Columns.Cast(Of Windows.Forms.ColumnHeader).Select(Function(C) C.Text)))
+        Assert.Equal("24-06-2024||CT/2|Petty Cash||500.00|500.00||", Row(List, 1))
+        Assert.Equal("20,500.00|500.00|150.00", Totals(5, 3))
+        Assert.Equal("City Bank : -10,500.00 , Petty Cash : 350.00", Labels("Lbl_Footer1").Text)
+
+        ' The older book takes receipts and payments only.
+        List = Run("loadCashAndBankBook1", 0, "ALL", 1, #6/1/2024#, 2, #6/30/2024#, 3, "Y", 4, "N")
+        Assert.Equal("25-06-2024||PY/2|Packing||||150.00|", Row(List, 0))
+        Assert.Equal(1, List.Items.Count)
+
+        Assert.Equal(0, Run("loadCashAndBankBook", 0, "Bank O/D Account", 1, #6/1/2024#, 2, #6/30/2024#, 3, "N", 4, "N").Items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub ShortcutKeysListTheSavedKeysAndTheProgramsOwn()
+        Dim List As Windows.Forms.ListView = Run("LoadShortcutKeys")
+        Assert.Equal("Shortcut Keys", Labels("LableHading").Text)
+        Assert.Equal("Alt + R|Sales Register|Alt Key", Row(List, 0))
+        Assert.Equal("Ctrl + D|Day Book|Ctrl Key", Row(List, 1))
+        List = Run("LoadShortcutKeys2")
+        Assert.Equal("Account Ledger|Alt + L||", Row(List, 0))
+    End Sub
+
+    <Fact>
+    Public Sub DayBookInFullVoucherDetailsListsEveryLineOfEachVoucher()
+        Dim List As Windows.Forms.ListView = Run("Load_Day_Book", 0, #6/24/2024#, 1, #6/25/2024#, 2, "name", 7, "Full Voucher Details")
+        Assert.Equal("Day Book", Labels("LableHading").Text)
+        Assert.Equal("24-06-2024|Main|J/2|Machinery|20,000.00||", Row(List, 0))
+        Assert.Equal("|||City Bank||20,000.00|", Row(List, 1))
+        Assert.Equal(6, List.Items.Count)
+        Assert.Equal("20,650.00|20,650.00", Totals(4, 2))
+        Assert.Equal(0, Run("Load_Day_Book", 0, #7/1/2024#, 1, #7/31/2024#, 2, "name", 7, "Full Voucher Details").Items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub PaymentRegisterListsEachPaymentsLines()
+        Dim List As Windows.Forms.ListView = Run("loadPayReg", 0, "--All Series--", 1, #6/1/2024#, 2, #6/30/2024#, 3, "name")
+        Assert.Equal("Payment Register", Labels("LableHading").Text)
+        Assert.Equal("21-06-2024|PY/1|Shyam and Sons|5,000.00||", Row(List, 0))
+        Assert.Equal("||Petty Cash||150.00|", Row(List, 3))
+        Assert.Equal("5,150.00|5,150.00", Totals(3, 2))
+        Assert.Equal(0, Run("loadPayReg", 0, "--All Series--", 1, #7/1/2024#, 2, #7/31/2024#, 3, "name").Items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub SettlementDetailGivesEachSettledVouchersModes()
+        Dim List As Windows.Forms.ListView = Run("loadSattelmentDetails2", 0, "--All Series--", 1, "All Settlement Mode", 3, #6/1/2024#, 4, #6/30/2024#, 5, "N")
+        Assert.Equal("Settelment Detail", Labels("LableHading").Text)
+        Assert.Equal("Main|16-06-2024|S/1||3,000.00|2,700.00", String.Join("|", Row(List, 0).Split("|"c).Take(6)))
+        Assert.Equal("5,700.00", List.Items(0).SubItems(17).Text)
+        Assert.Equal(0, Run("loadSattelmentDetails2", 0, "--All Series--", 1, "All Settlement Mode", 3, #7/1/2024#, 4, #7/31/2024#, 5, "N").Items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub AccountLedgerGivesEachEntryWithTheOtherAccount()
+        Dim List As Windows.Forms.ListView = Run("OnePartyAccountLedger", 2, "Cash", 3, #6/1/2024#, 4, #6/30/2024#, 5, "name", 6, "Single Account (Auto)")
+        Assert.Equal("Account Ledger", Labels("LableHading").Text)
+        Assert.Equal("21-06-2024||R/1|Ram Traders|4,000.00| |4,000.00 Dr.", Row(List, 0))
+        Assert.Equal("28-06-2024||R/3|Hari Stores|800.00| |3,600.00 Dr.", Row(List, 3))
+        Assert.Equal("Closing Amt. : 3,600.00 Dr.", Labels("Lbl_Footer4").Text)
+        Assert.Equal("4,800.00|1,200.00", Totals(4, 2))
+
+        List = Run("OnePartyAccountLedger2", 0, "Cash", 2, "Cash", 3, #6/1/2024#, 4, #6/30/2024#, 5, "name", 6, "Single Account (Auto)")
+        Assert.Equal("22-06-2024||C/1|Bank| |1,000.00|3,000.00 Dr", Row(List, 1))
+        Assert.Equal("Closing Amt. : 3,600.00 Dr.", Labels("Lbl_Footer4").Text)
+
+        ' The ledger window: one account by ONE, otherwise by the account named in filter 0.
+        List = Run("loadLedgerAccWise", 0, "ONE", 2, "Petty Cash", 3, #6/1/2024#, 4, #6/30/2024#, 5, "name", 6, "Single Account (Auto)")
+        Assert.Equal("24-06-2024||CT/2|City Bank|500.00| |500.00 Dr.", Row(List, 0))
+        List = Run("loadLedgerAccWise", 0, "Cash", 2, "Cash", 3, #6/1/2024#, 4, #6/30/2024#, 5, "name", 6, "Single Account (Auto)")
+        Assert.Equal(4, List.Items.Count)
+
+        List = Run("OnePartyAccountLedger", 2, "Nobody", 3, #6/1/2024#, 4, #6/30/2024#, 5, "name", 6, "Single Account (Auto)")
+        Assert.Equal(0, List.Items.Count)
+        Assert.Equal("Closing Amt. : 0.00 Cr.", Labels("Lbl_Footer4").Text)
+    End Sub
+
+    <Fact>
+    Public Sub MonthlySummaryGivesTheMonthsOfTheYear()
+        Dim List As Windows.Forms.ListView = Run("loadMonthlysummary", 0, "ONE", 2, "Cash", 3, "April", 4, "June")
+        Assert.Equal("Monthly Summary", Labels("LableHading").Text)
+        Assert.Equal("April|0.00|0.00|0.00 Dr", Row(List, 0))
+        Assert.Equal("June|4,800.00|1,200.00|3,600.00 Dr", Row(List, 2))
+        Assert.Equal("Closing Amt. : 3,600.00 Dr", Labels("Lbl_Footer4").Text)
+
+        List = Run("loadMonthlysummary", 0, "GROUP", 1, "Bank Accounts", 3, "May", 4, "June")
+        Assert.Equal("City Bank|||||", Row(List, 0))
+        Assert.Equal("|June|10,000.00 Dr|0.00|20,500.00|10,500.00 Cr", Row(List, 2))
     End Sub
 End Class

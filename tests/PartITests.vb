@@ -7,7 +7,7 @@ Imports GALRAZO
 ''' outside this project write and so is inserted, as PartE1Tests does; the outstanding reports'
 ''' own party groups under their fixed codes, Debtors (116, holding Sundry Debtors) and
 ''' Sundry Creditors (117); under Sundry Creditors, Gopal Suppliers (bill by bill, credit limit
-''' 5000) with purchase P/2 of 10-Jun-2024 (1120) and payment PY/2 of 25-Jun-2024 settling 400
+''' 5000) with purchase P/2 of 10-Jun-2024 (1120, series Purchase Bills) and payment PY/2 of 25-Jun-2024 settling 400
 ''' of it; under Sundry Debtors, Hari Stores (bill by bill, credit limit 900) with sale S/2 of
 ''' 5-Jun-2024 (1680), receipt R/2 of 20-Jun-2024 settling 500 of it and receipt R/3 of
 ''' 28-Jun-2024 of 200 on account; journals J/2 (12-Jun, Hari owes 300) and J/3 (14-Jun, 150
@@ -32,7 +32,11 @@ Public Module PartIFixture
         Save(Co, Acc.Name, Co.Config.SetAccountMaster(Acc, "Admin"))
         Dim Gopal As Long = Co.Code("Gopal Suppliers")
 
+        Dim Bills As New MasterConfig.udtMasterGeneral
+        Bills.Name = "Purchase Bills" : Bills.PrintName = Bills.Name : Bills.MasterType = MasterConfig.eMasterType.Voucher_Type
+        Save(Co, Bills.Name, Co.Config.SetGeneralMaster(Bills, "Admin"))
         Dim P2 As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, PURCHASE, "P/2", #6/10/2024#, Gopal, Co.Code("GST Purchase"), {New Object() {Co.Code("Trouser"), 2.0, 500.0}}, Nothing)
+        P2.SeriesCode = Co.Code("Purchase Bills")
         Co.Code("P/2") = New InventryVoucherUDT().SaveInvVoucher(P2, PURCHASE, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
         Dim Bill As AccountingVoucherUDT.udtMasterOpn = VoucherFixture.NewBill(Gopal, "Adj. Ref.", "P/2", 1, 400.0)
         Bill.DebitAmt = 400 : Bill.CreditAmt = 0 : Bill.Amount = 400 : Bill.DC_Nature = 1 : Bill.Dated = #6/25/2024# : Bill.DueDate = #6/25/2024#
@@ -97,17 +101,18 @@ Public Module PartIFixture
         Co.Code("WB/1") = VoucherFixture.SaveInv(Co, Weigh_Bridge, "WB/1", #6/9/2024#, Gopal, 0, {New Object() {Trouser, 500.0, 2.0}}, Nothing)
 
         ' Their references, which the gate pass, indent and weighment screens keep outside this
-        ' project: GP/1 partly cleared by P/2 (2 of 5), GP/4 open; IN/1 partly cleared by MR/1 (3
-        ' of 10); WB/1 open.
+        ' project: GP/1 partly cleared by P/2 (2 of 5), GP/4 open, and the gate pass line of sale
+        ' S/2 (1 Shirt); IN/1 partly cleared by MR/1 (3 of 10); WB/1 open.
         Dim GP1 As Long = Co.Code("GP/1@08"), GP4 As Long = Co.Code("GP/4@12"), P2Code As Long = Co.Code("P/2")
         For Each R As String In {GP1 & ", 1, 'GP/1', 'GP/1', 28, 1, " & Gopal & ", " & Store & ", #08-Jun-2024#, 'Trouser 5 Pcs'",
                                  P2Code & ", 1, 'GP/1', 'P/2', 2, 2, " & Gopal & ", " & Store & ", #10-Jun-2024#, ''",
                                  GP4 & ", 2, 'GP/4', 'GP/4', 28, 1, " & Gopal & ", " & Store & ", #12-Jun-2024#, 'Trouser 3 Pcs'"}
             DatabaseHandles.Connection2.Execute("INSERT INTO VchGatePassRef (Vchcode, RefCode, RefNo, VchNo, VchType, Method, PartyCode, MCCode, Dated, ItemDesc) VALUES (" & R & ")")
         Next
-        For Each R As String In {"1, 14, 1, " & GP1 & ", 'GP/1', 28, " & Gopal & ", " & Trouser & ", #08-Jun-2024#, 'GP/1', 5, 2500",
-                                 "1, 14, 2, " & P2Code & ", 'P/2', 2, " & Gopal & ", " & Trouser & ", #10-Jun-2024#, 'GP/1', -2, -1000",
-                                 "2, 14, 1, " & GP4 & ", 'GP/4', 28, " & Gopal & ", " & Trouser & ", #12-Jun-2024#, 'GP/4', 3, 1500"}
+        For Each R As String In {"1, 13, 1, " & GP1 & ", 'GP/1', 28, " & Gopal & ", " & Trouser & ", #08-Jun-2024#, 'GP/1', 5, 2500",
+                                 "1, 13, 2, " & P2Code & ", 'P/2', 2, " & Gopal & ", " & Trouser & ", #10-Jun-2024#, 'GP/1', -2, -1000",
+                                 "2, 13, 1, " & GP4 & ", 'GP/4', 28, " & Gopal & ", " & Trouser & ", #12-Jun-2024#, 'GP/4', 3, 1500",
+                                 "3, 14, 1, " & Co.Code("S/2") & ", 'S/2', 9, " & Hari & ", " & Shirt & ", #05-Jun-2024#, 'S/2', 1, 1500"}
             DatabaseHandles.Connection2.Execute("INSERT INTO VchItemRef_GatePass (RefCode, RecType, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, Dated, RefNo, MainQty, Amount, MCCode) VALUES (" & R & ", " & Store & ")")
         Next
         For Each R As String In {"1, 39, 1, " & Co.Code("IN/1") & ", 'IN/1', 31, " & Shirt & ", #07-Jun-2024#, #17-Jun-2024#, 'IN/1', 10, 4500",
@@ -115,6 +120,24 @@ Public Module PartIFixture
             DatabaseHandles.Connection2.Execute("INSERT INTO VchItemRef (RefCode, RecType, Method, VchCode, VchNo, VchType, ItemCode, Dated, DueDate, RefNo, MainQty, Amount, MCCode, PartyCode) VALUES (" & R & ", " & Store & ", " & Co.Code("Shop") & ")")
         Next
         DatabaseHandles.Connection2.Execute("INSERT INTO VchWeighBridgeRef (RefCode, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, Dated, RefNo, MainQty) VALUES (1, 1, " & Co.Code("WB/1") & ", 'WB/1', 43, " & Gopal & ", " & Trouser & ", #09-Jun-2024#, 'WB/1', 500)")
+        ' Quality check of P/2 (series Purchase Bills, QC on): both Trousers received and
+        ' accepted. Job work: DN/1 sent Ram Traders 2 Shirts to finish (job JW-1, due
+        ' 25-Jun), one back on MR/1.
+        DatabaseHandles.Connection2.Execute("INSERT INTO SeriesConfig (Code, B87) VALUES (" & Co.Code("Purchase Bills") & ", 1)")
+        DatabaseHandles.Connection2.Execute("INSERT INTO VchQCItems (SrNo, ItemCode, MCCode, Vchcode, V1, V11, V14, V17) VALUES (1, " & Trouser & ", " & Store & ", " & P2Code & ", 2, 0, 0, 2)")
+        For Each R As String In {"1, " & Co.Code("DN/1") & ", 'JW-1', 1, #25-Jun-2024#, #18-Jun-2024#, 11, " & Co.Code("Ram Traders") & ", " & Shirt & ", 2, 2, " & Co.Code("Pcs") & ", 1, 'JW-1'",
+                                 "1, " & Co.Code("MR/1") & ", 'JW-1', 2, #25-Jun-2024#, #18-Jun-2024#, 4, " & Co.Code("Ram Traders") & ", " & Shirt & ", -1, 1, " & Co.Code("Pcs") & ", 1, 'JW-1'"}
+            DatabaseHandles.Connection2.Execute("INSERT INTO TrackFinishGoods (Srno, vchcode, JobId, Method, DueDated, Dated, vchtype, PartyCode, ItemCode, v1, v3, v4, RefCode, TrackID) VALUES (" & R & ")")
+        Next
+        ' Packing list PL/1 of Hari Stores (15-Jun), which the packing screen outside this project
+        ' writes: one carton line (packing material Trouser, 1 Pcs, packed 2 Pcs, 3.5 kg, box
+        ' BOX-1, marka HS-01, store Main Store) holding 2 Shirts worth 3000 (lot LOT-7).
+        DatabaseHandles.Connection2.Execute("INSERT INTO Tran1 (vchcode, VchType, Dated, VchNo, V1) VALUES (900, 35, #15-Jun-2024#, 'PL/1', " & Hari & ")")
+        DatabaseHandles.Connection2.Execute("INSERT INTO Tran2 (vchcode, VchType, Dated, VchNo, TranType, SrNo, Mastercode1, Mastercode2, V1, V4, V33, V34, V39, T24, T25) VALUES (900, 35, #15-Jun-2024#, 'PL/1', 1, 1, " & Trouser & ", " & Store & ", 1, " & Co.Code("Pcs") & ", 2, " & Co.Code("Pcs") & ", 3.5, 'BOX-1', 'HS-01')")
+        DatabaseHandles.Connection2.Execute("INSERT INTO Tran2 (vchcode, VchType, Dated, VchNo, TranType, SrNo, Mastercode1, V1, V4, V19, V153, T25) VALUES (900, 35, #15-Jun-2024#, 'PL/1', 8, 1, " & Shirt & ", 2, " & Co.Code("Pcs") & ", 3000, 1, 'LOT-7')")
+        For Each Grp As Long In {-1, Co.Code("Garments")}
+            DatabaseHandles.Connection2.Execute("INSERT INTO ParameterConfig (ItemGrpCode, NumberOfParameter) VALUES (" & Grp & ", 0)")
+        Next
         Return Co
     End Function
 
@@ -140,10 +163,17 @@ Public Class PartIRun
         Dim Reports As Type = GetType(AppGlobals).Assembly.GetType("GALRAZO." & Cls, True)
         Dim M As Reflection.MethodInfo = Reports.GetMethod(Proc)
         Dim RF As New ArrayList(Enumerable.Repeat(Of Object)("N", 30).ToArray())
-        For i As Integer = 0 To Filters.Length - 1 Step 2
-            RF(Filters(i)) = Filters(i + 1)
-        Next
         Dim R As New PartIRun
+        For i As Integer = 0 To Filters.Length - 1 Step 2
+            If TypeOf Filters(i) Is String AndAlso Filters(i) = "Columns" Then
+                ' A report whose window adds the columns before calling it.
+                For Each C As String In Filters(i + 1)
+                    R.List.Columns.Add(C)
+                Next
+            Else
+                RF(Filters(i)) = Filters(i + 1)
+            End If
+        Next
         Dim Ps() As Reflection.ParameterInfo = M.GetParameters()
         Dim Args(Ps.Length - 1) As Object
         For i As Integer = 0 To Ps.Length - 1
@@ -455,5 +485,271 @@ Public Class PartIOutstandingTests
         Assert.Equal("150.00", R.Footer(2))
 
         Assert.Equal(0, Run("loadSalesmanReceivables", 0, "ONE", 1, "Nobody", 2, F, 3, T, 4, T, 5, "Due", 7, "N", 8, "SaleMan 1", 9, "N").Items.Count)
+    End Sub
+End Class
+
+''' <summary>
+''' The audit and approval reports (AuditApproveRepModule) on the fixture: gate passes GP/1,
+''' GP/2 twice, GP/4 and one without a number in series Gate Pass, contra 1001, the audit trail
+''' of Hari Stores and S/2, Admin's log and Gopal Suppliers blocked; run by a user with account
+''' and item rights, under the Enterprise edition the program runs as.
+''' </summary>
+Public Class PartIAuditTests
+    Inherits PartIReportTests
+    Implements IClassFixture(Of PartICompany)
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartICompany)
+        Co = Fixture.Co
+        AppGlobals.CurrentEdition = 4
+    End Sub
+
+    Protected Overrides ReadOnly Property Cls As String
+        Get
+            Return "AuditApproveRepModule"
+        End Get
+    End Property
+
+    <Fact>
+    Public Sub VoucherNumberReportsFindRepeatedMissingAndBlankNumbers()
+        Dim List As Windows.Forms.ListView = Run("LoadDuplicateVoucherNos", 0, "Gate Pass In", 1, "--All Series--", 2, F, 3, T)
+        Assert.Equal("Date|Vch Series|Vch No.|Party|Amount|Reason", Columns(List))
+        Assert.Equal("09-06-2024|Gate Pass|GP/2|Gopal Suppliers|1,120.00|Used on : 09-06-2024", Row(List, 0))
+        Assert.Equal("11-06-2024|Gate Pass|GP/2|Gopal Suppliers|560.00|Used on : 11-06-2024", Row(List, 1))
+        Assert.Equal(2, List.Items.Count)
+
+        List = Run("LoadMissingVoucherNos", 0, "Gate Pass In", 1, "--All Series--", 2, "GP/", 3, "", 4, F, 5, T)
+        Assert.Equal({"Gate Pass|GP/3|Voucher No is Missing GP/3 Previous Vch Date : 09-06-2024"}, {Row(List, 0)})
+        Assert.Equal(1, List.Items.Count)
+
+        List = Run("LoadBlankVoucherNos", 0, "Gate Pass In", 1, "--All Series--", 2, F, 3, T)
+        Assert.Equal("Gate Pass|13-06-2024|Gopal Suppliers", Row(List, 0))
+
+        ' Numbers in figures sort before 3333333333, the mark the report compares them with.
+        List = Run("LoadUnsequencedVoucherNos", 0, "Contra", 1, "--All Series--", 4, F, 5, T)
+        Assert.Equal("|27-06-2024|1001|Due to Vch No. 1001 on Date 27-06-2024", Row(List, 1))
+
+        ' Nothing in this project cancels a voucher.
+        Assert.Equal(0, Run("LoadCancelledVoucherNos", 0, "Gate Pass In", 1, "--All Series--", 2, F, 3, T).Items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub HistoryReportsReadTheAuditTrail()
+        Dim List As Windows.Forms.ListView = Run("loadVchodehistory", 0, Co.Code("S/2"))
+        Assert.Equal("Voucher No. : S/2", Label("Lbl_Header2"))
+        Assert.Equal("DESK-1|Admin|05-06-2024 10:20|Add|Voucher", Row(List, 0))
+        Assert.Equal("DESK-1|Admin|07-06-2024 16:40|Modify|Voucher", Row(List, 1))
+
+        List = Run("loadMastercodehistory", 0, Co.Code("Hari Stores"))
+        Assert.Equal("AccountName : Hari Stores", Label("Lbl_Header2"))
+        Assert.Equal("DESK-1|Admin|05-06-2024 10:15|Add|Master", Row(List, 0))
+
+        List = Run("LoadUserAuditLog", 0, "ALL", 1, "Admin", 2, F, 3, T)
+        Assert.Equal("Admin|10-06-2024|10:05|DESK-1|Login|Company Opened", Row(List, 0))
+        Assert.Equal("Admin|12-06-2024|18:30|DESK-1|Report|Bills Payable", Row(List, 1))
+    End Sub
+
+    <Fact>
+    Public Sub AuditTrailReportsListAddedAndChangedEntries()
+        Dim List As Windows.Forms.ListView = Run("loadAuditTrailRepMasters", 0, "ALL", 1, "Admin", 2, F, 3, T, 4, "Added Entries")
+        Assert.Equal("Hari Stores||DESK-1|Admin|05-06-2024 10:15|Add", Row(List, 0))
+
+        ' Each voucher entry, then its ledger lines.
+        List = Run("loadAuditTrailRepAcc", 0, "ALL", 1, "Admin", 2, "All Entries", 3, F, 4, T, 5, "Y", 6, "Sales")
+        Assert.Equal("DESK-1|Admin|05-06-2024 10:20|Add|||S/2|05-06-2024||||1,680.00|1,680.00", Row(List, 0))
+        Assert.Equal("||||||||Hari Stores|1,680.00|||", Row(List, 1))
+        Assert.Equal("||||||||Sales||1,500.00||", Row(List, 2))
+        Assert.StartsWith("DESK-1|Admin|07-06-2024 16:40|Modify|", Row(List, 5))
+    End Sub
+
+    <Fact>
+    Public Sub HoldAndApprovalReportsListVouchersByStatus()
+        ' No voucher is held, and none waits for verification or approval.
+        Dim List As Windows.Forms.ListView = Run("loadHoldVoucher", 0, F, 1, T, 2, "All Vouchers")
+        Assert.Equal("Count : 0", Label("Lbl_Header2"))
+        Assert.Equal(0, List.Items.Count)
+        Assert.Equal(0, Run("loadMasterApproval3", 0, F, 1, T, 2, "All Vouchers", 3, "ALL", 5, "Y").Items.Count)
+        Assert.Equal(0, Run("loadMasterApproval4", 0, F, 1, T, 2, "All Vouchers", 3, "ALL", 5, "Y").Items.Count)
+        Assert.Equal(0, Run("loadMasterApproval1", 0, "All Masters").Items.Count)
+        Assert.Equal(0, Run("loadMasterApproval2", 0, "All Masters").Items.Count)
+        Assert.Equal(0, Run("loadMasterApproval5", 0, "All Masters", 1, "Approved").Items.Count)
+        Assert.Equal("Type : Approved", Label("Lbl_Header3"))
+
+        ' The voucher status report lists every voucher with its status.
+        List = Run("loadMasterApproval6", 0, F, 1, #6/12/2024#, 2, "Gate Pass In", 3, "All Status", 4, "ALL")
+        Assert.Equal("08-06-2024|GP/1||Gopal Suppliers|2,800.00|Not Required||", Row(List, 0))
+        Assert.Equal(4, List.Items.Count)
+        Assert.Equal("6,160.00", R.Footer(4))
+    End Sub
+
+    <Fact>
+    Public Sub StatisticsCountMastersAndVouchers()
+        AppGlobals.UserRights.MasterDetails.Account = True
+        AppGlobals.UserRights.MasterDetails.Item = True
+        Dim List As Windows.Forms.ListView = Run("loadMasterStatistic")
+        Assert.Equal("Master Type|Total Master", Columns(List))
+        Assert.Equal("Account|12", RowOf(List, "Account"))
+        Assert.Equal("Item|2", RowOf(List, "Item"))
+
+        ' One row a voucher type of the edition, counted by month of the year.
+        List = Run("loadVouchersStatistics", 0, #4/1/2024#, 1, #3/31/2025#)
+        Assert.Equal("Voucher Type|Total|Apr|May|Jun|Jul|Aug|Sep|Oct|Nov|Dec|Jan|Feb|Mar", Columns(List))
+        Assert.Equal("Sales|2|0|0|2|0|0|0|0|0|0|0|0|0", RowOf(List, "Sales"))
+        Assert.Equal("Contra|2|0|0|2|0|0|0|0|0|0|0|0|0", RowOf(List, "Contra"))
+        ' Gate passes count only where the company keeps them (EnableGatePassSystem).
+        Assert.Null(RowOf(List, "Gate Pass In"))
+        Assert.Equal("Receipt|3|0|0|3|0|0|0|0|0|0|0|0|0", RowOf(List, "Receipt"))
+    End Sub
+
+    <Fact>
+    Public Sub BlockedAndDeactivatedMastersAreListed()
+        Dim List As Windows.Forms.ListView = Run("loadListofBlockedMasters", 0, "Account")
+        Assert.Equal("Gopal Suppliers||Bills in dispute", Row(List, 0))
+        Assert.Equal(1, List.Items.Count)
+        Assert.Equal(0, Run("loadListofDeActivatedMasters", 0, "Account").Items.Count)
+    End Sub
+End Class
+
+''' <summary>
+''' The gate pass, indent, weighment, quality check, packing and job work reports
+''' (AdvInvRepModule), and the voucher listing of MisRepModule, on the fixture.
+''' </summary>
+Public Class PartIInventoryTests
+    Inherits PartIReportTests
+    Implements IClassFixture(Of PartICompany)
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ClassName As String = "AdvInvRepModule"
+
+    Public Sub New(ByVal Fixture As PartICompany)
+        Co = Fixture.Co
+    End Sub
+
+    Protected Overrides ReadOnly Property Cls As String
+        Get
+            Return ClassName
+        End Get
+    End Property
+
+    <Fact>
+    Public Sub GatePassInStatementsShowPendingAndClearedGatePasses()
+        Dim List As Windows.Forms.ListView = Run("loadPendingGatePassInlist1", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y", 8, "Y", 9, "All")
+        Assert.Equal("Date|Gate Pass No.|Party Name|Item Description|Qty.|Unit|Amount|Location|Adj. Date|Adj. Vchno.|Adj. Vchtype", Columns(List))
+        Assert.Equal("08-06-2024|GP/1|Gopal Suppliers|Trouser 5 Pcs|5.00|Pcs|2,800.00|Main Store|10-06-2024|P/2|", Row(List, 0))
+        Assert.Equal("12-06-2024|GP/4|Gopal Suppliers|Trouser 3 Pcs|3.00|Pcs|1,680.00|Main Store|||", Row(List, 1))
+        ' Pending only: GP/4 alone.
+        List = Run("loadPendingGatePassInlist1", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y", 8, "Y", 9, "Pending Only")
+        Assert.Equal(1, List.Items.Count)
+        Assert.Equal("GP/4", List.Items(0).SubItems(1).Text)
+
+        List = Run("loadPendingGatePassInlist", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y", 8, "Y", 9, "All", 10, "Y", 11, "Name")
+        Assert.Equal("08-06-2024|GP/1|Gopal Suppliers|Trouser|5.00|Pcs|2,500.00|Main Store|10-06-2024|P/2||2.00|3.00|2,800.00", Row(List, 0))
+        Assert.Equal("12-06-2024|GP/4|Gopal Suppliers|Trouser|3.00|Pcs|1,500.00|Main Store|||||3.00|1,680.00", Row(List, 1))
+
+        ' Opened from GP/1's row: the gate pass and what cleared it.
+        List = Run("loadPendingGatePassInlist_OnEnter", 0, F, 1, T, 2, "Y", 3, Co.Code("Gopal Suppliers"), 4, 1)
+        Assert.Equal("08-06-2024|GP/1||Gate Pass|Gopal Suppliers|Trouser|5.00|Pcs|2,800.00", Row(List, 0))
+        Assert.Equal("10-06-2024|P/2||New Ref.|Gopal Suppliers|Trouser|2.00|Pcs|1,120.00", Row(List, 1))
+    End Sub
+
+    <Fact>
+    Public Sub GatePassOutAndStatementListGatePassLines()
+        Dim List As Windows.Forms.ListView = Run("loadPendingGatePassOutlist", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y", 8, "Y")
+        Assert.Equal("08-06-2024|GP/1||Gopal Suppliers|Trouser|5.00|2.00|3.00|Trouser|2,500.00|Main Store||||", RowOf(List, "08-06-2024"))
+        Assert.Equal("|||||||||||10-06-2024|P/2|2.00|", RowOf(List, ""))
+        Assert.Equal("9.00|2.00|7.00", Footer(5, 7))
+
+        ' The statement of gate-passed sales lines.
+        List = Run("loadGatePassStatement", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y", 8, "Y", 9, "Y", 10, "Y")
+        Assert.Equal("05-06-2024|S/2|Hari Stores|Shirt|Main Store|1.00|0.00|1.00|Pcs|1500|1,500.00||||", Row(List, 0))
+        Assert.Equal(1, List.Items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub IndentAndProductionOrderStatementsShowClearedQuantities()
+        Dim List As Windows.Forms.ListView = Run("loadIndentwiseStatementReport", 0, "ALL", 3, "ALL", 6, "--All Series--", 7, F, 8, T, 9, "Name", 10, "Main", 11, "Y", 12, "Y", 14, "Y", 15, "Y", 16, "Y")
+        Assert.Equal("|07-06-2024|IN/1|Main Store|Shirt|Pcs|10.00|0.00|4,500.00|3.00|7.00|0.00||||||", Row(List, 0))
+        Assert.EndsWith("|18-06-2024|MR/1/|IN/1|3.00|1,350.00||", Row(List, 1))
+        ' An item with no indent.
+        Assert.Equal(0, Run("loadIndentwiseStatementReport", 0, "ALL", 3, "ONE", 5, "Trouser", 6, "--All Series--", 7, F, 8, T, 9, "Name", 10, "Main", 11, "Y", 12, "Y", 14, "Y", 15, "Y", 16, "Y").Items.Count)
+
+        List = Run("loadIndentwiseStatementReportPrdOrd", 0, "ALL", 3, "ALL", 7, F, 8, T, 9, "Name", 10, "Main", 12, "Y", 13, "Y")
+        Assert.Equal("07-06-2024|IN/1|Shirt|Main Store|Shop|Pcs|10.00|3.00|7.00|||||", Row(List, 0))
+        Assert.Equal("10.00|3.00|7.00", Footer(6, 8))
+    End Sub
+
+    <Fact>
+    Public Sub PendingBillingListsOpenReferences()
+        Dim List As Windows.Forms.ListView = Run("ReportOfSaleView_f", 0, "ALL", 3, "ALL", 6, F, 7, T, 8, "N")
+        Assert.Equal("07-06-2024|IN/1||Shop|Shirt|10.00||4,500.00|17-06-2024|", Row(List, 0))
+        Assert.Equal("|MR/1|||||3.00||18-06-2024|1,350.00", Row(List, 1))
+        ' Only references nothing has adjusted.
+        Assert.Equal(0, Run("ReportOfSaleView_f", 0, "ALL", 3, "ALL", 6, F, 7, T, 8, "Y").Items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub WeighBridgeStatementsListWeighments()
+        Dim List As Windows.Forms.ListView = Run("loadWeighBridgeInlist", 0, "ALL", 3, F, 4, T, 5, "--All Series--", 6, "Name", 7, "Y", 8, "Y", 9, "All")
+        Assert.Equal("09-06-2024|WB/1|Gopal Suppliers|Trouser|0.00|0.00|500.00|Pcs|||||", Row(List, 0))
+        Assert.Equal(0, Run("loadWeighBridgeInlist", 0, "ONE", 2, "Hari Stores", 3, F, 4, T, 5, "--All Series--", 6, "Name", 7, "Y", 8, "Y", 9, "All").Items.Count)
+
+        List = Run("loadWeighBridgeInlist_OnEnter", 0, F, 1, T, 2, Co.Code("Gopal Suppliers"), 3, 1)
+        Assert.Equal("09-06-2024|WB/1||Gopal Suppliers|Trouser|500.00||Pcs", Row(List, 0))
+    End Sub
+
+    <Fact>
+    Public Sub QualityCheckReportsShowThePurchasesChecked()
+        Dim List As Windows.Forms.ListView = Run("LoadQualityCheckStatus", 0, "--All Series--", 1, F, 2, #6/12/2024#, 3, "Name", 4, "Name", 5, "Y", 6, "Y", 7, "Y", 8, "Purchase")
+        Assert.Equal("10-06-2024|Purchase Bills|P/2|Gopal Suppliers|Main Store|Trouser|2.00|Pcs|Done||", Row(List, 0))
+
+        List = Run("LoadQualityCheckStatement", 0, "--All Series--", 1, F, 2, #6/12/2024#, 3, "Name", 4, "Name", 5, "Y", 6, "Y", 7, "Purchase")
+        Assert.Equal("10-06-2024|P/2||Gopal Suppliers|Main Store|Trouser|Pcs|2.00|0.00|0.00|2.00|Done", Row(List, 0))
+        Assert.Equal(1, List.Items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub PackingStatusListsSalesWithTheirPackingState()
+        Dim List As Windows.Forms.ListView = Run("loadVoucherWisePackingStatus", 0, F, 1, T, 2, "BOTH", 3, "ALL")
+        Assert.Equal("Date|Vch No.|Party Name|Pack Status", Columns(List))
+        Assert.Equal("05-06-2024|S/2|Hari Stores|UnPacked", Row(List, 0))
+        Assert.Equal("16-06-2024|S/1|Ram Traders|UnPacked", Row(List, 1))
+        Assert.Equal(0, Run("loadVoucherWisePackingStatus", 0, F, 1, T, 2, "SALE", 3, "PACKED").Items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub PackingStatementListsCartonsAndWhatTheyHold()
+        Dim List As Windows.Forms.ListView = Run("loadVoucherWisePackingStatement", 0, "ALL", 3, F, 4, T, 5, "Y", 6, "Y", 7, "Y", 8, "Main")
+        Assert.Equal("Dated|Vch No.|Party Name|MC|Packing Material|Main Qty.|Main Unit|Packed Qty.|Packed Unit|Gross weight|Packed Number|Marka No.|Packed Item Name|Packed Item Main Qty.|Packed Item Main Unit|Packed Item Amount", Columns(List))
+        Assert.Equal("15-06-2024|PL/1|Hari Stores|Main Store|Trouser|1.00|Pcs|2.00|Pcs|3.50|BOX-1|HS-01||||", Row(List, 0))
+        Assert.Equal("||||||||||||Shirt(Parameters : )|2.00|Pcs|3,000.00", Row(List, 1))
+        Assert.Equal("1.00||2.00||3.50||||2.00||3,000.00", Footer(5, 15))
+
+        ' One party: the voucher's, not the line's packing material.
+        List = Run("loadVoucherWisePackingStatement", 0, "ONE", 2, "Hari Stores", 3, F, 4, T, 5, "N", 6, "N", 7, "N", 8, "Alternate")
+        Assert.Equal("Party Name : Hari Stores", Label("Lbl_Header2"))
+        Assert.Equal("15-06-2024|PL/1|Hari Stores|0.00||2.00|Pcs|3.50|BOX-1|", Row(List, 0))
+        Assert.Equal(0, Run("loadVoucherWisePackingStatement", 0, "ONE", 2, "Gopal Suppliers", 3, F, 4, T, 5, "N", 6, "N", 7, "N", 8, "Main").Items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub JobWorkStatementsTrackGoodsSentAndReturned()
+        Dim List As Windows.Forms.ListView = Run("Loadjob_work_statementfg", 0, "ALL", 3, "ALL", 6, F, 7, T, 9, "Y", 10, "Y", 11, "N", 12, "Y", 13, "Both")
+        Assert.Equal("Date|Vch. No.|Type|Party Name|Item Name|Unit|Qty.|Cleared Qty.|Pending Qty.|Tracking ID", Columns(List))
+        Assert.Equal("18-06-2024|JW-1||Ram Traders|Shirt|Pcs|2.00|1.00|1.00|JW-1", Row(List, 0))
+
+        ' Opened from that row, with its filters.
+        List = Run("Loadjob_work_statementfg2", 0, "Ram Traders", 1, "Shirt", 2, "01-06-2024", 3, "30-06-2024", 4, "N", 5, "Y", 6, "Y", 7, "JW-1", 8, "Y", 9, "Both", 10, "Both")
+        Assert.Equal("18-06-2024|DN/1 ; |Ram Traders|Shirt|Pcs|2.00|0.00|0.00|JW-1", Row(List, 0))
+    End Sub
+
+    <Fact>
+    Public Sub MismatchListingShowsEachVoucherWithItsLines()
+        ClassName = "MisRepModule"
+        Dim List As Windows.Forms.ListView = Run("Load_MisMatchAccVch_FullVoucher", 0, #6/20/2024#, 1, #6/21/2024#, 2, "Name", 3, "Y", 4, "Y", 5, "Y", 6, "Y",
+                                                 "Columns", {"Date", "Series", "Vch No.", "Account", "Debit", "Credit", "Short"})
+        Assert.Equal("From : 20-06-2024 To : 21-06-2024", Label("Lbl_Header2"))
+        Assert.Equal("20-06-2024||R/2|Cash|500.00||", Row(List, 0))
+        Assert.Equal("|||Hari Stores||500.00|", Row(List, 1))
+        Assert.Equal("|||Adj. Ref. :S/2     Amt. 500.00 Cr.     Due Date : 20-06-2024|||", Row(List, 3))
+        Assert.Equal("9,500.00|9,500.00", Footer(4, 5))
     End Sub
 End Class

@@ -60,7 +60,7 @@ Partial Public Class AccRepModule
                         If Database.ActiveModel = "Acc_Model" Then
                             ' Acc_Model takes # around date literals, and any other model takes
                             ' quotes.
-                            c = "dated < #" & Format(CDate(ReportHelper.CheckDateFormate(ReportFilters(1))), "dd-MM-yyyy") & "# "
+                            c = "dated < #" & Format(CDate(ReportHelper.CheckDateFormate(ReportFilters(1))), "dd-MMM-yyyy") & "# "
                         Else
                             c = "dated < '" & Format(CDate(ReportHelper.CheckDateFormate(ReportFilters(1))), "dd-MM-yyyy") & "' "
                         End If
@@ -127,7 +127,7 @@ Partial Public Class AccRepModule
 
                     If ReportFilters(1) = ReportHelper.Get_Month(Month(DateAdd(DateInterval.Month, i1, d2))) Then
                         If Database.ActiveModel = "Acc_Model" Then
-                            d1 = "dated >= #" & Format(CDate(ReportHelper.CheckDateFormate(ReportFilters(1))), "dd-MM-yyyy") & "# "
+                            d1 = "dated >= #" & Format(CDate(ReportHelper.CheckDateFormate(ReportFilters(1))), "dd-MMM-yyyy") & "# "
                         Else
                             d1 = "dated >= '" & Format(CDate(ReportHelper.CheckDateFormate(ReportFilters(1))), "dd-MM-yyyy") & "' "
                         End If
@@ -155,7 +155,7 @@ Partial Public Class AccRepModule
 
                     If ReportFilters(2) = ReportHelper.Get_Month(Month(DateAdd(DateInterval.Month, i1, d2))) Then
                         If Database.ActiveModel = "Acc_Model" Then
-                            d4 = "dated < #" & Format(CDate(ReportHelper.CheckEndDateFormate(ReportFilters(2))), "dd-MM-yyyy") & "# "
+                            d4 = "dated < #" & Format(CDate(ReportHelper.CheckEndDateFormate(ReportFilters(2))), "dd-MMM-yyyy") & "# "
                         Else
                             d4 = "dated < '" & Format(CDate(ReportHelper.CheckEndDateFormate(ReportFilters(2))), "dd-MM-yyyy") & "' "
                         End If

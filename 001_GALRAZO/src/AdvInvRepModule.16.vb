@@ -149,18 +149,19 @@ Partial Public Class AdvInvRepModule
             strFetchingRecord = strFetchingRecord & " from tran2 where trantype=1 "
             If ReportFilters.Item(0) = "ONE" Then
                 ' The party name is turned into a code here, so the name in ReportFilters(2)
-                ' must match the master name exactly.
-                strFetchingRecord = strFetchingRecord & "  and Mastercode1 = " & gfOpenRecordSet.MasterName2Code(ReportFilters.Item(2), 2, 0) & "   "
+                ' must match the master name exactly. The party is the voucher's (tran1.v1);
+                ' a packing line's mastercode1 is its packing material.
+                strFetchingRecord = strFetchingRecord & "  and vchcode in (select vchcode from tran1 where v1 = " & gfOpenRecordSet.MasterName2Code(ReportFilters.Item(2), 2, 0) & ")   "
             ElseIf ReportFilters.Item(0) = "GROUP" Then
                 ' The group list is followed directly by -1, so it must end in a comma. The -1
                 ' also keeps the IN list from being empty when no groups come back.
-                strFetchingRecord = strFetchingRecord & " and  mastercode1 in (select code from master1 where mastertype=2 and parentgrp in (" & g_varget_GroupName_SubGroupName_Under_Selected_Group(ReportFilters.Item(1), False) & "-1 )) "
+                strFetchingRecord = strFetchingRecord & " and  vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & g_varget_GroupName_SubGroupName_Under_Selected_Group(ReportFilters.Item(1), False) & "-1 ))) "
             ElseIf ReportFilters.Item(0) = "ALL" Then
                 strFetchingRecord = strFetchingRecord & " "
             ElseIf ReportFilters.Item(0) = "SELECTED" Then
                 ' TempSelectedAccount is placed straight into IN (...), so it must be a
                 ' non-empty comma-separated list of codes.
-                strFetchingRecord = strFetchingRecord & " and Mastercode1 in (" & gAppVars.TempSelectedAccount & ")  "
+                strFetchingRecord = strFetchingRecord & " and vchcode in (select vchcode from tran1 where v1 in (" & gAppVars.TempSelectedAccount & "))  "
             End If
             ' Both ends of the date range are inclusive.
             strFetchingRecord = strFetchingRecord & " and dated >= " & g_Date(CDate(ReportFilters.Item(3)), 0, False) & "  and dated <= " & g_Date(CDate(ReportFilters.Item(4)), 0, False) & ""

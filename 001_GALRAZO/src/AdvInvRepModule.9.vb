@@ -135,6 +135,9 @@ Partial Public Class AdvInvRepModule
                 MastStr(8) = ""
                 MastStr(9) = ""
                 MastStr(10) = ""
+                MastStr(11) = ""
+                MastStr(12) = ""
+                MastStr(13) = ""
 
                 Dim qty As Double = 0
                 Dim amt As Double = 0

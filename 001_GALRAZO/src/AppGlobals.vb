@@ -1299,4 +1299,42 @@ Public Module AppGlobals
         End Get
     End Property
     Public Const Comp_CompDateType_AD As String = CompanyDateTypeAD
+    ''' <summary>NumberToWords.FormatAmount as MixReport.104 reaches it through this module (xrep).</summary>
+    Public Function xformatnumber(ByVal amount As Double, ByVal decimals As Double) As String
+        Return NumberToWords.FormatAmount(amount, decimals)
+    End Function
+    Public ReadOnly Property gblPCS As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    ''' <summary>The row counter MixReport.95 steps its progress bar by.</summary>
+    Public ReportSerialNo As Long
+    ''' <summary>
+    ''' The report flags and company values of this module as an object, the way the report files
+    ''' reach them through it (Common.Session, ReportGlobals.Session, cmn.gv).
+    ''' </summary>
+    Friend ReadOnly Session As New StockValuationReport.ReportOptions
+    Friend ReadOnly gv As StockValuationReport.ReportOptions = Session
+    ''' <summary>InventorySettings as MixReport.28 reaches it (mdlTrinity.Trinity).</summary>
+    Public ReadOnly Property Trinity As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    ''' <summary>InventorySettings as MixReport.3 reaches it (EntryPoint.StockMaintains).</summary>
+    Public ReadOnly Property StockMaintains As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return InventorySettings
+        End Get
+    End Property
+    ''' <summary>MasterData as the stock reports reach it (EntryPoint.MasterServicex, ClsMain.StockValuation).</summary>
+    Public MasterServicex As GALRAZO.MasterService = MasterData
+    Public StockValuation As GALRAZO.MasterService = MasterData
+    ''' <summary>QueryExecutor as MixReport.4, .54 and .67 reach it (ClsMain.rsDBTmp, Gbl.gQueryExecuteService, General.mydb).</summary>
+    Public rsDBTmp As GALRAZO.ExecuteQuery = QueryExecutor
+    Public gQueryExecuteService As GALRAZO.ExecuteQuery = QueryExecutor
+    Public mydb As GALRAZO.ExecuteQuery = QueryExecutor
+    ''' <summary>Configuration as MixReport.5 reaches it (ClsMain.ObjVchSerCon).</summary>
+    Public ObjVchSerCon As GALRAZO.ConfigurationInfo = Configuration
 End Module

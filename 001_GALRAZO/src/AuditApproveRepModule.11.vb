@@ -79,8 +79,8 @@ Partial Public Class AuditApproveRepModule
 
         ' One row per series and voucher type: the first number on or after the start date and the
         ' highest number on or before the end date.
-        Dim strsql As String = "select (select top 1 vchno from tran1  where  dated >= " & DbFormat.DTFormat(CDate(ReportFilters(4)), 0, False) & "  and vchtype = t.vchtype and seriescode = t.seriescode) as FirstVch," _
-                                & "(select   max(vchno) from tran1  where dated<= " & DbFormat.DTFormat(CDate(ReportFilters(5)), 0, False) & "   and vchtype = t.vchtype   and seriescode = t.seriescode ) as LastVch,(select name from master1 as m where m.code=t.seriescode) as series,seriescode,vchtype   "
+        Dim strsql As String = "select (select top 1 vchno from tran1  where  dated >= " & DTFormat(CDate(ReportFilters(4)), 0, False) & "  and vchtype = t.vchtype and seriescode = t.seriescode) as FirstVch," _
+                                & "(select   max(vchno) from tran1  where dated<= " & DTFormat(CDate(ReportFilters(5)), 0, False) & "   and vchtype = t.vchtype   and seriescode = t.seriescode ) as LastVch,(select name from master1 as m where m.code=t.seriescode) as series,seriescode,vchtype   "
         strsql = strsql + " from tran1 as t where "
         If ReportFilters(1) = "--All Series--" Then
             strsql = strsql + "   vchtype = " & AddSingleQuotes(ReportFilters(0))

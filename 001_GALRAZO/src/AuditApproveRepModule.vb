@@ -298,11 +298,32 @@ Partial Public Class AuditApproveRepModule
     Private Function Vchtype2Name(ByVal Vchtype_Code As Long) As String
         Return MasterData.Vchtype2LongName(Vchtype_Code)
     End Function
+    ''' <summary>
+    ''' The voucher type code of a voucher type as the audit reports' filter names it, the same
+    ''' names their voucher type conditions list.
+    ''' </summary>
     Private Function Vchtype2Code(ByVal VoucherTypeName As String) As Integer
+        Select Case VoucherTypeName
+            Case "Sale Quotation" : Return VchType.Sale_Quotation
+            Case "Purchase Quotation" : Return VchType.Purchase_Quotation
+            Case "Material Receipt Note" : Return VchType.Mat_Receipt_Note
+            Case "Job Work Transfer" : Return VchType.Job_Processing
+            Case "Purchase Requisition" : Return VchType.PurchaseRequisition
+            Case "Unassemble" : Return VchType.UnAssemble
+            Case "Stock Verification" : Return VchType.Stock_Verification
+            Case "Packing List" : Return VchType.PackingList
+            Case "Gate Pass In" : Return VchType.Gate_Pass_IN
+            Case "Gate Pass Out" : Return VchType.Gate_Pass_OUT
+            Case "QC Material In" : Return VchType.QC_Material_IN
+            Case "QC Material Out" : Return VchType.QC_Material_OUT
+            Case "Indent" : Return VchType.Indent
+            Case "Work Order" : Return VchType.Work_Order
+            Case "Job Card" : Return VchType.Job_Worker_Challan_New
+        End Select
         Return GetVoucherTypeCode(VoucherTypeName)
     End Function
     Private Function AddSingleQuotes(ByVal VoucherTypeName As String) As Integer
-        Return GetVoucherTypeCode(VoucherTypeName)
+        Return Vchtype2Code(VoucherTypeName)
     End Function
 
     ''' <summary>The name the master statistic shows for master type MasterType.</summary>

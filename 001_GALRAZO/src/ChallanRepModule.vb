@@ -914,5 +914,106 @@ Partial Public Class ChallanRepModule
     Private Function guiReportGrpListStr(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
         Return GetGroupMemberCodes(GroupName, IsGroup)
     End Function
+    ' The company state and settings reached as one object (gCompInfo, Company.CompanyMDI), and the
+    ' settings, series and helper objects the challan reports name.
+    Private ReadOnly gCompInfo As New StockValuationReport.ReportOptions
+    Private ReadOnly CompanyMDI As New StockValuationReport.ReportOptions
+    Private ReadOnly Property Company As ChallanRepModule
+        Get
+            Return Me
+        End Get
+    End Property
+    Private ReadOnly Property udtCompany As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property udtInvParameterDet As ConfigurationInfo.udtInvParameter
+        Get
+            Return AppGlobals.InventorySettings.udtInvParameterDet
+        End Get
+    End Property
+    Private ReadOnly Property ParameterDetails As Boolean
+        Get
+            Return AppGlobals.InventorySettings.ParameterDetails
+        End Get
+    End Property
+    Private ReadOnly Property companyOpt As UserControl.udtUserControl
+        Get
+            Return AppGlobals.UserRights
+        End Get
+    End Property
+    ''' <summary>
+    ''' The optional fields of the voucher series these statements would read; they load no series,
+    ''' so no optional field is counted and the Op cells stay as the rows left them.
+    ''' </summary>
+    Private msOpFields As ConfigurationInfo.udtVoucherSeriesConfig
+    Private OtherInfoSettings As ConfigurationInfo.udtVoucherSeriesConfig
+    Private ReadOnly Property MainUnit As ChallanRepModule
+        Get
+            Return Me
+        End Get
+    End Property
+    Private ReadOnly Property NumFormat As ChallanRepModule
+        Get
+            Return Me
+        End Get
+    End Property
+    Private ReadOnly Property Global_Manipulations As ChallanRepModule
+        Get
+            Return Me
+        End Get
+    End Property
+    Private Function ConvQty2String(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function Unit(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function GetStringFromDouble(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    ''' <summary>The report filters' dates, which are the dates the queries compare with.</summary>
+    Private Function ConverttoShortDate(ByVal value As Date) As Date
+        Return value
+    End Function
+    Private Function ChangeDateFormatToAD(ByVal value As Date) As Date
+        Return value
+    End Function
+    ''' <summary>
+    ''' DateFormat.SavDate is FormatDateLiteral and DateFormat.GeneralDate the format of
+    ''' Microsoft.VisualBasic.DateFormat, which SqlFormatter.DateFormat would hide here.
+    ''' </summary>
+    Private NotInheritable Class DateFormat
+        Public Const GeneralDate As Integer = Microsoft.VisualBasic.DateFormat.GeneralDate
+        Public Shared Function SavDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+            Return FormatDateLiteral(value, style, includeTime)
+        End Function
+    End Class
+    Private NotInheritable Class CalenderType
+        Public Const ShortDate As String = CompanyDateTypeAD
+    End Class
+    ''' <summary>What MasterParaName2Code gives for a name no parameter has.</summary>
+    Private Enum EnumMasterSeriesCode
+        NotExists = 0
+    End Enum
+    ''' <summary>The rectype of a purchase challan return line (as ChallanRepModule.24 writes it, 25).</summary>
+    Private Enum EnumRecType
+        Purchase_Challan_Return = 25
+    End Enum
+    Private Enum EnumMasterType
+        Supplier = MasterConfig.eMasterType.Account
+    End Enum
+    Private Enum lbnotypes
+        ItemGrp = MasterConfig.eMasterType.ItemGroup
+        MasterMC = MasterConfig.eMasterType.Material_Center
+    End Enum
+    ''' <summary>An item group whose parameters follow the common configuration (group -1).</summary>
+    Private Enum ParameterType
+        Voucher = MasterConfig.EnumGrpCategory.DefaultConfig
+    End Enum
+    Private Sub setListViewHeader(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
 #End Region
 End Class

@@ -500,5 +500,47 @@ Partial Public Class JobWorkRepModule
     Private Function makeInQryGroup(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
         Return GroupCodeWithUnderGroup(GroupNames)
     End Function
+    ' The helpers and state the job work out statement reaches through MainModule.
+    Private ReadOnly Property MainModule As JobWorkRepModule
+        Get
+            Return Me
+        End Get
+    End Property
+    Private ReadOnly gAppState As New StockValuationReport.ReportOptions
+    Private ReportRowCounter As Long
+    Private Const COMPANY_DATE_TYPE_AD As String = CompanyDateTypeAD
+    Private Sub su(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetListViewColor(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub ListView_Add(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Function cdtfo(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function SF(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function Ledger2Groups(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    ''' <summary>
+    ''' The optional fields of the voucher series these statements would read; they load no series,
+    ''' so no optional field is counted and the Op cells stay as the rows left them.
+    ''' </summary>
+    Private gOtherInfo As ConfigurationInfo.udtVoucherSeriesConfig
+    Private ReadOnly Property OptFld As Long
+        Get
+            Return gOtherInfo.OptFld
+        End Get
+    End Property
+    ''' <summary>An item group whose parameters follow the common configuration (group -1).</summary>
+    Private Enum ConfigYesORNo
+        No = MasterConfig.EnumGrpCategory.DefaultConfig
+    End Enum
+    Private ReadOnly RunSqlQueryReturn As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
 #End Region
 End Class

@@ -9,6 +9,9 @@ Partial Public Class MixReport
     ''' totals by column position.
     ''' </summary>
     Public Sub loadBundlingItemsStockledger(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim RsGroup As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim MasterSetting As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+        Dim tmprepcnt As Long
         ' A refresh request while ReportReload is already True does not rebuild anything. It only
         ' raises the abort flags that the row loop checks, then falls through to the common
         ' cleanup at the end.

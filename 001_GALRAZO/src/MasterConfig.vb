@@ -31,6 +31,7 @@ Public Class MasterConfig
         Item = 6
         Items = 6
         ItemName = 6
+        ItemMaster = 6
         Currency = 7
         Item_Unit = 8
         Unit = 8
@@ -60,6 +61,8 @@ Public Class MasterConfig
         AccountCategory = 101
         Category = 121
         ItemCategory = 121
+        ''' <summary>The item category as the process-wise report passes it.</summary>
+        RateLocation = 121
         City = GlobalConstant.ConstDefF3City
         StandardNarration = GlobalConstant.Master_StdNarr
         Bin = GlobalConstant.ConstMasterBin
@@ -67,6 +70,7 @@ Public Class MasterConfig
         ''' <summary>The process and its category as the process-wise reports pass them.</summary>
         Parameter2 = 206
         Parameter1 = 207
+        ProcessGroup = 207
         ProcessBOM = 208
         MasterTestCertificate = GlobalConstant.ConstMasterTestCertificate
         PaymentReminder = GlobalConstant.ConstMasterPaymentReminder

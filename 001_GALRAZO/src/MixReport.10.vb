@@ -2,6 +2,9 @@ Imports ADODB
 
 Partial Public Class MixReport
     Public Sub loadBatchExp1(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim udtInvJobworkOutDet As GALRAZO.ConfigurationInfo.udtInvJobworkOut = AppGlobals.InventorySettings.udtInvJobworkOutDet
+        Const Cd_FinYear As String = CompanyDateTypeAD
+        Dim bk_Sno As Long
         Dim MyItems As ListViewItem
         Dim RS As Recordset
         Dim StrQuery As String

@@ -6,6 +6,7 @@ Partial Public Class MixReport
 
     '------------ Item Transaction
     Sub loadItemTransaction(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim LastFoundr As Long
         ' ReportFilters holds: 0 item name, 1 "Y" to filter by material centre, 2 material centre
         ' name, 3 from date, 4 to date, 5 voucher type, 6 a 0/1 sub-flag read only for voucher
         ' types 5 to 8.

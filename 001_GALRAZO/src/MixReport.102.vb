@@ -4,6 +4,7 @@ Partial Public Class MixReport
     Sub loadAccountWisecreditlimitvarience(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer As String(), _
                                       ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, _
                                      ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster As String(), ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpholdername As Long
         ' When Refresh is checked and the report has already loaded, the list is left as it is and
         ' only the end-of-load flags are reset.
         If RefreshReport.Checked And ReportReload = True Then
@@ -167,6 +168,7 @@ Partial Public Class MixReport
     Sub loadGroupWisecreditlimitvarience(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer As String(), _
                                       ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, _
                                      ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster As String(), ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpholdername As Long
 
         If RefreshReport.Checked And ReportReload = True Then
             AppGlobal.tmpentercnt = True

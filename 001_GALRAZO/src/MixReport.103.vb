@@ -20,6 +20,9 @@ Partial Public Class MixReport
                                    ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, _
                                    ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, _
                                    ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim DBQ As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim MastObject As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim tmpcntr As Long
 
         Dim RowStr(14) As String
         Dim ColCounter As Integer

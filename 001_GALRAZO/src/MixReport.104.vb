@@ -4,6 +4,8 @@ Imports ADODB
 Imports VB = Microsoft.VisualBasic
 Partial Public Class MixReport
     Public Sub loadonclickItemWiseGrpDateRangeSaleAnalysis(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim mbox3 As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim pubvalue As Long
         ' When RefreshReport is checked and a report has already been loaded, this call rebuilds
         ' nothing. It only raises the abort flags and hides the progress bar. Nothing in this
         ' method sets ReportReload back to False, so while the box stays checked every later call

@@ -33,6 +33,7 @@ Partial Public Class MixReport
                                  ByRef SelectedMaster() As String, _
                                  ByRef RefreshReport As CheckBox, _
                                  ByRef ReportReload As Boolean)
+        Dim RowCounter As Long
 
 
         ' If RefreshReport is checked and a load has already run, this call does not rebuild the

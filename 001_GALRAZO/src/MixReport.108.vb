@@ -9,6 +9,8 @@ Partial Public Class MixReport
     ''' (3, 4) and whether price and amount are shown "Y"/"N" (5).
     ''' </summary>
     Public Sub loadonclickItemwiseTransQtrSaleAnalysis(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim gf As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim ReportOnDisplay_progress As Long
 
         ' When Refresh is checked and a load has already happened, this call only stops the report
         ' by raising the abort flag that the row loop checks.

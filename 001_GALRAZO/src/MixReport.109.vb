@@ -6,6 +6,8 @@ Partial Public Class MixReport
     ''' ReportFilters(3) to ReportFilters(4), and keeps running totals in Throw_Total_Footer.
     ''' </summary>
     Public Sub loadonclickPartyiseTransMonthSaleAnalysis(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim bknewfunctions As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim tabRow As Long
         ' When Refresh is ticked and a report is already loaded, this call only stops the running
         ' load and builds nothing.
         If RefreshReport.Checked = True And ReportReload = True Then

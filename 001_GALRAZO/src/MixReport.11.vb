@@ -24,6 +24,8 @@ Partial Public Class MixReport
                                       , ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label _
                                       , ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label _
                                       , ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean, ByRef NewMasterType As String)
+        Dim MasterService As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim StockConfig As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
         ' When refresh is ticked and a load has already run, nothing is rebuilt; only the
         ' completion flags are set and the progress bar is hidden.
         If RefreshReport.Checked = True And ReportReload = True Then

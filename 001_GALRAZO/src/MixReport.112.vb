@@ -9,6 +9,7 @@ Partial Public Class MixReport
     ''' 3 to 8 hold running totals for the matching list columns.
     ''' </summary>
     Public Sub loadPurchaseRegPurchaseTypeSummary(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim vcntr As Long
 
         ' A call made while a report is already loaded and RefreshReport is ticked only stops the
         ' report. It sets the abort flags and hides the progress bar without rebuilding anything.

@@ -15,6 +15,8 @@ Partial Public Class MixReport
                                                 ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label,
                                                 ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label,
                                                 ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim SalesTypeMasterService As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim tmpcnt As Long
 
 
         ' ReportReload is ByRef, so a second call made while it is True acts as an abort instead

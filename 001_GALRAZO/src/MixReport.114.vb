@@ -8,6 +8,7 @@ Partial Public Class MixReport
     ''' total tax rate, 2 from date, 3 to date.
     ''' </summary>
     Sub loadSaleRegSalesTypeSummary(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim progresscreater As Long
 
         ' A second call while Refresh is ticked and a load has already run acts as Stop: it raises
         ' reportAbort, which the row loop checks before each record, and DoEvents lets the stop

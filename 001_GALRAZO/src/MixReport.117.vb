@@ -6,6 +6,9 @@ Partial Public Class MixReport
     ''' </summary>
     Public Sub loadProcessWisePendency_2(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, _
                                     ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim mExecuteQuery As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim mMasterFunctions As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim Show_Progress As Long
         Dim LstList As ListViewItem
         ' A call with the refresh box ticked after a build has already begun acts as a stop
         ' request. It raises the abort flags and returns without rebuilding. Otherwise

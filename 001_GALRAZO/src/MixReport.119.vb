@@ -4,6 +4,8 @@ Partial Public Class MixReport
 
     Public Sub LoadPointLedger(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, _
                               ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim gbInfo As ConfigurationInfo.udtLoyalityPoints = AppGlobals.LoyaltyPointsSettings
+        Dim iCounter As Long
 
         ' When a refresh is ticked and the report has already loaded, it is not rebuilt. Only the
         ' abort and cleanup flags are set, which stops a listing that is still running. Otherwise

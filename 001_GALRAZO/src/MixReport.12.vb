@@ -9,6 +9,10 @@ Partial Public Class MixReport
     ''' Throw_Total_Footer receives the column totals.
     ''' </summary>
     Sub loadClosingStockGroupedDetail_Old(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const CompType_DateType As String = CompanyDateTypeAD
+        Dim I As Long
+        Dim ItemSetting As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim RsTemp As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
 
         ' When Refresh is ticked and a report was already loaded, the rebuild is skipped and the
         ' list is left as it is. Otherwise ReportReload is set (ByRef) so the caller sees that a

@@ -8,6 +8,9 @@ Partial Public Class MixReport
                                         ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, _
                                         ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, _
                                         ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim goDbQuery As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim goMastSrvice As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim TranCntr As Long
         ' The first call always loads and sets ReportReload. A later call with Refresh checked
         ' skips the query and only runs the closing steps at the label.
         If RefreshReport.Checked = True And ReportReload = True Then

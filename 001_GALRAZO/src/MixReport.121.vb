@@ -9,6 +9,7 @@ Partial Public Class MixReport
     ''' one row per sales voucher (vchtype 9) with a running point balance.
     ''' </summary>
     Public Sub LoadPointLedger270224(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportCnt As Long
 
         Dim j As Double
         ' With RefreshReport checked and the report already loaded, this only resets the flags and
@@ -240,6 +241,7 @@ Partial Public Class MixReport
     ''' they repeat on every line of that voucher.
     ''' </summary>
     Public Sub LoadPointLedger2(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportCnt As Long
 
         Dim j As Double
         If RefreshReport.Checked = True And ReportReload = True Then 'Report Refresh required 

@@ -7,6 +7,7 @@ Partial Public Class MixReport
     ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, _
     ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, _
     ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim cnt As Long
 
         ' When refresh is ticked and a report is already loaded, nothing is rebuilt and only the
         ' finishing steps below run.
@@ -215,6 +216,7 @@ Partial Public Class MixReport
     ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, _
     ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, _
     ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim cnt As Long
 
         If RefreshReport.Checked = True And ReportReload = True Then
             udtGlobal.tmpentercnt = True

@@ -19,6 +19,8 @@ Partial Public Class MixReport
                          ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, _
                          ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, _
                          ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim DatabaseModel As String = DatabaseHandles.ActiveModel
+        Dim TmpRecCount As Long
 
         ' When Refresh is ticked and a build has already run, only the abort flags are set and the
         ' bar is hidden; the list is left as it is. Otherwise ReportReload is set here. It is

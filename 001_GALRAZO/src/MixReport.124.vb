@@ -15,6 +15,8 @@ Partial Public Class MixReport
                               ByRef Lbl_Header2 As Windows.Forms.Label, ByRef Lbl_Header3 As Windows.Forms.Label, ByRef Lbl_Header4 As Windows.Forms.Label, ByRef Lbl_Header5 As Windows.Forms.Label, _
                             ByRef Lbl_Footer1 As Windows.Forms.Label, ByRef Lbl_Footer2 As Windows.Forms.Label, ByRef Lbl_Footer3 As Windows.Forms.Label, ByRef Lbl_Footer4 As Windows.Forms.Label, _
                             ByRef SelectedMaster() As String, ByRef RefreshReport As Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim DatabaseModel As String = DatabaseHandles.ActiveModel
+        Dim ReportProgressCount As Long
 
         ' This is a toggle across calls. When the refresh box is ticked and ReportReload is
         ' already True, the whole build is skipped and only the ReportEnd cleanup runs. Otherwise

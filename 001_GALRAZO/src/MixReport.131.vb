@@ -14,6 +14,8 @@ Partial Public Class MixReport
                              ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, _
                              ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, _
                              ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim mastMain As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim rsCompany As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
 
         ' A refresh request with a reload already pending only runs the shared ending. Otherwise
         ' ReportReload is set to true for the caller, so the next such request is skipped.

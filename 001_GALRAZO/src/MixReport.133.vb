@@ -2,6 +2,7 @@ Partial Public Class MixReport
 
 
     Public Sub loadBinWiseItemWise2(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpRowCounter As Long
         Dim fst As String
         ' A second call while Refresh is ticked skips the rebuild. ReportReload is set to True
         ' below, so only the first call after it is cleared actually reloads the grid.

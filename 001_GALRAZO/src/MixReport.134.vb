@@ -10,6 +10,8 @@ Partial Public Class MixReport
     ''' and ReportReload decides between loading and stopping.
     ''' </summary>
     Sub loadOpeningStockMCWise(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim udtinvclass As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim SrNo As Long
         ' With refresh checked and a report already loaded, this call only stops the running load
         ' and hides the progress bar; nothing is rebuilt.
         If ((RefreshReport.Checked) And (ReportReload)) Then
@@ -177,7 +179,7 @@ Partial Public Class MixReport
             AvgIssueRate2 = 0.0
             AvgIssueRate3 = 0.0
 
-            ' SrNo is not declared here. It numbers the MCs from 1, so the bar shows SrNo / count,
+            ' SrNo numbers the MCs from 1, so the bar shows SrNo / count,
             ' e.g. 25, 50, 75, 100 for four MCs. The RecordCount check keeps the division away
             ' from zero.
             SrNo = 1

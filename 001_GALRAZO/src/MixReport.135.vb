@@ -12,6 +12,9 @@ Partial Public Class MixReport
     ''' switches ("Y"), and 13 whether bundle rows are counted.
     ''' </summary>
     Public Sub loadClosingStockMCWise2(ByRef LableHading As Windows.Forms.Label, ByRef PrgressBar As Windows.Forms.ProgressBar, ByRef MastList As Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Windows.Forms.Label, ByRef Lbl_Header3 As Windows.Forms.Label, ByRef Lbl_Header4 As Windows.Forms.Label, ByRef Lbl_Header5 As Windows.Forms.Label, ByRef Lbl_Footer1 As Windows.Forms.Label, ByRef Lbl_Footer2 As Windows.Forms.Label, ByRef Lbl_Footer3 As Windows.Forms.Label, ByRef Lbl_Footer4 As Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim RsMain2 As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim gItemStock As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim tmpCounter As Long
 
         ' When RefreshReport is ticked and a load has already run, nothing is rebuilt; only the
         ' closing steps run. Otherwise ReportReload is set so that the next refresh call takes

@@ -4,6 +4,8 @@ Imports ADODB
 Imports System.Data.SQLite
 Partial Public Class MixReport
     Sub loadAnnualZeroGSTSummary(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim dbtransprt As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim RptRowCounter As Long
         ' When refresh is ticked and a load has already run, this call only stops it by setting
         ' the abort flag and hiding the progress bar. Otherwise it builds the report.
         If RefreshReport.Checked And ReportReload Then

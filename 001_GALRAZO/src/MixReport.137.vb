@@ -10,6 +10,7 @@ Partial Public Class MixReport
     ''' supply, 5 picks the sale subset and 6 picks the purchase subset.
     ''' </summary>
     Public Sub loadAnnualOutputGSTSummary(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim gDbTrn As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
 
         ' This is a second call on an already loaded report with refresh ticked. It does not
         ' rebuild: it only raises the abort flags and hides the bar. Execution then also runs the

@@ -9,6 +9,7 @@ Partial Public Class MixReport
     ''' period text.
     ''' </summary>
     Sub loadAnnualInputGSTSummary(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim cnt As Long
         ' Re-entry guard. When the refresh box is ticked and this report has already loaded, the
         ' method only runs the same closing steps as ReportEnd and leaves the list as it is.
         ' ReportReload is ByRef and is set to True below, so the caller's flag stays set after the
@@ -391,7 +392,7 @@ Partial Public Class MixReport
         End If
         Dim RsTotal As New ADODB.Recordset
         RsTotal = objExecuteQuery.RunSqlQueryReturn(SqlQuery1, 1)
-        ' cnt is not declared in this method. It is reset here before use so that the progress
+        ' cnt is reset here before use so that the progress
         ' ratio starts at the first total row.
         cnt = 1
         ' An aggregate query with no GROUP BY returns exactly one row, even for a period with no

@@ -7,6 +7,11 @@ Partial Public Class MixReport
     ''' totals are kept in Throw_Total_Footer.
     ''' </summary>
     Sub loadOneWorkOrderReport(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim gStkBalance As GALRAZO.MasterService.udtStkBalance
+        Const UK As String = CompanyDateTypeAD
+        Dim M2M As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim gCompInfo As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim tmn As Long
         ' With Refresh ticked and ReportReload already True, this call cancels instead of
         ' rebuilding. It sets the abort flags, hides the bar and returns.
         If RefreshReport.Checked = True And ReportReload = True Then

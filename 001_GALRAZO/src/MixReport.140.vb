@@ -2,6 +2,7 @@ Imports ADODB
 Imports GALRAZO.CLS
 Partial Public Class MixReport
     Public Sub loadGSTTaxCal(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ProgRow As Long
         ' A second call while the refresh box is ticked and a report is already loaded jumps
         ' straight to the cleanup, which sets reportAbort so any loop still running in the earlier
         ' call stops. No rows are built on this path.

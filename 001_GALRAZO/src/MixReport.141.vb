@@ -15,6 +15,10 @@ Partial Public Class MixReport
                     ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, _
                     ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, _
                     ByRef ReportReload As Boolean)
+        Dim G_ExecQuery As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim G_User As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim G_Setting As ConfigurationInfo.udtGSTInfoConfiguration = AppGlobals.GstInfoSettings
+        Dim ReportProgFileCnt As Long
         Dim ItmX As ListViewItem
         Dim SQLQuery As String, BranchQuery As String, m As Integer
         Dim DisplayValue() As String

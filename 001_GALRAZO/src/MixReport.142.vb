@@ -8,6 +8,8 @@ Partial Public Class MixReport
                  ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label,
                  ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String,
                  ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim VoucherTypeInfo As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim ReportRowNo As Long
 
         ' When the refresh box is checked and a load has already started, this call only raises
         ' the abort flag and hides the progress bar. It does not reload.

@@ -12,6 +12,8 @@ Partial Public Class MixReport
     ''' Throw_Total_Footer(3) the signed sum of the ledger rows, each ending in " Cr." or " Dr.".
     ''' </summary>
     Public Sub loadOPBalGSTSummary(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim db_Connection As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim ComPanyPre_IndexDesc As ConfigurationInfo.udtGSTInfoConfiguration = AppGlobals.GstInfoSettings
         ' With refresh ticked, a call after an earlier load leaves the list as it is and only runs
         ' the exit steps.
         If RefreshReport.Checked = True And ReportReload = True Then

@@ -10,6 +10,8 @@ Partial Public Class MixReport
 							   ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, _
 							   ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, _
 							   ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim MyCompanyDetail As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim RecCtr As Long
 
 
 		Dim ViewMain As Boolean

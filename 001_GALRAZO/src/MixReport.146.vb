@@ -13,6 +13,7 @@ Partial Public Class MixReport
     ''' added into Throw_Total_Footer at the same index as the column they belong to.
     ''' </summary>
     Public Sub loadBundlingItemsStockLedgerbundle_15062024(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim Comp_TempEnterCnt As Long
 
         ' When Refresh is ticked and a load has already been started through this method, the call
         ' cancels instead of loading. It raises gh.reportAbort, which the row loop checks before

@@ -11,6 +11,7 @@ Partial Public Class MixReport
     ''' hide zero-quantity rows, 6 "Y" to show the Amount column.
     ''' </summary>
     Public Sub loadGroupClsstk(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportRowCounter As Long
         Dim ItemCostRate As Double
         ' A second call while a report is loaded and Refresh is ticked acts as Stop. It raises the
         ' abort flag that both row loops check once per row, then falls through to ReportEnd.

@@ -7,6 +7,9 @@ Partial Public Class MixReport
   ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, _
   ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, _
   ByRef ReportReload As Boolean)
+        Dim G_ObjCreate As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim gDataBaseMaster As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim rowscount As Long
 
         If RefreshReport.Checked = True And ReportReload = True Then
             udtSelectionFrm.tmpentercnt = True

@@ -11,6 +11,7 @@ Partial Public Class MixReport
     ''' date, 6 "Y" adds amounts, 7 "Y" keeps zero rows, 8 is carried in the row tag.
     ''' </summary>
     Public Sub loadOpeningStockGrouped(ByRef LableHading As Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportRowCount As Long
         ' When Refresh is ticked and the report has already loaded once, the list is kept as is
         ' and only the progress state is reset. Any other call rebuilds the list and sets
         ' ReportReload so the next refreshed call skips.
@@ -222,6 +223,7 @@ Partial Public Class MixReport
     ''' -2100, showing required, available, shortfall, pending PO and final shortfall.
     ''' </summary>
     Public Sub LoadMRPReport(ByRef LableHading As Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportRowCount As Long
         If (RefreshReport.Checked = True) And (ReportReload = True) Then
             AppGlobals.tmpentercnt = True
             AppGlobals.reportAbort = True

@@ -12,6 +12,8 @@ Partial Public Class MixReport
     ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, _
     ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, _
     ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ClsMain As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim bkRowCount As Long
         ' A second call while Refresh is checked and a load is running acts as an abort: it raises
         ' reportAbort so the running loop exits, and skips loading.
         If RefreshReport.Checked = True And ReportReload = True Then

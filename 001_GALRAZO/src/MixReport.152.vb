@@ -10,6 +10,7 @@ Partial Public Class MixReport
     ''' accumulates per-column totals into Throw_Total_Footer.
     ''' </summary>
     Public Sub LoadB2CLarge_Old(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim counter As Long
 
         ' The first call with ReportReload False builds the report and sets it True. After that,
         ' while RefreshReport stays checked, each call only raises the abort flags, hides the

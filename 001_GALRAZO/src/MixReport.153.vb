@@ -2,6 +2,7 @@
 Partial Public Class MixReport
 
     Public Sub loadItmWiseSalesGSTSumM2(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim reportcount As Long
         ' ReportReload is already True once a report has been built. While RefreshReport is
         ' checked, a repeat call only resets the flags and hides the progress bar, leaving the
         ' list as it is.

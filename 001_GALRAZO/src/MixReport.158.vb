@@ -11,6 +11,7 @@ Partial Public Class MixReport
     ''' lstDet(7) controls whether the Amount column is shown.
     ''' </summary>
     Private Sub GroupOpnstk(ByRef lbl As Label, ByRef prg As ProgressBar, ByRef lvw As ListView, ByRef lstDet As ArrayList, ByRef lstRowTotal As String(), ByRef lb1 As Label, ByRef lb2 As Label, ByRef lb3 As Label, ByRef lb4 As Label, ByRef lb5 As Label, ByRef lb6 As Label, ByRef lb7 As Label, ByRef lb8 As Label, ByRef strColTotal As String(), ByRef chkAbort As CheckBox, ByRef blnfrmVchTypeWise As Boolean)
+        Dim ProgrVal As Long
         ' Aborts only when abort is ticked and this report already ran with blnfrmVchTypeWise set.
         ' The list is left as it is, and only the shared cleanup runs.
         If chkAbort.Checked And blnfrmVchTypeWise = True Then

@@ -10,6 +10,7 @@ Partial Public Class MixReport
                                   ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, _
                                   ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, _
                                   ByRef ReportReload As Boolean)
+        Dim count1 As Long
 
         Dim I As Integer, j As Integer
         Dim Throw_Values() As String

@@ -29,6 +29,8 @@ Partial Public Class MixReport
                                                       ByRef SelectedMaster() As String, _
                                                       ByRef RefreshReport As CheckBox, _
                                                       ByRef ReportReload As Boolean)
+        Const DbDatePattern As String = CompanyDateTypeAD
+        Dim bki As Long
 
         Dim cnt As Integer
         Dim Sqlstring As String

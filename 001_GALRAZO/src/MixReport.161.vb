@@ -9,6 +9,8 @@ Partial Public Class MixReport
     ''' end of an ArrayList throws, so callers must fill every position the chosen options use.
     ''' </summary>
     Public Sub LoadBillsPayable2(ByRef LableHading As System.Windows.Forms.Label, ByRef Lable11 As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim AppConfig As ConfigurationInfo.udtAccountConfiguration = AppGlobals.AccountSettings
+        Dim PrgressBarIntValue As Long
 
         Dim rstBillsReceivableDetails As ADODB.Recordset
         Dim TempStr As String

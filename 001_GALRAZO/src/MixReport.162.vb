@@ -6,6 +6,12 @@ Partial Public Class MixReport
     '====================================SPR-25 Introduced
 
     Public Sub loadGWorkOrderStatement(ByRef LableHading As Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim gCurAPARdefaultser As ConfigurationInfo.udtInvParameterSetting
+        Dim G_CompanySetting As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim G_Master_Service As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim G_MasterConfig_Service As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+        Dim G_Report_Service As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+        Dim Itr As Long
 
         Dim Tmp_Lst As System.Windows.Forms.ListViewItem
         Dim I As Integer

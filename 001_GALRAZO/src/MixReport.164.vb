@@ -7,6 +7,7 @@ Partial Public Class MixReport
                                               ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, _
                                               ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, _
                                               ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportRowNo As Long
 
         ' With Refresh Report ticked, any call after the first that set ReportReload only hides
         ' the progress bar and raises the abort flags, leaving the current list as it is.

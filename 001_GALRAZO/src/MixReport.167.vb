@@ -9,6 +9,9 @@ Partial Public Class MixReport
     ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, _
     ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, _
     ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ItemParameterConfig As ConfigurationInfo.udtInvParameterSetting
+        Dim ItemGrpSrv As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+        Dim RecordCounter As Long
 
         Const ColoumnWidth As Integer = 100
         Dim SQLQuery As String

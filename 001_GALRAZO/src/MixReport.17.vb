@@ -2,6 +2,8 @@ Imports ADODB
 
 Partial Public Class MixReport
     Public Sub loadPendingOneStockTransferReportParadet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const CompanyDateType_DOTNET As String = CompanyDateTypeAD
+        Dim tmpsrno As Long
         ' With the refresh box checked and the report already loaded once, nothing is rebuilt.
         ' Only the flags are set, the progress bar is hidden, and control jumps to the common
         ' exit.

@@ -15,6 +15,7 @@ Partial Public Class MixReport
     ''' totals, indexed the same way as the columns.
     ''' </summary>
     Sub ProfitbilityReportBCNWise(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportRowNo As Long
 
         Dim DiscAmt, ListPrice, SaleAmount, LineNetAmt, TotalNetSale, TotalGP, RunningNetSale, TotalQtyValue, TotalGP2 As Double
         Dim lvItem As ListViewItem

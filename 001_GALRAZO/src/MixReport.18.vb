@@ -1,6 +1,12 @@
 Imports ADODB
 Partial Public Class MixReport
     Public Sub loadWorkOrderStatementParaAdjdet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const TITWODATE As String = CompanyDateTypeAD
+        Dim dbUpdate As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim mdlGeneral As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim mdlMaster As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+        Dim mdlMasterService As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim mintRecordNo As Long
         If RefreshReport.Checked = True And ReportReload = True Then
             CF1.tmpentercnt = True
             CF1.reportAbort = True
@@ -107,7 +113,7 @@ Partial Public Class MixReport
                 MastList.Columns.Add("Pending Qty", 100, HorizontalAlignment.Right)
             End If
 
-            NumberFormat("WorkOrderStatementParadet", MastList)
+            LoadColumnWidths("WorkOrderStatementParadet", MastList)
 
             If CF1.Comp_CompanyDateType = TITWODATE Then
                 Lbl_Header2.Text = "Date From : " & ConvertDateFormat(ReportFilters(2)) & " To : " & ConvertDateFormat(ReportFilters(3))

@@ -15,6 +15,10 @@ Partial Public Class MixReport
     ''' not, 7 vchno, 9 tracking flag, 10 refcode.
     ''' </summary>
     Public Sub loadPendingStockTransferReportParaAdjdet(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim CfgFile As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+        Dim Frmstk As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim msRelObj As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim straptemp As Long
 
         Dim ql1 As String
         Dim ql2 As String

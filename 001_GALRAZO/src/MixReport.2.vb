@@ -11,6 +11,11 @@ Partial Public Class MixReport
     ''' type.
     ''' </summary>
     Public Sub loadAuditTrailRepInv(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Const CompYearDateType As String = CompanyDateTypeAD
+        Dim _Common As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim _ExeNew As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim _StockSetting As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim counter As Long
         ' A call made while Refresh is checked and a load has already started only raises the
         ' abort flag. The running loop sees the flag after DoEvents lets this call through.
         If RefreshReport.Checked = True And ReportReload = True Then

@@ -11,6 +11,9 @@ Partial Public Class MixReport
     ''' values land in the wrong column and footer slot.
     ''' </summary>
     Sub loadTrackingnowiseStatementParadet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const agAD As String = CompanyDateTypeAD
+        Dim lastJobProgDisplay As Long
+        Dim rsCompany As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
         ' With refresh checked, a second call after a load only ends the run and leaves the list
         ' as it is. ReportReload is ByRef, so the caller carries this state between calls.
         If RefreshReport.Checked And ReportReload Then

@@ -8,6 +8,9 @@ Partial Public Class MixReport
     ''' collects per-column totals across all rows.
     ''' </summary>
     Public Sub loadPendingStockTransferReportParadet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const mfgDbDate As String = CompanyDateTypeAD
+        Dim CurrentCompany As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim irow As Long
 
         Dim SWhereOneverall, SWhereOneOverallRef, mqty1, aqty1, sqty1, one, two As String
         Dim advstockcode As Long

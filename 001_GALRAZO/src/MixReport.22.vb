@@ -9,6 +9,9 @@ Partial Public Class MixReport
     ''' RetData1, so the order of cells must match the order in which columns are added.
     ''' </summary>
     Sub loadInternalChallanStatementdet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const YearDateFormat As String = CompanyDateTypeAD
+        Dim RowProgress As Long
+        Dim Sitting As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
         ' The parameter1 pair builds the issue query without parameter columns, the parameterg
         ' pair the issue query with them, and parametercmd with parameterspecial the adjustment
         ' query in both branches. Each cmd string adds raw quantity fields to the inner select;

@@ -9,6 +9,8 @@ Imports GALRAZO.EnumYesNo
 Partial Public Class MixReport
     Public Sub loadTrackingnowiseStatementdet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String,
                                          ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const CR_Book As String = CompanyDateTypeAD
+        Dim cmpy As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
         Dim rs As ADODB.Recordset
         ' When the refresh box is ticked and this report was already loaded, the call leaves the
         ' list as it is and only resets the same flags the normal end sets.

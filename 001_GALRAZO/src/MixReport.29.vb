@@ -5,6 +5,12 @@ Partial Public Class MixReport
 
 
     Public Sub loadTrackingNoJobCardJobWorkPedencyProcessDetails(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const Comp_CompanyDateType_FY As String = CompanyDateTypeAD
+        Dim cCommonOBJ As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim cEvbezaOBJ As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+        Dim cQueryOBJ As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim pValue As Long
+        Dim tmpConfigParameter As GALRAZO.ConfigurationInfo.udtInvParameterSetting
         ' With Refresh ticked and a report already loaded, nothing is queried or cleared. The
         ' existing rows stay as they are and only the abort/progress state is reset.
         If RefreshReport.Checked = True And ReportReload = True Then

@@ -9,6 +9,7 @@ Partial Public Class MixReport
 
 
     Public Sub loadTrackingNoJobCardJobWorkPedencyProcess(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim kk As Long
         Dim TmpStr() As String
         Dim LstMaxRow As ListViewItem
         Dim reportsql As String
@@ -91,6 +92,10 @@ nextStage:
 
 
     Public Sub loadTrackingNoJobCardJobWorkPedency(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const DB_DATEFORMAT_DMY As String = CompanyDateTypeAD
+        Dim gInvSettingObj As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim gMasterObj As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim kk As Long
         Dim TmpStr() As String
         Dim LstMaxRow As ListViewItem
         Dim reportsql As String

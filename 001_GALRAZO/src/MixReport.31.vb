@@ -4,6 +4,7 @@ Partial Public Class MixReport
 
 
     Public Sub loadCashFlowDetailsLst(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim QueryClient As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
         ' When Refresh is ticked and a load has already run, the list is left as it is and only
         ' the abort flags and progress bar are reset.
         If RefreshReport.Checked = True And ReportReload = True Then
@@ -47,7 +48,7 @@ Partial Public Class MixReport
             Dim CheckJobworkVchtype As String
             ' With this setting on, vchtype 39 is not in the exclusion list, so those vouchers are
             ' counted.
-            If AppConfig.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
+            If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
                 CheckJobworkVchtype = " and vchtype not in( 26,27,30,31,32,36) and vchcode not in(select vchcode from tran1 as t where t.adjrectype in(25,8) and t.vchtype in(2,9))"
             Else
                 CheckJobworkVchtype = " and vchtype not in( 26,27,30,31,32,39,36) and vchcode not in(select vchcode from tran1 as t where t.adjrectype in(25,8) and t.vchtype in(2,9))"
@@ -76,7 +77,7 @@ Partial Public Class MixReport
             ' child-code list is empty, the IN list still holds -1 and the SQL stays valid.
             Dim CQuery As String = "select mastercode1,(select name from master1 as m3 where m3.code=tran2.mastercode1) as accname,sum(v8) as inflowbal " _
                            & "from tran2 where " & MCondition & " " & CheckJobworkVchtype & " " & AndCondition & " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & GroupName2ChildCodes(CStr(ReportFilters(0)), False) & "-1)) and vchcode in (" & cfvch & ") and trantype=0 and mastercode1 not in(select code from master1 as m where m.parentgrp in (111,112)) group by mastercode1"
-            Rs3 = QueryClient.RunSqlQueryReturn(sqlQuery:=CQuery, whichPart:=1)
+            Rs3 = QueryClient.RunSqlQueryReturn(sqlQuery:=CQuery, DB:=1)
             Do While Rs3.EOF = False
                 If IsDBNull(Rs3.Fields("inflowbal").Value) = False Then
                     inflowbal = CDbl(Rs3.Fields("inflowbal").Value)
@@ -127,6 +128,8 @@ Partial Public Class MixReport
         Application.DoEvents()
     End Sub
     Public Sub loadCashFlowLedger(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim MasterClient As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim QueryClient As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
 
         If RefreshReport.Checked = True And ReportReload = True Then
             AppGlobals.tmpentercnt = True
@@ -167,7 +170,7 @@ Partial Public Class MixReport
             Dim SubItem(12) As String
             Dim LstItem As New ListViewItem
             Dim CheckJobworkVchtype As String
-            If AppConfig.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
+            If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
                 ' Unlike the details list, vchtype 12 and 13 are also excluded here.
                 CheckJobworkVchtype = " and vchtype not in(12,13,26,27,30,31,32,36) and vchcode not in(select vchcode from tran1 as t where t.adjrectype in(25,8) and t.vchtype in(2,9))"
             Else
@@ -194,7 +197,7 @@ Partial Public Class MixReport
             Dim CQuery As String = "select dated,vchno,vchcode,seriescode,vchtype,mastercode1,(select name from master1 as m3 where m3.code=tran2.mastercode1) as accname,sum(v8) as inflowbal " _
                                 & "from tran2 where " & MCondition & " " & CheckJobworkVchtype & " " & AndCondition & " and mastercode1 in (" & CStr(MasterClient.MasterName2Code(CStr(ReportFilters(0)), 2, 0)) & ") and vchcode in (" & cfvch & ") and trantype=0 group by mastercode1,dated,vchno,vchcode,vchtype,seriescode"
 
-            Rs3 = QueryClient.RunSqlQueryReturn(sqlQuery:=CQuery, whichPart:=1)
+            Rs3 = QueryClient.RunSqlQueryReturn(sqlQuery:=CQuery, DB:=1)
             Do While Rs3.EOF = False
                 If IsDBNull(Rs3.Fields("inflowbal").Value) = False Then
                     inflowbal = CDbl(Rs3.Fields("inflowbal").Value)

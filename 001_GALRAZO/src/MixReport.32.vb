@@ -11,6 +11,8 @@ Partial Public Class MixReport
                                ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, _
                                ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, _
                                ByRef ReportReload As Boolean)
+        Const Gu_EnglishDate As String = CompanyDateTypeAD
+        Dim tmpcnt As Long
 
         ' When the refresh box is ticked and a load has already run, this call only raises the
         ' stop flags and hides the progress bar. The list is left as it is. Only an unticked box

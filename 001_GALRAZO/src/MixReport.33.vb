@@ -8,6 +8,9 @@ Partial Public Class MixReport
                               ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, _
                               ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, _
                               ByRef ReportReload As Boolean)
+        Const date_format_AD As String = CompanyDateTypeAD
+        Dim MasterCategoryGroup As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim tmpi As Long
 
 
         ' When Refresh is ticked and the report has already loaded, the rows are not rebuilt. The

@@ -9,6 +9,8 @@ Partial Public Class MixReport
     ''' quantity kind; 14 item-wise flag.
     ''' </summary>
     Public Sub loadDateVchPartyTransPurc(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const Calender As String = CompanyDateTypeAD
+        Dim i As Long
         ' With the refresh box checked, a call after a load leaves the list as it is and only
         ' resets the flags and the progress bar. ReportReload is passed back set to True below.
         If RefreshReport.Checked = True And ReportReload = True Then
@@ -238,6 +240,8 @@ Partial Public Class MixReport
     End Sub
    
     Public Sub loadtempsalereport(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const Calender As String = CompanyDateTypeAD
+        Dim i As Long
         If RefreshReport.Checked = True And ReportReload = True Then
             GlobalVars.tmpentercnt = True
             GlobalVars.reportAbort = True

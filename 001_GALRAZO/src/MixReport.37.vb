@@ -17,6 +17,7 @@ Partial Public Class MixReport
                                        ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label,
                                        ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String,
                                        ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim j As Long
         'Click on refresh button than abort your report
         If RefreshReport.Checked = True And ReportReload = True Then
             ' A second call with refresh checked only sets the abort flags and leaves through

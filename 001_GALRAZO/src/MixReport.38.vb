@@ -12,6 +12,8 @@ Partial Public Class MixReport
     ''' show all, 8 location mode, 9 location category, 10 location name, 11 unit mode.
     ''' </summary>
     Public Sub LoadPSTSummaryWithStock_ParameterWise(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim MyCompany As GALRAZO.ConfigurationInfo.udtDefaultInfoConfiguration = AppGlobals.DefaultInfoSettings
+        Dim ReportRowIndex As Long
         Dim rsSale As Recordset
         Dim sqlstring As String
         Dim Itemcode As Double

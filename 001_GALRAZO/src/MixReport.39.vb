@@ -3,6 +3,9 @@ Imports System.Data.SQLite
 Partial Public Class MixReport
 
     Public Sub LoadPSTSummaryWithStock_UBCWise(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const cDateType As String = CompanyDateTypeAD
+        Dim mbuss As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim omini As Long
         If RefreshReport.Checked = True And ReportReload = True Then
             GlobalVars.tmpentercnt = True
             GlobalVars.reportAbort = True

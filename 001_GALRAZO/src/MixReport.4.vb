@@ -7,6 +7,8 @@ Partial Public Class MixReport
       ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, _
       ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, _
       ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const CmpDateIND As String = CompanyDateTypeAD
+        Dim i As Long
         ' On a reload with Refresh checked, nothing is rebuilt and only the cleanup at EndReport
         ' runs. Otherwise the flag is set so the next such call is skipped.
         If RefreshReport.Checked = True And ReportReload = True Then

@@ -3,6 +3,8 @@ Partial Public Class MixReport
 
 
     Public Sub LoadPSTSummaryWithStock_ParameterBatchWise(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const FinYearTypeCY As String = CompanyDateTypeAD
+        Dim ReportRowIndex As Long
         ' When the refresh box is ticked and the report was already loaded, this call only stops
         ' the run. It sets the same end flags as a normal finish and leaves the list unchanged.
         If RefreshReport.Checked = True And ReportReload = True Then

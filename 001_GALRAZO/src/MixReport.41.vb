@@ -36,6 +36,9 @@ Partial Public Class MixReport
         End If
     End Sub
     Public Sub LoadItemsMissingInPST_ItemWise(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer As String(), ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster As String(), ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim Comp_AltUnit As Boolean = AppGlobals.InventorySettings.AltUnit
+        Dim Comp_SubUnit As Boolean = AppGlobals.InventorySettings.SubUnit
+        Dim ReportsInc As Long
         If RefreshReport.Checked And ReportReload Then
             tmpentercnt = True : reportAbort = True
             PrgressBar.Visible = False : Application.DoEvents()

@@ -10,6 +10,10 @@ Partial Public Class MixReport
     ''' and (6) switch the Location and Group columns, and (7) picks the unit columns.
     ''' </summary>
     Public Sub LoadItemsMissingInPST_ParameterWise(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const ACDateType As String = CompanyDateTypeAD
+        Dim ParameterMaster As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim ReportProgressCount As Long
+        Dim localDatabase As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
         ' ReportReload is set True below when a load starts. A later call that finds it True with
         ' the refresh box ticked only raises the abort flag and does not rebuild the list.
         If (RefreshReport.Checked = True) And ReportReload = True Then

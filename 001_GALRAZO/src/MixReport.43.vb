@@ -1,6 +1,8 @@
 Partial Public Class MixReport
 
     Public Sub LoadItemsMissingInPST_UBCWise(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Const AD As String = CompanyDateTypeAD
+        Dim ParamMaster As GALRAZO.MasterService = AppGlobals.MasterData
         ' When the refresh box is checked and a report is already loaded, this call does not
         ' reload. It only sets the abort flags and hides the progress bar, so a load still running
         ' in the loop stops at its next row.

@@ -1,6 +1,9 @@
 Partial Public Class MixReport
 #Region "List Items Missing In PST - Parameter Batch Wise"
     Sub LoadItemsMissingInPST_ParameterBatchWise(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Const CompType_Accounts As String = CompanyDateTypeAD
+        Dim InvParameter As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim prgcnt As Long
         If RefreshReport.Checked = True And ReportReload = True Then
             GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
         Else

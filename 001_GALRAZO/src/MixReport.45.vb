@@ -7,6 +7,10 @@ Partial Public Class MixReport
     ''' is "Y" to show the MC column.
     ''' </summary>
     Public Sub LoadOJCOpeningRef(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ParameterDetails As Boolean = AppGlobals.InventorySettings.ParameterDetails
+        Const DateType_BS2AD As String = CompanyDateTypeAD
+        Dim ParaDetails As GALRAZO.ConfigurationInfo.udtInvParameterSetting
+        Dim reportcnt As Long
         Dim SQ4 As String
         Dim RsTemp2 As Recordset
         ' A call made while a reload is already marked and Refresh is checked only signals the

@@ -1,6 +1,13 @@
 Partial Public Class MixReport
 
     Public Sub LoadOJCOpeningVch(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim MasterService As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim EnableManufactureFeatures As Boolean = AppGlobals.InventorySettings.EnableManufactureFeatures
+        Dim EnableProcessManagement As Boolean = AppGlobals.InventorySettings.EnableProcessManagement
+        Dim MasterDetails As GALRAZO.UserControl.udtMaster = AppGlobals.UserRights.MasterDetails
+        Dim udtInvParameterDet As GALRAZO.ConfigurationInfo.udtInvParameter = AppGlobals.InventorySettings.udtInvParameterDet
+        Const LangFullDate As String = CompanyDateTypeAD
+        Dim TmpI As Long
         ' When a refresh is requested and the report has already loaded once, this call only stops
         ' any running fill and hides the progress bar, then exits without rebuilding the grid.
         If (RefreshReport.Checked = True) And (ReportReload = True) Then

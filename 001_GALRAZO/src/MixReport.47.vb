@@ -4,6 +4,12 @@ Partial Public Class MixReport
 
 
     Public Sub loadWorkOrderListDetail(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer As String(), ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster As String(), ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim AcName As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim BaseProcess As Long
+        Dim GrpInvDefault As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim InvParaConfig As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+        Dim ItemGrpConfig As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+        Dim ParaMaster As GALRAZO.MasterService = AppGlobals.MasterData
         If RefreshReport.Checked = True And ReportReload = True Then
             ReportState.tmpentercnt = True
             ReportState.reportAbort = True

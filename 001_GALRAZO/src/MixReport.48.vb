@@ -3,6 +3,9 @@ Partial Public Class MixReport
     ''' Builds the purchase requisition voucher list into MastList.
     ''' </summary>
     Public Sub loadPurchRequisitionList(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim cnnVOUCHER As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim gApplication As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim rCount As Long
         ' When a reload has already happened and refresh is checked, nothing is rebuilt. Only the
         ' abort flags are raised and the progress bar is hidden.
         If RefreshReport.Checked = True And ReportReload = True Then

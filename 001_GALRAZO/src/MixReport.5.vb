@@ -9,6 +9,9 @@ Partial Public Class MixReport
     ''' optional fields.
     ''' </summary>
     Public Sub LoadPackingRegister(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const DTTYPE_GREGORIAN As String = CompanyDateTypeAD
+        Dim CurrVchSeriesConfig As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+        Dim tmpCnt As Long
         Dim conc_master1 As String, conc_master2 As String
         Dim OFC_Op1 As Boolean, OFC_Op2 As Boolean, OFC_Op3 As Boolean, OFC_Op4 As Boolean, OFC_Op5 As Boolean, OFC_Op6 As Boolean, OFC_Op7 As Boolean, OFC_Op8 As Boolean
         Dim OFC_Op9 As Boolean, OFC_Op10 As Boolean, OFC_Op11 As Boolean, OFC_Op12 As Boolean, OFC_Op13 As Boolean, OFC_Op14 As Boolean, OFC_Op15 As Boolean, OFC_Op16 As Boolean, OFC_Op17 As Boolean

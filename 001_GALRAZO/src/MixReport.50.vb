@@ -1,6 +1,10 @@
 Partial Public Class MixReport
 
     Public Sub loadFreeQtyDetailsPartyWise(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Const gDateTypeNepali As String = CompanyDateTypeAD
+        Dim gCompInfo As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim gPrgBarSize As Long
+        Dim goSearch As GALRAZO.MasterService = AppGlobals.MasterData
 
         Dim TrQry As String, TrQry1 As String
         Dim ItemDetail(40) As String, c As System.Windows.Forms.ListViewItem

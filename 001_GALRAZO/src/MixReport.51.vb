@@ -21,6 +21,7 @@ Partial Public Class MixReport
                          ByRef SelectedMaster As String(), _
                          ByRef RefreshReport As Windows.Forms.CheckBox, _
                          ByRef ReportReload As Boolean)
+        Dim srno As Long
         Dim MastItem As Windows.Forms.ListViewItem
         Dim str() As String
         Dim rsmast As ADODB.Recordset

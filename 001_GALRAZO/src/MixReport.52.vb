@@ -13,6 +13,8 @@ Partial Public Class MixReport
                             ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label,
                             ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label,
                             ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+Const gCFromToDate As String = CompanyDateTypeAD
+Dim ICnt As Long
 
         ' A second call while ReportReload is True sets reportAbort, which the row loop checks on
         ' every pass. DoEvents lets the form handle pending input and repaint.

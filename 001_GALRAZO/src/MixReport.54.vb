@@ -5,6 +5,7 @@ Imports System.Data.SqlClient
 Imports VB = Microsoft.VisualBasic
 Partial Public Class MixReport
     Public Sub loadOnClickSalesAnalysis(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim RowNo As Long
         ' A second click while a report is loaded, with refresh ticked, acts as a stop: it raises
         ' the abort flags the loop checks and leaves without rebuilding.
         If RefreshReport.Checked = True And ReportReload = True Then

@@ -19,6 +19,10 @@ Partial Public Class MixReport
                                    ByRef Lbl_Footer2 As Windows.Forms.Label, ByRef Lbl_Footer3 As Windows.Forms.Label,
                                    ByRef Lbl_Footer4 As Windows.Forms.Label, ByRef SelectedMaster() As String,
                                    ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Const ymd As String = CompanyDateTypeAD
+        Dim gbls As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim mG As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim rorcnt As Long
         ' With the refresh box checked, a second call while ReportReload is True only raises the
         ' abort flags and hides the bar, and loads nothing. The running load sees reportAbort at
         ' the top of its next group and stops.

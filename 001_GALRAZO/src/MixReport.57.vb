@@ -5,6 +5,9 @@ Partial Public Class MixReport
 
 #Region "Sales Register"
     Sub loadSalesOnePartyGroupAllItems(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const ad As String = CompanyDateTypeAD
+        Dim DefMaster As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim iCnt As Long
         If RefreshReport.Checked = True And ReportReload = True Then
             tmpentercnt = True
             reportAbort = True

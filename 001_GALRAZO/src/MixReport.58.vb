@@ -9,6 +9,9 @@ Partial Public Class MixReport
     ''' the amount basis. 12 and 13 are only passed on in each row's Tag.
     ''' </summary>
     Public Sub loadOneItem_AllParties(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Const DateType_SA As String = CompanyDateTypeAD
+        Dim AccountingMode As String = DatabaseHandles.ActiveModel
+        Dim ReportRowCounter As Long
         Dim SalesQrymast As ADODB.Recordset
         Dim SalesQrytran As ADODB.Recordset
         ' This branch is the second call of a pair while RefreshReport is checked. It stops the

@@ -9,6 +9,8 @@ Partial Public Class MixReport
     ''' Tag.
     ''' </summary>
     Public Sub loadSalesOneItemAllPartyGroups(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const BS_DateIcon As String = CompanyDateTypeAD
+        Dim RowCounter As Long
 
         ' A call made while RefreshReport is checked and ReportReload is already True does not
         ' rebuild the list. It only raises the abort flag and hides the progress bar.

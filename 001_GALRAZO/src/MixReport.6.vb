@@ -5,6 +5,13 @@ Imports System.Drawing.Printing
 Partial Public Class MixReport
 
 	Public Sub loadPurcOrder(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+		Dim ObjTempParameter As GALRAZO.ConfigurationInfo.udtInvParameterSetting
+		Dim ReportRowCounter As Long
+		Dim myAcConfig As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+		Dim myProfile As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+		Dim objAccountConfig As GALRAZO.ConfigurationInfo.udtAccountConfiguration = AppGlobals.AccountSettings
+		Dim objInvConfig As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+		Dim objVoucherSeriesConfig As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
 		Dim TempVchseries As Long
 		Dim tmpTds As Long
 		Dim Par1, Par2, Par3, Par4, Par5, Par6, Par7, Par8, Par9, Par10, Par11, Par12 As Boolean

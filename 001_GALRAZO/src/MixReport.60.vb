@@ -2,6 +2,10 @@ Imports ADODB
 
 Partial Public Class MixReport
     Public Sub loadSalesOneItemGroupAllParties(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const ADC As String = CompanyDateTypeAD
+        Dim DBMaster As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim DataBaseType As String = DatabaseHandles.ActiveModel
+        Dim pub_tmpcnt As Long
         If RefreshReport.Checked = True And ReportReload = True Then
             PubVar.tmpentercnt = True
             PubVar.reportAbort = True

@@ -13,6 +13,7 @@ Partial Public Class MixReport
     ''' ReportFilters must have entries up to index 6, and Throw_Total_Footer at least 27.
     ''' </summary>
     Sub loadSalesItemGroupWiseStandardMonthly2(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer As String(), ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster As String(), ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim DbEngine As String = DatabaseHandles.ActiveModel
         Dim AmtSum As Double, FinalTotalSum As Double
         ' With the refresh box checked and ReportReload already True, nothing is rebuilt. The
         ' flags are set and the progress bar hidden, and the grid keeps its previous contents.

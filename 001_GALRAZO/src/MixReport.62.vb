@@ -9,6 +9,8 @@ Partial Public Class MixReport
     ''' left True so the caller knows the list is loaded.
     ''' </summary>
     Public Sub loadSalesItemGroupWiseStandardQuarterly2(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim Acc_Model As String = DatabaseHandles.ActiveModel
+        Dim indexq1 As Long
 
         ' When the refresh box is ticked and the list is already loaded, nothing is queried. The
         ' list is left as it is and the method leaves through the common exit steps.

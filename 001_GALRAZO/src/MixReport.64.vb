@@ -11,6 +11,10 @@ Partial Public Class MixReport
     ''' month, and "N" gives amount only.
     ''' </summary>
     Public Sub loadSalesPartyGroupWiseStandardMonthly2(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportType As String = DatabaseHandles.ActiveModel
+        Dim gAcMast1 As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim gdbdefault As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim tmpint As Long
 
         ' A call while RefreshReport is checked and a load has already run takes the abort path.
         ' It hides the bar and pumps messages so a loop still running sees reportAbort and stops.

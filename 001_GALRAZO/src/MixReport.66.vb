@@ -2,6 +2,8 @@ Partial Public Class MixReport
 
 
     Sub loadOnClickPurchaseAnalysis(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim Master1 As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim i As Long
 
         ' A second click while the report is loaded and Refresh is checked only stops the run and
         ' hides the progress bar. ReportReload is ByRef, so the caller sees the flag set below.

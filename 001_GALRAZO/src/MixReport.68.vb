@@ -15,8 +15,8 @@ Partial Public Class MixReport
         ' session flags and hides the progress bar. Otherwise ReportReload is set, and the caller
         ' sees that because it is ByRef.
         If RefreshReport.Checked = True And ReportReload = True Then
-            localCommon.CurrentSession.tmpentercnt = True
-            localCommon.CurrentSession.reportAbort = True
+            localCommon.tmpentercnt = True
+            localCommon.reportAbort = True
             PrgressBar.Visible = False
             ' Lets the form repaint the hidden progress bar before returning.
             Application.DoEvents()
@@ -41,7 +41,7 @@ Partial Public Class MixReport
 
         ' CDate parses the filter dates under the current culture before they are shown in either
         ' format.
-        If localCommon.CurrentSession.Comp_CompanyDateType = localCommon.SpecialDateType Then
+        If localCommon.Comp_CompanyDateType = localCommon.SpecialDateType Then
             Lbl_Header3.Text = "Date From : " & cvtdate(CDate(ReportFilters(3))) & " To : " & cvtdate(CDate(ReportFilters(4)))
         Else
             Lbl_Header3.Text = "Date From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -128,7 +128,7 @@ Partial Public Class MixReport
             ' The abort flag is checked before each group, so rows already added stay in the list.
             ' The method leaves reportAbort True on exit. It must be cleared before the next run,
             ' or the loop stops before the first group.
-            If localCommon.CurrentSession.reportAbort Then Exit Do
+            If localCommon.reportAbort Then Exit Do
             ' Progress is the counter divided by RecordCount, times 100. The counter starts at 1,
             ' so the third of 12 groups shows 25. The last group reaches 100.
             PrgressBar.Value = (localCommon.ProgressCounter / rowPgroups.RecordCount) * 100
@@ -709,8 +709,8 @@ Partial Public Class MixReport
 
         ' Both session flags are left True on normal exit, the same as in the early return at the
         ' top.
-        localCommon.CurrentSession.tmpentercnt = True
-        localCommon.CurrentSession.reportAbort = True
+        localCommon.tmpentercnt = True
+        localCommon.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

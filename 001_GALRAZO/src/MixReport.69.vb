@@ -11,6 +11,9 @@ Partial Public Class MixReport
         ''' collects the column totals by column position.
         ''' </summary>
         Public Sub loadPurchaseItemGroupWiseStandardDateRange2(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+            Const CalType_BS As String = CompanyDateTypeAD
+            Dim i As Long
+            Dim objGPack As GALRAZO.MasterService = AppGlobals.MasterData
             Dim Itm1() As String
             Dim lvi As ListViewItem
             Dim salevch, srtnvch, saleqty, srtnqty, nettsaleqty, saleamt, srtnamt, nettsaleamt, salegstamt, srtngstamt As Double

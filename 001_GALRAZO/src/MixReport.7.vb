@@ -11,6 +11,8 @@ Partial Public Class MixReport
     ''' party's order, 30 stock.
     ''' </summary>
     Public Sub loadSalesOrder(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim OptionFieldValue As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
+        Dim V As Long
 
         ' A call made while ReportReload is already True and RefreshReport is checked only
         ' raises the abort flags and hides the bar. It then falls through to ReportEnd, which

@@ -9,6 +9,10 @@ Partial Public Class MixReport
     ''' reportAbort True and hides the progress bar.
     ''' </summary>
     Public Sub loadPurchaseItemGroupWiseStandardMonthly2(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ExecuteQuery As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim MasterService As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim DataBaseModel As String = DatabaseHandles.ActiveModel
+        Dim bki As Long
         Dim tmpstr As String
         Dim MastItem As ListViewItem
         Dim Drop1 As Recordset

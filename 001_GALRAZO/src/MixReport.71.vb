@@ -1,6 +1,8 @@
 Partial Public Class MixReport
 
     Public Sub loadPurchaseItemGroupWiseStandardQuarterly2(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim DatabaseModel As String = DatabaseHandles.ActiveModel
+        Dim ReportRecordCounter As Long
         ' If this is called again while a reload is flagged and Refresh is checked, it only raises
         ' the abort flags and hides the bar. The running loop sees reportAbort and stops.
         If RefreshReport.Checked = True And ReportReload = True Then

@@ -8,6 +8,8 @@ Partial Public Class MixReport
     ''' into Throw_Total_Footer.
     ''' </summary>
     Public Sub loadPurchasePartyGroupWiseStandardDateRange2(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const CompanyTypeAccounting As String = CompanyDateTypeAD
+        Dim LoopCount As Long
 
         ' A second call while Refresh is checked does not rebuild the report. It only raises the
         ' abort flag, which stops a load in progress at its next supplier.

@@ -6,6 +6,8 @@ Partial Public Class MixReport
     ''' amount per month, and "N" shows amounts only.
     ''' </summary>
     Sub loadPurchasePartyGroupWiseStandardMonthly2(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportProgressCount As Long
+        Dim gridStyle As String = DatabaseHandles.ActiveModel
 
         ' ReportReload is set True below and left True on return. A second call with RefreshReport
         ' checked therefore takes this branch: it raises the abort flags and returns without

@@ -15,6 +15,8 @@ Partial Public Class MixReport
     ''' running column totals in Throw_Total_Footer.
     ''' </summary>
     Public Sub loadOnEntersalesmanitemwisedetails(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer As String(), ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster As String(), ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const BS As String = CompanyDateTypeAD
+        Dim reportReportIndex As Long
         ' A second call while the refresh box is checked and a load is running does not rebuild
         ' the report. It sets the abort flag that the voucher loop below checks, and then stops.
         If RefreshReport.Checked = True And ReportReload = True Then

@@ -16,6 +16,8 @@ Partial Public Class MixReport
                      ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, _
                      ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, _
                       ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const EN As String = CompanyDateTypeAD
+        Dim ReportRowNo As Long
 
         ' A second call while the report is loaded and Refresh is checked only stops it. It raises
         ' the abort flag, which the item loop checks on its next pass, and exits without

@@ -3,6 +3,8 @@ Imports GALRAZO.Reports
 Partial Public Class MixReport
 
     Public Sub LoadSalemanVchItemWise(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const CompType_Financial As String = CompanyDateTypeAD
+        Dim RecordsCount As Long
 
         ' Rebuilds only when ReportReload is False or the refresh box is unchecked. The rebuild
         ' branch sets ReportReload to True, so a later call with the box checked leaves the list
@@ -184,6 +186,8 @@ Partial Public Class MixReport
     End Sub
 
     Public Sub LoadOnEnterSalemanComReport(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const CompType_Financial As String = CompanyDateTypeAD
+        Dim RecordsCount As Long
 
         If RefreshReport.Checked = True And ReportReload = True Then
             Mainclass.tmpentercnt = True

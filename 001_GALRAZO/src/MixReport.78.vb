@@ -7,6 +7,8 @@ Partial Public Class MixReport
     ''' instead of starting a new one.
     ''' </summary>
     Public Sub loadDateVchItemTransPurc(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const FinYearDateType As String = CompanyDateTypeAD
+        Dim RecCount As Long
         ' A second call during a load only sets reportAbort. The row loop checks that flag before
         ' each row and stops.
         If RefreshReport.Checked = True And ReportReload = True Then

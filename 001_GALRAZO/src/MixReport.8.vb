@@ -16,6 +16,15 @@ Partial Public Class MixReport
                                        ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, _
                                        ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, _
                                        ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const RecType_Fixed As Integer = 3
+        Const RecType_Open As Integer = 5
+        Const PRD_MonthStartDate As String = CompanyDateTypeAD
+        Dim ReportRowCount As Long
+        Dim objAccountConfig As GALRAZO.ConfigurationInfo.udtAccountConfiguration = AppGlobals.AccountSettings
+        Dim objItemGroup As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+        Dim objParameter As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+        Dim udtItemMasterConfigDetail As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim udtParameterConfig As GALRAZO.ConfigurationInfo.udtInvParameterSetting
         Dim bytpara1 As Boolean
         Dim bytpara2 As Boolean
         Dim bytpara3 As Boolean

@@ -9,6 +9,10 @@ Partial Public Class MixReport
     ''' load instead of starting another.
     ''' </summary>
     Public Sub LoadHSNWiseSummaryDet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim adminSetup As GALRAZO.ConfigurationInfo.udtGSTInfoConfiguration = AppGlobals.GstInfoSettings
+        Const SeparateDate As String = CompanyDateTypeAD
+        Dim DbExecuteQuery As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim RSi As Long
         Dim MasterName(16) As String
         Dim ListLoad As ListViewItem
 

@@ -11,6 +11,10 @@ Partial Public Class MixReport
     ''' 16 for taxable instead of amount; and 17 for the report kind.
     ''' </summary>
     Sub loadItem_Transaction_Date_VchNo_Wise(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const DateTypeShortDate As String = CompanyDateTypeAD
+        Dim D2 As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim M_Master As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim Sn As Long
         'Item Transaction 
 
         If RefreshReport.Checked = True And ReportReload = True Then

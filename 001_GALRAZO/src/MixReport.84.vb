@@ -4,6 +4,9 @@ Imports System.Data.SQLite
 Partial Public Class MixReport
 
     Public Sub loadPartyPurchaseTrans(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim GCn As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Const CompDate As String = CompanyDateTypeAD
+        Dim PrgressBar_Value As Long
 
 
         ' With Refresh checked and a report already loaded, nothing is rebuilt. The current list
@@ -278,6 +281,9 @@ Partial Public Class MixReport
     ''' through the voucher-number helper, whatever the company date type.
     ''' </summary>
     Public Sub loadParty_GroupTransaction_Sales(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim GCn As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Const CompDate As String = CompanyDateTypeAD
+        Dim PrgressBar_Value As Long
 
 
         If RefreshReport.Checked = True And ReportReload = True Then

@@ -27,6 +27,8 @@ Partial Public Class MixReport
                                     ByRef SelectedMaster() As String, _
                                     ByRef RefreshReport As CheckBox, _
                                     ByRef ReportReload As Boolean)
+        Dim Acc_Model As String = DatabaseHandles.ActiveModel
+        Dim ReportProgress As Long
 
         Dim Qtr1TQ As Double
         Dim Qtr1TA As Double

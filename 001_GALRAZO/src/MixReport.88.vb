@@ -15,6 +15,8 @@ Partial Public Class MixReport
 	''' and up to 13 otherwise.
 	''' </summary>
 	Public Sub PartywiseGrpMonthSaleAnalysis(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim global_manager As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim Acc_Model As String = DatabaseHandles.ActiveModel
 		' With Refresh ticked, a call made after a build has started only resets the run flags and
 		' hides the progress bar, and the list keeps its rows. With Refresh unticked the report is
 		' always rebuilt.

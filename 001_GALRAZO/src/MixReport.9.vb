@@ -11,6 +11,7 @@ Partial Public Class MixReport
                             ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label,
                             ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label,
                             ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim RptRowCount As Long
         Dim ExcludeVchtypes As String
         ' A second call while RefreshReport is checked does not rebuild. ReportReload is ByRef and
         ' is set True just below, so the next call with both true only raises the flags and hides

@@ -9,6 +9,7 @@ Partial Public Class MixReport
     ''' build instead of starting another.
     ''' </summary>
     Public Sub loadPurchasePartyWiseColumnarAutoconfigured(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpcnt As Long
         Dim tsql As String
         ' ReportReload is set True below when a build starts, so a second call while the box is
         ' ticked takes this cancel branch.

@@ -115,13 +115,13 @@ Partial Public Class MixReport
 
             If ReportFilters(6) = "Voucher-Wise" Then
                 If ReportGlobals.Session.Comp_CompanyDateType = ReportGlobals.AltDateType Then
-                    Lbl_Header5.Text = "Vchno. From : " & ReportGlobals.ToAltDateString(CDate(ReportFilters(7))) & " To : " & ReportGlobals.ToAltDateString(CDate(ReportFilters(9)))
+                    Lbl_Header5.Text = "Vchno. From : " & DateUtil.ToAltDateString(CDate(ReportFilters(7))) & " To : " & DateUtil.ToAltDateString(CDate(ReportFilters(9)))
                 Else
                     Lbl_Header5.Text = "Vchno. From : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(9)), "dd-MM-yyyy")
                 End If
             Else
                 If ReportGlobals.Session.Comp_CompanyDateType = ReportGlobals.AltDateType Then
-                    Lbl_Header5.Text = "Date From : " & ReportGlobals.ToAltDateString(CDate(ReportFilters(8))) & " To : " & ReportGlobals.ToAltDateString(CDate(ReportFilters(10)))
+                    Lbl_Header5.Text = "Date From : " & DateUtil.ToAltDateString(CDate(ReportFilters(8))) & " To : " & DateUtil.ToAltDateString(CDate(ReportFilters(10)))
                 Else
                     Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(8)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(10)), "dd-MM-yyyy")
                 End If

@@ -16,6 +16,7 @@ Partial Public Class MixReport
                              ByRef SelectedMaster As String(), _
                              ByRef RefreshReport As CheckBox, _
                              ByRef ReportReload As Boolean)
+        Dim cnt As Long
 
         ' When Refresh is ticked and ReportReload is already True, this call stops the report
         ' instead of rebuilding it. It sets reportAbort so a running loop ends at its next row
@@ -107,6 +108,7 @@ Partial Public Class MixReport
                              ByRef SelectedMaster As String(), _
                              ByRef RefreshReport As CheckBox, _
                              ByRef ReportReload As Boolean)
+        Dim cnt As Long
 
         ' Unlike the user and BOM lists, this path leaves ReportStatus.tmpentercnt unchanged.
         If RefreshReport.Checked And ReportReload = True Then
@@ -270,6 +272,8 @@ Partial Public Class MixReport
                             ByRef SelectedMaster As String(), _
                             ByRef RefreshReport As CheckBox, _
                             ByRef ReportReload As Boolean)
+        Dim LoginInfo As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim cnt As Long
         ' Every runtime error in this method is skipped one statement at a time, so a failure part
         ' way leaves a partial list on screen instead of raising.
         On Error Resume Next

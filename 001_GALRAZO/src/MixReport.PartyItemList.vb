@@ -15,6 +15,11 @@ Partial Public Class MixReport
     ''' other side too, or values land under the wrong header.
     ''' </summary>
     Sub loadPartyItemList(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim udtMasterConfig As ConfigurationInfo.udtInvParameterSetting
+        Dim udtCompanyConfig As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim MasterItemGrp As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+        Dim MasterPriceParameter As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+        Dim tmpcounter As Long
 
         ' A call made while RefreshReport is checked and ReportReload is already True does not
         ' rebuild the list. It only raises GlobalVar.reportAbort and hides the progress bar. Any

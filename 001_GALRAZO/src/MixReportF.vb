@@ -6,6 +6,8 @@ Partial Public Class MixReport
                      , ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label _
            , ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label _
            , ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim GstSettings As ConfigurationInfo.udtGSTInfoConfiguration = AppGlobals.GstInfoSettings
+        Dim MainPrgresCounter As Long
 
         ' A second call while the refresh box is ticked and the report is already loaded does not
         ' rebuild anything. It only raises the abort flag, so a load that is still running stops

@@ -11,6 +11,8 @@ Partial Public Class MixReport
     ''' receives running column totals.
     ''' </summary>
     Public Sub loadPurchasePartyGroupWiseStandardQuarterly2(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim AccountMaster As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim bki As Long
         Dim CreditProject, DebitProject As Double
         Dim CreditProject1, DebitProject1, CreditProject2, DebitProject2, CreditProject3, DebitProject3 As Double
         Dim Tot_CreditProject, Tot_DebitProject As Double
@@ -348,5 +350,806 @@ EndLn:
 
     End Sub
 
+
+#Region "The names this class's report files call the shared helpers by"
+    ' Company date type names compared with Comp_CompanyDateType: the alternative (Nepali) date type.
+    Private Const A_D As String = CompanyDateTypeAD
+    Private Const ApplicationDateTypeEnglish As String = CompanyDateTypeAD
+    Private Const BindingDate As String = CompanyDateTypeAD
+    Private Const BS As String = CompanyDateTypeAD
+    Private Const CalanderTypeC As String = CompanyDateTypeAD
+    Private Const candt As String = CompanyDateTypeAD
+    Private Const CMPDateTypeBS As String = CompanyDateTypeAD
+    Private Const CmpDaTy1 As String = CompanyDateTypeAD
+    Private Const Comp_AD As String = CompanyDateTypeAD
+    Private Const Comp_DDMMMYYYY As String = CompanyDateTypeAD
+    Private Const comp_EngDateType As String = CompanyDateTypeAD
+    Private Const Company_Mix As String = CompanyDateTypeAD
+    Private Const CompanyDateTypeMonth As String = CompanyDateTypeAD
+    Private Const CompanyTypeDatabase As String = CompanyDateTypeAD
+    Private Const CompDate_Computer As String = CompanyDateTypeAD
+    Private Const CompDateTypeBE As String = CompanyDateTypeAD
+    Private Const compDT_Financial As String = CompanyDateTypeAD
+    Private Const compFinYear As String = CompanyDateTypeAD
+    Private Const CompListCode_DateType As String = CompanyDateTypeAD
+    Private Const compShortCalender As String = CompanyDateTypeAD
+    Private Const CONS_englishDate As String = CompanyDateTypeAD
+    Private Const ConvertDateType As String = CompanyDateTypeAD
+    Private Const DateFormatMDY As String = CompanyDateTypeAD
+    Private Const DateType_Au As String = CompanyDateTypeAD
+    Private Const DateType_Gregg As String = CompanyDateTypeAD
+    Private Const DateType_Multi As String = CompanyDateTypeAD
+    Private Const DateTypeMild As String = CompanyDateTypeAD
+    Private Const DateTypeNone As String = CompanyDateTypeAD
+    Private Const DateTypeNormal As String = CompanyDateTypeAD
+    Private Const DefCompDatesymbol As String = CompanyDateTypeAD
+    Private Const DenDateType As String = CompanyDateTypeAD
+    Private Const EnglishDateText As String = CompanyDateTypeAD
+    Private Const Entry_Format As String = CompanyDateTypeAD
+    Private Const Finyear As String = CompanyDateTypeAD
+    Private Const g_apr_mar As String = CompanyDateTypeAD
+    Private Const G_GSTDate As String = CompanyDateTypeAD
+    Private Const gblBikramSambat As String = CompanyDateTypeAD
+    Private Const gRoman_BooksFrom_CurrentPeriod_Date As String = CompanyDateTypeAD
+    Private Const HijriDate As String = CompanyDateTypeAD
+    Private Const LibDateType As String = CompanyDateTypeAD
+    Private Const M_EngDate As String = CompanyDateTypeAD
+    Private Const M_MITI As String = CompanyDateTypeAD
+    Private Const MIX_DATE_FORMAT As String = CompanyDateTypeAD
+    Private Const MonthNameType As String = CompanyDateTypeAD
+    Private Const SITE_WEB As String = CompanyDateTypeAD
+    Private Const strCDT_AD As String = CompanyDateTypeAD
+    Private Const SysDate As String = CompanyDateTypeAD
+    Private Const system_date As String = CompanyDateTypeAD
+    Private Const system_DateType As String = CompanyDateTypeAD
+    Private Const TDateTypeBS As String = CompanyDateTypeAD
+    Private Const TP_FinDate As String = CompanyDateTypeAD
+    Private Const vbCompanyDateTypeBoth As String = CompanyDateTypeAD
+    Private Const xbl_english As String = CompanyDateTypeAD
+    ' Header and footer labels and the footer totals cleared before a report fills them.
+    Private Sub ad(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub AddHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub AdjustReportHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub assignfooter2label(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub AssignHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub AutoFitCol(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub BlankHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub call_FillLabels(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub clear_Hading_footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Clear_Header_And_Footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Clear_Header_N_Footer_Label(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearFooterAndHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub clearFormHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub clearGridHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub clearHeaderandFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearMasEntries(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearMaster(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub clearReportHeader_FooterTitle(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearReportHeaderANDFooterCaption(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub clearReportsSettings(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearRptHead(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub clearrptlabel(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub commonFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub CreateFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Dim10(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub disappearHFlabels(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub disply_heading(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Erase_Headers_Footers(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub FillHeaders(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub FillReportHeaders(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub FindControl(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Formate_Bottems(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub formatHeadAndFoot(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub formatLables(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub FrmHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub gridheadstyle(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub gridviewHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Header_Footer_Hide(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub HideLables(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub initFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub initializecontrols(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub LablesVisibleAbled(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub load_FooterText(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub load_MasterPage(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub MonthlyHeading(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub pLabel_Head(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub prn_HeadingFooting(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Re_SetHeaderFooterLabels(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ReportHdrResize(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ReportHeadFoot(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ReportHeadingSelected(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ReportLED_SetHeadingFont(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Reprint_Headings(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub reset_hdr_ftr(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ResetDirectMenu(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ResetFooterPosition(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ResetHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ResetHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub resetLabelCaptions(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ResetReportFields(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub setHeaderFooterText(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub setHeadFootnew(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetHeadingFooting(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub setLabel(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetReportForms(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetReportHeadingNFooting(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetReportHGColumns(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetReportProperties(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetSearchGridHeadingFooting(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Showrptfooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Support_Heading_Footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub table_view_body_sub_total(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Uncheck_Header_Footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ViewData(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    ' The saved column widths of report ReportName put back on its list.
+    Private Sub acname(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub AddBlankListColumn(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub addcolintolistviews(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub AddColWidths(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub AddMastListEnterprise(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub AlterControlView(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ApplyColumnSettings(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub applyHeaderStyle(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub applyListViewSettingsOnList(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ApplyReportSetting(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ApplySetting(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ArrangereportData(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub Assign_MasterReport_Header(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ControlMaximize(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub CrackListViewFormat(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub Create_Heading(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub Create_Temp_Table(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub create_TmpTblrptbrCList(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub CreateColumList(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub CreateReportColumns(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub doReportFilters(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub FieldSetup(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub FieldsWidthAdjustment(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub fillColoumnSetting(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub fillcolumnwidth(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub FIllColWidthServer(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub FillListViewColumnName(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub FillStListView(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub getreportbreadhcrumb(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub GetReportFilters(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub getReportGodownandLocationFields(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub hideSupergridColumns(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ItemListFontSettings(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ListView_ItemValues(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub loadaddcolumns(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub loadFirstRowView(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadGridLayoutMaster(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadList(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadMaster(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadPreferencesMaster(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub Logtxt(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub MakeheadingList(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub printcolheader(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ProcessExceptionReport(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub Range_Selection(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub RefreshUserGrid(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ReportConfiguration(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub reportHD(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ResetListColumnWidth(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub setGridColHeight(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub setGridColumnWidthAll(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub setLastCmdValue(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SetListHead(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SetListHeaderHeight(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SetListLvwColumnOrder(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub setListview(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SetListViewColumnOrder(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub setReportCol(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SetReportFormat(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ShowHeader(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub showVchListInListViewBox(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    ' A figure shown with the given count of decimals.
+    Private Function _round(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ADDLED(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function C2(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function CalcFormat(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function CheckNumDBVal(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function Common_ProperCheckNo2(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ConDow(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ConvDecimalsToString(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ConvRupees(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function CurrDecode(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function DoRoundForOutput(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function Fmt(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function FormatAmtPreDec(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function FormatFixed(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function FormatNo(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function FR(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function funNumberFormat(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function GetFormattedNumber_View(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function GetNumeric(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function GetRoundNumericString(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function gprdw(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function mathFormat(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function prtAmt(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function Rounded_Value(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function roundmethod(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function roundval(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function rptA123(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function tmpdecnt(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ToDisplay2(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ToNumeric(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function Val2String(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ValueWithPrecision(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    ' A balance shown with Dr or Cr.
+    Private Function ASLLibMoneyFmt(ByVal amount As Double, ByVal Caption As Label) As String
+        Return FormatBalanceDrCr(amount, Caption)
+    End Function
+    Private Function Curr_2Print(ByVal amount As Double, ByVal Caption As Label) As String
+        Return FormatBalanceDrCr(amount, Caption)
+    End Function
+    Private Function Fn_Print_Amt(ByVal amount As Double, ByVal Caption As Label) As String
+        Return FormatBalanceDrCr(amount, Caption)
+    End Function
+    Private Function olddrcrtotal(ByVal amount As Double, ByVal Caption As Label) As String
+        Return FormatBalanceDrCr(amount, Caption)
+    End Function
+    Private Function ReverseConvert_Currency(ByVal amount As Double, ByVal Caption As Label) As String
+        Return FormatBalanceDrCr(amount, Caption)
+    End Function
+    ' A date as a literal in the SQL of the company database.
+    Private Function _sqldate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function CDateFPS(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function CDateToStr(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function CDateToStringFor_SQLExpressXXX(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function CDTS(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function Change_Date_To_SQL_FORMAT(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function CompanyDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function ConvDateForDB(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function ConvDateWRTCompType(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function ConvertDateForSearch(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function ConvertDateTo_Server_Locale(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function convertDateTypeToDb(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function Date_Code(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function dateconvertor(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function DBDate1(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function FixDate2(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function Format2Date(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function formatDateForSqlite(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function FormatDateSerach(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function FormatSDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function FunRchallanDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function funSetDateForDB(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function GetSQLDateStr(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function gRepDateFormat(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function gridDateStr(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function MasterNo_Prefix_Suffix(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function MyDateString(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function RetDateQryFrManat(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function SQ(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function SQL1(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    ' A date as the company's users read it.
+    Private Function _date(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ADDateToAC(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ADToBS(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function as2(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function as_ENG(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function as_g(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ASLLibDateType(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function AsOnDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function BetDateToFyYear(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function BRLLDateFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function CDateToStringForDMY(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function Change_Date_To_Application_FORMAT(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ChangeOrignalDateFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ConvertDateToBS(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ConvertDateToBSDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ConvSQLDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function dateNormal(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function DateToMildFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function DefaultDateFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function dsql(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function FormatAltCalendarDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function FormatDateMDY(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function FormatDateText(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function FormatGreggDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function FormatMixDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function FormatSystemDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function FromBStoAD(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function funONLYDateCurrentFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function getdates(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function GetGlobalDateType(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function getSystemDateFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function GetTranDBDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function GSTDateToString(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function Hijri_DateAsString(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function Merge_Date(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function RepDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ShDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ShowDateInSelectedSiteFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function showNepaliDates(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ShowYrFrom(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function SystemDateFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ToCompanyDateString(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function xeng(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+#End Region
 
 End Class

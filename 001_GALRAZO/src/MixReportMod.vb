@@ -8,6 +8,8 @@ Partial Public Class MixReport
     ''' Throw_Total_Footer collects the footer sums, using the same column indices as the row cells.
     ''' </summary>
     Public Sub LoadonclickPartywiseGrpQtrSaleAnalysis(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim Acc_Business As String = DatabaseHandles.ActiveModel
+        Dim ReportRowIndex As Long
         ' The same call acts as a toggle. Once a build has set ReportReload, a later call with
         ' RefreshReport checked only raises the abort flags and returns without rebuilding.
         If RefreshReport.Checked = True And ReportReload = True Then

@@ -17,6 +17,8 @@ Partial Public Class MixReport
                               ByRef SelectedMaster() As String, _
                               ByRef RefreshReport As System.Windows.Forms.CheckBox, _
                               ByRef ReportReload As Boolean)
+        Dim objRs As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim staticint As Long
         ' A second call while Refresh is checked and a load has already run stops the load instead
         ' of starting a new one. The abort flag is raised and DoEvents lets the running loop see
         ' it.

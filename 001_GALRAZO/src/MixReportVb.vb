@@ -10,6 +10,9 @@ Partial Public Class MixReport
     ''' number, 9 tracking-column flag.
     ''' </summary>
     Public Sub loadWorkOrderStatementParadet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim objExec As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim objDBClass As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+        Dim ReportRowCounter As Long
         ' This is the stop path: it sets reportAbort, which the row loop below checks before each
         ' order row. DoEvents lets the hidden progress bar repaint at once.
         If RefreshReport.Checked And ReportReload = True Then

@@ -688,4 +688,7 @@ Module NumberToWords
     Public Function ConvDBLtoSTR(ByVal amount As Double, ByVal decimals As Double) As String
         Return FormatAmount(amount, decimals)
     End Function
+    Public Function RoundText(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
 End Module

@@ -4,6 +4,7 @@ Partial Public Class ProdRepModule
     ''' acts as a stop when RefreshReport is checked and a load has already begun.
     ''' </summary>
     Public Sub loadWorkOrderReport(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim StkBalance As GALRAZO.MasterService.udtStkBalance
         Const ctCDTCommercial As String = CompanyDateTypeAD
         Dim i1index As Long
         Dim I As Integer

@@ -7,6 +7,7 @@ Partial Public Class ProdRepModule
     ''' Throw_Total_Footer.
     ''' </summary>
     Public Sub LoadOpenJobCardDetailed3(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim objMaster As MasterConfig = AppGlobals.MasterSettings
         Const CompDtOnSysDt As String = CompanyDateTypeAD
         ' This method also serves as the stop action. When refresh is ticked and a load has
         ' already started, a second call only sets reportAbort. The row loops check that flag on

@@ -460,5 +460,84 @@ Partial Public Class ProdRepModule
     Private Function Multi_CodeNameCollection(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
         Return GetBranchSeriesCodes(BranchName, IsGroup)
     End Function
+    ' The instances, settings and helper objects the production reports reach by these names.
+    Private ReadOnly MasterService As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly ExecuteQuery As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly Property GlobalObjects As ProdRepModule
+        Get
+            Return Me
+        End Get
+    End Property
+    Private ReadOnly ObjMasterService As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly ObjExecuteQuery As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly ObjMasterConfig As MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly Property g As ProdRepModule
+        Get
+            Return Me
+        End Get
+    End Property
+    Private ReadOnly MasterSvc As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly QueryExec As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly Property CompanySetup As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property Common_Procedures As ProdRepModule
+        Get
+            Return Me
+        End Get
+    End Property
+    Private ReadOnly Property modRnd As ProdRepModule
+        Get
+            Return Me
+        End Get
+    End Property
+    Private Sub FindReportFooterFooterText(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private ReadOnly udtCompany As New StockValuationReport.ReportOptions
+    Private ReadOnly Property udtInvParameterDet As ConfigurationInfo.udtInvParameter
+        Get
+            Return AppGlobals.InventorySettings.udtInvParameterDet
+        End Get
+    End Property
+    Private ReadOnly Property AltUnit As Boolean
+        Get
+            Return AppGlobals.InventorySettings.AltUnit
+        End Get
+    End Property
+    Private ReadOnly Property SubUnit As Boolean
+        Get
+            Return AppGlobals.InventorySettings.SubUnit
+        End Get
+    End Property
+    Private ReadOnly Property AppOptions As UserControl.udtUserControl
+        Get
+            Return AppGlobals.UserRights
+        End Get
+    End Property
+    Private Function r(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Sub setListViewHeader(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    ''' <summary>The voucher type of a production sheet: the production voucher's.</summary>
+    Private Enum enmVchType
+        ProductionSheet = GlobalConstant.PRODUCTION
+    End Enum
+    ''' <summary>A parameter whose values are typed in, not taken from PreDefineParameter.</summary>
+    Private Enum Predefined
+        NA = 0
+    End Enum
+    ''' <summary>An item group whose parameters follow the common configuration (group -1).</summary>
+    Private Enum ItemParameterConfigType
+        NoParameter = MasterConfig.EnumGrpCategory.DefaultConfig
+    End Enum
+    ''' <summary>The master type of the bill of material a production variance names.</summary>
+    Private Enum MasterMinorType
+        Dept = MasterConfig.eMasterType.Item_BOM
+    End Enum
 #End Region
 End Class

@@ -530,10 +530,12 @@ Partial Public Class PurAnalysRepModule
             MastList.Columns.Add("Price", 140, HorizontalAlignment.Right)
             MastList.Columns.Add("Amount", 140, HorizontalAlignment.Right)
         End If
-        If GlobalVars.Comp_GSTType <> "VAT" Then
-            MastList.Columns.Add("GST amt", 140, HorizontalAlignment.Left)
-        Else
-            MastList.Columns.Add("Vat amt ", 140, HorizontalAlignment.Left)
+        If ReportFilters(17) = "Y" Then
+            If GlobalVars.Comp_GSTType <> "VAT" Then
+                MastList.Columns.Add("GST amt", 140, HorizontalAlignment.Left)
+            Else
+                MastList.Columns.Add("Vat amt ", 140, HorizontalAlignment.Left)
+            End If
         End If
 
         If ReportFilters(18) = "Y" Then MastList.Columns.Add("No. of Vch", 140, HorizontalAlignment.Right)

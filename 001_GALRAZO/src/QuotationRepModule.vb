@@ -821,5 +821,59 @@ Partial Public Class QuotationRepModule
     Private Function ToBranchCode(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
         Return GetBranchSeriesCodes(BranchName, IsGroup)
     End Function
+    ' The connections, settings and loaders the quotation reports reach through AgL or by name.
+    Private ReadOnly Property AgL As QuotationRepModule
+        Get
+            Return Me
+        End Get
+    End Property
+    Private ReadOnly PubMasterDescConn As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly PubConn As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly PubItemGrpConn As MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly PubParameterConn As ConfigurationInfo = AppGlobals.Configuration
+    Private ReadOnly Property PubSalesManConfig As ConfigurationInfo.udtAccountConfiguration
+        Get
+            Return AppGlobals.AccountSettings
+        End Get
+    End Property
+    Private ReadOnly Property PubBaseCurrency As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property udtAccountSalesManConfigDet As ConfigurationInfo.udtAccountSalesManConfig
+        Get
+            Return AppGlobals.AccountSettings.udtAccountSalesManConfigDet
+        End Get
+    End Property
+    Private ReadOnly Property EnableBin As Boolean
+        Get
+            Return AppGlobals.InventorySettings.EnableBin
+        End Get
+    End Property
+    Private ReadOnly Property EnableMultiBranch As Boolean
+        Get
+            Return AppGlobals.InventorySettings.EnableMultiBranch
+        End Get
+    End Property
+    Private ReadOnly Property AltUnit As Boolean
+        Get
+            Return AppGlobals.InventorySettings.AltUnit
+        End Get
+    End Property
+    Private ReadOnly Property SubUnit As Boolean
+        Get
+            Return AppGlobals.InventorySettings.SubUnit
+        End Get
+    End Property
+    Private Function MasterCode2ParGrpCode(ByVal Master_Code As Long) As Long
+        Return AppGlobals.MasterData.MasterCode2ParGrpCode(Master_Code)
+    End Function
+    Private Function LoadItemGrpMaster(ByVal Master_Code As Long) As MasterConfig.udtMasterItemGrp
+        Return AppGlobals.MasterSettings.LoadItemGrpMaster(Master_Code)
+    End Function
+    Private Function LoadConfigParameter(ByVal ItemGrpCode As Long) As ConfigurationInfo.udtInvParameterSetting
+        Return AppGlobals.Configuration.LoadConfigParameter(ItemGrpCode)
+    End Function
 #End Region
 End Class

@@ -182,9 +182,9 @@ Partial Public Class SaleAnalysRepModule
                 End If
                 Sqlstr += ") as saleamt1, "
 
-                ' GST is the sum of the IGST, CGST and SGST amounts in GSTSummary for the same
-                ' voucher and srno as the outer tran2 row.
-                Sqlstr += "    (select sum(igstamt)+sum(cgstamt)+sum(sgstamt) from GSTSummary as g where g.vchcode=tran2.vchcode and g.srno=tran2.srno) as salegst"
+                ' GST is the sum of the IGST, CGST and SGST amounts in GSTSummary for the voucher's
+                ' items of the group, so each voucher stays one row of the distinct list.
+                Sqlstr += "    (select sum(igstamt)+sum(cgstamt)+sum(sgstamt) from GSTSummary as g where g.vchcode=tran2.vchcode and g.itemcode in (select code from master1 where parentgrp in( " & MasterId.Fields("code").Value & "))) as salegst"
 
                 ' Only voucher types 9 and 3 are fetched. The reading loop below treats 9 as sale
                 ' and 3 as return, and any other type returned would be ignored.

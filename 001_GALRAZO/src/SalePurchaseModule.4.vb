@@ -507,8 +507,10 @@ Partial Public Class SalePurchaseModule
                 Dim saleDays As Long = 0
                 Dim pcc As Integer = 0
 
-                While ReportstockRS.EOF = False
-
+                ' One pass more after the last record writes the last item's row, as a change of
+                ' item writes the row of the one before it.
+                While ReportstockRS.EOF = False Or prevItemCode <> 0
+                    If Not ReportstockRS.EOF Then
                     tmpMonthItem = 0
                     tmpMonthItem = ReportstockRS.Fields("TranMonth").Value & "_" & ReportstockRS.Fields("mastercode1").Value
                     pcc = 0
@@ -528,13 +530,14 @@ Partial Public Class SalePurchaseModule
                     reccnt = reccnt + 1
 
                     tmpMonthItemPrev = tmpMonthItemPrev & "," & tmpMonthItem
+                    End If
 
                     ' Rows arrive sorted by item code, so a change of mastercode1 means the
                     ' previous item is complete. Its row is built here from prvItm, the unit names
                     ' and the month buckets. These still hold the previous item's values because
                     ' they are overwritten only further down. A prevItemCode of 0 means no item
                     ' has been read yet, so the first record never writes a row.
-                    If prevItemCode <> 0 And prevItemCode <> ReportstockRS.Fields("mastercode1").Value Then
+                    If prevItemCode <> 0 AndAlso (ReportstockRS.EOF OrElse prevItemCode <> ReportstockRS.Fields("mastercode1").Value) Then
                         ' This clears the previous row's slots. A row uses at most 28 of them:
                         ' name, unit, 24 month columns and two totals.
                         ColArray(0) = ""
@@ -1340,6 +1343,7 @@ Partial Public Class SalePurchaseModule
 
                     End If
 
+                    If ReportstockRS.EOF Then Exit While
                     ' This must stay after the row-writing block. If it were moved above the
                     ' change test, that test would compare the record with itself.
                     prevItemCode = ReportstockRS.Fields("mastercode1").Value

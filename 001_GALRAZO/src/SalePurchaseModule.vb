@@ -606,11 +606,12 @@ EndF:
     Private Function SQ(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
         Return FormatDateLiteral(value, style, includeTime)
     End Function
-    Private Function SqlFromDate(ByVal value As Date) As String
-        Return FormatDateLiteral(value)
+    ''' <summary>The first day of month Month, and of the month after it, as SQL date literals.</summary>
+    Private Function SqlFromDate(ByVal Month As Object) As String
+        Return FilterStringGet(Month)
     End Function
-    Private Function SqlToDate(ByVal value As Date) As String
-        Return FormatDateLiteral(value)
+    Private Function SqlToDate(ByVal Month As Object) As String
+        Return FormatDateLiteral(conDate(Month).AddMonths(1), 0, False)
     End Function
     Private Function as400(ByVal value As Date) As String
         Return FormatCompanyDate(value)
@@ -717,5 +718,152 @@ EndF:
     Private Function GetSingleFieldValue(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
         Return GetBranchSeriesCodes(BranchName, IsGroup)
     End Function
+    ' The state, helpers and database model the sale reports reach through ModuleERP, UnitModule,
+    ' Common_Procedures and Database_Settings.
+    Private ReadOnly Property ModuleERP As SalePurchaseModule
+        Get
+            Return Me
+        End Get
+    End Property
+    Private ReadOnly ErpState As New StockValuationReport.ReportOptions
+    Private ReadOnly Property UnitModule As SalePurchaseModule
+        Get
+            Return Me
+        End Get
+    End Property
+    Private Sub ClearHeading(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub body_from_south(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub total_Acc_side_optimize_list(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private ReadOnly Property Common_Procedures As SalePurchaseModule
+        Get
+            Return Me
+        End Get
+    End Property
+    Private ReadOnly CurrentSession As New StockValuationReport.ReportOptions
+    Private Const StandardDateType As String = CompanyDateTypeAD
+    Private Property ProgressCounter As Long
+        Get
+            Return AppGlobals.ProgressCounter
+        End Get
+        Set(ByVal value As Long)
+            AppGlobals.ProgressCounter = value
+        End Set
+    End Property
+    Private Sub ClearReportLabels(ByVal ParamArray Args() As Object)
+        AppGlobals.ClearReportLabels(Args)
+    End Sub
+    Private Sub PrepareListView(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub ApplyColumnLayout(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub FormatListRow(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Function GetMonthNumber(ByVal MonthName As String) As Integer
+        Return GetMonthNo(MonthName)
+    End Function
+    Private Function GetMonthName(ByVal Month As Integer, Optional ByVal Abbreviate As Boolean = False) As String
+        Return SqlFormatter.GetMonthName(Month, Abbreviate)
+    End Function
+    ''' <summary>The condition on dated for the months FromMonth to ToMonth of the financial year.</summary>
+    Private Function GetDateFilter(ByVal FromMonth As Object, ByVal ToMonth As Object) As String
+        Return get_date(FromMonth, ToMonth)
+    End Function
+    Private Function GetDateFilterCustom(ByVal FromMonth As Object, ByVal ToMonth As Object) As String
+        Return get_date(FromMonth, ToMonth)
+    End Function
+    Private Function BetweenDateBS(ByVal FromMonth As Object, ByVal ToMonth As Object) As String
+        Return get_date(FromMonth, ToMonth)
+    End Function
+    Private Function BetweenDateAD(ByVal FromMonth As Object, ByVal ToMonth As Object) As String
+        Return get_date(FromMonth, ToMonth)
+    End Function
+    Private Function GetQueryDateBS(ByVal FromMonth As Object, ByVal ToMonth As Object) As String
+        Return get_date(FromMonth, ToMonth)
+    End Function
+    Private Function GetQueryDateMiti(ByVal FromMonth As Object, ByVal ToMonth As Object) As String
+        Return get_date(FromMonth, ToMonth)
+    End Function
+    Private Function DateRangeFilter(ByVal FromMonth As Object, ByVal ToMonth As Object) As String
+        Return get_date(FromMonth, ToMonth)
+    End Function
+    Private Function NepaliDateRangeFilter(ByVal FromMonth As Object, ByVal ToMonth As Object) As String
+        Return get_date(FromMonth, ToMonth)
+    End Function
+    Private Function getDateFilterForQuery(ByVal FromMonth As Object, ByVal ToMonth As Object) As String
+        Return get_date(FromMonth, ToMonth)
+    End Function
+    ''' <summary>The first and the last day of month Month of the financial year.</summary>
+    Private Function getDateStringFromStructureDate(ByVal Month As Object) As Date
+        Return conDate(Month)
+    End Function
+    Private Function getDateFromStructureDateString(ByVal Month As Object) As Date
+        Return conToDate(Month)
+    End Function
+    ''' <summary>
+    ''' The numbers of the months from FromDate's to ToDate's, separated by ";" (at most twelve).
+    ''' </summary>
+    Private Function getFinancialMonthRange(ByVal FromDate As Date, ByVal ToDate As Date) As String
+        Dim Months As New List(Of String)
+        Dim MonthStart As Date = DateSerial(Year(FromDate), Month(FromDate), 1)
+        Do While MonthStart <= ToDate And Months.Count < 12
+            Months.Add(CStr(Month(MonthStart)))
+            MonthStart = MonthStart.AddMonths(1)
+        Loop
+        Return Join(Months.ToArray(), ";")
+    End Function
+    Private Function getMonthFromNo(ByVal MonthNo As String) As String
+        Return GetMonthName(CInt(MonthNo), False)
+    End Function
+    ''' <summary>The database model the company files are opened as ("Acc_Model").</summary>
+    Private ReadOnly Property Database_Settings As SalePurchaseModule
+        Get
+            Return Me
+        End Get
+    End Property
+    Private ReadOnly Property DatabaseType As String
+        Get
+            Return DatabaseHandles.ActiveModel
+        End Get
+    End Property
+    Private ReadOnly Property Acc_Prefer As String
+        Get
+            Return DatabaseHandles.ActiveModel
+        End Get
+    End Property
+    Private ReadOnly Property AppDataModel As String
+        Get
+            Return DatabaseHandles.ActiveModel
+        End Get
+    End Property
+    Private ReadOnly Property Comp_BillWiseSuffix As String
+        Get
+            Return DatabaseHandles.ActiveModel
+        End Get
+    End Property
+    ''' <summary>Microsoft.VisualBasic.DateFormat, which SqlFormatter.DateFormat would hide here.</summary>
+    Private Enum DateFormat
+        GeneralDate = Microsoft.VisualBasic.DateFormat.GeneralDate
+    End Enum
 #End Region
+End Class
+
+''' <summary>
+''' What the item-wise sale analysis (SalePurchaseModule.vb) reaches as BL: the report state, its
+''' list style and the row counter of its progress bar.
+''' </summary>
+Friend NotInheritable Class BasicLogic
+    Public Shared ReadOnly Variables As New StockValuationReport.ReportOptions
+    Public Shared SubReportQty As Long
+    Public Shared Sub FormatListview(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
 End Class

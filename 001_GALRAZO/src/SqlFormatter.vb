@@ -796,4 +796,7 @@ ErrorHandler:
     Public Function ToSqlDateString(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
         Return FormatDateLiteral(value, style, includeTime)
     End Function
+    Public Function DBFormat(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
 End Module

@@ -16,8 +16,8 @@ Partial Public Class VATReportModule
         ' any loop still running, and then returns. Any other call flags the report as loaded and
         ' rebuilds it.
         If RefreshReport.Checked = True And ReportReload = True Then
-            CurrentCompany.tmpentercnt = True
-            CurrentCompany.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -73,13 +73,13 @@ Partial Public Class VATReportModule
         MastList.GridLines = True
         MastList.FullRowSelect = True
 
-        Lbl_Header2.Text = "TaxPayer's Name: " & CurrentCompany.Comp_Name
-        If CurrentCompany.Comp_CompanyDateType = LocalDateType And CurrentCompany.DateSettingRomanout = False Then
+        Lbl_Header2.Text = "TaxPayer's Name: " & AppGlobals.Comp_Name
+        If AppGlobals.Comp_CompanyDateType = LocalDateType And AppGlobals.DateSettingRomanout = False Then
             Lbl_Header3.Text = "TaxPeriod:  From: " & ToLocalDate(ReportFilters(0)) & " To : " & ToLocalDate(ReportFilters(1))
         Else
             Lbl_Header3.Text = "TaxPeriod:  From: " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
         End If
-        Lbl_Header5.Text = "TaxPayer's No.: " & CurrentCompany.Comp_PAN
+        Lbl_Header5.Text = "TaxPayer's No.: " & AppGlobals.Comp_PAN
 
         Dim RsBillWise As New ADODB.Recordset
         vchtypeString = "10"
@@ -148,7 +148,7 @@ Partial Public Class VATReportModule
 
         Do While rsBillwise_a.EOF = False
 
-            If CurrentCompany.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit Sub
             End If
             ' Progress is the current row as a percentage of all rows. For example, the 3rd of 12
@@ -249,7 +249,7 @@ Partial Public Class VATReportModule
             diffexempted = iSalesRetVatAmt * -1 + iSalesRetVatAmt2 * -1 + iSalesRetTaxAble * -1 + diffexempted2 * -1
 
             ' Row dates follow the same local or dd-MM-yyyy rule as the tax-period header.
-            If CurrentCompany.Comp_CompanyDateType = LocalDateType And CurrentCompany.DateSettingRomanout = False Then
+            If AppGlobals.Comp_CompanyDateType = LocalDateType And AppGlobals.DateSettingRomanout = False Then
                 ArrListStr(Col) = ToLocalDate(rsBillwise_a("dated").value)
             Else
                 ArrListStr(Col) = Format(CDate(rsBillwise_a("dated").value), "dd-MM-yyyy")
@@ -341,7 +341,7 @@ Partial Public Class VATReportModule
         MastList.FullRowSelect = True
         ' When the run finishes it leaves reportAbort set to True, which is the same state the
         ' refresh path sets.
-        CurrentCompany.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 
@@ -353,8 +353,8 @@ Partial Public Class VATReportModule
                                             ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label,
                                             ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         If RefreshReport.Checked = True And ReportReload = True Then
-            CurrentCompany.tmpentercnt = True
-            CurrentCompany.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub

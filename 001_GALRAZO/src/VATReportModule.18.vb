@@ -119,7 +119,7 @@ Partial Public Class VATReportModule
         MastList.FullRowSelect = True
         ' With English date type and no Roman setting, funcDate formats the date. Otherwise it is
         ' shown day-month-year with zero padding. Rows below use the same rule.
-        If gv.Comp_CompanyDateType = dbdateEnglish And gv.DateSettingRomanout <> True Then
+        If gv.Comp_CompanyDateType = dbdateEnglish And AppGlobals.DateSettingRomanout <> True Then
             Lbl_Header2.Text = "From : " & funcDate(ReportFilters.Item(0)) & " To : " & funcDate(ReportFilters.Item(1))
         Else
             Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters.Item(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy")
@@ -169,7 +169,7 @@ Partial Public Class VATReportModule
             ITM(10) = ""
 
             I = 0
-            If gv.Comp_CompanyDateType = dbdateEnglish And gv.DateSettingRomanout <> True Then
+            If gv.Comp_CompanyDateType = dbdateEnglish And AppGlobals.DateSettingRomanout <> True Then
                 ITM(I) = funcDate(RS.Fields("dated").Value)
             Else
                 ITM(I) = Format(CDate(RS.Fields("dated").Value), "dd-MM-yyyy")
