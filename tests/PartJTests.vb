@@ -151,63 +151,63 @@ Public Class PartJTests
     <Theory>
     <InlineData("LoadWeighBridgeList", "", "S;5=Y;6=Y", "List of Weighing Bridge Vouchers", "20-06-2024|WB/1|Ram Traders||0.00| / 20-06-2024|WB/1|Ram Traders|Shirt|6.00|Pcs / 20-06-2024|WB/1|Ram Traders|Trouser|4.00|Pcs", "4=10.00")>
     <InlineData("LoadUnassemble", "", "S", "List of Production Decompose Vouncher", "20-06-2024|UA/1|Main Store|Trouser|||4.00|Pcs / |||Shirt|2.00|Pcs||", "")>
-    <InlineData("loadInvReportList", "SalesList", "S;16=All;18=ITEM AMOUNT", "Sales List", "16-06-2024|S/1|Ram Traders|Shirt|5|Pcs / |||Trouser|2|Pcs", "4=7.00")>
-    <InlineData("loadInvReportList", "SaleOrderList", "S;16=All;18=ITEM AMOUNT", "Sale Order List", "20-06-2024|SO/1|Ram Traders|Shirt|20|Pcs / |||Trouser|10|Pcs / 21-06-2024|SO/O|Ram Traders|Trouser|3|Pcs", "4=33.00")>
-    <InlineData("loadInvReportList", "PurchReturnList", "S;16=All;18=ITEM AMOUNT", "Purchase Return List", "17-06-2024|PR/1|Shyam and Sons|Trouser|1|Pcs", "4=1.00")>
+    <InlineData("loadInvReportList", "SalesList", "S;16=All;18=ITEM AMOUNT", "Sales List", "16-06-2024|S/1|Ram Traders|Shirt|5.00|Pcs / |||Trouser|2.00|Pcs", "4=7.00")>
+    <InlineData("loadInvReportList", "SaleOrderList", "S;16=All;18=ITEM AMOUNT", "Sale Order List", "20-06-2024|SO/1|Ram Traders|Shirt|20.00|Pcs / |||Trouser|10.00|Pcs / 21-06-2024|SO/O|Ram Traders|Trouser|3.00|Pcs", "4=33.00")>
+    <InlineData("loadInvReportList", "PurchReturnList", "S;16=All;18=ITEM AMOUNT", "Purchase Return List", "17-06-2024|PR/1|Shyam and Sons|Trouser|1.00|Pcs", "4=1.00")>
     <InlineData("LoadInvReport_Rec_CrnoteList", "RecList", "S;5=All", "List of Receipt Vouchers", "21-06-2024|R/1|Cash|4,000.00|| / ||Ram Traders||4,000.00|", "3=4,000.00;4=4,000.00")>
     <InlineData("LoadInvReport_Rec_CrnoteList", "DrNoteList", "S;5=All", "List of Debit Note", "23-06-2024|DR/1|Shyam and Sons|250.00| / ||Purchase|-250.00|", "3=0.00")>
-    <InlineData("loadIntChallanList", "IntChallanOutList", "S", "List of Internal Challan Issue Vouchers", "20-06-2024|ICO/1|Consumption|Main Store|Shop|Shirt|6| / |||Main Store|Shop|Trouser|4|", "6=10.00")>
-    <InlineData("loadIntChallanList", "IntChallanInList", "S", "List of Internal Challan Receipt Vouchers", "20-06-2024|ICI/1|Against Stock Transfer|Main Store|Shop|Shirt|6| / |||Main Store|Shop|Trouser|4|", "6=10.00")>
-    <InlineData("loadSaleOrderList", "", "S", "List of Sale Order Vouchers", "20-06-2024|SO/1|Ram Traders|Shirt|20|Pcs / |||Trouser|10|Pcs", "4=30.00")>
-    <InlineData("loadSaleOrderListOpen", "", "O", "List of Sale Order Vouchers Open", "21-06-2024|SO/O|Ram Traders|Trouser|3|Pcs", "4=3.00")>
-    <InlineData("loadMatIssueList", "", "S", "List of Delivery Note Vouchers", "18-06-2024|DN/1|Ram Traders|Shirt|2|Pcs / || |Trouser|1|Pcs", "4=3.00")>
-    <InlineData("loadMatIssueListOpen", "", "O", "List of Delivery Note Vouchers Open", "21-06-2024|DN/O|Ram Traders|Trouser|3|Pcs", "4=3.00")>
-    <InlineData("LoadSalesList", "", "S", "List of Sales Vouchers", "16-06-2024|S/1|Ram Traders|Shirt|5|Pcs / |||Trouser|2|Pcs", "4=7.00")>
-    <InlineData("LoadSalesReturn", "", "S", "List of Sales Return Vouchers", "17-06-2024|SR/1|Ram Traders|Shirt|1|Pcs", "4=1.00")>
-    <InlineData("loadPurchQuotationList", "", "S", "List of Purchase Quotation Vouchers", "20-06-2024|PQ/1|Shyam and Sons|Shirt|6|Pcs / |||Trouser|4|Pcs", "4=10.00")>
-    <InlineData("loadPurchQuotationListOpen", "", "O", "List of Purchase Quotation Vouchers Open", "21-06-2024|PQ/O|Shyam and Sons|Trouser|3|Pcs", "4=3.00")>
-    <InlineData("loadPurchOrderList", "", "S", "List of Purchase Order Vouchers", "20-06-2024|PO/1|Shyam and Sons|Shirt|20|Pcs / |||Trouser|10|Pcs", "4=30.00")>
-    <InlineData("loadPurchOrderListOpen", "", "O", "List of Purchase Order Vouchers Open", "21-06-2024|PO/O|Shyam and Sons|Trouser|3|Pcs", "4=3.00")>
+    <InlineData("loadIntChallanList", "IntChallanOutList", "S", "List of Internal Challan Issue Vouchers", "20-06-2024|ICO/1|Consumption|Main Store|Shop|Shirt|6.00| / |||Main Store|Shop|Trouser|4.00|", "6=10.00")>
+    <InlineData("loadIntChallanList", "IntChallanInList", "S", "List of Internal Challan Receipt Vouchers", "20-06-2024|ICI/1|Against Stock Transfer|Main Store|Shop|Shirt|6.00| / |||Main Store|Shop|Trouser|4.00|", "6=10.00")>
+    <InlineData("loadSaleOrderList", "", "S", "List of Sale Order Vouchers", "20-06-2024|SO/1|Ram Traders|Shirt|20.00|Pcs / |||Trouser|10.00|Pcs", "4=30.00")>
+    <InlineData("loadSaleOrderListOpen", "", "O", "List of Sale Order Vouchers Open", "21-06-2024|SO/O|Ram Traders|Trouser|3.00|Pcs", "4=3.00")>
+    <InlineData("loadMatIssueList", "", "S", "List of Delivery Note Vouchers", "18-06-2024|DN/1|Ram Traders|Shirt|2.00|Pcs / || |Trouser|1.00|Pcs", "4=3.00")>
+    <InlineData("loadMatIssueListOpen", "", "O", "List of Delivery Note Vouchers Open", "21-06-2024|DN/O|Ram Traders|Trouser|3.00|Pcs", "4=3.00")>
+    <InlineData("LoadSalesList", "", "S", "List of Sales Vouchers", "16-06-2024|S/1|Ram Traders|Shirt|5.00|Pcs / |||Trouser|2.00|Pcs", "4=7.00")>
+    <InlineData("LoadSalesReturn", "", "S", "List of Sales Return Vouchers", "17-06-2024|SR/1|Ram Traders|Shirt|1.00|Pcs", "4=1.00")>
+    <InlineData("loadPurchQuotationList", "", "S", "List of Purchase Quotation Vouchers", "20-06-2024|PQ/1|Shyam and Sons|Shirt|6.00|Pcs / |||Trouser|4.00|Pcs", "4=10.00")>
+    <InlineData("loadPurchQuotationListOpen", "", "O", "List of Purchase Quotation Vouchers Open", "21-06-2024|PQ/O|Shyam and Sons|Trouser|3.00|Pcs", "4=3.00")>
+    <InlineData("loadPurchOrderList", "", "S", "List of Purchase Order Vouchers", "20-06-2024|PO/1|Shyam and Sons|Shirt|20.00|Pcs / |||Trouser|10.00|Pcs", "4=30.00")>
+    <InlineData("loadPurchOrderListOpen", "", "O", "List of Purchase Order Vouchers Open", "21-06-2024|PO/O|Shyam and Sons|Trouser|3.00|Pcs", "4=3.00")>
     <InlineData("LoadGatePassOutList", "", "S", "List of Gate Pass Out Vouchers", "20-06-2024|GPO/1|Ram Traders|Shirt / |||Trouser", "")>
     <InlineData("LoadGatePassOutListOpen", "", "O", "List of Gate Pass Out Vouchers Open", "21-06-2024|GPO/O|Ram Traders|*", "4=3.00")>
     <InlineData("LoadGatePassInList", "", "S", "List of Gate Pass In Vouchers", "20-06-2024|GPI/1|Shyam and Sons|Shirt / |||Trouser", "")>
     <InlineData("LoadGatePassInListOpen", "", "O", "List of Gate Pass In Vouchers Open", "21-06-2024|GPI/O|Shyam and Sons|*", "4=3.00")>
-    <InlineData("loadMatRetList", "", "S", "List of Material Receipt Vouchers", "18-06-2024|MR/1|Shyam and Sons|Shirt|3|Pcs / |||Trouser|3|Pcs", "4=6.00")>
-    <InlineData("loadMatRetListOpen", "", "O", "List of Material Receipt Vouchers Open", "21-06-2024|MR/O|Shyam and Sons|Trouser|3|Pcs", "4=3.00")>
-    <InlineData("loadJobWrkTranList", "", "S", "List of Job Work Transfer Vouchers", "20-06-2024|JW/1|Main Store|Main Store|Shirt|6| / ||||||", "5=6.00")>
-    <InlineData("LoadPurchaseList", "", "S", "List of Purchase Vouchers", "15-06-2024|P/1|Shyam and Sons|Shirt|20|Pcs / |||Trouser|10|Pcs", "4=30.00")>
-    <InlineData("loadPurchaseReturn", "", "S", "List of Purchase Return Vouchers", "17-06-2024|PR/1|Shyam and Sons|Trouser|1|Pcs", "4=1.00")>
+    <InlineData("loadMatRetList", "", "S", "List of Material Receipt Vouchers", "18-06-2024|MR/1|Shyam and Sons|Shirt|3.00|Pcs / |||Trouser|3.00|Pcs", "4=6.00")>
+    <InlineData("loadMatRetListOpen", "", "O", "List of Material Receipt Vouchers Open", "21-06-2024|MR/O|Shyam and Sons|Trouser|3.00|Pcs", "4=3.00")>
+    <InlineData("loadJobWrkTranList", "", "S", "List of Job Work Transfer Vouchers", "20-06-2024|JW/1|Main Store|Main Store|Shirt|6.00| / ||||||", "5=6.00")>
+    <InlineData("LoadPurchaseList", "", "S", "List of Purchase Vouchers", "15-06-2024|P/1|Shyam and Sons|Shirt|20.00|Pcs / |||Trouser|10.00|Pcs", "4=30.00")>
+    <InlineData("loadPurchaseReturn", "", "S", "List of Purchase Return Vouchers", "17-06-2024|PR/1|Shyam and Sons|Trouser|1.00|Pcs", "4=1.00")>
     <InlineData("loadRecList", "", "S;5=All", "List of Receipt Vouchers", "21-06-2024|R/1|Cash|4,000.00|| / ||Ram Traders||4,000.00|", "3=4,000.00;4=4,000.00")>
     <InlineData("loadPayList", "", "S;5=All", "List of Payment Voucher", "21-06-2024|PY/1|Shyam and Sons|5,000.00|| / ||Bank||5,000.00|", "3=5,000.00;4=5,000.00")>
     <InlineData("loadJournalList", "", "S;5=All", "List of Journal Vouchers", "22-06-2024|J/1|Purchase|300.00| | / ||Cash| |200.00| / ||Bank| |100.00|", "3=300.00;4=300.00")>
     <InlineData("loadContralList", "", "S", "List of Contra Vouchers", "22-06-2024|C/1|Bank|1,000.00| | / ||Cash| |1,000.00|", "3=1,000.00;4=1,000.00")>
     <InlineData("loadDebitNoteList", "", "S;5=All", "List of Debit Note", "23-06-2024|DR/1|Shyam and Sons|250.00|", "3=250.00")>
     <InlineData("loadCreditNoteList", "", "S;5=All", "List of Credit Note", "23-06-2024|CR/1|Sales|-150.00|", "3=-150.00")>
-    <InlineData("loadStkTransList", "", "S", "List of Stock Transfer Vouchers", "19-06-2024|ST/1|Main Store|Shop|Shirt|4| / ||Main Store|Shop|Trouser|2|", "5=6.00")>
-    <InlineData("loadStkJournalList", "", "S", "List of Stock Journal Vouchers", "19-06-2024|SJ/1|Shirt|Pcs|1| / ||Trouser|Pcs||2", "4=1.00;5=2.00")>
-    <InlineData("loadBlendProdList", "", "O", "List of Blend Production Vouchers", "19-06-2024|SJ/1|Shirt|Pcs|1| / ||Trouser|Pcs||2", "4=1.00;5=2.00")>
+    <InlineData("loadStkTransList", "", "S", "List of Stock Transfer Vouchers", "19-06-2024|ST/1|Main Store|Shop|Shirt|4.00| / ||Main Store|Shop|Trouser|2.00|", "5=6.00")>
+    <InlineData("loadStkJournalList", "", "S", "List of Stock Journal Vouchers", "19-06-2024|SJ/1|Shirt|Pcs|1.00| / ||Trouser|Pcs||2.00", "4=1.00;5=2.00")>
+    <InlineData("loadBlendProdList", "", "O", "List of Blend Production Vouchers", "19-06-2024|SJ/1|Shirt|Pcs|1.00| / ||Trouser|Pcs||2.00", "4=1.00;5=2.00")>
     <InlineData("LoadProductionList", "", "S", "List of Production Vouchers", "20-06-2024|PD/1|Generated|Main Store|Shirt|2.00|Pcs|| / ||||Trouser|||4.00|Pcs", "5=2.00;7=4.00")>
-    <InlineData("LoadProductionList1", "", "S", "List of Production Vouchers", "20-06-2024|PD/1|Generated MC|Main Store|Shirt|2|Pcs / 20-06-2024|PD/1|Consumed MC|Main Store|Trouser|4|Pcs", "5=6.00")>
+    <InlineData("LoadProductionList1", "", "S", "List of Production Vouchers", "20-06-2024|PD/1|Generated MC|Main Store|Shirt|2.00|Pcs / 20-06-2024|PD/1|Consumed MC|Main Store|Trouser|4.00|Pcs", "5=6.00")>
     <InlineData("LoadPStkVerificationList", "", "S", "List of Physical Stock Taking", "20-06-2024|PS/1|Main Store|Item", "")>
-    <InlineData("loadIndentList", "", "S", "List of Indent Vouchers", "20-06-2024|IN/1|Main Store|Main Store|Shirt|6| / ||||Trouser|4|", "5=10.00")>
-    <InlineData("loadIndentList_Old", "", "S", "List of Indent Vouchers", "20-06-2024|IN/1|Main Store|Main Store|Shirt|6| / ||||Trouser|4|", "5=10.00")>
-    <InlineData("loadIndentListOpen", "", "O", "List of Indent Vouchers Open", "21-06-2024|IN/O|Main Store|Main Store|Trouser|3|", "5=3.00")>
+    <InlineData("loadIndentList", "", "S", "List of Indent Vouchers", "20-06-2024|IN/1|Main Store|Main Store|Shirt|6.00| / ||||Trouser|4.00|", "5=10.00")>
+    <InlineData("loadIndentList_Old", "", "S", "List of Indent Vouchers", "20-06-2024|IN/1|Main Store|Main Store|Shirt|6.00| / ||||Trouser|4.00|", "5=10.00")>
+    <InlineData("loadIndentListOpen", "", "O", "List of Indent Vouchers Open", "21-06-2024|IN/O|Main Store|Main Store|Trouser|3.00|", "5=3.00")>
     <InlineData("LoadJobCardCreationList", "", "S;3=All", "Job Card No List", "20-06-2024|JC/1|*", "*")>
     <InlineData("LoadJobCardCreationListOpen", "", "O", "Job Card No List Open", "21-06-2024|JC/O|*", "")>
-    <InlineData("loadIntChallanOutList", "", "S", "List of Internal Challan Out Vouchers", "20-06-2024|ICO/1|Consumption|Main Store|Shop|Shirt|6| / |||Main Store|Shop|Trouser|4|", "6=10.00")>
-    <InlineData("loadIntChallanOutListOpen", "", "O", "List of Internal Challan Out Vouchers Open", "21-06-2024|ICO/O|Consumption|Main Store|Shop|Trouser|3|", "6=3.00")>
-    <InlineData("loadIntChallanInList", "", "S", "List of Internal Challan In Vouchers", "20-06-2024|ICI/1|Stock Transfer|Main Store|Shop|Shirt|6| / |||Main Store|Shop|Trouser|4|", "6=10.00")>
-    <InlineData("loadSaleQuotationList", "", "S", "List of Sale Quotation Vouchers", "20-06-2024|SQ/1|Ram Traders|Shirt|6|Pcs / |||Trouser|4|Pcs", "4=10.00")>
-    <InlineData("loadSaleQuotationListOpen", "", "O", "List of Sale Quotation Vouchers Open", "21-06-2024|SQ/O|Ram Traders|Trouser|3|Pcs", "4=3.00")>
-    <InlineData("LoadListOfVch", "", "S;5=Sales", "Sales List", "16-06-2024|S/1|Ram Traders|Shirt|5|Pcs / |||Trouser|2|Pcs", "4=7.00")>
-    <InlineData("LoadListOfVch", "", "S;5=Sale Order", "Sale Order List", "20-06-2024|SO/1|Ram Traders|Shirt|20|Pcs / |||Trouser|10|Pcs / 21-06-2024|SO/O|Ram Traders|Trouser|3|Pcs", "4=33.00")>
+    <InlineData("loadIntChallanOutList", "", "S", "List of Internal Challan Out Vouchers", "20-06-2024|ICO/1|Consumption|Main Store|Shop|Shirt|6.00| / |||Main Store|Shop|Trouser|4.00|", "6=10.00")>
+    <InlineData("loadIntChallanOutListOpen", "", "O", "List of Internal Challan Out Vouchers Open", "21-06-2024|ICO/O|Consumption|Main Store|Shop|Trouser|3.00|", "6=3.00")>
+    <InlineData("loadIntChallanInList", "", "S", "List of Internal Challan In Vouchers", "20-06-2024|ICI/1|Stock Transfer|Main Store|Shop|Shirt|6.00| / |||Main Store|Shop|Trouser|4.00|", "6=10.00")>
+    <InlineData("loadSaleQuotationList", "", "S", "List of Sale Quotation Vouchers", "20-06-2024|SQ/1|Ram Traders|Shirt|6.00|Pcs / |||Trouser|4.00|Pcs", "4=10.00")>
+    <InlineData("loadSaleQuotationListOpen", "", "O", "List of Sale Quotation Vouchers Open", "21-06-2024|SQ/O|Ram Traders|Trouser|3.00|Pcs", "4=3.00")>
+    <InlineData("LoadListOfVch", "", "S;5=Sales", "Sales List", "16-06-2024|S/1|Ram Traders|Shirt|5.00|Pcs / |||Trouser|2.00|Pcs", "4=7.00")>
+    <InlineData("LoadListOfVch", "", "S;5=Sale Order", "Sale Order List", "20-06-2024|SO/1|Ram Traders|Shirt|20.00|Pcs / |||Trouser|10.00|Pcs / 21-06-2024|SO/O|Ram Traders|Trouser|3.00|Pcs", "4=33.00")>
     <InlineData("PaymentAdvice", "paymentreport", "S;5=All", "List of Payment Voucher", "21-06-2024|PY/1|Shyam and Sons|5,000.00|| / ||Bank||5,000.00|", "3=5,000.00;4=5,000.00")>
     <InlineData("loadQCMatRetList", "", "S;Q", "List of Material Receipt for QC", "10-07-2024|QC Main|MR/QC|Shyam and Sons|Pending", "")>
     <InlineData("LoadQCPurchaseList", "", "S;Q", "List of Purchase for QC", "10-07-2024|QC Main|P/QC|Shyam and Sons|Done", "")>
-    <InlineData("LoadQCPurchaseList", "", "S;Q;6=Y", "List of Purchase for QC", "10-07-2024|QC Main|P/QC|Shyam and Sons|Trouser|3|Pcs|Done", "5=3.00")>
-    <InlineData("LoadQCICRList", "", "S;Q;6=Y", "List of Internal Challan Receipt for QC", "10-07-2024|QC Main|ICI/QC|Main Store|Trouser|3|Pcs|Pending", "5=3.00")>
+    <InlineData("LoadQCPurchaseList", "", "S;Q;6=Y", "List of Purchase for QC", "10-07-2024|QC Main|P/QC|Shyam and Sons|Trouser|3.00|Pcs|Done", "5=3.00")>
+    <InlineData("LoadQCICRList", "", "S;Q;6=Y", "List of Internal Challan Receipt for QC", "10-07-2024|QC Main|ICI/QC|Main Store|Trouser|3.00|Pcs|Pending", "5=3.00")>
     <InlineData("loadQCStkTransList", "", "S;Q", "List of Stock Transfer for QC", "10-07-2024|QC Main|ST/QC|Main Store|Pending", "")>
-    <InlineData("loadQCStkJournalList", "", "S;Q;6=Y", "List of Stock Journal for QC", "10-07-2024|QC Main|SJ/QC||Trouser|3|Pcs|Pending", "5=3.00")>
+    <InlineData("loadQCStkJournalList", "", "S;Q;6=Y", "List of Stock Journal for QC", "10-07-2024|QC Main|SJ/QC||Trouser|3.00|Pcs|Pending", "5=3.00")>
     <InlineData("LoadQCProductionList", "", "S;Q", "List of Production for QC", "10-07-2024|QC Main|PD/QC|Generated MC|Trouser|Main Store|Pending / |||Consumed MC|Shirt|Main Store|Pending", "")>
     Public Sub ListShowsTheLinesOfItsVouchers(ByVal Proc As String, ByVal ReportID As String, ByVal Spec As String, ByVal Heading As String, ByVal Rows As String, ByVal Totals As String)
         Dim QC As Boolean = Spec.Contains("Q")
@@ -254,7 +254,7 @@ Public Class PartJTests
     Public Sub RegisterKeepsToThePickedItems()
         Dim List As Windows.Forms.ListView = Run("loadInvReportList", "SalesList", "S;16=All;18=ITEM AMOUNT", #6/1/2024#, #6/30/2024#, False, Nothing, CStr(Co.Code("Trouser")))
         Assert.Equal(1, List.Items.Count)
-        Assert.Equal("16-06-2024|S/1|Ram Traders|Trouser|2|Pcs", Row(List, 0))
+        Assert.Equal("16-06-2024|S/1|Ram Traders|Trouser|2.00|Pcs", Row(List, 0))
         Assert.Equal("2.00", Footer(4))
     End Sub
 

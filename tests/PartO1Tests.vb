@@ -136,7 +136,7 @@ Public Class PartO1Tests
         Assert.Equal({"1", "2"}, {P.Sr_No(P1, 1), P.Sr_No(P1, 2)})
         Assert.Equal("6205", P.Item_HSN(P1, 1))
         Assert.Equal("Pcs", P.Item_Main_Unit(P1, 1))
-        Assert.Equal({"20", "10"}, {P.Quantity_Main_Unit(P1, 1), P.Quantity_Main_Unit(P1, 2)})
+        Assert.Equal({"20.00", "10.00"}, {P.Quantity_Main_Unit(P1, 1), P.Quantity_Main_Unit(P1, 2)})
         Assert.Equal({"450.00", "800.00"}, {P.List_Price(P1, 1), P.List_Price(P1, 2)})
         Assert.Equal({"9,000.00", "8,000.00"}, {P.Amount_Before_GST_Tax(P1, 1), P.Amount_Before_GST_Tax(P1, 2)})
         Assert.Equal("6", P.CGST_Perc(P1, 1))
@@ -177,7 +177,7 @@ Public Class PartO1Tests
         Assert.Equal("5,600.00", P.Amount_Sub_Total(S1, 1))
         Assert.Equal("5,700.00", P.Amount_Grand_Total(S1, 1))
         Assert.Equal("2.00", P.Total_No_of_Items(S1, 1))
-        Assert.Equal("30", P.Quantity_Grand_Total(V("P/1"), 1))
+        Assert.Equal("30.00", P.Quantity_Grand_Total(V("P/1"), 1))
         ' Line 1 of the summary in the local layout (1) and the interstate layout (2).
         Assert.Equal("{TEXT,12.00%,9,L}{TEXT,5,000.00,10,R}{TEXT,300.00,10,R}{TEXT,300.00,10,R}{TEXT,600.00,10,R}", P.Tax_Summary_Line1(S1, 1))
         Assert.Equal("{TEXT,12.00%,9,L}{TEXT,5,000.00,10,R}{TEXT,0.00,10,R}{TEXT,600.00,10,R}", P.Tax_Summary_Line1(S1, 2))

@@ -260,6 +260,9 @@ Public Class TallyTests
             Rs.MoveNext()
         Loop
         Assert.Equal({"D-1:0:0:5", "PO-1:18:0:0", "PQ-1:16:0:0", "RN-1:0:0:5", "SO-1:3:0:0", "SQ-1:1:0:0"}, Kinds)
+        ' The sales order takes the sale type the sale/purchase type screen saved, the purchase order the purchase type.
+        Assert.Equal(Master(13, "Local Sale").Fields("Code").Value, Run(Year, "SELECT V3 FROM Tran1 WHERE ExternalVchId = 'SO-1'").Fields(0).Value)
+        Assert.Equal(Master(14, "Local Purchase").Fields("Code").Value, Run(Year, "SELECT V3 FROM Tran1 WHERE ExternalVchId = 'PO-1'").Fields(0).Value)
         ' The purchase brings 20 bulbs into the godown's default bin, the sale takes 10 out.
         Dim Stock As ADODB.Recordset = Run(Year, "SELECT V1 FROM MasterBinItem WHERE VchNo = ? AND MasterCode2 = ?", "PU/1", Master(130, "Warehouse").Fields("Code").Value)
         Assert.Equal(20.0, CDbl(Stock.Fields(0).Value))

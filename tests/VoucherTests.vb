@@ -256,9 +256,10 @@ Public Class VoucherTests
         Dim Invoice As Long = VoucherFixture.SaveInv(Co, SALE, "S/6", VoucherFixture.JunDate, Hari, Co.Code("GST Sale"), {New Object() {Co.Code("Shirt"), 3.0, 500.0}}, Nothing)
         Dim P As New PrintFuntions
 
-        ' A sale's quantity is stored going out: the invoice prints 3, the stock after it -3.
-        Assert.Equal("3", P.Quantity_Main_Unit(Invoice, 1))
-        Assert.Equal("-3", P.Item_Current_Stock(Invoice, 1))
+        ' A sale's quantity is stored going out: the invoice prints 3, the stock after it -3, in
+        ' the company's quantity decimals (2 by default).
+        Assert.Equal("3.00", P.Quantity_Main_Unit(Invoice, 1))
+        Assert.Equal("-3.00", P.Item_Current_Stock(Invoice, 1))
         Assert.Contains("{TEXT,S/6,14,L}{TEXT,15-06-2024,12,L}{TEXT,6205,12,L}", P.Tax_Summary_With_HSN_OrgVchno(Invoice, 1))
         ' The registers find the party on the line, its salesman (as the item-wise salesman print
         ' reads it) and his 2.5% of 1500.

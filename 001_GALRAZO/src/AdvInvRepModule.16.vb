@@ -264,7 +264,8 @@ Partial Public Class AdvInvRepModule
                     Throw_Total_Footer(Counter) = gfun_Round_Funcation(CDbl(Throw_Total_Footer(Counter)) + CDbl(Txn_Rst.Fields("main_qty").Value), 2)
 
                     Counter = Counter + 1
-                    vchArr(Counter) = (Txn_Rst.Fields("main_unit").Value)
+                    ' A unit the line does not have (code 0, no name) shows blank.
+                    vchArr(Counter) = If(IsDBNull(Txn_Rst.Fields("main_unit").Value), "", Txn_Rst.Fields("main_unit").Value)
                     Counter = Counter + 1
                 End If
                 If ReportFilters.Item(8) = "Alternate" Then
@@ -275,7 +276,7 @@ Partial Public Class AdvInvRepModule
                     Throw_Total_Footer(Counter) = gfun_Round_Funcation(CDbl(Throw_Total_Footer(Counter)) + CDbl(Txn_Rst.Fields("alt_qty").Value), 2)
 
                     Counter = Counter + 1
-                    vchArr(Counter) = (Txn_Rst.Fields("Alt_unit").Value)
+                    vchArr(Counter) = If(IsDBNull(Txn_Rst.Fields("Alt_unit").Value), "", Txn_Rst.Fields("Alt_unit").Value)
                     Counter = Counter + 1
                 End If
                 If ReportFilters.Item(8) = "Sub" Then
@@ -286,7 +287,7 @@ Partial Public Class AdvInvRepModule
                     Throw_Total_Footer(Counter) = gfun_Round_Funcation(CDbl(Throw_Total_Footer(Counter)) + CDbl(Txn_Rst.Fields("sub_qty").Value), 2)
 
                     Counter = Counter + 1
-                    vchArr(Counter) = (Txn_Rst.Fields("sub_unit").Value)
+                    vchArr(Counter) = If(IsDBNull(Txn_Rst.Fields("sub_unit").Value), "", Txn_Rst.Fields("sub_unit").Value)
                     Counter = Counter + 1
                 End If
                 ' Packed quantity is always shown and totalled, whatever unit set
@@ -298,7 +299,7 @@ Partial Public Class AdvInvRepModule
                 Throw_Total_Footer(Counter) = gfun_Round_Funcation(CDbl(Throw_Total_Footer(Counter)) + CDbl(Txn_Rst.Fields("packed_qty").Value), 2)
 
                 Counter = Counter + 1
-                vchArr(Counter) = (Txn_Rst.Fields("packed_unit").Value)
+                vchArr(Counter) = If(IsDBNull(Txn_Rst.Fields("packed_unit").Value), "", Txn_Rst.Fields("packed_unit").Value)
                 Counter = Counter + 1
                 ' Gross weight is rounded to 2 places both in the cell and in the footer
                 ' total.
@@ -444,7 +445,7 @@ Partial Public Class AdvInvRepModule
                             Throw_Total_Footer(Counter) = gfun_Round_Funcation(CDbl(Throw_Total_Footer(Counter)) + CDbl(Txn_Rs2.Fields("Main_qty").Value), 2)
 
                             Counter = Counter + 1
-                            vchArr(Counter) = (Txn_Rs2.Fields("main_unit").Value)
+                            vchArr(Counter) = If(IsDBNull(Txn_Rs2.Fields("main_unit").Value), "", Txn_Rs2.Fields("main_unit").Value)
                             Counter = Counter + 1
                         End If
                         If ReportFilters.Item(8) = "Alternate" Then
@@ -455,7 +456,7 @@ Partial Public Class AdvInvRepModule
                             Throw_Total_Footer(Counter) = gfun_Round_Funcation(CDbl(Throw_Total_Footer(Counter)) + CDbl(Txn_Rs2.Fields("alt_qty").Value), 2)
 
                             Counter = Counter + 1
-                            vchArr(Counter) = (Txn_Rs2.Fields("Alt_unit").Value)
+                            vchArr(Counter) = If(IsDBNull(Txn_Rs2.Fields("Alt_unit").Value), "", Txn_Rs2.Fields("Alt_unit").Value)
                             Counter = Counter + 1
                         End If
                         If ReportFilters.Item(8) = "sub" Then
@@ -466,7 +467,7 @@ Partial Public Class AdvInvRepModule
                             Throw_Total_Footer(Counter) = gfun_Round_Funcation(CDbl(Throw_Total_Footer(Counter)) + CDbl(Txn_Rs2.Fields("sub_qty").Value), 2)
 
                             Counter = Counter + 1
-                            vchArr(Counter) = (Txn_Rs2.Fields("sub_unit").Value)
+                            vchArr(Counter) = If(IsDBNull(Txn_Rs2.Fields("sub_unit").Value), "", Txn_Rs2.Fields("sub_unit").Value)
                             Counter = Counter + 1
                         End If
                         If gCompanyInfo.udtInvParameterDet.MaintainMRP = True Then

@@ -318,6 +318,16 @@ Public Class ConfigurationInfo
         Dim EnableGST As Boolean
         Dim EnableCess As Boolean
         Dim EnableAddCess As Boolean
+        Dim udtGSTEWayBillDet As udtGSTEWayBillConfig
+    End Structure
+
+    ''' <summary>The company's e-way bill details the e-way bill error list checks a voucher against.</summary>
+    Public Structure udtGSTEWayBillConfig
+        Dim CompanyDeliveryPlace As String
+        Dim PinCode As String
+        Dim EwayBillDistance As Double
+        Dim GSPUserID As String
+        Dim GSPPassword As String
     End Structure
 
     ''' <summary>No caller reads a field of this group yet (see udtWarningAlarm).</summary>
@@ -530,6 +540,8 @@ Public Class ConfigurationInfo
     ''' <summary>0 keeps a customer's points on the voucher's contact, otherwise on its party.</summary>
     Public Structure udtLoyalityPoints
         Dim MaintCustMast As Integer
+        ''' <summary>Above 0 when points are given on the voucher's lines, which the point ledger then shows.</summary>
+        Dim PointsAppOn As Integer
     End Structure
 
     ''' <summary>

@@ -233,14 +233,17 @@ ExitSub:
 
     End Function
     ''' <summary>
-    ''' Appends the failed statement to ErrorsFY on CacheConnection. Any exception raised in the Try
-    ''' block, including by the CREATE TABLE, ends the method silently through the Catch.
+    ''' Appends the failed statement to ErrorsFY on CacheConnection, creating the table the first
+    ''' time. Any other exception raised in the Try block ends the method silently through the Catch.
     ''' </summary>
     Private Function ErrorsToFile(ByRef SqlQuery As String, ByVal ErrDescrp As String)
         Dim Counter As Long
         Dim rs As ADODB.Recordset
         Try
-            CacheConnection.Execute("CREATE TABLE ErrorsFY ([Dated] DateTime, [SqlQuery] Text ,[ErrorDescrption] Text) ")
+            Try
+                CacheConnection.Execute("CREATE TABLE ErrorsFY ([Dated] DateTime, [SqlQuery] Text ,[ErrorDescrption] Text) ")
+            Catch ex As Exception
+            End Try
             Dim clsidRecordset As Guid = New Guid("00000535-0000-0010-8000-00AA006D2EA4")
             rs = New ADODB.Recordset
             rs = QueryExecutor.RunSqlQueryReturn("SELECT * FROM ErrorsFY ")

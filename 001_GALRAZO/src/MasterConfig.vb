@@ -75,6 +75,12 @@ Public Class MasterConfig
         MasterTestCertificate = GlobalConstant.ConstMasterTestCertificate
         PaymentReminder = GlobalConstant.ConstMasterPaymentReminder
         Bill_Reference_Group = 115
+        ''' <summary>The names the stock journal report passes (MixReport.169): its item category and
+        ''' group, the machine of a line, and the process master ("Cutting Process").</summary>
+        ItemCate = Category
+        ItemGrp = ItemGroup
+        MachineName = GlobalConstant.ConstMasterMachine
+        Member = ProcessMaster
     End Enum
 
     ' An item group's ParameterConfigType: 0 reads the common parameter configuration (the

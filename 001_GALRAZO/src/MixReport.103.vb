@@ -135,7 +135,7 @@ Partial Public Class MixReport
 
         ' The date format in the header follows the company date type. Otherwise it falls back to
         ' day-month-year.
-        If GlobalVars.Comp_CompanyDateType = [cDATE] Then
+        If GlobalVars.Comp_CompanyDateType = CompanyDateTypeAD Then
             Lbl_Header3.Text = ("Date From : " & as_g(CDate(ReportFilters(2))) & " To : " & as_g(CDate(ReportFilters(3))))
         Else
             Lbl_Header3.Text = ("Date From : " & Format(CDate(ReportFilters(2)), ("dd-MM-yyyy")) & " To : " & Format(CDate(ReportFilters(3)), ("dd-MM-yyyy")))

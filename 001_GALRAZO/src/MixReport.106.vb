@@ -11,6 +11,7 @@ Partial Public Class MixReport
     ''' voucher types. Column totals go into Throw_Total_Footer by column index.
     ''' </summary>
     Public Sub loadOnclickPartyWiseTransSaleAnalysis(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim i As Long
         Dim objMastLed As GALRAZO.MasterService = AppGlobals.MasterData
         ' When a reload is already marked and refresh is checked, nothing is rebuilt. Only the
         ' shared flags and the progress bar are reset.

@@ -3,6 +3,7 @@ Imports Microsoft.VisualBasic
 
 Partial Public Class MixReport
     Public Sub loadProcessWisePendencyDetail(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const BSDate As String = CompanyDateTypeAD
         Dim cls_MasterService As GALRAZO.MasterService = AppGlobals.MasterData
         Dim udtCompanyDet As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
         Dim cls_DBINTERFACE As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor

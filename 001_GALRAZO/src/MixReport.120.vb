@@ -8,6 +8,7 @@ Partial Public Class MixReport
                                         ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, _
                                         ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, _
                                         ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim goCompanymain As ConfigurationInfo.udtLoyalityPoints = AppGlobals.LoyaltyPointsSettings
         Dim goDbQuery As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
         Dim goMastSrvice As GALRAZO.MasterService = AppGlobals.MasterData
         Dim TranCntr As Long

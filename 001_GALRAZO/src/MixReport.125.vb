@@ -7,6 +7,8 @@ Partial Public Class MixReport
     ''' is checked and a report is loaded stops the running load instead of rebuilding.
     ''' </summary>
     Public Sub loadPurchaseItemWiseColumnarAutoConfigured(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Windows.Forms.Label, ByRef Lbl_Header3 As Windows.Forms.Label, ByRef Lbl_Header4 As Windows.Forms.Label, ByRef Lbl_Header5 As Windows.Forms.Label, ByRef Lbl_Footer1 As Windows.Forms.Label, ByRef Lbl_Footer2 As Windows.Forms.Label, ByRef Lbl_Footer3 As Windows.Forms.Label, ByRef Lbl_Footer4 As Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim Abs As Long
+        Dim ReportFunctions As MixReport = Me
         Dim DbaseCompanies As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
         ' This branch only raises the abort flag that the row loop polls. The grid is left as
         ' it is.

@@ -3,6 +3,7 @@ Imports System.Math
 
 Partial Public Class MixReport
     Public Sub loadSalesPartyGroupWiseColumnarAutoConfigured(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim Common_Procedures As MixReport = Me
         Dim gLocalCodeName As GALRAZO.MasterService = AppGlobals.MasterData
         Dim PrgCnt As Long
         ' A second call with Refresh ticked, after a load has already started, stops the report

@@ -3,6 +3,7 @@ Imports ADODB
 Partial Public Class MixReport
 
     Sub loadSalesItemGroupWiseStandardDateRange2(ByRef LableHading As Windows.Forms.Label, ByRef PrgressBar As Windows.Forms.ProgressBar, ByRef MastList As Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer As String(), ByRef Lbl_Header2 As Windows.Forms.Label, ByRef Lbl_Header3 As Windows.Forms.Label, ByRef Lbl_Header4 As Windows.Forms.Label, ByRef Lbl_Header5 As Windows.Forms.Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim CommonCode As MixReport = Me
         Dim ReportRowCounter As Long
         ' A second call while a load is marked active and RefreshReport is checked does not
         ' reload. It only sets the abort flag that the row loop checks between groups.

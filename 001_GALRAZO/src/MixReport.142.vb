@@ -8,6 +8,7 @@ Partial Public Class MixReport
                  ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label,
                  ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String,
                  ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim CurrentCompany As StockValuationReport.ReportOptions = AppGlobals.Session
         Dim VoucherTypeInfo As GALRAZO.MasterService = AppGlobals.MasterData
         Dim ReportRowNo As Long
 

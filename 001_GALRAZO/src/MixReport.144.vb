@@ -7,6 +7,7 @@ Partial Public Class MixReport
     ''' and hides the progress bar.
     ''' </summary>
     Public Sub loadEwayBillError(ByVal tmpvchcode As Long, ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim udtGSTEWayBillDet As ConfigurationInfo.udtGSTEWayBillConfig = AppGlobals.GstInfoSettings.udtGSTEWayBillDet
         Dim tmpcurrcnt As Long
         Dim AccLst As ListViewItem
         Dim IndvList() As String

@@ -10,6 +10,7 @@ Partial Public Class MixReport
                              ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, _
                              ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, _
                              ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const dbtype As String = CompanyDateTypeAD
         Dim rowpos As Long
 
         ' When Refresh is ticked and a report is already loaded, this call only stops the running
@@ -44,7 +45,7 @@ Partial Public Class MixReport
             Range_Selection("GroupClsstk1", MastList)
             Lbl_Header4.Text = "Group : - " & ReportFilters(1)
             If GlobalVar.Comp_CompanyDateType = dbtype Then
-                Lbl_Header5.Text = "Report Date As On : " & as1(ReportFilters(0))
+                Lbl_Header5.Text = "Report Date As On : " & FormatCompanyDate(ReportFilters(0))
             Else
                 Lbl_Header5.Text = "Report Date As On : " & Format$(CDate(ReportFilters(0)), "dd-MM-yyyy")
             End If

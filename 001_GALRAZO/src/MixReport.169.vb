@@ -72,7 +72,7 @@ Partial Public Class MixReport
 
             Call Support_Heading_Footer(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
-            If GlobalObj.CompanySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+            If GlobalObj.InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
                 JWOutQty_Filter = "vchtype not in(12,13,26,27,30,31,32,36)"
             Else
                 JWOutQty_Filter = "vchtype not in(12,13,26,27,30,31,32,39,36)"
@@ -96,7 +96,7 @@ Partial Public Class MixReport
             ' Code -1 stands for no single item group and is passed on as it is. A group whose
             ' ParameterConfigType is 0 falls back to -1, so its columns are built the same way as
             ' for ALL.
-            ParGrpConfig = GlobalObj.ItemGrpConfig.LoadItemGrpMaster(ParGrpCode)
+            ParGrpConfig = GlobalObj.MasterSettings.LoadItemGrpMaster(ParGrpCode)
             If ParGrpConfig.ParameterConfigType = 0 Then
                 ParGrpCode = -1
             End If

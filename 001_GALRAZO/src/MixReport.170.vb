@@ -7,11 +7,12 @@ Partial Public Class MixReport
     ''' nothing.
     ''' </summary>
     Public Sub PurcColumner(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ModGlobal As MixReport = Me
         ' ReportReload is set True as soon as a build starts. A second call with RefreshReport
         ' checked therefore lands here and stops that build instead of starting another.
         If (RefreshReport.Checked = True) And ReportReload = True Then
-            ModGlobal.CompanySettings.tmpentercnt = True
-            ModGlobal.CompanySettings.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -76,7 +77,7 @@ Partial Public Class MixReport
             End If
             ' The same date-type setting decides the format of the header dates and of every row
             ' date below.
-            If ModGlobal.CompanySettings.Comp_CompanyDateType = ModGlobal.CalendarDateType Then
+            If AppGlobals.Comp_CompanyDateType = ModGlobal.CalendarDateType Then
                 Lbl_Header3.Text = "Date From : " & ModGlobal.CalendarDate(CDate(ReportFilters(3))) & " To : " & ModGlobal.CalendarDate(CDate(ReportFilters(4)))
             Else
                 Lbl_Header3.Text = "Date From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -137,7 +138,7 @@ Partial Public Class MixReport
             ElseIf ReportFilters(0) = "SELECTED" Then
                 ' TempSelectedAccount is placed into the SQL as written. It must hold a
                 ' comma-separated list of account codes, and an empty value leaves "in ()".
-                strQuery = strQuery & " and V1 in (" & ModGlobal.CompanySettings.TempSelectedAccount & ")  "
+                strQuery = strQuery & " and V1 in (" & AppGlobals.TempSelectedAccount & ")  "
                 strQuery = strQuery & "   and dated >= " & ModDate.ToSqlDate(CDate(ReportFilters(3)), 0, False) & _
                 "  and dated <= " & ModDate.ToSqlDate(CDate(ReportFilters(4)), 0, False) & " "
                 strQuery = strQuery & "  order by Dated"
@@ -153,7 +154,7 @@ Partial Public Class MixReport
             While MyRecordSet.EOF = False
                 ' The loop runs only while reportAbort is False. This method itself only ever sets
                 ' it to True, in the abort branch and again at the end.
-                If ModGlobal.CompanySettings.reportAbort Then Exit While
+                If AppGlobals.reportAbort Then Exit While
                 ' ReportRowNo is read before it is incremented, so row n shows n / RecordCount *
                 ' 100. With 50 rows, the first shows 2 and the last shows 100. An empty result
                 ' never enters the loop.
@@ -226,13 +227,13 @@ Partial Public Class MixReport
                 sub_FieldsList(5) = ""
 
                 sub_FieldsList(0) = LTrim(CStr(MyRecordSet.Fields("vchno").Value)) '0 Gin No
-                If ModGlobal.CompanySettings.Comp_CompanyDateType = ModGlobal.CalendarDateType Then
+                If AppGlobals.Comp_CompanyDateType = ModGlobal.CalendarDateType Then
                     sub_FieldsList(1) = ModGlobal.CalendarDate(CDate(MyRecordSet.Fields("dated").Value)) ' Strin DATE 
                 Else
                     sub_FieldsList(1) = Format(MyRecordSet.Fields("Dated").Value, "dd-MM-yyyy")
                 End If
                 sub_FieldsList(2) = CStr(MyRecordSet.Fields("PurcBillNO").Value) ' Inv NO
-                If ModGlobal.CompanySettings.Comp_CompanyDateType = ModGlobal.CalendarDateType Then
+                If AppGlobals.Comp_CompanyDateType = ModGlobal.CalendarDateType Then
                     sub_FieldsList(3) = ModGlobal.CalendarDate(CDate(MyRecordSet.Fields("PurcBillDate").Value)) ' Inv DATE
                 Else
                     sub_FieldsList(3) = Format(MyRecordSet.Fields("PurcBillDate").Value, "dd-MM-yyyy")
@@ -511,8 +512,8 @@ Partial Public Class MixReport
         End If
         ' Both branches end here. After this, the loop of any build still running stops at its
         ' next row check.
-        ModGlobal.CompanySettings.tmpentercnt = True
-        ModGlobal.CompanySettings.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

@@ -14,6 +14,7 @@ Partial Public Class MixReport
                             ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label,
                                                   ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label,
                             ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim VchPrintModule As String = DatabaseHandles.ActiveModel
         Dim BalanceRecalc As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
         Dim ReportRowCount As Long
 

@@ -141,7 +141,7 @@ Partial Public Class MixReport
             If ReportFilters(3) = "ALL" Then
                 Sql1 = Sql1 & ""
             ElseIf ReportFilters(3) = "GROUP" Then
-                Sql1 = Sql1 & " and  v150 in (select code from master1 where Parentgrp in (" & cmd(ReportFilters(4), False) & "-1))"
+                Sql1 = Sql1 & " and  v150 in (select code from master1 where Parentgrp in (" & GetSubGroupCodes(ReportFilters(4), False) & "-1))"
             ElseIf ReportFilters(3) = "ONE" Then
                 Sql1 = Sql1 & " and v150 = " & MasterSvc.MasterName2Code(ReportFilters(5), 2, 0) & ""
             ElseIf ReportFilters(3) = "SELECTED" Then

@@ -88,8 +88,8 @@ Partial Public Class MixReport
         Dim GPRatio, NPPer, ROI, RoE, RoWC As Double
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            CompSettings.tmpentercnt = True
-            CompSettings.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -127,7 +127,7 @@ Partial Public Class MixReport
 
             ' Only this branch converts the date for the alternate company date type. Every query
             ' built from NbCon gets the converted value.
-            If CompSettings.Comp_CompanyDateType = AltDateType Then
+            If AppGlobals.Comp_CompanyDateType = AltDateType Then
                 NbCon = " dated <= " & FormatSqlDate(ConvertCompanyDate(CStr(DateVar)), 0, False) & " "
             Else
                 NbCon = " dated <= " & FormatSqlDate((DateVar), 0, False) & " "
@@ -136,7 +136,7 @@ Partial Public Class MixReport
             ' The day count runs to the filter date itself, not to DateVar. If the filter date is
             ' 90 days after Comp_BooksFrom, CntrMnth = 90, while NbCon covers days up to 89. A
             ' filter date before the books start gives a negative count.
-            CntrMnth = CInt(DateDiff(DateInterval.Day, CompSettings.Comp_BooksFrom, CDate(GetFilterDate(ReportFilters(0)))))
+            CntrMnth = CInt(DateDiff(DateInterval.Day, AppGlobals.Comp_BooksFrom, CDate(GetFilterDate(ReportFilters(0)))))
 
             dAmt = 0
             ClossTrnsBal = 0
@@ -1038,8 +1038,8 @@ Partial Public Class MixReport
 
         ' Both the refresh path and the full load end here. DoEvents processes pending window
         ' messages so the hidden progress bar is repainted before control returns.
-        CompSettings.tmpentercnt = True
-        CompSettings.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

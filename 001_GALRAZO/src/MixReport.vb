@@ -828,9 +828,6 @@ Partial Public Class MixReport
     Private Function InsertSingleCode(ByVal GroupNames As String) As String
         Return GroupCodeWithUnderGroup(GroupNames)
     End Function
-    Private Function ItemGroupCodes(ByVal GroupNames As String) As String
-        Return GroupCodeWithUnderGroup(GroupNames)
-    End Function
     Private Function MasterGroupName2Code(ByVal GroupNames As String) As String
         Return GroupCodeWithUnderGroup(GroupNames)
     End Function
@@ -1023,9 +1020,6 @@ Partial Public Class MixReport
         ClearReportLabels(Args)
     End Sub
     Private Sub ReportHead1113(ByVal ParamArray Args() As Object)
-        ClearReportLabels(Args)
-    End Sub
-    Private Sub ReportHeader(ByVal ParamArray Args() As Object)
         ClearReportLabels(Args)
     End Sub
     Private Sub ReportHeader2222(ByVal ParamArray Args() As Object)
@@ -1365,9 +1359,6 @@ Partial Public Class MixReport
     Private Function funcMasterGroup(ByVal GroupCode As Long) As String
         Return GetSubGroupCodes(GroupCode)
     End Function
-    Private Function LoadConfigParameter(ByVal ItemGrpCode As Long) As ConfigurationInfo.udtInvParameterSetting
-        Return Configuration.LoadConfigParameter(ItemGrpCode)
-    End Function
     ' The voucher dates from DateFrom to DateTo, both inclusive, as a condition on the dated column.
     Private Function getVoucherDateCondition(ByVal DateFrom As Date, ByVal DateTo As Date) As String
         Return " dated >= " & FormatDateLiteral(DateFrom) & " and dated <= " & FormatDateLiteral(DateTo) & " "
@@ -1483,6 +1474,57 @@ Partial Public Class MixReport
         Public Enum MasterParameterConfigType
             [SINGLE] = MasterConfig.EnumGrpCategory.GroupConfig
         End Enum
+    End Class
+    ' A text as a quoted literal for a ReportLoadData row.
+    Private Function f50(ByVal text As String) As String
+        Return QuoteSqlString(text)
+    End Function
+    Private Function FixG(ByVal text As String) As String
+        Return QuoteSqlString(text)
+    End Function
+    Private Function encodetext(ByVal text As String) As String
+        Return QuoteSqlString(text)
+    End Function
+    Private Function SqlEscapeString(ByVal text As String) As String
+        Return QuoteSqlString(text)
+    End Function
+    ''' <summary>A column of ReportLoadData and the SQL text of its value, for one INSERT.</summary>
+    Private Class ListDet
+        Public FieldName As String
+        Public FieldValue As String
+        Public Sub New(ByVal Name As String, ByVal Value As String)
+            FieldName = Name
+            FieldValue = Value
+        End Sub
+        Public ReadOnly Property Key As String
+            Get
+                Return FieldName
+            End Get
+        End Property
+        Public ReadOnly Property Value As String
+            Get
+                Return FieldValue
+            End Get
+        End Property
+    End Class
+    ' The names the stock summary reports give the same pair.
+    Private Class kvp
+        Inherits ListDet
+        Public Sub New(ByVal Name As String, ByVal Value As String)
+            MyBase.New(Name, Value)
+        End Sub
+    End Class
+    Private Class TagDateClass
+        Inherits ListDet
+        Public Sub New(ByVal Name As String, ByVal Value As String)
+            MyBase.New(Name, Value)
+        End Sub
+    End Class
+    Private Class KeyValuePair
+        Inherits ListDet
+        Public Sub New(ByVal Name As String, ByVal Value As String)
+            MyBase.New(Name, Value)
+        End Sub
     End Class
 #End Region
 End Class

@@ -11,6 +11,7 @@ Partial Public Class MixReport
     ''' receives running column totals.
     ''' </summary>
     Public Sub loadPurchasePartyGroupWiseStandardQuarterly2(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim gs As MixReport = Me
         Dim AccountMaster As GALRAZO.MasterService = AppGlobals.MasterData
         Dim bki As Long
         Dim CreditProject, DebitProject As Double
@@ -1150,6 +1151,492 @@ EndLn:
     Private Function xeng(ByVal value As Date) As String
         Return FormatCompanyDate(value)
     End Function
+#End Region
+
+#Region "The other helpers this class's report files call"
+    ' Further names the report files clear their labels, restore their column widths and show
+    ' their figures and dates by.
+    Private Sub funcsetheaderfooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub DisplayHDR(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ReportHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ColWidthRet(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub setColoumnWidthFromDB(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub MakeHeading(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    Private Sub InsertInList(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Function ShowListTotal_NoDbl(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    Private Function g(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function FormatN2(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function IndianFormat(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function getDateUsingSrNoType(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function CDateFmtd(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function DateConvFunc(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function Format_SQLDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function ChangeRepDateToMonth(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function FormatDispDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function SysDateConvert(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ENG2BS(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function gABL(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function CompanyAsOn(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function asonfun(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function AsOnDateText(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ConvertDateSqlToDDMMYYYY(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function CalendarDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function PV(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    ' A date a filter gives in the company's calendar, as the date the queries compare: the
+    ' filters hold it as the date itself (as ChangeDateFormatToAD takes it).
+    Private Function GSTStringtoDate(ByVal value As Date) As Date
+        Return value
+    End Function
+    Private Function FromLocalDateString(ByVal value As Date) As Date
+        Return value
+    End Function
+    Private Function CompanyBSDate(ByVal value As Date) As Date
+        Return value
+    End Function
+    Private Function GetFilterDate(ByVal value As Date) As Date
+        Return value
+    End Function
+    Private Function ConvertCompanyDate(ByVal value As Date) As Date
+        Return value
+    End Function
+    Private Function GetDateTime(ByVal value As Date) As Date
+        Return value
+    End Function
+    Private Function GetDateTimeTo(ByVal value As Date) As Date
+        Return value
+    End Function
+    Private Function GetEnglishDateTo(ByVal value As Date) As Date
+        Return value
+    End Function
+    ''' <summary>The condition on dated for a date range, both ends included.</summary>
+    Private Function BuildItemMiscSearchQuery(ByVal FromDate As Date, ByVal ToDate As Date) As String
+        Return " dated >= " & FormatDateLiteral(FromDate) & " and dated <= " & FormatDateLiteral(ToDate)
+    End Function
+    ''' <summary>The last day of the calendar quarter Dated falls in.</summary>
+    Private Function GetQuarterEndDate(ByVal Dated As Date) As Date
+        Return DateSerial(Year(Dated), ((Month(Dated) - 1) \ 3) * 3 + 4, 0)
+    End Function
+    ' The first day of the financial year the company is open in (as AccRepModule's
+    ' ReportFromDateText), and the day its books start.
+    Private Function GetCurrentDate() As String
+        Return Format(AppGlobals.Comp_FYBegin_Roman, "dd-MM-yyyy")
+    End Function
+    Private Function FinancialYearStart(ByVal Value As String) As Date
+        Return AppGlobals.Comp_FYBegin
+    End Function
+    Private Function OpeningDate(ByVal Value As String) As Date
+        Return AppGlobals.Comp_BooksFrom
+    End Function
+    ' A row tag's text field, and a figure read from a field, Null as 0 (StockValuationReport).
+    Private Function PrepareTag(ByVal Value As String) As String
+        Return R14(Value)
+    End Function
+    Private Function getUserProperty(ByVal Value As String) As String
+        Return R14(Value)
+    End Function
+    Private Function GetTagPrefix(ByVal Value As String) As String
+        Return R14(Value)
+    End Function
+    Private Function ValOrZero(ByVal Value As Object) As Double
+        Return getBundleCommaValueDoubleNew(Value)
+    End Function
+    Private ReadOnly Property Acc_Name As String
+        Get
+            Return DatabaseHandles.ActiveModel
+        End Get
+    End Property
+    Private Function LoadItemGrpMaster(ByVal Master_Code As Long) As MasterConfig.udtMasterItemGrp
+        Return AppGlobals.MasterSettings.LoadItemGrpMaster(Master_Code)
+    End Function
+    Private Function LoadConfigParameter(ByVal ItemGrpCode As Long) As ConfigurationInfo.udtInvParameterSetting
+        Return AppGlobals.Configuration.LoadConfigParameter(ItemGrpCode)
+    End Function
+
+    ' Group code lists, each code followed by a comma, for an IN list the caller closes with -1:
+    ' an item, material centre or account group named GroupNames and the groups under it; an
+    ' account group by name; the voucher series of a branch; an account group by code.
+    Private Function WOIRSPG(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function MastGrpStr(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function funcMasterGroupSet(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetGrpCodes(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function mg(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetMCCollection(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function pGroupWithSub(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetAllChrGrp(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetMaster_GroupCode(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetMastItemString(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function getGroupsMaster(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetSqlValue(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function MasterGroupGetAllChildCSV(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function CreateString(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetMCGrpCodes(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetMachineGroupList(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetItemGroupList(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function Fetch_MasterGRPCodeFromMaster(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetMasterCodeCollection(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function ItemGroupCodes(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetPRMID(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetMcID(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function Convert2Ledger_Code(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function q(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function stritemgroupcodestring(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function cmd1(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetGroupCodes(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function TagGroupName(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function AcGroup_StringForInNotInCriteria(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function FindAllUnderThisUnderlyingItemGroup(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GroupCodeList(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function Getgroupunder(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function MastercodeString(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function GetMasterGrpString(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function MultiParent2Ledger_Code(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function AccountGroupGetAllChildCSV(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function getstringautofill(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function GetGroupMaterCode(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function BracketList(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function TagGrpName(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function AcGroup_String1ForInNotInCriteria(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function GetAccountGroupCodes(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function FindAllUnderThisUnderlyingGroup(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function GroupNameToCode(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function AddMasterCodeOfSubGrouped(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function Change_MultipleString_IntoSeries(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function GroupToCode(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
+        Return GetBranchSeriesCodes(BranchName, IsGroup)
+    End Function
+    Private Function _getstringvalform(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
+        Return GetBranchSeriesCodes(BranchName, IsGroup)
+    End Function
+    Private Function GenerateString(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
+        Return GetBranchSeriesCodes(BranchName, IsGroup)
+    End Function
+    Private Function MakeRepString(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
+        Return GetBranchSeriesCodes(BranchName, IsGroup)
+    End Function
+    Private Function SubGroupLevelCode(ByVal GroupCode As Long) As String
+        Return GetSubGroupCodes(GroupCode)
+    End Function
+    Private Function getvariable(ByVal GroupCode As Long) As String
+        Return GetSubGroupCodes(GroupCode)
+    End Function
+
+    ''' <summary>
+    ''' The codes of the masters under the groups GroupCodes (a code list ending in a comma), each
+    ''' followed by a comma, for an IN list the caller closes with -1.
+    ''' </summary>
+    Private Function MemberCodes(ByVal GroupCodes As String) As String
+        Dim Codes As String = ""
+        Dim rs As ADODB.Recordset = AccountingVoucherUDT.RunParamQuery("SELECT Code FROM Master1 WHERE ParentGrp IN (" & GroupCodes & "-1)", New Object() {})
+        Do Until rs.EOF
+            Codes = Codes & rs.Fields("Code").Value & ","
+            rs.MoveNext()
+        Loop
+        Return Codes
+    End Function
+    ' The items of an item group (by code, or by name) and of the groups under it; the accounts of
+    ' an account group by code; the material centres of a centre group by name.
+    Private Function GetGroupItemCodes(ByVal GroupCode As Long) As String
+        Return MemberCodes(NewMasterService.getItemGrpCode(GroupCode))
+    End Function
+    Private Function cnt(ByVal GroupCode As Long) As String
+        Return GetGroupItemCodes(GroupCode)
+    End Function
+    Private Function cq(ByVal GroupCode As Long) As String
+        Return GetGroupItemCodes(GroupCode)
+    End Function
+    Private Function GroupTree(ByVal GroupNames As String) As String
+        Return MemberCodes(GroupCodeWithUnderGroup(GroupNames))
+    End Function
+    Private Function SubItemCategory(ByVal GroupNames As String) As String
+        Return MemberCodes(GroupCodeWithUnderGroup(GroupNames))
+    End Function
+    Private Function GroupAccountCodes(ByVal GroupCode As Long) As String
+        Return MemberCodes(GetSubGroupCodes(GroupCode))
+    End Function
+
+    ' Month filters as the GST summaries take them: a month by name (or a date in it) as its
+    ' number, a quarter by its months' names ("Apr-Jun") as its month numbers, and a month
+    ' number as the name of its quarter.
+    Private Function getMonth(ByVal Month As Object) As Integer
+        Dim MonthNo As Integer = GetMonthNo(Trim(CStr(Month)))
+        If MonthNo = 0 Then MonthNo = Microsoft.VisualBasic.Month(CDate(Month))
+        Return MonthNo
+    End Function
+    Private Function Get_MonthNo(ByVal Month As Object) As Integer
+        Return getMonth(Month)
+    End Function
+    Private Function prtMonthNameReturnMonNo(ByVal Month As Object) As Integer
+        Return getMonth(Month)
+    End Function
+    Private Function GetQuarterMonths(ByVal Quarter As Object) As String
+        Dim FirstMonth As Integer = getMonth(Left(Trim(CStr(Quarter)), 3))
+        Return FirstMonth & "," & ((FirstMonth Mod 12) + 1) & "," & (((FirstMonth + 1) Mod 12) + 1)
+    End Function
+    Private Function Get_MonthNumbers(ByVal Quarter As Object) As String
+        Return GetQuarterMonths(Quarter)
+    End Function
+    Private Function jobno(ByVal Quarter As Object) As String
+        Return GetQuarterMonths(Quarter)
+    End Function
+    Private Function Qutrmonths(ByVal Quarter As Object) As String
+        Return GetQuarterMonths(Quarter)
+    End Function
+    Private Function cityname(ByVal MonthNo As Integer) As String
+        Dim FirstMonth As Integer = ((MonthNo - 1) \ 3) * 3 + 1
+        Return GetMonthName(FirstMonth, True) & "-" & GetMonthName(FirstMonth + 2, True)
+    End Function
+    Private Function prtMonth(ByVal MonthNo As Integer) As String
+        Return cityname(MonthNo)
+    End Function
+    Private Function prtMonthNo(ByVal MonthNo As Integer, ByVal Abbreviate As Boolean) As String
+        Return GetMonthName(MonthNo, Abbreviate)
+    End Function
+
+    ''' <summary>
+    ''' An item group's stock as "quantity,rate,value": the items of GroupCode and of the groups
+    ''' under it, as on AsOn, in the material centres MCMode ("ALL", "ONE" with MCName) picks
+    ''' (StockValuationReport.StockGroupSelect).
+    ''' </summary>
+    Private Function GroupStockText(ByVal GroupCode As Long, ByVal AsOn As Date, ByVal MCMode As String, ByVal MCName As String) As String
+        Dim Figures() As String = Split(StockGroupSelect(GroupCode, AsOn, MCMode, "", MCName, AppGlobals.TempSelectedMC, "Y", False, Nothing), ";")
+        Dim Rate As Double = 0
+        If CDbl(Figures(0)) <> 0 Then Rate = CDbl(Figures(1)) / CDbl(Figures(0))
+        Return Figures(0) & "," & Rate & "," & Figures(1)
+    End Function
+    ''' <summary>
+    ''' The opening stock entered in the item masters (MasterOpnItem) of an item group's items and
+    ''' of the groups under it, as "quantity,rate,value".
+    ''' </summary>
+    Private Function GroupOpeningText(ByVal GroupCode As Long) As String
+        Dim rs As ADODB.Recordset = AccountingVoucherUDT.RunParamQuery("SELECT SUM(v1) AS Qty, SUM(v4) AS Amt FROM MasterOpnItem WHERE MasterCode1 IN (" & GetGroupItemCodes(GroupCode) & "-1)", New Object() {})
+        Dim Qty As Double = Val("" & rs.Fields("Qty").Value)
+        Dim Amt As Double = Val("" & rs.Fields("Amt").Value)
+        Return Qty & "," & If(Qty = 0, 0, Amt / Qty) & "," & Amt
+    End Function
+    Private Function GroupStockSummary(ByVal GroupCode As Long, ByVal ValuationMethod As Integer, ByVal Level As Integer, ByVal ReportFilters As ArrayList) As String
+        Return GroupStockText(GroupCode, CDate(ReportFilters(0)), ReportFilters(3), ReportFilters(4))
+    End Function
+    Private Function GetOpeningstockvalue(ByVal GroupCode As Long, ByVal ValuationMethod As Integer, ByVal Level As Integer, ByVal ReportFilters As ArrayList) As String
+        Return GroupStockText(GroupCode, CDate(ReportFilters(4)), ReportFilters(2), ReportFilters(3))
+    End Function
+    Private Function GetItemOpnQty(ByVal GroupCode As Long, ByVal ValuationMethod As Integer, ByVal Level As Integer, ByVal GroupName As String) As String
+        Return GroupOpeningText(GroupCode)
+    End Function
+    Private Function StkValuationMethod_Costing(ByVal GroupCode As Long, ByVal ValuationMethod As Integer, ByVal Level As Integer, ByVal GroupName As String) As String
+        Return GroupOpeningText(GroupCode)
+    End Function
+
+    ' The container names some files reach this class's helpers and the report flags through.
+    Private ReadOnly Property MDIMain As StockValuationReport.ReportOptions
+        Get
+            Return AppGlobals.Session
+        End Get
+    End Property
+    Private tmprsrecordcount1 As Long
+    Private ReportRowNo As Long
+    Private Const CalendarDateType As String = CompanyDateTypeAD
+    Private NotInheritable Class GF
+        Public Shared Function Format(ByVal amount As Double, ByVal decimals As Double) As String
+            Return FormatAmount(amount, decimals)
+        End Function
+    End Class
+    Private NotInheritable Class Save
+        Public Shared Function DateFormat(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+            Return FormatDateLiteral(value, style, includeTime)
+        End Function
+    End Class
+    ''' <summary>
+    ''' DateFormat.GeneralDate as Microsoft.VisualBasic.DateFormat has it, which SqlFormatter.DateFormat
+    ''' would hide here.
+    ''' </summary>
+    Private NotInheritable Class DateFormat
+        Public Const GeneralDate As Integer = Microsoft.VisualBasic.DateFormat.GeneralDate
+    End Class
+    Private NotInheritable Class DateType
+        Public Const BS As String = CompanyDateTypeAD
+    End Class
+    Private NotInheritable Class eCompanyDateType
+        Public Const ENGLISH As String = CompanyDateTypeAD
+    End Class
+    ''' <summary>
+    ''' The voucher types the reconciliation ledger names: the three a ledger leaves out (as
+    ''' VchType.J, GST_TDS and Material_Receipts_Note) and the stock vouchers.
+    ''' </summary>
+    Private Enum enVchType
+        ApprovalReceipt = VchType.J
+        DelChalan = VchType.GST_TDS
+        ManufacDocNo = VchType.Material_Receipts_Note
+        Sales = VchType.Sales
+        SalesReturn = VchType.SalesReturn
+        Purchase = VchType.Purchase
+        PurcReturn = VchType.PurchaseReturn
+        MaterialIssue = VchType.MaterialIssue
+        MaterialReceipt = VchType.MaterialReceipt
+        StockTransfer = VchType.StockTransfer
+    End Enum
+    ''' <summary>The TranType of a tran2 line: 1 an item line, 2 a bill sundry (InventryVoucherUDT).</summary>
+    Private Enum enDetailSrNoType
+        ItemOrRateDetail = 1
+        AddLessAmt = 2
+    End Enum
+    ''' <summary>The DC of a bill reference: 1 debit, 2 credit (InventryVoucherUDT).</summary>
+    Private Enum enDrCr
+        Dr = 1
+        Cr = 2
+    End Enum
+    Private Enum GroupType
+        ParameterGroup = MasterConfig.eMasterType.ItemGroup
+        Item = MasterConfig.eMasterType.Item
+        Category = MasterConfig.eMasterType.Category
+    End Enum
+    ''' <summary>An item group that keeps the common parameter configuration (group -1).</summary>
+    Private Enum ParameterConfigurationType
+        Itemwise = MasterConfig.EnumGrpCategory.DefaultConfig
+    End Enum
 #End Region
 
 End Class

@@ -5,6 +5,7 @@ Imports System.Data.SqlClient
 Partial Public Class MixReport
 
     Sub loadStockActivity_123565(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim i As Long
         ' With the refresh box ticked and a load already done, this call stops a running load
         ' instead of building a new one. It raises the abort flag that the loop below checks on
         ' each row.
@@ -98,7 +99,7 @@ Partial Public Class MixReport
             MastList.FullRowSelect = True
 
             If GlobalVars.Comp_CompanyDateType = MonthNameType Then
-                Lbl_Header2.Text = "Date From : " & MonthName(CDate(ReportFilters(0))) & " To : " & MonthName(CDate(ReportFilters(1)))
+                Lbl_Header2.Text = "Date From : " & FormatCompanyDate(CDate(ReportFilters(0))) & " To : " & FormatCompanyDate(CDate(ReportFilters(1)))
             Else
                 Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
             End If

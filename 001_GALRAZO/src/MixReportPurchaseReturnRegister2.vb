@@ -9,6 +9,7 @@ Partial Public Class MixReport
     ''' line-wise, 17 cancelled ("N" hides them).
     ''' </summary>
     Sub loadPurchaseReturnRegister2(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster As String(), ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim MainModule As MixReport = Me
         Dim tmprow As Long
         ' With RefreshReport checked and a run already started, this call only raises the abort
         ' flags. The record loop reads reportAbort and stops, and the rows already added stay in

@@ -15,6 +15,7 @@ Partial Public Class MixReport
                                         , ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label _
                                         , ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label _
                                         , ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim i As Long
         Dim AppStartUp As ConfigurationInfo.udtAccountConfiguration = AppGlobals.AccountSettings
         ' With RefreshReport checked and a report already loaded, this call does not rebuild. It
         ' raises AppState.reportAbort and tmpentercnt, hides the bar, and then falls through to

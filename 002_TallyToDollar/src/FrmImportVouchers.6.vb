@@ -94,10 +94,11 @@ Partial Public Class FrmImportVouchers
 
             Dim SalePurTypeName As String = ""
             Dim SalePurTypeConfigCode As Integer
-            ' Types 9, 11, 3 and 26 take the sale/purchase type name from C1 or C2 and look it up
-            ' in master type 13. All other types use C3 or C4 and master type 14. The state
-            ' comparison is an exact string match, so two empty names count as the same state.
-            If _VchType = 9 Or _VchType = 11 Or _VchType = 3 Or _VchType = 26 Then
+            ' Types 9, 11, 12, 3 and 26 (the sale side, as FrmSTPT names it) take the sale/purchase
+            ' type name from C1 or C2 and look it up in master type 13. All other types use C3 or C4
+            ' and master type 14. The state comparison is an exact string match, so two empty names
+            ' count as the same state.
+            If _VchType = 9 Or _VchType = 11 Or _VchType = 12 Or _VchType = 3 Or _VchType = 26 Then
                 SalePurTypeConfigCode = 13 'GST CreatedType 
                 If CustomerStateName = CompanyStateName Then
                     SalePurTypeName = rsGodown!C1
@@ -156,7 +157,7 @@ Partial Public Class FrmImportVouchers
                 GoTo ERR1
             End If
             If udtPVSC.SalePurType = 0 And UdtGStConfig.EnableGST = False Then
-                If _VchType = 9 Or _VchType = 11 Or _VchType = 3 Or _VchType = 26 Then
+                If _VchType = 9 Or _VchType = 11 Or _VchType = 12 Or _VchType = 3 Or _VchType = 26 Then
                     udtPVSC.SalePurType = 1183
                 Else
                     udtPVSC.SalePurType = 1204
