@@ -27,7 +27,7 @@ Public Class GReportsCompany
         Challan(MATERIAL_ISSUE, "DN/2", #6/10/2024#, Ram, 12, {New Object() {Shirt, 4.0, 600.0}, New Object() {Trouser, 2.0, 1000.0}})
         Ref(11, 6, 1, "DN/2", Shirt, 4, 2400) : Ref(12, 6, 1, "DN/2", Trouser, 2, 2000)
         Ref(11, 6, 2, "S/1", Shirt, -3, -1800)
-        Challan(MATERIAL_RECEIPT, "MRN/2", #6/11/2024#, Shyam, 13, {New Object() {Shirt, 6.0, 450.0}})
+        Challan(MATERIAL_RECEIPT, "MRN/2", #6/11/2024#, Shyam, 12, {New Object() {Shirt, 6.0, 450.0}})
         Ref(21, 23, 1, "MRN/2", Shirt, 6, 2700) : Ref(21, 23, 2, "P/1", Shirt, -5, -2250)
         Challan(MATERIAL_ISSUE, "SC/1", #6/12/2024#, Ram, 8, {New Object() {Trouser, 3.0, 1000.0}})
         Ref(31, 8, 1, "SC/1", Trouser, 3, 3000) : Ref(31, 8, 2, "S/1", Trouser, -2, -2000)
@@ -39,6 +39,40 @@ Public Class GReportsCompany
         Ref(51, 66, 1, "RI/1", Trouser, 5, 250) : Ref(51, 66, 2, "RRI/1", Trouser, -2, -100)
         Challan(MATERIAL_ISSUE, "NG/1", #6/14/2024#, Ram, 5, {New Object() {Shirt, 1.0, 450.0}})
         Challan(MATERIAL_RECEIPT, "NGR/1", #6/22/2024#, Shyam, 5, {New Object() {Trouser, 1.0, 800.0}})
+        Challan(MATERIAL_RECEIPT, "PCR/1", #6/18/2024#, Shyam, 12, {New Object() {Shirt, 3.0, 450.0}})
+        Ref(61, 25, 1, "PCR/1", Shirt, 3, 1350) : Ref(61, 25, 2, "PR/1", Shirt, -1, -450)
+        ' Internal challans from Main Store to Shop and back, and a job worker's issue and receipt.
+        Dim Store As Long = Co.Code("Main Store"), Shop As Long = Co.Code("Shop")
+        Challan(INTERNAL_CHALLAN_OUT, "IC/1", #6/19/2024#, Shop, 19, {New Object() {Shirt, 2.0, 450.0}})
+        Job(71, 801, 1, "IC/1", Shirt, 2, 900, Shop, Store)
+        Challan(INTERNAL_CHALLAN_IN, "ICI/1", #6/24/2024#, Store, 19, {New Object() {Shirt, 1.0, 450.0}})
+        Job(71, 801, 2, "ICI/1", Shirt, -1, -450, Shop, Store)
+        ' Job work out to Shyam and Sons (JW/2, 3 of 5 Shirt back by JR/2) and job work in from Ram
+        ' Traders (JWI/1, 2 of 4 Trouser returned by JWO/1); job charges challans for sale (12),
+        ' purchase (29) and job work transfer (59), each partly billed.
+        Challan(MATERIAL_ISSUE, "JW/2", #6/19/2024#, Shyam, 3, {New Object() {Shirt, 5.0, 450.0}})
+        Job(81, 801, 1, "JW/2", Shirt, 5, 2250, Shyam, Store)
+        Challan(MATERIAL_RECEIPT, "JR/2", #6/25/2024#, Shyam, 3, {New Object() {Shirt, 3.0, 450.0}})
+        Job(81, 801, 2, "JR/2", Shirt, -3, -1350, Shyam, Store)
+        Challan(MATERIAL_RECEIPT, "JWI/1", #6/20/2024#, Ram, 3, {New Object() {Trouser, 4.0, 800.0}})
+        Job(82, 803, 1, "JWI/1", Trouser, 4, 3200, Ram, Store)
+        Challan(MATERIAL_ISSUE, "JWO/1", #6/26/2024#, Ram, 3, {New Object() {Trouser, 2.0, 800.0}})
+        Job(82, 803, 2, "JWO/1", Trouser, -2, -1600, Ram, Store)
+        Challan(MATERIAL_ISSUE, "JCS/1", #6/21/2024#, Ram, 3, {New Object() {Shirt, 2.0, 50.0}})
+        Ref(101, 12, 1, "JCS/1", Shirt, 2, 100) : Ref(101, 12, 2, "S/1", Shirt, -1, -50)
+        Challan(MATERIAL_RECEIPT, "JCP/1", #6/21/2024#, Shyam, 3, {New Object() {Trouser, 3.0, 40.0}})
+        Ref(102, 29, 1, "JCP/1", Trouser, 3, 120) : Ref(102, 29, 2, "P/1", Trouser, -2, -80)
+        Challan(JOB_WORK_TRANSFER, "JT/1", #6/22/2024#, Shyam, 3, {New Object() {Shirt, 2.0, 30.0}})
+        Ref(103, 59, 1, "JT/1", Shirt, 2, 60) : Ref(103, 59, 2, "P/1", Shirt, -1, -30)
+        ' A sale and a purchase quotation, partly taken up by SO/1 and PO/1.
+        Co.Code("SQ/1") = VoucherFixture.SaveInv(Co, SALE_QUOTATION, "SQ/1", #6/8/2024#, Ram, Co.Code("GST Sale"), {New Object() {Shirt, 10.0, 500.0}}, Nothing)
+        Ref(91, 16, 1, "SQ/1", Shirt, 10, 5000) : Ref(91, 16, 2, "SO/1", Shirt, -4, -2000)
+        Co.Code("PQ/1") = VoucherFixture.SaveInv(Co, PURCHASE_QUOTATION, "PQ/1", #6/9/2024#, Shyam, Co.Code("GST Purchase"), {New Object() {Trouser, 8.0, 700.0}}, Nothing)
+        Ref(92, 16, 1, "PQ/1", Trouser, 8, 5600) : Ref(92, 16, 2, "PO/1", Trouser, -5, -3500)
+        Challan(MATERIAL_RECEIPT, "PCR/2", #6/18/2024#, Shyam, 12, {New Object() {Trouser, 2.0, 800.0}})
+        Ref(62, 10, 1, "PCR/2", Trouser, 2, 1600) : Ref(62, 10, 2, "PR/1", Trouser, -1, -800)
+        ' The company's own item parameters, as the parameter configuration screen keeps them.
+        DatabaseHandles.Connection2.Execute("INSERT INTO ParameterConfig (ItemGrpCode, NumberOfParameter, P1, P2) VALUES (-1, 2, 'Colour', 'Size')")
     End Sub
 
     ''' <summary>An inventory voucher of kind MatIssRecType, saved as the voucher screen saves it.</summary>
@@ -57,6 +91,17 @@ Public Class GReportsCompany
         AccountingVoucherUDT.RunParamQuery("INSERT INTO VchItemRef (RefCode, RecType, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, MCCode, SrNo, ItemSrNo, Dated, DueDate, RefNo, MainQty, Amount) " &
             "SELECT ?, ?, ?, VchCode, VchNo, VchType, V1, ?, ?, 1, 1, Dated, Dated, ?, ?, ? FROM Tran1 WHERE VchNo = ?",
             New Object() {RefCode, RecType, Method, Item, Co.Code("Main Store"), "R" & RefCode, Qty, Amount, VchNo})
+    End Sub
+
+    ''' <summary>
+    ''' A job detail line of voucher VchNo (VchJobDetails, kept by the internal challan and job work
+    ''' screens): item, main quantity (v3) and amount (v15), to MC2 (a centre or the job worker)
+    ''' from MC3.
+    ''' </summary>
+    Public Sub Job(ByVal RefCode As Long, ByVal RecType As Integer, ByVal Method As Integer, ByVal VchNo As String, ByVal Item As Long, ByVal Qty As Double, ByVal Amount As Double, ByVal MC2 As Long, ByVal MC3 As Long)
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO VchJobDetails (RefCode, RecType, Method, VchCode, VchNo, VchType, Dated, DueDated, JobID, SrNo, ItemSrNo, MasterCode1, MasterCode2, MasterCode3, V2, V3, V15) " &
+            "SELECT ?, ?, ?, VchCode, VchNo, VchType, Dated, Dated, ?, 1, 1, ?, ?, ?, ?, ?, ? FROM Tran1 WHERE VchNo = ?",
+            New Object() {RefCode, RecType, Method, "J" & RefCode, Item, MC2, MC3, Co.Code("Pcs"), Qty, Amount, VchNo})
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -7,10 +7,11 @@ Imports GALRAZO
 ''' Shyam and Sons, S/1 sale of 5 Shirt at 600 and 2 Trouser at 1000 to Ram Traders, SR/1 return of
 ''' 1 Shirt, PR/1 return of 1 Trouser, all at GST 6% + 6%), plus: the company record (financial
 ''' year and books from 1-Apr-2024, English dates), the report working file and the Nepali dates
-''' (CreateCompDB.TmpDatabase), TDS category Contractors with a deduction of 100 from Shyam and
-''' Sons' payment PY/1 of 5000 and its deposit, TCS of 40 collected on Ram Traders' receipt R/1 and
-''' Shyam and Sons' GSTR-2A invoice P/1. Nothing in the program writes TDS, TCS or GST2ASummary (a
-''' voucher screen and the GST portal import outside this project do), so those rows are inserted.
+''' (CreateCompDB.TmpDatabase), TDS category Contractors (limit 30000) with a deduction of 100 from
+''' Shyam and Sons' payment PY/1 of 5000 and its deposit, TCS of 40 collected on Ram Traders' receipt R/1 and
+''' Shyam and Sons' GSTR-2A invoice P/1. Nothing in the program writes TDS, TCS, MasterTDSConfig,
+''' Master2 or GST2ASummary (screens and the GST portal import outside this project do), so those
+''' rows are inserted.
 ''' Dates show in the form the reports build their Jet date literals from (dd-MMM-yyyy).
 ''' </summary>
 Public Class HReportsCompany
@@ -29,6 +30,9 @@ Public Class HReportsCompany
             DatabaseHandles.Connection2.Execute("INSERT INTO TDS (Method, RefNo, RefCode, SrNo, VchCode, VchType, MasterCode1, MasterCode2, EntryDate, DateOfCr, VchAmt, TDSRate, TDSAmt, ChalanNo, Quater) VALUES (" &
                 T(0) & ", 'T/1', 1, 1, " & T(1) & ", " & T(2) & ", " & Co.Code("Shyam and Sons") & ", " & Co.Code("Contractors") & ", #" & T(3) & "#, #" & T(3) & "#, " & T(4) & ", 2, " & T(5) & ", '" & T(6) & "', 1)")
         Next
+        ' Shyam and Sons deducted at payment (Master2 V10 = 2), Contractors' limit of 30000 a year for payees of category 0.
+        DatabaseHandles.Connection2.Execute("INSERT INTO Master2 (Code, MasterType, V10) VALUES (" & Co.Code("Shyam and Sons") & ", 2, 2)")
+        DatabaseHandles.Connection2.Execute("INSERT INTO MasterTDSConfig (MasterCode, Dated, SNo, PayeeCategory, ThreasHoldLimit, TDSWithPAN, TDSWithoutPAN) VALUES (" & Co.Code("Contractors") & ", #01-Apr-2024#, 1, 0, 30000, 2, 20)")
         DatabaseHandles.Connection2.Execute("INSERT INTO TCS (Method, RefNo, VchCode, VchType, MasterCode1, MasterCode2, EntryDate, DateOfCredit, VchAmt, TCSRate, TCSAmt, OtherAmt, CategoryCode, SubCategoryCode) VALUES (1, 'C/1', " &
             Co.Code("R/1") & ", " & RECEIPT & ", " & Co.Code("Ram Traders") & ", " & Co.Code("Ram Traders") & ", #21-Jun-2024#, #21-Jun-2024#, 4000, 1, 40, 4040, '206C', 'A')")
         DatabaseHandles.Connection2.Execute("INSERT INTO GST2ASummary (RecType, GSTIN, Dated, VchNo, InvType, TotalAmt) VALUES (1, '07AAACR1234A1Z5', #15-Jun-2024#, 'P/1', 'R', 0)")
@@ -124,4 +128,425 @@ Public Class PartHTests
     Private Function Foot(ByVal Index As Integer, ByVal Count As Integer) As String
         Return String.Join("|", Footer.Skip(Index).Take(Count))
     End Function
+    ' ---------------------------------------------------------------- Sale analysis
+    <Fact>
+    Public Sub ItemWiseSalesDateRangeListsEachItemsSalesAndReturns()
+        Dim List As Windows.Forms.ListView = Run("SaleAnalysRepModule", "loadSale_Analysis_Item_Date_VchNo_Wise2", 0, "ALL", 3, "ALL", 6, "ALL", 9, "Date-Wise", 11, F, 13, T, 14, "Name", 15, "Main", 16, "Y", 17, "Y", 18, "Y", 19, "Sales Only")
+        Assert.Equal("Standard - Date/Voucher - Wise", Labels("LableHading").Text)
+        Assert.Equal("Item Name|Unit|Sale Qty|Sales Amt|Avg Price|GST Amt (Sale)|No. of vch (Sale)", Heads(List))
+        Assert.Equal("Shirt|Pcs|5.00|3,000.00|600.00|360.00|1.00", RowOf(List, "Shirt"))
+        Assert.Equal("Trouser|Pcs|2.00|2,000.00|1,000.00|240.00|1.00", RowOf(List, "Trouser"))
+        Assert.Equal("7.00|5,000.00", Foot(2, 2))
+
+        List = Run("SaleAnalysRepModule", "loadSale_Analysis_Item_Date_VchNo_Wise2", 0, "ALL", 3, "ALL", 6, "ALL", 9, "Date-Wise", 11, F, 13, T, 14, "Name", 15, "Main", 16, "Y", 17, "Y", 18, "Y", 19, "Sales Return Only")
+        Assert.Equal("Shirt|Pcs|1.00|600.00|600.00|72.00|1.00", Row(List, 0))
+
+        ' The item sale report of the other layout, sales and returns side by side.
+        List = Run("SaleAnalysRepModule", "loadSale_Analysis_Item_Date_VchNo_Wise3", 0, "ALL", 3, "ALL", 6, "ALL", 9, "Date-Wise", 11, F, 13, T, 14, "Name", 15, "Main", 16, "Y", 17, "Y", 18, "Y", 19, "Sales And Sales Return")
+        Assert.Equal("Item Wise Sales (Date Range)", Labels("LableHading").Text)
+        Assert.Equal("Trouser|Pcs|2.00|0.00|2.00|2,000.00|0.00|2,000.00|1,000.00|240.00|0.00|1.00|0.00", RowOf(List, "Trouser"))
+        Assert.Equal("7.00|1.00", Foot(2, 2))
+
+        Assert.Equal(0, Run("SaleAnalysRepModule", "loadSale_Analysis_Item_Date_VchNo_Wise2", 0, "ONE", 2, "Shirt", 3, "ALL", 6, "ALL", 9, "Date-Wise", 11, #7/1/2024#, 13, #7/31/2024#, 14, "Name", 15, "Main", 16, "Y", 19, "Sales Only").Items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub PartyWiseSalesByMonthAndQuarterTotalTheYear()
+        Dim List As Windows.Forms.ListView = Run("SaleAnalysRepModule", "loadSale_Analysis_PartyWise_Month", 0, "ALL", 3, "ALL", 6, "ALL", 9, "April", 10, "June", 11, "Name", 12, "Main", 13, "Y")
+        Assert.Equal("Account Name|Main Unit|April Qty.|April Amt.|May Qty.|May Amt.|June Qty.|June Amt.|Total Qty|Total Amt", Heads(List))
+        ' June's 7 sold less 1 returned, at 5000 less 600.
+        Assert.Equal("Ram Traders|Pcs|0.00|0.00|0.00|0.00|6.00|4,400.00|6.00|4,400.00", Row(List, 0))
+        Assert.Equal(0, Run("SaleAnalysRepModule", "loadSale_Analysis_PartyWise_Month", 0, "ONE", 2, "Ram Traders", 3, "ALL", 6, "ALL", 9, "April", 10, "May", 11, "Name", 12, "Main", 13, "Y").Items.Count)
+
+        List = Run("SaleAnalysRepModule", "loadSale_Analysis_PartyWise_Month11", 0, "ALL", 3, "ALL", 6, "ALL", 9, #4/1/2024#, 10, #3/31/2025#, 11, "Name", 12, "Main", 13, "N", 14, "Y")
+        Assert.StartsWith("Ram Traders|||||6.00|4,400.00|", Row(List, 0))
+        Assert.EndsWith("|6.00|4,400.00", Row(List, 0))
+
+        List = Run("SaleAnalysRepModule", "loadSale_Analysis_ItemWise_Quaterly", 0, "ALL", 3, "ALL", 6, "ALL", 9, "Name", 10, "Main", 11, "Y", 12, "Item Basic Amount")
+        Assert.Equal("Shirt|Pcs|4.00|2,400.00|0|0|0|0|0|0|4.00|2,400.00", Row(List, 0))
+        Assert.Equal("Trouser|Pcs|2.00|2,000.00|0|0|0|0|0|0|2.00|2,000.00", Row(List, 1))
+        Assert.Equal(0, Run("SaleAnalysRepModule", "loadSale_Analysis_ItemWise_Quaterly", 0, "ONE", 2, "Nobody", 3, "ALL", 6, "ALL", 9, "Name", 10, "Main", 11, "Y", 12, "Item Basic Amount").Items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub ItemGroupWiseSalesNetTheGroupsSalesAndReturns()
+        Dim List As Windows.Forms.ListView = Run("SaleAnalysRepModule", "loadSalesItemGroupWiseStandardDateRange1", 0, "Y", 1, "Main Store", 2, F, 3, T, 4, "Y", 5, "Name", 6, "Y", 7, "Y", 8, "Y", 9, "Nett Sale", 10, "Y")
+        Assert.Equal("Item Group Wise Sales (Date Range)", Labels("LableHading").Text)
+        ' One sale voucher and one return: 7 - 1 pieces for 5000 - 600.
+        Assert.StartsWith("Garments|Units|6.00|4,400.00|733.33|", RowOf(List, "Garments"))
+        Assert.EndsWith("|1.00|1.00", RowOf(List, "Garments"))
+
+        List = Run("SaleAnalysRepModule", "loadSalesItemGroupWiseStandardMonthly", 0, "Y", 1, "Main Store", 2, "ALL", 3, "Garments", 4, "N", 5, "N")
+        Assert.Equal("Garments|||6.00||||||||||6.00", RowOf(List, "Garments"))
+
+        List = Run("SaleAnalysRepModule", "loadSalesItemGroupWiseStandardQuarterly", 0, "Y", 1, "Main Store", 2, "N", 3, "Y", 4, "Y", 7, "Garments")
+        Assert.Equal("Garments|6.00|4,400.00|||||||6.00|4,400.00", RowOf(List, "Garments"))
+        Assert.Equal("General|||||||||0.00|0.00", RowOf(List, "General"))
+    End Sub
+
+    <Fact>
+    Public Sub ItemAndPartyCrossAnalysesShowEachPartysItems()
+        ' Summarized over every party, price and amount from the items' basic amounts.
+        Dim List As Windows.Forms.ListView = Run("SaleAnalysRepModule", "loadAllPartyAllItemSaleAnalysis", 0, "ALL", 3, F, 4, T, 5, "Y", 6, "N", 7, "N", 8, "Summarized")
+        Assert.Equal("Item Name|Qty|Unit|Price|Amount", Heads(List))
+        Assert.Equal("Shirt|4.00|Pcs|600.00|2,400.00", Row(List, 0))
+        Assert.Equal("Trouser|2.00|Pcs|1,000.00|2,000.00", Row(List, 1))
+        List = Run("SaleAnalysRepModule", "loadAllPartyAllItemSaleAnalysis", 0, "ALL", 3, F, 4, T, 5, "Y", 6, "N", 7, "N", 8, "Detailed")
+        Assert.Equal("*******  Ram Traders  *******  ||||", Row(List, 0))
+        Assert.Equal("Shirt|4.00|Pcs|600.00|2,400.00", Row(List, 1))
+
+        List = Run("SaleAnalysRepModule", "loadAllItemAllPartySaleAnalysis", 0, "ALL", 3, F, 4, T, 5, "Y", 6, "N", 7, "N", 8, "ItemWise")
+        Assert.Equal("Ram Traders|5.00|Pcs|600.00|3,000.00", Row(List, 1))
+        List = Run("SaleAnalysRepModule", "loadAllItemAllPartySaleAnalysis", 0, "ALL", 3, F, 4, T, 5, "Y", 6, "N", 7, "N", 8, "Summarized")
+        Assert.Equal("Trouser|2.00|Pcs|1,000.00|2,000.00", Row(List, 1))
+
+        List = Run("SaleAnalysRepModule", "loadPartyWise_ItemWise_21062024", 0, "ONE", 2, "Ram Traders", 3, "ALL", 6, "ALL", 9, F, 10, T, 11, "Y", 12, "N", 13, "N", 14, "Summarized", 15, "Item Cost Amount")
+        Assert.Equal("Shirt|5.00|Pcs|600.00|3,000.00", Row(List, 0))
+        Assert.Equal("Trouser|2.00|Pcs|1,000.00|2,000.00", Row(List, 1))
+        List = Run("SaleAnalysRepModule", "loadPartyWise_ItemWise_21062024", 0, "ALL", 3, "ALL", 6, "ALL", 9, F, 10, T, 11, "Y", 12, "N", 13, "N", 14, "Detailed", 15, "Item Basic Amount")
+        Assert.Equal("*******  Ram Traders  *******  ||||", Row(List, 0))
+        Assert.StartsWith("Shirt|4.00|Pcs|", Row(List, 1))
+
+        List = Run("SaleAnalysRepModule", "loadItemWise_PartyWise12", 0, "ONE", 2, "Trouser", 3, "ALL", 6, "ALL", 9, F, 10, T, 11, "Y", 12, "N", 13, "N", 14, "ItemWise", 15, "Item Basic Amount")
+        Assert.Equal(1, List.Items.Count)
+        Assert.StartsWith("Ram Traders|2.00|Pcs|", Row(List, 0))
+        Assert.Equal(0, Run("SaleAnalysRepModule", "loadItemWise_PartyWise12", 0, "ONE", 2, "Trouser", 3, "ALL", 6, "ALL", 9, #7/1/2024#, 10, #7/31/2024#, 11, "Y", 14, "ItemWise", 15, "Item Basic Amount").Items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub OnePartyAndOneItemAnalysesListTheirSales()
+        Dim List As Windows.Forms.ListView = Run("SaleAnalysRepModule", "loadOneParty_OneItem_Wise", 0, "Ram Traders", 1, "Trouser", 2, "ALL", 5, F, 6, T, 7, "Y", 8, "N", 9, "N")
+        Assert.Equal("Vch No.|Dated|Qty|Unit|Price|Amount", Heads(List))
+        Assert.Equal("S/1|16-06-2024|2.00|Pcs|1,000.00|2,000.00", Row(List, 0))
+
+        List = Run("SaleAnalysRepModule", "loadItemPartyTransactionSaleAnalys", 0, "Ram Traders", 1, "Shirt", 2, "ALL", 5, F, 6, T, 7, "Y", 8, "N", 9, "N", 10, "Item Cost Amount")
+        Assert.Equal("16-06-2024|S/1||5.00|Pcs|600.00|3,000.00", Row(List, 0))
+        Assert.StartsWith("17-06-2024|SR/1||-1.00|Pcs|", Row(List, 1))
+
+        List = Run("SaleAnalysRepModule", "loadOneItem_GroupParties", 0, "Local Debtors", 1, "Shirt", 2, "N", 4, F, 5, T, 6, "Sales Only", 7, "Name", 8, "Y", 9, "Y", 10, "Y", 11, "Y", 12, "Y", 15, "Y")
+        Assert.Equal("Ram Traders;12 Main Road   |07AAACR1234A1Z5|5.00|3,000.00|600.00|360.00|1.00", Row(List, 0))
+        List = Run("SaleAnalysRepModule", "loadOneItem_GroupParties", 0, "Local Debtors", 1, "Shirt", 2, "Y", 3, "Main Store", 4, F, 5, T, 6, "Net Sale", 7, "Name", 8, "Y", 9, "Y", 10, "Y", 11, "N", 12, "N", 15, "Y")
+        Assert.StartsWith("Ram Traders;12 Main Road   |07AAACR1234A1Z5|4.00|2,400.00|600.00", Row(List, 0))
+
+        List = Run("SaleAnalysRepModule", "loadSalesOnePartyGroupItems", 0, "Garments", 1, "Ram Traders", 2, "N", 4, F, 5, T, 6, "Sales Only", 7, "Name", 8, "Y", 9, "N", 10, "Y", 11, "Y", 13, "N", 14, "N")
+        Assert.Equal("Shirt|Pcs|5.00|360.00|1.00", Row(List, 0))
+        Assert.Equal("Trouser|Pcs|2.00|240.00|1.00", Row(List, 1))
+        List = Run("SaleAnalysRepModule", "loadSalesOnePartyGroupGroupItems", 0, "Garments", 1, "Local Debtors", 2, "Y", 3, "Main Store", 4, F, 5, T, 6, "Net Sale", 7, "Name", 8, "Y", 9, "Y", 10, "Y", 11, "N", 13, "N", 14, "N")
+        Assert.StartsWith("Shirt|Pcs|4.00|2,400.00|600.00", Row(List, 0))
+        Assert.StartsWith("Trouser|Pcs|2.00|2,000.00|1,000.00", Row(List, 1))
+    End Sub
+    <Fact>
+    Public Sub NepaliQuarterlyItemSalesFollowTheNepaliYear()
+        ' The Nepali days around the quarters of the year 2080/81 (Shrawan 2080 to Asar 2081), in
+        ' the Nepali calendar file the program reads them from.
+        Dim Days As Object() = {New Object() {"2080-04-01", #7/17/2023#}, New Object() {"2080-06-30", #10/17/2023#}, New Object() {"2080-07-01", #10/18/2023#},
+                                New Object() {"2080-09-29", #1/14/2024#}, New Object() {"2080-10-01", #1/15/2024#}, New Object() {"2080-12-19", #4/1/2024#},
+                                New Object() {"2080-12-30", #4/12/2024#}, New Object() {"2081-01-01", #4/13/2024#}, New Object() {"2081-03-31", #7/15/2024#}}
+        Try
+            For Each D As Object() In Days
+                Dim P() As String = CStr(D(0)).Split("-"c)
+                AuditConnection.Execute("INSERT INTO Nepalidate (NepaliDate, RomanDate, NepaliDay, NepaliMonth, NepaliYear, NepaliDaysInMonth) VALUES ('" & D(0) & "', #" & Format(D(1), "dd-MMM-yyyy") & "#, " & Val(P(2)) & ", " & Val(P(1)) & ", " & Val(P(0)) & ", 30)")
+            Next
+            Dim List As Windows.Forms.ListView = Run("SaleAnalysRepModule", "loadSale_Analysis_ItemWise_Quaterly_Nepal", 0, "ALL", 3, "ALL", 6, "ALL", 9, "Name", 10, "Main", 11, "Y", 12, "Item Basic Amount")
+            Assert.Equal("Item Name|Main Unit|Q1 Qty.|Amt.|Q2 Qty.|Amt.|Q3 Qty.|Amt.|Q4 Qty.|Amt.|Total Qty|Total Amt", Heads(List))
+            ' June 2024 is in Jestha/Asar 2081, the fourth quarter.
+            Assert.Equal("Shirt|Pcs|0.00|0.00|0.00|0.00|0.00|0.00|4.00|2,400.00|4.00|2,400.00", RowOf(List, "Shirt"))
+        Finally
+            AuditConnection.Execute("DELETE FROM Nepalidate WHERE NepaliYear IN (2080, 2081)")
+        End Try
+    End Sub
+    ' ---------------------------------------------------------------- Purchase analysis
+    <Fact>
+    Public Sub ItemAndPartyWisePurchasesForADateRange()
+        Dim List As Windows.Forms.ListView = Run("PurAnalysRepModule", "loadPurchaseItemWiseStandardDateVoucherWise", 0, "ALL", 3, "ALL", 6, "ALL", 9, "Date-Wise", 11, F, 13, T, 14, "Name", 15, "Main", 16, "Y", 17, "N", 18, "Y")
+        Assert.Equal("Standard - Date/Voucher - Wise", Labels("LableHading").Text)
+        Assert.Equal("Item Name|Hsncode|Unit|Qty|Price|Amount|No. of Vch", Heads(List))
+        Assert.Equal("Shirt|6205|Pcs|20.00|450.00|9,000.00|1.00", RowOf(List, "Shirt"))
+        ' 10 bought and 1 returned.
+        Assert.StartsWith("Trouser|6205|Pcs|9.00|", RowOf(List, "Trouser"))
+
+        List = Run("PurAnalysRepModule", "loadPurchasePartyWiseStandardDateVoucherWise", 0, "ALL", 3, "ALL", 6, "ALL", 9, "Date-Wise", 11, F, 13, T, 14, "Name", 15, "Main", 16, "Y", 17, "N", 18, "Y")
+        Assert.Equal("Party Wise Purchase (Date Range)", Labels("LableHading").Text)
+        Assert.StartsWith("Shyam and Sons|07AAACR1234A1Z5|", Row(List, 0))
+        Assert.Equal(0, Run("PurAnalysRepModule", "loadPurchasePartyWiseStandardDateVoucherWise", 0, "ONE", 2, "Ram Traders", 3, "ALL", 6, "ALL", 9, "Date-Wise", 11, F, 13, T, 14, "Name", 15, "Main", 16, "Y", 18, "Y").Items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub PurchasesByMonthAndQuarter()
+        For Each P As String In {"loadPurchaseItemWiseStandardMonthly", "loadPurchaseItemWiseStandardMonthly_0033"}
+            Dim List As Windows.Forms.ListView = Run("PurAnalysRepModule", P, 0, "ALL", 3, "ALL", 6, "ALL", 9, "April", 10, "June", 11, "Name", 12, "Main", 13, "Y", 14, "Y", 15, "Item Basic Amount")
+            Assert.Equal("Standard - Monthly", Labels("LableHading").Text)
+            Assert.Equal("Shirt|Pcs|||||||20.00|450.00|9,000.00", String.Join("|", Row(List, 0).Split("|"c).Take(11)))
+        Next
+        Dim Quarters As Windows.Forms.ListView = Run("PurAnalysRepModule", "loadPurchaseItemWiseStandardQuarterly", 0, "ALL", 3, "ALL", 6, "ALL", 9, "Name", 10, "Main", 11, "Y", 12, "Item Basic Amount")
+        Assert.Equal("Shirt|Pcs|20.00|9,000.00|||||||20.00|9,000.00", Row(Quarters, 0))
+        Assert.StartsWith("Trouser|Pcs|9.00|", Row(Quarters, 1))
+
+        Dim Parties As Windows.Forms.ListView = Run("PurAnalysRepModule", "loadPurchasePartyWiseStandardMonthly", 0, "ALL", 3, "ALL", 6, "ALL", 9, "April", 10, "June", 11, "Name", 12, "Main", 13, "N", 14, "N")
+        Assert.Equal("Shyam and Sons|||17,000.00||||||||||17,000.00", Row(Parties, 0))
+        Parties = Run("PurAnalysRepModule", "loadPurchasePartyWiseStandardQuarterly", 0, "ALL", 3, "ALL", 6, "ALL", 9, "Name", 10, "Main", 11, "Y", 12, "Y")
+        Assert.Equal("Shyam and Sons|07AAACR1234A1Z5|30.00|17,000.00|||||||30.00|17,000.00", Row(Parties, 0))
+    End Sub
+
+    <Fact>
+    Public Sub ItemGroupWisePurchasesNetTheReturns()
+        Dim List As Windows.Forms.ListView = Run("PurAnalysRepModule", "loadPurchaseItemGroupWiseStandardDateRange", 0, "Y", 1, "Main Store", 2, F, 3, T, 4, "Y", 5, "Name", 6, "Y", 7, "N", 8, "Y", 9, "Nett Purchase", 10, "Y")
+        Assert.Equal("Item Group Wise Purchase Analysis (Date Range)", Labels("LableHading").Text)
+        ' 30 bought for 17000 and 1 returned for 800; GST 1020 + 1020 on the purchase.
+        Assert.StartsWith("Garments|||29.00|16,200.00|558.62|2,040.00|", Row(List, 0))
+        Assert.EndsWith("|1.00|1.00", Row(List, 0))
+
+        List = Run("PurAnalysRepModule", "loadPurchaseItemGroupWiseStandardMonthly", 0, "Y", 1, "Main Store", 2, "ALL", 3, "Garments", 4, "Y", 5, "Y")
+        Assert.StartsWith("Garments|0.00|0.00|0.00|0.00|30.00|17,000.00|", RowOf(List, "Garments"))
+        List = Run("PurAnalysRepModule", "loadPurchaseItemGroupWiseStandardQuarterly", 0, "N", 1, "Main Store", 3, "Y", 4, "Y")
+        Assert.Equal("Garments|30.00|17,000.00|0.00|0.00|0.00|0.00|0.00|0.00|30.00|17,000.00", RowOf(List, "Garments"))
+    End Sub
+
+    <Fact>
+    Public Sub OneItemAndOnePartyPurchaseAnalyses()
+        Dim List As Windows.Forms.ListView = Run("PurAnalysRepModule", "loadPurchaseOneItemAllParties", 0, "Trouser", 1, "N", 3, F, 4, T, 5, "Purchase Only", 6, "Name", 7, "Y", 8, "Y", 9, "Y", 10, "Y", 11, "N", 14, "Y")
+        Assert.Equal("Party Name & Address|GST No.|Purchase Qty|Purchase Amt|Avg Price|GST Amt (Purchase)", Heads(List))
+        Assert.Equal("Shyam and Sons;12 Main Road   |07AAACR1234A1Z5|10.00|8,000.00|800.00|960.00", Row(List, 0))
+        List = Run("PurAnalysRepModule", "loadPurchaseOneItemAllParties", 0, "Trouser", 1, "N", 3, F, 4, T, 5, "Purchase Return Only", 6, "Name", 7, "Y", 8, "Y", 9, "Y", 10, "Y", 11, "N", 14, "Y")
+        Assert.StartsWith("Shyam and Sons;12 Main Road   |07AAACR1234A1Z5|1.00|800.00|800.00|", Row(List, 0))
+        List = Run("PurAnalysRepModule", "loadPurchaseOneItemGroupofParties", 0, "Local Debtors", 1, "Trouser", 2, "N", 4, F, 5, T, 6, "Purchase Only", 7, "Name", 8, "Y", 9, "Y", 10, "Y", 11, "Y", 12, "N", 15, "Y")
+        Assert.Equal("Shyam and Sons;12 Main Road   |07AAACR1234A1Z5|10.00|8,000.00|800.00|960.00", Row(List, 0))
+        List = Run("PurAnalysRepModule", "loadPurchaseOneItemGroupAllParties", 0, "Garments", 1, "N", 3, F, 4, T, 5, "Purchase Only", 6, "Name", 7, "Y", 8, "Y", 9, "Y", 10, "Y", 11, "N", 14, "Y")
+        Assert.Equal("Shyam and Sons;12 Main Road   |07AAACR1234A1Z5|30.00|17,000.00|566.67|2,040.00", Row(List, 0))
+
+        For Each P As Object() In {New Object() {"loadPurchaseOnePartyAllItems", 0, "Shyam and Sons"}, New Object() {"loadPurchaseOnePartyGroupAllItems", 0, "Local Debtors"}}
+            List = Run("PurAnalysRepModule", P(0), P(1), P(2), 1, "N", 3, F, 4, T, 5, "Purchase Only", 6, "Name", 7, "Y", 8, "Y", 9, "Y", 10, "N", 12, "N", 13, "N")
+            Assert.Equal("Shirt|Pcs|20.00|9,000.00|450.00|1,080.00", Row(List, 0))
+            Assert.Equal("Trouser|Pcs|10.00|8,000.00|800.00|960.00", Row(List, 1))
+        Next
+        List = Run("PurAnalysRepModule", "loadPurchaseOnePartyGroupofItems", 0, "Garments", 1, "Shyam and Sons", 2, "N", 4, F, 5, T, 6, "Nett Purchase", 7, "Name", 8, "Y", 9, "Y", 10, "Y", 11, "N", 13, "N", 14, "N")
+        Assert.StartsWith("Trouser|Pcs|9.00|", Row(List, 1))
+        ' A party that bought nothing lists every item with nothing bought.
+        List = Run("PurAnalysRepModule", "loadPurchaseOnePartyAllItems", 0, "Ram Traders", 1, "N", 3, F, 4, T, 5, "Purchase Only", 6, "Name", 7, "Y")
+        Assert.Equal({"Shirt|Pcs|0.00", "Trouser|Pcs|0.00"}, {Row(List, 0), Row(List, 1)})
+    End Sub
+    ' ---------------------------------------------------------------- VAT registers and returns
+    <Fact>
+    Public Sub VATRegistersListEachBillsItems()
+        Dim List As Windows.Forms.ListView = Run("VATReportModule", "LoadVATRegister_PurchaseBillWise", 0, F, 1, T, 2, "Y", 5, "Y")
+        Assert.Equal("Purchase Register", Labels("LableHading").Text)
+        Assert.Equal("15-06-2024|P/1||Shyam and Sons||Shirt|20.00|Pcs|9,000.00|0.00|0.00|0.00|9,000.00|0.00|0.00|0.00", Row(List, 0))
+        Assert.StartsWith("17-06-2024|PR/1||Shyam and Sons||Trouser|1.00|Pcs|-800.00|", Row(List, 2))
+        Assert.Equal("16,200.00", Footer(8))
+
+        List = Run("VATReportModule", "LoadVATRegister_SaleBillWise", 0, F, 1, T, 2, "Y", 5, "Y")
+        Assert.Equal("Sales Register", Labels("LableHading").Text)
+        ' GST Sale is no local (VAT) sale type, so its sales are zero rated.
+        Assert.StartsWith("16-06-2024|S/1||Ram Traders||Shirt|-5.00|Pcs|3,000.00|0.00|0.00|0.00|3,000.00|", Row(List, 0))
+        Assert.Equal("4,400.00", Footer(8))
+
+        List = Run("VATReportModule", "LoadVATRegister_PurchaseReturnBillWise", 0, F, 1, T, 4, "Y")
+        Assert.Equal("Purchase Return Book", Labels("LableHading").Text)
+        Assert.StartsWith("17-06-2024|PR/1|Shyam and Sons||Trouser|-1.00|Pcs|800.00|", Row(List, 0))
+        List = Run("VATReportModule", "LoadVATRegister_SaleReturnBillWise", 0, F, 1, T, 4, "Y")
+        Assert.StartsWith("17-06-2024|SR/1|Ram Traders||Shirt|1.00|Pcs|600.00|", Row(List, 0))
+
+        Assert.Equal(0, Run("VATReportModule", "LoadVATRegister_PurchaseBillWise", 0, #7/1/2024#, 1, #7/31/2024#, 2, "Y", 5, "Y").Items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub MonthlyVATRegisterCountsTheMonthsInvoices()
+        Dim List As Windows.Forms.ListView = Run("VATReportModule", "LoadMonthlyVATRegister", 0, "Purchase Register", 1, F, 2, T, 3, "Y")
+        Assert.Equal("Monthly VAT Register - Purchase", Labels("LableHading").Text)
+        Assert.Equal("June|2|16,200.00|0.00|0.00|0.00|16,200.00|0.00|0.00|0.00", Row(List, 0))
+        List = Run("VATReportModule", "LoadMonthlyVATRegister", 0, "Sales Register", 1, F, 2, T, 3, "Y")
+        Assert.Equal("June|2|4,400.00|0.00|0.00|0.00|4,400.00|0.00|0.00|0.00", Row(List, 0))
+        ' The row opens the bill-wise register for the month.
+        Assert.StartsWith("VATRegister_SaleBillWise;01-Jun-2024;30-Jun-2024;Y;", CStr(List.Items(0).Tag))
+    End Sub
+
+    <Fact>
+    Public Sub VATReturnAndItsDetails()
+        Dim List As Windows.Forms.ListView = Run("VATReportModule", "LoadVATReports_VAT_Return", 0, F, 1, T)
+        Assert.Equal("VAT Return", Labels("LableHading").Text)
+        Assert.Equal(" 1.1 Taxable Sales|4,400.00|0.00|264.00", RowOf(List, " 1.1 Taxable Sales"))
+        Assert.Equal(" 2.1 Taxable Purchase|16,200.00|972.00|0.00", RowOf(List, " 2.1 Taxable Purchase"))
+        Assert.Equal("7. Net Tax Payable (5-6) Rs.|||-708.00", RowOf(List, "7. Net Tax Payable (5-6) Rs."))
+        Assert.Equal(" Number of Sales Invoice|||1", RowOf(List, " Number of Sales Invoice"))
+
+        List = Run("VATReportModule", "LoadVATReports_VAT_Return_Detailed", 0, F, 1, T, 2, "Taxable_Sales")
+        Assert.Equal("1.1 Taxable Sales", Labels("LableHading").Text)
+        Assert.Equal({"16-06-2024|S/1||Ram Traders|5,000.00|300.00", "17-06-2024|SR/1||Ram Traders|-600.00|-36.00"}, {Row(List, 0), Row(List, 1)})
+        List = Run("VATReportModule", "LoadVATReports_VAT_Return_Detailed", 0, F, 1, T, 2, "Taxable_Purchase")
+        Assert.Equal("16,200.00|972.00", Foot(4, 2))
+    End Sub
+
+    <Fact>
+    Public Sub VATSummariesByRateAndType()
+        Dim List As Windows.Forms.ListView = Run("VATReportModule", "LoadVATSummaries_PurchaseVATSummary", 0, F, 1, T)
+        Assert.Equal("Purchase VAT Summary", Labels("LableHading").Text)
+        Assert.Equal(1, List.Items.Count)
+        Assert.Equal("Local-12%|17,000.00|1,020.00|800.00|48.00|16,200.00|972.00", Row(List, 0))
+        List = Run("VATReportModule", "LoadVATSummaries_SaleVATSummary", 0, F, 1, T)
+        Assert.Equal("Local-12%|5,000.00|300.00|600.00|36.00|4,400.00|264.00", Row(List, 0))
+        List = Run("VATReportModule", "LoadVATSummaries_PurchaseTypeWiseSummary", 0, F, 1, T)
+        Assert.Equal("GST Purchase|17,000.00|1,020.00|800.00|48.00|16,200.00|972.00", Row(List, 0))
+        List = Run("VATReportModule", "LoadVATSummaries_SaleTypeWiseSummary", 0, F, 1, T)
+        Assert.Equal(1, List.Items.Count)
+        Assert.Equal("GST Sale|5,000.00|300.00|600.00|36.00|4,400.00|264.00", Row(List, 0))
+
+        List = Run("VATReportModule", "LoadVATSummaries_Purchase", 0, F, 1, T, 2, "0", 3, "12")
+        Assert.Equal("15-06-2024|P/1|Shyam and Sons|10,080.00|540.00|Main Store", Row(List, 0))
+        List = Run("VATReportModule", "LoadVATSummaries_Sales", 0, F, 1, T, 2, "0", 3, "12")
+        Assert.Equal("4,928.00|264.00", Foot(3, 2))
+
+        List = Run("VATReportModule", "LoadVATSummaries_PurchaseTypeWiseRegister", 0, F, 1, T, 2, "All")
+        Assert.Equal("15-06-2024|P/1|Shyam and Sons|GST Purchase|19,240.00|19,040.00|17,000.00|1,020.00|1,220.00", Row(List, 0))
+        List = Run("VATReportModule", "LoadVATSummaries_SaleTypeWiseRegister", 0, F, 1, T, 2, "ONE", 3, "GST Sale")
+        Assert.Equal("16-06-2024|S/1|Ram Traders|GST Sale|5,700.00|5,600.00|5,000.00|300.00|400.00", Row(List, 0))
+        Assert.Equal(0, Run("VATReportModule", "LoadVATSummaries_SaleTypeWiseRegister", 0, #7/1/2024#, 1, #7/31/2024#, 2, "All").Items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub VATSummaryAndItsDrillDown()
+        Dim List As Windows.Forms.ListView = Run("VATReportModule", "LoadVATSummaries_VATSummary", 0, F, 1, T)
+        Assert.Equal("Vat Summary", Labels("LableHading").Text)
+        Assert.Equal("VAT 12%|5,000.00|600.00|600.00|72.00|4,400.00|528.00", RowOf(List, "VAT 12%"))
+        List = Run("VATReportModule", "LoadVATSummaries_VATSummary1", 0, F, 1, T)
+        Assert.Equal(" 1.4 VAT 12 %|17,000.00|2,040.00|800.00|96.00|16,200.00|1,944.00", Row(List, 1))
+        List = Run("VATReportModule", "LoadVATSummaries_VATSummaryOnEnter", 0, F, 1, T, 2, "12", 3, "Sale", 4, "Local")
+        Assert.Equal({"16-06-2024|S/1|Ram Traders||5,700.00|5,000.00|600.00", "17-06-2024|SR/1|Ram Traders||-672.00|-600.00|-72.00"}, {Row(List, 0), Row(List, 1)})
+    End Sub
+
+    <Fact>
+    Public Sub NepalVATSummaryReportSumsTheNepaliMonth()
+        ' The month columns are those of a company keeping Nepali dates; June falls in Asar.
+        AppGlobals.Comp_CompanyDateType = CompanyDateTypeAD
+        Try
+            Dim List As Windows.Forms.ListView = Run("VATReportModule", "LoadVATSumReport", 0, "Date-Wise", 1, "01-06-2024", 2, F, 3, "30-06-2024", 4, T)
+            Assert.Equal("VATSumReport|Asar Qty.|Total", Heads(List))
+            Assert.Equal("Taxable Sales|4,400.00|4,400.00", RowOf(List, "Taxable Sales"))
+        Finally
+            AppGlobals.Comp_CompanyDateType = ""
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AnnexureThirteenSplitsPartiesSalesAndPurchases()
+        Dim List As Windows.Forms.ListView = Run("VATReportModule", "LoadVATReports_VATAnnaxure13Debitor", 0, F, 1, T, 2, "0")
+        Assert.Equal("Debitor Annaxure", Labels("LableHading").Text)
+        ' Parties under the 1,00,000 limit are summed on one line.
+        Assert.Equal("|Party Sales and Balances Under 1,00,000.00|1,500.00|0.00|4,400.00|4,400.00|2,378.00", Row(List, 0))
+        List = Run("VATReportModule", "LoadVATReports_VATAnnaxure13", 0, F, 1, T, 2, "Debitor Annaxure")
+        Assert.Equal("Debitor Annaxure", Labels("LableHading").Text)
+        List = Run("VATReportModule", "LoadVATReports_VATAnnaxure13creditor", 0, F, 1, T, 2, "0")
+        Assert.Equal("|Party Purchase and Balances Under 1,00,000.00|700.00|0.00|0.00|0.00|16,200.00|16,200.00|13,794.00", Row(List, 0))
+        List = Run("VATReportModule", "LoadVATReports_VATAnnaxure13combined", 0, F, 1, T, 2, "0")
+        Assert.StartsWith("|Party Sales/Purchase and Balances Under 1,00,000.00|2,200.00|", Row(List, 0))
+
+        List = Run("VATReportModule", "LoadAnnaxure13_OnEnter2", 0, Co.Code("Ram Traders") & "," & Co.Code("Shyam and Sons"), 1, F, 2, T, 3, "Both")
+        Assert.Equal("|Ram Traders|1,500.00|0.00|0.00|0.00|0.00|0.00|0.00|4,400.00|4,400.00|2,378.00 Dr", Row(List, 0))
+        Assert.Equal("|Shyam and Sons|700.00|0.00|0.00|0.00|16,200.00|16,200.00|0.00|0.00|0.00|13,794.00 Cr", Row(List, 1))
+        List = Run("VATReportModule", "LoadAnnaxure13_OnEnter1", 0, "Ram Traders", 1, F, 2, T, 3, "Debitor Annaxure")
+        Assert.Equal(" Opening Bal : 1,500.00 Dr", Labels("Lbl_Header3").Text)
+        Assert.Equal({"16-06-2024||S/1|Sales|5,700.00|5,000.00|600.00", "17-06-2024||SR/1|Sales|-672.00|-600.00|-72.00"}, {Row(List, 0), Row(List, 1)})
+    End Sub
+
+    <Fact>
+    Public Sub ConfirmationOfVATAndBalanceOfAParty()
+        Dim List As Windows.Forms.ListView = Run("VATReportModule", "LoadVATandBal", 0, "Ram Traders", 1, F, 2, T, 3, "Y")
+        Assert.Equal("Confirmation Of VAT And Balance", Labels("LableHading").Text)
+        Assert.Equal("Sales|0.00|5,000.00|300.00|5,300.00", RowOf(List, "Sales"))
+        Assert.Equal("Net Sales|0.00|4,400.00|264.00|4,664.00", RowOf(List, "Net Sales"))
+        Assert.Equal("Account Balance (Closing) : |2,378.00 Dr|||", RowOf(List, "Account Balance (Closing) : "))
+    End Sub
+
+    <Fact>
+    Public Sub InvalidTaxRateAndReconciliationReports()
+        ' The item's rate (its category's CGST) against the voucher's.
+        Dim List As Windows.Forms.ListView = Run("VATReportModule", "LoadVATReports_InvalidTaxRateSaleLocal", 0, F, 1, T)
+        Assert.Equal("Invalid Tax Rate In Sale", Labels("LableHading").Text)
+        Assert.Equal("16-06-2024||S/1|Shirt|6.00|12.00|3,360.00|180.00", Row(List, 0))
+        Assert.Equal(3, Run("VATReportModule", "LoadVATReports_InvalidTaxRateSale", 0, F, 1, T, 2, "Local").Items.Count)
+        Assert.Equal(3, Run("VATReportModule", "LoadVATReports_InvalidTaxRateSalecombined", 0, F, 1, T).Items.Count)
+        Assert.Equal(0, Run("VATReportModule", "LoadVATReports_InvalidTaxRateSaleExport", 0, F, 1, T).Items.Count)
+        List = Run("VATReportModule", "LoadVATReports_InvalidTaxRatePurchase", 0, F, 1, T, 2, "Local")
+        Assert.Equal("15-06-2024||P/1|Shirt|6.00|12.00|10,080.00|540.00", Row(List, 0))
+        Assert.Equal(3, Run("VATReportModule", "LoadVATReports_InvalidTaxRatePurchase", 0, F, 1, T, 2, "Combined").Items.Count)
+
+        List = Run("VATReportModule", "LoadVATReports_ReconcileAccountPurchaseTax", 0, F, 1, T, 2, "0")
+        Assert.Equal("Reconcile Account with Purchase", Labels("LableHading").Text)
+        Assert.Equal("|||VAT|17,000.00|0.00|0.00|0.00", Row(List, 1))
+        List = Run("VATReportModule", "LoadVATReports_ReconcileAccountSaleTax", 0, F, 1, T, 2, "0")
+        Assert.Equal("|||VAT|5,000.00|0.00|0.00|0.00", Row(List, 1))
+    End Sub
+
+    ' ---------------------------------------------------------------- GST reconciliation
+    ''' <summary>The rows a GST reconciliation left in the report working file, as "T2 T3 V1 V2 V4 V6".</summary>
+    Private Shared Function LoadData() As String()
+        Dim Rows As New List(Of String)
+        Dim rs As ADODB.Recordset = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn("SELECT T2, T3, V1, V2, V4, V6 FROM ReportLoadData ORDER BY V1, Dated1, T2", 1)
+        Do Until rs.EOF
+            Rows.Add(rs!T2.Value & " " & rs!T3.Value & " " & rs!V1.Value & " " & rs!V2.Value & " " & rs!V4.Value & " " & rs!V6.Value)
+            rs.MoveNext()
+        Loop
+        Return Rows.ToArray()
+    End Function
+
+    <Fact>
+    Public Sub GSTReconciliationsPutBooksAndReturnsSideBySide()
+        Run("GSTRepModule", "loadReconcileGSTR2APartyWiseDetail", 0, "N", 2, F, 3, T, 6, "V", 9, "V")
+        ' The books' purchase and debit note (V1 1) and the supplier's GSTR-2A invoice (V1 2).
+        Assert.Equal({"P/1 B2B 1 19240 17000 1020", "PR/1 CDRN 1 896 -800 -48", "P/1 B2B 2 19040 17000 1020"}, LoadData())
+        Run("GSTRepModule", "loadReconcileGSTR2BPartyWiseDetail", 0, "N", 2, F, 3, T, 6, "V", 9, "V")
+        Assert.Equal({"P/1 B2B 1 19240 17000 1020", "PR/1 B2B 1 896 -800 -48"}, LoadData())
+        Run("GSTRepModule", "load_GSTR_IMS_Detail", 0, "N", 2, F, 3, T, 6, "V", 9, "V")
+        Assert.Equal({"P/1 B2B 1 19240 17000 1020", "PR/1 B2B 1 -896 800 48"}, LoadData())
+
+        Run("GSTRepModule", "loadReconcileGSTR1_Details", 0, F, 1, T, 5, "N")
+        Assert.Equal(2, LoadData().Length)
+        Assert.StartsWith("S/1 ", LoadData()(0))
+    End Sub
+
+    ' ---------------------------------------------------------------- TDS and TCS
+    <Fact>
+    Public Sub Form26QAndItsAnnexureShowTheQuartersDeposits()
+        Dim List As Windows.Forms.ListView = Run("TDSTCSRepModule", "loadForm26Q", 0, "1", 1, "1")
+        Assert.Equal("Form 26Q", Labels("LableHading").Text)
+        Assert.Equal("1|Contractors|100.00|0.00||0.00|100.00||CH-7|CH-7|07-07-2024|", Row(List, 0))
+        Assert.Equal(0, Run("TDSTCSRepModule", "loadForm26Q", 0, "Q2", 1, "1").Items.Count)
+
+        List = Run("TDSTCSRepModule", "loadForm26QAnnexure", 0, "Contractors", 1, "1")
+        Assert.Equal("TDS Category: Contractors", Labels("Lbl_Header4").Text)
+        Assert.StartsWith("1|T/1|||Shyam and Sons||21-06-2024|5,000.00|100.00|100.00|21-06-2024|2.00|", Row(List, 0))
+
+        ' Form 27EQ and its annexure show their columns and the quarter only.
+        List = Run("TDSTCSRepModule", "loadForm27EQ", 0, "1")
+        Assert.Equal("For the Quarter : 1", Labels("Lbl_Header4").Text)
+        Assert.Equal(0, List.Items.Count)
+        Assert.Equal(0, Run("TDSTCSRepModule", "loadForm27EQAnnexure", 0, "1").Items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub TDSDetailsAuditAndPaymentsOfThePeriod()
+        Dim List As Windows.Forms.ListView = Run("TDSTCSRepModule", "loadTDSDeductionNS", 0, "ALL", 2, "All", 3, F, 4, T, 5, T, 6, "N")
+        Assert.StartsWith("Contractors|T/1|Shyam and Sons|5,000.00|21-06-2024|2.00|100.00|||100.00|21-06-2024|100.00|07-07-2024|CH-7|", Row(List, 0))
+        List = Run("TDSTCSRepModule", "loadAuditReport", 0, F, 1, T)
+        Assert.Equal("TDS Audit Report", Labels("LableHading").Text)
+        Assert.StartsWith("Contractors||Shyam and Sons|5,000.00|", Row(List, 0))
+        Assert.EndsWith("|2.00||100.00|100.00", Row(List, 0))
+
+        List = Run("TDSTCSRepModule", "loadTDSOnPayment", 0, "ALL", 3, F, 4, T)
+        Assert.Equal("PAN|Accounts|Payment For Full F.Y.|Payment During Period|Eligible Payment|TDS Rate(%)|TDS Deductible|TDS Deducted", Heads(List))
+        Assert.StartsWith("|Shyam and Sons|5,000.00|5,000.00|", Row(List, 0))
+        List = Run("TDSTCSRepModule", "loadTDSOnPayment2", 0, "ALL", 3, F, 4, T)
+        Assert.Equal("21-Jun-2024||Shyam and Sons|5,000.00", Row(List, 0))
+        Assert.Equal(0, Run("TDSTCSRepModule", "loadTDSOnPayment2", 0, "ONE", 2, "Ram Traders", 3, F, 4, T).Items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub TCSCollectionsOnReceipts()
+        Dim List As Windows.Forms.ListView = Run("TDSTCSRepModule", "loadTCSCollectionDetails", 0, "ALL", 3, F, 4, T, 5, T, 7, "Name")
+        Assert.StartsWith("206C|A|C/1|Ram Traders|4,000.00|21-06-2024|1.00|40.00|||4,040.00|21-06-2024|", Row(List, 0))
+        List = Run("TDSTCSRepModule", "loadRecieptsEligibleForTCS", 0, F, 1, T, 2, "Ram Traders")
+        Assert.StartsWith("|Ram Traders|4,000.00|4,000.00|", Row(List, 0))
+        List = Run("TDSTCSRepModule", "loadRecieptsEligibleForTCS3", 0, F, 1, T, 2, "Ram Traders")
+        Assert.Equal("21-06-2024|R/1|Ram Traders|4,040.00", Row(List, 0))
+        Assert.Equal(0, Run("TDSTCSRepModule", "loadRecieptsEligibleForTCS3", 0, F, 1, T, 2, "Shyam and Sons").Items.Count)
+    End Sub
 End Class

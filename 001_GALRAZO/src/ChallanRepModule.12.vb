@@ -316,26 +316,26 @@ Partial Public Class ChallanRepModule
             ' An empty footer slot is seeded with 0 before the add. Each running total is stored
             ' back as a string rounded to the currency decimal places.
             If VB.Len(VB.Trim(Throw_Total_Footer(I1))) = 0 Then Throw_Total_Footer(I1) = 0
-            Throw_Total_Footer(I1) = Format(CDbl(Throw_Total_Footer(I1)) + CDbl(vch_list.Fields("qty").Value), DefaultInfoSettings.CurrencyDecimalPlace)
+            Throw_Total_Footer(I1) = FormatAmount(CDbl(Throw_Total_Footer(I1)) + CDbl(vch_list.Fields("qty").Value), DefaultInfoSettings.CurrencyDecimalPlace)
             I1 = I1 + 1
             ' The adjustment is shown and totalled with its sign flipped. A raw AdjQty of -4
             ' appears as 4.
             Values(I1) = FormatQty(vch_list.Fields("Adj_qty").Value * -1, InvConfig.QtyDecimal)
             If VB.Len(VB.Trim(Throw_Total_Footer(I1))) = 0 Then Throw_Total_Footer(I1) = 0
-            Throw_Total_Footer(I1) = Format(CDbl(Throw_Total_Footer(I1)) + CDbl(vch_list.Fields("Adj_qty").Value) * -1#, DefaultInfoSettings.CurrencyDecimalPlace)
+            Throw_Total_Footer(I1) = FormatAmount(CDbl(Throw_Total_Footer(I1)) + CDbl(vch_list.Fields("Adj_qty").Value) * -1#, DefaultInfoSettings.CurrencyDecimalPlace)
             I1 = I1 + 1
             Values(I1) = FormatQty(vch_list.Fields("Pending").Value, InvConfig.QtyDecimal)
             If VB.Len(VB.Trim(Throw_Total_Footer(I1))) = 0 Then Throw_Total_Footer(I1) = 0
-            Throw_Total_Footer(I1) = Format(CDbl(Throw_Total_Footer(I1)) + CDbl(vch_list.Fields("Pending").Value), DefaultInfoSettings.CurrencyDecimalPlace)
+            Throw_Total_Footer(I1) = FormatAmount(CDbl(Throw_Total_Footer(I1)) + CDbl(vch_list.Fields("Pending").Value), DefaultInfoSettings.CurrencyDecimalPlace)
             I1 = I1 + 1
             Values(I1) = vch_list.Fields("unit_name").Value
             I1 = I1 + 1
             If ReportFilters.Item(8) = "Y" Then
-                Values(I1) = Format(CDbl(vch_list.Fields("price").Value), DefaultInfoSettings.CurrencyDecimalPlace)
+                Values(I1) = FormatAmount(CDbl(vch_list.Fields("price").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                 I1 = I1 + 1
-                Values(I1) = Format(CDbl(vch_list.Fields("Amountt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
+                Values(I1) = FormatAmount(CDbl(vch_list.Fields("Amountt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                 If VB.Len(VB.Trim(Throw_Total_Footer(I1))) = 0 Then Throw_Total_Footer(I1) = 0
-                Throw_Total_Footer(I1) = Format(CDbl(Throw_Total_Footer(I1)) + CDbl(vch_list.Fields("Amountt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
+                Throw_Total_Footer(I1) = FormatAmount(CDbl(Throw_Total_Footer(I1)) + CDbl(vch_list.Fields("Amountt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                 I1 = I1 + 1
             End If
 

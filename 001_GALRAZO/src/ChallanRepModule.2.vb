@@ -791,11 +791,11 @@ Partial Public Class ChallanRepModule
     End Sub
 
     ''' <summary>
-    ''' Returns the name in double quotes with any embedded double quotes doubled, so SQL reads it
-    ''' as one identifier. Example: ab"c becomes "ab""c".
+    ''' Returns the name in brackets with any embedded closing bracket doubled, so Jet SQL reads it
+    ''' as one identifier (a double-quoted name would be a text literal). Example: ab]c becomes [ab]]c].
     ''' </summary>
     Private Function QuoteColumnName(ByVal columnName As String) As String
-        Return """" & Replace(columnName, """", """""") & """"
+        Return "[" & Replace(columnName, "]", "]]") & "]"
     End Function
 
 

@@ -92,7 +92,7 @@ Partial Public Class ChallanRepModule
                 str1 = str1 & " ) as amt "
                 str1 = str1 & "  from vchitemref where method=1 and rectype in( " & EnumRecType.Purchase_Challan_Return & ")"
                 str1 = str1 & " and dated>=" & FormatDateTime(ReportFilters.Item(4), 0) & " and dated<=" & FormatDateTime(ReportFilters.Item(5), 0) & ""
-                str1 = str1 + (" and partycode in (select code from master1 where  mastertype=" & EnumMasterType.Supplier & "  and (" & "name='" & Replace(ReportFilters.Item(2), "'", "''") & "' or alias='" & Replace(ReportFilters.Item(2), "'", "''") & "') ) " & "and mccode=" & aMasterService.MasterName2Code(ReportFilters.Item(2), 11) & "")
+                str1 = str1 + (" and partycode in (select code from master1 where  mastertype=" & EnumMasterType.Supplier & "  and (" & "name='" & Replace(ReportFilters.Item(0), "'", "''") & "' or alias='" & Replace(ReportFilters.Item(0), "'", "''") & "') ) " & "and mccode=" & aMasterService.MasterName2Code(ReportFilters.Item(2), 11) & "")
                 If IGD.ParameterConfigType = MasterConfig.EnumGrpCategory.DefaultConfig Then
                     If ReportFilters.Item(10) <> "" Then
                         ParaI = aMasterService.MasterParaName2Code(ReportFilters.Item(10), 1)
@@ -201,7 +201,7 @@ Partial Public Class ChallanRepModule
                 Else
                     str1 = str1 & " and dated>=" & FormatDateTime(ReportFilters.Item(4), 0) & " and dated<=" & FormatDateTime(ReportFilters.Item(5), 0) & ""
                 End If
-                str1 = str1 + (" and partycode in (select code from master1 where  mastertype=" & EnumMasterType.Supplier & "  and (" & "name='" & Replace(ReportFilters.Item(2), "'", "''") & "' or alias='" & Replace(ReportFilters.Item(2), "'", "''") & "') ) " & "and mccode=" & aMasterService.MasterName2Code(ReportFilters.Item(2), 11) & "")
+                str1 = str1 + (" and partycode in (select code from master1 where  mastertype=" & EnumMasterType.Supplier & "  and (" & "name='" & Replace(ReportFilters.Item(0), "'", "''") & "' or alias='" & Replace(ReportFilters.Item(0), "'", "''") & "') ) " & "and mccode=" & aMasterService.MasterName2Code(ReportFilters.Item(2), 11) & "")
                 If IGD.ParameterConfigType = MasterConfig.EnumGrpCategory.DefaultConfig Then
                     If ReportFilters.Item(10) <> "" Then
                         ParaI = aMasterService.MasterParaName2Code(ReportFilters.Item(10), 1)
@@ -303,7 +303,7 @@ Partial Public Class ChallanRepModule
                 str1 = str1 & " ) as amt "
                 str1 = str1 & "  from vchitemref where method=1 and rectype in( " & EnumRecType.Purchase_Challan_Return & ") "
                 str1 = str1 & " and dated>=" & FormatDateTime(ReportFilters.Item(4), 0) & " and dated<=" & FormatDateTime(ReportFilters.Item(5), 0) & ""
-                str1 = str1 + (" and partycode in (select code from master1 where  mastertype=" & EnumMasterType.Supplier & "  and (" & "name='" & Replace(ReportFilters.Item(2), "'", "''") & "' or alias='" & Replace(ReportFilters.Item(2), "'", "''") & "') )")
+                str1 = str1 + (" and partycode in (select code from master1 where  mastertype=" & EnumMasterType.Supplier & "  and (" & "name='" & Replace(ReportFilters.Item(0), "'", "''") & "' or alias='" & Replace(ReportFilters.Item(0), "'", "''") & "') )")
                 If IGD.ParameterConfigType = MasterConfig.EnumGrpCategory.DefaultConfig Then
                     If ReportFilters.Item(10) <> "" Then
                         ParaI = aMasterService.MasterParaName2Code(ReportFilters.Item(10), 1)
@@ -407,7 +407,7 @@ Partial Public Class ChallanRepModule
                 str1 = str1 & " ) as amt "
                 str1 = str1 & "  from vchitemref where method=2 and rectype in( " & EnumRecType.Purchase_Challan_Return & ") "
                 str1 = str1 & " and dated>=" & FormatDateTime(ReportFilters.Item(4), 0) & " and dated<=" & FormatDateTime(ReportFilters.Item(5), 0) & ""
-                str1 = str1 + (" and partycode in (select code from master1 where  mastertype=" & EnumMasterType.Supplier & "  and (" & "name='" & Replace(ReportFilters.Item(2), "'", "''") & "' or alias='" & Replace(ReportFilters.Item(2), "'", "''") & "') )")
+                str1 = str1 + (" and partycode in (select code from master1 where  mastertype=" & EnumMasterType.Supplier & "  and (" & "name='" & Replace(ReportFilters.Item(0), "'", "''") & "' or alias='" & Replace(ReportFilters.Item(0), "'", "''") & "') )")
                 If IGD.ParameterConfigType = MasterConfig.EnumGrpCategory.DefaultConfig Then
                     If ReportFilters.Item(10) <> "" Then
                         ParaI = aMasterService.MasterParaName2Code(ReportFilters.Item(10), 1)

@@ -56,7 +56,7 @@ Partial Public Class ChallanRepModule
                 SqlQry = SqlQry & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1  and ip.partycode=" & MasterServ.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.mccode=" & MasterServ.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.itemcode=" & MasterServ.MasterName2Code(ReportFilters(7), 6, 0) & ") as amt "
                 SqlQry = SqlQry & "  from vchitemref where method=1 and rectype in( " & 25 & ") "
                 SqlQry = SqlQry & "  and dated>=" & DateToSql(CDate(ReportFilters(4)), 0, False) & " and dated<=" & DateToSql(CDate(ReportFilters(5)), 0, False) & ""
-                SqlQry = SqlQry & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(2)), "'", "''") & "') ) and mccode=" & MasterServ.MasterName2Code(ReportFilters(2), 11, 0) & ""
+                SqlQry = SqlQry & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(0)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(0)), "'", "''") & "') ) and mccode=" & MasterServ.MasterName2Code(ReportFilters(2), 11, 0) & ""
                 If ReportFilters(3) = "--All Series--" Then
                     SqlQry = SqlQry & ""
                 Else
@@ -72,7 +72,7 @@ Partial Public Class ChallanRepModule
                 SqlQry = SqlQry & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterServ.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterServ.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.mccode=" & MasterServ.MasterName2Code(ReportFilters(2), 11, 0) & ") as amt "
                 SqlQry = SqlQry & "  from vchitemref where method=2 and rectype in( " & 25 & ") and refcode = " & ReportFilters(9) & " "
                 SqlQry = SqlQry & "  and dated>=" & DateToSql(CDate(ReportFilters(4)), 0, False) & " and dated<=" & DateToSql(CDate(ReportFilters(5)), 0, False) & ""
-                SqlQry = SqlQry & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(2)), "'", "''") & "') ) and mccode=" & MasterServ.MasterName2Code(ReportFilters(2), 11, 0) & ""
+                SqlQry = SqlQry & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(0)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(0)), "'", "''") & "') ) and mccode=" & MasterServ.MasterName2Code(ReportFilters(2), 11, 0) & ""
                 If ReportFilters(3) = "--All Series--" Then
                     SqlQry = SqlQry & ""
                 Else
@@ -87,7 +87,7 @@ Partial Public Class ChallanRepModule
                 SqlQry = SqlQry & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1  and ip.partycode=" & MasterServ.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterServ.MasterName2Code(ReportFilters(7), 6, 0) & ") as amt "
                 SqlQry = SqlQry & "  from vchitemref where method=1 and rectype in( " & 25 & ") "
                 SqlQry = SqlQry & "  and dated>=" & DateToSql(CDate(ReportFilters(4)), 0, False) & " and dated<=" & DateToSql(CDate(ReportFilters(5)), 0, False) & " and refcode = " & ReportFilters(9) & " "
-                SqlQry = SqlQry & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(2)), "'", "''") & "') )"
+                SqlQry = SqlQry & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(0)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(0)), "'", "''") & "') )"
                 If ReportFilters(3) = "--All Series--" Then
                     SqlQry = SqlQry & ""
                 Else
@@ -102,7 +102,7 @@ Partial Public Class ChallanRepModule
                 SqlQry = SqlQry & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterServ.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterServ.MasterName2Code(ReportFilters(7), 6, 0) & " ) as amt "
                 SqlQry = SqlQry & "  from vchitemref where method=2 and rectype in( " & 25 & ") and refcode = " & ReportFilters(9) & ""
                 SqlQry = SqlQry & "  and dated>=" & DateToSql(CDate(ReportFilters(4)), 0, False) & " and dated<=" & DateToSql(CDate(ReportFilters(5)), 0, False) & ""
-                SqlQry = SqlQry & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(2)), "'", "''") & "') )"
+                SqlQry = SqlQry & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(0)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(0)), "'", "''") & "') )"
                 If ReportFilters(3) = "--All Series--" Then
                     SqlQry = SqlQry & ""
                 Else

@@ -369,6 +369,67 @@ Partial Public Class ChallanRepModule
         Exit Sub
     End Sub
 
+    ''' <summary>
+    ''' The voucher view of the internal challan consumption (ReportFilters(9) "Voucher", as the
+    ''' summary rows open it): one row per consumption line (voucher type 40, MatIssRecType 19) in
+    ''' the period ReportFilters(1) to (2), with the same series and source/target centre filters
+    ''' as the summary; the quantity (shown positive) and the amount are totalled in
+    ''' Throw_Total_Footer.
+    ''' </summary>
+    Private Sub loadInternalChallanDetailed(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim Sql As String = "SELECT t.Dated, t.VchNo, t.VchCode, (SELECT Name FROM Master1 WHERE Code = h.V2) AS SourceMC, (SELECT Name FROM Master1 WHERE Code = h.V1) AS TargetMC, " &
+            "(SELECT Name FROM Master1 WHERE Code = t.Mastercode1) AS IName, (SELECT Name FROM Master1 WHERE Code = t.V4) AS MUnit, t.V145 AS Qty, t.V151 AS Amt " &
+            "FROM Tran2 AS t INNER JOIN Tran1 AS h ON h.VchCode = t.VchCode WHERE t.TranType = 1 AND t.VchType = 40 AND t.MatIssRecType = 19 AND t.Dated >= ? AND t.Dated <= ?"
+        Dim Values As New List(Of Object) From {CDate(ReportFilters(1)), CDate(ReportFilters(2))}
+        If ReportFilters(0) <> "--All Series--" Then
+            Sql = Sql & " AND t.SeriesCode = ?"
+            Values.Add(obj.MasterSeriesName2Code(ReportFilters(0), 40))
+        End If
+        For Each Side As Object() In {New Object() {"t.Mastercode2", 3}, New Object() {"h.V1", 6}}
+            Select Case ReportFilters(Side(1))
+                Case "ONE"
+                    Sql = Sql & " AND " & Side(0) & " = ?"
+                    Values.Add(obj.MasterName2Code(ReportFilters(Side(1) + 2), lbnotypes.MasterMC, 0))
+                Case "GROUP"
+                    Sql = Sql & " AND " & Side(0) & " IN (SELECT Code FROM Master1 WHERE ParentGrp IN (" & CreateGroupString(ReportFilters(Side(1) + 1)) & "-1))"
+                Case "SELECTED"
+                    Sql = Sql & " AND " & Side(0) & " IN (" & If(Side(1) = 3, GlobalVars.TempSelectedMC, GlobalVars.TempSelectedItem) & ")"
+            End Select
+        Next
+        Sql = Sql & " ORDER BY t.Dated, t.VchCode, t.SrNo"
+
+        LableHading.Text = "Internal Challan Consumption"
+        MastList.Items.Clear()
+        MastList.Columns.Clear()
+        MastList.Columns.Add("Date", 100, HorizontalAlignment.Left)
+        MastList.Columns.Add("Vch No", 80, HorizontalAlignment.Left)
+        MastList.Columns.Add("Source MC", 120, HorizontalAlignment.Left)
+        MastList.Columns.Add("Target MC", 120, HorizontalAlignment.Left)
+        MastList.Columns.Add("Item Name", 130, HorizontalAlignment.Left)
+        MastList.Columns.Add("Quantity", 100, HorizontalAlignment.Right)
+        MastList.Columns.Add("Unit", 100, HorizontalAlignment.Left)
+        MastList.Columns.Add("Amount", 100, HorizontalAlignment.Right)
+        ApplyListViewStyle(MastList)
+        Lbl_Header2.Text = "Series Name : " & ReportFilters(0)
+        Lbl_Header3.Text = "From : " & FormatCompanyDate(CDate(ReportFilters(1))) & " To : " & FormatCompanyDate(CDate(ReportFilters(2)))
+        Throw_Total_Footer(5) = 0 : Throw_Total_Footer(7) = 0
+
+        Dim Rs As ADODB.Recordset = AccountingVoucherUDT.RunParamQuery(Sql, Values.ToArray())
+        Dim Cells(7) As String
+        Do Until Rs.EOF Or GlobalVars.reportAbort
+            Cells(0) = FormatCompanyDate(Rs.Fields("Dated").Value) : Cells(1) = Trim(Rs.Fields("VchNo").Value & "")
+            Cells(2) = Rs.Fields("SourceMC").Value & "" : Cells(3) = Rs.Fields("TargetMC").Value & "" : Cells(4) = Rs.Fields("IName").Value & ""
+            Cells(5) = FormatAmount(-Val("" & Rs.Fields("Qty").Value), 2) : Cells(6) = Rs.Fields("MUnit").Value & "" : Cells(7) = FormatAmount(Val("" & Rs.Fields("Amt").Value), 2)
+            Throw_Total_Footer(5) = FormatAmount(CDbl(Throw_Total_Footer(5)) - Val("" & Rs.Fields("Qty").Value), 2)
+            Throw_Total_Footer(7) = FormatAmount(CDbl(Throw_Total_Footer(7)) + Val("" & Rs.Fields("Amt").Value), 2)
+            MastList.Items.Add(New ListViewItem(Cells) With {.Tag = Rs.Fields("VchCode").Value})
+            Rs.MoveNext()
+        Loop
+        GlobalVars.tmpentercnt = True
+        GlobalVars.reportAbort = True
+        PrgressBar.Visible = False
+    End Sub
+
 #Region "Helpers under the names this report class calls them"
     ' Each hands on to the one helper or instance that does the step: the MasterService, query,
     ' master and configuration instances and the settings of AppGlobals, its ClearReportLabels,
@@ -518,9 +579,7 @@ Partial Public Class ChallanRepModule
     Private Sub killFooter(ByVal ParamArray Args() As Object)
         ClearReportLabels(Args)
     End Sub
-    Private Sub loadInternalChallanDetailed(ByVal ParamArray Args() As Object)
-        ClearReportLabels(Args)
-    End Sub
+
     Private Sub PopulateForHeaderFooter(ByVal ParamArray Args() As Object)
         ClearReportLabels(Args)
     End Sub

@@ -414,5 +414,29 @@ Err_Active:
         End Get
     End Property
 
+    ''' <summary>
+    ''' The services and the inventory settings as the reports reach them through the open company
+    ''' (Company.MasterService, Company.ExecuteQuery, Company.MasterConfig, Company.ConfigSettings).
+    ''' </summary>
+    Public Shared ReadOnly Property MasterService As GALRAZO.MasterService
+        Get
+            Return AppGlobals.MasterData
+        End Get
+    End Property
+    Public Shared ReadOnly Property ExecuteQuery As GALRAZO.ExecuteQuery
+        Get
+            Return AppGlobals.QueryExecutor
+        End Get
+    End Property
+    Public Shared ReadOnly Property MasterConfig As GALRAZO.MasterConfig
+        Get
+            Return AppGlobals.MasterSettings
+        End Get
+    End Property
+    Public Shared ReadOnly Property ConfigSettings As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
 End Class
 

@@ -76,10 +76,10 @@ Public Class MasterConfig
         PaymentReminder = GlobalConstant.ConstMasterPaymentReminder
         Bill_Reference_Group = 115
         ''' <summary>The names the stock journal report passes (MixReport.169): its item category and
-        ''' group, the machine of a line, and the process master ("Cutting Process").</summary>
+        ''' group, the material centre of a line, and the process master ("Cutting Process").</summary>
         ItemCate = Category
         ItemGrp = ItemGroup
-        MachineName = GlobalConstant.ConstMasterMachine
+        MachineName = Material_Center
         Member = ProcessMaster
     End Enum
 

@@ -13,6 +13,7 @@ Partial Public Class MixReport
 	''' "N" hides PDC lines. ReportReload is written back to the caller.
 	''' </summary>
 	Public Sub LoadLedgerAccWiseOneParty(ByRef LableHading As Label, ByRef Lable11 As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim g As New ReportServices, e As New ReportServices, h As New FigureFormat, i As New ReportSteps, f As New SqlDates
 		' With the refresh box ticked, a call that finds ReportReload already True builds nothing
 		' and only runs the closing steps at MyExit. The next line sets the flag, so the first
 		' such call builds the report and later ones skip it until the caller resets the flag.
@@ -44,8 +45,8 @@ Partial Public Class MixReport
 				If RsTrans.Fields("V16").Value = 1 Then
 					' The dialog is modal, so the report waits until the user closes it.
 					Dim objMsgOk As New frmMsgOk
-					objMsgOk.j.Text = "Sub Account"
-					objMsgOk.l.Text = "You Are Opening Sub Account's Ledger."
+					objMsgOk.TitleLabel.Text = "Sub Account"
+					objMsgOk.MessageLabel.Text = "You Are Opening Sub Account's Ledger."
 					objMsgOk.ShowDialog()
 					objMsgOk.Dispose()
 

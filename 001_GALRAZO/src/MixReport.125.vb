@@ -121,7 +121,7 @@ Partial Public Class MixReport
                 strSql = "select mastercode1,(select name from master1 as m where m.code=tran2.mastercode1) as Iname,mastercode2, sum(v145) as mqty,"
                 strSql = strSql & "(select name from master1 as ms where ms.code in (select v4 from tran2 as t where t.mastercode1=tran2.mastercode1)) as unit,"
                 strSql = strSql & "sum(v146) as aqty,sum(v147) as sqty, sum(v19) as amount,v150 from tran2 where trantype=1"
-                strSql = strSql & " and dated>=" & FormatDateTime(ReportFilters.Item(8), DateFormat.GeneralDate, False) & " and dated<=" & FormatDateTime(ReportFilters.Item(9), DateFormat.GeneralDate, False) & " "
+                strSql = strSql & " and dated>=" & FormatDateTime(ReportFilters.Item(8), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & " and dated<=" & FormatDateTime(ReportFilters.Item(9), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & " "
                 If ReportFilters.Item(0) = "ALL" Then
                     strSql = strSql & ""
                 ElseIf ReportFilters.Item(0) = "GROUP" Then
@@ -272,7 +272,7 @@ Partial Public Class MixReport
                         Dim strsql1 As String
                         strsql1 = "select sum(v145) as mqty,sum(v146) as aqty,sum(v147) as sqty, sum(v19) as amount from tran2"
                         strsql1 = strsql1 & " where trantype=1 and mastercode1=" & rsmastBal.Fields("mastercode1").Value & " "
-                        strsql1 = strsql1 & " and dated>=" & FormatDateTime(ReportFilters.Item(8), DateFormat.GeneralDate, False) & " and dated<=" & FormatDateTime(ReportFilters.Item(9), DateFormat.GeneralDate, False) & " "
+                        strsql1 = strsql1 & " and dated>=" & FormatDateTime(ReportFilters.Item(8), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & " and dated<=" & FormatDateTime(ReportFilters.Item(9), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & " "
                         If ReportFilters.Item(14) = "Nett Purchase" Then
                             strsql1 = strsql1 & " and vchtype in(2,10)"
                         ElseIf ReportFilters.Item(14) = "Purchase And Purchase Return" Then

@@ -10,6 +10,7 @@ Partial Public Class MixReport
 
 
     Public Sub LoadMutliCurrencyLedger2(ByRef LableHading As Label, ByRef Lable11 As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim MasterService As GALRAZO.MasterService = AppGlobals.MasterData
 
         Dim myItem As ListViewItem
         ' When the refresh box is ticked and a load has already started, this call only stops the

@@ -5,6 +5,7 @@ Imports ADODB
 
 Partial Public Class MixReport
     Public Sub LoadBankAllEntries2(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer As String(), ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster As String(), ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim MasterService As GALRAZO.MasterService = AppGlobals.MasterData
         Dim oDbmaster As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
         Dim cCompany As ConfigurationInfo.udtDefaultInfoConfiguration = AppGlobals.DefaultInfoSettings
         If RefreshReport.Checked = True And ReportReload = True Then

@@ -11,6 +11,7 @@ Partial Public Class MixReport
     ''' set True once a build starts.
     ''' </summary>
     Public Sub GDeliverynote_Pending(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim g As New ReportServices, h As New FigureFormat, i As New ReportSteps, f As New SqlDates
         ' A second call with RefreshReport checked only raises the abort flags and hides the
         ' progress bar; it does not rebuild the list.
         If RefreshReport.Checked And ReportReload = True Then

@@ -66,8 +66,8 @@ Partial Public Class MixReport
                 If rs_AcLedger.Fields("V16").Value = 1 Then
 
                     Dim frmMsgOk As New frmMsgOk
-                    frmMsgOk.Lbl_Msg__mdt_FontSize11.Text = "Sub Account"
-                    frmMsgOk.Lbl_Msg__mdl_FontSize12.Text = "You Are Opening Sub Account's Ledger."
+                    frmMsgOk.TitleLabel.Text = "Sub Account"
+                    frmMsgOk.MessageLabel.Text = "You Are Opening Sub Account's Ledger."
                     frmMsgOk.ShowDialog()
                     frmMsgOk.Dispose()
 

@@ -50,7 +50,7 @@ Partial Public Class MixReport
             Call ResetDirectMenu(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
             FromDate = BL_ReportEngine.Comp_BooksFrom
-            For i As Integer = 0 To 11
+            For i = 0 To 11
                 ' Example: books from 1 April give 4,5,...,12,1,2,3, so Qtr1 is April to June and
                 ' Qtr4 is January to March. Only the month is kept. DateAdd clamps the day, so 31
                 ' Jan plus one month is the last day of February, and a month-end start still

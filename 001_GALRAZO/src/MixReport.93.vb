@@ -7,6 +7,7 @@ Partial Public Class MixReport
     ''' box is ticked while a report is already loaded, the call cancels instead.
     ''' </summary>
     Public Sub loadPurchaseItemWiseColumnar1(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ExecuteQuery As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
         Dim mbApp As GALRAZO.MasterService = AppGlobals.MasterData
         Dim ReportCounter As Long
 

@@ -1,6 +1,9 @@
 Partial Public Class MixReport
 
     Public Sub loadPurchaseItemWiseColumnarforCATEGORY(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ExecuteQuery As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+        Dim MasterService As GALRAZO.MasterService = AppGlobals.MasterData
+        Dim g As Integer
         Dim tmp_Progress As Long
         ' When a refresh is requested and a report is already loaded, the list is kept as it is.
         ' ReportReload is passed ByRef and set True below, so later refresh calls keep skipping
@@ -317,6 +320,7 @@ Partial Public Class MixReport
     End Sub
 
     Public Sub loadUserList1(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ExecuteQuery As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
         Dim tmp_Progress As Long
 
         If RefreshReport.Checked = True And ReportReload = True Then

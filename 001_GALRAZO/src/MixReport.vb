@@ -1406,12 +1406,12 @@ Partial Public Class MixReport
         If GSTIN = "" Then Return "GSTIN not entered"
         If Len(GSTIN) <> 15 Then Return "GSTIN must have 15 characters"
         If Not GSTIN Like "##[A-Z][A-Z][A-Z][A-Z][A-Z]####[A-Z][0-9A-Z]Z[0-9A-Z]" Then Return "GSTIN is not in the PAN based format"
-        If Val(Left(GSTIN, 2)) <> StateCode Then Return "State code " & Left(GSTIN, 2) & " does not match the state " & StateName
+        If Val(GSTIN.Substring(0, 2)) <> StateCode Then Return "State code " & GSTIN.Substring(0, 2) & " does not match the state " & StateName
         For Index = 1 To 14
             Product = (InStr(CodeChars, Mid(GSTIN, Index, 1)) - 1) * IIf(Index Mod 2 = 0, 2, 1)
             Sum = Sum + Product \ 36 + Product Mod 36
         Next
-        If Mid(CodeChars, (36 - Sum Mod 36) Mod 36 + 1, 1) <> Right(GSTIN, 1) Then Return "Check character of GSTIN is wrong"
+        If Mid(CodeChars, (36 - Sum Mod 36) Mod 36 + 1, 1) <> GSTIN.Substring(14, 1) Then Return "Check character of GSTIN is wrong"
         Return ""
     End Function
     ''' <summary>

@@ -6,6 +6,7 @@ Partial Public Class MixReport3
                             ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, _
                             ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, _
                             ByRef SelectedMaster As String(), ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim g As New ReportServices, h As New FigureFormat, i As New ReportSteps, f As New SqlDates
         ' A second call while a load is marked active (ReportReload) with RefreshReport checked
         ' only raises the abort flags and returns. The list and labels are left as they are, and
         ' the running loop stops at its next reportAbort check.

@@ -10,6 +10,8 @@ Partial Public Class MixReport3
     ''' start date.
     ''' </summary>
     Public Sub loadQueryOnBarCodeforMIS(ByRef LableHading As Windows.Forms.Label, ByRef PrgressBar As Windows.Forms.ProgressBar, ByRef MastList As Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Windows.Forms.Label, ByRef Lbl_Header3 As Windows.Forms.Label, ByRef Lbl_Header4 As Windows.Forms.Label, ByRef Lbl_Header5 As Windows.Forms.Label, ByRef Lbl_Footer1 As Windows.Forms.Label, ByRef Lbl_Footer2 As Windows.Forms.Label, ByRef Lbl_Footer3 As Windows.Forms.Label, ByRef Lbl_Footer4 As Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim RowCounter As Integer
+        Dim VchTypeFilter As String
         ' With the box checked and ReportReload already True, the call acts as a stop. It raises
         ' the abort flag checked in the row loop and hides the progress bar, leaving the list as
         ' it is.

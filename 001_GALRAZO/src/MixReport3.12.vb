@@ -11,6 +11,9 @@ Partial Public Class MixReport3
     ''' 8) and the unit mode (9).
     ''' </summary>
     Public Sub loadLotNoWiseReportDetail(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ClauseDtl As String
+        Dim cnt As Integer
+        Const Mydate As String = CompanyDateTypeAD
         ' When Refresh is checked and a load has already run, this call only stops the report by
         ' raising the abort flag and hiding the bar. It does not reload.
         If RefreshReport.Checked = True And ReportReload = True Then

@@ -5,6 +5,7 @@ Partial Public Class MixReport3
 
 
     Public Sub loadPurcQuotationsItemParaWiseDet(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim ibrecor As Integer
 
         ' With the checkbox ticked and a load already done, this call only stops the report: it
         ' raises the abort flag and hides the bar without loading.
@@ -63,7 +64,7 @@ Partial Public Class MixReport3
                 End If
                 ' AltQtyDecimal and SubUnitDecimal equal to -1 turn the alternate and sub unit
                 ' groups on. The loop tests the same flags so that headers and cells stay aligned.
-                If CompanySettings.AltQtyDecimal = -1 Then
+                If InventorySettings.AltQtyDecimal = -1 Then
                     MastList.Columns.Add("Alt Unit", 70, HorizontalAlignment.Left)
                     MastList.Columns.Add("Alt Qty", 80, HorizontalAlignment.Right)
                     MastList.Columns.Add("Alt Adj. Qty", 80, HorizontalAlignment.Right)
@@ -72,7 +73,7 @@ Partial Public Class MixReport3
                         MastList.Columns.Add("Price", 80, HorizontalAlignment.Right)
                     End If
                 End If
-                If CompanySettings.SubUnitDecimal = -1 Then
+                If InventorySettings.SubUnitDecimal = -1 Then
                     MastList.Columns.Add("Sub Unit", 70, HorizontalAlignment.Left)
                     MastList.Columns.Add("Sub Qty", 80, HorizontalAlignment.Right)
                     MastList.Columns.Add("Sub Adj. Qty", 80, HorizontalAlignment.Right)
@@ -104,7 +105,7 @@ Partial Public Class MixReport3
 
             ' The header shows the bin name only when bins are enabled; the parameter names are
             ' resolved from the codes in filters 12 to 16.
-            If CompanySettings.EnableBin = True Then
+            If InventorySettings.EnableBin = True Then
                 Lbl_Header3.Text = "Bin Name : " & ReportFilters.Item(11) & ", Para1:" & objMasterService.MasterParameterCode2Name(ReportFilters.Item(12)) & ", Para2:" & objMasterService.MasterParameterCode2Name(ReportFilters.Item(13)) & ", Para3:" & objMasterService.MasterParameterCode2Name(ReportFilters.Item(14)) & ", Para4:" & objMasterService.MasterParameterCode2Name(ReportFilters.Item(15)) & ", Para5:" & objMasterService.MasterParameterCode2Name(ReportFilters.Item(16)) & ""
             Else
                 Lbl_Header3.Text = "Para1:" + objMasterService.MasterParameterCode2Name(ReportFilters.Item(12)) + ", Para2:" + objMasterService.MasterParameterCode2Name(ReportFilters.Item(13)) + ", Para3:" + objMasterService.MasterParameterCode2Name(ReportFilters.Item(14)) + ", Para4:" + objMasterService.MasterParameterCode2Name(ReportFilters.Item(15)) + ", Para5:" + objMasterService.MasterParameterCode2Name(ReportFilters.Item(16)) + ""
@@ -453,7 +454,7 @@ Partial Public Class MixReport3
                             cnt = cnt + 1
                         End If
 
-                        If CompanySettings.AltQtyDecimal = -1 Then
+                        If InventorySettings.AltQtyDecimal = -1 Then
 
                             arr(cnt) = rsdis.Fields("aunit").Value
                             cnt = cnt + 1
@@ -478,7 +479,7 @@ Partial Public Class MixReport3
 
                         End If
 
-                        If CompanySettings.SubUnitDecimal = -1 Then
+                        If InventorySettings.SubUnitDecimal = -1 Then
                             arr(cnt) = rsdis.Fields("sunit").Value
                             cnt = cnt + 1
 
@@ -663,7 +664,7 @@ Partial Public Class MixReport3
 
                         End If
 
-                        If CompanySettings.AltQtyDecimal = -1 Then
+                        If InventorySettings.AltQtyDecimal = -1 Then
 
                             arr(cnt) = rsdis.Fields("aunit").Value
                             cnt = cnt + 1
@@ -726,7 +727,7 @@ Partial Public Class MixReport3
                         End If
 
 
-                        If CompanySettings.SubUnitDecimal = -1 Then
+                        If InventorySettings.SubUnitDecimal = -1 Then
 
                             arr(cnt) = rsdis.Fields("sunit").Value
                             cnt = cnt + 1

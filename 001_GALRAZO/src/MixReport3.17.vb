@@ -7,6 +7,7 @@ Partial Public Class MixReport3
     ''' machine, 11 bin, 12 to 16 Para1 to Para5.
     ''' </summary>
     Sub loadPurcQuotationItemParaWiseOpenDet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpcnt As Integer
         ' ReportReload is set True on every run that gets past this check. With RefreshReport
         ' checked, later calls therefore return here until the caller clears ReportReload.
         If RefreshReport.Checked And ReportReload Then

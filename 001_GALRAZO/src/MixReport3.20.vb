@@ -9,6 +9,7 @@ Partial Public Class MixReport3
     ''' column index.
     ''' </summary>
     Sub loadSaleQuotationPartyWiseOpenDet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tRec As Integer
         Dim ItmStr(40) As String
         Dim lv As ListViewItem
         Dim Rsrpt As ADODB.Recordset

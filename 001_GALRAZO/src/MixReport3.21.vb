@@ -7,6 +7,7 @@ Partial Public Class MixReport3
     ''' flag, 8 refcode, 9 rectype, 10 MC, 11 bin, 12 to 16 parameters.
     ''' </summary>
     Sub loadSaleQuotationsItemParaWiseDet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportRowCounter As Integer
         Dim title As Long
         Dim tmpPartyCode As Long
         ' A second call with RefreshReport checked returns at once. The list is left as it is and

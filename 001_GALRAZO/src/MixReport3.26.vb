@@ -23,6 +23,7 @@ Partial Public Class MixReport3
                                     ByRef SelectedMaster() As String,
                                     ByRef RefreshReport As CheckBox,
                                     ByRef ReportReload As Boolean)
+        Dim ReportRowIndex As Integer
 
 
         Dim Throw_Display() As String

@@ -10,6 +10,7 @@ Partial Public Class MixReport3
                                          ByRef Lbl_Footer2 As Label, _
                                          ByRef Lbl_Footer3 As Label, _
                                          ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmp As Integer
 
         If RefreshReport.Checked And ReportReload = True Then
             tmpentercnt = True

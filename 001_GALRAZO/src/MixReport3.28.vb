@@ -4,6 +4,7 @@ Imports System.Windows.Forms.ListViewItem
 Partial Public Class MixReport3
 
     Sub LordLrNoWiseStock(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim SrNo As Integer
         ' When Refresh is ticked and the report is already loaded, the list is not rebuilt. The
         ' flags are reset the same way as at the end.
         If RefreshReport.Checked And (ReportReload = True) Then

@@ -11,6 +11,7 @@ Partial Public Class MixReport3
     ''' (All, Main, Alternate or Sub), 14 batch codes on Y. ReportReload is changed for the caller.
     ''' </summary>
     Public Sub loadMRPWiseStockLedger(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim StkLedgerFilter As String
         ' After the loop, these hold the last ledger row's balances, units and MRP. The X variants
         ' hold the second query's values, which are used when the ledger has no rows.
         Dim ItemOP As Double, ItemCL As Double

@@ -30,6 +30,7 @@ Partial Public Class MixReport3
 
 
     Public Sub LoadQuickSearchAccMaster(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim rec As Integer
 
         ' With Refresh checked and a report already loaded, the list is left as it is. The abort
         ' flag and hidden bar still signal that loading is finished.
@@ -145,29 +146,29 @@ Partial Public Class MixReport3
                 ' shows "250" under Opening Bal. Dr. and adds 250 to footer 2.
                 If opamt < 0 Then
                     ' Amounts use the company currency decimal places.
-                    tmpval(2) = Format(opamt * -1, CompSettings.CurrencyDecimalPlace)
+                    tmpval(2) = Format(opamt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     ' The footer totals are kept as formatted strings and parsed back with CDbl
                     ' for each row, with a blank entry counted as 0. This method never resets
                     ' them, so the caller must clear them before a load or the totals carry over.
                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                    Throw_Total_Footer(2) = Format((CDbl(Throw_Total_Footer(2)) + (opamt * -1)), CompSettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(2) = Format((CDbl(Throw_Total_Footer(2)) + (opamt * -1)), DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
                 If opamt > 0 Then
-                    tmpval(3) = Format(opamt, CompSettings.CurrencyDecimalPlace)
+                    tmpval(3) = Format(opamt, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                    Throw_Total_Footer(3) = Format((CDbl(Throw_Total_Footer(3)) + opamt), CompSettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(3) = Format((CDbl(Throw_Total_Footer(3)) + opamt), DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
 
                 If balamt < 0 Then
-                    tmpval(4) = Format(balamt * -1, CompSettings.CurrencyDecimalPlace)
+                    tmpval(4) = Format(balamt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                    Throw_Total_Footer(4) = Format((CDbl(Throw_Total_Footer(4)) + (balamt * -1)), CompSettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(4) = Format((CDbl(Throw_Total_Footer(4)) + (balamt * -1)), DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
 
                 If balamt > 0 Then
-                    tmpval(5) = Format(balamt, CompSettings.CurrencyDecimalPlace)
+                    tmpval(5) = Format(balamt, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
-                    Throw_Total_Footer(5) = Format((CDbl(Throw_Total_Footer(5)) + (balamt)), CompSettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(5) = Format((CDbl(Throw_Total_Footer(5)) + (balamt)), DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
 
                 item = New ListViewItem(tmpval)
@@ -189,6 +190,7 @@ Partial Public Class MixReport3
     End Sub
 
     Public Sub LoadQuickSearchItemMaster(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim rec As Integer
 
         If RefreshReport.Checked And ReportReload Then
             tmpentercnt = True
@@ -276,23 +278,23 @@ Partial Public Class MixReport3
                 ' 10.
                 If opqty < 0 Then
                     ' Quantities are formatted with the currency decimal places as well.
-                    tmpval(1) = Format(opqty * -1, CompSettings.CurrencyDecimalPlace)
+                    tmpval(1) = Format(opqty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                    Throw_Total_Footer(1) = Format((CDbl(Throw_Total_Footer(1)) + (opqty * -1)), CompSettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(1) = Format((CDbl(Throw_Total_Footer(1)) + (opqty * -1)), DefaultInfoSettings.CurrencyDecimalPlace)
                 Else
-                    tmpval(1) = Format(opqty, CompSettings.CurrencyDecimalPlace)
+                    tmpval(1) = Format(opqty, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                    Throw_Total_Footer(1) = Format((CDbl(Throw_Total_Footer(1)) + (opqty)), CompSettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(1) = Format((CDbl(Throw_Total_Footer(1)) + (opqty)), DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
 
                 If balqty < 0 Then
-                    tmpval(2) = Format(balqty * -1, CompSettings.CurrencyDecimalPlace)
+                    tmpval(2) = Format(balqty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                    Throw_Total_Footer(2) = Format((CDbl(Throw_Total_Footer(2)) + (balqty * -1)), CompSettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(2) = Format((CDbl(Throw_Total_Footer(2)) + (balqty * -1)), DefaultInfoSettings.CurrencyDecimalPlace)
                 Else
-                    tmpval(2) = Format(balqty, CompSettings.CurrencyDecimalPlace)
+                    tmpval(2) = Format(balqty, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                    Throw_Total_Footer(2) = Format((CDbl(Throw_Total_Footer(2)) + (balqty)), CompSettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(2) = Format((CDbl(Throw_Total_Footer(2)) + (balqty)), DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
                 If IsDBNull(mastrs("units").Value) = False Then tmpval(3) = mastrs("units").Value
                 item = New ListViewItem(tmpval)
@@ -309,6 +311,7 @@ Partial Public Class MixReport3
     End Sub
 
     Public Sub LoadQuickSearchContactMaster(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim rec As Integer
 
         If RefreshReport.Checked And ReportReload Then
             tmpentercnt = True

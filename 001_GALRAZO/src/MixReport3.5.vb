@@ -12,6 +12,7 @@ Partial Public Class MixReport3
                             ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, _
                             ByRef SelectedMaster() As String, _
                             ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim slno As Integer
 
         ' A second call with RefreshReport ticked after a load does not reload. It only resets the
         ' flags and hides the progress bar.
@@ -130,6 +131,8 @@ Partial Public Class MixReport3
                                   ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, _
                                   ByRef SelectedMaster() As String, _
                                   ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim slno As Integer
+        Dim WhereClause As String
 
         If RefreshReport.Checked = True And ReportReload = True Then
             udtEntryGr1.tmpentercnt = True

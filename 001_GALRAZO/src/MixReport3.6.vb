@@ -8,6 +8,9 @@ Partial Public Class MixReport3
     ''' flag.
     ''' </summary>
     Public Sub loadItemVsParameter(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim regcnt As Integer
+        Dim bvchtype3 As String
+        Dim udtParameterReportConfig As ConfigurationInfo.udtInvParameterSetting
         ' When the refresh box is checked, a second call after a completed load returns without
         ' rebuilding. Otherwise ReportReload is set so the next such call stops here.
         If RefreshReport.Checked = True And ReportReload = True Then

@@ -4,6 +4,8 @@ Imports ADODB
 Partial Public Class MixReport3
     Inherits System.Windows.Forms.Form
     Public Sub loadClDetailed22(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpmixercnt As Integer
+        Dim gsqlMatchVchTypeInGodwnOS As String
         If RefreshReport.Checked = True And ReportReload = True Then
             gGlobalVars.tmpentercnt = True
             gGlobalVars.reportAbort = True

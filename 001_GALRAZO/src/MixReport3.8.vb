@@ -6,6 +6,7 @@ Partial Public Class MixReport3
     ''' name; 5 MC name; 6 as-on date; 7 split parameter number; 10 "Y" for amount columns.
     ''' </summary>
     Sub loadClAutoConfigured1(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim vouchertype As String
         ' A rebuild runs only when RefreshReport is unchecked or ReportReload is False. Otherwise
         ' the list is left as it is and only the finishing flags are set.
         If RefreshReport.Checked And ReportReload = True Then

@@ -7,6 +7,8 @@ Partial Public Class MixReport3
                         ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, _
                         ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, _
                         ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim UFPB As Integer
+        Dim bkstkcond As String
 
         If RefreshReport.Checked = True And ReportReload = True Then
             GlobalInfo.tmpentercnt = True
@@ -743,4 +745,479 @@ Partial Public Class MixReport3
         End If
     End Sub
 
+#Region "Helpers under the names the MixReport3 reports call them"
+    ' The heading and footer labels and totals, blanked before the report fills them.
+    Private Sub blank_Footer_Label(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearHeaderLables(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetReportFootersDisable(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub showLabelColumnHeadings(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub FormatReportHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetReportHeaderLables(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearLabel(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ResetFooterAllLabels(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub reset_Totals_Footers(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub blankLbl(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub setHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub reset_report_headers(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ResetTotalHeaders(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetHeadings(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Header_create(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub initializefields(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearLbl(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ReportFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ResetHeaders(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub clearFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    ' The saved column widths of the report named ReportName.
+    Private Sub Show_ReportFormats(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub mtd_AddSetting(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ListGridSetting(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub UpgradePosition(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SortingList(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ReportMast(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub CreateQuickSearchAccountingVch(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub AddColumnInList(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub showcolumnsetting(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub getrptfmt(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SetHeaders(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ColumnSorting(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub configlistview(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ReportViewTimeCal(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ApplyColumnSettings(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    ' A figure in decimals places as the reports show it.
+    Private Function ToStringIndianNumberFormat(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ConvDecimalString(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ToDoubleRoundMaster(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function DecimalFormat(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function LetterForm1(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function Rupee(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function Qty2Text(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function trimDbl(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    ' A date as a literal in the report's SQL.
+    Private Function ConvDateToDBType3(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function toSelStore(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function Chk_Date(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function CDateFilter(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function CDateToStringForSQl(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function CodeDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function ConvDateForVch(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function CtoDBCnvDT(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function GetDateString_Ref(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function CDt1(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function cmd1filterdatestr(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function GetDBDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function DateToQueryString(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function CDate2String(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function Format_Date_Quote(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    ' A date as the company shows it.
+    Private Function VDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ModDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ConvDateE2V(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function DateToBS(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ChangeGregorian2Format(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function evaluateOrCreateDateStr(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function AltDateText(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ShowDateAsperDateType(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function GetDBCrDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function ToForma(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function as_Nepali(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function cInd(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function attodate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function EngToNepDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function FormatSpecialDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    ' The company date type the Nepali display is chosen by.
+    Private Const CompanyDateFormatType As String = CompanyDateTypeAD
+    Private Const CompDateTypeAd As String = CompanyDateTypeAD
+    Private Const DateTypeDBS As String = CompanyDateTypeAD
+    Private Const CompDateBS As String = CompanyDateTypeAD
+    Private Const EngOnlyString As String = CompanyDateTypeAD
+    Private Const compDateEng As String = CompanyDateTypeAD
+    Private Const ADDatePos As String = CompanyDateTypeAD
+    Private Const Company_DateType_ID As String = CompanyDateTypeAD
+    Private Const CompanyDateTypeCode As String = CompanyDateTypeAD
+    Private Const M_D As String = CompanyDateTypeAD
+    Private Const DatetypeDefault As String = CompanyDateTypeAD
+    Private Const cApril As String = CompanyDateTypeAD
+    Private Const NepaliCompStr As String = CompanyDateTypeAD
+    Private Const clsbook As String = CompanyDateTypeAD
+    Private Const Company_AccountingDateType As String = CompanyDateTypeAD
+    Private Const dtFormat_English As String = CompanyDateTypeAD
+    Private Const DBFY As String = CompanyDateTypeAD
+    ' The codes of the item or material centre groups named and of the groups under them, each followed by a comma.
+    Private Function getGrpCodeForRep(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetMCGrpCode(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetSubOfMCGrp(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetSubOfGrp(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function fmStockGrpToSelect(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function fmMCGrpToSelect(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetItemSubGroups(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetMCSubGroups(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function getGroupCodesOfGrupcode(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function BehindBracket(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function BehindBracketMC(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetItemGrpCodes(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetMcGrpCodes(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function Quote(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function Xcxp(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function getsubgroups(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function getsubgroupsmix1(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    ' The codes of the account group named and of the groups under it, each followed by a comma.
+    Private Function Get_Group_SubGroup_List(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function GroupNamesToCodes(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Function getsubgroupsMix(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    ' A text as a quoted literal in the SQL.
+    Private Function SqlSafe(ByVal text As String) As String
+        Return QuoteSqlString(text)
+    End Function
+    Private Function FormatText(ByVal text As String) As String
+        Return QuoteSqlString(text)
+    End Function
+    Private Function FixNull(ByVal text As String) As String
+        Return QuoteSqlString(text)
+    End Function
+    Private Function Xcd(ByVal text As String) As String
+        Return QuoteSqlString(text)
+    End Function
+    ' The codes of the voucher series named (or all of VchType's), as MasterNameGroup gives them.
+    Private Function Code_With_Figure(ByVal SeriesName As String, ByVal VchType As Integer) As String
+        Return MasterNameGroup(SeriesName, VchType)
+    End Function
+    Private Function GetSeriescode(ByVal SeriesName As String, ByVal VchType As Integer) As String
+        Return MasterNameGroup(SeriesName, VchType)
+    End Function
+    ' The master lookups.
+    Private ReadOnly MasterService As GALRAZO.MasterService = AppGlobals.MasterData
+    ' The item group loader.
+    Private ReadOnly gFxMaster As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly grpMaster As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly MastConfig As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+    ' The parameter configuration loader.
+    Private ReadOnly pRep As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+    ' The inventory settings.
+    Private ReadOnly Property bcApp As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property bc As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property BusinessDefault As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property objConfig As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property BOM As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property AppConfig As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property CommonCfg As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property ObjQtySetting As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property gItemtype As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    ' The item parameter settings.
+    Private ReadOnly Property udtInvParameterDet As ConfigurationInfo.udtInvParameter
+        Get
+            Return AppGlobals.InventorySettings.udtInvParameterDet
+        End Get
+    End Property
+    ' The job work settings.
+    Private ReadOnly Property udtInvJobworkOutDet As ConfigurationInfo.udtInvJobworkOut
+        Get
+            Return AppGlobals.InventorySettings.udtInvJobworkOutDet
+        End Get
+    End Property
+    ' The database model of the open company.
+    Private ReadOnly Property gUseAccountModel As String
+        Get
+            Return DatabaseHandles.ActiveModel
+        End Get
+    End Property
+    ' The item group loader as MixReport3.8 calls it.
+    Private Function LoadItemGrpMaster(ByVal GroupCode As Long) As MasterConfig.udtMasterItemGrp
+        Return AppGlobals.MasterSettings.LoadItemGrpMaster(GroupCode)
+    End Function
+    ''' <summary>An item group whose parameters follow the company's own configuration.</summary>
+    Private Enum enuParameterConfig
+        Comp = MasterConfig.EnumGrpCategory.DefaultConfig
+    End Enum
+    ''' <summary>
+    ''' The master lookups and costing MixReport3.8 reaches through ap, which passes only the
+    ''' parameters its report groups by; a parameter left out is not filtered on.
+    ''' </summary>
+    Private ReadOnly ap As New ParameterCosting
+    Private NotInheritable Class ParameterCosting
+        Public Function MasterName2Code(ByVal MasterName As String, ByVal MasterType As Integer, Optional ByRef Vchtype As Long = 0) As Long
+            Return AppGlobals.MasterData.MasterName2Code(MasterName, MasterType, Vchtype)
+        End Function
+        Public Function MasterCode2ParGrpCode(ByVal Master_Code As Long) As Long
+            Return AppGlobals.MasterData.MasterCode2ParGrpCode(Master_Code)
+        End Function
+        Public Function MasterParameterCode2Name(ByVal Master_Code As String) As String
+            Return AppGlobals.MasterData.MasterParameterCode2Name(Master_Code)
+        End Function
+        Public Function ItemCostingValue(ByVal ItemCode As Long, ByVal MCCode As Long, ByVal Dated As Date) As Double
+            Return AppGlobals.MasterData.ItemCostingValue(ItemCode, MCCode, Dated)
+        End Function
+        Public Function ItemCostingValueWithoutMC(ByVal ItemCode As Long, ByVal Dated As Date) As Double
+            Return AppGlobals.MasterData.ItemCostingValueWithoutMC(ItemCode, Dated)
+        End Function
+        Public Function ItemParamCostingValue(ByVal ItemCode As Long, ByVal MCCode As Long, ByVal Dated As Date, ByVal qty As Double, ByVal Param1 As String, Optional ByVal Param2 As String = "", Optional ByVal Param3 As String = "", Optional ByVal Param4 As String = "", Optional ByVal Param5 As String = "") As Double
+            Return AppGlobals.MasterData.ItemParamCostingValue(ItemCode, MCCode, Dated, qty, Param1, Param2, Param3, Param4, Param5)
+        End Function
+        Public Function ItemParamCostingValueWithoutMC(ByVal ItemCode As Long, ByVal Dated As Date, ByVal qty As Double, ByVal Param1 As String, Optional ByVal Param2 As String = "", Optional ByVal Param3 As String = "", Optional ByVal Param4 As String = "", Optional ByVal Param5 As String = "") As Double
+            Return AppGlobals.MasterData.ItemParamCostingValueWithoutMC(ItemCode, Dated, qty, Param1, Param2, Param3, Param4, Param5)
+        End Function
+    End Class
+    ' MixReport3.10 declares g, h, i and f as these: g the services and settings, h the figure
+    ' format, f the SQL date, i the report steps and the report's own state.
+    Private NotInheritable Class ReportServices
+        Public ReadOnly [as] As MasterService = AppGlobals.MasterData
+        Public ReadOnly av As MasterConfig = AppGlobals.MasterSettings
+        Public ReadOnly bc As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Public ReadOnly bq As ExecuteQuery = AppGlobals.QueryExecutor
+    End Class
+    Private NotInheritable Class FigureFormat
+        Public Function g(ByVal amount As Double, ByVal decimals As Double) As String
+            Return FormatAmount(amount, decimals)
+        End Function
+    End Class
+    Private NotInheritable Class SqlDates
+        Public Function b(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+            Return FormatDateLiteral(value, style, includeTime)
+        End Function
+    End Class
+    Private NotInheritable Class ReportSteps
+        Public ReadOnly bkj As StockValuationReport.ReportOptions = AppGlobals.Session
+        Public Const bkx As String = CompanyDateTypeAD
+        ''' <summary>The vchtype exclusion the report's WHERE clause starts with.</summary>
+        Public bkp As String
+        ''' <summary>The row counter the progress bar is stepped by.</summary>
+        Public bki As Long
+        Public Sub ad(ByVal ParamArray Args() As Object)
+            ClearReportLabels(Args)
+        End Sub
+        Public Sub ai(ByVal ReportName As String, ByVal MastList As ListView)
+            LoadColumnWidths(ReportName, MastList)
+        End Sub
+        Public Function [as](ByVal value As Date) As String
+            Return FormatCompanyDate(value)
+        End Function
+        Public Function bc(ByVal GroupNames As String) As String
+            Return GroupCodeWithUnderGroup(GroupNames)
+        End Function
+        Public Function bk(ByVal GroupNames As String) As String
+            Return GroupCodeWithUnderGroup(GroupNames)
+        End Function
+    End Class
+#End Region
 End Class

@@ -1513,7 +1513,7 @@ EndLn:
         Return getMonth(Month)
     End Function
     Private Function GetQuarterMonths(ByVal Quarter As Object) As String
-        Dim FirstMonth As Integer = getMonth(Left(Trim(CStr(Quarter)), 3))
+        Dim FirstMonth As Integer = getMonth(Strings.Left(Trim(CStr(Quarter)), 3))
         Return FirstMonth & "," & ((FirstMonth Mod 12) + 1) & "," & (((FirstMonth + 1) Mod 12) + 1)
     End Function
     Private Function Get_MonthNumbers(ByVal Quarter As Object) As String
@@ -1589,13 +1589,6 @@ EndLn:
             Return FormatDateLiteral(value, style, includeTime)
         End Function
     End Class
-    ''' <summary>
-    ''' DateFormat.GeneralDate as Microsoft.VisualBasic.DateFormat has it, which SqlFormatter.DateFormat
-    ''' would hide here.
-    ''' </summary>
-    Private NotInheritable Class DateFormat
-        Public Const GeneralDate As Integer = Microsoft.VisualBasic.DateFormat.GeneralDate
-    End Class
     Private NotInheritable Class DateType
         Public Const BS As String = CompanyDateTypeAD
     End Class
@@ -1630,6 +1623,7 @@ EndLn:
     End Enum
     Private Enum GroupType
         ParameterGroup = MasterConfig.eMasterType.ItemGroup
+        MachineGroup = MasterConfig.eMasterType.Material_Center
         Item = MasterConfig.eMasterType.Item
         Category = MasterConfig.eMasterType.Category
     End Enum
@@ -1637,6 +1631,91 @@ EndLn:
     Private Enum ParameterConfigurationType
         Itemwise = MasterConfig.EnumGrpCategory.DefaultConfig
     End Enum
+#End Region
+
+#Region "The one-letter names MixReport.115 and MixReport.166 reach their helpers by"
+    ' Each of those reports declares g, h, i and f as one of these: g (and e) the services,
+    ' settings and database model, h the figure format, f the SQL date, i the report steps and
+    ' the report's own state.
+    Private NotInheritable Class ReportServices
+        Public ReadOnly ar As ConfigurationInfo = AppGlobals.Configuration
+        Public ReadOnly [as] As MasterService = AppGlobals.MasterData
+        Public ReadOnly av As MasterConfig = AppGlobals.MasterSettings
+        Public ReadOnly ax As ConfigurationInfo.udtAccountConfiguration = AppGlobals.AccountSettings
+        Public ReadOnly ay As ConfigurationInfo.udtDefaultInfoConfiguration = AppGlobals.DefaultInfoSettings
+        Public ReadOnly bc As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Public ReadOnly bq As ExecuteQuery = AppGlobals.QueryExecutor
+        Public ReadOnly br As ExecuteQuery = AppGlobals.QueryExecutor
+        Public ReadOnly ag As String = DatabaseHandles.ActiveModel
+    End Class
+    Private NotInheritable Class FigureFormat
+        Public Function g(ByVal amount As Double, ByVal decimals As Double) As String
+            Return FormatAmount(amount, decimals)
+        End Function
+    End Class
+    Private NotInheritable Class SqlDates
+        Public Function b(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+            Return FormatDateLiteral(value, style, includeTime)
+        End Function
+    End Class
+    Private NotInheritable Class ReportSteps
+        Public ReadOnly bkj As StockValuationReport.ReportOptions = AppGlobals.Session
+        Public Const bkx As String = CompanyDateTypeAD
+        ''' <summary>The row counter the progress bar is stepped by.</summary>
+        Public bki As Long
+        ''' <summary>The parameter configuration of the report's item group.</summary>
+        Public bkl As ConfigurationInfo.udtInvParameterSetting
+        Public Sub ad(ByVal ParamArray Args() As Object)
+            ClearReportLabels(Args)
+        End Sub
+        Public Sub ai(ByVal ReportName As String, ByVal MastList As ListView)
+            LoadColumnWidths(ReportName, MastList)
+        End Sub
+        Public Sub d(ByVal MastList As ListView)
+            ApplyListViewStyle(MastList)
+        End Sub
+        Public Sub av(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+            FillListValues(MastList, Cells)
+        End Sub
+        Public Function ax(ByVal MastList As ListView, ByVal Totals() As String) As String()
+            Return ShowListTotal(MastList, Totals)
+        End Function
+        Public Function [as](ByVal value As Date) As String
+            Return FormatCompanyDate(value)
+        End Function
+        Public Function aj(ByVal GroupCode As Long) As String
+            Return GetSubGroupCodes(GroupCode)
+        End Function
+        Public Function bc(ByVal GroupNames As String) As String
+            Return GroupCodeWithUnderGroup(GroupNames)
+        End Function
+        Public Function bk(ByVal GroupNames As String) As String
+            Return GroupCodeWithUnderGroup(GroupNames)
+        End Function
+        Public Function e(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
+            Return GetBranchSeriesCodes(BranchName, IsGroup)
+        End Function
+        ''' <summary>The first day of the financial year the company is open in, as dd-MM-yyyy.</summary>
+        Public Function j() As String
+            Return Format(AppGlobals.Comp_FYBegin_Roman, "dd-MM-yyyy")
+        End Function
+    End Class
+    ''' <summary>
+    ''' The account groups of the balance sheet the ledger counts opening balances for, by their
+    ''' fixed codes (the codes MixReport.172 lists in the same order).
+    ''' </summary>
+    Private NotInheritable Class TB_Enum
+        Public Enum BS
+            Fixet_Assets = 122
+            Intangible_Assets = 123
+            LivestockExcludedFromCurAsset = 124
+            Long_Term_Investment = 126
+            Long_Term_Loans_And_Advances = 125
+            Non_Current_Assets_EX_Items = 127
+            Share_Capital = 115
+            BalanceOfProfit = 108
+        End Enum
+    End Class
 #End Region
 
 End Class

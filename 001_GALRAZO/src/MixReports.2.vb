@@ -17,6 +17,7 @@ Partial Public Class MixReport
     ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, _
     ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, _
     ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpcntrecdNO As Integer
 
         ' The short path needs both conditions; an unticked box or a first call with ReportReload
         ' False always rebuilds. The block after End If still runs in either path.
@@ -72,7 +73,7 @@ Partial Public Class MixReport
                     ' Each enabled setting adds its own Main group. With AltUnit and SubUnit both
                     ' on, the Main columns appear twice, and the row loop writes the main group in
                     ' both blocks to match.
-                    If CompanySettings.AltUnit = True Then
+                    If InventorySettings.AltUnit = True Then
                         MastList.Columns.Add("Main Unit", 80, HorizontalAlignment.Left)
                         MastList.Columns.Add("Generated Qty", 100, HorizontalAlignment.Right)
                         MastList.Columns.Add("Consumed Qty", 100, HorizontalAlignment.Right)
@@ -84,7 +85,7 @@ Partial Public Class MixReport
                         MastList.Columns.Add("Adj. Qty", 100, HorizontalAlignment.Right)
                         MastList.Columns.Add("Pending Qty", 100, HorizontalAlignment.Right)
                     End If
-                    If CompanySettings.SubUnit = True Then
+                    If InventorySettings.SubUnit = True Then
                         MastList.Columns.Add("Main Unit", 80, HorizontalAlignment.Left)
                         MastList.Columns.Add("Generated Qty", 100, HorizontalAlignment.Right)
                         MastList.Columns.Add("Consumed Qty", 100, HorizontalAlignment.Right)
@@ -185,7 +186,7 @@ Partial Public Class MixReport
 
                     ' Alternate sums are included only when the company has alternate units on,
                     ' matching the header test above.
-                    If CompanySettings.AltUnit = True Then
+                    If InventorySettings.AltUnit = True Then
 
                         ' These are the same main and alternate sums as in All mode. The text is
                         ' repeated in every branch and every part, so a change to one sum must be
@@ -205,7 +206,7 @@ Partial Public Class MixReport
                     End If
                     ' Sub-unit sums are included only when the company has sub units on, matching
                     ' the header test above.
-                    If CompanySettings.SubUnit = True Then
+                    If InventorySettings.SubUnit = True Then
 
                         TmpCmd1 = TmpCmd1 & " (select sum(mainqty) from vchitemref as ip where ip.vchtype=0 and ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & tmpdatestr1 & " and ip.v6=1)as mopqty,"
                         TmpCmd1 = TmpCmd1 & " (select sum(mainqty) from vchitemref as ip where ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5 and ip.vchtype<>0   and ip.method=1" & tmpdatestr1 & " and ip.v6=1) as mqty1,"
@@ -301,7 +302,7 @@ Partial Public Class MixReport
             Else
                 If ReportFilters(5) = "Both" Then
 
-                    If CompanySettings.AltUnit = True Then
+                    If InventorySettings.AltUnit = True Then
                         TmpCmd1 = TmpCmd1 & " (select sum(mainqty) from vchitemref as ip where ip.vchtype=0 and ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & tmpdatestr1 & " and ip.v6=2)as mopqty,"
                         TmpCmd1 = TmpCmd1 & " (select sum(mainqty) from vchitemref as ip where ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5 and ip.vchtype<>0   and ip.method=1" & tmpdatestr1 & " and ip.v6=2) as mqty1,"
 
@@ -314,7 +315,7 @@ Partial Public Class MixReport
                         TmpCmd1 = TmpCmd1 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as aunit "
 
                     End If
-                    If CompanySettings.SubUnit = True Then
+                    If InventorySettings.SubUnit = True Then
                         TmpCmd1 = TmpCmd1 & " (select sum(mainqty) from vchitemref as ip where ip.vchtype=0 and ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & tmpdatestr1 & " and ip.v6=2)as mopqty,"
                         TmpCmd1 = TmpCmd1 & " (select sum(mainqty) from vchitemref as ip where ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5 and ip.vchtype<>0   and ip.method=1" & tmpdatestr1 & " and ip.v6=2) as mqty1,"
 
@@ -394,7 +395,7 @@ Partial Public Class MixReport
             Else
                 If ReportFilters(5) = "Both" Then
 
-                    If CompanySettings.AltUnit = True Then
+                    If InventorySettings.AltUnit = True Then
                         TmpCmd1 = TmpCmd1 & " 0 as mopqty,0 as mqty1,"
                         TmpCmd1 = TmpCmd1 & " (select sum(mainqty) from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5 and ip.vchtype<>0   and ip.method=2 " & tmpdatestr1 & " and ip.v6=1)as recmqty1,"
                         TmpCmd1 = TmpCmd1 & " (select sum(mainqty) from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & tmpdatestr1 & " and ip.v6=1) as mclqty,"
@@ -406,7 +407,7 @@ Partial Public Class MixReport
                         TmpCmd1 = TmpCmd1 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as aunit "
 
                     End If
-                    If CompanySettings.SubUnit = True Then
+                    If InventorySettings.SubUnit = True Then
                         TmpCmd1 = TmpCmd1 & " 0 as mopqty,0 as mqty1,"
                         TmpCmd1 = TmpCmd1 & " (select sum(mainqty) from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5 and ip.vchtype<>0   and ip.method=2 " & tmpdatestr1 & " and ip.v6=1)as recmqty1,"
                         TmpCmd1 = TmpCmd1 & " (select sum(mainqty) from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & tmpdatestr1 & " and ip.v6=1) as mclqty,"
@@ -475,7 +476,7 @@ Partial Public Class MixReport
             Else
                 If ReportFilters(5) = "Both" Then
 
-                    If CompanySettings.AltUnit = True Then
+                    If InventorySettings.AltUnit = True Then
                         TmpCmd1 = TmpCmd1 & " 0 as mopqty,0 as mqty1,"
                         TmpCmd1 = TmpCmd1 & " (select sum(mainqty) from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5 and ip.vchtype<>0   and ip.method=2 " & tmpdatestr1 & " and ip.v6=2)as recmqty1,"
                         TmpCmd1 = TmpCmd1 & " (select sum(mainqty) from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & tmpdatestr1 & " and ip.v6=2) as mclqty,"
@@ -487,7 +488,7 @@ Partial Public Class MixReport
                         TmpCmd1 = TmpCmd1 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as aunit "
 
                     End If
-                    If CompanySettings.SubUnit = True Then
+                    If InventorySettings.SubUnit = True Then
                         TmpCmd1 = TmpCmd1 & " 0 as mopqty,0 as mqty1,"
                         TmpCmd1 = TmpCmd1 & " (select sum(mainqty) from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5 and ip.vchtype<>0   and ip.method=2 " & tmpdatestr1 & " and ip.v6=2)as recmqty1,"
                         TmpCmd1 = TmpCmd1 & " (select sum(mainqty) from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & tmpdatestr1 & " and ip.v6=2) as mclqty,"
@@ -860,7 +861,7 @@ Partial Public Class MixReport
                     ' sub. The query, the headers and this loop all test the same two settings, so
                     ' they must change together.
                     If ReportFilters(5) = "Both" Then
-                        If CompanySettings.AltUnit = True Then
+                        If InventorySettings.AltUnit = True Then
                             If IsDBNull(rcdtmpstr.Fields("mqty1").Value) = False Then
                                 tmpMydata(ColCnt) = rcdtmpstr.Fields("munit").Value
                                 ColCnt = ColCnt + 1
@@ -985,7 +986,7 @@ Partial Public Class MixReport
                                 ColCnt = ColCnt + 1
                             End If
                         End If
-                        If CompanySettings.SubUnit = True Then
+                        If InventorySettings.SubUnit = True Then
                             ' This is the second main group for SubUnit. It is written again even
                             ' if the AltUnit block above already wrote one, to match the second
                             ' set of Main headers.

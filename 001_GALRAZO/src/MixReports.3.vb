@@ -1,10 +1,11 @@
 Partial Public Class MixReport
 
     Public Sub loadInternalChallanStatementProcessdet(ByRef LableHading As Windows.Forms.Label, ByRef PrgressBar As Windows.Forms.ProgressBar, ByRef MastList As Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Windows.Forms.Label, ByRef Lbl_Header3 As Windows.Forms.Label, ByRef Lbl_Header4 As Windows.Forms.Label, ByRef Lbl_Header5 As Windows.Forms.Label, ByRef Lbl_Footer1 As Windows.Forms.Label, ByRef Lbl_Footer2 As Windows.Forms.Label, ByRef Lbl_Footer3 As Windows.Forms.Label, ByRef Lbl_Footer4 As Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportCounter As Integer
 
         If (RefreshReport.Checked = True And ReportReload = True) Then
-            CompanyConfig.tmpentercnt = True
-            CompanyConfig.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -118,7 +119,7 @@ Partial Public Class MixReport
                         MastList.Columns.Add("Pending Qty", 100, HorizontalAlignment.Right)
                     End If
                     setListViewColumns("InternalChallanStatementProcessdet", MastList)
-                    If CompanyConfig.Comp_CompanyDateType = DisplayDateFormat Then
+                    If AppGlobals.Comp_CompanyDateType = DisplayDateFormat Then
                         Lbl_Header2.Text = "Date From : " & DisplayDate(ReportFilters(2)) & " To : " & DisplayDate(ReportFilters(3))
                     Else
                         Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
@@ -202,7 +203,7 @@ Partial Public Class MixReport
                     rs111 = Company.ExecuteQuery.RunSqlQueryReturn(sql_OM, 1)
                     ReportCounter = 1
                     While Not rs111.EOF
-                        If CompanyConfig.reportAbort = True Then GoTo ReportDone
+                        If AppGlobals.reportAbort = True Then GoTo ReportDone
                         PrgressBar.Value = (ReportCounter / rs111.RecordCount) * 100
 
                         ReportCounter = ReportCounter + 1
@@ -214,7 +215,7 @@ Partial Public Class MixReport
                         array1(35) = "" : array1(36) = "" : array1(37) = ""
 
                         k = 0
-                        If CompanyConfig.Comp_CompanyDateType = DisplayDateFormat Then
+                        If AppGlobals.Comp_CompanyDateType = DisplayDateFormat Then
                             array1(k) = DisplayDate(rs111.Fields("dated").Value)
                         Else
                             array1(k) = Format(rs111.Fields("dated").Value, "dd-MM-yyyy")
@@ -454,7 +455,7 @@ Partial Public Class MixReport
                             array1(28) = "" : array1(29) = "" : array1(30) = "" : array1(31) = "" : array1(32) = "" : array1(33) = "" : array1(34) = ""
                             array1(35) = "" : array1(36) = "" : array1(37) = ""
                             k = 0
-                            If CompanyConfig.Comp_CompanyDateType = DisplayDateFormat Then
+                            If AppGlobals.Comp_CompanyDateType = DisplayDateFormat Then
                                 array1(k) = DisplayDate(rs1.Fields("dated").Value)
                             Else
                                 array1(k) = Format(rs1.Fields("dated").Value, "dd-MM-yyyy")
@@ -794,7 +795,7 @@ Partial Public Class MixReport
                     MastList.Columns.Add("Pending Qty", 100, HorizontalAlignment.Right)
                 End If
                 setListViewColumns("InternalChallanStatementProcessdet", MastList)
-                If CompanyConfig.Comp_CompanyDateType = DisplayDateFormat Then
+                If AppGlobals.Comp_CompanyDateType = DisplayDateFormat Then
                     Lbl_Header2.Text = "Date From : " & DisplayDate(ReportFilters(2)) & " To : " & DisplayDate(ReportFilters(3))
                 Else
                     Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
@@ -870,7 +871,7 @@ Partial Public Class MixReport
                 rs111 = Company.ExecuteQuery.RunSqlQueryReturn(sql_OM, 1)
                 ReportCounter = 1
                 While Not rs111.EOF
-                    If CompanyConfig.reportAbort = True Then Exit While
+                    If AppGlobals.reportAbort = True Then Exit While
                     PrgressBar.Value = (ReportCounter / rs111.RecordCount) * 100
                     ReportCounter = ReportCounter + 1
                     array1(0) = "" : array1(1) = "" : array1(2) = "" : array1(3) = "" : array1(4) = "" : array1(5) = "" : array1(6) = ""
@@ -880,7 +881,7 @@ Partial Public Class MixReport
                     array1(28) = "" : array1(29) = "" : array1(30) = "" : array1(31) = "" : array1(32) = "" : array1(33) = "" : array1(34) = ""
                     array1(35) = "" : array1(36) = "" : array1(37) = ""
                     k = 0
-                    If CompanyConfig.Comp_CompanyDateType = DisplayDateFormat Then
+                    If AppGlobals.Comp_CompanyDateType = DisplayDateFormat Then
                         array1(k) = DisplayDate(rs111.Fields("dated").Value)
                     Else
                         array1(k) = Format(rs111.Fields("dated").Value, "dd-MM-yyyy")
@@ -1072,7 +1073,7 @@ Partial Public Class MixReport
                         array1(28) = "" : array1(29) = "" : array1(30) = "" : array1(31) = "" : array1(32) = "" : array1(33) = "" : array1(34) = ""
                         array1(35) = "" : array1(36) = "" : array1(37) = ""
                         k = 0
-                        If CompanyConfig.Comp_CompanyDateType = DisplayDateFormat Then
+                        If AppGlobals.Comp_CompanyDateType = DisplayDateFormat Then
                             array1(k) = DisplayDate(rs_item.Fields("dated").Value)
                         Else
                             array1(k) = Format(rs_item.Fields("dated").Value, "dd-MM-yyyy")
@@ -1336,8 +1337,8 @@ ReportDone:
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        CompanyConfig.tmpentercnt = True
-        CompanyConfig.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

@@ -9,11 +9,12 @@ Partial Public Class MixReport
     ''' the opening label.
     ''' </summary>
     Public Sub loadStockLedgerBinWiseItemOpen(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportRowIndex As Integer
         ' A second call with Refresh checked skips the rebuild and only runs the cleanup at 1000.
         ' Any other call sets ReportReload so the next checked call takes this path.
         If RefreshReport.Checked And ReportReload = True Then
-            CompanySettings.tmpentercnt = True
-            CompanySettings.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo 1000
@@ -91,7 +92,7 @@ Partial Public Class MixReport
         End If
 
         Lbl_Header3.Text = "Item Name : " & ReportFilters.Item(2)
-        If CompanySettings.Comp_CompanyDateType = AltDateType Then
+        If AppGlobals.Comp_CompanyDateType = AltDateType Then
             Lbl_Header4.Text = "Date From : " & FormatAltDate(CDate(ReportFilters.Item(0))) & " To : " & FormatAltDate(CDate(ReportFilters.Item(1)))
         Else
             Lbl_Header4.Text = "Date From : " & Format(CDate(ReportFilters.Item(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy")
@@ -110,7 +111,7 @@ Partial Public Class MixReport
         tmpSQL1 += " from MasterBinItem"
         ' The end date itself is included only when it equals the financial-year start. For any
         ' other end date the upper bound is exclusive.
-        If ReportFilters.Item(1) <> Format(CompanySettings.Comp_FYBegin, "dd-MM-yyyy") Then
+        If ReportFilters.Item(1) <> Format(AppGlobals.Comp_FYBegin, "dd-MM-yyyy") Then
             tmpSQL1 = tmpSQL1 & " where " & Cmd & " and vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))"
             tmpSQL1 = tmpSQL1 & " and dated >=" & FormatedDate(CDate(ReportFilters.Item(0)), 0, False) & "  and dated < " & FormatedDate(CDate(ReportFilters.Item(1)), 0, False) & ""
         Else
@@ -142,7 +143,7 @@ Partial Public Class MixReport
 
 
         While tmpRS1.EOF = False
-            If CompanySettings.reportAbort = True Then GoTo 1000
+            If AppGlobals.reportAbort = True Then GoTo 1000
             ' ReportRowIndex starts at 1, so with 4 rows the bar shows 25, 50, 75, 100.
             PrgressBar.Value = (ReportRowIndex / tmpRS1.RecordCount) * 100
             ReportRowIndex = ReportRowIndex + 1
@@ -185,7 +186,7 @@ Partial Public Class MixReport
                 RunningTotalAmt = Close_value
             End If
 
-            If CompanySettings.Comp_CompanyDateType = AltDateType Then
+            If AppGlobals.Comp_CompanyDateType = AltDateType Then
                 tmpitem(0) = FormatAltDate(CDate(tmpRS1.Fields("dated").Value))
             Else
                 tmpitem(0) = Trim(Format(tmpRS1.Fields("dated").Value, "dd-MM-yyyy"))
@@ -321,7 +322,7 @@ Partial Public Class MixReport
 
 1000:
         ' This cleanup is reached after a full run, after an abort and on a skipped refresh.
-        CompanySettings.tmpentercnt = True : CompanySettings.reportAbort = True : PrgressBar.Visible = False
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
 

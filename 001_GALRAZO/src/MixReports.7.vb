@@ -5,6 +5,8 @@ Partial Public Class MixReport
 
 
     Public Sub loadOutPutRCM(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const FinancialDate As String = CompanyDateTypeAD
+        Dim AAA As Integer
 
         ' A second call while a report is loading acts as a stop. It sets reportAbort so the
         ' running loop exits at its next row.

@@ -4,6 +4,8 @@ Imports System.IO.StringReader
 Imports System.Data.SQLite
 Partial Public Class MixReport
     Public Sub LoadBankAllEntries24(ByRef LableHading As Label, ByRef Lable19 As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportCounter As Integer
+        Dim BankReport As New AccRepModule
         Dim Srno As Integer
         Dim ConcatKey As Double
         If RefreshReport.Checked And ReportReload Then

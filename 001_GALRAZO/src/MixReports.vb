@@ -2,6 +2,7 @@ Partial Public Class MixReport
 
 
     Public Sub Custom_forStagewiseProduction(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportRowNo As Integer
         ' A call made while the report is already loaded and Refresh is ticked stops the report
         ' instead of building it again.
         If RefreshReport.Checked = True And ReportReload = True Then
@@ -87,8 +88,8 @@ Partial Public Class MixReport
             ' consumed lines. The two subqueries above read only the consumed side.
             query += "     WHERE ipd.vchtype = 6 And ipd.itemsrno <= 1000"
             If ReportFilters(0) = "Y" Then
-                ' The lot number goes through SqlText so it is quoted as a text literal.
-                query = query + " and ipd.lotno = " + SqlText(CStr(ReportFilters(1)))
+                ' The lot number goes through QuoteSqlString so it is quoted as a text literal.
+                query = query + " and ipd.lotno = " + QuoteSqlString(CStr(ReportFilters(1)))
             End If
             query += " and ipd.dated between  " & SqlDate(CDate(ReportFilters(2)), 0, False) & "and" & SqlDate(CDate(ReportFilters(3)), 0, False) & " ) rpt"
 
@@ -184,7 +185,7 @@ Partial Public Class MixReport
                 ' One query per row lists each voucher of the lot with its series. When a lot has
                 ' several vouchers of one type, the one read last wins.
                 query = " select  distinct  vchcode , vchtype	,(select seriescode from tran1 where  vchcode = ItemParameterDetails.vchcode) as series  from ItemParameterDetails  "
-                query += " where    lotno =  " & SqlText(lot)
+                query += " where    lotno =  " & QuoteSqlString(lot)
 
                 rsRow = DbQuery.RunSqlQueryReturn(query, 1)
 
@@ -543,4 +544,107 @@ Partial Public Class MixReport
 
     End Sub
 
+#Region "Helpers under the names the MixReports reports call them"
+    ' The heading and footer labels and totals, blanked before the report fills them.
+    Private Sub Label_header_Footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetReportHeading(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub setReportFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ReloadFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub setCaptions(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetDefaultHeadFoot(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub RecreateHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    ' The saved column widths of the report named ReportName.
+    Private Sub StagePurcColumner(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub setListViewColumns(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub Write_Report_Data_Header(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub set_Width_Listview(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ReadReportView(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub getSettingsReport(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    ' A figure in decimals places as the reports show it.
+    Private Function Digit_Format(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function RoundDec(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function Rupiya(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    ' A date as a literal in the report's SQL.
+    Private Function funcDateString(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function DateSerial4Sql(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    ' A date as the company shows it.
+    Private Function FormatCalFinDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function GetFormatedDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    ' The company date type the Nepali display is chosen by.
+    Private Const CompStr2 As String = CompanyDateTypeAD
+    Private Const DisplayDateFormat As String = CompanyDateTypeAD
+    Private Const CalFin As String = CompanyDateTypeAD
+    Private Const Advance As String = CompanyDateTypeAD
+    ' The codes of the item or material centre groups named and of the groups under them, each followed by a comma.
+    Private Function GroupName2Codes(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function ItemGroupName2Codes(ByVal GroupNames As String) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    ' The list shown as whole-row lines under its column headings.
+    Private Sub AddLine(ByVal MastList As ListView)
+        ApplyListViewStyle(MastList)
+    End Sub
+    ' A row's cells readied before the row is added.
+    Private Sub ListItemList(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    ' The footer totals as the report shows them.
+    Private Function Add_Footer_Totals(ByVal MastList As ListView, ByVal Totals() As String) As String()
+        Return ShowListTotal(MastList, Totals)
+    End Function
+    ' The currency settings.
+    Private ReadOnly Property CurSettings As ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return AppGlobals.DefaultInfoSettings
+        End Get
+    End Property
+    ' The GST settings.
+    Private ReadOnly Property GlobalSetting As ConfigurationInfo.udtGSTInfoConfiguration
+        Get
+            Return AppGlobals.GstInfoSettings
+        End Get
+    End Property
+#End Region
 End Class

@@ -6,6 +6,7 @@ Imports BasicFunctions_vb
 Partial Public Class MixReport
 
     Public Sub loadOnclickPartyWiseGrpDateRangeSaleAnalysis(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim cntr As Integer
         ' Slot 0 holds the account name and the other slots follow the column order built above.
         ' The widest layout uses slots 0 to 9. Slots 0 to 10 are blanked for every row, which
         ' covers that, and the unused trailing slots become empty subitems.

@@ -179,9 +179,9 @@ Partial Public Class QuotationRepModule
                             bal(j) = rs_Main.Fields("pname").Value
 
                             j = j + 1
-                            bal(j) = Format(CDbl(rs_Main.Fields("pqty1").Value), ThisCompany.CurrencyDecimalPlace)
+                            bal(j) = FormatAmount(CDbl(rs_Main.Fields("pqty1").Value), ThisCompany.CurrencyDecimalPlace)
                             j = j + 1
-                            bal(j) = Format(CDbl(rs_Main.Fields("price").Value), ThisCompany.CurrencyDecimalPlace)
+                            bal(j) = FormatAmount(CDbl(rs_Main.Fields("price").Value), ThisCompany.CurrencyDecimalPlace)
 
                             j = j + 1
                             bal(j) = Trim(rs_Main.Fields("vchno").Value)
@@ -200,9 +200,9 @@ Partial Public Class QuotationRepModule
                             bal(j) = rs_Main.Fields("pname").Value
 
                             j = j + 1
-                            bal(j) = Format(CDbl(rs_Main.Fields("pqty1").Value), ThisCompany.CurrencyDecimalPlace)
+                            bal(j) = FormatAmount(CDbl(rs_Main.Fields("pqty1").Value), ThisCompany.CurrencyDecimalPlace)
                             j = j + 1
-                            bal(j) = Format(CDbl(rs_Main.Fields("price").Value), ThisCompany.CurrencyDecimalPlace)
+                            bal(j) = FormatAmount(CDbl(rs_Main.Fields("price").Value), ThisCompany.CurrencyDecimalPlace)
 
                             j = j + 1
                             bal(j) = Trim(rs_Main.Fields("vchno").Value)

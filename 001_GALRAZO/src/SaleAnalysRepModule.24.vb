@@ -145,11 +145,11 @@ Partial Public Class SaleAnalysRepModule
             Else : MyArr(1) = Format(MyTableS.Fields("dated").Value, "dd-MM-yyyy")
             End If
 
-            MyArr(2) = FormatDecimal(Qty * -1, 2)
+            MyArr(2) = FormatDecimal(Qty, 2)
             ' An empty footer slot becomes 0 before the first add. The footer index follows the
             ' column index, so each total sits under its own column.
             If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-            Throw_Total_Footer(2) = FormatDecimal(CDbl(Throw_Total_Footer(2)) + Qty * -1, 2)
+            Throw_Total_Footer(2) = FormatDecimal(CDbl(Throw_Total_Footer(2)) + Qty, 2)
 
             MyArr(3) = MyTableS.Fields("mainunit").Value
             ' The first four cells are always voucher number, date, quantity and main unit. The
@@ -158,11 +158,11 @@ Partial Public Class SaleAnalysRepModule
             mycnt = 4
 
             If ReportFilters(7) = "Y" Then
-                ' Example for vchtype 9 with qty 10 and amt 500: Qty is -10, so Price is -50 and
-                ' the cell shows 50. Price is a Long, so the quotient is rounded to a whole number
-                ' before formatting.
+                ' Example for vchtype 9 with stored qty -10 and amt 500: Qty is 10, so the cell
+                ' shows 50. Price is a Long, so the quotient is rounded to a whole number before
+                ' formatting.
                 Dim Price As Long = (Amount / Qty)
-                MyArr(mycnt) = FormatDecimal(Price * -1, 2)
+                MyArr(mycnt) = FormatDecimal(Price, 2)
                 mycnt = mycnt + 1
             End If
             If ReportFilters(8) = "Y" Then

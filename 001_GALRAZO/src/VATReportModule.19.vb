@@ -74,8 +74,8 @@ Partial Public Class VATReportModule
         tmpsql = tmpsql + " and dated >= " & SqlDate(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & SqlDate(CDate(ReportFilters(1)), 0, False) & ""
 
 
-        ' There is one row per STPTCode, date, rate and local/import combination, listed by date.
-        tmpsql = tmpsql + " group by STPTCode,dated,taxrate,localinterstate order by dated  "
+        ' There is one row per STPTCode, rate and local/import combination.
+        tmpsql = tmpsql + " group by STPTCode,taxrate,localinterstate order by STPTCode  "
 
 
         rs = New ADODB.Recordset

@@ -3,7 +3,7 @@ Option Explicit On
 Imports ADODB
 Partial Public Class VATReportModule
     ''' <summary>
-    ''' Fills MastList with one row per group of tax code, date, rate and local/import flag, and
+    ''' Fills MastList with one row per group of tax code, rate and local/import flag, and
     ''' keeps a running footer total for each column. Columns and footer slots share the same index,
     ''' 1 to 6.
     ''' </summary>
@@ -71,7 +71,7 @@ Partial Public Class VATReportModule
         StrSql += " from GSTSummary where vchtype in(9,3) "
         ' Both ends of the date range are inclusive.
         StrSql += " and dated >= " & funcGetDate(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & funcGetDate(CDate(ReportFilters(1)), 0, False) & ""
-        StrSql += " group by STPTCode,dated,taxrate,localinterstate order by dated  "
+        StrSql += " group by STPTCode,taxrate,localinterstate order by STPTCode  "
 
         Dim mrs As Recordset = New Recordset
         mrs = objExecute.RunSqlQueryReturn(StrSql, 1)

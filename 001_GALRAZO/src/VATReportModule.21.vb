@@ -59,8 +59,8 @@ Partial Public Class VATReportModule
 
         Dim sql As String
 
-        ' There is one result row per STPTCode and date, ordered by date. Type 2 feeds the
-        ' purchase columns and type 10 feeds the return columns.
+        ' There is one result row per STPTCode. Type 2 feeds the purchase columns and type 10
+        ' feeds the return columns.
         sql = " select STPTCode,"
         sql = sql & " (select name from Master1 where Master1.Code=GSTSummary.STPTCode) as name,"
         sql = sql & " (select SUM(taxamt) from GSTSummary as m where m.STPTCode =GSTSummary.STPTCode and VchType=2) as sale_amt,"
@@ -72,7 +72,7 @@ Partial Public Class VATReportModule
         sql = sql & " and dated >= " & Date_ConvertToString(CDate(ReportFilters(0)), 0, False)
         sql = sql & "  and dated <= " & Date_ConvertToString(CDate(ReportFilters(1)), 0, False)
 
-        sql = sql & " group by STPTCode,dated order by dated  "
+        sql = sql & " group by STPTCode order by STPTCode  "
         Dim outRecordSet As New Recordset
         outRecordSet = Cn.RunSqlQueryReturn(sql, 1)
 

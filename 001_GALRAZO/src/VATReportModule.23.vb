@@ -5,8 +5,8 @@ Imports System.Data.SQLite
 Partial Public Class VATReportModule
 
     ''' <summary>
-    ''' Fills MastList with sales, sales returns, their taxes and net figures per sale type and
-    ''' date, adding each column into Throw_Total_Footer for the footer. If the report is already
+    ''' Fills MastList with sales, sales returns, their taxes and net figures per sale type,
+    ''' adding each column into Throw_Total_Footer for the footer. If the report is already
     ''' loaded and RefreshReport is checked, it only stops the load.
     ''' </summary>
     Sub LoadVATSummaries_SaleTypeWiseSummary(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
@@ -75,9 +75,8 @@ Partial Public Class VATReportModule
 
             Qry = Qry & " and dated >= " & FormatDateTime(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & FormatDateTime(CDate(ReportFilters(1)), 0, False) & ""
 
-            ' Grouping by dated as well as STPTCode gives one row per sale type and date, so the
-            ' same name can appear on several rows.
-            Qry = Qry & " group by STPTCode,dated order by dated  "
+            ' One row per sale type.
+            Qry = Qry & " group by STPTCode order by STPTCode  "
 
             Dim RSSql As ADODB.Recordset = New ADODB.Recordset
             RSSql = GSTExecute.RunSqlQueryReturn(Qry, 1)

@@ -17,7 +17,7 @@ Module Program
         Console.WriteLine("Company " & Creator.CompanyCode & " in " & DataDir)
 
         Dim Masters As New MasterConfig
-        Dim Ack As String = Masters.ActivateAddOn(Jet(Folder & "\db.dds"), Jet(Folder & "\db2024.dds"), "Acc_Model")
+        Dim Ack As String = Masters.ActivateAddOn(Jet(Folder & "\db2024.dds"), Jet(Folder & "\db.dds"), "Acc_Model")
         If Ack <> "Sucess" Then Console.WriteLine("Can't open the company: " & Ack) : Return
 
         Dim Group As New MasterConfig.udtMasterAccGrp
