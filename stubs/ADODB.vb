@@ -356,6 +356,7 @@ Namespace ADODB
     End Class
 
     Public Class Fields
+        Implements IEnumerable
 
         Private ReadOnly _rs As Recordset
         Friend Sub New(ByVal rs As Recordset)
@@ -378,6 +379,9 @@ Namespace ADODB
                 Return New Field(_rs, n)
             End Get
         End Property
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return Enumerable.Range(0, Count).Select(Function(i) New Field(_rs, i)).GetEnumerator()
+        End Function
     End Class
 
     Public Class Recordset

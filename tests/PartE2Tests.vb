@@ -11,8 +11,8 @@ Imports GALRAZO
 ''' Packing from Petty Cash, journal J/3 billing Hari Stores 1000 (bill H/1) and receipt R/3 of
 ''' 800 from Hari Stores into Cash, 600 of it against H/1. What the reports read and screens
 ''' outside this project write is inserted, as ConfigurationTests and PartE1Tests do: the
-''' company record (financial year and books from 1-Apr-2024, two decimals, English dates), each
-''' account's Master2 row (V16 0: an account of its own), the Company Act figures of Machinery,
+''' company record (financial year and books from 1-Apr-2024, two decimals, English dates), the
+''' Company Act figures of Machinery,
 ''' Ram Traders' own cost centre (Delhi Office), the cost centres' group, the cost centre
 ''' allocations (J/1's Purchase 200 to Delhi and 100 to Mumbai, S/1's Sales 3000 and R/1's Ram
 ''' Traders 4000 to Delhi) and the opening allocation of Ram Traders' 1500 Dr to Delhi Office, two
@@ -69,7 +69,6 @@ Public Class E2ReportsCompany
         Bill.Dated = #6/28/2024#
         Co.Code("R/3") = SaveVch(Co, RECEIPT, "R/3", #6/28/2024#, {New Object() {Co.Code("Cash"), -800.0}, New Object() {Co.Code("Hari Stores"), 800.0}}, {Bill})
 
-        DatabaseHandles.Connection2.Execute("INSERT INTO Master2 (Code, MasterType, V16, V17) SELECT Code, 2, 0, 0 FROM Master1 WHERE MasterType = 2")
         ' The Company Act figures of the fixed asset (cost, useful life in years, date of purchase and class).
         ' Ram Traders' own cost centre.
         DatabaseHandles.Connection2.Execute("UPDATE Master1 SET V67 = " & Co.Code("Delhi Office") & " WHERE Code = " & Co.Code("Ram Traders"))

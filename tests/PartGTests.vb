@@ -13,7 +13,10 @@ Imports GALRAZO
 ''' S/1 took 2; RO/1 rent out to Ram Traders on 12-Jun (2 Shirt at 100), 1 back on 20-Jun by
 ''' RR/1; RI/1 rent in from Shyam and Sons on 13-Jun (5 Trouser at 50), 2 sent back on 21-Jun by
 ''' RRI/1; NRGP issue NG/1 to Ram Traders on 14-Jun (1 Shirt at 450) and NRGP receipt NGR/1 from
-''' Shyam and Sons on 22-Jun (1 Trouser at 800).
+''' Shyam and Sons on 22-Jun (1 Trouser at 800); purchase challans PCR/1 and PCR/2, internal
+''' challans IC/1 and ICI/1, job work JW/2, JR/2, JWI/1, JWO/1, job charges challans JCS/1,
+''' JCP/1 and JT/1, quotations SQ/1 and PQ/1, work order WO/1 and production PD/1, as noted below.
+''' Dates show as the program's users see them (en-IN, dd-MM-yyyy).
 ''' </summary>
 Public Class GReportsCompany
     Implements IDisposable
@@ -61,7 +64,7 @@ Public Class GReportsCompany
         Challan(MATERIAL_ISSUE, "JCS/1", #6/21/2024#, Ram, 3, {New Object() {Shirt, 2.0, 50.0}})
         Ref(101, 12, 1, "JCS/1", Shirt, 2, 100) : Ref(101, 12, 2, "S/1", Shirt, -1, -50)
         Challan(MATERIAL_RECEIPT, "JCP/1", #6/21/2024#, Shyam, 3, {New Object() {Trouser, 3.0, 40.0}})
-        Ref(102, 29, 1, "JCP/1", Trouser, 3, 120) : Ref(102, 29, 2, "P/1", Trouser, -2, -80)
+        Ref(102, 29, 1, "JCP/1", Trouser, 3, 120, 29) : Ref(102, 29, 2, "P/1", Trouser, -2, -80, 29)
         Challan(JOB_WORK_TRANSFER, "JT/1", #6/22/2024#, Shyam, 3, {New Object() {Shirt, 2.0, 30.0}})
         Ref(103, 59, 1, "JT/1", Shirt, 2, 60) : Ref(103, 59, 2, "P/1", Shirt, -1, -30)
         ' A sale and a purchase quotation, partly taken up by SO/1 and PO/1.
@@ -71,6 +74,20 @@ Public Class GReportsCompany
         Ref(92, 16, 1, "PQ/1", Trouser, 8, 5600) : Ref(92, 16, 2, "PO/1", Trouser, -5, -3500)
         Challan(MATERIAL_RECEIPT, "PCR/2", #6/18/2024#, Shyam, 12, {New Object() {Trouser, 2.0, 800.0}})
         Ref(62, 10, 1, "PCR/2", Trouser, 2, 1600) : Ref(62, 10, 2, "PR/1", Trouser, -1, -800)
+        ' A work order of Ram Traders for 6 Shirt (an output line, V6 1), 2 of them made by
+        ' production PD/1 from 4 Trouser in Main Store by bill of material Shirt Kit (Tran1 V35
+        ' to V37, set by the production screen's BOM choice).
+        Challan(WORK_ORDER, "WO/1", #6/15/2024#, Ram, 0, {New Object() {Shirt, 6.0, 500.0}})
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, PRODUCTION, "PD/1", #6/23/2024#, Store, 0, {New Object() {Shirt, 2.0, 1700.0}}, Nothing, 0, {New Object() {Trouser, 4.0, 850.0}})
+        Co.Code("PD/1") = New InventryVoucherUDT().SaveInvVoucher(H, PRODUCTION, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        DatabaseHandles.Connection2.Execute("UPDATE Tran1 SET V35 = " & Co.Code("Shirt Kit") & ", V36 = 2, V37 = " & Co.Code("Pcs") & " WHERE VchCode = " & Co.Code("PD/1"))
+        Ref(111, 41, 1, "WO/1", Shirt, 6, 3000, 0, 1) : Ref(111, 41, 2, "PD/1", Shirt, -2, -1000, 0, 1)
+        ' The work order's process, Stitching (kept in V4 of its references).
+        Dim Process As New MasterConfig.udtMasterGeneral
+        Process.Name = "Stitching" : Process.PrintName = Process.Name : Process.MasterType = MasterConfig.eMasterType.ProcessMaster
+        Assert.Equal("Saved", Co.Config.SetGeneralMaster(Process, "Admin"))
+        Co.Code("Stitching") = Co.Config.AfterSaveMasterCode
+        DatabaseHandles.Connection2.Execute("UPDATE VchItemRef SET V4 = " & Co.Code("Stitching") & " WHERE RefCode = 111")
         ' The company's own item parameters, as the parameter configuration screen keeps them.
         DatabaseHandles.Connection2.Execute("INSERT INTO ParameterConfig (ItemGrpCode, NumberOfParameter, P1, P2) VALUES (-1, 2, 'Colour', 'Size')")
     End Sub
@@ -87,10 +104,11 @@ Public Class GReportsCompany
     ''' An item reference of voucher VchNo (its code, type, date and party from Tran1): Method 1
     ''' raises reference RefCode, Method 2 adjusts it; quantities out of a reference are negative.
     ''' </summary>
-    Public Sub Ref(ByVal RefCode As Long, ByVal RecType As Integer, ByVal Method As Integer, ByVal VchNo As String, ByVal Item As Long, ByVal Qty As Double, ByVal Amount As Double)
-        AccountingVoucherUDT.RunParamQuery("INSERT INTO VchItemRef (RefCode, RecType, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, MCCode, SrNo, ItemSrNo, Dated, DueDate, RefNo, MainQty, Amount) " &
-            "SELECT ?, ?, ?, VchCode, VchNo, VchType, V1, ?, ?, 1, 1, Dated, Dated, ?, ?, ? FROM Tran1 WHERE VchNo = ?",
-            New Object() {RefCode, RecType, Method, Item, Co.Code("Main Store"), "R" & RefCode, Qty, Amount, VchNo})
+    Public Sub Ref(ByVal RefCode As Long, ByVal RecType As Integer, ByVal Method As Integer, ByVal VchNo As String, ByVal Item As Long, ByVal Qty As Double, ByVal Amount As Double,
+                   Optional ByVal AdjRecType As Integer = 0, Optional ByVal V6 As Integer = 0)
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO VchItemRef (RefCode, RecType, AdjRecType, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, MCCode, SrNo, ItemSrNo, Dated, DueDate, RefNo, MainQty, Amount, MarkupPrice, V6, T3) " &
+            "SELECT ?, ?, ?, ?, VchCode, VchNo, VchType, V1, ?, ?, 1, 1, Dated, Dated, ?, ?, ?, ?, ?, '' FROM Tran1 WHERE VchNo = ?",
+            New Object() {RefCode, RecType, AdjRecType, Method, Item, Co.Code("Main Store"), "R" & RefCode, Qty, Amount, Amount, V6, VchNo})
     End Sub
 
     ''' <summary>
@@ -125,6 +143,318 @@ Public Class PartGTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    ' ---- Challans ----
+
+    <Fact>
+    Public Sub DeliveryNoteStatementShowsWhatIsPendingOfEachChallanLine()
+        Dim List As Windows.Forms.ListView = Run("ChallanRepModule", "loadDeliveryNoteStatement", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y", 8, "Y", 9, "N")
+        Assert.Equal("Delivery Note Statement", Labels("LableHading").Text)
+        Assert.Equal("From : 01-06-2024 To : 30-06-2024", Labels("Lbl_Header5").Text)
+        ' The price is the challan's amount over what is still pending (2,400 over 1 Shirt).
+        Assert.Equal("10-06-2024|DN/2|Ram Traders|Shirt|Main Store|4.00|3.00|1.00|Pcs|2400|2400", Row(List, 0))
+        Assert.Equal("|||Trouser|Main Store|2.00||2.00|Pcs|1000|2000", Row(List, 1))
+        Assert.Equal({"6", "3", "3", "4400"}, {Footer(5), Footer(6), Footer(7), Footer(10)})
+
+        List = Run("ChallanRepModule", "loadDeliveryNoteStatement", 0, "ONE", 2, "Shyam and Sons", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y", 8, "Y", 9, "N")
+        Assert.Equal(0, List.Items.Count)
+        Assert.Equal("Account Name : Shyam and Sons", Labels("Lbl_Header2").Text)
+    End Sub
+
+    <Fact>
+    Public Sub RgpAndMaterialReceiptStatementsShowTheirChallans()
+        Dim List As Windows.Forms.ListView = Run("ChallanRepModule", "LoadRGPstatement", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y", 8, "Y", 9, "N")
+        Assert.Equal("10-06-2024|DN/2|Ram Traders|Shirt|Main Store|4.00|3.00|1.00|Pcs|2,400.00|2,400.00", Row(List, 0))
+        Assert.Equal("4,400.00", Footer(10))
+
+        List = Run("ChallanRepModule", "loadMaterialReceiptNoteStatement", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y", 8, "Y", 9, "N")
+        Assert.Equal(1, List.Items.Count)
+        Assert.Equal("11-06-2024|MRN/2|Shyam and Sons|Shirt|Main Store|6.00|5.00|1.00|Pcs|2,700.00|2,700.00", Row(List, 0))
+    End Sub
+
+    <Fact>
+    Public Sub SaleChallanStatementsShowTheChallanReference()
+        Dim List As Windows.Forms.ListView = Run("ChallanRepModule", "loadSaleChallan", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y", 8, "Y", 9, "N", 10, "N")
+        Assert.Equal("Sales Challan Statement", Labels("LableHading").Text)
+        Assert.Equal("12-06-2024|R31|Ram Traders|Trouser|Main Store|3.00|2.00|1.00|Pcs|1000|3,000.00", Row(List, 0))
+
+        List = Run("ChallanRepModule", "loadSaleChallan1", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y", 8, "Y", 9, "N", 10, "N")
+        Assert.Equal("12-06-2024|R31|Ram Traders|Trouser|Main Store|3.00|2.00|1.00|Pcs|1,000.00|1,000.00", Row(List, 0))
+        Assert.Equal({"3.00", "2.00", "1.00"}, {Footer(5), Footer(6), Footer(7)})
+    End Sub
+
+    <Fact>
+    Public Sub RentOutAndRentInShowWhatIsStillOut()
+        Dim List As Windows.Forms.ListView = Run("ChallanRepModule", "loadDeliveryRentOut", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y", 8, "Y", 9, "N")
+        Assert.Equal("12-06-2024|RO/1|Ram Traders|Shirt|Main Store|2.00|1.00|1.00|Pcs|100.00|200.00", Row(List, 0))
+        Assert.Equal("Ram Traders|1.00", Row(Run("ChallanRepModule", "loadDeliveryRentOutParty", 0, "ALL", 3, F, 4, T, 5, "Name", 6, "N", 7, "N"), 0))
+        Assert.Equal("Shirt|1.00", Row(Run("ChallanRepModule", "loadDeliveryRentOutItem", 0, "ALL", 3, F, 4, T, 5, "Name", 6, "N", 7, "N"), 0))
+
+        List = Run("ChallanRepModule", "loadDeliveryRentIn", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y", 8, "Y", 9, "N")
+        Assert.Equal("13-06-2024|RI/1|Shyam and Sons|Trouser|Main Store|5.00|2.00|3.00|Pcs|50.00|250.00", Row(List, 0))
+        Assert.Equal("Shyam and Sons|3.00", Row(Run("ChallanRepModule", "loadDeliveryRentInParty", 0, "ALL", 3, F, 4, T, 5, "Name", 6, "N", 7, "N", 9, "All"), 0))
+        Assert.Equal("Trouser|3.00", Row(Run("ChallanRepModule", "loadDeliveryRentInItem", 0, "ALL", 3, F, 4, T, 5, "Name", 6, "N", 7, "N"), 0))
+    End Sub
+
+    <Fact>
+    Public Sub NrgpRegistersAndSummaries()
+        Dim List As Windows.Forms.ListView = Run("ChallanRepModule", "loadNonReturnableMaterialIssue", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y", 8, "Y")
+        Assert.Equal("NRGP (Delivery) Register", Labels("LableHading").Text)
+        Assert.Equal("14-06-2024|NG/1|Ram Traders|07AAACR1234A1Z5||Shirt|Main Store|1.00|Pcs|450.00|450.00", Row(List, 0))
+        List = Run("ChallanRepModule", "loadNonReturnableMaterialRcv", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y", 8, "Y")
+        Assert.Equal("22-06-2024|NGR/1|Shyam and Sons|||Trouser|Main Store|1|Pcs|800.00|800.00", Row(List, 0))
+
+        ' The summaries take every issue and receipt challan of the party and item.
+        List = Run("ChallanRepModule", "LoadNRGPsummaryDeliver", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y")
+        Assert.Equal("Ram Traders|Shirt|Pcs|11.00|4,350.00|1.00|100.00|10.00|", RowOf(List, "Ram Traders"))
+        Assert.Equal("Shyam and Sons|Trouser|Pcs|2.00|100.00|14.00|5,170.00||12.00", RowOf(List, "Shyam and Sons"))
+        List = Run("ChallanRepModule", "LoadNRGPsummaryIssue", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name")
+        Assert.Equal("Shyam and Sons|Trouser|Pcs|1.00|800.00|2.00|100.00|-1.00", Row(List, 0))
+        List = Run("ChallanRepModule", "loadNRGPSummary_onEnter", 1, "Shirt", 2, "Ram Traders", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y")
+        Assert.Equal("14-06-2024|NG/1|Ram Traders|Shirt|Main Store|Pcs|1.00|450.00|||1.00|", Row(List, 0))
+    End Sub
+
+    <Fact>
+    Public Sub PurchaseReturnChallansShowTheChallanAndWhatWasReturned()
+        Dim List As Windows.Forms.ListView = Run("ChallanRepModule", "loadPurcReturnChallanold2", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y", 8, "Y", 9, "N", 10, "N")
+        Assert.Equal("18-06-2024|R62|Shyam and Sons|Trouser|Main Store|2.00|1.00|1.00|Pcs|800.00|800.00", Row(List, 0))
+
+        ' The details of reference 61 (PCR/1, 1 of 3 Shirt returned by PR/1).
+        List = Run("ChallanRepModule", "loadPurcReturnChallandet", 0, "Shyam and Sons", 1, "Y", 2, "Main Store", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Shirt", 8, "Y", 9, "61")
+        Assert.Equal("17-06-2024|PR/1||Shyam and Sons|Shirt|Main Store||1.00|Pcs|450.00|450.00", Row(List, 0))
+        Assert.Equal("18-06-2024|PCR/1||Shyam and Sons|Shirt|Main Store|3.00||Pcs|450.00|1,350.00", Row(List, 1))
+        List = Run("ChallanRepModule", "loadPurcReturnChallanPartywisedet", 0, "Shyam and Sons", 1, "R61", 2, "Shirt", 3, F, 4, T, 5, "Dated", 6, "Main", 7, "Y", 8, "61", 9, "25", 10, "Main Store", 11, "")
+        Assert.Equal("R61|18-06-2024|18-06-2024|PCR/1||Shirt|Pcs|3.00|||450.00|1,350.00", Row(List, 1))
+        Assert.Equal({"3.00", "1.00", "1,800.00"}, {Footer(7), Footer(8), Footer(11)})
+    End Sub
+
+    <Fact>
+    Public Sub InternalChallanReportsFollowTheChallanFromStoreToShop()
+        Dim List As Windows.Forms.ListView = Run("ChallanRepModule", "loadInternalChallanConsumption", 0, "--All Series--", 1, F, 2, T, 3, "ALL", 6, "ALL", 9, "Summary")
+        Assert.Equal("Main Store|Shop|Shirt|-2.00|Pcs|900.00", Row(List, 0))
+        List = Run("ChallanRepModule", "loadInternalChallanConsumption", 0, "--All Series--", 1, F, 2, T, 3, "ALL", 6, "ALL", 9, "Voucher")
+        Assert.Equal("19-06-2024|IC/1|Main Store|Shop|Shirt|-2.00|Pcs|900.00", Row(List, 0))
+        Assert.Equal("Main Store|Shop|Shirt|-2.00|Pcs|900.00", Row(Run("ChallanRepModule", "loadInternalChallanSummary", 0, "--All Series--", 1, F, 2, T, 3, "ALL", 6, "ALL"), 0))
+
+        Dim Common() As Object = {0, "--All Series--", 1, "ALL", 3, "ALL", 4, "ALL", 7, "ALL", 10, "ALL", 13, F, 14, T, 15, "Name", 16, "All", 17, "Y", 18, "Y", 19, "N", 20, "N", 21, "N", 22, "N", 23, "N", 24, "ALL"}
+        List = Run("ChallanRepModule", "loadInternalChallanStatement", Common)
+        Assert.Equal("Internal Challan Issue Statement", Labels("LableHading").Text)
+        Assert.StartsWith("19-06-2024|IC/1|Main Store|Shop|Shirt|Pcs|2.00|1.00|1.00|", Row(List, 0))
+        Assert.Contains("|24-06-2024|", Row(List, 1))
+        Assert.Contains("ICI/1|1.00|", Row(List, 1))
+        List = Run("ChallanRepModule", "JobIternalChallanParaStatement", Common)
+        Assert.Equal("19-06-2024|IC/1|Shop|Shirt||||Pcs|2.00|1.00|1.00|0.00|0.00|0.00|450.00|450.00|||||||||", Row(List, 0))
+
+        Dim Registers() As Object = {0, "--All Series--", 1, "ALL", 4, "ALL", 7, "ALL", 10, "ALL", 13, F, 14, T, 15, "Name", 16, "All", 17, "Y", 18, "Y", 19, "N", 20, "N", 21, "N", 22, "ALL"}
+        Assert.Equal("19-06-2024|IC/1|Main Store|Shop|Shirt|||Pcs|2.00|0.00|0.00|900.00", Row(Run("ChallanRepModule", "loadInternalChallanStatementReg", Registers), 0))
+        Assert.Equal("24-06-2024|ICI/1|Main Store|Shop|Shirt|||Pcs|1.00|0.00|0.00|-450.00", Row(Run("ChallanRepModule", "loadInternalChallanStatementOutReg", Registers), 0))
+    End Sub
+
+    <Fact>
+    Public Sub PartyItemJobLedgerRunsTheBalanceOfTheJobWorker()
+        Dim List As Windows.Forms.ListView = Run("ChallanRepModule", "loadPartyItemJobLeg", 0, "Shyam and Sons", 1, "Shirt", 2, F, 3, T, 4, "Y")
+        Assert.Equal("Party Item Job Ledger(Out-Side)", Labels("LableHading").Text)
+        Assert.Equal("19-06-2024|J81||JW/2|Shirt|5.00||5.00", Row(List, 0))
+        Assert.Equal("25-06-2024|J81||JR/2|Shirt||3.00|2.00", Row(List, 1))
+        Assert.Equal({"5.00", "3.00"}, {Footer(5), Footer(6)})
+    End Sub
+
+    ' ---- Quotations ----
+
+    <Fact>
+    Public Sub QuotationStatementsShowWhatIsPendingOfEachQuotation()
+        Dim Filters() As Object = {0, "ALL", 3, "ALL", 6, "ALL", 9, "ALL", 12, "--All Series--", 13, F, 14, T, 15, "Name", 16, "All", 17, "Y", 18, "Y", 19, "N", 20, "N", 22, "N", 23, "N"}
+        Dim List As Windows.Forms.ListView = Run("QuotationRepModule", "loadSalesQuotation", Filters)
+        Assert.Equal("Sale Quotation Statements", Labels("LableHading").Text)
+        Assert.Equal("08-06-2024|SQ/1|Ram Traders|Shirt|Pcs|10.00|4.00|6.00|500.00|5000||||", Row(List, 0))
+        Assert.Equal({"10.00", "4.00", "6.00", "5,000.00"}, {Footer(5), Footer(6), Footer(7), Footer(9)})
+
+        List = Run("QuotationRepModule", "loadPurchaseQuotation", Filters)
+        Assert.Equal("09-06-2024|PQ/1|Shyam and Sons|Trouser|Pcs|8.00|5.00|3.00|700.00|5600||||", Row(List, 0))
+        ' The order that took 5 Trouser, on the row below.
+        Assert.Equal({"20-06-2024", "5.00", "3,500.00"}, {List.Items(1).SubItems(10).Text, List.Items(1).SubItems(12).Text, List.Items(1).SubItems(13).Text})
+
+        Dim Para() As Object = Filters.Concat(New Object() {2, "Trouser"}).ToArray()
+        Assert.Equal("09-06-2024|PQ/1|Shyam and Sons|Trouser|Pcs|8.00|5.00|3.00|700.00|5600||||", Row(Run("QuotationRepModule", "loadPurchaseQuotationpara", Para), 0))
+    End Sub
+
+    <Fact>
+    Public Sub QuotationComparisonsGiveTheBestPrice()
+        Assert.Equal("Shyam and Sons|Trouser|8.00|700.00|PQ/1|09-06-2024", Row(Run("QuotationRepModule", "loadPartyWisecomparison", 0, "ALL", 3, F, 4, T), 0))
+        Assert.Equal("Trouser|Shyam and Sons|8.00|700.00|PQ/1|09-06-2024", Row(Run("QuotationRepModule", "loadItemWisecomparison", 0, "ALL", 3, F, 4, T), 0))
+    End Sub
+
+    <Fact>
+    Public Sub QuotationRegistersListTheQuotations()
+        Dim List As Windows.Forms.ListView = Run("QuotationRepModule", "LoadSQ_Register", 0, "ALL", 3, "ALL", 5, "--All Series--", 6, F, 7, T, 8, "Name", 9, "Y", 10, "N", 11, "N", 12, "N", 13, "N", 14, "N", 15, "N", 16, "Y")
+        Assert.Equal("08-06-2024|SQ/1|Ram Traders|Shirt|Main Store|GST Sale|-10.00|Pcs|0.00||0.00|", Row(List, 0))
+        List = Run("QuotationRepModule", "LoadPQ_Register", 0, "ALL", 3, "ALL", 5, "--All Series--", 6, F, 7, T, 8, "Name", 9, "Y", 10, "N", 11, "N", 12, "N", 13, "N", 14, "N", 15, "N", 16, "N", 17, "Y")
+        Assert.Equal("09-06-2024|PQ/1|Shyam and Sons|Trouser|Main Store|GST Purchase|8.00|Pcs", Row(List, 0))
+    End Sub
+
+    ' ---- Job work ----
+
+    <Fact>
+    Public Sub JobChargesChallansShowTheBillThatTookThem()
+        Dim List As Windows.Forms.ListView = Run("JobWorkRepModule", "loadJobChargesChallansSaleSStatement", 0, "ALL", 3, F, 4, T, 7, "Y")
+        Assert.Equal("JCS/1|21-06-2024||Shirt|2.00|100.00|S/1|16-06-2024||Shirt|1.00|50.00", Row(List, 0))
+        List = Run("JobWorkRepModule", "loadJobChargesChallansPurchaseStatement", 0, "ALL", 3, F, 4, T, 7, "Y")
+        Assert.Equal("JCP/1|21-06-2024||Trouser|3.00|120.00|P/1|15-06-2024||Trouser|2.00|80.00", Row(List, 0))
+    End Sub
+
+    <Fact>
+    Public Sub JobWorkStatementsShowEachIssueAndWhatCameBack()
+        Dim List As Windows.Forms.ListView = Run("JobWorkRepModule", "loadJobWorkOutStatement", 0, "ALL", 3, "ALL", 6, F, 7, T, 8, "Name", 10, "Y", 11, "Y", 12, "N", 13, "N", 14, "N", 15, "N", 16, "ALL", 19, "N")
+        Assert.Equal("Job Work Out Statements", Labels("LableHading").Text)
+        Assert.Equal("19-06-2024|JW/2|Shyam and Sons|Shirt|Pcs|5.00|3.00|2.00|450.00|900.00||||||", Row(List, 0))
+        Assert.StartsWith("|||||||||||25-06-2024|", Row(List, 1))
+        Assert.EndsWith("JR/2|3.00|-450.00|-1,350.00", Row(List, 1))
+
+        List = Run("JobWorkRepModule", "loadJobWorkInStatement", 0, "ALL", 3, "ALL", 6, F, 7, T, 8, "Name", 10, "Y", 11, "Y", 12, "N", 13, "N", 14, "N", 15, "ALL")
+        Assert.Equal("20-06-2024|JWI/1|J82|Ram Traders|Trouser|Pcs|4.00|2.00|0.00|2.00|800.00|1,600.00||||||", Row(List, 0))
+        Assert.EndsWith("JWO/1|2.00|800.00|1,600.00||", Row(List, 1))
+
+        List = Run("JobWorkRepModule", "JobWorkInParaStatement", 0, "ALL", 3, "ALL", 5, "Trouser", 6, F, 7, T, 8, "Name", 10, "Y", 11, "Y", 12, "N", 14, "N", 15, "ALL")
+        Assert.Equal("P1(Colour)|P2(Size)", List.Columns(5).Text & "|" & List.Columns(6).Text)
+        Assert.Equal("20-06-2024|JWI/1|J82|Ram Traders|Trouser|||Pcs|4.00|2.00|0.00|2.00|800.00|1,600.00||||||", Row(List, 0))
+        List = Run("JobWorkRepModule", "JobWorkOutParaStatement", 0, "ALL", 3, "ALL", 5, "Shirt", 6, F, 7, T, 8, "Name", 10, "Y", 11, "Y", 12, "N", 14, "N", 15, "N", 16, "ALL", 19, "N")
+        Assert.Equal("19-06-2024|JW/2|Shyam and Sons|Shirt||||Pcs|5.00|3.00|2.00|450.00|900.00|||||||", Row(List, 0))
+    End Sub
+
+    ' ---- Production ----
+
+    <Fact>
+    Public Sub PendingJobChargesShowsTheChallanNotYetBilled()
+        Dim List As Windows.Forms.ListView = Run("ProdRepModule", "LoadPending_job_charges_statement", 0, "ALL", 3, F, 4, T, 5, "Name", 6, "Main", 7, "Y", 8, "ALL", 11, "Dated", 12, "N")
+        Assert.Equal("Pending Job Charges Statement(OUT)", Labels("LableHading").Text)
+        Assert.Equal("21-06-2024|JCP/1||Shyam and Sons|Trouser|3.00|1.00|2.00|Pcs|120.00|R102", Row(List, 0))
+        ' With the item parameters, their columns come after the item.
+        List = Run("ProdRepModule", "LoadPending_job_charges_statement", 0, "ALL", 3, F, 4, T, 5, "Name", 6, "Main", 7, "Y", 8, "ALL", 11, "Dated", 12, "Y")
+        Assert.Equal("21-06-2024|JCP/1||Shyam and Sons|Trouser|||3.00|1.00|2.00|Pcs|120.00|R102", Row(List, 0))
+    End Sub
+
+    <Fact>
+    Public Sub WorkOrderReportsShowWhatIsMadeAndWhatIsPending()
+        Dim List As Windows.Forms.ListView = Run("ProdRepModule", "loadWorkOrderStatement", 0, "ALL", 3, "ALL", 6, F, 7, T, 8, "Name", 9, "Main", 10, "Y", 12, "N", 13, "All", 14, "Y", 15, "Y", 16, "N", 17, "N", 28, "All")
+        Assert.Equal("Work Order Statement", Labels("LableHading").Text)
+        Assert.Equal("15-06-2024|WO/1|Stitching|Shirt|Pcs|6.00||2.00|4.00|0.00|||", Row(List, 0))
+        Assert.StartsWith("|||||||||23-06-2024|PD/1", Row(List, 1))
+
+        List = Run("ProdRepModule", "loadWorkOrderReport", 0, "ALL", 3, "--All Series--", 4, "Date-Wise", 6, F, 8, T, 10, "Main", 11, "Dated", 12, "Output Goods", 13, "N", 14, "N", 16, "N", 17, "N")
+        Assert.Equal("Work Order|Item Detail|Unit|Stitching|Adj. Qty|Pending. Qty|Type", String.Join("|", List.Columns.Cast(Of Windows.Forms.ColumnHeader).Select(Function(C) C.Text)))
+        Assert.Equal("WO/1|Shirt|Pcs|6.00|2.00|4.00|Output Goods", Row(List, 0))
+
+        List = Run("ProdRepModule", "loadWorkOrderNoWiseStatement", 0, "--All Series--", 1, "WO/1", 2, "ALL", 5, "N", 6, "N", 7, "N", 8, "N")
+        Assert.Equal("Date : 15-06-2024", Labels("Lbl_Header2").Text)
+        Assert.Equal("||Shirt|Pcs|6.00||", Row(List, 0))
+        Assert.Equal("15-06-2024|WO/1||", Row(Run("ProdRepModule", "loadProcessWisePendency", 0, F, 1, T, 2, "N", 4, "N", 6, "N", 8, "N", 10, "N", 12, "N"), 0))
+    End Sub
+
+    <Fact>
+    Public Sub ProductionVarianceComparesTheProductionWithItsBillOfMaterial()
+        Dim List As Windows.Forms.ListView = Run("ProdRepModule", "LoadProductionVariance", 0, "ALL", 2, F, 3, T, 4, "--All Series--", 5, "Y", 6, "Y", 7, "N")
+        Assert.Equal("23-06-2024|PD/1|Shirt Kit|Pcs|2.00|||||||", Row(List, 0))
+        Assert.Equal("||Shirt|Pcs||2.00|||1,700.00|3,400.00|0.00|0.00%", Row(List, 1))
+        Assert.Equal("||Trouser||||4.00|0.00|850.00|3,400.00|0.00|0.00%", Row(List, 2))
+
+        List = Run("ProdRepModule", "LoadProductionVariance_Summary", 0, "Shirt Kit", 1, F, 2, T, 3, "--All Series--", 4, "Y", 5, "Y")
+        Assert.Equal("Shirt Kit|Pcs|2.00|||||||", Row(List, 0))
+        Assert.Equal("Trouser||||4.00|0.00|850.00|3,400.00|0.00|0.00%", Row(List, 2))
+    End Sub
+
+    <Fact>
+    Public Sub CostSheetPricesTheBillOfMaterial()
+        Dim List As Windows.Forms.ListView = Run("ProdRepModule", "loadcostsheetbillmaterial", 0, "Shirt Kit", 1, T, 2, "Weighted Average", 3, "1", 4, "All Location", 5, "Y", 6, "Y")
+        Assert.Equal("Cost Sheet (Bill Of Material)", Labels("LableHading").Text)
+        Assert.Equal(" => Trouser|I/P|0.00|2.00|||667.00|1,334.00", Row(List, 1))
+        Assert.Equal("Grand Total|||||||1,334.00", Row(List, 3))
+    End Sub
+
+    ' ---- Sale analysis ----
+
+    <Fact>
+    Public Sub ItemWiseSaleNetsTheReturnAgainstTheSale()
+        Dim List As Windows.Forms.ListView = Run("SalePurchaseModule", "LoadSale_Analysis_Item_Date_VchNo_Wise", 0, "ALL", 3, "ALL", 6, "ALL", 9, "Date-Wise", 11, F, 13, T, 14, "Name", 15, "Main", 16, "Y", 17, "Y", 19, "Net Sale")
+        Assert.Equal("Item Wise Sale (Date Range)", Labels("LableHading").Text)
+        Assert.StartsWith("Shirt|6205|Garments|Pcs|4.00|2,400.00|600.00|", RowOf(List, "Shirt"))
+        Assert.StartsWith("Trouser|6205|Garments|Pcs|2.00|2,000.00|1,000.00|", RowOf(List, "Trouser"))
+        Assert.Equal({"6.00", "4,400.00"}, {Footer(4), Footer(5)})
+
+        List = Run("SalePurchaseModule", "loadSalesItemWiseStandardDateVoucherWise1", 1, "ALL", 4, "ALL", 7, "Date-Wise", 10, F, 11, T, 13, "Main", 14, "Y", 17, "Net Sale", 18, Co.Code("Shirt"))
+        Assert.StartsWith("16-06-2024|Ram Traders|S/1|5.00|Pcs|600|3,000.00|", Row(List, 0))
+        Assert.StartsWith("17-06-2024|Ram Traders|SR/1|-1.00|Pcs|600|-600.00|", Row(List, 1))
+
+        List = Run("SalePurchaseModule", "loadItemWise_PartyWise", 0, "ALL", 3, "ALL", 6, "ALL", 9, F, 10, T, 11, "Y", 12, "Main", 13, "ItemWise", 14, "Net Sale")
+        Assert.Equal("********  Trouser  ********  ||||", Row(List, 3))
+        Assert.Equal("Ram Traders|Pcs|2.00|2,000.00|1,000.00", Row(List, 4))
+    End Sub
+
+    <Fact>
+    Public Sub MonthlySaleGivesEachMonthOfTheYear()
+        Dim List As Windows.Forms.ListView = Run("SalePurchaseModule", "loadSalesItemWiseStandardMonthly", 0, "ALL", 3, "ALL", 6, "ALL", 9, "April", 10, "March", 11, "Name", 12, "Main", 13, "Y", 14, "Item Basic Amount")
+        Assert.Equal(28, List.Columns.Count)
+        Assert.Equal("Shirt|Pcs|0.00|0.00|0.00|0.00|4.00|2,400.00", String.Join("|", RowOf(List, "Shirt").Split("|"c).Take(8)))
+        Assert.EndsWith("|2.00|2,000.00", RowOf(List, "Trouser"))
+
+        List = Run("SalePurchaseModule", "loadSalesItemWiseStandardMonthly1", 0, "ALL", 3, "ALL", 6, "ALL", 9, "June", 10, "June", 12, "Main", 13, "Y", 14, "Y", 15, "Y", 16, Co.Code("Shirt"))
+        Assert.StartsWith("16-06-2024|Ram Traders|S/1|5.00|Pcs|600.00|3,000.00|", Row(List, 0))
+
+        List = Run("SalePurchaseModule", "loadSalesPartyGroupWiseStandardMonthly12", 0, "April", 1, "March", 2, "Main", 3, "Y", 4, Co.Code("Ram Traders"))
+        Assert.Equal("Ram Traders|Pcs|0.00|0.00|0.00|0.00|6.00|4,400.00", String.Join("|", Row(List, 0).Split("|"c).Take(8)))
+    End Sub
+
+    <Fact>
+    Public Sub GroupAndPartyWiseSaleSumTheBills()
+        Dim List As Windows.Forms.ListView = Run("SalePurchaseModule", "loadSalesItemGroupWiseStandardDateRange", 0, "N", 1, "", 2, F, 3, T, 4, "Name", 5, "Y", 8, "Y", 9, "Net Sale", 10, "Y", 12, "Y", 13, "Y")
+        Assert.Equal("Garments||Pcs|6.00|4,400.00|528.00|4,928.00|733.33|6.00|1", Row(List, 0))
+
+        List = Run("SalePurchaseModule", "loadSalesPartyGroupWiseStandardDateRange", 0, "N", 1, "", 2, F, 3, T, 4, "Y", 5, "Y", 7, "Net Sale", 8, "Y", 9, "Y")
+        Assert.StartsWith("Ram Traders|6.00|4,400.00|", Row(List, 0))
+        List = Run("SalePurchaseModule", "loadSale_Analysis_Party_Date_VchNo_Wise11", 1, "ALL", 4, "ALL", 7, "Date-Wise", 10, F, 11, T, 12, "Name", 13, "Y", 15, "Y", 16, "Y", 17, "Net Sale", 18, Co.Code("Local Debtors"))
+        Assert.Equal("Ram Traders|Pcs|6.00|4,400.00|1", Row(List, 0))
+    End Sub
+
+    <Fact>
+    Public Sub PartyWiseLastVisitGivesTheSalesOfEachParty()
+        Dim List As Windows.Forms.ListView = Run("SalePurchaseModule", "loadPartyWiseSalesDetails", 0, F, 1, T, 2, "ALL", 5, "Y", 6, "N", 7, "Party Master")
+        Assert.Equal("Party Wise Last Visit", Labels("LableHading").Text)
+        Assert.StartsWith("Ram Traders||7.00|5,000.00|1|", Row(List, 0))
+        List = Run("SalePurchaseModule", "loadPartyWiseSalesDetails2", 0, F, 1, T, 2, "N", 3, Co.Code("Ram Traders"), 4, "Party Master")
+        Assert.Equal("16-06-2024|S/1|Ram Traders|7.00|5,000.00", Row(List, 0))
+    End Sub
+
+    ''' <summary>
+    ''' Reports whose data the fixture has none of (job cards, labour charges, finished goods
+    ''' tracking, blends, process bills of material): they run through and give their heading and
+    ''' no rows. Spec is "index=value;...", F and T standing for the June dates.
+    ''' </summary>
+    <Theory>
+    <InlineData("ProdRepModule", "loadOpenJobCardSatusReport", "0=F;1=T;2=Main", "Job Card Statement")>
+    <InlineData("ProdRepModule", "loadOpenJobCardSatusReport1", "0=F;1=T;3=0;4=Y", "Job Card Statement")>
+    <InlineData("ProdRepModule", "loadOpenJobCardSatusReport12", "0=F;1=T;2=Main", "Job Card Statement")>
+    <InlineData("ProdRepModule", "loadOpenJobCardDetailed", "0=F;1=T;2=Main", "Job Card Status")>
+    <InlineData("ProdRepModule", "LoadOpenJobCardDetailed2", "0=F;1=T;4=Main", "Job Card Status")>
+    <InlineData("ProdRepModule", "LoadOpenJobCardDetailed3", "0=F;1=T;4=Main", "Job Card Status")>
+    <InlineData("ProdRepModule", "LoadOpeningjobcardrefstatus", "0=F;1=T;2=Main;6=ALL", "Open job card Reference Status")>
+    <InlineData("ProdRepModule", "LoadOpeningjobcardrefstatusProcessWise", "0=F;1=T;2=Main;6=ALL", "Open job card Reference Status")>
+    <InlineData("ProdRepModule", "loadLabourChargesReport", "0=ALL;3=ALL;6=F;7=T", "Worker Wise Process Wise Report")>
+    <InlineData("ProdRepModule", "loadVoucherLabourChargesReport", "0=ALL;3=ALL;6=F;7=T", "Voucher Wise Worker & Process Wise Report")>
+    <InlineData("ProdRepModule", "loadTrackingnowiseStatement", "1=ALL;4=ALL;7=F;8=T;9=Name;10=All", "Tracking No. wise Work Order Statement")>
+    <InlineData("ProdRepModule", "loadProcessWisePendencyInOut", "0=F;1=T", "Process Wise Pendency In/Out")>
+    <InlineData("ProdRepModule", "LoadPending_job_charges_statement_sale", "0=ALL;3=ALL;6=F;7=T;8=Name;9=Y;10=Y;11=Y", "Job Work Statement (In-house FG)")>
+    <InlineData("ProdRepModule", "LoadBlendMasterlist", "", "Blend Production List")>
+    <InlineData("ProdRepModule", "loadCostSheet", "0=Shirt Kit;1=T;2=Weighted Average;3=Main;4=All Location", "Cost Sheet - Process BOM Based")>
+    <InlineData("JobWorkRepModule", "loadPendingfinishgoodsoutItemwise", "0=ALL;3=ALL;6=F;7=T;8=Name;9=Main;10=Dated;11=Y", "Pending FG Out (Item Wise)")>
+    Public Sub ReportsWithoutTheirDataGiveNoRows(ByVal Cls As String, ByVal Proc As String, ByVal Spec As String, ByVal Heading As String)
+        Dim Filters As New List(Of Object)
+        For Each Part As String In Spec.Split({";"c}, StringSplitOptions.RemoveEmptyEntries)
+            Dim Value As String = Part.Split("="c)(1)
+            Filters.Add(CInt(Part.Split("="c)(0)))
+            Filters.Add(If(Value = "F", CObj(F), If(Value = "T", CObj(T), Value)))
+        Next
+        Assert.Equal(0, Run(Cls, Proc, Filters.ToArray()).Items.Count)
+        Assert.Equal(Heading, Labels("LableHading").Text)
     End Sub
 
     ''' <summary>

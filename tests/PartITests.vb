@@ -62,11 +62,11 @@ Public Module PartIFixture
             Co.Code(J(0)) = VoucherFixture.SaveAcc(Co, JOURNAL, J(0), J(1), {New Object() {J(2), -J(4)}, New Object() {J(3), J(4)}}, {Bill})
         Next
 
-        ' The parties' further details, kept in Master2 by the account screen outside this project
-        ' (nothing here writes that table): V12 the enterprise size, 1 (MSME) for Gopal, 0 (other)
-        ' for the rest.
+        ' The parties' further details, kept in their Master2 rows by the account screen outside
+        ' this project (SetAccountMaster writes the rows, not this column): V12 the enterprise size,
+        ' 1 (MSME) for Gopal, 0 (other) for the rest.
         For Each Name As String In {"Ram Traders", "Shyam and Sons", "Gopal Suppliers", "Hari Stores"}
-            DatabaseHandles.Connection2.Execute("INSERT INTO Master2 (Code, MasterType, V12) VALUES (" & Co.Code(Name) & ", 2, " & If(Name = "Gopal Suppliers", 1, 0) & ")")
+            DatabaseHandles.Connection2.Execute("UPDATE Master2 SET V12 = " & If(Name = "Gopal Suppliers", 1, 0) & " WHERE Code = " & Co.Code(Name))
         Next
 
         ' Contra 1001 (27-Jun, 30 from Bank to Cash), numbered in figures.
@@ -478,10 +478,10 @@ Public Class PartIOutstandingTests
     Public Sub SalesmanReportsTotalTheBillsOfEachSalesman()
         Dim List As Windows.Forms.ListView = Run("loadSalesmanReceivables", 0, "ALL", 2, F, 3, T, 4, T, 5, "Due", 7, "Y", 8, "SaleMan 1", 9, "N")
         Assert.Equal("Salesman|Mobile No.|Pending Amt.", Columns(List))
-        Assert.Equal("Mohan||300.00", Row(List, 0))
+        Assert.Equal("Mohan|9810012345|300.00", Row(List, 0))
 
         List = Run("loadSalesmanPayable", 0, "ALL", 2, F, 3, T, 4, T, 5, "Due", 7, "Y", 8, "SaleMan 1", 9, "N")
-        Assert.Equal("Mohan||150.00", Row(List, 0))
+        Assert.Equal("Mohan|9810012345|150.00", Row(List, 0))
         Assert.Equal("150.00", R.Footer(2))
 
         Assert.Equal(0, Run("loadSalesmanReceivables", 0, "ONE", 1, "Nobody", 2, F, 3, T, 4, T, 5, "Due", 7, "N", 8, "SaleMan 1", 9, "N").Items.Count)

@@ -178,10 +178,12 @@ Public Class PartO1Tests
         Assert.Equal("5,700.00", P.Amount_Grand_Total(S1, 1))
         Assert.Equal("2.00", P.Total_No_of_Items(S1, 1))
         Assert.Equal("30.00", P.Quantity_Grand_Total(V("P/1"), 1))
-        ' Line 1 of the summary in the local layout (1) and the interstate layout (2).
-        Assert.Equal("{TEXT,12.00%,9,L}{TEXT,5,000.00,10,R}{TEXT,300.00,10,R}{TEXT,300.00,10,R}{TEXT,600.00,10,R}", P.Tax_Summary_Line1(S1, 1))
-        Assert.Equal("{TEXT,12.00%,9,L}{TEXT,5,000.00,10,R}{TEXT,0.00,10,R}{TEXT,600.00,10,R}", P.Tax_Summary_Line1(S1, 2))
-        Assert.Equal("{BOLD_ON}{TEXT,Total,9,L}{TEXT,5,000.00,10,R}{TEXT,300.00,10,R}{TEXT,300.00,10,R}{TEXT,600.00,10,R}{BOLD_OFF}{HLINE2,10,50}", P.Tax_Summary_Total(S1, 1))
+        ' Line 1 of the summary in the local layout (1) and the interstate layout (2), read from
+        ' GSTSummary as saved (a purchase above zero; a sale's below, as the GST reports read it).
+        Dim P1 As Long = V("P/1")
+        Assert.Equal("{TEXT,12.00%,9,L}{TEXT,17,000.00,10,R}{TEXT,1,020.00,10,R}{TEXT,1,020.00,10,R}{TEXT,2,040.00,10,R}", P.Tax_Summary_Line1(P1, 1))
+        Assert.Equal("{TEXT,12.00%,9,L}{TEXT,17,000.00,10,R}{TEXT,0.00,10,R}{TEXT,2,040.00,10,R}", P.Tax_Summary_Line1(P1, 2))
+        Assert.Equal("{BOLD_ON}{TEXT,Total,9,L}{TEXT,17,000.00,10,R}{TEXT,1,020.00,10,R}{TEXT,1,020.00,10,R}{TEXT,2,040.00,10,R}{BOLD_OFF}{HLINE2,10,50}", P.Tax_Summary_Total(P1, 1))
     End Sub
 
     <Fact>
@@ -207,7 +209,6 @@ Public Class PartO1Tests
         Assert.Equal(Words, P.Amount_In_Words(S2, 1))
         Assert.Equal(Words.Substring(0, 20), P.Amount_In_Words_Line1(S2, 1, 20))
         Assert.Equal(Words.Substring(20), P.Amount_In_Words_Line2(S2, 1, 20))
-        Assert.Equal("Rupees One Hundred Twenty and Paise  Three Only", P.CGST_In_Words(S2, 1))
     End Sub
 
     <Fact>

@@ -97,11 +97,17 @@ Public Module VoucherFixture
             End With
         Next
         V.PartyCode = V.UdtTranBodyDetails(0).Mastercode1
+        ' A bill without a date is dated the voucher's day, as the importer dates it.
+        If Bills IsNot Nothing Then
+            For I As Integer = 0 To Bills.Length - 1
+                If Bills(I).Dated = Nothing Then Bills(I).Dated = Dated
+            Next
+        End If
         V.udtMasterOpnDetails = Bills
         Return New AccountingVoucherUDT().SetAccvchDetails(V, VchType, "Admin", #4/1/2024#, Date.MinValue)
     End Function
 
-    ''' <summary>A bill of an accounting voucher; Amount is debit positive, on voucher line AccountRow.</summary>
+    ''' <summary>A bill of an accounting voucher; Amount is debit positive, on voucher line AccountRow; SaveAcc dates it.</summary>
     Public Function NewBill(ByVal Account As Long, ByVal Method As String, ByVal RefNo As String, ByVal AccountRow As Integer, ByVal CreditAmt As Double) As AccountingVoucherUDT.udtMasterOpn
         Dim B As New AccountingVoucherUDT.udtMasterOpn
         B.SrNo = 1 : B.MasterCode = Account : B.Method = Method : B.RefNo = RefNo : B.AccountRow = AccountRow
@@ -206,11 +212,13 @@ Public Class VoucherTests
         Assert.Equal(-1000.0, VoucherFixture.Movement(Cash))
         Assert.Equal(600.0, VoucherFixture.Movement(Ram))
         Assert.Equal(400.0, VoucherFixture.Movement(Shyam))
-        Dim Rs As ADODB.Recordset = AppGlobals.BalanceRecalculator.RunSqlQueryReturn("SELECT VchType, VchNo, Amount, V1 FROM Tran1 WHERE VchCode = " & Code, 1)
+        ' V40 1: posted, as the ledger reports read it (approval off).
+        Dim Rs As ADODB.Recordset = AppGlobals.BalanceRecalculator.RunSqlQueryReturn("SELECT VchType, VchNo, Amount, V1, V40 FROM Tran1 WHERE VchCode = " & Code, 1)
         Assert.Equal(CDbl(RECEIPT), CDbl(Rs.Fields("VchType").Value))
         Assert.Equal("R/7", Rs.Fields("VchNo").Value)
         Assert.Equal(1000.0, CDbl(Rs.Fields("Amount").Value))
         Assert.Equal(CDbl(Cash), CDbl(Rs.Fields("V1").Value))
+        Assert.Equal(1.0, CDbl(Rs.Fields("V40").Value))
         Assert.Equal(3L, Count("Tran2 WHERE TranType = 0 AND VchCode = " & Code))
         ' As the PDC register reads them: the debit in v1 and the credit in v2; the monthly summary
         ' sums v6 and v7 the same way.
@@ -288,6 +296,21 @@ Public Class VoucherTests
     End Sub
 
     <Fact>
+    Public Sub SavingAPartyAgainKeepsItsVoucherBillsAndItsOtherDetails()
+        Dim Ram As Long = Co.Code("Ram Traders")
+        Dim SaleCode As Long = VoucherFixture.SaveInv(Co, SALE, "S/4", VoucherFixture.JunDate, Ram, Co.Code("GST Sale"), {New Object() {Co.Code("Shirt"), 1.0, 500.0}}, Nothing)
+        ' A detail the account screen keeps in Master2 (V12, the enterprise size).
+        DatabaseHandles.Connection2.Execute("UPDATE Master2 SET V12 = 1 WHERE Code = " & Ram)
+
+        Dim Acc As MasterConfig.udtMasterAcc = Co.Config.LoadAccMaster(Ram, 0, "")
+        Acc.OpnBal = 900 : Acc.TDS194Q = 2
+        Assert.Equal("Saved", Co.Config.SetAccountMaster(Acc, "Admin"))
+        Assert.Equal(560.0, CDbl(MastersFixture.ReadValue("SELECT Amount FROM MasterOpening WHERE VchCode = " & SaleCode)))
+        ' Its Master2 row keeps the screen's column and takes the account's own (V10, as LoadAccMaster reads it).
+        Assert.Equal(1L, Count("Master2 WHERE V12 = 1 AND V10 = 2 AND Code = " & Ram))
+    End Sub
+
+    <Fact>
     Public Sub SaleWithTwoItemsAndBillSundriesTakesStockOutAndPostsTheTax()
         Dim Shirt As Long = Co.Code("Shirt"), Trouser As Long = Co.Code("Trouser"), Store As Long = Co.Code("Main Store")
         Dim ShirtBefore As Double = VoucherFixture.Stock(Shirt, Store), TrouserBefore As Double = VoucherFixture.Stock(Trouser, Store)
@@ -305,7 +328,8 @@ Public Class VoucherTests
         Assert.Equal(0.0, CDbl(MastersFixture.ReadValue("SELECT SUM(v8) FROM Tran2 WHERE TranType = 0 AND VchCode = " & Code)))
         Assert.Equal(2L, Count("Tran2 WHERE TranType = 1 AND VchCode = " & Code))
         Assert.Equal(50.0, CDbl(MastersFixture.ReadValue("SELECT V3 FROM Tran2 WHERE TranType = 2 AND VchCode = " & Code)))
-        Assert.Equal(210.0, CDbl(MastersFixture.ReadValue("SELECT SUM(CGSTAmt) FROM GSTSummary WHERE VchCode = " & Code)))
+        ' The GST summary signs a sale's tax as the GST reports read it: output below zero.
+        Assert.Equal(-210.0, CDbl(MastersFixture.ReadValue("SELECT SUM(CGSTAmt) FROM GSTSummary WHERE VchCode = " & Code)))
         Assert.Equal(3970.0, CDbl(MastersFixture.ReadValue("SELECT Amount FROM Tran1 WHERE VchCode = " & Code)))
         Assert.Equal("Billing S/2", MastersFixture.ReadValue("SELECT PartyName FROM BillSettlement WHERE VchCode = " & Code))
         Assert.Equal("GR-S/2", MastersFixture.ReadValue("SELECT GRNo FROM VchTransport WHERE VchCode = " & Code))
@@ -338,9 +362,11 @@ Public Class VoucherTests
             H.GridInfo(I).CGSTPer = 0 : H.GridInfo(I).SGSTPer = 0 : H.GridInfo(I).CGSTAmt = 0 : H.GridInfo(I).SGSTAmt = 0 : H.GridInfo(I).NetAmt = H.GridInfo(I).Amount
         Next
         Dim Code As Long = New InventryVoucherUDT().SaveInvVoucher(H, PURCHASE, Nothing, 0)
-        ' Approval is on for purchases (2) and the user may not post an unapproved voucher.
+        Assert.Equal(1.0, CDbl(MastersFixture.ReadValue("SELECT V40 FROM Tran1 WHERE VchCode = " & Code)))
+        ' Approval is on for purchases (2): another user (99) approves them, and an unapproved
+        ' voucher may not be posted.
         AppGlobals.GeneralSettings.EnableVoucherApproval = True
-        DatabaseHandles.CompanyConnection.Execute("INSERT INTO UserApproval (V1, V3, V4, V5, V8, V9, V10) VALUES (2, 2, 0, 0, 0, 0, 0)")
+        DatabaseHandles.CompanyConnection.Execute("INSERT INTO UserApproval (V1, V3, V4, V5, V8, V9, V10, V20) VALUES (2, 2, 0, -1, 0, 0, 0, 99)")
         Try
             Call New ExternalVoucherUDT().AfterSaveRegenerate(Code, PURCHASE, H)
         Finally
@@ -355,8 +381,10 @@ Public Class VoucherTests
         Assert.Equal(450.0, CDbl(Rs.Fields("V17").Value))
         Assert.Equal(5000.0, CDbl(Rs.Fields("V3").Value))
         Assert.Equal(5000.0, CDbl(Rs.Fields("V151").Value))
+        ' Awaiting approval (4), so neither its rows nor its header (V40) count as posted.
         Assert.Equal(0L, Count("MasterBinItem WHERE PostApprovalStatus = 1 AND VchCode = " & Code))
         Assert.Equal(2L, Count("GSTSummary WHERE PostApprovalStatus = 0 AND VchCode = " & Code))
+        Assert.Equal(1L, Count("Tran1 WHERE ApprovalStatus = 4 AND V40 = 0 AND VchCode = " & Code))
     End Sub
 
     <Fact>

@@ -487,7 +487,7 @@ Public Class AccountingVoucherUDT
 
     ''' <summary>
     ''' Saves a whole accounting voucher and returns its Vchcode: the header through
-    ''' SetReGeneratevchDetails, each line of UdtTranBodyDetails as a ledger posting in tran2
+    ''' SetReGeneratevchDetails (V40 1, the voucher posted, as the reports read it), each line of UdtTranBodyDetails as a ledger posting in tran2
     ''' (TranType 0, v3 and v8 credit positive, the debit in v1 and v6, the credit in v2 and v7)
     ''' and each bill of udtMasterOpnDetails into MasterOpening. A Vchcode above zero replaces that voucher, unless MasterService.RistrictRefModify
     ''' refuses it (thrown with its message); zero takes the next free code.
@@ -513,6 +513,7 @@ Public Class AccountingVoucherUDT
             AccVch.Vchcode = TranMaxCode()
         End If
         SetReGeneratevchDetails(AccVch, Vchtype, CurrentUser, BooksFrom_Roman, CurrentFinYear)
+        RunParamQuery("UPDATE Tran1 SET V40 = 1 WHERE VchCode = ?", New Object() {AccVch.Vchcode})
 
         If Not AccVch.UdtTranBodyDetails Is Nothing Then
             For Each Line As udtPaymentGrid In AccVch.UdtTranBodyDetails

@@ -1337,4 +1337,182 @@ Public Module AppGlobals
     Public mydb As GALRAZO.ExecuteQuery = QueryExecutor
     ''' <summary>Configuration as MixReport.5 reaches it (ClsMain.ObjVchSerCon).</summary>
     Public ObjVchSerCon As GALRAZO.ConfigurationInfo = Configuration
+    ' The names the pending order, challan and job work reports (MixReport2) call ClearReportLabels by.
+    Public Sub setupheader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub add_column_header(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub loadLblHeadFootDetail(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub Report_Footer_Array_Blank(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub Rep_Calc_Position(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub clearHead(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub GodownHeadingDetail(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub LblToMasterSet(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub reportheaderSetup(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub clear_Labels_Headers(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub Cleardetails(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub clearFields(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub blankallfotterandheader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub CreateReportHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub cleartotalArray(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub funReset(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub ClearLblTextSub(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub reset_Label_FirstHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub format3(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub TermfrmReportHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub Blank_Lb_Header_Footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub LoadReportHeadersText(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub ReshMastHead(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub Report_Footer_Settings(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub msubRefreshReportsWithFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub HideHeader_Footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub blank_Label(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub ResetReportHeaders(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub generatemasHeadings(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub EmptyHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub ResetHeadFooters(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub setLabels(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub setPrintingHedding(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub LoadHeader_Footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub Throw_Footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub dispClear(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub ResetHeaderTotal(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub All_Controls_Vouchers(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub clear_headerfooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub ClrLblLine(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub LableReportFormat(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub loadLstHeading(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub assignHeaderFooterLabels(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Public Sub loadReportHeadersInous(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    ' The names the pending order, challan and job work reports (MixReport2) call LoadColumnWidths by.
+    Public Sub ExcelRowSetup(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Public Sub SetColumnSetup(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Public Sub ColumnToFit(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Public Sub CustomSizeColumn(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Public Sub setLVWidth(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Public Sub GridViewColumnWidth(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    ' The names the pending order, challan and job work reports (MixReport2) compare
+    ' Comp_CompanyDateType with.
+    Public Const RealDateType As String = CompanyDateTypeAD
+    Public Const CompanyDateType_FROMTO As String = CompanyDateTypeAD
+    ''' <summary>The parameter captions of the item group the sales quotation report (MixReport2.81) lists.</summary>
+    Public parameter_BL As GALRAZO.ConfigurationInfo.udtInvParameterSetting
+    Public Const mDateAsPerAcYear As String = CompanyDateTypeAD
+    Public Const CompDate_BS As String = CompanyDateTypeAD
+    Public Const CompDateType_CHRISTIAN As String = CompanyDateTypeAD
+    Public Const EngFinDateType As String = CompanyDateTypeAD
+    Public Const Comp_CompanyDateType_Financial As String = CompanyDateTypeAD
+    Public Const DDMMYYYY As String = CompanyDateTypeAD
+    Public Const DateTypeMDY As String = CompanyDateTypeAD
+    Public Const bActiveYear As String = CompanyDateTypeAD
+    Public Const ServerDateFormatType As String = CompanyDateTypeAD
+    Public Const adCompDateBS As String = CompanyDateTypeAD
+    Public Const CalendarAD As String = CompanyDateTypeAD
+    Public Const DateTypedd_MM_yyyy As String = CompanyDateTypeAD
+    Public Const gCnst_CompanyDateType_FY As String = CompanyDateTypeAD
+    Public Const Cas As String = CompanyDateTypeAD
+    Public Const CalenderType_Nepali As String = CompanyDateTypeAD
+    Public Const CompDateType_ADBS As String = CompanyDateTypeAD
+    Public Const sad_Date As String = CompanyDateTypeAD
+    Public Const DateTypeBAD As String = CompanyDateTypeAD
+    Public Const MIS_DateType As String = CompanyDateTypeAD
+    Public Const DayDateType As String = CompanyDateTypeAD
 End Module

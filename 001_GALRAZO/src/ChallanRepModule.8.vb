@@ -7,6 +7,7 @@ Partial Public Class ChallanRepModule
     ''' ReportFilters is read by position only and is never written here.
     ''' </summary>
     Public Sub Old_loadDeliveryRentOut(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim g As New ReportServices, h As New FigureFormat, i As New ReportSteps, f As New SqlDates
         ' A call with Refresh checked while ReportReload is already True builds nothing. It raises
         ' the abort flags, hides the progress bar and leaves through the common exit. Any other
         ' call sets ReportReload to True, so with Refresh checked the next call takes this early
@@ -1191,4 +1192,54 @@ EXIT_PROC1:
         ' list repaint before the method returns.
         Application.DoEvents()
     End Sub
+#Region "The one-letter names Old_loadDeliveryRentOut reaches its helpers by"
+    ' g the settings and the query runner, h the figure format, f the SQL date, i the report
+    ' steps and the report's own row counter.
+    Private NotInheritable Class ReportServices
+        Public ReadOnly [as] As MasterService = AppGlobals.MasterData
+        Public ReadOnly ay As ConfigurationInfo.udtDefaultInfoConfiguration = AppGlobals.DefaultInfoSettings
+        Public ReadOnly bc As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Public ReadOnly bq As ExecuteQuery = AppGlobals.QueryExecutor
+    End Class
+    Private NotInheritable Class FigureFormat
+        Public Function g(ByVal amount As Double, ByVal decimals As Double) As String
+            Return FormatAmount(amount, decimals)
+        End Function
+    End Class
+    Private NotInheritable Class SqlDates
+        Public Function b(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+            Return FormatDateLiteral(value, style, includeTime)
+        End Function
+    End Class
+    Private NotInheritable Class ReportSteps
+        Public ReadOnly bkj As StockValuationReport.ReportOptions = AppGlobals.Session
+        Public Const bkx As String = CompanyDateTypeAD
+        ''' <summary>The row counter the progress bar is stepped by.</summary>
+        Public bki As Long
+        Public Sub ad(ByVal ParamArray Args() As Object)
+            ClearReportLabels(Args)
+        End Sub
+        Public Sub ai(ByVal ReportName As String, ByVal MastList As ListView)
+            LoadColumnWidths(ReportName, MastList)
+        End Sub
+        Public Sub d(ByVal MastList As ListView)
+            ApplyListViewStyle(MastList)
+        End Sub
+        Public Sub av(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+            FillListValues(MastList, Cells)
+        End Sub
+        Public Function ax(ByVal MastList As ListView, ByVal Totals() As String) As String()
+            Return ShowListTotal(MastList, Totals)
+        End Function
+        Public Function ar(ByVal amount As Double, ByVal decimals As Double) As String
+            Return FormatAmount(amount, decimals)
+        End Function
+        Public Function [as](ByVal value As Date) As String
+            Return FormatCompanyDate(value)
+        End Function
+        Public Function co(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+            Return GroupCodeWithUnderGroup(GroupNames)
+        End Function
+    End Class
+#End Region
 End Class

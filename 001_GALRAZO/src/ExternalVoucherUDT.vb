@@ -56,9 +56,11 @@ Public Class ExternalVoucherUDT
     ''' <summary>
     ''' Regenerates a saved inventory voucher: the item tax from the items' tax categories, the
     ''' items' cost over the bill sundries, the GST summary of a job work issue (mode 3, "Issued for
-    ''' Job Work") and its approval status from MasterService.LoadMasterVchApproval. A voucher left
-    ''' unapproved has its detail rows posted (PostApprovalStatus 1) only where the user may post
-    ''' unapproved vouchers, else 0. The ledger balances follow the recomputed costs.
+    ''' Job Work") and its approval status from MasterService.LoadMasterVchApproval. A voucher that
+    ''' awaits approval (a status other than 0, none needed, and 6, approved) has its detail rows
+    ''' posted (PostApprovalStatus 1) only where unapproved vouchers may be posted, else 0; tran1.V40
+    ''' takes the same flag, which tran1 keeps in place of PostApprovalStatus. The ledger balances
+    ''' follow the recomputed costs.
     ''' </summary>
     Public Sub AfterSaveRegenerate(ByVal Vchcode As Long, ByVal VchType As Long, ByRef VchHead As InventryVoucherUDT.TranSaleVchHeaderDetails)
         Dim C_Regen As New InventryVchRegenrate
@@ -77,8 +79,8 @@ Public Class ExternalVoucherUDT
             C_Regen.RegenrateGSTSummary_IssueForJobWork(Vchcode, VchHead.udtBillingDetail.StateName, "", CompInfo.State)
         End If
         Approval = AppGlobals.MasterData.LoadMasterVchApproval(VchType, 2, VchHead.UserName, VchHead.SeriesCode)
-        If Approval.MasterApprovalStatus = 0 And Not Approval.PostUnApprovedVch Then PostStatus = 0 Else PostStatus = 1
-        AccountingVoucherUDT.RunParamQuery("UPDATE Tran1 SET ApprovalStatus = ? WHERE VchCode = ?", New Object() {Approval.MasterApprovalStatus, Vchcode})
+        If Approval.MasterApprovalStatus <> 0 And Approval.MasterApprovalStatus <> 6 And Not Approval.PostUnApprovedVch Then PostStatus = 0 Else PostStatus = 1
+        AccountingVoucherUDT.RunParamQuery("UPDATE Tran1 SET ApprovalStatus = ?, V40 = ? WHERE VchCode = ?", New Object() {Approval.MasterApprovalStatus, PostStatus, Vchcode})
         C_Regen.VchPostApprovalStatus(Vchcode, PostStatus)
         AppGlobals.BalanceRecalculator.UpdateLedgers(AppGlobals.BalanceRecalculator.LedgerMasters(Vchcode))
     End Sub

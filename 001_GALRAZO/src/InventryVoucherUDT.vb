@@ -310,7 +310,9 @@ Public Class InventryVoucherUDT
         End If
         VchHead.VchNetAmt = ItemTotal + BSTotal
 
-        ' Header into tran1 through the accounting voucher's own save, then the inventory columns.
+        ' Header into tran1 through the accounting voucher's own save, then the inventory columns and
+        ' V40, the voucher posted (1, as its detail rows' PostApprovalStatus, until the regeneration
+        ' gives the approval's).
         Head.VchCode = VchCode
         Head.SeriesCode = VchHead.SeriesCode
         Head.VchType = VchType
@@ -342,7 +344,7 @@ Public Class InventryVoucherUDT
         If Head.CreationDate = Nothing Then Head.CreationDate = Now
         If Head.PrintingDate = Nothing Then Head.PrintingDate = Now
         C_AccVch.SaveRegenrateTransaction(Head, VchType, VchHead.UserName, BooksFrom_Roman, CurrentFinYear)
-        AccountingVoucherUDT.RunParamQuery("UPDATE Tran1 SET StkUpdateDated = ?, MatIssRecType = ?, RecType = ?, AdjRecType = ?, PurcBillNo = ?, PurcBillDate = ?, [Currency] = ?, CurrencyFact = ?, CurrencySymbol = ? WHERE VchCode = ?",
+        AccountingVoucherUDT.RunParamQuery("UPDATE Tran1 SET V40 = 1, StkUpdateDated = ?, MatIssRecType = ?, RecType = ?, AdjRecType = ?, PurcBillNo = ?, PurcBillDate = ?, [Currency] = ?, CurrencyFact = ?, CurrencySymbol = ? WHERE VchCode = ?",
                    New Object() {AccountingVoucherUDT.ParamDate(VchHead.VchDualDate), VchHead.MatIssRecType, VchHead.Rectype, VchHead.RectypeAdjustID, "" & VchHead.udtVchPurchaseGst.PurchaseBillNo, AccountingVoucherUDT.ParamDate(VchHead.udtVchPurchaseGst.Dated), VchHead.Currency, VchHead.CurrencyFact, VchHead.CurrencySymbol, VchCode})
         If Not myProgress Is Nothing Then myProgress.Report(30)
 
@@ -428,12 +430,15 @@ Public Class InventryVoucherUDT
     ''' functions, the stock reports and the print sum them; the amounts (v3, v11...) keep the
     ''' caller's. The line also carries the party (v80), the party's salesmen (v84 to v86), their
     ''' commission rate (v90 to v92) and its amount on the line's amount before tax (v93 to v95);
-    ''' its GST summary the item's HSN code and the bill it stands on (the supplier's, where given).
+    ''' its GST summary the item's HSN code and the bill it stands on (the supplier's, where given),
+    ''' its amounts in GSTSummary signed as the GST reports and the invoice print read them: a sale
+    ''' and a purchase return below zero, a purchase and a sale return above.
     ''' </summary>
     Private Sub SaveItemLine(ByRef VchHead As TranSaleVchHeaderDetails, ByVal Line As TranSaleVchBodyDetails, ByRef STPT As NewMasterService.udtMasterSalePurchaseType, ByVal Salesmen() As Double)
         Dim StkMain As Double, StkAlt As Double, StkSub As Double
         Dim TaxRate As Double, Sgn As Double
         Dim OrgNo As String, OrgDate As Date
+        Dim GSTSgn As Double = IIf(VchHead.VchType = SALE Or VchHead.VchType = PURCHASE_RETURN, -1, 1)
         Dim k As Integer
 
         StkMain = 0 : StkAlt = 0 : StkSub = 0
@@ -475,8 +480,8 @@ Public Class InventryVoucherUDT
                 "OrgVchNo", "" & OrgNo, "OrgVchDate", AccountingVoucherUDT.ParamDate(OrgDate), "STPTCode", VchHead.SalePurType,
                 "ItmMainQty", Line.MainQty, "ItmAltQty", Line.AltQty, "ItmSubQty", Line.SubQty, "PartyCode", VchHead.Party,
                 "PartyState", VchHead.udtBillingDetail.StateName, "LocalInterstate", STPT.Region, "GSTRepBasis", VchHead.udtBillingDetail.GSTReportBasis, "TypeOfDealear", VchHead.udtBillingDetail.TypeDealer,
-                "ActualAmt", Math.Abs(Line.NetAmt), "TaxAmt", Math.Abs(Line.AmtBeforeTax), "TaxRate", TaxRate, "IGSTPer", Line.IGSTPer, "CGSTPer", Line.CGSTPer, "SGSTPer", Line.SGSTPer,
-                "IGSTAmt", Math.Abs(Line.IGSTAmt), "CGSTAmt", Math.Abs(Line.CGSTAmt), "SGSTAmt", Math.Abs(Line.SGSTAmt), "NepaliDate", "" & VchHead.NepaliDate, "NepaliFY", "" & VchHead.NepaliFY})
+                "ActualAmt", GSTSgn * Math.Abs(Line.NetAmt), "TaxAmt", GSTSgn * Math.Abs(Line.AmtBeforeTax), "TaxRate", TaxRate, "IGSTPer", Line.IGSTPer, "CGSTPer", Line.CGSTPer, "SGSTPer", Line.SGSTPer,
+                "IGSTAmt", GSTSgn * Math.Abs(Line.IGSTAmt), "CGSTAmt", GSTSgn * Math.Abs(Line.CGSTAmt), "SGSTAmt", GSTSgn * Math.Abs(Line.SGSTAmt), "NepaliDate", "" & VchHead.NepaliDate, "NepaliFY", "" & VchHead.NepaliFY})
     End Sub
 
 End Class

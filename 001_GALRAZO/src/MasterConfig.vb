@@ -80,6 +80,8 @@ Public Class MasterConfig
         ItemCate = Category
         ItemGrp = ItemGroup
         MachineName = Material_Center
+        ''' <summary>The material centre as the indent-wise statement (MixReport2.95) passes it.</summary>
+        Machine = Material_Center
         Member = ProcessMaster
     End Enum
 
@@ -439,7 +441,7 @@ Public Class MasterConfig
         End With
     End Function
 
-    ''' <summary>Salesman: V1 commission, V8 its type, the accounts in V3 to V13, the address as an account's.</summary>
+    ''' <summary>Salesman: V1 commission, V8 its type, the accounts in V3 to V13, the address as an account's, T6 the mobile its reports read.</summary>
     Public Function SetSaleManMaster(ByVal SM As udtMasterSalesMan, ByVal UserName As String) As String
         With SM
             Return SaveMaster(.MasterCode, eMasterType.SalesMan, .Name, .AliasName, .PrintName, 0, Nothing,
@@ -447,7 +449,7 @@ Public Class MasterConfig
                 "V6", .SalesManAppliedOn, "V7", .SalesManDebitPurAcc, "V8", .SalesManType, "V9", .SalesManDebitPurAmt,
                 "V10", .SalesManDebitReceiptMode, "V11", .SalesManDebitReceiptAcc, "V12", .SalesManDebitPaymentMode,
                 "V13", .SalesManDebitPaymentAcc, "T2", .Add1, "T3", .Add2, "T4", .Add3, "T5", .Add4, "T8", .Email,
-                "T14", .Telno, "T18", .MobNo, "B1", .CommDetails, "B2", .CommFrz)
+                "T14", .Telno, "T6", .MobNo, "B1", .CommDetails, "B2", .CommFrz)
         End With
     End Function
 
@@ -493,10 +495,11 @@ Public Class MasterConfig
     ''' <summary>
     ''' Account: the Master1 columns LoadAccMaster reads, V12 the opening balance signed as balances
     ''' are (a debit below zero), one MultiCurrency row a currency (debit above zero, as the account
-    ''' list reads it) and, billwise, its opening references in MasterOpening.
+    ''' list reads it), in its Master2 row the columns LoadAccMaster reads there and, billwise, its
+    ''' opening references in MasterOpening (VchCode 0; the references its vouchers made stay).
     ''' </summary>
     Public Function SetAccountMaster(ByVal Acc As udtMasterAcc, ByVal UserName As String) As String
-        Dim Rows As New DetailRows("MultiCurrency.Code", "MasterOpening.MasterCode")
+        Dim Rows As New DetailRows("MultiCurrency.Code", "MasterOpening.VchCode = 0 AND MasterCode")
         Dim SNo As Integer = 0
         If Acc.OpnInfoMultiCurr IsNot Nothing Then
             For Each C As udtMasterMultiCurrOp In Acc.OpnInfoMultiCurr
@@ -515,7 +518,7 @@ Public Class MasterConfig
         End If
         If SNo = 0 And Acc.OpnBal <> 0 Then Rows.Add("INSERT INTO MultiCurrency (SNo,Code,Currency,OpBal,DC,OpBalRs) VALUES (1,@Code,?,?,?,?)", Acc.MultiDefCurr, Acc.OpnBal, Acc.OpnBalDRCR, IIf(Acc.OpnBalDRCR = 2, -Acc.OpnBal, Acc.OpnBal))
         With Acc
-            Return SaveMaster(.MasterCode, eMasterType.Account, .Name, .AliasName, .PrintName, .UnderGrp, Rows,
+            SetAccountMaster = SaveMaster(.MasterCode, eMasterType.Account, .Name, .AliasName, .PrintName, .UnderGrp, Rows,
                 "V1", .OpnBal, "V2", .CountryName, "V3", .CreditDayPur, "V4", .CreditDaySale, "V5", .DefaultSaleType,
                 "V6", .OpnBalDRCR, "V7", .PrvBal, "V8", .PrvBalDRCR, "V9", .DefaultPurcType, "V10", .StateName, "V11", .TypeDealer,
                 "V12", IIf(.OpnBalDRCR = 1, -.OpnBal, .OpnBal), "V13", IIf(.PrvBalDRCR = 1, -.PrvBal, .PrvBal),
@@ -544,12 +547,16 @@ Public Class MasterConfig
                 "B15", .udtSalemanDetails.SpecifySalesman2, "B16", .udtSalemanDetails.SpecifySalesman3, "B17", .SpcSalesman,
                 "B18", .SpcContact, "B20", .AllocateItemCost)
         End With
+        If SetAccountMaster = "Saved" Then
+            If RunSql("SELECT Code FROM Master2 WHERE Code = ?", AfterSaveMasterCode).EOF Then RunSql("INSERT INTO Master2 (Code, MasterType) VALUES (?, 2)", AfterSaveMasterCode)
+            RunSql("UPDATE Master2 SET V9 = ?, B1 = ?, B2 = ?, V10 = ?, V11 = ? WHERE Code = ?", Acc.TagItemCategory, Acc.EnableTagItemCategory, Acc.TDSTCSApplicable, Acc.TDS194Q, Acc.TCS206C, AfterSaveMasterCode)
+        End If
     End Function
 
     ''' <summary>
-    ''' The rows a master keeps in the tables beside Master1: each table of Keys ("Table.KeyColumn")
-    ''' is emptied for the master, then Rows inserted, each an SQL text and its values, @Code
-    ''' standing for the master's code.
+    ''' The rows a master keeps in the tables beside Master1: each table of Keys ("Table.KeyColumn",
+    ''' the column may follow a condition) is emptied for the master, then Rows inserted, each an
+    ''' SQL text and its values, @Code standing for the master's code.
     ''' </summary>
     Private Class DetailRows
         Public Keys() As String

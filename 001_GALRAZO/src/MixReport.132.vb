@@ -11,6 +11,7 @@ Partial Public Class MixReport
     ''' set here so that the next call with Refresh checked takes that stop path.
     ''' </summary>
     Public Sub loadBinWiseItemWiseOpen(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpentercnt As Long
         Dim vGeneral As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
         ' And does not short-circuit, so both conditions are always evaluated. The stop path only
         ' raises the abort flags and hides the progress bar; the list keeps whatever rows were

@@ -62,9 +62,9 @@ Partial Public Class MixReport
                     StrSQLQuery = "select * from(select month(dated) as mname,dated,vchtype,vchno,vchcode,seriescode,compstatecode,partycode,refno, sum(igstamt) as igst,"
                     StrSQLQuery = StrSQLQuery & "(select name from master1 where code=gstsummary.partycode) as partyname, "
                     ' A party code equal to the company state code counts as local. The
-                    ' inter-state query uses <> instead. Journal and contra vouchers are included
+                    ' inter-state query uses <> instead. Debit and credit notes are included
                     ' only when tran1 marks them as notes issued against sale.
-                    StrSQLQuery = StrSQLQuery & " sum(taxamt) as saleamt, sum(cgstamt) as cgst,sum(sgstamt) as sgst from gstsummary where (vchtype in (" & VchType.Sale & "," & VchType.DebitNote & ") or vchcode in(select vchcode from  tran1 as t where t.t1 in('Dr. Note Issued against Sale','Cr. Note Issued against Sale') and t.vchtype in(" & VchType.Journal & "," & VchType.Contra & "))) and partycode=compstatecode and (cgstper+cgstper)= " & ReportFilters(5) & "  "
+                    StrSQLQuery = StrSQLQuery & " sum(taxamt) as saleamt, sum(cgstamt) as cgst,sum(sgstamt) as sgst from gstsummary where (vchtype in (" & VchType.Sale & "," & VchType.SalesReturn & ") or vchcode in(select vchcode from  tran1 as t where t.t1 in('Dr. Note Issued against Sale','Cr. Note Issued against Sale') and t.vchtype in(" & VchType.DebitNote & "," & VchType.CreditNote & "))) and partycode=compstatecode and (cgstper+cgstper)= " & ReportFilters(5) & "  "
                     ' Only month numbers are compared, with no year. If the start month number is
                     ' above the end month number, no row can match.
                     StrSQLQuery = StrSQLQuery & " and month(dated) >= " & getMonth(ReportFilters(2)) & " and  month(dated) <= " & getMonth(ReportFilters(4)) & " "
@@ -76,7 +76,7 @@ Partial Public Class MixReport
                     'fillter by q1/q2/q3/q4
                     StrSQLQuery = "select * from(select month(dated) as mname,dated,vchtype,vchno,vchcode,seriescode,compstatecode,partycode,refno,  sum(igstamt) as igst,"
                     StrSQLQuery = StrSQLQuery & "(select name from master1 where code=gstsummary.partycode) as partyname, "
-                    StrSQLQuery = StrSQLQuery & " sum(taxamt) as saleamt, sum(cgstamt) as cgst,sum(sgstamt) as sgst from gstsummary where (vchtype in (" & VchType.Sale & "," & VchType.DebitNote & ") or vchcode in(select vchcode from  tran1 as t where t.t1 in('Dr. Note Issued against Sale','Cr. Note Issued against Sale') and t.vchtype in(" & VchType.Journal & "," & VchType.Contra & "))) and partycode=compstatecode and (cgstper+cgstper)= " & ReportFilters(5) & "  "
+                    StrSQLQuery = StrSQLQuery & " sum(taxamt) as saleamt, sum(cgstamt) as cgst,sum(sgstamt) as sgst from gstsummary where (vchtype in (" & VchType.Sale & "," & VchType.SalesReturn & ") or vchcode in(select vchcode from  tran1 as t where t.t1 in('Dr. Note Issued against Sale','Cr. Note Issued against Sale') and t.vchtype in(" & VchType.DebitNote & "," & VchType.CreditNote & "))) and partycode=compstatecode and (cgstper+cgstper)= " & ReportFilters(5) & "  "
                     StrSQLQuery = StrSQLQuery & " and month(dated) in (" & GetQuarterMonths(ReportFilters(1)) & "," & GetQuarterMonths(ReportFilters(3)) & "))"
                     StrSQLQuery = StrSQLQuery & " group by dated,vchtype,vchno,vchcode,seriescode,compstatecode,partycode,refno"
                     StrSQLQuery = StrSQLQuery & ") as v where igst=0 and cgst=0 and sgst = 0"
@@ -86,7 +86,7 @@ Partial Public Class MixReport
                     'fillter by month()
                     StrSQLQuery = "select * from(select month(dated) as mname,dated,vchtype,vchno,vchcode,seriescode,compstatecode,partycode,refno, sum(igstamt) as igst,"
                     StrSQLQuery = StrSQLQuery & "(select name from master1 where code=gstsummary.partycode) as partyname, "
-                    StrSQLQuery = StrSQLQuery & " sum(taxamt) as saleamt, sum(cgstamt) as cgst,sum(sgstamt) as sgst from gstsummary where (vchtype in (" & VchType.Sale & "," & VchType.DebitNote & ") or vchcode in(select vchcode from  tran1 as t where t.t1 in('Dr. Note Issued against Sale','Cr. Note Issued against Sale') and t.vchtype in(" & VchType.Journal & "," & VchType.Contra & "))) and partycode<>compstatecode and (cgstper+cgstper)= " & ReportFilters(5) & "  "
+                    StrSQLQuery = StrSQLQuery & " sum(taxamt) as saleamt, sum(cgstamt) as cgst,sum(sgstamt) as sgst from gstsummary where (vchtype in (" & VchType.Sale & "," & VchType.SalesReturn & ") or vchcode in(select vchcode from  tran1 as t where t.t1 in('Dr. Note Issued against Sale','Cr. Note Issued against Sale') and t.vchtype in(" & VchType.DebitNote & "," & VchType.CreditNote & "))) and partycode<>compstatecode and (cgstper+cgstper)= " & ReportFilters(5) & "  "
                     StrSQLQuery = StrSQLQuery & " and month(dated) >= " & getMonth(ReportFilters(2)) & " and  month(dated) <= " & getMonth(ReportFilters(4)) & " "
                     StrSQLQuery = StrSQLQuery & " group by dated,vchtype,vchno,vchcode,seriescode,compstatecode,partycode,refno"
                     StrSQLQuery = StrSQLQuery & ") as v where igst=0 and cgst=0 and sgst = 0"
@@ -94,7 +94,7 @@ Partial Public Class MixReport
                     'fillter by q1/q2/q3/q4
                     StrSQLQuery = "select * from(select month(dated) as mname,dated,vchtype,vchno,vchcode,seriescode,compstatecode,partycode,refno,  sum(igstamt) as igst,"
                     StrSQLQuery = StrSQLQuery & "(select name from master1 where code=gstsummary.partycode) as partyname, "
-                    StrSQLQuery = StrSQLQuery & " sum(taxamt) as saleamt, sum(cgstamt) as cgst,sum(sgstamt) as sgst from gstsummary where (vchtype in (" & VchType.Sale & "," & VchType.DebitNote & ") or vchcode in(select vchcode from  tran1 as t where t.t1 in('Dr. Note Issued against Sale','Cr. Note Issued against Sale') and t.vchtype in(" & VchType.Journal & "," & VchType.Contra & "))) and partycode<>compstatecode and (cgstper+cgstper)= " & ReportFilters(5) & "  "
+                    StrSQLQuery = StrSQLQuery & " sum(taxamt) as saleamt, sum(cgstamt) as cgst,sum(sgstamt) as sgst from gstsummary where (vchtype in (" & VchType.Sale & "," & VchType.SalesReturn & ") or vchcode in(select vchcode from  tran1 as t where t.t1 in('Dr. Note Issued against Sale','Cr. Note Issued against Sale') and t.vchtype in(" & VchType.DebitNote & "," & VchType.CreditNote & "))) and partycode<>compstatecode and (cgstper+cgstper)= " & ReportFilters(5) & "  "
                     StrSQLQuery = StrSQLQuery & " and month(dated) in (" & GetQuarterMonths(ReportFilters(1)) & "," & GetQuarterMonths(ReportFilters(3)) & "))"
                     StrSQLQuery = StrSQLQuery & " group by dated,vchtype,vchno,vchcode,seriescode,compstatecode,partycode,refno"
                     StrSQLQuery = StrSQLQuery & ") as v where igst=0 and cgst=0 and sgst = 0"

@@ -190,6 +190,7 @@ Partial Public Class MixReport
             EntrQry = EntrQry & " order by dated,vchcode,vchno,srno"
 
             Dim EntrRs As ADODB.Recordset
+            Dim tmpentercnt As Long
             EntrRs = New ADODB.Recordset
             EntrRs = oDbmaster.RunSqlQueryReturn(EntrQry, 1)
             tmpentercnt = 1

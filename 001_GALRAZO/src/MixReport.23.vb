@@ -9,6 +9,7 @@ Partial Public Class MixReport
     ''' 7 the voucher number, 9 the tracking column switch and 10 the refcode.
     ''' </summary>
     Public Sub loadPendingStockTransferReportAdjdet(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpentercnt As Long
         Const GregorianText As String = CompanyDateTypeAD
         Dim bc As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
         Dim master_Renamed As GALRAZO.MasterService = AppGlobals.MasterData

@@ -14,6 +14,7 @@ Partial Public Class MixReport
                                               ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, _
                                               ByRef SelectedMaster() As String, _
                                               ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpentercnt As Long
         Const DateTypeEng As String = CompanyDateTypeAD
         Dim masterso As GALRAZO.MasterService = AppGlobals.MasterData
         '======================================Creating Columns================================================

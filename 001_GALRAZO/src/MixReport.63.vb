@@ -2,6 +2,7 @@ Partial Public Class MixReport
 
 
     Public Sub loadSalesPartyGroupWiseStandardDateRange2(ByRef LableHading As Windows.Forms.Label, ByRef PrgressBar As Windows.Forms.ProgressBar, ByRef MastList As Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpentercnt As Long
 
         ' When the refresh box is ticked and a load has already run, this call stops the report
         ' instead of rebuilding it. It sets reportAbort so the row loop exits, then jumps to the

@@ -424,7 +424,7 @@ Partial Public Class MixReport
                         Itm1(PerticularLastCol) = hsncode
                         PerticularLastCol = PerticularLastCol + 1
 
-                        Itm1(PerticularLastCol) = rsrep1.Fields("unit").Value
+                        Itm1(PerticularLastCol) = "" & rsrep1.Fields("unit").Value
                         PerticularLastCol = PerticularLastCol + 1
 
                         If ReportFilters(9) = "Nett Purchase" Then
@@ -663,7 +663,7 @@ Partial Public Class MixReport
                             Itm1(PerticularLastCol) = hsncode
                             PerticularLastCol = PerticularLastCol + 1
 
-                            Itm1(PerticularLastCol) = rsrep1.Fields("unit").Value
+                            Itm1(PerticularLastCol) = "" & rsrep1.Fields("unit").Value
                             PerticularLastCol = PerticularLastCol + 1
 
                             If ReportFilters(9) = "Nett Purchase" Then

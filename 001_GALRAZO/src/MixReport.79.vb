@@ -15,6 +15,7 @@ Partial Public Class MixReport
                           ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, _
                           ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, _
                           ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpentercnt As Long
 
         ' When Refresh is ticked and a load has already run, this call only stops that load (sets
         ' the abort flag, hides the progress bar). Otherwise it marks the report as loaded and
@@ -161,6 +162,7 @@ Partial Public Class MixReport
                           ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, _
                           ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, _
                           ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpentercnt As Long
         If RefreshReport.Checked = True And ReportReload Then
             GlobalVars.tmpentercnt = True
             GlobalVars.reportAbort = True

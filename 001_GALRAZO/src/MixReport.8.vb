@@ -2024,17 +2024,19 @@ Partial Public Class MixReport
 
                     ' Negative pending planned is shown as 0.00 and kept out of the footer, as in
                     ' the pending-only branch.
-                    If (MPenqty) < 0 Then
-                        TmpStr(ColCnt) = FormatNumber(0, 2)
+                    If ReportFilters.Item(25) = "Y" Then
+                        If (MPenqty) < 0 Then
+                            TmpStr(ColCnt) = FormatNumber(0, 2)
 
-                    Else
-                        TmpStr(ColCnt) = FormatNumber((MPenqty), 2)
-                        If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then
-                            Throw_Total_Footer(ColCnt) = 0
+                        Else
+                            TmpStr(ColCnt) = FormatNumber((MPenqty), 2)
+                            If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then
+                                Throw_Total_Footer(ColCnt) = 0
+                            End If
+                            Throw_Total_Footer(ColCnt) = FormatNumber(CDbl(Throw_Total_Footer(ColCnt)) + ((MPenqty)), 2)
                         End If
-                        Throw_Total_Footer(ColCnt) = FormatNumber(CDbl(Throw_Total_Footer(ColCnt)) + ((MPenqty)), 2)
+                        ColCnt = ColCnt + 1
                     End If
-                    ColCnt = ColCnt + 1
                     If ReportFilters.Item(18) = "Y" Then
                         TmpStr(ColCnt) = FormatNumber(AvgRate, 2)
                         If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then
@@ -2081,17 +2083,19 @@ Partial Public Class MixReport
                     End If
                     Throw_Total_Footer(ColCnt) = FormatNumber(CDbl(Throw_Total_Footer(ColCnt)) + (PALTQTY), 2)
                     ColCnt = ColCnt + 1
-                    If (APenqty) < 0 Then
-                        TmpStr(ColCnt) = FormatNumber(0, 2)
+                    If ReportFilters.Item(25) = "Y" Then
+                        If (APenqty) < 0 Then
+                            TmpStr(ColCnt) = FormatNumber(0, 2)
 
-                    Else
-                        TmpStr(ColCnt) = FormatNumber(APenqty, 2)
-                        If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then
-                            Throw_Total_Footer(ColCnt) = 0
+                        Else
+                            TmpStr(ColCnt) = FormatNumber(APenqty, 2)
+                            If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then
+                                Throw_Total_Footer(ColCnt) = 0
+                            End If
+                            Throw_Total_Footer(ColCnt) = FormatNumber(CDbl(Throw_Total_Footer(ColCnt)) + (APenqty), 2)
                         End If
-                        Throw_Total_Footer(ColCnt) = FormatNumber(CDbl(Throw_Total_Footer(ColCnt)) + (APenqty), 2)
+                        ColCnt = ColCnt + 1
                     End If
-                    ColCnt = ColCnt + 1
                     If ReportFilters.Item(18) = "Y" Then
                         TmpStr(ColCnt) = FormatNumber(ItemAmt / AAorqty, 2)
                         If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then
@@ -2138,17 +2142,19 @@ Partial Public Class MixReport
                         Throw_Total_Footer(ColCnt) = FormatNumber(CDbl(Throw_Total_Footer(ColCnt)) + (PSUBQTY), 2)
                         ColCnt = ColCnt + 1
 
-                        If (SPenqty) < 0 Then
-                            TmpStr(ColCnt) = FormatNumber(0, 2)
+                        If ReportFilters.Item(25) = "Y" Then
+                            If (SPenqty) < 0 Then
+                                TmpStr(ColCnt) = FormatNumber(0, 2)
 
-                        Else
-                            TmpStr(ColCnt) = FormatNumber(SPenqty, 2)
-                            If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then
-                                Throw_Total_Footer(ColCnt) = 0
+                            Else
+                                TmpStr(ColCnt) = FormatNumber(SPenqty, 2)
+                                If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then
+                                    Throw_Total_Footer(ColCnt) = 0
+                                End If
+                                Throw_Total_Footer(ColCnt) = FormatNumber(CDbl(Throw_Total_Footer(ColCnt)) + (SPenqty), 2)
                             End If
-                            Throw_Total_Footer(ColCnt) = FormatNumber(CDbl(Throw_Total_Footer(ColCnt)) + (SPenqty), 2)
+                            ColCnt = ColCnt + 1
                         End If
-                        ColCnt = ColCnt + 1
                         If ReportFilters.Item(18) = "Y" Then
                             TmpStr(ColCnt) = FormatNumber(ItemAmt / SOrdQty, 2)
                             If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then
@@ -2194,17 +2200,19 @@ Partial Public Class MixReport
                     End If
                     Throw_Total_Footer(ColCnt) = FormatNumber(CDbl(Throw_Total_Footer(ColCnt)) + (PMainQty), 2)
                     ColCnt = ColCnt + 1
-                    If (MPenqty) < 0 Then
-                        TmpStr(ColCnt) = FormatNumber(0, 2)
+                    If ReportFilters.Item(25) = "Y" Then
+                        If (MPenqty) < 0 Then
+                            TmpStr(ColCnt) = FormatNumber(0, 2)
 
-                    Else
-                        TmpStr(ColCnt) = FormatNumber((MPenqty), 2)
-                        If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then
-                            Throw_Total_Footer(ColCnt) = 0
+                        Else
+                            TmpStr(ColCnt) = FormatNumber((MPenqty), 2)
+                            If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then
+                                Throw_Total_Footer(ColCnt) = 0
+                            End If
+                            Throw_Total_Footer(ColCnt) = FormatNumber(CDbl(Throw_Total_Footer(ColCnt)) + ((MPenqty)), 2)
                         End If
-                        Throw_Total_Footer(ColCnt) = FormatNumber(CDbl(Throw_Total_Footer(ColCnt)) + ((MPenqty)), 2)
+                        ColCnt = ColCnt + 1
                     End If
-                    ColCnt = ColCnt + 1
 
                     If ReportFilters.Item(18) = "Y" Then
                         TmpStr(ColCnt) = FormatNumber(AvgRate, 2)
@@ -2251,17 +2259,19 @@ Partial Public Class MixReport
                     End If
                     Throw_Total_Footer(ColCnt) = FormatNumber(CDbl(Throw_Total_Footer(ColCnt)) + (PALTQTY), 2)
                     ColCnt = ColCnt + 1
-                    If (APenqty) < 0 Then
-                        TmpStr(ColCnt) = FormatNumber(0, 2)
+                    If ReportFilters.Item(25) = "Y" Then
+                        If (APenqty) < 0 Then
+                            TmpStr(ColCnt) = FormatNumber(0, 2)
 
-                    Else
-                        TmpStr(ColCnt) = FormatNumber(APenqty, 2)
-                        If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then
-                            Throw_Total_Footer(ColCnt) = 0
+                        Else
+                            TmpStr(ColCnt) = FormatNumber(APenqty, 2)
+                            If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then
+                                Throw_Total_Footer(ColCnt) = 0
+                            End If
+                            Throw_Total_Footer(ColCnt) = FormatNumber(CDbl(Throw_Total_Footer(ColCnt)) + (APenqty), 2)
                         End If
-                        Throw_Total_Footer(ColCnt) = FormatNumber(CDbl(Throw_Total_Footer(ColCnt)) + (APenqty), 2)
+                        ColCnt = ColCnt + 1
                     End If
-                    ColCnt = ColCnt + 1
                     If ReportFilters.Item(18) = "Y" Then
                         TmpStr(ColCnt) = FormatNumber(ItemAmt / AAorqty, 2)
                         If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then
@@ -2308,16 +2318,18 @@ Partial Public Class MixReport
                         Throw_Total_Footer(ColCnt) = FormatNumber(CDbl(Throw_Total_Footer(ColCnt)) + (PSUBQTY), 2)
                         ColCnt = ColCnt + 1
 
-                        If (SPenqty) < 0 Then
-                            TmpStr(ColCnt) = FormatNumber(0, 2)
-                        Else
-                            TmpStr(ColCnt) = FormatNumber(SPenqty, 2)
-                            If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then
-                                Throw_Total_Footer(ColCnt) = 0
+                        If ReportFilters.Item(25) = "Y" Then
+                            If (SPenqty) < 0 Then
+                                TmpStr(ColCnt) = FormatNumber(0, 2)
+                            Else
+                                TmpStr(ColCnt) = FormatNumber(SPenqty, 2)
+                                If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then
+                                    Throw_Total_Footer(ColCnt) = 0
+                                End If
+                                Throw_Total_Footer(ColCnt) = FormatNumber(CDbl(Throw_Total_Footer(ColCnt)) + (SPenqty), 2)
                             End If
-                            Throw_Total_Footer(ColCnt) = FormatNumber(CDbl(Throw_Total_Footer(ColCnt)) + (SPenqty), 2)
+                            ColCnt = ColCnt + 1
                         End If
-                        ColCnt = ColCnt + 1
                         If ReportFilters.Item(18) = "Y" Then
                             TmpStr(ColCnt) = FormatNumber(ItemAmt / SOrdQty, 2)
                             If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then

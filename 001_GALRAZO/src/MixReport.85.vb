@@ -11,6 +11,8 @@ Partial Public Class MixReport
     ''' </summary>
     Public Sub LoadonclickPartywiseGrpMonthSaleAnalysis(ByRef LableHading As Windows.Forms.Label, ByRef PrgressBar As Windows.Forms.ProgressBar, ByRef MastList As Windows.Forms.ListView, ByRef ReportFilters As ArrayList _
 , ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Windows.Forms.Label, ByRef Lbl_Header3 As Windows.Forms.Label, ByRef Lbl_Header4 As Windows.Forms.Label, ByRef Lbl_Header5 As Windows.Forms.Label, ByRef Lbl_Footer1 As Windows.Forms.Label, ByRef Lbl_Footer2 As Windows.Forms.Label, ByRef Lbl_Footer3 As Windows.Forms.Label, ByRef Lbl_Footer4 As Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        ' Format(x, 2) in this report shows x with two decimals.
+        Dim Format As Func(Of Double, Double, String) = AddressOf FormatAmount
         Dim gReportTechStr As String = DatabaseHandles.ActiveModel
         Dim reportCounter As Long
 

@@ -256,7 +256,7 @@ Partial Public Class MixReport
 				' The code list goes straight into an IN (...) clause. With an empty result the
 				' list is just -1, which keeps the SQL valid. Because -1 is appended with no
 				' separator, a non-empty result must end with a comma.
-				Dim monthcodeincome As String = GetSubGroupCodes(RsHead.Fields("code").Value) & "-1"
+				Dim monthcodeincome As String = GroupAccountCodes(RsHead.Fields("code").Value) & "-1"
 
 
 				' Any value other than "N" takes the party-filtered query, while the party header

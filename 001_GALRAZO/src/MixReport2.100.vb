@@ -211,6 +211,7 @@ Partial Public Class MixReport2
             sqa = sqa & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode"
             Dim rs As New ADODB.Recordset
             rs = dbQuery.RunSqlQueryReturn(sqa, 1)
+            Dim rcnt As Integer
             rcnt = 1
             ' These hold the amt/quantity unit price from the most recent row that had a
             ' non-negative quantity. Rows with a negative quantity show this stored price instead

@@ -48,6 +48,7 @@ Partial Public Class MixReport2
             End If
             ' Both the parameter headers and the per-row parameter cells read this configuration.
             ' It must not change between building the columns and filling the rows.
+            Dim gblnParameterBasedPassageNoConfi As ConfigurationInfo.udtInvParameterSetting
             gblnParameterBasedPassageNoConfi = gParaConfig.LoadConfigParameter(lng_ItemGroupMaster_Code)
             MastList.Columns.Add("Item Detail", 100, HorizontalAlignment.Left)
             MastList.Columns.Add("MC Detail", 100, HorizontalAlignment.Left)
@@ -233,6 +234,7 @@ Partial Public Class MixReport2
             str_PendingIndentReportPrdOrd &= " order by ItemName"
             Dim RsPendingIndentReportPrdOrd As New ADODB.Recordset
             RsPendingIndentReportPrdOrd = gExecuteQuery.RunSqlQueryReturn(str_PendingIndentReportPrdOrd, 1)
+            Dim int_rssrno As Integer
             int_rssrno = 1
             Do While RsPendingIndentReportPrdOrd.EOF = False
                 ' The abort flag is checked once per row, so a stop takes effect before the next

@@ -84,7 +84,7 @@ Partial Public Class MixReport2
             Lbl_Header5.Text = "MC Name : " & ReportFilters(0)
             ' The bin header is written only when bins are enabled; otherwise this method leaves
             ' Lbl_Header3 untouched.
-            If g.bc.EnableBin = True Then
+            If InventorySettings.EnableBin = True Then
                 Lbl_Header3.Text = "Bin Name : " & ReportFilters(2)
             End If
 
@@ -112,7 +112,7 @@ Partial Public Class MixReport2
             ' rows that share a refcode get the same total.
             If ReportFilters(7) = "All" Then
                 '''For Main
-                sql2 = sql2 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & VchItemRectype._AgainstPurchaseOrder & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & g.[as].MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and ip.vchtype<>0 and ip.bincode = " & g.[as].MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & " and itemcode = " & g.[as].MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
+                sql2 = sql2 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & VchItemRectype._AgainstPurchaseOrder & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
                 ' Both ends of the date range are inclusive. ReportFilters(4) and (5) go through
                 ' CDate, which parses by the current culture and throws on text that is not a
                 ' date.
@@ -121,28 +121,28 @@ Partial Public Class MixReport2
                 sql2 = sql2 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as munit, "
 
                 '''For Alt
-                sql2 = sql2 & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & VchItemRectype._AgainstPurchaseOrder & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & g.[as].MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and ip.vchtype<>0 and ip.bincode = " & g.[as].MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & " and itemcode = " & g.[as].MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
+                sql2 = sql2 & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & VchItemRectype._AgainstPurchaseOrder & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
                 sql2 = sql2 & "  and ip.dated>=" & dateDBformat(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & dateDBformat(CDate(ReportFilters(5)), 0, False) & "  "
                 sql2 = sql2 & "  ) as aqty1,"
                 sql2 = sql2 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as aunit, "
 
                 ''For Sub
-                sql2 = sql2 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & VchItemRectype._AgainstPurchaseOrder & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & g.[as].MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and ip.vchtype<>0 and ip.bincode = " & g.[as].MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & " and itemcode = " & g.[as].MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
+                sql2 = sql2 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & VchItemRectype._AgainstPurchaseOrder & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
                 sql2 = sql2 & "  and ip.dated>=" & dateDBformat(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & dateDBformat(CDate(ReportFilters(5)), 0, False) & "  "
                 sql2 = sql2 & "  ) as sqty1,"
                 sql2 = sql2 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as sunit "
             ElseIf ReportFilters(7) = "Main" Then
-                sql2 = sql2 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & VchItemRectype._AgainstPurchaseOrder & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & g.[as].MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and ip.vchtype<>0 and ip.bincode = " & g.[as].MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & " and itemcode = " & g.[as].MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
+                sql2 = sql2 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & VchItemRectype._AgainstPurchaseOrder & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
                 sql2 = sql2 & "  and ip.dated>=" & dateDBformat(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & dateDBformat(CDate(ReportFilters(5)), 0, False) & "  "
                 sql2 = sql2 & "  ) as qty1,"
                 sql2 = sql2 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
             ElseIf ReportFilters(7) = "Alternate" Then
-                sql2 = sql2 & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & VchItemRectype._AgainstPurchaseOrder & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & g.[as].MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and ip.vchtype<>0 and ip.bincode = " & g.[as].MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & " and itemcode = " & g.[as].MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
+                sql2 = sql2 & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & VchItemRectype._AgainstPurchaseOrder & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
                 sql2 = sql2 & "  and ip.dated>=" & dateDBformat(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & dateDBformat(CDate(ReportFilters(5)), 0, False) & "  "
                 sql2 = sql2 & "  ) as qty1,"
                 sql2 = sql2 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
             ElseIf ReportFilters(7) = "Sub" Then
-                sql2 = sql2 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & VchItemRectype._AgainstPurchaseOrder & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & g.[as].MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and ip.vchtype<>0 and ip.bincode = " & g.[as].MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & " and itemcode = " & g.[as].MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
+                sql2 = sql2 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & VchItemRectype._AgainstPurchaseOrder & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
                 sql2 = sql2 & "  and ip.dated>=" & dateDBformat(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & dateDBformat(CDate(ReportFilters(5)), 0, False) & "  "
                 sql2 = sql2 & "  ) as qty1,"
                 sql2 = sql2 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
@@ -150,13 +150,13 @@ Partial Public Class MixReport2
 
             ' amt sums amount over the vchtype 31, method=1 rows that share the refcode and match
             ' the same filters.
-            sql2 = sql2 & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & VchItemRectype._AgainstPurchaseOrder & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & g.[as].MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and ip.vchtype<>0   and ip.bincode = " & g.[as].MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & " and itemcode = " & g.[as].MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & " and ip.refcode=vchitemref.refcode and ip.method=1 "
+            sql2 = sql2 & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & VchItemRectype._AgainstPurchaseOrder & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and ip.vchtype<>0   and ip.bincode = " & MasterData.MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & " and ip.refcode=vchitemref.refcode and ip.method=1 "
             sql2 = sql2 & "  and ip.dated>=" & dateDBformat(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & dateDBformat(CDate(ReportFilters(5)), 0, False) & "  "
             sql2 = sql2 & "  ) as amt"
             ' The item, machine and bin names are turned into codes and written into the SQL as
             ' literals, both in the outer filter and in every subquery. All parts of the query
             ' therefore narrow to the same item, machine and bin.
-            sql2 = sql2 & "  from vchitemref where vchtype in(31) and method=1 and Bincode = " & g.[as].MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & "  and mccode = " & g.[as].MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and itemcode = " & g.[as].MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & " and rectype = " & VchItemRectype._AgainstPurchaseOrder & ""
+            sql2 = sql2 & "  from vchitemref where vchtype in(31) and method=1 and Bincode = " & MasterData.MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & "  and mccode = " & MasterData.MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & " and rectype = " & VchItemRectype._AgainstPurchaseOrder & ""
             sql2 = sql2 & "  and dated>=" & dateDBformat(CDate(ReportFilters(4)), 0, False) & " and dated<=" & dateDBformat(CDate(ReportFilters(5)), 0, False) & "  "
 
             ' Only the exact text "--All Series--" skips the series restriction. Any other text is
@@ -164,7 +164,7 @@ Partial Public Class MixReport2
             If ReportFilters(3) = "--All Series--" Then
                 sql2 = sql2 & ""
             Else
-                sql2 = sql2 & " and vchcode in (select vchcode from tran1 as t where t.seriescode = " & g.[as].MasterSeriesName2Code(ReportFilters(3), ENTITYTYPE_CODE.ENTITY_VOUCHER) & ")  "
+                sql2 = sql2 & " and vchcode in (select vchcode from tran1 as t where t.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), ENTITYTYPE_CODE.ENTITY_VOUCHER) & ")  "
             End If
             ' Every vchitemref column named in the select list is in this group by. That includes
             ' the outer references inside the correlated subqueries: itemcode, refcode, bincode,
@@ -182,53 +182,54 @@ Partial Public Class MixReport2
             sql2 = sql2 & " select dated,vchno,vchtype,refcode,refno,duedate,itemcode,bincode,(select name from master1 as m where m.code=vchitemref.bincode and m.mastertype=130) as binname,mccode,(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11) as mcname,partycode,vchcode,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select " & QuoteNameColumn(ReportFilters(6)) & " from master1 as m where m.code=vchitemref.partycode) as pname,(select " & QuoteNameColumn(ReportFilters(6)) & " from master1 as m where m.code=vchitemref.itemcode)as Iname,"
             If ReportFilters(7) = "All" Then
                 '''For Main
-                sql2 = sql2 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & VchItemRectype._AgainstPurchaseOrder & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & g.[as].MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and ip.vchtype<>0 and ip.bincode = " & g.[as].MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & " and itemcode = " & g.[as].MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=2 "
+                sql2 = sql2 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & VchItemRectype._AgainstPurchaseOrder & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=2 "
                 sql2 = sql2 & "  and ip.dated>=" & dateDBformat(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & dateDBformat(CDate(ReportFilters(5)), 0, False) & "  "
                 sql2 = sql2 & "  ) as mqty1,"
                 sql2 = sql2 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as munit, "
 
                 ''''For Alt
-                sql2 = sql2 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & VchItemRectype._AgainstPurchaseOrder & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & g.[as].MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and ip.vchtype<>0 and ip.bincode = " & g.[as].MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & " and itemcode = " & g.[as].MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=2 "
+                sql2 = sql2 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & VchItemRectype._AgainstPurchaseOrder & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=2 "
                 sql2 = sql2 & "  and ip.dated>=" & dateDBformat(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & dateDBformat(CDate(ReportFilters(5)), 0, False) & "  "
                 sql2 = sql2 & "  ) as aqty1,"
                 sql2 = sql2 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as aunit, "
 
                 ''''For Sub
-                sql2 = sql2 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & VchItemRectype._AgainstPurchaseOrder & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & g.[as].MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and ip.vchtype<>0 and ip.bincode = " & g.[as].MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & " and itemcode = " & g.[as].MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=2 "
+                sql2 = sql2 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & VchItemRectype._AgainstPurchaseOrder & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=2 "
                 sql2 = sql2 & "  and ip.dated>=" & dateDBformat(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & dateDBformat(CDate(ReportFilters(5)), 0, False) & "  "
                 sql2 = sql2 & "  ) as sqty1,"
                 sql2 = sql2 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as sunit "
             ElseIf ReportFilters(7) = "Main" Then
-                sql2 = sql2 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & VchItemRectype._AgainstPurchaseOrder & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & g.[as].MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and ip.vchtype<>0 and ip.bincode = " & g.[as].MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & " and itemcode = " & g.[as].MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=2 "
+                sql2 = sql2 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & VchItemRectype._AgainstPurchaseOrder & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=2 "
                 sql2 = sql2 & "  and ip.dated>=" & dateDBformat(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & dateDBformat(CDate(ReportFilters(5)), 0, False) & "  "
                 sql2 = sql2 & "  ) as qty1,"
                 sql2 = sql2 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
             ElseIf ReportFilters(7) = "Alternate" Then
-                sql2 = sql2 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & VchItemRectype._AgainstPurchaseOrder & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & g.[as].MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and ip.vchtype<>0 and ip.bincode = " & g.[as].MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & " and itemcode = " & g.[as].MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=2 "
+                sql2 = sql2 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & VchItemRectype._AgainstPurchaseOrder & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=2 "
                 sql2 = sql2 & "  and ip.dated>=" & dateDBformat(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & dateDBformat(CDate(ReportFilters(5)), 0, False) & "  "
                 sql2 = sql2 & "  ) as qty1,"
                 sql2 = sql2 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
             ElseIf ReportFilters(7) = "Sub" Then
-                sql2 = sql2 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & VchItemRectype._AgainstPurchaseOrder & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & g.[as].MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and ip.vchtype<>0 and ip.bincode = " & g.[as].MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & " and itemcode = " & g.[as].MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=2 "
+                sql2 = sql2 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & VchItemRectype._AgainstPurchaseOrder & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=2 "
                 sql2 = sql2 & "  and ip.dated>=" & dateDBformat(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & dateDBformat(CDate(ReportFilters(5)), 0, False) & "  "
                 sql2 = sql2 & "  ) as qty1,"
                 sql2 = sql2 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
             End If
 
-            sql2 = sql2 & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & VchItemRectype._AgainstPurchaseOrder & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & g.[as].MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and ip.vchtype<>0   and ip.bincode = " & g.[as].MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & " and itemcode = " & g.[as].MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & " and ip.refcode=vchitemref.refcode and ip.method=1 "
+            sql2 = sql2 & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & VchItemRectype._AgainstPurchaseOrder & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and ip.vchtype<>0   and ip.bincode = " & MasterData.MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & " and ip.refcode=vchitemref.refcode and ip.method=1 "
             sql2 = sql2 & "  and ip.dated>=" & dateDBformat(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & dateDBformat(CDate(ReportFilters(5)), 0, False) & "  "
             sql2 = sql2 & "  ) as amt"
 
-            sql2 = sql2 & "  from vchitemref where method=2 and Bincode = " & g.[as].MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & "  and mccode = " & g.[as].MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and itemcode = " & g.[as].MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & " and rectype = " & VchItemRectype._AgainstPurchaseOrder & " "
+            sql2 = sql2 & "  from vchitemref where method=2 and Bincode = " & MasterData.MasterName2Code(ReportFilters(2), ENTITYTYPE_CODE.ENTITY_BIN, 0) & "  and mccode = " & MasterData.MasterName2Code(ReportFilters(0), ENTITYTYPE_CODE.ENTITY_MACHINE, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(1), ENTITYTYPE_CODE.ENTITY_ITEM_TYPE, 0) & " and rectype = " & VchItemRectype._AgainstPurchaseOrder & " "
             sql2 = sql2 & "  and dated>=" & dateDBformat(CDate(ReportFilters(4)), 0, False) & " and dated<=" & dateDBformat(CDate(ReportFilters(5)), 0, False) & "  "
             If ReportFilters(3) = "--All Series--" Then
                 sql2 = sql2 & ""
             Else
-                sql2 = sql2 & " and vchcode in (select vchcode from tran1 as t where t.seriescode = " & g.[as].MasterSeriesName2Code(ReportFilters(3), ENTITYTYPE_CODE.ENTITY_VOUCHER) & ")  "
+                sql2 = sql2 & " and vchcode in (select vchcode from tran1 as t where t.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), ENTITYTYPE_CODE.ENTITY_VOUCHER) & ")  "
             End If
             sql2 = sql2 & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode"
             vchData = New ADODB.Recordset
-            vchData = g.bq.RunSqlQueryReturn(sql2, 1)
+            vchData = QueryExecutor.RunSqlQueryReturn(sql2, 1)
+            Dim rowcounter As Integer
             rowcounter = 1
 
             ' All three are Double. They hold the unrounded per-unit rates and are set to 0 only
@@ -284,7 +285,7 @@ Partial Public Class MixReport2
                         fldindex = fldindex + 1
                         tmpdata(fldindex) = Trim(vchData.Fields("vchno").Value)
                         fldindex = fldindex + 1
-                        tmpdata(fldindex) = g.[as].Vchtype2ShortName(vchData.Fields("vchtype").Value)
+                        tmpdata(fldindex) = MasterData.Vchtype2ShortName(vchData.Fields("vchtype").Value)
                         fldindex = fldindex + 1
                         ' The item name and all quantity, price and amount cells are written only
                         ' when nm differs from this row's itemcode. Otherwise the row holds just
@@ -299,7 +300,7 @@ Partial Public Class MixReport2
 
                                         tmpdata(fldindex) = vchData.Fields("munit").Value
                                         fldindex = fldindex + 1
-                                        tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("mqty1").value, 2)
+                                        tmpdata(fldindex) = RoundAmount(vchData.Fields("mqty1").value, 2)
                                         ' Footer totals are kept by column index, so fldindex here
                                         ' must equal the list column this value lands in. A blank
                                         ' slot is set to 0 first because CDbl of an empty string
@@ -307,7 +308,7 @@ Partial Public Class MixReport2
                                         ' every addition. With unit "All" and prices on, totals
                                         ' land in slots 6, 9, 12, 14, 16, 18 and 20.
                                         If Len(Trim(Throw_Total_Footer(fldindex))) = 0 Then Throw_Total_Footer(fldindex) = 0
-                                        Throw_Total_Footer(fldindex) = fg.RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("mqty1").Value), 2)
+                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("mqty1").Value), 2)
                                         fldindex = fldindex + 1
 
                                         If ReportFilters(8) = "Y" Then
@@ -316,7 +317,7 @@ Partial Public Class MixReport2
                                             ' columns of later rows, while the cell shows it
                                             ' rounded. With amt 1200 and mqty1 40, the rate is 30.
                                             Throw_Main_Amount = vchData.Fields("amt").Value / vchData.Fields("mqty1").Value
-                                            tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("amt").Value / vchData.Fields("mqty1").Value, 2)
+                                            tmpdata(fldindex) = RoundAmount(vchData.Fields("amt").Value / vchData.Fields("mqty1").Value, 2)
                                             fldindex = fldindex + 1
                                         End If
 
@@ -336,14 +337,14 @@ Partial Public Class MixReport2
 
                                         tmpdata(fldindex) = vchData.Fields("aunit").Value
                                         fldindex = fldindex + 1
-                                        tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("aqty1").value, 2)
+                                        tmpdata(fldindex) = RoundAmount(vchData.Fields("aqty1").value, 2)
                                         If Len(Trim(Throw_Total_Footer(fldindex))) = 0 Then Throw_Total_Footer(fldindex) = 0
-                                        Throw_Total_Footer(fldindex) = fg.RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("aqty1").Value), 2)
+                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("aqty1").Value), 2)
                                         fldindex = fldindex + 1
 
                                         If ReportFilters(8) = "Y" Then
                                             Throw_Alt_Amount = vchData.Fields("amt").Value / vchData.Fields("aqty1").Value
-                                            tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("amt").Value / vchData.Fields("aqty1").Value, 2)
+                                            tmpdata(fldindex) = RoundAmount(vchData.Fields("amt").Value / vchData.Fields("aqty1").Value, 2)
                                             fldindex = fldindex + 1
                                         End If
 
@@ -363,14 +364,14 @@ Partial Public Class MixReport2
 
                                         tmpdata(fldindex) = vchData.Fields("sunit").Value
                                         fldindex = fldindex + 1
-                                        tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("sqty1").value, 2)
+                                        tmpdata(fldindex) = RoundAmount(vchData.Fields("sqty1").value, 2)
                                         If Len(Trim(Throw_Total_Footer(fldindex))) = 0 Then Throw_Total_Footer(fldindex) = 0
-                                        Throw_Total_Footer(fldindex) = fg.RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("sqty1").Value), 2)
+                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("sqty1").Value), 2)
                                         fldindex = fldindex + 1
 
                                         If ReportFilters(8) = "Y" Then
                                             Throw_Sub_Amount = vchData.Fields("amt").Value / vchData.Fields("sqty1").Value
-                                            tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("amt").Value / vchData.Fields("sqty1").Value, 2)
+                                            tmpdata(fldindex) = RoundAmount(vchData.Fields("amt").Value / vchData.Fields("sqty1").Value, 2)
                                             fldindex = fldindex + 1
                                         End If
 
@@ -426,13 +427,13 @@ Partial Public Class MixReport2
                                     If Not (IsDBNull(vchData.Fields("qty1").value)) Then
                                         tmpdata(fldindex) = vchData.Fields("unit").Value
                                         fldindex = fldindex + 1
-                                        tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("qty1").value, 2)
+                                        tmpdata(fldindex) = RoundAmount(vchData.Fields("qty1").value, 2)
                                         If Len(Trim(Throw_Total_Footer(fldindex))) = 0 Then Throw_Total_Footer(fldindex) = 0
-                                        Throw_Total_Footer(fldindex) = fg.RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("qty1").Value), 2)
+                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("qty1").Value), 2)
                                         fldindex = fldindex + 1
                                         If ReportFilters(8) = "Y" Then
                                             Throw_Main_Amount = vchData.Fields("amt").Value / vchData.Fields("qty1").Value
-                                            tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("amt").Value / vchData.Fields("qty1").Value, 2)
+                                            tmpdata(fldindex) = RoundAmount(vchData.Fields("amt").Value / vchData.Fields("qty1").Value, 2)
                                             fldindex = fldindex + 1
                                         End If
                                     End If
@@ -458,9 +459,9 @@ Partial Public Class MixReport2
 
                                     If Not (IsDBNull(vchData.Fields("mqty1").value)) Then
 
-                                        tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("mqty1").Value * -1, 2)
+                                        tmpdata(fldindex) = RoundAmount(vchData.Fields("mqty1").Value * -1, 2)
                                         If Len(Trim(Throw_Total_Footer(fldindex))) = 0 Then Throw_Total_Footer(fldindex) = 0
-                                        Throw_Total_Footer(fldindex) = fg.RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("mqty1").Value * -1), 2)
+                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("mqty1").Value * -1), 2)
                                         fldindex = fldindex + 1
                                         If ReportFilters(8) = "Y" Then
                                             ' The price of an adjusted row is the unrounded rate
@@ -469,7 +470,7 @@ Partial Public Class MixReport2
                                             ' The rates start at 0 and carry over from row to row,
                                             ' so an adjustment that comes before any ordered row
                                             ' shows a price of 0.
-                                            tmpdata(fldindex) = fg.RoundAmount(Throw_Main_Amount, 2)
+                                            tmpdata(fldindex) = RoundAmount(Throw_Main_Amount, 2)
                                             fldindex = fldindex + 1
                                         End If
 
@@ -486,12 +487,12 @@ Partial Public Class MixReport2
 
                                     If Not (IsDBNull(vchData.Fields("aqty1").value)) Then
 
-                                        tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("aqty1").Value * -1, 2)
+                                        tmpdata(fldindex) = RoundAmount(vchData.Fields("aqty1").Value * -1, 2)
                                         If Len(Trim(Throw_Total_Footer(fldindex))) = 0 Then Throw_Total_Footer(fldindex) = 0
-                                        Throw_Total_Footer(fldindex) = fg.RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("aqty1").Value * -1), 2)
+                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("aqty1").Value * -1), 2)
                                         fldindex = fldindex + 1
                                         If ReportFilters(8) = "Y" Then
-                                            tmpdata(fldindex) = fg.RoundAmount(Throw_Alt_Amount, 2)
+                                            tmpdata(fldindex) = RoundAmount(Throw_Alt_Amount, 2)
                                             fldindex = fldindex + 1
                                         End If
 
@@ -508,12 +509,12 @@ Partial Public Class MixReport2
 
                                     If Not (IsDBNull(vchData.Fields("sqty1").value)) Then
 
-                                        tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("sqty1").Value * -1, 2)
+                                        tmpdata(fldindex) = RoundAmount(vchData.Fields("sqty1").Value * -1, 2)
                                         If Len(Trim(Throw_Total_Footer(fldindex))) = 0 Then Throw_Total_Footer(fldindex) = 0
-                                        Throw_Total_Footer(fldindex) = fg.RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("sqty1").Value * -1), 2)
+                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("sqty1").Value * -1), 2)
                                         fldindex = fldindex + 1
                                         If ReportFilters(8) = "Y" Then
-                                            tmpdata(fldindex) = fg.RoundAmount(Throw_Sub_Amount, 2)
+                                            tmpdata(fldindex) = RoundAmount(Throw_Sub_Amount, 2)
                                             fldindex = fldindex + 1
                                         End If
 
@@ -560,12 +561,12 @@ Partial Public Class MixReport2
                                 ' qty1.
                                 If vchData.Fields("qty1").value < 0 Then
                                     If Not (IsDBNull(vchData.Fields("qty1").value)) Then
-                                        tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("qty1").Value * -1, 2)
+                                        tmpdata(fldindex) = RoundAmount(vchData.Fields("qty1").Value * -1, 2)
                                         If Len(Trim(Throw_Total_Footer(fldindex))) = 0 Then Throw_Total_Footer(fldindex) = 0
-                                        Throw_Total_Footer(fldindex) = fg.RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("qty1").Value * -1), 2)
+                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("qty1").Value * -1), 2)
                                         fldindex = fldindex + 1
                                         If ReportFilters(8) = "Y" Then
-                                            tmpdata(fldindex) = fg.RoundAmount(Throw_Main_Amount, 2)
+                                            tmpdata(fldindex) = RoundAmount(Throw_Main_Amount, 2)
                                             fldindex = fldindex + 1
                                         End If
                                     End If
@@ -584,27 +585,27 @@ Partial Public Class MixReport2
                                         ' The amount of an adjusted row is the kept rate times the
                                         ' negated quantity. With a rate of 30 and mqty1 of -5,
                                         ' that is 30 × 5 = 150.
-                                        tmpdata(fldindex) = fg.RoundAmount(Throw_Main_Amount * (vchData.Fields("mqty1").Value * -1), 2)
+                                        tmpdata(fldindex) = RoundAmount(Throw_Main_Amount * (vchData.Fields("mqty1").Value * -1), 2)
                                         If Len(Trim(Throw_Total_Footer(fldindex))) = 0 Then Throw_Total_Footer(fldindex) = 0
-                                        Throw_Total_Footer(fldindex) = fg.RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(Throw_Main_Amount * (vchData.Fields("mqty1").Value * -1)), 2)
+                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(Throw_Main_Amount * (vchData.Fields("mqty1").Value * -1)), 2)
                                         fldindex = fldindex + 1
                                     Else
                                         ' A non-negative quantity takes the summed amount of the
                                         ' refcode as it stands.
-                                        tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("amt").value, 2)
+                                        tmpdata(fldindex) = RoundAmount(vchData.Fields("amt").value, 2)
                                         If Len(Trim(Throw_Total_Footer(fldindex))) = 0 Then Throw_Total_Footer(fldindex) = 0
-                                        Throw_Total_Footer(fldindex) = fg.RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("amt").value), 2)
+                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("amt").value), 2)
                                         fldindex = fldindex + 1
                                     End If
                                 Else
                                     If vchData.Fields("qty1").value < 0 Then
-                                        tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("amt").value * (vchData.Fields("qty1").Value * -1), 2)
+                                        tmpdata(fldindex) = RoundAmount(vchData.Fields("amt").value * (vchData.Fields("qty1").Value * -1), 2)
                                         If Len(Trim(Throw_Total_Footer(fldindex))) = 0 Then Throw_Total_Footer(fldindex) = 0
-                                        Throw_Total_Footer(fldindex) = fg.RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("amt").value * (vchData.Fields("qty1").Value * -1)), 2)
+                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("amt").value * (vchData.Fields("qty1").Value * -1)), 2)
                                     Else
-                                        tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("amt").value, 2)
+                                        tmpdata(fldindex) = RoundAmount(vchData.Fields("amt").value, 2)
                                         If Len(Trim(Throw_Total_Footer(fldindex))) = 0 Then Throw_Total_Footer(fldindex) = 0
-                                        Throw_Total_Footer(fldindex) = fg.RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("amt").value), 2)
+                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("amt").value), 2)
                                         fldindex = fldindex + 1
                                     End If
                                 End If
@@ -631,14 +632,14 @@ Partial Public Class MixReport2
 
                                         tmpdata(fldindex) = vchData.Fields("munit").Value
                                         fldindex = fldindex + 1
-                                        tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("mqty1").value, 2)
+                                        tmpdata(fldindex) = RoundAmount(vchData.Fields("mqty1").value, 2)
                                         If Len(Trim(Throw_Total_Footer(fldindex))) = 0 Then Throw_Total_Footer(fldindex) = 0
-                                        Throw_Total_Footer(fldindex) = fg.RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("mqty1").Value), 2)
+                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("mqty1").Value), 2)
                                         fldindex = fldindex + 1
 
                                         If ReportFilters(8) = "Y" Then
                                             Throw_Main_Amount = vchData.Fields("amt").Value / vchData.Fields("mqty1").Value
-                                            tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("amt").Value / vchData.Fields("mqty1").Value, 2)
+                                            tmpdata(fldindex) = RoundAmount(vchData.Fields("amt").Value / vchData.Fields("mqty1").Value, 2)
                                             fldindex = fldindex + 1
                                         End If
 
@@ -657,14 +658,14 @@ Partial Public Class MixReport2
 
                                         tmpdata(fldindex) = vchData.Fields("aunit").Value
                                         fldindex = fldindex + 1
-                                        tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("aqty1").value, 2)
+                                        tmpdata(fldindex) = RoundAmount(vchData.Fields("aqty1").value, 2)
                                         If Len(Trim(Throw_Total_Footer(fldindex))) = 0 Then Throw_Total_Footer(fldindex) = 0
-                                        Throw_Total_Footer(fldindex) = fg.RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("aqty1").Value), 2)
+                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("aqty1").Value), 2)
                                         fldindex = fldindex + 1
 
                                         If ReportFilters(8) = "Y" Then
                                             Throw_Alt_Amount = vchData.Fields("amt").Value / vchData.Fields("aqty1").Value
-                                            tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("amt").Value / vchData.Fields("aqty1").Value, 2)
+                                            tmpdata(fldindex) = RoundAmount(vchData.Fields("amt").Value / vchData.Fields("aqty1").Value, 2)
                                             fldindex = fldindex + 1
                                         End If
 
@@ -683,14 +684,14 @@ Partial Public Class MixReport2
 
                                         tmpdata(fldindex) = vchData.Fields("sunit").Value
                                         fldindex = fldindex + 1
-                                        tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("sqty1").value, 2)
+                                        tmpdata(fldindex) = RoundAmount(vchData.Fields("sqty1").value, 2)
                                         If Len(Trim(Throw_Total_Footer(fldindex))) = 0 Then Throw_Total_Footer(fldindex) = 0
-                                        Throw_Total_Footer(fldindex) = fg.RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("sqty1").Value), 2)
+                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("sqty1").Value), 2)
                                         fldindex = fldindex + 1
 
                                         If ReportFilters(8) = "Y" Then
                                             Throw_Sub_Amount = vchData.Fields("amt").Value / vchData.Fields("sqty1").Value
-                                            tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("amt").Value / vchData.Fields("sqty1").Value, 2)
+                                            tmpdata(fldindex) = RoundAmount(vchData.Fields("amt").Value / vchData.Fields("sqty1").Value, 2)
                                             fldindex = fldindex + 1
                                         End If
 
@@ -740,13 +741,13 @@ Partial Public Class MixReport2
                                     If Not (IsDBNull(vchData.Fields("qty1").value)) Then
                                         tmpdata(fldindex) = vchData.Fields("unit").Value
                                         fldindex = fldindex + 1
-                                        tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("qty1").value, 2)
+                                        tmpdata(fldindex) = RoundAmount(vchData.Fields("qty1").value, 2)
                                         If Len(Trim(Throw_Total_Footer(fldindex))) = 0 Then Throw_Total_Footer(fldindex) = 0
-                                        Throw_Total_Footer(fldindex) = fg.RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("qty1").Value), 2)
+                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("qty1").Value), 2)
                                         fldindex = fldindex + 1
                                         If ReportFilters(8) = "Y" Then
                                             Throw_Main_Amount = vchData.Fields("amt").Value / vchData.Fields("qty1").Value
-                                            tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("amt").Value / vchData.Fields("qty1").Value, 2)
+                                            tmpdata(fldindex) = RoundAmount(vchData.Fields("amt").Value / vchData.Fields("qty1").Value, 2)
                                             fldindex = fldindex + 1
                                         End If
                                     End If
@@ -764,12 +765,12 @@ Partial Public Class MixReport2
                             If ReportFilters(7) = "All" Then
                                 If vchData.Fields("mqty1").value < 0 Then
                                     If Not (IsDBNull(vchData.Fields("mqty1").value)) Then
-                                        tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("mqty1").Value * -1, 2)
+                                        tmpdata(fldindex) = RoundAmount(vchData.Fields("mqty1").Value * -1, 2)
                                         If Len(Trim(Throw_Total_Footer(fldindex))) = 0 Then Throw_Total_Footer(fldindex) = 0
-                                        Throw_Total_Footer(fldindex) = fg.RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("mqty1").Value * -1), 2)
+                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("mqty1").Value * -1), 2)
                                         fldindex = fldindex + 1
                                         If ReportFilters(8) = "Y" Then
-                                            tmpdata(fldindex) = fg.RoundAmount(Throw_Main_Amount, 2)
+                                            tmpdata(fldindex) = RoundAmount(Throw_Main_Amount, 2)
                                             fldindex = fldindex + 1
                                         End If
                                     Else
@@ -782,12 +783,12 @@ Partial Public Class MixReport2
                                     End If
 
                                     If Not (IsDBNull(vchData.Fields("aqty1").value)) Then
-                                        tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("aqty1").Value * -1, 2)
+                                        tmpdata(fldindex) = RoundAmount(vchData.Fields("aqty1").Value * -1, 2)
                                         If Len(Trim(Throw_Total_Footer(fldindex))) = 0 Then Throw_Total_Footer(fldindex) = 0
-                                        Throw_Total_Footer(fldindex) = fg.RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("aqty1").Value * -1), 2)
+                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("aqty1").Value * -1), 2)
                                         fldindex = fldindex + 1
                                         If ReportFilters(8) = "Y" Then
-                                            tmpdata(fldindex) = fg.RoundAmount(Throw_Alt_Amount, 2)
+                                            tmpdata(fldindex) = RoundAmount(Throw_Alt_Amount, 2)
                                             fldindex = fldindex + 1
                                         End If
                                     Else
@@ -800,12 +801,12 @@ Partial Public Class MixReport2
                                     End If
 
                                     If Not (IsDBNull(vchData.Fields("sqty1").value)) Then
-                                        tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("sqty1").Value * -1, 2)
+                                        tmpdata(fldindex) = RoundAmount(vchData.Fields("sqty1").Value * -1, 2)
                                         If Len(Trim(Throw_Total_Footer(fldindex))) = 0 Then Throw_Total_Footer(fldindex) = 0
-                                        Throw_Total_Footer(fldindex) = fg.RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("sqty1").Value * -1), 2)
+                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("sqty1").Value * -1), 2)
                                         fldindex = fldindex + 1
                                         If ReportFilters(8) = "Y" Then
-                                            tmpdata(fldindex) = fg.RoundAmount(Throw_Sub_Amount, 2)
+                                            tmpdata(fldindex) = RoundAmount(Throw_Sub_Amount, 2)
                                             fldindex = fldindex + 1
                                         End If
                                     Else
@@ -843,12 +844,12 @@ Partial Public Class MixReport2
                             Else
                                 If vchData.Fields("qty1").value < 0 Then
                                     If Not (IsDBNull(vchData.Fields("qty1").value)) Then
-                                        tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("qty1").Value * -1, 2)
+                                        tmpdata(fldindex) = RoundAmount(vchData.Fields("qty1").Value * -1, 2)
                                         If Len(Trim(Throw_Total_Footer(fldindex))) = 0 Then Throw_Total_Footer(fldindex) = 0
-                                        Throw_Total_Footer(fldindex) = fg.RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("qty1").Value * -1), 2)
+                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("qty1").Value * -1), 2)
                                         fldindex = fldindex + 1
                                         If ReportFilters(8) = "Y" Then
-                                            tmpdata(fldindex) = fg.RoundAmount(Throw_Main_Amount, 2)
+                                            tmpdata(fldindex) = RoundAmount(Throw_Main_Amount, 2)
                                             fldindex = fldindex + 1
                                         End If
                                     End If
@@ -864,25 +865,25 @@ Partial Public Class MixReport2
                             If ReportFilters(8) = "Y" Then
                                 If ReportFilters(7) = "All" Then
                                     If vchData.Fields("mqty1").value < 0 Then
-                                        tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("amt").Value * (vchData.Fields("mqty1").Value * -1), 2)
+                                        tmpdata(fldindex) = RoundAmount(vchData.Fields("amt").Value * (vchData.Fields("mqty1").Value * -1), 2)
                                         If Len(Trim(Throw_Total_Footer(fldindex))) = 0 Then Throw_Total_Footer(fldindex) = 0
-                                        Throw_Total_Footer(fldindex) = fg.RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("amt").Value * (vchData.Fields("mqty1").Value * -1)), 2)
+                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("amt").Value * (vchData.Fields("mqty1").Value * -1)), 2)
                                         fldindex = fldindex + 1
                                     Else
-                                        tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("amt").value, 2)
+                                        tmpdata(fldindex) = RoundAmount(vchData.Fields("amt").value, 2)
                                         If Len(Trim(Throw_Total_Footer(fldindex))) = 0 Then Throw_Total_Footer(fldindex) = 0
-                                        Throw_Total_Footer(fldindex) = fg.RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("amt").value), 2)
+                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("amt").value), 2)
                                         fldindex = fldindex + 1
                                     End If
                                 Else
                                     If vchData.Fields("qty1").value < 0 Then
-                                        tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("amt").value * (vchData.Fields("qty1").Value * -1), 2)
+                                        tmpdata(fldindex) = RoundAmount(vchData.Fields("amt").value * (vchData.Fields("qty1").Value * -1), 2)
                                         If Len(Trim(Throw_Total_Footer(fldindex))) = 0 Then Throw_Total_Footer(fldindex) = 0
-                                        Throw_Total_Footer(fldindex) = fg.RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("amt").value * (vchData.Fields("qty1").Value * -1)), 2)
+                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("amt").value * (vchData.Fields("qty1").Value * -1)), 2)
                                     Else
-                                        tmpdata(fldindex) = fg.RoundAmount(vchData.Fields("amt").value, 2)
+                                        tmpdata(fldindex) = RoundAmount(vchData.Fields("amt").value, 2)
                                         If Len(Trim(Throw_Total_Footer(fldindex))) = 0 Then Throw_Total_Footer(fldindex) = 0
-                                        Throw_Total_Footer(fldindex) = fg.RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("amt").value), 2)
+                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("amt").value), 2)
                                         fldindex = fldindex + 1
                                     End If
                                 End If

@@ -77,6 +77,7 @@ Partial Public Class MixReport2
                     " order by dated,vchcode,vchno,refcode"
             rsFill = New ADODB.Recordset
             rsFill = QueryExec.RunSqlQueryReturn(sSql, 1)
+            Dim tmpctr As Integer
             tmpctr = 1
             puresqty = 0.0
             pqqty1 = 0.0

@@ -286,6 +286,7 @@ Partial Public Class MixReport2
             Dim RSItem1 As New Recordset
             RSItem1 = QueryExecutor.RunSqlQueryReturn(qrystring, 1)
 
+            Dim itemCount As Integer
             itemCount = 1
 
             While (RSItem1.EOF = False)

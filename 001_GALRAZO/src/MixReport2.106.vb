@@ -18,8 +18,8 @@ Partial Public Class MixReport2
         ' the row loop checks, hides the progress bar, and pumps messages so the running loop can
         ' see the flag.
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportGlobals.AppState.tmpentercnt = True
-            ReportGlobals.AppState.reportAbort = True
+            ReportGlobals.tmpentercnt = True
+            ReportGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -90,8 +90,8 @@ Partial Public Class MixReport2
             End If
             ' Dates follow the company's date type: Date2Str for the English type, dd-MM-yyyy
             ' otherwise.
-            If ReportGlobals.AppState.Comp_CompanyDateType = ReportGlobals.EngDateType Then
-                Lbl_Header2.Text = "Date From : " & ReportGlobals.Date2Str(ReportFilters(3)) & " To : " & ReportGlobals.Date2Str(ReportFilters(4))
+            If ReportGlobals.Comp_CompanyDateType = ReportGlobals.EngDateType Then
+                Lbl_Header2.Text = "Date From : " & Date2Str(ReportFilters(3)) & " To : " & Date2Str(ReportFilters(4))
             Else
                 Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
             End If
@@ -226,16 +226,16 @@ Partial Public Class MixReport2
             TlySqty = Nothing
             RsTmp = New ADODB.Recordset
             RsTmp = AppServices.Query.RunSqlQueryReturn(r, 1)
-            ReportGlobals.ReportRowNo = 1
+            ReportGlobals.ProgressCounter = 1
             While Not RsTmp.EOF
                 ' The abort flag is checked before each row, so cancelling stops at a row boundary
                 ' and keeps the rows already added. This method never sets the flag back to False,
                 ' so rows are read only if it is False on entry.
-                If ReportGlobals.AppState.reportAbort = True Then Exit While
+                If ReportGlobals.reportAbort = True Then Exit While
                 ' Progress is the row number over the record count, as a percentage. Row 5 of 20
                 ' gives 25, and the last row gives 100 because the counter starts at 1.
-                PrgressBar.Value = (ReportGlobals.ReportRowNo / RsTmp.RecordCount) * 100
-                ReportGlobals.ReportRowNo = ReportGlobals.ReportRowNo + 1
+                PrgressBar.Value = (ReportGlobals.ProgressCounter / RsTmp.RecordCount) * 100
+                ReportGlobals.ProgressCounter = ReportGlobals.ProgressCounter + 1
                 ' BlankItem is reused for every row, so slots written by the previous row are
                 ' blanked before the next row is built.
                 BlankItem(0) = ""
@@ -295,8 +295,8 @@ Partial Public Class MixReport2
                     ' Order rows, method 1, fill the ordered quantity and leave the adjusted and
                     ' pending cells blank.
                     BlankItem(ic) = RsTmp.Fields("refno").Value : ic = ic + 1
-                    If ReportGlobals.AppState.Comp_CompanyDateType = ReportGlobals.EngDateType Then
-                        BlankItem(ic) = ReportGlobals.Date2Str(RsTmp.Fields("dated").Value)
+                    If ReportGlobals.Comp_CompanyDateType = ReportGlobals.EngDateType Then
+                        BlankItem(ic) = Date2Str(RsTmp.Fields("dated").Value)
                     Else
                         BlankItem(ic) = Format(RsTmp.Fields("dated").Value, "dd-MM-yyyy")
                     End If
@@ -380,8 +380,8 @@ Partial Public Class MixReport2
                         End If
                     End If
                     BlankItem(ic) = RsTmp.Fields("refno").Value : ic = ic + 1
-                    If ReportGlobals.AppState.Comp_CompanyDateType = ReportGlobals.EngDateType Then
-                        BlankItem(ic) = ReportGlobals.Date2Str(RsTmp.Fields("dated").Value)
+                    If ReportGlobals.Comp_CompanyDateType = ReportGlobals.EngDateType Then
+                        BlankItem(ic) = Date2Str(RsTmp.Fields("dated").Value)
                     Else
                         BlankItem(ic) = Format(RsTmp.Fields("dated").Value, "dd-MM-yyyy")
                     End If
@@ -583,8 +583,8 @@ Partial Public Class MixReport2
         ' These lines run after a load and after a cancel alike. Both paths end with the list in
         ' detail view, the abort flag raised and the progress bar hidden.
         MastList.View = View.Details : MastList.GridLines = True : MastList.FullRowSelect = True
-        ReportGlobals.AppState.tmpentercnt = True
-        ReportGlobals.AppState.reportAbort = True
+        ReportGlobals.tmpentercnt = True
+        ReportGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

@@ -352,6 +352,7 @@ Partial Public Class MixReport2
         Dim VAR_Rs As New ADODB.Recordset
         VAR_Rs = Cn.RunSqlQueryReturn(Sqlstring, 1)
 
+        Dim tmpenteri As Integer
         tmpenteri = 1
         Do While VAR_Rs.EOF = False
             ' This method always ends by setting GlobalVars.reportAbort to True, so the caller

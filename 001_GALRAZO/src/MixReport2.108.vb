@@ -88,6 +88,7 @@ Partial Public Class MixReport2
 
 
             LRs = objGP189.RunSqlQueryReturn(Str, 1)
+            Dim ReportRowNo As Integer
             ReportRowNo = 1
 
             While LRs.EOF = False

@@ -485,6 +485,7 @@ Partial Public Class MixReport2
         main2qty = main2qty & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,bincode,mccode,partycode) as v order by Iname,refcode,dated"
         Rs = New ADODB.Recordset
         Rs = RsQry.RunSqlQueryReturn(main2qty, 1)
+        Dim bki As Integer
         bki = 1
         Do While Not Rs.EOF
             If bkj.reportAbort Then Exit Do

@@ -484,6 +484,7 @@ Partial Public Class MixReport2
 			Dim FilterRs As Recordset : FilterRs = New Recordset
 			FilterRs = RsSrvrFilt.RunSqlQueryReturn(FilterStr11, 1)
 
+			Dim repcnt As Integer
 			repcnt = 1
 			Do While FilterRs.EOF = False
 				If gVar.reportAbort = True Then
@@ -498,7 +499,7 @@ Partial Public Class MixReport2
 						If gVar.Comp_CompanyDateType = gEnglishDateType Then
 							tmpst(tmpElvCtr) = OnlyDateEnglish(FilterRs.Fields("dated").Value)
 						Else
-							tmpst(tmpElvCtr) = Format(FilterRs.Fields("dated").Value, "dd-MM-yyyy")
+							tmpst(tmpElvCtr) = Strings.Format(FilterRs.Fields("dated").Value, "dd-MM-yyyy")
 						End If
 						tmpElvCtr = tmpElvCtr + 1
 						tmpst(tmpElvCtr) = Trim(FilterRs.Fields("vchno").Value) : tmpElvCtr = tmpElvCtr + 1
@@ -588,7 +589,7 @@ Partial Public Class MixReport2
 						If gVar.Comp_CompanyDateType = gEnglishDateType Then
 							tmpst(tmpElvCtr) = OnlyDateEnglish(FilterRs.Fields("dated").Value)
 						Else
-							tmpst(tmpElvCtr) = Format(FilterRs.Fields("dated").Value, "dd-MM-yyyy")
+							tmpst(tmpElvCtr) = Strings.Format(FilterRs.Fields("dated").Value, "dd-MM-yyyy")
 						End If
 						tmpElvCtr = tmpElvCtr + 1
 						tmpst(tmpElvCtr) = Trim(FilterRs.Fields("vchno").Value) : tmpElvCtr = tmpElvCtr + 1

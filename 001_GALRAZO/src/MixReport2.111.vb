@@ -98,6 +98,7 @@ Partial Public Class MixReport2
 
             rs = New ADODB.Recordset
             rs = QueryExec.RunSqlQueryReturn(IStr, 1)
+            Dim rno As Integer
             rno = 1
             Dim TotQty As Double = 0, mQty As Double = 0, aQty As Double = 0, sQty As Double = 0, AvgRat As Double = 0, TotQty2 As Double = 0, aQty2 As Double = 0, sQty2 As Double = 0, TotgQty As Double = 0
             While rs.EOF = False

@@ -149,6 +149,7 @@ Partial Public Class MixReport2
 
             ' Progress starts at 1, so the last record gives 100. For example, with 4 records the
             ' bar shows 25, 50, 75 and 100.
+            Dim tindex As Integer
             tindex = 1
 
             TQty = 0

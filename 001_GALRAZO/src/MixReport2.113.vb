@@ -387,6 +387,7 @@ Partial Public Class MixReport2
             rs = New ADODB.Recordset
 
             rs = gdb.RunSqlQueryReturn(strQuery, 1)
+            Dim RecordPosition As Integer
             RecordPosition = 1
             TotOrdAmount = 0
             TotAdjAmount = 0

@@ -172,6 +172,7 @@ Partial Public Class MixReport2
 
         Dim rsMain As New ADODB.Recordset
         rsMain = Globals.QueryExec.RunSqlQueryReturn(Sql, 1)
+        Dim DevCount As Integer
         DevCount = 1
         Dim orderqty As Double = 0
         Dim adjqty As Double = 0

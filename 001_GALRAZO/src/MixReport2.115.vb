@@ -78,8 +78,9 @@ Partial Public Class MixReport2
             tmpStr = tmpStr & " and dated between " & Save_Date(CDate(ReportFilters.Item(5)), 0, False) & "  and " & Save_Date(CDate(ReportFilters.Item(6)), 0, False) & ") as v where MainQty <>0 "
 
             Temp_Rs = New ADODB.Recordset
-            Temp_Rs = Services.ExecuteQuery.RunSqlQueryReturn(tmpStr, 1)
+            Temp_Rs = Services.QueryExecutor.RunSqlQueryReturn(tmpStr, 1)
 
+            Dim tmpInt As Integer
             tmpInt = 1
             Do While Not Temp_Rs.EOF
 
@@ -263,7 +264,8 @@ Partial Public Class MixReport2
             ' produce separate rows.
             tmpquery = tmpquery & " ) as v " & " group by v.Item_name,v.unit_name,v.Mc_name,v.Party_name "
 
-            Temp_Rs = Services.ExecuteQuery.RunSqlQueryReturn(tmpquery, 1)
+            Temp_Rs = Services.QueryExecutor.RunSqlQueryReturn(tmpquery, 1)
+            Dim tmpInt As Integer
             tmpInt = 1
             If ReportFilters.Item(0) = "ONE" Then
                 Lbl_Header2.Text = "Account Name : " & ReportFilters.Item(2)
@@ -303,11 +305,11 @@ Partial Public Class MixReport2
                 ' CurrencyDecimalPlace.
                 ListArr(Col) = format_Number(Temp_Rs.Fields("qty1").Value, Services.InventoryConfig.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(Col))) = 0 Then Throw_Total_Footer(Col) = 0
-                Throw_Total_Footer(Col) = FormatDecimal(CDbl(Throw_Total_Footer(Col)) + CDbl(Temp_Rs.Fields("qty1").Value), Services.CompanyConfig.CurrencyDecimalPlace)
+                Throw_Total_Footer(Col) = FormatDecimal(CDbl(Throw_Total_Footer(Col)) + CDbl(Temp_Rs.Fields("qty1").Value), Services.DefaultInfoSettings.CurrencyDecimalPlace)
                 Col += 1
                 ListArr(Col) = format_Number(Temp_Rs.Fields("Pending1").Value, Services.InventoryConfig.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(Col))) = 0 Then Throw_Total_Footer(Col) = 0
-                Throw_Total_Footer(Col) = FormatDecimal(CDbl(Throw_Total_Footer(Col)) + CDbl(Temp_Rs.Fields("Pending1").Value), Services.CompanyConfig.CurrencyDecimalPlace)
+                Throw_Total_Footer(Col) = FormatDecimal(CDbl(Throw_Total_Footer(Col)) + CDbl(Temp_Rs.Fields("Pending1").Value), Services.DefaultInfoSettings.CurrencyDecimalPlace)
                 Col += 1
                 set_item_w_subtotal(MastList, ListArr, 0, 1, 1, 1, 0)
 

@@ -54,7 +54,7 @@ Partial Public Class MixReport2
 
             ' Follows the company date setting, and falls back to dd-MM-yyyy otherwise.
             If AppState.Comp_CompanyDateType = Comp_Company_Date_Type_Date Then
-                Lbl_Header5.Text = "From : " & conn.Date1(CType(ReportFilters(5), Date)) & " To : " & conn.Date1(CType(ReportFilters(6), Date))
+                Lbl_Header5.Text = "From : " & FormatCompanyDate(CType(ReportFilters(5), Date)) & " To : " & FormatCompanyDate(CType(ReportFilters(6), Date))
             Else
                 Lbl_Header5.Text = "From : " & Format(CType(ReportFilters(5), Date), "dd-MM-yyyy") & " To : " & Format(CType(ReportFilters(6), Date), "dd-MM-yyyy")
             End If
@@ -75,7 +75,7 @@ Partial Public Class MixReport2
 
             tmpsqlstring &= " and PartyCode =" & ms.MasterName2Code(CType(ReportFilters(1), String), 2, 0)
 
-            tmpsqlstring &= " and dated between " & funObj.GetDateQueryString(CDate(ReportFilters(5)), 0, False) & "  and " & funObj.GetDateQueryString(CDate(ReportFilters(6)), 0, False)
+            tmpsqlstring &= " and dated between " & GetDateQueryString(CDate(ReportFilters(5)), 0, False) & "  and " & GetDateQueryString(CDate(ReportFilters(6)), 0, False)
 
 
             tmpsqlstring &= "   union all "
@@ -89,7 +89,7 @@ Partial Public Class MixReport2
                 "      GROUP BY ItemCode, RefCode ) A ON A.ItemCode = VR.ItemCode AND A.RefCode = VR.RefCode)"
             tmpsqlstring &= " where VchType = 4 And vr.ItemCode =" & ms.MasterName2Code(CType(ReportFilters(0), String), 6, 0) & " And method = 2 And RecType = 64  "
             tmpsqlstring &= " and PartyCode =" & ms.MasterName2Code(CType(ReportFilters(1), String), 2, 0)
-            tmpsqlstring &= " and dated between " & funObj.GetDateQueryString(CDate(ReportFilters(5)), 0, False) & "  and " & funObj.GetDateQueryString(CDate(ReportFilters(6)), 0, False)
+            tmpsqlstring &= " and dated between " & GetDateQueryString(CDate(ReportFilters(5)), 0, False) & "  and " & GetDateQueryString(CDate(ReportFilters(6)), 0, False)
             ' Zero-quantity rows are dropped. Ordering by RefCode then Dated puts each rent-out
             ' next to its returns, oldest first.
             tmpsqlstring &= ") as v where MainQty <>0 order by RefCode ,Dated "
@@ -97,6 +97,7 @@ Partial Public Class MixReport2
             Dim rs As New Recordset
             rs = exS.RunSqlQueryReturn(tmpsqlstring, 1)
 
+            Dim tmpRecCnt As Integer
             tmpRecCnt = 1
             While rs.EOF = False
                 ' The loop exits at once if reportAbort is already True. This method only ever
@@ -115,14 +116,14 @@ Partial Public Class MixReport2
                 LvwSubItemIndex = 0
 
                 If AppState.Comp_CompanyDateType = Comp_Company_Date_Type_Date Then
-                    LvwSubItem(LvwSubItemIndex) = conn.Date1(rs.Fields("Dated").Value)
+                    LvwSubItem(LvwSubItemIndex) = FormatCompanyDate(rs.Fields("Dated").Value)
                 Else
                     LvwSubItem(LvwSubItemIndex) = Format(rs.Fields("Dated").Value, "dd-MM-yyyy")
                 End If
                 LvwSubItemIndex = LvwSubItemIndex + 1
 
                 If AppState.Comp_CompanyDateType = Comp_Company_Date_Type_Date Then
-                    LvwSubItem(LvwSubItemIndex) = conn.Date1(rs.Fields("DueDate").Value)
+                    LvwSubItem(LvwSubItemIndex) = FormatCompanyDate(rs.Fields("DueDate").Value)
                 Else
                     LvwSubItem(LvwSubItemIndex) = Format(rs.Fields("DueDate").Value, "dd-MM-yyyy")
                 End If
@@ -251,7 +252,7 @@ Partial Public Class MixReport2
             tmp_sqlstring = tmp_sqlstring + " LEFT JOIN (SELECT ItemCode, RefCode, SUM(MainQty) AS AdjQty FROM VchItemRef WHERE Method = 2 AND VchType = 4    GROUP BY ItemCode, RefCode ) as A ON A.ItemCode = VR.ItemCode AND A.RefCode = VR.RefCode) "
             ' Unlike the detail report, RecType 65 is included alongside 64.
             tmp_sqlstring = tmp_sqlstring + " WHERE VR.VchType = 11 AND VR.Method = 1 and vr.RecType in(64,65) "
-            tmp_sqlstring = tmp_sqlstring + " and  dated between " & funObj.GetDateQueryString(CDate(ReportFilters(5)), 0, False) & " and " & funObj.GetDateQueryString(CDate(ReportFilters(6)), 0, False)
+            tmp_sqlstring = tmp_sqlstring + " and  dated between " & GetDateQueryString(CDate(ReportFilters(5)), 0, False) & " and " & GetDateQueryString(CDate(ReportFilters(6)), 0, False)
             ' Party, item and MCCode filters are added only when their text is non-empty.
             If ReportFilters(0) <> "" Then
                 tmp_sqlstring = tmp_sqlstring + " and vr.PartyCode = " & ms.MasterName2Code(ReportFilters(0), 2, 0)
@@ -284,6 +285,7 @@ Partial Public Class MixReport2
             tmp_sqlstring = tmp_sqlstring + " ) as v  group by v.Item_name,v.unit_name,v.Mc_name,v.Party_name "
 
             rs = exS.RunSqlQueryReturn(tmp_sqlstring, 1)
+            Dim tmpRecCnt As Integer
             tmpRecCnt = 1
             If ReportFilters(0) = "ONE" Then
                 Lbl_Header2.Text = "Account Name : " & ReportFilters(2)

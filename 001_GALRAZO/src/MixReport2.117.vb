@@ -102,6 +102,7 @@ Partial Public Class MixReport2
 
             Dim rs As New ADODB.Recordset
             rs = objExecuteQuery.RunSqlQueryReturn(SqlStr, 1)
+            Dim tmpentercnt As Long
             tmpentercnt = 1
             Do While rs.EOF = False
                 If GlobalVariables.reportAbort = True Then Exit Do
@@ -303,6 +304,7 @@ Partial Public Class MixReport2
 
             sqlStr = sqlStr + " ) as v  group by v.Item_name,v.unit_name,v.Mc_name,v.Party_name "
             RsSumGp = objExecuteQuery.RunSqlQueryReturn(sqlStr, 1)
+            Dim tmpentercnt As Long
             tmpentercnt = 1
             If ReportFilters.Item(0) = "ONE" Then
                 Lbl_Header2.Text = "Account Name : " & ReportFilters(2)

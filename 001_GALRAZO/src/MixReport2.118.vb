@@ -86,6 +86,7 @@ Partial Public Class MixReport2
             Dim RsAccount As New ADODB.Recordset
             RsAccount = ExecQuery.RunSqlQueryReturn(tmpstr, 1)
 
+            Dim run_i As Integer
             run_i = 1
             Do While RsAccount.EOF = False
 
@@ -300,6 +301,7 @@ Partial Public Class MixReport2
 
             RsStock = ExecQuery.RunSqlQueryReturn(TStr, 1)
 
+            Dim run_i As Integer
             run_i = 1
 
             If ReportFilters(0) = "ONE" Then

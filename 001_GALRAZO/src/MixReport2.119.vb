@@ -103,6 +103,7 @@ Partial Public Class MixReport2
             MyRecordSet = QueryRunner.RunSqlQueryReturn(Qstring, 1)
             ' The counter starts at 1, so the first row already moves the bar and the last row
             ' reaches 100. For example, row 50 of 200 gives 25.
+            Dim RecordCounter As Integer
             RecordCounter = 1
 
             If ReportFilters(0) = "ONE" Then

@@ -100,6 +100,7 @@ Partial Public Class MixReport2
             PrnRs = DB.RunSqlQueryReturn(SqlStr, 1)
             ' The counter starts at 1 so that the last row reports 100; for example, row 200 of
             ' 200 gives 100.
+            Dim RtCnt As Integer
             RtCnt = 1
 
             'Account filter criteria

@@ -103,6 +103,7 @@ Partial Public Class MixReport2
             rsTmp = New Recordset
             rsTmp = objExecuteQuery.RunSqlQueryReturn(Qry, 1)
 
+            Dim cnt As Integer
             cnt = 1
             While Not rsTmp.EOF
                 If AppGlobals.reportAbort = True Then

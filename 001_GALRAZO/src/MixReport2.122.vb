@@ -87,6 +87,7 @@ Partial Public Class MixReport2
             Dim rst As ADODB.Recordset
             rst = New ADODB.Recordset
             rst = AppServices.SqlExec.RunSqlQueryReturn(Qrystr, 1)
+            Dim tmpcnt As Integer
             tmpcnt = 1
             While Not rst.EOF
 

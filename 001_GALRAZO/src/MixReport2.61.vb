@@ -78,7 +78,7 @@ Partial Public Class MixReport2
             ClearReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
             '********* SET THE MASTER PARAMETER CONFIGURATION *********
-            Dim Mredr As MasterConfig.udtMasterItemGrp = AccountSelectionList.MasterConfiguration.LoadItemGrpMaster(AccountSelectionList.MasterServices.MasterCode2ParGrpCode(AccountSelectionList.MasterServices.MasterName2Code(ReportFilters.Item(2), 6, 0)))
+            Dim Mredr As MasterConfig.udtMasterItemGrp = AccountSelectionList.MasterSettings.LoadItemGrpMaster(AccountSelectionList.MasterServices.MasterCode2ParGrpCode(AccountSelectionList.MasterServices.MasterName2Code(ReportFilters.Item(2), 6, 0)))
 
             '********* SET THE COLUMN SETTINGS OF THE LISTVIEW MASTERS *********
             MastList.Columns.Add("Ref. No.", 80, HorizontalAlignment.Left)
@@ -524,7 +524,8 @@ Partial Public Class MixReport2
             p_totalulamt = 0
 
             Rs1 = New ADODB.Recordset
-            Rs1 = AccountSelectionList.mbcn.RunSqlQueryReturn(SQLQuery, 1)
+            Rs1 = AccountSelectionList.QueryExecutor.RunSqlQueryReturn(SQLQuery, 1)
+            Dim count As Integer
             count = 1
 
             '******************* SCROLL THROUGH THE WHOLE TABLE *******************
@@ -1008,4 +1009,441 @@ Partial Public Class MixReport2
 
 
     End Sub
+#Region "Helpers under the names this report class calls them"
+    ' Each hands on to the one helper, instance or setting that does the step: AppGlobals'
+    ' ClearReportLabels, LoadColumnWidths and FillListValues, SqlFormatter's FormatCompanyDate and
+    ' StockValuationReport.GroupCodeWithUnderGroup.
+    Private ReadOnly MasterService As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly ExecuteQuery As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+    Private Function EngDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Function BS(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Private Sub clr(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private ReadOnly AccessToMaster As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly objService As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly BACK As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly asItemmaster As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly MasterNo2 As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly SM As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly MasC As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly GST1 As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly master_one As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly FuncObj As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly master_s As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly gobjMaster As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly vs As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly objGP189 As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly RsQry As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly RsSrvrFilt As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly gdb As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly exS As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly BaseReportsDataBase As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly ExecQuery_S As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly CA1 As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly SqlQuery As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly gconCydarel As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly gLoadingConfig As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly mGrpMaster_S As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly ItemGroupSrv As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly MA As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly MasterFileConfig As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly MFGRPMST As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly MC As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly MasterConfiguration As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly gParaConfig As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+    Private ReadOnly ConfigPara_S As GALRAZO.ConfigurationInfo = AppGlobals.Configuration
+    Private ReadOnly Property CompBinMngTrac As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property SysPrefrence As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property AppConfig As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property CompanyFlags As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property BinService_S As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property SysConfig As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property Depends As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property rsCompany As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property ItemDetail As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property objQtySettings As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property Comp_UnitManagement As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property mbk As ConfigurationInfo.udtInventoryConfiguration
+        Get
+            Return AppGlobals.InventorySettings
+        End Get
+    End Property
+    Private ReadOnly Property rsCurrency As ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return AppGlobals.DefaultInfoSettings
+        End Get
+    End Property
+    Private ReadOnly Property gc_buffer As ConfigurationInfo.udtDefaultInfoConfiguration
+        Get
+            Return AppGlobals.DefaultInfoSettings
+        End Get
+    End Property
+    Private ReadOnly Property EnableBin As Boolean
+        Get
+            Return AppGlobals.InventorySettings.EnableBin
+        End Get
+    End Property
+    Private Const compdatetypeprev As String = CompanyDateTypeAD
+    Private Const dts_financial As String = CompanyDateTypeAD
+    Private Const chkAD As String = CompanyDateTypeAD
+    Private Const CDT_Gre As String = CompanyDateTypeAD
+    Private Const gCompTypeGregorian As String = CompanyDateTypeAD
+    Private Const Comp_Company_Date_Type_Date As String = CompanyDateTypeAD
+    Private Const DtpBs As String = CompanyDateTypeAD
+    Private Const CompanyWiseDateType As String = CompanyDateTypeAD
+    Private Const cs_Company_Date_Type_AD As String = CompanyDateTypeAD
+    Private Const DatedDateType As String = CompanyDateTypeAD
+    Private Const ADbasic As String = CompanyDateTypeAD
+    Private Const CompanyDateType_YYYYMMDD As String = CompanyDateTypeAD
+    Private Const VATDateType As String = CompanyDateTypeAD
+    Private Const ADCompDateType As String = CompanyDateTypeAD
+    Private Const DateType_AccountingYear As String = CompanyDateTypeAD
+    Private Const DateTypeMiladi As String = CompanyDateTypeAD
+    Private Const CompDate1 As String = CompanyDateTypeAD
+    Private Const CNV As String = CompanyDateTypeAD
+    Private Const CDTAF As String = CompanyDateTypeAD
+    Private Const DBEngDate As String = CompanyDateTypeAD
+    Private Const COMPANYDATE_BIKRAMI As String = CompanyDateTypeAD
+    Private Const dtEnglishCaption As String = CompanyDateTypeAD
+    Private Const SQL_Financial As String = CompanyDateTypeAD
+    Private Const CDT_DE As String = CompanyDateTypeAD
+    Private Const CompanyDateType_Gregorian As String = CompanyDateTypeAD
+    Private Const DTypeAD As String = CompanyDateTypeAD
+    Private Const MixDateType As String = CompanyDateTypeAD
+    Private Const DDMMMYY As String = CompanyDateTypeAD
+    Private Sub clearheader_footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub namefooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub cleargrid(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub HideHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SalesOrderParadetHead(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub LoadAllHeadings(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearAllFooters(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub clear_reports_heading_footers(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub loaddate2grid(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Reset_Header_Footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub loadHeadings2(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub BlankHeaderandFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub setHeaderFooterText(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Display_Reportname_onheader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub AccountsListExtFormat(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Add_Header_Footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ad(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub makeHeaderEmpty(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearFields(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub clearheadfootval(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub clearfooter1details(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Total(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub LoadHeaderFooterLables(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub hideall(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Clear_Label_Heading(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub resetValues(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Reset_Report(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub BlankReportHeadings(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub blankheaderfooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Initialise_Header_Footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ResetAllFooters(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub EmptyLabelList(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub SetHeading(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub MakeHeadingFooting(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub fgh(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub frmt(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub setdesig(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ApplyColumnSettings(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub AlternateListColor(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub addFooterRow(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ShowFilterParameters(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub AddSessionVariant(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub setColumnOrderAndSize(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub auditp(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub add_item2report(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub vchtype_array(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ExpandableColNoTotalArray(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub loadGridCustomization(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub BlankListView(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub check_mdiToolsTrack(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub setSavedLvwColWidth(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SaveListView(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub FixColumns(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SaveSeqNo(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ApplyListSettings(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub LoadListViewLayout(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub setColumnWidth(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub set_item_w_subtotal(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub vchtype_array_for_optionfield(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub loaditemstoExpandableListview(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub modify_gridstring(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub AddItemToList(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Sub AddDatainList(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+    Private Function GetAllGroupCode(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetAllGroupMCCode(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function bc(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function bk(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function bc3(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function getGrpCode(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function getAcList(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function SetGroupArr(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function GetMultiSelectedMasterNameQueryString(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function ConvertedVchType(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function getGroupsOfParent(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function getCode(ByVal GroupNames As String, Optional ByVal IsGroup As Boolean = False) As String
+        Return GroupCodeWithUnderGroup(GroupNames)
+    End Function
+    Private Function D5(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function Fn_g(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function Str(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function rsm(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function adsf(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function GetDateQueryString(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function GetSqlValue(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    ''' <summary>The master types the job-work reports pass to MasterName2Code.</summary>
+    Private NotInheritable Class AutoEnum
+        Public Enum MasterTypeEnum
+            Party = MasterConfig.eMasterType.Account
+            Item = MasterConfig.eMasterType.Item
+            MachineItem = MasterConfig.eMasterType.Material_Center
+        End Enum
+    End Class
+    Private Enum FieldType
+        PartyName = MasterConfig.eMasterType.Account
+        ItemName = MasterConfig.eMasterType.Item
+        MachineName = MasterConfig.eMasterType.Material_Center
+    End Enum
+    ''' <summary>The master types and voucher type of the pending indent (purchase order) report.</summary>
+    Private Enum ENTITYTYPE_CODE
+        ENTITY_ITEM_TYPE = MasterConfig.eMasterType.Item
+        ENTITY_MACHINE = MasterConfig.eMasterType.Material_Center
+        ENTITY_BIN = MasterConfig.eMasterType.Bin
+        ENTITY_VOUCHER = 12
+    End Enum
+    ''' <summary>Job work in: the order lines (802), the material received against them (803) and
+    ''' the purchase lines adjusting them (4).</summary>
+    Private Enum vchNatureType
+        Material_Out = StockValuationReport.Option802
+        Material_Issue = StockValuationReport.Option803
+        VchPurcExp = 4
+    End Enum
+    ''' <summary>The rectype of the indent lines a purchase order takes (39).</summary>
+    Private Enum VchItemRectype
+        _AgainstPurchaseOrder = 39
+    End Enum
+    ''' <summary>The rectype of an in-house indent line (37).</summary>
+    Private Enum VchRecdType
+        Item = 37
+    End Enum
+    ''' <summary>An item group whose parameters follow the common configuration (group -1).</summary>
+    Private Enum enumParameterConfigType
+        ParameterConfig = MasterConfig.EnumGrpCategory.DefaultConfig
+    End Enum
+#End Region
 End Class

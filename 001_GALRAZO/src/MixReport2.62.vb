@@ -450,6 +450,7 @@ Partial Public Class MixReport2
 
             Dim rs As New ADODB.Recordset
             rs = gExecuteQuery.RunSqlQueryReturn(WrkString, 1)
+            Dim ReportRowCounter As Integer
             ReportRowCounter = 1
             Do While rs.EOF = False
                 ' Setting cEnv.reportAbort elsewhere stops the loop at the next row. Rows already

@@ -1102,6 +1102,7 @@ Partial Public Class MixReport2
             rsitem = objExecuteQuery.RunSqlQueryReturn(Sql1, 1)
             ' tmpcnt counts from 1, so with the default 0 to 100 range the last record sets the
             ' bar to 100.
+            Dim tmpcnt As Integer
             tmpcnt = 1
             While rsitem.EOF = False
                 ' The abort flag is checked once per record, so a stop request ends the listing

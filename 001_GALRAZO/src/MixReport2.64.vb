@@ -581,6 +581,7 @@ Partial Public Class MixReport2
             Dim Msqty1a As Double = 0, MTlqty1a As Double = 0, Msqty2a As Double = 0, MTlqty2a As Double = 0
             Dim Msqty1b As Double = 0, MTlqty1b As Double = 0, Msqty2b As Double = 0, MTlqty2b As Double = 0
             Dim RsTemp As New ADODB.Recordset
+            Dim rowcolor As Integer
             RsTemp = QueryRunner.RunSqlQueryReturn(Query, 1) : rowcolor = 1
             With RsTemp
                 Do While Not RsTemp.EOF

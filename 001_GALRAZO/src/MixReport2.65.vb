@@ -703,6 +703,7 @@ Partial Public Class MixReport2
             Dim rs1 As New ADODB.Recordset
             rs1 = QueryExec.RunSqlQueryReturn(BifurcatedQryStr, 1)
             ' tmprow is not declared in this method, so it is reset here before each load.
+            Dim tmprow As Integer
             tmprow = 1
             While rs1.EOF = False
                 ' reportAbort is checked before each row so a long load can be stopped between

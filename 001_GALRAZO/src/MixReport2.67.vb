@@ -377,6 +377,7 @@ Partial Public Class MixReport2
 
             Rsmf = New ADODB.Recordset
             Rsmf = QueryExec.RunSqlQueryReturn(Query, 1)
+            Dim ReportRowNo As Integer
             ReportRowNo = 1
             While Not Rsmf.EOF
 

@@ -695,6 +695,7 @@ Partial Public Class MixReport2
             tmpbal3 = 0
             Runsql = New ADODB.Recordset
             Runsql = objExecuteQuery.RunSqlQueryReturn(columnname, 1)
+            Dim tmpabsloopcnt As Integer
             tmpabsloopcnt = 1
             Do While (Runsql.EOF = False)
                 ' The abort flag is raised by the refresh path at the top of this method, and the

@@ -29,7 +29,7 @@ Partial Public Class MixReport2
             Call Add_Header_Footer(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             ' The item is resolved by name with master type 6, and its parameter-group
             ' configuration decides below which lookup the parameter filters use.
-            Dim ParaConfig As MasterConfig.udtMasterItemGrp = mbApp.MasterConfig.LoadItemGrpMaster(mbapp.MasterService.MasterCode2ParGrpCode(mbapp.MasterService.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0)))
+            Dim ParaConfig As MasterConfig.udtMasterItemGrp = mbApp.MasterSettings.LoadItemGrpMaster(mbapp.MasterService.MasterCode2ParGrpCode(mbapp.MasterService.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0)))
             .Columns.Add("Ref. No.", 80, HorizontalAlignment.Left)
             .Columns.Add("Date", 100, HorizontalAlignment.Left)
             .Columns.Add("Due Date", 100, HorizontalAlignment.Left)
@@ -700,7 +700,8 @@ Partial Public Class MixReport2
 
             With MastList
                 Dim rsPartyBook As New ADODB.Recordset
-                rsPartyBook = mbapp.ExecuteQuery.RunSqlQueryReturn(tmpdt, 1)
+                rsPartyBook = mbapp.QueryExecutor.RunSqlQueryReturn(tmpdt, 1)
+                Dim m_ProgressBarCounter As Integer
                 m_ProgressBarCounter = 1
                 ' The loop stops at once whenever reportAbort is True, including on entry. This
                 ' method sets it only to True, at the end, so a caller must clear it before a run

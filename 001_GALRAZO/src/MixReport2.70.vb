@@ -243,6 +243,7 @@ Partial Public Class MixReport2
 
             Mastrec = New ADODB.Recordset
             Mastrec = CA1.RunSqlQueryReturn(Mastqrystr, 1)
+            Dim tmpentercnt As Long
             tmpentercnt = 1
 
             ' An empty result skips the loop, and the list keeps its headers with no rows.

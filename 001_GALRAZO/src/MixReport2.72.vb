@@ -153,6 +153,7 @@ Partial Public Class MixReport2
             psqty = 0 : S1 = 0 : sqty = 0 : tlS1 = 0
             Dim MasterRes As New ADODB.Recordset
             MasterRes = QueryExec.RunSqlQueryReturn(SqlStr1, 1)
+            Dim tmpSrNo As Integer
             tmpSrNo = 1
             Do While MasterRes.EOF = False
                 ' An abort raised from another call stops the load here and leaves the rows added

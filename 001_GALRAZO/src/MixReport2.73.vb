@@ -9,6 +9,7 @@ Partial Public Class MixReport2
     ''' Throw_Total_Footer needs a slot for every column index the chosen layout uses, up to 23.
     ''' </summary>
     Public Sub loadPurcOrdersPartyWiseOpenDet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const AD As String = CompanyDateTypeAD
         ' When RefreshReport is ticked and a report has already been loaded, this call only stops
         ' the load in progress. It sets reportAbort, which the row loop checks, and hides the bar
         ' without rebuilding.
@@ -245,6 +246,7 @@ Partial Public Class MixReport2
             rs = SqlQuery.RunSqlQueryReturn(sql, 1)
             ' Rcnt counts from 1, so row n of N sets the bar to n/N*100: row 5 of 20 sets 25, and
             ' the last row sets 100.
+            Dim Rcnt As Integer
             Rcnt = 1
             While rs.EOF = False
                 ' The loop stops between rows once reportAbort is True. Rows already added stay in

@@ -2,6 +2,7 @@ Imports ADODB
 
 Partial Public Class MixReport2
     Sub loadSaleOrdersPartyWiseDet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const EngDate As String = CompanyDateTypeAD
         ' With Refresh ticked and a report already loaded, the list is left as it is. Only the
         ' abort flags and progress bar are reset.
         If RefreshReport.Checked = True And ReportReload = True Then
@@ -225,6 +226,7 @@ Partial Public Class MixReport2
             RSet = objExecuteQuery.RunSqlQueryReturn(str, 1)
             Dim irow As Integer
             Dim itm As ListViewItem
+            Dim pcnt As Integer
             pcnt = 1
 
             If RSet.EOF = False Then

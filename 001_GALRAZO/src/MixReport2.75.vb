@@ -78,7 +78,7 @@ Partial Public Class MixReport2
             End If
             ' The bin name appears in the header only when bins are enabled. The para names are
             ' always shown.
-            If CompanySettings.EnableBin = True Then
+            If InventorySettings.EnableBin = True Then
                 Lbl_Header3.Text = "Bin Name : " & ReportFilters(11) & ", Para1:" & mas.MasterParameterCode2Name(ReportFilters(12)) & ", Para2:" & mas.MasterParameterCode2Name(ReportFilters(13)) & ", Para3:" & mas.MasterParameterCode2Name(ReportFilters(14)) & ", Para4:" & mas.MasterParameterCode2Name(ReportFilters(15)) & ", Para5:" & mas.MasterParameterCode2Name(ReportFilters(16)) & ""
             Else
                 Lbl_Header3.Text = "Para1:" & mas.MasterParameterCode2Name(ReportFilters(12)) & ", Para2:" & mas.MasterParameterCode2Name(ReportFilters(13)) & ", Para3:" & mas.MasterParameterCode2Name(ReportFilters(14)) & ", Para4:" & mas.MasterParameterCode2Name(ReportFilters(15)) & ", Para5:" & mas.MasterParameterCode2Name(ReportFilters(16)) & ""

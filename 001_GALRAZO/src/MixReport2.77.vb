@@ -441,6 +441,7 @@ Partial Public Class MixReport2
 
             Dim Q1 As New ADODB.Recordset
             Q1 = QueryExec.RunSqlQueryReturn(sql, 1)
+            Dim rowNo As Integer
             rowNo = 1
             Do While Not Q1.EOF()
                 ' The loop stops as soon as AppGlobals.reportAbort is True. This method also sets

@@ -68,6 +68,7 @@ Partial Public Class MixReport2
             Dim adotemp As ADODB.Recordset = New ADODB.Recordset, gdQuoQty As Double : Dim gdMainQuoQty As Double, gdAltQuoQty As Double, gdSubQuoQty As Double, dblRate As Double
             Dim dblAdjQty As Double, dblPenQty As Double, TotEditAltQty As Double, TotEditQty As Double
             adotemp = BaseReportsDataBase.RunSqlQueryReturn(sSql, 1)
+            Dim gintCtr As Integer
             gintCtr = 1
             gdQuoQty = 0 : gdMainQuoQty = 0 : gdAltQuoQty = 0 : gdSubQuoQty = 0 : dblRate = 0 : dblAdjQty = 0 : dblPenQty = 0 : TotEditAltQty = 0 : TotEditQty = 0
             Do While adotemp.EOF = False

@@ -46,7 +46,7 @@ Partial Public Class MixReport2
             Lbl_Header2.Text = "Unit : " & ReportFilters(8)
             Lbl_Header4.Text = "Item Name : " & ReportFilters(1)
             If Comp_CompanyDateType = CNV Then
-                Lbl_Header5.Text = "From : " & Convert.ToDateString(CType(ReportFilters(5), Date)) & " To : " & Convert.ToDateString(CType(ReportFilters(6), Date))
+                Lbl_Header5.Text = "From : " & ToDateString(CType(ReportFilters(5), Date)) & " To : " & ToDateString(CType(ReportFilters(6), Date))
             Else
                 Lbl_Header5.Text = "From : " & Format(CType(ReportFilters(5), Date), "dd-MM-yyyy") & " To : " & Format(CType(ReportFilters(6), Date), "dd-MM-yyyy")
             End If
@@ -130,7 +130,7 @@ Partial Public Class MixReport2
                 itemdet(15) = ""
                 Index = 0
                 If Comp_CompanyDateType = CNV Then
-                    itemdet(Index) = Convert.ToDateString(CType(Rs.Fields("dated").Value, Date))
+                    itemdet(Index) = ToDateString(CType(Rs.Fields("dated").Value, Date))
                 Else
                     itemdet(Index) = Format(Rs.Fields("dated").Value, "dd-MM-yyyy")
                 End If

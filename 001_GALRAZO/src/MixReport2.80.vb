@@ -109,6 +109,7 @@ Partial Public Class MixReport2
             Dim Mrs As New Recordset
             Mrs = ExecuteQueryObj.RunSqlQueryReturn(CmdStr, 1)
 
+            Dim sb As Integer
             sb = 1
 
             While Not Mrs.EOF

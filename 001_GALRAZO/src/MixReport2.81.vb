@@ -22,8 +22,8 @@ Partial Public Class MixReport2
         ' reportAbort so a load polling the flag stops, and hides the progress bar. ReportReload
         ' is set True on every load, so only the first call with Refresh ticked reloads.
         If RefreshReport.Checked = True And ReportReload = True Then
-            common.CompInfo.tmpentercnt = True
-            common.CompInfo.reportAbort = True
+            common.tmpentercnt = True
+            common.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the hidden progress bar repaint and pending UI events run before
             ' returning.
@@ -140,8 +140,8 @@ Partial Public Class MixReport2
 
             Lbl_Header2.Text = "Unit : " & ReportFilters(8)
             Lbl_Header4.Text = "Item Name : " & ReportFilters(1)
-            If common.CompInfo.Comp_CompanyDateType = common.EN Then
-                Lbl_Header5.Text = "From : " & common.ConvDateToString(ReportFilters(5)) & " " & "To : " & common.ConvDateToString(ReportFilters(6))
+            If common.Comp_CompanyDateType = common.CompanyDateTypeAD Then
+                Lbl_Header5.Text = "From : " & FormatCompanyDate(ReportFilters(5)) & " " & "To : " & FormatCompanyDate(ReportFilters(6))
             Else
                 Lbl_Header5.Text = "From : " & VB.Format(CDate(ReportFilters(5)), "dd-MM-yyyy") & " " & "To : " & VB.Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
             End If
@@ -217,18 +217,18 @@ Partial Public Class MixReport2
             Dim PenAmt As Double = 0
 
 
-            common.RowCounter = 1
+            common.ProgressCounter = 1
 
             Do While rsItemMaster.EOF = False
                 ' The abort flag is polled once per quotation row. The inner adjustment loop does
                 ' not check it, so the current quotation's adjustments always finish first.
-                If common.CompInfo.reportAbort = True Then
+                If common.reportAbort = True Then
                     Exit Do
                 End If
                 ' RowCounter starts at 1 and is read before being increased, so the first row
                 ' already shows progress. For example, row 3 of 12 gives 25.
-                PrgressBar.Value = common.RowCounter / rsItemMaster.RecordCount * 100
-                common.RowCounter = common.RowCounter + 1
+                PrgressBar.Value = common.ProgressCounter / rsItemMaster.RecordCount * 100
+                common.ProgressCounter = common.ProgressCounter + 1
 
                 ' Only slots 0 to 15 are blanked. Higher slots hold stale text until overwritten,
                 ' which holds only because every column position up to the last one is assigned,
@@ -263,8 +263,8 @@ Partial Public Class MixReport2
                 par4val = ""
                 par5val = ""
 
-                If common.CompInfo.Comp_CompanyDateType = common.EN Then
-                    Myitem(isql) = common.ConvDateToString(rsItemMaster.Fields("dated").Value)
+                If common.Comp_CompanyDateType = common.CompanyDateTypeAD Then
+                    Myitem(isql) = FormatCompanyDate(rsItemMaster.Fields("dated").Value)
                 Else
                     Myitem(isql) = VB.Format(rsItemMaster.Fields("dated").Value, "dd-MM-yyyy")
                 End If
@@ -494,8 +494,8 @@ Partial Public Class MixReport2
                     Myitem(15) = ""
 
                     Dim isql_j As Integer = 0
-                    If common.CompInfo.Comp_CompanyDateType = common.EN Then
-                        Myitem(isql_j) = common.ConvDateToString(rsItemMaster1.Fields("dated").Value)
+                    If common.Comp_CompanyDateType = common.CompanyDateTypeAD Then
+                        Myitem(isql_j) = FormatCompanyDate(rsItemMaster1.Fields("dated").Value)
                     Else
                         Myitem(isql_j) = VB.Format(rsItemMaster1.Fields("dated").Value, "dd-MM-yyyy")
                     End If
@@ -657,11 +657,11 @@ Partial Public Class MixReport2
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        common.setColumnWidth("SalesQuotationdet", MastList)
+        setColumnWidth("SalesQuotationdet", MastList)
         ' Both paths leave reportAbort True, and this method never sets it False. The row loop
         ' stops at its first check while the flag is True, so a caller must clear it before a load
         ' or the grid stays empty.
-        common.CompInfo.reportAbort = True
+        common.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

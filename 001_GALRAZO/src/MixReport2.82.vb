@@ -27,6 +27,7 @@ Partial Public Class MixReport2
             pargroupcode = MasterSrv.MasterCode2ParGrpCode(MasterSrv.MasterName2Code(ReportFilters(2), 6, 0))
             Dim masterg As MasterConfig.udtMasterItemGrp = ItemGroupSrv.LoadItemGrpMaster(pargroupcode)
             If masterg.ParameterConfigType = 0 Then pargroupcode = -1
+            Dim ParameterConfig As ConfigurationInfo.udtInvParameterSetting
             ParameterConfig = ConfigSrv.LoadConfigParameter(pargroupcode)
 
             Dim fp1 As Boolean
@@ -144,6 +145,7 @@ Partial Public Class MixReport2
 
             Dim rs As New ADODB.Recordset
             rs = QueryExec.RunSqlQueryReturn(sql, 1)
+            Dim tmpcounter As Integer
             tmpcounter = 1
             Dim cgvchqty As Double = 0.0
             Dim cgGvchqty As Double = 0.0

@@ -90,7 +90,7 @@ Partial Public Class MixReport2
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
             End If
-            If CompanySettings.EnableBin = True Then
+            If InventorySettings.EnableBin = True Then
                 Lbl_Header3.Text = "MC Name : " & ReportFilters(2) & " , Bin Name : " & ReportFilters(3)
             Else
                 Lbl_Header3.Text = "MC Name : " & ReportFilters(2)

@@ -134,6 +134,7 @@ Partial Public Class MixReport2
             sqString &= " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,method,para1,para2,para3,para4,para5,partycode order by dated,vchcode,vchno,refcode"
             Dim Reco As New Recordset
             Reco = QueryExec.RunSqlQueryReturn(sqString, 1)
+            Dim ReportRowNo As Integer
             ReportRowNo = 1
 
             Dim tq1 As Double

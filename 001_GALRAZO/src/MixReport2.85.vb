@@ -107,6 +107,7 @@ Partial Public Class MixReport2
             tSql = tSql & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,itemsrno,srno,bincode,mccode,partycode) as v order by dated,vchcode,itemsrno,srno,refcode"
             MRs = New ADODB.Recordset
             MRs = QueryExecutor.RunSqlQueryReturn(tSql, 1)
+            Dim ReportRowCounter As Integer
             ReportRowCounter = 1
 
             Do While (Not MRs.EOF)

@@ -33,7 +33,7 @@ Partial Public Class MixReport2
 
             hideall(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             hideall(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
-            Mitems = MasterConfig.LoadItemGrpMaster(MasterService.MasterCode2ParGrpCode(MasterService.MasterName2Code(ReportFilters(1), 6)))
+            Mitems = MasterSettings.LoadItemGrpMaster(MasterService.MasterCode2ParGrpCode(MasterService.MasterName2Code(ReportFilters(1), 6)))
             Dim PSql As String
             Dim PRst As ADODB.Recordset
             If Mitems.ParameterConfigType = 0 Then
@@ -303,6 +303,7 @@ Partial Public Class MixReport2
                     Dim QryRec As New Recordset
                     QryRec = ExecuteQuery.RunSqlQueryReturn(SqlStr, 1)
 
+                    Dim RCnt As Integer
                     RCnt = 1
                     While QryRec.EOF = False
                         If GlobalVar.reportAbort = True Then

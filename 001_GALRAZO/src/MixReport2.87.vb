@@ -251,6 +251,7 @@ Partial Public Class MixReport2
                 RSet = New ADODB.Recordset
                 RSet = EQ.RunSqlQueryReturn(Qry, 1)
 
+                Dim PI As Integer
                 PI = 1
                 ' reportAbort is checked on every row, so a cancel set elsewhere stops filling at
                 ' the next record.

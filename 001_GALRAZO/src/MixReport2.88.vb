@@ -382,6 +382,7 @@ Partial Public Class MixReport2
                         ITmRecordSet = QueryExecutor.RunSqlQueryReturn(SQLQuery, 1)
 
 
+                        Dim i As Integer
                         i = 1
                         ' AppGlobals.reportAbort is tested before every row and this method sets
                         ' it True on exit, so the caller has to clear it before each run; if it is
@@ -895,6 +896,7 @@ Partial Public Class MixReport2
                 ItemName = New ADODB.Recordset
                 ItemName = QueryExecutor.RunSqlQueryReturn(SQLQuery, 1)
 
+                Dim i As Integer
                 i = 1
                 Do While ItemName.EOF = False
                     ' Exit Do leaves the loop and falls through to ReportDone, ending the same way

@@ -6,10 +6,10 @@ Partial Public Class MixReport2
         ' the list. It raises reportAbort, which both row loops check before each row. It then
         ' hides the progress bar and jumps straight to the shared exit block.
         If RefreshReport.Checked = True And ReportReload = True Then
-            MAIN.REPORTS.temp1.tmpentercnt = True
+            AppGlobals.tmpentercnt = True
             ' tmpentercnt and reportAbort are set together. reportAbort is the flag the row loops
             ' read before each row.
-            MAIN.REPORTS.temp1.reportAbort = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' This lets the hidden progress bar repaint before the exit block runs.
             Application.DoEvents()
@@ -38,7 +38,7 @@ Partial Public Class MixReport2
             Dim itemGrpMast As MasterConfig.udtMasterItemGrp
             ' The item group is the parent group of the chosen item, which is looked up by name
             ' through MasterName2Code.
-            itemGrpMast = MAIN.MasterConfiguration.LoadItemGrpMaster(objService.MasterCode2ParGrpCode(objService.MasterName2Code(ReportFilters(1), AutoEnum.MasterTypeEnum.Item)))
+            itemGrpMast = MasterSettings.LoadItemGrpMaster(objService.MasterCode2ParGrpCode(objService.MasterName2Code(ReportFilters(1), AutoEnum.MasterTypeEnum.Item)))
             ' With ParameterConfigType 0, the configuration row is read for group code -1 instead
             ' of the parent group of the chosen item.
             If itemGrpMast.ParameterConfigType = 0 Then
@@ -116,7 +116,7 @@ Partial Public Class MixReport2
                         ' In "Both" mode each company flag brings its own pair of groups. AltUnit
                         ' adds main and alternate, and SubUnit adds main and sub, so the main
                         ' group appears under each flag that is on.
-                        If COMPANY.AddnlCompany.AltUnit = True Then
+                        If InventorySettings.AltUnit = True Then
                             MastList.Columns.Add("Main Unit", 80, HorizontalAlignment.Left)
                             MastList.Columns.Add("Main Ord. Qty.", 100, HorizontalAlignment.Right)
                             MastList.Columns.Add("Main Pen. Qty", 100, HorizontalAlignment.Right)
@@ -134,7 +134,7 @@ Partial Public Class MixReport2
                         End If
                         ' The SubUnit pair is added after the AltUnit pair, and the "Both" cell
                         ' code fills its cells in the same order.
-                        If COMPANY.AddnlCompany.SubUnit = True Then
+                        If InventorySettings.SubUnit = True Then
                             MastList.Columns.Add("Main Unit", 80, HorizontalAlignment.Left)
                             MastList.Columns.Add("Main Ord. Qty.", 100, HorizontalAlignment.Right)
                             MastList.Columns.Add("Main Pen. Qty", 100, HorizontalAlignment.Right)
@@ -172,7 +172,7 @@ Partial Public Class MixReport2
                     Lbl_Header4.Text = "Item Name : " & ReportFilters(1)
                     ' With dtEnglishCaption the dates go through Ent_Dt. Otherwise they are shown
                     ' day-month-year, separated by dashes.
-                    If MAIN.REPORTS.temp1.Comp_CompanyDateType = dtEnglishCaption Then
+                    If AppGlobals.Comp_CompanyDateType = dtEnglishCaption Then
                         Lbl_Header5.Text = "From : " & Ent_Dt(ReportFilters(5)) & " To : " & Ent_Dt(ReportFilters(6))
                     Else
                         Lbl_Header5.Text = "From : " & Format(ReportFilters(5), "dd-MM-yyyy") & " To : " & Format(ReportFilters(6), "dd-MM-yyyy")
@@ -304,7 +304,7 @@ Partial Public Class MixReport2
                     ElseIf ReportFilters(9) = "Both" Then
                         ' In "Both" mode the subquery groups follow the same flags, in the same
                         ' order, as the column groups built above.
-                        If COMPANY.AddnlCompany.AltUnit = True Then
+                        If InventorySettings.AltUnit = True Then
                             If ReportFilters(2) = "ALL" Then
                                 cqr = cqr & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(11) and ip.rectype = 6 and ip.itemcode=" & objService.MasterName2Code(ReportFilters(1), AutoEnum.MasterTypeEnum.Item) & " and ip.partycode=" & objService.MasterName2Code(ReportFilters(0), AutoEnum.MasterTypeEnum.Party) & "  and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as mqty1,"
                                 cqr = cqr & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = 6 and ip.itemcode=" & objService.MasterName2Code(ReportFilters(1), AutoEnum.MasterTypeEnum.Item) & " and ip.partycode=" & objService.MasterName2Code(ReportFilters(0), AutoEnum.MasterTypeEnum.Party) & "  and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as mpqty1,"
@@ -333,7 +333,7 @@ Partial Public Class MixReport2
 
                             End If
                         End If
-                        If COMPANY.AddnlCompany.SubUnit = True Then
+                        If InventorySettings.SubUnit = True Then
                             If ReportFilters(2) = "ALL" Then
                                 cqr = cqr & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(11) and ip.rectype = 6 and ip.itemcode=" & objService.MasterName2Code(ReportFilters(1), AutoEnum.MasterTypeEnum.Item) & " and ip.partycode=" & objService.MasterName2Code(ReportFilters(0), AutoEnum.MasterTypeEnum.Party) & "  and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as mqty1,"
                                 cqr = cqr & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = 6 and ip.itemcode=" & objService.MasterName2Code(ReportFilters(1), AutoEnum.MasterTypeEnum.Item) & " and ip.partycode=" & objService.MasterName2Code(ReportFilters(0), AutoEnum.MasterTypeEnum.Party) & "  and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as mpqty1,"
@@ -432,18 +432,18 @@ Partial Public Class MixReport2
 
                     rs = New ADODB.Recordset
                     rs = DbQuery.RunSqlQueryReturn(cqr)
-                    ' REPORTS.m counts rows for the progress bar. Starting at 1 means the first
+                    ' ProgressCounter counts rows for the progress bar. Starting at 1 means the first
                     ' row already counts as done.
-                    REPORTS.m = 1
+                    ProgressCounter = 1
                     While Not rs.EOF
                         ' This is checked before each row. Rows already added stay in the list,
                         ' and the exit block still runs.
-                        If REPORTS.temp1.reportAbort = True Then
+                        If AppGlobals.reportAbort = True Then
                             GoTo getout
                         End If
                         ' With 4 rows, the bar reads 25, 50, 75 and 100 in turn.
-                        PrgressBar.Value = (REPORTS.m / rs.RecordCount) * 100
-                        REPORTS.m = REPORTS.m + 1
+                        PrgressBar.Value = (ProgressCounter / rs.RecordCount) * 100
+                        ProgressCounter = ProgressCounter + 1
                         ' This clears the slots from the previous row, so a cell not written this
                         ' time shows blank instead of the old value.
                         myItems1(0) = ""
@@ -690,7 +690,7 @@ Partial Public Class MixReport2
                         ElseIf ReportFilters(9) = "Both" Then
                             ' "Both" fills its groups in the same order as its columns: the
                             ' AltUnit pair first, then the SubUnit pair.
-                            If COMPANY.AddnlCompany.AltUnit = True Then
+                            If InventorySettings.AltUnit = True Then
                                 If Not IsDBNull(rs.Fields("mqty1").Value) Then
                                     myItems1(ilc) = rs.Fields("munit").Value
                                     ilc = ilc + 1
@@ -790,7 +790,7 @@ Partial Public Class MixReport2
                                     ilc = ilc + 1
                                 End If
                             End If
-                            If COMPANY.AddnlCompany.SubUnit = True Then
+                            If InventorySettings.SubUnit = True Then
                                 If Not IsDBNull(rs.Fields("mqty1").Value) Then
                                     myItems1(ilc) = rs.Fields("munit").Value
                                     ilc = ilc + 1
@@ -993,7 +993,7 @@ Partial Public Class MixReport2
 
             Lbl_Header2.Text = "Party Name : " & ReportFilters(0)
             Lbl_Header4.Text = "Item Name : " & ReportFilters(1)
-            If MAIN.REPORTS.temp1.Comp_CompanyDateType = dtEnglishCaption Then
+            If AppGlobals.Comp_CompanyDateType = dtEnglishCaption Then
                 Lbl_Header5.Text = "From : " & Ent_Dt(ReportFilters(5)) & " To : " & Ent_Dt(ReportFilters(6))
             Else
                 Lbl_Header5.Text = "From : " & Format(ReportFilters(5), "dd-MM-yyyy") & " To : " & Format(ReportFilters(6), "dd-MM-yyyy")
@@ -1055,13 +1055,13 @@ Partial Public Class MixReport2
 
             rs = New ADODB.Recordset
             rs = DbQuery.RunSqlQueryReturn(cqr)
-            REPORTS.m = 1
+            ProgressCounter = 1
             While Not rs.EOF
-                If REPORTS.temp1.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     GoTo getout
                 End If
-                PrgressBar.Value = (REPORTS.m / rs.RecordCount) * 100
-                REPORTS.m = REPORTS.m + 1
+                PrgressBar.Value = (ProgressCounter / rs.RecordCount) * 100
+                ProgressCounter = ProgressCounter + 1
                 myItems1(0) = ""
                 myItems1(1) = ""
                 myItems1(2) = ""
@@ -1170,7 +1170,7 @@ getout:
         ' reportAbort is left True at the end of every run, whether the run finished or was
         ' stopped. Nothing in this method sets it back to False. It has to be cleared before the
         ' next fill, or both row loops stop at their first row.
-        REPORTS.temp1.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         ' This lets the filled list and the hidden progress bar repaint.
         Application.DoEvents()

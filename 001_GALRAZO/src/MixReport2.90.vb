@@ -17,6 +17,7 @@ Partial Public Class MixReport2
     ''' at the same index as the column.
     ''' </summary>
     Public Sub loadReturnableMaterialRcvdt(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpentercnt As Long
         Dim udtMstItemGrp As MasterConfig.udtMasterItemGrp
         Dim rcnt As Integer
         ' With Refresh checked, a call made after a load has begun is a stop request. It raises

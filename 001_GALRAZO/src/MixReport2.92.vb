@@ -169,6 +169,7 @@ Partial Public Class MixReport2
             ' * 100) = 25, and the last row gives 100. This relies on RecordCount returning the
             ' real count, since ADO reports -1 for cursors that cannot count. An empty recordset
             ' never enters the loop, so the division never runs with a zero count.
+            Dim fgBal As Integer
             fgBal = 1
             ' These are reset once per run, not per row, so their values carry from one row to the
             ' next.

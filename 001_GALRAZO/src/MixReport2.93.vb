@@ -305,6 +305,7 @@ Partial Public Class MixReport2
             rs1 = New ADODB.Recordset
             rs1 = QueryExec.RunSqlQueryReturn(sql1, 1)
 
+            Dim ReportRowCnt As Integer
             ReportRowCnt = 1
             Dim QAMT As Double
             Dim QAMT1 As Double

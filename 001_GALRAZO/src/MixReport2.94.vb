@@ -149,6 +149,7 @@ Partial Public Class MixReport2
 
             tmpDt = New ADODB.Recordset
             tmpDt = QueryExec.RunSqlQueryReturn(tmpstr, 1)
+            Dim rowcnt As Integer
             rowcnt = 1
             LastMainqty = -1
             LastAltqty = -1

@@ -468,6 +468,7 @@ Partial Public Class MixReport2
 
             rs = New ADODB.Recordset
             rs = ExecQuery.RunSqlQueryReturn(SQLItemStr, 1)
+            Dim Counter As Integer
             Counter = 1
             TmpPara2Code = -1 : TmpParaCode = -1
             While Not rs.EOF = True

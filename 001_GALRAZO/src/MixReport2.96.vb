@@ -192,6 +192,7 @@ Partial Public Class MixReport2
             rs = New ADODB.Recordset
             rs = AppGlobals.QueryRunner.RunSqlQueryReturn(SqlStr, 1)
             Dim t1, t2 As Long
+            Dim ReportRowNo As Integer
             ReportRowNo = 1
             t1 = -1
             t2 = -1

@@ -27,7 +27,7 @@ Partial Public Class MixReport2
             Call ResetAllFooters(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
             ' ItemgrpMaster comes from the parameter group of the item named in ReportFilters(0).
-            Dim ItemgrpMaster As MasterConfig.udtMasterItemGrp = AppGlobals.MasterHelper.LoadItemGrpMaster(AppGlobals.MasterService.MasterCode2ParGrpCode(AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0)))
+            Dim ItemgrpMaster As MasterConfig.udtMasterItemGrp = AppGlobals.MasterSettings.LoadItemGrpMaster(AppGlobals.MasterService.MasterCode2ParGrpCode(AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0)))
             Dim tmpCode2 As Long
             Dim Rowcnt As Integer
             Dim TmpStr As String
@@ -393,6 +393,7 @@ Partial Public Class MixReport2
 
             Dim Rsmast As New ADODB.Recordset
             Rsmast = AppGlobals.QueryExecutor.RunSqlQueryReturn(TmpStr, 1)
+            Dim rowno As Integer
             rowno = 1
             tmpvchtype = -1
             tmpvchcode = -1

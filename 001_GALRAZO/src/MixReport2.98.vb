@@ -199,6 +199,7 @@ Partial Public Class MixReport2
             rsTemp = QuerySvc.RunSqlQueryReturn(Strsql, 1)
             ' Rows are counted from 1 for the progress bar. Row 25 of 200 gives 12.5, and
             ' assigning that to the Integer Value rounds to even, giving 12.
+            Dim ReportRowNo As Integer
             ReportRowNo = 1
             Dim vchseries As Long = -1
             Dim vchvtype As Long = -1

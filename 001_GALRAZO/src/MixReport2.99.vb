@@ -63,13 +63,13 @@ Partial Public Class MixReport2
             MastList.Columns.Add("Indent Qty (MU)", 100, HorizontalAlignment.Right)
             MastList.Columns.Add("Adjust Qty (MU)", 100, HorizontalAlignment.Right)
             MastList.Columns.Add("Pending Qty (MU)", 100, HorizontalAlignment.Right)
-            If Common_Procedures.settings.AltUnit = True Then
+            If InventorySettings.AltUnit = True Then
                 MastList.Columns.Add("Alt. Unit", 80, HorizontalAlignment.Left)
                 MastList.Columns.Add("Indent Qty (AU)", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Adjust Qty (AU)", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Pending Qty (AU)", 100, HorizontalAlignment.Right)
             End If
-            If Common_Procedures.settings.SubUnit = True Then
+            If InventorySettings.SubUnit = True Then
                 MastList.Columns.Add("Sub. Unit", 80, HorizontalAlignment.Left)
                 MastList.Columns.Add("Indent Qty (SU)", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Adjust Qty (SU)", 100, HorizontalAlignment.Right)
@@ -88,23 +88,23 @@ Partial Public Class MixReport2
         ' doubled so that a code containing one stays inside the SQL literal.
         If ReportFilters(8) = "Y" Then
             If Trim(Len(ReportFilters(9))) > 0 Then
-                Lbl_Header2.Text = Lbl_Header2.Text & " ,Para 1 : " & Common_Procedures.Master_Return.MasterParameterCode2Name(ReportFilters(9))
+                Lbl_Header2.Text = Lbl_Header2.Text & " ,Para 1 : " & MasterData.MasterParameterCode2Name(ReportFilters(9))
                 paraFilter = paraFilter & " and para1='" & Replace(ReportFilters(9), "'", "''") & "'"
             End If
             If Trim(Len(ReportFilters(10))) > 0 Then
-                Lbl_Header2.Text = Lbl_Header2.Text & " ,Para 2 : " & Common_Procedures.Master_Return.MasterParameterCode2Name(ReportFilters(10))
+                Lbl_Header2.Text = Lbl_Header2.Text & " ,Para 2 : " & MasterData.MasterParameterCode2Name(ReportFilters(10))
                 paraFilter = paraFilter & " and para2='" & Replace(ReportFilters(10), "'", "''") & "'"
             End If
             If Trim(Len(ReportFilters(11))) > 0 Then
-                Lbl_Header2.Text = Lbl_Header2.Text & " Para 3 : " & Common_Procedures.Master_Return.MasterParameterCode2Name(ReportFilters(11))
+                Lbl_Header2.Text = Lbl_Header2.Text & " Para 3 : " & MasterData.MasterParameterCode2Name(ReportFilters(11))
                 paraFilter = paraFilter & " and para3='" & Replace(ReportFilters(11), "'", "''") & "'"
             End If
             If Trim(Len(ReportFilters(12))) > 0 Then
-                Lbl_Header2.Text = Lbl_Header2.Text & " ,Para 4 : " & Common_Procedures.Master_Return.MasterParameterCode2Name(ReportFilters(12))
+                Lbl_Header2.Text = Lbl_Header2.Text & " ,Para 4 : " & MasterData.MasterParameterCode2Name(ReportFilters(12))
                 paraFilter = paraFilter & " and para4='" & Replace(ReportFilters(12), "'", "''") & "'"
             End If
             If Trim(Len(ReportFilters(13))) > 0 Then
-                Lbl_Header2.Text = Lbl_Header2.Text & " ,Para 5 : " & Common_Procedures.Master_Return.MasterParameterCode2Name(ReportFilters(13))
+                Lbl_Header2.Text = Lbl_Header2.Text & " ,Para 5 : " & MasterData.MasterParameterCode2Name(ReportFilters(13))
                 paraFilter = paraFilter & " and para5='" & Replace(ReportFilters(13), "'", "''") & "'"
             End If
 
@@ -145,16 +145,17 @@ Partial Public Class MixReport2
         ' Item and party names are turned into codes here. Order lines are limited to the voucher
         ' in ReportFilters(2) through Val, so a non-numeric value becomes 0. Rows come sorted by
         ' refno, then refcode.
-        sSql = sSql & " from VchItemRef   where itemcode = " & Common_Procedures.Master_Return.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and partycode = " & Common_Procedures.Master_Return.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and vchcode=" & Val(ReportFilters(2)) & " and method=1 " & paraFilter & " "
+        sSql = sSql & " from VchItemRef   where itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and partycode = " & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and vchcode=" & Val(ReportFilters(2)) & " and method=1 " & paraFilter & " "
 
         sSql = sSql & " order by refno,refcode  "
 
         Dim ReportTable As ADODB.Recordset
         ReportTable = New ADODB.Recordset
-        ReportTable = Common_Procedures.Execute_Query.RunSqlQueryReturn(sSql, 1)
+        ReportTable = QueryExecutor.RunSqlQueryReturn(sSql, 1)
 
 
         ' rno counts order lines for the progress bar and is reset on each load.
+        Dim rno As Integer
         rno = 1
 
         Dim MainP As Double = 0
@@ -297,7 +298,7 @@ Partial Public Class MixReport2
                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                 Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + MainP, 2)
                 i = i + 1
-                If Common_Procedures.settings.AltUnit = True Then
+                If InventorySettings.AltUnit = True Then
                     If IsDBNull(ReportTable.Fields("AUnitName").Value) = False Then
                         Details(i) = ReportTable.Fields("AUnitName").Value
                     End If
@@ -318,7 +319,7 @@ Partial Public Class MixReport2
                     Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + AltP, 2)
                     i = i + 1
                 End If
-                If Common_Procedures.settings.SubUnit = True Then
+                If InventorySettings.SubUnit = True Then
                     If IsDBNull(ReportTable.Fields("SUnitName").Value) = False Then
                         Details(i) = ReportTable.Fields("SUnitName").Value
                     End If
@@ -424,7 +425,7 @@ Partial Public Class MixReport2
             ' This inner loop does not test reportAbort, so a stop request takes effect only at
             ' the next order line.
             Dim AllDetails1 As New ADODB.Recordset
-            AllDetails1 = Common_Procedures.Execute_Query.RunSqlQueryReturn(strSql1, 1)
+            AllDetails1 = QueryExecutor.RunSqlQueryReturn(strSql1, 1)
             While (AllDetails1.EOF = False)
 
                 For k As Integer = 0 To 39
@@ -548,7 +549,7 @@ Partial Public Class MixReport2
                         Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("MainQty").Value), 2)
                     End If
                     i = i + 1
-                    If Common_Procedures.settings.AltUnit = True Then
+                    If InventorySettings.AltUnit = True Then
                         If IsDBNull(AllDetails1.Fields("AUnitName").Value) = False Then
                             Details(i) = AllDetails1.Fields("AUnitName").Value
                         End If
@@ -571,7 +572,7 @@ Partial Public Class MixReport2
                         End If
                         i = i + 1
                     End If
-                    If Common_Procedures.settings.SubUnit = True Then
+                    If InventorySettings.SubUnit = True Then
                         If IsDBNull(AllDetails1.Fields("SUnitName").Value) = False Then
                             Details(i) = AllDetails1.Fields("SUnitName").Value
                         End If

@@ -217,7 +217,7 @@ Partial Public Class MixReport3
             End If
             strsql += " ,(select sum(mainqty) from itemmrpwisedetails as imrp where imrp." & bkstkcond
 
-            strsql += " and imrp.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(" & VchType.ItemLocTransfer & "," & VchType.BomAdj & ") and t.vchtype in(" & VchType.CreditNote & "," & VchType.SaleInvoice & "))  and imrp.itemcode=itemmrpwisedetails.itemcode  and  imrp.mrp=itemmrpwisedetails.mrp "
+            strsql += " and imrp.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(" & VchType.ItemLocTransfer & "," & VchType.BomAdj & ") and t.vchtype in(" & VchType.Purchase & "," & VchType.SaleInvoice & "))  and imrp.itemcode=itemmrpwisedetails.itemcode  and  imrp.mrp=itemmrpwisedetails.mrp "
             If part1 = True Then
                 strsql += " and  imrp.saleprice1=itemmrpwisedetails.saleprice1 "
             End If
@@ -238,7 +238,7 @@ Partial Public Class MixReport3
             strsql += " ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=itemmrpwisedetails.itemcode))as munit "
 
             strsql += " ,(select sum(AltQty) from itemmrpwisedetails as imrp where imrp." & bkstkcond & " and imrp.vchcode "
-            strsql += " not in(select vchcode from tran2 as t where t.adjrectype in(" & VchType.ItemLocTransfer & "," & VchType.BomAdj & ") and t.vchtype in(" & VchType.CreditNote & "," & VchType.SaleInvoice & ")) and imrp.itemcode=itemmrpwisedetails.itemcode and  imrp.mrp=itemmrpwisedetails.mrp"
+            strsql += " not in(select vchcode from tran2 as t where t.adjrectype in(" & VchType.ItemLocTransfer & "," & VchType.BomAdj & ") and t.vchtype in(" & VchType.Purchase & "," & VchType.SaleInvoice & ")) and imrp.itemcode=itemmrpwisedetails.itemcode and  imrp.mrp=itemmrpwisedetails.mrp"
             If part1 = True Then
                 strsql += " and  imrp.saleprice1=itemmrpwisedetails.saleprice1 "
             End If
@@ -258,7 +258,7 @@ Partial Public Class MixReport3
                               CDt1(CDate(ReportFilters(9)), 0, False) & " ) as aclqty "
             strsql += " ,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=itemmrpwisedetails.itemcode))as aunit "
             strsql += " ,(select sum(SubQty) from itemmrpwisedetails as imrp where imrp." & bkstkcond & "  and imrp.vchcode "
-            strsql += "  not in (select vchcode from tran2 as t where t.adjrectype in(" & VchType.ItemLocTransfer & "," & VchType.BomAdj & ") and t.vchtype in(" & VchType.CreditNote & "," & VchType.SaleInvoice & ")) and imrp.itemcode=itemmrpwisedetails.itemcode  and  imrp.mrp=itemmrpwisedetails.mrp "
+            strsql += "  not in (select vchcode from tran2 as t where t.adjrectype in(" & VchType.ItemLocTransfer & "," & VchType.BomAdj & ") and t.vchtype in(" & VchType.Purchase & "," & VchType.SaleInvoice & ")) and imrp.itemcode=itemmrpwisedetails.itemcode  and  imrp.mrp=itemmrpwisedetails.mrp "
             If part1 = True Then
                 strsql += " and  imrp.saleprice1=itemmrpwisedetails.saleprice1 "
             End If
@@ -281,7 +281,7 @@ Partial Public Class MixReport3
             strsql += " ,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=itemmrpwisedetails.itemcode))as sunit "
 
             strsql += " ,(select sum(v3) from itemmrpwisedetails as imrp where imrp." & bkstkcond
-            strsql += " and imrp.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(" & VchType.ItemLocTransfer & "," & VchType.BomAdj & ") and t.vchtype in(" & VchType.CreditNote & "," & VchType.SaleInvoice & "))  and imrp.itemcode=itemmrpwisedetails.itemcode  and  imrp.mrp=itemmrpwisedetails.mrp "
+            strsql += " and imrp.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(" & VchType.ItemLocTransfer & "," & VchType.BomAdj & ") and t.vchtype in(" & VchType.Purchase & "," & VchType.SaleInvoice & "))  and imrp.itemcode=itemmrpwisedetails.itemcode  and  imrp.mrp=itemmrpwisedetails.mrp "
             If part1 = True Then
                 strsql += " and  imrp.saleprice1=itemmrpwisedetails.saleprice1 "
             End If
@@ -437,7 +437,7 @@ Partial Public Class MixReport3
                 strsql += " union all select 0 as rectype,code ,(select top 1 mastercode2 from tran2 where mastercode1 = master1.code) as mastercode1, 0 as bincode "
                 strsql += " ,(select sum(v145) from tran2  as t where t." & bkstkcond
                 strsql += "  and t.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(" & VchType.ItemLocTransfer & "," & VchType.BomAdj & ") " _
-                            & " and t.vchtype in(" & VchType.CreditNote & "," & VchType.SaleInvoice & ")) "
+                            & " and t.vchtype in(" & VchType.Purchase & "," & VchType.SaleInvoice & ")) "
                 strsql += "  and t.trantype=1 and t.mastercode1=code " _
                     & " and dated<=" & CDt1(CDate(ReportFilters(9)), 0, False) & " ) as mclqty1"
 
@@ -445,7 +445,7 @@ Partial Public Class MixReport3
 
                 strsql += " ,(select sum(v146) from tran2 as t where t." & bkstkcond
                 strsql += "  and t.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(" & VchType.ItemLocTransfer & "," & VchType.BomAdj & ")" _
-                        & " and t.vchtype in(" & VchType.CreditNote & "," & VchType.SaleInvoice & ")) "
+                        & " and t.vchtype in(" & VchType.Purchase & "," & VchType.SaleInvoice & ")) "
                 strsql += "  and  t.trantype=1 and t.mastercode1=code " _
                     & " and dated<=" & CDt1(CDate(ReportFilters(9)), 0, False) & " )  as aclqty1"
 
@@ -453,7 +453,7 @@ Partial Public Class MixReport3
 
                 strsql += " ,(select sum(v147) from tran2 as t where t." & bkstkcond
                 strsql += "  and t.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(" & VchType.ItemLocTransfer & "," & VchType.BomAdj & ")" _
-                        & " and t.vchtype in(" & VchType.CreditNote & "," & VchType.SaleInvoice & ")) "
+                        & " and t.vchtype in(" & VchType.Purchase & "," & VchType.SaleInvoice & ")) "
                 strsql += "  and t.trantype=1 and t.mastercode1=code " _
                     & " and dated<=" & CDt1(CDate(ReportFilters(9)), 0, False) & " )  as sclqty1"
 
@@ -461,7 +461,7 @@ Partial Public Class MixReport3
 
                 strsql += " , (select sum(v151) from tran2 as t where t." & bkstkcond
                 strsql += "  and t.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(" & VchType.ItemLocTransfer & "," & VchType.BomAdj & ")" _
-                        & " and t.vchtype in(" & VchType.CreditNote & "," & VchType.SaleInvoice & ")) "
+                        & " and t.vchtype in(" & VchType.Purchase & "," & VchType.SaleInvoice & ")) "
                 strsql += " and t.trantype=1 and t.mastercode1=code" _
                     & " and dated<=" & CDt1(CDate(ReportFilters(9)), 0, False) & " ) as amount1 ," & ReportFilters(10) & ",0 as mrp"
 

@@ -36,7 +36,7 @@ Partial Public Class PrintFuntions
             ' BulkUBCPrint rather than an item line.
             TSQL = "select UBC from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim tfsubc As Guid = New Guid("00000535-0000-0010-8000-00AA006D2EA4")
-            rsubc = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(tfsubc)), Recordset)
+            rsubc = New ADODB.Recordset
             rsubc = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TSQL, 1)
             If rsubc.RecordCount > 0 Then
                 If IsDBNull(rsubc.Fields("UBC").Value) = False Then
@@ -73,7 +73,7 @@ Partial Public Class PrintFuntions
         Else
             TSQL = "select UBC from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim tfsubc As Guid = New Guid("00000535-0000-0010-8000-00AA006D2EA4")
-            rsubc = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(tfsubc)), Recordset)
+            rsubc = New ADODB.Recordset
             rsubc = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TSQL, 1)
             If rsubc.RecordCount > 0 Then
                 If IsDBNull(rsubc.Fields("UBC").Value) = False Then
@@ -118,7 +118,7 @@ Partial Public Class PrintFuntions
             ' summed over all of that item's rows below.
             TSQL = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim tfsubc As Guid = New Guid("00000535-0000-0010-8000-00AA006D2EA4")
-            rsubc = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(tfsubc)), Recordset)
+            rsubc = New ADODB.Recordset
             rsubc = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TSQL, 1)
             ' If the bulk row is missing or its ItemCode is null, the code stays 0 and the sum
             ' below runs for item code 0.
@@ -176,7 +176,7 @@ Partial Public Class PrintFuntions
         Else
             TSQL = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim tfsubc As Guid = New Guid("00000535-0000-0010-8000-00AA006D2EA4")
-            rsubc = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(tfsubc)), Recordset)
+            rsubc = New ADODB.Recordset
             rsubc = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TSQL, 1)
             TMPUBCCOD = 0
             If rsubc.RecordCount > 0 Then
@@ -320,7 +320,7 @@ Partial Public Class PrintFuntions
         Else
             TSQL = "select SP1 from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim tfssp1 As Guid = New Guid("00000535-0000-0010-8000-00AA006D2EA4")
-            rssp1 = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(tfssp1)), Recordset)
+            rssp1 = New ADODB.Recordset
             rssp1 = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TSQL, 1)
             If rssp1.RecordCount > 0 Then
                 If IsDBNull(rssp1.Fields("SP1").Value) = False Then
@@ -359,7 +359,7 @@ Partial Public Class PrintFuntions
         Else
             TSQL = "select SP2 from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim tfssp2 As Guid = New Guid("00000535-0000-0010-8000-00AA006D2EA4")
-            rssp2 = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(tfssp2)), Recordset)
+            rssp2 = New ADODB.Recordset
             rssp2 = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TSQL, 1)
             If rssp2.RecordCount > 0 Then
                 If IsDBNull(rssp2.Fields("SP2").Value) = False Then
@@ -397,7 +397,7 @@ Partial Public Class PrintFuntions
         Else
             TSQL = "select SP3 from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim tfssp3 As Guid = New Guid("00000535-0000-0010-8000-00AA006D2EA4")
-            rssp3 = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(tfssp3)), Recordset)
+            rssp3 = New ADODB.Recordset
             rssp3 = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TSQL, 1)
             If rssp3.RecordCount > 0 Then
                 If IsDBNull(rssp3.Fields("SP3").Value) = False Then

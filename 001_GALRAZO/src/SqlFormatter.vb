@@ -799,4 +799,355 @@ ErrorHandler:
     Public Function DBFormat(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
         Return FormatDateLiteral(value, style, includeTime)
     End Function
+    ' The names the pending order, challan and job work reports (MixReport2) build their date
+    ' conditions with (funChangeDateFromat also with the date alone).
+    Public Function DateToSqlNum(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function pub_GetDateConditionString(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function funChangeDateFromat(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function FindBetweenDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function funcjulianstartdate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function ISODateTime(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function Convert2YMD(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function CDateSQL(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function DateConvFunction(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function ConvServerDateToBDEDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function ConvertDateToStr(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function funcToGetDateString(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function convertdatevariable(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function FormatDateScript(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function universalDateFun(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function Cdate2SqlDateString(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function cDateNum2(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function toLongDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function CalFromDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function Date2StringInvCommaY(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function CDateSt(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function SqlDateFunc(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function FormatTextForSql(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function DateSaveFormat(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function by_DateClause(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function DateSeperator(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    ' The names the pending order, challan and job work reports (MixReport2) show a date by.
+    Public Function DateMitiSetup(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function StrDateFunc(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function Anni2Bsdate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ASharp(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function mGetDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function GetCustomDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ConvertToAltDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function datefinyear(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function Convert2Dmy(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function CDateMDY(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ConvertDateForDisplay(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ConvServerDateTimeToDisplayDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function BsToEn(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ADDateToBSDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function StartOf(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function gobjInitMain(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function DateToCompanyFormat(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function Date2StrDMY(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ConvDateG2N(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function getMisDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function FormatDayDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ConvGregorianToTamil(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function pub_GetDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    ' The names part M2's reports (MixReport2.61-.122) call FormatDateLiteral by.
+    Public Function dateDBformat(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function funConvertADBSDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function FormatDateSQLServer(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function change_ACC_Date(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function FormatDateToText(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function StrFromDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ConvDateMtoC(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function ConvertToCompanyDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ConvertDate2SqlStr(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function as_ConvertToRegionalDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ADJustDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function Format2Local(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function Get_DateForDB(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function DateToCalendarString(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function LTF_wide_format(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function CBGDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ENG2INTDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function DisplayDate2(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function CreateDateString(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function Convert_AD2BS(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function Format_Date_MDY(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function FromDateDMY(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function Date2Sql(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function FormatDateTimeForQry(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function ConvertDateToSqlFormat(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function FromDateFilter(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function PlainSQLDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function AmtStrDBFormat(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function FindDateClauseNew(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function ConvertDate2VoucherDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function CalendarColumn2(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function vchknowDateStr(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function funcStringForDBDateSR(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function FormatDateQid(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function CDDate1(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function DateString2FullAccessDateString(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Public Function FromDateStore(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    ' The names part M2's reports call FormatCompanyDate by.
+    Public Function ENG2DMY(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ConvDatecToM(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ToLocalDateText(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ConvertDate2Str(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function get_DateINYMD(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function FormatDateVAT(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function AD2MD(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function getDateVal(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function getDateConversion(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ToCustomDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function GetFinancialDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function GreToFy(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function gGregorianToPersian(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function DateFromulate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function GetDateEngBs(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ToBsDateString(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function Ch_Year(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ConvertD2BK(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function GetDateFormatString(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function Ent_Dt(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function CTODATE(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function FININGdate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function OnlyDateEnglish(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function GRegDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function DateString2FormatedMixDateString(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ConvDateDMY_AD(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function DiplayDate(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    Public Function ToDateString(ByVal value As Date) As String
+        Return FormatCompanyDate(value)
+    End Function
+    ''' <summary>A filter's date text as the date it names, for FormatDateLiteral (AmtStrDBFormat).</summary>
+    Public Function AmtStrMDY(ByVal value As Object) As Date
+        Return CDate(value)
+    End Function
 End Module

@@ -265,26 +265,26 @@ Partial Public Class MixReport
                                     ' From here on, intJ tracks the next free cell. The same index
                                     ' picks the slot in Throw_Total_Footer, so each footer total
                                     ' sits under its own column.
-                                    mm(intJ) = Strmulcurr & " " & CStr(Format(CDbl(mstrClsRs.Fields("orginalbillamt").Value), 2))
+                                    mm(intJ) = Strmulcurr & " " & CStr(FormatAmt(CDbl(mstrClsRs.Fields("orginalbillamt").Value), 2))
                                     ' A blank footer slot is seeded with "0" because CDbl of an
                                     ' empty or blank string throws InvalidCastException.
                                     If Len(Trim(Throw_Total_Footer(intJ))) = 0 Then
                                         Throw_Total_Footer(intJ) = CStr(0)
                                     End If
-                                    Throw_Total_Footer(intJ) = CStr(Format(CDbl(Throw_Total_Footer(intJ)) + CDbl(mstrClsRs.Fields("orginalbillamt").Value), 2))
+                                    Throw_Total_Footer(intJ) = CStr(FormatAmt(CDbl(Throw_Total_Footer(intJ)) + CDbl(mstrClsRs.Fields("orginalbillamt").Value), 2))
                                     intJ = intJ + 1
                                 End If
-                                mm(intJ) = Strmulcurr & " " & CStr(Format(CDbl(mstrClsRs.Fields("amount").Value), 2))
+                                mm(intJ) = Strmulcurr & " " & CStr(FormatAmt(CDbl(mstrClsRs.Fields("amount").Value), 2))
                                 If Len(Trim(Throw_Total_Footer(intJ))) = 0 Then
                                     Throw_Total_Footer(intJ) = CStr(0)
                                 End If
-                                Throw_Total_Footer(intJ) = CStr(Format(CDbl(Throw_Total_Footer(intJ)) + CDbl(mstrClsRs.Fields("amount").Value), 2))
+                                Throw_Total_Footer(intJ) = CStr(FormatAmt(CDbl(Throw_Total_Footer(intJ)) + CDbl(mstrClsRs.Fields("amount").Value), 2))
                                 intJ = intJ + 1
-                                mm(intJ) = Strmulcurr & " " & CStr(Format(CDbl(mstrClsRs.Fields("pending").Value), 2))
+                                mm(intJ) = Strmulcurr & " " & CStr(FormatAmt(CDbl(mstrClsRs.Fields("pending").Value), 2))
                                 If Len(Trim(Throw_Total_Footer(intJ))) = 0 Then
                                     Throw_Total_Footer(intJ) = CStr(0)
                                 End If
-                                Throw_Total_Footer(intJ) = CStr(Format(CDbl(Throw_Total_Footer(intJ)) + CDbl(mstrClsRs.Fields("pending").Value), 2))
+                                Throw_Total_Footer(intJ) = CStr(FormatAmt(CDbl(Throw_Total_Footer(intJ)) + CDbl(mstrClsRs.Fields("pending").Value), 2))
                                 intJ = intJ + 1
                                 If AppState.Comp_CompanyDateType = strCDT_AD Then
                                     mm(intJ) = ADDateToAC(mstrClsRs.Fields("duedate").Value)
@@ -493,11 +493,11 @@ Partial Public Class MixReport
                                     End If
                                     ' The adjustment amount is shown and added to the footer with
                                     ' its sign flipped, so a stored -400 appears as 400.
-                                    mm(intJ) = Strmulcurr & " " & CStr(Format(CDbl(clsRsMast.Fields("amount").Value * -1), 2))
+                                    mm(intJ) = Strmulcurr & " " & CStr(FormatAmt(CDbl(clsRsMast.Fields("amount").Value * -1), 2))
                                     If Len(Trim(Throw_Total_Footer(intJ))) = 0 Then
                                         Throw_Total_Footer(intJ) = CStr(0)
                                     End If
-                                    Throw_Total_Footer(intJ) = CStr(Format(CDbl(Throw_Total_Footer(intJ)) + CDbl(clsRsMast.Fields("amount").Value * -1), 2))
+                                    Throw_Total_Footer(intJ) = CStr(FormatAmt(CDbl(Throw_Total_Footer(intJ)) + CDbl(clsRsMast.Fields("amount").Value * -1), 2))
                                     intJ = intJ + 1
                                     lst = New System.Windows.Forms.ListViewItem(mm)
                                     ' Adjustment rows reuse the parent bill's dayDiff, so they
@@ -525,24 +525,24 @@ Partial Public Class MixReport
                                     End If
                                     intJ = 3
                                     If ReportFilters.Item(18) = "Y" Then
-                                        mm(intJ) = Strmulcurr & " " & CStr(Format(CDbl(mstrClsRs.Fields("orginalbillamt").Value), 2))
+                                        mm(intJ) = Strmulcurr & " " & CStr(FormatAmt(CDbl(mstrClsRs.Fields("orginalbillamt").Value), 2))
                                         If Len(Trim(Throw_Total_Footer(intJ))) = 0 Then
                                             Throw_Total_Footer(intJ) = CStr(0)
                                         End If
-                                        Throw_Total_Footer(intJ) = CStr(Format(CDbl(Throw_Total_Footer(intJ)) + CDbl(mstrClsRs.Fields("orginalbillamt").Value), 2))
+                                        Throw_Total_Footer(intJ) = CStr(FormatAmt(CDbl(Throw_Total_Footer(intJ)) + CDbl(mstrClsRs.Fields("orginalbillamt").Value), 2))
                                         intJ = intJ + 1
                                     End If
-                                    mm(intJ) = Strmulcurr & " " & CStr(Format(CDbl(mstrClsRs.Fields("amount").Value), 2))
+                                    mm(intJ) = Strmulcurr & " " & CStr(FormatAmt(CDbl(mstrClsRs.Fields("amount").Value), 2))
                                     If Len(Trim(Throw_Total_Footer(intJ))) = 0 Then
                                         Throw_Total_Footer(intJ) = CStr(0)
                                     End If
-                                    Throw_Total_Footer(intJ) = CStr(Format(CDbl(Throw_Total_Footer(intJ)) + CDbl(mstrClsRs.Fields("amount").Value), 2))
+                                    Throw_Total_Footer(intJ) = CStr(FormatAmt(CDbl(Throw_Total_Footer(intJ)) + CDbl(mstrClsRs.Fields("amount").Value), 2))
                                     intJ = intJ + 1
-                                    mm(intJ) = Strmulcurr & " " & CStr(Format(CDbl(mstrClsRs.Fields("pending").Value), 2))
+                                    mm(intJ) = Strmulcurr & " " & CStr(FormatAmt(CDbl(mstrClsRs.Fields("pending").Value), 2))
                                     If Len(Trim(Throw_Total_Footer(intJ))) = 0 Then
                                         Throw_Total_Footer(intJ) = CStr(0)
                                     End If
-                                    Throw_Total_Footer(intJ) = CStr(Format(CDbl(Throw_Total_Footer(intJ)) + CDbl(mstrClsRs.Fields("pending").Value), 2))
+                                    Throw_Total_Footer(intJ) = CStr(FormatAmt(CDbl(Throw_Total_Footer(intJ)) + CDbl(mstrClsRs.Fields("pending").Value), 2))
                                     intJ = intJ + 1
                                     If AppState.Comp_CompanyDateType = strCDT_AD Then
                                         mm(intJ) = ADDateToAC(mstrClsRs.Fields("duedate").Value)
@@ -720,11 +720,11 @@ Partial Public Class MixReport
                                             mm(intJ) = " "
                                             intJ = intJ + 1
                                         End If
-                                        mm(intJ) = Strmulcurr & " " & CStr(Format(CDbl(clsRsMast.Fields("amount").Value * -1), 2))
+                                        mm(intJ) = Strmulcurr & " " & CStr(FormatAmt(CDbl(clsRsMast.Fields("amount").Value * -1), 2))
                                         If Len(Trim(Throw_Total_Footer(intJ))) = 0 Then
                                             Throw_Total_Footer(intJ) = CStr(0)
                                         End If
-                                        Throw_Total_Footer(intJ) = CStr(Format(CDbl(Throw_Total_Footer(intJ)) + CDbl(clsRsMast.Fields("amount").Value * -1), 2))
+                                        Throw_Total_Footer(intJ) = CStr(FormatAmt(CDbl(Throw_Total_Footer(intJ)) + CDbl(clsRsMast.Fields("amount").Value * -1), 2))
                                         intJ = intJ + 1
                                         lst = New System.Windows.Forms.ListViewItem(mm)
                                         If dayDiff - ledgday > 0 Then
@@ -837,26 +837,26 @@ Partial Public Class MixReport
                                 ' Strmulcurr is not recomputed for payable rows. It still holds
                                 ' the currency name from the last receivable row handled above, or
                                 ' is empty when there was none.
-                                mm(intJ) = Strmulcurr & " " & CStr(Format(CDbl(clsRsData.Fields("orginalbillamt").Value), 2))
+                                mm(intJ) = Strmulcurr & " " & CStr(FormatAmt(CDbl(clsRsData.Fields("orginalbillamt").Value), 2))
                                 If Len(Trim(Throw_Total_Footer(intJ))) = 0 Then
                                     Throw_Total_Footer(intJ) = CStr(0)
                                 End If
-                                Throw_Total_Footer(intJ) = CStr(Format(CDbl(Throw_Total_Footer(intJ)) + CDbl(clsRsData.Fields("orginalbillamt").Value), 2))
+                                Throw_Total_Footer(intJ) = CStr(FormatAmt(CDbl(Throw_Total_Footer(intJ)) + CDbl(clsRsData.Fields("orginalbillamt").Value), 2))
                                 intJ = intJ + 1
                             End If
                             ' Amount and pending are negated for display and footer totals, so a
                             ' stored -250 shows and totals as 250.
-                            mm(intJ) = Strmulcurr & " " & CStr(Format(CDbl(clsRsData.Fields("amount").Value * -1), 2))
+                            mm(intJ) = Strmulcurr & " " & CStr(FormatAmt(CDbl(clsRsData.Fields("amount").Value * -1), 2))
                             If Len(Trim(Throw_Total_Footer(intJ))) = 0 Then
                                 Throw_Total_Footer(intJ) = CStr(0)
                             End If
-                            Throw_Total_Footer(intJ) = CStr(Format(CDbl(Throw_Total_Footer(intJ)) + CDbl(clsRsData.Fields("amount").Value * -1), 2))
+                            Throw_Total_Footer(intJ) = CStr(FormatAmt(CDbl(Throw_Total_Footer(intJ)) + CDbl(clsRsData.Fields("amount").Value * -1), 2))
                             intJ = intJ + 1
-                            mm(intJ) = Strmulcurr & " " & CStr(Format(CDbl(clsRsData.Fields("pending").Value * -1), 2))
+                            mm(intJ) = Strmulcurr & " " & CStr(FormatAmt(CDbl(clsRsData.Fields("pending").Value * -1), 2))
                             If Len(Trim(Throw_Total_Footer(intJ))) = 0 Then
                                 Throw_Total_Footer(intJ) = CStr(0)
                             End If
-                            Throw_Total_Footer(intJ) = CStr(Format(CDbl(Throw_Total_Footer(intJ)) + CDbl(clsRsData.Fields("pending").Value * -1), 2))
+                            Throw_Total_Footer(intJ) = CStr(FormatAmt(CDbl(Throw_Total_Footer(intJ)) + CDbl(clsRsData.Fields("pending").Value * -1), 2))
                             intJ = intJ + 1
                             If AppState.Comp_CompanyDateType = strCDT_AD Then
                                 mm(intJ) = ADDateToAC(clsRsData.Fields("duedate").Value)
@@ -1082,19 +1082,19 @@ Partial Public Class MixReport
                             ' is "Y", otherwise Reference Amt., and footer slot 3 receives the
                             ' same figure.
                             If ParentCode1 > 0 Then
-                                mm(3) = Strmulcurr & " " & CStr(Format(CDbl(ParentCode1 * -1), 2))
+                                mm(3) = Strmulcurr & " " & CStr(FormatAmt(CDbl(ParentCode1 * -1), 2))
                                 intJ = 3
                                 If Len(Trim(Throw_Total_Footer(intJ))) = 0 Then
                                     Throw_Total_Footer(intJ) = CStr(0)
                                 End If
-                                Throw_Total_Footer(intJ) = CStr(Format(CDbl(Throw_Total_Footer(intJ)) + CDbl(ParentCode1 * -1), 2))
+                                Throw_Total_Footer(intJ) = CStr(FormatAmt(CDbl(Throw_Total_Footer(intJ)) + CDbl(ParentCode1 * -1), 2))
                             Else
-                                mm(3) = Strmulcurr & " " & CStr(Format(CDbl(ParentCode1), 2))
+                                mm(3) = Strmulcurr & " " & CStr(FormatAmt(CDbl(ParentCode1), 2))
                                 intJ = 3
                                 If Len(Trim(Throw_Total_Footer(intJ))) = 0 Then
                                     Throw_Total_Footer(intJ) = CStr(0)
                                 End If
-                                Throw_Total_Footer(intJ) = CStr(Format(CDbl(Throw_Total_Footer(intJ)) + CDbl(ParentCode1), 2))
+                                Throw_Total_Footer(intJ) = CStr(FormatAmt(CDbl(Throw_Total_Footer(intJ)) + CDbl(ParentCode1), 2))
                             End If
                             lst = New System.Windows.Forms.ListViewItem(mm)
 
@@ -1156,20 +1156,20 @@ Partial Public Class MixReport
                             End If
 
                             If ParentCode1 > 0 Then
-                                mm(3) = Strmulcurr & " " & CStr(Format(CDbl((ParentCode2 * -1)), 2))
+                                mm(3) = Strmulcurr & " " & CStr(FormatAmt(CDbl((ParentCode2 * -1)), 2))
 
                                 intJ = 3
                                 If Len(Trim(Throw_Total_Footer(intJ))) = 0 Then
                                     Throw_Total_Footer(intJ) = CStr(0)
                                 End If
-                                Throw_Total_Footer(intJ) = CStr(Format(CDbl(Throw_Total_Footer(intJ)) + CDbl(ParentCode2 * -1), 2))
+                                Throw_Total_Footer(intJ) = CStr(FormatAmt(CDbl(Throw_Total_Footer(intJ)) + CDbl(ParentCode2 * -1), 2))
                             Else
-                                mm(3) = Strmulcurr & " " & CStr(Format((CDbl(ParentCode2)), 2))
+                                mm(3) = Strmulcurr & " " & CStr(FormatAmt((CDbl(ParentCode2)), 2))
                                 intJ = 3
                                 If Len(Trim(Throw_Total_Footer(intJ))) = 0 Then
                                     Throw_Total_Footer(intJ) = CStr(0)
                                 End If
-                                Throw_Total_Footer(intJ) = CStr(Format(CDbl(Throw_Total_Footer(intJ)) + CDbl(ParentCode2), 2))
+                                Throw_Total_Footer(intJ) = CStr(FormatAmt(CDbl(Throw_Total_Footer(intJ)) + CDbl(ParentCode2), 2))
                             End If
                             lst = New System.Windows.Forms.ListViewItem(mm)
 
@@ -1194,7 +1194,7 @@ Partial Public Class MixReport
                     While Not clsRsData.EOF
 
                         ' With no matching receipt, Lbl_Footer4 keeps whatever text it had before.
-                        Lbl_Footer4.Text = " Last Receipt:" & Strmulcurr & " " & Format(CDbl(clsRsData.Fields("v3").Value), 2) & " On : " & clsRsData.Fields("dated").Value
+                        Lbl_Footer4.Text = " Last Receipt:" & Strmulcurr & " " & FormatAmt(CDbl(clsRsData.Fields("v3").Value), 2) & " On : " & clsRsData.Fields("dated").Value
 
                         clsRsData.MoveNext()
 
@@ -1209,9 +1209,9 @@ Partial Public Class MixReport
                     ' -1200 reads as 1200 Dr.
                     Dim dblAmt As Double = objMasterService.GetAccountBalance(objMasterService.MasterName2Code(ReportFilters.Item(2), 2, 0), ReportFilters.Item(8), 0, True, False)
                     If dblAmt < 0 Then
-                        Lbl_Footer3.Text = "(Ledger Balance : " & Strmulcurr & " " & Format(dblAmt * -1, 2) & " Dr)"
+                        Lbl_Footer3.Text = "(Ledger Balance : " & Strmulcurr & " " & FormatAmt(dblAmt * -1, 2) & " Dr)"
                     Else
-                        Lbl_Footer3.Text = "(Ledger Balance : " & Strmulcurr & " " & Format(dblAmt, 2) & " Cr)"
+                        Lbl_Footer3.Text = "(Ledger Balance : " & Strmulcurr & " " & FormatAmt(dblAmt, 2) & " Cr)"
                     End If
                 End If
             ElseIf ReportFilters.Item(0) = "ALL" Or ReportFilters.Item(0) = "GROUP" Or ReportFilters.Item(0) = "SELECTED" Or ReportFilters.Item(0) = "CATEGORY" Then
@@ -1440,18 +1440,18 @@ Partial Public Class MixReport
 
                                         intJ = 4
                                         If ReportFilters.Item(18) = "Y" Then
-                                            mm(intJ) = Strmulcurr & " " & CStr(Format(CDbl(mstrClsRs.Fields("orginalbillamt").Value), 2))
+                                            mm(intJ) = Strmulcurr & " " & CStr(FormatAmt(CDbl(mstrClsRs.Fields("orginalbillamt").Value), 2))
                                             ' The totals grow only on rows printed with figures.
                                             ' Blank repeat rows add nothing.
-                                            dblTMPBSAmount = dblTMPBSAmount + Format(CDbl(mstrClsRs.Fields("orginalbillamt").Value), 2)
+                                            dblTMPBSAmount = dblTMPBSAmount + FormatAmt(CDbl(mstrClsRs.Fields("orginalbillamt").Value), 2)
                                             intJ = intJ + 1
                                         End If
 
-                                        mm(intJ) = Strmulcurr & " " & CStr(Format(CDbl(mstrClsRs.Fields("amount").Value), 2))
-                                        dblTmpAmount = dblTmpAmount + Format(CDbl(mstrClsRs.Fields("amount").Value), 2)
+                                        mm(intJ) = Strmulcurr & " " & CStr(FormatAmt(CDbl(mstrClsRs.Fields("amount").Value), 2))
+                                        dblTmpAmount = dblTmpAmount + FormatAmt(CDbl(mstrClsRs.Fields("amount").Value), 2)
                                         intJ = intJ + 1
-                                        mm(intJ) = Strmulcurr & " " & CStr(Format(CDbl(mstrClsRs.Fields("pending").Value), 2))
-                                        dblTmpPendAmount = dblTmpPendAmount + Format(CDbl(mstrClsRs.Fields("pending").Value), 2)
+                                        mm(intJ) = Strmulcurr & " " & CStr(FormatAmt(CDbl(mstrClsRs.Fields("pending").Value), 2))
+                                        dblTmpPendAmount = dblTmpPendAmount + FormatAmt(CDbl(mstrClsRs.Fields("pending").Value), 2)
                                         intJ = intJ + 1
                                         mm(intJ) = Microsoft.VisualBasic.Format(mstrClsRs.Fields("duedate").Value, "dd-MM-yyyy")
                                         intJ = intJ + 1
@@ -1638,7 +1638,7 @@ Partial Public Class MixReport
                                             ' Adjustment amounts in this branch are for display
                                             ' only; neither the running totals nor the footer
                                             ' change.
-                                            mm(intJ) = Strmulcurr & " " & CStr(Format(CDbl(clsRsMast1.Fields("amount").Value * -1), 2))
+                                            mm(intJ) = Strmulcurr & " " & CStr(FormatAmt(CDbl(clsRsMast1.Fields("amount").Value * -1), 2))
 
                                             intJ = intJ + 1
 
@@ -1668,16 +1668,16 @@ Partial Public Class MixReport
 
                                             intJ = 4
                                             If ReportFilters.Item(18) = "Y" Then
-                                                mm(intJ) = Strmulcurr & " " & CStr(Format(CDbl(mstrClsRs.Fields("orginalbillamt").Value), 2))
-                                                dblTMPBSAmount = dblTMPBSAmount + Format(CDbl(mstrClsRs.Fields("orginalbillamt").Value), 2)
+                                                mm(intJ) = Strmulcurr & " " & CStr(FormatAmt(CDbl(mstrClsRs.Fields("orginalbillamt").Value), 2))
+                                                dblTMPBSAmount = dblTMPBSAmount + FormatAmt(CDbl(mstrClsRs.Fields("orginalbillamt").Value), 2)
                                                 intJ = intJ + 1
                                             End If
 
-                                            mm(intJ) = Strmulcurr & " " & CStr(Format(CDbl(mstrClsRs.Fields("amount").Value), 2))
-                                            dblTmpAmount = dblTmpAmount + Format(CDbl(mstrClsRs.Fields("amount").Value), 2)
+                                            mm(intJ) = Strmulcurr & " " & CStr(FormatAmt(CDbl(mstrClsRs.Fields("amount").Value), 2))
+                                            dblTmpAmount = dblTmpAmount + FormatAmt(CDbl(mstrClsRs.Fields("amount").Value), 2)
                                             intJ = intJ + 1
-                                            mm(intJ) = Strmulcurr & " " & CStr(Format(CDbl(mstrClsRs.Fields("pending").Value), 2))
-                                            dblTmpPendAmount = dblTmpPendAmount + Format(CDbl(mstrClsRs.Fields("pending").Value), 2)
+                                            mm(intJ) = Strmulcurr & " " & CStr(FormatAmt(CDbl(mstrClsRs.Fields("pending").Value), 2))
+                                            dblTmpPendAmount = dblTmpPendAmount + FormatAmt(CDbl(mstrClsRs.Fields("pending").Value), 2)
                                             intJ = intJ + 1
                                             mm(intJ) = Microsoft.VisualBasic.Format(mstrClsRs.Fields("duedate").Value, "dd-MM-yyyy")
                                             intJ = intJ + 1
@@ -1857,7 +1857,7 @@ Partial Public Class MixReport
                                                     mm(intJ) = " "
                                                     intJ = intJ + 1
                                                 End If
-                                                mm(intJ) = Strmulcurr & " " & CStr(Format(CDbl(clsRsMast1.Fields("amount").Value * -1), 2))
+                                                mm(intJ) = Strmulcurr & " " & CStr(FormatAmt(CDbl(clsRsMast1.Fields("amount").Value * -1), 2))
                                                 intJ = intJ + 1
                                                 lst = New System.Windows.Forms.ListViewItem(mm)
                                                 If (dayDiff) - ledgday > 0 Then
@@ -1899,13 +1899,13 @@ Partial Public Class MixReport
                                     mm(3) = ""
                                     intJ = 4
                                     If ReportFilters.Item(18) = "Y" Then
-                                        mm(intJ) = Strmulcurr & " " & CStr(Format(dblTMPBSAmount, 2))
+                                        mm(intJ) = Strmulcurr & " " & CStr(FormatAmt(dblTMPBSAmount, 2))
                                         intJ = intJ + 1
                                     End If
-                                    mm(intJ) = Strmulcurr & " " & CStr(Format(dblTmpAmount, 2))
+                                    mm(intJ) = Strmulcurr & " " & CStr(FormatAmt(dblTmpAmount, 2))
                                     intJ = intJ + 1
 
-                                    mm(intJ) = Strmulcurr & " " & CStr(Format(dblTmpPendAmount, 2))
+                                    mm(intJ) = Strmulcurr & " " & CStr(FormatAmt(dblTmpPendAmount, 2))
                                     intJ = intJ + 1
                                     mm(intJ) = ""
                                     intJ = intJ + 1
@@ -1949,13 +1949,13 @@ Partial Public Class MixReport
                             mm(3) = ""
                             intJ = 4
                             If ReportFilters.Item(18) = "Y" Then
-                                mm(intJ) = Strmulcurr & " " & CStr(Format(dblTMPBSAmount, 2))
+                                mm(intJ) = Strmulcurr & " " & CStr(FormatAmt(dblTMPBSAmount, 2))
                                 intJ = intJ + 1
                             End If
-                            mm(intJ) = Strmulcurr & " " & CStr(Format(dblTmpAmount, 2))
+                            mm(intJ) = Strmulcurr & " " & CStr(FormatAmt(dblTmpAmount, 2))
                             intJ = intJ + 1
 
-                            mm(intJ) = Strmulcurr & " " & CStr(Format(dblTmpPendAmount, 2))
+                            mm(intJ) = Strmulcurr & " " & CStr(FormatAmt(dblTmpPendAmount, 2))
                             intJ = intJ + 1
                             mm(intJ) = ""
                             intJ = intJ + 1
@@ -2072,30 +2072,30 @@ Partial Public Class MixReport
                                     End If
                                     intJ = 4
                                     If ReportFilters.Item(18) = "Y" Then
-                                        mm(intJ) = Strmulcurr & " " & CStr(Format(CDbl(clsrsdata1.Fields("orginalbillamt").Value), 2))
+                                        mm(intJ) = Strmulcurr & " " & CStr(FormatAmt(CDbl(clsrsdata1.Fields("orginalbillamt").Value), 2))
 
-                                        dblTMPBSAmount = dblTMPBSAmount + Format(CDbl(clsrsdata1.Fields("orginalbillamt").Value), 2)
+                                        dblTMPBSAmount = dblTMPBSAmount + FormatAmt(CDbl(clsrsdata1.Fields("orginalbillamt").Value), 2)
                                         If Len(Trim(Throw_Total_Footer(intJ))) = 0 Then
                                             Throw_Total_Footer(intJ) = CStr(0)
                                         End If
-                                        Throw_Total_Footer(intJ) = CStr(Format(CDbl(Throw_Total_Footer(intJ)) + CDbl(clsrsdata1.Fields("orginalbillamt").Value), 2))
+                                        Throw_Total_Footer(intJ) = CStr(FormatAmt(CDbl(Throw_Total_Footer(intJ)) + CDbl(clsrsdata1.Fields("orginalbillamt").Value), 2))
                                         intJ = intJ + 1
                                     End If
 
-                                    mm(intJ) = Strmulcurr & " " & CStr(Format(CDbl(clsrsdata1.Fields("amount").Value * -1), 2))
-                                    dblTmpAmount = dblTmpAmount + Format(CDbl(clsrsdata1.Fields("amount").Value * -1), 2)
+                                    mm(intJ) = Strmulcurr & " " & CStr(FormatAmt(CDbl(clsrsdata1.Fields("amount").Value * -1), 2))
+                                    dblTmpAmount = dblTmpAmount + FormatAmt(CDbl(clsrsdata1.Fields("amount").Value * -1), 2)
                                     If Len(Trim(Throw_Total_Footer(intJ))) = 0 Then
                                         Throw_Total_Footer(intJ) = CStr(0)
                                     End If
-                                    Throw_Total_Footer(intJ) = CStr(Format(CDbl(Throw_Total_Footer(intJ)) + CDbl(clsrsdata1.Fields("amount").Value * -1), 2))
+                                    Throw_Total_Footer(intJ) = CStr(FormatAmt(CDbl(Throw_Total_Footer(intJ)) + CDbl(clsrsdata1.Fields("amount").Value * -1), 2))
                                     intJ = intJ + 1
 
-                                    mm(intJ) = Strmulcurr & " " & CStr(Format(CDbl(clsrsdata1.Fields("pending").Value * -1), 2))
-                                    dblTmpPendAmount = dblTmpPendAmount + Format(CDbl(clsrsdata1.Fields("pending").Value * -1), 2)
+                                    mm(intJ) = Strmulcurr & " " & CStr(FormatAmt(CDbl(clsrsdata1.Fields("pending").Value * -1), 2))
+                                    dblTmpPendAmount = dblTmpPendAmount + FormatAmt(CDbl(clsrsdata1.Fields("pending").Value * -1), 2)
                                     If Len(Trim(Throw_Total_Footer(intJ))) = 0 Then
                                         Throw_Total_Footer(intJ) = CStr(0)
                                     End If
-                                    Throw_Total_Footer(intJ) = CStr(Format(CDbl(Throw_Total_Footer(intJ)) + CDbl(clsrsdata1.Fields("pending").Value * -1), 2))
+                                    Throw_Total_Footer(intJ) = CStr(FormatAmt(CDbl(Throw_Total_Footer(intJ)) + CDbl(clsrsdata1.Fields("pending").Value * -1), 2))
                                     intJ = intJ + 1
 
                                     mm(intJ) = Microsoft.VisualBasic.Format(clsrsdata1.Fields("duedate").Value, "dd-MM-yyyy")
@@ -2132,13 +2132,13 @@ Partial Public Class MixReport
                                 mm(3) = ""
                                 intJ = 4
                                 If ReportFilters.Item(18) = "Y" Then
-                                    mm(intJ) = Format(dblTMPBSAmount, 2)
+                                    mm(intJ) = FormatAmt(dblTMPBSAmount, 2)
                                     intJ = intJ + 1
                                 End If
-                                mm(intJ) = Format(dblTmpAmount, 2)
+                                mm(intJ) = FormatAmt(dblTmpAmount, 2)
                                 intJ = intJ + 1
 
-                                mm(intJ) = Format(dblTmpPendAmount, 2)
+                                mm(intJ) = FormatAmt(dblTmpPendAmount, 2)
                                 intJ = intJ + 1
                                 mm(intJ) = ""
                                 intJ = intJ + 1
@@ -2354,9 +2354,9 @@ Partial Public Class MixReport
                                     ' so both branches show a value of zero or less. Here the
                                     ' figure is not added to the footer.
                                     If ParentCode1 > 0 Then
-                                        mm(4) = Strmulcurr & " " & CStr(Format(CDbl(ParentCode1 * -1), 2))
+                                        mm(4) = Strmulcurr & " " & CStr(FormatAmt(CDbl(ParentCode1 * -1), 2))
                                     Else
-                                        mm(4) = Strmulcurr & " " & CStr(Format(CDbl(ParentCode1), 2))
+                                        mm(4) = Strmulcurr & " " & CStr(FormatAmt(CDbl(ParentCode1), 2))
                                     End If
                                     lst = New System.Windows.Forms.ListViewItem(mm)
 
@@ -2412,9 +2412,9 @@ Partial Public Class MixReport
                                     End If
 
                                     If ParentCode1 > 0 Then
-                                        mm(4) = Strmulcurr & " " & CStr(Format(CDbl((ParentCode2 * -1)), 2))
+                                        mm(4) = Strmulcurr & " " & CStr(FormatAmt(CDbl((ParentCode2 * -1)), 2))
                                     Else
-                                        mm(4) = Strmulcurr & " " & CStr(Format((CDbl(ParentCode2)), 2))
+                                        mm(4) = Strmulcurr & " " & CStr(FormatAmt((CDbl(ParentCode2)), 2))
                                     End If
                                     lst = New System.Windows.Forms.ListViewItem(mm)
 

@@ -443,6 +443,7 @@ Partial Public Class MixReport2
             aa = EQ.RunSqlQueryReturn(str1, 1)
 
 
+            Dim i As Integer
             i = 1
             Dim op1, op, op2 As Double
             op1 = 0
