@@ -202,6 +202,9 @@ Namespace ADODB
                     p = Regex.Replace(p, "\b((N?VARCHAR|N?CHAR)\s*\(\s*\d+\s*\)|N?TEXT)", "$1 COLLATE NOCASE", RegexOptions.IgnoreCase)
                 End If
                 p = Regex.Replace(p, "(?<![<>!])&(?!&)", "||")
+                ' Jet reads "< =" as "<="; Left( and Right( are SQLite join words, called quoted.
+                p = Regex.Replace(p, "([<>])\s+([=>])", "$1$2")
+                p = Regex.Replace(p, "\b(left|right)\s*\(", """$1""(", RegexOptions.IgnoreCase)
                 parts(k) = p
             Next
             Dim r As String = String.Concat(parts)
@@ -217,14 +220,60 @@ Namespace ADODB
                         If depth = 0 Then Exit While
                         depth -= 1
                     End If
+                    If Not q AndAlso depth = 0 AndAlso UnionAt.IsMatch(r.Substring(j, Math.Min(6, r.Length - j))) AndAlso Not Char.IsLetterOrDigit(r(j - 1)) Then Exit While
                     j += 1
                 End While
                 Dim body As String = r.Substring(m.Index + m.Length, j - m.Index - m.Length).TrimEnd()
                 If body.EndsWith(";") Then body = body.Substring(0, body.Length - 1)
-                r = r.Substring(0, m.Index) & "SELECT" & m.Groups(1).Value & " " & body & " LIMIT " & m.Groups(2).Value & r.Substring(j)
+                r = r.Substring(0, m.Index) & "SELECT" & m.Groups(1).Value & " " & body & " LIMIT " & m.Groups(2).Value & " " & r.Substring(j)
                 m = TopN.Match(r)
             End While
-            Return r
+            Return Unions(r)
+        End Function
+
+        Private ReadOnly UnionAt As New Regex("^UNION\b", RegexOptions.IgnoreCase)
+
+        ''' <summary>
+        ''' Jet lets each SELECT of a UNION have its own ORDER BY and TOP; SQLite only the whole
+        ''' compound: such a member becomes SELECT * FROM (member), at every bracket depth.
+        ''' </summary>
+        Private Function Unions(ByVal s As String) As String
+            Dim sb As New StringBuilder, masked As New StringBuilder
+            Dim i As Integer = 0, q As Boolean = False
+            While i < s.Length
+                If s(i) = "'"c Then q = Not q
+                If Not q AndAlso s(i) = "("c Then
+                    Dim depth As Integer = 0, j As Integer = i, q2 As Boolean = False
+                    While j < s.Length
+                        If s(j) = "'"c Then q2 = Not q2
+                        If Not q2 AndAlso s(j) = "("c Then depth += 1
+                        If Not q2 AndAlso s(j) = ")"c Then
+                            depth -= 1
+                            If depth = 0 Then Exit While
+                        End If
+                        j += 1
+                    End While
+                    Dim inner As String = Unions(s.Substring(i + 1, Math.Min(j, s.Length) - i - 1))
+                    sb.Append("(" & inner & ")") : masked.Append("(" & New String(" "c, inner.Length) & ")")
+                    i = j + 1 : Continue While
+                End If
+                sb.Append(s(i)) : masked.Append(If(q OrElse s(i) = "'"c, " "c, s(i)))
+                i += 1
+            End While
+            Dim text As String = sb.ToString(), mask As String = masked.ToString()
+            Dim cuts As MatchCollection = Regex.Matches(mask, "\bUNION(\s+ALL)?\b", RegexOptions.IgnoreCase)
+            If cuts.Count = 0 Then Return text
+            Dim result As New StringBuilder, start As Integer = 0
+            For k As Integer = 0 To cuts.Count
+                Dim finish As Integer = If(k < cuts.Count, cuts(k).Index, text.Length)
+                Dim member As String = text.Substring(start, finish - start)
+                If Regex.IsMatch(mask.Substring(start, finish - start), If(k < cuts.Count, "\b(ORDER\s+BY|LIMIT)\b", "\bLIMIT\b"), RegexOptions.IgnoreCase) Then
+                    member = " SELECT * FROM (" & member.Trim() & ") "
+                End If
+                result.Append(member)
+                If k < cuts.Count Then result.Append(cuts(k).Value) : start = finish + cuts(k).Length
+            Next
+            Return result.ToString()
         End Function
     End Module
 

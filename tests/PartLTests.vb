@@ -1,0 +1,271 @@
+Imports GALRAZO
+
+''' <summary>
+''' The MixReport reports of part L, run as a report window runs them, on part K's company
+''' (PartKCompany: VoucherFixture's June 2024 vouchers and what part K adds to them).
+''' Dates show as the program's users see them (en-IN, dd-MM-yyyy).
+''' </summary>
+Public Class PartLTests
+    Implements IClassFixture(Of PartKCompany), IDisposable
+
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private Labels As Dictionary(Of String, Windows.Forms.Label)
+    Private Footer() As String
+    Private Shared ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedMC = "" : AppGlobals.TempSelectedAccount = ""
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    ''' <summary>
+    ''' Runs MixReport's report Proc as a report window does: fresh labels, list, progress bar and
+    ''' footer, the filters given by index (the others "N"), the stop flag cleared.
+    ''' </summary>
+    Private Function Run(ByVal Proc As String, ByVal ParamArray Filters() As Object) As Windows.Forms.ListView
+        Dim M As Reflection.MethodInfo = GetType(MixReport).GetMethod(Proc)
+        Dim RF As New ArrayList(Enumerable.Repeat(Of Object)("N", 40).ToArray())
+        For i As Integer = 0 To Filters.Length - 1 Step 2
+            RF(Filters(i)) = Filters(i + 1)
+        Next
+        Dim List As New Windows.Forms.ListView
+        Dim Ps() As Reflection.ParameterInfo = M.GetParameters()
+        Dim Args(Ps.Length - 1) As Object
+        Dim FooterAt As Integer = -1
+        Labels = New Dictionary(Of String, Windows.Forms.Label)
+        For i As Integer = 0 To Ps.Length - 1
+            Dim PT As Type = Ps(i).ParameterType.GetElementType()
+            If PT Is Nothing Then PT = Ps(i).ParameterType
+            If PT Is GetType(Windows.Forms.ListView) Then
+                Args(i) = List
+            ElseIf PT Is GetType(Windows.Forms.ProgressBar) Then
+                Args(i) = New Windows.Forms.ProgressBar
+            ElseIf PT Is GetType(ArrayList) Then
+                Args(i) = RF
+            ElseIf PT Is GetType(String()) Then
+                If FooterAt < 0 Then FooterAt = i : Args(i) = New String(49) {} Else Args(i) = New String() {}
+            ElseIf PT Is GetType(Windows.Forms.CheckBox) Then
+                Args(i) = New Windows.Forms.CheckBox
+            ElseIf PT Is GetType(Boolean) Then
+                Args(i) = False
+            ElseIf PT Is GetType(Windows.Forms.Label) Then
+                Labels(Ps(i).Name) = New Windows.Forms.Label With {.Text = "old"}
+                Args(i) = Labels(Ps(i).Name)
+            End If
+        Next
+        AppGlobals.reportAbort = False
+        M.Invoke(New MixReport, Args)
+        Footer = Args(FooterAt)
+        Return List
+    End Function
+
+    <Fact>
+    Public Sub RegistersByTypeListEachVoucherWithItsTaxes()
+        ' S/1: 5000 + CGST and SGST 300 each + packing 100; S/2: 1400 + 84 each; all at 12%.
+        Dim L = Run("loadSaleRegSalesTypeSummary", 0, "GST Sale", 1, "12", 2, F, 3, T)
+        Assert.Equal({"16-06-2024|S/1|Ram Traders|5,700.00|5,000.00|0.00|300.00|300.00|100.00", "22-06-2024|S/2|Gita Stores|1,568.00|1,400.00|0.00|84.00|84.00|0.00"}, Rows(L))
+        Assert.Equal("|||7,268.00|6,400.00|0.00|384.00|384.00|100.00", Totals(L))
+        L = Run("loadPurchaseRegPurchaseTypeSummary", 0, "GST Purchase", 1, "12", 2, F, 3, T)
+        Assert.Equal({"15-06-2024|P/1|Shyam and Sons|19,240.00|17,000.00|0.00|1,020.00|1,020.00|200.00", "24-06-2024|P/2|Hari Mills|4,200.00|3,750.00|0.00|225.00|225.00|0.00"}, Rows(L))
+        Assert.Equal({"17-06-2024|SR/1|Ram Traders|672.00|600.00|0.00|36.00|36.00|0.00"}, Rows(Run("loadSaleReturnRegSalesTypeSummary", 0, "GST Sale", 1, "12", 2, F, 3, T)))
+        L = Run("loadPurchaseReturnRegister2", 0, "ALL", 3, "ALL", 5, "--All Series--", 6, F, 7, T, 8, "Name", 9, "Y", 17, "N")
+        Assert.Equal({"17-06-2024|PR/1|Shyam and Sons|07AAACR1234A1Z5|GST Purchase|896.00"}, Rows(L))
+        ' No sale is taxed at 18%.
+        Assert.Empty(Rows(Run("loadSaleRegSalesTypeSummary", 0, "GST Sale", 1, "18", 2, F, 3, T)))
+    End Sub
+
+    <Fact>
+    Public Sub GstSummariesSplitInputOutputAndNotes()
+        ' Input: P/1 17000 and P/2 3750, PR/1 -800; output: S/1 5000 and S/2 1400, SR/1 -600; 6% CGST and SGST each.
+        Dim L = Run("loadGSTSummary_old1", 0, F, 1, T, 2, "Y", 3, "V")
+        Assert.Equal({"Input GST|20,750.00|0.00|1,245.00|1,245.00|2,490.00", " @ 12% (Local)|20,750.00|0.00|1,245.00|1,245.00|2,490.00", "|||||",
+                      "Dr/Cr Note (Input GST)|-800.00|0.00|-48.00|-48.00|-96.00", " @ 12% (Local)|-800.00|0.00|-48.00|-48.00|-96.00", "|||||",
+                      "Output GST|6,400.00|0.00|384.00|384.00|768.00", " @ 12% (Local)|6,400.00|0.00|384.00|384.00|768.00", "|||||",
+                      "Dr/Cr Note (Output GST)|-600.00|0.00|-36.00|-36.00|-72.00"}, Rows(L).Take(10).ToArray())
+        Assert.Equal({" @ 12 % (Local)|-600.00|0.00|-36.00|-36.00|-72.00"}, Rows(Run("loadDrCrNoteOutputGST", 0, F, 1, T, 2, "V")))
+        L = Run("loadAnnualCGSTSummary2", 0, "MONTHLY", 1, "Q1", 2, "June", 3, "Q1", 4, "June", 5, "12", 6, "Y")
+        Assert.Equal({"15-06-2024||P/1|Shyam and Sons|17,000.00|1,020.00|1,020.00", "24-06-2024||P/2|Hari Mills|3,750.00|225.00|225.00", "17-06-2024||PR/1|Shyam and Sons|-800.00|-48.00|-48.00"}, Rows(L))
+        Assert.Equal("||||19,950.00|1,197.00|1,197.00", Totals(L))
+        L = Run("loadAnnualInputGSTSummary", 0, "MONTHLY", 1, "Q1", 2, "June", 4, "ALL", 5, "Nett Sale", 6, "Nett Purchase")
+        Assert.Equal("Input GST| @ 12% (Local)|19,950.00|0.00|1,197.00|1,197.00|2,394.00", Row(L, 1))
+        L = Run("loadAnnualOutputGSTSummary", 0, "QUARTERLY", 1, "Apr-Jun", 4, "ALL", 5, "Nett Sale", 6, "Nett Purchase")
+        Assert.Equal("Output GST| @ 12% (Local)|-5,800.00|0.00|-348.00|-348.00|-696.00", Row(L, 1))
+        ' By month the window hands a day of the month.
+        Assert.Equal("Output GST| @ 12% (Local)|-5,800.00|0.00|-348.00|-348.00|-696.00", Row(Run("loadAnnualOutputGSTSummary", 0, "MONTHLY", 2, T, 4, "ALL", 5, "Nett Sale", 6, "Nett Purchase"), 1))
+        Assert.Contains("Output GST|5,800.00|0.00|348.00|348.00", Rows(Run("loadGSTTaxCal", 0, F, 1, T)))
+        ' Sales less returns of each item: Shirt 3000 + 1400 - 600, Trouser 2000.
+        L = Run("loadItmWiseSalesGSTSumM2", 0, "ALL", 3, F, 4, T, 5, "Y")
+        Assert.Equal({"Shirt|-3,800.00|-228.00|-3,800.00|-228.00", "Trouser|-2,000.00|-120.00|-2,000.00|-120.00"}, Rows(L))
+        Assert.Empty(Rows(Run("loadDrCrNoteOutputGST", 0, #7/1/2024#, 1, #7/31/2024#, 2, "V")))
+    End Sub
+
+    <Fact>
+    Public Sub LedgerListsEachVoucherWithItsOtherSide()
+        ' Ram Traders: opening 1500 Dr; S/1 5700 Dr, SR/1 672 Cr, R/1 4000 Cr, CR/1 150 Cr.
+        Dim L = Run("loadLedgerAccWise2", 0, "ONE", 2, "Ram Traders", 3, F, 4, T, 5, "Name", 6, "Full Voucher Details", 7, "Y", 8, "Y", 12, "N", 13, "Y")
+        Assert.Equal("Opening Balance : 1,500.00 Dr", Labels("Lbl_Header5").Text)
+        Assert.Equal({"16-06-2024||S/1|Ram Traders : 5,700.00 Dr|5,700.00| |7,200.00 Dr|", "17-06-2024||SR/1|Ram Traders : 672.00 Cr| |672.00|6,528.00 Dr|",
+                      "21-06-2024||R/1|Cash : 4,000.00 Dr| |4,000.00|2,528.00 Dr|", "23-06-2024||CR/1|Sales : 150.00 Dr| |150.00|2,378.00 Dr|"},
+                     Rows(L).Where(Function(R) R.StartsWith("2") OrElse R.StartsWith("1")).ToArray())
+        Assert.Contains("|||Packing : 100.00 Cr||||", Rows(L))
+        Assert.Equal("Closing Balance : 2,378.00 Dr", Labels("Lbl_Footer4").Text.Trim())
+        ' The group's accounts one after the other, each with its opening and closing.
+        L = Run("loadLedgerAccWise2", 0, "GROUP", 1, "Local Debtors", 3, F, 4, T, 5, "Name", 6, "Full Voucher Details", 12, "N", 13, "Y")
+        Assert.Equal({"||| *** Gita Stores ***    | | | ", "||| *** Ram Traders ***    | | | ", "||| *** Shyam and Sons ***    | | | "}, Rows(L).Where(Function(R) R.Contains("***")).ToArray())
+        Assert.Contains("|||Closing Balance|||568.00 Dr", Rows(L))
+        Assert.Empty(Rows(Run("loadLedgerAccWise2", 0, "ONE", 2, "Ram Traders", 3, #7/1/2024#, 4, #7/31/2024#, 5, "Name", 6, "Full Voucher Details", 12, "N", 13, "Y")))
+    End Sub
+
+    <Fact>
+    Public Sub CreditLimitVarianceComparesBalancesWithTheLimit()
+        ' No limits are set: Ram Traders owes 2378; the group nets Shyam and Sons' 13394 Cr against 2378 and 568 Dr.
+        Assert.Equal({"Ram Traders|0.00|-2,378.00||2,378.00"}, Rows(Run("loadAccountWisecreditlimitvarience", 0, "ONE", 1, "Local Debtors", 2, "Ram Traders", 3, T, 4, "Y")))
+        Assert.Equal({"Local Debtors|0.00|10,448.00|10,448.00|"}, Rows(Run("loadGroupWisecreditlimitvarience", 0, "GROUP", 1, "Local Debtors", 2, T, 3, "Y")))
+        ' Before any voucher only the openings count.
+        Assert.Equal({"Ram Traders|0.00|-1,500.00||1,500.00"}, Rows(Run("loadAccountWisecreditlimitvarience", 0, "ONE", 1, "Local Debtors", 2, "Ram Traders", 3, #5/31/2024#, 4, "Y")))
+    End Sub
+
+    <Fact>
+    Public Sub SaleAnalysesByGroupCountSalesLessReturns()
+        ' Sold: Shirt 5 (S/1) + 2 (S/2), Trouser 2; returned: Shirt 1 (SR/1). All in June, the first quarter.
+        Dim L = Run("ItemwiseGrpMonthSaleAnalysis", 0, "N", 2, "Y", 3, "Y")
+        Assert.StartsWith("Garments|0.00|0.00|0.00|0.00|8.00|", Row(L, 0))
+        Assert.StartsWith("Garments|8.00|", Row(Run("ItemwiseGrpQtrSaleAnalysis", 0, "N", 2, "Y", 3, "Y"), 0))
+        L = Run("PartywiseGrpMonthSaleAnalysis", 0, "N", 2, "Y", 3, "Y")
+        Assert.StartsWith("Local Debtors|||||8.00|", Rows(L).Single(Function(R) R.StartsWith("Local Debtors")))
+        L = Run("PartywiseGrpQtrSaleAnalysis", 0, "N", 2, "Y", 3, "Y")
+        Assert.StartsWith("Local Debtors|8.00|", Rows(L).Single(Function(R) R.StartsWith("Local Debtors")))
+        Assert.Equal("Cash-in-Hand||||||||||", Row(L, 0))
+        L = Run("LoadonclickPartywiseGrpQtrSaleAnalysis", 0, "Local Debtors", 1, "N", 3, "Y", 4, "Y")
+        Assert.Equal({"Gita Stores|2.00", "Ram Traders|6.00", "Shyam and Sons|"}, Rows(L).Select(Function(R) String.Join("|", R.Split("|"c).Take(2))).ToArray())
+        L = Run("loadonclickItemwiseGrpQtrSaleAnalysis", 0, "Garments", 1, "N", 3, "Y", 4, "Y")
+        Assert.Equal({"Shirt|Pcs|6.00", "Trouser|Pcs|2.00"}, Rows(L).Select(Function(R) String.Join("|", R.Split("|"c).Take(3))).ToArray())
+        ' Date range: sales 6400 at list price, returns 600, in two sales and one return.
+        L = Run("loadItemWiseGrpDateRangeSaleAnalysis", 0, "N", 2, F, 3, T, 4, "Name", 5, "Y", 6, "Y", 7, "Y", 8, "Y", 9, "Sales And Sales Return")
+        Assert.StartsWith("Garments|Unit|9.00|1.00|8.00|6,400.00|600.00|", Row(L, 0))
+        Assert.EndsWith("|-696.00|2|1", Row(L, 0))
+        L = Run("loadPartyWiseGrpDateRangeSaleAnalysis", 0, "N", 2, F, 3, T, 4, "Y", 5, "Y", 6, "Y", 7, "Sales And Sales Return")
+        Assert.StartsWith("Local Debtors|Unit|9.00|1.00|8.00|", Row(L, 0))
+        L = Run("loadSalesItemGroupWiseStandardDateRange2", 0, "N", 2, F, 3, T, 6, "Y", 7, "N", 8, "Y", 9, "Nett Sale", 10, "Y", 12, "Garments")
+        Assert.Equal({"Shirt|Units|6.00|3,392.86|565.48|-528.00|72.00|2.00|1.00", "Trouser|Units|2.00|1,785.72|892.86|-240.00|0.00|1.00|0.00"}, Rows(L))
+        Assert.Equal({"Hari Mills|5.00|3,348.22|||||||5.00|3,348.22"}, Rows(Run("loadPurchasePartyGroupWiseStandardQuarterly2", 0, "N", 3, "Y", 4, "Sundry Creditors")))
+        Assert.Empty(Rows(Run("loadonclickItemwiseGrpQtrSaleAnalysis", 0, "Garments", 1, "Y", 2, "Shop", 3, "N", 4, "Y")))
+    End Sub
+
+    <Fact>
+    Public Sub SaleTransactionsListTheVoucherLines()
+        ' Shirt: S/1 5 at 600 and S/2 2 at 700 (taxable 2678.58 and 1250, GST inside), SR/1 1 back.
+        Dim L = Run("loadonclickItemTransSaleAnalysis", 0, "Shirt", 1, "N", 3, F, 4, T, 5, "Name", 6, "Y", 8, "Y", 10, "Sales And Sales Return")
+        Assert.Equal({"16-06-2024|Ram Traders|S/1|5.00|Pcs|600.00|2,678.58|-360.00", "17-06-2024|Ram Traders|SR/1|1.00|Pcs|600.00|535.72|72.00", "22-06-2024|Gita Stores|S/2|2.00|Pcs|700.00|1,250.00|-168.00"}, Rows(L))
+        Dim ShirtLines As String() = {"16-06-2024|Ram Traders|S/1|5.00|Pcs|600.00|2,678.58", "17-06-2024|Ram Traders|SR/1|1.00|Pcs|600.00|535.72", "22-06-2024|Gita Stores|S/2|2.00|Pcs|700.00|1,250.00"}
+        Assert.Equal(ShirtLines, Rows(Run("loadonclickItemwiseTransQtrSaleAnalysis", 0, "Shirt", 1, "N", 3, #4/1/2024#, 4, #3/31/2025#, 5, "Y")))
+        Assert.Equal(ShirtLines, Rows(Run("loadonclickItemwiseTransMonthSaleAnalysis", 0, "Shirt", 1, "N", 3, #4/1/2024#, 4, #3/31/2025#, 5, "Y")))
+        Assert.Equal({"16-06-2024|S/1|7.00|Unit|4,464.30"}, Rows(Run("loadOnclickPartyWiseTransSaleAnalysis", 0, "Ram Traders", 1, "N", 3, F, 4, T, 5, "Y", 8, "Sales Only")))
+        Assert.Equal({"16-06-2024|S/1|7|Unit|4464.3", "17-06-2024|SR/1|1|Unit|535.72"}, Rows(Run("loadonclickPartyiseTransMonthSaleAnalysis", 0, "Ram Traders", 1, "N", 3, #4/1/2024#, 4, #3/31/2025#, 5, "Y")))
+        L = Run("loadParty_Transaction_Sales", 0, "Ram Traders", 1, "ALL", 4, "ALL", 7, F, 8, T, 11, "Y")
+        Assert.Equal({"16-06-2024|S/1|7.00|Pcs|4,464.30", "17-06-2024|SR/1|-1.00|Pcs|-535.72"}, Rows(L))
+        Assert.Equal("||6.00||3,928.58", Totals(L))
+        L = Run("loadItemTransaction", 0, "Shirt", 1, "N", 3, F, 4, T, 5, SALE, 6, 0)
+        Assert.Equal({"16-06-2024|Ram Traders|S/1|5.00|Pcs|535.72|2,678.58", "22-06-2024|Gita Stores|S/2|2.00|Pcs|625.00|1,250.00"}, Rows(L))
+        Assert.Empty(Rows(Run("loadItemTransaction", 0, "Shirt", 1, "N", 3, #7/1/2024#, 4, #7/31/2024#, 5, SALE, 6, 0)))
+    End Sub
+
+    <Fact>
+    Public Sub StockReportsValueTheStockOfEachGroupAndCentre()
+        ' Opening: Shirt 10 (4500), Trouser 5.5 (4400), in Main Store.
+        Assert.Equal({"Garments|15.50|Units|8,900.00", "      General|0.00|Units|0.00"}, Rows(Run("loadOpeningStockGrouped", 0, "ALL", 2, "ALL", 4, #4/1/2024#, 6, "Y", 7, "Y", 8, "Name")))
+        ' On 30-Jun: Shirt 26, Trouser 17.5 in all centres.
+        Dim L = Run("loadGroupClsstk", 0, T, 1, "Garments", 2, "ALL", 3, "ALL", 5, "N", 6, "Y")
+        Assert.Equal({"Shirt|Item|26.00|Pcs", "Trouser|Item|17.50|Pcs"}, Rows(L).Select(Function(R) String.Join("|", R.Split("|"c).Take(4))).ToArray())
+        Assert.Equal({"Shirt|Item|26.00|Pcs", "Trouser|Item|17.50|Pcs"}, Rows(Run("loadGroupOpnstk", 0, T, 1, "Garments", 2, "ALL", 3, "ALL", 5, "N", 6, "Y")).Select(Function(R) String.Join("|", R.Split("|"c).Take(4))).ToArray())
+        ' Main Store: Shirt 22 and Trouser 15.5 after the transfers to Shop.
+        L = Run("loadClosingStockMCWise2", 0, "ALL", 3, "ALL", 6, T, 7, "Name", 8, "Main", 9, "Y", 10, "Y", 11, "Y", 12, "Y", 13, "Y")
+        Assert.StartsWith("Main Store|37.50|", Row(L, 0))
+        ' Shirt: 10 + 20 bought, 7 sold, 1 returned; Trouser: 5.5 + 15 bought, 1 sent back, 2 sold.
+        L = Run("loadStockActivity", 0, F, 1, T, 2, "Y")
+        Assert.Equal({"Shirt|10.00", "Trouser|5.50"}, Rows(L).Select(Function(R) String.Join("|", R.Split("|"c).Take(2))).ToArray())
+        Assert.Equal({"20.00|8,035.72|30.00|0.00|0.00|7.00|1.00|24.00", "15.00|10,491.08|20.50|1.00|714.28|2.00|0.00|17.50"}, Rows(L).Select(Function(R) String.Join("|", R.Split("|"c).Skip(4).Take(8))).ToArray())
+        Assert.Empty(Rows(Run("loadGroupClsstk", 0, T, 1, "General", 2, "ALL", 3, "ALL", 5, "N", 6, "Y")))
+    End Sub
+
+    <Fact>
+    Public Sub BillsShowWhatIsStillPending()
+        ' S/1's 5700, of which R/1 settled 4000; P/1's 19240 is unpaid.
+        Dim L = Run("LoadBillReceivables2", 0, "ONE", 1, "Local Debtors", 2, "Ram Traders", 3, "ALL", 6, "All", 7, #4/1/2024#, 8, T, 9, T, 10, "Name", 11, "0", 21, "N")
+        Assert.Equal("S/1||16-06-2024| 5,700.00| 1,700.00|16-06-2024|14", Row(L, 0))
+        Assert.Equal("|||5,700.00|1,700.00||", Totals(L))
+        L = Run("LoadBillsPayable2", 0, "ONE", 1, "Sundry Creditors", 2, "Shyam and Sons", 3, "ALL", 6, "All", 7, #4/1/2024#, 8, T, 9, T, 10, "Name", 11, "0", 21, "N")
+        Assert.Equal({"P/1||15-06-2024| 19,240.00| 19,240.00|15-06-2024|15", "Total||| 19,240.00| 19,240.00||"}, Rows(L))
+        ' Before the vouchers nothing was billed.
+        Assert.Empty(Rows(Run("LoadBillsPayable2", 0, "ONE", 1, "Sundry Creditors", 2, "Shyam and Sons", 3, "ALL", 6, "All", 7, #4/1/2024#, 8, #5/31/2024#, 9, #5/31/2024#, 10, "Name", 11, "0", 21, "N")))
+    End Sub
+
+    <Fact>
+    Public Sub BankEntriesListTheBanksVouchers()
+        ' PY/1 paid 5000 from Bank, C/1 put 1000 into it.
+        Dim L = Run("LoadBankAllEntries2", 0, "Bank", 1, F, 2, T, 3, "Name", 4, "Y", 5, "Y")
+        Assert.Equal({"21-06-2024||PY/1|Shyam and Sons||5,000.00||5,000.00|||", "22-06-2024||C/1|Cash|1,000.00|||1,000.00||N.A|"}, Rows(L))
+        Assert.Equal({"21-06-2024||PY/1|Shyam and Sons||5,000.00||5,000.00|||"}, Rows(Run("LoadBankAllEntries17sep", 0, "Bank", 1, F, 2, T, 3, "Name", 4, "Y", 5, "Y", 6, "All Entries")).Take(1).ToArray())
+        Assert.Empty(Rows(Run("LoadBankAllEntries2", 0, "Bank", 1, #7/1/2024#, 2, #7/31/2024#, 3, "Name", 4, "Y", 5, "Y")))
+        ' The reconciliation ledger runs a balance over them, J/1's 100 from Bank too; nothing is reconciled yet.
+        L = Run("LoadReconcilationLedger", 0, "Bank", 1, F, 2, T, 4, "Single Account (Auto)", 11, "All", 15, "Y")
+        Assert.Equal({"21-06-2024||PY/1|Shyam and Sons| |5,000.00|5,000.00 Cr.", "22-06-2024||J/1|Purchase| |100.00|5,100.00 Cr.", "22-06-2024||C/1|Cash|1,000.00| |4,100.00 Cr."},
+                     Rows(L).Select(Function(R) String.Join("|", R.Split("|"c).Take(7))).ToArray())
+        Assert.Equal("Closing Amt. : 4,100.00 Cr.", Labels("Lbl_Footer4").Text)
+        Assert.Empty(Rows(Run("LoadReconcilationLedger", 0, "Bank", 1, F, 2, T, 4, "Single Account (Auto)", 11, "Reconciled Entries", 15, "Y")))
+    End Sub
+
+    <Fact>
+    Public Sub ColumnarAnalysesPutPartiesBesideItems()
+        ' Quantities sold (negative) and bought, party by item.
+        Dim L = Run("loadSalesItemWiseColumnarAutoConfigured", 0, "ALL", 3, "ALL", 8, F, 9, T, 11, "Main", 12, "Y", 13, "Y", 14, "Nett Sale")
+        Assert.Equal("Item|Unit|Ram Traders|Amount|Gita Stores|Amount|Total Qty.|Total Amount", Columns(L))
+        Assert.Equal({"Shirt|Pcs|-4.00|-2.00|-6.00", "Trouser|Pcs|-2.00||-2.00"}, Rows(L).Select(Function(R) R.Split("|"c)).Select(Function(C) String.Join("|", C(0), C(1), C(2), C(4), C(6))).ToArray())
+        L = Run("loadPurchasePartyWiseColumnarAutoconfigured", 0, "ALL", 3, "ALL", 8, F, 9, T, 11, "Main", 12, "Y", 13, "Y", 14, "Nett Purchase")
+        Assert.Equal({"Hari Mills|||5.00", "Shyam and Sons|20.00|8,035.72|9.00"}, Rows(L).Select(Function(R) String.Join("|", R.Split("|"c).Take(4))).ToArray())
+        L = Run("loadPurchaseItemWiseColumnarAutoConfigured", 0, "ALL", 3, "ALL", 8, F, 9, T, 11, "Main", 12, "Y", 13, "Y", 14, "Nett Purchase")
+        Assert.Equal("Item|Unit|Shyam and Sons|Amount|Hari Mills|Amount|Total Qty.|Total Amount", Columns(L))
+        Assert.Equal({"Shirt|Pcs|20.00||20.00", "Trouser|Pcs|9.00|5.00|14.00"}, Rows(L).Select(Function(R) R.Split("|"c)).Select(Function(C) String.Join("|", C(0), C(1), C(2), C(4), C(6))).ToArray())
+        Assert.Empty(Rows(Run("loadSalesItemWiseColumnarAutoConfigured", 0, "ALL", 3, "ALL", 8, #7/1/2024#, 9, #7/31/2024#, 11, "Main", 12, "Y", 13, "Y", 14, "Nett Sale")))
+    End Sub
+
+    <Fact>
+    Public Sub ListsShowTheMastersAndMessages()
+        ' Shirt Kit makes Shirt from 2 Trouser.
+        Dim L = Run("loadBOMList")
+        Assert.StartsWith("Shirt Kit|Shirt|", Row(L, 0))
+        Assert.Equal("|||Raw Material|Trouser|2.00", Row(L, 1))
+        ' The messages shown on the voucher screens, which no screen of this project writes: one for sales, one for payments.
+        For Each Msg As Object() In {New Object() {#6/10/2024#, SALE, "Festive offer"}, New Object() {#6/12/2024#, PAYMENT, "Cheques only"}}
+            AccountingVoucherUDT.RunParamQuery("INSERT INTO DailyMassage ([Date], ValidUpDate, Vchtype, VchSeries, Msg1, Msg2, ValidDays) VALUES (?, ?, ?, 0, ?, '', 5)",
+                                               New Object() {Msg(0), CDate(Msg(0)).AddDays(5), Msg(1), Msg(2)})
+        Next
+        L = Run("loadDailyMessageList", 0, "Sales", 1, "--All Series--", 2, F, 3, T)
+        Assert.Equal(1, L.Items.Count)
+        Assert.StartsWith("10-06-2024|15-06-2024|5|", Row(L, 0))
+        Assert.EndsWith("|All Series|Festive offer|", Row(L, 0))
+        Assert.Empty(Rows(Run("loadDailyMessageList", 0, "Sales", 1, "--All Series--", 2, #7/1/2024#, 3, #7/31/2024#)))
+    End Sub
+
+    ''' <summary>A row's cells up to the list's last column, joined by "|".</summary>
+    Private Shared Function Row(ByVal List As Windows.Forms.ListView, ByVal Index As Integer) As String
+        Return String.Join("|", List.Items(Index).SubItems.Cast(Of Windows.Forms.ListViewItem.ListViewSubItem).Take(List.Columns.Count).Select(Function(S) S.Text))
+    End Function
+
+    Private Shared Function Rows(ByVal List As Windows.Forms.ListView) As String()
+        Return Enumerable.Range(0, List.Items.Count).Select(Function(i) Row(List, i)).ToArray()
+    End Function
+
+    Private Shared Function Columns(ByVal List As Windows.Forms.ListView) As String
+        Return String.Join("|", List.Columns.Cast(Of Windows.Forms.ColumnHeader).Select(Function(C) C.Text))
+    End Function
+
+    ''' <summary>The footer's cells up to the list's last column, joined by "|".</summary>
+    Private Function Totals(ByVal List As Windows.Forms.ListView) As String
+        Return String.Join("|", Footer.Take(List.Columns.Count))
+    End Function
+End Class
