@@ -410,10 +410,13 @@ Namespace ADODB
 
         ' rs("Name") and rs!Name give the field typed Object, as COM's late binding does, so that
         ' rs!Name.Value works and so does rs!Name * 2 (the field standing for its value).
-        Default Public ReadOnly Property Item(ByVal Index As Object) As Object
+        Default Public Property Item(ByVal Index As Object) As Object
             Get
                 Return Fields(Index)
             End Get
+            Set(ByVal value As Object)
+                Fields(Index).Value = If(TypeOf value Is Field, DirectCast(value, Field).Value, value)
+            End Set
         End Property
 
         Public ReadOnly Property RecordCount As Integer

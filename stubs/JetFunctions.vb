@@ -47,10 +47,23 @@ Namespace ADODB
         End Function
     End Class
 
-    <SqliteFunction(Name:="IsNull", Arguments:=1, FuncType:=FunctionType.Scalar)>
+    ' IsNull(x), and the form IsNull(x, y) (x, or y where x is Null) that some statements use.
+    <SqliteFunction(Name:="IsNull", Arguments:=-1, FuncType:=FunctionType.Scalar)>
     Public Class JetIsNull : Inherits SqliteFunction
         Public Overrides Function Invoke(ByVal args() As Object) As Object
+            If args.Length > 1 Then Return If(JetValue.IsNull(args(0)), args(1), args(0))
             Return If(JetValue.IsNull(args(0)), -1, 0)
+        End Function
+    End Class
+
+    ' Jet's First aggregate: the group's first value.
+    <SqliteFunction(Name:="First", Arguments:=1, FuncType:=FunctionType.Aggregate)>
+    Public Class JetFirst : Inherits SqliteFunction
+        Public Overrides Sub [Step](ByVal args() As Object, ByVal stepNumber As Integer, ByRef contextData As Object)
+            If stepNumber = 1 Then contextData = args(0)
+        End Sub
+        Public Overrides Function Final(ByVal contextData As Object) As Object
+            Return contextData
         End Function
     End Class
 

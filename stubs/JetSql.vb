@@ -202,9 +202,10 @@ Namespace ADODB
                     p = Regex.Replace(p, "\b((N?VARCHAR|N?CHAR)\s*\(\s*\d+\s*\)|N?TEXT)", "$1 COLLATE NOCASE", RegexOptions.IgnoreCase)
                 End If
                 p = Regex.Replace(p, "(?<![<>!])&(?!&)", "||")
-                ' Jet reads "< =" as "<="; Left( and Right( are SQLite join words, called quoted.
+                ' Jet reads "< =" as "<="; Left(, Right( and IsNull( are SQLite key words, called quoted.
                 p = Regex.Replace(p, "([<>])\s+([=>])", "$1$2")
-                p = Regex.Replace(p, "\b(left|right)\s*\(", """$1""(", RegexOptions.IgnoreCase)
+                p = Regex.Replace(p, "\b(left|right|isnull)\s*\(", """$1""(", RegexOptions.IgnoreCase)
+                p = Regex.Replace(p, "\bDATEDIFF\s*\(\s*(DAY|DD)\s*,", "DateDiff('d',", RegexOptions.IgnoreCase)
                 parts(k) = p
             Next
             Dim r As String = String.Concat(parts)
@@ -228,7 +229,20 @@ Namespace ADODB
                 r = r.Substring(0, m.Index) & "SELECT" & m.Groups(1).Value & " " & body & " LIMIT " & m.Groups(2).Value & " " & r.Substring(j)
                 m = TopN.Match(r)
             End While
-            Return Unions(r)
+            r = Unions(r)
+            ' a bracketed statement, (SELECT ... UNION ...) ORDER BY ...
+            If r.TrimStart().StartsWith("(") Then
+                Dim depth As Integer = 0, j As Integer = r.IndexOf("("c), q As Boolean = False
+                While j < r.Length
+                    If r(j) = "'"c Then q = Not q
+                    If Not q AndAlso r(j) = "("c Then depth += 1
+                    If Not q AndAlso r(j) = ")"c Then depth -= 1
+                    If depth = 0 Then Exit While
+                    j += 1
+                End While
+                If Regex.IsMatch(r.Substring(Math.Min(j + 1, r.Length)), "^\s*(ORDER\s+BY\b[^()]*)?;?\s*$", RegexOptions.IgnoreCase) Then r = "SELECT * FROM " & r
+            End If
+            Return r
         End Function
 
         Private ReadOnly UnionAt As New Regex("^UNION\b", RegexOptions.IgnoreCase)
@@ -269,6 +283,9 @@ Namespace ADODB
                 Dim member As String = text.Substring(start, finish - start)
                 If Regex.IsMatch(mask.Substring(start, finish - start), If(k < cuts.Count, "\b(ORDER\s+BY|LIMIT)\b", "\bLIMIT\b"), RegexOptions.IgnoreCase) Then
                     member = " SELECT * FROM (" & member.Trim() & ") "
+                ElseIf Regex.IsMatch(mask.Substring(start, finish - start), "^\s*\(\s*\)\s*$") Then
+                    ' a bracketed member, (SELECT ...) UNION (SELECT ...)
+                    member = " SELECT * FROM " & member.Trim() & " "
                 End If
                 result.Append(member)
                 If k < cuts.Count Then result.Append(cuts(k).Value) : start = finish + cuts(k).Length

@@ -310,7 +310,7 @@ Public Class PartFTests
         Assert.Equal("Item Details|Closing Qty|Unit|(0-12) Days|(13-30) Days|(>= 31) Days", Columns(L))
         Assert.Equal({"Shirt|28.00|Pcs|8.00|20.00| ", "Trouser|12.50|Pcs|5.00|7.50| "}, Rows(L))
         L = Run("InvRepModule", "loadClosingStockSupplierwise", 0, "ALL", 3, "ALL", 6, T, 7, "N", 9, "Name", 10, "Y")
-        Assert.Equal({"||Trouser|12.50|Pcs|", "19-06-2024|ST/1|Trouser|2.00||11", "18-06-2024|MR/1|Trouser|3.00||12", "15-06-2024|P/1|Trouser|7.50||15"}, Rows(L).Skip(6).ToArray())
+        Assert.Equal({"||Trouser|12.50|Pcs|", "19-06-2024|ST/1|Trouser|2.00||11", "18-06-2024|MR/1|Shyam and Sons|3.00||12", "15-06-2024|P/1|Shyam and Sons|7.50||15"}, Rows(L).Skip(6).ToArray())
         L = Run("BatchRepModule", "LoadBatchAgeing", 0, "ALL", 3, "ALL", 6, "ALL", 7, F, 8, T, 9, T, 11, "Name")
         Assert.Equal({"Shirt|Main Store|B-1|15.00|Pcs|15.00|15.00|0.00|0.00|0.00|0.00|0.00"}, Rows(L))
         ' Serial ageing: a row for each day a serial's running quantity is not nil (T-1 came and went).

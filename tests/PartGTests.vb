@@ -90,6 +90,8 @@ Public Class GReportsCompany
         DatabaseHandles.Connection2.Execute("UPDATE VchItemRef SET V4 = " & Co.Code("Stitching") & " WHERE RefCode = 111")
         ' The company's own item parameters, as the parameter configuration screen keeps them.
         DatabaseHandles.Connection2.Execute("INSERT INTO ParameterConfig (ItemGrpCode, NumberOfParameter, P1, P2) VALUES (-1, 2, 'Colour', 'Size')")
+        ' The party of each item line (tran2.V150), which the voucher screen writes beside V80.
+        DatabaseHandles.Connection2.Execute("UPDATE Tran2 SET V150 = V80 WHERE TranType = 1")
     End Sub
 
     ''' <summary>An inventory voucher of kind MatIssRecType, saved as the voucher screen saves it.</summary>
@@ -190,6 +192,18 @@ Public Class PartGTests
         Assert.Equal("12-06-2024|RO/1|Ram Traders|Shirt|Main Store|2.00|1.00|1.00|Pcs|100.00|200.00", Row(List, 0))
         Assert.Equal("Ram Traders|1.00", Row(Run("ChallanRepModule", "loadDeliveryRentOutParty", 0, "ALL", 3, F, 4, T, 5, "Name", 6, "N", 7, "N"), 0))
         Assert.Equal("Shirt|1.00", Row(Run("ChallanRepModule", "loadDeliveryRentOutItem", 0, "ALL", 3, F, 4, T, 5, "Name", 6, "N", 7, "N"), 0))
+        ' The older statement takes the rent-out challans kept as material issue type 23; its price
+        ' is the amount over what was sent out, or, with the parameter column, over what is pending.
+        DatabaseHandles.Connection2.Execute("UPDATE Tran1 SET MatIssRecType = 23 WHERE VchNo = 'RO/1'")
+        Try
+            Assert.Equal("12-06-2024|RO/1|Ram Traders|Shirt|Main Store|2.00|1.00|1.00|Pcs|100.00|200.00", Row(Run("ChallanRepModule", "Old_loadDeliveryRentOut", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y", 8, "Y", 9, "N"), 0))
+            Assert.Equal({"2.00", "1.00", "1.00", "200.00"}, {Footer(5), Footer(6), Footer(7), Footer(10)})
+            List = Run("ChallanRepModule", "Old_loadDeliveryRentOut", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y", 8, "Y", 9, "Y")
+            Assert.Equal("12-06-2024|RO/1|Ram Traders|Shirt|Main Store||2.00|1.00|1.00|Pcs|200.00|200.00", Row(List, 0))
+            Assert.Equal(0, Run("ChallanRepModule", "Old_loadDeliveryRentOut", 0, "ONE", 2, "Shyam and Sons", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y", 8, "Y", 9, "N").Items.Count)
+        Finally
+            DatabaseHandles.Connection2.Execute("UPDATE Tran1 SET MatIssRecType = 64 WHERE VchNo = 'RO/1'")
+        End Try
 
         List = Run("ChallanRepModule", "loadDeliveryRentIn", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y", 8, "Y", 9, "N")
         Assert.Equal("13-06-2024|RI/1|Shyam and Sons|Trouser|Main Store|5.00|2.00|3.00|Pcs|50.00|250.00", Row(List, 0))
@@ -227,6 +241,22 @@ Public Class PartGTests
         List = Run("ChallanRepModule", "loadPurcReturnChallanPartywisedet", 0, "Shyam and Sons", 1, "R61", 2, "Shirt", 3, F, 4, T, 5, "Dated", 6, "Main", 7, "Y", 8, "61", 9, "25", 10, "Main Store", 11, "")
         Assert.Equal("R61|18-06-2024|18-06-2024|PCR/1||Shirt|Pcs|3.00|||450.00|1,350.00", Row(List, 1))
         Assert.Equal({"3.00", "1.00", "1,800.00"}, {Footer(7), Footer(8), Footer(11)})
+        List = Run("ChallanRepModule", "loadPurcReturnChallanItemwisedet", 0, "Shyam and Sons", 1, "R61", 2, "Shirt", 3, F, 4, T, 5, "Dated", 6, "Main", 7, "Y", 8, "61", 9, "25", 10, "Main Store", 11, "")
+        Assert.Equal("R61|17-06-2024|17-06-2024|PR/1||Shyam and Sons|Pcs||1.00|2.00|450.00|450.00", Row(List, 0))
+        Assert.Equal("R61|18-06-2024|18-06-2024|PCR/1||Shyam and Sons|Pcs|3.00|||450.00|1,350.00", Row(List, 1))
+
+        ' With parameters, the columns of the item group's own parameter configuration.
+        DatabaseHandles.Connection2.Execute("INSERT INTO ParameterConfig (ItemGrpCode, NumberOfParameter, P1) VALUES (" & Co.Code("Garments") & ", 1, 'Fit')")
+        Try
+            List = Run("ChallanRepModule", "loadPurcReturnChallanParadet", 0, "Shyam and Sons", 1, "Y", 2, "Main Store", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Shirt", 8, "Y", 9, "61")
+            Assert.Equal("17-06-2024|PR/1||Shyam and Sons|Shirt|Main Store||1.00|Pcs|450.00|450.00|", Row(List, 0))
+            Assert.Equal("18-06-2024|PCR/1||Shyam and Sons|Shirt|Main Store|3.00||Pcs|450.00|1,350.00|", Row(List, 1))
+            List = Run("ChallanRepModule", "loadPurcReturnChallanItemwiseParadet", 0, "Shyam and Sons", 1, "R61", 2, "Shirt", 3, F, 4, T, 5, "Dated", 6, "Main", 7, "Y", 8, "61", 9, "25", 10, "Main Store")
+            Assert.Equal("P1(Fit)", List.Columns(6).Text)
+            Assert.Equal("R61|18-06-2024|18-06-2024|PCR/1||Shyam and Sons||Pcs|3.00|||450.00|1,350.00", Row(List, 1))
+        Finally
+            DatabaseHandles.Connection2.Execute("DELETE FROM ParameterConfig WHERE P1 = 'Fit'")
+        End Try
     End Sub
 
     <Fact>
@@ -249,6 +279,12 @@ Public Class PartGTests
         Dim Registers() As Object = {0, "--All Series--", 1, "ALL", 4, "ALL", 7, "ALL", 10, "ALL", 13, F, 14, T, 15, "Name", 16, "All", 17, "Y", 18, "Y", 19, "N", 20, "N", 21, "N", 22, "ALL"}
         Assert.Equal("19-06-2024|IC/1|Main Store|Shop|Shirt|||Pcs|2.00|0.00|0.00|900.00", Row(Run("ChallanRepModule", "loadInternalChallanStatementReg", Registers), 0))
         Assert.Equal("24-06-2024|ICI/1|Main Store|Shop|Shirt|||Pcs|1.00|0.00|0.00|-450.00", Row(Run("ChallanRepModule", "loadInternalChallanStatementOutReg", Registers), 0))
+
+        ' The adjustment details of reference 71: the challan out and the one that brought 1 back.
+        List = Run("ChallanRepModule", "loadIntChallanParaStatementdet", 0, "Shop", 1, "Shirt", 2, "Main Store", 3, "", 4, "71", 6, F, 7, T, 8, "J71", 9, "Y", 14, "Y", 15, "Y", 18, "", 19, "", 20, "", 21, "", 22, "")
+        Assert.Equal("Internal Challan Statements - Adjustment Details", Labels("LableHading").Text)
+        Assert.Equal("19-06-2024|IC/1 ; ||Shop|Shirt|Pcs|2.00|0.00|||450.00|900.00||", Row(List, 0))
+        Assert.Equal("24-06-2024|ICI/1 ; ||Shop|Shirt|Pcs||1.00|0.00|1.00|-450.00|-450.00||", Row(List, 1))
     End Sub
 
     <Fact>
@@ -269,6 +305,12 @@ Public Class PartGTests
         Assert.Equal("Sale Quotation Statements", Labels("LableHading").Text)
         Assert.Equal("08-06-2024|SQ/1|Ram Traders|Shirt|Pcs|10.00|4.00|6.00|500.00|5000||||", Row(List, 0))
         Assert.Equal({"10.00", "4.00", "6.00", "5,000.00"}, {Footer(5), Footer(6), Footer(7), Footer(9)})
+        ' The order that took 4 Shirt, under the clearing columns.
+        Assert.Equal("||||||||||20-06-2024||4.00|2,000.00", Row(List, 1))
+        List = Run("QuotationRepModule", "loadSalesQuotationpara", Filters.Concat(New Object() {2, "Shirt", 20, "Y"}).ToArray())
+        Assert.Equal("P1(Colour)|P2(Size)", List.Columns(4).Text & "|" & List.Columns(5).Text)
+        Assert.Equal("08-06-2024|SQ/1|Ram Traders|Shirt|||Pcs|10.00|4.00|6.00|500.00|5000||||", Row(List, 0))
+        Assert.Equal("||||||||||||20-06-2024||4.00|2,000.00", Row(List, 1))
 
         List = Run("QuotationRepModule", "loadPurchaseQuotation", Filters)
         Assert.Equal("09-06-2024|PQ/1|Shyam and Sons|Trouser|Pcs|8.00|5.00|3.00|700.00|5600||||", Row(List, 0))
@@ -349,6 +391,10 @@ Public Class PartGTests
         Assert.Equal("Date : 15-06-2024", Labels("Lbl_Header2").Text)
         Assert.Equal("||Shirt|Pcs|6.00||", Row(List, 0))
         Assert.Equal("15-06-2024|WO/1||", Row(Run("ProdRepModule", "loadProcessWisePendency", 0, F, 1, T, 2, "N", 4, "N", 6, "N", 8, "N", 10, "N", 12, "N"), 0))
+        Assert.Equal("15-06-2024|WO/1||", Row(Run("ProdRepModule", "loadProcessWisePendencyInOut", 0, F, 1, T), 0))
+        Assert.Equal("Process Wise Pendency In/Out", Labels("LableHading").Text)
+        List = Run("ProdRepModule", "loadTrackingnoParameterwiseStatement", 0, "ALL", 3, "ALL", 6, F, 7, T, 8, "Name", 9, "All", 24, "Detailed")
+        Assert.StartsWith("Stitching|||Shirt|||Pcs|6.00||2.00|4.00|", Row(List, 0))
     End Sub
 
     <Fact>
@@ -356,18 +402,18 @@ Public Class PartGTests
         Dim List As Windows.Forms.ListView = Run("ProdRepModule", "LoadProductionVariance", 0, "ALL", 2, F, 3, T, 4, "--All Series--", 5, "Y", 6, "Y", 7, "N")
         Assert.Equal("23-06-2024|PD/1|Shirt Kit|Pcs|2.00|||||||", Row(List, 0))
         Assert.Equal("||Shirt|Pcs||2.00|||1,700.00|3,400.00|0.00|0.00%", Row(List, 1))
-        Assert.Equal("||Trouser||||4.00|0.00|850.00|3,400.00|0.00|0.00%", Row(List, 2))
+        Assert.Equal("||Trouser||||4.00|4.00|850.00|3,400.00|0.00|0.00%", Row(List, 2))
 
         List = Run("ProdRepModule", "LoadProductionVariance_Summary", 0, "Shirt Kit", 1, F, 2, T, 3, "--All Series--", 4, "Y", 5, "Y")
         Assert.Equal("Shirt Kit|Pcs|2.00|||||||", Row(List, 0))
-        Assert.Equal("Trouser||||4.00|0.00|850.00|3,400.00|0.00|0.00%", Row(List, 2))
+        Assert.Equal("Trouser||||4.00|4.00|850.00|3,400.00|0.00|0.00%", Row(List, 2))
     End Sub
 
     <Fact>
     Public Sub CostSheetPricesTheBillOfMaterial()
         Dim List As Windows.Forms.ListView = Run("ProdRepModule", "loadcostsheetbillmaterial", 0, "Shirt Kit", 1, T, 2, "Weighted Average", 3, "1", 4, "All Location", 5, "Y", 6, "Y")
         Assert.Equal("Cost Sheet (Bill Of Material)", Labels("LableHading").Text)
-        Assert.Equal(" => Trouser|I/P|0.00|2.00|||667.00|1,334.00", Row(List, 1))
+        Assert.Equal(" => Trouser|I/P|1.00|2.00|||667.00|1,334.00", Row(List, 1))
         Assert.Equal("Grand Total|||||||1,334.00", Row(List, 3))
     End Sub
 
@@ -380,6 +426,7 @@ Public Class PartGTests
         Assert.StartsWith("Shirt|6205|Garments|Pcs|4.00|2,400.00|600.00|", RowOf(List, "Shirt"))
         Assert.StartsWith("Trouser|6205|Garments|Pcs|2.00|2,000.00|1,000.00|", RowOf(List, "Trouser"))
         Assert.Equal({"6.00", "4,400.00"}, {Footer(4), Footer(5)})
+        Assert.Equal("Shirt|6205|Garments|Pcs|4.00|2,400.00|600.00|288.00", RowOf(Run("SalePurchaseModule", "LoadSale_Analysis_Item_Date_VchNo_Wise_old", 0, "ALL", 3, "ALL", 6, "ALL", 9, "Date-Wise", 11, F, 13, T, 14, "Name", 15, "Main", 16, "Y", 17, "Y", 19, "Net Sale"), "Shirt"))
 
         List = Run("SalePurchaseModule", "loadSalesItemWiseStandardDateVoucherWise1", 1, "ALL", 4, "ALL", 7, "Date-Wise", 10, F, 11, T, 13, "Main", 14, "Y", 17, "Net Sale", 18, Co.Code("Shirt"))
         Assert.StartsWith("16-06-2024|Ram Traders|S/1|5.00|Pcs|600|3,000.00|", Row(List, 0))
@@ -402,6 +449,9 @@ Public Class PartGTests
 
         List = Run("SalePurchaseModule", "loadSalesPartyGroupWiseStandardMonthly12", 0, "April", 1, "March", 2, "Main", 3, "Y", 4, Co.Code("Ram Traders"))
         Assert.Equal("Ram Traders|Pcs|0.00|0.00|0.00|0.00|6.00|4,400.00", String.Join("|", Row(List, 0).Split("|"c).Take(8)))
+        List = Run("SalePurchaseModule", "loadSalesPartyGroupWiseStandardMonthly", 0, "April", 1, "March", 2, "Y", 6, "Main")
+        Assert.Equal("Local Debtors|Pcs|0.00|0.00|0.00|0.00|6.00|4,400.00", String.Join("|", Row(List, 0).Split("|"c).Take(8)))
+        Assert.EndsWith("|6.00|4,400.00", Row(List, 0))
     End Sub
 
     <Fact>
@@ -410,7 +460,13 @@ Public Class PartGTests
         Assert.Equal("Garments||Pcs|6.00|4,400.00|528.00|4,928.00|733.33|6.00|1", Row(List, 0))
 
         List = Run("SalePurchaseModule", "loadSalesPartyGroupWiseStandardDateRange", 0, "N", 1, "", 2, F, 3, T, 4, "Y", 5, "Y", 7, "Net Sale", 8, "Y", 9, "Y")
-        Assert.StartsWith("Ram Traders|6.00|4,400.00|", Row(List, 0))
+        ' GST is the sale's 600 less the return's 72.
+        Assert.Equal("Ram Traders|6.00|4,400.00|528.00|1", Row(List, 0))
+        Assert.Equal("Ram Traders|6.00|4,400.00|528.00|1", Row(Run("SalePurchaseModule", "loadSalesPartyGroupWiseStandardDateRange_69", 0, "N", 1, "", 2, F, 3, T, 4, "Y", 5, "Y", 7, "Net Sale", 8, "Y", 9, "Y"), 0))
+        ' By party group: 7 sold less 1 returned.
+        List = Run("SalePurchaseModule", "loadSale_Analysis_Party_Date_VchNo_Wise", 0, "ALL", 3, "ALL", 6, "ALL", 9, "Date-Wise", 11, F, 13, T, 14, "Name", 15, "Y", 16, "Main", 17, "Y", 18, "N", 19, "Net Sale")
+        Assert.Equal("Party Group Wise Sales (Date Range)", Labels("LableHading").Text)
+        Assert.Equal("Local Debtors|Pcs|6.00|4,400.00", Row(List, 0))
         List = Run("SalePurchaseModule", "loadSale_Analysis_Party_Date_VchNo_Wise11", 1, "ALL", 4, "ALL", 7, "Date-Wise", 10, F, 11, T, 12, "Name", 13, "Y", 15, "Y", 16, "Y", 17, "Net Sale", 18, Co.Code("Local Debtors"))
         Assert.Equal("Ram Traders|Pcs|6.00|4,400.00|1", Row(List, 0))
     End Sub
@@ -441,7 +497,9 @@ Public Class PartGTests
     <InlineData("ProdRepModule", "loadLabourChargesReport", "0=ALL;3=ALL;6=F;7=T", "Worker Wise Process Wise Report")>
     <InlineData("ProdRepModule", "loadVoucherLabourChargesReport", "0=ALL;3=ALL;6=F;7=T", "Voucher Wise Worker & Process Wise Report")>
     <InlineData("ProdRepModule", "loadTrackingnowiseStatement", "1=ALL;4=ALL;7=F;8=T;9=Name;10=All", "Tracking No. wise Work Order Statement")>
-    <InlineData("ProdRepModule", "loadProcessWisePendencyInOut", "0=F;1=T", "Process Wise Pendency In/Out")>
+    <InlineData("ProdRepModule", "LoadPending_job_charges_statement2", "0=F;1=T;2=1;3=Main;4=Y", "Pending Job Charges Statement(OUT)")>
+    <InlineData("ProdRepModule", "LoadPending_job_charges_statement3", "0=F;1=T;2=1;3=Main;4=Y", "Pending Job Charges Statement(OUT)")>
+    <InlineData("ProdRepModule", "LoadPending_job_charges_statement_sale1", "0=Ram Traders;1=Shirt;2=F;3=T;5=Y;6=Y;7=J1", "Job Work Statement (In-house FG)")>
     <InlineData("ProdRepModule", "LoadPending_job_charges_statement_sale", "0=ALL;3=ALL;6=F;7=T;8=Name;9=Y;10=Y;11=Y", "Job Work Statement (In-house FG)")>
     <InlineData("ProdRepModule", "LoadBlendMasterlist", "", "Blend Production List")>
     <InlineData("ProdRepModule", "loadCostSheet", "0=Shirt Kit;1=T;2=Weighted Average;3=Main;4=All Location", "Cost Sheet - Process BOM Based")>

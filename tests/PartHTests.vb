@@ -255,6 +255,50 @@ Public Class PartHTests
             AuditConnection.Execute("DELETE FROM Nepalidate WHERE NepaliYear IN (2080, 2081)")
         End Try
     End Sub
+    <Fact>
+    Public Sub PartyWiseSalesByQuarterAndByItem()
+        ' The quarter's quantity nets June's 7 sold and 1 returned; Trouser was not returned.
+        Dim List As Windows.Forms.ListView = Run("SaleAnalysRepModule", "loadSale_Analysis_PartyWise_Quater", 0, "ALL", 3, "ALL", 6, "ALL", 9, "Name", 10, "Main", 11, "Y", 12, "Y")
+        Assert.Equal("Party Wise Sales (Quarterly)", Labels("LableHading").Text)
+        Assert.StartsWith("Ram Traders|07AAACR1234A1Z5|6.00|", Row(List, 0))
+        Assert.Equal(0, Run("SaleAnalysRepModule", "loadSale_Analysis_PartyWise_Quater", 0, "ONE", 2, "Shyam and Sons", 3, "ALL", 6, "ALL", 9, "Name", 10, "Main", 11, "Y", 12, "Y").Items.Count)
+
+        List = Run("SaleAnalysRepModule", "loadPartyWise_ItemWise", 0, "ALL", 3, "ALL", 6, "ALL", 9, F, 10, T, 11, "Y", 12, "N", 13, "N", 15, "Item Cost Amount")
+        Assert.Equal("Party Name|Item Name|Qty|Unit|Price|Amount", Heads(List))
+        Assert.StartsWith("Ram Traders|Shirt|4.00|Pcs|", Row(List, 0))
+        Assert.Equal("|Trouser|2.00|Pcs|1,000.00|2,000.00", Row(List, 1))
+        Assert.Equal(0, Run("SaleAnalysRepModule", "loadPartyWise_ItemWise", 0, "ONE", 2, "Shyam and Sons", 3, "ALL", 6, "ALL", 9, F, 10, T, 11, "Y", 12, "N", 13, "N", 15, "Item Cost Amount").Items.Count)
+    End Sub
+
+    ' ---------------------------------------------------------------- Party group analyses
+    <Fact>
+    Public Sub PartyGroupWiseSalesAndPurchasesSumTheGroupsParties()
+        ' Ram Traders and Shyam and Sons stand under Local Debtors.
+        Dim List As Windows.Forms.ListView = Run("SaleAnalysRepModule", "loadSalesPartyGroupWiseStandardDateRange1", 0, "N", 2, F, 3, T, 5, "Y", 7, "Sales And Sales Return", 8, "Y")
+        Assert.Equal("Local Debtors|Unit|7.00|1.00|6.00|5,000.00|600.00|4,400.00|1.00|1.00", RowOf(List, "Local Debtors"))
+        List = Run("SaleAnalysRepModule", "loadSalesPartyGroupWiseStandardDateRange1", 0, "N", 2, #7/1/2024#, 3, #7/31/2024#, 5, "Y", 7, "Nett Sale", 8, "N")
+        Assert.Equal("Local Debtors|Unit|0.00|0.00", RowOf(List, "Local Debtors"))
+
+        ' By party, the party's name and then its figures under their headings.
+        List = Run("SaleAnalysRepModule", "loadSale_Analysis_Party_Date_VchNo_Wise1", 0, "ALL", 3, "ALL", 6, "ALL", 9, "Date-Wise", 11, F, 13, T, 16, "Y", 17, "Y", 19, "Sales And Sales Return")
+        Assert.Equal("Party Name|GSTIN|Sale Qty|Return Qty|Nett Sale Qty|Sale Amt|Return Amt|Nett Sale Amt", Heads(List))
+        Assert.Equal("Ram Traders|gst|7.00|1.00|6.00|5,000.00|600.00|4,400.00", Row(List, 0))
+        ' A party that sold nothing: its group's row, blank and zero.
+        List = Run("SaleAnalysRepModule", "loadSale_Analysis_Party_Date_VchNo_Wise1", 0, "ONE", 2, "Shyam and Sons", 3, "ALL", 6, "ALL", 9, "Date-Wise", 11, F, 13, T, 16, "Y", 17, "Y", 19, "Sales And Sales Return")
+        Assert.Equal("|gst|0.00|0.00|0.00|0.00|0.00|0.00", Row(List, 0))
+
+        ' By month: June's sale (7 for 5000) less its return (1 for 600) in June's columns.
+        List = Run("SaleAnalysRepModule", "loadSalesPartyGroupWiseStandardMonthly1", 0, "N", 3, "Y", 4, "ALL")
+        Assert.StartsWith("Local Debtors|||||6.00|4,400.00|||", RowOf(List, "Local Debtors"))
+
+        List = Run("PurAnalysRepModule", "loadPurchasePartyGroupWiseStandardDateRange", 0, "N", 2, F, 3, T, 5, "Y", 7, "Purchase Only", 8, "Y")
+        Assert.Equal("Local Debtors|Unit|30.00|17,000.00|1.00", RowOf(List, "Local Debtors"))
+        ' By month and by quarter: 30 bought less 1 returned in June, the first quarter.
+        List = Run("PurAnalysRepModule", "loadPurchasePartyGroupWiseStandardMonthly", 0, "N", 3, "Y", 4, "ALL")
+        Assert.StartsWith("Local Debtors|||||29.00|", RowOf(List, "Local Debtors"))
+        List = Run("PurAnalysRepModule", "loadPurchasePartyGroupWiseStandardQuarterly", 0, "N", 3, "Y", 4, "ALL")
+        Assert.StartsWith("Local Debtors|29.00|", RowOf(List, "Local Debtors"))
+    End Sub
     ' ---------------------------------------------------------------- Purchase analysis
     <Fact>
     Public Sub ItemAndPartyWisePurchasesForADateRange()
@@ -326,7 +370,7 @@ Public Class PartHTests
         Assert.Equal({"Shirt|Pcs|0.00", "Trouser|Pcs|0.00"}, {Row(List, 0), Row(List, 1)})
     End Sub
     ' ---------------------------------------------------------------- VAT registers and returns
-    <Fact(Skip:="in work")>
+    <Fact>
     Public Sub VATRegistersListEachBillsItems()
         Dim List As Windows.Forms.ListView = Run("VATReportModule", "LoadVATRegister_PurchaseBillWise", 0, F, 1, T, 2, "Y", 5, "Y")
         Assert.Equal("Purchase Register", Labels("LableHading").Text)
@@ -349,7 +393,7 @@ Public Class PartHTests
         Assert.Equal(0, Run("VATReportModule", "LoadVATRegister_PurchaseBillWise", 0, #7/1/2024#, 1, #7/31/2024#, 2, "Y", 5, "Y").Items.Count)
     End Sub
 
-    <Fact(Skip:="in work")>
+    <Fact>
     Public Sub MonthlyVATRegisterCountsTheMonthsInvoices()
         Dim List As Windows.Forms.ListView = Run("VATReportModule", "LoadMonthlyVATRegister", 0, "Purchase Register", 1, F, 2, T, 3, "Y")
         Assert.Equal("Monthly VAT Register - Purchase", Labels("LableHading").Text)
@@ -426,7 +470,7 @@ Public Class PartHTests
         End Try
     End Sub
 
-    <Fact(Skip:="in work")>
+    <Fact>
     Public Sub AnnexureThirteenSplitsPartiesSalesAndPurchases()
         Dim List As Windows.Forms.ListView = Run("VATReportModule", "LoadVATReports_VATAnnaxure13Debitor", 0, F, 1, T, 2, "0")
         Assert.Equal("Debitor Annaxure", Labels("LableHading").Text)

@@ -11,7 +11,11 @@ Imports GALRAZO
 ''' GSTINs a character short and of another state); states Delhi (code 7) and Goa (none); unit
 ''' Dozen (no GST unit); on 24-Jun purchase P/2 of 5 Trouser (0.5 Box) at 750 from Hari Mills. What screens outside this
 ''' project write is inserted: the party of each item line (tran2.V150), the order lines of SO/1 and
-''' PO/1 and what cleared them (VchItemRef).
+''' PO/1 and what cleared them (VchItemRef). Further: series Main (S/2, P/2), process Stitching,
+''' bin Rack A, parameter item Kurta (group Kurtas), physical stock count PS/1, requisition PRQ/1,
+''' work order WO/1; and, as outside screens write them, the audit trail, master
+''' approvals, packing list PL/1, parameter and lot lines, work order and transfer references,
+''' and the opening job card OJC/1 (each described where it is made).
 ''' Dates show as the program's users see them (en-IN, dd-MM-yyyy).
 ''' </summary>
 Public Class PartKCompany
@@ -34,9 +38,15 @@ Public Class PartKCompany
         Acc.udtSalemanDetails.SalesmanName1 = Co.Code("Mohan") : Acc.udtSalemanDetails.Commission1 = 2.5
         Save(Acc.Name, C.SetAccountMaster(Acc, "Admin"))
 
+        ' Series Main, which S/2 and P/2 are numbered in; process Stitching; bin Rack A.
+        For Each General As MasterConfig.udtMasterGeneral In {New MasterConfig.udtMasterGeneral With {.Name = "Main", .PrintName = "Main", .MasterType = MasterConfig.eMasterType.Voucher_Type},
+                                                               New MasterConfig.udtMasterGeneral With {.Name = "Stitching", .PrintName = "Stitching", .MasterType = MasterConfig.eMasterType.ProcessMaster},
+                                                               New MasterConfig.udtMasterGeneral With {.Name = "Rack A", .PrintName = "Rack A", .MasterType = MasterConfig.eMasterType.Bin}}
+            Save(General.Name, C.SetGeneralMaster(General, "Admin"))
+        Next
         ' S/2's line also carries its quantity in the alternate unit (Box of 10).
         Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, SALE, "S/2", #6/22/2024#, Co.Code("Gita Stores"), Co.Code("GST Sale"), {New Object() {Co.Code("Shirt"), 2.0, 700.0}}, Nothing)
-        H.GridInfo(0).AltUnit = Co.Code("Box") : H.GridInfo(0).AltQty = 0.2
+        H.GridInfo(0).AltUnit = Co.Code("Box") : H.GridInfo(0).AltQty = 0.2 : H.SeriesCode = Co.Code("Main")
         Co.Code("S/2") = New InventryVoucherUDT().SaveInvVoucher(H, SALE, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
         Call New ExternalVoucherUDT().AfterSaveRegenerate(Co.Code("S/2"), SALE, H)
         ' The creditors: account group Sundry Creditors under its fixed code 117, state masters Delhi
@@ -62,10 +72,65 @@ Public Class PartKCompany
         Save(Unit.Name, C.SetUnitMaster(Unit, "Admin"))
         ' On 24-Jun purchase P/2 of 5 Trouser (0.5 Box) at 750 from Hari Mills.
         H = VoucherFixture.NewInvVoucher(Co, PURCHASE, "P/2", #6/24/2024#, Co.Code("Hari Mills"), Co.Code("GST Purchase"), {New Object() {Co.Code("Trouser"), 5.0, 750.0}}, Nothing)
-        H.GridInfo(0).AltUnit = Co.Code("Box") : H.GridInfo(0).AltQty = 0.5
+        H.GridInfo(0).AltUnit = Co.Code("Box") : H.GridInfo(0).AltQty = 0.5 : H.SeriesCode = Co.Code("Main")
         Co.Code("P/2") = New InventryVoucherUDT().SaveInvVoucher(H, PURCHASE, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
         Call New ExternalVoucherUDT().AfterSaveRegenerate(Co.Code("P/2"), PURCHASE, H)
         AppGlobals.BalanceRecalculator.UpdateLedgers(New Dictionary(Of Long, Date) From {{Co.Code("Shirt"), Date.MinValue}, {Co.Code("Trouser"), Date.MinValue}})
+        ' Kurta, kept by one parameter (colour): group Kurtas (parameter-wise, V21 2; its B7 and the
+        ' item's B6 set by the masters screens), 10 at the start, 6 Red and 4 Blue; the parameter
+        ' lines are the voucher and item screens' (ItemParameterDetails).
+        Dim KGrp As New MasterConfig.udtMasterItemGrp
+        KGrp.Name = "Kurtas" : KGrp.PrimaryGrp = True : KGrp.ParameterConfigType = 2
+        Save(KGrp.Name, C.SetItemGrpMaster(KGrp, "Admin"))
+        Dim Kurta As New MasterConfig.udtMasterItem
+        Kurta.Name = "Kurta" : Kurta.PrintName = "Kurta" : Kurta.UnderGrp = Co.Code("Kurtas") : Kurta.MainUnit = Co.Code("Pcs") : Kurta.MainOpnBal = 10
+        Kurta.TaxCategory = Co.Code("GST 12%") : Kurta.HSNCodeGST = "6205" : Kurta.MaintainStk = True
+        Save(Kurta.Name, C.SetItemMaster(Kurta, "Admin"))
+        ' Saree, kept by unique barcode (group Sarees, V21 0), and Stole, by batch (Stoles, V21 1),
+        ' in the same way.
+        For Each G As Object() In {New Object() {"Sarees", "Saree", 0}, New Object() {"Stoles", "Stole", 1}}
+            KGrp = New MasterConfig.udtMasterItemGrp
+            KGrp.Name = G(0) : KGrp.PrimaryGrp = True : KGrp.ParameterConfigType = G(2)
+            Save(KGrp.Name, C.SetItemGrpMaster(KGrp, "Admin"))
+            Kurta = New MasterConfig.udtMasterItem
+            Kurta.Name = G(1) : Kurta.PrintName = G(1) : Kurta.UnderGrp = Co.Code(G(0)) : Kurta.MainUnit = Co.Code("Pcs")
+            Kurta.TaxCategory = Co.Code("GST 12%") : Kurta.HSNCodeGST = "6205" : Kurta.MaintainStk = True
+            Save(Kurta.Name, C.SetItemMaster(Kurta, "Admin"))
+        Next
+        DatabaseHandles.Connection2.Execute("UPDATE Master1 SET B7 = -1 WHERE Code IN (" & Co.Code("Kurtas") & ", " & Co.Code("Sarees") & ", " & Co.Code("Stoles") & ")")
+        DatabaseHandles.Connection2.Execute("UPDATE Master1 SET B6 = -1 WHERE Code IN (" & Co.Code("Kurta") & ", " & Co.Code("Saree") & ", " & Co.Code("Stole") & ")")
+        ' On 25-Jun physical stock count PS/1 of 25 Shirt and 5 Kurta in Main Store.
+        Co.Code("PS/1") = VoucherFixture.SaveInv(Co, PSTK_VERIFICATION, "PS/1", #6/25/2024#, 0, 0, {New Object() {Co.Code("Shirt"), 25.0, 450.0}, New Object() {Co.Code("Kurta"), 5.0, 400.0}}, Nothing)
+        ' Packing list PL/1 (23-Jun), which the packing screen outside this project writes: S/2's
+        ' 2 Shirt (the sale in Tran1 ExternalVchCode) in carton BOX-1 marked GS-01, worth 1400
+        ' (the packed goods line, TranType 8).
+        Co.Code("PL/1") = 9101
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO Tran1 (VchCode, VchType, Dated, VchNo, V1, ExternalVchCode) VALUES (9101, 35, ?, 'PL/1', ?, ?)", New Object() {#6/23/2024#, Co.Code("Gita Stores"), Co.Code("S/2")})
+        For Each Line As Object() In {New Object() {1, 0.0}, New Object() {8, 1400.0}}
+            AccountingVoucherUDT.RunParamQuery("INSERT INTO Tran2 (VchCode, VchType, Dated, VchNo, TranType, SrNo, MasterCode1, MasterCode2, V1, V4, V19, T24, T25) VALUES (9101, 35, ?, 'PL/1', ?, 1, ?, ?, 2, ?, ?, 'BOX-1', 'GS-01')",
+                New Object() {#6/23/2024#, Line(0), Co.Code("Shirt"), Co.Code("Main Store"), Co.Code("Pcs"), Line(1)})
+        Next
+        ' Kurta's parameter lines: the opening 6 Red and 4 Blue, PS/1's 5 Red, and production PD/7's
+        ' (24-Jun) 5 Green of lot L-7 out of 4 Trouser (a consumed line, ItemSrNo past 1000);
+        ' Saree's: the opening U-1 and U-2, PS/1's U-1; Stole's: the opening 7 of batch B-9, PS/1's 6.
+        For Each P As Object() In {New Object() {0L, 0, "", #4/1/2024#, "Kurta", 2, 1, "Red", 6.0, ""}, New Object() {0L, 0, "", #4/1/2024#, "Kurta", 2, 2, "Blue", 4.0, ""},
+                                   New Object() {Co.Code("PS/1"), PSTK_VERIFICATION, "PS/1", #6/25/2024#, "Kurta", 2, 1, "Red", 5.0, ""},
+                                   New Object() {9102L, PRODUCTION, "PD/7", #6/24/2024#, "Kurta", 1, 1, "Green", 5.0, "L-7"}, New Object() {9102L, PRODUCTION, "PD/7", #6/24/2024#, "Trouser", 1001, 1, "", -4.0, "L-7"},
+                                   New Object() {0L, 0, "", #4/1/2024#, "Saree", 3, 1, "", 1.0, "", "U-1"}, New Object() {0L, 0, "", #4/1/2024#, "Saree", 3, 2, "", 1.0, "", "U-2"},
+                                   New Object() {Co.Code("PS/1"), PSTK_VERIFICATION, "PS/1", #6/25/2024#, "Saree", 3, 1, "", 1.0, "", "U-1"},
+                                   New Object() {0L, 0, "", #4/1/2024#, "Stole", 4, 1, "", 7.0, "", "", "B-9"}, New Object() {Co.Code("PS/1"), PSTK_VERIFICATION, "PS/1", #6/25/2024#, "Stole", 4, 1, "", 6.0, "", "", "B-9"}}
+            AccountingVoucherUDT.RunParamQuery("INSERT INTO ItemParameterDetails (VchCode, VchType, RecType, AdjRecType, VchNo, VchDate, Dated, ItemCode, MasterCode1, ItemSrNo, SrNo, Para1, Para2, Para3, Para4, Para5, BCN, BatchNo, LotNo, MainQty, AltQty, SubQty, MainPrice) VALUES (?, ?, 0, 0, ?, ?, ?, ?, ?, ?, ?, ?, '', '', '', '', ?, ?, ?, ?, 0, 0, 400)",
+                New Object() {P(0), P(1), P(2), P(3), P(3), Co.Code(P(4)), Co.Code("Main Store"), P(5), P(6), P(7), If(P.Length > 10, P(10), ""), If(P.Length > 11, P(11), ""), P(9), P(8)})
+        Next
+        ' On 25-Jun purchase requisition PRQ/1 of 4 Trouser from Shyam and Sons; on 18-Jun work
+        ' order WO/1 of Ram Traders for 6 Shirt out of 3 Trouser.
+        Co.Code("PRQ/1") = VoucherFixture.SaveInv(Co, PURCHASE_REQUISITION, "PRQ/1", #6/25/2024#, Co.Code("Shyam and Sons"), 0, {New Object() {Co.Code("Trouser"), 4.0, 800.0}}, Nothing)
+        Co.Code("WO/1") = VoucherFixture.SaveInv(Co, WORK_ORDER, "WO/1", #6/18/2024#, Co.Code("Ram Traders"), 0, {New Object() {Co.Code("Shirt"), 6.0, 500.0}, New Object() {Co.Code("Trouser"), 3.0, 800.0}}, Nothing)
+        ' The work order screen keeps each line's process (V12), work area (V13, 1 in-house) and
+        ' mode (V14): Shirt the output goods (1), Trouser the input goods (2).
+        DatabaseHandles.Connection2.Execute("UPDATE Tran2 SET V12 = " & Co.Code("Stitching") & ", V13 = 1, V14 = SrNo WHERE TranType = 1 AND VchCode = " & Co.Code("WO/1"))
+        ' and the bill of material chosen on it, Shirt Kit for 6 Pcs (Tran1 V35 to V37).
+        DatabaseHandles.Connection2.Execute("UPDATE Tran1 SET V35 = " & Co.Code("Shirt Kit") & ", V36 = 6, V37 = " & Co.Code("Pcs") & " WHERE VchCode = " & Co.Code("WO/1"))
         DatabaseHandles.Connection2.Execute("UPDATE Tran1 SET V40 = -1")
         ' The party of each item line (tran2.V150), which the reports read and the voucher screen
         ' writes; InventryVoucherUDT writes it to V80 only.
@@ -82,6 +147,44 @@ Public Class PartKCompany
         Ref(3, 18, 1, "PO/1", PURCHASE_ORDER, "Shyam and Sons", "Shirt", 1, 20, 9000)
         Ref(4, 18, 1, "PO/1", PURCHASE_ORDER, "Shyam and Sons", "Trouser", 2, 10, 8000)
         Ref(3, 18, 2, "MR/1", MATERIAL_RECEIPT, "Shyam and Sons", "Shirt", 1, -3, -1350)
+        ' WO/1's output line (job work rectype 41, process Stitching in V4, output V6 1, tracking
+        ' ID TR-1 in T1), 2 Shirt of it made by SJ/1.
+        Ref(5, 41, 1, "WO/1", WORK_ORDER, "Ram Traders", "Shirt", 1, 6, 3000)
+        Ref(5, 41, 2, "SJ/1", STOCK_JOURNAL, "Ram Traders", "Shirt", 1, -2, -1000)
+        DatabaseHandles.Connection2.Execute("UPDATE VchItemRef SET V4 = " & Co.Code("Stitching") & ", V5 = 0, V6 = 1, T1 = 'TR-1', T3 = '' WHERE RefCode = 5")
+        ' ST/1's 4 Shirt sent to Shop for Stitching (a transfer reference, T3 '1'), 1 back by S/2.
+        Ref(6, 41, 1, "ST/1", STOCK_TRANSFER, "Ram Traders", "Shirt", 1, 4, 1800)
+        Ref(6, 41, 2, "S/2", SALE, "Ram Traders", "Shirt", 1, -1, -450)
+        DatabaseHandles.Connection2.Execute("UPDATE VchItemRef SET V4 = " & Co.Code("Stitching") & ", V5 = 0, V6 = 1, T3 = '1' WHERE RefCode = 6")
+        ' ST/1 also sends 3 Red Kurta for Stitching (only its reference is kept here, so the stock
+        ' stays as the other parts count it), 1 back by S/2; Kurtas' own parameter, Colour.
+        Ref(7, 41, 1, "ST/1", STOCK_TRANSFER, "Ram Traders", "Kurta", 2, 3, 1200)
+        Ref(7, 41, 2, "S/2", SALE, "Ram Traders", "Kurta", 1, -1, -400)
+        DatabaseHandles.Connection2.Execute("UPDATE VchItemRef SET V4 = " & Co.Code("Stitching") & ", V5 = 0, V6 = 1, T3 = '1', Para1 = 'Red', Para2 = '', Para3 = '', Para4 = '', Para5 = '' WHERE RefCode = 7")
+        ' WO/1 also asks for 2 Blue Kurta by Stitching, 1 of them made by SJ/1.
+        Ref(8, 41, 1, "WO/1", WORK_ORDER, "Ram Traders", "Kurta", 3, 2, 800)
+        Ref(8, 41, 2, "SJ/1", STOCK_JOURNAL, "Ram Traders", "Kurta", 1, -1, -400)
+        DatabaseHandles.Connection2.Execute("UPDATE VchItemRef SET V4 = " & Co.Code("Stitching") & ", V5 = 0, V6 = 1, T3 = '', Para1 = 'Blue', Para2 = '', Para3 = '', Para4 = '', Para5 = '' WHERE RefCode = 8")
+        DatabaseHandles.Connection2.Execute("INSERT INTO ParameterConfig (ItemGrpCode, NumberOfParameter, P1) VALUES (" & Co.Code("Kurtas") & ", 1, 'Colour')")
+        ' The job cards open at the start (1-Apr), which the opening screen writes: OJC/1 of Ram
+        ' Traders to make 5 Shirt by Shirt Kit, holding 4 Trouser (Main Store, Rack A, lot L-1) for
+        ' Stitching.
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO OpenJobCardOpn (Dated, VchType, VchCode, TranType, SrNo, VchNo, MasterCode1, MasterCode2, MasterCode4, MainQty, MainUnit) VALUES (?, 1300, 9001, 1, 1, 'OJC/1', ?, ?, ?, 5, ?)",
+            New Object() {#4/1/2024#, Co.Code("Ram Traders"), Co.Code("Shirt Kit"), Co.Code("Shirt"), Co.Code("Pcs")})
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO VchItemRef (RefCode, RecType, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, MCCode, BinCode, ItemSrNo, SrNo, Dated, DueDate, RefNo, MainQty, Amount, V4, T1, T2, T3, T5, Para1, Para2, Para3, Para4, Para5) " &
+            "VALUES (9, 50, 1, 9001, 'OJC/1', 1300, ?, ?, ?, ?, 1, 1, ?, ?, 'OJC/1', 4, 3200, ?, '', 'L-1', '', 'OJC/1', '', '', '', '', '')",
+            New Object() {Co.Code("Ram Traders"), Co.Code("Trouser"), Co.Code("Main Store"), Co.Code("Rack A"), #4/1/2024#, #6/30/2024#, Co.Code("Stitching")})
+
+        ' The audit trail and the approvals the screens write: S/2 added then modified, P/2 added;
+        ' Gita Stores waiting for approval (g1 2), added by Admin, Hari Mills for verification (g1 1).
+        For Each Row As String In {"9, " & Co.Code("S/2") & ", 'S/2', 1, #22-Jun-2024#, '22-06-2024 10:20', #22-Jun-2024#, 1568", "9, " & Co.Code("S/2") & ", 'S/2', 2, #22-Jun-2024#, '23-06-2024 16:40', #23-Jun-2024#, 1680",
+                                 "2, " & Co.Code("P/2") & ", 'P/2', 1, #24-Jun-2024#, '24-06-2024 11:00', #24-Jun-2024#, 4200"}
+            DatabaseHandles.Connection2.Execute("INSERT INTO CheckList (Type, TranMastType, Vchcode, Vchno, Method, VchDate, EntryDate, EntryDate1, VchAmount, UserName, ComputerName) VALUES (2, " & Row & ", 'Admin', 'DESK-1')")
+        Next
+        DatabaseHandles.Connection2.Execute("UPDATE Master1 SET G1 = 2 WHERE Code = " & Co.Code("Gita Stores"))
+        DatabaseHandles.Connection2.Execute("UPDATE Master1 SET G1 = 1 WHERE Code = " & Co.Code("Hari Mills"))
+        DatabaseHandles.Connection2.Execute("INSERT INTO MasterVchApproval (Code, T1, T2) VALUES (" & Co.Code("Gita Stores") & ", 'Admin', '21-06-2024 09:30')")
+        DatabaseHandles.Connection2.Execute("INSERT INTO MasterVchApproval (Code, T1, T2) VALUES (" & Co.Code("Hari Mills") & ", 'Admin', '21-06-2024 09:45')")
     End Sub
 
     Private Sub Ref(ByVal RefCode As Long, ByVal RecType As Integer, ByVal Method As Integer, ByVal VchNo As String, ByVal VchType As Integer, ByVal Party As String, ByVal Item As String, ByVal ItemSrNo As Integer,
@@ -169,9 +272,9 @@ Public Class PartKTests
         Assert.Contains("|20.00|", Row(L, 0))
         Assert.Contains("|43.50|", Row(L, 0))
         L = Run("loadStockStatusHSNCode_Wise1", 0, F, 1, T, 2, "Y", 3, "6205")
-        Assert.Equal({"Shirt|10.00|4,500.00|28.00", "Trouser|5.50|4,400.00|20.00"}, Rows(L).Select(Function(R) String.Join("|", R.Split("|"c).Take(4))).ToArray())
-        Assert.Equal({"13.00", "7.00"}, Rows(L).Select(Function(R) R.Split("|"c)(5)).ToArray())
-        Assert.Equal({"26.00", "17.50"}, Rows(L).Select(Function(R) R.Split("|"c)(7)).ToArray())
+        Assert.Equal({"Kurta|0.00|0.00|0.00", "Saree|0.00|0.00|0.00", "Shirt|10.00|4,500.00|28.00", "Stole|0.00|0.00|0.00", "Trouser|5.50|4,400.00|20.00"}, Rows(L).Select(Function(R) String.Join("|", R.Split("|"c).Take(4))).ToArray())
+        Assert.Equal({"13.00", "7.00"}, Rows(L).Where(Function(R) R.StartsWith("Shirt|") Or R.StartsWith("Trouser|")).Select(Function(R) R.Split("|"c)(5)).ToArray())
+        Assert.Equal({"26.00", "17.50"}, Rows(L).Where(Function(R) R.StartsWith("Shirt|") Or R.StartsWith("Trouser|")).Select(Function(R) R.Split("|"c)(7)).ToArray())
         Assert.Empty(Rows(Run("loadStockStatusHSNCode_Wise1", 0, F, 1, T, 2, "Y", 3, "9999")))
         ' Grouped: In and Out here count the returns too (SR/1 in, PR/1 out).
         L = Run("loadClosingStockGroupedDetail", 0, "ALL", 2, "ALL", 5, F, 6, T, 7, "Y", 10, "Main")
@@ -179,7 +282,7 @@ Public Class PartKTests
         Assert.Contains("|21.00|", Row(L, 0))
         L = Run("loadClosingStockGroupedDetail_Old", 0, "ALL", 2, "ALL", 5, F, 6, T, 7, "Y")
         Assert.StartsWith("Garments|15.50|8,900.00|48.00|", Row(L, 0))
-        Assert.Equal(Row(L, 0).Substring(8), Totals(L).Substring(0))
+        Assert.Equal(Row(L, 0).Substring(8), Totals(L))
         L = Run("loadClosingStockGroupedDetail1", 0, "ALL", 2, "ALL", 5, F, 6, T, 7, "Y", 8, Co.Code("Garments"))
         Assert.Equal({"Shirt", "Trouser"}, L.Items.Cast(Of Windows.Forms.ListViewItem).Select(Function(I) I.Text).ToArray())
         Assert.Equal({"26.00", "17.50"}, Rows(L).Select(Function(R) R.Split("|"c)(7)).ToArray())
@@ -264,7 +367,7 @@ Public Class PartKTests
         L = Run("loadSalesOnePartyAllItemGroups", 0, "Ram Traders", 1, "N", 3, F, 4, T, 5, "Nett Sale", 6, "Name", 7, "Y", 8, "Y", 9, "Y", 10, "Y")
         Assert.StartsWith("Garments|Unit|6.00|", Row(L, 0))
         L = Run("loadSalesOnePartyGroupAllItems", 0, "Local Debtors", 1, "N", 3, F, 4, T, 5, "Nett Sale", 6, "Name", 7, "Y", 8, "Y", 9, "Y", 10, "Y")
-        Assert.Equal({"Shirt|Pcs|6.00", "Trouser|Pcs|2.00"}, Rows(L).Select(Function(R) String.Join("|", R.Split("|"c).Take(3))).ToArray())
+        Assert.Equal({"Kurta|Pcs|0.00", "Saree|Pcs|0.00", "Shirt|Pcs|6.00", "Stole|Pcs|0.00", "Trouser|Pcs|2.00"}, Rows(L).Select(Function(R) String.Join("|", R.Split("|"c).Take(3))).ToArray())
         L = Run("loadOneItem_AllParties", 0, "Shirt", 1, "N", 3, F, 4, T, 5, "Nett Sale", 6, "Name", 7, "Y", 8, "Y", 9, "Y", 10, "Y", 11, "Y", 14, "Y", 15, "Item Basic Amount")
         Assert.Equal({"Gita Stores;   |07AAACR1234A1Z5|2.00|1,400.00", "Ram Traders;12 Main Road   |07AAACR1234A1Z5|4.00|3,600.00"}, Rows(L).Select(Function(R) String.Join("|", R.Split("|"c).Take(4))).ToArray())
         L = Run("loadSalesOneItemAllPartyGroups", 0, "Shirt", 1, "N", 3, F, 4, T, 5, "Nett Sale", 6, "Name", 7, "Y", 8, "Y", 9, "Y", 12, "Y")
@@ -377,9 +480,144 @@ Public Class PartKTests
         L = Run("LoadUpdateSettlement", 0, "Sales", 1, "--All Series--", 2, F, 3, T, 4, "All")
         Assert.Equal({"16-06-2024|S/1|Ram Traders|5,700.00", "22-06-2024|S/2|Gita Stores|1,568.00"}, Rows(L).Select(Function(R) String.Join("|", R.Split("|"c).Take(4))).ToArray())
         Assert.Empty(Rows(Run("LoadUpdateSettlement", 0, "Purchase Return", 1, "--All Series--", 2, #7/1/2024#, 3, #7/31/2024#, 4, "All")))
-        ' With no physical stock taken, every item in stock is missing from it.
-        L = Run("LoadItemsMissingInPST", 0, F, 1, T, 2, T, 3, "Item Wise", 4, "Name", 5, "Y", 6, "Y", 7, "Main")
-        Assert.Equal({"Shirt|Garments|Main Store|26.00|Pcs", "Trouser|Garments|Main Store|17.50|Pcs"}, Rows(L))
+    End Sub
+
+    <Fact>
+    Public Sub AuditTrailsListEachEntryWithItsLines()
+        ' S/2 added (1568) then modified (1680), P/2 added; the inventory one shows the line's
+        ' signed quantity and the voucher's amount now.
+        Dim L = Run("loadAuditTrailRep", 0, "All", 1, F, 2, T)
+        Assert.Equal({"DESK-1|Admin|22-06-2024 10:20|Add||Main|S/2|22-06-2024|Gita Stores|Shirt|2.00|Pcs|625.00|1,250.00||1,568.00",
+                      "DESK-1|Admin|23-06-2024 16:40|Modify||Main|S/2|22-06-2024|Gita Stores|Shirt|2.00|Pcs|625.00|1,250.00|1,568.00|1,680.00",
+                      "DESK-1|Admin|24-06-2024 11:00|Add||Main|P/2|24-06-2024|Hari Mills|Trouser|5.00|Pcs|669.64|3,348.22||4,200.00"}, Rows(L))
+        Assert.Equal({"P/2"}, Rows(Run("loadAuditTrailRep", 0, "Added Entries", 1, #6/24/2024#, 2, T)).Select(Function(R) R.Split("|"c)(6)).ToArray())
+        L = Run("loadAuditTrailRepInv", 0, "ALL", 2, "Modified Entries", 3, F, 4, T, 5, "Y", 6, "Sales")
+        Assert.Equal({"DESK-1|Admin|23-06-2024 16:40|Modify||Main|S/2|22-06-2024|Gita Stores|Shirt|-2.00|Pcs|-625.00|1,250.00|1,568.00|1,680.00"}, Rows(L))
+        Assert.Empty(Rows(Run("loadAuditTrailRepInv", 0, "ALL", 2, "All", 3, F, 4, T, 5, "Y", 6, "Purchase Return")))
+        Assert.Empty(Rows(Run("loadAuditTrailRep", 0, "Deleted Entries", 1, F, 2, T)))
+    End Sub
+
+    <Fact>
+    Public Sub MasterApprovalListsTheMastersWaiting()
+        Assert.Equal({"Account|Gita Stores|Local Debtors|0.00|Verified|Admin|21-06-2024 09:30"}, Rows(Run("loadMasterApproval", 1, "To Be Approved")))
+        Assert.Equal({"Account|Hari Mills|Sundry Creditors|0.00|UnVerified|Admin|21-06-2024 09:45"}, Rows(Run("loadMasterApproval", 1, "To Be Verified")))
+        Assert.Empty(Rows(Run("loadMasterApproval", 1, "Approved")))
+    End Sub
+
+    <Fact>
+    Public Sub RequisitionWorkOrderAndPackingListsShowTheirLines()
+        Dim L = Run("loadPurchRequisitionList", 0, "--All Series--", 1, F, 2, T, 3, "Name", 4, "Name", 5, "Y", 6, "Y", 7, "Y", 8, "Y", 9, "Y", 10, "Y", 11, "Y")
+        Assert.Equal("Date|Vch No|Party Name|GST No.|Material Centre|Item Name|Qty|Unit|Price|Amount", Columns(L))
+        Assert.Equal({"25-06-2024|PRQ/1|Shyam and Sons|07AAACR1234A1Z5|Main Store|Trouser|4.00|Pcs|800.00|3,584.00"}, Rows(L))
+        Assert.Empty(Rows(Run("loadPurchRequisitionList", 0, "--All Series--", 1, #7/1/2024#, 2, #7/31/2024#, 3, "Name", 4, "Name", 5, "Y", 6, "Y", 7, "Y", 8, "Y", 9, "Y", 10, "Y", 11, "Y")))
+        ' WO/1: Shirt generated, Trouser consumed.
+        L = Run("loadWorkOrderListDetail", 0, Co.Code("WO/1"), 2, "WO/1", 3, "Name", 4, "Name", 6, "Y", 7, "Y", 8, "Y", 9, "Y")
+        Assert.Equal({"Stitching|In-House|Output Goods|Shirt|Main Store||6.00|Pcs||", "Stitching|In-House|Input Goods|Trouser|Main Store|3.00||Pcs||"}, Rows(L))
+        Assert.Equal("|||||3.00|6.00|||", Totals(L))
+        ' The packing register: PL/1, not packed yet.
+        L = Run("LoadPackingRegister", 0, F, 1, T, 2, "Y", 3, "Y", 4, "Y", 5, "Y", 6, "--All Series--")
+        Assert.Equal({"23-06-2024|PL/1|Gita Stores|Shirt|2.00|1,400.00|UnPacked"}, Rows(L).Select(Function(R) String.Join("|", R.Split("|"c).Take(7))).ToArray())
+        Assert.Empty(Rows(Run("LoadPackingRegister", 0, #7/1/2024#, 1, #7/31/2024#, 2, "Y", 3, "Y", 4, "Y", 5, "Y", 6, "--All Series--")))
+    End Sub
+
+    <Fact>
+    Public Sub PhysicalStockIsSetAgainstTheBooks()
+        ' PS/1 counted 25 Shirt in Main Store, which holds 22 (10 + 20 - 5 + 1 - 2 + 3 - 4 + 1 - 2),
+        ' and 5 Red Kurta of the 6 opened.
+        Dim L = Run("LoadPSTSummaryWithStock", 0, F, 1, T, 2, T, 3, "Item Wise", 4, "Name", 5, "Y", 6, "Y", 7, "Y", 8, "ALL", 11, "Main")
+        Assert.Equal("Item Name|Group|Location|PST Stock|Unit|Book Stock (Main)|Difference (Main)", Columns(L))
+        Assert.Equal({"Shirt|Garments|Main Store|25.00|Pcs|22.00|3.00"}, Rows(L))
+        L = Run("LoadPSTSummaryWithStock", 0, F, 1, T, 2, T, 3, "Parameter Wise", 4, "Name", 5, "Y", 6, "Y", 7, "Y", 8, "ALL", 11, "Main")
+        Assert.Equal({"Kurta|Kurtas|Main Store|Red|5.00|Pcs|6.00|-1.00"}, Rows(L))
+        ' Missing from the count: Trouser, and Kurta's 4 Blue and the 5 Green PD/7 made.
+        Assert.Equal({"Trouser|Garments|Main Store|17.50|Pcs"}, Rows(Run("LoadItemsMissingInPST", 0, F, 1, T, 2, T, 3, "Item Wise", 4, "Name", 5, "Y", 6, "Y", 7, "Main")))
+        Assert.Equal({"Kurta|Kurtas|Main Store|Blue|4.00|Pcs", "Kurta|Kurtas|Main Store|Green|5.00|Pcs"}, Rows(Run("LoadItemsMissingInPST", 0, F, 1, T, 2, T, 3, "Parameter Wise", 4, "Name", 5, "Y", 6, "Y", 7, "Main")))
+        ' By barcode: PS/1 found Saree U-1, U-2 is missing.
+        Assert.Equal({"Saree|Sarees|Main Store|U-1||1.00|Pcs|1.00|0.00"}, Rows(Run("LoadPSTSummaryWithStock", 0, F, 1, T, 2, T, 3, "UBC Wise", 4, "Name", 5, "Y", 6, "Y", 7, "Y", 8, "ALL", 11, "Main")))
+        Assert.Equal({"Saree|Sarees|Main Store|U-2||1.00|Pcs"}, Rows(Run("LoadItemsMissingInPST", 0, F, 1, T, 2, T, 3, "UBC Wise", 4, "Name", 5, "Y", 6, "Y", 7, "Main")))
+        ' By batch: 6 of Stole's 7 in B-9 counted.
+        Assert.Equal({"Stole|Stoles|Main Store|B-9||6.00|Pcs|7.00|-1.00"}, Rows(Run("LoadPSTSummaryWithStock", 0, F, 1, T, 2, T, 3, "Parameter Batch Wise", 4, "Name", 5, "Y", 6, "Y", 7, "Y", 8, "ALL", 11, "Main")))
+        ' Nothing counted in May.
+        Assert.Empty(Rows(Run("LoadPSTSummaryWithStock", 0, #5/1/2024#, 1, #5/31/2024#, 2, T, 3, "Item Wise", 4, "Name", 5, "Y", 6, "Y", 7, "Y", 8, "ALL", 11, "Main")))
+    End Sub
+
+    <Fact>
+    Public Sub WorkOrderStatementsShowWhatIsStillToMake()
+        ' WO/1's 6 Shirt by Stitching, 2 of them made by SJ/1: 4 pending.
+        Dim Lines As String() = {"18-06-2024|WO/1|WO/1||Pcs|6.00|||", "19-06-2024|SJ/1|SJ/1||Pcs|||2.00|4.00"}
+        Dim L = Run("loadWorkOrderStatementdet", 0, "Shirt", 1, Co.Code("Stitching"), 2, F, 3, T, 4, "Name", 5, "Main", 6, "Date", 7, "WO/1", 8, 0, 9, "N")
+        Assert.Equal("Date|Ref. No.|W.O. No.|Vch. Type|Unit|Generated Qty|Consumed Qty|Adj. Qty|Pending Qty", Columns(L))
+        Assert.Equal(Lines, Rows(L))
+        Assert.Equal("|||||6.00||2.00|4.00", Totals(L))
+        ' By its tracking ID.
+        L = Run("loadTrackingnowiseStatementdet", 0, "TR-1", 1, Co.Code("Shirt"), 2, Co.Code("Stitching"), 3, 0, 4, F, 5, T, 7, "Main", 8, "N")
+        Assert.Equal({"18-06-2024|WO/1||WO/1|Pcs|6.00|||", "19-06-2024|SJ/1||SJ/1|Pcs|||2.00|4.00"}, Rows(L))
+        ' The work order report, and the adjustments of its reference.
+        L = Run("loadWorkOrderReportdet", 0, "Shirt", 1, "WO/1", 2, "Date-Wise", 4, F, 6, T, 7, "Name", 8, "Main", 9, "Date", 10, "Output Goods", 11, "N", 12, "N", 13, "Stitching")
+        Assert.Equal({"18-06-2024|WO/1|Stitching|Pcs|Output Goods|6.00|2.00|4.00"}, Rows(L))
+        L = Run("loadWorkOrderReportAdjdet", 0, "Shirt", 1, 5, 2, "Date-Wise", 4, F, 6, T, 7, "Name", 8, "Main", 9, "Date", 10, "Output Goods", 11, "N", 12, "N", 13, "Stitching")
+        Assert.Equal({"18-06-2024|WO/1||Pcs|Output Goods|6.00||", "19-06-2024|SJ/1||Pcs|Output Goods||2.00|4.00"}, Rows(L))
+        Assert.Empty(Rows(Run("loadWorkOrderReportdet", 0, "Shirt", 1, "WO/1", 2, "Date-Wise", 4, F, 6, T, 7, "Name", 8, "Main", 9, "Date", 10, "Input Goods", 11, "N", 12, "N", 13, "Stitching")))
+        ' The history of WO/1's first line.
+        L = Run("loadWorkOrderNoWiseStatementDetail", 0, Co.Code("WO/1"), 1, 1, 2, 0, 3, 1)
+        Assert.Equal({"WO/1|18-06-2024|WO/1||Shirt||6.00", "SJ/1|19-06-2024|SJ/1||Shirt||-2.00"}, Rows(L))
+        ' ST/1's 4 Shirt sent for Stitching, 1 back by S/2: 3 pending.
+        L = Run("loadPendingStockTransferReportdet", 0, "Shirt", 1, Co.Code("Stitching"), 2, F, 3, T, 4, "Name", 5, "Main", 6, "Date", 7, "ST/1", 8, 0, 9, "N")
+        Assert.Equal({"19-06-2024|ST/1|ST/1||Pcs|4.00|||", "22-06-2024|S/2|S/2||Pcs|||1.00|3.00"}, Rows(L))
+        Assert.Empty(Rows(Run("loadPendingStockTransferReportdet", 0, "Shirt", 1, Co.Code("Stitching"), 2, F, 3, T, 4, "Name", 5, "Main", 6, "Date", 7, "WO/1", 8, 0, 9, "N")))
+    End Sub
+
+    <Fact>
+    Public Sub JobWorkPendencyFollowsTheWorkOrdersProcess()
+        ' WO/1 makes 6 Shirt by bill of material Shirt Kit; its Stitching carries tracking ID TR-1.
+        Dim L = Run("loadTrackingNoJobCardJobWorkPedency", 0, "ALL", 3, "ALL", 6, F, 7, T)
+        Assert.Equal({"18-06-2024|WO/1|Shirt Kit|Shirt|Pcs|6.00"}, Rows(L))
+        ' Its Kurta line carries no tracking ID.
+        Assert.Equal({"Stitching|", "Stitching|TR-1"}, Rows(Run("loadTrackingNoJobCardJobWorkPedencyProcess", 0, Co.Code("WO/1"))))
+        L = Run("loadTrackingNoJobCardJobWorkPedencyProcessDetails", 0, Co.Code("WO/1"), 1, Co.Code("Stitching"), 2, "TR-1")
+        Assert.Equal({"18-06-2024||WO/1|WO/1|Shirt|Pcs|6.00||2.00|4.00", "19-06-2024||SJ/1|SJ/1|Shirt|Pcs|||2.00|"}, Rows(L).Take(2).ToArray())
+        Assert.Empty(Rows(Run("loadTrackingNoJobCardJobWorkPedency", 0, "ALL", 3, "ALL", 6, #7/1/2024#, 7, #7/31/2024#)))
+        Assert.Empty(Rows(Run("loadWorkOrderStatementdet", 0, "Trouser", 1, Co.Code("Stitching"), 2, F, 3, T, 4, "Name", 5, "Main", 6, "Date", 7, "WO/1", 8, 0, 9, "N")))
+    End Sub
+
+    <Fact>
+    Public Sub ParameterStatementsShowEachReferencesColour()
+        ' ST/1's 3 Red Kurta, 1 back by S/2; WO/1's 2 Blue Kurta, 1 made by SJ/1. The adjustment
+        ' details show the adjusted quantity as the reference holds it (out of it, negative).
+        Dim L = Run("loadPendingStockTransferReportParadet", 0, "Kurta", 1, Co.Code("Stitching"), 2, F, 3, T, 4, "Name", 5, "Main", 6, "Date", 7, "ST/1", 8, 0, 9, "N")
+        Assert.Equal("Date|Ref. No.|W.O. No.|Vch. Type|P1(Colour)|Unit|Generated Qty|Consumed Qty|Adj. Qty|Pending Qty", Columns(L))
+        Assert.Equal({"19-06-2024|ST/1|ST/1||Red|Pcs|3.00|||", "22-06-2024|S/2|S/2||Red|Pcs|||1.00|2.00"}, Rows(L))
+        L = Run("loadPendingOneStockTransferReportParadet", 0, "Kurta", 1, Co.Code("Stitching"), 2, F, 3, T, 4, "Name", 5, "Main", 6, "Date", 7, "ST/1", 8, 0, 9, "N")
+        Assert.Equal({"19-06-2024|ST/1|ST/1||Red|Pcs|3.00||0.00|0.00", "22-06-2024|S/2|S/2||Red|Pcs|||1.00|2.00"}, Rows(L))
+        L = Run("loadPendingStockTransferReportParaAdjdet", 0, "Kurta", 1, Co.Code("Stitching"), 2, F, 3, T, 4, "Name", 5, "Main", 6, "Date", 7, "ST/1", 8, 0, 9, "N", 10, 7)
+        Assert.Equal({"19-06-2024|ST/1|ST/1||Red|Pcs|3.00", "22-06-2024|S/2|S/2||Red|Pcs|||-1.00"}, Rows(L).Select(Function(R) String.Join("|", R.Split("|"c).Take(If(R.StartsWith("19"), 7, 9)))).ToArray())
+        L = Run("loadWorkOrderStatementParaAdjdet", 0, "Kurta", 1, Co.Code("Stitching"), 2, F, 3, T, 4, "Name", 5, "Main", 6, "Date", 7, "WO/1", 8, 0, 9, "N", 10, 8)
+        Assert.Equal({"18-06-2024|WO/1|WO/1||Blue|Pcs|2.00", "19-06-2024|SJ/1|SJ/1||Blue|Pcs|||-1.00"}, Rows(L).Select(Function(R) String.Join("|", R.Split("|"c).Take(If(R.StartsWith("18"), 7, 9)))).ToArray())
+        ' WO/1 holds no transfer reference.
+        Assert.Empty(Rows(Run("loadPendingStockTransferReportParadet", 0, "Kurta", 1, Co.Code("Stitching"), 2, F, 3, T, 4, "Name", 5, "Main", 6, "Date", 7, "WO/1", 8, 0, 9, "N")))
+        Assert.Equal({"19-06-2024|ST/1|ST/1||Pcs|4.00", "22-06-2024|S/2|S/2||Pcs|||-1.00"}, Rows(Run("loadPendingStockTransferReportAdjdet", 0, "Shirt", 1, Co.Code("Stitching"), 2, F, 3, T, 4, "Name", 5, "Main", 6, "Date", 7, "ST/1", 8, 0, 9, "N", 10, 6)).Select(Function(R) String.Join("|", R.Split("|"c).Take(If(R.StartsWith("19"), 6, 8)))).ToArray())
+        Assert.Equal({"18-06-2024|WO/1|WO/1||Pcs|6.00", "19-06-2024|SJ/1|SJ/1||Pcs|||-2.00"}, Rows(Run("loadWorkOrderStatementAdjdet", 0, "Shirt", 1, Co.Code("Stitching"), 2, F, 3, T, 4, "Name", 5, "Main", 6, "Date", 7, "WO/1", 8, 0, 9, "N", 10, 5)).Select(Function(R) String.Join("|", R.Split("|"c).Take(If(R.StartsWith("18"), 6, 8)))).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub OpenJobCardsListTheOpeningCardsAndWhatTheyHold()
+        Dim L = Run("LoadOJCOpeningVch", 0, "ALL", 3, T, 4, "Main", 5, "N", 6, "Y")
+        Assert.Equal({"01-04-2024|OJC/1|Shirt|Ram Traders|5|Pcs"}, Rows(L))
+        L = Run("LoadOJCOpeningRef", 0, "ALL", 3, "ALL", 6, #4/1/2024#, 7, T, 8, "Main", 9, "N")
+        Assert.Equal("Dated|DueDate|Job Card Number|Refcode|RefNo.|Party Name|Item Name|Bin|Process|BCN|LotNO.|TrackingID|Main Qty.|Main Unit|Amount", Columns(L))
+        Assert.Equal({"01-04-2024|30-06-2024|OJC/1|9|OJC/1|Ram Traders|Trouser|Rack A|Stitching||L-1||4|Pcs|3200"}, Rows(L))
+        Assert.Empty(Rows(Run("LoadOJCOpeningRef", 0, "ONE", 2, "Gita Stores", 3, "ALL", 6, #4/1/2024#, 7, T, 8, "Main", 9, "N")))
+        Assert.Empty(Rows(Run("LoadOJCOpeningVch", 0, "ALL", 3, #3/31/2024#, 4, "Main", 5, "N", 6, "Y")))
+        ' The job card status lays out its columns; the first commit lists no rows in it.
+        Assert.Equal("Date|Vch No.|Item Name|Qty.|Unit", Columns(Run("loadOpenJobCardSatusReportDet", 0, 9001, 2, "Main")))
+    End Sub
+
+    <Fact>
+    Public Sub StagewiseProductionFollowsEachLot()
+        ' PD/7 made lot L-7, 5 Kurta, out of 4 Trouser; nothing has moved it on yet.
+        Dim L = Run("Custom_forStagewiseProduction2", 0, "Y", 1, "L-7", 2, F, 3, T)
+        Assert.Equal({"L-7|24-06-2024|Trouser|4.00|Kurta|Pcs|5.00"}, Rows(L).Select(Function(R) String.Join("|", R.Split("|"c).Take(7))).ToArray())
+        Assert.Empty(Rows(Run("Custom_forStagewiseProduction2", 0, "Y", 1, "L-8", 2, F, 3, T)))
     End Sub
 
     ''' <summary>A row's cells up to the list's last column, joined by "|".</summary>

@@ -11,9 +11,12 @@ Public Class PartLTests
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private Labels As Dictionary(Of String, Windows.Forms.Label)
     Private Footer() As String
+    Private VchCodeArg As Long
     Private Shared ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
 
+    Private Fx As PartKCompany
     Public Sub New(ByVal Fixture As PartKCompany)
+        Fx = Fixture
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
         AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedMC = "" : AppGlobals.TempSelectedAccount = ""
     End Sub
@@ -50,6 +53,8 @@ Public Class PartLTests
                 If FooterAt < 0 Then FooterAt = i : Args(i) = New String(49) {} Else Args(i) = New String() {}
             ElseIf PT Is GetType(Windows.Forms.CheckBox) Then
                 Args(i) = New Windows.Forms.CheckBox
+            ElseIf PT Is GetType(Long) Then
+                Args(i) = VchCodeArg
             ElseIf PT Is GetType(Boolean) Then
                 Args(i) = False
             ElseIf PT Is GetType(Windows.Forms.Label) Then
@@ -177,7 +182,8 @@ Public Class PartLTests
     <Fact>
     Public Sub StockReportsValueTheStockOfEachGroupAndCentre()
         ' Opening: Shirt 10 (4500), Trouser 5.5 (4400), in Main Store.
-        Assert.Equal({"Garments|15.50|Units|8,900.00", "      General|0.00|Units|0.00"}, Rows(Run("loadOpeningStockGrouped", 0, "ALL", 2, "ALL", 4, #4/1/2024#, 6, "Y", 7, "Y", 8, "Name")))
+        ' The groups with no opening stock (part K's fixture adds more) follow with zeros.
+        Assert.Equal({"Garments|15.50|Units|8,900.00", "      General|0.00|Units|0.00"}, Rows(Run("loadOpeningStockGrouped", 0, "ALL", 2, "ALL", 4, #4/1/2024#, 6, "Y", 7, "Y", 8, "Name")).Take(2).ToArray())
         ' On 30-Jun: Shirt 26, Trouser 17.5 in all centres.
         Dim L = Run("loadGroupClsstk", 0, T, 1, "Garments", 2, "ALL", 3, "ALL", 5, "N", 6, "Y")
         Assert.Equal({"Shirt|Item|26.00|Pcs", "Trouser|Item|17.50|Pcs"}, Rows(L).Select(Function(R) String.Join("|", R.Split("|"c).Take(4))).ToArray())
@@ -186,9 +192,10 @@ Public Class PartLTests
         L = Run("loadClosingStockMCWise2", 0, "ALL", 3, "ALL", 6, T, 7, "Name", 8, "Main", 9, "Y", 10, "Y", 11, "Y", 12, "Y", 13, "Y")
         Assert.StartsWith("Main Store|37.50|", Row(L, 0))
         ' Shirt: 10 + 20 bought, 7 sold, 1 returned; Trouser: 5.5 + 15 bought, 1 sent back, 2 sold.
-        L = Run("loadStockActivity", 0, F, 1, T, 2, "Y")
-        Assert.Equal({"Shirt|10.00", "Trouser|5.50"}, Rows(L).Select(Function(R) String.Join("|", R.Split("|"c).Take(2))).ToArray())
-        Assert.Equal({"20.00|8,035.72|30.00|0.00|0.00|7.00|1.00|24.00", "15.00|10,491.08|20.50|1.00|714.28|2.00|0.00|17.50"}, Rows(L).Select(Function(R) String.Join("|", R.Split("|"c).Skip(4).Take(8))).ToArray())
+        ' (Part K's fixture adds Kurta, Saree and Stole, left out here.)
+        Dim Activity = Rows(Run("loadStockActivity", 0, F, 1, T, 2, "Y")).Where(Function(R) R.StartsWith("Shirt|") Or R.StartsWith("Trouser|"))
+        Assert.Equal({"Shirt|10.00", "Trouser|5.50"}, Activity.Select(Function(R) String.Join("|", R.Split("|"c).Take(2))).ToArray())
+        Assert.Equal({"20.00|8,035.72|30.00|0.00|0.00|7.00|1.00|24.00", "15.00|10,491.08|20.50|1.00|714.28|2.00|0.00|17.50"}, Activity.Select(Function(R) String.Join("|", R.Split("|"c).Skip(4).Take(8))).ToArray())
         Assert.Empty(Rows(Run("loadGroupClsstk", 0, T, 1, "General", 2, "ALL", 3, "ALL", 5, "N", 6, "Y")))
     End Sub
 
@@ -249,6 +256,59 @@ Public Class PartLTests
         Assert.StartsWith("10-06-2024|15-06-2024|5|", Row(L, 0))
         Assert.EndsWith("|All Series|Festive offer|", Row(L, 0))
         Assert.Empty(Rows(Run("loadDailyMessageList", 0, "Sales", 1, "--All Series--", 2, #7/1/2024#, 3, #7/31/2024#)))
+    End Sub
+
+    <Fact>
+    Public Sub ScratchL2Dump()
+        Dim Out As New Text.StringBuilder
+        Dim K As PartKCompany = Fx
+        Dim Try1 = Sub(Name As String, Proc As String, Filters As Object())
+                       Out.AppendLine("== " & Name)
+                       Try
+                           Dim L = Run(Proc, Filters)
+                           Out.AppendLine("COLS " & Columns(L))
+                           For Each R In Rows(L) : Out.AppendLine(R) : Next
+                           Out.AppendLine("TOT " & String.Join("|", Footer.Take(L.Columns.Count)))
+                           For Each kv In Labels : Out.AppendLine("LBL " & kv.Key & "=" & kv.Value.Text) : Next
+                       Catch ex As Exception
+                           Out.AppendLine("EX " & If(ex.InnerException, ex).ToString())
+                       End Try
+                   End Sub
+        Dim Dump = Sub(Sql As String)
+                       Out.AppendLine("SQL " & Sql)
+                       Try
+                           Dim Rs As New ADODB.Recordset
+                           Rs.Open(Sql, DatabaseHandles.Connection2)
+                           Do While Not Rs.EOF
+                               Dim Cells As New List(Of String)
+                               For c As Integer = 0 To Rs.Fields.Count - 1 : Cells.Add("" & Rs.Fields(c).Value) : Next
+                               Out.AppendLine("  " & String.Join("|", Cells))
+                               Rs.MoveNext()
+                           Loop
+                       Catch ex As Exception
+                           Out.AppendLine("EX " & ex.Message)
+                       End Try
+                   End Sub
+        Try1("grpcls1Y", "loadGroupClsstk1", New Object() {0, T, 1, "Garments", 2, "Y", 3, "ALL", 7, "Y"})
+        Dim Rack As Long = K.Co.Code("Rack A")
+        DatabaseHandles.Connection2.Execute("UPDATE MasterBinItem SET MasterCode2 = " & Rack)
+        Try1("binopen", "loadBinWiseItemWiseOpen", New Object() {0, T, 1, "ALL", 4, "ALL", 8, "Y", 9, "Y", 10, "N", 11, "N", 12, "Y"})
+        Dump("SELECT MasterCode, MasterCode1, SUM(V1), SUM(V6) FROM MasterBinItem WHERE Dated < '2024-06-30' AND VchCode NOT IN (SELECT VchCode FROM Tran2 WHERE RecType = 16 AND TranType = 1) GROUP BY MasterCode, MasterCode1")
+        Dump("SELECT DISTINCT VchCode, VchType, VchNo, RecType FROM Tran2 WHERE VchCode IN (SELECT VchCode FROM MasterBinItem)")
+        For Each Cur As String In {"USD", "EUR"}
+            K.Co.Config.SetGeneralMaster(New MasterConfig.udtMasterGeneral With {.Name = Cur, .PrintName = Cur, .MasterType = MasterConfig.eMasterType.Currency}, "Admin")
+            K.Co.Code(Cur) = K.Co.Config.AfterSaveMasterCode
+        Next
+        Dim Acc As New NewMasterService.udtMasterAcc
+        Acc.Name = "Global Imports" : Acc.PrintName = Acc.Name : Acc.UnderGrp = 117
+        K.Co.Config.SetAccountMaster(Acc, "Admin")
+        K.Co.Code(Acc.Name) = K.Co.Config.AfterSaveMasterCode
+        Dim PY As Long = VoucherFixture.SaveAcc(K.Co, PAYMENT, "PY/9", #6/26/2024#, {New Object() {K.Co.Code("Global Imports"), -10.0}, New Object() {K.Co.Code("Petty Cash"), 10.0}}, Nothing)
+        DatabaseHandles.Connection2.Execute("UPDATE Tran1 SET V23 = " & K.Co.Code("USD") & ", V24 = 80 WHERE VchCode = " & PY)
+        Try1("mcledger", "LoadMutliCurrencyLedger2", New Object() {0, "Global Imports", 1, "ALL", 5, F, 6, T})
+        Try1("mcledgerUSD", "LoadMutliCurrencyLedger2", New Object() {0, "Global Imports", 1, "ONE", 3, "USD", 5, F, 6, T})
+        Try1("mcledgerEUR", "LoadMutliCurrencyLedger2", New Object() {0, "Global Imports", 1, "ONE", 3, "EUR", 5, F, 6, T})
+        IO.File.WriteAllText("/tmp/L2dump.txt", Out.ToString())
     End Sub
 
     ''' <summary>A row's cells up to the list's last column, joined by "|".</summary>

@@ -1515,4 +1515,7 @@ Public Module AppGlobals
     Public Const DateTypeBAD As String = CompanyDateTypeAD
     Public Const MIS_DateType As String = CompanyDateTypeAD
     Public Const DayDateType As String = CompanyDateTypeAD
+    Public Function SaveDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
 End Module

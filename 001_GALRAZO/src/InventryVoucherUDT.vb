@@ -428,10 +428,10 @@ Public Class InventryVoucherUDT
     ''' v145 to v147 hold the line's stock quantities, summed over its bins; the quantities (v1, v5,
     ''' v8) and the stock value (v19) carry the same sign (out negative), as the stock balance
     ''' functions, the stock reports and the print sum them; the amounts (v3, v11...) keep the
-    ''' caller's. The line also carries the party (v80), the party's salesmen (v84 to v86), their
+    ''' caller's. The line also carries the party (v80 and v150), the party's salesmen (v84 to v86), their
     ''' commission rate (v90 to v92) and its amount on the line's amount before tax (v93 to v95);
-    ''' its GST summary the item's HSN code and the bill it stands on (the supplier's, where given),
-    ''' its amounts in GSTSummary signed as the GST reports and the invoice print read them: a sale
+    ''' its GST summary the item's HSN code, tax category and zero tax type and the bill it stands on (the supplier's, where given),
+    ''' its amounts in GSTSummary signed as the GST and VAT reports read them: a sale
     ''' and a purchase return below zero, a purchase and a sale return above.
     ''' </summary>
     Private Sub SaveItemLine(ByRef VchHead As TranSaleVchHeaderDetails, ByVal Line As TranSaleVchBodyDetails, ByRef STPT As NewMasterService.udtMasterSalePurchaseType, ByVal Salesmen() As Double)
@@ -462,7 +462,7 @@ Public Class InventryVoucherUDT
                 "V1", Sgn * Math.Abs(Line.MainQty), "V2", Line.ListPriceMU, "V3", Line.AmtBeforeTax, "V4", Line.MainUnit, "V5", Sgn * Math.Abs(Line.AltQty), "V6", Line.ListPriceAU, "V7", Line.AltUnit, "V8", Sgn * Math.Abs(Line.SubQty), "V9", Line.ListPriceSU, "V10", Line.SubUnit,
                 "V11", Line.NetAmt, "V12", Line.IGSTPer, "V13", Line.CGSTPer, "V14", Line.SGSTPer, "V15", Line.IGSTAmt, "V16", Line.CGSTAmt, "V17", Line.SGSTAmt, "V19", Sgn * Math.Abs(Line.Amount),
                 "V21", Line.NetPriceAllUnit, "V22", Line.TotalDiscount, "V43", Line.Price, "V45", Line.AmtBeforeTax, "V46", Line.IGSTPer, "V47", Line.CGSTPer, "V48", Line.SGSTPer,
-                "V49", Line.IGSTAmt, "V50", Line.CGSTAmt, "V51", Line.SGSTAmt, "V73", Line.ListPrice, "V80", VchHead.Party, "V84", Salesmen(0), "V85", Salesmen(1), "V86", Salesmen(2),
+                "V49", Line.IGSTAmt, "V50", Line.CGSTAmt, "V51", Line.SGSTAmt, "V73", Line.ListPrice, "V80", VchHead.Party, "V150", VchHead.Party, "V84", Salesmen(0), "V85", Salesmen(1), "V86", Salesmen(2),
                 "V90", Salesmen(3), "V91", Salesmen(4), "V92", Salesmen(5), "V93", Math.Round(Math.Abs(Line.AmtBeforeTax) * Salesmen(3) / 100, 2),
                 "V94", Math.Round(Math.Abs(Line.AmtBeforeTax) * Salesmen(4) / 100, 2), "V95", Math.Round(Math.Abs(Line.AmtBeforeTax) * Salesmen(5) / 100, 2), "V105", Line.IGSTAmt + Line.CGSTAmt + Line.SGSTAmt, "V106", Line.Amount,
                 "V129", Line.IGSTPer, "V130", Line.CGSTPer, "V131", Line.SGSTPer, "V138", Line.IGSTAmt, "V139", Line.CGSTAmt, "V140", Line.SGSTAmt, "V141", Line.PerUnitSelection,
@@ -474,9 +474,11 @@ Public Class InventryVoucherUDT
         If TaxRate = 0 Then TaxRate = Line.CGSTPer + Line.SGSTPer
         OrgNo = VchHead.udtVchPurchaseGst.PurchaseBillNo : OrgDate = VchHead.udtVchPurchaseGst.Dated
         If Trim("" & OrgNo) = "" Then OrgNo = VchHead.Vchno : OrgDate = VchHead.VchDate
+        ' The item's HSN code, its tax category and that category's zero tax type (V5), as the VAT reports read them.
+        Dim Itm As ADODB.Recordset = AccountingVoucherUDT.RunParamQuery("SELECT T5, V40, (SELECT V5 FROM Master1 AS C WHERE C.Code = Master1.V40) FROM Master1 WHERE Code = ?", New Object() {Line.ItemCode})
         AccountingVoucherUDT.SaveRow(IIf(VchHead.VchType = SALE Or VchHead.VchType = PURCHASE Or VchHead.VchType = SALE_RETURN Or VchHead.VchType = PURCHASE_RETURN, "GSTSummary", "GSTSummaryOtherVch"),
                 New Object() {"VchCode", VchHead.VchCode, "Dated", AccountingVoucherUDT.ParamDate(VchHead.VchDate), "SeriesCode", VchHead.SeriesCode, "VchType", VchHead.VchType, "RecType", VchHead.Rectype, "SrNo", Line.SrNo, "VchNo", "" & VchHead.Vchno,
-                "ItemCode", Line.ItemCode, "HSNCode", "" & AccountingVoucherUDT.RunParamQuery("SELECT T5 FROM Master1 WHERE Code = ?", New Object() {Line.ItemCode}).Fields(0).Value,
+                "ItemCode", Line.ItemCode, "HSNCode", "" & Itm.Fields(0).Value, "TaxCat", Val("" & Itm.Fields(1).Value), "ZeroTaxType", Val("" & Itm.Fields(2).Value),
                 "OrgVchNo", "" & OrgNo, "OrgVchDate", AccountingVoucherUDT.ParamDate(OrgDate), "STPTCode", VchHead.SalePurType,
                 "ItmMainQty", Line.MainQty, "ItmAltQty", Line.AltQty, "ItmSubQty", Line.SubQty, "PartyCode", VchHead.Party,
                 "PartyState", VchHead.udtBillingDetail.StateName, "LocalInterstate", STPT.Region, "GSTRepBasis", VchHead.udtBillingDetail.GSTReportBasis, "TypeOfDealear", VchHead.udtBillingDetail.TypeDealer,

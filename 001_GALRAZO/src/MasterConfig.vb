@@ -118,6 +118,7 @@ Public Class MasterConfig
     End Enum
     Public Enum udtParameterConfigType
         Paramaterwise = 0
+        ItemGroupLevel = 0
     End Enum
     Public Structure udtParConfigType
         Dim ParameterConfigType As Integer
@@ -454,7 +455,7 @@ Public Class MasterConfig
     End Function
 
     ''' <summary>
-    ''' Bill of material: V1 item produced, V2 its unit, V3 quantity, V4/V5 the default material
+    ''' Bill of material: V1 item produced, V2 its unit, V5 quantity (as the BOM list reads it), V3/V4 the default material
     ''' centres; its lines go to BomMaster under BomCode (Type 1 consumed, 2 by-product, 3 sundry).
     ''' </summary>
     Public Function SetBomMaster(ByVal Bom As udtMasterBOM, ByVal UserName As String) As String
@@ -469,7 +470,7 @@ Public Class MasterConfig
         Next
         With Bom
             Return SaveMaster(.MasterCode, eMasterType.Item_BOM, .Name, .AliasName, .Name, 0, Rows,
-                "V1", .ItemProduce, "V2", .Unit, "V3", .Qty, "V4", .DefaultMCGenerate, "V5", .DefaultMCConsume,
+                "V1", .ItemProduce, "V2", .Unit, "V3", .DefaultMCConsume, "V4", .DefaultMCGenerate, "V5", .Qty,
                 "V6", .MarkupStructure, "V7", .ProcessMaster, "T1", .BOMParam1, "T2", .BOMParam2, "T3", .BOMParam3,
                 "T4", .BOMParam4, "T5", .BOMParam5, "T6", .CompoundMarkup, "B1", .EnableParameter, "B2", .EnableMCGenerate,
                 "B3", .EnableMCConsume)

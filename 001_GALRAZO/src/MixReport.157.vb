@@ -162,7 +162,7 @@ Partial Public Class MixReport
                         If ReportFilters(2) = "N" Then
                             isql = "select parentgrp,code"
                             isql = isql & " ,(select name from master1 as v where v.code in(select mastercode1 from masteropnitem as m where m.mastercode1=master1.code)) as Iname"
-                            isql = isql & " ,(select name from master1 as v where v.code in(select v8 from master1 as a where a.code=master1.code)) as unit"
+                            isql = isql & " ,(select name from master1 as v where v.code in(select v1 from master1 as a where a.code=master1.code)) as unit"
                             ' Selects only this item's own row; the group by collapses it to one
                             ' row carrying its name and unit.
                             isql = isql & " FROM master1 WHERE code in (" & group.Fields("code").Value & ") and mastertype=6"
@@ -171,7 +171,7 @@ Partial Public Class MixReport
                         Else
                             isql = "select parentgrp,code"
                             isql = isql & " ,(select name from master1 as v where v.code in(select mastercode1 from masteropnitem as m where m.mastercode1=master1.code)) as Iname"
-                            isql = isql & " ,(select name from master1 as v where v.code in(select v8 from master1 as a where a.code=master1.code)) as unit"
+                            isql = isql & " ,(select name from master1 as v where v.code in(select v1 from master1 as a where a.code=master1.code)) as unit"
                             isql = isql & " FROM master1 WHERE code in (" & group.Fields("code").Value & ") and mastertype=6 and v45<>4"
                             isql = isql & "  group by parentgrp,code"
                         End If
@@ -233,7 +233,7 @@ Partial Public Class MixReport
                                 arr(0) = itemrs1.Fields("Iname").Value
                                 arr(1) = "Item"
                                 arr(2) = round((itemrs1.Fields("qty").Value), 2)
-                                ' The unit comes from the item's master row (via v8), not from the
+                                ' The unit comes from the item's master row (its main unit, v1), not from the
                                 ' quantity query.
                                 arr(3) = isrs.Fields("unit").Value
                                 arr(4) = round((itemrs1.Fields("amount").Value), 2)

@@ -268,6 +268,13 @@ Partial Public Class MixReport
                 x = x + 1
                 vArrColumnValue(x) = mdlMasterService.Vchtype2ShortName(Recordset_MasterList.Fields("vchtype").Value)
                 x = x + 1
+                ' One cell for each parameter column of the header, shown by name.
+                If RsParaCount.Fields("numberofparameter").Value >= 1 And RsParaCount.Fields("numberofparameter").Value <= 5 Then
+                    For ParaNo As Integer = 1 To RsParaCount.Fields("numberofparameter").Value
+                        vArrColumnValue(x) = mdlMasterService.MasterParameterCode2Name(Recordset_MasterList.Fields("para" & ParaNo).Value & "")
+                        x = x + 1
+                    Next
+                End If
                 If ReportFilters(5) = "All" Then
                     If IsDBNull(Recordset_MasterList.Fields("mqty").Value) = False Then
                         vArrColumnValue(x) = Recordset_MasterList.Fields("munit").Value
@@ -592,7 +599,7 @@ Partial Public Class MixReport
                 qrySource1 = "select dated,vchno,v4,v5,v6,t1,refcode,refno,itemcode "
                 qrySource1 = qrySource1 & ",para1,para2,para3,para4,para5," & "(select " & ReportFilters(4) & " from master1 as m where m.code=v.itemcode) as iname,(select name from master1 as m where m.code=v.partycode) as pname"
                 qrySource1 = qrySource1 & SQL6 & ","
-                qrySource1 += " vchcode,(select seriescode from tran1 as t where t.vchcode=V2.vchcode) as series,vchtype" & " " & " from("
+                qrySource1 += " vchcode,(select seriescode from tran1 as t where t.vchcode=v.vchcode) as series,vchtype" & " " & " from("
                 qrySource1 = qrySource1 & " select   V2.dated" & "," & " V2.vchno,V2.para1,V2.para2,V2.para3,V2.para4,V2.para5,V2.v4,V2.t1," & " V2.v5,V2.v6,V2.refno,V2.refcode,V2.partycode,V2.itemcode,V2.vchcode,V2.vchtype" & SQL5 & " from vchitemref as V2 "
                 qrySource1 = qrySource1 & " where "
                 qrySource1 = qrySource1 & " ( " & SQL1 & " and V2.refcode=" & Recordset_MasterList.Fields("refcode").Value & ")"
@@ -657,6 +664,13 @@ Partial Public Class MixReport
                     x = x + 1
                     vArrColumnValue(x) = mdlMasterService.Vchtype2ShortName(Rec_Master.Fields("vchtype").Value)
                     x = x + 1
+                    ' One cell for each parameter column of the header, shown by name.
+                    If RsParaCount.Fields("numberofparameter").Value >= 1 And RsParaCount.Fields("numberofparameter").Value <= 5 Then
+                        For ParaNo As Integer = 1 To RsParaCount.Fields("numberofparameter").Value
+                            vArrColumnValue(x) = mdlMasterService.MasterParameterCode2Name(Rec_Master.Fields("para" & ParaNo).Value & "")
+                            x = x + 1
+                        Next
+                    End If
                     If ReportFilters(5) = "All" Then
                         If IsDBNull(Rec_Master.Fields("mqty").Value) = False Then
                             vArrColumnValue(x) = Rec_Master.Fields("munit").Value

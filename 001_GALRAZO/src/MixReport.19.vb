@@ -368,6 +368,13 @@ Partial Public Class MixReport
                 s += 1
                 cnt(s) = msRelObj.Vchtype2ShortName(rsSub.Fields("vchtype").Value)
                 s += 1
+                ' One cell for each parameter column of the header, shown by name.
+                If rsCfg.Fields("numberofparameter").Value >= 1 And rsCfg.Fields("numberofparameter").Value <= 5 Then
+                    For ParaNo As Integer = 1 To rsCfg.Fields("numberofparameter").Value
+                        cnt(s) = msRelObj.MasterParameterCode2Name(rsSub.Fields("para" & ParaNo).Value & "")
+                        s += 1
+                    Next
+                End If
 
                 ' Every unit block writes five cells (unit name, Generated, Consumed, Adj.,
                 ' Pending), whether or not its quantity is NULL. This matches the five headings
@@ -816,7 +823,7 @@ Partial Public Class MixReport
                 op_Total_Sqty = 0
 
                 xl = "select dated,vchno,v4,v5,v6,t1,refcode,refno,itemcode ,para1,para2,para3,para4,para5,(select [" & Replace(CStr(ReportFilters.Item(4)), "]", "]]") & "] from master1 as m where m.code=v.itemcode) as iname,(select name from master1 as m where m.code=v.partycode) as pname" & ql6 & ","
-                xl = xl & " vchcode,(select seriescode from tran1 as t where t.vchcode=V2.vchcode) as series,vchtype  from("
+                xl = xl & " vchcode,(select seriescode from tran1 as t where t.vchcode=v.vchcode) as series,vchtype  from("
                 xl = xl & " select   V2.dated, V2.vchno,V2.para1,V2.para2,V2.para3,V2.para4,V2.para5,V2.v4,V2.t1, V2.v5,V2.v6,V2.refno,V2.refcode,V2.partycode,V2.itemcode,V2.vchcode,V2.vchtype" & ql5 & " from vchitemref as V2 "
                 xl = xl & " where "
                 ' Ties the adjustment rows to the current main row through its refcode. This costs
@@ -885,6 +892,13 @@ Partial Public Class MixReport
                     s += 1
                     cnt(s) = msRelObj.Vchtype2ShortName(rsSub1.Fields("vchtype").Value)
                     s += 1
+                    ' One cell for each parameter column of the header, shown by name.
+                    If rsCfg.Fields("numberofparameter").Value >= 1 And rsCfg.Fields("numberofparameter").Value <= 5 Then
+                        For ParaNo As Integer = 1 To rsCfg.Fields("numberofparameter").Value
+                            cnt(s) = msRelObj.MasterParameterCode2Name(rsSub1.Fields("para" & ParaNo).Value & "")
+                            s += 1
+                        Next
+                    End If
 
                     If ReportFilters.Item(5) = "All" Then
                         If Not IsDBNull(rsSub1.Fields("mqty").Value) Then

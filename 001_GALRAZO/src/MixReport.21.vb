@@ -744,7 +744,7 @@ Partial Public Class MixReport
                 ' Receipts are fetched per entry by refcode, so each entry is followed directly by
                 ' its own receipts. This runs one query for each entry row.
                 QryStr = "select dated,vchno,v4,v5,v6,t1,refcode,refno,itemcode ,para1,para2,para3,para4,para5,(select " & QuoteColumnName(CStr(ReportFilters.Item(4))) & " from master1 as m where m.code=v.itemcode) as iname,(select name from master1 as m where m.code=v.partycode) as pname" + aqty1 + ","
-                QryStr = QryStr + " vchcode,(select seriescode from tran1 as t where t.vchcode=V2.vchcode) as series,vchtype  from("
+                QryStr = QryStr + " vchcode,(select seriescode from tran1 as t where t.vchcode=v.vchcode) as series,vchtype  from("
                 QryStr = QryStr + " select   V2.dated, V2.vchno,V2.para1,V2.para2,V2.para3,V2.para4,V2.para5,V2.v4,V2.t1, V2.v5,V2.v6,V2.refno,V2.refcode,V2.partycode,V2.itemcode,V2.vchcode,V2.vchtype" + mqty1 + " from vchitemref as V2 "
                 QryStr = QryStr + " where "
 

@@ -660,7 +660,7 @@ Partial Public Class MixReport
                 ' One child query runs for each parent row, and select3 and select4 make it mirror
                 ' the parent query's columns.
                 TempQuery = "select dated,vchno,v4,v5,v6,t1,refcode,refno,itemcode ,(select [" & Replace(ReportFilters(4) & "", "]", "]]") & "] from master1 as m where m.code=v.itemcode) as iname,(select name from master1 as m where m.code=v.partycode) as pname" & select4
-                TempQuery = TempQuery & "," & " vchcode,(select seriescode from tran1 as t where t.vchcode=V2.vchcode) as series,vchtype  from("
+                TempQuery = TempQuery & "," & " vchcode,(select seriescode from tran1 as t where t.vchcode=v.vchcode) as series,vchtype  from("
 
 
                 TempQuery = TempQuery & " select   V2.dated, V2.vchno,V2.v4,V2.t1, V2.v5,V2.v6,V2.refno,V2.refcode,V2.partycode,V2.itemcode,V2.vchcode,V2.vchtype" & select3 & " from vchitemref as V2 "

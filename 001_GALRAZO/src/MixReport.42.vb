@@ -213,13 +213,9 @@ Partial Public Class MixReport
                 If IsDBNull(tmprscnt.Fields("Sstockqty1").Value) = False Then
                     tmpSubQty = tmpSubQty + tmprscnt.Fields("Sstockqty1").Value
                 End If
-                ' The two sums are added and the sign flipped to give book stock. For example,
-                ' Mstockqty -12 and Mstockqty1 2 give 10. Only the main quantity decides below
+                ' The two sums are added to give book stock. Only the main quantity decides below
                 ' whether the row is listed: zero main stock skips the variant even when alt or
                 ' sub is nonzero, and negative stock is listed.
-                tmpQty *= -1
-                tmpAltQty *= -1
-                tmpSubQty *= -1
                 '------------------------------------------------
                 If tmpQty <> 0 Then
 

@@ -178,13 +178,13 @@ Partial Public Class MixReport
 
             Rptstr = Rptstr & " from itemparameterdetails as tb2 left join itemparameterdetails as tb3 on tb2.itemcode=tb3.itemcode"
             Rptstr = Rptstr & " and tb2.mastercode1=tb3.mastercode1 and tb2.para1=tb3.para1 and tb2.para2=tb3.para2 and tb2.para3=tb3.para3 and tb2.para4=tb3.para4 and tb2.para5=tb3.para5 and tb2.bcn=tb3.bcn "
-            Rptstr = Rptstr & " where (tb2.vchtype <> 36 And tb3.itemcode Is null) "
             Rptstr = Rptstr & " and  tb3.vchtype=36 "
 
-            ' The date range from filters 0 and 1 applies only to the tb3 rows. All quantities and
-            ' prices use the stock date.
+            ' The date range from filters 0 and 1 applies only to the joined tb3 rows (a count in the
+            ' range drops the barcode). All quantities and prices use the stock date.
             Rptstr = Rptstr & " and tb3.vchdate>=" & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & ""
             Rptstr = Rptstr & " and tb3.vchdate <=" & DateToSql(CDate(ReportFilters.Item(1)), 0, False) & ""
+            Rptstr = Rptstr & " where (tb2.vchtype <> 36 And tb3.itemcode Is null) "
 
             Rptstr = Rptstr & " and tb2.itemcode in (select code from master1 where b5=0 and b6<>0 and b7=0 and b8=0 and mastertype=6)"
 
@@ -256,13 +256,6 @@ Partial Public Class MixReport
                 If IsDBNull(Rsrep.Fields("Sstockqty1").Value) = False Then
                     SubBookStockQty = SubBookStockQty + Rsrep.Fields("Sstockqty1").Value
                 End If
-
-                ' Movements are summed with the opposite sign to the stock shown, so the total is
-                ' negated. For example, Mstockqty -30 and Mstockqty1 +10 give -20, which is shown
-                ' as 20.
-                BookStockQty = BookStockQty * (-1)
-                AftBookStockQty = AftBookStockQty * (-1)
-                SubBookStockQty = SubBookStockQty * (-1)
 
                 ' Only main book stock decides whether a row is listed. A combination with zero
                 ' main stock but nonzero alt or sub stock is skipped, even when filter 7 shows

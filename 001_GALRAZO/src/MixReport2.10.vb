@@ -3,6 +3,8 @@ Imports ADODB
 Imports System.Data.SQLite
 Partial Public Class MixReport2
     Public Sub loadPurcChallanPartywisedet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const DateMiti As String = CompanyDateTypeAD
+        Dim bki As Integer
         ' ReportReload is passed ByRef and set to True whenever the list is built. So once a
         ' report has loaded, a call with RefreshReport checked only raises the abort flags and
         ' keeps the existing rows.

@@ -572,10 +572,10 @@ Partial Public Class MixReport2
 
                                 Else
                                     If rs.Fields("qty1").Value < 0 Then
-                                        itmArr(j) = GetDecimalString(rs.Fields("amt").Value * (rs.Fields("qty1").Value * -1), 2)
+                                        itmArr(j) = GetDecimalString(m_Mtotal * (rs.Fields("qty1").Value * -1), 2)
 
                                         If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
-                                        Throw_Total_Footer(j) = GetDecimalString(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("amt").Value * (rs.Fields("qty1").Value * -1)), 2)
+                                        Throw_Total_Footer(j) = GetDecimalString(CDbl(Throw_Total_Footer(j)) + CDbl(m_Mtotal * (rs.Fields("qty1").Value * -1)), 2)
                                     Else
                                         itmArr(j) = GetDecimalString(rs.Fields("amt").Value, 2)
 
@@ -838,10 +838,10 @@ Partial Public Class MixReport2
                             If ReportFilters.Item(8) = "Y" Then
                                 If ReportFilters.Item(7) = "All" Then
                                     If rs.Fields("mqty1").Value < 0 Then
-                                        itmArr(j) = GetDecimalString(rs.Fields("amt").Value * (rs.Fields("mqty1").Value * -1), 2)
+                                        itmArr(j) = GetDecimalString(m_Mtotal * (rs.Fields("mqty1").Value * -1), 2)
 
                                         If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
-                                        Throw_Total_Footer(j) = GetDecimalString(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("amt").Value * (rs.Fields("mqty1").Value * -1)), 2)
+                                        Throw_Total_Footer(j) = GetDecimalString(CDbl(Throw_Total_Footer(j)) + CDbl(m_Mtotal * (rs.Fields("mqty1").Value * -1)), 2)
 
                                         j = j + 1
                                     Else
@@ -854,10 +854,10 @@ Partial Public Class MixReport2
 
                                 Else
                                     If rs.Fields("qty1").Value < 0 Then
-                                        itmArr(j) = GetDecimalString(rs.Fields("amt").Value * (rs.Fields("qty1").Value * -1), 2)
+                                        itmArr(j) = GetDecimalString(m_Mtotal * (rs.Fields("qty1").Value * -1), 2)
 
                                         If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
-                                        Throw_Total_Footer(j) = GetDecimalString(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("amt").Value * (rs.Fields("qty1").Value * -1)), 2)
+                                        Throw_Total_Footer(j) = GetDecimalString(CDbl(Throw_Total_Footer(j)) + CDbl(m_Mtotal * (rs.Fields("qty1").Value * -1)), 2)
 
                                     Else
                                         itmArr(j) = GetDecimalString(rs.Fields("amt").Value, 2)

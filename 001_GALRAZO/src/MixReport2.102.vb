@@ -599,9 +599,9 @@ Partial Public Class MixReport2
                                     End If
                                 Else
                                     If vchData.Fields("qty1").value < 0 Then
-                                        tmpdata(fldindex) = RoundAmount(vchData.Fields("amt").value * (vchData.Fields("qty1").Value * -1), 2)
+                                        tmpdata(fldindex) = RoundAmount(Throw_Main_Amount * (vchData.Fields("qty1").Value * -1), 2)
                                         If Len(Trim(Throw_Total_Footer(fldindex))) = 0 Then Throw_Total_Footer(fldindex) = 0
-                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("amt").value * (vchData.Fields("qty1").Value * -1)), 2)
+                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(Throw_Main_Amount * (vchData.Fields("qty1").Value * -1)), 2)
                                     Else
                                         tmpdata(fldindex) = RoundAmount(vchData.Fields("amt").value, 2)
                                         If Len(Trim(Throw_Total_Footer(fldindex))) = 0 Then Throw_Total_Footer(fldindex) = 0
@@ -865,9 +865,9 @@ Partial Public Class MixReport2
                             If ReportFilters(8) = "Y" Then
                                 If ReportFilters(7) = "All" Then
                                     If vchData.Fields("mqty1").value < 0 Then
-                                        tmpdata(fldindex) = RoundAmount(vchData.Fields("amt").Value * (vchData.Fields("mqty1").Value * -1), 2)
+                                        tmpdata(fldindex) = RoundAmount(Throw_Main_Amount * (vchData.Fields("mqty1").Value * -1), 2)
                                         If Len(Trim(Throw_Total_Footer(fldindex))) = 0 Then Throw_Total_Footer(fldindex) = 0
-                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("amt").Value * (vchData.Fields("mqty1").Value * -1)), 2)
+                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(Throw_Main_Amount * (vchData.Fields("mqty1").Value * -1)), 2)
                                         fldindex = fldindex + 1
                                     Else
                                         tmpdata(fldindex) = RoundAmount(vchData.Fields("amt").value, 2)
@@ -877,9 +877,9 @@ Partial Public Class MixReport2
                                     End If
                                 Else
                                     If vchData.Fields("qty1").value < 0 Then
-                                        tmpdata(fldindex) = RoundAmount(vchData.Fields("amt").value * (vchData.Fields("qty1").Value * -1), 2)
+                                        tmpdata(fldindex) = RoundAmount(Throw_Main_Amount * (vchData.Fields("qty1").Value * -1), 2)
                                         If Len(Trim(Throw_Total_Footer(fldindex))) = 0 Then Throw_Total_Footer(fldindex) = 0
-                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(vchData.Fields("amt").value * (vchData.Fields("qty1").Value * -1)), 2)
+                                        Throw_Total_Footer(fldindex) = RoundAmount(CDbl(Throw_Total_Footer(fldindex)) + CDbl(Throw_Main_Amount * (vchData.Fields("qty1").Value * -1)), 2)
                                     Else
                                         tmpdata(fldindex) = RoundAmount(vchData.Fields("amt").value, 2)
                                         If Len(Trim(Throw_Total_Footer(fldindex))) = 0 Then Throw_Total_Footer(fldindex) = 0

@@ -49,8 +49,8 @@ Partial Public Class MixReport2
             Dim tmprefcode As Long = -1
             Dim tmpseriescode As Long = -1
 
-            Lbl_Header2.Text = "Party Name : " & ReportFilters(0)
-            Lbl_Header4.Text = "Item Name : " & ReportFilters(1)
+            Lbl_Header2.Text = "Party Name : " & ReportFilters(1)
+            Lbl_Header4.Text = "Item Name : " & ReportFilters(0)
 
             ' Follows the company date setting, and falls back to dd-MM-yyyy otherwise.
             If AppState.Comp_CompanyDateType = Comp_Company_Date_Type_Date Then

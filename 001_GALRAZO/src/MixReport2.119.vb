@@ -84,20 +84,20 @@ Partial Public Class MixReport2
             ' ONE matches a single party code and GROUP matches the parties whose parent group is
             ' the chosen one. SELECTED uses the prepared code list, and ALL adds no condition.
             If ReportFilters(0) = "ONE" Then
-                Qstring = Qstring & " and partycode = " & MasterSrv.MasterName2Code(ReportFilters(2), 2, 0)
+                Qstring = Qstring & " and vr.partycode = " & MasterSrv.MasterName2Code(ReportFilters(2), 2, 0)
             ElseIf ReportFilters(0) = "GROUP" Then
-                Qstring = Qstring & " and partycode in ( select code from master1 where parentgrp = " & MasterSrv.MasterName2Code(ReportFilters(1), 1, 0) & ")"
+                Qstring = Qstring & " and vr.partycode in ( select code from master1 where parentgrp = " & MasterSrv.MasterName2Code(ReportFilters(1), 1, 0) & ")"
             ElseIf ReportFilters(0) = "SELECTED" Then
-                Qstring = Qstring & " and partycode in (" & CurrentReport.TempSelectedAccount & ")"
+                Qstring = Qstring & " and vr.partycode in (" & CurrentReport.TempSelectedAccount & ")"
             End If
             ' The item filter follows the same modes as the party filter, using filter slots 3, 4
             ' and 5.
             If ReportFilters(3) = "ONE" Then
-                Qstring = Qstring & " and itemcode = " & MasterSrv.MasterName2Code(ReportFilters(5), 6, 0)
+                Qstring = Qstring & " and vr.itemcode = " & MasterSrv.MasterName2Code(ReportFilters(5), 6, 0)
             ElseIf ReportFilters(3) = "GROUP" Then
-                Qstring = Qstring & " and itemcode in ( select code from master1 where parentgrp = " & MasterSrv.MasterName2Code(ReportFilters(4), 5, 0) & ")"
+                Qstring = Qstring & " and vr.itemcode in ( select code from master1 where parentgrp = " & MasterSrv.MasterName2Code(ReportFilters(4), 5, 0) & ")"
             ElseIf ReportFilters(3) = "SELECTED" Then
-                Qstring = Qstring & " and itemcode in (" & CurrentReport.TempSelectedItem & ")"
+                Qstring = Qstring & " and vr.itemcode in (" & CurrentReport.TempSelectedItem & ")"
             End If
             Qstring = Qstring & " order by vr.RefCode,vr.method "
             MyRecordSet = QueryRunner.RunSqlQueryReturn(Qstring, 1)

@@ -75,21 +75,21 @@ Partial Public Class MixReport2
             SqlStr = SqlStr & "WHERE vr.AdjRecType = 65 and vr.Dated between  " & FromDateFilter(CDate(ReportFilters(6)), 0, False) & " and " & FromDateFilter(CDate(ReportFilters(7)), 0, False)
             '-----------Account-----------
             If ReportFilters(0) = "ONE" Then
-                SqlStr = SqlStr & " and partycode = " & vs.MasterName2Code(CStr(ReportFilters(2)), 2, 0)
+                SqlStr = SqlStr & " and vr.partycode = " & vs.MasterName2Code(CStr(ReportFilters(2)), 2, 0)
             ElseIf ReportFilters(0) = "GROUP" Then
-                SqlStr = SqlStr & " and partycode in ( select code from master1 where parentgrp = " & vs.MasterName2Code(CStr(ReportFilters(1)), 1, 0) & ")"
+                SqlStr = SqlStr & " and vr.partycode in ( select code from master1 where parentgrp = " & vs.MasterName2Code(CStr(ReportFilters(1)), 1, 0) & ")"
             ElseIf ReportFilters(0) = "SELECTED" Then
                 ' The selection string is placed as it is inside IN (...), so it must be a
                 ' comma-separated list of codes.
-                SqlStr = SqlStr & " and partycode in (" & bkj.TempSelectedAccount & ")"
+                SqlStr = SqlStr & " and vr.partycode in (" & bkj.TempSelectedAccount & ")"
             End If
             '-----------Item-----------
             If ReportFilters(3) = "ONE" Then
-                SqlStr = SqlStr & " and itemcode = " & vs.MasterName2Code(CStr(ReportFilters(5)), 6, 0)
+                SqlStr = SqlStr & " and vr.itemcode = " & vs.MasterName2Code(CStr(ReportFilters(5)), 6, 0)
             ElseIf ReportFilters(3) = "GROUP" Then
-                SqlStr = SqlStr & " and itemcode in ( select code from master1 where parentgrp = " & vs.MasterName2Code(CStr(ReportFilters(4)), 5, 0) & ")"
+                SqlStr = SqlStr & " and vr.itemcode in ( select code from master1 where parentgrp = " & vs.MasterName2Code(CStr(ReportFilters(4)), 5, 0) & ")"
             ElseIf ReportFilters(3) = "SELECTED" Then
-                SqlStr = SqlStr & " and itemcode in (" & bkj.TempSelectedItem & ")"
+                SqlStr = SqlStr & " and vr.itemcode in (" & bkj.TempSelectedItem & ")"
             End If
 
             ' Sorting by RefCode and then method puts a reference's Method 1 row ahead of its

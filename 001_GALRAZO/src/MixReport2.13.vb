@@ -4,6 +4,8 @@ Imports System.Math
 Partial Public Class MixReport2
     'Pending Purchase Challan Details Statement with Parameters
     Sub loadPurcChallanParadet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim objMasterServices As GALRAZO.MasterService = MasterData
+        Dim tmpEnteredRecordCount As Integer
         Dim I As Object
         Dim T As Integer
         Dim List1 As ListViewItem
@@ -585,4 +587,8 @@ Partial Public Class MixReport2
 End_Cmd:
         tmpentercnt = True : reportAbort = True : PrgressBar.Visible = False : Application.DoEvents() : Exit Sub
     End Sub
+    ' The date filters reach the report as Gregorian dates, so the range needs no conversion.
+    Private Function ADBSDateConversion(ByVal value As Date) As Date
+        Return value
+    End Function
 End Class

@@ -2,6 +2,8 @@ Imports ADODB
 
 Partial Public Class MixReport2
     Sub loadPurcOrderItemWiseDet(ByRef LableHading As Windows.Forms.Label, ByRef PrgressBar As Windows.Forms.ProgressBar, ByRef MastList As Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Windows.Forms.Label, ByRef Lbl_Header3 As Windows.Forms.Label, ByRef Lbl_Header4 As Windows.Forms.Label, ByRef Lbl_Header5 As Windows.Forms.Label, ByRef Lbl_Footer1 As Windows.Forms.Label, ByRef Lbl_Footer2 As Windows.Forms.Label, ByRef Lbl_Footer3 As Windows.Forms.Label, ByRef Lbl_Footer4 As Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim MasterConf As GALRAZO.MasterConfig = MasterSettings
+        Dim AccMaster As GALRAZO.MasterService = MasterData
         ' When the refresh box is ticked and a load has already run (ReportReload True), the
         ' list is not rebuilt. Only the closing steps after the End If run. Otherwise
         ' ReportReload is set True, so the next call with the box ticked skips the rebuild.
@@ -99,7 +101,7 @@ Partial Public Class MixReport2
             Lbl_Header4.Text = "Item Name : " & ReportFilters.Item(2)
             ' Only the label changes here. The query always filters on both the MC and the bin
             ' code from Item(10) and Item(11).
-            If CompInfo.EnableBin = True Then
+            If InventorySettings.EnableBin = True Then
                 Lbl_Header5.Text = "Bin Name : " & ReportFilters.Item(11)
             Else
                 Lbl_Header5.Text = "MC Name : " & ReportFilters.Item(10)

@@ -11,6 +11,8 @@ Partial Public Class MixReport2
     ''' running totals.
     ''' </summary>
     Public Sub loadOpenPurcOrderdet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const CompanyDateType_English As String = CompanyDateTypeAD
+        Dim tmpcnt As Integer
         ' When both are True, the list is not rebuilt and only the finishing steps at ReportEnd
         ' run. Otherwise ReportReload is set to True, so a later call with RefreshReport checked
         ' takes this skip path.

@@ -24,6 +24,8 @@ Partial Public Class MixReport2
                                 ByRef SelectedMaster() As String, _
                                 ByRef RefreshReport As Windows.Forms.CheckBox, _
                                 ByRef ReportReload As Boolean)
+        Dim tmpentercnt As Integer
+        Const GR_BS As String = CompanyDateTypeAD
         ' A call with Refresh checked, made after a load has already set ReportReload, does not
         ' rebuild the list. It raises reportAbort so the row loop below stops at its next check.
         If RefreshReport.Checked = True And ReportReload = True Then
@@ -122,7 +124,7 @@ Partial Public Class MixReport2
             opbalstr = opbalstr & "  and dated>=" & FormatDateTime(CDate(ReportFilters(2)), 0, False) & "  and dated<=" & FormatDateTime(CDate(ReportFilters.Item(3)), 0, False) & ""
             ' Ordering by item name first keeps the lines of one item together in the list.
             opbalstr = opbalstr & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,bincode,mccode,partycode) as v order by Iname,refcode,dated"
-            rsopbal1 = MyCompany.MyDB.RunSqlQueryReturn(opbalstr, 1)
+            rsopbal1 = QueryExecutor.RunSqlQueryReturn(opbalstr, 1)
             tmpentercnt = 1
             lessadd2 = -1
 
@@ -177,7 +179,7 @@ Partial Public Class MixReport2
                 opbalrs_itemcode = opbalrs_itemcode & "  and dated>=" & FormatDateTime(CDate(ReportFilters(2)), 0, False) & "  and dated<=" & FormatDateTime(CDate(ReportFilters.Item(3)), 0, False) & ""
                 opbalrs_itemcode = opbalrs_itemcode & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode order by dated,vchno,refcode"
                 Dim rsopbal1_item As New ADODB.Recordset
-                rsopbal1_item = MyCompany.MyDB.RunSqlQueryReturn(opbalrs_itemcode, 1)
+                rsopbal1_item = QueryExecutor.RunSqlQueryReturn(opbalrs_itemcode, 1)
                 While rsopbal1_item.EOF = False
 
                     ' Cells are cleared on every row so values from the previous row cannot carry
@@ -213,13 +215,13 @@ Partial Public Class MixReport2
                             arr(i) = Format(rsopbal1_item.Fields("dated").Value, "dd-MM-yyyy")
                         End If
                         i = i + 1
-                        arr(i) = MyCompany.Master1.MasterCode2Name(rsopbal1_item.Fields("partycode").Value)
+                        arr(i) = MasterData.MasterCode2Name(rsopbal1_item.Fields("partycode").Value)
                         i = i + 1
-                        arr(i) = MyCompany.Master1.MasterCode2Name(rsopbal1_item.Fields("itemcode").Value)
+                        arr(i) = MasterData.MasterCode2Name(rsopbal1_item.Fields("itemcode").Value)
                         i = i + 1
                         ' Shown as the trimmed voucher number, a slash, then the short name of its
                         ' voucher type.
-                        arr(i) = Trim(rsopbal1_item.Fields("vchno").Value) & "/" & MyCompany.Master1.Vchtype2ShortName(rsopbal1_item.Fields("vchtype").Value)
+                        arr(i) = Trim(rsopbal1_item.Fields("vchno").Value) & "/" & MasterData.Vchtype2ShortName(rsopbal1_item.Fields("vchtype").Value)
                         i = i + 1
                         ' The quantity is negated for both display and total, so a stored -5 is
                         ' shown and added as 5.

@@ -6,6 +6,8 @@ Partial Public Class MixReport2
     ''' ref code, 9 MC, 10 bin. Footer totals are added into the caller's Throw_Total_Footer.
     ''' </summary>
     Sub loadPendingPurchaseRequisitionDet(ByRef LableHading As Windows.Forms.Label, ByRef PrgressBar As Windows.Forms.ProgressBar, ByRef MastList As Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const BSDate As String = CompanyDateTypeAD
+        Dim abc As Integer
         Dim Throw_Fields() As String
         Dim LVitem As ListViewItem
         Dim FC As Integer
@@ -136,10 +138,10 @@ Partial Public Class MixReport2
             If ReportFilters.Item(4) = "Due" Then
                 ' Only vchtype 32 rows count as ordered entries.
                 TSql = TSql & "  from vchitemref where  method=1 and rectype = vchitemref.refcode " & " and vchtype in(32) "
-                TSql = TSql & "  and duedate>=" & ConvDate(CDate(ReportFilters.Item(2))) & "  and duedate<=" & ConvDate(CDate(ReportFilters.Item(3))) & ""
+                TSql = TSql & "  and duedate>=" & FormatDateLiteral(CDate(ReportFilters.Item(2))) & "  and duedate<=" & FormatDateLiteral(CDate(ReportFilters.Item(3))) & ""
             Else
                 TSql = TSql & "  from vchitemref where  method=1 and rectype = vchitemref.refcode " & " and vchtype in(32)  "
-                TSql = TSql & "  and dated>=" & ConvDate(CDate(ReportFilters.Item(2))) & "  and dated<=" & ConvDate(CDate(ReportFilters.Item(3))) & ""
+                TSql = TSql & "  and dated>=" & FormatDateLiteral(CDate(ReportFilters.Item(2))) & "  and dated<=" & FormatDateLiteral(CDate(ReportFilters.Item(3))) & ""
             End If
             ' Item, MC and bin names are turned into codes and compared unquoted. The same three
             ' lookups are repeated in every subquery, so both halves filter on one item, MC and
@@ -197,10 +199,10 @@ Partial Public Class MixReport2
                 ' Adjustment rows are not limited to vchtype 32. Their subqueries exclude only
                 ' vchtype 0.
                 TSql = TSql & "  from vchitemref where method=2 and rectype = vchitemref.refcode "
-                TSql = TSql & "  and duedate>=" & ConvDate(CDate(ReportFilters.Item(2))) & "  and duedate<=" & ConvDate(CDate(ReportFilters.Item(3))) & ""
+                TSql = TSql & "  and duedate>=" & FormatDateLiteral(CDate(ReportFilters.Item(2))) & "  and duedate<=" & FormatDateLiteral(CDate(ReportFilters.Item(3))) & ""
             Else
                 TSql = TSql & "  from vchitemref where method=2 and  rectype = vchitemref.refcode  "
-                TSql = TSql & "  and dated>=" & ConvDate(CDate(ReportFilters.Item(2))) & "  and dated<=" & ConvDate(CDate(ReportFilters.Item(3))) & ""
+                TSql = TSql & "  and dated>=" & FormatDateLiteral(CDate(ReportFilters.Item(2))) & "  and dated<=" & FormatDateLiteral(CDate(ReportFilters.Item(3))) & ""
             End If
             TSql = TSql & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6) & " and mccode = " & MasterSvc.MasterName2Code(ReportFilters.Item(9), 11) & " and bincode=" & MasterSvc.MasterName2Code(ReportFilters.Item(10), 130) & " "
             TSql = TSql & " and refno = '" & Replace(CStr(ReportFilters.Item(0)), "'", "''") & "' and refcode = " & RefCodeSql & "  and rectype = vchitemref.refcode"

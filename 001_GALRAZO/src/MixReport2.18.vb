@@ -11,6 +11,11 @@ Partial Public Class MixReport2
     ''' path ends at ReportDone.
     ''' </summary>
     Public Sub loadJobworkout(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim RS_InvParameterDet As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = InventorySettings
+        Dim I_ExecuteQuery As GALRAZO.ExecuteQuery = QueryExecutor
+        Dim I_MasterConfig As GALRAZO.MasterConfig = MasterSettings
+        Dim I_MasterService As GALRAZO.MasterService = MasterData
+        Dim i As Integer
 
         Dim strSQLQuery As String
         Dim j As Object

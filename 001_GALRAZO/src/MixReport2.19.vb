@@ -13,6 +13,10 @@ Partial Public Class MixReport2
                   ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, _
                   ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, _
                   ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpentercnt As Integer
+        Dim Invoice As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = InventorySettings
+        Dim masConfig As GALRAZO.MasterConfig = MasterSettings
+        Dim objMastService As GALRAZO.MasterService = MasterData
 
         ' ReportReload is passed by reference and set True when a load starts, and nothing here
         ' clears it. So with RefreshReport checked, a later call cancels instead of loading.
@@ -104,7 +108,7 @@ Partial Public Class MixReport2
                 strqry &= (" and seriescode = " & objMastService.MasterSeriesName2Code(ReportFilters(3), 11) & " ")
             End If
             ' Both ends of the date range are inclusive.
-            strqry &= (" and dated >= " & MainModule.ConvDateValue(CDate(ReportFilters(4))) & "  and dated <= " & MainModule.ConvDateValue(CDate(ReportFilters(5))) & "  ")
+            strqry &= (" and dated >= " & MainModule.ConvDateValue(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & MainModule.ConvDateValue(CDate(ReportFilters(5)), 0, False) & "  ")
 
             ' The correlated subqueries refer to mastercode1, vchcode and v4, so those have to
             ' stay in the group by even though v4 is not selected. Rows equal in every grouped
@@ -455,7 +459,7 @@ Partial Public Class MixReport2
                     Else
                         strqry &= (" and seriescode = " & objMastService.MasterSeriesName2Code(ReportFilters(3), 11) & " ")
                     End If
-                    strqry &= (" and dated >= " & MainModule.ConvDateValue(CDate(ReportFilters(4))) & "  and dated <= " & MainModule.ConvDateValue(CDate(ReportFilters(5))) & "  ")
+                    strqry &= (" and dated >= " & MainModule.ConvDateValue(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & MainModule.ConvDateValue(CDate(ReportFilters(5)), 0, False) & "  ")
                     ' itemcode, vchcode and mastercode2 stay grouped because the name, series and
                     ' party subqueries use them. Rows equal in every grouped column are merged
                     ' into one.

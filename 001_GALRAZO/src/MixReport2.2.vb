@@ -9,6 +9,7 @@ Partial Public Class MixReport2
     ''' that must convert with CLng.
     ''' </summary>
     Sub loadPurcChallandet(ByRef LableHading As Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Const ACCDate As String = CompanyDateTypeAD
         Dim lvwColHdrText() As String, lvitm As ListViewItem, i As Integer
         Dim C As Object
         ' A repeat call with Refresh ticked after a load does not rebuild the list. It only ends

@@ -9,6 +9,10 @@ Partial Public Class MixReport2
     ''' refcode, 9 unit mode.
     ''' </summary>
     Public Sub loadPendingMaterialReceiptNoteRepdet(ByRef LableHading As Windows.Forms.Label, ByRef PrgressBar As Windows.Forms.ProgressBar, ByRef MastList As Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Windows.Forms.Label, ByRef Lbl_Header3 As Windows.Forms.Label, ByRef Lbl_Header4 As Windows.Forms.Label, ByRef Lbl_Header5 As Windows.Forms.Label, ByRef Lbl_Footer1 As Windows.Forms.Label, ByRef Lbl_Footer2 As Windows.Forms.Label, ByRef Lbl_Footer3 As Windows.Forms.Label, ByRef Lbl_Footer4 As Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim UnitConfig As GALRAZO.ConfigurationInfo.udtInventoryConfiguration = InventorySettings
+        Dim aconn As GALRAZO.ExecuteQuery = QueryExecutor
+        Const CompanyDateENG As String = CompanyDateTypeAD
+        Dim tmpi As Integer
 
         ' With the refresh box ticked and a load already recorded, no query runs. The abort flags
         ' are raised, the bar is hidden and control jumps straight to the final view settings.
@@ -510,24 +514,24 @@ Partial Public Class MixReport2
                             ' For an adjusted (negative) quantity the price is the issue amount
                             ' divided by the issued quantity mopqty. For example, amt 1000 and
                             ' mopqty 50 give 20.00.
-                            tmpData(fld) = NumFormat(rs.Fields("amt").value / rs.Fields("mopqty").value, 2)
+                            tmpData(fld) = NumFormat(rs.Fields("mamt").value / rs.Fields("mopqty").value, 2)
                             fld = fld + 1
                             ' The adjusted amount is that price times the absolute adjusted
                             ' quantity. With price 20 and mqty1 = -10 this gives 200.00, and the
                             ' same figure goes into the footer total for this column.
-                            tmpData(fld) = NumFormat(rs.Fields("amt").value / rs.Fields("mopqty").value * (rs.Fields("mqty1").value * -1), 2)
+                            tmpData(fld) = NumFormat(rs.Fields("mamt").value / rs.Fields("mopqty").value * (rs.Fields("mqty1").value * -1), 2)
                             If Len(Trim(Throw_Total_Footer(fld))) = 0 Then Throw_Total_Footer(fld) = 0
-                            Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(rs.Fields("amt").value / rs.Fields("mopqty").value * (rs.Fields("mqty1").value * -1)), 2)
+                            Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(rs.Fields("mamt").value / rs.Fields("mopqty").value * (rs.Fields("mqty1").value * -1)), 2)
                             fld = fld + 1
                         Else
                             ' For an issued (positive) quantity the price is the amount divided by
                             ' the quantity, and the amount itself is shown. For example, amt 1500
                             ' and qty 30 give a price of 50.00 and an amount of 1500.00.
-                            tmpData(fld) = NumFormat(rs.Fields("amt").value / rs.Fields("mqty1").value, 2)
+                            tmpData(fld) = NumFormat(rs.Fields("mamt").value / rs.Fields("mqty1").value, 2)
                             fld = fld + 1
-                            tmpData(fld) = NumFormat(rs.Fields("amt").value, 2)
+                            tmpData(fld) = NumFormat(rs.Fields("mamt").value, 2)
                             If Len(Trim(Throw_Total_Footer(fld))) = 0 Then Throw_Total_Footer(fld) = 0
-                            Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(rs.Fields("amt").value), 2)
+                            Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(rs.Fields("mamt").value), 2)
                             fld = fld + 1
                         End If
                     End If
@@ -559,18 +563,18 @@ Partial Public Class MixReport2
 
                     If ReportFilters.Item(7) = "Y" Then
                         If rs.Fields("aqty1").value < 0 Then
-                            tmpData(fld) = NumFormat(rs.Fields("amt").value / rs.Fields("aopqty").value, 2)
+                            tmpData(fld) = NumFormat(rs.Fields("aamt").value / rs.Fields("aopqty").value, 2)
                             fld = fld + 1
-                            tmpData(fld) = NumFormat(rs.Fields("amt").value / rs.Fields("aopqty").value * (rs.Fields("aqty1").value * -1), 2)
+                            tmpData(fld) = NumFormat(rs.Fields("aamt").value / rs.Fields("aopqty").value * (rs.Fields("aqty1").value * -1), 2)
                             If Len(Trim(Throw_Total_Footer(fld))) = 0 Then Throw_Total_Footer(fld) = 0
-                            Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(rs.Fields("amt").value / rs.Fields("aopqty").value * (rs.Fields("aqty1").value * -1)), 2)
+                            Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(rs.Fields("aamt").value / rs.Fields("aopqty").value * (rs.Fields("aqty1").value * -1)), 2)
                             fld = fld + 1
                         Else
-                            tmpData(fld) = NumFormat(rs.Fields("amt").value / rs.Fields("aqty1").value, 2)
+                            tmpData(fld) = NumFormat(rs.Fields("aamt").value / rs.Fields("aqty1").value, 2)
                             fld = fld + 1
-                            tmpData(fld) = NumFormat(rs.Fields("amt").value, 2)
+                            tmpData(fld) = NumFormat(rs.Fields("aamt").value, 2)
                             If Len(Trim(Throw_Total_Footer(fld))) = 0 Then Throw_Total_Footer(fld) = 0
-                            Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(rs.Fields("amt").value), 2)
+                            Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(rs.Fields("aamt").value), 2)
                             fld = fld + 1
                         End If
                     End If
@@ -601,18 +605,18 @@ Partial Public Class MixReport2
 
                     If ReportFilters.Item(7) = "Y" Then
                         If rs.Fields("sqty1").value < 0 Then
-                            tmpData(fld) = NumFormat(rs.Fields("amt").value / rs.Fields("sopqty").value, 2)
+                            tmpData(fld) = NumFormat(rs.Fields("samt").value / rs.Fields("sopqty").value, 2)
                             fld = fld + 1
-                            tmpData(fld) = NumFormat(rs.Fields("amt").value / rs.Fields("sopqty").value * (rs.Fields("sqty1").value * -1), 2)
+                            tmpData(fld) = NumFormat(rs.Fields("samt").value / rs.Fields("sopqty").value * (rs.Fields("sqty1").value * -1), 2)
                             If Len(Trim(Throw_Total_Footer(fld))) = 0 Then Throw_Total_Footer(fld) = 0
-                            Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(rs.Fields("amt").value / rs.Fields("sopqty").value * (rs.Fields("sqty1").value * -1)), 2)
+                            Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(rs.Fields("samt").value / rs.Fields("sopqty").value * (rs.Fields("sqty1").value * -1)), 2)
                             fld = fld + 1
                         Else
-                            tmpData(fld) = NumFormat(rs.Fields("amt").value / rs.Fields("sqty1").value, 2)
+                            tmpData(fld) = NumFormat(rs.Fields("samt").value / rs.Fields("sqty1").value, 2)
                             fld = fld + 1
-                            tmpData(fld) = NumFormat(rs.Fields("amt").value, 2)
+                            tmpData(fld) = NumFormat(rs.Fields("samt").value, 2)
                             If Len(Trim(Throw_Total_Footer(fld))) = 0 Then Throw_Total_Footer(fld) = 0
-                            Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(rs.Fields("amt").value), 2)
+                            Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(rs.Fields("samt").value), 2)
                             fld = fld + 1
                         End If
                     End If
@@ -650,18 +654,18 @@ Partial Public Class MixReport2
 
                         If ReportFilters.Item(7) = "Y" Then
                             If rs.Fields("mqty1").value < 0 Then
-                                tmpData(fld) = NumFormat(rs.Fields("amt").value / rs.Fields("mopqty").value, 2)
+                                tmpData(fld) = NumFormat(rs.Fields("mamt").value / rs.Fields("mopqty").value, 2)
                                 fld = fld + 1
-                                tmpData(fld) = NumFormat(rs.Fields("amt").value / rs.Fields("mopqty").value * (rs.Fields("mqty1").value * -1), 2)
+                                tmpData(fld) = NumFormat(rs.Fields("mamt").value / rs.Fields("mopqty").value * (rs.Fields("mqty1").value * -1), 2)
                                 If Len(Trim(Throw_Total_Footer(fld))) = 0 Then Throw_Total_Footer(fld) = 0
-                                Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(rs.Fields("amt").value / rs.Fields("mopqty").value * (rs.Fields("mqty1").value * -1)), 2)
+                                Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(rs.Fields("mamt").value / rs.Fields("mopqty").value * (rs.Fields("mqty1").value * -1)), 2)
                                 fld = fld + 1
                             Else
-                                tmpData(fld) = NumFormat(rs.Fields("amt").value / rs.Fields("mqty1").value, 2)
+                                tmpData(fld) = NumFormat(rs.Fields("mamt").value / rs.Fields("mqty1").value, 2)
                                 fld = fld + 1
-                                tmpData(fld) = NumFormat(rs.Fields("amt").value, 2)
+                                tmpData(fld) = NumFormat(rs.Fields("mamt").value, 2)
                                 If Len(Trim(Throw_Total_Footer(fld))) = 0 Then Throw_Total_Footer(fld) = 0
-                                Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(rs.Fields("amt").value), 2)
+                                Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(rs.Fields("mamt").value), 2)
                                 fld = fld + 1
                             End If
                         End If
@@ -689,18 +693,18 @@ Partial Public Class MixReport2
                         End If
                         If ReportFilters.Item(7) = "Y" Then
                             If rs.Fields("aqty1").value < 0 Then
-                                tmpData(fld) = NumFormat(rs.Fields("amt").value / rs.Fields("aopqty").value, 2)
+                                tmpData(fld) = NumFormat(rs.Fields("aamt").value / rs.Fields("aopqty").value, 2)
                                 fld = fld + 1
-                                tmpData(fld) = NumFormat(rs.Fields("amt").value / rs.Fields("aopqty").value * (rs.Fields("aqty1").value * -1), 2)
+                                tmpData(fld) = NumFormat(rs.Fields("aamt").value / rs.Fields("aopqty").value * (rs.Fields("aqty1").value * -1), 2)
                                 If Len(Trim(Throw_Total_Footer(fld))) = 0 Then Throw_Total_Footer(fld) = 0
-                                Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(rs.Fields("amt").value / rs.Fields("aopqty").value * (rs.Fields("aqty1").value * -1)), 2)
+                                Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(rs.Fields("aamt").value / rs.Fields("aopqty").value * (rs.Fields("aqty1").value * -1)), 2)
                                 fld = fld + 1
                             Else
-                                tmpData(fld) = NumFormat(rs.Fields("amt").value / rs.Fields("aqty1").value, 2)
+                                tmpData(fld) = NumFormat(rs.Fields("aamt").value / rs.Fields("aqty1").value, 2)
                                 fld = fld + 1
-                                tmpData(fld) = NumFormat(rs.Fields("amt").value, 2)
+                                tmpData(fld) = NumFormat(rs.Fields("aamt").value, 2)
                                 If Len(Trim(Throw_Total_Footer(fld))) = 0 Then Throw_Total_Footer(fld) = 0
-                                Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(rs.Fields("amt").value), 2)
+                                Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(rs.Fields("aamt").value), 2)
                                 fld = fld + 1
                             End If
                         End If
@@ -734,18 +738,18 @@ Partial Public Class MixReport2
                         End If
                         If ReportFilters.Item(7) = "Y" Then
                             If rs.Fields("mqty1").value < 0 Then
-                                tmpData(fld) = NumFormat(rs.Fields("amt").value / rs.Fields("mopqty").value, 2)
+                                tmpData(fld) = NumFormat(rs.Fields("mamt").value / rs.Fields("mopqty").value, 2)
                                 fld = fld + 1
-                                tmpData(fld) = NumFormat(rs.Fields("amt").value / rs.Fields("mopqty").value * (rs.Fields("mqty1").value * -1), 2)
+                                tmpData(fld) = NumFormat(rs.Fields("mamt").value / rs.Fields("mopqty").value * (rs.Fields("mqty1").value * -1), 2)
                                 If Len(Trim(Throw_Total_Footer(fld))) = 0 Then Throw_Total_Footer(fld) = 0
-                                Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(rs.Fields("amt").value / rs.Fields("mopqty").value * (rs.Fields("mqty1").value * -1)), 2)
+                                Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(rs.Fields("mamt").value / rs.Fields("mopqty").value * (rs.Fields("mqty1").value * -1)), 2)
                                 fld = fld + 1
                             Else
-                                tmpData(fld) = NumFormat(rs.Fields("amt").value / rs.Fields("mqty1").value, 2)
+                                tmpData(fld) = NumFormat(rs.Fields("mamt").value / rs.Fields("mqty1").value, 2)
                                 fld = fld + 1
-                                tmpData(fld) = NumFormat(rs.Fields("amt").value, 2)
+                                tmpData(fld) = NumFormat(rs.Fields("mamt").value, 2)
                                 If Len(Trim(Throw_Total_Footer(fld))) = 0 Then Throw_Total_Footer(fld) = 0
-                                Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(rs.Fields("amt").value), 2)
+                                Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(rs.Fields("mamt").value), 2)
                                 fld = fld + 1
                             End If
                         End If
@@ -774,18 +778,18 @@ Partial Public Class MixReport2
 
                         If ReportFilters.Item(7) = "Y" Then
                             If rs.Fields("sqty1").value < 0 Then
-                                tmpData(fld) = NumFormat(rs.Fields("amt").value / rs.Fields("sopqty").value, 2)
+                                tmpData(fld) = NumFormat(rs.Fields("samt").value / rs.Fields("sopqty").value, 2)
                                 fld = fld + 1
-                                tmpData(fld) = NumFormat(rs.Fields("amt").value / rs.Fields("sopqty").value * (rs.Fields("sqty1").value * -1), 2)
+                                tmpData(fld) = NumFormat(rs.Fields("samt").value / rs.Fields("sopqty").value * (rs.Fields("sqty1").value * -1), 2)
                                 If Len(Trim(Throw_Total_Footer(fld))) = 0 Then Throw_Total_Footer(fld) = 0
-                                Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(rs.Fields("amt").value / rs.Fields("sopqty").value * (rs.Fields("sqty1").value * -1)), 2)
+                                Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(rs.Fields("samt").value / rs.Fields("sopqty").value * (rs.Fields("sqty1").value * -1)), 2)
                                 fld = fld + 1
                             Else
-                                tmpData(fld) = NumFormat(rs.Fields("amt").value / rs.Fields("sqty1").value, 2)
+                                tmpData(fld) = NumFormat(rs.Fields("samt").value / rs.Fields("sqty1").value, 2)
                                 fld = fld + 1
-                                tmpData(fld) = NumFormat(rs.Fields("amt").value, 2)
+                                tmpData(fld) = NumFormat(rs.Fields("samt").value, 2)
                                 If Len(Trim(Throw_Total_Footer(fld))) = 0 Then Throw_Total_Footer(fld) = 0
-                                Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(rs.Fields("amt").value), 2)
+                                Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(rs.Fields("samt").value), 2)
                                 fld = fld + 1
                             End If
                         End If
@@ -818,13 +822,13 @@ Partial Public Class MixReport2
 
                     If ReportFilters.Item(7) = "Y" Then
                         If rs.Fields("qty1").value < 0 Then
-                            tmpData(fld) = NumFormat(rs.Fields("amt").value / rs.Fields("qty1").value * -1, 2)
+                            tmpData(fld) = NumFormat(rs.Fields("amt").value / rs.Fields("opqty").value, 2)
                             fld = fld + 1
                             tmpData(fld) = ""
                             fld = fld + 1
-                            tmpData(fld) = NumFormat(rs.Fields("amt").value, 2)
+                            tmpData(fld) = NumFormat(rs.Fields("amt").value / rs.Fields("opqty").value * (rs.Fields("qty1").value * -1), 2)
                             If Len(Trim(Throw_Total_Footer(fld))) = 0 Then Throw_Total_Footer(fld) = 0
-                            Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(NumFormat(rs.Fields("amt").value, 2)), 2)
+                            Throw_Total_Footer(fld) = NumFormat(Throw_Total_Footer(fld) + CDbl(NumFormat(rs.Fields("amt").value / rs.Fields("opqty").value * (rs.Fields("qty1").value * -1), 2)), 2)
                             fld = fld + 1
                         Else
                             ' Positive quantity: the price is amount over quantity and the amount

@@ -1,6 +1,7 @@
 Partial Public Class MixReport2
 
     Public Sub loadDeliveryNoteStatementdet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim rCnt As Integer
         ' Before Excuting The Query of report Check Refresh Recorrd is True Then Exit 
         If RefreshReport.Checked = True And ReportReload = True Then
             GlobalVars.tmpentercnt = True
@@ -113,6 +114,7 @@ Partial Public Class MixReport2
             End If
             PrgressBar.Value = (rCnt / rsGetDeliveryNotes.RecordCount) * 100
             rCnt += 1
+            RamountOut = 0
 
             SelectedColumnsdata(0) = ""
             SelectedColumnsdata(1) = ""
@@ -162,9 +164,9 @@ Partial Public Class MixReport2
                     SelectedColumnsdata(ColumnCounter) = RoundValue(rsGetDeliveryNotes.Fields("qty1").Value * (-1), 2)
                     If Len(Trim(Throw_Total_Footer(ColumnCounter))) = 0 Then Throw_Total_Footer(ColumnCounter) = 0
                     Throw_Total_Footer(ColumnCounter) = RoundValue(Throw_Total_Footer(ColumnCounter) + CDbl(rsGetDeliveryNotes.Fields("qty1").Value * (-1)), 2)
-                    ColumnCounter += 1
                     RamountOut = (rsGetDeliveryNotes.Fields("amt").Value / rsGetDeliveryNotes.Fields("tqty1").Value) * rsGetDeliveryNotes.Fields("qty1").Value
                 End If
+                ColumnCounter += 1
             End If
 
             If ReportFilters.Item(9) = "Y" Then

@@ -2,6 +2,9 @@ Imports ADODB
 Partial Public Class MixReport2
 
     Sub loadDeliveryNoteStatementParadet(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim BillPara As GALRAZO.MasterService = MasterData
+        Const CompCDT As String = CompanyDateTypeAD
+        Dim PrgressCnt As Integer
 
         Dim ParaRecordSet As ADODB.Recordset
         Dim BillParaGroup As MasterConfig.udtMasterItemGrp
@@ -34,7 +37,7 @@ Partial Public Class MixReport2
 
         Call ClearHeaderFooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
-        With OBJMASTER
+        With MasterSettings
             BillParaGroup = .LoadItemGrpMaster(BillPara.MasterCode2ParGrpCode(BillPara.MasterName2Code(ReportFilters(1), 6, 0)))
         End With
 
@@ -352,6 +355,7 @@ Partial Public Class MixReport2
                 If AppSession.reportAbort Then GoTo lstEntry
                 PrgressBar.Value = (PrgressCnt / StockRs.RecordCount) * 100
                 PrgressCnt = PrgressCnt + 1
+                AdjVal = 0
                 StrArr(0) = ""
                 StrArr(1) = ""
                 StrArr(2) = ""
@@ -380,6 +384,10 @@ Partial Public Class MixReport2
                 StrArr(n) = Trim(StockRs.Fields("vchno").Value) & "/" & BillPara.Vchtype2ShortName(StockRs.Fields("vchtype").Value)
 
                 n = n + 1
+                For ParaNo As Integer = 1 To ParaRecordSet.Fields("numberofparameter").Value
+                    StrArr(n) = StockRs.Fields("para" & ParaNo).Value
+                    n = n + 1
+                Next
 
                 If ReportFilters(8) = "All" Then
 
@@ -399,11 +407,13 @@ Partial Public Class MixReport2
                     n = n + 1
                     AdjVal = ((StockRs.Fields("amt").Value / StockRs.Fields("tmqty1").Value) * StockRs.Fields("mqty1").Value)
                 Else
-                    StrArr(n) = FormatDecimal(StockRs.Fields("qty1").Value * -1, 2)
-                    If Len(Trim(Throw_Total_Footer(n))) = 0 Then Throw_Total_Footer(n) = 0
-                    Throw_Total_Footer(n) = FormatDecimal(Throw_Total_Footer(n) + CDbl(StockRs.Fields("qty1").Value * -1), 2)
+                    If IsDBNull(StockRs.Fields("qty1").Value) = False Then
+                        StrArr(n) = FormatDecimal(StockRs.Fields("qty1").Value * -1, 2)
+                        If Len(Trim(Throw_Total_Footer(n))) = 0 Then Throw_Total_Footer(n) = 0
+                        Throw_Total_Footer(n) = FormatDecimal(Throw_Total_Footer(n) + CDbl(StockRs.Fields("qty1").Value * -1), 2)
+                        AdjVal = ((StockRs.Fields("amt").Value / StockRs.Fields("tqty1").Value) * StockRs.Fields("qty1").Value)
+                    End If
                     n = n + 1
-                    AdjVal = ((StockRs.Fields("amt").Value / StockRs.Fields("tqty1").Value) * StockRs.Fields("qty1").Value)
                 End If
 
                 If ReportFilters(9) = "Y" Then

@@ -9,6 +9,8 @@ Partial Public Class MixReport2
     ''' switch.
     ''' </summary>
     Sub loadMaterialReceiptNoteStatementdet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const AD As String = CompanyDateTypeAD
+        Dim i As Integer
         ' With refresh checked and ReportReload already True, this call only raises the abort
         ' flags and hides the progress bar. The Else branch sets ReportReload to True, so the next
         ' refreshed call takes this branch.

@@ -1,5 +1,7 @@
 Partial Public Class MixReport2
     Public Sub loadMaterialReceiptNoteStatementParadet(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim ClsMasterConfig As GALRAZO.MasterConfig = MasterSettings
+        Dim ReportCounter As Integer
         If RefreshReport.Checked = True And ReportReload = True Then
             GlobalVar.tmpentercnt = True
             GlobalVar.reportAbort = True
@@ -18,7 +20,7 @@ Partial Public Class MixReport2
             Dim ParaGrpBy As MasterConfig.udtMasterItemGrp = ClsMasterConfig.LoadItemGrpMaster(ClsMaster.MasterCode2ParGrpCode(ClsMaster.MasterName2Code(ReportFilters(1), 6)))
             'Load Parameter Description
             Dim sqlstr As String
-            If ParaGrpBy.ParameterConfigType = ParameterConfigTypeEnum.MasterType Then
+            If ParaGrpBy.ParameterConfigType = MasterConfig.EnumGrpCategory.DefaultConfig Then
                 sqlstr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
             Else
                 sqlstr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & ClsMaster.MasterName2Code(ReportFilters(1), 6) & ")"
@@ -128,7 +130,7 @@ Partial Public Class MixReport2
                     sqlstr1 = sqlstr1 & ",(select sum(amount) from vchitemref as ip where ip.rectype in(23) and ip.mccode=vchitemref.mccode and ip.vchtype=4   and ip.refcode=" & ReportFilters(4) & " and ip.itemcode=" & ClsMaster.MasterName2Code(ReportFilters(1), 6) & " and ip.partycode=" & ClsMaster.MasterName2Code(ReportFilters(0), 2) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 and ip.dated>=" & Format2SqlDate(CDate(ReportFilters(5))) & " and ip.dated<=" & Format2SqlDate(CDate(ReportFilters(6))) & " and ip.method=1) as amt"
                     sqlstr1 = sqlstr1 & "  from vchitemref where refcode=" & ReportFilters(4) & " and rectype in(23) and  dated>=" & Format2SqlDate(CDate(ReportFilters(5))) & "  and dated<=" & Format2SqlDate(CDate(ReportFilters(6))) & " and itemcode=" & ClsMaster.MasterName2Code(ReportFilters(1), 6) & " and partycode=" & ClsMaster.MasterName2Code(ReportFilters(0), 2) & ""
                 End If
-                If ParaGrpBy.ParameterConfigType = ParameterConfigTypeEnum.MasterType Then
+                If ParaGrpBy.ParameterConfigType = MasterConfig.EnumGrpCategory.DefaultConfig Then
                     If ReportFilters(10) <> "" Then
                         ParaCode = ClsMaster.MasterParaName2Code(ReportFilters(10), 1)
                         If ParaCode = 0 Then
@@ -228,6 +230,7 @@ Partial Public Class MixReport2
                     If GlobalVar.reportAbort Then GoTo LoopOut1
                     PrgressBar.Value = ReportCounter / rsTranDet.RecordCount * 100
                     ReportCounter += 1
+                    AdviceAmt = 0
                     ListArr(0) = ""
                     ListArr(1) = ""
                     ListArr(2) = ""
@@ -255,6 +258,10 @@ Partial Public Class MixReport2
                     J += 1
                     ListArr(J) = Trim(rsTranDet.Fields("vchno").Value) & "/" & ClsMaster.Vchtype2ShortName(rsTranDet.Fields("vchtype").Value)
                     J += 1
+                    For ParaNo As Integer = 1 To rsParaDesc.Fields("numberofparameter").Value
+                        ListArr(J) = rsTranDet.Fields("para" & ParaNo).Value
+                        J += 1
+                    Next
                     If ReportFilters(8) = "All" Then
                         ListArr(J) = Round(rsTranDet.Fields("mqty1").Value * (-1), 2)
                         If Len(Trim(Throw_Total_Footer(J))) = 0 Then Throw_Total_Footer(J) = 0
@@ -270,11 +277,13 @@ Partial Public Class MixReport2
                         J += 1
                         AdviceAmt = CDbl(rsTranDet.Fields("amt").Value / rsTranDet.Fields("tmqty1").Value * rsTranDet.Fields("mqty1").Value)
                     Else
-                        ListArr(J) = Round(rsTranDet.Fields("qty1").Value * (-1), 2)
-                        If Len(Trim(Throw_Total_Footer(J))) = 0 Then Throw_Total_Footer(J) = 0
-                        Throw_Total_Footer(J) = Round(Throw_Total_Footer(J) + CDbl(rsTranDet.Fields("qty1").Value * (-1)), 2)
+                        If IsDBNull(rsTranDet.Fields("qty1").Value) = False Then
+                            ListArr(J) = Round(rsTranDet.Fields("qty1").Value * (-1), 2)
+                            If Len(Trim(Throw_Total_Footer(J))) = 0 Then Throw_Total_Footer(J) = 0
+                            Throw_Total_Footer(J) = Round(Throw_Total_Footer(J) + CDbl(rsTranDet.Fields("qty1").Value * (-1)), 2)
+                            AdviceAmt = CDbl(rsTranDet.Fields("amt").Value / rsTranDet.Fields("tqty1").Value * rsTranDet.Fields("qty1").Value)
+                        End If
                         J += 1
-                        AdviceAmt = CDbl(rsTranDet.Fields("amt").Value / rsTranDet.Fields("tqty1").Value * rsTranDet.Fields("qty1").Value)
                     End If
 
                     If ReportFilters(9) = "Y" Then

@@ -8,6 +8,8 @@ Partial Public Class MixReport2
     ''' reference, 9 tracking toggle.
     ''' </summary>
     Public Sub loadJobWorkOutStatementdet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const CompanyDateType2_Financial As String = CompanyDateTypeAD
+        Dim prgessCnt As Integer
         ' A call while a report is loaded and RefreshReport is checked only raises the abort flags
         ' and hides the progress bar, so a running load stops instead of starting again.
         If RefreshReport.Checked = True And ReportReload = True Then

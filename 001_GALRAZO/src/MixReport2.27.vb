@@ -2,6 +2,8 @@ Imports GALRAZO.modMain
 Partial Public Class MixReport2
 
     Public Sub loadJobWorkOutStatementOrderdet(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Const CalenderType As String = CompanyDateTypeAD
+        Dim ReportRowCounter As Integer
 
         If RefreshReport.Checked = True And ReportReload = True Then
             AppState.tmpentercnt = True

@@ -9,6 +9,8 @@ Partial Public Class MixReport2
     ''' para 1 to 5. Throw_Total_Footer receives one running total per row cell index.
     ''' </summary>
     Public Sub loadSaleChallanItemwiseParadet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster As String(), ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim execute As GALRAZO.ExecuteQuery = QueryExecutor
+        Dim tlSrno As Integer
 
         ' When the refresh box is checked and a reload has already been flagged, this call only
         ' stops the report: it sets the abort flag, hides the progress bar and lets the form
@@ -44,7 +46,7 @@ Partial Public Class MixReport2
 
         ' The item group master decides, through ParameterConfigType, which parameterconfig row
         ' supplies the parameter names.
-        udtMasterItemGrp = comp.LoadItemGrpMaster(master2.MasterCode2ParGrpCode(master2.MasterName2Code(ReportFilters(2), 6, 0)))
+        udtMasterItemGrp = MasterSettings.LoadItemGrpMaster(master2.MasterCode2ParGrpCode(master2.MasterName2Code(ReportFilters(2), 6, 0)))
 
         ' When ParameterConfigType is 0, the row stored under itemgrpcode -1 is read. Otherwise
         ' the row for the item's parent group is read.
@@ -310,7 +312,7 @@ Partial Public Class MixReport2
             End If
 
 
-            sql1 = sql1 & " and partycode = " & master2.MasterName2Code(ReportFilters(0), 2, 0) & ""
+            sql1 = sql1 & ParaFilter & " and partycode = " & master2.MasterName2Code(ReportFilters(0), 2, 0) & ""
             ' refno is the only free-text value placed in quotes, and any quotes inside it are
             ' doubled. refcode and rectype go through CLng, which throws on non-numeric text.
             sql1 = sql1 & " and refno = '" & Replace(ReportFilters(1) & "", "'", "''") & "' and refcode =" & CLng(ReportFilters(8)) & "  and rectype = " & CLng(ReportFilters(9)) & ""
@@ -480,7 +482,7 @@ Partial Public Class MixReport2
             End If
 
 
-            sql1 = sql1 & " and partycode = " & master2.MasterName2Code(ReportFilters(0), 2, 0) & ""
+            sql1 = sql1 & ParaFilter & " and partycode = " & master2.MasterName2Code(ReportFilters(0), 2, 0) & ""
             sql1 = sql1 & " and refno = '" & Replace(ReportFilters(1) & "", "'", "''") & "' and refcode =" & CLng(ReportFilters(8)) & "  and rectype = " & CLng(ReportFilters(9)) & ""
 
             sql1 = sql1 & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,para1,para2,para3,para4,para5,vchcode,vchno,vchtype order by dated,vchcode,itemsrno,srno,refcode"
@@ -605,6 +607,10 @@ Partial Public Class MixReport2
                     NoOfColumns = NoOfColumns + 1
                     [Throw](NoOfColumns) = InvItemRS.Fields("pname").Value
                     NoOfColumns = NoOfColumns + 1
+                    For ParaNo As Integer = 1 To SelectedMasterRS.Fields("numberofparameter").Value
+                        [Throw](NoOfColumns) = InvItemRS.Fields("para" & ParaNo).Value
+                        NoOfColumns = NoOfColumns + 1
+                    Next
 
                     If ReportFilters(6) = "ALL" Then
                         [Throw](NoOfColumns) = InvItemRS.Fields("munit").Value
@@ -795,6 +801,10 @@ Partial Public Class MixReport2
                     NoOfColumns = NoOfColumns + 1
                     [Throw](NoOfColumns) = InvItemRS.Fields("pname").Value
                     NoOfColumns = NoOfColumns + 1
+                    For ParaNo As Integer = 1 To SelectedMasterRS.Fields("numberofparameter").Value
+                        [Throw](NoOfColumns) = InvItemRS.Fields("para" & ParaNo).Value
+                        NoOfColumns = NoOfColumns + 1
+                    Next
 
                     If ReportFilters(6) = "ALL" Then
                         [Throw](NoOfColumns) = InvItemRS.Fields("munit").Value

@@ -7,6 +7,7 @@ Partial Public Class MixReport2
     ''' reloading it.
     ''' </summary>
     Public Sub loadJobWorkInParaStatementdet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim itemcount As Integer
         ' This branch is the stop path. It sets the abort flag that the delivery loop checks and
         ' hides the progress bar.
         If RefreshReport.Checked = True And ReportReload = True Then
@@ -289,4 +290,75 @@ Partial Public Class MixReport2
     End Sub
 #End Region
 
+#Region "Names the report files from MixReport2.30 on reach shared things by"
+    ' Each hands on to the one instance, helper or setting that does the work: AppGlobals'
+    ' MasterData, MasterSettings, QueryExecutor and ClearReportLabels, NumberToWords.FormatAmount,
+    ' SqlFormatter's FormatDateLiteral and BSDate.
+    Private ReadOnly MastSer As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly Master1S As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly msmaster As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly gobjMasterService As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly AppMasterService As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly MasterObj As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly Dtpm As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly masterfly As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly clsmst As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly cMaster As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly Cn_Master As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly MasterNo_Temp As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly Master1Helper As GALRAZO.MasterService = AppGlobals.MasterData
+    Private ReadOnly Master1Con As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly MasterC As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly mconfig As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly MasterPref As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly master1 As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly mastconfig As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly AppMasterConfig As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly gobjMasterConfig As GALRAZO.MasterConfig = AppGlobals.MasterSettings
+    Private ReadOnly RsSql As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly Cn_Execute As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly clsqry As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly REP_QUERY As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly AppExecuteQuery As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+    Private ReadOnly gobjConAdo As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
+    Private Const FinDateType As String = CompanyDateTypeAD
+    Private Const CommerceDateType As String = CompanyDateTypeAD
+    Private Const viewdatetype As String = CompanyDateTypeAD
+    Private Function g(ByVal amount As Double, ByVal decimals As Double) As String
+        Return FormatAmount(amount, decimals)
+    End Function
+    Private Function ToBS(ByVal value As Date) As String
+        Return BSDate(value)
+    End Function
+    Private Function datesep(ByVal value As Date) As String
+        Return FormatDateLiteral(value)
+    End Function
+    Private Function FromDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function Get_Date(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
+    Private Function myChildList(ByVal GroupName As String, ByVal IsGroup As Boolean) As String
+        Return GetSubGroupCodes(GroupName, IsGroup)
+    End Function
+    Private Sub cleardata(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub clearheaderlables(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub clearlbl(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub setReportHeaderFooterLabels(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Enum item_rightborder
+        None = 0
+    End Enum
+    Private Sub AddListItemArray(ByVal MastList As ListView, ByVal Cells As Object, ByVal ParamArray Flags() As Object)
+        FillListValues(MastList, Cells)
+    End Sub
+#End Region
 End Class

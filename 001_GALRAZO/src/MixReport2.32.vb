@@ -7,6 +7,7 @@ Partial Public Class MixReport2
     ''' units; "Main", "Alternate" or "Sub" shows one.
     ''' </summary>
     Public Sub loadJobWorkInParaStatementOrderdet(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim Cnt As Integer
         Dim i As Integer
         Dim lvit As ListViewItem
         Dim vchagnscd As Integer
@@ -52,11 +53,11 @@ Partial Public Class MixReport2
 
         tmpItemParent = Master1Con.LoadItemGrpMaster(Master1S.MasterCode2ParGrpCode(Master1S.MasterName2Code(ReportFilters.Item(1), 6, 0)))
         ' For item-group-level configuration the row stored under itemgrpcode -1 is used.
-        ' Otherwise the configuration of the parent group of the master named by Item(2) is used.
+        ' Otherwise the configuration of the parent group of the item named by Item(1) is used.
         If tmpItemParent.ParameterConfigType = UdtParameterConfigType.ItemGroupLevel Then
             tmpsql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
         Else
-            tmpsql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & Master1S.MasterName2Code(ReportFilters.Item(2), 6, 0) & ")"
+            tmpsql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & Master1S.MasterName2Code(ReportFilters.Item(1), 6, 0) & ")"
         End If
 
         rsGetParCfg = New ADODB.Recordset

@@ -22,6 +22,7 @@ Partial Public Class MixReport2
                                               ByRef SelectedMaster() As String, _
                                               ByRef RefreshReport As CheckBox, _
                                               ByRef ReportReload As Boolean)
+        Dim rowno As Integer
 
         ' The first call always builds, because ReportReload starts False and is set True only in
         ' the Else branch. Once it is True, a call with RefreshReport checked only raises the

@@ -4,6 +4,7 @@ Partial Public Class MixReport2
     ''' Pending Internal Challan Item-Wise Details
     ''' </summary>
     Public Sub loadPendingInternalChallanItemwisedet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportRowNo As Integer
         ' Lists the original entries (method 1) and their adjustments (method 2) for one party,
         ' reference and item. If the refresh box is ticked and a report is already loaded, nothing
         ' is rebuilt: the call only raises the abort flags and hides the progress bar. Otherwise

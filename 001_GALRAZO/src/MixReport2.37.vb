@@ -1,5 +1,6 @@
 Partial Public Class MixReport2
     Public Sub loadPendingJobWorkOutItemwisedet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpctr1 As Integer
         ' When a refresh is requested while ReportReload is still True, nothing is rebuilt. The
         ' abort flag is raised and the progress bar hidden, and then the common tail below runs.
         If RefreshReport.Checked = True And ReportReload = True Then

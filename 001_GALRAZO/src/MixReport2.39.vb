@@ -51,8 +51,8 @@ Partial Public Class MixReport2
 
 
             SSQL = "select * ,(select Top 1 Mastercode1 from tran2 where Tran2.vchcode = vchitemref.vchcode and Tran2.Srno = vchitemref.itemsrno and tran2.trantype =1 ) as VICode from vchitemref where  " & _
-                "   dated>=" & FormatDateTime(ReportFilters(3), DateFormat.GeneralDate) & _
-                "  and dated<=" & FormatDateTime(ReportFilters(4), DateFormat.GeneralDate) & " " & _
+                "   dated>=" & FormatDateTime(ReportFilters(3), Microsoft.VisualBasic.DateFormat.GeneralDate) & _
+                "  and dated<=" & FormatDateTime(ReportFilters(4), Microsoft.VisualBasic.DateFormat.GeneralDate) & " " & _
                 " and  vchtype = 11 and   rectype in (12) "
 
             Select Case ReportFilters(0)

@@ -9,6 +9,10 @@ Partial Public Class MixReport2
     ''' elements as the list has columns.
     ''' </summary>
     Public Sub loadPurcChallanItemwiseParadet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim query_exec As GALRAZO.ExecuteQuery = QueryExecutor
+        Dim master_cls As GALRAZO.MasterConfig = MasterSettings
+        Dim master_svc As GALRAZO.MasterService = MasterData
+        Dim Rcount As Integer
         ' With the refresh box checked, a call after an earlier load keeps the current list and
         ' only runs the closing steps at End1. The caller must set ReportReload to False to force
         ' a rebuild while the box is checked.

@@ -22,6 +22,7 @@ Partial Public Class MixReport2
                                   ByRef SelectedMaster() As String, _
                                   ByRef RefreshReport As System.Windows.Forms.CheckBox, _
                                   ByRef ReportReload As Boolean)
+        Dim rptCnt As Integer
         '-----------------
         Dim arrCodes As String
         Dim Where As String
@@ -359,7 +360,7 @@ Partial Public Class MixReport2
                     currentcolumn = currentcolumn + 1
 
                     If ReportFilters.Item(6) = "All" Then
-                        columnsArray(currentcolumn) = rsEntry!munit
+                        If Not IsDBNull(rsEntry!munit.Value) Then columnsArray(currentcolumn) = rsEntry!munit
                         currentcolumn = currentcolumn + 1
                         columnsArray(currentcolumn) = ConvToString(rsEntry!mqty1, 2)
                         ' Footer totals are kept as strings, indexed by column. A blank slot
@@ -381,7 +382,7 @@ Partial Public Class MixReport2
                             columnsArray(currentcolumn) = ConvToString((Amt1 / rsEntry!mqty1), 2)
                             currentcolumn = currentcolumn + 1
                         End If
-                        columnsArray(currentcolumn) = rsEntry!aunit
+                        If Not IsDBNull(rsEntry!aunit.Value) Then columnsArray(currentcolumn) = rsEntry!aunit
                         currentcolumn = currentcolumn + 1
                         columnsArray(currentcolumn) = ConvToString(rsEntry!aqty1, 2)
                         If Len(Trim(Throw_Total_Footer(currentcolumn))) = 0 Then
@@ -397,7 +398,7 @@ Partial Public Class MixReport2
                             columnsArray(currentcolumn) = ConvToString((Amt1 / rsEntry!aqty1), 2)
                             currentcolumn = currentcolumn + 1
                         End If
-                        columnsArray(currentcolumn) = rsEntry!sunit
+                        If Not IsDBNull(rsEntry!sunit.Value) Then columnsArray(currentcolumn) = rsEntry!sunit
                         currentcolumn = currentcolumn + 1
                         columnsArray(currentcolumn) = ConvToString(rsEntry!sqty1, 2)
                         If Len(Trim(Throw_Total_Footer(currentcolumn))) = 0 Then
@@ -420,7 +421,7 @@ Partial Public Class MixReport2
                             currentcolumn = currentcolumn + 1
                         End If
                     Else
-                        columnsArray(currentcolumn) = rsEntry!unit
+                        If Not IsDBNull(rsEntry!unit.Value) Then columnsArray(currentcolumn) = rsEntry!unit
                         currentcolumn = currentcolumn + 1
                         columnsArray(currentcolumn) = ConvToString(rsEntry!qty1, 2)
                         If Len(Trim(Throw_Total_Footer(currentcolumn))) = 0 Then
@@ -484,7 +485,7 @@ Partial Public Class MixReport2
 
                     If ReportFilters.Item(6) = "All" Then
                         '------
-                        columnsArray(currentcolumn) = rsEntry!munit
+                        If Not IsDBNull(rsEntry!munit.Value) Then columnsArray(currentcolumn) = rsEntry!munit
                         currentcolumn = currentcolumn + 1
                         columnsArray(currentcolumn) = ""
                         currentcolumn = currentcolumn + 1
@@ -549,7 +550,7 @@ Partial Public Class MixReport2
                             currentcolumn = currentcolumn + 1
                         End If
                         '-----------
-                        columnsArray(currentcolumn) = rsEntry!aunit
+                        If Not IsDBNull(rsEntry!aunit.Value) Then columnsArray(currentcolumn) = rsEntry!aunit
                         currentcolumn = currentcolumn + 1
                         columnsArray(currentcolumn) = ""
                         currentcolumn = currentcolumn + 1
@@ -600,7 +601,7 @@ Partial Public Class MixReport2
                             currentcolumn = currentcolumn + 1
                         End If
                         '-----------------
-                        columnsArray(currentcolumn) = rsEntry!sunit
+                        If Not IsDBNull(rsEntry!sunit.Value) Then columnsArray(currentcolumn) = rsEntry!sunit
                         currentcolumn = currentcolumn + 1
                         columnsArray(currentcolumn) = ""
                         currentcolumn = currentcolumn + 1
@@ -655,7 +656,7 @@ Partial Public Class MixReport2
                         currentcolumn = currentcolumn + 1
 
                     Else
-                        columnsArray(currentcolumn) = rsEntry!unit
+                        If Not IsDBNull(rsEntry!unit.Value) Then columnsArray(currentcolumn) = rsEntry!unit
                         currentcolumn = currentcolumn + 1
                         columnsArray(currentcolumn) = ""
                         currentcolumn = currentcolumn + 1

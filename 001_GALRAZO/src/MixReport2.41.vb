@@ -6,6 +6,7 @@ Partial Public Class MixReport2
     ''' toggle between loading and aborting, and it persists across calls.
     ''' </summary>
     Public Sub loadPendingfinishgoodsoutItemwisedet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportProgressStatus As Integer
         Dim Vouchertype As String
         Dim sqlwhr As String
         Dim ArrStrData() As String
@@ -96,9 +97,9 @@ Partial Public Class MixReport2
             If ReportFilters(5) = "Due" Then
                 ' This sqlwhr holds only the date condition. It is reused inside each correlated
                 ' subquery so that the sums cover the same period as the outer rows.
-                sqlwhr = " and ip.duedated>=" & FormatDateTime(CDate(ReportFilters(3)), DateFormat.GeneralDate, False) & " and ip.duedated<=" & FormatDateTime(CDate(ReportFilters(4)), DateFormat.GeneralDate, False) & ""
+                sqlwhr = " and ip.duedated>=" & FormatDateTime(CDate(ReportFilters(3)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & " and ip.duedated<=" & FormatDateTime(CDate(ReportFilters(4)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & ""
             Else
-                sqlwhr = " and ip.dated>=" & FormatDateTime(CDate(ReportFilters(3)), DateFormat.GeneralDate, False) & " and ip.dated<=" & FormatDateTime(CDate(ReportFilters(4)), DateFormat.GeneralDate, False) & ""
+                sqlwhr = " and ip.dated>=" & FormatDateTime(CDate(ReportFilters(3)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & " and ip.dated<=" & FormatDateTime(CDate(ReportFilters(4)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & ""
             End If
             ' There are 41 slots; the widest layout ("All") uses 17. ListViewItem takes the whole
             ' array, so the slots past the last column become extra empty subitems.
@@ -130,9 +131,9 @@ Partial Public Class MixReport2
             End If
 
             If ReportFilters(5) = "Due" Then
-                sqlqry = sqlqry & "  from trackfinishgoods where  method=1 and rectype = " & ReportFilters(7) & "  and vchtype in(" & Vouchertype & ")  and duedated>=" & FormatDateTime(CDate(ReportFilters(3)), DateFormat.GeneralDate, False) & "  and duedated<=" & FormatDateTime(CDate(ReportFilters(4)), DateFormat.GeneralDate, False) & ""
+                sqlqry = sqlqry & "  from trackfinishgoods where  method=1 and rectype = " & ReportFilters(7) & "  and vchtype in(" & Vouchertype & ")  and duedated>=" & FormatDateTime(CDate(ReportFilters(3)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & "  and duedated<=" & FormatDateTime(CDate(ReportFilters(4)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & ""
             Else
-                sqlqry = sqlqry & "  from trackfinishgoods where  method=1 and rectype = " & ReportFilters(7) & "  and vchtype in(" & Vouchertype & ")  and dated>=" & FormatDateTime(CDate(ReportFilters(3)), DateFormat.GeneralDate, False) & "  and dated<=" & FormatDateTime(CDate(ReportFilters(4)), DateFormat.GeneralDate, False) & ""
+                sqlqry = sqlqry & "  from trackfinishgoods where  method=1 and rectype = " & ReportFilters(7) & "  and vchtype in(" & Vouchertype & ")  and dated>=" & FormatDateTime(CDate(ReportFilters(3)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & "  and dated<=" & FormatDateTime(CDate(ReportFilters(4)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & ""
             End If
 
             ' Item and party are given by name in the filters and turned into codes here, with
@@ -182,9 +183,9 @@ Partial Public Class MixReport2
                 sqlqry = sqlqry & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit "
             End If
             If ReportFilters(5) = "Due" Then
-                sqlqry = sqlqry & "  from trackfinishgoods where method=2 and rectype = " & ReportFilters(7) & "  and duedated>=" & FormatDateTime(CDate(ReportFilters(3)), DateFormat.GeneralDate, False) & "  and duedated<=" & FormatDateTime(CDate(ReportFilters(4)), DateFormat.GeneralDate, False) & ""
+                sqlqry = sqlqry & "  from trackfinishgoods where method=2 and rectype = " & ReportFilters(7) & "  and duedated>=" & FormatDateTime(CDate(ReportFilters(3)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & "  and duedated<=" & FormatDateTime(CDate(ReportFilters(4)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & ""
             Else
-                sqlqry = sqlqry & "  from trackfinishgoods where method=2 and rectype = " & ReportFilters(7) & " and dated>=" & FormatDateTime(CDate(ReportFilters(3)), DateFormat.GeneralDate, False) & "  and dated<=" & FormatDateTime(CDate(ReportFilters(4)), DateFormat.GeneralDate, False) & ""
+                sqlqry = sqlqry & "  from trackfinishgoods where method=2 and rectype = " & ReportFilters(7) & " and dated>=" & FormatDateTime(CDate(ReportFilters(3)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & "  and dated<=" & FormatDateTime(CDate(ReportFilters(4)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & ""
             End If
 
             sqlqry = sqlqry & " and itemcode = " & ObjMasterService.MasterName2Code(ReportFilters(2), 6) & "  "

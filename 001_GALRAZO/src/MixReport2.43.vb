@@ -1,12 +1,13 @@
 Partial Public Class MixReport2
 
     Sub loadPendingJobWorkInItemwisedet(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpCounter As Integer
 
         ' With RefreshReport checked and ReportReload already True, a call only raises the abort
         ' flags and hides the progress bar instead of rebuilding the list.
         If RefreshReport.Checked = True And ReportReload = True Then
-            gf.tmpentercnt = True
-            gf.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -82,7 +83,7 @@ Partial Public Class MixReport2
             End If
 
 
-            If gf.Comp_CompanyDateType = DMY Then
+            If AppGlobals.Comp_CompanyDateType = DMY Then
                 Lbl_Header2.Text = "From : " & DateToText(ReportFilters(3)) & " To : " & DateToText(ReportFilters(4))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -242,11 +243,11 @@ Partial Public Class MixReport2
             Dim rsTmp As New ADODB.Recordset
             rsTmp = ClsMain.QueryExec.RunSqlQueryReturn(SqlStr, 1)
             tmpCounter = 1
-            ' The loop stops at the next row once gf.reportAbort is True. The end of this method
+            ' The loop stops at the next row once AppGlobals.reportAbort is True. The end of this method
             ' always sets it True, so the caller must reset it to False before a new load, or no
             ' rows are listed.
             Do While Not rsTmp.EOF
-                If gf.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 ' Progress is a percentage from the 1-based row counter. For example, row 3 of 12
                 ' gives 25.
                 PrgressBar.Value = (tmpCounter / rsTmp.RecordCount) * 100
@@ -276,13 +277,13 @@ Partial Public Class MixReport2
 
                     Fields(gridsr) = rsTmp.Fields("jobid").Value
                     gridsr += 1
-                    If gf.Comp_CompanyDateType = DMY Then
+                    If AppGlobals.Comp_CompanyDateType = DMY Then
                         Fields(gridsr) = DateToText(rsTmp.Fields("dated").Value)
                     Else
                         Fields(gridsr) = Format(rsTmp.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     gridsr += 1
-                    If gf.Comp_CompanyDateType = DMY Then
+                    If AppGlobals.Comp_CompanyDateType = DMY Then
                         Fields(gridsr) = DateToText(rsTmp.Fields("duedated").Value)
                     Else
                         Fields(gridsr) = Format(rsTmp.Fields("duedated").Value, "dd-MM-yyyy")
@@ -393,13 +394,13 @@ Partial Public Class MixReport2
                     End If
                     Fields(gridsr) = rsTmp.Fields("jobid").Value
                     gridsr += 1
-                    If gf.Comp_CompanyDateType = DMY Then
+                    If AppGlobals.Comp_CompanyDateType = DMY Then
                         Fields(gridsr) = DateToText(rsTmp.Fields("dated").Value)
                     Else
                         Fields(gridsr) = Format(rsTmp.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     gridsr += 1
-                    If gf.Comp_CompanyDateType = DMY Then
+                    If AppGlobals.Comp_CompanyDateType = DMY Then
                         Fields(gridsr) = DateToText(rsTmp.Fields("duedated").Value)
                     Else
                         Fields(gridsr) = Format(rsTmp.Fields("duedated").Value, "dd-MM-yyyy")
@@ -589,9 +590,9 @@ Partial Public Class MixReport2
                         Else
                             subTotalPurchaseQty20 = rsTmp.Fields("tlqty1").Value
                         End If
-                        ' Here qty1 is added with the sign the query returned, unlike the All
-                        ' branch, which negates it first. For example, tlqty1 = 100 and qty1 = -30
-                        ' give 70.
+                        ' As in the All branch, qty1 is negated first. For example, tlqty1 = 100
+                        ' and qty1 = 30 give 70.
+                        rsTmp.Fields("qty1").Value = rsTmp.Fields("qty1").Value * -1
                         If tSubTotalPurchaseQty20 = 0 Then
                             TotalPurchaseQty20 = subTotalPurchaseQty20 + rsTmp.Fields("qty1").Value
                             tSubTotalPurchaseQty20 = 1
@@ -632,8 +633,8 @@ Partial Public Class MixReport2
         MastList.GridLines = True
         MastList.FullRowSelect = True
 
-        gf.tmpentercnt = True
-        gf.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -8,6 +8,7 @@ Partial Public Class MixReport2
     ''' basis, 6 unit mode, 7 prices flag "Y", 8 refcode, 9 rectype, 10 to 14 parameter names.
     ''' </summary>
     Public Sub loadPendingInternalChallanProcessMCwiseParadet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ipcnt As Integer
 
         ' When Refresh is unchecked, every call loads. When it is checked, only the first call
         ' loads; later calls find ReportReload True and jump to dk, leaving the rows and headings

@@ -6,6 +6,7 @@ Partial Public Class MixReport2
     ''' refcode (8), rectype (9) and parameters (10 to 14).
     ''' </summary>
     Public Sub loadPendingInternalChallanProcessItemwiseParadet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportRowCount As Integer
         Dim VchStr As String
         Dim MG As MasterConfig.udtMasterItemGrp
 

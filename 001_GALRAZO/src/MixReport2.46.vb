@@ -601,7 +601,7 @@ Partial Public Class MixReport2
                     NoofColumn = NoofColumn + 1
 
                     If ReportFilters(6) = "All" Then
-                        PItemArr(NoofColumn) = TmpRs.Fields("munit").Value
+                        If Not IsDBNull(TmpRs.Fields("munit").Value) Then PItemArr(NoofColumn) = TmpRs.Fields("munit").Value
 
                         NoofColumn = NoofColumn + 1
                         PItemArr(NoofColumn) = GetQtyDecimalFormat_Challan(TmpRs.Fields("mqty1").Value, 2)
@@ -630,7 +630,7 @@ Partial Public Class MixReport2
                             NoofColumn = NoofColumn + 1
                         End If
 
-                        PItemArr(NoofColumn) = TmpRs.Fields("aunit").Value
+                        If Not IsDBNull(TmpRs.Fields("aunit").Value) Then PItemArr(NoofColumn) = TmpRs.Fields("aunit").Value
 
                         NoofColumn = NoofColumn + 1
                         PItemArr(NoofColumn) = GetQtyDecimalFormat_Challan(TmpRs.Fields("aqty1").Value, 2)
@@ -650,7 +650,7 @@ Partial Public Class MixReport2
 
                             NoofColumn = NoofColumn + 1
                         End If
-                        PItemArr(NoofColumn) = TmpRs.Fields("sunit").Value
+                        If Not IsDBNull(TmpRs.Fields("sunit").Value) Then PItemArr(NoofColumn) = TmpRs.Fields("sunit").Value
 
                         NoofColumn = NoofColumn + 1
                         PItemArr(NoofColumn) = GetQtyDecimalFormat_Challan(TmpRs.Fields("sqty1").Value, 2)
@@ -683,7 +683,7 @@ Partial Public Class MixReport2
                             NoofColumn = NoofColumn + 1
                         End If
                     Else
-                        PItemArr(NoofColumn) = TmpRs.Fields("unit").Value
+                        If Not IsDBNull(TmpRs.Fields("unit").Value) Then PItemArr(NoofColumn) = TmpRs.Fields("unit").Value
                         NoofColumn = NoofColumn + 1
                         PItemArr(NoofColumn) = GetQtyDecimalFormat_Challan(TmpRs.Fields("qty1").Value, 2)
                         If Len(Trim(Throw_Total_Footer(NoofColumn))) = 0 Then
@@ -752,7 +752,7 @@ Partial Public Class MixReport2
                     NoofColumn = NoofColumn + 1
 
                     If ReportFilters(6) = "All" Then
-                        PItemArr(NoofColumn) = TmpRs.Fields("munit").Value
+                        If Not IsDBNull(TmpRs.Fields("munit").Value) Then PItemArr(NoofColumn) = TmpRs.Fields("munit").Value
 
                         NoofColumn = NoofColumn + 1
                         PItemArr(NoofColumn) = ""
@@ -825,7 +825,7 @@ Partial Public Class MixReport2
                             NoofColumn = NoofColumn + 1
                         End If
 
-                        PItemArr(NoofColumn) = TmpRs.Fields("aunit").Value
+                        If Not IsDBNull(TmpRs.Fields("aunit").Value) Then PItemArr(NoofColumn) = TmpRs.Fields("aunit").Value
 
                         NoofColumn = NoofColumn + 1
                         PItemArr(NoofColumn) = ""
@@ -880,7 +880,7 @@ Partial Public Class MixReport2
 
                             NoofColumn = NoofColumn + 1
                         End If
-                        PItemArr(NoofColumn) = TmpRs.Fields("sunit").Value
+                        If Not IsDBNull(TmpRs.Fields("sunit").Value) Then PItemArr(NoofColumn) = TmpRs.Fields("sunit").Value
 
                         NoofColumn = NoofColumn + 1
                         PItemArr(NoofColumn) = ""
@@ -950,7 +950,7 @@ Partial Public Class MixReport2
 
                         NoofColumn = NoofColumn + 1
                     Else
-                        PItemArr(NoofColumn) = TmpRs.Fields("unit").Value
+                        If Not IsDBNull(TmpRs.Fields("unit").Value) Then PItemArr(NoofColumn) = TmpRs.Fields("unit").Value
 
                         NoofColumn = NoofColumn + 1
                         PItemArr(NoofColumn) = ""

@@ -1,6 +1,7 @@
 Partial Public Class MixReport2
 
     Public Sub loadPendingInternalChallanItemwiseParadet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportRowNo As Integer
         ' With Refresh checked and a report already loaded, this call only raises the abort flags
         ' and hides the progress bar; the list is not rebuilt.
         If RefreshReport.Checked = True And ReportReload = True Then

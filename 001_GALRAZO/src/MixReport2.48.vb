@@ -2,6 +2,7 @@ Imports ADODB
 Partial Public Class MixReport2
 
     Sub loadPendingJobWorkOutItemwiseParadet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const EngDate As String = CompanyDateTypeAD
         Dim StrSTRXS As String
         Dim udt As MasterConfig.udtMasterItemGrp
         Dim Rsd As Integer
@@ -112,10 +113,10 @@ Partial Public Class MixReport2
             Lbl_Header4.Text = "Item Name : " & ReportFilters(2)
 
             If ReportFilters.Item(5) = "Due" Then
-                Daterng = " and ip.duedated>=" & DateFunc.DateString(CDate(ReportFilters(3)), 0, False) & " and ip.duedated<=" & DateFunc.DateString(CDate(ReportFilters(4)), 0, False) _
+                Daterng = " and ip.duedated>=" & DateFunc.FormatDateLiteral(CDate(ReportFilters(3)), 0, False) & " and ip.duedated<=" & DateFunc.FormatDateLiteral(CDate(ReportFilters(4)), 0, False) _
                 & " and ip.para1=vchjobdetails.para1 and ip.para2=vchjobdetails.para2 and ip.para3=vchjobdetails.para3 and ip.para4=vchjobdetails.para4 and ip.para5=vchjobdetails.para5"
             Else
-                Daterng = " and ip.dated>=" & DateFunc.DateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunc.DateString(CDate(ReportFilters(4)), 0, False) _
+                Daterng = " and ip.dated>=" & DateFunc.FormatDateLiteral(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunc.FormatDateLiteral(CDate(ReportFilters(4)), 0, False) _
                 & " and ip.para1=vchjobdetails.para1 and ip.para2=vchjobdetails.para2 and ip.para3=vchjobdetails.para3 and ip.para4=vchjobdetails.para4 and ip.para5=vchjobdetails.para5"
             End If
 
@@ -178,9 +179,9 @@ Partial Public Class MixReport2
                                           "  and ip.mastercode1=vchjobdetails.mastercode1  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & _
                                           "  and ip.method=1 " & Daterng & ") as amt,0 as tlamt"
             If ReportFilters.Item(5) = "Due" Then
-                SELECTQUERY1 = SELECTQUERY1 & "  from vchjobdetails where  method=1 and rectype = " & ReportFilters.Item(9) & "  and vchtype in(" & StrSTRXS & ")  and duedated>=" & DateFunc.DateString(CDate(ReportFilters(3)), 0, False) & "  and duedated<=" & DateFunc.DateString(CDate(ReportFilters(4)), 0, False) & ""
+                SELECTQUERY1 = SELECTQUERY1 & "  from vchjobdetails where  method=1 and rectype = " & ReportFilters.Item(9) & "  and vchtype in(" & StrSTRXS & ")  and duedated>=" & DateFunc.FormatDateLiteral(CDate(ReportFilters(3)), 0, False) & "  and duedated<=" & DateFunc.FormatDateLiteral(CDate(ReportFilters(4)), 0, False) & ""
             Else
-                SELECTQUERY1 = SELECTQUERY1 & "  from vchjobdetails where  method=1 and rectype = " & ReportFilters.Item(9) & "  and vchtype in(" & StrSTRXS & ")  and dated>=" & DateFunc.DateString(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & DateFunc.DateString(CDate(ReportFilters(4)), 0, False) & ""
+                SELECTQUERY1 = SELECTQUERY1 & "  from vchjobdetails where  method=1 and rectype = " & ReportFilters.Item(9) & "  and vchtype in(" & StrSTRXS & ")  and dated>=" & DateFunc.FormatDateLiteral(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & DateFunc.FormatDateLiteral(CDate(ReportFilters(4)), 0, False) & ""
             End If
             SELECTQUERY1 = SELECTQUERY1 & " and mastercode1 = " & objMasterService.MasterName2Code(ReportFilters(2), 6, 0) & "  "
             SELECTQUERY1 = SELECTQUERY1 & " and mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(0), 2, 0) & ""
@@ -356,9 +357,9 @@ Partial Public Class MixReport2
                                            "  and ip.method=1 " & Daterng & ") as tlamt"
 
             If ReportFilters.Item(5) = "Due" Then
-                SELECTQUERY1 = SELECTQUERY1 & "  from vchjobdetails where method=2 and rectype = " & ReportFilters.Item(9) & "  and duedated>=" & DateFunc.DateString(CDate(ReportFilters(3)), 0, False) & "  and duedated<=" & DateFunc.DateString(CDate(ReportFilters(4)), 0, False) & ""
+                SELECTQUERY1 = SELECTQUERY1 & "  from vchjobdetails where method=2 and rectype = " & ReportFilters.Item(9) & "  and duedated>=" & DateFunc.FormatDateLiteral(CDate(ReportFilters(3)), 0, False) & "  and duedated<=" & DateFunc.FormatDateLiteral(CDate(ReportFilters(4)), 0, False) & ""
             Else
-                SELECTQUERY1 = SELECTQUERY1 & "  from vchjobdetails where method=2 and rectype = " & ReportFilters.Item(9) & " and dated>=" & DateFunc.DateString(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & DateFunc.DateString(CDate(ReportFilters(4)), 0, False) & ""
+                SELECTQUERY1 = SELECTQUERY1 & "  from vchjobdetails where method=2 and rectype = " & ReportFilters.Item(9) & " and dated>=" & DateFunc.FormatDateLiteral(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & DateFunc.FormatDateLiteral(CDate(ReportFilters(4)), 0, False) & ""
 
             End If
             SELECTQUERY1 = SELECTQUERY1 & " and mastercode1 = " & objMasterService.MasterName2Code(ReportFilters(2), 6, 0) & "  "

@@ -7,6 +7,7 @@ Partial Public Class MixReport2
     ''' price and amount, 8 refcode, 9 rectype, 10 to 14 the parameter names.
     ''' </summary>
     Sub loadPendingJobChargesChallansParadet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim RecCount As Integer
         ' Both flags set means a report is already loaded and refresh is requested. This call then
         ' only sets the stop flags and hides the bar, without querying.
         If RefreshReport.Checked And ReportReload Then
@@ -108,7 +109,7 @@ Partial Public Class MixReport2
             Dim paraCode As Integer
             Dim paraCon As String = ""
             Cmd = "select dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,para1,para2,para3,para4,para5,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
-            Cmd = Cmd + "(select name from master1 as m where m.code=vchitemref.mastercode2)as pname,"
+            Cmd = Cmd + "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
 
             ' ReportFilters item 6 must be "All", "Main", "Alternate" or "Sub". Any other value
             ' adds no quantity or unit column to the query, and the loop's reads of "unit" and
@@ -249,7 +250,7 @@ Partial Public Class MixReport2
             ' those names in both branches. Duplicate rows are kept.
             Cmd = Cmd & " union all "
             Cmd = Cmd & " select dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,para1,para2,para3,para4,para5,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
-            Cmd = Cmd + "(select name from master1 as m where m.code=vchitemref.mastercode2)as pname,"
+            Cmd = Cmd + "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
             If ReportFilters.Item(6) = "All" Then
                 ' This is correlated on vchcode and method 2, so it is the adjustment of this
                 ' voucher only, negated by *-1. The loop shows it as a positive figure in the Adj.

@@ -1,6 +1,7 @@
 Imports ADODB
 Partial Public Class MixReport2
     Public Sub loadSaleChallanItemwisedet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportRowNo As Integer
         If RefreshReport.Checked = True And ReportReload = True Then
             GlobalState.tmpentercnt = True
             GlobalState.reportAbort = True
@@ -13,12 +14,12 @@ Partial Public Class MixReport2
         MastList.Items.Clear()
         MastList.Columns.Clear()
         MastList.Refresh()
-        clr(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+        ClearReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
         Dim ds As ADODB.Recordset
         Dim dd As ADODB.Recordset
         Dim ColIndex As Object
         Dim udtMasterParameter As MasterConfig.udtMasterItemGrp
-        udtMasterParameter = GetMasterConfig.LoadItemGrpMaster(MasterSrv.MasterCode2ParGrpCode(MasterSrv.MasterName2Code(ReportFilters(7), 6, 0)))
+        udtMasterParameter = MasterSettings.LoadItemGrpMaster(MasterSrv.MasterCode2ParGrpCode(MasterSrv.MasterName2Code(ReportFilters(7), 6, 0)))
         Dim Qry As String
         If udtMasterParameter.ParameterConfigType = 0 Then
             Qry = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
@@ -496,7 +497,7 @@ Partial Public Class MixReport2
                 End If
                 Tmp_QryCondition = Tmp_QryCondition & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
             End If
-            clr(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+            ClearReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             Lbl_Header2.Text = "Account Name : " & ReportFilters(0)
             Lbl_Header3.Text = "Item Name : " & ReportFilters(7)
             Lbl_Header4.Text = "Series Name : " & ReportFilters(3) & ", Para1:" & MasterSrv.MasterParameterCode2Name(ReportFilters(10)) & ", Para2:" & MasterSrv.MasterParameterCode2Name(ReportFilters(11)) & ", Para3:" & MasterSrv.MasterParameterCode2Name(ReportFilters(12)) & ", Para4:" & MasterSrv.MasterParameterCode2Name(ReportFilters(13)) & ", Para5:" & MasterSrv.MasterParameterCode2Name(ReportFilters(14)) & ""

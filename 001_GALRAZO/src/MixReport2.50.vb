@@ -2,6 +2,7 @@ Imports VB = Microsoft.VisualBasic
 Imports ADODB
 Partial Public Class MixReport2
     Public Sub loadPendingJobChargesChallansSaleParadet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpentercnt As Integer
         If RefreshReport.Checked And ReportReload Then
             GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
         Else
@@ -54,9 +55,9 @@ Partial Public Class MixReport2
             Lbl_Header4.Text = "Item Name : " & ReportFilters(2)
             Dim JoinStr As String
             If ReportFilters(5) = "Due" Then
-                JoinStr = " and ip.duedate>=" & FormatDateTime(CDate(ReportFilters(3)), DateFormat.GeneralDate, False) & " and ip.duedate<=" & FormatDateTime(CDate(ReportFilters(4)), DateFormat.GeneralDate, False) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5"
+                JoinStr = " and ip.duedate>=" & FormatDateTime(CDate(ReportFilters(3)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & " and ip.duedate<=" & FormatDateTime(CDate(ReportFilters(4)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5"
             Else
-                JoinStr = " and ip.dated>=" & FormatDateTime(CDate(ReportFilters(3)), DateFormat.GeneralDate, False) & " and ip.dated<=" & FormatDateTime(CDate(ReportFilters(4)), DateFormat.GeneralDate, False) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5"
+                JoinStr = " and ip.dated>=" & FormatDateTime(CDate(ReportFilters(3)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & " and ip.dated<=" & FormatDateTime(CDate(ReportFilters(4)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5"
             End If
             Dim sqlStr As String
             Dim VchItemRefRecord(40) As String
@@ -70,7 +71,7 @@ Partial Public Class MixReport2
             Dim WhereClause As String
             WhereClause = ""
             sqlStr = "select dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,para1,para2,para3,para4,para5,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
-            sqlStr += "(select name from master1 as m where m.code=vchitemref.mastercode2)as pname,"
+            sqlStr += "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
             If ReportFilters(6) = "All" Then
                 sqlStr += " (select sum(mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1 " & JoinStr & ") as mqty1,0 as tlmqty1,0 as pmqty1,"
                 sqlStr += "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
@@ -90,9 +91,9 @@ Partial Public Class MixReport2
             End If
             sqlStr += " (select sum(MarkupPrice) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1 " & JoinStr & ") as amt,0 as tlamt"
             If ReportFilters(5) = "Due" Then
-                sqlStr += "  from vchitemref where  method=1 and rectype = " & ReportFilters(9) & " " & " and duedate>=" & FormatDateTime(CDate(ReportFilters(3)), DateFormat.GeneralDate, False) & " " & " and duedate<=" & FormatDateTime(CDate(ReportFilters(4)), DateFormat.GeneralDate, False) & ""
+                sqlStr += "  from vchitemref where  method=1 and rectype = " & ReportFilters(9) & " " & " and duedate>=" & FormatDateTime(CDate(ReportFilters(3)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & " " & " and duedate<=" & FormatDateTime(CDate(ReportFilters(4)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & ""
             Else
-                sqlStr += "  from vchitemref where  method=1 and rectype = " & ReportFilters(9) & " " & " and dated>=" & FormatDateTime(CDate(ReportFilters(3)), DateFormat.GeneralDate, False) & " " & " and dated<=" & FormatDateTime(CDate(ReportFilters(4)), DateFormat.GeneralDate, False) & ""
+                sqlStr += "  from vchitemref where  method=1 and rectype = " & ReportFilters(9) & " " & " and dated>=" & FormatDateTime(CDate(ReportFilters(3)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & " " & " and dated<=" & FormatDateTime(CDate(ReportFilters(4)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & ""
             End If
             sqlStr += " and itemcode = " & MasterObj.MasterName2Code(ReportFilters(2), 6, 0) & "  " '' item code----
             sqlStr += " and partycode =  " & MasterObj.MasterName2Code(ReportFilters(0), 2, 0) & "" '' party code
@@ -181,7 +182,7 @@ Partial Public Class MixReport2
             sqlStr += " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,refno,method"
             sqlStr += " union all "
             sqlStr += " select dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,para1,para2,para3,para4,para5,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
-            sqlStr += "(select name from master1 as m where m.code=vchitemref.mastercode2)as pname,"
+            sqlStr += "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
             If ReportFilters(6) = "All" Then
                 sqlStr += " (select sum(mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.vchcode=vchitemref.vchcode " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=2 " & JoinStr & ") as mqty1,"
                 sqlStr += " (select sum(mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1 " & JoinStr & ") as tlmqty1,"
@@ -214,9 +215,9 @@ Partial Public Class MixReport2
             sqlStr += " (select sum(MarkupPrice)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.vchcode=vchitemref.vchcode " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=2 " & JoinStr & ") as amt,"
             sqlStr += " (select sum(MarkupPrice) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1 " & JoinStr & ") as tlamt"
             If ReportFilters(5) = "Due" Then
-                sqlStr += "  from vchitemref where method=2 and rectype = " & ReportFilters(9) & " " & " and duedate>=" & FormatDateTime(CDate(ReportFilters(3)), DateFormat.GeneralDate, False) & " " & " and duedate<=" & FormatDateTime(CDate(ReportFilters(4)), DateFormat.GeneralDate, False) & ""
+                sqlStr += "  from vchitemref where method=2 and rectype = " & ReportFilters(9) & " " & " and duedate>=" & FormatDateTime(CDate(ReportFilters(3)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & " " & " and duedate<=" & FormatDateTime(CDate(ReportFilters(4)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & ""
             Else
-                sqlStr += "  from vchitemref where method=2 and rectype = " & ReportFilters(9) & " and dated>=" & FormatDateTime(CDate(ReportFilters(3)), DateFormat.GeneralDate, False) & " " & " and dated<=" & FormatDateTime(CDate(ReportFilters(4)), DateFormat.GeneralDate, False) & ""
+                sqlStr += "  from vchitemref where method=2 and rectype = " & ReportFilters(9) & " and dated>=" & FormatDateTime(CDate(ReportFilters(3)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & " " & " and dated<=" & FormatDateTime(CDate(ReportFilters(4)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & ""
             End If
             sqlStr += " and partycode =  " & MasterObj.MasterName2Code(ReportFilters(0), 2, 0) & "" '' party code
             sqlStr += " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & ReportFilters(8) & "  and rectype = " & ReportFilters(9) & ""

@@ -9,6 +9,7 @@ Partial Public Class MixReport2
     ''' Throw_Total_Footer gathers column totals by column index.
     ''' </summary>
     Public Sub loadPendingJobWorkOutPartywisedet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportRowNo As Integer
         ' When the refresh box is checked and a load has already run, nothing is rebuilt: the call
         ' only raises the abort flags and hides the progress bar. Otherwise ReportReload is set,
         ' so the next checked call takes this branch.

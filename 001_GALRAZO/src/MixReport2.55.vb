@@ -9,6 +9,7 @@ Partial Public Class MixReport2
     ''' Throw_Total_Footer is indexed by column and collects the column totals.
     ''' </summary>
     Public Sub loadPendingfinishgoodsOutPartywisedet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportRowCounter As Integer
 
         ' A call with RefreshReport checked and ReportReload already True builds nothing; it only
         ' runs the shared finish steps at the end.

@@ -671,6 +671,7 @@ Partial Public Class MixReport2
                         End If
                         ' Outside All mode, clqty is the first-row flag and oqty holds the
                         ' running balance, seeded from the open total tlqty.
+                        rst("qty1").Value = rst("qty1").Value * -1
                         If clqty = 0 Then
                             oqty = tlqty + rst("qty1").Value
                             clqty = 1

@@ -10,6 +10,7 @@ Partial Public Class MixReport2
     ''' each column position.
     ''' </summary>
     Public Sub loadPendingJobWorkInPartywisedet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportRowIndex As Integer
         Dim vchtypes As String
         Dim Master() As String
         Dim mItem As ListViewItem
@@ -599,6 +600,7 @@ Partial Public Class MixReport2
                         ' seeds the balance from the total ordered quantity, and later ones add to
                         ' the previous balance. Example: with 100 ordered, returns of -30 then -20
                         ' give 70 then 50.
+                        rs2.Fields("mqty1").Value = rs2.Fields("mqty1").Value * -1
                         If madjcnt = 0 Then
                             madjqty = mTlqty + rs2.Fields("mqty1").Value
                             madjcnt = 1
@@ -739,8 +741,9 @@ Partial Public Class MixReport2
                             Tlqty = rs2.Fields("tlqty1").Value
                         End If
                         ' Same running balance for the single selected unit. The first row starts
-                        ' from tlqty1 plus the returned quantity, and later rows add to the
+                        ' from tlqty1 less the returned quantity, and later rows take it from the
                         ' previous balance.
+                        rs2.Fields("qty1").Value = rs2.Fields("qty1").Value * -1
                         If adjcnt = 0 Then
                             adjqty = Tlqty + (rs2.Fields("qty1").Value)
                             adjcnt = 1

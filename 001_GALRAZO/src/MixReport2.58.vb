@@ -11,6 +11,7 @@ Partial Public Class MixReport2
     ''' position.
     ''' </summary>
     Public Sub loadPendingJobWorkOutPartywiseParadet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim nocnt As Integer
         Dim SQLPlus As String
         Dim SQLquery As String
         Dim tmpWhere As String
@@ -882,6 +883,7 @@ Partial Public Class MixReport2
                         ' In single-unit mode, duqty is a one-time flag like duqty1. The running
                         ' pending is seeded once from tlqty1 and then accumulates over every later
                         ' return row.
+                        Rs.fields("qty1").value = Rs.fields("qty1").value * -1
                         If duqty = 0 Then
 
                             Daqty = ptqty + Rs.fields("qty1").value

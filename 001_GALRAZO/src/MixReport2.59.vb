@@ -1,6 +1,7 @@
 Imports ADODB
 Partial Public Class MixReport2
     Public Sub loadPendingfinishgoodsOutPartywiseParadet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim gRsTmpAdoCntr As Integer
         Dim Vch_Jobbing As String
         ' When the refresh box is checked and a report has already been loaded (ReportReload
         ' True), this call only stops loading and hides the progress bar; it does not rebuild.

@@ -2,6 +2,7 @@ Partial Public Class MixReport2
 
 
     Public Sub loadSaleChallanPartywisedet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim cnt As Integer
         ' 41 slots, indices 0 to 40, one per grid cell; the widest layout uses 24 of them.
         Dim Total_Footer(40) As String
         Dim rsreport As ADODB.Recordset
@@ -397,11 +398,11 @@ Partial Public Class MixReport2
                         End If
 
                     Else
-                        Total_Footer(Fld_Cnt) = rsreport.Fields("Munit").Value
+                        Total_Footer(Fld_Cnt) = rsreport.Fields("unit").Value
                         Fld_Cnt += 1
-                        Total_Footer(Fld_Cnt) = FormatDecimal(CDbl(rsreport.Fields("Mqty1").Value), 2)
+                        Total_Footer(Fld_Cnt) = FormatDecimal(CDbl(rsreport.Fields("qty1").Value), 2)
                         If (Len(Trim(Throw_Total_Footer(Fld_Cnt))) = 0) Then Throw_Total_Footer(Fld_Cnt) = 0
-                        Throw_Total_Footer(Fld_Cnt) = FormatDecimal(CDbl(Throw_Total_Footer(Fld_Cnt)) + CDbl(rsreport.Fields("Mqty1").Value), 2)
+                        Throw_Total_Footer(Fld_Cnt) = FormatDecimal(CDbl(Throw_Total_Footer(Fld_Cnt)) + CDbl(rsreport.Fields("qty1").Value), 2)
                         Fld_Cnt += 1
                         Total_Footer(Fld_Cnt) = ""
                         Fld_Cnt += 1
@@ -409,7 +410,7 @@ Partial Public Class MixReport2
                         Fld_Cnt += 1
 
                         If (ReportFilters(7) = "Y") Then
-                            Total_Footer(Fld_Cnt) = FormatDecimal(CDbl(rsreport.Fields("amt").Value / rsreport.Fields("Mqty1").Value), 2)
+                            Total_Footer(Fld_Cnt) = FormatDecimal(CDbl(rsreport.Fields("amt").Value / rsreport.Fields("qty1").Value), 2)
                             Fld_Cnt += 1
                             Total_Footer(Fld_Cnt) = FormatDecimal(CDbl(rsreport.Fields("amt").Value), 2)
                             If (Len(Trim(Throw_Total_Footer(Fld_Cnt))) = 0) Then Throw_Total_Footer(Fld_Cnt) = 0
@@ -609,34 +610,34 @@ Partial Public Class MixReport2
                     Else
                         ' This branch keeps its own running balance in totqty2 and closbalqty2,
                         ' seeded and added the same way as in the ALL branch.
-                        Total_Footer(Fld_Cnt) = rsreport.Fields("Munit").Value
+                        Total_Footer(Fld_Cnt) = rsreport.Fields("unit").Value
                         Fld_Cnt += 1
                         Total_Footer(Fld_Cnt) = ""
                         Fld_Cnt += 1
 
-                        If (rsreport.Fields("aqty1").Value < 0) Then
-                            Total_Footer(Fld_Cnt) = FormatDecimal(CDbl(rsreport.Fields("aqty1").Value * -1), 2)
+                        If (rsreport.Fields("qty1").Value < 0) Then
+                            Total_Footer(Fld_Cnt) = FormatDecimal(CDbl(rsreport.Fields("qty1").Value * -1), 2)
                             If (Len(Trim(Throw_Total_Footer(Fld_Cnt))) = 0) Then Throw_Total_Footer(Fld_Cnt) = 0
-                            Throw_Total_Footer(Fld_Cnt) = FormatDecimal(CDbl(Throw_Total_Footer(Fld_Cnt)) + CDbl(rsreport.Fields("aqty1").Value * -1), 2)
+                            Throw_Total_Footer(Fld_Cnt) = FormatDecimal(CDbl(Throw_Total_Footer(Fld_Cnt)) + CDbl(rsreport.Fields("qty1").Value * -1), 2)
                             Fld_Cnt += 1
                         Else
-                            Total_Footer(Fld_Cnt) = FormatDecimal(CDbl(rsreport.Fields("aqty1").Value), 2)
+                            Total_Footer(Fld_Cnt) = FormatDecimal(CDbl(rsreport.Fields("qty1").Value), 2)
                             If (Len(Trim(Throw_Total_Footer(Fld_Cnt))) = 0) Then Throw_Total_Footer(Fld_Cnt) = 0
-                            Throw_Total_Footer(Fld_Cnt) = FormatDecimal(CDbl(Throw_Total_Footer(Fld_Cnt)) + CDbl(rsreport.Fields("aqty1").Value), 2)
+                            Throw_Total_Footer(Fld_Cnt) = FormatDecimal(CDbl(Throw_Total_Footer(Fld_Cnt)) + CDbl(rsreport.Fields("qty1").Value), 2)
                             Fld_Cnt += 1
                         End If
-                        If (IsDBNull(rsreport.Fields("tlaqty1").Value)) Then
+                        If (IsDBNull(rsreport.Fields("tlqty1").Value)) Then
                             paltotqty2 = 0
                         Else
-                            paltotqty2 = rsreport.Fields("tlaqty1").Value
+                            paltotqty2 = rsreport.Fields("tlqty1").Value
                         End If
-                        rsreport.Fields("aqty1").Value = rsreport.Fields("aqty1").Value * -1
+                        rsreport.Fields("qty1").Value = rsreport.Fields("qty1").Value * -1
 
                         If (closbalqty2 = 0) Then
-                            totqty2 = paltotqty2 + rsreport.Fields("aqty1").Value
+                            totqty2 = paltotqty2 + rsreport.Fields("qty1").Value
                             closbalqty2 = 1
                         Else
-                            mqty2 = totqty2 + rsreport.Fields("aqty1").Value
+                            mqty2 = totqty2 + rsreport.Fields("qty1").Value
                             totqty2 = mqty2
                         End If
 
@@ -649,11 +650,11 @@ Partial Public Class MixReport2
                         End If
 
                         If (ReportFilters(7) = "Y") Then
-                            Total_Footer(Fld_Cnt) = FormatDecimal(CDbl(rsreport.Fields("tlamt").Value / rsreport.Fields("tlaqty1").Value), 2)
+                            Total_Footer(Fld_Cnt) = FormatDecimal(CDbl(rsreport.Fields("tlamt").Value / rsreport.Fields("tlqty1").Value), 2)
                             Fld_Cnt += 1
-                            Total_Footer(Fld_Cnt) = FormatDecimal(CDbl((rsreport.Fields("tlamt").Value / rsreport.Fields("tlaqty1").Value) * (rsreport.Fields("aqty1").Value * -1)), 2)
+                            Total_Footer(Fld_Cnt) = FormatDecimal(CDbl((rsreport.Fields("tlamt").Value / rsreport.Fields("tlqty1").Value) * (rsreport.Fields("qty1").Value * -1)), 2)
                             If (Len(Trim(Throw_Total_Footer(Fld_Cnt))) = 0) Then Throw_Total_Footer(Fld_Cnt) = 0
-                            Throw_Total_Footer(Fld_Cnt) = FormatDecimal(CDbl(Throw_Total_Footer(Fld_Cnt)) + CDbl((rsreport.Fields("tlamt").Value / rsreport.Fields("tlaqty1").Value) * (rsreport.Fields("aqty1").Value * -1)), 2)
+                            Throw_Total_Footer(Fld_Cnt) = FormatDecimal(CDbl(Throw_Total_Footer(Fld_Cnt)) + CDbl((rsreport.Fields("tlamt").Value / rsreport.Fields("tlqty1").Value) * (rsreport.Fields("qty1").Value * -1)), 2)
                             Fld_Cnt += 1
                         End If
 

@@ -8,6 +8,7 @@ Partial Public Class MixReport2
     ''' collects the column totals.
     ''' </summary>
     Public Sub loadPendingfinishgoodsPartywiseParadet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim reccount As Integer
         Dim VchHead As String
         Dim MstRec As MasterConfig.udtMasterItemGrp
         Dim ColIndex As Integer
@@ -68,7 +69,7 @@ Partial Public Class MixReport2
             ' MstRec is taken from the item's parameter group. Its ParameterConfigType chooses how
             ' parameter names are turned into codes below. The value 6 matches the item mastertype
             ' used in the unit subqueries.
-            MstRec = MasterConfig.LoadItemGrpMaster(MasterService.MasterCode2ParGrpCode(MasterService.MasterName2Code(ReportFilters.Item(2), 6, 0)))   'item code
+            MstRec = MasterSettings.LoadItemGrpMaster(MasterService.MasterCode2ParGrpCode(MasterService.MasterName2Code(ReportFilters.Item(2), 6, 0)))   'item code
 
             ' The column order here must match the order in which Ditem is filled below, because
             ' ColIndex serves both as the list column and as the Throw_Total_Footer slot. With

@@ -125,9 +125,9 @@ Partial Public Class MixReport2
                 ' rows to the same date window as the outer query and to rows whose five
                 ' parameters equal the outer row's parameters. As a result, totals split by
                 ' parameter combination and not just by item.
-                duedtcond = " and ip.duedated>=" & ADJustDate(CDate(ReportFilters(3)), 0, False) & "  and ip.duedated<=" & ADJustDate(CDate(ReportFilters(4)), 0, False) & " and ip.para1=vchjobdetails.para1 and ip.para2=vchjobdetails.para2 and ip.para3=vchjobdetails.para3 and ip.para4=vchjobdetails.para4 and ip.para5=vchjobdetails.para5"
+                duedtcond = " and ip.duedated>=" & ADJustDate(CDate(ReportFilters(3)), 0, False) & "  and ip.duedated<=" & ADJustDate(CDate(ReportFilters(4)), 0, False) & " and ip.para1=vchjobdetails.para1 and ip.para2=vchjobdetails.para2 and ip.para3=vchjobdetails.para3 and ip.para4=vchjobdetails.para4 and ip.para5=vchjobdetails.para5 "
             Else
-                duedtcond = " and ip.dated>=" & ADJustDate(CDate(ReportFilters(3)), 0, False) & "  and ip.dated<=" & ADJustDate(CDate(ReportFilters(4)), 0, False) & " and ip.para1=vchjobdetails.para1 and ip.para2=vchjobdetails.para2 and ip.para3=vchjobdetails.para3 and ip.para4=vchjobdetails.para4 and ip.para5=vchjobdetails.para5"
+                duedtcond = " and ip.dated>=" & ADJustDate(CDate(ReportFilters(3)), 0, False) & "  and ip.dated<=" & ADJustDate(CDate(ReportFilters(4)), 0, False) & " and ip.para1=vchjobdetails.para1 and ip.para2=vchjobdetails.para2 and ip.para3=vchjobdetails.para3 and ip.para4=vchjobdetails.para4 and ip.para5=vchjobdetails.para5 "
             End If
             ' Both sources produce the same column names. vchitemref's refno, duedate, itemcode
             ' and partycode are aliased to jobid, duedated, mastercode1 and mastercode2, so the

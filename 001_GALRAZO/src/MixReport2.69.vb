@@ -314,8 +314,8 @@ Partial Public Class MixReport2
                     tmpdt = tmpdt & "  from vchjobdetails where method=2 and rectype in(" & vchNatureType.Material_Out & ") and dated>=" & Get_DateForDB(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & Get_DateForDB(CDate(ReportFilters(4)), 0, False) & ""
                 End If
 
-                tmpdt = tmpdt + " and mastercode1 = " & mbapp.MasterService.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0) + "  "
-                tmpdt = tmpdt + " and mastercode2 = " & mbapp.MasterService.MasterName2Code(CStr(ReportFilters.Item(0)), 2, 0) + ""
+                tmpdt = tmpdt + " and mastercode1 = " & mbapp.MasterService.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0) & "  "
+                tmpdt = tmpdt + " and mastercode2 = " & mbapp.MasterService.MasterName2Code(CStr(ReportFilters.Item(0)), 2, 0) & ""
                 tmpdt = tmpdt & " and jobid = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & refCodeFilter & "  and rectype in(" & vchNatureType.Material_Issue & "," & vchNatureType.Material_Out & ")"
                 If ParaConfig.ParameterConfigType = MasterConfig.udtMasterItemGrp.ParameterConfigTypes.Normal Then
                     If CStr(ReportFilters.Item(10)) <> "" Then
@@ -442,8 +442,8 @@ Partial Public Class MixReport2
                 Else
                     tmpdt = tmpdt & "  from vchitemref where  method=1 and rectype in(" & vchNatureType.Material_Issue & "," & vchNatureType.Material_Issue & "," & vchNatureType.VchPurcExp & ") and vchtype in(" & allvchType & ")  and dated>=" & Get_DateForDB(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & Get_DateForDB(CDate(ReportFilters(4)), 0, False) & ""
                 End If
-                tmpdt = tmpdt + " and itemcode = " & mbapp.MasterService.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0) + "  "
-                tmpdt = tmpdt + " and partycode = " & mbapp.MasterService.MasterName2Code(CStr(ReportFilters.Item(0)), 2, 0) + ""
+                tmpdt = tmpdt + " and itemcode = " & mbapp.MasterService.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0) & "  "
+                tmpdt = tmpdt + " and partycode = " & mbapp.MasterService.MasterName2Code(CStr(ReportFilters.Item(0)), 2, 0) & ""
                 tmpdt = tmpdt & " and jobid = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & refCodeFilter & "  and rectype in(" & vchNatureType.Material_Issue & "," & vchNatureType.Material_Issue & "," & vchNatureType.VchPurcExp & ")"
                 tmpdt = tmpdt & " and vchcode in(select vchcode from tran1 as t where t.matissrectype in(" & vchNatureType.Material_Issue & ",4) or (t.matissrectype=12 and t.type=11))"
                 If ParaConfig.ParameterConfigType = MasterConfig.udtMasterItemGrp.ParameterConfigTypes.Normal Then
@@ -582,8 +582,8 @@ Partial Public Class MixReport2
                     tmpdt = tmpdt & "  from vchitemref where method=2 and rectype in(" & vchNatureType.Material_Issue & "," & vchNatureType.Material_Issue & "," & vchNatureType.VchPurcExp & ") and dated>=" & Get_DateForDB(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & Get_DateForDB(CDate(ReportFilters(4)), 0, False) & ""
                 End If
 
-                tmpdt = tmpdt + " and itemcode = " & mbapp.MasterService.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0) + "  "
-                tmpdt = tmpdt + " and partycode = " & mbapp.MasterService.MasterName2Code(CStr(ReportFilters.Item(0)), 2, 0) + ""
+                tmpdt = tmpdt + " and itemcode = " & mbapp.MasterService.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0) & "  "
+                tmpdt = tmpdt + " and partycode = " & mbapp.MasterService.MasterName2Code(CStr(ReportFilters.Item(0)), 2, 0) & ""
                 tmpdt = tmpdt & " and jobid = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & refCodeFilter & "  and rectype in(" & vchNatureType.Material_Issue & "," & vchNatureType.Material_Issue & "," & vchNatureType.VchPurcExp & ")"
                 If ParaConfig.ParameterConfigType = MasterConfig.udtMasterItemGrp.ParameterConfigTypes.Normal Then
                     If CStr(ReportFilters.Item(10)) <> "" Then

@@ -10,6 +10,7 @@ Partial Public Class MixReport2
     ''' balance. Quantity and amount columns are totalled into Throw_Total_Footer by column index.
     ''' </summary>
     Sub loadSaleChallanPartywiseParadet(ByRef LableHading As Windows.Forms.Label, ByRef PrgressBar As ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Windows.Forms.Label, ByRef Lbl_Header3 As Windows.Forms.Label, ByRef Lbl_Header4 As Windows.Forms.Label, ByRef Lbl_Header5 As Windows.Forms.Label, ByRef Lbl_Footer1 As Windows.Forms.Label, ByRef Lbl_Footer2 As Windows.Forms.Label, ByRef Lbl_Footer3 As Windows.Forms.Label, ByRef Lbl_Footer4 As Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportRowIndex As Integer
         Dim partycode_2_Parent As MasterConfig.udtMasterItemGrp
         Dim parameter_where As String
         Dim NParameter As ADODB.Recordset

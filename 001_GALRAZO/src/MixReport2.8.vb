@@ -5,6 +5,7 @@ Imports BL
 Partial Public Class MixReport2
 
     Public Sub loadPurcChallanPartywiseParadet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim tmpcntr1 As Integer
         If RefreshReport.Checked And ReportReload = True Then
             GlobalVars.tmpentercnt = True
             GlobalVars.reportAbort = True
@@ -449,6 +450,10 @@ Partial Public Class MixReport2
                         para = para + 1
                         rowarr(para) = ADS_tranx_Report1.Fields.Item("Iname").Value
                         para = para + 1
+                        For ParaNo As Integer = 1 To reco1.Fields.Item("numberofparameter").Value
+                            rowarr(para) = ADS_tranx_Report1.Fields.Item("para" & ParaNo).Value
+                            para = para + 1
+                        Next
                         If ReportFilters.Item(6) = "ALL" Then
                             rowarr(para) = ADS_tranx_Report1.Fields.Item("munit").Value
                             para = para + 1
@@ -554,6 +559,10 @@ Partial Public Class MixReport2
                         para = para + 1
                         rowarr(para) = ADS_tranx_Report1.Fields.Item("Iname").Value
                         para = para + 1
+                        For ParaNo As Integer = 1 To reco1.Fields.Item("numberofparameter").Value
+                            rowarr(para) = ADS_tranx_Report1.Fields.Item("para" & ParaNo).Value
+                            para = para + 1
+                        Next
                         If ReportFilters.Item(6) = "ALL" Then
                             rowarr(para) = ADS_tranx_Report1.Fields.Item("munit").Value
                             para = para + 1

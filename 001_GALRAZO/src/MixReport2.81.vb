@@ -620,7 +620,7 @@ Partial Public Class MixReport2
                     End If
 
                     If ReportFilters(9) = "Y" Then
-                        Myitem(isql_j) = Format_Renamed(rsItemMaster1.Fields("amt").Value / rsItemMaster1.Fields("tqty1").Value, 2)
+                        Myitem(isql_j) = Format_Renamed(rsItemMaster1.Fields("amt").Value / rsItemMaster1.Fields(If(ReportFilters(8) = "All", "tmqty1", "tqty1")).Value, 2)
                         isql_j = isql_j + 1
 
                         ' Like the quotation amount, a negative pending amount is shown and

@@ -476,9 +476,9 @@ Partial Public Class MixReport2
                                         End If
                                     Else
                                         If Detqty < 0 Then
-                                            DcItemName(VchCnt) = FormatDecimal((.Fields("amt").Value * (Detqty * (-1))), 2)
+                                            DcItemName(VchCnt) = FormatDecimal((DetamtP * (Detqty * (-1))), 2)
                                             If Len(Trim(Throw_Total_Footer(VchCnt))) = 0 Then Throw_Total_Footer(VchCnt) = 0
-                                            Throw_Total_Footer(VchCnt) = FormatDecimal(Throw_Total_Footer(VchCnt) + CDbl(.Fields("amt").Value * (Detqty * (-1))), 2)
+                                            Throw_Total_Footer(VchCnt) = FormatDecimal(Throw_Total_Footer(VchCnt) + DetamtP * (Detqty * (-1)), 2)
                                         Else
                                             DcItemName(VchCnt) = FormatDecimal((.Fields("amt").Value), 2)
                                             If Len(Trim(Throw_Total_Footer(VchCnt))) = 0 Then Throw_Total_Footer(VchCnt) = 0
@@ -718,9 +718,9 @@ Partial Public Class MixReport2
                                 If ReportFilters(8) = "Y" Then
                                     If ReportFilters(7) = "All" Then
                                         If DetMqty < 0 Then
-                                            DcItemName(VchCnt) = FormatDecimal(.Fields("amt").Value * (DetMqty * (-1)), 2)
+                                            DcItemName(VchCnt) = FormatDecimal(DetamtP * (DetMqty * (-1)), 2)
                                             If Len(Trim(Throw_Total_Footer(VchCnt))) = 0 Then Throw_Total_Footer(VchCnt) = 0
-                                            Throw_Total_Footer(VchCnt) = FormatDecimal(Throw_Total_Footer(VchCnt) + CDbl(.Fields("amt").Value * (DetMqty * (-1))), 2)
+                                            Throw_Total_Footer(VchCnt) = FormatDecimal(Throw_Total_Footer(VchCnt) + DetamtP * (DetMqty * (-1)), 2)
                                             VchCnt = VchCnt + 1
                                         Else
                                             DcItemName(VchCnt) = FormatDecimal((.Fields("amt").Value), 2)
@@ -730,9 +730,9 @@ Partial Public Class MixReport2
                                         End If
                                     Else
                                         If Detqty < 0 Then
-                                            DcItemName(VchCnt) = FormatDecimal(.Fields("amt").Value * (Detqty * (-1)), 2)
+                                            DcItemName(VchCnt) = FormatDecimal(DetamtP * (Detqty * (-1)), 2)
                                             If Len(Trim(Throw_Total_Footer(VchCnt))) = 0 Then Throw_Total_Footer(VchCnt) = 0
-                                            Throw_Total_Footer(VchCnt) = FormatDecimal(Throw_Total_Footer(VchCnt) + CDbl(.Fields("amt").Value * (Detqty * (-1))), 2)
+                                            Throw_Total_Footer(VchCnt) = FormatDecimal(Throw_Total_Footer(VchCnt) + DetamtP * (Detqty * (-1)), 2)
                                         Else
                                             DcItemName(VchCnt) = FormatDecimal((.Fields("amt").Value), 2)
                                             If Len(Trim(Throw_Total_Footer(VchCnt))) = 0 Then Throw_Total_Footer(VchCnt) = 0

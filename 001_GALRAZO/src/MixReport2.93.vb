@@ -606,9 +606,9 @@ Partial Public Class MixReport2
                                     End If
                                 Else
                                     If rs1.Fields("qty1").Value < 0 Then
-                                        objgroup(colX) = FormatDecimals(CDbl(rs1.Fields("amt").Value * (rs1.Fields("qty1").Value * -1)), 2)
+                                        objgroup(colX) = FormatDecimals(CDbl(QAMT * (rs1.Fields("qty1").Value * -1)), 2)
                                         If Len(Trim(Throw_Total_Footer(colX))) = 0 Then Throw_Total_Footer(colX) = 0
-                                        Throw_Total_Footer(colX) = FormatDecimals(CDbl(Throw_Total_Footer(colX)) + CDbl(rs1.Fields("amt").Value * (rs1.Fields("qty1").Value * -1)), 2)
+                                        Throw_Total_Footer(colX) = FormatDecimals(CDbl(Throw_Total_Footer(colX)) + CDbl(QAMT * (rs1.Fields("qty1").Value * -1)), 2)
 
                                     Else
                                         objgroup(colX) = FormatDecimals(CDbl(rs1.Fields("amt").Value), 2)
@@ -864,9 +864,9 @@ Partial Public Class MixReport2
 
                                 If ReportFilters.Item(7) = "All" Then
                                     If rs1.Fields("mqty1").Value < 0 Then
-                                        objgroup(colX) = FormatDecimals(CDbl(rs1.Fields("amt").Value * (rs1.Fields("mqty1").Value * -1)), 2)
+                                        objgroup(colX) = FormatDecimals(CDbl(QAMT * (rs1.Fields("mqty1").Value * -1)), 2)
                                         If Len(Trim(Throw_Total_Footer(colX))) = 0 Then Throw_Total_Footer(colX) = 0
-                                        Throw_Total_Footer(colX) = FormatDecimals(CDbl(Throw_Total_Footer(colX)) + CDbl(rs1.Fields("amt").Value * (rs1.Fields("mqty1").Value * -1)), 2)
+                                        Throw_Total_Footer(colX) = FormatDecimals(CDbl(Throw_Total_Footer(colX)) + CDbl(QAMT * (rs1.Fields("mqty1").Value * -1)), 2)
                                         colX = colX + 1
                                     Else
                                         objgroup(colX) = FormatDecimals(CDbl(rs1.Fields("amt").Value), 2)
@@ -877,9 +877,9 @@ Partial Public Class MixReport2
 
                                 Else
                                     If rs1.Fields("qty1").Value < 0 Then
-                                        objgroup(colX) = FormatDecimals(CDbl(rs1.Fields("amt").Value * (rs1.Fields("qty1").Value * -1)), 2)
+                                        objgroup(colX) = FormatDecimals(CDbl(QAMT * (rs1.Fields("qty1").Value * -1)), 2)
                                         If Len(Trim(Throw_Total_Footer(colX))) = 0 Then Throw_Total_Footer(colX) = 0
-                                        Throw_Total_Footer(colX) = FormatDecimals(CDbl(Throw_Total_Footer(colX)) + CDbl(rs1.Fields("amt").Value * (rs1.Fields("qty1").Value * -1)), 2)
+                                        Throw_Total_Footer(colX) = FormatDecimals(CDbl(Throw_Total_Footer(colX)) + CDbl(QAMT * (rs1.Fields("qty1").Value * -1)), 2)
 
                                     Else
                                         objgroup(colX) = FormatDecimals(CDbl(rs1.Fields("amt").Value), 2)

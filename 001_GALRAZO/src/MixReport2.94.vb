@@ -287,7 +287,7 @@ Partial Public Class MixReport2
                     If tmpDt.Fields("recqty1").Value < 0 Then
                         Itm(i) = FormatDecimal(Write_Value * (tmpDt.Fields("recqty1").Value * -1), 2)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + CDbl(tmpDt.Fields("recqty1").Value * -1), 2)
+                        Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + CDbl(Write_Value * (tmpDt.Fields("recqty1").Value * -1)), 2)
                         i = i + 1
                     Else
                         Itm(i) = FormatDecimal(tmpDt.Fields("recamt").Value, 2)

@@ -12,6 +12,7 @@ Partial Public Class MixReport2
     ''' per column index.
     ''' </summary>
     Public Sub loadSaleOrdersItemWiseOpendet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim rowno As Integer
         Dim Old_VchType As Long
         Dim PartyCode As Long
         ' With RefreshReport ticked, the list is rebuilt only while ReportReload is False. Once a
@@ -43,7 +44,7 @@ Partial Public Class MixReport2
             MastList.Columns.Clear()
             ' Repaints the emptied list before the query runs.
             MastList.Refresh()
-            Common.ResetHeaderFooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+            Common.ClearReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             ' This column order is the contract for the loop below. j is the column index and
             ' advances once per column in exactly this order, and Throw_Total_Footer(j) totals
             ' that same column. Adding or moving a column needs the matching j step changed in
@@ -95,7 +96,7 @@ Partial Public Class MixReport2
             End If
             ' Header dates follow the company date type, the same rule the rows use for dated and
             ' duedate.
-            If Common.Session.Comp_CompanyDateType = Common.RealDateType Then : Lbl_Header2.Text = "From : " + Common.DefaultDateFormat(ReportFilters(3)) + " To : " + Common.DefaultDateFormat(ReportFilters(4))
+            If Common.Session.Comp_CompanyDateType = Common.RealDateType Then : Lbl_Header2.Text = "From : " + FormatCompanyDate(ReportFilters(3)) + " To : " + FormatCompanyDate(ReportFilters(4))
             Else : Lbl_Header2.Text = "From : " + Format(CDate(ReportFilters(3)), "dd-MM-yyyy") + " To : " + Format(CDate(ReportFilters(4)), "dd-MM-yyyy") : End If
             Lbl_Header3.Text = "Bin Name : " & ReportFilters(11)
             Lbl_Header4.Text = "Item Name : " & ReportFilters(2)
@@ -416,15 +417,15 @@ Partial Public Class MixReport2
             Dim SubMainOrderQty As Double = 0.0
             Dim rs As New ADODB.Recordset
             rs = AppServices.Query.RunSqlQueryReturn(Qry, 1)
-            Common.rowno = 1
+            rowno = 1
             Do While Not rs.EOF
                 ' Stops between rows when reportAbort is set, leaving the rows added so far in the
                 ' list.
                 If Common.Session.reportAbort = True Then Exit Do
                 ' ProgressBar.Value is an Integer, so the percentage is rounded: with 3 records
                 ' the bar reads 33, 67 and 100. An empty result never enters the loop.
-                PrgressBar.Value = Common.rowno / rs.RecordCount * 100
-                Common.rowno = Common.rowno + 1
+                PrgressBar.Value = rowno / rs.RecordCount * 100
+                rowno = rowno + 1
                 ' Str is reused for every row, and clearing it keeps a previous row's text out of
                 ' this one.
                 Str(0) = "" : Str(1) = "" : Str(2) = "" : Str(3) = "" : Str(4) = "" : Str(5) = "" : Str(6) = "" : Str(7) = "" : Str(8) = "" : Str(9) = "" : Str(10) = "" : Str(11) = "" : Str(12) = "" : Str(13) = "" : Str(14) = ""
@@ -437,9 +438,9 @@ Partial Public Class MixReport2
                 ' running pending quantities.
                 If rs.Fields("method").Value = 1 Then
                     Str(j) = rs.Fields("refno").Value : j = j + 1
-                    If Common.Session.Comp_CompanyDateType = Common.RealDateType Then : Str(j) = Common.DefaultDateFormat(rs.Fields("dated").Value) : Else : Str(j) = Format(rs.Fields("dated").Value, "dd-MM-yyyy") : End If
+                    If Common.Session.Comp_CompanyDateType = Common.RealDateType Then : Str(j) = FormatCompanyDate(rs.Fields("dated").Value) : Else : Str(j) = Format(rs.Fields("dated").Value, "dd-MM-yyyy") : End If
                     j = j + 1
-                    If Common.Session.Comp_CompanyDateType = Common.RealDateType Then : Str(j) = Common.DefaultDateFormat(rs.Fields("duedate").Value) : Else : Str(j) = Format(rs.Fields("duedate").Value, "dd-MM-yyyy") : End If
+                    If Common.Session.Comp_CompanyDateType = Common.RealDateType Then : Str(j) = FormatCompanyDate(rs.Fields("duedate").Value) : Else : Str(j) = Format(rs.Fields("duedate").Value, "dd-MM-yyyy") : End If
                     j = j + 1
                     Str(j) = Trim(rs.Fields("vchno").Value) : j = j + 1
                     Str(j) = AppServices.Master.Vchtype2ShortName(rs.Fields("vchtype").Value) : j = j + 1
@@ -522,9 +523,9 @@ Partial Public Class MixReport2
                     MastList.Items.Add(Itm)
                 Else
                     Str(j) = rs.Fields("refno").Value : j = j + 1
-                    If Common.Session.Comp_CompanyDateType = Common.RealDateType Then : Str(j) = Common.DefaultDateFormat(rs.Fields("dated").Value) : Else : Str(j) = Format(rs.Fields("dated").Value, "dd-MM-yyyy") : End If
+                    If Common.Session.Comp_CompanyDateType = Common.RealDateType Then : Str(j) = FormatCompanyDate(rs.Fields("dated").Value) : Else : Str(j) = Format(rs.Fields("dated").Value, "dd-MM-yyyy") : End If
                     j = j + 1
-                    If Common.Session.Comp_CompanyDateType = Common.RealDateType Then : Str(j) = Common.DefaultDateFormat(rs.Fields("duedate").Value) : Else : Str(j) = Format(rs.Fields("duedate").Value, "dd-MM-yyyy") : End If
+                    If Common.Session.Comp_CompanyDateType = Common.RealDateType Then : Str(j) = FormatCompanyDate(rs.Fields("duedate").Value) : Else : Str(j) = Format(rs.Fields("duedate").Value, "dd-MM-yyyy") : End If
                     j = j + 1
                     Str(j) = Trim(rs.Fields("vchno").Value) : j = j + 1
                     Str(j) = AppServices.Master.Vchtype2ShortName(rs.Fields("vchtype").Value) : j = j + 1

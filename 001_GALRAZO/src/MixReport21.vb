@@ -8,6 +8,8 @@ Partial Public Class MixReport2
     ''' parameters 1 to 5.
     ''' </summary>
     Public Sub loadSaleOrderItemWiseDet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Const ADCompDate_AD As String = CompanyDateTypeAD
+        Dim tmp_enter_cnt As Integer
         Dim PIID, PartyCode As Long
         Dim mast_list As ListViewItem
         Dim prmfilter As String
@@ -123,7 +125,7 @@ Partial Public Class MixReport2
 
             ' Only one of bin or MC is named in the header, but the query below filters on both
             ' mccode and bincode.
-            If objCompanyConfig.EnableBin = True Then
+            If InventorySettings.EnableBin = True Then
                 Lbl_Header5.Text = "Bin Name : " & ReportFilters.Item(11)
             Else
                 Lbl_Header5.Text = "MC Name : " & ReportFilters.Item(10)

@@ -7,6 +7,7 @@ Partial Public Class MixReport2
     ''' </summary>
     Public Sub loadPendingIndentReportPrdOrdParadet(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, _
                                             ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
+        Dim ReportRowIndex As Integer
         ' A call made while the refresh box is checked and a report has already been loaded only
         ' raises the abort flags and hides the progress bar. The list is rebuilt only when
         ' ReportReload is False or the box is unchecked. The Else branch sets ReportReload, so the
@@ -134,8 +135,8 @@ Partial Public Class MixReport2
             stg = stg & "  and dated>=" & CDateFld(CDate(ReportFilters(2)), 0, False) & "  and dated<=" & CDateFld(CDate(ReportFilters(3)), 0, False)
             ' The names from the filters are turned into codes for the query, while the header
             ' labels keep showing the names.
-            stg = stg & " and itemcode=" & MasterSvc.MasterName2Code(ReportFilters(1), enumMasterType.Item, _
-                            0) & " and partycode=" & MasterSvc.MasterName2Code(ReportFilters(0), enumMasterType.FromMstPartyAC, 0)
+            stg = stg & " and itemcode=" & MasterSvc.MasterName2Code(ReportFilters(1), eMasterType.Item, _
+                            0) & " and partycode=" & MasterSvc.MasterName2Code(ReportFilters(0), eMasterType.Account, 0)
 
             ' FilterPara is empty unless the flag is "Y", so this test and the earlier one must
             ' stay in step.

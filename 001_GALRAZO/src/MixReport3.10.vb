@@ -385,7 +385,7 @@ Partial Public Class MixReport3
                         LnsList(bln_ContainsData) = h.g(rsTemp.Fields("mqty1").Value * -1, 2)
                         bln_ContainsData += 1
                         If ReportFilters(13) = "Y" Then
-                            LnsList(bln_ContainsData) = h.g(rsTemp.Fields("amt").Value, 2)
+                            LnsList(bln_ContainsData) = h.g(rsTemp.Fields("amt").Value * -1, 2)
                             bln_ContainsData += 1
                         End If
                     Else
@@ -436,7 +436,7 @@ Partial Public Class MixReport3
                         LnsList(bln_ContainsData) = h.g(rsTemp.Fields("aqty1").Value * -1, 2)
                         bln_ContainsData += 1
                         If ReportFilters(13) = "Y" Then
-                            LnsList(bln_ContainsData) = h.g(rsTemp.Fields("amt").Value, 2)
+                            LnsList(bln_ContainsData) = h.g(rsTemp.Fields("amt").Value * -1, 2)
                             bln_ContainsData += 1
                         End If
                     Else
@@ -482,7 +482,7 @@ Partial Public Class MixReport3
                         LnsList(bln_ContainsData) = h.g(rsTemp.Fields("sqty1").Value * -1, 2)
                         bln_ContainsData += 1
                         If ReportFilters(13) = "Y" Then
-                            LnsList(bln_ContainsData) = h.g(rsTemp.Fields("amt").Value, 2)
+                            LnsList(bln_ContainsData) = h.g(rsTemp.Fields("amt").Value * -1, 2)
                             bln_ContainsData += 1
                         End If
                     Else
@@ -528,7 +528,7 @@ Partial Public Class MixReport3
                         LnsList(bln_ContainsData) = h.g(rsTemp.Fields("qty1").Value * -1, 2)
                         bln_ContainsData += 1
                         If ReportFilters(13) = "Y" Then
-                            LnsList(bln_ContainsData) = h.g(rsTemp.Fields("amt").Value, 2)
+                            LnsList(bln_ContainsData) = h.g(rsTemp.Fields("amt").Value * -1, 2)
                             bln_ContainsData += 1
                         End If
                     Else

@@ -659,12 +659,13 @@ Partial Public Class MixReport3
                     End If
                     ' tlqty1 is the local first-row flag, not the recordset column. The first
                     ' adjusting row seeds the balance from the original total pqref, and each
-                    ' later adjusting row adds to the carried balance.
+                    ' later adjusting row takes its adjusted quantity (shown positive) off the
+                    ' carried balance, as the All layout does.
                     If tlqty1 = 0 Then
-                        tlqty = pqref + aprec.Fields("qty1").Value
+                        tlqty = pqref - aprec.Fields("qty1").Value
                         tlqty1 = 1
                     Else
-                        tlrate = tlqty + aprec.Fields("qty1").Value
+                        tlrate = tlqty - aprec.Fields("qty1").Value
                         tlqty = tlrate
                     End If
                     If tlqty < 0 Then

@@ -241,7 +241,7 @@ Partial Public Class MixReport3
         tlsbalamt = 0
         rsMemoreport = New ADODB.Recordset
         rsMemoreport = gblQueryResult.RunSqlQueryReturn(qry, 1)
-        tmpentercnt = 1
+        Dim tmpentercnt As Long = 1
         While rsMemoreport.EOF = False
             ' gblVars.reportAbort must be False on entry. This method sets it True before it
             ' returns, so it has to be cleared again before the next run, or the loop ends before
@@ -307,12 +307,12 @@ Partial Public Class MixReport3
                 If ReportFilters.Item(6) = "ALL" Then
                     t_v(cnt) = rsMemoreport.Fields("munit").Value
                     cnt = cnt + 1
-                    t_v(cnt) = Format(rsMemoreport.Fields("mqty1").Value, 2)
+                    t_v(cnt) = FormatAmount(rsMemoreport.Fields("mqty1").Value, 2)
                     ' Footer slots share the cell index cnt, so each total sits under its own
                     ' column. A blank slot starts at 0. The running total is kept as text and
                     ' parsed back with CDbl on every row.
                     If VB.Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                    Throw_Total_Footer(cnt) = Format(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("mqty1").Value), 2)
+                    Throw_Total_Footer(cnt) = FormatAmount(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("mqty1").Value), 2)
                     cnt = cnt + 1
                     ' Quotation rows leave Adj. Qty and Pending Qty blank and adjustment rows
                     ' leave Qty blank, so each figure lands in one column only and the footer
@@ -326,69 +326,69 @@ Partial Public Class MixReport3
                         ' whole reference; amt 1000 over qty 100 shows 10. The same amt is divided
                         ' by the main, alt and sub quantity in turn, so each unit block shows its
                         ' own rate.
-                        t_v(cnt) = Format((rsMemoreport.Fields("amt").Value / rsMemoreport.Fields("mqty1").Value), 2)
+                        t_v(cnt) = FormatAmount((rsMemoreport.Fields("amt").Value / rsMemoreport.Fields("mqty1").Value), 2)
                         cnt = cnt + 1
-                        t_v(cnt) = Format(rsMemoreport.Fields("amt").Value, 2)
+                        t_v(cnt) = FormatAmount(rsMemoreport.Fields("amt").Value, 2)
                         If VB.Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                        Throw_Total_Footer(cnt) = Format(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("amt").Value), 2)
+                        Throw_Total_Footer(cnt) = FormatAmount(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("amt").Value), 2)
                         cnt = cnt + 1
                     End If
 
                     t_v(cnt) = rsMemoreport.Fields("aunit").Value
                     cnt = cnt + 1
-                    t_v(cnt) = Format(rsMemoreport.Fields("aqty1").Value, 2)
+                    t_v(cnt) = FormatAmount(rsMemoreport.Fields("aqty1").Value, 2)
                     If VB.Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                    Throw_Total_Footer(cnt) = Format(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("aqty1").Value), 2)
+                    Throw_Total_Footer(cnt) = FormatAmount(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("aqty1").Value), 2)
                     cnt = cnt + 1
                     t_v(cnt) = ""
                     cnt = cnt + 1
                     t_v(cnt) = ""
                     cnt = cnt + 1
                     If ReportFilters.Item(7) = "Y" Then
-                        t_v(cnt) = Format((rsMemoreport.Fields("amt").Value / rsMemoreport.Fields("aqty1").Value), 2)
+                        t_v(cnt) = FormatAmount((rsMemoreport.Fields("amt").Value / rsMemoreport.Fields("aqty1").Value), 2)
                         cnt = cnt + 1
-                        t_v(cnt) = Format(rsMemoreport.Fields("amt").Value, 2)
+                        t_v(cnt) = FormatAmount(rsMemoreport.Fields("amt").Value, 2)
                         If VB.Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                        Throw_Total_Footer(cnt) = Format(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("amt").Value), 2)
+                        Throw_Total_Footer(cnt) = FormatAmount(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("amt").Value), 2)
                         cnt = cnt + 1
                     End If
 
                     t_v(cnt) = rsMemoreport.Fields("sunit").Value
                     cnt = cnt + 1
-                    t_v(cnt) = Format(rsMemoreport.Fields("sqty1").Value, 2)
+                    t_v(cnt) = FormatAmount(rsMemoreport.Fields("sqty1").Value, 2)
                     If VB.Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                    Throw_Total_Footer(cnt) = Format(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("sqty1").Value), 2)
+                    Throw_Total_Footer(cnt) = FormatAmount(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("sqty1").Value), 2)
                     cnt = cnt + 1
                     t_v(cnt) = ""
                     cnt = cnt + 1
                     t_v(cnt) = ""
                     cnt = cnt + 1
                     If ReportFilters.Item(7) = "Y" Then
-                        t_v(cnt) = Format((rsMemoreport.Fields("amt").Value / rsMemoreport.Fields("sqty1").Value), 2)
+                        t_v(cnt) = FormatAmount((rsMemoreport.Fields("amt").Value / rsMemoreport.Fields("sqty1").Value), 2)
                         cnt = cnt + 1
-                        t_v(cnt) = Format(rsMemoreport.Fields("amt").Value, 2)
+                        t_v(cnt) = FormatAmount(rsMemoreport.Fields("amt").Value, 2)
                         If VB.Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                        Throw_Total_Footer(cnt) = Format(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("amt").Value), 2)
+                        Throw_Total_Footer(cnt) = FormatAmount(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("amt").Value), 2)
                         cnt = cnt + 1
                     End If
 
                 Else
                     t_v(cnt) = rsMemoreport.Fields("unit").Value
                     cnt = cnt + 1
-                    t_v(cnt) = Format(rsMemoreport.Fields("qty1").Value, 2)
+                    t_v(cnt) = FormatAmount(rsMemoreport.Fields("qty1").Value, 2)
                     If VB.Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                    Throw_Total_Footer(cnt) = Format(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("qty1").Value), 2)
+                    Throw_Total_Footer(cnt) = FormatAmount(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("qty1").Value), 2)
                     cnt = cnt + 1
                     t_v(cnt) = ""
                     cnt = cnt + 1
                     t_v(cnt) = ""
                     cnt = cnt + 1
                     If ReportFilters.Item(7) = "Y" Then
-                        t_v(cnt) = Format((rsMemoreport.Fields("amt").Value / rsMemoreport.Fields("qty1").Value), 2)
+                        t_v(cnt) = FormatAmount((rsMemoreport.Fields("amt").Value / rsMemoreport.Fields("qty1").Value), 2)
                         cnt = cnt + 1
-                        t_v(cnt) = Format(rsMemoreport.Fields("amt").Value, 2)
+                        t_v(cnt) = FormatAmount(rsMemoreport.Fields("amt").Value, 2)
                         If VB.Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                        Throw_Total_Footer(cnt) = Format(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("amt").Value), 2)
+                        Throw_Total_Footer(cnt) = FormatAmount(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("amt").Value), 2)
                         cnt = cnt + 1
                     End If
 
@@ -419,14 +419,14 @@ Partial Public Class MixReport3
                     ' figure without sign and adds that same figure to the column total, so the
                     ' footer adds up what the column shows.
                     If rsMemoreport.Fields("mqty1").Value < 0 Then
-                        t_v(cnt) = Format((rsMemoreport.Fields("mqty1").Value * (-1)), 2)
+                        t_v(cnt) = FormatAmount((rsMemoreport.Fields("mqty1").Value * (-1)), 2)
                         If VB.Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                        Throw_Total_Footer(cnt) = Format(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("mqty1").Value * (-1)), 2)
+                        Throw_Total_Footer(cnt) = FormatAmount(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("mqty1").Value * (-1)), 2)
                         cnt = cnt + 1
                     Else
-                        t_v(cnt) = Format(rsMemoreport.Fields("mqty1").Value, 2)
+                        t_v(cnt) = FormatAmount(rsMemoreport.Fields("mqty1").Value, 2)
                         If VB.Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                        Throw_Total_Footer(cnt) = Format(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("mqty1").Value), 2)
+                        Throw_Total_Footer(cnt) = FormatAmount(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("mqty1").Value), 2)
                         cnt = cnt + 1
                     End If
 
@@ -456,10 +456,10 @@ Partial Public Class MixReport3
                     ' Pending is shown without its sign, so a balance of -5 appears as 5 and stays
                     ' indistinguishable from an open 5.
                     If tlmbalqty < 0 Then
-                        t_v(cnt) = Format((tlmbalqty) * -1, 2)
+                        t_v(cnt) = FormatAmount((tlmbalqty) * -1, 2)
                         cnt = cnt + 1
                     Else
-                        t_v(cnt) = Format(tlmbalqty, 2)
+                        t_v(cnt) = FormatAmount(tlmbalqty, 2)
                         cnt = cnt + 1
                     End If
 
@@ -467,14 +467,14 @@ Partial Public Class MixReport3
                         ' An adjustment is priced at the quoted rate: the total quoted amount over
                         ' the total quoted quantity, not the voucher's own amount. Example: tlamt
                         ' 1000 over tlmqty1 100 gives 10.
-                        t_v(cnt) = Format((rsMemoreport.Fields("tlamt").Value / rsMemoreport.Fields("tlmqty1").Value), 2)
+                        t_v(cnt) = FormatAmount((rsMemoreport.Fields("tlamt").Value / rsMemoreport.Fields("tlmqty1").Value), 2)
                         cnt = cnt + 1
                         ' The amount is the quoted rate times the quantity shown in Adj. Qty. With
                         ' rate 10 and 30 shown, 300 is written and added to the footer slot of
                         ' this column.
-                        t_v(cnt) = Format(((rsMemoreport.Fields("tlamt").Value / rsMemoreport.Fields("tlmqty1").Value) * (rsMemoreport.Fields("mqty1").Value * (-1))), 2)
+                        t_v(cnt) = FormatAmount(((rsMemoreport.Fields("tlamt").Value / rsMemoreport.Fields("tlmqty1").Value) * (rsMemoreport.Fields("mqty1").Value * (-1))), 2)
                         If VB.Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                        Throw_Total_Footer(cnt) = Format(CDbl(Throw_Total_Footer(cnt)) + CDbl((rsMemoreport.Fields("tlamt").Value / rsMemoreport.Fields("tlmqty1").Value) * (rsMemoreport.Fields("mqty1").Value * (-1))), 2)
+                        Throw_Total_Footer(cnt) = FormatAmount(CDbl(Throw_Total_Footer(cnt)) + CDbl((rsMemoreport.Fields("tlamt").Value / rsMemoreport.Fields("tlmqty1").Value) * (rsMemoreport.Fields("mqty1").Value * (-1))), 2)
                         cnt = cnt + 1
                     End If
                     t_v(cnt) = rsMemoreport.Fields("aunit").Value
@@ -482,14 +482,14 @@ Partial Public Class MixReport3
                     t_v(cnt) = ""
                     cnt = cnt + 1
                     If rsMemoreport.Fields("aqty1").Value < 0 Then
-                        t_v(cnt) = Format((rsMemoreport.Fields("aqty1").Value * (-1)), 2)
+                        t_v(cnt) = FormatAmount((rsMemoreport.Fields("aqty1").Value * (-1)), 2)
                         If VB.Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                        Throw_Total_Footer(cnt) = Format(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("aqty1").Value * (-1)), 2)
+                        Throw_Total_Footer(cnt) = FormatAmount(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("aqty1").Value * (-1)), 2)
                         cnt = cnt + 1
                     Else
-                        t_v(cnt) = Format(rsMemoreport.Fields("aqty1").Value, 2)
+                        t_v(cnt) = FormatAmount(rsMemoreport.Fields("aqty1").Value, 2)
                         If VB.Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                        Throw_Total_Footer(cnt) = Format(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("aqty1").Value), 2)
+                        Throw_Total_Footer(cnt) = FormatAmount(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("aqty1").Value), 2)
                         cnt = cnt + 1
                     End If
 
@@ -510,20 +510,20 @@ Partial Public Class MixReport3
                     End If
 
                     If tlabalqty < 0 Then
-                        t_v(cnt) = Format((tlabalqty) * -1, 2)
+                        t_v(cnt) = FormatAmount((tlabalqty) * -1, 2)
                         cnt = cnt + 1
 
                     Else
-                        t_v(cnt) = Format(tlabalqty, 2)
+                        t_v(cnt) = FormatAmount(tlabalqty, 2)
                         cnt = cnt + 1
                     End If
 
                     If ReportFilters.Item(7) = "Y" Then
-                        t_v(cnt) = Format((rsMemoreport.Fields("tlamt").Value / rsMemoreport.Fields("tlaqty1").Value), 2)
+                        t_v(cnt) = FormatAmount((rsMemoreport.Fields("tlamt").Value / rsMemoreport.Fields("tlaqty1").Value), 2)
                         cnt = cnt + 1
-                        t_v(cnt) = Format(((rsMemoreport.Fields("tlamt").Value / rsMemoreport.Fields("tlaqty1").Value) * (rsMemoreport.Fields("aqty1").Value * (-1))), 2)
+                        t_v(cnt) = FormatAmount(((rsMemoreport.Fields("tlamt").Value / rsMemoreport.Fields("tlaqty1").Value) * (rsMemoreport.Fields("aqty1").Value * (-1))), 2)
                         If VB.Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                        Throw_Total_Footer(cnt) = Format(CDbl(Throw_Total_Footer(cnt)) + CDbl((rsMemoreport.Fields("tlamt").Value / rsMemoreport.Fields("tlaqty1").Value) * (rsMemoreport.Fields("aqty1").Value * (-1))), 2)
+                        Throw_Total_Footer(cnt) = FormatAmount(CDbl(Throw_Total_Footer(cnt)) + CDbl((rsMemoreport.Fields("tlamt").Value / rsMemoreport.Fields("tlaqty1").Value) * (rsMemoreport.Fields("aqty1").Value * (-1))), 2)
                         cnt = cnt + 1
                     End If
 
@@ -533,14 +533,14 @@ Partial Public Class MixReport3
                     cnt = cnt + 1
 
                     If rsMemoreport.Fields("sqty1").Value < 0 Then
-                        t_v(cnt) = Format((rsMemoreport.Fields("sqty1").Value * (-1)), 2)
+                        t_v(cnt) = FormatAmount((rsMemoreport.Fields("sqty1").Value * (-1)), 2)
                         If VB.Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                        Throw_Total_Footer(cnt) = Format(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("sqty1").Value * (-1)), 2)
+                        Throw_Total_Footer(cnt) = FormatAmount(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("sqty1").Value * (-1)), 2)
                         cnt = cnt + 1
                     Else
-                        t_v(cnt) = Format(rsMemoreport.Fields("sqty1").Value, 2)
+                        t_v(cnt) = FormatAmount(rsMemoreport.Fields("sqty1").Value, 2)
                         If VB.Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                        Throw_Total_Footer(cnt) = Format(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("sqty1").Value), 2)
+                        Throw_Total_Footer(cnt) = FormatAmount(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("sqty1").Value), 2)
                         cnt = cnt + 1
                     End If
 
@@ -559,19 +559,19 @@ Partial Public Class MixReport3
                         tlsbalqty = sbalqty
                     End If
                     If tlsbalqty < 0 Then
-                        t_v(cnt) = Format((tlsbalqty) * -1, 2)
+                        t_v(cnt) = FormatAmount((tlsbalqty) * -1, 2)
                         cnt = cnt + 1
                     Else
-                        t_v(cnt) = Format(tlsbalqty, 2)
+                        t_v(cnt) = FormatAmount(tlsbalqty, 2)
                         cnt = cnt + 1
                     End If
 
                     If ReportFilters.Item(7) = "Y" Then
-                        t_v(cnt) = Format((rsMemoreport.Fields("tlamt").Value / rsMemoreport.Fields("tlsqty1").Value), 2)
+                        t_v(cnt) = FormatAmount((rsMemoreport.Fields("tlamt").Value / rsMemoreport.Fields("tlsqty1").Value), 2)
                         cnt = cnt + 1
-                        t_v(cnt) = Format(((rsMemoreport.Fields("tlamt").Value / rsMemoreport.Fields("tlsqty1").Value) * (rsMemoreport.Fields("sqty1").Value * (-1))), 2)
+                        t_v(cnt) = FormatAmount(((rsMemoreport.Fields("tlamt").Value / rsMemoreport.Fields("tlsqty1").Value) * (rsMemoreport.Fields("sqty1").Value * (-1))), 2)
                         If VB.Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                        Throw_Total_Footer(cnt) = Format(CDbl(Throw_Total_Footer(cnt)) + CDbl((rsMemoreport.Fields("tlamt").Value / rsMemoreport.Fields("tlsqty1").Value) * (rsMemoreport.Fields("sqty1").Value * (-1))), 2)
+                        Throw_Total_Footer(cnt) = FormatAmount(CDbl(Throw_Total_Footer(cnt)) + CDbl((rsMemoreport.Fields("tlamt").Value / rsMemoreport.Fields("tlsqty1").Value) * (rsMemoreport.Fields("sqty1").Value * (-1))), 2)
                         cnt = cnt + 1
                     End If
 
@@ -581,14 +581,14 @@ Partial Public Class MixReport3
                     t_v(cnt) = ""
                     cnt = cnt + 1
                     If rsMemoreport.Fields("qty1").Value < 0 Then
-                        t_v(cnt) = Format(((rsMemoreport.Fields("qty1").Value) * (-1)), 2)
+                        t_v(cnt) = FormatAmount(((rsMemoreport.Fields("qty1").Value) * (-1)), 2)
                         If VB.Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                        Throw_Total_Footer(cnt) = Format(CDbl(Throw_Total_Footer(cnt)) + CDbl((rsMemoreport.Fields("qty1").Value) * (-1)), 2)
+                        Throw_Total_Footer(cnt) = FormatAmount(CDbl(Throw_Total_Footer(cnt)) + CDbl((rsMemoreport.Fields("qty1").Value) * (-1)), 2)
                         cnt = cnt + 1
                     Else
-                        t_v(cnt) = Format(rsMemoreport.Fields("qty1").Value, 2)
+                        t_v(cnt) = FormatAmount(rsMemoreport.Fields("qty1").Value, 2)
                         If VB.Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                        Throw_Total_Footer(cnt) = Format(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("qty1").Value), 2)
+                        Throw_Total_Footer(cnt) = FormatAmount(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsMemoreport.Fields("qty1").Value), 2)
                         cnt = cnt + 1
                     End If
 
@@ -608,19 +608,19 @@ Partial Public Class MixReport3
                         tlbalqty = balqty
                     End If
                     If tlbalqty < 0 Then
-                        t_v(cnt) = Format(((tlbalqty) * -1), 2)
+                        t_v(cnt) = FormatAmount(((tlbalqty) * -1), 2)
                         cnt = cnt + 1
                     Else
-                        t_v(cnt) = Format(tlbalqty, 2)
+                        t_v(cnt) = FormatAmount(tlbalqty, 2)
                         cnt = cnt + 1
                     End If
 
                     If ReportFilters.Item(7) = "Y" Then
-                        t_v(cnt) = Format((rsMemoreport.Fields("tlamt").Value / rsMemoreport.Fields("tlqty1").Value), 2)
+                        t_v(cnt) = FormatAmount((rsMemoreport.Fields("tlamt").Value / rsMemoreport.Fields("tlqty1").Value), 2)
                         cnt = cnt + 1
-                        t_v(cnt) = Format(((rsMemoreport.Fields("tlamt").Value / rsMemoreport.Fields("tlqty1").Value) * (rsMemoreport.Fields("qty1").Value * (-1))), 2)
+                        t_v(cnt) = FormatAmount(((rsMemoreport.Fields("tlamt").Value / rsMemoreport.Fields("tlqty1").Value) * (rsMemoreport.Fields("qty1").Value * (-1))), 2)
                         If VB.Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                        Throw_Total_Footer(cnt) = Format(CDbl(Throw_Total_Footer(cnt)) + CDbl((rsMemoreport.Fields("tlamt").Value / rsMemoreport.Fields("tlqty1").Value) * (rsMemoreport.Fields("qty1").Value * (-1))), 2)
+                        Throw_Total_Footer(cnt) = FormatAmount(CDbl(Throw_Total_Footer(cnt)) + CDbl((rsMemoreport.Fields("tlamt").Value / rsMemoreport.Fields("tlqty1").Value) * (rsMemoreport.Fields("qty1").Value * (-1))), 2)
                         cnt = cnt + 1
                     End If
 

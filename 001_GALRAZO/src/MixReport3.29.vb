@@ -189,6 +189,7 @@ Partial Public Class MixReport3
         rs = ExecQuery.RunSqlQueryReturn(Sql, 1)
 
         Dim colCnt As Integer
+        Dim tmpentercnt As Long
 
         Dim lvitem As ListViewItem
         colCnt = 0

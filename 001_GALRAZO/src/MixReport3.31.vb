@@ -146,29 +146,29 @@ Partial Public Class MixReport3
                 ' shows "250" under Opening Bal. Dr. and adds 250 to footer 2.
                 If opamt < 0 Then
                     ' Amounts use the company currency decimal places.
-                    tmpval(2) = Format(opamt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
+                    tmpval(2) = FormatAmount(opamt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     ' The footer totals are kept as formatted strings and parsed back with CDbl
                     ' for each row, with a blank entry counted as 0. This method never resets
                     ' them, so the caller must clear them before a load or the totals carry over.
                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                    Throw_Total_Footer(2) = Format((CDbl(Throw_Total_Footer(2)) + (opamt * -1)), DefaultInfoSettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(2) = FormatAmount((CDbl(Throw_Total_Footer(2)) + (opamt * -1)), DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
                 If opamt > 0 Then
-                    tmpval(3) = Format(opamt, DefaultInfoSettings.CurrencyDecimalPlace)
+                    tmpval(3) = FormatAmount(opamt, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                    Throw_Total_Footer(3) = Format((CDbl(Throw_Total_Footer(3)) + opamt), DefaultInfoSettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(3) = FormatAmount((CDbl(Throw_Total_Footer(3)) + opamt), DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
 
                 If balamt < 0 Then
-                    tmpval(4) = Format(balamt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
+                    tmpval(4) = FormatAmount(balamt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                    Throw_Total_Footer(4) = Format((CDbl(Throw_Total_Footer(4)) + (balamt * -1)), DefaultInfoSettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(4) = FormatAmount((CDbl(Throw_Total_Footer(4)) + (balamt * -1)), DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
 
                 If balamt > 0 Then
-                    tmpval(5) = Format(balamt, DefaultInfoSettings.CurrencyDecimalPlace)
+                    tmpval(5) = FormatAmount(balamt, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
-                    Throw_Total_Footer(5) = Format((CDbl(Throw_Total_Footer(5)) + (balamt)), DefaultInfoSettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(5) = FormatAmount((CDbl(Throw_Total_Footer(5)) + (balamt)), DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
 
                 item = New ListViewItem(tmpval)
@@ -278,23 +278,23 @@ Partial Public Class MixReport3
                 ' 10.
                 If opqty < 0 Then
                     ' Quantities are formatted with the currency decimal places as well.
-                    tmpval(1) = Format(opqty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
+                    tmpval(1) = FormatAmount(opqty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                    Throw_Total_Footer(1) = Format((CDbl(Throw_Total_Footer(1)) + (opqty * -1)), DefaultInfoSettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(1) = FormatAmount((CDbl(Throw_Total_Footer(1)) + (opqty * -1)), DefaultInfoSettings.CurrencyDecimalPlace)
                 Else
-                    tmpval(1) = Format(opqty, DefaultInfoSettings.CurrencyDecimalPlace)
+                    tmpval(1) = FormatAmount(opqty, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                    Throw_Total_Footer(1) = Format((CDbl(Throw_Total_Footer(1)) + (opqty)), DefaultInfoSettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(1) = FormatAmount((CDbl(Throw_Total_Footer(1)) + (opqty)), DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
 
                 If balqty < 0 Then
-                    tmpval(2) = Format(balqty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
+                    tmpval(2) = FormatAmount(balqty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                    Throw_Total_Footer(2) = Format((CDbl(Throw_Total_Footer(2)) + (balqty * -1)), DefaultInfoSettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(2) = FormatAmount((CDbl(Throw_Total_Footer(2)) + (balqty * -1)), DefaultInfoSettings.CurrencyDecimalPlace)
                 Else
-                    tmpval(2) = Format(balqty, DefaultInfoSettings.CurrencyDecimalPlace)
+                    tmpval(2) = FormatAmount(balqty, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                    Throw_Total_Footer(2) = Format((CDbl(Throw_Total_Footer(2)) + (balqty)), DefaultInfoSettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(2) = FormatAmount((CDbl(Throw_Total_Footer(2)) + (balqty)), DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
                 If IsDBNull(mastrs("units").Value) = False Then tmpval(3) = mastrs("units").Value
                 item = New ListViewItem(tmpval)

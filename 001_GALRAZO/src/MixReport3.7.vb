@@ -419,6 +419,10 @@ Partial Public Class MixReport3
                         S_Cl_Qty = 0
                         Cl_Qty = 0
 
+                        OpAmt = 0
+                        InAmt = 0
+                        OutAmt = 0
+
                         Dim tstr As String
                         If Len(MCQuery) = 0 Then
                             tstr = "select " & Maincol & "sum(v5) as amtin "

@@ -625,7 +625,7 @@ Partial Public Class MixReport3
                 ' further up.
                 If CompConfig.udtInvParameterDet.NumberofParameter = 1 And (ReportFilters(7) = 1 Or ReportFilters(7) = 0 Or ReportFilters(7) = 2 Or ReportFilters(7) = 3 Or ReportFilters(7) = 4 Or ReportFilters(7) = 5) Then
                     Dim PE1 As String = "select para1 from itemparameterdetails"
-                    PE1 &= " where "
+                    PE1 &= " where " & VchTypeFilter & " "
                     PE1 &= "and vchdate<=" & toSelStore(CDate(ReportFilters(6)), 0, False) & ""
                     PE1 &= " group by para1"
                     Dim PE1R As New Recordset
@@ -653,7 +653,7 @@ Partial Public Class MixReport3
                     ItemDetIndex = ItemDetIndex + 1
 
                     Dim PE1 As String = "select para1 from itemparameterdetails"
-                    PE1 &= " where "
+                    PE1 &= " where " & VchTypeFilter & " "
                     PE1 &= "and vchdate<=" & toSelStore(CDate(ReportFilters(6)), 0, False) & ""
                     PE1 &= " group by para1"
 
@@ -681,7 +681,7 @@ Partial Public Class MixReport3
                     ItemDetIndex = ItemDetIndex + 1
 
                     Dim PE1 As String = "select para2 from itemparameterdetails"
-                    PE1 &= " where "
+                    PE1 &= " where " & VchTypeFilter & " "
                     PE1 &= "and vchdate<=" & toSelStore(CDate(ReportFilters(6)), 0, False) & ""
                     PE1 &= " group by para2"
 
@@ -795,7 +795,7 @@ Partial Public Class MixReport3
                     ItemDetIndex = ItemDetIndex + 1
 
                     Dim PE1 As String = "select para1 from itemparameterdetails"
-                    PE1 &= " where "
+                    PE1 &= " where " & VchTypeFilter & " "
                     PE1 &= "and vchdate<=" & toSelStore(CDate(ReportFilters(6)), 0, False) & ""
                     PE1 &= " group by para1"
 
@@ -857,7 +857,7 @@ Partial Public Class MixReport3
                     ItemDetIndex = ItemDetIndex + 1
 
                     Dim PE1 As String = "select para3 from itemparameterdetails"
-                    PE1 &= " where "
+                    PE1 &= " where " & VchTypeFilter & " "
                     PE1 &= "and vchdate<=" & toSelStore(CDate(ReportFilters(6)), 0, False) & ""
                     PE1 &= " group by para3"
 
@@ -919,7 +919,7 @@ Partial Public Class MixReport3
                     ItemDetIndex = ItemDetIndex + 1
 
                     Dim PE1 As String = "select para1 from itemparameterdetails"
-                    PE1 &= " where "
+                    PE1 &= " where " & VchTypeFilter & " "
                     PE1 &= "and vchdate<=" & toSelStore(CDate(ReportFilters(6)), 0, False) & ""
                     PE1 &= " group by para1"
 
@@ -951,7 +951,7 @@ Partial Public Class MixReport3
                     ItemDetIndex = ItemDetIndex + 1
 
                     Dim PE1 As String = "select para2 from itemparameterdetails"
-                    PE1 &= " where "
+                    PE1 &= " where " & VchTypeFilter & " "
                     PE1 &= "and vchdate<=" & toSelStore(CDate(ReportFilters(6)), 0, False) & ""
                     PE1 &= " group by para2"
 
@@ -1015,7 +1015,7 @@ Partial Public Class MixReport3
                     ItemDetIndex = ItemDetIndex + 1
 
                     Dim PE1 As String = "select para4 from itemparameterdetails"
-                    PE1 &= " where "
+                    PE1 &= " where " & VchTypeFilter & " "
                     PE1 &= "and vchdate<=" & toSelStore(CDate(ReportFilters(6)), 0, False) & ""
                     PE1 &= " group by para4"
 
@@ -1047,7 +1047,7 @@ Partial Public Class MixReport3
                     ItemDetIndex = ItemDetIndex + 1
 
                     Dim PE1 As String = "select para5 from itemparameterdetails"
-                    PE1 &= " where "
+                    PE1 &= " where " & VchTypeFilter & " "
                     PE1 &= "and vchdate<=" & toSelStore(CDate(ReportFilters(6)), 0, False) & ""
                     PE1 &= " group by para5"
 

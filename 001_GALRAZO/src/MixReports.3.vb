@@ -440,7 +440,7 @@ Partial Public Class MixReport
                         m_a1 = 0 : m_a2 = 0 : m_a3 = 0
                         m_r1 = 1 : m_r2 = 1 : m_r3 = 1
                         sql4 = "select dated,0 as vchno,v4,v5,v6,refcode,jobid,itemcode,para1,para2,para3,para4,para5 ,(select " & ReportFilters(4) & " from master1 as m where m.code=v.itemcode) as iname,(select name from master1 as m where m.code=v.partycode) as pname" & f4 & ","
-                        sql4 = sql4 & " vchcode,(select seriescode from tran1 as t where t.vchcode=V2.vchcode) as series,vchtype  from("
+                        sql4 = sql4 & " vchcode,(select seriescode from tran1 as t where t.vchcode=v.vchcode) as series,vchtype  from("
                         sql4 = sql4 & " select   V2.dated, V2.v4,V2.para1,V2.para2,V2.para3,V2.para4,V2.para5, V2.v5,V2.v6,V2.jobid,V2.refcode,V2.partycode,V2.itemcode,V2.vchcode,V2.vchtype" & f3 & " from trackfinishgoods as V2 "
                         sql4 = sql4 & " where "
                         sql4 = sql4 & " ( " & sql2 & " and V2.refcode=" & rs111.Fields("refcode").Value & ")"
@@ -1058,7 +1058,7 @@ Partial Public Class MixReport
                     m_a1 = 0 : m_a2 = 0 : m_a3 = 0
                     m_r1 = 1 : m_r2 = 1 : m_r3 = 1
                     mitem = "select dated,0 as vchno,v4,v5,v6,refcode,jobid,itemcode ,(select " & ReportFilters(4) & " from master1 as m where m.code=v.itemcode) as iname,(select name from master1 as m where m.code=v.partycode) as pname" & f4 & ","
-                    mitem = mitem & " vchcode,(select seriescode from tran1 as t where t.vchcode=V2.vchcode) as series,vchtype  from("
+                    mitem = mitem & " vchcode,(select seriescode from tran1 as t where t.vchcode=v.vchcode) as series,vchtype  from("
                     mitem = mitem & " select   V2.dated, V2.v4, V2.v5,V2.v6,V2.jobid,V2.refcode,V2.partycode,V2.itemcode,V2.vchcode,V2.vchtype" & f3 & " from trackfinishgoods as V2 "
                     mitem = mitem & " where "
                     mitem = mitem & " ( " & sql2 & " and V2.refcode=" & rs111.Fields("refcode").Value & ")"

@@ -421,11 +421,11 @@ Partial Public Class PrintFuntions
     End Function
 
     ''' <summary>
-    ''' Uses the same master1 Name lookup on the tracked ItemCode as FG_Item_Name.
+    ''' The master1 Name of the tracked line's ProcessCode.
     ''' </summary>
     Function FG_Process_Name(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
         FG_Process_Name = ""
-        Dim SqlStr As String = "select Name from master1 where code in (select ItemCode from trackfinishgoods where srno=" & TMPSRNO & " and vchcode=" & TMPVCHCODE & ")"
+        Dim SqlStr As String = "select Name from master1 where code in (select ProcessCode from trackfinishgoods where srno=" & TMPSRNO & " and vchcode=" & TMPVCHCODE & ")"
         If Recordset2.State = 1 Then Recordset2.Close()
         Recordset2.Open(SqlStr, Connection2, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
         If Recordset2.RecordCount > 0 Then

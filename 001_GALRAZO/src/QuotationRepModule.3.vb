@@ -820,6 +820,7 @@ Partial Public Class QuotationRepModule
                                         ColCount = ColCount + 1
                                     End If
 
+                                    If AltUnit = True Then
                                     ItemLists(ColCount) = ""
                                     ColCount = ColCount + 1
 
@@ -836,7 +837,9 @@ Partial Public Class QuotationRepModule
                                         ItemLists(ColCount) = ""
                                         ColCount = ColCount + 1
                                     End If
+                                    End If
 
+                                    If SubUnit = True Then
                                     ItemLists(ColCount) = ""
                                     ColCount = ColCount + 1
 
@@ -852,6 +855,7 @@ Partial Public Class QuotationRepModule
                                     If ReportFilters.Item(17) = "Y" Then
                                         ItemLists(ColCount) = ""
                                         ColCount = ColCount + 1
+                                    End If
                                     End If
 
                                     ItemLists(ColCount) = ""

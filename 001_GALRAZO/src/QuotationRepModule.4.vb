@@ -1342,9 +1342,9 @@ Partial Public Class QuotationRepModule
                             End If
                         End If
 
-                        ' Unit mode "All" writes a fixed run of blanks: three groups of four, each
-                        ' with one more when prices are shown, then one for Amount. That is 16
-                        ' cells with prices and 13 without.
+                        ' Unit mode "All" writes one blank per unit column built above: the main group of
+                        ' four, the alternate and sub groups when those units are on, each with one more when
+                        ' prices are shown, then one for Amount.
                         If ReportFilters(16) = "All" Then
                             ItemDetail(ColCount) = ""
                             ColCount = ColCount + 1
@@ -1362,6 +1362,7 @@ Partial Public Class QuotationRepModule
                                 ColCount = ColCount + 1
                             End If
 
+                            If AgL.PubBaseCurrency.AltUnit = True Then
                             ItemDetail(ColCount) = ""
                             ColCount = ColCount + 1
 
@@ -1377,7 +1378,9 @@ Partial Public Class QuotationRepModule
                                 ItemDetail(ColCount) = ""
                                 ColCount = ColCount + 1
                             End If
+                            End If
 
+                            If AgL.PubBaseCurrency.SubUnit = True Then
                             ItemDetail(ColCount) = ""
                             ColCount = ColCount + 1
 
@@ -1392,6 +1395,7 @@ Partial Public Class QuotationRepModule
                             If ReportFilters(17) = "Y" Then
                                 ItemDetail(ColCount) = ""
                                 ColCount = ColCount + 1
+                            End If
                             End If
 
                             ItemDetail(ColCount) = ""

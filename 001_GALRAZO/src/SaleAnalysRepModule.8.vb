@@ -288,38 +288,38 @@ Partial Public Class SaleAnalysRepModule
                     If ReportFilters(0) = "ONE" Then
                         ' An account can be matched by either name or alias. The filter text is
                         ' quote-escaped because it goes inside a string literal.
-                        Qry = Qry + " and partycode in  (select code from master1 where mastertype=2 and  (name='" & EscapeSqlValue(ReportFilters(2)) & "' or alias='" & EscapeSqlValue(ReportFilters(2)) & "')) "
+                        Qry = Qry + " and v80 in  (select code from master1 where mastertype=2 and  (name='" & EscapeSqlValue(ReportFilters(2)) & "' or alias='" & EscapeSqlValue(ReportFilters(2)) & "')) "
                     ElseIf ReportFilters(0) = "GROUP" Then
                         ' GetAccountGroupCodes must return either an empty string or codes that
                         ' end with a comma. Appending -1 closes the IN list, so an empty result
                         ' still gives the valid "in ( -1 )".
-                        Qry = Qry + " and partycode in (select code from master1 where mastertype=2 and parentgrp in (" + ItmGrpCode + " -1 )) "
+                        Qry = Qry + " and v80 in (select code from master1 where mastertype=2 and parentgrp in (" + ItmGrpCode + " -1 )) "
                     ElseIf ReportFilters(0) = "ALL" Then
                         Qry = Qry + " "
                     ElseIf ReportFilters(0) = "SELECTED" Then
                         ' TempSelectedAccount is inserted into the IN list as it stands, so it
                         ' must hold comma-separated numeric codes.
-                        Qry = Qry + " and partycode in (" + GlobalVars.TempSelectedAccount + ") "
+                        Qry = Qry + " and v80 in (" + GlobalVars.TempSelectedAccount + ") "
                     ElseIf ReportFilters(0) = "CATEGORY" Then
                         ' The category name is resolved to a code with master type 101. It is
                         ' concatenated as a number, so it needs no quoting.
-                        Qry = Qry + " and partycode in (select mastercode from mastercategory where catecode = " + CStr(MasterSrv.MasterName2Code(ReportFilters(2), 101, 0)) + ")"
+                        Qry = Qry + " and v80 in (select mastercode from mastercategory where catecode = " + CStr(MasterSrv.MasterName2Code(ReportFilters(2), 101, 0)) + ")"
                     End If
 
                     If ReportFilters(3) = "ONE" Then
-                        Qry = Qry + "  and partycode in (select code from master1 where  mastertype=6  and (name='" & EscapeSqlValue(ReportFilters(5)) & "' or alias='" & EscapeSqlValue(ReportFilters(5)) & "') ) "
+                        Qry = Qry + "  and mastercode1 in (select code from master1 where  mastertype=6  and (name='" & EscapeSqlValue(ReportFilters(5)) & "' or alias='" & EscapeSqlValue(ReportFilters(5)) & "') ) "
                     ElseIf ReportFilters(3) = "GROUP" Then
                         Dim ItmGrpCode1 As String = GetItemGroupCodes(ReportFilters(4))
                         ' The same trailing-comma rule applies to GetItemGroupCodes. An empty list
                         ' becomes "in (-1)".
-                        Qry = Qry + " and partycode in (select code from master1 where mastertype=6 and parentgrp in (" + ItmGrpCode1 + "-1))  "
+                        Qry = Qry + " and mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" + ItmGrpCode1 + "-1))  "
                     ElseIf ReportFilters(3) = "SELECTED" Then
                         ' TempSelectedItem is inserted as it stands and must be a comma-separated
                         ' code list.
-                        Qry = Qry + " and partycode in (" + GlobalVars.TempSelectedItem + ")  "
+                        Qry = Qry + " and mastercode1 in (" + GlobalVars.TempSelectedItem + ")  "
                     ElseIf ReportFilters(3) = "CATEGORY" Then
                         ' Item categories are resolved with master type 121.
-                        Qry = Qry + " and partycode in (select mastercode from mastercategory where catecode = " + CStr(MasterSrv.MasterName2Code(ReportFilters(5), 121, 0)) + ")"
+                        Qry = Qry + " and mastercode1 in (select mastercode from mastercategory where catecode = " + CStr(MasterSrv.MasterName2Code(ReportFilters(5), 121, 0)) + ")"
                     End If
 
                     If ReportFilters(6) = "ONE" Then
@@ -419,6 +419,7 @@ Partial Public Class SaleAnalysRepModule
                     i = i + 1
                 End If
             End If
+            TotalColumn = i
 
             If ReportFilters(17) = "Y" Then
                 If ReportFilters(19) = "Nett Sale" Then

@@ -324,7 +324,7 @@ Partial Public Class SaleAnalysRepModule
                             ' against MonthNumber. With books starting in April, the Jan_
                             ' variables and the first month columns collect April, and the Dec_
                             ' ones collect March.
-                            If rsrcs(0).Value = MonthNumber(0) Then
+                            If rsrcs(1).Value = MonthNumber(0) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
                                     Jan_Sales_Qty = Jan_Sales_Qty + rsrcs("qty").Value
                                     Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value * -1
@@ -357,7 +357,7 @@ Partial Public Class SaleAnalysRepModule
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
                                     Throw_Total_Footer(1) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(1)) + CDbl(Jan_Sales_Value), 2)
                                 End If
-                            ElseIf rsrcs(0).Value = MonthNumber(1) Then
+                            ElseIf rsrcs(1).Value = MonthNumber(1) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
                                     Feb_Sales_Qty = Feb_Sales_Qty + rsrcs("qty").Value
                                     Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value * -1
@@ -381,7 +381,7 @@ Partial Public Class SaleAnalysRepModule
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                                     Throw_Total_Footer(2) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(2)) + CDbl(Feb_Sales_Value), 2)
                                 End If
-                            ElseIf rsrcs(0).Value = MonthNumber(2) Then
+                            ElseIf rsrcs(1).Value = MonthNumber(2) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
                                     Mar_Sales_Qty = Mar_Sales_Qty + rsrcs("qty").Value
                                     Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value * -1
@@ -405,7 +405,7 @@ Partial Public Class SaleAnalysRepModule
                                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                                     Throw_Total_Footer(3) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(3)) + CDbl(rsrcs("amt").Value), 2)
                                 End If
-                            ElseIf rsrcs(0).Value = MonthNumber(3) Then
+                            ElseIf rsrcs(1).Value = MonthNumber(3) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
                                     Apr_Sales_Qty = Apr_Sales_Qty + rsrcs("qty").Value
                                     Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value * -1
@@ -429,7 +429,7 @@ Partial Public Class SaleAnalysRepModule
                                     If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                     Throw_Total_Footer(4) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(4)) + CDbl(rsrcs("amt").Value), 2)
                                 End If
-                            ElseIf rsrcs(0).Value = MonthNumber(4) Then
+                            ElseIf rsrcs(1).Value = MonthNumber(4) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
                                     May_Sales_Qty = May_Sales_Qty + rsrcs("qty").Value
                                     Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value * -1
@@ -453,7 +453,7 @@ Partial Public Class SaleAnalysRepModule
                                     If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
                                     Throw_Total_Footer(5) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(5)) + CDbl(May_Sales_Value), 2)
                                 End If
-                            ElseIf rsrcs(0).Value = MonthNumber(5) Then
+                            ElseIf rsrcs(1).Value = MonthNumber(5) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
                                     Jun_Sales_Qty = Jun_Sales_Qty + rsrcs("qty").Value
                                     Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value * -1
@@ -477,7 +477,7 @@ Partial Public Class SaleAnalysRepModule
                                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
                                     Throw_Total_Footer(6) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(6)) + CDbl(Jun_Sales_Value), 2)
                                 End If
-                            ElseIf rsrcs(0).Value = MonthNumber(6) Then
+                            ElseIf rsrcs(1).Value = MonthNumber(6) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
                                     Jul_Sales_Qty = Jul_Sales_Qty + rsrcs("qty").Value
                                     Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value * -1
@@ -501,7 +501,7 @@ Partial Public Class SaleAnalysRepModule
                                     If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
                                     Throw_Total_Footer(7) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(7)) + CDbl(Jul_Sales_Value), 2)
                                 End If
-                            ElseIf rsrcs(0).Value = MonthNumber(7) Then
+                            ElseIf rsrcs(1).Value = MonthNumber(7) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
                                     Aug_Sales_Qty = Aug_Sales_Qty + rsrcs("qty").Value
                                     Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value * -1
@@ -525,7 +525,7 @@ Partial Public Class SaleAnalysRepModule
                                     If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
                                     Throw_Total_Footer(8) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(8)) + CDbl(Aug_Sales_Value), 2)
                                 End If
-                            ElseIf rsrcs(0).Value = MonthNumber(8) Then
+                            ElseIf rsrcs(1).Value = MonthNumber(8) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
                                     Sep_Sales_Qty = Sep_Sales_Qty + rsrcs("qty").Value
                                     Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value * -1
@@ -549,7 +549,7 @@ Partial Public Class SaleAnalysRepModule
                                     If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
                                     Throw_Total_Footer(9) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(9)) + CDbl(Sep_Sales_Value), 2)
                                 End If
-                            ElseIf rsrcs(0).Value = MonthNumber(9) Then
+                            ElseIf rsrcs(1).Value = MonthNumber(9) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
                                     Oct_Sales_Qty = Oct_Sales_Qty + rsrcs("qty").Value
                                     Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value * -1
@@ -573,7 +573,7 @@ Partial Public Class SaleAnalysRepModule
                                     If Len(Trim(Throw_Total_Footer(10))) = 0 Then Throw_Total_Footer(10) = 0
                                     Throw_Total_Footer(10) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(10)) + CDbl(Oct_Sales_Value), 2)
                                 End If
-                            ElseIf rsrcs(0).Value = MonthNumber(10) Then
+                            ElseIf rsrcs(1).Value = MonthNumber(10) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
                                     Nov_Sales_Qty = Nov_Sales_Qty + rsrcs("qty").Value
                                     Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value * -1
@@ -597,7 +597,7 @@ Partial Public Class SaleAnalysRepModule
                                     If Len(Trim(Throw_Total_Footer(11))) = 0 Then Throw_Total_Footer(11) = 0
                                     Throw_Total_Footer(11) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(11)) + CDbl(Nov_Sales_Value), 2)
                                 End If
-                            ElseIf rsrcs(0).Value = MonthNumber(11) Then
+                            ElseIf rsrcs(1).Value = MonthNumber(11) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
                                     Dec_Sales_Qty = Dec_Sales_Qty + rsrcs("qty").Value
                                     Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value * -1

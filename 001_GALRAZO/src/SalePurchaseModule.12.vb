@@ -408,11 +408,11 @@ Partial Public Class SalePurchaseModule
                         If Not IsDBNull(rsTmp1.Fields("srtnvch").Value) Then
                             srtnVch = rsTmp1.Fields("srtnvch").Value
                         End If
-                        ' The voucher total adds the two counts rather than netting them. For
-                        ' example, 5 sale vouchers and 2 return vouchers give 7, while 10 sold
-                        ' less 3 returned gives a net quantity of 7.
+                        ' The voucher total adds the two counts rather than netting them. The
+                        ' quantities carry their stock sign (a sale below zero, a return above),
+                        ' so they net by adding: 10 sold (-10) and 3 returned (3) give -7.
                         NetSaleVch = saleVch + srtnVch
-                        NetSaleQty = SaleQty - SrtnQty
+                        NetSaleQty = SaleQty + SrtnQty
                         NetSaleAmt = SaleAmt - SrtnAmt
                         SaleQty_tot = SaleQty_tot + SaleQty
                         SrtnQty_tot = SrtnQty_tot + SrtnQty

@@ -177,7 +177,7 @@ Partial Public Class SalePurchaseModule
         RetrieveQuery1 = RetrieveQuery1 + " ,iif(t2.VchType = 3,sum(t2.v151),0) as sReturnAmt1 "
         RetrieveQuery1 = RetrieveQuery1 + ",iif(t2.VchType = 9,count(t2.vchcode),0) as SaleVch1 "
         RetrieveQuery1 = RetrieveQuery1 + " ,iif(t2.VchType = 3,count(t2.vchcode),0) as SReturnVch1 "
-        RetrieveQuery1 = RetrieveQuery1 + ",iif(t2.VchType = 9,sum(t2.v15)+sum(t2.v16)+sum(t2.v17),0) as Salegst "
+        RetrieveQuery1 = RetrieveQuery1 + ",iif(t2.VchType = 9,(sum(t2.v15)+sum(t2.v16)+sum(t2.v17))*-1,0) as Salegst "
         RetrieveQuery1 = RetrieveQuery1 + ",iif(t2.VchType = 3,sum(t2.v15)+sum(t2.v16)+sum(t2.v17),0) as SReturngst "
 
         RetrieveQuery1 = RetrieveQuery1 + "from ( "

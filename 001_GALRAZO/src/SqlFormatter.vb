@@ -1150,4 +1150,7 @@ ErrorHandler:
     Public Function AmtStrMDY(ByVal value As Object) As Date
         Return CDate(value)
     End Function
+    Public Function DBDateFormate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
+        Return FormatDateLiteral(value, style, includeTime)
+    End Function
 End Module

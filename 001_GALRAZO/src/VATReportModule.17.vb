@@ -90,7 +90,7 @@ Partial Public Class VATReportModule
         Lbl_Header5.Text = "TaxPayer's No.: " & GlobalVars.Comp_PAN
 
 
-        Dim RS As Recordset
+        Dim RS As Recordset, tmpentercnt As Long
         Dim ZeroRatedSaleAmount, NonVatSales, GstTotalAmt, TaxableSales As Double
         Dim VatSales, VatAmount, TotalSale, IGSTAmount, SGSTAmount As Double
         Dim SQLQuery As String

@@ -80,7 +80,7 @@ Partial Public Class VATReportModule
 
             Dim Rs5 As ADODB.Recordset = New ADODB.Recordset
 
-            tmpentercnt = 1
+            Dim tmpentercnt As Long = 1
             Do While Rs1.EOF = False
                 If AppGlobals.reportAbort = True Then Exit Sub
                 ' tmpentercnt starts at 1, so the last record gives 100; for example, the 5th of

@@ -822,11 +822,11 @@ Partial Public Class MixReport2
                                     End If
                                 Else
                                     If aa.Fields("qty1").Value < 0 Then
-                                        ile(k) = GetDecimalStringCurrency(aa.Fields("amt").Value * (aa.Fields("qty1").Value * (-1)), 2)
+                                        ile(k) = GetDecimalStringCurrency(op1 * (aa.Fields("qty1").Value * (-1)), 2)
                                         If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                             Throw_Total_Footer(k) = 0
                                         End If
-                                        Throw_Total_Footer(k) = GetDecimalStringCurrency(CDbl(Throw_Total_Footer(k)) + CDbl(aa.Fields("amt").Value * (aa.Fields("qty1").Value * (-1))), 2)
+                                        Throw_Total_Footer(k) = GetDecimalStringCurrency(CDbl(Throw_Total_Footer(k)) + CDbl(op1 * (aa.Fields("qty1").Value * (-1))), 2)
                                         k = k + 1
                                     Else
                                         ile(k) = GetDecimalStringCurrency(aa.Fields("amt").Value, 2)
@@ -1098,11 +1098,11 @@ Partial Public Class MixReport2
                             If ReportFilters(8) = "Y" Then
                                 If ReportFilters(7) = "All" Then
                                     If aa.Fields("mqty1").Value < 0 Then
-                                        ile(k) = GetDecimalStringCurrency(aa.Fields("amt").Value * (aa.Fields("mqty1").Value * (-1)), 2)
+                                        ile(k) = GetDecimalStringCurrency(op1 * (aa.Fields("mqty1").Value * (-1)), 2)
                                         If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                             Throw_Total_Footer(k) = 0
                                         End If
-                                        Throw_Total_Footer(k) = GetDecimalStringCurrency(CDbl(Throw_Total_Footer(k)) + CDbl(aa.Fields("amt").Value * (aa.Fields("mqty1").Value * (-1))), 2)
+                                        Throw_Total_Footer(k) = GetDecimalStringCurrency(CDbl(Throw_Total_Footer(k)) + CDbl(op1 * (aa.Fields("mqty1").Value * (-1))), 2)
                                         k = k + 1
                                     Else
                                         ile(k) = GetDecimalStringCurrency(aa.Fields("amt").Value, 2)
@@ -1114,11 +1114,11 @@ Partial Public Class MixReport2
                                     End If
                                 Else
                                     If aa.Fields("qty1").Value < 0 Then
-                                        ile(k) = GetDecimalStringCurrency(aa.Fields("amt").Value * (aa.Fields("qty1").Value * (-1)), 2)
+                                        ile(k) = GetDecimalStringCurrency(op1 * (aa.Fields("qty1").Value * (-1)), 2)
                                         If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                             Throw_Total_Footer(k) = 0
                                         End If
-                                        Throw_Total_Footer(k) = GetDecimalStringCurrency(CDbl(Throw_Total_Footer(k)) + CDbl(aa.Fields("amt").Value * (aa.Fields("qty1").Value * (-1))), 2)
+                                        Throw_Total_Footer(k) = GetDecimalStringCurrency(CDbl(Throw_Total_Footer(k)) + CDbl(op1 * (aa.Fields("qty1").Value * (-1))), 2)
                                     Else
                                         ile(k) = GetDecimalStringCurrency(aa.Fields("amt").Value, 2)
                                         If Len(Trim(Throw_Total_Footer(k))) = 0 Then

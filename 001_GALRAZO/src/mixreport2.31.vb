@@ -11,6 +11,7 @@ Partial Public Class MixReport2
     ''' through FlowNext.
     ''' </summary>
     Public Sub loadJobWorkOutParaStatementOrderdet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
+        Dim itm_cnt As Integer
         Dim str As String
         Dim Rsmaster As ADODB.Recordset
         Dim Fldno As Integer
@@ -50,7 +51,7 @@ Partial Public Class MixReport2
             If masitg.ParameterConfigType = 0 Then
                 str = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
             Else
-                str = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MastSer.MasterName2Code(ReportFilters.Item(2), 6, 0) & ")"
+                str = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MastSer.MasterName2Code(ReportFilters.Item(1), 6, 0) & ")"
             End If
             Rsmaster = New ADODB.Recordset
             Rsmaster = ExeQry.RunSqlQueryReturn(str, 1)
