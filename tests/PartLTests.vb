@@ -12,9 +12,9 @@ Public Class PartLTests
     Private Labels As Dictionary(Of String, Windows.Forms.Label)
     Private Footer() As String
     Private VchCodeArg As Long
+    Private ReadOnly Fx As PartKCompany
     Private Shared ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
 
-    Private Fx As PartKCompany
     Public Sub New(ByVal Fixture As PartKCompany)
         Fx = Fixture
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
@@ -259,56 +259,118 @@ Public Class PartLTests
     End Sub
 
     <Fact>
-    Public Sub ScratchL2Dump()
-        Dim Out As New Text.StringBuilder
-        Dim K As PartKCompany = Fx
-        Dim Try1 = Sub(Name As String, Proc As String, Filters As Object())
-                       Out.AppendLine("== " & Name)
-                       Try
-                           Dim L = Run(Proc, Filters)
-                           Out.AppendLine("COLS " & Columns(L))
-                           For Each R In Rows(L) : Out.AppendLine(R) : Next
-                           Out.AppendLine("TOT " & String.Join("|", Footer.Take(L.Columns.Count)))
-                           For Each kv In Labels : Out.AppendLine("LBL " & kv.Key & "=" & kv.Value.Text) : Next
-                       Catch ex As Exception
-                           Out.AppendLine("EX " & If(ex.InnerException, ex).ToString())
-                       End Try
-                   End Sub
-        Dim Dump = Sub(Sql As String)
-                       Out.AppendLine("SQL " & Sql)
-                       Try
-                           Dim Rs As New ADODB.Recordset
-                           Rs.Open(Sql, DatabaseHandles.Connection2)
-                           Do While Not Rs.EOF
-                               Dim Cells As New List(Of String)
-                               For c As Integer = 0 To Rs.Fields.Count - 1 : Cells.Add("" & Rs.Fields(c).Value) : Next
-                               Out.AppendLine("  " & String.Join("|", Cells))
-                               Rs.MoveNext()
-                           Loop
-                       Catch ex As Exception
-                           Out.AppendLine("EX " & ex.Message)
-                       End Try
-                   End Sub
-        Try1("grpcls1Y", "loadGroupClsstk1", New Object() {0, T, 1, "Garments", 2, "Y", 3, "ALL", 7, "Y"})
-        Dim Rack As Long = K.Co.Code("Rack A")
-        DatabaseHandles.Connection2.Execute("UPDATE MasterBinItem SET MasterCode2 = " & Rack)
-        Try1("binopen", "loadBinWiseItemWiseOpen", New Object() {0, T, 1, "ALL", 4, "ALL", 8, "Y", 9, "Y", 10, "N", 11, "N", 12, "Y"})
-        Dump("SELECT MasterCode, MasterCode1, SUM(V1), SUM(V6) FROM MasterBinItem WHERE Dated < '2024-06-30' AND VchCode NOT IN (SELECT VchCode FROM Tran2 WHERE RecType = 16 AND TranType = 1) GROUP BY MasterCode, MasterCode1")
-        Dump("SELECT DISTINCT VchCode, VchType, VchNo, RecType FROM Tran2 WHERE VchCode IN (SELECT VchCode FROM MasterBinItem)")
+    Public Sub AccountLedgerOfOnePartyListsItsVouchers()
+        ' Ram Traders: opening 1500 Dr; S/1 5700 Dr, SR/1 672 Cr, R/1 4000 Cr, CR/1 150 Cr.
+        Dim L = Run("LoadLedgerAccWiseOneParty", 0, "Ram Traders", 1, F, 2, T, 4, "Single Account (Auto)")
+        Assert.Equal({"16-06-2024||S/1|Sales|5,700.00| |7,200.00 Dr", "17-06-2024||SR/1|Sales| |672.00|6,528.00 Dr", "21-06-2024||R/1|Cash| |4,000.00|2,528.00 Dr", "23-06-2024||CR/1|Sales| |150.00|2,378.00 Dr"}, Rows(L))
+        Assert.Equal("||||5,700.00|4,822.00|", Totals(L))
+        Assert.Equal("Closing Amt. : 2,378.00 Dr", Labels("Lbl_Footer4").Text)
+        ' Full details add each voucher's other lines under it.
+        L = Run("LoadLedgerAccWiseOneParty", 0, "Ram Traders", 1, F, 2, T, 4, "Full Voucher Details")
+        Assert.Equal("16-06-2024||S/1|Ram Traders : 5,700.00 Dr|5,700.00|0.00|7,200.00 Dr", Row(L, 0))
+        Assert.Equal({"|||Sales : 3,000.00 Cr|||", "|||CGST : 180.00 Cr|||"}, Rows(L).Skip(1).Take(2).ToArray())
+        Assert.Equal(16, L.Items.Count)
+        ' July has no voucher: the closing is the opening.
+        Assert.Empty(Rows(Run("LoadLedgerAccWiseOneParty", 0, "Ram Traders", 1, #7/1/2024#, 2, #7/31/2024#, 4, "Single Account (Auto)")))
+        Assert.Equal("Closing Amt. : 2,378.00 Dr", Labels("Lbl_Footer4").Text)
+    End Sub
+
+    <Fact>
+    Public Sub MultiCurrencyLedgerConvertsAtTheVouchersRate()
+        ' Payment PY/9 (26-Jun) of 10 USD at 80 to Global Imports, in a group of its own.
+        Dim C As MasterConfig = Fx.Co.Config
         For Each Cur As String In {"USD", "EUR"}
-            K.Co.Config.SetGeneralMaster(New MasterConfig.udtMasterGeneral With {.Name = Cur, .PrintName = Cur, .MasterType = MasterConfig.eMasterType.Currency}, "Admin")
-            K.Co.Code(Cur) = K.Co.Config.AfterSaveMasterCode
+            Assert.Equal("Saved", C.SetGeneralMaster(New MasterConfig.udtMasterGeneral With {.Name = Cur, .PrintName = Cur, .MasterType = MasterConfig.eMasterType.Currency}, "Admin"))
+            Fx.Co.Code(Cur) = C.AfterSaveMasterCode
         Next
+        Assert.Equal("Saved", C.SetAccountGrpMaster(New MasterConfig.udtMasterAccGrp With {.Name = "Foreign Parties", .PrimaryGrp = True}, "Admin"))
         Dim Acc As New NewMasterService.udtMasterAcc
-        Acc.Name = "Global Imports" : Acc.PrintName = Acc.Name : Acc.UnderGrp = 117
-        K.Co.Config.SetAccountMaster(Acc, "Admin")
-        K.Co.Code(Acc.Name) = K.Co.Config.AfterSaveMasterCode
-        Dim PY As Long = VoucherFixture.SaveAcc(K.Co, PAYMENT, "PY/9", #6/26/2024#, {New Object() {K.Co.Code("Global Imports"), -10.0}, New Object() {K.Co.Code("Petty Cash"), 10.0}}, Nothing)
-        DatabaseHandles.Connection2.Execute("UPDATE Tran1 SET V23 = " & K.Co.Code("USD") & ", V24 = 80 WHERE VchCode = " & PY)
-        Try1("mcledger", "LoadMutliCurrencyLedger2", New Object() {0, "Global Imports", 1, "ALL", 5, F, 6, T})
-        Try1("mcledgerUSD", "LoadMutliCurrencyLedger2", New Object() {0, "Global Imports", 1, "ONE", 3, "USD", 5, F, 6, T})
-        Try1("mcledgerEUR", "LoadMutliCurrencyLedger2", New Object() {0, "Global Imports", 1, "ONE", 3, "EUR", 5, F, 6, T})
-        IO.File.WriteAllText("/tmp/L2dump.txt", Out.ToString())
+        Acc.Name = "Global Imports" : Acc.PrintName = Acc.Name : Acc.UnderGrp = C.AfterSaveMasterCode
+        Assert.Equal("Saved", C.SetAccountMaster(Acc, "Admin"))
+        Fx.Co.Code(Acc.Name) = C.AfterSaveMasterCode
+        Dim PY As Long = VoucherFixture.SaveAcc(Fx.Co, PAYMENT, "PY/9", #6/26/2024#, {New Object() {Fx.Co.Code("Global Imports"), -10.0}, New Object() {Fx.Co.Code("Petty Cash"), 10.0}}, Nothing)
+        ' The voucher screen's currency and rate (Tran1 V23, V24), which VoucherFixture leaves at home currency.
+        DatabaseHandles.Connection2.Execute("UPDATE Tran1 SET V23 = " & Fx.Co.Code("USD") & ", V24 = 80 WHERE VchCode = " & PY)
+        Dim Line As String() = {"26-06-2024||PY/9|Petty Cash|USD|10.00||800.00||800.00 Dr"}
+        Assert.Equal(Line, Rows(Run("LoadMutliCurrencyLedger2", 0, "Global Imports", 1, "ALL", 5, F, 6, T)))
+        Assert.Equal(Line, Rows(Run("LoadMutliCurrencyLedger2", 0, "Global Imports", 1, "ONE", 3, "USD", 5, F, 6, T)))
+        Assert.Equal("Closing Amt.800.00 Dr", Labels("Lbl_Footer4").Text)
+        Assert.Empty(Rows(Run("LoadMutliCurrencyLedger2", 0, "Global Imports", 1, "ONE", 3, "EUR", 5, F, 6, T)))
+        Assert.Equal("Closing Amt. : 0.00", Labels("Lbl_Footer4").Text)
+    End Sub
+
+    <Fact>
+    Public Sub EwayBillErrorsNameTheFirstFaultOfEachLine()
+        ' P/2 from Hari Mills (Delhi, GSTIN of Delhi), who has no place set.
+        VchCodeArg = Fx.Co.Code("P/2")
+        Dim L = Run("loadEwayBillError")
+        Assert.Equal(1, L.Items.Count)
+        Assert.StartsWith("Party Place not found|||Supply Inward|P/2|24-06-2024|", Row(L, 0))
+        Assert.Contains("|Hari Mills|07AAACH1234H1Z|", Row(L, 0))
+        ' R/1 has no GST lines.
+        VchCodeArg = Fx.Co.Code("R/1")
+        Assert.Empty(Rows(Run("loadEwayBillError")))
+    End Sub
+
+    <Fact>
+    Public Sub StockByCentreAndGroup()
+        ' Opening: Shirt 10 (4500), Trouser 5.5 (4400), in Main Store.
+        Assert.Equal({"Main Store|15.50|0.00|0.00|8,900.00"}, Rows(Run("loadOpeningStockMCWise", 0, "ALL", 3, "ALL", 6, #4/1/2024#, 9, "Y", 10, "Y", 11, "Y", 12, "Y", 13, "N")))
+        Assert.Empty(Rows(Run("loadOpeningStockMCWise", 0, "GROUP", 1, "General", 3, "ALL", 6, #4/1/2024#, 9, "Y", 10, "Y", 11, "Y", 12, "Y", 13, "N")))
+        ' Group closing stock on 17-Jun: Shirt 10 + 20 (P/1) - 5 (S/1) + 1 (SR/1), Trouser 5.5 + 10 - 2 - 1 (PR/1).
+        Dim L = Run("loadGroupClsstk1", 0, #6/17/2024#, 1, "Garments", 2, "Y", 3, "ALL", 7, "Y")
+        Assert.Equal({"Shirt|Item|26|Pcs", "Trouser|Item|12.5|Pcs"}, Rows(L).Skip(1).Select(Function(R) String.Join("|", R.Split("|"c).Take(4))).ToArray())
+        Assert.Equal({"Shirt|Item|10|Pcs|4500", "Trouser|Item|5.5|Pcs|4400"}, Rows(Run("loadGroupClsstk1", 0, #6/14/2024#, 1, "Garments", 2, "N", 3, "ALL", 7, "Y")).Skip(1).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub BinStockSumsTheVouchersOfEachBin()
+        ' The bin the voucher screens put each line in (MasterBinItem.MasterCode2), and Shirt's
+        ' alternate and sub units (Box, Dozen), which the item screen sets; put back afterwards.
+        DatabaseHandles.Connection2.Execute("UPDATE MasterBinItem SET MasterCode2 = " & Fx.Co.Code("Rack A"))
+        Try
+            ' The vouchers' stock (the opening is not kept by bin): Main Store Shirt 12, Trouser 10; Shop 4 and 2.
+            Dim L = Run("loadBinWiseItemWiseOpen", 0, T, 1, "ALL", 4, "ALL", 8, "Y", 9, "Y", 10, "N", 11, "N", 12, "Y")
+            Assert.Equal({"Rack A|Main Store|Pcs|22.00", "Rack A|Shop|Pcs|6.00"}, Rows(L).Select(Function(R) String.Join("|", R.Split("|"c).Take(4))).ToArray())
+            Assert.Equal("|||28.00||15,700.00", Totals(L))
+            ' Before 15-Jun no voucher had stock.
+            Assert.Empty(Rows(Run("loadBinWiseItemWiseOpen", 0, #6/14/2024#, 1, "ALL", 4, "ALL", 8, "Y", 9, "Y", 10, "N", 11, "N", 12, "Y")))
+            DatabaseHandles.Connection2.Execute("UPDATE Master1 SET V8 = " & Fx.Co.Code("Dozen") & " WHERE Code = " & Fx.Co.Code("Shirt"))
+            L = Run("loadItemWiseBinWise2", 0, T, 1, "ONE", 3, "Shirt", 4, "ALL", 8, "Y", 9, "Y", 10, "Y", 11, "Y")
+            Assert.Equal("Bin Name|Qty|Pcs|Main Price|Alt. Qty|Box|Alt. Price|Sub Qty|Dozen|Sub Price|Value", Columns(L))
+            Assert.Equal({"Rack A|16.00|Pcs|434.38|0.00|Box|0.00|0.00|Dozen|0.00|6,950.00"}, Rows(L))
+        Finally
+            DatabaseHandles.Connection2.Execute("UPDATE MasterBinItem SET MasterCode2 = 0")
+            DatabaseHandles.Connection2.Execute("UPDATE Master1 SET V8 = 0 WHERE Code = " & Fx.Co.Code("Shirt"))
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub WorkOrderStatementsShowWhatIsStillToMake()
+        ' WO/1 asks for 6 Shirt and 2 Blue Kurta (Stitching); SJ/1 made 1 Blue Kurta.
+        Dim L = Run("loadGWorkOrderStatement", 0, "ALL", 3, "ALL", 6, F, 7, T, 9, "Main", 23, "All")
+        Assert.Equal({"Shirt|Pcs|6.00", "Kurta|Pcs|2.00"}, Rows(L).Select(Function(R) String.Join("|", R.Split("|"c).Take(3))).ToArray())
+        Assert.Empty(Rows(Run("loadGWorkOrderStatement", 0, "ALL", 3, "ALL", 6, #7/1/2024#, 7, #7/31/2024#, 9, "Main", 23, "All")))
+        L = Run("loadWorkOrderStatementParadet", 0, "Kurta", 1, CStr(Fx.Co.Code("Stitching")), 8, "0", 7, "WO/1", 2, F, 3, T, 4, "Name", 5, "Main", 6, "Date", 9, "Y")
+        Assert.Equal("Date|Ref. No.|Tracking. No.|W.O. No.|Vch. Type|P1(Colour)|Unit|Generated Qty|Consumed Qty|Adj. Qty|Pending Qty", Columns(L))
+        Assert.Equal({"18-06-2024|WO/1||WO/1||Blue|Pcs|2.00|||", "19-06-2024|SJ/1||SJ/1||Blue|Pcs|||1.00|1.00"}, Rows(L))
+        Assert.Empty(Rows(Run("loadWorkOrderStatementParadet", 0, "Kurta", 1, CStr(Fx.Co.Code("Stitching")), 8, "0", 7, "WO/9", 2, F, 3, T, 4, "Name", 5, "Main", 6, "Date", 9, "Y")))
+    End Sub
+
+    <Fact>
+    Public Sub ItemVsParameterListsLinesWhoseParametersDiffer()
+        ' Issue DN/9 (5-Jul) of 5 Kurta to Gita Stores, its line's parameters 3 Red and 2 Blue.
+        Dim DN As Long = VoucherFixture.SaveInv(Fx.Co, MATERIAL_ISSUE, "DN/9", #7/5/2024#, Fx.Co.Code("Gita Stores"), 0, {New Object() {Fx.Co.Code("Kurta"), 5.0, 400.0}}, Nothing)
+        Dim AddParameter = Sub(SrNo As Integer, Colour As String, Qty As Double)
+                               AccountingVoucherUDT.RunParamQuery("INSERT INTO ItemParameterDetails (VchCode, VchType, RecType, AdjRecType, VchNo, VchDate, Dated, ItemCode, MasterCode1, ItemSrNo, SrNo, Para1, MainQty) VALUES (?, ?, 0, 0, 'DN/9', ?, ?, ?, ?, 1, ?, ?, ?)",
+                                   New Object() {DN, MATERIAL_ISSUE, #7/5/2024#, #7/5/2024#, Fx.Co.Code("Kurta"), Fx.Co.Code("Main Store"), SrNo, Colour, Qty})
+                           End Sub
+        AddParameter(1, "Red", -3) : AddParameter(2, "Blue", -2)
+        Assert.Empty(Rows(Run("LoadItemVsParameter2", 0, #7/31/2024#, 1, "Kurta", 2, "Main Store")))
+        ' A third, Green, one too many.
+        AddParameter(3, "Green", -1)
+        Assert.Equal({"05-07-2024|DN/9||-5.00|-6.00"}, Rows(Run("LoadItemVsParameter2", 0, #7/31/2024#, 1, "Kurta", 2, "Main Store")))
+        Assert.Empty(Rows(Run("LoadItemVsParameter2", 0, T, 1, "Kurta", 2, "Main Store")))
     End Sub
 
     ''' <summary>A row's cells up to the list's last column, joined by "|".</summary>

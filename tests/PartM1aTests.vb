@@ -9,7 +9,10 @@ Imports GALRAZO
 ''' Shirt of SO/1; MR/1 as purchase challan (rectype 25) and as returnable material receipt
 ''' (rectype 23) of 3 Shirt at 450, P/1 adjusting 1 of each; the job work orders out (rectype 20:
 ''' DN/1's 2 Shirt at 600, MR/1 receiving 1 back) and in (rectype 4: MR/1's 3, P/1 adjusting 1);
-''' purchase requisition RQ/1 (refcode 16) of 10 Shirt at 450, PO/1 taking 4.
+''' purchase requisition RQ/1 (refcode 16) of 10 Shirt at 450, PO/1 taking 4; the open order
+''' lines (rectype 21 and 5) of PO/1 and SO/1; delivery notes (rectype 6) and returnable material
+''' (rectype 7); production order PD-1 (rectype 39); Red Kurta challan lines (parameter-wise); the
+''' job work lines (VchJobDetails) and challan types (Tran1 MatIssRecType) the job work screens keep.
 ''' Dates show as the program's users see them (en-IN, dd-MM-yyyy).
 ''' </summary>
 Public Class PartM1aTests
@@ -54,6 +57,8 @@ Public Class PartM1aTests
             Ref(25, 6, 2, "S/1", SALE, "Ram Traders", -1, -500, "DN/1", Nothing, "Kurta", "Red")
             Ref(26, 23, 1, "MR/1", MATERIAL_RECEIPT, "Shyam and Sons", 3, 1200, "MR/1", Nothing, "Kurta", "Red")
             Ref(26, 23, 2, "P/1", PURCHASE, "Shyam and Sons", -2, -800, "MR/1", Nothing, "Kurta", "Red")
+            Ref(28, 10, 1, "DN/1", 31, "Main Store", 10, 4500, "IN-1")
+            Ref(28, 10, 2, "MR/1", MATERIAL_RECEIPT, "Main Store", -4, -1800, "IN-1")
             Ref(27, 7, 1, "MR/1", MATERIAL_RECEIPT, "Shyam and Sons", 3, 1350, "MR/1")
             Ref(27, 7, 2, "P/1", PURCHASE, "Shyam and Sons", -1, -450, "MR/1")
             ' Job work of process Stitching, which the job work screens keep (VchJobDetails, V3 the
@@ -265,6 +270,8 @@ Public Class PartM1aTests
 
         L = Run("loadDeliveryNoteStatementParadet", 0, "Ram Traders", 1, "Kurta", 2, "", 4, "25", 5, "01-05-2024", 6, "31-05-2024", 7, "name", 8, "Main", 9, "Y")
         Assert.Empty(Rows(L))
+        Assert.Empty(Rows(Run("loadDeliveryNoteStatementParadet", 0, "Ram Traders", 1, "Kurta", 2, "", 4, "25", 5, F, 6, T, 7, "name", 8, "Main", 9, "Y", 10, "Blue")))
+        Assert.Empty(Rows(Run("loadMaterialReceiptNoteStatementParadet", 0, "Shyam and Sons", 1, "Kurta", 2, "", 4, "26", 5, F, 6, T, 7, "name", 8, "Main", 9, "Y", 10, "Blue")))
     End Sub
 
     ''' <summary>
@@ -286,6 +293,8 @@ Public Class PartM1aTests
         Assert.Equal("||||||||3.00|2.00|||2,000.00", Totals(L))
 
         L = Run("loadSaleChallanItemwiseParadet", 0, "Ram Traders", 1, "DN/1", 2, "Kurta", 3, F, 4, T, 5, "Dated", 6, "Main", 7, "Y", 8, "22", 9, "8", 10, "Main Store", 12, "Blue")
+        Assert.Empty(Rows(L))
+        L = Run("loadPurcChallanPartywiseParadet", 0, "Shyam and Sons", 1, "MR/1", 2, "Kurta", 3, F, 4, T, 5, "Dated", 6, "Main", 7, "Y", 8, "23", 9, "25", 10, "Main Store", 12, "Blue")
         Assert.Empty(Rows(L))
     End Sub
 
@@ -346,45 +355,78 @@ Public Class PartM1aTests
         Assert.Empty(Rows(R))
     End Sub
 
+    ''' <summary>
+    ''' Job work out and in: DN/1 (a job work issue) sent 2 Shirt at 600 to Ram Traders, MR/1 (a
+    ''' job work receipt) took in 3 Shirt at 450 from Shyam and Sons. A May range shows nothing.
+    ''' </summary>
     <Fact>
-    Public Sub M1cDump()
-        Dim Out As New Text.StringBuilder
-        Dim Ps As New List(Of Object()) From {
-            New Object() {"loadDeliveryNoteStatementdet", 0, "Ram Traders", 1, "Shirt", 2, "", 4, "20", 5, F, 6, T, 7, "name", 8, "Main", 9, "Y"},
-            New Object() {"loadDeliveryNoteStatementParadet", 0, "Ram Traders", 1, "Kurta", 2, "", 4, "25", 5, F, 6, T, 7, "name", 8, "Main", 9, "Y"},
-            New Object() {"loadMaterialReceiptNoteStatementParadet", 0, "Shyam and Sons", 1, "Kurta", 2, "", 4, "26", 5, F, 6, T, 7, "name", 8, "Main", 9, "Y"},
-            New Object() {"loadJobWorkOutStatementdet", 0, "Ram Traders", 1, "Shirt", 2, "Stitching", 3, F, 4, T, 7, "Y", 8, "30", 9, "Y"},
-            New Object() {"loadJobWorkInStatementdet", 0, "Shyam and Sons", 1, "Shirt", 2, "Stitching", 3, F, 4, T, 7, "Y", 8, "31", 9, "Y"},
-            New Object() {"loadJobWorkOutParaStatementdet", 0, "Ram Traders", 1, "Shirt", 2, "Stitching", 3, F, 4, T, 7, "Y", 8, "30", 14, "Y"},
-            New Object() {"loadOpenPurcOrderdet", 0, "3", 2, F, 3, T, 4, "Main", 5, "Y"},
-            New Object() {"loadOpenSalesOrderdet", 0, "1", 2, F, 3, T, 4, "Main", 5, "Y"},
-            New Object() {"loadJobworkout", 0, "ONE", 1, "Ram Traders", 2, "Shirt", 3, "--All Series--", 4, F, 5, T, 7, "Y", 8, "Y", 9, "N"},
-            New Object() {"loadJobworkin", 0, "ONE", 1, "Shyam and Sons", 2, "Shirt", 3, "--All Series--", 4, F, 5, T, 7, "Y", 8, "Y", 9, "N"},
-            New Object() {"loadPendingMaterialReceiptNoteRepdet", 0, "Shyam and Sons", 1, "Shirt", 2, "Main", 4, "Main Store", 5, F, 6, T, 7, "Y", 8, "27", 9, "Main"},
-            New Object() {"loadPendingMaterialReceiptNoteRepdet", 0, "Shyam and Sons", 1, "Shirt", 2, "Main", 4, "Main Store", 5, F, 6, T, 7, "Y", 8, "27", 9, "All"},
-            New Object() {"loadSaleOrderItemWiseDet", 0, "Ram Traders", 1, "SO/1", 2, "Shirt", 3, F, 4, T, 5, "Dated", 6, "Main", 7, "Y", 8, "1", 9, "3", 10, "Main Store"},
-            New Object() {"loadPendingIndentReportPrdOrdParadet", 0, "Ram Traders", 1, "Shirt", 2, F, 3, T, 4, "All", 6, "N"},
-            New Object() {"loadSaleChallanItemwisedet", 0, "Ram Traders", 1, "DN/1", 2, "Shirt", 3, F, 4, T, 5, "Dated", 6, "Main", 7, "Y", 8, "5", 9, "8", 10, "Main Store"},
-            New Object() {"loadSaleChallanItemwiseParadet", 0, "Ram Traders", 1, "DN/1", 2, "Kurta", 3, F, 4, T, 5, "Dated", 6, "Main", 7, "Y", 8, "22", 9, "8", 10, "Main Store", 12, "Red"},
-            New Object() {"loadSaleChallanPartywiseParadet", 0, "Ram Traders", 1, "DN/1", 2, "Kurta", 3, F, 4, T, 5, "Dated", 6, "Main", 7, "Y", 8, "22", 9, "8", 10, "Main Store", 12, "Red"},
-            New Object() {"loadPurcChallanItemwiseParadet", 0, "Shyam and Sons", 1, "MR/1", 2, "Kurta", 3, F, 4, T, 5, "Dated", 6, "Main", 7, "Y", 8, "23", 9, "25", 10, "Main Store", 12, "Red"},
-            New Object() {"loadPurcChallanPartywiseParadet", 0, "Shyam and Sons", 1, "MR/1", 2, "Kurta", 3, F, 4, T, 5, "Dated", 6, "Main", 7, "Y", 8, "23", 9, "25", 10, "Main Store", 12, "Red"},
-            New Object() {"loadSaleChallanItemwisedet", 0, "Ram Traders", 1, "N", 2, "Ram Traders", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Kurta", 8, "Y", 9, "22"},
-            New Object() {"loadSaleChallanParadet", 0, "Ram Traders", 1, "N", 2, "Ram Traders", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Kurta", 8, "Y", 9, "22"},
-            New Object() {"loadPurcChallanParadet", 0, "Shyam and Sons", 1, "N", 2, "Shyam and Sons", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Kurta", 8, "Y", 9, "23"}}
-        DatabaseHandles.Connection2.Execute("UPDATE Master1 SET V4 = " & Co.Code("Box") & ", V8 = " & Co.Code("Box") & " WHERE Code = " & Co.Code("Shirt"))
-        Out.AppendLine("VT: " & MastersFixture.ReadValue("SELECT group_concat(printname || ':' || v1) FROM master1 WHERE mastertype=21").ToString())
-        For Each P As Object() In Ps
-            Out.AppendLine("=== " & P(0))
-            Try
-                Dim L = Run(CStr(P(0)), P.Skip(1).ToArray())
-                Out.AppendLine("C: " & Columns(L))
-                For Each R In Rows(L) : Out.AppendLine("R: " & R) : Next
-                Out.AppendLine("T: " & Totals(L))
-            Catch Ex As Exception
-                Out.AppendLine("X: " & String.Join(" ~ ", If(Ex.InnerException, Ex).ToString().Split(ControlChars.Lf).Take(4)))
-            End Try
+    Public Sub JobWorkOutAndInListTheChallanLines()
+        Dim L = Run("loadJobworkout", 0, "ONE", 1, "Ram Traders", 2, "Shirt", 3, "--All Series--", 4, F, 5, T, 7, "Y", 8, "Y", 9, "N")
+        Assert.Equal("Date|Vch No|Type|Party Name|Item Details|Qty. |Unit|Price|Amount", Columns(L))
+        Assert.Equal({"18-06-2024|DN/1||Ram Traders|Shirt|2.00|Pcs|600.00|1,200.00"}, Rows(L))
+        Assert.Equal("|||||2.00|||1,200.00", Totals(L))
+        L = Run("loadJobworkin", 0, "ONE", 1, "Shyam and Sons", 2, "Shirt", 3, "--All Series--", 4, F, 5, T, 7, "Y", 8, "Y", 9, "N")
+        Assert.Equal({"18-06-2024|MR/1||Shyam and Sons|Shirt|3.00|Pcs|450.00|1,350.00"}, Rows(L))
+
+        L = Run("loadJobworkin", 0, "ONE", 1, "Shyam and Sons", 2, "Shirt", 3, "--All Series--", 4, "01-05-2024", 5, "31-05-2024", 7, "Y", 8, "Y", 9, "N")
+        Assert.Empty(Rows(L))
+    End Sub
+
+    ''' <summary>
+    ''' Open order adjustments: PO/1's open line (refcode 3, rectype 21) of 20 Shirt for 9,000 with
+    ''' P/1 adjusting 2, and SO/1's (refcode 1, rectype 5) with S/1 adjusting 3; each row's amount
+    ''' is its quantity at the order's price (450), with its stored sign. A May range shows nothing.
+    ''' </summary>
+    <Fact>
+    Public Sub OpenOrderAdjustmentsPriceEachRowAtTheOrderPrice()
+        Dim L = Run("loadOpenPurcOrderdet", 0, "3", 2, F, 3, T, 4, "Main", 5, "Y")
+        Assert.Equal("Date|Party Name|Item Name|Adj. By|Adj. Qty|Adj. Amt.|Remarks", Columns(L))
+        Assert.Equal({"15-06-2024|Shyam and Sons|Shirt|P/1/|2.00|-900.00|", "20-06-2024|Shyam and Sons|Shirt|PO/1/|-20.00|9,000.00|"}, Rows(L))
+        Assert.Equal("||||-18.00|8,100.00|", Totals(L))
+        L = Run("loadOpenSalesOrderdet", 0, "1", 2, F, 3, T, 4, "Main", 5, "Y")
+        Assert.Equal({"16-06-2024|Ram Traders|Shirt|S/1/|3.00|-1,350.00|", "20-06-2024|Ram Traders|Shirt|SO/1/|-20.00|9,000.00|"}, Rows(L))
+
+        L = Run("loadOpenPurcOrderdet", 0, "3", 2, "01-05-2024", 3, "31-05-2024", 4, "Main", 5, "Y")
+        Assert.Empty(Rows(L))
+    End Sub
+
+    ''' <summary>
+    ''' Pending indent IN-1 (refcode 28, rectype 10, voucher type 31) of Main Store for 10 Shirt
+    ''' at 450, MR/1 taking 4: 10 indented, 4 adjusted at 450, 6 pending. The indent row shows its
+    ''' stored amount negated, as the pending purchase order report does. A May range shows nothing.
+    ''' </summary>
+    <Fact>
+    Public Sub PendingIndentShowsOrderedAdjustedAndPending()
+        Dim L = Run("loadSaleOrderItemWiseDet", 0, "Main Store", 1, "IN-1", 2, "Shirt", 3, F, 4, T, 5, "Dated", 6, "Main", 7, "Y", 8, "28", 9, "10", 10, "Main Store")
+        Assert.Equal("Ref. No.|Date|Vch. No.|Type|Particulars|Units|Ord. Qty|Adj. Qty|Pending Qty|Price|Amount", Columns(L))
+        Assert.Equal({"IN-1|18-06-2024|DN/1||Main Store|Pcs|10.00|||-450.00|-4,500.00", "IN-1|18-06-2024|MR/1||Main Store|Pcs||4.00|6.00|450.00|1,800.00"}, Rows(L))
+        Assert.Equal("||||||10.00|4.00|||-2,700.00", Totals(L))
+
+        L = Run("loadSaleOrderItemWiseDet", 0, "Main Store", 1, "IN-1", 2, "Shirt", 3, "01-05-2024", 4, "31-05-2024", 5, "Dated", 6, "Main", 7, "Y", 8, "28", 9, "10", 10, "Main Store")
+        Assert.Empty(Rows(L))
+    End Sub
+
+    ''' <summary>
+    ''' Pending challan statements with parameters, for the challan line chosen (filter 9): DN/1's
+    ''' Red Kurta (refcode 22) of 4 at 500, S/1 adjusting 1, in the sale challan statement and its
+    ''' item-wise form; MR/1's (refcode 23) of 3 at 400, P/1 adjusting 2, in the purchase one. The
+    ''' party's Shirt lines stay out. A May range, or Blue, shows nothing.
+    ''' </summary>
+    <Fact>
+    Public Sub ChallanStatementsWithParametersShowTheChosenLine()
+        For Each Proc As String In {"loadSaleChallanParadet", "loadSaleChallanItemwisedet"}
+            Dim L = Run(Proc, 0, "Ram Traders", 1, "N", 2, "Ram Traders", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Kurta", 8, "Y", 9, "22")
+            Assert.Equal("Date|Vch No|VchType|Party Name|Item Details|P1(Colour)|Challan Qty. |Adj. Qty. |Unit|Price|Amount", Columns(L))
+            Assert.Equal({"16-06-2024|S/1||Ram Traders|Kurta|Red||1.00|Pcs|500.00|500.00", "18-06-2024|DN/1||Ram Traders|Kurta|Red|4.00||Pcs|500.00|2,000.00"}, Rows(L))
+            Assert.Equal("||||||4.00|1.00|||2,500.00", Totals(L))
         Next
-        IO.File.WriteAllText("/tmp/m1c-dump.txt", Out.ToString())
+        Dim R = Run("loadPurcChallanParadet", 0, "Shyam and Sons", 1, "N", 2, "Shyam and Sons", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Kurta", 8, "Y", 9, "23")
+        Assert.Equal({"15-06-2024|P/1||Shyam and Sons|Kurta|Red||2.00|Pcs|400.00|800.00", "18-06-2024|MR/1||Shyam and Sons|Kurta|Red|3.00||Pcs|400.00|1,200.00"}, Rows(R))
+
+        R = Run("loadPurcChallanParadet", 0, "Shyam and Sons", 1, "N", 2, "Shyam and Sons", 3, "--All Series--", 4, "01-05-2024", 5, "31-05-2024", 6, "Name", 7, "Kurta", 8, "Y", 9, "23")
+        Assert.Empty(Rows(R))
+        ' Another colour (parameter 1, filter 10) shows nothing.
+        Assert.Empty(Rows(Run("loadSaleChallanItemwisedet", 0, "Ram Traders", 1, "N", 2, "Ram Traders", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Kurta", 8, "Y", 9, "22", 10, "Blue")))
+        Assert.Empty(Rows(Run("loadPurcChallanParadet", 0, "Shyam and Sons", 1, "N", 2, "Shyam and Sons", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Kurta", 8, "Y", 9, "23", 10, "Blue")))
     End Sub
 End Class

@@ -275,7 +275,7 @@ Partial Public Class MixReport
             Lbl_Header4.Text = "MC Name : " & ReportFilters(2)
 
             strQuery1 = "   select * from (select vchcode,vchtype,seriescode,vchno,dated, SUM(v145) as item_qty, "
-            strQuery1 = strQuery1 & "  (select sum(mainqty) from ItemParameterDetails as v where v.Vchcode =Tran2.vchcode and v.Srno=Tran2.SrNo    ) as itempara_qty "
+            strQuery1 = strQuery1 & "  (select sum(mainqty) from ItemParameterDetails as v where v.Vchcode =Tran2.vchcode and v.ItemSrNo=Tran2.SrNo    ) as itempara_qty "
             strQuery1 = strQuery1 & "  from tran2 where " & StrNonJobworksale & " "
             ' A name that does not resolve still yields a code, and the query then matches
             ' whatever that code selects.

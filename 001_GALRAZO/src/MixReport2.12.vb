@@ -95,7 +95,7 @@ Partial Public Class MixReport2
                     qstr &= ",(select sum(amount) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1  and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                     qstr &= " and ip.dated>=" & pub_GetDateConditionString(CDate(ReportFilters.Item(4)), 0, False) & " and ip.dated<=" & pub_GetDateConditionString(CDate(ReportFilters.Item(5)), 0, False)
                     qstr &= " ) as amt "
-                    qstr &= "  from vchitemref where method=1 and rectype in(" & 8 & ") "
+                    qstr &= "  from vchitemref where method=1 and rectype in(" & 8 & ") and refcode = " & CLng(ReportFilters(9)) & " "
                     qstr &= " and dated>=" & pub_GetDateConditionString(CDate(ReportFilters.Item(4)), 0, False) & " and dated<=" & pub_GetDateConditionString(CDate(ReportFilters.Item(5)), 0, False)
                     qstr &= " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(2)), "'", "''") & "') ) and mccode=" & MasterSvc.MasterName2Code(ReportFilters(2), 11, 0) & ""
 
@@ -191,7 +191,7 @@ Partial Public Class MixReport2
                     Else : qstr &= ""
                     End If
 
-                    qstr &= " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,mccode,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
+                    qstr &= cqstr & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,mccode,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
 
                     qstr &= " union all "
                     qstr &= " select * from(select dated,refcode,refno,duedate,itemcode,mccode,partycode,vchno,vchcode,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select " & QuoteItemNameColumn(ReportFilters.Item(6)) & " from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6)as Iname,(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11)as mcname,"
@@ -204,7 +204,7 @@ Partial Public Class MixReport2
                     qstr &= ",(select sum(amount) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                     qstr &= " and ip.dated>=" & pub_GetDateConditionString(CDate(ReportFilters.Item(4)), 0, False) & " and ip.dated<=" & pub_GetDateConditionString(CDate(ReportFilters.Item(5)), 0, False)
                     qstr &= " ) as amt "
-                    qstr &= "  from vchitemref where method=2 and rectype in(" & 8 & ") "
+                    qstr &= "  from vchitemref where method=2 and rectype in(" & 8 & ") and refcode = " & CLng(ReportFilters(9)) & " "
                     qstr &= " and dated>=" & pub_GetDateConditionString(CDate(ReportFilters.Item(4)), 0, False) & " and dated<=" & pub_GetDateConditionString(CDate(ReportFilters.Item(5)), 0, False)
 
                     qstr &= " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(2)), "'", "''") & "') ) and mccode=" & MasterSvc.MasterName2Code(ReportFilters(2), 11, 0) & ""
@@ -300,7 +300,7 @@ Partial Public Class MixReport2
                     Else : qstr &= ""
                     End If
 
-                    qstr &= " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,mccode,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
+                    qstr &= cqstr & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,mccode,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
 
 
                 Else
@@ -312,7 +312,7 @@ Partial Public Class MixReport2
                     qstr &= ",(select sum(amount) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1  and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                     qstr &= " and ip.dated>=" & pub_GetDateConditionString(CDate(ReportFilters.Item(4)), 0, False) & " and ip.dated<=" & pub_GetDateConditionString(CDate(ReportFilters.Item(5)), 0, False)
                     qstr &= " ) as amt "
-                    qstr &= "  from vchitemref where method=1 and rectype in(" & 8 & ") "
+                    qstr &= "  from vchitemref where method=1 and rectype in(" & 8 & ") and refcode = " & CLng(ReportFilters(9)) & " "
                     qstr &= " and dated>=" & pub_GetDateConditionString(CDate(ReportFilters.Item(4)), 0, False) & " and dated<=" & pub_GetDateConditionString(CDate(ReportFilters.Item(5)), 0, False)
 
                     qstr &= " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(2)), "'", "''") & "') )"
@@ -408,7 +408,7 @@ Partial Public Class MixReport2
                         qstr &= " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterSvc.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
                     Else : qstr &= ""
                     End If
-                    qstr &= " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
+                    qstr &= cqstr & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
 
 
                     qstr &= " union all "
@@ -422,7 +422,7 @@ Partial Public Class MixReport2
                     qstr &= ",(select sum(amount) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters(7), 6, 0) & "  and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                     qstr &= " and ip.dated>=" & pub_GetDateConditionString(CDate(ReportFilters.Item(4)), 0, False) & " and ip.dated<=" & pub_GetDateConditionString(CDate(ReportFilters.Item(5)), 0, False)
                     qstr &= " ) as amt "
-                    qstr &= "  from vchitemref where method=2 and rectype in(" & 8 & ") "
+                    qstr &= "  from vchitemref where method=2 and rectype in(" & 8 & ") and refcode = " & CLng(ReportFilters(9)) & " "
                     qstr &= " and dated>=" & pub_GetDateConditionString(CDate(ReportFilters.Item(4)), 0, False) & " and dated<=" & pub_GetDateConditionString(CDate(ReportFilters.Item(5)), 0, False)
 
                     qstr &= " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(2)), "'", "''") & "') )"
@@ -517,7 +517,7 @@ Partial Public Class MixReport2
                         qstr &= " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterSvc.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
                     Else : qstr &= ""
                     End If
-                    qstr &= " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
+                    qstr &= cqstr & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
                 End If
 
                 loadLblHeadFootDetail(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
@@ -569,6 +569,10 @@ Partial Public Class MixReport2
                     End If
 
 
+                    For ParaNo As Integer = 1 To rsp.Fields("numberofparameter").Value
+                        Drow(i) = MyRecordset.Fields.Item("para" & ParaNo).Value
+                        i = i + 1
+                    Next
                     If IsDBNull(MyRecordset.Fields.Item("qty1").Value) = False Then
 
                         If MyRecordset.Fields.Item("qty1").Value >= 0 Then

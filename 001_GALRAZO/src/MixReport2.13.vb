@@ -77,7 +77,7 @@ Partial Public Class MixReport2
                 StrSql = StrSql & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
                 StrSql = StrSql & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1  and ip.partycode=" & objMasterServices.MasterName2Code(ReportFilters.Item(0), 2) & " and ip.mccode=" & objMasterServices.MasterName2Code(ReportFilters.Item(2), 11) & " and ip.itemcode=" & objMasterServices.MasterName2Code(ReportFilters.Item(7), 6) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                 StrSql = StrSql & " and ip.dated>=" & funChangeDateFromat(CDate(ReportFilters.Item(4))) & " and ip.dated<=" & funChangeDateFromat(CDate(ReportFilters.Item(5))) & " ) as amt "
-                StrSql = StrSql & "  from vchitemref where method=1 and rectype in( " & 25 & ")"
+                StrSql = StrSql & "  from vchitemref where method=1 and rectype in( " & 25 & ") and refcode = " & CLng(ReportFilters.Item(9)) & ""
                 StrSql = StrSql & " and dated>=" & funChangeDateFromat(CDate(ReportFilters.Item(4))) & " and dated<=" & funChangeDateFromat(CDate(ReportFilters.Item(5)))
                 StrSql = StrSql & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters.Item(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters.Item(2)), "'", "''") & "') ) and mccode=" & objMasterServices.MasterName2Code(ReportFilters.Item(2), 11) & ""
                 If ItemMasterGroup.ParameterConfigType = 0 Then
@@ -172,7 +172,7 @@ Partial Public Class MixReport2
                     StrSql = StrSql & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & objMasterServices.MasterSeriesName2Code(ReportFilters.Item(3), 11) & ")  "
                 End If
 
-                StrSql = StrSql & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,mccode,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
+                StrSql = StrSql & ParaStrSql & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,mccode,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
                 StrSql = StrSql & " union all "
                 StrSql = StrSql & " select * from(select dated,refcode,refno,duedate,itemcode,mccode,partycode,vchno,vchcode,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select " & ReportFilters.Item(6) & " from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6)as Iname,(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11)as mcname,"
                 StrSql = StrSql & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & objMasterServices.MasterName2Code(ReportFilters.Item(0), 2) & " and ip.mccode=" & objMasterServices.MasterName2Code(ReportFilters.Item(2), 11) & " and ip.itemcode=" & objMasterServices.MasterName2Code(ReportFilters.Item(7), 6) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
@@ -182,7 +182,7 @@ Partial Public Class MixReport2
                 StrSql = StrSql & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
                 StrSql = StrSql & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & objMasterServices.MasterName2Code(ReportFilters.Item(0), 2) & " and ip.itemcode=" & objMasterServices.MasterName2Code(ReportFilters.Item(7), 6) & " and ip.mccode=" & objMasterServices.MasterName2Code(ReportFilters.Item(2), 11) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                 StrSql = StrSql & " and ip.dated>=" & funChangeDateFromat(CDate(ReportFilters.Item(4))) & " and ip.dated<=" & funChangeDateFromat(CDate(ReportFilters.Item(5))) & " ) as amt "
-                StrSql = StrSql & "  from vchitemref where method=2 and rectype in( " & 25 & ") "
+                StrSql = StrSql & "  from vchitemref where method=2 and rectype in( " & 25 & ") and refcode = " & CLng(ReportFilters.Item(9)) & " "
 
                 If Comp_CompanyDateType = CompDateType_ADBS Then
                     StrSql = StrSql & " and dated>=" & funChangeDateFromat(ADBSDateConversion(ReportFilters.Item(4))) & " and dated<=" & funChangeDateFromat(ADBSDateConversion(ReportFilters.Item(5))) & ""
@@ -283,7 +283,7 @@ Partial Public Class MixReport2
                 Else
                     StrSql = StrSql & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & objMasterServices.MasterSeriesName2Code(ReportFilters.Item(3), 11) & ")  "
                 End If
-                StrSql = StrSql & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,mccode,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
+                StrSql = StrSql & ParaStrSql & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,mccode,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
             Else
                 StrSql = "select * from(select dated,refcode,refno,duedate,itemcode,partycode,vchno,vchcode,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select " & ReportFilters.Item(6) & " from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6)as Iname,"
                 StrSql = StrSql & " 0 as opqty,(select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & objMasterServices.MasterName2Code(ReportFilters.Item(0), 2) & " and ip.itemcode=" & objMasterServices.MasterName2Code(ReportFilters.Item(7), 6) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
@@ -291,7 +291,7 @@ Partial Public Class MixReport2
                 StrSql = StrSql & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
                 StrSql = StrSql & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1  and ip.partycode=" & objMasterServices.MasterName2Code(ReportFilters.Item(0), 2) & " and ip.itemcode=" & objMasterServices.MasterName2Code(ReportFilters.Item(7), 6) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                 StrSql = StrSql & " and ip.dated>=" & funChangeDateFromat(CDate(ReportFilters.Item(4))) & " and ip.dated<=" & funChangeDateFromat(CDate(ReportFilters.Item(5))) & " ) as amt "
-                StrSql = StrSql & "  from vchitemref where method=1 and rectype in( " & 25 & ") "
+                StrSql = StrSql & "  from vchitemref where method=1 and rectype in( " & 25 & ") and refcode = " & CLng(ReportFilters.Item(9)) & " "
                 StrSql = StrSql & " and dated>=" & funChangeDateFromat(CDate(ReportFilters.Item(4))) & " and dated<=" & funChangeDateFromat(CDate(ReportFilters.Item(5)))
                 StrSql = StrSql & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters.Item(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters.Item(2)), "'", "''") & "') )"
                 If ItemMasterGroup.ParameterConfigType = 0 Then
@@ -386,7 +386,7 @@ Partial Public Class MixReport2
                 Else
                     StrSql = StrSql & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & objMasterServices.MasterSeriesName2Code(ReportFilters.Item(3), 11) & ")  "
                 End If
-                StrSql = StrSql & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
+                StrSql = StrSql & ParaStrSql & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
                 StrSql = StrSql & " union all "
                 StrSql = StrSql & " select * from(select dated,refcode,refno,duedate,itemcode,partycode,vchno,vchcode,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select " & ReportFilters.Item(6) & " from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6)as Iname,"
                 StrSql = StrSql & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & objMasterServices.MasterName2Code(ReportFilters.Item(0), 2) & " and ip.itemcode=" & objMasterServices.MasterName2Code(ReportFilters.Item(7), 6) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
@@ -396,7 +396,7 @@ Partial Public Class MixReport2
                 StrSql = StrSql & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
                 StrSql = StrSql & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & objMasterServices.MasterName2Code(ReportFilters.Item(0), 2) & " and ip.itemcode=" & objMasterServices.MasterName2Code(ReportFilters.Item(7), 6) & "  and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                 StrSql = StrSql & " and ip.dated>=" & funChangeDateFromat(CDate(ReportFilters.Item(4))) & " and ip.dated<=" & funChangeDateFromat(CDate(ReportFilters.Item(5))) & " ) as amt "
-                StrSql = StrSql & "  from vchitemref where method=2 and rectype in( " & 25 & ") "
+                StrSql = StrSql & "  from vchitemref where method=2 and rectype in( " & 25 & ") and refcode = " & CLng(ReportFilters.Item(9)) & " "
                 StrSql = StrSql & " and dated>=" & funChangeDateFromat(CDate(ReportFilters.Item(4))) & " and dated<=" & funChangeDateFromat(CDate(ReportFilters.Item(5)))
                 StrSql = StrSql & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters.Item(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters.Item(2)), "'", "''") & "') )"
                 If ItemMasterGroup.ParameterConfigType = 0 Then
@@ -491,7 +491,7 @@ Partial Public Class MixReport2
                 Else
                     StrSql = StrSql & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & objMasterServices.MasterSeriesName2Code(ReportFilters.Item(3), 11) & ")  "
                 End If
-                StrSql = StrSql & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
+                StrSql = StrSql & ParaStrSql & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
             End If
             Call Report_Footer_Array_Blank(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
@@ -533,6 +533,10 @@ Partial Public Class MixReport2
                         T = T + 1
                     End If
                 End If
+                For ParaNo As Integer = 1 To ParaMstRst.Fields("numberofparameter").Value
+                    ArrLst(T) = StockMst.Fields("para" & ParaNo).Value
+                    T = T + 1
+                Next
                 If Not IsDBNull(StockMst.Fields("qty1").Value) Then
                     If StockMst.Fields("qty1").Value >= 0 Then
                         ArrLst(T) = Sgn_F2(CDbl(StockMst.Fields("qty1").Value), 2)

@@ -197,13 +197,13 @@ Partial Public Class MixReport2
                     Throw_Total_Footer(j) = frmtCurrency(CDbl(Throw_Total_Footer(j)) + (CDbl(rs1("qty1").Value * (-1))), 2)
                     j = j + 1
                     If ReportFilters(5) = "Y" Then
-                        ' The amount is the adjustment amount divided by the order row's qty1,
-                        ' times the adjustment qty1. For example, amt 500, order qty1 10 and
+                        ' The amount is the order's amount divided by the order's qty1, times
+                        ' this row's qty1. For example, order amt 500, order qty1 10 and
                         ' adjustment qty1 4 give 200. The order qty1 must be non-null and non-zero
                         ' here. Unlike the quantity, the amount keeps its stored sign.
-                        PrtArr(j) = frmtCurrency(((rs1("amt").Value / rs("qty1").Value) * rs1("qty1").Value), 2)
+                        PrtArr(j) = frmtCurrency(((rs("amt").Value / rs("qty1").Value) * rs1("qty1").Value), 2)
                         If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
-                        Throw_Total_Footer(j) = frmtCurrency(CDbl(Throw_Total_Footer(j)) + ((rs1("amt").Value / rs("qty1").Value) * rs1("qty1").Value), 2)
+                        Throw_Total_Footer(j) = frmtCurrency(CDbl(Throw_Total_Footer(j)) + ((rs("amt").Value / rs("qty1").Value) * rs1("qty1").Value), 2)
                         j = j + 1
                     End If
                 Else

@@ -239,11 +239,11 @@ Partial Public Class MixReport2
                             ' The line amount is split in proportion to quantity: amt / outer qty1
                             ' * row qty1. For example, an amount of 1000 over an order quantity of
                             ' 10, with 4 adjusted, gives 400. The amount is not negated.
-                            arr(i) = FormatNum(rsopbal1_item.Fields("amt").Value / rsopbal1.Fields("qty1").Value * rsopbal1_item.Fields("qty1").Value, 2)
+                            arr(i) = FormatNum(rsopbal1.Fields("amt").Value / rsopbal1.Fields("qty1").Value * rsopbal1_item.Fields("qty1").Value, 2)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                                 Throw_Total_Footer(i) = 0
                             End If
-                            Throw_Total_Footer(i) = FormatNum(Throw_Total_Footer(i) + CDbl(rsopbal1_item.Fields("amt").Value / rsopbal1.Fields("qty1").Value * rsopbal1_item.Fields("qty1").Value), 2)
+                            Throw_Total_Footer(i) = FormatNum(Throw_Total_Footer(i) + CDbl(rsopbal1.Fields("amt").Value / rsopbal1.Fields("qty1").Value * rsopbal1_item.Fields("qty1").Value), 2)
                             i = i + 1
                         End If
                     Else

@@ -347,7 +347,7 @@ Partial Public Class MixReport2
                     End If
                 End If
             End If
-            StockStr = StockStr & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,mccode,partycode,para1,para2,para3,para4,para5 order by dated,vchcode,vchno,refcode"
+            StockStr = StockStr & ParaDynStr & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,mccode,partycode,para1,para2,para3,para4,para5 order by dated,vchcode,vchno,refcode"
             StockRs = New ADODB.Recordset
             StockRs = OBJQUERY.RunSqlQueryReturn(StockStr, 1)
             PrgressCnt = 1

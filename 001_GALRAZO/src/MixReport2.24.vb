@@ -222,7 +222,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                 End If
-                sqlstr1 = sqlstr1 & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,mccode,partycode,para1,para2,para3,para4,para5 order by dated,vchcode,vchno,refcode"
+                sqlstr1 = sqlstr1 & SrchPartItem & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,mccode,partycode,para1,para2,para3,para4,para5 order by dated,vchcode,vchno,refcode"
                 Dim rsTranDet As New ADODB.Recordset
                 rsTranDet = ClsExecQuery.RunSqlQueryReturn(sqlstr1)
                 ReportCounter = 1

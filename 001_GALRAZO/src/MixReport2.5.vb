@@ -87,7 +87,7 @@ Partial Public Class MixReport2
                 Tmp_QryCondition = Tmp_QryCondition & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1  and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                 Tmp_QryCondition = Tmp_QryCondition & " and ip.dated>=" & SqlDateString(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & SqlDateString(CDate(ReportFilters(5)), 0, False)
                 Tmp_QryCondition = Tmp_QryCondition & " ) as amt "
-                Tmp_QryCondition = Tmp_QryCondition & "  from vchitemref where method=1 and rectype in(" & 8 & ") "
+                Tmp_QryCondition = Tmp_QryCondition & "  from vchitemref where method=1 and rectype in(" & 8 & ") and refcode = " & CLng(ReportFilters(9)) & " "
                 Tmp_QryCondition = Tmp_QryCondition & " and dated>=" & SqlDateString(CDate(ReportFilters(4)), 0, False) & " and dated<=" & SqlDateString(CDate(ReportFilters(5)), 0, False)
                 Tmp_QryCondition = Tmp_QryCondition & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(ReportFilters(2), "'", "''") & "' or alias='" & Replace(ReportFilters(2), "'", "''") & "') ) and mccode=" & MasterSrv.MasterName2Code(ReportFilters(2), 11, 0) & ""
                 If udtMasterParameter.ParameterConfigType = 0 Then
@@ -179,7 +179,7 @@ Partial Public Class MixReport2
                 Else
                     Tmp_QryCondition = Tmp_QryCondition
                 End If
-                Tmp_QryCondition = Tmp_QryCondition & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,mccode,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
+                Tmp_QryCondition = Tmp_QryCondition & Tmp_WhereCondition & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,mccode,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
                 Tmp_QryCondition = Tmp_QryCondition & " union all "
 
                 Tmp_QryCondition = Tmp_QryCondition & " select * from(select dated,refcode,refno,duedate,itemcode,mccode,partycode,vchno,vchcode,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select " & ReportFilters(6) & " from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6)as Iname,(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11)as mcname,"
@@ -193,7 +193,7 @@ Partial Public Class MixReport2
                 Tmp_QryCondition = Tmp_QryCondition & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                 Tmp_QryCondition = Tmp_QryCondition & " and ip.dated>=" & SqlDateString(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & SqlDateString(CDate(ReportFilters(5)), 0, False)
                 Tmp_QryCondition = Tmp_QryCondition & " ) as amt "
-                Tmp_QryCondition = Tmp_QryCondition & "  from vchitemref where method=2 and rectype in(" & 8 & ") "
+                Tmp_QryCondition = Tmp_QryCondition & "  from vchitemref where method=2 and rectype in(" & 8 & ") and refcode = " & CLng(ReportFilters(9)) & " "
                 Tmp_QryCondition = Tmp_QryCondition & " and dated>=" & SqlDateString(CDate(ReportFilters(4)), 0, False) & " and dated<=" & SqlDateString(CDate(ReportFilters(5)), 0, False)
                 Tmp_QryCondition = Tmp_QryCondition & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(ReportFilters(2), "'", "''") & "' or alias='" & Replace(ReportFilters(2), "'", "''") & "') ) and mccode=" & MasterSrv.MasterName2Code(ReportFilters(2), 11, 0) & ""
 
@@ -286,7 +286,7 @@ Partial Public Class MixReport2
                 Else
                     Tmp_QryCondition = Tmp_QryCondition
                 End If
-                Tmp_QryCondition = Tmp_QryCondition & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,mccode,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
+                Tmp_QryCondition = Tmp_QryCondition & Tmp_WhereCondition & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,mccode,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
 
             Else
                 Tmp_QryCondition = "select * from(select dated,refcode,refno,duedate,itemcode,partycode,vchno,vchcode,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select " & ReportFilters(6) & " from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6)as Iname,"
@@ -297,7 +297,7 @@ Partial Public Class MixReport2
                 Tmp_QryCondition = Tmp_QryCondition & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1  and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                 Tmp_QryCondition = Tmp_QryCondition & " and ip.dated>=" & SqlDateString(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & SqlDateString(CDate(ReportFilters(5)), 0, False)
                 Tmp_QryCondition = Tmp_QryCondition & " ) as amt "
-                Tmp_QryCondition = Tmp_QryCondition & "  from vchitemref where method=1 and rectype in(" & 8 & ") "
+                Tmp_QryCondition = Tmp_QryCondition & "  from vchitemref where method=1 and rectype in(" & 8 & ") and refcode = " & CLng(ReportFilters(9)) & " "
                 Tmp_QryCondition = Tmp_QryCondition & " and dated>=" & SqlDateString(CDate(ReportFilters(4)), 0, False) & " and dated<=" & SqlDateString(CDate(ReportFilters(5)), 0, False)
                 Tmp_QryCondition = Tmp_QryCondition & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(ReportFilters(2), "'", "''") & "' or alias='" & Replace(ReportFilters(2), "'", "''") & "') )"
                 If udtMasterParameter.ParameterConfigType = 0 Then
@@ -389,7 +389,7 @@ Partial Public Class MixReport2
                 Else
                     Tmp_QryCondition = Tmp_QryCondition
                 End If
-                Tmp_QryCondition = Tmp_QryCondition & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
+                Tmp_QryCondition = Tmp_QryCondition & Tmp_WhereCondition & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
                 Tmp_QryCondition = Tmp_QryCondition & " union all "
 
                 Tmp_QryCondition = Tmp_QryCondition & " select * from(select dated,refcode,refno,duedate,itemcode,partycode,vchno,vchcode,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select " & ReportFilters(6) & " from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6)as Iname,"
@@ -403,7 +403,7 @@ Partial Public Class MixReport2
                 Tmp_QryCondition = Tmp_QryCondition & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters(7), 6, 0) & "  and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                 Tmp_QryCondition = Tmp_QryCondition & " and ip.dated>=" & SqlDateString(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & SqlDateString(CDate(ReportFilters(5)), 0, False)
                 Tmp_QryCondition = Tmp_QryCondition & " ) as amt "
-                Tmp_QryCondition = Tmp_QryCondition & "  from vchitemref where method=2 and rectype in(" & 8 & ") "
+                Tmp_QryCondition = Tmp_QryCondition & "  from vchitemref where method=2 and rectype in(" & 8 & ") and refcode = " & CLng(ReportFilters(9)) & " "
                 Tmp_QryCondition = Tmp_QryCondition & " and dated>=" & SqlDateString(CDate(ReportFilters(4)), 0, False) & " and dated<=" & SqlDateString(CDate(ReportFilters(5)), 0, False)
                 Tmp_QryCondition = Tmp_QryCondition & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(ReportFilters(2), "'", "''") & "' or alias='" & Replace(ReportFilters(2), "'", "''") & "') )"
                 If udtMasterParameter.ParameterConfigType = 0 Then
@@ -495,7 +495,7 @@ Partial Public Class MixReport2
                 Else
                     Tmp_QryCondition = Tmp_QryCondition
                 End If
-                Tmp_QryCondition = Tmp_QryCondition & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
+                Tmp_QryCondition = Tmp_QryCondition & Tmp_WhereCondition & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
             End If
             ClearReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             Lbl_Header2.Text = "Account Name : " & ReportFilters(0)
@@ -536,6 +536,10 @@ Partial Public Class MixReport2
                         Tmp_List_Item_Cnt = Tmp_List_Item_Cnt + 1
                     End If
                 End If
+                For ParaNo As Integer = 1 To dd.Fields("numberofparameter").Value
+                    Tmp_List_Item(Tmp_List_Item_Cnt) = ds.Fields("para" & ParaNo).Value
+                    Tmp_List_Item_Cnt = Tmp_List_Item_Cnt + 1
+                Next
                 If IsDBNull(ds.Fields("qty1").Value) = False Then
                     If ds.Fields("qty1").Value >= 0 Then
                         Tmp_List_Item(Tmp_List_Item_Cnt) = ground(ds.Fields("qty1").Value, 2)

@@ -221,7 +221,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                 End If
-                ParaMastName = ParaMastName & " and partycode = " & objMasterService.MasterName2Code(ReportFilters.Item(0), 2) & ""
+                ParaMastName = ParaMastName & parastr1 & " and partycode = " & objMasterService.MasterName2Code(ReportFilters.Item(0), 2) & ""
                 ParaMastName = ParaMastName & " and refno = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and refcode =" & ReportFilters.Item(8) & " " & " and rectype = " & ReportFilters.Item(9) & ""
                 ParaMastName = ParaMastName & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,para1,para2,para3,para4,para5,vchcode,vchno,vchtype order by dated,vchcode,itemsrno,srno,refcode"
                 ParaMastName = ParaMastName & " union all "
@@ -350,7 +350,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                 End If
-                ParaMastName = ParaMastName & " and partycode = " & objMasterService.MasterName2Code(ReportFilters.Item(0), 2) & ""
+                ParaMastName = ParaMastName & parastr1 & " and partycode = " & objMasterService.MasterName2Code(ReportFilters.Item(0), 2) & ""
                 ParaMastName = ParaMastName & " and refno = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and refcode =" & ReportFilters.Item(8) & " " & " and rectype = " & ReportFilters.Item(9) & ""
                 ParaMastName = ParaMastName & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,para1,para2,para3,para4,para5,vchcode,vchno,vchtype order by dated,vchcode,itemsrno,srno,refcode"
 

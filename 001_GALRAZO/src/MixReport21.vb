@@ -141,7 +141,7 @@ Partial Public Class MixReport2
             RefCodeNo = CLng(ReportFilters.Item(8))
             RecTypeNo = CLng(ReportFilters.Item(9))
             ' This is the first half of the UNION ALL and returns the method=1 rows. Its
-            ' quantities and amount are sums over the method=2 rows of the same refcode within the
+            ' quantities and amount are sums over the method=1 rows of the same refcode within the
             ' PIID voucher type. The tl and p columns are literal 0 so that both halves return the
             ' same columns under the same names.
             sql_fld = "select dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
@@ -149,25 +149,25 @@ Partial Public Class MixReport2
             If ReportFilters.Item(6) = "ALL" Then
                 ' Aliases such as mqty1, tlmqty1, munit, qty1 and unit are read by name in the
                 ' loop, so they must be spelt the same in both halves.
-                sql_fld = sql_fld & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=2) as mqty1,0 as tlmqty1,0 as pmqty1,"
+                sql_fld = sql_fld & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
                 ' The unit name is the master1 name of the code held in the item's v1. v4 and v8
                 ' give the alternate and sub unit in the same way.
                 sql_fld = sql_fld & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
-                sql_fld = sql_fld & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=2) as aqty1,0 as tlaqty1,0 as paqty1,"
+                sql_fld = sql_fld & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
                 sql_fld = sql_fld & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
-                sql_fld = sql_fld & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=2) as sqty1,0 as tlsqty1,0 as psqty1,"
+                sql_fld = sql_fld & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
                 sql_fld = sql_fld & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
             ElseIf ReportFilters.Item(6) = "Main" Then
-                sql_fld = sql_fld & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=2) as qty1,0 as tlqty1,0 as pqty1,"
+                sql_fld = sql_fld & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 sql_fld = sql_fld & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters.Item(6) = "Alternate" Then
-                sql_fld = sql_fld & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=2) as qty1,0 as tlqty1,0 as pqty1,"
+                sql_fld = sql_fld & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 sql_fld = sql_fld & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters.Item(6) = "Sub" Then
-                sql_fld = sql_fld & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=2) as qty1,0 as tlqty1,0 as pqty1,"
+                sql_fld = sql_fld & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 sql_fld = sql_fld & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             End If
-            sql_fld = sql_fld & " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=2) as amt,0 as tlamt"
+            sql_fld = sql_fld & " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=1) as amt,0 as tlamt"
 
             ' "Due" filters on duedate and anything else filters on the voucher date. Both bounds
             ' are inclusive.
@@ -291,30 +291,30 @@ Partial Public Class MixReport2
                 sql_fld = sql_fld + "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
 
                 sql_fld = sql_fld & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeNo & "  and ip.refcode=" & RefCodeNo & "  and ip.method=2) as aqty1,"
-                sql_fld = sql_fld & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=2) as tlaqty1,"
+                sql_fld = sql_fld & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=1) as tlaqty1,"
                 sql_fld = sql_fld & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & RecTypeNo & "  and ip.refcode=" & RefCodeNo & ") as paqty1,"
 
                 sql_fld = sql_fld + "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
 
                 sql_fld = sql_fld & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeNo & "  and ip.refcode=" & RefCodeNo & "  and ip.method=2) as sqty1,"
-                sql_fld = sql_fld & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=2) as tlsqty1,"
+                sql_fld = sql_fld & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=1) as tlsqty1,"
                 sql_fld = sql_fld & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & RecTypeNo & "  and ip.refcode=" & RefCodeNo & ") as psqty1,"
 
                 sql_fld = sql_fld + "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
 
             ElseIf ReportFilters.Item(6) = "Main" Then
                 sql_fld = sql_fld & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeNo & "  and ip.refcode=" & RefCodeNo & "  and ip.method=2) as qty1,"
-                sql_fld = sql_fld & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=2) as tlqty1,"
+                sql_fld = sql_fld & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=1) as tlqty1,"
                 sql_fld = sql_fld & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & RecTypeNo & "  and ip.refcode=" & RefCodeNo & ") as pqty1,"
                 sql_fld = sql_fld + "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters.Item(6) = "Alternate" Then
                 sql_fld = sql_fld & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeNo & "  and ip.refcode=" & RefCodeNo & "  and ip.method=2) as qty1,"
-                sql_fld = sql_fld & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=2) as tlqty1,"
+                sql_fld = sql_fld & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=1) as tlqty1,"
                 sql_fld = sql_fld & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & RecTypeNo & "  and ip.refcode=" & RefCodeNo & ") as pqty1,"
                 sql_fld = sql_fld + "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters.Item(6) = "Sub" Then
                 sql_fld = sql_fld & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeNo & "  and ip.refcode=" & RefCodeNo & "  and ip.method=2) as qty1,"
-                sql_fld = sql_fld & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=2) as tlqty1,"
+                sql_fld = sql_fld & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=1) as tlqty1,"
                 sql_fld = sql_fld & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & RecTypeNo & "  and ip.refcode=" & RefCodeNo & ") as pqty1,"
                 sql_fld = sql_fld + "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             End If
@@ -322,7 +322,7 @@ Partial Public Class MixReport2
             ' amt is negated here, as the quantity columns are. tlamt is the base for the price
             ' shown on adjustment rows.
             sql_fld = sql_fld & " (select sum(amount)*-1 from vchitemref as ip where ip.rectype = " & RecTypeNo & "  and ip.refcode=" & RefCodeNo & "  and ip.method=2) as amt,"
-            sql_fld = sql_fld & " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=2) as tlamt"
+            sql_fld = sql_fld & " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=1) as tlamt"
 
 
             If ReportFilters.Item(5) = "Due" Then
