@@ -132,6 +132,7 @@ Public Class PartE2Tests
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private Labels As Dictionary(Of String, Windows.Forms.Label)
     Private Footer() As String
+    Private ReadOnly Runner As New ReportRunner(LabelsOnly:=True, Kind:="")
 
     Public Sub New(ByVal Fixture As E2ReportsCompany)
         Co = Fixture.Co
@@ -142,51 +143,9 @@ Public Class PartE2Tests
         Threading.Thread.CurrentThread.CurrentCulture = Culture
     End Sub
 
-    ''' <summary>
-    ''' Runs report Proc as a report window does: fresh labels, list, progress bar and footer, the
-    ''' filters given as index, value pairs (the others "N"), "Kind" for a grouped report's
-    ''' master type, the stop flag cleared. Returns the filled list.
-    ''' </summary>
+    ''' <summary>Runs report Proc of AccRepModule as a report window does (see ReportRunner), the unset filters "N", "Kind" for a grouped report's master type.</summary>
     Private Function Run(ByVal Proc As String, ByVal ParamArray Filters() As Object) As Windows.Forms.ListView
-        Dim Reports As Type = GetType(AppGlobals).Assembly.GetType("GALRAZO.AccRepModule", True)
-        Dim M As Reflection.MethodInfo = Reports.GetMethod(Proc)
-        Dim RF As New ArrayList(Enumerable.Repeat(Of Object)("N", 30).ToArray())
-        Dim Kind As String = ""
-        For i As Integer = 0 To Filters.Length - 1 Step 2
-            If Filters(i) Is "Kind" Then Kind = Filters(i + 1) Else RF(Filters(i)) = Filters(i + 1)
-        Next
-        Dim List As New Windows.Forms.ListView
-        Dim Ps() As Reflection.ParameterInfo = M.GetParameters()
-        Dim Args(Ps.Length - 1) As Object
-        Labels = New Dictionary(Of String, Windows.Forms.Label)
-        For i As Integer = 0 To Ps.Length - 1
-            Select Case Ps(i).Name
-                Case "MastList" : Args(i) = List
-                Case "PrgressBar" : Args(i) = New Windows.Forms.ProgressBar
-                Case "ReportFilters" : Args(i) = RF
-                Case "Throw_Total_Footer" : Args(i) = New String(49) {}
-                Case "SelectedMaster" : Args(i) = New String() {}
-                Case "RefreshReport" : Args(i) = New Windows.Forms.CheckBox
-                Case "ReportReload" : Args(i) = False
-                Case "NewMasterType", "newmastertype" : Args(i) = Kind
-                Case Else
-                    If Ps(i).ParameterType.GetElementType() Is GetType(Windows.Forms.Label) Then
-                        Labels(Ps(i).Name) = New Windows.Forms.Label With {.Text = "old"}
-                        Args(i) = Labels(Ps(i).Name)
-                    ElseIf Ps(i).ParameterType.IsValueType Then
-                        Args(i) = Activator.CreateInstance(Ps(i).ParameterType)
-                    End If
-            End Select
-        Next
-        AppGlobals.reportAbort = False
-        M.Invoke(Activator.CreateInstance(Reports), Args)
-        Footer = Args(Array.FindIndex(Ps, Function(P) P.Name = "Throw_Total_Footer"))
-        Return List
-    End Function
-
-    ''' <summary>A row's cells up to the list's last column, joined by "|".</summary>
-    Private Shared Function Row(ByVal List As Windows.Forms.ListView, ByVal Index As Integer) As String
-        Return String.Join("|", List.Items(Index).SubItems.Cast(Of Windows.Forms.ListViewItem.ListViewSubItem).Take(List.Columns.Count).Select(Function(S) S.Text))
+        Run = Runner.Run("AccRepModule", Proc, Filters) : Labels = Runner.Labels : Footer = Runner.Footer
     End Function
 
     ''' <summary>The first row whose first cell, trimmed, is Text, without the cell's indent.</summary>

@@ -67,6 +67,7 @@ Public Class PartFTests
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private Labels As Dictionary(Of String, Windows.Forms.Label)
     Private Footer() As String
+    Private ReadOnly Runner As New ReportRunner()
 
     Public Sub New(ByVal Fixture As PartFCompany)
         Co = Fixture.Co
@@ -78,67 +79,9 @@ Public Class PartFTests
         Threading.Thread.CurrentThread.CurrentCulture = Culture
     End Sub
 
-    ''' <summary>
-    ''' Runs report Proc of class Reports as a report window does: fresh labels, list, progress bar
-    ''' and footer, the filters given by index (the others "N") and other arguments by name, the
-    ''' stop flag cleared.
-    ''' </summary>
+    ''' <summary>Runs report Proc of class Reports as a report window does (see ReportRunner), the unset filters "N", MasterType the report's name.</summary>
     Private Function Run(ByVal Reports As String, ByVal Proc As String, ByVal ParamArray Filters() As Object) As Windows.Forms.ListView
-        ' Named rather than typed, so this file builds while part F's files are still out of the build.
-        Dim T As Type = GetType(AppGlobals).Assembly.GetType("GALRAZO." & Reports, True)
-        Dim M As Reflection.MethodInfo = T.GetMethod(Proc)
-        Dim RF As New ArrayList(Enumerable.Repeat(Of Object)("N", 30).ToArray())
-        Dim Named As New Dictionary(Of String, Object)
-        For i As Integer = 0 To Filters.Length - 1 Step 2
-            If TypeOf Filters(i) Is String Then Named(Filters(i)) = Filters(i + 1) Else RF(Filters(i)) = Filters(i + 1)
-        Next
-        Dim List As New Windows.Forms.ListView
-        Dim Ps() As Reflection.ParameterInfo = M.GetParameters()
-        Dim Args(Ps.Length - 1) As Object
-        Labels = New Dictionary(Of String, Windows.Forms.Label)
-        For i As Integer = 0 To Ps.Length - 1
-            Select Case Ps(i).Name
-                Case "MastList" : Args(i) = List
-                Case "PrgressBar" : Args(i) = New Windows.Forms.ProgressBar
-                Case "ReportFilters" : Args(i) = RF
-                Case "Throw_Total_Footer" : Args(i) = New String(49) {}
-                Case "SelectedMaster" : Args(i) = New String() {}
-                Case "RefreshReport" : Args(i) = New Windows.Forms.CheckBox
-                Case "ReportReload" : Args(i) = False
-                Case "MasterType" : Args(i) = Proc.Replace("load", "")
-                Case "Reptype" : Args(i) = 0
-                Case Else
-                    If Named.ContainsKey(Ps(i).Name) Then Args(i) = Named(Ps(i).Name) : Continue For
-                    Labels(Ps(i).Name) = New Windows.Forms.Label With {.Text = "old"}
-                    Args(i) = Labels(Ps(i).Name)
-            End Select
-        Next
-        AppGlobals.reportAbort = False
-        M.Invoke(Activator.CreateInstance(T), Args)
-        Footer = Args(Array.FindIndex(Ps, Function(P) P.Name = "Throw_Total_Footer"))
-        Return List
-    End Function
-
-    ''' <summary>A row's cells up to the list's last column, joined by "|".</summary>
-    Private Shared Function Row(ByVal List As Windows.Forms.ListView, ByVal Index As Integer) As String
-        Return String.Join("|", List.Items(Index).SubItems.Cast(Of Windows.Forms.ListViewItem.ListViewSubItem).Take(List.Columns.Count).Select(Function(S) S.Text))
-    End Function
-
-    ''' <summary>The row whose first cell is Text.</summary>
-    Private Shared Function RowOf(ByVal List As Windows.Forms.ListView, ByVal Text As String) As String
-        For i As Integer = 0 To List.Items.Count - 1
-            If List.Items(i).Text = Text Then Return Row(List, i)
-        Next
-        Return Nothing
-    End Function
-
-    Private Shared Function Columns(ByVal List As Windows.Forms.ListView) As String
-        Return String.Join("|", List.Columns.Cast(Of Windows.Forms.ColumnHeader).Select(Function(C) C.Text))
-    End Function
-
-    ''' <summary>All the rows, each as Row gives it.</summary>
-    Private Shared Function Rows(ByVal List As Windows.Forms.ListView) As String()
-        Return Enumerable.Range(0, List.Items.Count).Select(Function(i) Row(List, i)).ToArray()
+        Run = Runner.Run(Reports, Proc, Filters.Concat({"MasterType", Proc.Replace("load", ""), "Reptype", 0}).ToArray()) : Labels = Runner.Labels : Footer = Runner.Footer
     End Function
 
     ''' <summary>The footer's cells up to the list's last column, joined by "|".</summary>

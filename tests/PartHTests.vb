@@ -56,6 +56,7 @@ Public Class PartHTests
     Private ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
     Private Labels As Dictionary(Of String, Windows.Forms.Label)
     Private Footer() As String
+    Private ReadOnly Runner As New ReportRunner()
 
     Public Sub New(ByVal Fixture As HReportsCompany)
         Co = Fixture.Co
@@ -68,55 +69,9 @@ Public Class PartHTests
         Threading.Thread.CurrentThread.CurrentCulture = Culture
     End Sub
 
-    ''' <summary>
-    ''' Runs report Proc of class Module as a report window does: fresh labels, list, progress bar
-    ''' and footer, the filters given by index (the others "N"), the stop flag cleared. Returns the
-    ''' filled list.
-    ''' </summary>
+    ''' <summary>Runs report Proc of class [Module] as a report window does (see ReportRunner), the unset filters "N".</summary>
     Private Function Run(ByVal [Module] As String, ByVal Proc As String, ByVal ParamArray Filters() As Object) As Windows.Forms.ListView
-        ' Named rather than typed, so this file builds while part H's files are still out of the build.
-        Dim Reports As Type = GetType(AppGlobals).Assembly.GetType("GALRAZO." & [Module], True)
-        Dim M As Reflection.MethodInfo = Reports.GetMethod(Proc)
-        Dim RF As New ArrayList(Enumerable.Repeat(Of Object)("N", 30).ToArray())
-        For i As Integer = 0 To Filters.Length - 1 Step 2
-            RF(Filters(i)) = Filters(i + 1)
-        Next
-        Dim List As New Windows.Forms.ListView
-        Dim Ps() As Reflection.ParameterInfo = M.GetParameters()
-        Dim Args(Ps.Length - 1) As Object
-        Labels = New Dictionary(Of String, Windows.Forms.Label)
-        For i As Integer = 0 To Ps.Length - 1
-            Select Case Ps(i).Name
-                Case "MastList" : Args(i) = List
-                Case "PrgressBar" : Args(i) = New Windows.Forms.ProgressBar
-                Case "ReportFilters" : Args(i) = RF
-                Case "Throw_Total_Footer" : Args(i) = New String(49) {}
-                Case "SelectedMaster" : Args(i) = New String() {}
-                Case "RefreshReport" : Args(i) = New Windows.Forms.CheckBox
-                Case "ReportReload" : Args(i) = False
-                Case Else
-                    Labels(Ps(i).Name) = New Windows.Forms.Label With {.Text = "old"}
-                    Args(i) = Labels(Ps(i).Name)
-            End Select
-        Next
-        AppGlobals.reportAbort = False
-        M.Invoke(Activator.CreateInstance(Reports), Args)
-        Dim FI As Integer = Array.FindIndex(Ps, Function(P) P.Name = "Throw_Total_Footer")
-        If FI >= 0 Then Footer = Args(FI)
-        Return List
-    End Function
-
-    ''' <summary>A row's cells up to the list's last column, joined by "|".</summary>
-    Private Shared Function Row(ByVal List As Windows.Forms.ListView, ByVal Index As Integer) As String
-        Return String.Join("|", List.Items(Index).SubItems.Cast(Of Windows.Forms.ListViewItem.ListViewSubItem).Take(List.Columns.Count).Select(Function(S) S.Text))
-    End Function
-
-    ''' <summary>The first row whose first cell is Text.</summary>
-    Private Shared Function RowOf(ByVal List As Windows.Forms.ListView, ByVal Text As String) As String
-        For i As Integer = 0 To List.Items.Count - 1
-            If List.Items(i).Text = Text Then Return Row(List, i)
-        Next
-        Return Nothing
+        Run = Runner.Run([Module], Proc, Filters) : Labels = Runner.Labels : Footer = Runner.Footer
     End Function
 
     ''' <summary>The column headings joined by "|".</summary>

@@ -147,56 +147,6 @@ Public Module PartIFixture
     End Sub
 End Module
 
-''' <summary>One report run as a report window runs it, and what it filled.</summary>
-Public Class PartIRun
-    Public List As New Windows.Forms.ListView
-    Public Labels As New Dictionary(Of String, Windows.Forms.Label)
-    Public Footer() As String
-
-    ''' <summary>
-    ''' Runs report Proc of class Cls (OutStandRepModule, AdvInvRepModule, ...) with fresh labels,
-    ''' list, progress bar and footer, the filters given by index (the others "N"), the stop flag
-    ''' cleared.
-    ''' </summary>
-    Public Shared Function Run(ByVal Cls As String, ByVal Proc As String, ByVal ParamArray Filters() As Object) As PartIRun
-        ' Named rather than typed, so this file builds while part I's files are still out of the build.
-        Dim Reports As Type = GetType(AppGlobals).Assembly.GetType("GALRAZO." & Cls, True)
-        Dim M As Reflection.MethodInfo = Reports.GetMethod(Proc)
-        Dim RF As New ArrayList(Enumerable.Repeat(Of Object)("N", 30).ToArray())
-        Dim R As New PartIRun
-        For i As Integer = 0 To Filters.Length - 1 Step 2
-            If TypeOf Filters(i) Is String AndAlso Filters(i) = "Columns" Then
-                ' A report whose window adds the columns before calling it.
-                For Each C As String In Filters(i + 1)
-                    R.List.Columns.Add(C)
-                Next
-            Else
-                RF(Filters(i)) = Filters(i + 1)
-            End If
-        Next
-        Dim Ps() As Reflection.ParameterInfo = M.GetParameters()
-        Dim Args(Ps.Length - 1) As Object
-        For i As Integer = 0 To Ps.Length - 1
-            Select Case Ps(i).Name
-                Case "MastList" : Args(i) = R.List
-                Case "PrgressBar" : Args(i) = New Windows.Forms.ProgressBar
-                Case "ReportFilters" : Args(i) = RF
-                Case "Throw_Total_Footer" : Args(i) = New String(49) {}
-                Case "SelectedMaster" : Args(i) = New String() {}
-                Case "RefreshReport" : Args(i) = New Windows.Forms.CheckBox
-                Case "ReportReload" : Args(i) = False
-                Case Else
-                    R.Labels(Ps(i).Name) = New Windows.Forms.Label With {.Text = "old"}
-                    Args(i) = R.Labels(Ps(i).Name)
-            End Select
-        Next
-        AppGlobals.reportAbort = False
-        M.Invoke(Activator.CreateInstance(Reports), Args)
-        R.Footer = Args(Array.FindIndex(Ps, Function(P) P.Name = "Throw_Total_Footer"))
-        Return R
-    End Function
-End Class
-
 ''' <summary>The fixture company, shared by the tests of a class and closed after them.</summary>
 Public Class PartICompany
     Implements IDisposable
@@ -216,7 +166,7 @@ Public MustInherit Class PartIReportTests
     Implements IDisposable
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Protected ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
-    Protected R As PartIRun
+    Protected ReadOnly R As New ReportRunner
 
     Public Sub New()
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
@@ -232,31 +182,13 @@ Public MustInherit Class PartIReportTests
 
     Protected MustOverride ReadOnly Property Cls As String
 
-    ''' <summary>Runs report Proc with the filters given by index; returns its list.</summary>
+    ''' <summary>Runs report Proc with the filters given by index (see ReportRunner); returns its list.</summary>
     Protected Function Run(ByVal Proc As String, ByVal ParamArray Filters() As Object) As Windows.Forms.ListView
-        R = PartIRun.Run(Cls, Proc, Filters)
-        Return R.List
+        Return R.Run(Cls, Proc, Filters)
     End Function
 
     Protected Function Label(ByVal Name As String) As String
         Return R.Labels(Name).Text
-    End Function
-
-    ''' <summary>A row's cells up to the list's last column, joined by "|".</summary>
-    Protected Shared Function Row(ByVal List As Windows.Forms.ListView, ByVal Index As Integer) As String
-        Return String.Join("|", List.Items(Index).SubItems.Cast(Of Windows.Forms.ListViewItem.ListViewSubItem).Take(List.Columns.Count).Select(Function(S) S.Text))
-    End Function
-
-    ''' <summary>The row whose first cell is Text, or Nothing.</summary>
-    Protected Shared Function RowOf(ByVal List As Windows.Forms.ListView, ByVal Text As String) As String
-        For i As Integer = 0 To List.Items.Count - 1
-            If List.Items(i).Text = Text Then Return Row(List, i)
-        Next
-        Return Nothing
-    End Function
-
-    Protected Shared Function Columns(ByVal List As Windows.Forms.ListView) As String
-        Return String.Join("|", List.Columns.Cast(Of Windows.Forms.ColumnHeader).Select(Function(C) C.Text))
     End Function
 
     ''' <summary>The footer totals from index First to Last, joined by "|".</summary>

@@ -137,11 +137,6 @@ Public Class PartJTests
         Return List
     End Function
 
-    ''' <summary>A row's cells up to the list's last column, joined by "|".</summary>
-    Private Shared Function Row(ByVal List As Windows.Forms.ListView, ByVal Index As Integer) As String
-        Return String.Join("|", List.Items(Index).SubItems.Cast(Of Windows.Forms.ListViewItem.ListViewSubItem).Take(List.Columns.Count).Select(Function(S) S.Text))
-    End Function
-
     ''' <summary>
     ''' Each list, run over June 2024 (July for the QC lists), shows the lines of the fixture's
     ''' vouchers of its kind: Rows are its rows joined by " / " (a row ending in "*" is matched by

@@ -373,19 +373,6 @@ Public Class PartLTests
         Assert.Empty(Rows(Run("LoadItemVsParameter2", 0, T, 1, "Kurta", 2, "Main Store")))
     End Sub
 
-    ''' <summary>A row's cells up to the list's last column, joined by "|".</summary>
-    Private Shared Function Row(ByVal List As Windows.Forms.ListView, ByVal Index As Integer) As String
-        Return String.Join("|", List.Items(Index).SubItems.Cast(Of Windows.Forms.ListViewItem.ListViewSubItem).Take(List.Columns.Count).Select(Function(S) S.Text))
-    End Function
-
-    Private Shared Function Rows(ByVal List As Windows.Forms.ListView) As String()
-        Return Enumerable.Range(0, List.Items.Count).Select(Function(i) Row(List, i)).ToArray()
-    End Function
-
-    Private Shared Function Columns(ByVal List As Windows.Forms.ListView) As String
-        Return String.Join("|", List.Columns.Cast(Of Windows.Forms.ColumnHeader).Select(Function(C) C.Text))
-    End Function
-
     ''' <summary>The footer's cells up to the list's last column, joined by "|".</summary>
     Private Function Totals(ByVal List As Windows.Forms.ListView) As String
         Return String.Join("|", Footer.Take(List.Columns.Count))

@@ -140,12 +140,6 @@ Public Class PartM1aTests
         Return List
     End Function
 
-    Private Shared Function Rows(ByVal List As Windows.Forms.ListView) As String()
-        Return List.Items.Cast(Of Windows.Forms.ListViewItem).Select(Function(R) String.Join("|", R.SubItems.Cast(Of Windows.Forms.ListViewItem.ListViewSubItem).Take(List.Columns.Count).Select(Function(S) S.Text))).ToArray()
-    End Function
-    Private Shared Function Columns(ByVal List As Windows.Forms.ListView) As String
-        Return String.Join("|", List.Columns.Cast(Of Windows.Forms.ColumnHeader).Select(Function(C) C.Text))
-    End Function
     Private Function Totals(ByVal List As Windows.Forms.ListView) As String
         Return String.Join("|", Footer.Take(List.Columns.Count))
     End Function

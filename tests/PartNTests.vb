@@ -184,6 +184,7 @@ Public Class PartNTests
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private Labels As Dictionary(Of String, Windows.Forms.Label)
     Private Footer() As String
+    Private ReadOnly Runner As New ReportRunner(Count:=160, FooterCells:=100, LabelsOnly:=True)
     Private Shared ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
 
     Public Sub New(ByVal Fixture As PartNCompany)
@@ -195,52 +196,9 @@ Public Class PartNTests
         Threading.Thread.CurrentThread.CurrentCulture = Culture
     End Sub
 
-    ''' <summary>
-    ''' Runs report Proc of class Cls (MixReport3 or MixReports) as a report window does: fresh
-    ''' labels, list, progress bar and footer, the filters given by index (the others "N").
-    ''' </summary>
+    ''' <summary>Runs report Proc of class Cls as a report window does (see ReportRunner), 160 filters, the unset ones "N", 100 footer cells.</summary>
     Private Function Run(ByVal Cls As String, ByVal Proc As String, ByVal ParamArray Filters() As Object) As Windows.Forms.ListView
-        Dim Type As Type = GetType(AppGlobals).Assembly.GetType("GALRAZO." & Cls, True)
-        Dim M As Reflection.MethodInfo = Type.GetMethod(Proc)
-        Dim RF As New ArrayList(Enumerable.Repeat(Of Object)("N", 160).ToArray())
-        For i As Integer = 0 To Filters.Length - 1 Step 2
-            RF(Filters(i)) = Filters(i + 1)
-        Next
-        Dim List As New Windows.Forms.ListView
-        Dim Ps() As Reflection.ParameterInfo = M.GetParameters()
-        Dim Args(Ps.Length - 1) As Object
-        Labels = New Dictionary(Of String, Windows.Forms.Label)
-        For i As Integer = 0 To Ps.Length - 1
-            Select Case Ps(i).Name
-                Case "MastList" : Args(i) = List
-                Case "PrgressBar" : Args(i) = New Windows.Forms.ProgressBar
-                Case "ReportFilters" : Args(i) = RF
-                Case "Throw_Total_Footer" : Args(i) = New String(99) {}
-                Case "SelectedMaster" : Args(i) = New String() {}
-                Case "RefreshReport" : Args(i) = New Windows.Forms.CheckBox
-                Case "ReportReload" : Args(i) = False
-                Case Else
-                    If Ps(i).ParameterType.GetElementType() IsNot GetType(Windows.Forms.Label) Then Continue For
-                    Labels(Ps(i).Name) = New Windows.Forms.Label With {.Text = "old"}
-                    Args(i) = Labels(Ps(i).Name)
-            End Select
-        Next
-        AppGlobals.reportAbort = False
-        M.Invoke(Activator.CreateInstance(Type), Args)
-        Footer = Args(Array.FindIndex(Ps, Function(P) P.Name = "Throw_Total_Footer"))
-        Return List
-    End Function
-
-    Private Shared Function Row(ByVal List As Windows.Forms.ListView, ByVal Index As Integer) As String
-        Return String.Join("|", List.Items(Index).SubItems.Cast(Of Windows.Forms.ListViewItem.ListViewSubItem).Take(List.Columns.Count).Select(Function(S) S.Text))
-    End Function
-
-    Private Shared Function Rows(ByVal List As Windows.Forms.ListView) As String()
-        Return Enumerable.Range(0, List.Items.Count).Select(Function(i) Row(List, i)).ToArray()
-    End Function
-
-    Private Shared Function Columns(ByVal List As Windows.Forms.ListView) As String
-        Return String.Join("|", List.Columns.Cast(Of Windows.Forms.ColumnHeader).Select(Function(C) C.Text))
+        Run = Runner.Run(Cls, Proc, Filters) : Labels = Runner.Labels : Footer = Runner.Footer
     End Function
 
     Private Function Totals(ByVal List As Windows.Forms.ListView) As String
