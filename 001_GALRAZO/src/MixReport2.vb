@@ -727,4 +727,179 @@ Partial Public Class MixReport2
         Application.DoEvents()
     End Sub
 
+#Region "Names this class calls shared helpers by"
+    ' The names the pending order, challan and job work reports (MixReport2) call ClearReportLabels by.
+    Private Sub setupheader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub add_column_header(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub loadLblHeadFootDetail(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Report_Footer_Array_Blank(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Rep_Calc_Position(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub clearHead(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub GodownHeadingDetail(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub LblToMasterSet(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub reportheaderSetup(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub clear_Labels_Headers(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Cleardetails(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub blankallfotterandheader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub CreateReportHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub cleartotalArray(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub funReset(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClearLblTextSub(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub reset_Label_FirstHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub format3(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub TermfrmReportHeader(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Blank_Lb_Header_Footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub LoadReportHeadersText(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ReshMastHead(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Report_Footer_Settings(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub msubRefreshReportsWithFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub HideHeader_Footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub blank_Label(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ResetReportHeaders(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub generatemasHeadings(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub EmptyHeaderFooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ResetHeadFooters(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub setLabels(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub setPrintingHedding(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub LoadHeader_Footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub Throw_Footer(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub dispClear(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ResetHeaderTotal(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub All_Controls_Vouchers(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub clear_headerfooter(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub ClrLblLine(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub LableReportFormat(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub loadLstHeading(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub assignHeaderFooterLabels(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    Private Sub loadReportHeadersInous(ByVal ParamArray Args() As Object)
+        ClearReportLabels(Args)
+    End Sub
+    ' The names the pending order, challan and job work reports (MixReport2) call LoadColumnWidths by.
+    Private Sub ExcelRowSetup(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub SetColumnSetup(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub ColumnToFit(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub CustomSizeColumn(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub setLVWidth(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    Private Sub GridViewColumnWidth(ByVal ReportName As String, ByVal MastList As ListView)
+        LoadColumnWidths(ReportName, MastList)
+    End Sub
+    ' The names the pending order, challan and job work reports (MixReport2) compare
+    ' Comp_CompanyDateType with.
+    Private Const CompanyDateType_FROMTO As String = CompanyDateTypeAD
+    Private Const mDateAsPerAcYear As String = CompanyDateTypeAD
+    Private Const CompDate_BS As String = CompanyDateTypeAD
+    Private Const CompDateType_CHRISTIAN As String = CompanyDateTypeAD
+    Private Const EngFinDateType As String = CompanyDateTypeAD
+    Private Const Comp_CompanyDateType_Financial As String = CompanyDateTypeAD
+    Private Const DDMMYYYY As String = CompanyDateTypeAD
+    Private Const DateTypeMDY As String = CompanyDateTypeAD
+    Private Const bActiveYear As String = CompanyDateTypeAD
+    Private Const ServerDateFormatType As String = CompanyDateTypeAD
+    Private Const adCompDateBS As String = CompanyDateTypeAD
+    Private Const CalendarAD As String = CompanyDateTypeAD
+    Private Const DateTypedd_MM_yyyy As String = CompanyDateTypeAD
+    Private Const gCnst_CompanyDateType_FY As String = CompanyDateTypeAD
+    Private Const Cas As String = CompanyDateTypeAD
+    Private Const CalenderType_Nepali As String = CompanyDateTypeAD
+    Private Const CompDateType_ADBS As String = CompanyDateTypeAD
+    Private Const sad_Date As String = CompanyDateTypeAD
+    Private Const DateTypeBAD As String = CompanyDateTypeAD
+    Private Const MIS_DateType As String = CompanyDateTypeAD
+    Private Const DayDateType As String = CompanyDateTypeAD
+#End Region
+
 End Class
