@@ -97,13 +97,13 @@ Public Class PartFTests
         ' to Shop by ST/1. Trouser: 5.5 opening, +10, -2, -1 PR/1, -1, +3, -2 used by SJ/1 = 12.5, 2 in Shop.
         Dim L = Run("InvRepModule", "loadBalanceOnly", 0, "ALL", 3, "ALL", 6, T, 9, "Name", 10, "Y", 13, "Y", 16, "Closing Bal.")
         Assert.Equal("Item Details|Main Qty|Price|Main Unit|Amount", Columns(L))
-        Assert.Equal({"Shirt|28.00|465.05|Pcs|13,021.45", "Trouser|12.50|760.81|Pcs|9,510.12"}, Rows(L))
+        Assert.Equal({"Shirt|28.00|490.30|Pcs|13,728.45", "Trouser|12.50|800.00|Pcs|10,000.00"}, Rows(L))
         Assert.Equal("Report as on : 30-06-2024", Labels("Lbl_Header3").Text)
         L = Run("InvRepModule", "loadStock_Status_Grouped", 0, "ALL", 2, "ALL", 5, T, 6, "Name")
         Assert.Equal({"Garments|40.50", "General|0.00"}, Rows(L))
         L = Run("InvRepModule", "loadStock_Hierarchical_balance", 0, "ALL", 2, "ALL", 4, T, 5, "Name", 6, "Y", 7, "Y", 9, "Closing Bal.")
-        Assert.Equal(" Garments||40.50|556.66|22,544.59", Row(L, 0))
-        Assert.Equal({"  Shirt|Pcs|28.00|464.74|13,012.85", "  Trouser|Pcs|12.50|762.54|9,531.74"}, Rows(L).Skip(2).ToArray())
+        Assert.Equal(" Garments||40.50|585.32|23,705.42", Row(L, 0))
+        Assert.Equal({"  Shirt|Pcs|28.00|489.48|13,705.42", "  Trouser|Pcs|12.50|800.00|10,000.00"}, Rows(L).Skip(2).ToArray())
         L = Run("InvRepModule", "loadStockStatusColumnar", 0, "ALL", 3, T, 5, "Name", 6, "Main")
         Assert.Equal("Item Detail|Main Unit|Main Store|Shop|Total Stock", Columns(L))
         Assert.Equal({"Shirt|Pcs|24.00|4.00|28.00", "Trouser|Pcs|10.50|2.00|12.50"}, Rows(L))
@@ -125,10 +125,10 @@ Public Class PartFTests
         ' ST/1's departure from Main Store. Amounts are the lines' stock values (tran2.v151).
         Dim L = Run("InvRepModule", "loadStockStatusDetailes", 0, "ALL", 3, "ALL", 6, F, 7, T, 8, "Name", 9, "ALL", 10, "Y", 11, "Y", 16, "Main", "NewMasterType", "StockStatusDetailed")
         Assert.Equal("Item Details|Unit|Op. Qty|Price|Op. Amt.|Qty. Purc|Price|Purc. Amt.|Qty. In|Price|Qty. In Amt.|Qty. Sale|Price|Sale. Amt.|Qty. Out|Price|Qty. Out Amt.|Cl. Qty|Price|Cl. Amt.", Columns(L))
-        Assert.StartsWith("Shirt|Pcs|10.00|450.00|4,500.00|20.00|401.79|8,035.72|9.00|587.30|5,285.72|5.00|535.72|2,678.58|6.00|", Row(L, 0))
-        Assert.StartsWith("Trouser|Pcs|5.50|800.00|4,400.00|10.00|714.29|7,142.86|5.00|800.00|4,000.00|2.00|892.86|1,785.72|6.00|", Row(L, 1))
-        Assert.StartsWith("||15.50||8,900.00|30.00||15,178.58|14.00||9,285.72|7.00||4,464.30|12.00||", Totals(L))
-        Assert.EndsWith("|40.50||22,531.57", Totals(L))
+        Assert.StartsWith("Shirt|Pcs|10.00|450.00|4,500.00|20.00|450.00|9,000.00|9.00|594.44|5,350.00|5.00|600.00|3,000.00|6.00|", Row(L, 0))
+        Assert.StartsWith("Trouser|Pcs|5.50|800.00|4,400.00|10.00|800.00|8,000.00|5.00|800.00|4,000.00|2.00|1,000.00|2,000.00|6.00|", Row(L, 1))
+        Assert.StartsWith("||15.50||8,900.00|30.00||17,000.00|14.00||9,350.00|7.00||5,000.00|12.00||", Totals(L))
+        Assert.EndsWith("|40.50||23,728.45", Totals(L))
         Assert.Equal("Stock Status (Detailed)", Labels("LableHading").Text)
         Run("InvRepModule", "loadStockStatusDetailes", 0, "ALL", 3, "ALL", 6, F, 7, T, 8, "Name", 9, "ALL", 16, "Main", "NewMasterType", "ConsolidatedSummaryItemWise")
         Assert.Equal("Consolidated Summary Item Wise", Labels("LableHading").Text)
@@ -137,17 +137,17 @@ Public Class PartFTests
         Assert.StartsWith("Shirt|Main Store|Pcs|10.00|450.00|4,500.00|20.00|", Row(L, 0))
         Assert.Equal("|Shop|Pcs|0.00|0.00|0.00|0.00|0.00|0.00|4.00|450.00|1,800.00|0.00|0.00|0.00|0.00|0.00|0.00|4.00|450.00|1,800.00", Row(L, 1))
         L = Run("InvRepModule", "loadClosingStockHierarchicalDetailed", 0, "ALL", 2, "ALL", 4, T, 5, F, 6, "Name", 7, "Y", 8, "Y")
-        Assert.Equal("  Shirt|Pcs|10.00|450.00|4,500.00|29.00|459.36|13,321.44|11.00|516.23|5,678.58|28.00|464.74|13,012.85", Row(L, 2))
+        Assert.Equal("  Shirt|Pcs|10.00|450.00|4,500.00|29.00|494.83|14,350.00|11.00|545.45|6,000.00|28.00|489.48|13,705.42", Row(L, 2))
         ' Each amount column totals its own rows.
-        Assert.Equal("||15.50||8,900.00|44.00||24,464.30|19.00||12,378.58|40.50||22,544.59", Totals(L))
+        Assert.Equal("||15.50||8,900.00|44.00||26,350.00|19.00||13,000.00|40.50||23,705.42", Totals(L))
     End Sub
 
     <Fact>
     Public Sub ItemLedgersRunTheBalanceVoucherByVoucher()
         Dim L = Run("InvRepModule", "loadItemWise", 0, "Shirt", 1, "ALL", 4, F, 5, T, 7, "Y", 10, "Y")
         Assert.Equal("Date|Type|Vch No|Particular|Pcs (In)|Pcs (Amt. In)|Pcs (Out)|Pcs (Amt. Out)|Pcs (Balance)", Columns(L))
-        Assert.Equal({"15-06-2024||P/1|Shyam and Sons|20.00|8,035.72|||30.00", "16-06-2024||S/1|Ram Traders|||5.00|2,678.58|25.00",
-                      "17-06-2024||SR/1|Ram Traders|1.00|535.72|||26.00", "18-06-2024||MR/1|Shyam and Sons|3.00|1,350.00|||29.00",
+        Assert.Equal({"15-06-2024||P/1|Shyam and Sons|20.00|9,000.00|||30.00", "16-06-2024||S/1|Ram Traders|||5.00|3,000.00|25.00",
+                      "17-06-2024||SR/1|Ram Traders|1.00|600.00|||26.00", "18-06-2024||MR/1|Shyam and Sons|3.00|1,350.00|||29.00",
                       "18-06-2024||DN/1|Ram Traders|||2.00|1,200.00|27.00", "19-06-2024||ST/1|Shop|4.00|1,800.00|||31.00",
                       "19-06-2024||SJ/1|Main Store|1.00|1,600.00|||32.00", "19-06-2024||ST/1|Main Store|||4.00|1,800.00|28.00"}, Rows(L))
         Assert.Equal("Opn Bal : 10.00(Pcs) , Amt : 4,500.00 /- ", Labels("Lbl_Header5").Text)
@@ -159,7 +159,7 @@ Public Class PartFTests
         L = Run("InvRepModule", "loadItemMCLedger", 0, "Shirt", 1, F, 2, T, 3, "ALL", 6, "Name", 7, "Y")
         Assert.Equal(8, L.Items.Count)
         Assert.Equal("19-06-2024||SJ/1|Main Store|1.00|1,600.00|||28.00", Row(L, 7))
-        Assert.Equal("||||29.00|13,321.44|11.00|5,678.58|", Totals(L))
+        Assert.Equal("||||29.00|14,350.00|11.00|6,000.00|", Totals(L))
         ' The bin ledgers: these lines have no bin.
         L = Run("InvRepModule", "loadStockLedgerBinWiseItem", 1, T, 2, "Shirt", 3, "ALL", 7, "Y")
         Assert.Equal("19-06-2024|SJ/1|||1.00||18.00", Row(L, 7))

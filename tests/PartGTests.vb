@@ -75,12 +75,11 @@ Public Class GReportsCompany
         Challan(MATERIAL_RECEIPT, "PCR/2", #6/18/2024#, Shyam, 12, {New Object() {Trouser, 2.0, 800.0}})
         Ref(62, 10, 1, "PCR/2", Trouser, 2, 1600) : Ref(62, 10, 2, "PR/1", Trouser, -1, -800)
         ' A work order of Ram Traders for 6 Shirt (an output line, V6 1), 2 of them made by
-        ' production PD/1 from 4 Trouser in Main Store by bill of material Shirt Kit (Tran1 V35
-        ' to V37, set by the production screen's BOM choice).
+        ' production PD/1 from 4 Trouser in Main Store by bill of material Shirt Kit (2 Pcs).
         Challan(WORK_ORDER, "WO/1", #6/15/2024#, Ram, 0, {New Object() {Shirt, 6.0, 500.0}})
         Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, PRODUCTION, "PD/1", #6/23/2024#, Store, 0, {New Object() {Shirt, 2.0, 1700.0}}, Nothing, 0, {New Object() {Trouser, 4.0, 850.0}})
+        H.BOMCode = Co.Code("Shirt Kit") : H.BOMQty = 2 : H.BomUnitCode = Co.Code("Pcs")
         Co.Code("PD/1") = New InventryVoucherUDT().SaveInvVoucher(H, PRODUCTION, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
-        DatabaseHandles.Connection2.Execute("UPDATE Tran1 SET V35 = " & Co.Code("Shirt Kit") & ", V36 = 2, V37 = " & Co.Code("Pcs") & " WHERE VchCode = " & Co.Code("PD/1"))
         Ref(111, 41, 1, "WO/1", Shirt, 6, 3000, 0, 1) : Ref(111, 41, 2, "PD/1", Shirt, -2, -1000, 0, 1)
         ' The work order's process, Stitching (kept in V4 of its references).
         Dim Process As New MasterConfig.udtMasterGeneral

@@ -156,26 +156,26 @@ Public Class PartLTests
         L = Run("loadPartyWiseGrpDateRangeSaleAnalysis", 0, "N", 2, F, 3, T, 4, "Y", 5, "Y", 6, "Y", 7, "Sales And Sales Return")
         Assert.StartsWith("Local Debtors|Unit|9.00|1.00|8.00|", Row(L, 0))
         L = Run("loadSalesItemGroupWiseStandardDateRange2", 0, "N", 2, F, 3, T, 6, "Y", 7, "N", 8, "Y", 9, "Nett Sale", 10, "Y", 12, "Garments")
-        Assert.Equal({"Shirt|Units|6.00|3,392.86|565.48|-528.00|72.00|2.00|1.00", "Trouser|Units|2.00|1,785.72|892.86|-240.00|0.00|1.00|0.00"}, Rows(L))
-        Assert.Equal({"Hari Mills|5.00|3,348.22|||||||5.00|3,348.22"}, Rows(Run("loadPurchasePartyGroupWiseStandardQuarterly2", 0, "N", 3, "Y", 4, "Sundry Creditors")))
+        Assert.Equal({"Shirt|Units|6.00|3,800.00|633.33|-528.00|72.00|2.00|1.00", "Trouser|Units|2.00|2,000.00|1,000.00|-240.00|0.00|1.00|0.00"}, Rows(L))
+        Assert.Equal({"Hari Mills|5.00|3,750.00|||||||5.00|3,750.00"}, Rows(Run("loadPurchasePartyGroupWiseStandardQuarterly2", 0, "N", 3, "Y", 4, "Sundry Creditors")))
         Assert.Empty(Rows(Run("loadonclickItemwiseGrpQtrSaleAnalysis", 0, "Garments", 1, "Y", 2, "Shop", 3, "N", 4, "Y")))
     End Sub
 
     <Fact>
     Public Sub SaleTransactionsListTheVoucherLines()
-        ' Shirt: S/1 5 at 600 and S/2 2 at 700 (taxable 2678.58 and 1250, GST inside), SR/1 1 back.
+        ' Shirt: S/1 5 at 600 and S/2 2 at 700 (taxable 3000 and 1400, before GST), SR/1 1 back.
         Dim L = Run("loadonclickItemTransSaleAnalysis", 0, "Shirt", 1, "N", 3, F, 4, T, 5, "Name", 6, "Y", 8, "Y", 10, "Sales And Sales Return")
-        Assert.Equal({"16-06-2024|Ram Traders|S/1|5.00|Pcs|600.00|2,678.58|-360.00", "17-06-2024|Ram Traders|SR/1|1.00|Pcs|600.00|535.72|72.00", "22-06-2024|Gita Stores|S/2|2.00|Pcs|700.00|1,250.00|-168.00"}, Rows(L))
-        Dim ShirtLines As String() = {"16-06-2024|Ram Traders|S/1|5.00|Pcs|600.00|2,678.58", "17-06-2024|Ram Traders|SR/1|1.00|Pcs|600.00|535.72", "22-06-2024|Gita Stores|S/2|2.00|Pcs|700.00|1,250.00"}
+        Assert.Equal({"16-06-2024|Ram Traders|S/1|5.00|Pcs|600.00|3,000.00|-360.00", "17-06-2024|Ram Traders|SR/1|1.00|Pcs|600.00|600.00|72.00", "22-06-2024|Gita Stores|S/2|2.00|Pcs|700.00|1,400.00|-168.00"}, Rows(L))
+        Dim ShirtLines As String() = {"16-06-2024|Ram Traders|S/1|5.00|Pcs|600.00|3,000.00", "17-06-2024|Ram Traders|SR/1|1.00|Pcs|600.00|600.00", "22-06-2024|Gita Stores|S/2|2.00|Pcs|700.00|1,400.00"}
         Assert.Equal(ShirtLines, Rows(Run("loadonclickItemwiseTransQtrSaleAnalysis", 0, "Shirt", 1, "N", 3, #4/1/2024#, 4, #3/31/2025#, 5, "Y")))
         Assert.Equal(ShirtLines, Rows(Run("loadonclickItemwiseTransMonthSaleAnalysis", 0, "Shirt", 1, "N", 3, #4/1/2024#, 4, #3/31/2025#, 5, "Y")))
-        Assert.Equal({"16-06-2024|S/1|7.00|Unit|4,464.30"}, Rows(Run("loadOnclickPartyWiseTransSaleAnalysis", 0, "Ram Traders", 1, "N", 3, F, 4, T, 5, "Y", 8, "Sales Only")))
-        Assert.Equal({"16-06-2024|S/1|7|Unit|4464.3", "17-06-2024|SR/1|1|Unit|535.72"}, Rows(Run("loadonclickPartyiseTransMonthSaleAnalysis", 0, "Ram Traders", 1, "N", 3, #4/1/2024#, 4, #3/31/2025#, 5, "Y")))
+        Assert.Equal({"16-06-2024|S/1|7.00|Unit|5,000.00"}, Rows(Run("loadOnclickPartyWiseTransSaleAnalysis", 0, "Ram Traders", 1, "N", 3, F, 4, T, 5, "Y", 8, "Sales Only")))
+        Assert.Equal({"16-06-2024|S/1|7|Unit|5000", "17-06-2024|SR/1|1|Unit|600"}, Rows(Run("loadonclickPartyiseTransMonthSaleAnalysis", 0, "Ram Traders", 1, "N", 3, #4/1/2024#, 4, #3/31/2025#, 5, "Y")))
         L = Run("loadParty_Transaction_Sales", 0, "Ram Traders", 1, "ALL", 4, "ALL", 7, F, 8, T, 11, "Y")
-        Assert.Equal({"16-06-2024|S/1|7.00|Pcs|4,464.30", "17-06-2024|SR/1|-1.00|Pcs|-535.72"}, Rows(L))
-        Assert.Equal("||6.00||3,928.58", Totals(L))
+        Assert.Equal({"16-06-2024|S/1|7.00|Pcs|5,000.00", "17-06-2024|SR/1|-1.00|Pcs|-600.00"}, Rows(L))
+        Assert.Equal("||6.00||4,400.00", Totals(L))
         L = Run("loadItemTransaction", 0, "Shirt", 1, "N", 3, F, 4, T, 5, SALE, 6, 0)
-        Assert.Equal({"16-06-2024|Ram Traders|S/1|5.00|Pcs|535.72|2,678.58", "22-06-2024|Gita Stores|S/2|2.00|Pcs|625.00|1,250.00"}, Rows(L))
+        Assert.Equal({"16-06-2024|Ram Traders|S/1|5.00|Pcs|600.00|3,000.00", "22-06-2024|Gita Stores|S/2|2.00|Pcs|700.00|1,400.00"}, Rows(L))
         Assert.Empty(Rows(Run("loadItemTransaction", 0, "Shirt", 1, "N", 3, #7/1/2024#, 4, #7/31/2024#, 5, SALE, 6, 0)))
     End Sub
 
@@ -195,7 +195,7 @@ Public Class PartLTests
         ' (Part K's fixture adds Kurta, Saree and Stole, left out here.)
         Dim Activity = Rows(Run("loadStockActivity", 0, F, 1, T, 2, "Y")).Where(Function(R) R.StartsWith("Shirt|") Or R.StartsWith("Trouser|"))
         Assert.Equal({"Shirt|10.00", "Trouser|5.50"}, Activity.Select(Function(R) String.Join("|", R.Split("|"c).Take(2))).ToArray())
-        Assert.Equal({"20.00|8,035.72|30.00|0.00|0.00|7.00|1.00|24.00", "15.00|10,491.08|20.50|1.00|714.28|2.00|0.00|17.50"}, Activity.Select(Function(R) String.Join("|", R.Split("|"c).Skip(4).Take(8))).ToArray())
+        Assert.Equal({"20.00|9,000.00|30.00|0.00|0.00|7.00|1.00|24.00", "15.00|11,750.00|20.50|1.00|800.00|2.00|0.00|17.50"}, Activity.Select(Function(R) String.Join("|", R.Split("|"c).Skip(4).Take(8))).ToArray())
         Assert.Empty(Rows(Run("loadGroupClsstk", 0, T, 1, "General", 2, "ALL", 3, "ALL", 5, "N", 6, "Y")))
     End Sub
 
@@ -233,7 +233,7 @@ Public Class PartLTests
         Assert.Equal("Item|Unit|Ram Traders|Amount|Gita Stores|Amount|Total Qty.|Total Amount", Columns(L))
         Assert.Equal({"Shirt|Pcs|-4.00|-2.00|-6.00", "Trouser|Pcs|-2.00||-2.00"}, Rows(L).Select(Function(R) R.Split("|"c)).Select(Function(C) String.Join("|", C(0), C(1), C(2), C(4), C(6))).ToArray())
         L = Run("loadPurchasePartyWiseColumnarAutoconfigured", 0, "ALL", 3, "ALL", 8, F, 9, T, 11, "Main", 12, "Y", 13, "Y", 14, "Nett Purchase")
-        Assert.Equal({"Hari Mills|||5.00", "Shyam and Sons|20.00|8,035.72|9.00"}, Rows(L).Select(Function(R) String.Join("|", R.Split("|"c).Take(4))).ToArray())
+        Assert.Equal({"Hari Mills|||5.00", "Shyam and Sons|20.00|9,000.00|9.00"}, Rows(L).Select(Function(R) String.Join("|", R.Split("|"c).Take(4))).ToArray())
         L = Run("loadPurchaseItemWiseColumnarAutoConfigured", 0, "ALL", 3, "ALL", 8, F, 9, T, 11, "Main", 12, "Y", 13, "Y", 14, "Nett Purchase")
         Assert.Equal("Item|Unit|Shyam and Sons|Amount|Hari Mills|Amount|Total Qty.|Total Amount", Columns(L))
         Assert.Equal({"Shirt|Pcs|20.00||20.00", "Trouser|Pcs|9.00|5.00|14.00"}, Rows(L).Select(Function(R) R.Split("|"c)).Select(Function(C) String.Join("|", C(0), C(1), C(2), C(4), C(6))).ToArray())

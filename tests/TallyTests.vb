@@ -248,7 +248,15 @@ Public Class TallyTests
                          CType(D, FrmSeriesConfigure).CmdSave.PerformClick()
                          Return True
                      End Function
-        ImportVouchers(A, Data("TallyVouchers.xml"), Sub(V) V.CmdSelectAll.Checked = True)
+        ' Nothing is printed (the item and series loaders report a failed read there).
+        Dim Printed As New IO.StringWriter, Shown As IO.TextWriter = Console.Out
+        Console.SetOut(Printed)
+        Try
+            ImportVouchers(A, Data("TallyVouchers.xml"), Sub(V) V.CmdSelectAll.Checked = True)
+        Finally
+            Console.SetOut(Shown)
+        End Try
+        Assert.Equal("", Printed.ToString())
         ' Every kind but the stock journal and stock transfer, which the import reads and has no save for.
         Assert.Equal({"C-1:15:C/1", "CA-1:18:CA/1", "CN-1:3:CN/1", "D-1:11:D/1", "DA-1:17:DA/1", "DN-1:10:DN/1", "J-1:16:J/1", "P-1:19:P/1",
                       "PO-1:13:PO/1", "PQ-1:27:PQ/1", "PU-1:2:PU/1", "R-1:14:R/1", "RN-1:4:RN/1", "S-1:9:S/1", "SO-1:12:SO/1", "SQ-1:26:SQ/1"}, SavedVouchers())
@@ -267,6 +275,10 @@ Public Class TallyTests
         Dim Stock As ADODB.Recordset = Run(Year, "SELECT V1 FROM MasterBinItem WHERE VchNo = ? AND MasterCode2 = ?", "PU/1", Master(130, "Warehouse").Fields("Code").Value)
         Assert.Equal(20.0, CDbl(Stock.Fields(0).Value))
         Assert.Equal(-10.0, CDbl(Run(Year, "SELECT V1 FROM MasterBinItem WHERE VchNo = ?", "S/1").Fields(0).Value))
+        ' Regenerated, the purchase line keeps its 1600 as the import gave it (Tally's sign) and no
+        ' tax of its own, its tax being in the bill sundries.
+        Dim Line As ADODB.Recordset = Run(Year, "SELECT V3, V16 FROM Tran2 WHERE TranType = 1 AND VchNo = ?", "PU/1")
+        Assert.Equal({-1600.0, 0.0}, {CDbl(Line.Fields(0).Value), CDbl(Line.Fields(1).Value)})
     End Sub
 
     <Fact>

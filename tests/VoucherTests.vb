@@ -150,7 +150,7 @@ Public Module VoucherFixture
     Private Function Lines(ByVal Co As MastersFixture.MastersCompany, ByVal Items As Object(), ByVal Dated As Date, ByVal StockSign As Integer, ByVal MC As Long) As InventryVoucherUDT.TranSaleVchBodyDetails()
         Dim Grid(Items.Length - 1) As InventryVoucherUDT.TranSaleVchBodyDetails
         For I As Integer = 0 To Items.Length - 1
-            Dim Tax As MasterConfig.udtMasterTaxCategory = Co.Config.LoadTaxCategory(Co.Code("GST 12%"), Dated)
+            Dim Tax As MasterConfig.udtMasterTaxCategory = Co.Config.LoadTaxCategory(CLng(MastersFixture.ReadValue("SELECT V40 FROM Master1 WHERE Code = " & Items(I)(0))), Dated)
             With Grid(I)
                 .SrNo = I + 1 : .ItemCode = Items(I)(0) : .MatCentCode = MC : .MainUnit = Co.Code("Pcs") : .PerUnitSelection = .MainUnit
                 .MainQty = Items(I)(1) : .BillMainQty = .MainQty : .MainQtyPlusFreeQty = .MainQty
@@ -352,12 +352,103 @@ Public Class VoucherTests
         Assert.Equal("Shop", New PrintFuntions().Target_Location_Name(Transfer, 1))
     End Sub
 
+    ''' <summary>
+    ''' Tax category GST 5% (2.5% CGST and SGST) and item Cap under it, with its own sale and
+    ''' purchase accounts (Sales and Purchase); Hari Stores under Local Debtors, bill by bill, given
+    ''' 30 days' credit on sales; the company record the outstanding reports read.
+    ''' </summary>
+    Private Sub AddCapAndHari()
+        Dim Tax As New MasterConfig.udtMasterTaxCategory
+        Tax.Name = "GST 5%" : Tax.TaxIGST = 5 : Tax.TaxCGST = 2.5 : Tax.TaxSGST = 2.5
+        Assert.Equal("Saved", Co.Config.SetTaxCategoryMaster(Tax, "Admin"))
+        Dim Itm As New MasterConfig.udtMasterItem
+        Itm.Name = "Cap" : Itm.PrintName = Itm.Name : Itm.UnderGrp = Co.Code("Garments") : Itm.MainUnit = Co.Code("Pcs") : Itm.TaxCategory = Co.Config.AfterSaveMasterCode
+        Itm.MaintainStk = True : Itm.SpcSalesAcc = True : Itm.SalesAccName = Co.Code("Sales") : Itm.SpcPurcAcc = True : Itm.PurAccName = Co.Code("Purchase")
+        Assert.Equal("Saved", Co.Config.SetItemMaster(Itm, "Admin"))
+        Co.Code("Cap") = Co.Config.AfterSaveMasterCode
+        Dim Acc As New MasterConfig.udtMasterAcc
+        Acc.Name = "Hari Stores" : Acc.PrintName = Acc.Name : Acc.UnderGrp = Co.Code("Local Debtors") : Acc.BillByBill = True : Acc.CreditDaySale = 30
+        Assert.Equal("Saved", Co.Config.SetAccountMaster(Acc, "Admin"))
+        Co.Code("Hari Stores") = Co.Config.AfterSaveMasterCode
+        DatabaseHandles.CompanyConnection.Execute("INSERT INTO CompanyInfo (Name, Country, State, FYBegin, BooksFrom, CurrSymbol, CurrFormat, DateType) VALUES ('Asha Traders', 'India', 'Delhi', #01-Apr-2024#, #01-Apr-2024#, 'Rs.', '##,##,##0.00', '')")
+        AppGlobals.LoadCompanySettings()
+    End Sub
+
+    ''' <summary>Runs an outstanding report (OutStandRepModule) with the filters given by index.</summary>
+    Private Function Outstanding(ByVal Proc As String, ByVal ParamArray Filters() As Object) As Windows.Forms.ListView
+        Return New ReportRunner().Run("OutStandRepModule", Proc, Filters)
+    End Function
+
+    <Fact>
+    Public Sub ASaleAtTwoRatesFallsDueAfterTheCreditDaysAndKeepsItsTaxThroughTheRegeneration()
+        AddCapAndHari()
+        Dim Hari As Long = Co.Code("Hari Stores")
+        ' On 15-Jun, Shirt 3 at 500 (12%: 1500 + 90 + 90) and Cap 4 at 250 (5%: 1000 + 25 + 25), 2730 in all.
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, SALE, "S/20", VoucherFixture.JunDate, Hari, Co.Code("GST Sale"),
+                                                                                            {New Object() {Co.Code("Shirt"), 3.0, 500.0}, New Object() {Co.Code("Cap"), 4.0, 250.0}}, Nothing)
+        Dim Code As Long = New InventryVoucherUDT().SaveInvVoucher(H, SALE)
+        Call New ExternalVoucherUDT().AfterSaveRegenerate(Code, SALE, H)
+
+        ' The regeneration leaves the lines as saved, so lines and postings still agree.
+        Dim Rs As ADODB.Recordset = AppGlobals.BalanceRecalculator.RunSqlQueryReturn("SELECT V3, V16, V17 FROM Tran2 WHERE TranType = 1 AND VchCode = " & Code & " ORDER BY SrNo", 1)
+        Assert.Equal({1500.0, 90.0, 90.0}, {CDbl(Rs.Fields(0).Value), CDbl(Rs.Fields(1).Value), CDbl(Rs.Fields(2).Value)})
+        Rs.MoveNext()
+        Assert.Equal({1000.0, 25.0, 25.0}, {CDbl(Rs.Fields(0).Value), CDbl(Rs.Fields(1).Value), CDbl(Rs.Fields(2).Value)})
+        Assert.Equal({-2730.0, 2500.0, 115.0, 115.0}, {VoucherFixture.Movement(Hari), VoucherFixture.Movement(Co.Code("Sales")), VoucherFixture.Movement(Co.Code("CGST")), VoucherFixture.Movement(Co.Code("SGST"))})
+
+        ' Due 30 days after the bill, on 15-Jul: on 30-Jun not yet due, on 20-Jul overdue.
+        Dim List As Windows.Forms.ListView = Outstanding("loadBillWiseStatement", 0, "ONE", 2, "Hari Stores", 3, #6/1/2024#, 4, #6/30/2024#, 5, #6/30/2024#, 6, "Y", 7, "N", 8, "N", 9, "N", 10, "N")
+        Assert.Equal("S/20||15-06-2024|2,730.00|2,730.00||15-07-2024|15", Row(List, 0))
+        List = Outstanding("LoadBillsReceivableSummary", 0, "ONE", 2, "Hari Stores", 3, #6/1/2024#, 4, #6/30/2024#, 5, #6/30/2024#, 6, "name", 7, "Y", 8, "Y", 9, "N", 10, "N", 11, "N", 12, "N")
+        Assert.Equal("Hari Stores|2,730.00|2,730.00|0.00|2,730.00", Row(List, 0))
+        List = Outstanding("LoadBillsReceivableSummary", 0, "ONE", 2, "Hari Stores", 3, #6/1/2024#, 4, #6/30/2024#, 5, #7/20/2024#, 6, "name", 7, "Y", 8, "Y", 9, "N", 10, "N", 11, "N", 12, "N")
+        Assert.Equal("Hari Stores|2,730.00|2,730.00|2,730.00|0.00", Row(List, 0))
+    End Sub
+
+    <Fact>
+    Public Sub EditingASaleKeepsTheReceiptAdjustedAgainstItsBill()
+        AddCapAndHari()
+        Dim Hari As Long = Co.Code("Hari Stores")
+        ' S/21 for 2 Shirts at 500 (1120), 500 of it received on R/21; then S/21 edited to 3 Shirts (1680).
+        Dim Bill As Long = VoucherFixture.SaveInv(Co, SALE, "S/21", VoucherFixture.JunDate, Hari, Co.Code("GST Sale"), {New Object() {Co.Code("Shirt"), 2.0, 500.0}}, Nothing)
+        Dim Received As AccountingVoucherUDT.udtMasterOpn = VoucherFixture.NewBill(Hari, "Adj. Ref.", "S/21", 2, 500.0)
+        Received.DueDate = VoucherFixture.JunDate.AddDays(5)
+        VoucherFixture.SaveAcc(Co, RECEIPT, "R/21", VoucherFixture.JunDate.AddDays(5), {New Object() {Co.Code("Cash"), -500.0}, New Object() {Hari, 500.0}}, {Received})
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, SALE, "S/21", VoucherFixture.JunDate, Hari, Co.Code("GST Sale"), {New Object() {Co.Code("Shirt"), 3.0, 500.0}}, Nothing)
+        Assert.Equal(Bill, New InventryVoucherUDT().SaveInvVoucher(H, SALE, Nothing, Bill))
+
+        ' The bill is now 1680, with the receipt's 500 still against it: 1180 pending.
+        Dim List As Windows.Forms.ListView = Outstanding("loadBillWiseStatement", 0, "ONE", 2, "Hari Stores", 3, #6/1/2024#, 4, #6/30/2024#, 5, #6/30/2024#, 6, "Y", 7, "N", 8, "N", 9, "N", 10, "N")
+        Assert.Equal("S/21||15-06-2024|1,680.00|1,180.00||15-07-2024|15", Row(List, 0))
+        List = Outstanding("loadBillRefernceDetails", 0, "N", 2, "S/21", 3, "Y")
+        Assert.Equal(" |R/21||20-06-2024|20-06-2024||500.00|Voucher R/21", Row(List, 1))
+    End Sub
+
+    <Fact>
+    Public Sub TheVoucherItemLoaderGivesAnItemsOwnAccountsWithoutAnError()
+        AddCapAndHari()
+        Dim Printed As New IO.StringWriter, Shown As IO.TextWriter = Console.Out
+        Dim Cap As MasterConfig.udtMasterItem
+        Console.SetOut(Printed)
+        Try
+            Cap = Co.Config.LoadItemInfo_Vch(Co.Code("Cap"))
+        Finally
+            Console.SetOut(Shown)
+        End Try
+        Assert.Equal("", Printed.ToString())
+        Assert.Equal({Co.Code("Sales"), Co.Code("Purchase")}, {Cap.SalesAccName, Cap.PurAccName})
+        Assert.Equal("Sales", Cap.SalesAccountName)
+        Assert.True(Cap.SpcSalesAcc)
+    End Sub
+
     <Fact>
     Public Sub RegenerationRecomputesItemTaxCostAndApproval()
-        ' As the importer saves it: item lines without tax, the tax in CGST/SGST bill sundries.
-        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, PURCHASE, "P/8", #10/15/2024#, Co.Code("Shyam and Sons"), Co.Code("GST Purchase"),
-                                                                                            {New Object() {Co.Code("Shirt"), 10.0, 590.0}, New Object() {Co.Code("Trouser"), 5.0, 1180.0}},
-                                                                                            {New Object() {Co.Code("CGST Tax"), 855.0}, New Object() {Co.Code("SGST Tax"), 855.0}})
+        ' A purchase type whose prices include tax (B4), its lines saved at those prices without the tax taken out.
+        Dim ST As New MasterConfig.udtMasterSalePurchaseType
+        ST.Name = "GST Purchase Incl" : ST.AccInfo = 1 : ST.GoodsAcc = Co.Code("Purchase") : ST.TaxType = ECTaxType.GSTTax : ST.Region = STPTTypesRegion_Local : ST.TaxInclu = True
+        Assert.Equal("Saved", Co.Config.SetPurchaseTypeMaster(ST, "Admin"))
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, PURCHASE, "P/8", #10/15/2024#, Co.Code("Shyam and Sons"), Co.Config.AfterSaveMasterCode,
+                                                                                            {New Object() {Co.Code("Shirt"), 10.0, 590.0}, New Object() {Co.Code("Trouser"), 5.0, 1180.0}}, Nothing)
         For I As Integer = 0 To 1
             H.GridInfo(I).CGSTPer = 0 : H.GridInfo(I).SGSTPer = 0 : H.GridInfo(I).CGSTAmt = 0 : H.GridInfo(I).SGSTAmt = 0 : H.GridInfo(I).NetAmt = H.GridInfo(I).Amount
         Next

@@ -54,7 +54,10 @@ Public Class ExternalVoucherUDT
     End Function
 
     ''' <summary>
-    ''' Regenerates a saved inventory voucher: the item tax from the items' tax categories, the
+    ''' Regenerates a saved inventory voucher: the item tax from the items' tax categories where the
+    ''' sale/purchase type's prices include tax (TaxInclu) or the voucher is a job work issue, whose
+    ''' GST summary takes the rates it writes (ReCalulateItemTax takes the tax out of price times
+    ''' quantity; other lines keep the tax they were saved with, as their postings do), the
     ''' items' cost over the bill sundries, the GST summary of a job work issue (mode 3, "Issued for
     ''' Job Work") and its approval status from MasterService.LoadMasterVchApproval. A voucher that
     ''' awaits approval (a status other than 0, none needed, and 6, approved) has its detail rows
@@ -70,8 +73,8 @@ Public Class ExternalVoucherUDT
         Dim Approval As MasterService.udtMasterVchApproval
         Dim PostStatus As Integer
 
-        C_Regen.ReCalulateItemTax(Vchcode, VchHead.SeriesCode)
         STypes = C_Regen.LoadSaleTypeMaster(VchHead.SalePurType, 0)
+        If STypes.TaxInclu Or VchHead.MatIssRecType = 3 Then C_Regen.ReCalulateItemTax(Vchcode, VchHead.SeriesCode)
         VchSer = AppGlobals.Configuration.LoadVoucherSeriesConfig(VchHead.SeriesCode)
         C_Regen.CalculateItemCosting_Tran2(Vchcode, STypes, VchSer, "", 0, VchType)
         If VchHead.MatIssRecType = 3 Then

@@ -22,8 +22,8 @@ Partial Public Class InventryVchRegenrate
     ''' <summary>
     ''' Loads a sale or purchase type from Master1, in the columns MasterConfig saves it to (V1
     ''' account info, V2/V3 goods and service account, V4 tax type, V5 kind of transaction, V6
-    ''' region, V7 to V12 the rates, V16 to V20 the tax accounts). An unknown code gives an empty
-    ''' type.
+    ''' region, V7 to V12 the rates, V16 to V20 the tax accounts, B4 prices inclusive of tax). An
+    ''' unknown code gives an empty type.
     ''' </summary>
     Public Function LoadSaleTypeMaster(ByVal Master_Code As Long, Optional ByVal tmppVchcode As Long = 0) As NewMasterService.udtMasterSalePurchaseType
         Dim rs As ADODB.Recordset
@@ -50,6 +50,7 @@ Partial Public Class InventryVchRegenrate
             STPT.TaxAccIGST = rs.Fields("V18").Value
             STPT.TaxAccCess = rs.Fields("V19").Value
             STPT.TaxAccAddcess = rs.Fields("V20").Value
+            STPT.TaxInclu = rs.Fields("B4").Value <> 0
             rs.MoveNext()
         End While
         Return STPT

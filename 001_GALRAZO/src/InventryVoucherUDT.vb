@@ -203,6 +203,10 @@ Public Class InventryVoucherUDT
         Dim CurrencyRate As Double
         Dim VchWiseMC As Boolean
         Dim JobCardProcess As Long
+        ' A production's bill of material, its quantity and unit.
+        Dim BOMCode As Long
+        Dim BOMQty As Double
+        Dim BomUnitCode As Long
         Dim ITCEligility As String
         Dim Rectype As Long
         Dim RectypeAdjustID As Long
@@ -235,7 +239,8 @@ Public Class InventryVoucherUDT
     ''' free code. Item lines with no item are left out; consumed lines (stock journal) are stored
     ''' from SrNo 1001. Sale, purchase and their returns also post to the
     ''' ledgers (party, the sale/purchase type's accounts and the bill sundries' accounts) and open
-    ''' a reference for the party. A stock transfer brings its items in at their centre (GridInfo)
+    ''' a reference for the party, due after its credit days; a replaced voucher keeps its
+    ''' reference. A stock transfer brings its items in at their centre (GridInfo)
     ''' from the centre of its consumed lines, and keeps the centre they go to in tran1.V1. The
     ''' ledger balances follow (RecalculateBalance.UpdateLedgers). FormID, ModifyVch, RegenerateVch
     ''' (the caller regenerates through ExternalVoucherUDT.AfterSaveRegenerate), CurrentFinYear and
@@ -254,6 +259,7 @@ Public Class InventryVoucherUDT
         Dim RefusedMsg As String
         Dim Touched As New Dictionary(Of Long, Date)
         Dim Salesmen(5) As Double
+        Dim CreditDays As Double, RefCode As Long
         Dim rs As Recordset
 
         If Not myProgress Is Nothing Then myProgress.Report(10)
@@ -262,6 +268,9 @@ Public Class InventryVoucherUDT
             ' A voucher whose references another voucher has adjusted stays as it is.
             RefusedMsg = AppGlobals.MasterData.RistrictRefModify(VchCode)
             If RefusedMsg <> "" Then Throw New InvalidOperationException(RefusedMsg)
+            ' The bill keeps its reference, which receipts may already have adjusted.
+            rs = AccountingVoucherUDT.RunParamQuery("SELECT RefCode FROM MasterOpening WHERE VchCode = ? AND Method = 'New Ref.'", New Object() {VchCode})
+            If Not rs.EOF Then RefCode = RecalculateBalance.Num(rs.Fields(0).Value)
             AppGlobals.BalanceRecalculator.LedgerMasters(VchCode, Touched)
             For Each Tbl As String In New String() {"Tran1", "Tran2", "MasterBinItem", "MasterOpening", "GSTSummary", "GSTSummaryOtherVch", "BillSettlement", "VchTransport"}
                 AccountingVoucherUDT.RunParamQuery("DELETE FROM " & Tbl & " WHERE VchCode = ?", New Object() {VchCode})
@@ -347,12 +356,16 @@ Public Class InventryVoucherUDT
         AccountingVoucherUDT.RunParamQuery("UPDATE Tran1 SET V40 = 1, StkUpdateDated = ?, MatIssRecType = ?, RecType = ?, AdjRecType = ?, PurcBillNo = ?, PurcBillDate = ?, [Currency] = ?, CurrencyFact = ?, CurrencySymbol = ? WHERE VchCode = ?",
                    New Object() {AccountingVoucherUDT.ParamDate(VchHead.VchDualDate), VchHead.MatIssRecType, VchHead.Rectype, VchHead.RectypeAdjustID, "" & VchHead.udtVchPurchaseGst.PurchaseBillNo, AccountingVoucherUDT.ParamDate(VchHead.udtVchPurchaseGst.Dated), VchHead.Currency, VchHead.CurrencyFact, VchHead.CurrencySymbol, VchCode})
         If Not myProgress Is Nothing Then myProgress.Report(30)
+        ' The bill of material in V35 to V37, where the production reports read it.
+        AccountingVoucherUDT.RunParamQuery("UPDATE Tran1 SET V35 = ?, V36 = ?, V37 = ? WHERE VchCode = ?", New Object() {VchHead.BOMCode, VchHead.BOMQty, VchHead.BomUnitCode, VchCode})
 
-        ' The party's salesmen (its master's V38, V41, V44) and their commission (V40, V43, V46).
-        rs = AccountingVoucherUDT.RunParamQuery("SELECT V38, V41, V44, V40, V43, V46 FROM Master1 WHERE Code = ?", New Object() {VchHead.Party})
+        ' The party's salesmen (its master's V38, V41, V44) and their commission (V40, V43, V46),
+        ' and its credit days (V3 on purchases, V4 on sales, as LoadAccMaster reads them).
+        rs = AccountingVoucherUDT.RunParamQuery("SELECT V38, V41, V44, V40, V43, V46, V3, V4 FROM Master1 WHERE Code = ?", New Object() {VchHead.Party})
         For i = 0 To 5
             If Not rs.EOF Then Salesmen(i) = RecalculateBalance.Num(rs.Fields(i).Value)
         Next
+        If Not rs.EOF Then CreditDays = RecalculateBalance.Num(rs.Fields(IIf(VchType = PURCHASE Or VchType = PURCHASE_RETURN, 6, 7)).Value)
         For Each Line As TranSaleVchBodyDetails In Lines
             SaveItemLine(VchHead, Line, STPT, Salesmen)
             If Side <> 0 And Line.SrNo < 1000 Then
@@ -392,10 +405,12 @@ Public Class InventryVoucherUDT
                             "NepaliDate", "" & VchHead.NepaliDate, "NepaliFY", "" & VchHead.NepaliFY})
                 End If
             Next
-            ' The bill stays open against the party as a new reference (debit positive).
-            AccountingVoucherUDT.SaveRow("MasterOpening", New Object() {"MasterCode", VchHead.Party, "Method", "New Ref.", "MasterType", 2, "VchCode", VchCode, "RefCode", C_AccVch.GetMax_RefCode(), "VchType", VchType, "SrNo", 1,
+            ' The bill stays open against the party as a new reference (debit positive), due after
+            ' the party's credit days.
+            If RefCode = 0 Then RefCode = C_AccVch.GetMax_RefCode()
+            AccountingVoucherUDT.SaveRow("MasterOpening", New Object() {"MasterCode", VchHead.Party, "Method", "New Ref.", "MasterType", 2, "VchCode", VchCode, "RefCode", RefCode, "VchType", VchType, "SrNo", 1,
                     "Refno", Trim("" & VchHead.Vchno), "Dated", AccountingVoucherUDT.ParamDate(VchHead.VchDate), "DebitAmt", IIf(Side > 0, VchHead.VchNetAmt, 0), "CreditAmount", IIf(Side < 0, VchHead.VchNetAmt, 0),
-                    "Amount", Side * VchHead.VchNetAmt, "DC", IIf(Side > 0, 1, 2), "DueDate", AccountingVoucherUDT.ParamDate(VchHead.VchDate), "OrginalBillAmt", VchHead.VchNetAmt, "DefCurrAmt", VchHead.VchNetAmt,
+                    "Amount", Side * VchHead.VchNetAmt, "DC", IIf(Side > 0, 1, 2), "DueDate", AccountingVoucherUDT.ParamDate(VchHead.VchDate.AddDays(CreditDays)), "OrginalBillAmt", VchHead.VchNetAmt, "DefCurrAmt", VchHead.VchNetAmt,
                     "CurrCode", VchHead.CurrencyCode, "CurrRate", VchHead.CurrencyRate, "NepaliDate", "" & VchHead.NepaliDate, "NepaliFY", "" & VchHead.NepaliFY})
         End If
 
@@ -460,7 +475,7 @@ Public Class InventryVoucherUDT
         AccountingVoucherUDT.SaveRow("Tran2", New Object() {"SeriesCode", VchHead.SeriesCode, "Dated", AccountingVoucherUDT.ParamDate(VchHead.VchDate), "StkUpdateDated", AccountingVoucherUDT.ParamDate(VchHead.VchDualDate), "VchType", VchHead.VchType, "VchCode", VchHead.VchCode, "TranType", 1,
                 "SrNo", Line.SrNo, "VchNo", "" & VchHead.Vchno, "Mastercode1", Line.ItemCode, "Mastercode2", Line.MatCentCode,
                 "V1", Sgn * Math.Abs(Line.MainQty), "V2", Line.ListPriceMU, "V3", Line.AmtBeforeTax, "V4", Line.MainUnit, "V5", Sgn * Math.Abs(Line.AltQty), "V6", Line.ListPriceAU, "V7", Line.AltUnit, "V8", Sgn * Math.Abs(Line.SubQty), "V9", Line.ListPriceSU, "V10", Line.SubUnit,
-                "V11", Line.NetAmt, "V12", Line.IGSTPer, "V13", Line.CGSTPer, "V14", Line.SGSTPer, "V15", Line.IGSTAmt, "V16", Line.CGSTAmt, "V17", Line.SGSTAmt, "V19", Sgn * Math.Abs(Line.Amount),
+                "V11", Line.Amount, "V12", Line.IGSTPer, "V13", Line.CGSTPer, "V14", Line.SGSTPer, "V15", Line.IGSTAmt, "V16", Line.CGSTAmt, "V17", Line.SGSTAmt, "V19", Sgn * Math.Abs(Line.Amount),
                 "V21", Line.NetPriceAllUnit, "V22", Line.TotalDiscount, "V43", Line.Price, "V45", Line.AmtBeforeTax, "V46", Line.IGSTPer, "V47", Line.CGSTPer, "V48", Line.SGSTPer,
                 "V49", Line.IGSTAmt, "V50", Line.CGSTAmt, "V51", Line.SGSTAmt, "V73", Line.ListPrice, "V80", VchHead.Party, "V150", VchHead.Party, "V84", Salesmen(0), "V85", Salesmen(1), "V86", Salesmen(2),
                 "V90", Salesmen(3), "V91", Salesmen(4), "V92", Salesmen(5), "V93", Math.Round(Math.Abs(Line.AmtBeforeTax) * Salesmen(3) / 100, 2),

@@ -479,7 +479,8 @@ Public Class MasterConfig
 
     ''' <summary>
     ''' Item: the columns LoadItemInfo_Vch_ole and the item list read (V1/V4/V8 units, V2 opening
-    ''' quantity, V19/V22/V25 prices, V40 tax category, T5 HSN code, B18 maintain stock).
+    ''' quantity, V19/V22/V25 prices, V40 tax category, T5 HSN code, B18 maintain stock, V34/V35
+    ''' its own sale and purchase accounts, which B1/B2 mark as given).
     ''' </summary>
     Public Function SetItemMaster(ByVal Itm As udtMasterItem, ByVal UserName As String) As String
         With Itm
@@ -489,7 +490,8 @@ Public Class MasterConfig
                 "V20", .AltSalePrice, "V21", .SubSalePrice, "V22", .MainPurPrice, "V23", .AltPurPrice, "V24", .SubPurPrice,
                 "V25", .MainMRPPrice, "V26", .AltMRPPrice, "V27", .SubMRPPrice, "V40", .TaxCategory, "V45", .TypeOfItem,
                 "T1", .ItmDesc1, "T2", .ItmDesc2, "T3", .ItmDesc3, "T4", .ItmDesc4, "T5", .HSNCodeGST,
-                "B5", .BatchWise, "B6", .ParameterDet, "B7", .SerialNoWise, "B8", .MRPWise, "B18", .MaintainStk)
+                "B5", .BatchWise, "B6", .ParameterDet, "B7", .SerialNoWise, "B8", .MRPWise, "B18", .MaintainStk,
+                "V34", .SalesAccName, "V35", .PurAccName, "B1", .SpcSalesAcc, "B2", .SpcPurcAcc)
         End With
     End Function
 

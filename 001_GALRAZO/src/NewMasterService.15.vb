@@ -34,7 +34,7 @@ Partial Public Class NewMasterService
                                          "V4,V5,V6,V8,V9,V10,V16,V17 " &
                                          ",V18,V19,V20,V21 " &
                                          ",V22,V23,V24,V25 " &
-                                         ",V26,V27,V36,V38,V39,V40,V41,V42,V43,V44,V45,V49,V50,V51,V52,V53,V54,V55,V56,V57,V58,V59,V60,V61,V62,V63,V64,V65,V66,V67,V68,V69,B1,B2,B3,B4,B5,B6,B7,B8,B9,B10,B11,B12,B13,B14,B15,B18,B19,B20,B21,B22,B23,B24,B25,B29,B30,B32,T1,T2,T3,T4,T5,T6,T7,T8,T9,t51,t52,t53,t71,t72,t73,t74,t75,t76,t82,t83 FROM " &
+                                         ",V26,V27,V34,V35,V36,V38,V39,V40,V41,V42,V43,V44,V45,V49,V50,V51,V52,V53,V54,V55,V56,V57,V58,V59,V60,V61,V62,V63,V64,V65,V66,V67,V68,V69,B1,B2,B3,B4,B5,B6,B7,B8,B9,B10,B11,B12,B13,B14,B15,B18,B19,B20,B21,B22,B23,B24,B25,B29,B30,B32,T1,T2,T3,T4,T5,T6,T7,T8,T9,t51,t52,t53,t71,t72,t73,t74,t75,t76,t82,t83 FROM " &
                                          "Master1 as m1 where Code = " & Master_Code & " ", DatabaseHandles.GenericConnection)
         ElseIf TypeOf DatabaseHandles.GenericConnection Is SqlConnection Then
             cmd = New SqlCommand("SELECT (select Name from master1 where code=m1.V35) as " &
@@ -48,7 +48,7 @@ Partial Public Class NewMasterService
                                  "V4,V5,V6,V8,V9,V10,V16,V17 " &
                                  ",V18,V19,V20,V21 " &
                                  ",V22,V23,V24,V25 " &
-                                 ",V26,V27,V36,V38,V39,V40,V41,V42,V43,V44,V45,V49,V50,V51,V52,V53,V54,V55,V56,V57,V58,V59,V60,V61,V62,V63,V64,V65,V66,V67,V68,V69,B1,B2,B3,B4,B5,B6,B7,B8,B9,B10,B11,B12,B13,B14,B15,B18,B19,B20,B21,B22,B23,B24,B25,B29,B30,B32,T1,T2,T3,T4,T5,T6,T7,T8,T9,t51,t52,t53,t71,t72,t73,t74,t75,t76,t82,t83 FROM " &
+                                 ",V26,V27,V34,V35,V36,V38,V39,V40,V41,V42,V43,V44,V45,V49,V50,V51,V52,V53,V54,V55,V56,V57,V58,V59,V60,V61,V62,V63,V64,V65,V66,V67,V68,V69,B1,B2,B3,B4,B5,B6,B7,B8,B9,B10,B11,B12,B13,B14,B15,B18,B19,B20,B21,B22,B23,B24,B25,B29,B30,B32,T1,T2,T3,T4,T5,T6,T7,T8,T9,t51,t52,t53,t71,t72,t73,t74,t75,t76,t82,t83 FROM " &
                                  "Master1 as m1 where Code = " & Master_Code & " ", DatabaseHandles.GenericConnection)
         Else
             Throw New InvalidOperationException("Connection is not initialized or of an unknown type.")
