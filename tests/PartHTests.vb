@@ -8,8 +8,9 @@ Imports GALRAZO
 ''' 1 Shirt, PR/1 return of 1 Trouser, all at GST 6% + 6%), plus: the company record (financial
 ''' year and books from 1-Apr-2024, English dates), the report working file and the Nepali dates
 ''' (CreateCompDB.TmpDatabase), TDS category Contractors (limit 30000) with a deduction of 100 from
-''' Shyam and Sons' payment PY/1 of 5000 and its deposit, TCS of 40 collected on Ram Traders' receipt R/1 and
-''' Shyam and Sons' GSTR-2A invoice P/1. Nothing in the program writes TDS, TCS, MasterTDSConfig,
+''' Shyam and Sons' payment PY/1 of 5000 and its deposit by contra C/1 (both saved again with their
+''' TDS details, as the voucher window saves them), TCS of 40 collected on Ram Traders' receipt R/1 and
+''' Shyam and Sons' GSTR-2A invoice P/1. Nothing in the program writes TCS, MasterTDSConfig,
 ''' Master2 or GST2ASummary (screens and the GST portal import outside this project do), so those
 ''' rows are inserted.
 ''' Dates show in the form the reports build their Jet date literals from (dd-MMM-yyyy).
@@ -26,9 +27,14 @@ Public Class HReportsCompany
         Category.Name = "Contractors" : Category.PrintName = Category.Name : Category.MasterType = 201
         Assert.Equal("Saved", Co.Config.SetGeneralMaster(Category, "Admin"))
         Co.Code("Contractors") = Co.Config.AfterSaveMasterCode
-        For Each T As Object() In {New Object() {1, Co.Code("PY/1"), PAYMENT, "21-Jun-2024", 5000, 100, ""}, New Object() {2, Co.Code("C/1"), CONTRA, "07-Jul-2024", 0, 100, "CH-7"}}
-            DatabaseHandles.Connection2.Execute("INSERT INTO TDS (Method, RefNo, RefCode, SrNo, VchCode, VchType, MasterCode1, MasterCode2, EntryDate, DateOfCr, VchAmt, TDSRate, TDSAmt, ChalanNo, Quater) VALUES (" &
-                T(0) & ", 'T/1', 1, 1, " & T(1) & ", " & T(2) & ", " & Co.Code("Shyam and Sons") & ", " & Co.Code("Contractors") & ", #" & T(3) & "#, #" & T(3) & "#, " & T(4) & ", 2, " & T(5) & ", '" & T(6) & "', 1)")
+        ' Reference T/1: 100 (2%) deducted on 21-Jun from PY/1's 5000, deposited on 7-Jul by challan CH-7.
+        Dim Shyam As Long = Co.Code("Shyam and Sons"), Bank As Long = Co.Code("Bank")
+        For Each T As Object() In {New Object() {1, "PY/1", PAYMENT, VoucherFixture.JunDate.AddDays(6), New Object() {New Object() {Shyam, -5000.0}, New Object() {Bank, 5000.0}}, #6/21/2024#, 5000.0, ""},
+                                   New Object() {2, "C/1", CONTRA, VoucherFixture.JunDate.AddDays(7), New Object() {New Object() {Bank, -1000.0}, New Object() {Co.Code("Cash"), 1000.0}}, #7/7/2024#, 0.0, "CH-7"}}
+            Dim Tds As New AccountingVoucherUDT.udtAccTDS
+            Tds.Method = T(0) : Tds.RefNo = "T/1" : Tds.RefCode = 1 : Tds.SrNo = 1 : Tds.MasterCode1 = Shyam : Tds.Mastercode2 = Co.Code("Contractors")
+            Tds.EntryDate = T(5) : Tds.DateOfCr = T(5) : Tds.VchAmt = T(6) : Tds.TDSRate = 2 : Tds.TDSAmt = 100 : Tds.ChalanNo = T(7) : Tds.Quater = 1
+            VoucherFixture.SaveAcc(Co, T(2), T(1), T(3), T(4), Nothing, Co.Code(T(1)), {Tds})
         Next
         ' Shyam and Sons deducted at payment (Master2 V10 = 2), Contractors' limit of 30000 a year for payees of category 0.
         DatabaseHandles.Connection2.Execute("UPDATE Master2 SET V10 = 2 WHERE Code = " & Co.Code("Shyam and Sons"))

@@ -83,9 +83,9 @@ Public Module VoucherFixture
 
     ''' <summary>
     ''' Saves an accounting voucher. Each line is {account, amount}: negative debits, positive
-    ''' credits. Returns its code.
+    ''' credits; a third item is the day the bank cleared the line. Returns its code.
     ''' </summary>
-    Public Function SaveAcc(ByVal Co As MastersFixture.MastersCompany, ByVal VchType As Integer, ByVal VchNo As String, ByVal Dated As Date, ByVal Lines As Object(), ByVal Bills As AccountingVoucherUDT.udtMasterOpn(), Optional ByVal VchCode As Long = 0) As Long
+    Public Function SaveAcc(ByVal Co As MastersFixture.MastersCompany, ByVal VchType As Integer, ByVal VchNo As String, ByVal Dated As Date, ByVal Lines As Object(), ByVal Bills As AccountingVoucherUDT.udtMasterOpn(), Optional ByVal VchCode As Long = 0, Optional ByVal TDS As AccountingVoucherUDT.udtAccTDS() = Nothing) As Long
         Dim V As New AccountingVoucherUDT.udtAccountingVch
         V.Vchcode = VchCode : V.VchType = VchType : V.VchNo = VchNo : V.VchDate = Dated : V.PDCDate = Dated
         V.Narr1 = "Voucher " & VchNo : V.GstNature = "Not Applicable" : V.CurrencyRate = 1
@@ -94,9 +94,11 @@ Public Module VoucherFixture
             With V.UdtTranBodyDetails(I)
                 .SrNo = I + 1 : .VchType = VchType : .VchDate = Dated : .VchNo = VchNo : .Mastercode1 = Lines(I)(0) : .Amount = Lines(I)(1)
                 If .Amount < 0 Then .DebitAmt = -.Amount Else .CreditAmt = .Amount : V.VchAmt += .Amount
+                If Lines(I).Length > 2 Then .ClrVch = True : .ClrDate = Lines(I)(2)
             End With
         Next
         V.PartyCode = V.UdtTranBodyDetails(0).Mastercode1
+        V.udtAccTDSDetails = TDS
         ' A bill without a date is dated the voucher's day, as the importer dates it.
         If Bills IsNot Nothing Then
             For I As Integer = 0 To Bills.Length - 1
@@ -194,13 +196,38 @@ Public Class VoucherTests
     Implements IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany = VoucherFixture.NewCompanyWithVoucherMasters()
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly Runner As New ReportRunner
+    Private Reporting As Boolean
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
         Co.Config.DeActivateAddOn()
     End Sub
 
     Private Function Count(ByVal Sql As String) As Long
         Return CLng(MastersFixture.ReadValue("SELECT COUNT(*) FROM " & Sql))
+    End Function
+
+    ''' <summary>
+    ''' Runs report Proc of class Cls as a report window does (see ReportRunner). The first run puts
+    ''' in the company record the reports read (books from 1-Apr-2024, Rs. with two decimals,
+    ''' English dates), which the company screen outside this project writes, as the report
+    ''' fixtures do; dates show as the users see them (en-IN) and ageing goes by the slabs a report
+    ''' window sets (0-10, 11-20, 21-30 days and over).
+    ''' </summary>
+    Private Function Report(ByVal Cls As String, ByVal Proc As String, ByVal ParamArray Filters() As Object) As Windows.Forms.ListView
+        If Not Reporting Then
+            DatabaseHandles.CompanyConnection.Execute("INSERT INTO CompanyInfo (Name, Country, State, FYBegin, BooksFrom, CurrSymbol, CurrFormat, DateType) VALUES ('Asha Traders', 'India', 'Delhi', #01-Apr-2024#, #01-Apr-2024#, 'Rs.', '##,##,##0.00', '')")
+            AppGlobals.LoadCompanySettings()
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+            AppGlobals.NoOfSlab = 3
+            AppGlobals.StartSlab1 = 0 : AppGlobals.EndSlab1 = 10
+            AppGlobals.StartSlab2 = 11 : AppGlobals.EndSlab2 = 20
+            AppGlobals.StartSlab3 = 21 : AppGlobals.EndSlab3 = 30
+            Reporting = True
+        End If
+        Return Runner.Run(Cls, Proc, Filters)
     End Function
 
     <Fact>
@@ -226,6 +253,84 @@ Public Class VoucherTests
         Assert.Equal({1000.0, 0.0, 1000.0, 0.0}, {CDbl(Rs.Fields("deb").Value), CDbl(Rs.Fields("cre").Value), CDbl(Rs.Fields("v6").Value), CDbl(Rs.Fields("v7").Value)})
         Rs.MoveNext()
         Assert.Equal({0.0, 600.0, 0.0, 600.0}, {CDbl(Rs.Fields("deb").Value), CDbl(Rs.Fields("cre").Value), CDbl(Rs.Fields("v6").Value), CDbl(Rs.Fields("v7").Value)})
+    End Sub
+
+    <Fact>
+    Public Sub ABankLineClearedInTheVoucherIsReconciledInTheLedgerAndLeftOutOfTheStatement()
+        Dim Bank As Long = Co.Code("Bank")
+        ' Payment PY/8 of 700 to Shyam and Sons, which the bank cleared on 20-Jun; receipt R/8 of
+        ' 1200 from Ram Traders, not cleared yet.
+        VoucherFixture.SaveAcc(Co, PAYMENT, "PY/8", #6/10/2024#, {New Object() {Co.Code("Shyam and Sons"), -700.0}, New Object() {Bank, 700.0, #6/20/2024#}}, Nothing)
+        VoucherFixture.SaveAcc(Co, RECEIPT, "R/8", #6/12/2024#, {New Object() {Bank, -1200.0}, New Object() {Co.Code("Ram Traders"), 1200.0}}, Nothing)
+
+        ' The bank ledger with its Reconcile and Remark columns.
+        Dim List As Windows.Forms.ListView = Report("AccRepModule", "OnePartyAccountLedger", 2, "Bank", 3, #6/1/2024#, 4, #6/30/2024#, 5, "name", 6, "Single Account (Auto)", 15, "Y")
+        Assert.Equal({"10-06-2024||PY/8|Shyam and Sons| |700.00|700.00 Cr.|Yes|", "12-06-2024||R/8|Ram Traders|1,200.00| |500.00 Dr.|No|"}, Rows(List))
+        ' The statement agrees: the ledger's 500 Dr less the 1200 deposited and not cleared is the
+        ' bank's 700 Cr, and no issue is left uncleared.
+        List = Report("AccRepModule", "LoadReconciliationStatement", 0, "Bank", 1, #6/1/2024#, 2, #6/30/2024#)
+        Assert.Equal("Bank Balance as per ledger as on 30-06-2024|500.00 Dr", Row(List, 0))
+        Assert.Equal("Cheque Deposit From 01-06-2024 To 30-06-2024 but not cleared |1,200.00", Row(List, 3))
+        Assert.Equal("Cheque Issue From 01-06-2024 To 30-06-2024 but not cleared |0.00", Row(List, 7))
+        Assert.Equal("Actual Bank Balance as on 30-06-2024|700.00 Cr", Row(List, 10))
+    End Sub
+
+    <Fact>
+    Public Sub AJournalWithTDSDetailsIsListedByTheTDSReports()
+        Dim Category As New MasterConfig.udtMasterGeneral
+        Category.Name = "Contractors" : Category.PrintName = Category.Name : Category.MasterType = 201
+        Assert.Equal("Saved", Co.Config.SetGeneralMaster(Category, "Admin"))
+        Dim Contractors As Long = Co.Config.AfterSaveMasterCode
+        Dim Payable As New MasterConfig.udtMasterAcc
+        Payable.Name = "TDS Payable" : Payable.PrintName = Payable.Name : Payable.UnderGrp = Co.Code("General Ledgers")
+        Assert.Equal("Saved", Co.Config.SetAccountMaster(Payable, "Admin"))
+        Dim TdsPayable As Long = Co.Config.AfterSaveMasterCode
+        ' Journal J/5: 10000 of work by Shyam and Sons, 2% of it (200) kept back as TDS; saved
+        ' again under its code, as the voucher window saves a change.
+        Dim Tds As New AccountingVoucherUDT.udtAccTDS
+        Tds.Method = 1 : Tds.RefNo = "T/5" : Tds.RefCode = 1 : Tds.SrNo = 1 : Tds.MasterCode1 = Co.Code("Shyam and Sons") : Tds.Mastercode2 = Contractors
+        Tds.EntryDate = #7/10/2024# : Tds.DateOfCr = #7/10/2024# : Tds.VchAmt = 10000 : Tds.TDSRate = 2 : Tds.TDSAmt = 200 : Tds.Quater = 2
+        Dim Lines As Object() = {New Object() {Co.Code("Purchase"), -10000.0}, New Object() {Co.Code("Shyam and Sons"), 9800.0}, New Object() {TdsPayable, 200.0}}
+        Dim Code As Long = VoucherFixture.SaveAcc(Co, JOURNAL, "J/5", #7/10/2024#, Lines, Nothing, 0, {Tds})
+        VoucherFixture.SaveAcc(Co, JOURNAL, "J/5", #7/10/2024#, Lines, Nothing, Code, {Tds})
+
+        ' Its deduction, not deposited yet, once.
+        Dim List As Windows.Forms.ListView = Report("TDSTCSRepModule", "loadTDSDeductionNS", 0, "ALL", 2, "Pending", 3, #7/1/2024#, 4, #7/31/2024#, 5, #7/31/2024#, 6, "N")
+        Assert.Equal({"Contractors|T/5|Shyam and Sons|10,000.00|10-07-2024|2.00|200.00|||200.00|10-07-2024"}, Rows(List))
+        Assert.Equal(CStr(Code) & ";" & JOURNAL & ";0;", List.Items(0).Tag)
+        ' The payments the deductee had, the year's and July's, and what was deducted of them.
+        List = Report("TDSTCSRepModule", "loadTDSOnPayment", 0, "ALL", 3, #7/1/2024#, 4, #7/31/2024#)
+        Assert.Equal({"Without PAN|Shyam and Sons|10,000.00|10,000.00|10,000.00|2|200.00|200.00"}, Rows(List))
+        ' A category that is not there lists nothing.
+        Assert.Equal(0, Report("TDSTCSRepModule", "loadTDSDeductionNS", 0, "ONE", 1, "Nobody", 2, "All", 3, #7/1/2024#, 4, #7/31/2024#, 5, #7/31/2024#, 6, "N").Items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub AReceiptAgainstAnOpeningBillLeavesItsRestAndTheOtherBillOutstanding()
+        ' Hari Stores, kept bill by bill, opens with bills MC-101 of 1500 (10-Mar-2024) and
+        ' MC-102 of 1000 (25-Mar-2024).
+        Dim Acc As New MasterConfig.udtMasterAcc
+        Acc.Name = "Hari Stores" : Acc.PrintName = Acc.Name : Acc.UnderGrp = Co.Code("Local Debtors") : Acc.BillByBill = True : Acc.OpnBal = 2500 : Acc.OpnBalDRCR = 1
+        ReDim Acc.OpnInfoMultiCurr(0)
+        Acc.OpnInfoMultiCurr(0).OpBalRs = 2500 : Acc.OpnInfoMultiCurr(0).OpBalCurr = 2500 : Acc.OpnInfoMultiCurr(0).DC = 1
+        ReDim Acc.OpnInfoMultiCurr(0).AccRef(1)
+        For I As Integer = 0 To 1
+            With Acc.OpnInfoMultiCurr(0).AccRef(I)
+                .SrNo = I + 1 : .Method = "New Ref." : .RefNo = If(I = 0, "MC-101", "MC-102") : .Dated = If(I = 0, #3/10/2024#, #3/25/2024#) : .DueDate = .Dated
+                .Amount = If(I = 0, 1500, 1000) : .DebitAmt = .Amount : .DC_Nature = 1 : .OrgnalBillAmt = .Amount
+            End With
+        Next
+        Assert.Equal("Saved", Co.Config.SetAccountMaster(Acc, "Admin"))
+        Dim Hari As Long = Co.Config.AfterSaveMasterCode
+        ' Receipt R/6 of 5-Jun: 1400 against MC-101.
+        VoucherFixture.SaveAcc(Co, RECEIPT, "R/6", #6/5/2024#, {New Object() {Co.Code("Cash"), -1400.0}, New Object() {Hari, 1400.0}}, {VoucherFixture.NewBill(Hari, "Adj. Ref.", "MC-101", 2, 1400.0)})
+
+        ' As on 30-Jun: 100 of MC-101 (112 days old) and all of MC-102 (97 days), the ledger's 1100.
+        Dim List As Windows.Forms.ListView = Report("OutStandRepModule", "loadBillWiseStatement", 0, "ONE", 2, "Hari Stores", 3, #1/1/2024#, 4, #6/30/2024#, 5, #6/30/2024#, 6, "Y", 7, "N", 8, "Y", 9, "N", 10, "N")
+        Assert.Equal({"MC-101|Opng|10-03-2024|1,500.00|100.00||10-03-2024|112", "MC-102|Opng|25-03-2024|1,000.00|1,000.00||25-03-2024|97"}, Rows(List))
+        Assert.Equal("(Ledger Balance : 1,100.00 Dr)", Runner.Labels("Lbl_Footer3").Text)
+        List = Report("OutStandRepModule", "LoadAgeingReceivables", 0, "ONE", 2, "Hari Stores", 3, "B", 4, #1/1/2024#, 5, #6/30/2024#, 6, #6/30/2024#)
+        Assert.Equal({"MC-101|Opn|10-03-2024|10-03-2024|1,500.00|100.00||||100.00", "MC-102|Opn|25-03-2024|25-03-2024|1,000.00|1,000.00||||1,000.00"}, Rows(List))
     End Sub
 
     <Fact>

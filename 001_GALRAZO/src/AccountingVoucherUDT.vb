@@ -488,8 +488,9 @@ Public Class AccountingVoucherUDT
     ''' <summary>
     ''' Saves a whole accounting voucher and returns its Vchcode: the header through
     ''' SetReGeneratevchDetails (V40 1, the voucher posted, as the reports read it), each line of UdtTranBodyDetails as a ledger posting in tran2
-    ''' (TranType 0, v3 and v8 credit positive, the debit in v1 and v6, the credit in v2 and v7)
-    ''' and each bill of udtMasterOpnDetails into MasterOpening. A Vchcode above zero replaces that voucher, unless MasterService.RistrictRefModify
+    ''' (TranType 0, v3 and v8 credit positive, the debit in v1 and v6, the credit in v2 and v7, a cleared line's -1 in ClrVch and
+    ''' in v22, where the ledger's Reconcile column reads it), each bill of udtMasterOpnDetails into MasterOpening and each
+    ''' row of udtAccTDSDetails into TDS, as the TDS reports read it. A Vchcode above zero replaces that voucher, unless MasterService.RistrictRefModify
     ''' refuses it (thrown with its message); zero takes the next free code.
     ''' An adjusting bill with no RefCode takes the code of the account's new reference of that RefNo.
     ''' The ledger balances follow (RecalculateBalance.UpdateLedgers).
@@ -506,7 +507,7 @@ Public Class AccountingVoucherUDT
             RefusedMsg = AppGlobals.MasterData.RistrictRefModify(AccVch.Vchcode)
             If RefusedMsg <> "" Then Throw New InvalidOperationException(RefusedMsg)
             AppGlobals.BalanceRecalculator.LedgerMasters(AccVch.Vchcode, Touched)
-            For Each Tbl As String In New String() {"Tran1", "Tran2", "MasterOpening"}
+            For Each Tbl As String In New String() {"Tran1", "Tran2", "MasterOpening", "TDS"}
                 RunParamQuery("DELETE FROM " & Tbl & " WHERE VchCode = ?", New Object() {AccVch.Vchcode})
             Next
         Else
@@ -519,7 +520,7 @@ Public Class AccountingVoucherUDT
             For Each Line As udtPaymentGrid In AccVch.UdtTranBodyDetails
                 If Line.Mastercode1 > 0 Then
                     Amt = Line.CreditAmt - Line.DebitAmt
-                    SaveRow("Tran2", New Object() {"SeriesCode", AccVch.SeriesCode, "Dated", ParamDate(AccVch.VchDate), "ClrVch", Line.ClrVch, "ClrDated", ParamDate(Line.ClrDate), "VchType", Vchtype, "VchCode", AccVch.Vchcode,
+                    SaveRow("Tran2", New Object() {"SeriesCode", AccVch.SeriesCode, "Dated", ParamDate(AccVch.VchDate), "ClrVch", Line.ClrVch, "ClrDated", ParamDate(Line.ClrDate), "V22", Line.ClrVch, "VchType", Vchtype, "VchCode", AccVch.Vchcode,
                             "TranType", 0, "SrNo", Line.SrNo, "VchNo", "" & AccVch.VchNo, "Mastercode1", Line.Mastercode1, "Mastercode2", Line.Mastercode2, "Narration1", "" & Line.Narration,
                             "V1", Math.Max(-Amt, 0), "V2", Math.Max(Amt, 0), "V6", Math.Max(-Amt, 0), "V7", Math.Max(Amt, 0), "V3", Amt, "V4", Line.InstType, "V8", Amt, "V9", Line.Saleman1, "V10", Line.Saleman2, "V11", Line.Saleman3, "V17", Line.SubAccount,
                             "T1", "" & Line.TransactionType, "T2", "" & Line.InstNo, "NepaliDate", "" & Line.NepaliDate, "NepaliFY", "" & Line.NepaliFY})
@@ -542,6 +543,19 @@ Public Class AccountingVoucherUDT
                             "Saleman1", Bill.SaleMan1, "Saleman2", Bill.SaleMan2, "Saleman3", Bill.SaleMan3, "MultiCurSymbol", Bill.MultiCur, "OrginalBillAmt", Bill.OrgnalBillAmt,
                             "EnableSaleman1", Bill.SaleManEnable1, "EnableSaleman2", Bill.SaleManEnable2, "EnableSaleman3", Bill.SaleManEnable3, "DefCurrAmt", Bill.DefCurrencyAmt,
                             "CurrCode", Bill.CurrencyCode, "CurrRate", Bill.CurrencyRate, "NepaliDate", "" & Bill.NepaliDate, "NepaliFY", "" & Bill.NepaliFY})
+                End If
+            Next
+        End If
+
+        If Not AccVch.udtAccTDSDetails Is Nothing Then
+            For Each Tds As udtAccTDS In AccVch.udtAccTDSDetails
+                If Tds.MasterCode1 > 0 Then
+                    SaveRow("TDS", New Object() {"Method", Tds.Method, "RefNo", "" & Tds.RefNo, "RefCode", Tds.RefCode, "SrNo", Tds.SrNo, "VchCode", AccVch.Vchcode, "VchType", Vchtype,
+                            "MasterCode1", Tds.MasterCode1, "Mastercode2", Tds.Mastercode2, "EntryDate", ParamDate(Tds.EntryDate), "DateOfCr", ParamDate(Tds.DateOfCr), "VchAmt", Tds.VchAmt,
+                            "TDSRate", Tds.TDSRate, "TDSAmt", Tds.TDSAmt, "SurRate", Tds.SurRate, "SurAmt", Tds.SurAmt, "CessRate", Tds.CessRate, "CessAmt", Tds.CessAmt,
+                            "SHECessRate", Tds.SHECessRate, "SHECessAmt", Tds.SHECessAmt, "Interest", Tds.Interest, "OtherAmt", Tds.OtherAmt, "LowerRate", Tds.LowerRate, "Reason", "" & Tds.Reason,
+                            "CertificateNo", "" & Tds.CertificateNo, "ChalanNo", "" & Tds.ChalanNo, "ChequeNo", "" & Tds.ChequeNo, "ChequeDate", ParamDate(Tds.ChequeDate), "Quater", Tds.Quater,
+                            "Rectype", Tds.Rectype, "NepaliDate", "" & Tds.NepaliDate, "NepaliFY", "" & Tds.NepaliFY})
                 End If
             Next
         End If

@@ -497,11 +497,13 @@ Public Class MasterConfig
     ''' Account: the Master1 columns LoadAccMaster reads, V12 the opening balance signed as balances
     ''' are (a debit below zero), one MultiCurrency row a currency (debit above zero, as the account
     ''' list reads it), in its Master2 row the columns LoadAccMaster reads there and, billwise, its
-    ''' opening references in MasterOpening (VchCode 0; the references its vouchers made stay).
+    ''' opening references in MasterOpening (VchCode 0, each under its RefCode or the next free one, which a
+    ''' voucher's adjusting bill takes up; the references its vouchers made stay).
     ''' </summary>
     Public Function SetAccountMaster(ByVal Acc As udtMasterAcc, ByVal UserName As String) As String
         Dim Rows As New DetailRows("MultiCurrency.Code", "MasterOpening.VchCode = 0 AND MasterCode")
         Dim SNo As Integer = 0
+        Dim RefCode As Long = 0
         If Acc.OpnInfoMultiCurr IsNot Nothing Then
             For Each C As udtMasterMultiCurrOp In Acc.OpnInfoMultiCurr
                 If C.Currency = 0 And C.OpBalRs = 0 Then Continue For
@@ -510,8 +512,10 @@ Public Class MasterConfig
                 If Acc.BillByBill = False Or C.AccRef Is Nothing Then Continue For
                 For Each R As AccountingVoucherUDT.udtMasterOpn In C.AccRef
                     If R.SrNo = 0 Then Continue For
-                    Rows.Add("INSERT INTO MasterOpening (MasterCode,Method,MasterType,SrNo,Refno,Dated,DebitAmt,CreditAmount,Amount,DC,DueDate,MultiAmount,Narration,RefGrp,Saleman1,Saleman2,Saleman3,MultiCurSymbol,OrginalBillAmt,EnableSaleman1,EnableSaleman2,EnableSaleman3,DefCurrAmt,CurrCode,CurrRate,NepaliDate,NepaliFY) VALUES (@Code,?,2,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)",
-                                           R.Method, R.SrNo, R.RefNo, R.Dated, R.DebitAmt, R.CreditAmt, R.Amount, R.DC_Nature, R.DueDate, R.MiltiCurrAmt,
+                    If RefCode = 0 Then RefCode = New AccountingVoucherUDT().GetMax_RefCode()
+                    If R.RefCode = 0 Then R.RefCode = RefCode : RefCode = RefCode + 1
+                    Rows.Add("INSERT INTO MasterOpening (MasterCode,Method,MasterType,RefCode,SrNo,Refno,Dated,DebitAmt,CreditAmount,Amount,DC,DueDate,MultiAmount,Narration,RefGrp,Saleman1,Saleman2,Saleman3,MultiCurSymbol,OrginalBillAmt,EnableSaleman1,EnableSaleman2,EnableSaleman3,DefCurrAmt,CurrCode,CurrRate,NepaliDate,NepaliFY) VALUES (@Code,?,2,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)",
+                                           R.Method, R.RefCode, R.SrNo, R.RefNo, R.Dated, R.DebitAmt, R.CreditAmt, R.Amount, R.DC_Nature, R.DueDate, R.MiltiCurrAmt,
                                            R.Narration, R.RefGrp, R.SaleMan1, R.SaleMan2, R.SaleMan3, R.MultiCur, R.OrgnalBillAmt, R.SaleManEnable1,
                                            R.SaleManEnable2, R.SaleManEnable3, R.DefCurrencyAmt, R.CurrencyCode, R.CurrencyRate, R.NepaliDate, R.NepaliFY)
                 Next

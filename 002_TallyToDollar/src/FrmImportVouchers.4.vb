@@ -256,10 +256,11 @@ Partial Public Class FrmImportVouchers
                     AccountingVoucher.udtMasterOpnDetails(j2).RefNo = cBill.GetChildContent("NAME")
                     AccountingVoucher.udtMasterOpnDetails(j2).Dated = AccountingVoucher.VchDate
 
-                    AccountingVoucher.udtMasterOpnDetails(j2).Amount = cBill.GetChildContent("AMOUNT")
-                    ' Bill allocations use the opposite sign from ledger lines. A positive amount
-                    ' gives DC_Nature 1 with DebitAmt, and zero or negative gives DC_Nature 2 with
-                    ' CreditAmt.
+                    AccountingVoucher.udtMasterOpnDetails(j2).Amount = cBill.GetChildContent("AMOUNT") * -1
+                    ' A bill allocation is signed as its ledger line (a debit below zero), and the
+                    ' bill's Amount as the bills are kept (a debit above zero): an allocation of
+                    ' -500 gives DC_Nature 1 with DebitAmt 500, one of 500 DC_Nature 2 with
+                    ' CreditAmt 500.
                     If AccountingVoucher.udtMasterOpnDetails(j2).Amount > 0 Then
                         AccountingVoucher.udtMasterOpnDetails(j2).DC_Nature = 1
                         AccountingVoucher.udtMasterOpnDetails(j2).DebitAmt = AccountingVoucher.udtMasterOpnDetails(j2).Amount
