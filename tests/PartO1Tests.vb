@@ -2,9 +2,11 @@ Imports GALRAZO
 
 ''' <summary>
 ''' VoucherFixture's company plus what a printed voucher reads that the fixture leaves out: the
-''' company's record (CompanyInfo; nothing in the program writes it), a currency Rupees (fraction
-''' Paise), a city Delhi, a party Gupta Stores in Delhi with a website and a shipping address, and
-''' a sale S/2 to it in Rupees: Shirt 3 x 333.50 and Trouser 1 x 1000 at 6% CGST and 6% SGST.
+''' company's record (CompanyInfo; nothing in the program writes it) in Rs., the currency Rs.
+''' (Rupees, fraction Paise; code 1391), a city Delhi, a party Gupta Stores in Delhi with a website and a
+''' shipping address, and, saved without a currency after these: a sale S/2 to it (Shirt 3 x 333.50
+''' and Trouser 1 x 1000), a purchase P/2 from it (Shirt 2 x 450), both at 6% CGST and 6% SGST,
+''' and its receipt R/2 of 1500.75 in cash.
 ''' </summary>
 Public Class PartO1Company
     Public ReadOnly Co As MastersFixture.MastersCompany
@@ -13,21 +15,22 @@ Public Class PartO1Company
         Co = VoucherFixture.NewCompanyWithVouchers()
         DatabaseHandles.CompanyConnection.Execute("INSERT INTO CompanyInfo (Name, PrintName, ShortName, Country, State, Add1, Add2, GSTIN, PAN, CurrSymbol, CurrString, CurrSubString) " &
             "VALUES ('Galaxy Traders', 'Galaxy Traders Pvt. Ltd.', 'GT', 'India', 'Delhi', '4 Ring Road', 'New Delhi', '07AAACG1234B1Z2', 'AAACG1234B', 'Rs.', 'Rupees', 'Paise')")
-        For Each G As Object() In {New Object() {"Rupees", MasterConfig.eMasterType.Currency}, New Object() {"Delhi", MasterConfig.eMasterType.City}}
-            Dim M As New MasterConfig.udtMasterGeneral
-            M.Name = G(0) : M.PrintName = G(0) : M.MasterType = G(1)
-            Save(M.Name, Co.Config.SetGeneralMaster(M, "Admin"))
-        Next
-        ' The fraction's name: no master form of the program writes it.
-        DatabaseHandles.Connection2.Execute("UPDATE Master1 SET T1 = 'Paise' WHERE Code = " & Co.Code("Rupees"))
+        Dim Rupee As New MasterConfig.udtMasterCurrency
+        ' Under the program's own code for it, which TallyToDollar's vouchers carry.
+        Rupee.MasterCode = 1391 : Rupee.Name = "Rs." : Rupee.PrintName = "Rupees" : Rupee.SubString = "Paise"
+        Save(Rupee.Name, Co.Config.SetCurrencyMaster(Rupee, "Admin"))
+        Dim City As New MasterConfig.udtMasterGeneral
+        City.Name = "Delhi" : City.PrintName = City.Name : City.MasterType = MasterConfig.eMasterType.City
+        Save(City.Name, Co.Config.SetGeneralMaster(City, "Admin"))
         Dim Acc As New MasterConfig.udtMasterAcc
         Acc.Name = "Gupta Stores" : Acc.PrintName = Acc.Name : Acc.UnderGrp = Co.Code("Local Debtors") : Acc.Add1 = "5 Mall Road"
         Acc.City = Co.Code("Delhi") : Acc.Website = "guptastores.in" : Acc.AddAlt1 = "Plot 7 Industrial Area"
         Save(Acc.Name, Co.Config.SetAccountMaster(Acc, "Admin"))
-        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, SALE, "S/2", VoucherFixture.JunDate.AddDays(9), Co.Code("Gupta Stores"),
-            Co.Code("GST Sale"), {New Object() {Co.Code("Shirt"), 3.0, 333.5}, New Object() {Co.Code("Trouser"), 1.0, 1000.0}}, Nothing)
-        H.CurrencyCode = Co.Code("Rupees")
-        Co.Code("S/2") = New InventryVoucherUDT().SaveInvVoucher(H, SALE, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        Dim Gupta As Long = Co.Code("Gupta Stores")
+        Co.Code("S/2") = VoucherFixture.SaveInv(Co, SALE, "S/2", VoucherFixture.JunDate.AddDays(9), Gupta, Co.Code("GST Sale"),
+            {New Object() {Co.Code("Shirt"), 3.0, 333.5}, New Object() {Co.Code("Trouser"), 1.0, 1000.0}}, Nothing)
+        Co.Code("P/2") = VoucherFixture.SaveInv(Co, PURCHASE, "P/2", VoucherFixture.JunDate.AddDays(10), Gupta, Co.Code("GST Purchase"), {New Object() {Co.Code("Shirt"), 2.0, 450.0}}, Nothing)
+        Co.Code("R/2") = VoucherFixture.SaveAcc(Co, RECEIPT, "R/2", VoucherFixture.JunDate.AddDays(11), {New Object() {Co.Code("Cash"), -1500.75}, New Object() {Gupta, 1500.75}}, Nothing)
     End Sub
 
     Private Sub Save(ByVal Name As String, ByVal Ack As String)
@@ -184,6 +187,8 @@ Public Class PartO1Tests
         Assert.Equal("{TEXT,12.00%,9,L}{TEXT,17,000.00,10,R}{TEXT,1,020.00,10,R}{TEXT,1,020.00,10,R}{TEXT,2,040.00,10,R}", P.Tax_Summary_Line1(P1, 1))
         Assert.Equal("{TEXT,12.00%,9,L}{TEXT,17,000.00,10,R}{TEXT,0.00,10,R}{TEXT,2,040.00,10,R}", P.Tax_Summary_Line1(P1, 2))
         Assert.Equal("{BOLD_ON}{TEXT,Total,9,L}{TEXT,17,000.00,10,R}{TEXT,1,020.00,10,R}{TEXT,1,020.00,10,R}{TEXT,2,040.00,10,R}{BOLD_OFF}{HLINE2,10,50}", P.Tax_Summary_Total(P1, 1))
+        ' The summary by HSN code turns a sale's sign: S/1's 5000 at 12%, 300 CGST and 300 SGST.
+        Assert.Contains("{TEXT,6205,12,L}{TEXT,12%,9,L}{TEXT,5,000.00,12,R}{TEXT,300.00,12,R}{TEXT,300.00,12,R}{TEXT,600.00,12,R}", P.Tax_Summary_With_HSN(V("S/1"), 1))
     End Sub
 
     <Fact>
@@ -200,15 +205,22 @@ Public Class PartO1Tests
     End Sub
 
     <Fact>
-    Public Sub AmountsInWordsInTheVouchersCurrency()
+    Public Sub AmountsInWordsInTheCompanysCurrency()
         ' S/2: 1000.50 + 1000 before tax, 60.03 + 60 CGST and as much SGST: 2240.56 in all.
-        Dim S2 As Long = V("S/2")
+        Dim S2 As Long = V("S/2"), P2 As Long = V("P/2"), R2 As Long = V("R/2")
         Assert.Equal("2,240.56", P.Amount_Grand_Total(S2, 1))
         ' The fraction's words are not trimmed as the whole's are, hence the double spaces.
         Dim Words As String = "Rupees Two Thousand Two Hundred Forty  and Paise  Fifty Six Only"
         Assert.Equal(Words, P.Amount_In_Words(S2, 1))
         Assert.Equal(Words.Substring(0, 20), P.Amount_In_Words_Line1(S2, 1, 20))
         Assert.Equal(Words.Substring(20), P.Amount_In_Words_Line2(S2, 1, 20))
+        ' The sale's CGST and SGST, 120.03 each, kept below zero in GSTSummary, are worded without the sign.
+        Assert.Equal({"Rupees One Hundred Twenty and Paise  Three Only", "Rupees One Hundred Twenty and Paise  Three Only"}, {P.CGST_In_Words(S2, 1), P.SGST_In_Words(S2, 1)})
+        ' P/2: 900 and 54 each of CGST and SGST, 1008 in all.
+        Assert.Equal({"Rupees One Thousand  Eight Only", "Rupees Fifty Four Only"}, {P.Amount_In_Words(P2, 1), P.CGST_In_Words(P2, 1)})
+        ' R/2: 1500.75 received; the cheque's words name the fraction alone.
+        Assert.Equal("Rupees One Thousand Five Hundred  and Paise  Seventy Five Only", P.Amount_In_Words_Acc_Vch(R2, 1))
+        Assert.Equal(" One Thousand Five Hundred  and Paise  Seventy Five Only", P.Cheque_Amount_in_Words(R2, 1))
     End Sub
 
     <Fact>
@@ -230,6 +242,8 @@ Public Class PartO1Tests
         Assert.Equal("", P.Amount_Grand_Total(None, 1))
         Assert.Equal("", P.Tax_Summary_Line1(None, 1))
         Assert.Equal("", P.Amount_In_Words(None, 1))
+        Assert.Equal("", P.Amount_In_Words_Acc_Vch(None, 1))
+        Assert.Equal("", P.CGST_In_Words(None, 1))
         ' Some answer with a single space.
         Assert.Equal(" ", P.Voucher_Type(None, 1))
         Assert.Equal(" ", P.Item_Current_Stock(None, 1))

@@ -44,10 +44,10 @@ Public Class PartO2Tests
 
     <Fact>
     Public Sub StockOfTheLinesItemByLocation()
-        ' Shirt in Main Store: 20 - 5 + 1 - 2 + 3 - 4 + 1 - 3 (S/2), and 4 moved to Shop; the
-        ' opening stock, kept in no material centre, is in neither.
+        ' Shirt in Main Store: 20 - 5 + 1 - 2 + 3 - 4 + 1 - 3 (S/2) + 2 (P/2), and 4 moved to Shop;
+        ' the opening stock, kept in no material centre, is in neither.
         Dim S1 As Long = V("S/1")
-        Assert.Equal("{TEXT,Main Store : 11.00<NewRow>Shop : 4.00<NewRow>,0,}", P.Item_Stock_Location_Wise_Main_Unit(S1, 1))
+        Assert.Equal("{TEXT,Main Store : 13.00<NewRow>Shop : 4.00<NewRow>,0,}", P.Item_Stock_Location_Wise_Main_Unit(S1, 1))
         ' Trouser: 10 - 2 - 1 - 1 + 3 - 2 - 2 - 1 in Main Store, 2 in Shop.
         Assert.Equal("{TEXT,Main Store : 4.00<NewRow>Shop : 2.00<NewRow>,0,}", P.Item_Stock_Location_Wise_Main_Unit(S1, 2))
         Assert.Equal("{TEXT,Main Store :  : 4.00<NewRow>,0,}", P.Item_Stock_BIN_Wise_Main_Unit_Current_Location(S1, 2))

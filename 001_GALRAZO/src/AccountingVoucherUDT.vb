@@ -490,7 +490,8 @@ Public Class AccountingVoucherUDT
     ''' SetReGeneratevchDetails (V40 1, the voucher posted, as the reports read it), each line of UdtTranBodyDetails as a ledger posting in tran2
     ''' (TranType 0, v3 and v8 credit positive, the debit in v1 and v6, the credit in v2 and v7)
     ''' and each bill of udtMasterOpnDetails into MasterOpening. A Vchcode above zero replaces that voucher, unless MasterService.RistrictRefModify
-    ''' refuses it (thrown with its message); zero takes the next free code.
+    ''' refuses it (thrown with its message); zero takes the next free code. A voucher without a
+    ''' currency carries the company's (CompanyCurrency).
     ''' An adjusting bill with no RefCode takes the code of the account's new reference of that RefNo.
     ''' The ledger balances follow (RecalculateBalance.UpdateLedgers).
     ''' </summary>
@@ -512,6 +513,7 @@ Public Class AccountingVoucherUDT
         Else
             AccVch.Vchcode = TranMaxCode()
         End If
+        If AccVch.CurrencyCode = 0 Then AccVch.CurrencyCode = CompanyCurrency()
         SetReGeneratevchDetails(AccVch, Vchtype, CurrentUser, BooksFrom_Roman, CurrentFinYear)
         RunParamQuery("UPDATE Tran1 SET V40 = 1 WHERE VchCode = ?", New Object() {AccVch.Vchcode})
 
@@ -692,6 +694,16 @@ Public Class AccountingVoucherUDT
         rs.CursorLocation = CursorLocationEnum.adUseClient
         rs.Open(cmd)
         Return rs
+    End Function
+
+    ''' <summary>
+    ''' The company's currency, which a voucher saved without one carries in tran1.V23, where the
+    ''' amount-in-words print fields read its name and fraction: the currency master named by the
+    ''' company record's symbol (CompanyInfo.CurrSymbol; the currency list shows a currency's name
+    ''' as its symbol). 0 when the company has none.
+    ''' </summary>
+    Friend Shared Function CompanyCurrency() As Long
+        Return AppGlobals.MasterData.MasterName2Code(AppGlobals.Company.LoadCompanyInfo("").CurrSymbol, MasterConfig.eMasterType.Currency)
     End Function
 
     ''' <summary>

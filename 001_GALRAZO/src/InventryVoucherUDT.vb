@@ -239,7 +239,7 @@ Public Class InventryVoucherUDT
     ''' from the centre of its consumed lines, and keeps the centre they go to in tran1.V1. The
     ''' ledger balances follow (RecalculateBalance.UpdateLedgers). FormID, ModifyVch, RegenerateVch
     ''' (the caller regenerates through ExternalVoucherUDT.AfterSaveRegenerate), CurrentFinYear and
-    ''' FromExe change nothing here.
+    ''' FromExe change nothing here. A voucher without a currency carries the company's.
     ''' </summary>
     Public Function SaveInvVoucher(ByVal VchHead As TranSaleVchHeaderDetails, ByVal VchType As Long, Optional ByVal myProgress As System.IProgress(Of Integer) = Nothing, Optional ByVal VchCode As Long = 0, Optional ByVal FormID As String = "", Optional ByRef BooksFrom_Roman As Date = Nothing, Optional ByVal ModifyVch As Boolean = False, Optional ByVal RegenerateVch As Boolean = False, Optional ByRef CurrentFinYear As Date = Nothing, Optional ByVal FromExe As Boolean = False) As Long
         Dim C_AccVch As New AccountingVoucherUDT
@@ -258,6 +258,7 @@ Public Class InventryVoucherUDT
 
         If Not myProgress Is Nothing Then myProgress.Report(10)
         VchHead.VchType = VchType
+        If VchHead.CurrencyCode = 0 Then VchHead.CurrencyCode = AccountingVoucherUDT.CompanyCurrency()
         If VchCode > 0 Then
             ' A voucher whose references another voucher has adjusted stays as it is.
             RefusedMsg = AppGlobals.MasterData.RistrictRefModify(VchCode)

@@ -178,6 +178,16 @@ Public Class MasterConfig
         Dim EInvoice As String
     End Structure
 
+    ''' <summary>A currency: Name its symbol, PrintName its name and SubString its fraction's, as amounts are worded in it.</summary>
+    Public Structure udtMasterCurrency
+        Dim MasterCode As Long
+        Dim Name As String
+        Dim AliasName As String
+        Dim PrintName As String
+        Dim SubString As String
+        Dim ConvMode As Integer
+    End Structure
+
     ''' <summary>A master of a type with no fields of its own (bank, transporter, ...), saved under MasterType.</summary>
     Public Structure udtMasterGeneral
         Dim MasterCode As Long
@@ -365,6 +375,14 @@ Public Class MasterConfig
     ''' <summary>Unit: T1 its GST unit (UQC), T2 e-way bill unit, T3 e-invoice unit.</summary>
     Public Function SetUnitMaster(ByVal Unit As udtMasterUnit, ByVal UserName As String) As String
         Return SaveMaster(Unit.MasterCode, eMasterType.Unit, Unit.Name, Unit.AliasName, Unit.PrintName, 0, Nothing, "T1", Unit.GSTEReturn, "T2", Unit.EWayBill, "T3", Unit.EInvoice)
+    End Function
+
+    ''' <summary>
+    ''' Currency: T1 its fraction's name, read with PrintName by the amount-in-words print fields and
+    ''' the currency list; V1 its conversion mode (0 BPA, else APB).
+    ''' </summary>
+    Public Function SetCurrencyMaster(ByVal Curr As udtMasterCurrency, ByVal UserName As String) As String
+        Return SaveMaster(Curr.MasterCode, eMasterType.Currency, Curr.Name, Curr.AliasName, Curr.PrintName, 0, Nothing, "T1", Curr.SubString, "V1", Curr.ConvMode)
     End Function
 
     Public Function SetGeneralMaster(ByVal General As udtMasterGeneral, ByVal UserName As String) As String

@@ -40,10 +40,11 @@ Module NumberToWords
 
     ''' <summary>
     ''' The last three digits are worded as hundreds and the rest in Indian groups, so 1234567 is
-    ''' Twelve Lakh Thirty Four Thousand Five Hundred Sixty Seven.
+    ''' Twelve Lakh Thirty Four Thousand Five Hundred Sixty Seven. A negative amount is worded as
+    ''' its absolute value, as ToWordsHundreds words it.
     ''' </summary>
     Public Function ToWordsWithThousands(ByVal amount As Decimal) As String
-        Dim digits As String = CStr(amount)
+        Dim digits As String = CStr(Math.Abs(amount))
         If Len(digits) <= 3 Then
             Return ToWordsHundreds(CDbl(digits))
         Else
