@@ -491,7 +491,8 @@ Public Class AccountingVoucherUDT
     ''' (TranType 0, v3 and v8 credit positive, the debit in v1 and v6, the credit in v2 and v7, a cleared line's -1 in ClrVch and
     ''' in v22, where the ledger's Reconcile column reads it), each bill of udtMasterOpnDetails into MasterOpening and each
     ''' row of udtAccTDSDetails into TDS, as the TDS reports read it. A Vchcode above zero replaces that voucher, unless MasterService.RistrictRefModify
-    ''' refuses it (thrown with its message); zero takes the next free code.
+    ''' refuses it (thrown with its message); zero takes the next free code. A voucher without a
+    ''' currency carries the company's (CompanyCurrency).
     ''' An adjusting bill with no RefCode takes the code of the account's new reference of that RefNo.
     ''' The ledger balances follow (RecalculateBalance.UpdateLedgers).
     ''' </summary>
@@ -513,6 +514,7 @@ Public Class AccountingVoucherUDT
         Else
             AccVch.Vchcode = TranMaxCode()
         End If
+        If AccVch.CurrencyCode = 0 Then AccVch.CurrencyCode = CompanyCurrency()
         SetReGeneratevchDetails(AccVch, Vchtype, CurrentUser, BooksFrom_Roman, CurrentFinYear)
         RunParamQuery("UPDATE Tran1 SET V40 = 1 WHERE VchCode = ?", New Object() {AccVch.Vchcode})
 
@@ -706,6 +708,16 @@ Public Class AccountingVoucherUDT
         rs.CursorLocation = CursorLocationEnum.adUseClient
         rs.Open(cmd)
         Return rs
+    End Function
+
+    ''' <summary>
+    ''' The company's currency, which a voucher saved without one carries in tran1.V23, where the
+    ''' amount-in-words print fields read its name and fraction: the currency master named by the
+    ''' company record's symbol (CompanyInfo.CurrSymbol; the currency list shows a currency's name
+    ''' as its symbol). 0 when the company has none.
+    ''' </summary>
+    Friend Shared Function CompanyCurrency() As Long
+        Return AppGlobals.MasterData.MasterName2Code(AppGlobals.Company.LoadCompanyInfo("").CurrSymbol, MasterConfig.eMasterType.Currency)
     End Function
 
     ''' <summary>
