@@ -4,9 +4,10 @@ Imports GALRAZO
 ''' <summary>
 ''' One company made the way the program makes it, for the tests of every part: a new data folder
 ''' named in the registry (HKCU\DollarERP\SetDataDir, model Acc_Model), a company created there by
-''' CreateCompDB.ACCDatabase with the default rows of its InsertDefault… procedures, its working
-''' file made by TmpDatabase, and the company opened by MasterConfig.ActivateAddOn. Use it as
-''' IClassFixture(Of CompanyFixture), or New CompanyFixture where each test needs its own company.
+''' the library example's WorkingCompany.Create (CreateCompDB.ACCDatabase with the default rows of
+''' its InsertDefault… procedures, its working file made by TmpDatabase), and the company opened by
+''' MasterConfig.ActivateAddOn. Use it as IClassFixture(Of CompanyFixture), or New CompanyFixture
+''' where each test needs its own company; MakeWorking gives it what a user's company has.
 ''' </summary>
 Public Class CompanyFixture
     Implements IDisposable
@@ -21,15 +22,25 @@ Public Class CompanyFixture
 
     Public Sub New()
         SetDataDir(DataDir)
-        Dim Creator As New CreateCompDB
-        If Not Creator.ACCDatabase(StartFYear) Then Throw New InvalidOperationException("ACCDatabase made no company in " & DataDir)
-        InsertDefaults(Creator)
+        Dim Creator As CreateCompDB = LibraryExample.WorkingCompany.Create(StartFYear, TmpName)
+        If Creator Is Nothing Then Throw New InvalidOperationException("ACCDatabase made no company in " & DataDir)
         CompanyCode = Creator.CompanyCode
         CompanyConn = CompanyFile.JetString(DataDir & "\" & CompanyCode & "\db.dds")
         YearConn = CompanyFile.JetString(DataDir & "\" & CompanyCode & "\db" & StartFYear & ".dds")
-        Creator.TmpDatabase(TmpName)
         Activate()
     End Sub
+
+    ''' <summary>
+    ''' Gives this company what the library example gives a user's company (WorkingCompany: its
+    ''' record, then, opened again so the library reads the record, its masters) and returns each
+    ''' master's code by name.
+    ''' </summary>
+    Public Function MakeWorking() As Dictionary(Of String, Long)
+        LibraryExample.WorkingCompany.AddCompanyInfo(CompanyConn, StartFYear)
+        Config.DeActivateAddOn()
+        Activate()
+        Return LibraryExample.WorkingCompany.AddMasters(Config, YearConn)
+    End Function
 
     ''' <summary>Opens this company again as the program's company (after a test opened another).</summary>
     Public Sub Activate()
@@ -42,20 +53,6 @@ Public Class CompanyFixture
     Public Shared Sub SetDataDir(ByVal Folder As String)
         Microsoft.Win32.Registry.SetValue("HKEY_CURRENT_USER\DollarERP", "SetDataDir", Folder)
         Microsoft.Win32.Registry.SetValue("HKEY_CURRENT_USER\DollarERP", "StringModel", "Acc_Model")
-    End Sub
-
-    ''' <summary>The default rows of a company ACCDatabase has just made (its files still open).</summary>
-    Public Shared Sub InsertDefaults(ByVal Creator As CreateCompDB)
-        Creator.NepalidateAcess()
-        Creator.InsertDefaultMaster_Edition()
-        Creator.InsertDefaultMasterHelp()
-        Creator.InsertAccItemListConfig()
-        Creator.InsertDefaultColumnConfig()
-        Creator.InsertDefaultMasterAddFldDesc()
-        Creator.InsertDefaultMaster_SeriesSideWays()
-        Creator.InsertDefaultMaster_Configuration2()
-        Creator.InsertDefaultMaster_DisStructure()
-        Creator.InsertDefaultTDS_Config(SqlFormatter.FormatDateLiteral(New Date(CInt(StartFYear), 4, 1)))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -25,7 +25,7 @@ Public Module MastersFixture
         Microsoft.Win32.Registry.SetValue("HKEY_CURRENT_USER\DollarERP", "StringModel", "Acc_Model")
         Dim Creator As New CreateCompDB
         Assert.True(Creator.ACCDatabase("2024"))
-        CompanyFixture.InsertDefaults(Creator)
+        LibraryExample.WorkingCompany.InsertDefaults(Creator, "2024")
         Co.CompanyConn = CompanyFile.JetString(Co.DataDir & "\" & Creator.CompanyCode & "\db.dds")
         Co.YearConn = CompanyFile.JetString(Co.DataDir & "\" & Creator.CompanyCode & "\db2024.dds")
         Assert.Equal("Sucess", Co.Config.ActivateAddOn(Co.YearConn, Co.CompanyConn, "Acc_Model"))

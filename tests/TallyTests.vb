@@ -4,8 +4,8 @@ Imports GALRAZO
 Imports TallyToDollar
 
 ''' <summary>
-''' TallyToDollar's jobs, run in-process the way its start runs them (StartModule), on a company
-''' made by CreateCompDB and the Tally exports in tests/data. The dialogs a job opens are answered
+''' TallyToDollar's jobs, run in-process the way its start runs them (StartModule), on the company
+''' the library example makes and the Tally exports in tests/data. The dialogs a job opens are answered
 ''' by an Answerer; each test reads back the rows the job wrote.
 ''' </summary>
 Public Class TallyTests
@@ -15,40 +15,14 @@ Public Class TallyTests
     Private ReadOnly Year As New ADODB.Connection
 
     ''' <summary>
-    ''' The groups, store group, tax categories, sale/purchase types and voucher series a company
-    ''' starts with, which the import maps Tally's onto (Sundry Debtors and Creditors under the codes
-    ''' the program knows them by), the company record, and the company opened by the program's start.
+    ''' The company a user works in, as the library example makes it (its record, the account
+    ''' groups under the codes the program knows them by, the store group and store, tax categories,
+    ''' sale/purchase types, bill sundries and voucher series the import maps Tally's onto), opened
+    ''' by the program's start.
     ''' </summary>
     Public Sub New()
         Year.Open(Fx.YearConn)
-        For Each G As Object() In {New Object() {"Sundry Debtors", 116}, New Object() {"Sundry Creditors", 117}, New Object() {"Cash-in-Hand", 0}, New Object() {"Bank Accounts", 0}, New Object() {"Duties & Taxes", 0}}
-            Dim Grp As New MasterConfig.udtMasterAccGrp
-            Grp.Name = G(0) : Grp.MasterCode = G(1) : Grp.PrimaryGrp = True
-            Assert.Equal("Saved", Fx.Config.SetAccountGrpMaster(Grp, "Admin"))
-        Next
-        Dim Stores As New MasterConfig.udtMasterMCGrp
-        Stores.Name = "Stores" : Stores.PrimaryGrp = True
-        Assert.Equal("Saved", Fx.Config.SetMCGrpMaster(Stores, "Admin"))
-        For Each Rate As Integer In {18, 12}
-            Dim Tax As New MasterConfig.udtMasterTaxCategory
-            Tax.Name = "GST " & Rate & "%" : Tax.TaxIGST = Rate : Tax.TaxCGST = Rate / 2 : Tax.TaxSGST = Rate / 2
-            Assert.Equal("Saved", Fx.Config.SetTaxCategoryMaster(Tax, "Admin"))
-        Next
-        For Each T As String In {"Local Sale", "Central Sale"}
-            Dim ST As New MasterConfig.udtMasterSalePurchaseType
-            ST.Name = T
-            Assert.Equal("Saved", Fx.Config.SetSaleTypeMaster(ST, "Admin"))
-            ST.Name = T.Replace("Sale", "Purchase")
-            Assert.Equal("Saved", Fx.Config.SetPurchaseTypeMaster(ST, "Admin"))
-        Next
-        ' Nothing in the code writes voucher series: one for each kind the screen imports.
-        For Each VchType As Integer In {2, 3, 4, 5, 8, 9, 10, 11, 12, 13, 14, 15, 16, 17, 18, 19, 26, 27}
-            Run(Year, "INSERT INTO Master1 (Code, MasterType, Name, V1) VALUES (?, 21, ?, ?)", 4000 + VchType, "Main " & VchType, VchType)
-        Next
-        Dim Company As New ADODB.Connection
-        Company.Open(Fx.CompanyConn)
-        Run(Company, "INSERT INTO CompanyInfo (Name, Country, State, FYBegin, BooksFrom, EnableGST) VALUES (?, ?, ?, ?, ?, ?)", "Tally Test Co", "India", "Delhi", #4/1/2024#, #4/1/2024#, True)
-        Company.Close()
+        Fx.MakeWorking()
         Fx.Config.DeActivateAddOn()
         CompanyFixture.SetDataDir(Fx.DataDir)
         Assert.True(StartModule.OpenDollarCompany(Fx.CompanyCode))
@@ -80,6 +54,35 @@ Public Class TallyTests
     End Function
 
 
+    <Fact>
+    Public Sub TheWorkingCompanyAnswersWhatTheImportsAndReportsLookUp()
+        ' The import screen's company: its name, first date and tax kind.
+        Assert.Equal("Asha Traders", DollarCompanyName)
+        Assert.Equal(#4/1/2024#, DollarCompanyStartDate)
+        Assert.Equal("GST", DollarGSTVat)
+        ' Groups by the codes the library walks: a party group keeps bills, cash and bank are cash
+        ' and bank, a party group is not.
+        Dim MS As New MasterService
+        Assert.True(MS.getBillByBillAccountGrp(116))
+        Assert.True(MS.getCashBankAccountGrp(111))
+        Assert.False(MS.getCashBankAccountGrp(117))
+        ' The voucher type's names the ledgers print, and the one series of the type the import takes.
+        Assert.Equal("Sale", MS.Vchtype2ShortName(9))
+        Assert.Equal("Receipt", MS.Vchtype2LongName(14))
+        Assert.Equal(4009, MS.MasterSeriesName2Code("Main", 9))
+        ' The store group godowns go under, and the store a voucher falls back on with its bin.
+        Assert.NotEqual("0", DollarMasterName2Code("General", 10))
+        Assert.Equal("201", DollarMasterName2Code("Main Store", 11))
+        Assert.True(MS.MasterMC2BinDefCode(201) > 0)
+        ' The inter-state sale type posts goods to Sales, its tax to IGST at the item's rate.
+        Dim Central As NewMasterService.udtMasterSalePurchaseType = New InventryVchRegenrate().LoadSaleTypeMaster(CLng(DollarMasterName2Code("Central Sale", 13)))
+        Assert.Equal(1, Central.Region)
+        Assert.Equal(CLng(DollarMasterName2Code("Sales", 2)), Central.GoodsAcc)
+        Assert.Equal(CLng(DollarMasterName2Code("IGST", 2)), Central.TaxAccIGST)
+        Dim Gst18 As MasterConfig.udtMasterTaxCategory = Fx.Config.LoadTaxCategory(CLng(DollarMasterName2Code("GST 18%", 25)), #4/1/2024#)
+        Assert.Equal({18.0, 9.0, 9.0}, {Gst18.TaxIGST, Gst18.TaxCGST, Gst18.TaxSGST})
+    End Sub
+
     ''' <summary>The tax category screen saved as it opens: each GST rate on the category named after it.</summary>
     Private Sub SaveTaxCategories(Optional ByVal Row As Integer = 0, Optional ByVal Category As String = "")
         Using F As New FrmConfigTaxCat
@@ -99,7 +102,7 @@ Public Class TallyTests
 
     <Fact>
     Public Sub ImportMastersCreatesEachKindUnderItsParentOnce()
-        SaveTaxCategories()
+        SaveTaxCategories(6, "Luxury 28%")
         Dim A As Answerer = ImportMasters()
 
         Dim LocalDebtors As ADODB.Recordset = Master(1, "Local Debtors")
@@ -126,12 +129,13 @@ Public Class TallyTests
         Assert.Equal(CLng(Bin.Fields("Code").Value), New MasterService().MasterMC2BinDefCode(Bin.Fields("V1").Value))
         Assert.Equal(16, CInt(Run(MyAtConn, "SELECT COUNT(*) AS N FROM DollarTbSeriesMast").Fields("N").Value))
 
-        ' A ledger under a group Dollar lacks, and an item whose rate has no category, are logged, not saved.
+        ' A ledger under a group Dollar lacks, and an item whose rate the screen ties to a category
+        ' the company lacks, are logged, not saved.
         Assert.Null(Master(2, "Petty Cash"))
         Assert.Null(Master(6, "Ceiling Fan"))
         Dim Log As String() = IO.File.ReadAllLines(IO.Path.Combine(My.Application.Info.DirectoryPath, "MasterLog.txt"))
         Assert.Contains(Log, Function(L) L.StartsWith("Account") AndAlso L.Contains("Petty Cash") AndAlso L.EndsWith("Account Group Not Found"))
-        Assert.Contains(Log, Function(L) L.Contains("Ceiling Fan") AndAlso L.Contains("Item Tax Category Not Found  ( Name : GST 28% )"))
+        Assert.Contains(Log, Function(L) L.Contains("Ceiling Fan") AndAlso L.Contains("Item Tax Category Not Found  ( Name : Luxury 28% )"))
         Assert.Contains(Log, Function(L) L.Contains("Ramesh Traders") AndAlso L.EndsWith("Saved"))
         Assert.Equal(Log.Length, A.ErrorList.Count)
 
@@ -211,9 +215,15 @@ Public Class TallyTests
         Assert.Contains(A.ErrorList, Function(L) L.Contains("S/2") AndAlso L.Contains("Item Master Not Found At SrNo 1 (Name : Table Lamp)"))
         Assert.Contains(A.ErrorList, Function(L) L.Contains("S/1") AndAlso L.Contains("Voucher Save Successfully !"))
         Assert.DoesNotContain(A.ErrorList, Function(L) L.Contains("S/0"))
-        ' The sale's tax ledgers became bill sundries.
-        Assert.NotNull(Master(9, "CGST"))
-        Assert.NotNull(Master(9, "SGST"))
+        ' The sale posts through the company's sale type and bill sundries: the party owes 1180, 1000
+        ' goes to Sales and 90 each to the CGST and SGST ledgers.
+        Dim Posts As ADODB.Recordset = Run(Year, "SELECT M.Name, T.V8 FROM Tran2 T INNER JOIN Master1 M ON M.Code = T.MasterCode1 WHERE T.TranType = 0 AND T.VchCode = (SELECT VchCode FROM Tran1 WHERE ExternalVchId = 'S-1') ORDER BY T.SrNo")
+        Dim Lines As New List(Of String)
+        Do While Not Posts.EOF
+            Lines.Add(Posts.Fields(0).Value & ":" & CDbl(Posts.Fields(1).Value))
+            Posts.MoveNext()
+        Loop
+        Assert.Equal({"Ramesh Traders:-1180", "Sales:1000", "CGST:90", "SGST:90"}, Lines)
         Dim Csv As String = IO.File.ReadAllText(IO.Path.Combine(My.Application.Info.DirectoryPath, "CSV.txt"))
         Assert.Contains("S/1,2,CGST, 9,90.00", Csv)
         ' The sale took the local sale type the sale/purchase type screen saved.
