@@ -228,6 +228,9 @@ Public Class TallyTests
         Assert.Contains("S/1,2,CGST, 9,90.00", Csv)
         ' The sale took the local sale type the sale/purchase type screen saved.
         Assert.Equal(Master(13, "Local Sale").Fields("Code").Value, Run(Year, "SELECT V3 FROM Tran1 WHERE ExternalVchId = 'S-1'").Fields(0).Value)
+        ' It carries the company's currency, whose name and fraction its amount in words prints.
+        Fx.Activate()
+        Assert.Equal("Rupees One Thousand One Hundred Eighty Only", New PrintFuntions().Amount_In_Words(Run(Year, "SELECT VchCode FROM Tran1 WHERE ExternalVchId = 'S-1'").Fields(0).Value, 1))
 
         ' Imported again, vouchers already there (by Tally's VCHKEY) are skipped.
         F = ImportVouchers(New Answerer, Data("TallyVouchers.xml"), Sub(V) V.CheckBoxInv1.Checked = True)

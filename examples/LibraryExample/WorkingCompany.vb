@@ -76,14 +76,14 @@ Public Module WorkingCompany
     End Sub
 
     ''' <summary>
-    ''' The company's record in its company file (CompanyConn): name, address, state, the financial
-    ''' year from 1 April of StartFYear and GST on. Write it before the company is opened, which
-    ''' reads it.
+    ''' The company's record in its company file (CompanyConn): name, address, state, its currency
+    ''' (symbol, name and fraction, as the currency master AddMasters saves), the financial year from
+    ''' 1 April of StartFYear and GST on. Write it before the company is opened, which reads it.
     ''' </summary>
     Public Sub AddCompanyInfo(ByVal CompanyConn As String, ByVal StartFYear As String)
         Dim FYBegin As New Date(CInt(StartFYear), 4, 1)
-        Run(CompanyConn, "INSERT INTO CompanyInfo (Name, PrintName, Country, State, Add1, Add2, GSTIN, FYBegin, BooksFrom, EnableGST) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?)",
-            "Asha Traders", "Asha Traders", "India", "Delhi", "4 Ring Road", "New Delhi", "07AAACA1234B1Z2", FYBegin, FYBegin, True)
+        Run(CompanyConn, "INSERT INTO CompanyInfo (Name, PrintName, Country, State, Add1, Add2, GSTIN, CurrSymbol, CurrString, CurrSubString, FYBegin, BooksFrom, EnableGST) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?)",
+            "Asha Traders", "Asha Traders", "India", "Delhi", "4 Ring Road", "New Delhi", "07AAACA1234B1Z2", "Rs.", "Rupees", "Paise", FYBegin, FYBegin, True)
     End Sub
 
     ''' <summary>
@@ -155,8 +155,12 @@ Public Module WorkingCompany
             If T(2) Then Save("Sale type", ST.Name, Config.SetSaleTypeMaster(ST, User)) Else Save("Purchase type", ST.Name, Config.SetPurchaseTypeMaster(ST, User))
         Next
 
-        ' The company's currency goes here: its currency master with its fraction name (TallyToDollar's
-        ' vouchers and openings name currency code 1391).
+        ' The company's currency, named by its symbol as the company record names it, with its name
+        ' and fraction name, which amounts in words print; under 1391, the code TallyToDollar's
+        ' vouchers and openings name.
+        Dim Rupee As New MasterConfig.udtMasterCurrency
+        Rupee.MasterCode = 1391 : Rupee.Name = "Rs." : Rupee.PrintName = "Rupees" : Rupee.SubString = "Paise"
+        Save("Currency", Rupee.Name, Config.SetCurrencyMaster(Rupee, User))
 
         ' Nothing in the library writes a voucher type or series master.
         For Each V As Object() In VoucherTypes
