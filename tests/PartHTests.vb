@@ -8,9 +8,9 @@ Imports GALRAZO
 ''' 1 Shirt, PR/1 return of 1 Trouser, all at GST 6% + 6%), plus: the company record (financial
 ''' year and books from 1-Apr-2024, English dates), the report working file and the Nepali dates
 ''' (CreateCompDB.TmpDatabase), TDS category Contractors (limit 30000) with a deduction of 100 from
-''' Shyam and Sons' payment PY/1 of 5000 and its deposit by contra C/1 (both saved again with their
-''' TDS details, as the voucher window saves them), TCS of 40 collected on Ram Traders' receipt R/1 and
-''' Shyam and Sons' GSTR-2A invoice P/1. Nothing in the program writes TCS, MasterTDSConfig,
+''' Shyam and Sons' payment PY/1 of 5000 and its deposit by contra C/1, TCS of 40 collected on Ram
+''' Traders' receipt R/1 (the three saved again with their TDS or TCS details, as the voucher window
+''' saves them) and Shyam and Sons' GSTR-2A invoice P/1. Nothing in the program writes MasterTDSConfig,
 ''' Master2 or GST2ASummary (screens and the GST portal import outside this project do), so those
 ''' rows are inserted.
 ''' Dates show in the form the reports build their Jet date literals from (dd-MMM-yyyy).
@@ -39,8 +39,15 @@ Public Class HReportsCompany
         ' Shyam and Sons deducted at payment (Master2 V10 = 2), Contractors' limit of 30000 a year for payees of category 0.
         DatabaseHandles.Connection2.Execute("UPDATE Master2 SET V10 = 2 WHERE Code = " & Co.Code("Shyam and Sons"))
         DatabaseHandles.Connection2.Execute("INSERT INTO MasterTDSConfig (MasterCode, Dated, SNo, PayeeCategory, ThreasHoldLimit, TDSWithPAN, TDSWithoutPAN) VALUES (" & Co.Code("Contractors") & ", #01-Apr-2024#, 1, 0, 30000, 2, 20)")
-        DatabaseHandles.Connection2.Execute("INSERT INTO TCS (Method, RefNo, VchCode, VchType, MasterCode1, MasterCode2, EntryDate, DateOfCredit, VchAmt, TCSRate, TCSAmt, OtherAmt, CategoryCode, SubCategoryCode) VALUES (1, 'C/1', " &
-            Co.Code("R/1") & ", " & RECEIPT & ", " & Co.Code("Ram Traders") & ", " & Co.Code("Ram Traders") & ", #21-Jun-2024#, #21-Jun-2024#, 4000, 1, 40, 4040, '206C', 'A')")
+        ' Reference C/1: 40 (1%) collected under 206C (A) on R/1's 4000 from Ram Traders, 4040 in all;
+        ' R/1 saved with it twice, as the voucher window saves a change (the second replaces its row).
+        Dim Ram As Long = Co.Code("Ram Traders")
+        Dim Tcs As New AccountingVoucherUDT.udtAccTCS
+        Tcs.Method = 1 : Tcs.RefNo = "C/1" : Tcs.MasterCode1 = Ram : Tcs.MasterCode2 = Ram : Tcs.EntryDate = #6/21/2024# : Tcs.DateOfCredit = #6/21/2024#
+        Tcs.VchAmt = 4000 : Tcs.TCSRate = 1 : Tcs.TCSAmt = 40 : Tcs.OtherAmt = 4040 : Tcs.CategoryCode = "206C" : Tcs.SubCategoryCode = "A"
+        For I As Integer = 1 To 2
+            VoucherFixture.SaveAcc(Co, RECEIPT, "R/1", VoucherFixture.JunDate.AddDays(6), {New Object() {Co.Code("Cash"), -4000.0}, New Object() {Ram, 4000.0}}, {VoucherFixture.NewBill(Ram, "Adj. Ref.", "S/1", 2, 4000.0)}, Co.Code("R/1"), Nothing, {Tcs})
+        Next
         DatabaseHandles.Connection2.Execute("INSERT INTO GST2ASummary (RecType, GSTIN, Dated, VchNo, InvType, TotalAmt) VALUES (1, '07AAACR1234A1Z5', #15-Jun-2024#, 'P/1', 'R', 0)")
         DatabaseHandles.Connection2.Execute("INSERT INTO GST2ASummary (RecType, GSTIN, Dated, VchNo, TotalAmt, TaxableAmt, TaxRate, CGST, SGST) VALUES (2, '07AAACR1234A1Z5', #15-Jun-2024#, 'P/1', 19040, 17000, 12, 1020, 1020)")
         Call New CreateCompDB().TmpDatabase(TmpName)
@@ -549,8 +556,12 @@ Public Class PartHTests
     Public Sub TCSCollectionsOnReceipts()
         Dim List As Windows.Forms.ListView = Run("TDSTCSRepModule", "loadTCSCollectionDetails", 0, "ALL", 3, F, 4, T, 5, T, 7, "Name")
         Assert.StartsWith("206C|A|C/1|Ram Traders|4,000.00|21-06-2024|1.00|40.00|||4,040.00|21-06-2024|", Row(List, 0))
+        ' Once, R/1's 4000 with its 1% (40), 4040 in all.
+        Assert.Equal(1, List.Items.Count)
+        Assert.Equal("4,000.00|||40.00|||4,040.00", Foot(4, 7))
         List = Run("TDSTCSRepModule", "loadRecieptsEligibleForTCS", 0, F, 1, T, 2, "Ram Traders")
         Assert.StartsWith("|Ram Traders|4,000.00|4,000.00|", Row(List, 0))
+        Assert.EndsWith("|1.00||4,040.00", Row(List, 0))
         List = Run("TDSTCSRepModule", "loadRecieptsEligibleForTCS3", 0, F, 1, T, 2, "Ram Traders")
         Assert.Equal("21-06-2024|R/1|Ram Traders|4,040.00", Row(List, 0))
         Assert.Equal(0, Run("TDSTCSRepModule", "loadRecieptsEligibleForTCS3", 0, F, 1, T, 2, "Shyam and Sons").Items.Count)

@@ -490,7 +490,7 @@ Public Class AccountingVoucherUDT
     ''' SetReGeneratevchDetails (V40 1, the voucher posted, as the reports read it), each line of UdtTranBodyDetails as a ledger posting in tran2
     ''' (TranType 0, v3 and v8 credit positive, the debit in v1 and v6, the credit in v2 and v7, a cleared line's -1 in ClrVch and
     ''' in v22, where the ledger's Reconcile column reads it), each bill of udtMasterOpnDetails into MasterOpening and each
-    ''' row of udtAccTDSDetails into TDS, as the TDS reports read it. A Vchcode above zero replaces that voucher, unless MasterService.RistrictRefModify
+    ''' row of udtAccTDSDetails into TDS and of udtAccTCSDetails into TCS, as the TDS and TCS reports read them. A Vchcode above zero replaces that voucher, unless MasterService.RistrictRefModify
     ''' refuses it (thrown with its message); zero takes the next free code. A voucher without a
     ''' currency carries the company's (CompanyCurrency).
     ''' An adjusting bill with no RefCode takes the code of the account's new reference of that RefNo.
@@ -508,7 +508,7 @@ Public Class AccountingVoucherUDT
             RefusedMsg = AppGlobals.MasterData.RistrictRefModify(AccVch.Vchcode)
             If RefusedMsg <> "" Then Throw New InvalidOperationException(RefusedMsg)
             AppGlobals.BalanceRecalculator.LedgerMasters(AccVch.Vchcode, Touched)
-            For Each Tbl As String In New String() {"Tran1", "Tran2", "MasterOpening", "TDS"}
+            For Each Tbl As String In New String() {"Tran1", "Tran2", "MasterOpening", "TDS", "TCS"}
                 RunParamQuery("DELETE FROM " & Tbl & " WHERE VchCode = ?", New Object() {AccVch.Vchcode})
             Next
         Else
@@ -558,6 +558,18 @@ Public Class AccountingVoucherUDT
                             "SHECessRate", Tds.SHECessRate, "SHECessAmt", Tds.SHECessAmt, "Interest", Tds.Interest, "OtherAmt", Tds.OtherAmt, "LowerRate", Tds.LowerRate, "Reason", "" & Tds.Reason,
                             "CertificateNo", "" & Tds.CertificateNo, "ChalanNo", "" & Tds.ChalanNo, "ChequeNo", "" & Tds.ChequeNo, "ChequeDate", ParamDate(Tds.ChequeDate), "Quater", Tds.Quater,
                             "Rectype", Tds.Rectype, "NepaliDate", "" & Tds.NepaliDate, "NepaliFY", "" & Tds.NepaliFY})
+                End If
+            Next
+        End If
+
+        If Not AccVch.udtAccTCSDetails Is Nothing Then
+            For Each Tcs As udtAccTCS In AccVch.udtAccTCSDetails
+                If Tcs.MasterCode1 > 0 Then
+                    SaveRow("TCS", New Object() {"Method", Tcs.Method, "RefNo", "" & Tcs.RefNo, "RefCode", Tcs.RefCode, "SrNo", Tcs.SrNo, "VchCode", AccVch.Vchcode, "VchType", Vchtype,
+                            "MasterCode1", Tcs.MasterCode1, "MasterCode2", Tcs.MasterCode2, "EntryDate", ParamDate(Tcs.EntryDate), "DateOfCredit", ParamDate(Tcs.DateOfCredit), "VchAmt", Tcs.VchAmt,
+                            "TCSRate", Tcs.TCSRate, "TCSAmt", Tcs.TCSAmt, "SurchargeRate", Tcs.SurchargeRate, "SurchargeAmt", Tcs.SurchargeAmt, "Interest", Tcs.Interest, "OtherAmt", Tcs.OtherAmt,
+                            "LowerRate", Tcs.LowerRate, "Reason", "" & Tcs.Reason, "ChallanNo", "" & Tcs.ChallanNo, "ChequeNo", "" & Tcs.ChequeNo, "ChequeDate", ParamDate(Tcs.ChequeDate), "Quarter", Tcs.Quarter,
+                            "RecType", Tcs.RecType, "CategoryCode", "" & Tcs.CategoryCode, "SubCategoryCode", "" & Tcs.SubCategoryCode, "BSRCode", "" & Tcs.BSRCode})
                 End If
             Next
         End If
