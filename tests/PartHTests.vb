@@ -8,8 +8,9 @@ Imports GALRAZO
 ''' 1 Shirt, PR/1 return of 1 Trouser, all at GST 6% + 6%), plus: the company record (financial
 ''' year and books from 1-Apr-2024, English dates), the report working file and the Nepali dates
 ''' (CreateCompDB.TmpDatabase), TDS category Contractors (limit 30000) with a deduction of 100 from
-''' Shyam and Sons' payment PY/1 of 5000 and its deposit, TCS of 40 collected on Ram Traders' receipt R/1 and
-''' Shyam and Sons' GSTR-2A invoice P/1. Nothing in the program writes TDS, TCS, MasterTDSConfig,
+''' Shyam and Sons' payment PY/1 of 5000 and its deposit by contra C/1, TCS of 40 collected on Ram
+''' Traders' receipt R/1 (the three saved again with their TDS or TCS details, as the voucher window
+''' saves them) and Shyam and Sons' GSTR-2A invoice P/1. Nothing in the program writes MasterTDSConfig,
 ''' Master2 or GST2ASummary (screens and the GST portal import outside this project do), so those
 ''' rows are inserted.
 ''' Dates show in the form the reports build their Jet date literals from (dd-MMM-yyyy).
@@ -26,15 +27,27 @@ Public Class HReportsCompany
         Category.Name = "Contractors" : Category.PrintName = Category.Name : Category.MasterType = 201
         Assert.Equal("Saved", Co.Config.SetGeneralMaster(Category, "Admin"))
         Co.Code("Contractors") = Co.Config.AfterSaveMasterCode
-        For Each T As Object() In {New Object() {1, Co.Code("PY/1"), PAYMENT, "21-Jun-2024", 5000, 100, ""}, New Object() {2, Co.Code("C/1"), CONTRA, "07-Jul-2024", 0, 100, "CH-7"}}
-            DatabaseHandles.Connection2.Execute("INSERT INTO TDS (Method, RefNo, RefCode, SrNo, VchCode, VchType, MasterCode1, MasterCode2, EntryDate, DateOfCr, VchAmt, TDSRate, TDSAmt, ChalanNo, Quater) VALUES (" &
-                T(0) & ", 'T/1', 1, 1, " & T(1) & ", " & T(2) & ", " & Co.Code("Shyam and Sons") & ", " & Co.Code("Contractors") & ", #" & T(3) & "#, #" & T(3) & "#, " & T(4) & ", 2, " & T(5) & ", '" & T(6) & "', 1)")
+        ' Reference T/1: 100 (2%) deducted on 21-Jun from PY/1's 5000, deposited on 7-Jul by challan CH-7.
+        Dim Shyam As Long = Co.Code("Shyam and Sons"), Bank As Long = Co.Code("Bank")
+        For Each T As Object() In {New Object() {1, "PY/1", PAYMENT, VoucherFixture.JunDate.AddDays(6), New Object() {New Object() {Shyam, -5000.0}, New Object() {Bank, 5000.0}}, #6/21/2024#, 5000.0, ""},
+                                   New Object() {2, "C/1", CONTRA, VoucherFixture.JunDate.AddDays(7), New Object() {New Object() {Bank, -1000.0}, New Object() {Co.Code("Cash"), 1000.0}}, #7/7/2024#, 0.0, "CH-7"}}
+            Dim Tds As New AccountingVoucherUDT.udtAccTDS
+            Tds.Method = T(0) : Tds.RefNo = "T/1" : Tds.RefCode = 1 : Tds.SrNo = 1 : Tds.MasterCode1 = Shyam : Tds.Mastercode2 = Co.Code("Contractors")
+            Tds.EntryDate = T(5) : Tds.DateOfCr = T(5) : Tds.VchAmt = T(6) : Tds.TDSRate = 2 : Tds.TDSAmt = 100 : Tds.ChalanNo = T(7) : Tds.Quater = 1
+            VoucherFixture.SaveAcc(Co, T(2), T(1), T(3), T(4), Nothing, Co.Code(T(1)), {Tds})
         Next
         ' Shyam and Sons deducted at payment (Master2 V10 = 2), Contractors' limit of 30000 a year for payees of category 0.
         DatabaseHandles.Connection2.Execute("UPDATE Master2 SET V10 = 2 WHERE Code = " & Co.Code("Shyam and Sons"))
         DatabaseHandles.Connection2.Execute("INSERT INTO MasterTDSConfig (MasterCode, Dated, SNo, PayeeCategory, ThreasHoldLimit, TDSWithPAN, TDSWithoutPAN) VALUES (" & Co.Code("Contractors") & ", #01-Apr-2024#, 1, 0, 30000, 2, 20)")
-        DatabaseHandles.Connection2.Execute("INSERT INTO TCS (Method, RefNo, VchCode, VchType, MasterCode1, MasterCode2, EntryDate, DateOfCredit, VchAmt, TCSRate, TCSAmt, OtherAmt, CategoryCode, SubCategoryCode) VALUES (1, 'C/1', " &
-            Co.Code("R/1") & ", " & RECEIPT & ", " & Co.Code("Ram Traders") & ", " & Co.Code("Ram Traders") & ", #21-Jun-2024#, #21-Jun-2024#, 4000, 1, 40, 4040, '206C', 'A')")
+        ' Reference C/1: 40 (1%) collected under 206C (A) on R/1's 4000 from Ram Traders, 4040 in all;
+        ' R/1 saved with it twice, as the voucher window saves a change (the second replaces its row).
+        Dim Ram As Long = Co.Code("Ram Traders")
+        Dim Tcs As New AccountingVoucherUDT.udtAccTCS
+        Tcs.Method = 1 : Tcs.RefNo = "C/1" : Tcs.MasterCode1 = Ram : Tcs.MasterCode2 = Ram : Tcs.EntryDate = #6/21/2024# : Tcs.DateOfCredit = #6/21/2024#
+        Tcs.VchAmt = 4000 : Tcs.TCSRate = 1 : Tcs.TCSAmt = 40 : Tcs.OtherAmt = 4040 : Tcs.CategoryCode = "206C" : Tcs.SubCategoryCode = "A"
+        For I As Integer = 1 To 2
+            VoucherFixture.SaveAcc(Co, RECEIPT, "R/1", VoucherFixture.JunDate.AddDays(6), {New Object() {Co.Code("Cash"), -4000.0}, New Object() {Ram, 4000.0}}, {VoucherFixture.NewBill(Ram, "Adj. Ref.", "S/1", 2, 4000.0)}, Co.Code("R/1"), Nothing, {Tcs})
+        Next
         DatabaseHandles.Connection2.Execute("INSERT INTO GST2ASummary (RecType, GSTIN, Dated, VchNo, InvType, TotalAmt) VALUES (1, '07AAACR1234A1Z5', #15-Jun-2024#, 'P/1', 'R', 0)")
         DatabaseHandles.Connection2.Execute("INSERT INTO GST2ASummary (RecType, GSTIN, Dated, VchNo, TotalAmt, TaxableAmt, TaxRate, CGST, SGST) VALUES (2, '07AAACR1234A1Z5', #15-Jun-2024#, 'P/1', 19040, 17000, 12, 1020, 1020)")
         Call New CreateCompDB().TmpDatabase(TmpName)
@@ -543,8 +556,12 @@ Public Class PartHTests
     Public Sub TCSCollectionsOnReceipts()
         Dim List As Windows.Forms.ListView = Run("TDSTCSRepModule", "loadTCSCollectionDetails", 0, "ALL", 3, F, 4, T, 5, T, 7, "Name")
         Assert.StartsWith("206C|A|C/1|Ram Traders|4,000.00|21-06-2024|1.00|40.00|||4,040.00|21-06-2024|", Row(List, 0))
+        ' Once, R/1's 4000 with its 1% (40), 4040 in all.
+        Assert.Equal(1, List.Items.Count)
+        Assert.Equal("4,000.00|||40.00|||4,040.00", Foot(4, 7))
         List = Run("TDSTCSRepModule", "loadRecieptsEligibleForTCS", 0, F, 1, T, 2, "Ram Traders")
         Assert.StartsWith("|Ram Traders|4,000.00|4,000.00|", Row(List, 0))
+        Assert.EndsWith("|1.00||4,040.00", Row(List, 0))
         List = Run("TDSTCSRepModule", "loadRecieptsEligibleForTCS3", 0, F, 1, T, 2, "Ram Traders")
         Assert.Equal("21-06-2024|R/1|Ram Traders|4,040.00", Row(List, 0))
         Assert.Equal(0, Run("TDSTCSRepModule", "loadRecieptsEligibleForTCS3", 0, F, 1, T, 2, "Shyam and Sons").Items.Count)
