@@ -460,7 +460,7 @@ Public Class VoucherTests
     ''' <summary>
     ''' Tax category GST 5% (2.5% CGST and SGST) and item Cap under it, with its own sale and
     ''' purchase accounts (Sales and Purchase); Hari Stores under Local Debtors, bill by bill, given
-    ''' 30 days' credit on sales; the company record the outstanding reports read.
+    ''' 30 days' credit on sales.
     ''' </summary>
     Private Sub AddCapAndHari()
         Dim Tax As New MasterConfig.udtMasterTaxCategory
@@ -475,14 +475,7 @@ Public Class VoucherTests
         Acc.Name = "Hari Stores" : Acc.PrintName = Acc.Name : Acc.UnderGrp = Co.Code("Local Debtors") : Acc.BillByBill = True : Acc.CreditDaySale = 30
         Assert.Equal("Saved", Co.Config.SetAccountMaster(Acc, "Admin"))
         Co.Code("Hari Stores") = Co.Config.AfterSaveMasterCode
-        DatabaseHandles.CompanyConnection.Execute("INSERT INTO CompanyInfo (Name, Country, State, FYBegin, BooksFrom, CurrSymbol, CurrFormat, DateType) VALUES ('Asha Traders', 'India', 'Delhi', #01-Apr-2024#, #01-Apr-2024#, 'Rs.', '##,##,##0.00', '')")
-        AppGlobals.LoadCompanySettings()
     End Sub
-
-    ''' <summary>Runs an outstanding report (OutStandRepModule) with the filters given by index.</summary>
-    Private Function Outstanding(ByVal Proc As String, ByVal ParamArray Filters() As Object) As Windows.Forms.ListView
-        Return New ReportRunner().Run("OutStandRepModule", Proc, Filters)
-    End Function
 
     <Fact>
     Public Sub ASaleAtTwoRatesFallsDueAfterTheCreditDaysAndKeepsItsTaxThroughTheRegeneration()
@@ -502,11 +495,11 @@ Public Class VoucherTests
         Assert.Equal({-2730.0, 2500.0, 115.0, 115.0}, {VoucherFixture.Movement(Hari), VoucherFixture.Movement(Co.Code("Sales")), VoucherFixture.Movement(Co.Code("CGST")), VoucherFixture.Movement(Co.Code("SGST"))})
 
         ' Due 30 days after the bill, on 15-Jul: on 30-Jun not yet due, on 20-Jul overdue.
-        Dim List As Windows.Forms.ListView = Outstanding("loadBillWiseStatement", 0, "ONE", 2, "Hari Stores", 3, #6/1/2024#, 4, #6/30/2024#, 5, #6/30/2024#, 6, "Y", 7, "N", 8, "N", 9, "N", 10, "N")
+        Dim List As Windows.Forms.ListView = Report("OutStandRepModule", "loadBillWiseStatement", 0, "ONE", 2, "Hari Stores", 3, #6/1/2024#, 4, #6/30/2024#, 5, #6/30/2024#, 6, "Y", 7, "N", 8, "N", 9, "N", 10, "N")
         Assert.Equal("S/20||15-06-2024|2,730.00|2,730.00||15-07-2024|15", Row(List, 0))
-        List = Outstanding("LoadBillsReceivableSummary", 0, "ONE", 2, "Hari Stores", 3, #6/1/2024#, 4, #6/30/2024#, 5, #6/30/2024#, 6, "name", 7, "Y", 8, "Y", 9, "N", 10, "N", 11, "N", 12, "N")
+        List = Report("OutStandRepModule", "LoadBillsReceivableSummary", 0, "ONE", 2, "Hari Stores", 3, #6/1/2024#, 4, #6/30/2024#, 5, #6/30/2024#, 6, "name", 7, "Y", 8, "Y", 9, "N", 10, "N", 11, "N", 12, "N")
         Assert.Equal("Hari Stores|2,730.00|2,730.00|0.00|2,730.00", Row(List, 0))
-        List = Outstanding("LoadBillsReceivableSummary", 0, "ONE", 2, "Hari Stores", 3, #6/1/2024#, 4, #6/30/2024#, 5, #7/20/2024#, 6, "name", 7, "Y", 8, "Y", 9, "N", 10, "N", 11, "N", 12, "N")
+        List = Report("OutStandRepModule", "LoadBillsReceivableSummary", 0, "ONE", 2, "Hari Stores", 3, #6/1/2024#, 4, #6/30/2024#, 5, #7/20/2024#, 6, "name", 7, "Y", 8, "Y", 9, "N", 10, "N", 11, "N", 12, "N")
         Assert.Equal("Hari Stores|2,730.00|2,730.00|2,730.00|0.00", Row(List, 0))
     End Sub
 
@@ -523,9 +516,9 @@ Public Class VoucherTests
         Assert.Equal(Bill, New InventryVoucherUDT().SaveInvVoucher(H, SALE, Nothing, Bill))
 
         ' The bill is now 1680, with the receipt's 500 still against it: 1180 pending.
-        Dim List As Windows.Forms.ListView = Outstanding("loadBillWiseStatement", 0, "ONE", 2, "Hari Stores", 3, #6/1/2024#, 4, #6/30/2024#, 5, #6/30/2024#, 6, "Y", 7, "N", 8, "N", 9, "N", 10, "N")
+        Dim List As Windows.Forms.ListView = Report("OutStandRepModule", "loadBillWiseStatement", 0, "ONE", 2, "Hari Stores", 3, #6/1/2024#, 4, #6/30/2024#, 5, #6/30/2024#, 6, "Y", 7, "N", 8, "N", 9, "N", 10, "N")
         Assert.Equal("S/21||15-06-2024|1,680.00|1,180.00||15-07-2024|15", Row(List, 0))
-        List = Outstanding("loadBillRefernceDetails", 0, "N", 2, "S/21", 3, "Y")
+        List = Report("OutStandRepModule", "loadBillRefernceDetails", 0, "N", 2, "S/21", 3, "Y")
         Assert.Equal(" |R/21||20-06-2024|20-06-2024||500.00|Voucher R/21", Row(List, 1))
     End Sub
 
