@@ -199,7 +199,7 @@ Public Class PartO1Tests
         Assert.Equal("100.00", P.Bill_Sundry1_Amount(S1, 1))
         Assert.Equal("ADD", P.Bill_Sundry1_Type_Add_Less(S1, 1))
         Assert.Equal("Total", P.BS_SubTotal_Heading(S1, 1))
-        ' The sub-total the first sundry is worked on: the items' amount before tax.
+        ' The sub-total the first sundry is worked on: the items' amounts.
         Assert.Equal("5,000.00", P.Bill_Sundry1_Subtotal(S1, 1))
         Assert.Equal("", P.Bill_Sundry2_Name(S1, 1))
     End Sub

@@ -35,9 +35,9 @@ Public Class PartO2Tests
         Assert.Equal({"Pcs", "5.00", "600.00"}, {P.Unit_As_Per_Vch(S1, 1), P.Qty_As_Per_Vch(S1, 1), P.Price_As_Per_Vch(S1, 1)})
         Assert.Equal({"2.00", "1,000.00"}, {P.Qty_As_Per_Vch(S1, 2), P.Price_As_Per_Vch(S1, 2)})
         Assert.Equal({"7.00", "Pcs", "2"}, {P.Quantity_Total_As_Per_Vch(S1, 1), P.Unit_Total_As_Per_Vch(S1, 1), P.Item_Count(S1, 1)})
-        ' The sale's items, their amount before tax: 3000 + 2000.
+        ' The sale's items: 3000 + 2000.
         Assert.Equal({"7.00", "5,000.00"}, {P.Generated_Total_Main_Qty(S1, 1), P.Generated_Total_Amount(S1, 1)})
-        ' The stock journal makes 1 Shirt out of 2 Trousers (1600); the transfer moves 4 + 2.
+        ' The stock journal makes 1 Shirt out of 2 Trousers (1600); the transfer moves 4 + 2 (1800 + 1600).
         Assert.Equal({"1.00", "2.00", "1,600.00"}, {P.Generated_Total_Main_Qty(SJ1, 1), P.Consumed_Total_Main_Qty(SJ1, 1), P.Consumed_Total_Amount(SJ1, 1)})
         Assert.Equal({"6.00", "3,400.00"}, {P.Consumed_Total_Main_Qty(ST1, 1), P.Consumed_Total_Amount(ST1, 1)})
     End Sub
