@@ -497,8 +497,7 @@ Public Class MasterConfig
 
     ''' <summary>
     ''' Item: the columns LoadItemInfo_Vch_ole and the item list read (V1/V4/V8 units, V2 opening
-    ''' quantity, V19/V22/V25 prices, V40 tax category, T5 HSN code, B18 maintain stock, V34/V35
-    ''' its own sale and purchase accounts, which B1/B2 mark as given).
+    ''' quantity, V19/V22/V25 prices, V40 tax category, T5 HSN code, B18 maintain stock).
     ''' </summary>
     Public Function SetItemMaster(ByVal Itm As udtMasterItem, ByVal UserName As String) As String
         With Itm
