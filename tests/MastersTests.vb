@@ -82,11 +82,7 @@ Public Module MastersFixture
         Save(Co, Tax.Name, C.SetTaxCategoryMaster(Tax, "Admin"))
 
         For Each I As Object() In {New Object() {"Shirt", 10.0, 450.0}, New Object() {"Trouser", 5.5, 800.0}}
-            Dim Itm As New MasterConfig.udtMasterItem
-            Itm.Name = I(0) : Itm.PrintName = I(0) : Itm.UnderGrp = Co.Code("Garments")
-            Itm.MainUnit = Co.Code("Pcs") : Itm.AltUnit = Co.Code("Box") : Itm.AltConFact = 10
-            Itm.MainOpnBal = I(1) : Itm.MainSalePrice = I(2) : Itm.TaxCategory = Co.Code("GST 12%")
-            Itm.HSNCodeGST = "6205" : Itm.MaintainStk = True
+            Dim Itm As MasterConfig.udtMasterItem = GarmentItem(Co, I(0), I(1), I(2))
             Save(Co, Itm.Name, C.SetItemMaster(Itm, "Admin"))
         Next
 
@@ -123,6 +119,19 @@ Public Module MastersFixture
         General.Name = "Speed Cargo" : General.PrintName = General.Name : General.MasterType = MasterConfig.eMasterType.Transport
         Save(Co, General.Name, C.SetGeneralMaster(General, "Admin"))
         Return Co
+    End Function
+
+    ''' <summary>
+    ''' An item of Garments as NewCompanyWithMasters saves Shirt and Trouser: in Pcs (Box of 10), GST
+    ''' 12%, HSN code 6205, with its opening quantity (no centre named) and sale price.
+    ''' </summary>
+    Public Function GarmentItem(ByVal Co As MastersCompany, ByVal Name As String, ByVal Opening As Double, ByVal Price As Double) As MasterConfig.udtMasterItem
+        Dim Itm As New MasterConfig.udtMasterItem
+        Itm.Name = Name : Itm.PrintName = Name : Itm.UnderGrp = Co.Code("Garments")
+        Itm.MainUnit = Co.Code("Pcs") : Itm.AltUnit = Co.Code("Box") : Itm.AltConFact = 10
+        Itm.MainOpnStkValue = Opening : Itm.MainSalePrice = Price : Itm.TaxCategory = Co.Code("GST 12%")
+        Itm.HSNCodeGST = "6205" : Itm.MaintainStk = True
+        Return Itm
     End Function
 
     Private Sub Save(ByVal Co As MastersCompany, ByVal Name As String, ByVal Ack As String)

@@ -3,10 +3,10 @@ Imports GALRAZO
 ''' <summary>
 ''' The inventory reports of InvRepModule, BatchRepModule, SerialNoRepModule and StockValuationReport
 ''' (part F), run as a report window runs them, on VoucherFixture's company with its June 2024
-''' vouchers. Costed as the program costs a saved voucher (ExternalVoucherUDT.AfterSaveRegenerate).
+''' vouchers and the items' opening stock in Main Store (Shirt 10 at 450, Trouser 5.5 at 800), saved
+''' through the item master. Costed as the program costs a saved voucher (ExternalVoucherUDT.AfterSaveRegenerate).
 ''' What screens outside this project write is inserted: the company record (books from
-''' 1-Apr-2024), the items' opening stock in Main Store (Shirt 10 at 450, Trouser 5.5 at 800), and
-''' the batch (Shirt B-1 from Shyam and Sons, on P/1 and S/1) and serial numbers (Trouser T-1, T-2 on P/1, T-1 on S/1)
+''' 1-Apr-2024), the batch (Shirt B-1 from Shyam and Sons, on P/1 and S/1) and serial numbers (Trouser T-1, T-2 on P/1, T-1 on S/1)
 ''' the voucher screen keeps, and the vouchers' approval mark. Dates show as the program's users see them (en-IN, dd-MM-yyyy).
 ''' </summary>
 Public Class PartFCompany
@@ -22,8 +22,14 @@ Public Class PartFCompany
         If Rs.Fields(0).Value = 0 Then Call New CreateCompDB().InsertDefaultMaster_Configuration2()
         AppGlobals.LoadCompanySettings()
         Dim Shirt As Long = Co.Code("Shirt"), Trouser As Long = Co.Code("Trouser"), Store As Long = Co.Code("Main Store")
-        DatabaseHandles.Connection2.Execute("INSERT INTO MasterOpnItem (SrNo, MasterCode1, MasterCode2, V1, V4) VALUES (1, " & Shirt & ", " & Store & ", 10, 4500)")
-        DatabaseHandles.Connection2.Execute("INSERT INTO MasterOpnItem (SrNo, MasterCode1, MasterCode2, V1, V4) VALUES (1, " & Trouser & ", " & Store & ", 5.5, 4400)")
+        ' The items' opening stock in Main Store, saved again with it as the item master screen saves it.
+        For Each I As Object() In {New Object() {"Shirt", 10.0, 450.0, 4500}, New Object() {"Trouser", 5.5, 800.0, 4400}}
+            Dim Itm As MasterConfig.udtMasterItem = MastersFixture.GarmentItem(Co, I(0), I(1), I(2))
+            Itm.MasterCode = Co.Code(I(0)) : Itm.MainOpnBal = I(3)
+            ReDim Itm.OpnItm(0)
+            Itm.OpnItm(0).MC = Store : Itm.OpnItm(0).MainQty = I(1) : Itm.OpnItm(0).Amt = I(3)
+            Assert.Equal("Saved", Co.Config.SetItemMaster(Itm, "Admin"))
+        Next
         For Each V As Object() In {New Object() {"P/1", PURCHASE, "GST Purchase"}, New Object() {"S/1", SALE, "GST Sale"}, New Object() {"SR/1", SALE_RETURN, "GST Sale"},
                                    New Object() {"PR/1", PURCHASE_RETURN, "GST Purchase"}, New Object() {"DN/1", MATERIAL_ISSUE, ""}, New Object() {"MR/1", MATERIAL_RECEIPT, ""},
                                    New Object() {"ST/1", STOCK_TRANSFER, ""}, New Object() {"SJ/1", STOCK_JOURNAL, ""}}

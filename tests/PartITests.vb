@@ -566,8 +566,8 @@ Public Class PartIInventoryTests
     Public Sub GatePassInStatementsShowPendingAndClearedGatePasses()
         Dim List As Windows.Forms.ListView = Run("loadPendingGatePassInlist1", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y", 8, "Y", 9, "All")
         Assert.Equal("Date|Gate Pass No.|Party Name|Item Description|Qty.|Unit|Amount|Location|Adj. Date|Adj. Vchno.|Adj. Vchtype", Columns(List))
-        Assert.Equal("08-06-2024|GP/1|Gopal Suppliers|Trouser 5 Pcs|5.00|Pcs|2,800.00|Main Store|10-06-2024|P/2|", Row(List, 0))
-        Assert.Equal("12-06-2024|GP/4|Gopal Suppliers|Trouser 3 Pcs|3.00|Pcs|1,680.00|Main Store|||", Row(List, 1))
+        Assert.Equal("08-06-2024|GP/1|Gopal Suppliers|Trouser 5 Pcs|5.00|Pcs|2,500.00|Main Store|10-06-2024|P/2|", Row(List, 0))
+        Assert.Equal("12-06-2024|GP/4|Gopal Suppliers|Trouser 3 Pcs|3.00|Pcs|1,500.00|Main Store|||", Row(List, 1))
         ' Pending only: GP/4 alone.
         List = Run("loadPendingGatePassInlist1", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y", 8, "Y", 9, "Pending Only")
         Assert.Equal(1, List.Items.Count)
@@ -579,8 +579,8 @@ Public Class PartIInventoryTests
 
         ' Opened from GP/1's row: the gate pass and what cleared it.
         List = Run("loadPendingGatePassInlist_OnEnter", 0, F, 1, T, 2, "Y", 3, Co.Code("Gopal Suppliers"), 4, 1)
-        Assert.Equal("08-06-2024|GP/1||Gate Pass|Gopal Suppliers|Trouser|5.00|Pcs|2,800.00", Row(List, 0))
-        Assert.Equal("10-06-2024|P/2||New Ref.|Gopal Suppliers|Trouser|2.00|Pcs|1,120.00", Row(List, 1))
+        Assert.Equal("08-06-2024|GP/1||Gate Pass|Gopal Suppliers|Trouser|5.00|Pcs|2,500.00", Row(List, 0))
+        Assert.Equal("10-06-2024|P/2||New Ref.|Gopal Suppliers|Trouser|2.00|Pcs|1,000.00", Row(List, 1))
     End Sub
 
     <Fact>

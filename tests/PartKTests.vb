@@ -9,9 +9,10 @@ Imports GALRAZO
 ''' Petty Cash and payment PY/2 of 400 from Petty Cash to Shyam and Sons; account group Sundry
 ''' Creditors under its fixed code 117 with Hari Mills and Shiv Traders (regular dealers in Delhi,
 ''' GSTINs a character short and of another state); states Delhi (code 7) and Goa (none); unit
-''' Dozen (no GST unit); on 24-Jun purchase P/2 of 5 Trouser (0.5 Box) at 750 from Hari Mills. What screens outside this
-''' project write is inserted: the party of each item line (tran2.V150), the order lines of SO/1 and
-''' PO/1 and what cleared them (VchItemRef). Further: series Main (S/2, P/2), process Stitching,
+''' Dozen (no GST unit); on 24-Jun purchase P/2 of 5 Trouser (0.5 Box) at 750 from Hari Mills; SO/1
+''' and PO/1 saved again as fixed orders, and DN/1 and MR/1 against them (the item references of
+''' their lines, VchItemRef). What screens outside this project write is inserted: the party of
+''' each item line (tran2.V150). Further: series Main (S/2, P/2), process Stitching,
 ''' bin Rack A, parameter item Kurta (group Kurtas), physical stock count PS/1, requisition PRQ/1,
 ''' work order WO/1; and, as outside screens write them, the audit trail, master
 ''' approvals, packing list PL/1, parameter and lot lines, work order and transfer references,
@@ -43,6 +44,19 @@ Public Class PartKCompany
                                                                New MasterConfig.udtMasterGeneral With {.Name = "Stitching", .PrintName = "Stitching", .MasterType = MasterConfig.eMasterType.ProcessMaster},
                                                                New MasterConfig.udtMasterGeneral With {.Name = "Rack A", .PrintName = "Rack A", .MasterType = MasterConfig.eMasterType.Bin}}
             Save(General.Name, C.SetGeneralMaster(General, "Admin"))
+        Next
+        ' SO/1 and PO/1 saved again as fixed orders (rec types 3 and 18), which raise a reference for
+        ' each line, and DN/1 and MR/1 as issued and received against them (adjusting rec types 3
+        ' and 18), which take their quantities out of those references; costed again as part F costs them.
+        Dim Items As Object() = {New Object() {Co.Code("Shirt"), 20.0, 450.0}, New Object() {Co.Code("Trouser"), 10.0, 800.0}}
+        For Each V As Object() In {New Object() {SALE_ORDER, "SO/1", 5, "Ram Traders", "GST Sale", Items, 3, 0},
+                                   New Object() {PURCHASE_ORDER, "PO/1", 5, "Shyam and Sons", "GST Purchase", Items, 18, 0},
+                                   New Object() {MATERIAL_ISSUE, "DN/1", 3, "Ram Traders", "", New Object() {New Object() {Co.Code("Shirt"), 2.0, 600.0}, New Object() {Co.Code("Trouser"), 1.0, 1000.0}}, 0, 3},
+                                   New Object() {MATERIAL_RECEIPT, "MR/1", 3, "Shyam and Sons", "", New Object() {New Object() {Co.Code("Shirt"), 3.0, 450.0}, New Object() {Co.Code("Trouser"), 3.0, 800.0}}, 0, 18}}
+            Dim Vch As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, V(0), V(1), VoucherFixture.JunDate.AddDays(V(2)), Co.Code(V(3)), If(V(4) = "", 0, Co.Code(V(4))), V(5), Nothing)
+            Vch.Rectype = V(6) : Vch.RectypeAdjustID = V(7)
+            Call New InventryVoucherUDT().SaveInvVoucher(Vch, V(0), Nothing, Co.Code(V(1)), "", #4/1/2024#, False, False, #4/1/2024#, True)
+            If V(7) <> 0 Then Call New ExternalVoucherUDT().AfterSaveRegenerate(Co.Code(V(1)), V(0), New InventryVoucherUDT.TranSaleVchHeaderDetails With {.UserName = "Admin"})
         Next
         ' S/2's line also carries its quantity in the alternate unit (Box of 10).
         Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, SALE, "S/2", #6/22/2024#, Co.Code("Gita Stores"), Co.Code("GST Sale"), {New Object() {Co.Code("Shirt"), 2.0, 700.0}}, Nothing)
@@ -83,7 +97,7 @@ Public Class PartKCompany
         KGrp.Name = "Kurtas" : KGrp.PrimaryGrp = True : KGrp.ParameterConfigType = 2
         Save(KGrp.Name, C.SetItemGrpMaster(KGrp, "Admin"))
         Dim Kurta As New MasterConfig.udtMasterItem
-        Kurta.Name = "Kurta" : Kurta.PrintName = "Kurta" : Kurta.UnderGrp = Co.Code("Kurtas") : Kurta.MainUnit = Co.Code("Pcs") : Kurta.MainOpnBal = 10
+        Kurta.Name = "Kurta" : Kurta.PrintName = "Kurta" : Kurta.UnderGrp = Co.Code("Kurtas") : Kurta.MainUnit = Co.Code("Pcs") : Kurta.MainOpnStkValue = 10
         Kurta.TaxCategory = Co.Code("GST 12%") : Kurta.HSNCodeGST = "6205" : Kurta.MaintainStk = True
         Save(Kurta.Name, C.SetItemMaster(Kurta, "Admin"))
         ' Saree, kept by unique barcode (group Sarees, V21 0), and Stole, by batch (Stoles, V21 1),
@@ -138,15 +152,6 @@ Public Class PartKCompany
         Co.Code("R/2") = VoucherFixture.SaveAcc(Co, RECEIPT, "R/2", #6/23/2024#, {New Object() {Co.Code("Petty Cash"), -1000.0}, New Object() {Co.Code("Gita Stores"), 1000.0}}, Nothing)
         Co.Code("PY/2") = VoucherFixture.SaveAcc(Co, PAYMENT, "PY/2", #6/23/2024#, {New Object() {Co.Code("Shyam and Sons"), -400.0}, New Object() {Co.Code("Petty Cash"), 400.0}}, Nothing)
 
-        ' The order lines (method 1) of SO/1 (fixed order, rectype 3) and PO/1 (fixed, 18), and
-        ' what cleared them (method 2, negative): DN/1's 2 Shirt and 1 Trouser, MR/1's 3 Shirt.
-        Ref(1, 3, 1, "SO/1", SALE_ORDER, "Ram Traders", "Shirt", 1, 20, 9000)
-        Ref(2, 3, 1, "SO/1", SALE_ORDER, "Ram Traders", "Trouser", 2, 10, 8000)
-        Ref(1, 3, 2, "DN/1", MATERIAL_ISSUE, "Ram Traders", "Shirt", 1, -2, -1200)
-        Ref(2, 3, 2, "DN/1", MATERIAL_ISSUE, "Ram Traders", "Trouser", 2, -1, -1000)
-        Ref(3, 18, 1, "PO/1", PURCHASE_ORDER, "Shyam and Sons", "Shirt", 1, 20, 9000)
-        Ref(4, 18, 1, "PO/1", PURCHASE_ORDER, "Shyam and Sons", "Trouser", 2, 10, 8000)
-        Ref(3, 18, 2, "MR/1", MATERIAL_RECEIPT, "Shyam and Sons", "Shirt", 1, -3, -1350)
         ' WO/1's output line (job work rectype 41, process Stitching in V4, output V6 1, tracking
         ' ID TR-1 in T1), 2 Shirt of it made by SJ/1.
         Ref(5, 41, 1, "WO/1", WORK_ORDER, "Ram Traders", "Shirt", 1, 6, 3000)
@@ -259,10 +264,10 @@ Public Class PartKTests
 
     <Fact>
     Public Sub OrderStatementsShowWhatIsStillPending()
-        ' PO/1: 20 Shirt and 10 Trouser, MR/1 cleared 3 Shirt; SO/1: the same, DN/1 cleared 2 and 1.
+        ' PO/1: 20 Shirt and 10 Trouser, MR/1 received 3 of each against it; SO/1: the same, DN/1 cleared 2 and 1.
         Dim L = Run("loadPurcOrder", 0, "ALL", 3, "ALL", 6, "ALL", 9, "ALL", 12, "--All Series--", 13, F, 14, T, 15, "Name", 16, "Name", 17, "Main", 18, "Y", 21, "Both")
         Assert.Equal("Date|Vch. No.|Type|Party Name|Item Name| Main Unit|Order Qty.|Cleared Qty.|Pending Qty.|Main Price|Main Amount", Columns(L))
-        Assert.Equal({"20-06-2024|PO/1|Fixed|Shyam and Sons|Shirt|Pcs|20.00|3.00|17.00|450.00|9,000.00", "||||Trouser|Pcs|10.00|0.00|10.00|800.00|8,000.00"}, Rows(L))
+        Assert.Equal({"20-06-2024|PO/1|Fixed|Shyam and Sons|Shirt|Pcs|20.00|3.00|17.00|450.00|9,000.00", "||||Trouser|Pcs|10.00|3.00|7.00|800.00|8,000.00"}, Rows(L))
         Dim SalesOrders As String() = {"20-06-2024|SO/1|Fixed|Ram Traders|Shirt|Pcs|20.00|2.00|18.00|450.00|9,000.00", "||||Trouser|Pcs|10.00|1.00|9.00|800.00|8,000.00"}
         L = Run("loadSalesOrder", 0, "ALL", 3, "ALL", 6, "ALL", 9, "ALL", 12, "--All Series--", 13, F, 14, T, 15, "Name", 16, "Name", 17, "Main", 18, "Y", 21, "Both")
         Assert.Equal(SalesOrders, Rows(L))
@@ -477,7 +482,7 @@ Public Class PartKTests
     Public Sub RequisitionWorkOrderAndPackingListsShowTheirLines()
         Dim L = Run("loadPurchRequisitionList", 0, "--All Series--", 1, F, 2, T, 3, "Name", 4, "Name", 5, "Y", 6, "Y", 7, "Y", 8, "Y", 9, "Y", 10, "Y", 11, "Y")
         Assert.Equal("Date|Vch No|Party Name|GST No.|Material Centre|Item Name|Qty|Unit|Price|Amount", Columns(L))
-        Assert.Equal({"25-06-2024|PRQ/1|Shyam and Sons|07AAACR1234A1Z5|Main Store|Trouser|4.00|Pcs|800.00|3,584.00"}, Rows(L))
+        Assert.Equal({"25-06-2024|PRQ/1|Shyam and Sons|07AAACR1234A1Z5|Main Store|Trouser|4.00|Pcs|800.00|3,200.00"}, Rows(L))
         Assert.Empty(Rows(Run("loadPurchRequisitionList", 0, "--All Series--", 1, #7/1/2024#, 2, #7/31/2024#, 3, "Name", 4, "Name", 5, "Y", 6, "Y", 7, "Y", 8, "Y", 9, "Y", 10, "Y", 11, "Y")))
         ' WO/1: Shirt generated, Trouser consumed.
         L = Run("loadWorkOrderListDetail", 0, Co.Code("WO/1"), 2, "WO/1", 3, "Name", 4, "Name", 6, "Y", 7, "Y", 8, "Y", 9, "Y")

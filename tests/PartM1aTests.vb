@@ -146,21 +146,23 @@ Public Class PartM1aTests
 
     ''' <summary>
     ''' Pending order details of SO/1's Shirt line (refcode 1, rectype 3): 20 ordered at 450, S/1
-    ''' adjusted 5, so 15 stay pending; PO/1's Shirt line (refcode 3, rectype 18) has 20 ordered
-    ''' and nothing adjusted; requisition RQ/1 has 6 of 10 pending. Another party's order shows
-    ''' nothing.
+    ''' adjusted 5 and DN/1 2, so 13 stay pending; PO/1's Shirt line (refcode 3, rectype 18) has 20
+    ''' ordered, MR/1 received 3 of them; requisition RQ/1 has 6 of 10 pending. Another party's
+    ''' order shows nothing.
     ''' </summary>
     <Fact>
     Public Sub PendingOrderDetailsShowOrderedAdjustedAndPending()
         Dim L = Run("loadSaleOrdersItemWiseOpendet", 0, "Ram Traders", 1, "SO/1", 2, "Shirt", 3, F, 4, T, 5, "Dated", 6, "Main", 7, "Y", 8, "1", 9, "3", 10, "Main Store")
         Assert.Equal("Ref. No.|Date|Due Date|Vch. No.|Type|Particulars|Units|Ord. Qty|Adj. Qty|Pending Qty|Price|Amount", Columns(L))
         Assert.Equal({"SO/1|16-06-2024|16-06-2024|S/1||Ram Traders|Pcs||5.00|15.00|450.00|2,250.00",
-                      "SO/1|20-06-2024|30-06-2024|SO/1||Ram Traders|Pcs|20.00|||450.00|9,000.00"}, Rows(L))
-        Assert.Equal("|||||||20.00|5.00|||11,250.00", Totals(L))
+                      "SO/1|18-06-2024|18-06-2024|DN/1||Ram Traders|Pcs||2.00|13.00|450.00|900.00",
+                      "SO/1|20-06-2024|20-06-2024|SO/1||Ram Traders|Pcs|20.00|||450.00|9,000.00"}, Rows(L))
+        Assert.Equal("|||||||20.00|7.00|||12,150.00", Totals(L))
 
         L = Run("loadPurcOrderItemWiseDet", 0, "Shyam and Sons", 1, "PO/1", 2, "Shirt", 3, F, 4, T, 5, "Dated", 6, "Main", 7, "Y", 8, "3", 9, "18", 10, "Main Store")
         Assert.Equal("Ref. No.|Date|Vch. No.|Type|Particulars|Units|Ord. Qty|Adj. Qty|Pending Qty|Price|Amount", Columns(L))
-        Assert.StartsWith("PO/1|20-06-2024|PO/1||Shyam and Sons|Pcs|20.00||", Rows(L).Single())
+        Assert.Equal("PO/1|18-06-2024|MR/1||Shyam and Sons|Pcs||3.00|17.00|450.00|1,350.00", Row(L, 0))
+        Assert.StartsWith("PO/1|20-06-2024|PO/1||Shyam and Sons|Pcs|20.00||", Row(L, 1))
 
         ' Requisition RQ/1 (refcode 16): 10 Shirt at 450, PO/1 took 4, so 6 stay pending.
         L = Run("loadPendingPurchaseRequisitionDet", 0, "RQ/1", 1, "Shirt", 2, F, 3, T, 4, "Dated", 5, "Main", 6, "Y", 7, "16", 9, "Main Store")

@@ -117,7 +117,7 @@ Public Class PartM1bTests
         Next
         Assert.Equal("10.00|4.00", String.Join("|", Footer.Skip(7).Take(2)))
         Dim All() As String = Run("loadPendingJobWorkOutPartywiseParadet", F.Concat({6, "All"}).ToArray())
-        Assert.Equal("JW-1|20-06-2024|25-06-2024|MR/1||Shirt|Pcs||4.00|6.00|450.00|Box||0.00|0.00|0.00|||0.00|0.00|0.00|2,700.00", All(1))
+        Assert.Equal("JW-1|20-06-2024|25-06-2024|MR/1||Shirt|Pcs||4.00|6.00|450.00|Box||0.00|0.00|0.00|Box||0.00|0.00|0.00|2,700.00", All(1))
         Assert.Empty(Run("loadPendingJobWorkOutItemwisedet", F.Concat({1, "JW-9"}).ToArray()))
     End Sub
 
@@ -127,12 +127,12 @@ Public Class PartM1bTests
         Dim F As Object() = {0, "Shyam and Sons", 1, "JW-2", 2, "Trouser", 6, "Main", 7, "Y", 8, "2", 9, "11"}
         Assert.Equal({"JW-2|19-06-2024|26-06-2024|ST/1||Shyam and Sons|Pcs|8.00|||800.00|6,400.00",
                       "JW-2|21-06-2024|26-06-2024|SJ/1||Shyam and Sons|Pcs||3.00|5.00|800.00|4,000.00"}, Run("loadPendingJobWorkInItemwisedet", F))
-        Assert.Equal("JW-2|21-06-2024|26-06-2024|SJ/1||Shyam and Sons|Pcs||3.00|5.00|800.00|Box||0.00|0.00|0.00|||0.00|0.00|0.00|4,000.00",
+        Assert.Equal("JW-2|21-06-2024|26-06-2024|SJ/1||Shyam and Sons|Pcs||3.00|5.00|800.00|Box||0.00|0.00|0.00|Box||0.00|0.00|0.00|4,000.00",
                      Run("loadPendingJobWorkInItemwisedet", F.Concat({6, "All"}).ToArray())(1))
         Assert.Equal("JW-2|21-06-2024|26-06-2024|SJ/1||Shyam and Sons|Pcs||3.00|5.00|800.00|4,000.00", Run("loadPendingJobWorkInItemwiseParadet", F)(1))
         Assert.Equal({"JW-2|19-06-2024|26-06-2024|ST/1||Trouser|Pcs|8.00|||800.00|6,400.00", "JW-2|21-06-2024|26-06-2024|SJ/1||Trouser|Pcs||3.00|5.00|800.00|4,000.00"},
                      Run("loadPendingJobWorkInPartywisedet", F))
-        Assert.EndsWith("|Pcs||3.00|5.00|800.00|Box||0.00|0.00|0.00|||0.00|0.00|0.00|4,000.00", Run("loadPendingJobWorkInPartywisedet", F.Concat({6, "All"}).ToArray())(1))
+        Assert.EndsWith("|Pcs||3.00|5.00|800.00|Box||0.00|0.00|0.00|Box||0.00|0.00|0.00|4,000.00", Run("loadPendingJobWorkInPartywisedet", F.Concat({6, "All"}).ToArray())(1))
     End Sub
 
     ''' <summary>

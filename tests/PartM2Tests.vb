@@ -2,8 +2,8 @@ Imports GALRAZO
 
 ''' <summary>
 ''' Part K's company plus quotations, an indent, returnable, rented and job work goods, saved through
-''' InventryVoucherUDT, with their reference lines (VchItemRef, which the voucher screens write and
-''' nothing in this project does): SQ/1 of 10-Jun quotes Ram Traders 5 Shirt at 600 (refcode 5,
+''' InventryVoucherUDT under no rec type, with their reference lines (VchItemRef) as the voucher
+''' screens write them: SQ/1 of 10-Jun quotes Ram Traders 5 Shirt at 600 (refcode 5,
 ''' rectype 2), of which SO/1 took 2; indent IN/1 of 12-Jun asks Main Store for 8 Shirt at 450
 ''' (refcode 6, vchtype 31, rectype 37), of which PO/1 ordered 3; the rest below.
 ''' </summary>
@@ -188,35 +188,35 @@ Public Class PartM2Tests
 
     ''' <summary>
     ''' Pending sale order details of SO/1's Shirt line (refcode 1, rectype 3): 20 ordered at 450,
-    ''' DN/1 cleared 2, so 18 stay pending (8,100). Party-wise and item-wise (one unit), and the
+    ''' DN/1 cleared 2, so 18 stay pending (8,100); the reference is SO/1's, due the day it was made. Party-wise and item-wise (one unit), and the
     ''' adjustment details by voucher (every unit) and with parameters; an unknown order shows nothing.
     ''' </summary>
     <Fact>
     Public Sub PendingSaleOrderDetailsShowOrderedAdjustedAndPending()
         Dim L = Run("loadSaleOrdersPartyWiseDet", 0, "Ram Traders", 1, "SO/1", 2, "Shirt", 3, F, 4, T, 5, "Dated", 6, "Main", 7, "Y", 8, "1", 9, "3", 10, "Main Store")
         Assert.Equal("Ref. No.|Date|Due Date|Vch. No.|Type|Item Name|Units|Ord. Qty|Adj. Qty|Pending Qty|Price|Amount", Columns(L))
-        Assert.Equal({"DN/1|18-06-2024|30-06-2024|DN/1||Shirt|Pcs||2.00|18.00|450.00|8,100.00",
-                      "SO/1|20-06-2024|30-06-2024|SO/1||Shirt|Pcs|20.00|||450.00|9,000.00"}, Rows(L))
+        Assert.Equal({"SO/1|18-06-2024|18-06-2024|DN/1||Shirt|Pcs||2.00|18.00|450.00|8,100.00",
+                      "SO/1|20-06-2024|20-06-2024|SO/1||Shirt|Pcs|20.00|||450.00|9,000.00"}, Rows(L))
         Assert.Equal("|||||||20.00|2.00|||", Totals(L))
         Assert.Equal("Party Name : Ram Traders", Labels(3).Text)
 
         L = Run("loadSaleOrdersItemWiseDet", 0, "Ram Traders", 1, "SO/1", 2, "Shirt", 3, F, 4, T, 5, "Dated", 6, "Main", 7, "Y", 8, "1", 9, "3", 10, "Main Store")
-        Assert.Equal({"DN/1|18-06-2024|30-06-2024|DN/1||Ram Traders|Pcs||2.00|18.00|450.00|8,100.00",
-                      "SO/1|20-06-2024|30-06-2024|SO/1||Ram Traders|Pcs|20.00|||450.00|9,000.00"}, Rows(L))
+        Assert.Equal({"SO/1|18-06-2024|18-06-2024|DN/1||Ram Traders|Pcs||2.00|18.00|450.00|8,100.00",
+                      "SO/1|20-06-2024|20-06-2024|SO/1||Ram Traders|Pcs|20.00|||450.00|9,000.00"}, Rows(L))
 
         L = Run("loadSaleOrdersItemParaWiseDet", 0, "Ram Traders", 1, "SO/1", 2, "Shirt", 3, F, 4, T, 5, "Dated", 6, "Main", 7, "Y", 8, "1", 9, "3", 10, "Main Store")
-        Assert.Equal({"DN/1|18-06-2024|DN/1||Ram Traders|Pcs||2.00|18.00|450.00|8,100.00", "SO/1|20-06-2024|SO/1||Ram Traders|Pcs|20.00|||450.00|9,000.00"}, Rows(L))
+        Assert.Equal({"SO/1|18-06-2024|DN/1||Ram Traders|Pcs||2.00|18.00|450.00|8,100.00", "SO/1|20-06-2024|SO/1||Ram Traders|Pcs|20.00|||450.00|9,000.00"}, Rows(L))
         L = Run("loadSaleOrdersPartyParaWiseDet", 0, "Ram Traders", 1, "SO/1", 2, "Shirt", 3, F, 4, T, 5, "Dated", 6, "Main", 7, "Y", 8, "1", 9, "3", 10, "Main Store")
-        Assert.Equal({"DN/1|18-06-2024|DN/1||Shirt|Pcs||2.00|18.00|450.00|8,100.00", "SO/1|20-06-2024|SO/1||Shirt|Pcs|20.00|||450.00|9,000.00"}, Rows(L))
-        ' The open-order view lists the order line (DN/1 is dated before SO/1).
+        Assert.Equal({"SO/1|18-06-2024|DN/1||Shirt|Pcs||2.00|18.00|450.00|8,100.00", "SO/1|20-06-2024|SO/1||Shirt|Pcs|20.00|||450.00|9,000.00"}, Rows(L))
+        ' The open-order view lists the order line and DN/1's adjustment of it (DN/1 is dated before SO/1).
         L = Run("loadSaleOrdersPartyWiseOpenDet", 0, "Ram Traders", 1, "SO/1", 2, "Shirt", 3, F, 4, T, 5, "Dated", 6, "Main", 7, "Y", 8, "1", 9, "3", 10, "Main Store")
-        Assert.Equal({"SO/1|20-06-2024|30-06-2024|SO/1||Shirt|Pcs|20.00|||450.00|9,000.00"}, Rows(L))
+        Assert.Equal({"SO/1|18-06-2024|18-06-2024|DN/1||Shirt|Pcs||2.00|18.00|450.00|900.00", "SO/1|20-06-2024|20-06-2024|SO/1||Shirt|Pcs|20.00|||450.00|9,000.00"}, Rows(L))
 
         For Each Proc As String In {"loadSalesOrderdet", "loadSalesOrderParadet1", "loadSalesOrderParadet"}
             Dim Name As String = If(Proc = "loadSalesOrderParadet1", "Shirt", "Ram Traders")
             L = Run(Proc, 0, "Ram Traders", 1, "Shirt", 2, "Main Store", 3, "", 4, Co.Code("SO/1"), 5, F, 6, T, 7, "Name", 8, "All", 9, "Y", 10, "3", 15, "1")
             Assert.Equal({"20-06-2024|SO/1|" & Name & "|SO/1/|20.00|||0.00|||0.00|||9,000.00|",
-                          "18-06-2024|DN/1|" & Name & "|DN/1/||2.00|18.00||0.00|0.00||0.00|0.00|8,100.00|"}, Rows(L))
+                          "18-06-2024|SO/1|" & Name & "|DN/1/||2.00|18.00||0.00|0.00||0.00|0.00|8,100.00|"}, Rows(L))
             Assert.Equal("||||20.00|2.00||0.00|0.00||0.00|0.00||17,100.00|", Totals(L))
         Next
 
@@ -233,22 +233,23 @@ Public Class PartM2Tests
     <Fact>
     Public Sub PendingPurchaseOrderDetailsShowOrderedReceivedAndPending()
         Dim L = Run("loadPurcOrdersPartyWiseDet", 0, "Shyam and Sons", 1, "PO/1", 2, "Shirt", 3, F, 4, T, 5, "Dated", 6, "Main", 7, "Y", 8, "3", 9, "18", 10, "Main Store")
-        Assert.Equal({"MR/1|18-06-2024|30-06-2024|MR/1||Shirt|Pcs||3.00|17.00|450.00|7,650.00",
-                      "PO/1|20-06-2024|30-06-2024|PO/1||Shirt|Pcs|20.00|||450.00|9,000.00"}, Rows(L))
+        Assert.Equal({"PO/1|18-06-2024|18-06-2024|MR/1||Shirt|Pcs||3.00|17.00|450.00|7,650.00",
+                      "PO/1|20-06-2024|20-06-2024|PO/1||Shirt|Pcs|20.00|||450.00|9,000.00"}, Rows(L))
         Assert.Equal("|||||||20.00|3.00|||", Totals(L))
         L = Run("loadPurcOrderParadet", 0, "Shyam and Sons", 1, "Shirt", 2, "Main Store", 3, "", 4, Co.Code("PO/1"), 5, F, 6, T, 7, "Name", 8, "All", 9, "Y", 15, "18")
         Assert.Equal({"20-06-2024|PO/1|Shyam and Sons|PO/1/|20.00|||0.00|||0.00|||9,000.00|",
-                      "18-06-2024|MR/1|Shyam and Sons|MR/1/||3.00|17.00||0.00|0.00||0.00|0.00|7,650.00|"}, Rows(L))
+                      "18-06-2024|PO/1|Shyam and Sons|MR/1/||3.00|17.00||0.00|0.00||0.00|0.00|7,650.00|"}, Rows(L))
         L = Run("loadPurcOrdersItemWiseDet", 0, "Shyam and Sons", 1, "PO/1", 2, "Shirt", 3, F, 4, T, 5, "Dated", 6, "Main", 7, "Y", 8, "3", 9, "18", 10, "Main Store")
-        Assert.Equal({"MR/1|18-06-2024|30-06-2024|MR/1||Shyam and Sons|Pcs||3.00|17.00|450.00|7,650.00", "PO/1|20-06-2024|30-06-2024|PO/1||Shyam and Sons|Pcs|20.00|||450.00|9,000.00"}, Rows(L))
+        Assert.Equal({"PO/1|18-06-2024|18-06-2024|MR/1||Shyam and Sons|Pcs||3.00|17.00|450.00|7,650.00", "PO/1|20-06-2024|20-06-2024|PO/1||Shyam and Sons|Pcs|20.00|||450.00|9,000.00"}, Rows(L))
         For Each Proc As String In {"loadPurcOrdersPartyWiseOpenDet", "loadPurcOrdersItemWiseOpendet"}
             L = Run(Proc, 0, "Shyam and Sons", 1, "PO/1", 2, "Shirt", 3, F, 4, T, 5, "Dated", 6, "Main", 7, "Y", 8, "3", 9, "18", 10, "Main Store")
-            Assert.Equal({"PO/1|20-06-2024|30-06-2024|PO/1||" & If(Proc = "loadPurcOrdersPartyWiseOpenDet", "Shirt", "Shyam and Sons") & "|Pcs|20.00|||450.00|9,000.00"}, Rows(L))
+            Dim Name As String = If(Proc = "loadPurcOrdersPartyWiseOpenDet", "Shirt", "Shyam and Sons")
+            Assert.Equal({"PO/1|18-06-2024|18-06-2024|MR/1||" & Name & "|Pcs||3.00|17.00|450.00|1,350.00", "PO/1|20-06-2024|20-06-2024|PO/1||" & Name & "|Pcs|20.00|||450.00|9,000.00"}, Rows(L))
         Next
 
         L = Run("loadpurcorderdet", 0, "Shyam and Sons", 1, "Shirt", 2, "Main Store", 3, "", 4, Co.Code("PO/1"), 5, F, 6, T, 7, "Name", 8, "All", 9, "Y", 10, "18")
         Assert.Equal({"20-06-2024|PO/1|Shyam and Sons|PO/1/|20.00|||0.00|||0.00|||9,000.00|",
-                      "18-06-2024|MR/1|Shyam and Sons|MR/1/||3.00|17.00||0.00|0.00||0.00|0.00|7,650.00|"}, Rows(L))
+                      "18-06-2024|PO/1|Shyam and Sons|MR/1/||3.00|17.00||0.00|0.00||0.00|0.00|7,650.00|"}, Rows(L))
         Assert.Equal("Date From : 01-06-2024 To : 30-06-2024", Labels(4).Text)
 
         L = Run("loadPurcOrdersPartyWiseDet", 0, "Shyam and Sons", 1, "PO/1", 2, "Shirt", 3, "01-05-2024", 4, "31-05-2024", 5, "Dated", 6, "Main", 7, "Y", 8, "3", 9, "18", 10, "Main Store")

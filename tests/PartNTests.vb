@@ -36,7 +36,7 @@ Public Class PartNCompany
             Dim Itm As New MasterConfig.udtMasterItem
             Itm.MasterCode = Co.Code(I(0)) : Itm.Name = I(0) : Itm.PrintName = I(0) : Itm.UnderGrp = Co.Code("Garments")
             Itm.MainUnit = Co.Code("Pcs") : Itm.AltUnit = Co.Code("Box") : Itm.AltConFact = 10
-            Itm.MainOpnBal = I(1) : Itm.MainSalePrice = I(2) : Itm.TaxCategory = Co.Code("GST 12%")
+            Itm.MainOpnStkValue = I(1) : Itm.MainSalePrice = I(2) : Itm.TaxCategory = Co.Code("GST 12%")
             Itm.HSNCodeGST = "6205" : Itm.MaintainStk = True : Itm.MRPWise = True : Itm.ParameterDet = I(3)
             Assert.Equal("Saved", Co.Config.SetItemMaster(Itm, "Admin"))
         Next
@@ -326,7 +326,8 @@ Public Class PartNTests
         Assert.Equal({"Ram Traders|Local Debtors|1,500.00||2,748.00|"}, Rows(L))
         Assert.Empty(Rows(Run("MixReport3", "LoadQuickSearchAccMaster", 0, "Y", 5, "Local Debtors", 1, "Y", 9, "Greater Then", 10, "5000")))
         L = Run("MixReport3", "LoadQuickSearchItemMaster", 0, "Y", 4, "Garments")
-        Assert.Equal({"Shirt|0.00|18.00|", "Trouser|0.00|6.00|"}, Rows(L))
+        ' The unit shown is the sub unit, which an item saved without one takes from its alternate (Box).
+        Assert.Equal({"Shirt|0.00|18.00|Box", "Trouser|0.00|6.00|Box"}, Rows(L))
         L = Run("MixReport3", "LoadQuickSearchContactMaster", 0, "Y", 5, "Suppliers")
         Assert.Equal({"Anil Kumar|Suppliers||Shyam and Sons|9811122233"}, Rows(L))
     End Sub

@@ -142,7 +142,7 @@ Public Class PartO1Tests
         Assert.Equal("6", P.CGST_Perc(P1, 1))
         Assert.Equal("12 %", P.GST_Perc(P1, 1))
         Assert.Equal({"540.00", "480.00"}, {P.CGST_Amount(P1, 1), P.CGST_Amount(P1, 2)})
-        Assert.Equal({"10,080.00", "8,960.00"}, {P.Amount(P1, 1), P.Amount(P1, 2)})
+        Assert.Equal({"9,000.00", "8,000.00"}, {P.Amount(P1, 1), P.Amount(P1, 2)})
         ' Running totals up to the line.
         Assert.Equal({"9,000.00", "17,000.00"}, {P.Amount_Before_GST_Tax_Sub_Total(P1, 1), P.Amount_Before_GST_Tax_Sub_Total(P1, 2)})
         Assert.Equal("Trouser", P.Item_Name_Second(V("S/1"), 1))
@@ -174,7 +174,7 @@ Public Class PartO1Tests
         Assert.Equal("300.00", P.CGST_Grand_Total(S1, 1))
         Assert.Equal("300.00", P.SGST_Grand_Total(S1, 1))
         Assert.Equal("600.00", P.GST_Grand_Total(S1, 1))
-        Assert.Equal("5,600.00", P.Amount_Sub_Total(S1, 1))
+        Assert.Equal("5,000.00", P.Amount_Sub_Total(S1, 1))
         Assert.Equal("5,700.00", P.Amount_Grand_Total(S1, 1))
         Assert.Equal("2.00", P.Total_No_of_Items(S1, 1))
         Assert.Equal("30.00", P.Quantity_Grand_Total(V("P/1"), 1))
@@ -194,8 +194,8 @@ Public Class PartO1Tests
         Assert.Equal("100.00", P.Bill_Sundry1_Amount(S1, 1))
         Assert.Equal("ADD", P.Bill_Sundry1_Type_Add_Less(S1, 1))
         Assert.Equal("Total", P.BS_SubTotal_Heading(S1, 1))
-        ' The sub-total the first sundry is worked on: the items with their tax.
-        Assert.Equal("5,600.00", P.Bill_Sundry1_Subtotal(S1, 1))
+        ' The sub-total the first sundry is worked on: the items' amounts.
+        Assert.Equal("5,000.00", P.Bill_Sundry1_Subtotal(S1, 1))
         Assert.Equal("", P.Bill_Sundry2_Name(S1, 1))
     End Sub
 

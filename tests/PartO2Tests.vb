@@ -35,11 +35,11 @@ Public Class PartO2Tests
         Assert.Equal({"Pcs", "5.00", "600.00"}, {P.Unit_As_Per_Vch(S1, 1), P.Qty_As_Per_Vch(S1, 1), P.Price_As_Per_Vch(S1, 1)})
         Assert.Equal({"2.00", "1,000.00"}, {P.Qty_As_Per_Vch(S1, 2), P.Price_As_Per_Vch(S1, 2)})
         Assert.Equal({"7.00", "Pcs", "2"}, {P.Quantity_Total_As_Per_Vch(S1, 1), P.Unit_Total_As_Per_Vch(S1, 1), P.Item_Count(S1, 1)})
-        ' The sale's items with their tax: 5000 + 600.
-        Assert.Equal({"7.00", "5,600.00"}, {P.Generated_Total_Main_Qty(S1, 1), P.Generated_Total_Amount(S1, 1)})
-        ' The stock journal makes 1 Shirt out of 2 Trousers (1600 + 12%); the transfer moves 4 + 2.
-        Assert.Equal({"1.00", "2.00", "1,792.00"}, {P.Generated_Total_Main_Qty(SJ1, 1), P.Consumed_Total_Main_Qty(SJ1, 1), P.Consumed_Total_Amount(SJ1, 1)})
-        Assert.Equal({"6.00", "3,808.00"}, {P.Consumed_Total_Main_Qty(ST1, 1), P.Consumed_Total_Amount(ST1, 1)})
+        ' The sale's items: 3000 + 2000.
+        Assert.Equal({"7.00", "5,000.00"}, {P.Generated_Total_Main_Qty(S1, 1), P.Generated_Total_Amount(S1, 1)})
+        ' The stock journal makes 1 Shirt out of 2 Trousers (1600); the transfer moves 4 + 2 (1800 + 1600).
+        Assert.Equal({"1.00", "2.00", "1,600.00"}, {P.Generated_Total_Main_Qty(SJ1, 1), P.Consumed_Total_Main_Qty(SJ1, 1), P.Consumed_Total_Amount(SJ1, 1)})
+        Assert.Equal({"6.00", "3,400.00"}, {P.Consumed_Total_Main_Qty(ST1, 1), P.Consumed_Total_Amount(ST1, 1)})
     End Sub
 
     <Fact>
@@ -154,8 +154,9 @@ Public Class PartO2Tests
 
     <Fact>
     Public Sub OrderReferencesOfALineAndLoyaltyPoints()
-        ' Nothing in a voucher's save writes VchItemRef or VchPoints: SO/1's Shirt line opens
-        ' reference ORD-7 (due 30-Jun) and S/1's Shirt line takes 5 of it; S/1 earns 57 points.
+        ' SO/1 and S/1 are saved under no rec type, so their saves raise and adjust no reference, and
+        ' nothing writes VchPoints: SO/1's Shirt line opens reference ORD-7 (due 30-Jun) and S/1's
+        ' Shirt line takes 5 of it; S/1 earns 57 points.
         Dim S1 As Long = V("S/1"), SO1 As Long = V("SO/1")
         For Each R As Object() In {New Object() {1, SO1, "SO/1", 12, "2024-06-20", 20}, New Object() {2, S1, "S/1", 9, "2024-06-16", -5}}
             DatabaseHandles.Connection2.Execute("INSERT INTO VchItemRef (RefCode, RecType, ItemSrNo, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, SrNo, Dated, DueDate, RefNo, MainQty) VALUES (77, 1, 1, " &
@@ -194,7 +195,7 @@ Public Class PartO2Tests
     <Fact>
     Public Sub QuantitiesOfAReferenceInTheItemsUnits()
         ' An item kept in Pcs, Box (of 10) and Carton (of 5 Boxes): order SO/3 of 120 Jackets opens
-        ' reference ORD-9, and sale S/3 of 50 takes from it (nothing in a voucher's save writes VchItemRef).
+        ' reference ORD-9, and sale S/3 of 50 takes from it (saved under no rec type, so inserted).
         Dim Unit As New MasterConfig.udtMasterUnit
         Unit.Name = "Carton" : Unit.PrintName = Unit.Name
         Assert.Equal("Saved", Co.Config.SetUnitMaster(Unit, "Admin"))

@@ -194,8 +194,10 @@ Public Class VoucherTests
     Implements IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany = VoucherFixture.NewCompanyWithVoucherMasters()
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
         Co.Config.DeActivateAddOn()
     End Sub
 
@@ -420,10 +422,12 @@ Public Class VoucherTests
     Public Sub ChangingAnOrderOtherVouchersHaveAdjustedIsRefusedWithTheReason()
         Dim Order As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, SALE_ORDER, "SO/3", VoucherFixture.JunDate, Co.Code("Ram Traders"), Co.Code("GST Sale"),
                                                                                                 {New Object() {Co.Code("Shirt"), 5.0, 450.0}, New Object() {Co.Code("Trouser"), 1.0, 800.0}}, Nothing)
+        ' A fixed order raises a reference for each line, which a sale (SI/3) made against fixed orders adjusts.
+        Order.Rectype = GetVchRectypeID(SALE_ORDER, "Fixed Mode", "").newRectypeID
         Dim Code As Long = New InventryVoucherUDT().SaveInvVoucher(Order, SALE_ORDER)
-        ' The order raises a reference that a sale (SI/3) adjusts; nothing in the program writes VchItemRef yet.
-        AccountingVoucherUDT.RunParamQuery("INSERT INTO VchItemRef (VchCode, VchType, VchNo, Dated, RefCode, Method) VALUES (?, ?, 'SO/3', ?, 7, 1)", New Object() {Code, SALE_ORDER, VoucherFixture.JunDate})
-        AccountingVoucherUDT.RunParamQuery("INSERT INTO VchItemRef (VchCode, VchType, VchNo, Dated, RefCode, Method) VALUES (?, ?, 'SI/3', ?, 7, 2)", New Object() {Code + 100, SALE, VoucherFixture.JunDate.AddDays(2)})
+        Dim Invoice As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, SALE, "SI/3", VoucherFixture.JunDate.AddDays(2), Co.Code("Ram Traders"), Co.Code("GST Sale"), {New Object() {Co.Code("Shirt"), 2.0, 450.0}}, Nothing)
+        Invoice.RectypeAdjustID = Order.Rectype
+        Call New InventryVoucherUDT().SaveInvVoucher(Invoice, SALE)
 
         Order.GridInfo(0).MainQty = 6
         Dim Saver As New InventryVoucherUDT
@@ -431,5 +435,152 @@ Public Class VoucherTests
         Assert.StartsWith("References are Adjusted in Vchtype : ", Refused.Message)
         Assert.Contains("Vchno: SI/3  Dated : 17-06-2024 .Can't Allow to Modify.", Refused.Message)
         Assert.Equal(5.0, CDbl(MastersFixture.ReadValue("SELECT V1 FROM Tran2 WHERE TranType = 1 AND SrNo = 1 AND VchCode = " & Code)))
+    End Sub
+
+    ' ---- Issue 24: what the stock, order and GST reports read from the saves ----
+
+    ''' <summary>
+    ''' The company record the reports read (books from 1-Apr-2024, two decimals), which the
+    ''' company screen writes, and the users' dates (en-IN, dd-MM-yyyy) until the test ends.
+    ''' </summary>
+    Private Sub ForReports()
+        DatabaseHandles.CompanyConnection.Execute("INSERT INTO CompanyInfo (Name, Country, State, FYBegin, BooksFrom, CurrSymbol, CurrFormat, DateType) VALUES ('Asha Traders', 'India', 'Delhi', #01-Apr-2024#, #01-Apr-2024#, 'Rs.', '##,##,##0.00', '')")
+        If CLng(MastersFixture.ReadValue("SELECT COUNT(*) FROM Configuration2")) = 0 Then Call New CreateCompDB().InsertDefaultMaster_Configuration2()
+        AppGlobals.LoadCompanySettings()
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    <Fact>
+    Public Sub OpeningStockInTwoCentresRunsThroughTheStockReports()
+        ForReports()
+        Dim Store As Long = Co.Code("Main Store"), Shop As Long = Co.Code("Shop")
+        ' Jacket opens with 6 in Main Store and 4 in Shop at 500, Cap with 3 and 2 at 100.
+        For Each I As Object() In {New Object() {"Jacket", 6.0, 4.0, 500.0}, New Object() {"Cap", 3.0, 2.0, 100.0}}
+            Dim Itm As MasterConfig.udtMasterItem = MastersFixture.GarmentItem(Co, I(0), I(1) + I(2), I(3))
+            Itm.MainOpnBal = (I(1) + I(2)) * I(3)
+            ReDim Itm.OpnItm(1)
+            Itm.OpnItm(0).MC = Store : Itm.OpnItm(0).MainQty = I(1) : Itm.OpnItm(0).Amt = I(1) * I(3)
+            Itm.OpnItm(1).MC = Shop : Itm.OpnItm(1).MainQty = I(2) : Itm.OpnItm(1).Amt = I(2) * I(3)
+            Assert.Equal("Saved", Co.Config.SetItemMaster(Itm, "Admin"))
+            Co.Code(I(0)) = Co.Config.AfterSaveMasterCode
+        Next
+        Dim Jacket As Long = Co.Code("Jacket")
+        ' 5 bought into Main Store, 3 sold from there and 2 from Shop, then 4 moved to Shop.
+        VoucherFixture.SaveInv(Co, PURCHASE, "P/7", VoucherFixture.JunDate, Co.Code("Shyam and Sons"), Co.Code("GST Purchase"), {New Object() {Jacket, 5.0, 500.0}}, Nothing)
+        Dim Invoice As Long = VoucherFixture.SaveInv(Co, SALE, "S/7", VoucherFixture.JunDate.AddDays(1), Co.Code("Ram Traders"), Co.Code("GST Sale"), {New Object() {Jacket, 3.0, 800.0}}, Nothing)
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, SALE, "S/8", VoucherFixture.JunDate.AddDays(2), Co.Code("Ram Traders"), Co.Code("GST Sale"), {New Object() {Jacket, 2.0, 800.0}}, Nothing)
+        H.MatCent = Shop : H.GridInfo(0).MatCentCode = Shop : H.GridInfo(0).udtVchItemMCBinRef(0).MCCode = Shop
+        Call New InventryVoucherUDT().SaveInvVoucher(H, SALE)
+        VoucherFixture.SaveInv(Co, STOCK_TRANSFER, "ST/7", VoucherFixture.JunDate.AddDays(3), 0, 0, {New Object() {Jacket, 4.0, 500.0}}, Nothing, Shop)
+
+        ' Main Store holds 6 + 5 - 3 - 4 = 4 Jacket, Shop 4 - 2 + 4 = 6; after S/7 Main Store had 8.
+        Assert.Equal("8.00", New PrintFuntions().Item_Current_Stock(Invoice, 1))
+        Assert.Equal(10.0, New MasterService().GetStk_Balance(Jacket, 0, #6/30/2024#).StkBalance)
+        Dim Runner As New ReportRunner()
+        Dim L = Runner.Run("InvRepModule", "loadStockStatusColumnar", 0, "ALL", 3, #6/30/2024#, 5, "Name", 6, "Main", "MasterType", "StockStatusColumnar", "Reptype", 0)
+        Assert.Equal("Item Detail|Main Unit|Main Store|Shop|Total Stock", Columns(L))
+        Assert.Equal("Cap|Pcs|3.00|2.00|5.00", RowOf(L, "Cap"))
+        Assert.Equal("Jacket|Pcs|4.00|6.00|10.00", RowOf(L, "Jacket"))
+        L = Runner.Run("InvRepModule", "loadBalanceOnly", 0, "ALL", 3, "ALL", 6, #6/30/2024#, 9, "Name", 10, "Y", 16, "Closing Bal.", "MasterType", "BalanceOnly", "Reptype", 0)
+        Assert.Equal("Cap|5.00|Pcs", RowOf(L, "Cap"))
+        Assert.Equal("Jacket|10.00|Pcs", RowOf(L, "Jacket"))
+        ' The item ledger opens with the 10 of both centres (5000) and runs to 10.
+        L = Runner.Run("InvRepModule", "loadItemWise", 0, "Jacket", 1, "ALL", 4, #6/1/2024#, 5, #6/30/2024#, 7, "Y", 10, "Y", "MasterType", "ItemWise", "Reptype", 0)
+        Assert.Equal("Opn Bal : 10.00(Pcs) , Amt : 5,000.00 /- ", Runner.Labels("Lbl_Header5").Text)
+        Assert.Equal({"15.00", "12.00", "10.00", "14.00", "10.00"}, Rows(L).Select(Function(R) R.Split("|"c).Last()).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub OrdersAndChallansStayPendingUntilSalesAreMadeAgainstThem()
+        ForReports()
+        Dim Ram As Long = Co.Code("Ram Traders"), Shirt As Long = Co.Code("Shirt"), Trouser As Long = Co.Code("Trouser")
+        ' A fixed sale order of 5 Shirt and a sales challan of 2 Trouser, each raising its references.
+        Dim Order As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, SALE_ORDER, "SO/7", VoucherFixture.JunDate, Ram, Co.Code("GST Sale"), {New Object() {Shirt, 5.0, 450.0}}, Nothing)
+        Order.Rectype = GetVchRectypeID(SALE_ORDER, "Fixed Mode", "").newRectypeID
+        Call New InventryVoucherUDT().SaveInvVoucher(Order, SALE_ORDER)
+        Dim Challan As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, MATERIAL_ISSUE, "SC/7", VoucherFixture.JunDate, Ram, 0, {New Object() {Trouser, 2.0, 800.0}}, Nothing)
+        Challan.Rectype = GetVchRectypeID(MATERIAL_ISSUE, "Sales Challan", "").newRectypeID : Challan.MatIssRecType = 13
+        Call New InventryVoucherUDT().SaveInvVoucher(Challan, MATERIAL_ISSUE)
+
+        Dim Orders As New ReportRunner(Count:=40, LabelsOnly:=True)
+        Dim OrderFilters As Object() = {0, "ALL", 3, "ALL", 6, "ALL", 9, "ALL", 12, "--All Series--", 13, #6/1/2024#, 14, #6/30/2024#, 15, "Name", 16, "Name", 17, "Main", 18, "Y", 20, "Y", 21, "Fixed Order"}
+        Assert.Equal({"15-06-2024|SO/7|Ram Traders|Shirt|Pcs|5.00|0.00|5.00|450.00|2,250.00"}, Rows(Orders.Run("MixReport", "loadSalesOrder", OrderFilters)))
+        Dim Challans As New ReportRunner()
+        Dim ChallanFilters As Object() = {0, "ALL", 3, "--All Series--", 4, #6/1/2024#, 5, #6/30/2024#, 6, "Name", 7, "Y", 8, "Y", 9, "N", 10, "N"}
+        Assert.StartsWith("15-06-2024|SC/7|Ram Traders|Trouser|Main Store|2.00|0.00|2.00|Pcs|", Row(Challans.Run("ChallanRepModule", "loadSaleChallan", ChallanFilters), 0))
+
+        ' S/7 made against fixed orders takes the 5 Shirt; S/8 against sales challans the 2 Trouser
+        ' (a challan's sale moves no stock again).
+        Dim Invoice As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, SALE, "S/7", VoucherFixture.JunDate.AddDays(1), Ram, Co.Code("GST Sale"), {New Object() {Shirt, 5.0, 500.0}}, Nothing)
+        Invoice.RectypeAdjustID = Order.Rectype
+        Call New InventryVoucherUDT().SaveInvVoucher(Invoice, SALE)
+        Invoice = VoucherFixture.NewInvVoucher(Co, SALE, "S/8", VoucherFixture.JunDate.AddDays(1), Ram, Co.Code("GST Sale"), {New Object() {Trouser, 2.0, 900.0}}, Nothing)
+        Invoice.RectypeAdjustID = Challan.Rectype : Invoice.MatIssRecType = 1
+        Call New InventryVoucherUDT().SaveInvVoucher(Invoice, SALE)
+
+        ' No order line is pending; the challan's 2 are adjusted, none pending.
+        Assert.Empty(Rows(Orders.Run("MixReport", "loadSalesOrder", OrderFilters)))
+        Assert.StartsWith("15-06-2024|SC/7|Ram Traders|Trouser|Main Store|2.00|2.00|0.00|Pcs|", Row(Challans.Run("ChallanRepModule", "loadSaleChallan", ChallanFilters), 0))
+    End Sub
+
+    <Fact>
+    Public Sub ASaleAtTwoRatesReadsRightInTheRegisterTheAnalysisAndTheGstSummary()
+        ForReports()
+        ' Cap is taxed at 5% (2.5% CGST and SGST), Shirt at 12%.
+        Dim Tax As New MasterConfig.udtMasterTaxCategory
+        Tax.Name = "GST 5%" : Tax.TaxIGST = 5 : Tax.TaxCGST = 2.5 : Tax.TaxSGST = 2.5 : Tax.ZeroTaxType = 4
+        Assert.Equal("Saved", Co.Config.SetTaxCategoryMaster(Tax, "Admin"))
+        Dim Cap As MasterConfig.udtMasterItem = MastersFixture.GarmentItem(Co, "Cap", 0, 250)
+        Cap.TaxCategory = Co.Config.AfterSaveMasterCode
+        Assert.Equal("Saved", Co.Config.SetItemMaster(Cap, "Admin"))
+        ' S/9: 2 Shirt at 500 (1000, 60 + 60) and 4 Cap at 250 (1000, 25 + 25): 2170.
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, SALE, "S/9", VoucherFixture.JunDate, Co.Code("Ram Traders"), Co.Code("GST Sale"),
+                                                                                            {New Object() {Co.Code("Shirt"), 2.0, 500.0}, New Object() {Co.Config.AfterSaveMasterCode, 4.0, 250.0}}, Nothing)
+        With H.GridInfo(1)
+            .CGSTPer = 2.5 : .SGSTPer = 2.5 : .CGSTAmt = 25 : .SGSTAmt = 25 : .NetAmt = 1050
+        End With
+        Call New InventryVoucherUDT().SaveInvVoucher(H, SALE)
+
+        Dim Runner As New ReportRunner()
+        Dim L = Runner.Run("AccRepModule", "loadSaleRegister", 0, "ALL", 3, "ALL", 5, "--All Series--", 6, #6/1/2024#, 7, #6/30/2024#, 8, "Name", 21, "Y")
+        Assert.Contains("Sales Type", Columns(L))
+        Assert.Contains("|GST Sale|", Row(L, 0))
+        Assert.EndsWith("|2,170.00", Row(L, 0))
+        L = Runner.Run("SaleAnalysRepModule", "loadPartyWise_ItemWise", 0, "ALL", 3, "ALL", 6, "ALL", 9, #6/1/2024#, 10, #6/30/2024#, 11, "Y", 12, "N", 13, "N", 15, "Item Basic Amount")
+        Assert.Equal("Ram Traders|Cap|4.00|Pcs|250.00|1,000.00", Row(L, 0))
+        Assert.Equal("|Shirt|2.00|Pcs|500.00|1,000.00", Row(L, 1))
+        ' Output GST by voucher date ("V") and by bill date alike.
+        For Each Mode As String In {"V", "B"}
+            L = Runner.Run("MixReport", "loadGSTSummary_old1", 0, #6/1/2024#, 1, #6/30/2024#, 2, "Y", 3, Mode)
+            Dim Output As String() = Rows(L).SkipWhile(Function(R) Not R.StartsWith("Output GST")).Take(3).ToArray()
+            Assert.Equal("Output GST|2,000.00|0.00|85.00|85.00|170.00", Output(0))
+            Assert.Equal({" @ 12% (Local)|1,000.00|0.00|60.00|60.00|120.00", " @ 5% (Local)|1,000.00|0.00|25.00|25.00|50.00"}, Output.Skip(1).OrderBy(Function(R) R).ToArray())
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ThePrintsUnitTotalsNameTheUnitOfItemsWithAndWithoutOtherUnits()
+        ' Cap is saved with no alternate or sub unit; Shirt's alternate unit is Box, its sub unit none.
+        Dim Cap As MasterConfig.udtMasterItem = MastersFixture.GarmentItem(Co, "Cap", 0, 250)
+        Cap.AltUnit = 0 : Cap.AltConFact = 0
+        Assert.Equal("Saved", Co.Config.SetItemMaster(Cap, "Admin"))
+        Co.Code("Cap") = Co.Config.AfterSaveMasterCode
+        Dim Sales As New Dictionary(Of String, Long)
+        For Each Items As String() In {New String() {"Cap"}, New String() {"Shirt"}, New String() {"Cap", "Shirt"}}
+            Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, SALE, "S/" & String.Join("+", Items), VoucherFixture.JunDate, Co.Code("Ram Traders"), Co.Code("GST Sale"),
+                                                                                                Items.Select(Function(I) New Object() {Co.Code(I), 1.0, 300.0}).ToArray(), Nothing)
+            ' The lines take the item's units as the importer loads them (LoadItemInfo_Vch).
+            For i As Integer = 0 To Items.Length - 1
+                Dim Itm As NewMasterService.udtMasterItem = New NewMasterService().LoadItemInfo_Vch(Co.Code(Items(i)))
+                H.GridInfo(i).AltUnit = Itm.AltUnit : H.GridInfo(i).SubUnit = Itm.SubUnit
+            Next
+            Sales(String.Join("+", Items)) = New InventryVoucherUDT().SaveInvVoucher(H, SALE)
+        Next
+        Dim P As New PrintFuntions
+        ' A unit-less item's other units are its main unit; Shirt's sub unit is its alternate.
+        Assert.Equal({"Pcs", "Pcs", "Pcs", "Pcs"}, {P.Alt_Unit_Total(Sales("Cap"), 1), P.Sub_Unit_Total(Sales("Cap"), 1), P.Unit_Total_Alt(Sales("Cap"), 1), P.Unit_Total_Sub(Sales("Cap"), 1)})
+        Assert.Equal({"Box", "Box", "Box", "Box"}, {P.Alt_Unit_Total(Sales("Shirt"), 1), P.Sub_Unit_Total(Sales("Shirt"), 1), P.Unit_Total_Alt(Sales("Shirt"), 1), P.Unit_Total_Sub(Sales("Shirt"), 1)})
+        ' Two lines in different units total under "Unit".
+        Assert.Equal({"Unit", "Unit"}, {P.Alt_Unit_Total(Sales("Cap+Shirt"), 2), P.Unit_Total_Sub(Sales("Cap+Shirt"), 2)})
     End Sub
 End Class

@@ -44,8 +44,8 @@ End Enum
 ''' <summary>
 ''' Inventory voucher as callers hand it in, and SaveInvVoucher, which writes it into the voucher
 ''' tables: tran1 (header), tran2 (TranType 1 item lines, 2 bill sundries, 0 ledger postings),
-''' MasterBinItem (stock per bin), GSTSummary, MasterOpening (party reference), BillSettlement and
-''' VchTransport.
+''' MasterBinItem (stock per bin), GSTSummary, MasterOpening (party reference), BillSettlement,
+''' VchTransport and VchItemRef (item references of orders, challans and quotations).
 ''' </summary>
 Public Class InventryVoucherUDT
 
@@ -263,7 +263,7 @@ Public Class InventryVoucherUDT
             RefusedMsg = AppGlobals.MasterData.RistrictRefModify(VchCode)
             If RefusedMsg <> "" Then Throw New InvalidOperationException(RefusedMsg)
             AppGlobals.BalanceRecalculator.LedgerMasters(VchCode, Touched)
-            For Each Tbl As String In New String() {"Tran1", "Tran2", "MasterBinItem", "MasterOpening", "GSTSummary", "GSTSummaryOtherVch", "BillSettlement", "VchTransport"}
+            For Each Tbl As String In New String() {"Tran1", "Tran2", "MasterBinItem", "MasterOpening", "GSTSummary", "GSTSummaryOtherVch", "BillSettlement", "VchTransport", "VchItemRef"}
                 AccountingVoucherUDT.RunParamQuery("DELETE FROM " & Tbl & " WHERE VchCode = ?", New Object() {VchCode})
             Next
         Else
@@ -345,7 +345,7 @@ Public Class InventryVoucherUDT
         If Head.PrintingDate = Nothing Then Head.PrintingDate = Now
         C_AccVch.SaveRegenrateTransaction(Head, VchType, VchHead.UserName, BooksFrom_Roman, CurrentFinYear)
         AccountingVoucherUDT.RunParamQuery("UPDATE Tran1 SET V40 = 1, StkUpdateDated = ?, MatIssRecType = ?, RecType = ?, AdjRecType = ?, PurcBillNo = ?, PurcBillDate = ?, [Currency] = ?, CurrencyFact = ?, CurrencySymbol = ? WHERE VchCode = ?",
-                   New Object() {AccountingVoucherUDT.ParamDate(VchHead.VchDualDate), VchHead.MatIssRecType, VchHead.Rectype, VchHead.RectypeAdjustID, "" & VchHead.udtVchPurchaseGst.PurchaseBillNo, AccountingVoucherUDT.ParamDate(VchHead.udtVchPurchaseGst.Dated), VchHead.Currency, VchHead.CurrencyFact, VchHead.CurrencySymbol, VchCode})
+                   New Object() {AccountingVoucherUDT.ParamDate(VchHead.VchDualDate), VchHead.MatIssRecType, VchHead.Rectype, VchHead.RectypeAdjustID, "" & VchHead.udtVchPurchaseGst.PurchaseBillNo, AccountingVoucherUDT.ParamDate(IIf(VchHead.udtVchPurchaseGst.Dated = Nothing, VchHead.VchDate, VchHead.udtVchPurchaseGst.Dated)), VchHead.Currency, VchHead.CurrencyFact, VchHead.CurrencySymbol, VchCode})
         If Not myProgress Is Nothing Then myProgress.Report(30)
 
         ' The party's salesmen (its master's V38, V41, V44) and their commission (V40, V43, V46).
@@ -355,6 +355,7 @@ Public Class InventryVoucherUDT
         Next
         For Each Line As TranSaleVchBodyDetails In Lines
             SaveItemLine(VchHead, Line, STPT, Salesmen)
+            If Line.SrNo < 1000 Then SaveItemRef(VchHead, Line)
             If Side <> 0 And Line.SrNo < 1000 Then
                 PostList.Add(New KeyValuePair(Of Long, Double)(STPT.GoodsAcc, Side * (Math.Abs(Line.NetAmt) - Math.Abs(Line.IGSTAmt) - Math.Abs(Line.CGSTAmt) - Math.Abs(Line.SGSTAmt))))
                 PostList.Add(New KeyValuePair(Of Long, Double)(STPT.TaxAccIGST, Side * Math.Abs(Line.IGSTAmt)))
@@ -423,6 +424,45 @@ Public Class InventryVoucherUDT
     End Function
 
     ''' <summary>
+    ''' The item references of one line (VchItemRef), as the pending order, challan and quotation
+    ''' statements read them. A voucher saved under a rec type (an order, a challan, a quotation:
+    ''' Const_Management.GetVchRectypeID) raises a reference for the line (Method 1, RefNo its
+    ''' number, its quantities and amount). One adjusted against a rec type (RectypeAdjustID) takes
+    ''' the line's quantity out of the party's references of that type for the item still pending,
+    ''' the oldest first (Method 2, negative, under the reference's RefCode and RefNo, RecType and
+    ''' AdjRecType the type adjusted).
+    ''' </summary>
+    Private Sub SaveItemRef(ByRef VchHead As TranSaleVchHeaderDetails, ByVal Line As TranSaleVchBodyDetails)
+        Dim Qty As Double = Math.Abs(Line.MainQty), Part As Double
+        Dim k As Integer = 0
+        Dim rs As Recordset
+        If VchHead.Rectype <> 0 Then
+            rs = AccountingVoucherUDT.RunParamQuery("SELECT MAX(RefCode) FROM VchItemRef", New Object() {})
+            ItemRefRow(VchHead, Line, RecalculateBalance.Num(rs.Fields(0).Value) + 1, VchHead.Rectype, VchHead.RectypeAdjustID, 1, 1, "" & VchHead.Vchno, 1)
+        End If
+        If VchHead.RectypeAdjustID = 0 Or Qty = 0 Then Exit Sub
+        rs = AccountingVoucherUDT.RunParamQuery("SELECT RefCode, SUM(MainQty), MAX(IIF(Method = 1, RefNo, '')) FROM VchItemRef WHERE RecType = ? AND PartyCode = ? AND ItemCode = ? GROUP BY RefCode HAVING SUM(MainQty) > 0 ORDER BY MIN(Dated), RefCode",
+                                                New Object() {VchHead.RectypeAdjustID, VchHead.Party, Line.ItemCode})
+        While Not rs.EOF And Qty > 0
+            Part = Math.Min(Qty, rs.Fields(1).Value)
+            k = k + 1
+            ItemRefRow(VchHead, Line, rs.Fields(0).Value, VchHead.RectypeAdjustID, VchHead.RectypeAdjustID, 2, k, "" & rs.Fields(2).Value, -Part / Math.Abs(Line.MainQty))
+            Qty = Qty - Part
+            rs.MoveNext()
+        End While
+    End Sub
+
+    ''' <summary>One VchItemRef row of a line, Share of its quantities and amount (below zero out of a reference).</summary>
+    Private Sub ItemRefRow(ByRef VchHead As TranSaleVchHeaderDetails, ByVal Line As TranSaleVchBodyDetails, ByVal RefCode As Long, ByVal RecType As Long, ByVal AdjRecType As Long,
+                           ByVal Method As Integer, ByVal SrNo As Integer, ByVal RefNo As String, ByVal Share As Double)
+        AccountingVoucherUDT.SaveRow("VchItemRef", New Object() {"RefCode", RefCode, "RecType", RecType, "AdjRecType", AdjRecType, "ItemSrNo", Line.SrNo, "Method", Method, "VchCode", VchHead.VchCode,
+                "VchNo", "" & VchHead.Vchno, "VchType", VchHead.VchType, "PartyCode", VchHead.Party, "ItemCode", Line.ItemCode, "MCCode", Line.MatCentCode, "SrNo", SrNo,
+                "Dated", AccountingVoucherUDT.ParamDate(VchHead.VchDate), "DueDate", AccountingVoucherUDT.ParamDate(VchHead.VchDate), "RefNo", RefNo,
+                "MainQty", Share * Math.Abs(Line.MainQty), "AltQty", Share * Math.Abs(Line.AltQty), "SubQty", Share * Math.Abs(Line.SubQty), "Amount", Share * Math.Abs(Line.Amount),
+                "NepaliDate", "" & VchHead.NepaliDate, "NepaliFY", "" & VchHead.NepaliFY})
+    End Sub
+
+    ''' <summary>
     ''' One item line into tran2 (TranType 1), its bin references into MasterBinItem and its tax into
     ''' the GST summary (GSTSummary for sale, purchase and returns, GSTSummaryOtherVch otherwise).
     ''' v145 to v147 hold the line's stock quantities, summed over its bins; the quantities (v1, v5,
@@ -460,9 +500,9 @@ Public Class InventryVoucherUDT
         AccountingVoucherUDT.SaveRow("Tran2", New Object() {"SeriesCode", VchHead.SeriesCode, "Dated", AccountingVoucherUDT.ParamDate(VchHead.VchDate), "StkUpdateDated", AccountingVoucherUDT.ParamDate(VchHead.VchDualDate), "VchType", VchHead.VchType, "VchCode", VchHead.VchCode, "TranType", 1,
                 "SrNo", Line.SrNo, "VchNo", "" & VchHead.Vchno, "Mastercode1", Line.ItemCode, "Mastercode2", Line.MatCentCode,
                 "V1", Sgn * Math.Abs(Line.MainQty), "V2", Line.ListPriceMU, "V3", Line.AmtBeforeTax, "V4", Line.MainUnit, "V5", Sgn * Math.Abs(Line.AltQty), "V6", Line.ListPriceAU, "V7", Line.AltUnit, "V8", Sgn * Math.Abs(Line.SubQty), "V9", Line.ListPriceSU, "V10", Line.SubUnit,
-                "V11", Line.NetAmt, "V12", Line.IGSTPer, "V13", Line.CGSTPer, "V14", Line.SGSTPer, "V15", Line.IGSTAmt, "V16", Line.CGSTAmt, "V17", Line.SGSTAmt, "V19", Sgn * Math.Abs(Line.Amount),
+                "V11", Line.Amount, "V12", Line.IGSTPer, "V13", Line.CGSTPer, "V14", Line.SGSTPer, "V15", Line.IGSTAmt, "V16", Line.CGSTAmt, "V17", Line.SGSTAmt, "V19", Sgn * Math.Abs(Line.Amount),
                 "V21", Line.NetPriceAllUnit, "V22", Line.TotalDiscount, "V43", Line.Price, "V45", Line.AmtBeforeTax, "V46", Line.IGSTPer, "V47", Line.CGSTPer, "V48", Line.SGSTPer,
-                "V49", Line.IGSTAmt, "V50", Line.CGSTAmt, "V51", Line.SGSTAmt, "V73", Line.ListPrice, "V80", VchHead.Party, "V150", VchHead.Party, "V84", Salesmen(0), "V85", Salesmen(1), "V86", Salesmen(2),
+                "V49", Line.IGSTAmt, "V50", Line.CGSTAmt, "V51", Line.SGSTAmt, "V73", Line.ListPrice, "V80", VchHead.Party, "V81", VchHead.SalePurType, "V150", VchHead.Party, "V84", Salesmen(0), "V85", Salesmen(1), "V86", Salesmen(2),
                 "V90", Salesmen(3), "V91", Salesmen(4), "V92", Salesmen(5), "V93", Math.Round(Math.Abs(Line.AmtBeforeTax) * Salesmen(3) / 100, 2),
                 "V94", Math.Round(Math.Abs(Line.AmtBeforeTax) * Salesmen(4) / 100, 2), "V95", Math.Round(Math.Abs(Line.AmtBeforeTax) * Salesmen(5) / 100, 2), "V105", Line.IGSTAmt + Line.CGSTAmt + Line.SGSTAmt, "V106", Line.Amount,
                 "V129", Line.IGSTPer, "V130", Line.CGSTPer, "V131", Line.SGSTPer, "V138", Line.IGSTAmt, "V139", Line.CGSTAmt, "V140", Line.SGSTAmt, "V141", Line.PerUnitSelection,

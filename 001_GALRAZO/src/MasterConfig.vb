@@ -479,18 +479,31 @@ Public Class MasterConfig
 
     ''' <summary>
     ''' Item: the columns LoadItemInfo_Vch_ole and the item list read (V1/V4/V8 units, V2 opening
-    ''' quantity, V19/V22/V25 prices, V40 tax category, T5 HSN code, B18 maintain stock).
+    ''' quantity, V19/V22/V25 prices, V40 tax category, T5 HSN code, B18 maintain stock). The opening
+    ''' quantity is MainOpnStkValue and its value MainOpnBal (V3), as the Tally import hands them; an
+    ''' absent alternate unit is the main unit and an absent sub unit the alternate, as the import
+    ''' saves a unit-less item. Its opening in each material centre (OpnItm) goes to MasterOpnItem
+    ''' (V1 to V3 the quantities, V4 the value), which the stock balances read and its day-end stock
+    ''' ledger (RecalculateBalance.UpdateLedgers), which the stock reports read, opens with.
     ''' </summary>
     Public Function SetItemMaster(ByVal Itm As udtMasterItem, ByVal UserName As String) As String
+        Dim Rows As New DetailRows("MasterOpnItem.MasterCode1")
+        Dim AltUnit As Long = IIf(Itm.AltUnit = 0, Itm.MainUnit, Itm.AltUnit)
+        If Itm.OpnItm IsNot Nothing Then
+            For Each O As udtMasterOpnItem In Itm.OpnItm
+                If O.MC <> 0 Then Rows.Add("INSERT INTO MasterOpnItem (SrNo,MasterCode1,MasterCode2,V1,V2,V3,V4) VALUES (?,@Code,?,?,?,?,?)", Rows.Rows.Count + 1, O.MC, O.MainQty, O.AltQty, O.SubQty, O.Amt)
+            Next
+        End If
         With Itm
-            Return SaveMaster(.MasterCode, eMasterType.Item, .Name, .AliasName, .PrintName, .UnderGrp, Nothing,
-                "V1", .MainUnit, "V2", .MainOpnBal, "V3", .MainOpnStkValue, "V4", .AltUnit, "V5", .AltConFact,
-                "V6", .AltConType, "V8", .SubUnit, "V9", .SubConFact, "V10", .subConType, "V19", .MainSalePrice,
+            SetItemMaster = SaveMaster(.MasterCode, eMasterType.Item, .Name, .AliasName, .PrintName, .UnderGrp, Rows,
+                "V1", .MainUnit, "V2", .MainOpnStkValue, "V3", .MainOpnBal, "V4", AltUnit, "V5", .AltConFact,
+                "V6", .AltConType, "V8", IIf(.SubUnit = 0, AltUnit, .SubUnit), "V9", .SubConFact, "V10", .subConType, "V19", .MainSalePrice,
                 "V20", .AltSalePrice, "V21", .SubSalePrice, "V22", .MainPurPrice, "V23", .AltPurPrice, "V24", .SubPurPrice,
                 "V25", .MainMRPPrice, "V26", .AltMRPPrice, "V27", .SubMRPPrice, "V40", .TaxCategory, "V45", .TypeOfItem,
                 "T1", .ItmDesc1, "T2", .ItmDesc2, "T3", .ItmDesc3, "T4", .ItmDesc4, "T5", .HSNCodeGST,
                 "B5", .BatchWise, "B6", .ParameterDet, "B7", .SerialNoWise, "B8", .MRPWise, "B18", .MaintainStk)
         End With
+        If SetItemMaster = "Saved" Then AppGlobals.BalanceRecalculator.UpdateLedgers(New Dictionary(Of Long, Date) From {{AfterSaveMasterCode, Date.MinValue}})
     End Function
 
     ''' <summary>
