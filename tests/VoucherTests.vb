@@ -629,9 +629,8 @@ Public Class VoucherTests
         Call New InventryVoucherUDT().SaveInvVoucher(H, SALE)
 
         Dim L = Report("AccRepModule", "loadSaleRegister", 0, "ALL", 3, "ALL", 5, "--All Series--", 6, #6/1/2024#, 7, #6/30/2024#, 8, "Name", 21, "Y")
-        Assert.Contains("Sales Type", Columns(L))
-        Assert.Contains("|GST Sale|", Row(L, 0))
-        Assert.EndsWith("|2,170.00", Row(L, 0))
+        Assert.Equal("Date|Vch No|Party Name|Sales Type|Bill Amount", Columns(L))
+        Assert.Equal("15-06-2024|S/9|Ram Traders|GST Sale|2,170.00", Row(L, 0))
         L = Report("SaleAnalysRepModule", "loadPartyWise_ItemWise", 0, "ALL", 3, "ALL", 6, "ALL", 9, #6/1/2024#, 10, #6/30/2024#, 11, "Y", 12, "N", 13, "N", 15, "Item Basic Amount")
         Assert.Equal("Ram Traders|Cap|4.00|Pcs|250.00|1,000.00", Row(L, 0))
         Assert.Equal("|Shirt|2.00|Pcs|500.00|1,000.00", Row(L, 1))
