@@ -466,9 +466,8 @@ Public Class VoucherTests
         Dim Tax As New MasterConfig.udtMasterTaxCategory
         Tax.Name = "GST 5%" : Tax.TaxIGST = 5 : Tax.TaxCGST = 2.5 : Tax.TaxSGST = 2.5
         Assert.Equal("Saved", Co.Config.SetTaxCategoryMaster(Tax, "Admin"))
-        Dim Itm As New MasterConfig.udtMasterItem
-        Itm.Name = "Cap" : Itm.PrintName = Itm.Name : Itm.UnderGrp = Co.Code("Garments") : Itm.MainUnit = Co.Code("Pcs") : Itm.TaxCategory = Co.Config.AfterSaveMasterCode
-        Itm.MaintainStk = True : Itm.SpcSalesAcc = True : Itm.SalesAccName = Co.Code("Sales") : Itm.SpcPurcAcc = True : Itm.PurAccName = Co.Code("Purchase")
+        Dim Itm As MasterConfig.udtMasterItem = MastersFixture.GarmentItem(Co, "Cap", 0, 250)
+        Itm.TaxCategory = Co.Config.AfterSaveMasterCode : Itm.SpcSalesAcc = True : Itm.SalesAccName = Co.Code("Sales") : Itm.SpcPurcAcc = True : Itm.PurAccName = Co.Code("Purchase")
         Assert.Equal("Saved", Co.Config.SetItemMaster(Itm, "Admin"))
         Co.Code("Cap") = Co.Config.AfterSaveMasterCode
         Dim Acc As New MasterConfig.udtMasterAcc
