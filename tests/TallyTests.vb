@@ -123,8 +123,8 @@ Public Class TallyTests
         Assert.Equal(Master(5, "Lighting").Fields("Code").Value, Bulb.Fields("ParentGrp").Value)
         Assert.Equal(Master(8, "Nos").Fields("Code").Value, Bulb.Fields("V1").Value)
         Assert.Equal(Master(25, "GST 18%").Fields("Code").Value, Bulb.Fields("V40").Value)
-        ' Its opening 10 Nos is the quantity the item list shows (V2), its value Tally's -800 (V3).
-        Assert.Equal({10.0, -800.0}, {CDbl(Bulb.Fields("V2").Value), CDbl(Bulb.Fields("V3").Value)})
+        ' Its opening 10 Nos is the quantity the item list shows (V2), its value 800 (V3; Tally's debit -800).
+        Assert.Equal({10.0, 800.0}, {CDbl(Bulb.Fields("V2").Value), CDbl(Bulb.Fields("V3").Value)})
         ' The godown's stock goes to the default bin saved with it.
         Dim Bin As ADODB.Recordset = Master(130, "Warehouse")
         Assert.Equal(Master(11, "Warehouse").Fields("Code").Value, Bin.Fields("V1").Value)

@@ -465,7 +465,8 @@ Module MasterCreateModule
                 Ack = "Item Tax Category Not Found  ( Name : " & RSTaxCat.Fields("C2").Value & " ) "
             Else
                 UdtGrp.MainOpnStkValue = Val(XML.GetChildContent("OPENINGBALANCE"))
-                UdtGrp.MainOpnBal = Val(XML.GetChildContent("OPENINGVALUE"))
+                ' The export keeps a debit value below zero, as its ledger balances; the stock's value is a debit.
+                UdtGrp.MainOpnBal = Val(XML.GetChildContent("OPENINGVALUE")) * -1
 
                 UdtGrp.AltOpnBal = Val(XML.GetChildContent("OPENINGBALANCE"))
                 UdtGrp.AltConFact = XML.GetChildContent("CONVERSION")
