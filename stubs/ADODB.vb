@@ -1,7 +1,8 @@
 ' Stand-in for the ADODB and ADOX COM libraries (Microsoft ActiveX Data Objects), which do not
 ' exist on Linux. Only the members the program calls are here. A Jet connection string's
 ' Data Source names an SQLite file, opened through Mono.Data.Sqlite; the Jet SQL the program
-' sends is mapped to SQLite by JetSql before it runs. Recordsets are read whole into memory.
+' sends is mapped to SQLite by JetSql before it runs (Execute attaches another file its SQL
+' names in Jet's brackets). Recordsets are read whole into memory.
 Imports System.Collections.Generic
 Imports Mono.Data.Sqlite
 
@@ -92,16 +93,21 @@ Namespace ADODB
         End Sub
 
         Public Function Execute(ByVal CommandText As String, Optional ByRef RecordsAffected As Object = Nothing, Optional ByVal Options As Integer = -1) As Recordset
-            Dim sql As String = JetSql.Translate(CommandText)
-            If JetSql.ReturnsRows(sql) Then
-                Dim rs As New Recordset
-                rs.Load(Native, sql, Nothing)
-                Return rs
-            End If
-            Using cmd As New SqliteCommand(sql, Native)
-                RecordsAffected = cmd.ExecuteNonQuery()
-            End Using
-            Return New Recordset
+            Dim attached As List(Of String) = JetSql.AttachExternal(Native, CommandText)
+            Try
+                Dim sql As String = JetSql.Translate(CommandText)
+                If JetSql.ReturnsRows(sql) Then
+                    Dim rs As New Recordset
+                    rs.Load(Native, sql, Nothing)
+                    Return rs
+                End If
+                Using cmd As New SqliteCommand(sql, Native)
+                    RecordsAffected = cmd.ExecuteNonQuery()
+                End Using
+                Return New Recordset
+            Finally
+                JetSql.Detach(Native, attached)
+            End Try
         End Function
     End Class
 

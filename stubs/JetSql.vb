@@ -1,7 +1,8 @@
 ' Part of the ADODB stand-in: maps the Jet (Access) SQL that the program sends onto SQLite.
 ' The program's SQL stays as written; what SQLite lacks is supplied here: Jet's functions as
 ' SQLite functions, TOP n as LIMIT n, #date# and 'dd-MMM-yyyy' literals as ISO text, True/False
-' as Jet's -1/0, and the * and ? wildcards of LIKE.
+' as Jet's -1/0, the * and ? wildcards of LIKE, and a table of another file named through
+' [MS Access;...;DATABASE=file].table as a table of that file ATTACHed.
 Imports System.Collections.Generic
 Imports System.Text
 Imports System.Text.RegularExpressions
@@ -54,6 +55,36 @@ Namespace ADODB
             Next
             Return sb.ToString()
         End Function
+
+        Private ReadOnly ExternalDb As New Regex("\[MS Access;[^\]]*?\bDATABASE=(?<file>[^\];]*)[^\]]*\]\.", RegexOptions.IgnoreCase)
+
+        ''' <summary>
+        ''' Jet's reference to a table of another file, [MS Access;PWD=...;DATABASE=file].table: the
+        ''' file is attached to cn (a missing one throws, as Jet does) and the reference becomes
+        ''' ext0.table, ext1.table, ... Returns the names attached, for Detach.
+        ''' </summary>
+        Friend Function AttachExternal(ByVal cn As SqliteConnection, ByRef sql As String) As List(Of String)
+            Dim names As New List(Of String)
+            sql = ExternalDb.Replace(sql, Function(m)
+                                              Dim file As String = m.Groups("file").Value.Trim().Replace("\"c, "/"c)
+                                              If Not System.IO.File.Exists(file) Then Throw New System.IO.FileNotFoundException("Could not find file '" & file & "'.", file)
+                                              names.Add("ext" & names.Count)
+                                              Using cmd As New SqliteCommand("ATTACH DATABASE @file AS " & names(names.Count - 1), cn)
+                                                  cmd.Parameters.AddWithValue("@file", file)
+                                                  cmd.ExecuteNonQuery()
+                                              End Using
+                                              Return names(names.Count - 1) & "."
+                                          End Function)
+            Return names
+        End Function
+
+        Friend Sub Detach(ByVal cn As SqliteConnection, ByVal names As List(Of String))
+            For Each name As String In names
+                Using cmd As New SqliteCommand("DETACH DATABASE " & name, cn)
+                    cmd.ExecuteNonQuery()
+                End Using
+            Next
+        End Sub
 
         Private ReadOnly MonthDate As New Regex("^(\d{1,2})[-/ ]([A-Za-z]{3})[-/ ](\d{4})(?:\s+(\d{1,2}):(\d{2})(?::(\d{2}))?\s*([AP]M)?)?$", RegexOptions.IgnoreCase)
 

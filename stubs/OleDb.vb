@@ -1,7 +1,11 @@
 ' Stand-in for the Jet OLE DB provider behind System.Data.OleDb (Microsoft.Jet.OLEDB.4.0), which
 ' Mono does not implement. GALRAZO reaches it as OleDb.OleDbConnection / OleDb.OleDbCommand
-' (a project-level alias points OleDb here). Like the ADODB stand-in it opens the SQLite file
-' that the connection string's Data Source names and runs the Jet SQL through JetSql.
+' (a project-level alias points OleDb here), or through Imports OleDbJet. Like the ADODB stand-in
+' it opens the SQLite file that the connection string's Data Source names and runs the Jet SQL
+' through JetSql. OleDbDataAdapter (Fill, Update of added rows) and OleDbCommandBuilder (an
+' INSERT for the adapter's one-table SELECT) move rows between files as a DataTable.
+Imports System.Collections.Generic
+Imports System.Text.RegularExpressions
 Imports Mono.Data.Sqlite
 
 Namespace OleDbJet
@@ -85,7 +89,7 @@ Namespace OleDbJet
         Private ReadOnly _cmd As New SqliteCommand
         Private _conn As OleDbConnection
 
-        Public Sub New(ByVal commandText As String, ByVal connection As OleDbConnection)
+        Public Sub New(ByVal commandText As String, Optional ByVal connection As OleDbConnection = Nothing)
             Me.CommandText = commandText
             _conn = connection
         End Sub
@@ -146,6 +150,93 @@ Namespace OleDbJet
         Public Sub Dispose() Implements IDisposable.Dispose
             _cmd.Dispose()
         End Sub
+    End Class
+
+    ''' <summary>
+    ''' Fill reads its SELECT into a DataTable (rows left Added when AcceptChangesDuringFill is off);
+    ''' Update sends InsertCommand once for each Added row. Each opens its command's connection when
+    ''' it is closed, and closes it again.
+    ''' </summary>
+    Public Class OleDbDataAdapter
+        Public Property SelectCommand As OleDbCommand
+        Public Property InsertCommand As OleDbCommand
+        Public Property AcceptChangesDuringFill As Boolean = True
+
+        Public Sub New(ByVal selectCommand As OleDbCommand)
+            Me.SelectCommand = selectCommand
+        End Sub
+
+        Public Function Fill(ByVal table As DataTable) As Integer
+            Dim before As Integer = table.Rows.Count
+            Dim cn As IDbConnection = SelectCommand.Connection, opened As Boolean = cn.State = ConnectionState.Closed
+            If opened Then cn.Open()
+            Try
+                Using rd As IDataReader = SelectCommand.ExecuteReader()
+                    table.Load(rd, If(AcceptChangesDuringFill, LoadOption.OverwriteChanges, LoadOption.Upsert))
+                End Using
+            Finally
+                If opened Then cn.Close()
+            End Try
+            Return table.Rows.Count - before
+        End Function
+
+        Public Function Update(ByVal table As DataTable) As Integer
+            Dim n As Integer
+            Dim cn As IDbConnection = InsertCommand.Connection, opened As Boolean = cn.State = ConnectionState.Closed
+            If opened Then cn.Open()
+            Try
+                For Each row As DataRow In table.Rows
+                    If row.RowState = DataRowState.Unchanged Then Continue For
+                    If row.RowState <> DataRowState.Added Then Throw New InvalidOperationException("Update requires a valid UpdateCommand or DeleteCommand when passed DataRow collection with modified or deleted rows.")
+                    For Each p As IDataParameter In InsertCommand.Parameters
+                        p.Value = row(p.SourceColumn)
+                    Next
+                    n += InsertCommand.ExecuteNonQuery()
+                    row.AcceptChanges()
+                Next
+            Finally
+                If opened Then cn.Close()
+            End Try
+            Return n
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' GetInsertCommand: INSERT INTO the one table the adapter's SELECT reads, with the columns it
+    ''' returns, each bound to the DataTable column of its name.
+    ''' </summary>
+    Public Class OleDbCommandBuilder
+        Private ReadOnly _adapter As OleDbDataAdapter
+
+        Public Sub New(ByVal adapter As OleDbDataAdapter)
+            _adapter = adapter
+        End Sub
+
+        Public Function GetInsertCommand() As OleDbCommand
+            Dim sel As OleDbCommand = _adapter.SelectCommand
+            Dim m As Match = Regex.Match(sel.CommandText, "^\s*SELECT\s.*?\sFROM\s+\[?(\w+)\]?\s*(WHERE\s.*)?$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+            If Not m.Success Then Throw New InvalidOperationException("Dynamic SQL generation is not supported against multiple base tables.")
+            Dim cols As New List(Of String)
+            Dim cn As IDbConnection = sel.Connection, opened As Boolean = cn.State = ConnectionState.Closed
+            If opened Then cn.Open()
+            Try
+                Using rd As IDataReader = sel.ExecuteReader(CommandBehavior.SchemaOnly)
+                    For i As Integer = 0 To rd.FieldCount - 1
+                        cols.Add(rd.GetName(i))
+                    Next
+                End Using
+            Finally
+                If opened Then cn.Close()
+            End Try
+            Dim cmd As New OleDbCommand("INSERT INTO [" & m.Groups(1).Value & "] ([" & String.Join("], [", cols) & "]) VALUES (" & String.Join(", ", cols.Select(Function(c, i) "@p" & i)) & ")", DirectCast(cn, OleDbConnection))
+            For i As Integer = 0 To cols.Count - 1
+                Dim p As IDbDataParameter = cmd.CreateParameter()
+                p.ParameterName = "@p" & i
+                p.SourceColumn = cols(i)
+                cmd.Parameters.Add(p)
+            Next
+            Return cmd
+        End Function
     End Class
 
 End Namespace

@@ -334,4 +334,50 @@ Public Class MastersTests
         Assert.StartsWith("Mohan", Row(RunList("LoadSalesMan"), 0))
         Assert.Equal(Co.Code("Speed Cargo") & "|Speed Cargo|", Row(RunList("LoadTransport"), 0))
     End Sub
+    <Fact>
+    Public Sub CopyMasterFromAnotherDBLeavesTheOtherCompanysMasters()
+        Using First As New CompanyFixture, Second As New CompanyFixture
+            Second.MakeWorking()
+            Dim Acc As New MasterConfig.udtMasterAcc
+            Acc.Name = "Gopal Stores" : Acc.PrintName = Acc.Name : Acc.UnderGrp = 116 : Acc.OpnBal = 2500 : Acc.OpnBalDRCR = 1
+            Assert.Equal("Saved", Second.Config.SetAccountMaster(Acc, "Admin"))
+            Dim Unit As New MasterConfig.udtMasterUnit
+            Unit.Name = "Pcs" : Unit.PrintName = "Pcs"
+            Assert.Equal("Saved", Second.Config.SetUnitMaster(Unit, "Admin"))
+            Dim Pcs As Long = Second.Config.AfterSaveMasterCode
+            Dim ItemGrp As New MasterConfig.udtMasterItemGrp
+            ItemGrp.Name = "Appliances" : ItemGrp.PrimaryGrp = True
+            Assert.Equal("Saved", Second.Config.SetItemGrpMaster(ItemGrp, "Admin"))
+            Dim Grp As Long = Second.Config.AfterSaveMasterCode
+            For Each I As Object() In {New Object() {"Kettle", 4.0}, New Object() {"Toaster", 2.0}}
+                Dim Itm As New MasterConfig.udtMasterItem
+                Itm.Name = I(0) : Itm.PrintName = I(0) : Itm.UnderGrp = Grp : Itm.MainUnit = Pcs : Itm.MainOpnStkValue = I(1) : Itm.MaintainStk = True
+                Assert.Equal("Saved", Second.Config.SetItemMaster(Itm, "Admin"))
+            Next
+
+            First.MakeWorking()
+            Acc = New MasterConfig.udtMasterAcc
+            Acc.Name = "Ram Traders" : Acc.PrintName = Acc.Name : Acc.UnderGrp = 116
+            Assert.Equal("Saved", First.Config.SetAccountMaster(Acc, "Admin"))
+            Dim SecondFile As String = Second.DataDir & "\" & Second.CompanyCode & "\db" & CompanyFixture.StartFYear & ".dds"
+
+            ' A file that is not there: the bulk copy into Master1 throws, after its delete (Master1
+            ' empty) and before the tables after it are read or cleared.
+            Dim Help As Object = ReadValue("SELECT COUNT(*) FROM MasterHelp")
+            Assert.Throws(Of IO.FileNotFoundException)(Sub() Call New CreateCompDB().CopyMasterFromAnotherDB(SecondFile & ".missing"))
+            Assert.Equal(0, CInt(ReadValue("SELECT COUNT(*) FROM Master1")))
+            Assert.Equal(Help, ReadValue("SELECT COUNT(*) FROM MasterHelp"))
+
+            ' The second's file: the first now lists the second's accounts (Ram Traders gone, Gopal
+            ' Stores 2500 Dr) and its two items (4 + 2 = 6 Pcs).
+            Call New CreateCompDB().CopyMasterFromAnotherDB(SecondFile)
+            Dim List As Windows.Forms.ListView = RunList("LoadAccountListMaster", "", "ALL", "", "", "N")
+            Assert.Equal({"CGST||Duties & Taxes||", "Gopal Stores||Sundry Debtors|2,500|", "IGST||Duties & Taxes||", "Purchases||Purchase||", "Sales||Sale||", "SGST||Duties & Taxes||"},
+                         Enumerable.Range(0, List.Items.Count).Select(Function(K) Row(List, K)))
+            Assert.Equal(2500.0, CDbl(Footer(3)))
+            List = RunList("LoadItemMaster", "", "ALL", "", "", "N", "", "Y")
+            Assert.Equal({"Kettle||Appliances||4.00|Pcs", "Toaster||Appliances||2.00|Pcs"}, Enumerable.Range(0, List.Items.Count).Select(Function(K) Row(List, K)))
+            Assert.Equal("6.00", Footer(4))
+        End Using
+    End Sub
 End Class

@@ -1,7 +1,6 @@
 Imports GALRAZO
-Imports System.Data.OleDb
+Imports OleDbJet
 
-Namespace Global.SalesmanReports
 Partial Public Class CreateCompDB
 
     ''' <summary>
@@ -1133,4 +1132,3 @@ Partial Public Class CreateCompDB
     End Sub
 
 End Class
-End Namespace
