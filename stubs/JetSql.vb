@@ -2,7 +2,8 @@
 ' The program's SQL stays as written; what SQLite lacks is supplied here: Jet's functions as
 ' SQLite functions, TOP n as LIMIT n, #date# and 'dd-MMM-yyyy' literals as ISO text, True/False
 ' as Jet's -1/0, the * and ? wildcards of LIKE, and a table of another file named through
-' [MS Access;...;DATABASE=file].table as a table of that file ATTACHed.
+' [MS Access;...;DATABASE=file].table as a table of that file ATTACHed. Quoted text passes
+' through unchanged, but for a date literal and a LIKE pattern.
 Imports System.Collections.Generic
 Imports System.Text
 Imports System.Text.RegularExpressions
@@ -56,7 +57,7 @@ Namespace ADODB
             Return sb.ToString()
         End Function
 
-        Private ReadOnly ExternalDb As New Regex("\[MS Access;[^\]]*?\bDATABASE=(?<file>[^\];]*)[^\]]*\]\.", RegexOptions.IgnoreCase)
+        Private ReadOnly ExternalDb As New Regex("\[MS Access;[^\]]*?\bDATABASE=(?<file>[^\];]*)[^\]]*\]\." & Unquoted, RegexOptions.IgnoreCase)
 
         ''' <summary>
         ''' Jet's reference to a table of another file, [MS Access;PWD=...;DATABASE=file].table: the
@@ -171,11 +172,13 @@ Namespace ADODB
             Return s
         End Function
 
-        Private ReadOnly JoinUpdate As New Regex("^\s*UPDATE\s+(?<t1>\w+)\s+(?<a1>\w+)\s*,\s*(?<t2>\w+)\s+(?<a2>\w+)\s+SET\s+(?<set>.*?)\s+WHERE\s+(?<where>.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+        ' What a pattern ends with to match only outside quoted text: an even number of quotes follows.
+        Private Const Unquoted As String = "(?=(?:[^']*'[^']*')*[^']*$)"
+        Private ReadOnly JoinUpdate As New Regex("^\s*UPDATE\s+(?<t1>\w+)\s+(?<a1>\w+)\s*,\s*(?<t2>\w+)\s+(?<a2>\w+)\s+SET\s+(?<set>.*?)\s+WHERE\s+" & Unquoted & "(?<where>.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
         Private ReadOnly IndexName As New Regex("^\s*CREATE\s+(?<u>UNIQUE\s+)?INDEX\s+\[?(?<n>[^\]\s]+)\]?\s+ON\s+(?<on>\[?(?<t>[^\]\s(]+)\]?)", RegexOptions.IgnoreCase)
         Private ReadOnly TableDdl As New Regex("^\s*(CREATE|ALTER)\s+TABLE\b", RegexOptions.IgnoreCase)
 
-        Private ReadOnly TopN As New Regex("\bSELECT(\s+DISTINCT)?\s+TOP\s+(\d+)\s", RegexOptions.IgnoreCase)
+        Private ReadOnly TopN As New Regex("\bSELECT(\s+DISTINCT)?\s+TOP\s+(\d+)\s" & Unquoted, RegexOptions.IgnoreCase)
 
         ''' <summary>Keyword-level mappings, applied outside quoted text and [names].</summary>
         Private Function MapWords(ByVal s As String) As String

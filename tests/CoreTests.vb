@@ -69,13 +69,14 @@ Public Class CoreTests
     Public Sub AFailedStatementIsWrittenToErrorsFYOfTheYearFile()
         Dim ErrNo As Integer
         Dim ErrDesc As String = ""
-        Assert.Null(AppGlobals.QueryExecutor.RunSqlQueryReturn("SELECT Name FROM UserControl", 1))
+        Assert.Null(AppGlobals.QueryExecutor.RunSqlQueryReturn("SELECT TOP 1 Name FROM UserControl", 1))
         Assert.Null(AppGlobals.QueryExecutor.RunSqlQueryExecute("SELECT Name FROM NoSuchTable", 0, ErrNo, ErrDesc, False, False))
         Assert.NotEqual(0, ErrNo)
         Assert.Contains("NoSuchTable", ErrDesc)
 
         Dim rs As ADODB.Recordset = AppGlobals.QueryExecutor.RunSqlQueryReturn("SELECT SqlQuery, ErrorDescrption FROM ErrorsFY", 1)
-        Assert.Equal("SELECT Name FROM UserControl", rs.Fields("SqlQuery").Value)
+        ' logged as it was sent: the TOP 1 inside the logged text stays as written
+        Assert.Equal("SELECT TOP 1 Name FROM UserControl", rs.Fields("SqlQuery").Value)
         Assert.Contains("UserControl", CStr(rs.Fields("ErrorDescrption").Value))
     End Sub
 
