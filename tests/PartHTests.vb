@@ -418,7 +418,9 @@ Public Class PartHTests
     Public Sub VATSummaryAndItsDrillDown()
         Dim List As Windows.Forms.ListView = Run("VATReportModule", "LoadVATSummaries_VATSummary", 0, F, 1, T)
         Assert.Equal("Vat Summary", Labels("LableHading").Text)
-        Assert.Equal("VAT 12%|5,000.00|600.00|600.00|72.00|4,400.00|528.00", RowOf(List, "VAT 12%"))
+        ' Purchases and sales at 12%, each with its return.
+        Assert.Equal({"VAT 12%|17,000.00|2,040.00|800.00|96.00|16,200.00|1,944.00", "VAT 12%|5,000.00|600.00|600.00|72.00|4,400.00|528.00"},
+                     List.Items.Cast(Of Windows.Forms.ListViewItem).Where(Function(I) I.Text = "VAT 12%").Select(Function(I) ReportLists.Row(List, I.Index)).ToArray())
         List = Run("VATReportModule", "LoadVATSummaries_VATSummary1", 0, F, 1, T)
         Assert.Equal(" 1.4 VAT 12 %|17,000.00|2,040.00|800.00|96.00|16,200.00|1,944.00", Row(List, 1))
         List = Run("VATReportModule", "LoadVATSummaries_VATSummaryOnEnter", 0, F, 1, T, 2, "12", 3, "Sale", 4, "Local")
@@ -565,5 +567,107 @@ Public Class PartHTests
         List = Run("TDSTCSRepModule", "loadRecieptsEligibleForTCS3", 0, F, 1, T, 2, "Ram Traders")
         Assert.Equal("21-06-2024|R/1|Ram Traders|4,040.00", Row(List, 0))
         Assert.Equal(0, Run("TDSTCSRepModule", "loadRecieptsEligibleForTCS3", 0, F, 1, T, 2, "Shyam and Sons").Items.Count)
+    End Sub
+End Class
+
+''' <summary>
+''' A working company (CompanyFixture.MakeWorking) with items Pen (GST 12%) and Ink (GST 5%) in
+''' Pcs, buyer Asha Buyers and supplier Gita Mills, and, through the voucher save in the Local
+''' types (which post the tax to the CGST and SGST ledgers): P/1 10-May (10 Pen at 100, 20 Ink at
+''' 50), S/1 20-May (2 Pen at 150), S/2 5-Jun (10 Ink at 80, 1 Pen at 150), P/2 10-Jun (5 Pen at
+''' 100), fixed-mode orders PO/1 12-Jun (4 Pen at 100) and SO/1 14-Jun (6 Ink at 80); and indent
+''' IN/1's reference (7-Jun, 10 Pen for 1000), which the indent screens outside this project write,
+''' under the record types the two indent statements read (37 and 38).
+''' </summary>
+Public Class HWorkingCompany
+    Inherits CompanyFixture
+    Public ReadOnly Co As New MastersFixture.MastersCompany
+
+    Public Sub New()
+        Co.Config = Config : Co.Code = MakeWorking()
+        Dim U As New MasterConfig.udtMasterUnit
+        U.Name = "Pcs" : U.PrintName = U.Name
+        Save(U.Name, Config.SetUnitMaster(U, "Admin"))
+        Dim G As New MasterConfig.udtMasterItemGrp
+        G.Name = "Stationery" : G.PrimaryGrp = True
+        Save(G.Name, Config.SetItemGrpMaster(G, "Admin"))
+        For Each I As String() In {New String() {"Pen", "GST 12%"}, New String() {"Ink", "GST 5%"}}
+            Dim Itm As New MasterConfig.udtMasterItem
+            Itm.Name = I(0) : Itm.PrintName = I(0) : Itm.UnderGrp = Co.Code("Stationery") : Itm.MainUnit = Co.Code("Pcs") : Itm.TaxCategory = Co.Code(I(1)) : Itm.MaintainStk = True
+            Save(Itm.Name, Config.SetItemMaster(Itm, "Admin"))
+        Next
+        For Each A As Object() In {New Object() {"Asha Buyers", 116}, New Object() {"Gita Mills", 117}}
+            Dim Acc As New MasterConfig.udtMasterAcc
+            Acc.Name = A(0) : Acc.PrintName = A(0) : Acc.UnderGrp = A(1)
+            Save(Acc.Name, Config.SetAccountMaster(Acc, "Admin"))
+        Next
+        Dim Pen As Long = Co.Code("Pen"), Ink As Long = Co.Code("Ink")
+        For Each V As Object() In {New Object() {PURCHASE, "P/1", #5/10/2024#, New Object() {New Object() {Pen, 10.0, 100.0}, New Object() {Ink, 20.0, 50.0}}},
+                                   New Object() {SALE, "S/1", #5/20/2024#, New Object() {New Object() {Pen, 2.0, 150.0}}},
+                                   New Object() {SALE, "S/2", #6/5/2024#, New Object() {New Object() {Ink, 10.0, 80.0}, New Object() {Pen, 1.0, 150.0}}},
+                                   New Object() {PURCHASE, "P/2", #6/10/2024#, New Object() {New Object() {Pen, 5.0, 100.0}}},
+                                   New Object() {PURCHASE_ORDER, "PO/1", #6/12/2024#, New Object() {New Object() {Pen, 4.0, 100.0}}},
+                                   New Object() {SALE_ORDER, "SO/1", #6/14/2024#, New Object() {New Object() {Ink, 6.0, 80.0}}}}
+            Dim Sale As Boolean = V(0) = SALE Or V(0) = SALE_ORDER
+            Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, V(0), V(1), V(2), Co.Code(If(Sale, "Asha Buyers", "Gita Mills")), Co.Code(If(Sale, "Local Sale", "Local Purchase")), V(3), Nothing)
+            H.Rectype = Const_Management.GetVchRectypeID(V(0), "Fixed Mode", "").newRectypeID
+            Call New InventryVoucherUDT().SaveInvVoucher(H, V(0), Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        Next
+        For Each RecType As Integer In {37, 38}
+            DatabaseHandles.Connection2.Execute("INSERT INTO VchItemRef (RefCode, RecType, Method, VchCode, VchNo, VchType, ItemCode, Dated, DueDate, RefNo, MainQty, Amount, MCCode, PartyCode) VALUES (1, " & RecType & ", 1, 90, 'IN/1', 31, " & Pen & ", #07-Jun-2024#, #17-Jun-2024#, 'IN/1', 10, 1000, " & Co.Code("Main Store") & ", 0)")
+        Next
+    End Sub
+
+    Private Sub Save(ByVal Name As String, ByVal Ack As String)
+        Assert.Equal("Saved", Ack)
+        Co.Code(Name) = Config.AfterSaveMasterCode
+    End Sub
+End Class
+
+''' <summary>Tax and order reports on HWorkingCompany, in June 2024.</summary>
+Public Class PartHWorkingCompanyTests
+    Implements IClassFixture(Of HWorkingCompany), IDisposable
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
+    Private ReadOnly R As New ReportRunner()
+
+    Public Sub New(ByVal Fixture As HWorkingCompany)
+        Dim C As New Globalization.CultureInfo("en-IN")
+        C.DateTimeFormat.ShortDatePattern = "dd-MMM-yyyy"
+        Threading.Thread.CurrentThread.CurrentCulture = C
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub VATSummariesAndTheTaxCalculationTakeJunesFiguresByRate()
+        ' June: bought P/2 500 at 12% (30 + 30); sold 800 at 5% (20 + 20) and 150 at 12% (9 + 9).
+        Dim L As Windows.Forms.ListView = R.Run("VATReportModule", "LoadVATSummaries_VATSummary", 0, F, 1, T)
+        Assert.Equal({"VAT 12%|500.00|60.00|0.00|0.00|500.00|60.00", "VAT 5%|800.00|40.00|0.00|0.00|800.00|40.00"}, {Row(L, 4), Row(L, 8)})
+        Assert.Equal("2.00", R.Footer(6))
+        L = R.Run("VATReportModule", "LoadVATSummaries_SaleVATSummary", 0, F, 1, T)
+        Assert.Equal({"Local-5%|800|20|||800|20", "Local-12%|150|9|||150|9"}, Rows(L))
+        Assert.Equal("950.00|29.00", String.Join("|", R.Footer.Skip(1).Take(2)))
+        ' May leaves 67 of CGST and of SGST in hand (85 bought less 18 sold); June adds 30 - 29.
+        L = R.Run("MixReport", "loadGSTSummary_old1", 0, F, 1, T, 2, "N", 3, "V")
+        Assert.Equal({"Opening Balance||0.00|67.00|67.00|134.00", "GST Payable||0.00|68.00|68.00|136.00"}, {RowOf(L, "Opening Balance"), RowOf(L, "GST Payable")})
+    End Sub
+
+    <Fact>
+    Public Sub IndentAndOrderStatementsReadEachFilterFromItsOwnSlot()
+        ' The indent lines by parameter: to-date in 7, unit in 8, amount in 9, parameters from 10.
+        For Each P As String In {"loadIndentwiseStatementReportParadet", "loadIndentwiseStatementReportPurReqParadet"}
+            Dim L As Windows.Forms.ListView = R.Run("MixReport2", P, 0, "Pen", 1, "Main Store", 5, "1", 6, F, 7, T, 8, "Main", 9, "Y", 10, "", 11, "", 12, "", 13, "", 14, "")
+            Assert.StartsWith("07-06-2024|IN/1||Pen|Pcs|10.00||1,000.00", Row(L, 0))
+        Next
+        For Each Mode As String In {"Dated", "Due"}
+            ' The orders fall due on their day: 4 Pen at 100 and 6 Ink at 80.
+            Dim L As Windows.Forms.ListView = R.Run("MixReport2", "loadPurcOrderWO", 0, "ALL", 3, "ALL", 6, "ALL", 9, "ALL", 12, F, 13, T, 14, "Name", 15, "Main", 16, "Y", 17, Mode)
+            Assert.Equal({"12-06-2024|PO/1|Gita Mills|Pen|4.00|Pcs|100.00|400.00"}, Rows(L))
+            L = R.Run("MixReport2", "loadSalesOrderWO", 0, "ALL", 3, "ALL", 6, "ALL", 9, "ALL", 12, F, 13, T, 14, "Name", 15, "Main", 16, "Y", 17, Mode)
+            Assert.Equal({"14-06-2024|SO/1|Asha Buyers|Ink|6.00|Pcs|80.00|480.00"}, Rows(L))
+        Next
     End Sub
 End Class

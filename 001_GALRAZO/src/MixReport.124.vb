@@ -930,12 +930,15 @@ Partial Public Class MixReport
             End If
 
         Else
-            ' For any other from date, the opening is derived from this range's own figures: input
-            ' plus purchase notes, less output plus sales notes. For example, IGST 1000 + (-100) -
-            ' (1500 + 200) gives -800.
-            OPIGSTAmt = PurchIGSTAmt + DrNotePurchIGSTAmt - (BillIGSTAmt + DrNoteSaleIGSTAmt)
-            OPCGSTAmt = PurchCGSTAmt + DrNotePurchCGSTAmt - (BillCGSTAmt + DrNoteSaleCGSTAmt)
-            OPSGSTAmt = PurchSGSTAmt + DrNotePurchSGSTAmt - (BillSGSTAmt + DrNoteSaleSGSTAmt)
+            ' A later from date opens with what the same GST ledgers carry to it: their openings
+            ' (V12) and postings before it (V8), both credit positive, turned to input in hand.
+            Dim Carried As ADODB.Recordset = AccountingVoucherUDT.RunParamQuery("select v25, sum(amt) as carried from (select v25, v12 as amt from master1 where mastertype=2 and parentgrp=118 union all select m.v25, t.v8 from tran2 as t, master1 as m where t.mastercode1=m.code and m.mastertype=2 and m.parentgrp=118 and t.dated < ?) as c group by v25", New Object() {CDate(ReportFilters(0))})
+            Do While Not Carried.EOF
+                If Carried.Fields("v25").Value = 0 Then OPIGSTAmt = -Carried.Fields("carried").Value
+                If Carried.Fields("v25").Value = 1 Then OPCGSTAmt = -Carried.Fields("carried").Value
+                If Carried.Fields("v25").Value = 2 Then OPSGSTAmt = -Carried.Fields("carried").Value
+                Carried.MoveNext()
+            Loop
         End If
 
         values(0) = "Opening Balance"

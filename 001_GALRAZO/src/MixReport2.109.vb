@@ -439,7 +439,7 @@ Partial Public Class MixReport2
                 main2qty = main2qty & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0  ) as amt "
             End If
         End If
-        If ReportFilters(12) = "Due" Then
+        If ReportFilters(17) = "Due" Then
             main2qty = main2qty & "  from vchitemref where rectype in( " & 18 & ") and vchtype in(13) and duedate>=" & CDateFmt(CDate(ReportFilters(12)), 0, False) & " and duedate<=" & CDateFmt(CDate(ReportFilters(13)), 0, False) & ""
         Else
             main2qty = main2qty & "  from vchitemref where rectype in( " & 18 & ") and vchtype in(13) and dated>=" & CDateFmt(CDate(ReportFilters(12)), 0, False) & " and dated<=" & CDateFmt(CDate(ReportFilters(13)), 0, False) & ""

@@ -436,7 +436,7 @@ Partial Public Class MixReport2
 					FilterStr11 = FilterStr11 & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0  ) as amt "
 				End If
 			End If
-			If ReportFilters(12) = "Due" Then
+			If ReportFilters(17) = "Due" Then
 				FilterStr11 = FilterStr11 & "  from vchitemref where rectype in( " & 3 & ") and vchtype in(12) and duedate>=" & vchknowDateStr(CType(ReportFilters(12), Date), 0, False) & " and duedate<=" & vchknowDateStr(CType(ReportFilters(13), Date), 0, False) & "" + ""
 			Else
 				FilterStr11 = FilterStr11 & "  from vchitemref where rectype in( " & 3 & ") and vchtype in(12) and dated>=" & vchknowDateStr(CType(ReportFilters(12), Date), 0, False) & " and dated<=" & vchknowDateStr(CType(ReportFilters(13), Date), 0, False) & "" + ""

@@ -73,7 +73,7 @@ Partial Public Class MixReport2
             End If
             MastList.Columns.Add("Remarks", 100, HorizontalAlignment.Right)
 
-            Lbl_Header2.Text = "Unit : " & ReportFilters(5) & "Para 1 : " & asItemmaster.MasterParameterCode2Name(CStr(ReportFilters(7))) & ",Para 2 : " & asItemmaster.MasterParameterCode2Name(CStr(ReportFilters(8))) & ",Para 3 : " & asItemmaster.MasterParameterCode2Name(CStr(ReportFilters(9))) & ",Para 4 : " & asItemmaster.MasterParameterCode2Name(CStr(ReportFilters(10))) & ",Para 5 : " & asItemmaster.MasterParameterCode2Name(CStr(ReportFilters(11)))
+            Lbl_Header2.Text = "Unit : " & ReportFilters(8) & "Para 1 : " & asItemmaster.MasterParameterCode2Name(CStr(ReportFilters(10))) & ",Para 2 : " & asItemmaster.MasterParameterCode2Name(CStr(ReportFilters(11))) & ",Para 3 : " & asItemmaster.MasterParameterCode2Name(CStr(ReportFilters(12))) & ",Para 4 : " & asItemmaster.MasterParameterCode2Name(CStr(ReportFilters(13))) & ",Para 5 : " & asItemmaster.MasterParameterCode2Name(CStr(ReportFilters(14)))
             If ReportFilters(0) = "ALL" Then
                 Lbl_Header4.Text = "All Items"
             ElseIf ReportFilters(0) = "GROUP" Then
@@ -196,84 +196,84 @@ Partial Public Class MixReport2
             SQLItemStr += " and itemcode = " & asItemmaster.MasterName2Code(CStr(ReportFilters(0)), eMasterType.Item, Nothing) & ""
 
             If ItemGroupMast.ParameterConfigType = 0 Then
-                If ReportFilters(7) <> "" Then
-                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(7)), 1, 0, -1)
+                If ReportFilters(10) <> "" Then
+                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(10)), 1, 0, -1)
                     If tmpcode = 0 Then
-                        ParaSql &= " and para1 = '" & CStr(ReportFilters(7)) & "'"
+                        ParaSql &= " and para1 = '" & CStr(ReportFilters(10)) & "'"
                     Else
                         ParaSql &= " and para1 = '@#@#@#" & CStr(tmpcode) & "'"
                     End If
                 End If
-                If ReportFilters(8) <> "" Then
-                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(8)), 2, 0, -1)
+                If ReportFilters(11) <> "" Then
+                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(11)), 2, 0, -1)
                     If tmpcode = 0 Then
-                        ParaSql &= " and para2 = '" & CStr(ReportFilters(8)) & "'"
+                        ParaSql &= " and para2 = '" & CStr(ReportFilters(11)) & "'"
                     Else
                         ParaSql &= " and para2 = '@#@#@#" & CStr(tmpcode) & "'"
                     End If
                 End If
-                If ReportFilters(9) <> "" Then
-                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(9)), 3, 0, -1)
+                If ReportFilters(12) <> "" Then
+                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(12)), 3, 0, -1)
                     If tmpcode = 0 Then
-                        ParaSql &= " and para3 = '" & CStr(ReportFilters(9)) & "'"
+                        ParaSql &= " and para3 = '" & CStr(ReportFilters(12)) & "'"
                     Else
                         ParaSql &= " and para3 = '@#@#@#" & CStr(tmpcode) & "'"
                     End If
                 End If
-                If ReportFilters(10) <> "" Then
-                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(10)), 4, 0, -1)
+                If ReportFilters(13) <> "" Then
+                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(13)), 4, 0, -1)
                     If tmpcode = 0 Then
-                        ParaSql &= " and para4 = '" & CStr(ReportFilters(10)) & "'"
+                        ParaSql &= " and para4 = '" & CStr(ReportFilters(13)) & "'"
                     Else
                         ParaSql &= " and para4 = '@#@#@#" & CStr(tmpcode) & "'"
                     End If
                 End If
-                If ReportFilters(11) <> "" Then
-                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(11)), 5, 0, -1)
+                If ReportFilters(14) <> "" Then
+                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(14)), 5, 0, -1)
                     If tmpcode = 0 Then
-                        ParaSql &= " and para5 = '" & CStr(ReportFilters(11)) & "'"
+                        ParaSql &= " and para5 = '" & CStr(ReportFilters(14)) & "'"
                     Else
                         ParaSql &= " and para5 = '@#@#@#" & CStr(tmpcode) & "'"
                     End If
                 End If
             Else
                 Dim TmpParaGrpCode As Long = asItemmaster.MasterCode2ParGrpCode(asItemmaster.MasterName2Code(CStr(ReportFilters(0)), eMasterType.Item, 0))
-                If ReportFilters(7) <> "" Then
-                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(7)), 1, 0, TmpParaGrpCode)
+                If ReportFilters(10) <> "" Then
+                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(10)), 1, 0, TmpParaGrpCode)
                     If tmpcode = 0 Then
-                        ParaSql &= " and para1 = '" & CStr(ReportFilters(7)) & "'"
+                        ParaSql &= " and para1 = '" & CStr(ReportFilters(10)) & "'"
                     Else
                         ParaSql &= " and para1 = '@#@#@#" & CStr(tmpcode) & "'"
                     End If
                 End If
-                If ReportFilters(8) <> "" Then
-                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(8)), 2, 0, TmpParaGrpCode)
+                If ReportFilters(11) <> "" Then
+                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(11)), 2, 0, TmpParaGrpCode)
                     If tmpcode = 0 Then
-                        ParaSql &= " and para2 = '" & CStr(ReportFilters(8)) & "'"
+                        ParaSql &= " and para2 = '" & CStr(ReportFilters(11)) & "'"
                     Else
                         ParaSql &= " and para2 = '@#@#@#" & CStr(tmpcode) & "'"
                     End If
                 End If
-                If ReportFilters(9) <> "" Then
-                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(9)), 3, 0, TmpParaGrpCode)
+                If ReportFilters(12) <> "" Then
+                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(12)), 3, 0, TmpParaGrpCode)
                     If tmpcode = 0 Then
-                        ParaSql &= " and para3 = '" & CStr(ReportFilters(9)) & "'"
+                        ParaSql &= " and para3 = '" & CStr(ReportFilters(12)) & "'"
                     Else
                         ParaSql &= " and para3 = '@#@#@#" & CStr(tmpcode) & "'"
                     End If
                 End If
-                If ReportFilters(10) <> "" Then
-                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(10)), 4, 0, TmpParaGrpCode)
+                If ReportFilters(13) <> "" Then
+                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(13)), 4, 0, TmpParaGrpCode)
                     If tmpcode = 0 Then
-                        ParaSql &= " and para4 = '" & CStr(ReportFilters(10)) & "'"
+                        ParaSql &= " and para4 = '" & CStr(ReportFilters(13)) & "'"
                     Else
                         ParaSql &= " and para4 = '@#@#@#" & CStr(tmpcode) & "'"
                     End If
                 End If
-                If ReportFilters(11) <> "" Then
-                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(11)), 5, 0, TmpParaGrpCode)
+                If ReportFilters(14) <> "" Then
+                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(14)), 5, 0, TmpParaGrpCode)
                     If tmpcode = 0 Then
-                        ParaSql &= " and para5 = '" & CStr(ReportFilters(11)) & "'"
+                        ParaSql &= " and para5 = '" & CStr(ReportFilters(14)) & "'"
                     Else
                         ParaSql &= " and para5 = '@#@#@#" & CStr(tmpcode) & "'"
                     End If
@@ -381,84 +381,84 @@ Partial Public Class MixReport2
             SQLItemStr += " and itemcode = " & asItemmaster.MasterName2Code(CStr(ReportFilters(0)), eMasterType.Item, Nothing) & ""
 
             If ItemGroupMast.ParameterConfigType = 0 Then
-                If ReportFilters(7) <> "" Then
-                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(7)), 1, 0, -1)
+                If ReportFilters(10) <> "" Then
+                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(10)), 1, 0, -1)
                     If tmpcode = 0 Then
-                        ParaSql &= " and para1 = '" & CStr(ReportFilters(7)) & "'"
+                        ParaSql &= " and para1 = '" & CStr(ReportFilters(10)) & "'"
                     Else
                         ParaSql &= " and para1 = '@#@#@#" & CStr(tmpcode) & "'"
                     End If
                 End If
-                If ReportFilters(8) <> "" Then
-                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(8)), 2, 0, -1)
+                If ReportFilters(11) <> "" Then
+                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(11)), 2, 0, -1)
                     If tmpcode = 0 Then
-                        ParaSql &= " and para2 = '" & CStr(ReportFilters(8)) & "'"
+                        ParaSql &= " and para2 = '" & CStr(ReportFilters(11)) & "'"
                     Else
                         ParaSql &= " and para2 = '@#@#@#" & CStr(tmpcode) & "'"
                     End If
                 End If
-                If ReportFilters(9) <> "" Then
-                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(9)), 3, 0, -1)
+                If ReportFilters(12) <> "" Then
+                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(12)), 3, 0, -1)
                     If tmpcode = 0 Then
-                        ParaSql &= " and para3 = '" & CStr(ReportFilters(9)) & "'"
+                        ParaSql &= " and para3 = '" & CStr(ReportFilters(12)) & "'"
                     Else
                         ParaSql &= " and para3 = '@#@#@#" & CStr(tmpcode) & "'"
                     End If
                 End If
-                If ReportFilters(10) <> "" Then
-                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(10)), 4, 0, -1)
+                If ReportFilters(13) <> "" Then
+                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(13)), 4, 0, -1)
                     If tmpcode = 0 Then
-                        ParaSql &= " and para4 = '" & CStr(ReportFilters(10)) & "'"
+                        ParaSql &= " and para4 = '" & CStr(ReportFilters(13)) & "'"
                     Else
                         ParaSql &= " and para4 = '@#@#@#" & CStr(tmpcode) & "'"
                     End If
                 End If
-                If ReportFilters(11) <> "" Then
-                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(11)), 5, 0, -1)
+                If ReportFilters(14) <> "" Then
+                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(14)), 5, 0, -1)
                     If tmpcode = 0 Then
-                        ParaSql &= " and para5 = '" & CStr(ReportFilters(11)) & "'"
+                        ParaSql &= " and para5 = '" & CStr(ReportFilters(14)) & "'"
                     Else
                         ParaSql &= " and para5 = '@#@#@#" & CStr(tmpcode) & "'"
                     End If
                 End If
             Else
                 Dim TmpParaGrpCode As Long = asItemmaster.MasterCode2ParGrpCode(asItemmaster.MasterName2Code(CStr(ReportFilters(0)), eMasterType.Item, Nothing))
-                If ReportFilters(7) <> "" Then
-                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(7)), 1, 0, TmpParaGrpCode)
+                If ReportFilters(10) <> "" Then
+                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(10)), 1, 0, TmpParaGrpCode)
                     If tmpcode = 0 Then
-                        ParaSql &= " and para1 = '" & CStr(ReportFilters(7)) & "'"
+                        ParaSql &= " and para1 = '" & CStr(ReportFilters(10)) & "'"
                     Else
                         ParaSql &= " and para1 = '@#@#@#" & CStr(tmpcode) & "'"
                     End If
                 End If
-                If ReportFilters(8) <> "" Then
-                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(8)), 2, 0, TmpParaGrpCode)
+                If ReportFilters(11) <> "" Then
+                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(11)), 2, 0, TmpParaGrpCode)
                     If tmpcode = 0 Then
-                        ParaSql &= " and para2 = '" & CStr(ReportFilters(8)) & "'"
+                        ParaSql &= " and para2 = '" & CStr(ReportFilters(11)) & "'"
                     Else
                         ParaSql &= " and para2 = '@#@#@#" & CStr(tmpcode) & "'"
                     End If
                 End If
-                If ReportFilters(9) <> "" Then
-                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(9)), 3, 0, TmpParaGrpCode)
+                If ReportFilters(12) <> "" Then
+                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(12)), 3, 0, TmpParaGrpCode)
                     If tmpcode = 0 Then
-                        ParaSql &= " and para3 = '" & CStr(ReportFilters(9)) & "'"
+                        ParaSql &= " and para3 = '" & CStr(ReportFilters(12)) & "'"
                     Else
                         ParaSql &= " and para3 = '@#@#@#" & CStr(tmpcode) & "'"
                     End If
                 End If
-                If ReportFilters(10) <> "" Then
-                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(10)), 4, 0, TmpParaGrpCode)
+                If ReportFilters(13) <> "" Then
+                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(13)), 4, 0, TmpParaGrpCode)
                     If tmpcode = 0 Then
-                        ParaSql &= " and para4 = '" & CStr(ReportFilters(10)) & "'"
+                        ParaSql &= " and para4 = '" & CStr(ReportFilters(13)) & "'"
                     Else
                         ParaSql &= " and para4 = '@#@#@#" & CStr(tmpcode) & "'"
                     End If
                 End If
-                If ReportFilters(11) <> "" Then
-                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(11)), 5, 0, TmpParaGrpCode)
+                If ReportFilters(14) <> "" Then
+                    tmpcode = asItemmaster.MasterParaName2Code(CStr(ReportFilters(14)), 5, 0, TmpParaGrpCode)
                     If tmpcode = 0 Then
-                        ParaSql &= " and para5 = '" & CStr(ReportFilters(11)) & "'"
+                        ParaSql &= " and para5 = '" & CStr(ReportFilters(14)) & "'"
                     Else
                         ParaSql &= " and para5 = '@#@#@#" & CStr(tmpcode) & "'"
                     End If

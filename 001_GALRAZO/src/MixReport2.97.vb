@@ -67,7 +67,7 @@ Partial Public Class MixReport2
             End If
             MastList.Columns.Add("Remarks", 100, HorizontalAlignment.Right)
 
-            Lbl_Header2.Text = "Unit : " & ReportFilters(5) & "Para 1 : " & AppGlobals.MasterService.MasterParameterCode2Name(ReportFilters(7)) & ",Para 2 : " & AppGlobals.MasterService.MasterParameterCode2Name(ReportFilters(8)) & ",Para 3 : " & AppGlobals.MasterService.MasterParameterCode2Name(ReportFilters(9)) & ",Para 4 : " & AppGlobals.MasterService.MasterParameterCode2Name(ReportFilters(10)) & ",Para 5 : " & AppGlobals.MasterService.MasterParameterCode2Name(ReportFilters(11))
+            Lbl_Header2.Text = "Unit : " & ReportFilters(8) & "Para 1 : " & AppGlobals.MasterService.MasterParameterCode2Name(ReportFilters(10)) & ",Para 2 : " & AppGlobals.MasterService.MasterParameterCode2Name(ReportFilters(11)) & ",Para 3 : " & AppGlobals.MasterService.MasterParameterCode2Name(ReportFilters(12)) & ",Para 4 : " & AppGlobals.MasterService.MasterParameterCode2Name(ReportFilters(13)) & ",Para 5 : " & AppGlobals.MasterService.MasterParameterCode2Name(ReportFilters(14))
 
             ' The scope keyword only changes this header text. The query below always resolves
             ' ReportFilters(0) as a single item name.
@@ -163,42 +163,42 @@ Partial Public Class MixReport2
                            " and itemcode = " & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & ""
 
             If ItemgrpMaster.ParameterConfigType = 0 Then
-                If ReportFilters(7) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(7), 1, 0, -1)
+                If ReportFilters(10) <> "" Then
+                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
                     If nparacode = 0 Then
-                        TmpAStr = TmpAStr & " and para1 = '" & ReportFilters(7) & "'"
+                        TmpAStr = TmpAStr & " and para1 = '" & ReportFilters(10) & "'"
                     Else
                         TmpAStr = TmpAStr & " and para1 = '@#@#@#" & nparacode & "'"
                     End If
                 End If
-                If ReportFilters(8) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(8), 2, 0, -1)
+                If ReportFilters(11) <> "" Then
+                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
                     If nparacode = 0 Then
-                        TmpAStr = TmpAStr & " and para2 = '" & ReportFilters(8) & "'"
+                        TmpAStr = TmpAStr & " and para2 = '" & ReportFilters(11) & "'"
                     Else
                         TmpAStr = TmpAStr & " and para2 = '@#@#@#" & nparacode & "'"
                     End If
                 End If
-                If ReportFilters(9) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(9), 3, 0, -1)
+                If ReportFilters(12) <> "" Then
+                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
                     If nparacode = 0 Then
-                        TmpAStr = TmpAStr & " and para3 = '" & ReportFilters(9) & "'"
+                        TmpAStr = TmpAStr & " and para3 = '" & ReportFilters(12) & "'"
                     Else
                         TmpAStr = TmpAStr & " and para3 = '@#@#@#" & nparacode & "'"
                     End If
                 End If
-                If ReportFilters(10) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(10), 4, 0, -1)
+                If ReportFilters(13) <> "" Then
+                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
                     If nparacode = 0 Then
-                        TmpAStr = TmpAStr & " and para4 = '" & ReportFilters(10) & "'"
+                        TmpAStr = TmpAStr & " and para4 = '" & ReportFilters(13) & "'"
                     Else
                         TmpAStr = TmpAStr & " and para4 = '@#@#@#" & nparacode & "'"
                     End If
                 End If
-                If ReportFilters(11) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(11), 5, 0, -1)
+                If ReportFilters(14) <> "" Then
+                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
                     If nparacode = 0 Then
-                        TmpAStr = TmpAStr & " and para5 = '" & ReportFilters(11) & "'"
+                        TmpAStr = TmpAStr & " and para5 = '" & ReportFilters(14) & "'"
                     Else
                         TmpAStr = TmpAStr & " and para5 = '@#@#@#" & nparacode & "'"
                     End If
@@ -206,42 +206,42 @@ Partial Public Class MixReport2
 
             Else
                 tmpCode2 = AppGlobals.MasterService.MasterCode2ParGrpCode(AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0))
-                If ReportFilters(7) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(7), 1, 0, tmpCode2)
+                If ReportFilters(10) <> "" Then
+                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(10), 1, 0, tmpCode2)
                     If nparacode = 0 Then
-                        TmpAStr = TmpAStr & " and para1 = '" & ReportFilters(7) & "'"
+                        TmpAStr = TmpAStr & " and para1 = '" & ReportFilters(10) & "'"
                     Else
                         TmpAStr = TmpAStr & " and para1 = '@#@#@#" & nparacode & "'"
                     End If
                 End If
-                If ReportFilters(8) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(8), 2, 0, tmpCode2)
+                If ReportFilters(11) <> "" Then
+                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(11), 2, 0, tmpCode2)
                     If nparacode = 0 Then
-                        TmpAStr = TmpAStr & " and para2 = '" & ReportFilters(8) & "'"
+                        TmpAStr = TmpAStr & " and para2 = '" & ReportFilters(11) & "'"
                     Else
                         TmpAStr = TmpAStr & " and para2 = '@#@#@#" & nparacode & "'"
                     End If
                 End If
-                If ReportFilters(9) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(9), 3, 0, tmpCode2)
+                If ReportFilters(12) <> "" Then
+                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(12), 3, 0, tmpCode2)
                     If nparacode = 0 Then
-                        TmpAStr = TmpAStr & " and para3 = '" & ReportFilters(9) & "'"
+                        TmpAStr = TmpAStr & " and para3 = '" & ReportFilters(12) & "'"
                     Else
                         TmpAStr = TmpAStr & " and para3 = '@#@#@#" & nparacode & "'"
                     End If
                 End If
-                If ReportFilters(10) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(10), 4, 0, tmpCode2)
+                If ReportFilters(13) <> "" Then
+                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(13), 4, 0, tmpCode2)
                     If nparacode = 0 Then
-                        TmpAStr = TmpAStr & " and para4 = '" & ReportFilters(10) & "'"
+                        TmpAStr = TmpAStr & " and para4 = '" & ReportFilters(13) & "'"
                     Else
                         TmpAStr = TmpAStr & " and para4 = '@#@#@#" & nparacode & "'"
                     End If
                 End If
-                If ReportFilters(11) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(11), 5, 0, tmpCode2)
+                If ReportFilters(14) <> "" Then
+                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(14), 5, 0, tmpCode2)
                     If nparacode = 0 Then
-                        TmpAStr = TmpAStr & " and para5 = '" & ReportFilters(11) & "'"
+                        TmpAStr = TmpAStr & " and para5 = '" & ReportFilters(14) & "'"
                     Else
                         TmpAStr = TmpAStr & " and para5 = '@#@#@#" & nparacode & "'"
                     End If
@@ -302,42 +302,42 @@ Partial Public Class MixReport2
 
 
             If ItemgrpMaster.ParameterConfigType = 0 Then
-                If ReportFilters(7) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(7), 1, 0, -1)
+                If ReportFilters(10) <> "" Then
+                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
                     If nparacode = 0 Then
-                        TmpAStr = TmpAStr & " and para1 = '" & ReportFilters(7) & "'"
+                        TmpAStr = TmpAStr & " and para1 = '" & ReportFilters(10) & "'"
                     Else
                         TmpAStr = TmpAStr & " and para1 = '@#@#@#" & nparacode & "'"
                     End If
                 End If
-                If ReportFilters(8) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(8), 2, 0, -1)
+                If ReportFilters(11) <> "" Then
+                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
                     If nparacode = 0 Then
-                        TmpAStr = TmpAStr & " and para2 = '" & ReportFilters(8) & "'"
+                        TmpAStr = TmpAStr & " and para2 = '" & ReportFilters(11) & "'"
                     Else
                         TmpAStr = TmpAStr & " and para2 = '@#@#@#" & nparacode & "'"
                     End If
                 End If
-                If ReportFilters(9) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(9), 3, 0, -1)
+                If ReportFilters(12) <> "" Then
+                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
                     If nparacode = 0 Then
-                        TmpAStr = TmpAStr & " and para3 = '" & ReportFilters(9) & "'"
+                        TmpAStr = TmpAStr & " and para3 = '" & ReportFilters(12) & "'"
                     Else
                         TmpAStr = TmpAStr & " and para3 = '@#@#@#" & nparacode & "'"
                     End If
                 End If
-                If ReportFilters(10) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(10), 4, 0, -1)
+                If ReportFilters(13) <> "" Then
+                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
                     If nparacode = 0 Then
-                        TmpAStr = TmpAStr & " and para4 = '" & ReportFilters(10) & "'"
+                        TmpAStr = TmpAStr & " and para4 = '" & ReportFilters(13) & "'"
                     Else
                         TmpAStr = TmpAStr & " and para4 = '@#@#@#" & nparacode & "'"
                     End If
                 End If
-                If ReportFilters(11) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(11), 5, 0, -1)
+                If ReportFilters(14) <> "" Then
+                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
                     If nparacode = 0 Then
-                        TmpAStr = TmpAStr & " and para5 = '" & ReportFilters(11) & "'"
+                        TmpAStr = TmpAStr & " and para5 = '" & ReportFilters(14) & "'"
                     Else
                         TmpAStr = TmpAStr & " and para5 = '@#@#@#" & nparacode & "'"
                     End If
@@ -345,42 +345,42 @@ Partial Public Class MixReport2
 
             Else
                 tmpCode2 = AppGlobals.MasterService.MasterCode2ParGrpCode(AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0))
-                If ReportFilters(7) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(7), 1, 0, tmpCode2)
+                If ReportFilters(10) <> "" Then
+                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(10), 1, 0, tmpCode2)
                     If nparacode = 0 Then
-                        TmpAStr = TmpAStr & " and para1 = '" & ReportFilters(7) & "'"
+                        TmpAStr = TmpAStr & " and para1 = '" & ReportFilters(10) & "'"
                     Else
                         TmpAStr = TmpAStr & " and para1 = '@#@#@#" & nparacode & "'"
                     End If
                 End If
-                If ReportFilters(8) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(8), 2, 0, tmpCode2)
+                If ReportFilters(11) <> "" Then
+                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(11), 2, 0, tmpCode2)
                     If nparacode = 0 Then
-                        TmpAStr = TmpAStr & " and para2 = '" & ReportFilters(8) & "'"
+                        TmpAStr = TmpAStr & " and para2 = '" & ReportFilters(11) & "'"
                     Else
                         TmpAStr = TmpAStr & " and para2 = '@#@#@#" & nparacode & "'"
                     End If
                 End If
-                If ReportFilters(9) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(9), 3, 0, tmpCode2)
+                If ReportFilters(12) <> "" Then
+                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(12), 3, 0, tmpCode2)
                     If nparacode = 0 Then
-                        TmpAStr = TmpAStr & " and para3 = '" & ReportFilters(9) & "'"
+                        TmpAStr = TmpAStr & " and para3 = '" & ReportFilters(12) & "'"
                     Else
                         TmpAStr = TmpAStr & " and para3 = '@#@#@#" & nparacode & "'"
                     End If
                 End If
-                If ReportFilters(10) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(10), 4, 0, tmpCode2)
+                If ReportFilters(13) <> "" Then
+                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(13), 4, 0, tmpCode2)
                     If nparacode = 0 Then
-                        TmpAStr = TmpAStr & " and para4 = '" & ReportFilters(10) & "'"
+                        TmpAStr = TmpAStr & " and para4 = '" & ReportFilters(13) & "'"
                     Else
                         TmpAStr = TmpAStr & " and para4 = '@#@#@#" & nparacode & "'"
                     End If
                 End If
-                If ReportFilters(11) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(11), 5, 0, tmpCode2)
+                If ReportFilters(14) <> "" Then
+                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(14), 5, 0, tmpCode2)
                     If nparacode = 0 Then
-                        TmpAStr = TmpAStr & " and para5 = '" & ReportFilters(11) & "'"
+                        TmpAStr = TmpAStr & " and para5 = '" & ReportFilters(14) & "'"
                     Else
                         TmpAStr = TmpAStr & " and para5 = '@#@#@#" & nparacode & "'"
                     End If

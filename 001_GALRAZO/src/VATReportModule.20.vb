@@ -62,12 +62,14 @@ Partial Public Class VATReportModule
 
         ' Rows with VchType 9 feed the sales columns and rows with VchType 3 feed the return
         ' columns. A subquery with no matching rows returns NULL, which leaves that cell blank.
+        ' Each total is the type's at the row's rate within the range.
+        Dim RateInRange As String = " and m.taxrate=GSTSummary.taxrate and m.dated >= " & funcGetDate(CDate(ReportFilters(0)), 0, False) & " and m.dated <= " & funcGetDate(CDate(ReportFilters(1)), 0, False)
         StrSql = " select STPTCode,taxrate,localinterstate,"
         StrSql += " (select name from Master1 where Master1.Code=GSTSummary.STPTCode) as name,"
-        StrSql += " (select SUM(taxamt) from GSTSummary as m where m.STPTCode =GSTSummary.STPTCode and VchType=9) as sale_amt,"
-        StrSql += " (select SUM(cgstamt) from GSTSummary as m where m.STPTCode=GSTSummary.STPTCode and VchType=9)  as tax_amt,"
-        StrSql += " (select  SUM(taxamt) from GSTSummary as m where m.STPTCode =GSTSummary.STPTCode and VchType=3) as salereturn_amt,"
-        StrSql += " (select SUM(cgstamt) from GSTSummary as m where m.STPTCode=GSTSummary.STPTCode and VchType=3)  as salereturntax_amt "
+        StrSql += " (select SUM(taxamt) from GSTSummary as m where m.STPTCode =GSTSummary.STPTCode and VchType=9" & RateInRange & ") as sale_amt,"
+        StrSql += " (select SUM(cgstamt) from GSTSummary as m where m.STPTCode=GSTSummary.STPTCode and VchType=9" & RateInRange & ")  as tax_amt,"
+        StrSql += " (select  SUM(taxamt) from GSTSummary as m where m.STPTCode =GSTSummary.STPTCode and VchType=3" & RateInRange & ") as salereturn_amt,"
+        StrSql += " (select SUM(cgstamt) from GSTSummary as m where m.STPTCode=GSTSummary.STPTCode and VchType=3" & RateInRange & ")  as salereturntax_amt "
         StrSql += " from GSTSummary where vchtype in(9,3) "
         ' Both ends of the date range are inclusive.
         StrSql += " and dated >= " & funcGetDate(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & funcGetDate(CDate(ReportFilters(1)), 0, False) & ""

@@ -160,9 +160,7 @@ Partial Public Class VATReportModule
         ssql2 = ssql2 & "   and g1.VchType=2 and dated >= " & Cdate_voucher(CDate(ReportFilters.Item(0)), 0, False) & "  and dated <= " & Cdate_voucher(CDate(ReportFilters.Item(1)), 0, False) & ") as PVatamt"
         ssql2 = ssql2 & "   ,(select sum(igstamt)+sum(Cgstamt)+sum(Sgstamt)  from gstsummary as g1 where g1.taxrate=gstsummary.taxrate and g1.ZeroTaxType= gstsummary.ZeroTaxType"
         ssql2 = ssql2 & "    and g1.VchType=10 and dated >= " & Cdate_voucher(CDate(ReportFilters.Item(0)), 0, False) & "  and dated <= " & Cdate_voucher(CDate(ReportFilters.Item(1)), 0, False) & ")  as PRVatamt"
-        ' Purchase rows include only entries whose STPTCode master has b7 <> 0. The sale query has
-        ' no such filter.
-        ssql2 = ssql2 & "     from gstsummary where vchtype in (2,10)  and (select b7 from master1 where code=gstsummary.STPTCode)<>0"
+        ssql2 = ssql2 & "     from gstsummary where vchtype in (2,10)"
         ssql2 = ssql2 & "    group by taxrate,ZeroTaxType"
         ' The outer GROUP BY returns one row per taxrate and ZeroTaxType. VchType 2 feeds purAmt
         ' and PurVat, and VchType 10 feeds PurRAmt and PurRvat.
