@@ -101,7 +101,7 @@ Public Module MastersFixture
         ST.Name = "Local Sale" : ST.TypeTrans = 0 : ST.CGST = 6 : ST.SGST = 6 : ST.IGST = 12
         Save(Co, ST.Name, C.SetSaleTypeMaster(ST, "Admin"))
         ST = New MasterConfig.udtMasterSalePurchaseType
-        ST.Name = "Central Purchase" : ST.TypeTrans = 1 : ST.IGST = 12
+        ST.Name = "Central Purchase" : ST.TypeTrans = 1 : ST.Region = 1 : ST.IGST = 12
         Save(Co, ST.Name, C.SetPurchaseTypeMaster(ST, "Admin"))
 
         Dim SM As New MasterConfig.udtMasterSalesMan

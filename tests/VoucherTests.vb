@@ -752,3 +752,66 @@ Public Class VoucherTests
         Assert.Equal({"Unit", "Unit"}, {P.Alt_Unit_Total(Sales("Cap+Shirt"), 2), P.Unit_Total_Sub(Sales("Cap+Shirt"), 2)})
     End Sub
 End Class
+
+''' <summary>
+''' Reports on the company the library example makes (CompanyFixture.MakeWorking), read for the
+''' figures of the master they are filtered by, their store and their as-on date.
+''' </summary>
+Public Class WorkingCompanyReportTests
+    Implements IDisposable
+
+    Private ReadOnly Fx As New CompanyFixture
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+        Fx.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub ReportsKeepToTheTypeTheStoreAndTheAsOnDateTheyAreGiven()
+        Dim Co As New MastersFixture.MastersCompany With {.Config = Fx.Config, .Code = Fx.MakeWorking()}
+        Dim Save = Sub(Name As String, Ack As String)
+                       Assert.Equal("Saved", Ack)
+                       Co.Code(Name) = Co.Config.AfterSaveMasterCode
+                   End Sub
+        For Each U As String In {"Pcs", "Box"}
+            Save(U, Co.Config.SetUnitMaster(New MasterConfig.udtMasterUnit With {.Name = U, .PrintName = U}, "Admin"))
+        Next
+        Save("Garments", Co.Config.SetItemGrpMaster(New MasterConfig.udtMasterItemGrp With {.Name = "Garments", .PrimaryGrp = True}, "Admin"))
+        Save("Shirt", Co.Config.SetItemMaster(MastersFixture.GarmentItem(Co, "Shirt", 0, 200), "Admin"))
+        Save("Shop", Co.Config.SetMCMaster(New MasterConfig.udtMasterMC With {.Name = "Shop", .PrintName = "Shop", .Group = Co.Code("General"), .ReflectBSheet = True}, "Admin"))
+        ' Ram Traders owes bill by bill at 30 days; Shyam and Sons is owed.
+        Save("Ram Traders", Co.Config.SetAccountMaster(New MasterConfig.udtMasterAcc With {.Name = "Ram Traders", .PrintName = "Ram Traders", .UnderGrp = 116, .BillByBill = True, .CreditDaySale = 30}, "Admin"))
+        Save("Shyam and Sons", Co.Config.SetAccountMaster(New MasterConfig.udtMasterAcc With {.Name = "Shyam and Sons", .PrintName = "Shyam and Sons", .UnderGrp = 117}, "Admin"))
+        Dim Shirt As Long = Co.Code("Shirt"), Ram As Long = Co.Code("Ram Traders"), Shyam As Long = Co.Code("Shyam and Sons")
+
+        ' P/1 (1-May, Local Purchase): 10 Shirt at 100 into Main Store, 1120 with 12% GST; P/2
+        ' (5-Jul, Central Purchase): 5 at 120 into Shop, 672. Sales to Ram at 200: S/1 (15-May, 2,
+        ' 448, due 14-Jun), S/2 (15-Jun, 3, 672, due 15-Jul), S/3 (15-Jul, 1, 224).
+        VoucherFixture.SaveInv(Co, PURCHASE, "P/1", #5/1/2024#, Shyam, Co.Code("Local Purchase"), {New Object() {Shirt, 10.0, 100.0}}, Nothing)
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, PURCHASE, "P/2", #7/5/2024#, Shyam, Co.Code("Central Purchase"), {New Object() {Shirt, 5.0, 120.0}}, Nothing)
+        H.MatCent = Co.Code("Shop") : H.GridInfo(0).MatCentCode = H.MatCent : H.GridInfo(0).udtVchItemMCBinRef(0).MCCode = H.MatCent
+        Call New InventryVoucherUDT().SaveInvVoucher(H, PURCHASE)
+        For Each S As Object() In {New Object() {"S/1", #5/15/2024#, 2.0}, New Object() {"S/2", #6/15/2024#, 3.0}, New Object() {"S/3", #7/15/2024#, 1.0}}
+            VoucherFixture.SaveInv(Co, SALE, S(0), S(1), Ram, Co.Code("Local Sale"), {New Object() {Shirt, S(2), 200.0}}, Nothing)
+        Next
+
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        AppGlobals.ReportBranchName = "ALL"
+        Dim R As New ReportRunner
+        ' The types' region (V6): local or inter-state.
+        Assert.Equal({"Central Sale|Inter-State", "Local Sale|Local"}, Rows(R.Run("MasterListModule", "LoadSaleTypeMaster")))
+        Assert.Equal({"Central Purchase|Inter-State", "Local Purchase|Local"}, Rows(R.Run("MasterListModule", "LoadPurchaseTypeMaster")))
+        ' The purchases of one purchase type.
+        Assert.Equal({"01-05-2024|P/1|Shyam and Sons|Local Purchase|1,120.00"}, Rows(R.Run("AccRepModule", "loadPurchaseRegister", 0, "ALL", 3, "ONE", 4, "Local Purchase", 5, "--All Series--", 6, #4/1/2024#, 7, #7/31/2024#, 8, "Name")))
+        ' As on 30-Jun Ram owes S/1 and S/2 (1120) and Shyam is owed P/1 (1120).
+        Assert.Equal({"Ram Traders|1,120"}, Rows(R.Run("OutStandRepModule", "LoadAmountReceivables", 0, "ALL", 3, #6/30/2024#, 4, "name", 5, "N", 6, "N", 9, "N")))
+        Assert.Equal({"Shyam and Sons|1,120"}, Rows(R.Run("OutStandRepModule", "LoadAmountPayable", 0, "ALL", 3, #6/30/2024#, 4, "name", 5, "N", 6, "N", 9, "N")))
+        ' Bills of April to July as on 30-Jun: 1344 billed, 1120 pending, S/1's 448 over due and
+        ' S/2's 672 not yet due.
+        Assert.Equal({"Ram Traders|1,344|1,120|448|672"}, Rows(R.Run("OutStandRepModule", "LoadBillsReceivableSummary", 0, "ONE", 2, "Ram Traders", 3, #4/1/2024#, 4, #7/31/2024#, 5, #6/30/2024#, 6, "name", 7, "Y", 8, "N", 9, "N", 10, "N", 11, "N", 12, "N")))
+        ' Main Store's purchases: P/1's 10 at 100.
+        Assert.StartsWith("Shirt|Pcs|0.00|0|0|10.00|100|1,000|", Row(R.Run("InvRepModule", "loadStockStatusDetailes", 0, "ALL", 3, "ONE", 5, "Main Store", 6, #4/1/2024#, 7, #7/31/2024#, 8, "Name", 9, "ALL", 10, "Y", 11, "Y", 16, "Main", "NewMasterType", "StockStatusDetailed"), 0))
+    End Sub
+End Class

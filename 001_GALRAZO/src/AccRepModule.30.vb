@@ -868,7 +868,7 @@ Partial Public Class AccRepModule
             End If
 
             If ReportFilters.Item(3) = "ONE" Then
-                qrystr = qrystr & " and t1.v3 in (" & AppContext.Masters.MasterName2Code(ReportFilters.Item(4), 13, 0) & ") "
+                qrystr = qrystr & " and t1.v3 in (" & AppContext.Masters.MasterName2Code(ReportFilters.Item(4), 14, 0) & ") "
             End If
 
             ' Without item lines, only srno 1 is kept, giving one row per voucher. With item lines
@@ -1067,7 +1067,7 @@ Partial Public Class AccRepModule
                 End If
 
                 If ReportFilters.Item(3) = "ONE" Then
-                    qrystr = qrystr & " and v3 in (" & AppContext.Masters.MasterName2Code(ReportFilters.Item(4), 13, 0) & ") "
+                    qrystr = qrystr & " and v3 in (" & AppContext.Masters.MasterName2Code(ReportFilters.Item(4), 14, 0) & ") "
                 End If
 
             End If

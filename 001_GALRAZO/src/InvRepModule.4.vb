@@ -276,7 +276,7 @@ Partial Public Class InvRepModule
                 ' and vchtype 2 rows the purchase columns. The iif turns an empty SUM into 0, so
                 ' the row loop never reads DBNull for an item with no such voucher.
                 ReadQuery = ReadQuery & ",(Select iif(sum(v151) is not null,sum(v151),0)  from tran2 where trantype = 1 and v65 <> 0 and vchtype = 9 and mastercode1 = vvk.code and dated Between " & SqlDateHelper.ToSqlDate(CDate(ReportFilters(6)), 0, False) & "  and      " & SqlDateHelper.ToSqlDate(CDate(ReportFilters(7)), 0, False) & MCTB1 & " )  as saleAmt"
-                ReadQuery = ReadQuery & ",(Select iif(sum(v151) is not null,sum(v151),0)  from tran2 where trantype = 1 and v65 <> 0 and vchtype = 2 and mastercode1 = vvk.code and dated Between " & SqlDateHelper.ToSqlDate(CDate(ReportFilters(6)), 0, False) & "  and  " & SqlDateHelper.ToSqlDate(CDate(ReportFilters(7)), 0, False) & ") as PurcAmt"
+                ReadQuery = ReadQuery & ",(Select iif(sum(v151) is not null,sum(v151),0)  from tran2 where trantype = 1 and v65 <> 0 and vchtype = 2 and mastercode1 = vvk.code and dated Between " & SqlDateHelper.ToSqlDate(CDate(ReportFilters(6)), 0, False) & "  and  " & SqlDateHelper.ToSqlDate(CDate(ReportFilters(7)), 0, False) & MCTB1 & ") as PurcAmt"
             End If
             If Mcsel = True Then
                 ' Sale quantity sums are negated, so the sale column shows the opposite sign of

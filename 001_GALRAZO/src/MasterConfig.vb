@@ -438,9 +438,9 @@ Public Class MasterConfig
     End Function
 
     ''' <summary>
-    ''' Sale or purchase type: V5 the kind of transaction (0 local, the value the type list shows as
-    ''' Local), V4 tax type, V6 region, V8 to V10 the CGST, SGST and IGST rates, V16 to V18 their
-    ''' accounts, T1/T2 invoice heading and description; its tax lines go to MasterSTPTMultiTax.
+    ''' Sale or purchase type: V5 the kind of transaction (STPTTypeTrans_*), V4 tax type, V6 region
+    ''' (0 local, which the type lists show as Local), V8 to V10 the CGST, SGST and IGST rates, V16
+    ''' to V18 their accounts, T1/T2 invoice heading and description; its tax lines go to MasterSTPTMultiTax.
     ''' </summary>
     Private Function SaveSalePurchaseType(ByVal T As udtMasterSalePurchaseType, ByVal MasterType As Integer) As String
         Dim Rows As New DetailRows("MasterSTPTMultiTax.MasterCode")

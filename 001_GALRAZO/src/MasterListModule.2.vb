@@ -607,7 +607,7 @@ Partial Public Class MasterListModule
 
             ' The appended condition must be empty or start with AND, since it follows
             ' "mastertype=13".
-            MData = objQuery.RunSqlQueryReturn(" select   code,Mastertype,name,v5  from master1 where mastertype=13 " & MasterCodeCondition(13, "") & " order by name ", 1)
+            MData = objQuery.RunSqlQueryReturn(" select   code,Mastertype,name,v6  from master1 where mastertype=13 " & MasterCodeCondition(13, "") & " order by name ", 1)
             Dim Lst As ListViewItem
             curDisplayItem = 1
             MastList.BeginUpdate()
@@ -621,8 +621,8 @@ Partial Public Class MasterListModule
                 Arr_Itm(0) = ""
                 Arr_Itm(1) = ""
                 Arr_Itm(0) = MData.Fields("name").Value
-                ' Only a v5 of 0 shows Local. Every other value shows Inter-State.
-                If MData.Fields("v5").Value = 0 Then
+                ' Only a region (v6) of 0 shows Local. Every other value shows Inter-State.
+                If MData.Fields("v6").Value = 0 Then
                     Arr_Itm(1) = "Local"
                 Else
                     Arr_Itm(1) = "Inter-State"

@@ -53,7 +53,7 @@ Partial Public Class MasterListModule
 
         RSet = New ADODB.Recordset
         ' Rows are ordered by name, so the list follows name order.
-        tmpQuery = " select   code,Mastertype,name,v5  from master1 where mastertype=14 " & Code_dbThermalnk_SQL(14, "") & " order by name "
+        tmpQuery = " select   code,Mastertype,name,v6  from master1 where mastertype=14 " & Code_dbThermalnk_SQL(14, "") & " order by name "
 
         RSet = QueryExecutor.RunSqlQueryReturn(tmpQuery, 1)
         'Fetch Records
@@ -76,8 +76,8 @@ Partial Public Class MasterListModule
             Fld_value(1) = ""
 
             Fld_value(0) = RSet.Fields("name").Value
-            ' Zero means Local. Any other value is shown as Inter-State.
-            If RSet.Fields("v5").Value = 0 Then
+            ' A region (v6) of zero means Local. Any other value is shown as Inter-State.
+            If RSet.Fields("v6").Value = 0 Then
                 Fld_value(1) = "Local"
             Else
                 Fld_value(1) = "Inter-State"

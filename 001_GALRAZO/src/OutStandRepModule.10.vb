@@ -79,7 +79,7 @@ Partial Public Class OutStandRepModule
         TempStr = " Select * from( "
 
         TempStr &= " Select  DISTINCT t.MasterCode1 As pcode, m." & ReportFilters.Item(4) & " As accname1, m.name As accname2, m1.name As accgrp , m.t18 As mobno1 , t.MasterCode1 "
-        TempStr = TempStr & " ,(Select TOP 1 a.BalAmt2 FROM TB_AccountLedger As a WHERE a.MasterCode1 = t.MasterCode1 ORDER BY a.Date DESC) As bal1  from TB_AccountLedger as t "
+        TempStr = TempStr & " ,(Select TOP 1 a.BalAmt2 FROM TB_AccountLedger As a WHERE a.MasterCode1 = t.MasterCode1 and a.Date <= " & DateToSql(CDate(ReportFilters.Item(3)), 0, False) & " ORDER BY a.Date DESC) As bal1  from TB_AccountLedger as t "
         TempStr = TempStr & " Left Join master1 as m on m.code= t.MasterCode1  "
         TempStr = TempStr & " Left Join master1 as m1 on m1.code= t.ParentCode  "
 

@@ -227,7 +227,7 @@ Partial Public Class OutStandRepModule
                 If ReportFilters(11) = "N" Then
                     qry = qry & " and (m1.vchcode in(select m.vchcode from tran1 as m where m.v21=0) or m1.vchcode=0) "
                 End If
-                qry = qry & " and dated >= " & PeriodTo_Date(CDate(ReportFilters(3)), 0, False) & " and dated <= " & PeriodTo_Date(CDate(ReportFilters(4)), 0, False) & "" & " and duedate > " & PeriodTo_Date(CDate(ReportFilters(5)), 0, False) & ") as unDue,"
+                qry = qry & " and dated >= " & PeriodTo_Date(CDate(ReportFilters(3)), 0, False) & " and dated <= " & PeriodTo_Date(CDate(ReportFilters(4)), 0, False) & "" & " and dated <= " & PeriodTo_Date(CDate(ReportFilters(5)), 0, False) & " and duedate > " & PeriodTo_Date(CDate(ReportFilters(5)), 0, False) & ") as unDue,"
                 qry = qry & " (select sum(amount) from masteropening as m1 where m1.CurrCode=masteropening.CurrCode and m1.refcode=masteropening.refcode"
                 If ReportFilters(11) = "N" Then
                     qry = qry & " and (m1.vchcode in(select m.vchcode from tran1 as m where m.v21=0) or m1.vchcode=0)   "

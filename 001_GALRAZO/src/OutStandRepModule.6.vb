@@ -74,7 +74,7 @@ Partial Public Class OutStandRepModule
 
         SqlStr = "select * from ( "
         SqlStr = SqlStr & " Select DISTINCT t.MasterCode1 As pcode,m." & ReportFilters.Item(4) & " As accname1,m.name As accname2,m1.name As accgrp ,m.t18 As mobno1, "
-        SqlStr = SqlStr & " ( Select TOP 1 a.BalAmt2 FROM TB_AccountLedger As a WHERE a.MasterCode1 = t.MasterCode1 ORDER BY a.Date DESC) As bal1 "
+        SqlStr = SqlStr & " ( Select TOP 1 a.BalAmt2 FROM TB_AccountLedger As a WHERE a.MasterCode1 = t.MasterCode1 and a.Date <= " & GetDateFormat(CDate(ReportFilters.Item(3)), 0, False) & " ORDER BY a.Date DESC) As bal1 "
         SqlStr = SqlStr & " FROM ((TB_AccountLedger As t "
         SqlStr = SqlStr & " left join master1 As m On m.code = t.mastercode1 ) "
         SqlStr = SqlStr & " left join master1 As m1 On m1.code = t.ParentCode ) "
