@@ -599,3 +599,73 @@ Public Class PartKTests
         Return String.Join("|", Footer.Take(List.Columns.Count))
     End Function
 End Class
+
+''' <summary>
+''' SalesmanReports' ParameterRepModule on the library example's company (CompanyFixture.MakeWorking)
+''' with items kept by parameter (colour, size) and barcode, bought and sold through SaveInvVoucher's
+''' parameter lines; the settings screen's rows (two parameters, MRP and one sale price) by SQL.
+''' </summary>
+Public Class ParameterRepModuleTests
+    Implements IDisposable
+    Private ReadOnly Fx As New CompanyFixture
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Fx.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub BarcodeStockGoesIntoPSTByType()
+        Dim Co As New MastersFixture.MastersCompany With {.Config = Fx.Config, .Code = Fx.MakeWorking()}
+        Dim C As MasterConfig = Co.Config
+        DatabaseHandles.Connection2.Execute("UPDATE Configuration2 SET V25 = 2, V26 = 1 WHERE MasterCode = 6 AND MasterType = 6")
+        DatabaseHandles.Connection2.Execute("UPDATE Configuration2 SET B62 = -1, B63 = -1 WHERE MasterCode = 6 AND MasterType = 5")
+        C.DeActivateAddOn() : Fx.Activate()
+        ' The working file the fixture's TmpDatabase made, open again after the company's reopening.
+        If ReportConnection.State = 0 Then ReportConnection.Open()
+        Dim Unit As New MasterConfig.udtMasterUnit With {.Name = "Pcs", .PrintName = "Pcs"}
+        Assert.Equal("Saved", C.SetUnitMaster(Unit, "Admin")) : Co.Code("Pcs") = C.AfterSaveMasterCode
+        Dim Grp As New MasterConfig.udtMasterItemGrp With {.Name = "Garments", .PrimaryGrp = True}
+        Assert.Equal("Saved", C.SetItemGrpMaster(Grp, "Admin")) : Co.Code("Garments") = C.AfterSaveMasterCode
+        For Each Name As String In {"Shirt", "Jeans"}
+            Dim Itm As New MasterConfig.udtMasterItem With {.Name = Name, .PrintName = Name, .UnderGrp = Co.Code("Garments"), .MainUnit = Co.Code("Pcs"),
+                                                         .TaxCategory = Co.Code("GST 12%"), .MaintainStk = True, .ParameterDet = True}
+            Assert.Equal("Saved", C.SetItemMaster(Itm, "Admin")) : Co.Code(Name) = C.AfterSaveMasterCode
+        Next
+        Dim Party As New MasterConfig.udtMasterAcc With {.Name = "Ravi Traders", .PrintName = "Ravi Traders", .UnderGrp = 117}
+        Assert.Equal("Saved", C.SetAccountMaster(Party, "Admin")) : Co.Code("Ravi Traders") = C.AfterSaveMasterCode
+        ' Each line's parameter lines: colour, size, barcode, quantity, MRP, sale price 1. P/1 (10-Jun)
+        ' buys 3 Red M and 2 Blue L Shirts and 4 Black 32 Jeans; S/1 (15-Jun) sells 3 Red M and
+        ' 4 Blue L Shirts and 1 Jeans; S/2 (25-Jun, after the report date) 2 Jeans.
+        Dim P As Func(Of String, String, String, Double, Double, Double, NewMasterService.udtItmParameterDetails) =
+            Function(Colour, Size, BCN, Qty, MRP, SP) New NewMasterService.udtItmParameterDetails With {.Para1 = Colour, .Para2 = Size, .BCN = BCN, .MainQty = Qty, .MRP = MRP, .SalePrice1 = SP}
+        For Each V As Object() In {New Object() {PURCHASE, "P/1", #6/10/2024#, New Object() {"Shirt", 5.0, 500.0, P("Red", "M", "SH-RM", 3, 799, 699), P("Blue", "L", "SH-BL", 2, 849, 749)},
+                                                 New Object() {"Jeans", 4.0, 900.0, P("Black", "32", "JN-B32", 4, 1499, 1299)}},
+                                   New Object() {SALE, "S/1", #6/15/2024#, New Object() {"Shirt", 7.0, 700.0, P("Red", "M", "SH-RM", -3, 0, 0), P("Blue", "L", "SH-BL", -4, 0, 0)},
+                                                 New Object() {"Jeans", 1.0, 1300.0, P("Black", "32", "JN-B32", -1, 0, 0)}},
+                                   New Object() {SALE, "S/2", #6/25/2024#, New Object() {"Jeans", 2.0, 1300.0, P("Black", "32", "JN-B32", -2, 0, 0)}}}
+            Dim Items As Object()() = V.Skip(3).Cast(Of Object()).ToArray()
+            Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, V(0), V(1), V(2), Co.Code("Ravi Traders"), Co.Code(If(V(0) = SALE, "Local Sale", "Local Purchase")),
+                                                                                                Items.Select(Function(L) New Object() {Co.Code(L(0)), L(1), L(2)}).ToArray(), Nothing)
+            For I As Integer = 0 To Items.Length - 1
+                H.GridInfo(I).udtVchItemMCBinRef(0).udtItmParameterRef = Items(I).Skip(3).Cast(Of NewMasterService.udtItmParameterDetails).ToArray()
+            Next
+            Call New InventryVoucherUDT().SaveInvVoucher(H, V(0), Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        Next
+        Dim Runner As New ReportRunner
+        Dim PST As Func(Of Integer, String()) = Function(Type As Integer)
+                                                     Runner.Run("ParameterRepModule", "barCode_onEnterPST", 0, "ALL", 3, "ALL", 6, "ALL", 9, #6/20/2024#, 10, "Name", 11, "Main", 20, "Closing Bal.", "type", Type)
+                                                     Dim Rs As ADODB.Recordset = ReportConnection.Execute("SELECT ItemCode, ItemGrp, MCCode, MainUnit, Para1, Para2, BCN, MainQty, MRP, SP1, SP2 FROM PST ORDER BY BCN")
+                                                     Dim Rows As New List(Of String)
+                                                     While Not Rs.EOF
+                                                         Rows.Add(String.Join("|", Enumerable.Range(0, 11).Select(Function(F) CStr(Rs.Fields(F).Value))))
+                                                         Rs.MoveNext()
+                                                     End While
+                                                     Return Rows.ToArray()
+                                                 End Function
+        ' To 20-Jun: Red M 3 - 3 = 0 (never written), Blue L 2 - 4 = -2, Jeans 4 - 1 = 3 (S/2 comes
+        ' later); each at its purchase's MRP and sale price; the centre the filter names (ALL: 201).
+        Dim Jeans As String = Co.Code("Jeans") & "|" & Co.Code("Garments") & "|201|" & Co.Code("Pcs") & "|Black|32|JN-B32|3|1499|1299|0"
+        Assert.Equal({Jeans}, PST(1))
+        Assert.Equal({Jeans, Co.Code("Shirt") & "|" & Co.Code("Garments") & "|201|" & Co.Code("Pcs") & "|Blue|L|SH-BL|-2|849|749|0"}, PST(3))
+    End Sub
+End Class

@@ -114,8 +114,8 @@ Public Class PartO2Tests
 
     <Fact>
     Public Sub ParametersOfALine()
-        ' Nothing in a voucher's save writes ItemParameterDetails: S/1's 5 Shirts as 3 Red M and
-        ' 2 Blue L, going out (negative quantity) as a sale keeps them.
+        ' S/1's parameter lines (ItemParameterDetails; R/1 has settled its bill, so S/1 is not saved
+        ' again): its 5 Shirts as 3 Red M and 2 Blue L, going out (negative quantity) as a sale keeps them.
         Dim S1 As Long = V("S/1")
         For Each R As Object() In {New Object() {1, -3, 700, 1800, "L-1", "BC-1", "Red", "M"}, New Object() {2, -2, 720, 1200, "L-2", "BC-2", "Blue", "L"}}
             DatabaseHandles.Connection2.Execute("INSERT INTO ItemParameterDetails (Vchcode, Vchtype, VchNo, VchDate, Dated, ItemCode, MasterCode1, ItemSrno, Srno, MainQty, MainPrice, MRP, V3, LotNo, BCN, Para1, Para2) VALUES (" &

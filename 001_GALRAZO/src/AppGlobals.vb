@@ -1213,8 +1213,9 @@ Public Module AppGlobals
 
     ''' <summary>
     ''' Reads the open company's record into the Comp_ values and its settings groups into the
-    ''' settings above, as every report expects of an open company; CompanyInfo.ActiveDatase calls
-    ''' it once both files are open. The TDS and TCS switches are those of the company record.
+    ''' settings above, as every report expects of an open company (StockValuationReport.DefaultText
+    ''' the stock vouchers' types, as the other stock reports choose them by the job work setting);
+    ''' CompanyInfo.ActiveDatase calls it once both files are open. The TDS and TCS switches are those of the company record.
     ''' </summary>
     Public Sub LoadCompanySettings()
         Dim Info As GALRAZO.CompanyInfo.udtCompanyInfo = Company.LoadCompanyInfo("")
@@ -1243,6 +1244,7 @@ Public Module AppGlobals
         DefaultInfoSettings = Configuration.LoadConfigDefaultInfo()
         GstInfoSettings = Configuration.LoadConfigGSTInfo()
         InventorySettings = Configuration.LoadConfigInventory()
+        StockValuationReport.DefaultText = IIf(InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty, "vchtype not in(12,13,26,27,30,31,32,36)", "vchtype not in(12,13,26,27,30,31,32,39,36)")
         HardwareSettings = Configuration.LoadConfigHardware()
         TdsTcsSettings.EnableTDS = Info.EnableTDS
         TdsTcsSettings.EnableTCS = Info.EnableTCS

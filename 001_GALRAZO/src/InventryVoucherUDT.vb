@@ -44,7 +44,7 @@ End Enum
 ''' <summary>
 ''' Inventory voucher as callers hand it in, and SaveInvVoucher, which writes it into the voucher
 ''' tables: tran1 (header), tran2 (TranType 1 item lines, 2 bill sundries, 0 ledger postings),
-''' MasterBinItem (stock per bin), GSTSummary, MasterOpening (party reference), BillSettlement,
+''' MasterBinItem (stock per bin), ItemParameterDetails (its parameter lines), GSTSummary, MasterOpening (party reference), BillSettlement,
 ''' VchTransport and VchItemRef (item references of orders, challans and quotations).
 ''' </summary>
 Public Class InventryVoucherUDT
@@ -61,11 +61,12 @@ Public Class InventryVoucherUDT
         Dim Amount As Double
         Dim Discount As Double
         Dim NetAmt As Double
+        Dim udtItmParameterRef() As NewMasterService.udtItmParameterDetails
     End Structure
 
     ''' <summary>
     ''' One item line. Quantities and amounts carry the sign the caller gives; the bin references
-    ''' carry the stock sign (negative out, positive in).
+    ''' and their parameter lines carry the stock sign (negative out, positive in).
     ''' </summary>
     Public Structure TranSaleVchBodyDetails
         Dim SrNo As Integer
@@ -273,7 +274,7 @@ Public Class InventryVoucherUDT
             rs = AccountingVoucherUDT.RunParamQuery("SELECT RefCode FROM MasterOpening WHERE VchCode = ? AND Method = 'New Ref.'", New Object() {VchCode})
             If Not rs.EOF Then RefCode = RecalculateBalance.Num(rs.Fields(0).Value)
             AppGlobals.BalanceRecalculator.LedgerMasters(VchCode, Touched)
-            For Each Tbl As String In New String() {"Tran1", "Tran2", "MasterBinItem", "MasterOpening", "GSTSummary", "GSTSummaryOtherVch", "BillSettlement", "VchTransport", "VchItemRef"}
+            For Each Tbl As String In New String() {"Tran1", "Tran2", "MasterBinItem", "ItemParameterDetails", "MasterOpening", "GSTSummary", "GSTSummaryOtherVch", "BillSettlement", "VchTransport", "VchItemRef"}
                 AccountingVoucherUDT.RunParamQuery("DELETE FROM " & Tbl & " WHERE VchCode = ?", New Object() {VchCode})
             Next
         Else
@@ -479,8 +480,8 @@ Public Class InventryVoucherUDT
     End Sub
 
     ''' <summary>
-    ''' One item line into tran2 (TranType 1), its bin references into MasterBinItem and its tax into
-    ''' the GST summary (GSTSummary for sale, purchase and returns, GSTSummaryOtherVch otherwise).
+    ''' One item line into tran2 (TranType 1), its bin references into MasterBinItem, their parameter
+    ''' lines into ItemParameterDetails (Srno counted through the line) and its tax into the GST summary (GSTSummary for sale, purchase and returns, GSTSummaryOtherVch otherwise).
     ''' v145 to v147 hold the line's stock quantities, summed over its bins; the quantities (v1, v5,
     ''' v8) and the stock value (v19) carry the same sign (out negative), as the stock balance
     ''' functions, the stock reports and the print sum them; the amounts (v3, v11...) keep the
@@ -495,7 +496,7 @@ Public Class InventryVoucherUDT
         Dim TaxRate As Double, Sgn As Double
         Dim OrgNo As String, OrgDate As Date
         Dim GSTSgn As Double = IIf(VchHead.VchType = SALE Or VchHead.VchType = PURCHASE_RETURN, -1, 1)
-        Dim k As Integer
+        Dim k As Integer, n As Integer
 
         StkMain = 0 : StkAlt = 0 : StkSub = 0
         If Not Line.udtVchItemMCBinRef Is Nothing Then
@@ -508,6 +509,18 @@ Public Class InventryVoucherUDT
                     AccountingVoucherUDT.SaveRow("MasterBinItem", New Object() {"VchCode", VchHead.VchCode, "VchType", VchHead.VchType, "VchNo", "" & VchHead.Vchno, "Dated", AccountingVoucherUDT.ParamDate(VchHead.VchDate), "MasterCode", Line.ItemCode,
                             "MCSrNo", Line.SrNo, "SrNo", k + 1, "MasterCode1", .MCCode, "MasterCode2", .Bin, "TargetBin", .TargetBin, "V1", .MainQty, "V2", .AltQty, "V3", .SubQty, "V4", .Discount, "V5", .NetAmt, "V6", .Amount,
                             "Rectype", VchHead.Rectype, "NepaliDate", "" & VchHead.NepaliDate, "NepaliFY", "" & VchHead.NepaliFY})
+                    If Not .udtItmParameterRef Is Nothing Then
+                        For Each P As NewMasterService.udtItmParameterDetails In .udtItmParameterRef
+                            n = n + 1
+                            AccountingVoucherUDT.SaveRow("ItemParameterDetails", New Object() {"VchCode", VchHead.VchCode, "VchType", VchHead.VchType, "RecType", VchHead.Rectype, "AdjRecType", VchHead.RectypeAdjustID, "VchNo", "" & VchHead.Vchno,
+                                    "VchDate", AccountingVoucherUDT.ParamDate(VchHead.VchDate), "Dated", AccountingVoucherUDT.ParamDate(VchHead.VchDate), "ItemCode", Line.ItemCode, "MasterCode1", .MCCode, "MasterCode2", P.MasterCode2, "BinCode", .Bin,
+                                    "ItemSrno", Line.SrNo, "Srno", n, "MainQty", P.MainQty, "MainPrice", P.MainPrice, "AltQty", P.AltQty, "AltPrice", P.AltPrice, "SubQty", P.SubQty, "SubPrice", P.SubPrice,
+                                    "MRP", P.MRP, "SalePrice1", P.SalePrice1, "SalePrice2", P.SalePrice2, "SalePrice3", P.SalePrice3, "Narration", "" & P.Narration, "Para1", "" & P.Para1, "Para2", "" & P.Para2,
+                                    "Para3", "" & P.Para3, "Para4", "" & P.Para4, "Para5", "" & P.Para5, "ListPrice", P.ListPrice, "Discount", P.Discount, "Markup", P.Markup, "Amount", P.Amount, "BCN", "" & P.BCN,
+                                    "AutoBCN", P.AutoBCN, "LotNo", "" & P.LotNo, "Supplier", P.SupplierName, "V1", P.V1, "V2", P.V2, "V3", P.V3, "V4", P.V4, "V5", P.V5, "BatchNo", "" & P.BatchNo,
+                                    "ExpDated", AccountingVoucherUDT.ParamDate(P.ExpiryDate), "MfgDated", AccountingVoucherUDT.ParamDate(P.ManuFacDate), "NepaliDate", "" & VchHead.NepaliDate, "NepaliFY", "" & VchHead.NepaliFY})
+                        Next
+                    End If
                 End With
             Next
         End If

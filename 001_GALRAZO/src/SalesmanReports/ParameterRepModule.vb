@@ -1,5 +1,4 @@
 Imports GALRAZO
-Namespace Global.SalesmanReports
 Public Class ParameterRepModule
 
 #Region "PSTBarcodePending"
@@ -518,7 +517,7 @@ Public Class ParameterRepModule
         MRP = 0 : SP1 = 0 : SP2 = 0 : SP3 = 0
         ItemCode = 0 : MasterCode1 = 0 : BinCode = 0
 
-        StockValuationReport.ProgressCounter = 1
+        ProgressCounter = 1
         s = 0
         ' PST is cleared before the query result is read. A run that finds no rows therefore
         ' leaves PST empty rather than keeping the previous snapshot.
@@ -531,8 +530,8 @@ Public Class ParameterRepModule
                 ' The counter starts at 1, so the last row reaches 100, which is the bar's default
                 ' maximum. With 200 rows, the first row gives CInt(0.5), which rounds to 0 under
                 ' banker's rounding.
-                PrgressBar.Value = CInt(StockValuationReport.ProgressCounter / rsList.RecordCount * 100)
-                StockValuationReport.ProgressCounter = StockValuationReport.ProgressCounter + 1
+                PrgressBar.Value = CInt(ProgressCounter / rsList.RecordCount * 100)
+                ProgressCounter = ProgressCounter + 1
 
                 ' Every holder is reset for each row, so a NULL field leaves "" or 0 rather than
                 ' the previous row's value.
@@ -661,13 +660,6 @@ Public Class ParameterRepModule
                     SubQty = StockValuationReport.funFromateString(rsList.Fields("sqty").Value, AppGlobals.InventorySettings.SubUnitDecimal)
                 End If
 
-                ' The sign is flipped before the type test, so the test sees the negated table
-                ' sum. For example, a summed mqty of -12 becomes 12 and is kept for type 1, while
-                ' a sum of 7 becomes -7 and is kept for type 2.
-                MainQty = MainQty * -1
-                AltQty = AltQty * -1
-                SubQty = SubQty * -1
-
 
                 If Mrp1 = True Then
                     If IsDBNull(rsList.Fields("MRP").Value) = False Then
@@ -791,5 +783,3 @@ Public Class ParameterRepModule
     End Function
 #End Region
 End Class
-
-End Namespace
