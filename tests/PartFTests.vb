@@ -326,3 +326,66 @@ Public Class PartFTests
         AppGlobals.reportAbort = False
     End Sub
 End Class
+
+''' <summary>
+''' Reports of an item kept in two stores, on the working company (CompanyFixture.MakeWorking) with,
+''' saved through MasterConfig, unit Pcs, item group Hardware, store Shop, parties Ram Traders and
+''' Shyam and Sons, and item Nut (10 opening in Main Store at 50); through InventryVoucherUDT,
+''' regenerated as the program regenerates a saved voucher, in June 2024: P/1 (15th) 10 into Shop
+''' at 60, S/1 (20th) 4 out of Main Store at 80, then P/2 (10th) 5 into Main Store at 55 and S/2
+''' (16th) 3 out of Shop at 80; gate passes in GPI/1 from Shyam and Sons and GPI/2 from Ram
+''' Traders, out GPO/1 to Ram Traders.
+''' </summary>
+Public Class PartFStoresTests
+    Private ReadOnly Runner As New ReportRunner()
+
+    <Fact>
+    Public Sub ReportsOfAnItemInTwoStoresCountEachStoreOnce()
+        Dim Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        Using Fx As New CompanyFixture
+            Dim Co As New MastersFixture.MastersCompany With {.Config = Fx.Config, .Code = Fx.MakeWorking()}
+            AppGlobals.LoadCompanySettings()
+            Dim C As MasterConfig = Co.Config
+            Dim Save = Sub(Name As String, Ack As String)
+                           Assert.Equal("Saved", Ack) : Co.Code(Name) = C.AfterSaveMasterCode
+                       End Sub
+            Save("Pcs", C.SetUnitMaster(New MasterConfig.udtMasterUnit With {.Name = "Pcs", .PrintName = "Pcs"}, "Admin"))
+            Save("Hardware", C.SetItemGrpMaster(New MasterConfig.udtMasterItemGrp With {.Name = "Hardware", .PrimaryGrp = True}, "Admin"))
+            Save("Shop", C.SetMCMaster(New MasterConfig.udtMasterMC With {.Name = "Shop", .PrintName = "Shop", .Group = Co.Code("General")}, "Admin"))
+            Save("Ram Traders", C.SetAccountMaster(New MasterConfig.udtMasterAcc With {.Name = "Ram Traders", .PrintName = "Ram Traders", .UnderGrp = 116}, "Admin"))
+            Save("Shyam and Sons", C.SetAccountMaster(New MasterConfig.udtMasterAcc With {.Name = "Shyam and Sons", .PrintName = "Shyam and Sons", .UnderGrp = 117}, "Admin"))
+            Dim Nut As New MasterConfig.udtMasterItem With {.Name = "Nut", .PrintName = "Nut", .UnderGrp = Co.Code("Hardware"), .MainUnit = Co.Code("Pcs"), .TaxCategory = Co.Code("GST 12%"),
+                                                           .MaintainStk = True, .MainOpnStkValue = 10, .MainOpnBal = 500}
+            Nut.OpnItm = {New MasterConfig.udtMasterOpnItem With {.MC = Co.Code("Main Store"), .MainQty = 10, .Amt = 500}}
+            Save("Nut", C.SetItemMaster(Nut, "Admin"))
+            For Each V As Object() In {New Object() {PURCHASE, "P/1", #6/15/2024#, "Shyam and Sons", 10.0, 60.0, "Shop"}, New Object() {SALE, "S/1", #6/20/2024#, "Ram Traders", 4.0, 80.0, "Main Store"},
+                                       New Object() {PURCHASE, "P/2", #6/10/2024#, "Shyam and Sons", 5.0, 55.0, "Main Store"}, New Object() {SALE, "S/2", #6/16/2024#, "Ram Traders", 3.0, 80.0, "Shop"},
+                                       New Object() {GATE_PASS_IN, "GPI/1", #6/17/2024#, "Shyam and Sons", 2.0, 60.0, "Main Store"}, New Object() {GATE_PASS_IN, "GPI/2", #6/18/2024#, "Ram Traders", 1.0, 60.0, "Main Store"},
+                                       New Object() {GATE_PASS_OUT, "GPO/1", #6/18/2024#, "Ram Traders", 1.0, 60.0, "Main Store"}}
+                Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, V(0), V(1), V(2), Co.Code(V(3)), If(V(0) = SALE, Co.Code("Local Sale"), If(V(0) = PURCHASE, Co.Code("Local Purchase"), 0)), {New Object() {Co.Code("Nut"), V(4), V(5)}}, Nothing)
+                H.SeriesCode = 4000 + V(0) : H.MatCent = Co.Code(V(6)) : H.GridInfo(0).MatCentCode = H.MatCent : H.GridInfo(0).udtVchItemMCBinRef(0).MCCode = H.MatCent
+                Call New ExternalVoucherUDT().AfterSaveRegenerate(New InventryVoucherUDT().SaveInvVoucher(H, V(0), Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True), V(0), H)
+            Next
+            Dim F As Date = #6/1/2024#, T As Date = #6/30/2024#
+            ' The day book runs in date order: 10 + 5 (P/2), + 10 (P/1), - 3 (S/2), - 4 (S/1). Each
+            ' store is valued at its stock ledger's average: Main Store 775 x 11/15 = 568.33, Shop
+            ' 600 x 7/10 = 420; 988.33 in all.
+            Dim L = Runner.Run("InvRepModule", "loadItemDayBook", 0, "Nut", 1, F, 2, T, 3, "Name")
+            Assert.Equal({"P/2|15.00", "P/1|25.00", "S/2|22.00", "S/1|18.00"}, L.Items.Cast(Of Windows.Forms.ListViewItem).Select(Function(I) I.SubItems(2).Text & "|" & I.SubItems(6).Text).ToArray())
+            Assert.Equal("Closing Balance : 18.00(Pcs) , Amount : 988.33", Runner.Labels("Lbl_Footer2").Text)
+            ' FIFO ageing values each store once, though Main Store comes again after Shop by date.
+            AppGlobals.NoOfSlab = 2 : AppGlobals.StartSlab1 = 0 : AppGlobals.EndSlab1 = 12 : AppGlobals.StartSlab2 = 13 : AppGlobals.EndSlab2 = 30
+            Assert.Equal({"Nut|18|988|Pcs| |15|3"}, Rows(Runner.Run("InvRepModule", "LoadStockAgeingFIFOBasis", 0, "ALL", 3, "ALL", 6, T, 7, "Y", 8, "Name", 9, "Main")))
+            ' The gate pass registers of one party.
+            Assert.Equal({"18-06-2024|GPI/2|Ram Traders||1.00|Pcs|60"}, Rows(Runner.Run("InvRepModule", "loadGatePassRegister", 0, "ONE", 2, "Ram Traders", 3, "--All Series--", 4, F, 5, T, 6, "Name", 8, "Y")))
+            Assert.Equal({"18-06-2024|GPO/1|Ram Traders||1.00|Pcs|60"}, Rows(Runner.Run("InvRepModule", "loadGatePassOutRegister", 0, "ONE", 2, "Ram Traders", 3, "--All Series--", 4, F, 5, T, 6, "Name", 8, "Y")))
+            ' Nut sold from both stores is one item: 7 for 560.
+            L = Runner.Run("SalePurchaseModule", "loadItemWise_PartyWise", 0, "ALL", 3, "ALL", 6, "ALL", 9, F, 10, T, 11, "Y", 12, "Main", 13, "ItemWise", 14, "Net Sale")
+            Assert.Equal({"********  Nut  ********  ||||", "Ram Traders|Pcs|4.00|320.00|80.00", "Ram Traders|Pcs|3.00|240.00|80.00"}, Rows(L))
+            Assert.Equal({"7.00", "560.00"}, {Runner.Footer(2), Runner.Footer(3)})
+            Assert.Equal({"Nut|Pcs|7.00|560.00|80.00"}, Rows(Runner.Run("SalePurchaseModule", "loadItemWise_PartyWise", 0, "ALL", 3, "ALL", 6, "ALL", 9, F, 10, T, 11, "Y", 12, "Main", 13, "Summarized", 14, "Net Sale")))
+        End Using
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+End Class

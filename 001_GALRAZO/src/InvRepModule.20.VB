@@ -119,7 +119,7 @@ Partial Public Class InvRepModule
         tmpqryname = tmpqryname & "v145 as mqty,v146 as aqty, v147 as sqty,v151 as amount"
         tmpqryname = tmpqryname & " from tran2 where " & vchview & qrybrgcondition1
         tmpqryname = tmpqryname & " and  dated>= " & ConvertDatetoString(CDate(ReportFilters(1)), 0, False) & " and dated<=" & ConvertDatetoString(CDate(ReportFilters(2)), 0, False) & ""
-        tmpqryname = tmpqryname & " and mastercode1=" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & " and vchcode in (select vchcode from tran1 where v40 <> 0)   order by seriescode"
+        tmpqryname = tmpqryname & " and mastercode1=" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & " and vchcode in (select vchcode from tran1 where v40 <> 0)   order by dated,seriescode"
         cn1 = New ADODB.Recordset
         cn1 = QueryExec.RunSqlQueryReturn(tmpqryname, 1)
         clvSrNo = 1
@@ -168,7 +168,12 @@ Partial Public Class InvRepModule
                 If Not IsDBNull(rsdummydailybalance.Fields("bal2").Value) Then ClsAltDailyBal = CDbl(Format11CurrencyWithoutSymbols(rsdummydailybalance.Fields("bal2").Value, 2))
                 If Not IsDBNull(rsdummydailybalance.Fields("bal3").Value) Then ClsSubDailyBal = CDbl(Format11CurrencyWithoutSymbols(rsdummydailybalance.Fields("bal3").Value, 2))
 
-                ItemWiseCostingvalue = MasterServ.ItemCostingValue(MasterServ.MasterName2Code(ReportFilters(0), 6, 0), cn1.Fields("mastercode2").Value, ReportFilters(2))
+                ItemWiseCostingvalue = 0
+                Dim rsMC As ADODB.Recordset = QueryExec.RunSqlQueryReturn("select code from master1 where mastertype = 11", 1)
+                While Not rsMC.EOF
+                    ItemWiseCostingvalue = ItemWiseCostingvalue + MasterServ.ItemCostingValue(MasterServ.MasterName2Code(ReportFilters(0), 6, 0), rsMC.Fields("code").Value, ReportFilters(2))
+                    rsMC.MoveNext()
+                End While
                 rsdummydailybalance.MoveNext()
             End While
             If firstrecord = 1 Then

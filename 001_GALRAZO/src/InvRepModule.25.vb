@@ -41,7 +41,7 @@ Partial Public Class InvRepModule
             SQuery = SQuery & " (select top 1 t1 from tran2 as t where t.vchcode=tran1.vchcode) as item_desc "
             SQuery = SQuery & " from tran1 where vchtype = " & 29 & ""
             If ReportFilters(0) = "ONE" Then
-                SQuery = SQuery & " and v1 in (" & ClsMaster.MasterName2Code(ReportFilters(2), 6, 0) & ")"
+                SQuery = SQuery & " and v1 in (" & ClsMaster.MasterName2Code(ReportFilters(2), 2, 0) & ")"
             ElseIf ReportFilters(0) = "ALL" Then
                 SQuery = SQuery & " "
             ElseIf ReportFilters(0) = "GROUP" Then
@@ -137,7 +137,7 @@ Partial Public Class InvRepModule
             SQuery = SQuery & " (select Top 1 t1 from tran2 as t where t.vchcode=tran1.vchcode ) as item_desc "
             SQuery = SQuery & " from tran1 where vchtype = " & 28 & ""
             If ReportFilters(0) = "ONE" Then
-                SQuery = SQuery & " and v1 in (" & ClsMaster.MasterName2Code(ReportFilters(2), 6, 0) & ")"
+                SQuery = SQuery & " and v1 in (" & ClsMaster.MasterName2Code(ReportFilters(2), 2, 0) & ")"
             ElseIf ReportFilters(0) = "ALL" Then
                 SQuery = SQuery & " "
             ElseIf ReportFilters(0) = "GROUP" Then

@@ -244,7 +244,7 @@ Partial Public Class InvRepModule
 
                 End If
 
-                strsql = strsql & " group by Dated, mastercode1,mastercode2 order by Dated"
+                strsql = strsql & " group by Dated, mastercode1,mastercode2 order by mastercode2,Dated"
 
                 Dim rs As Recordset = New ADODB.Recordset
                 rs = objExecuteQuery.RunSqlQueryReturn(strsql, 1)

@@ -185,11 +185,11 @@ Partial Public Class SalePurchaseModule
                 Dim sum_salereturnvch As Double = 0
                 Dim sum_netvch As Double = 0
                 Dim temp1 As String
-                ' The outer query returns one row per item (mastercode1) and MC (mastercode2) pair
-                ' that has a sale or sale-return line. Each pair gets a blue header row and its
-                ' own detail query. In this method vchtype 9 is used for sales and vchtype 3 for
-                ' sale returns.
-                temp1 = " select mastercode1,mastercode2,(select name from master1 as m where m.code=tran2.mastercode1) as iname from tran2 where trantype=1 and vchtype in (9,3)"
+                ' The outer query returns one row per item (mastercode1) that has a sale or
+                ' sale-return line. Each item gets a blue header row and its own detail query,
+                ' whose rows are split by MC. In this method vchtype 9 is used for sales and
+                ' vchtype 3 for sale returns.
+                temp1 = " select mastercode1,(select name from master1 as m where m.code=tran2.mastercode1) as iname from tran2 where trantype=1 and vchtype in (9,3)"
                 If ReportFilters(0) = "ONE" Then
                     ' Single quotes are doubled so that a name containing an apostrophe stays
                     ' inside the SQL string literal. The match succeeds on either the name or the
@@ -216,7 +216,7 @@ Partial Public Class SalePurchaseModule
                 ElseIf ReportFilters(6) = "SELECTED" Then
                     temp1 = temp1 & "  and mastercode2 in (" & AppGlobals.TempSelectedMC & ")   "
                 End If
-                temp1 = temp1 & "  group by mastercode1,mastercode2"
+                temp1 = temp1 & "  group by mastercode1"
                 rsTemp = New Recordset
                 rsTemp = GetRecordSet1.RunSqlQueryReturn(temp1, 1)
                 tmpcntr = 1
@@ -756,7 +756,7 @@ Partial Public Class SalePurchaseModule
                 ' voucher type and the date range. The party and MC conditions added further down
                 ' decide which items appear, not what these totals add up, so the same item shows
                 ' the same totals whatever party or MC filter is set.
-                temp1 = "    select itemname,salevchcount,saleqty,saleaqty,salesqty,saleamt,salereturnqty,salereturnaqty,salereturnsqty,salereturnamt,mastercode1,mastercode2,salegst,salereturngst,salereturnvchcount,unit,aunit,sunit from"
+                temp1 = "    select itemname,salevchcount,saleqty,saleaqty,salesqty,saleamt,salereturnqty,salereturnaqty,salereturnsqty,salereturnamt,mastercode1,salegst,salereturngst,salereturnvchcount,unit,aunit,sunit from"
                 temp1 = temp1 & " (select dated,vchtype,vchcode,vchno,srno,mastercode1,mastercode2,"
                 temp1 = temp1 & "  (select name from master1 as m where m.code=tran2.mastercode1) as itemname,"
                 temp1 = temp1 & "   (select name from master1 as m where m.code=tran2.v4) as unit,"
@@ -850,10 +850,10 @@ Partial Public Class SalePurchaseModule
                     temp1 = temp1 & "  and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
                 End If
                 ' The derived table has one row per voucher line. The outer group by then
-                ' collapses those rows into one row per combination of item, MC and unit names,
-                ' and each such row carries the same per-item totals.
+                ' collapses those rows into one row per combination of item and unit names, each
+                ' with the item's totals.
                 temp1 = temp1 & "    group by dated,vchtype,vchcode,vchno,srno,mastercode2,v4,mastercode1,v7,v10) as v  where vchtype in (9,3)"
-                temp1 = temp1 & "    group by mastercode1,mastercode2,itemname,saleqty,saleaqty,salesqty,saleamt,salereturnqty,salereturnaqty,salereturnsqty,salereturnamt,salevchcount,salegst,salereturngst,salereturnvchcount,unit,aunit,sunit "
+                temp1 = temp1 & "    group by mastercode1,itemname,saleqty,saleaqty,salesqty,saleamt,salereturnqty,salereturnaqty,salereturnsqty,salereturnamt,salevchcount,salegst,salereturngst,salereturnvchcount,unit,aunit,sunit "
                 temp1 = temp1 & "  order by mastercode1"
 
                 rsTemp1 = New Recordset
