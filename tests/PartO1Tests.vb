@@ -192,6 +192,22 @@ Public Class PartO1Tests
     End Sub
 
     <Fact>
+    Public Sub BillByBillColumnsAndTheHSNTotal()
+        ' The reference columns follow the print settings of a receipt, payment, journal, note or
+        ' contra (nothing in the program writes them): a receipt's with Ref No and Amount on prints
+        ' R/1's bill S/1, 4000 Cr. A sale and a purchase have none, so they print nothing.
+        DatabaseHandles.Connection2.Execute("INSERT INTO StandardPrintSetting (Code, [Type], B60, B62) VALUES (1355, 1, 1, 1)")
+        Assert.Equal("Ref No.".PadRight(20) & "Amount".PadLeft(20) & "  ", P.Bill_By_Bill_ReferanceNo_ContinuousHeader(V("R/1"), 1))
+        Assert.Equal("S/1".PadRight(20) & "4,000.00 Cr".PadLeft(20) & "  ", P.Bill_By_Bill_ReferanceNo_Continuous(V("R/1"), 1, 2))
+        For Each Vch As Long In {V("S/1"), V("P/1")}
+            Assert.Equal("", P.Bill_By_Bill_ReferanceNo_ContinuousHeader(Vch, 1))
+            Assert.Equal("", P.Bill_By_Bill_ReferanceNo_Continuous(Vch, 1))
+        Next
+        ' The HSN summary's total leaves the rate column blank: P/1's 17000, 1020 CGST and SGST, 2040 tax.
+        Assert.Equal("{BOLD_ON}{TEXT,Total,15,L}{TEXT,,9,L}{TEXT,17,000.00,10,R}{TEXT,1,020.00,10,R}{TEXT,1,020.00,10,R}{TEXT,2,040.00,10,R}{BOLD_OFF}{HLINE2,10,65}", P.Tax_Summary_Total_With_HSN(V("P/1"), 1))
+    End Sub
+
+    <Fact>
     Public Sub BillSundries()
         Dim S1 As Long = V("S/1")
         Assert.Equal("Packing Charges", P.Bill_Sundry1_Name(S1, 1))

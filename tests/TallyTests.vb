@@ -157,10 +157,11 @@ Public Class TallyTests
         Assert.Equal(Master(25, "GST 12%").Fields("Code").Value, Master(6, "Ceiling Fan").Fields("V40").Value)
     End Sub
 
-    ''' <summary>The sale/purchase type screen with its four choices made and saved.</summary>
-    Private Sub SaveSalePurchaseTypes()
+    ''' <summary>The sale/purchase type screen with its four choices made and saved (and Regenerate Item Tax Category Wise chosen).</summary>
+    Private Sub SaveSalePurchaseTypes(Optional ByVal Regenerate As Boolean = False)
         Using F As New FrmSTPT
             F.Show()
+            F.RadioButton2.Checked = Regenerate
             F.txtST.TextControl = "Local Sale" : F.txtSTC.TextControl = "Central Sale"
             F.txtPT.TextControl = "Local Purchase" : F.txtPTC.TextControl = "Central Purchase"
             F.CmdSave.PerformClick()
@@ -239,6 +240,52 @@ Public Class TallyTests
         Assert.DoesNotContain(F.ListBox1.Items.Cast(Of String), Function(L) L.Contains("S/1"))
         Assert.Contains(F.ListBox1.Items.Cast(Of String), Function(L) L.Contains("S/2"))
         Assert.Equal(4, Run(Year, "SELECT VchCode FROM Tran1").RecordCount)
+    End Sub
+
+    <Fact>
+    Public Sub RegeneratedTaxPostsToTheAccountOfTheVouchersSideAndTheListCountsTheVouchers()
+        ImportMastersWithBin()
+        ' CGST's bill sundry posts a purchase's tax to a ledger of its own, Input CGST.
+        Fx.Activate()
+        Dim Acc As New MasterConfig.udtMasterAcc
+        Acc.Name = "Input CGST" : Acc.PrintName = Acc.Name : Acc.UnderGrp = 118 : Acc.TaxType = 1
+        Assert.Equal("Saved", Fx.Config.SetAccountMaster(Acc, "Admin"))
+        Dim BS As New MasterConfig.udtMasterBillSundry
+        BS.PurAccHeadPost = Fx.Config.AfterSaveMasterCode : BS.SaleAccHeadPost = Master(2, "CGST").Fields("Code").Value
+        BS.MasterCode = Master(9, "CGST").Fields("Code").Value : BS.Name = "CGST" : BS.PrintName = "CGST" : BS.Nature = 4 : BS.SubTotalHeading = "Total" : BS.ConsolidateBSAmt = True : BS.PrvBSNo = 1
+        BS.SaleAffectAccounting = True : BS.SaleSpcAccHere = True : BS.SaleAdjustPartyAmt = True
+        BS.PurAffectAccounting = True : BS.PurSpcAccHere = True : BS.PurAdjustPartyAmt = True
+        Assert.Equal("Saved", Fx.Config.SetBillSundryMaster(BS, "Admin"))
+        Fx.Config.DeActivateAddOn()
+        SaveSalePurchaseTypes(True)
+        Dim A As New Answerer
+        A.OnDialog = Function(D)
+                         If Not TypeOf D Is FrmSeriesConfigure Then Return False
+                         CType(D.Controls("txtVchType1"), KPListDefault).TextControl = "Delivery Challan"
+                         CType(D, FrmSeriesConfigure).CmdSave.PerformClick()
+                         Return True
+                     End Function
+        ImportVouchers(A, Data("TallyVouchers.xml"), Sub(V)
+                                                           V.CheckBoxInv1.Checked = True : V.CheckBoxInv2.Checked = True
+                                                       End Sub)
+        ' The tax regenerated from the items' GST 18%: S/1's 90 CGST to CGST, PU/1's 1600 at 9%, 144,
+        ' to Input CGST.
+        Dim Lines As New List(Of String)
+        Dim Posts As ADODB.Recordset = Run(Year, "SELECT T.VchNo, M.Name, T.V8 FROM Tran2 T INNER JOIN Master1 M ON M.Code = T.MasterCode1 WHERE T.TranType = 0 ORDER BY T.VchNo DESC, T.SrNo")
+        Do While Not Posts.EOF
+            Lines.Add(Posts.Fields(0).Value & " " & Posts.Fields(1).Value & ":" & CDbl(Posts.Fields(2).Value))
+            Posts.MoveNext()
+        Loop
+        Assert.Equal({"S/1 Ramesh Traders:-1180", "S/1 Sales:1000", "S/1 CGST:90", "S/1 SGST:90",
+                      "PU/1 Sharma Suppliers:1888", "PU/1 Purchases:-1600", "PU/1 Input CGST:-144", "PU/1 SGST:-144"}, Lines)
+        ' The result window: the three vouchers met (S/0 lies before the dates), under its column headings.
+        Assert.Equal(3, A.ErrorList.Count)
+        Assert.DoesNotContain(A.ErrorList, Function(L) L.EndsWith("| Status"))
+        Using L As New FrmErrorList
+            L.P_Type = 2
+            L.Show()
+            Assert.Equal("Vouchers Imported  (3)", L.lblTitle.Text)
+        End Using
     End Sub
 
     <Fact>

@@ -36,8 +36,10 @@ Partial Public Class PrintFuntions
 
         If DatabaseHandles.Recordset2.State = ConnectionState.Open Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(Str, DatabaseHandles.Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
-        ' With no settings row, all six flags stay False and the heading is an empty string.
-        If DatabaseHandles.Recordset2.RecordCount > 0 Then
+        ' With no settings row, all six flags stay False and the heading is an empty string; so too
+        ' on a voucher type with no settings code (a sale, a purchase), whose one-column type query
+        ' stays open.
+        If DatabaseHandles.Recordset2.RecordCount > 0 And DatabaseHandles.Recordset2.Fields.Count = 6 Then
             ' The flags do not follow column order. B60 feeds T5 (Ref No), B61 feeds T1 (Ref
             ' Date), B62 feeds T2 (Amount), B63 feeds T4 (Ref Group), B64 feeds T3 (Due Date) and
             ' B65 feeds T6 (Narration). The row function repeats this exact mapping.
@@ -99,7 +101,7 @@ Partial Public Class PrintFuntions
 
         If DatabaseHandles.Recordset2.State = ConnectionState.Open Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(TMPSTR, DatabaseHandles.Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
-        If DatabaseHandles.Recordset2.RecordCount > 0 Then
+        If DatabaseHandles.Recordset2.RecordCount > 0 And DatabaseHandles.Recordset2.Fields.Count = 6 Then
             ' The same B60..B65 to T5, T1, T2, T4, T3, T6 mapping as the heading.
             T5 = DatabaseHandles.Recordset2.Fields(0).Value
             T1 = DatabaseHandles.Recordset2.Fields(1).Value

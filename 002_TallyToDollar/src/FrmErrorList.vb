@@ -38,6 +38,8 @@ Public Class FrmErrorList
         Cmd.Parameters.Append(Cmd.CreateParameter("FormID", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 50, FormID))
         Cmd.Parameters.Append(Cmd.CreateParameter("RecType", ADODB.DataTypeEnum.adInteger, ADODB.ParameterDirectionEnum.adParamInput, 0, P_Type))
         Dim Rs As ADODB.Recordset = Cmd.Execute()
+        ' A voucher import writes its heading row first (Voucher, Date, Vchno, Status): the columns carry it.
+        If P_Type = 2 And Not Rs.EOF Then Rs.MoveNext()
         Do While Not Rs.EOF
             ListView1.Items.Add(New ListViewItem(New String() {Rs.Fields("C1").Value & "", Rs.Fields("C2").Value & "", Rs.Fields("C3").Value & "", Rs.Fields("CStatus").Value & ""}))
             Rs.MoveNext()

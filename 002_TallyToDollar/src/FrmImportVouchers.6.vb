@@ -613,7 +613,8 @@ Partial Public Class FrmImportVouchers
                     udtPVSC.GridBSInfo(d).Percentage = VchBSGSTRate1
                     udtPVSC.GridBSInfo(d).BSType = UDTbs.Type
                     udtPVSC.GridBSInfo(d).BSPerRs = UDTbs.BSFedAs
-                    udtPVSC.GridBSInfo(d).AccountPost = UDTbs.SaleAccHeadPost
+                    ' The account worked out above for the voucher's side; a type neither list names keeps the sale head.
+                    udtPVSC.GridBSInfo(d).AccountPost = IIf(PrftCntr1 <> 0, PrftCntr1, UDTbs.SaleAccHeadPost)
                     udtPVSC.GridBSInfo(d).AccountPartyPost = UDTbs.SalePartyHeadPost
                     udtPVSC.GridBSInfo(d).BS_NonAffectiveNature = 1
                     d = d + 1
@@ -712,7 +713,8 @@ NXSUMRY:
                 udtPVSC.GridBSInfo(d).BSType = UDTbs.Type
                 udtPVSC.GridBSInfo(d).BSPerRs = UDTbs.BSFedAs
 
-                udtPVSC.GridBSInfo(d).AccountPost = UDTbs.SaleAccHeadPost
+                ' As above: the account worked out for the voucher's side, else the sale head.
+                udtPVSC.GridBSInfo(d).AccountPost = IIf(PrftCntr <> 0, PrftCntr, UDTbs.SaleAccHeadPost)
                 udtPVSC.GridBSInfo(d).AccountPartyPost = UDTbs.SalePartyHeadPost
                 udtPVSC.GridBSInfo(d).BS_NonAffectiveNature = 1
                 d = d + 1
