@@ -372,7 +372,7 @@ Public Class MastersTests
             ' Stores 2500 Dr) and its two items (4 + 2 = 6 Pcs).
             Call New CreateCompDB().CopyMasterFromAnotherDB(SecondFile)
             Dim List As Windows.Forms.ListView = RunList("LoadAccountListMaster", "", "ALL", "", "", "N")
-            Assert.Equal({"CGST||Duties & Taxes||", "Gopal Stores||Sundry Debtors|2,500|", "IGST||Duties & Taxes||", "Purchases||Purchase||", "Sales||Sale||", "SGST||Duties & Taxes||"},
+            Assert.Equal({"CGST||Duties & Taxes||", "Gopal Stores||Sundry Debtors|2,500.00|", "IGST||Duties & Taxes||", "Purchases||Purchase||", "Sales||Sale||", "SGST||Duties & Taxes||"},
                          Enumerable.Range(0, List.Items.Count).Select(Function(K) Row(List, K)))
             Assert.Equal(2500.0, CDbl(Footer(3)))
             List = RunList("LoadItemMaster", "", "ALL", "", "", "N", "", "Y")

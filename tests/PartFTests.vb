@@ -376,10 +376,10 @@ Public Class PartFStoresTests
             Assert.Equal("Closing Balance : 18.00(Pcs) , Amount : 988.33", Runner.Labels("Lbl_Footer2").Text)
             ' FIFO ageing values each store once, though Main Store comes again after Shop by date.
             AppGlobals.NoOfSlab = 2 : AppGlobals.StartSlab1 = 0 : AppGlobals.EndSlab1 = 12 : AppGlobals.StartSlab2 = 13 : AppGlobals.EndSlab2 = 30
-            Assert.Equal({"Nut|18|988|Pcs| |15|3"}, Rows(Runner.Run("InvRepModule", "LoadStockAgeingFIFOBasis", 0, "ALL", 3, "ALL", 6, T, 7, "Y", 8, "Name", 9, "Main")))
+            Assert.Equal({"Nut|18.00|988.33|Pcs| |15.00|3.00"}, Rows(Runner.Run("InvRepModule", "LoadStockAgeingFIFOBasis", 0, "ALL", 3, "ALL", 6, T, 7, "Y", 8, "Name", 9, "Main")))
             ' The gate pass registers of one party.
-            Assert.Equal({"18-06-2024|GPI/2|Ram Traders||1.00|Pcs|60"}, Rows(Runner.Run("InvRepModule", "loadGatePassRegister", 0, "ONE", 2, "Ram Traders", 3, "--All Series--", 4, F, 5, T, 6, "Name", 8, "Y")))
-            Assert.Equal({"18-06-2024|GPO/1|Ram Traders||1.00|Pcs|60"}, Rows(Runner.Run("InvRepModule", "loadGatePassOutRegister", 0, "ONE", 2, "Ram Traders", 3, "--All Series--", 4, F, 5, T, 6, "Name", 8, "Y")))
+            Assert.Equal({"18-06-2024|GPI/2|Ram Traders||1.00|Pcs|60.00"}, Rows(Runner.Run("InvRepModule", "loadGatePassRegister", 0, "ONE", 2, "Ram Traders", 3, "--All Series--", 4, F, 5, T, 6, "Name", 8, "Y")))
+            Assert.Equal({"18-06-2024|GPO/1|Ram Traders||1.00|Pcs|60.00"}, Rows(Runner.Run("InvRepModule", "loadGatePassOutRegister", 0, "ONE", 2, "Ram Traders", 3, "--All Series--", 4, F, 5, T, 6, "Name", 8, "Y")))
             ' Nut sold from both stores is one item: 7 for 560.
             L = Runner.Run("SalePurchaseModule", "loadItemWise_PartyWise", 0, "ALL", 3, "ALL", 6, "ALL", 9, F, 10, T, 11, "Y", 12, "Main", 13, "ItemWise", 14, "Net Sale")
             Assert.Equal({"********  Nut  ********  ||||", "Ram Traders|Pcs|4.00|320.00|80.00", "Ram Traders|Pcs|3.00|240.00|80.00"}, Rows(L))

@@ -648,7 +648,7 @@ Public Class PartHWorkingCompanyTests
         Assert.Equal({"VAT 12%|500.00|60.00|0.00|0.00|500.00|60.00", "VAT 5%|800.00|40.00|0.00|0.00|800.00|40.00"}, {Row(L, 4), Row(L, 8)})
         Assert.Equal("2.00", R.Footer(6))
         L = R.Run("VATReportModule", "LoadVATSummaries_SaleVATSummary", 0, F, 1, T)
-        Assert.Equal({"Local-5%|800|20|||800|20", "Local-12%|150|9|||150|9"}, Rows(L))
+        Assert.Equal({"Local-5%|800.00|20.00|||800.00|20.00", "Local-12%|150.00|9.00|||150.00|9.00"}, Rows(L))
         Assert.Equal("950.00|29.00", String.Join("|", R.Footer.Skip(1).Take(2)))
         ' May leaves 67 of CGST and of SGST in hand (85 bought less 18 sold); June adds 30 - 29.
         L = R.Run("MixReport", "loadGSTSummary_old1", 0, F, 1, T, 2, "N", 3, "V")

@@ -301,13 +301,13 @@ Public Class TallyTests
 
         ' The company opened in the program, its bill-wise statement as on 30-Apr: of Ramesh Traders'
         ' opening bill INV-7 (1500, 20-Mar-2024), R/1 received 1000 on 20-Apr, 500 is left, 41 days
-        ' old, the ledger's 500 Dr (the company shows no decimals).
+        ' old, the ledger's 500.00 Dr.
         Fx.Activate()
         AppGlobals.LoadCompanySettings()
         Dim Runner As New ReportRunner
         Dim List As ListView = Runner.Run("OutStandRepModule", "loadBillWiseStatement", 0, "ONE", 2, "Ramesh Traders", 3, #1/1/2024#, 4, #4/30/2024#, 5, #4/30/2024#, 6, "Y", 7, "N", 8, "Y", 9, "N", 10, "N")
-        Assert.Equal({"INV-7|Opng|20-03-2024|1,500|500||20-03-2024|41"}, Rows(List))
-        Assert.Equal("(Ledger Balance : 500 Dr)", Runner.Labels("Lbl_Footer3").Text)
+        Assert.Equal({"INV-7|Opng|20-03-2024|1,500.00|500.00||20-03-2024|41"}, Rows(List))
+        Assert.Equal("(Ledger Balance : 500.00 Dr)", Runner.Labels("Lbl_Footer3").Text)
     End Sub
 
     ''' <summary>Each voucher in Tran1, as its Tally key, Dollar voucher type and number.</summary>

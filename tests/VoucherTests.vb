@@ -806,12 +806,12 @@ Public Class WorkingCompanyReportTests
         ' The purchases of one purchase type.
         Assert.Equal({"01-05-2024|P/1|Shyam and Sons|Local Purchase|1,120.00"}, Rows(R.Run("AccRepModule", "loadPurchaseRegister", 0, "ALL", 3, "ONE", 4, "Local Purchase", 5, "--All Series--", 6, #4/1/2024#, 7, #7/31/2024#, 8, "Name")))
         ' As on 30-Jun Ram owes S/1 and S/2 (1120) and Shyam is owed P/1 (1120).
-        Assert.Equal({"Ram Traders|1,120"}, Rows(R.Run("OutStandRepModule", "LoadAmountReceivables", 0, "ALL", 3, #6/30/2024#, 4, "name", 5, "N", 6, "N", 9, "N")))
-        Assert.Equal({"Shyam and Sons|1,120"}, Rows(R.Run("OutStandRepModule", "LoadAmountPayable", 0, "ALL", 3, #6/30/2024#, 4, "name", 5, "N", 6, "N", 9, "N")))
+        Assert.Equal({"Ram Traders|1,120.00"}, Rows(R.Run("OutStandRepModule", "LoadAmountReceivables", 0, "ALL", 3, #6/30/2024#, 4, "name", 5, "N", 6, "N", 9, "N")))
+        Assert.Equal({"Shyam and Sons|1,120.00"}, Rows(R.Run("OutStandRepModule", "LoadAmountPayable", 0, "ALL", 3, #6/30/2024#, 4, "name", 5, "N", 6, "N", 9, "N")))
         ' Bills of April to July as on 30-Jun: 1344 billed, 1120 pending, S/1's 448 over due and
         ' S/2's 672 not yet due.
-        Assert.Equal({"Ram Traders|1,344|1,120|448|672"}, Rows(R.Run("OutStandRepModule", "LoadBillsReceivableSummary", 0, "ONE", 2, "Ram Traders", 3, #4/1/2024#, 4, #7/31/2024#, 5, #6/30/2024#, 6, "name", 7, "Y", 8, "N", 9, "N", 10, "N", 11, "N", 12, "N")))
+        Assert.Equal({"Ram Traders|1,344.00|1,120.00|448.00|672.00"}, Rows(R.Run("OutStandRepModule", "LoadBillsReceivableSummary", 0, "ONE", 2, "Ram Traders", 3, #4/1/2024#, 4, #7/31/2024#, 5, #6/30/2024#, 6, "name", 7, "Y", 8, "N", 9, "N", 10, "N", 11, "N", 12, "N")))
         ' Main Store's purchases: P/1's 10 at 100.
-        Assert.StartsWith("Shirt|Pcs|0.00|0|0|10.00|100|1,000|", Row(R.Run("InvRepModule", "loadStockStatusDetailes", 0, "ALL", 3, "ONE", 5, "Main Store", 6, #4/1/2024#, 7, #7/31/2024#, 8, "Name", 9, "ALL", 10, "Y", 11, "Y", 16, "Main", "NewMasterType", "StockStatusDetailed"), 0))
+        Assert.StartsWith("Shirt|Pcs|0.00|0.00|0.00|10.00|100.00|1,000.00|", Row(R.Run("InvRepModule", "loadStockStatusDetailes", 0, "ALL", 3, "ONE", 5, "Main Store", 6, #4/1/2024#, 7, #7/31/2024#, 8, "Name", 9, "ALL", 10, "Y", 11, "Y", 16, "Main", "NewMasterType", "StockStatusDetailed"), 0))
     End Sub
 End Class

@@ -77,13 +77,13 @@ Public Module WorkingCompany
 
     ''' <summary>
     ''' The company's record in its company file (CompanyConn): name, address, state, its currency
-    ''' (symbol, name and fraction, as the currency master AddMasters saves), the financial year from
+    ''' (symbol, name, fraction and format: two decimals, grouped as rupees are), the financial year from
     ''' 1 April of StartFYear and GST on. Write it before the company is opened, which reads it.
     ''' </summary>
     Public Sub AddCompanyInfo(ByVal CompanyConn As String, ByVal StartFYear As String)
         Dim FYBegin As New Date(CInt(StartFYear), 4, 1)
-        Run(CompanyConn, "INSERT INTO CompanyInfo (Name, PrintName, Country, State, Add1, Add2, GSTIN, CurrSymbol, CurrString, CurrSubString, FYBegin, BooksFrom, EnableGST) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?)",
-            "Asha Traders", "Asha Traders", "India", "Delhi", "4 Ring Road", "New Delhi", "07AAACA1234B1Z2", "Rs.", "Rupees", "Paise", FYBegin, FYBegin, True)
+        Run(CompanyConn, "INSERT INTO CompanyInfo (Name, PrintName, Country, State, Add1, Add2, GSTIN, CurrSymbol, CurrString, CurrSubString, CurrFormat, FYBegin, BooksFrom, EnableGST) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?)",
+            "Asha Traders", "Asha Traders", "India", "Delhi", "4 Ring Road", "New Delhi", "07AAACA1234B1Z2", "Rs.", "Rupees", "Paise", "##,##,##0.00", FYBegin, FYBegin, True)
     End Sub
 
     ''' <summary>
