@@ -769,6 +769,19 @@ Public Class WorkingCompanyReportTests
     End Sub
 
     <Fact>
+    Public Sub TheCompanysAmountsKeepTheirPaise()
+        Dim Co As New MastersFixture.MastersCompany With {.Config = Fx.Config, .Code = Fx.MakeWorking()}
+        Assert.Equal("Saved", Co.Config.SetAccountMaster(New MasterConfig.udtMasterAcc With {.Name = "Ram Traders", .PrintName = "Ram Traders", .UnderGrp = 116, .OpnBal = 1234.5, .OpnBalDRCR = 1}, "Admin"))
+        Assert.Equal("Saved", Co.Config.SetAccountMaster(New MasterConfig.udtMasterAcc With {.Name = "Shyam and Sons", .PrintName = "Shyam and Sons", .UnderGrp = 117, .OpnBal = 700, .OpnBalDRCR = 2}, "Admin"))
+        AppGlobals.ReportBranchName = "ALL"
+        Dim R As New ReportRunner
+        Dim L As Windows.Forms.ListView = R.Run("MasterListModule", "LoadAccountListMaster", 1, "ALL", 4, "N")
+        Assert.Equal({"Ram Traders||Sundry Debtors|1,234.50|", "Shyam and Sons||Sundry Creditors||700.00"}, {RowOf(L, "Ram Traders"), RowOf(L, "Shyam and Sons")})
+        R.Run("AccRepModule", "OnePartyAccountLedger", 2, "Ram Traders", 3, #4/1/2024#, 4, #6/30/2024#, 5, "name", 6, "Single Account (Auto)")
+        Assert.Equal("Closing Amt. : 1,234.50 Dr.", R.Labels("Lbl_Footer4").Text)
+    End Sub
+
+    <Fact>
     Public Sub ReportsKeepToTheTypeTheStoreAndTheAsOnDateTheyAreGiven()
         Dim Co As New MastersFixture.MastersCompany With {.Config = Fx.Config, .Code = Fx.MakeWorking()}
         Dim Save = Sub(Name As String, Ack As String)
