@@ -330,11 +330,13 @@ End Class
 ''' <summary>
 ''' Reports of an item kept in two stores, on the working company (CompanyFixture.MakeWorking) with,
 ''' saved through MasterConfig, unit Pcs, item group Hardware, store Shop, parties Ram Traders and
-''' Shyam and Sons, and item Nut (10 opening in Main Store at 50); through InventryVoucherUDT,
-''' regenerated as the program regenerates a saved voucher, in June 2024: P/1 (15th) 10 into Shop
-''' at 60, S/1 (20th) 4 out of Main Store at 80, then P/2 (10th) 5 into Main Store at 55 and S/2
-''' (16th) 3 out of Shop at 80; gate passes in GPI/1 from Shyam and Sons and GPI/2 from Ram
-''' Traders, out GPO/1 to Ram Traders.
+''' Shyam and Sons, and items Nut (10 opening in Main Store at 50) and Bolt (opening 60 in Main
+''' Store and 40 in Shop, each at 5); through InventryVoucherUDT, regenerated as the program
+''' regenerates a saved voucher, in June 2024: P/1 (15th) 10 Nut into Shop at 60, S/1 (20th) 4 out
+''' of Main Store at 80, then P/2 (10th) 5 into Main Store at 55 and S/2 (16th) 3 out of Shop at 80;
+''' P/3 (10th) 10 Bolt into Main Store at 5, S/3 (20th) 5 Bolt out of Shop at 8, and in August S/4
+''' (5th) 10 Bolt out of Main Store at 8; gate passes in GPI/1 from Shyam and Sons and GPI/2 from
+''' Ram Traders, out GPO/1 to Ram Traders.
 ''' </summary>
 Public Class PartFStoresTests
     Private ReadOnly Runner As New ReportRunner()
@@ -359,11 +361,16 @@ Public Class PartFStoresTests
                                                            .MaintainStk = True, .MainOpnStkValue = 10, .MainOpnBal = 500}
             Nut.OpnItm = {New MasterConfig.udtMasterOpnItem With {.MC = Co.Code("Main Store"), .MainQty = 10, .Amt = 500}}
             Save("Nut", C.SetItemMaster(Nut, "Admin"))
+            Dim Bolt As New MasterConfig.udtMasterItem With {.Name = "Bolt", .PrintName = "Bolt", .UnderGrp = Co.Code("Hardware"), .MainUnit = Co.Code("Pcs"), .TaxCategory = Co.Code("GST 12%"),
+                                                            .MaintainStk = True, .MainOpnStkValue = 100, .MainOpnBal = 500}
+            Bolt.OpnItm = {New MasterConfig.udtMasterOpnItem With {.MC = Co.Code("Main Store"), .MainQty = 60, .Amt = 300}, New MasterConfig.udtMasterOpnItem With {.MC = Co.Code("Shop"), .MainQty = 40, .Amt = 200}}
+            Save("Bolt", C.SetItemMaster(Bolt, "Admin"))
             For Each V As Object() In {New Object() {PURCHASE, "P/1", #6/15/2024#, "Shyam and Sons", 10.0, 60.0, "Shop"}, New Object() {SALE, "S/1", #6/20/2024#, "Ram Traders", 4.0, 80.0, "Main Store"},
                                        New Object() {PURCHASE, "P/2", #6/10/2024#, "Shyam and Sons", 5.0, 55.0, "Main Store"}, New Object() {SALE, "S/2", #6/16/2024#, "Ram Traders", 3.0, 80.0, "Shop"},
                                        New Object() {GATE_PASS_IN, "GPI/1", #6/17/2024#, "Shyam and Sons", 2.0, 60.0, "Main Store"}, New Object() {GATE_PASS_IN, "GPI/2", #6/18/2024#, "Ram Traders", 1.0, 60.0, "Main Store"},
-                                       New Object() {GATE_PASS_OUT, "GPO/1", #6/18/2024#, "Ram Traders", 1.0, 60.0, "Main Store"}}
-                Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, V(0), V(1), V(2), Co.Code(V(3)), If(V(0) = SALE, Co.Code("Local Sale"), If(V(0) = PURCHASE, Co.Code("Local Purchase"), 0)), {New Object() {Co.Code("Nut"), V(4), V(5)}}, Nothing)
+                                       New Object() {GATE_PASS_OUT, "GPO/1", #6/18/2024#, "Ram Traders", 1.0, 60.0, "Main Store"}, New Object() {PURCHASE, "P/3", #6/10/2024#, "Shyam and Sons", 10.0, 5.0, "Main Store", "Bolt"},
+                                       New Object() {SALE, "S/3", #6/20/2024#, "Ram Traders", 5.0, 8.0, "Shop", "Bolt"}, New Object() {SALE, "S/4", #8/5/2024#, "Ram Traders", 10.0, 8.0, "Main Store", "Bolt"}}
+                Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, V(0), V(1), V(2), Co.Code(V(3)), If(V(0) = SALE, Co.Code("Local Sale"), If(V(0) = PURCHASE, Co.Code("Local Purchase"), 0)), {New Object() {Co.Code(If(V.Length > 7, V(7), "Nut")), V(4), V(5)}}, Nothing)
                 H.SeriesCode = 4000 + V(0) : H.MatCent = Co.Code(V(6)) : H.GridInfo(0).MatCentCode = H.MatCent : H.GridInfo(0).udtVchItemMCBinRef(0).MCCode = H.MatCent
                 Call New ExternalVoucherUDT().AfterSaveRegenerate(New InventryVoucherUDT().SaveInvVoucher(H, V(0), Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True), V(0), H)
             Next
@@ -374,17 +381,32 @@ Public Class PartFStoresTests
             Dim L = Runner.Run("InvRepModule", "loadItemDayBook", 0, "Nut", 1, F, 2, T, 3, "Name")
             Assert.Equal({"P/2|15.00", "P/1|25.00", "S/2|22.00", "S/1|18.00"}, L.Items.Cast(Of Windows.Forms.ListViewItem).Select(Function(I) I.SubItems(2).Text & "|" & I.SubItems(6).Text).ToArray())
             Assert.Equal("Closing Balance : 18.00(Pcs) , Amount : 988.33", Runner.Labels("Lbl_Footer2").Text)
+            ' Bolt opens with both stores' stock, 60 + 40 = 100 for 300 + 200: + 10 (P/3), - 5 (S/3).
+            ' Closing: Main Store 70 and Shop 35, each at 5: 525.
+            L = Runner.Run("InvRepModule", "loadItemDayBook", 0, "Bolt", 1, F, 2, T, 3, "Name")
+            Assert.Equal({"P/3|110.00", "S/3|105.00"}, L.Items.Cast(Of Windows.Forms.ListViewItem).Select(Function(I) I.SubItems(2).Text & "|" & I.SubItems(6).Text).ToArray())
+            Assert.Equal({"Material Centre : ALL", "Opening Balance : 100.00(Pcs) , Amount : 500.00", "Closing Balance : 105.00(Pcs) , Amount : 525.00"},
+                         {Runner.Labels("Lbl_Header4").Text, Runner.Labels("Lbl_Header5").Text, Runner.Labels("Lbl_Footer2").Text})
             ' FIFO ageing values each store once, though Main Store comes again after Shop by date.
+            ' Bolt: 100 opening + 10 (P/3, 20 days old) - 5 = 105, the 95 beyond the slabs the opening's.
             AppGlobals.NoOfSlab = 2 : AppGlobals.StartSlab1 = 0 : AppGlobals.EndSlab1 = 12 : AppGlobals.StartSlab2 = 13 : AppGlobals.EndSlab2 = 30
-            Assert.Equal({"Nut|18.00|988.33|Pcs| |15.00|3.00"}, Rows(Runner.Run("InvRepModule", "LoadStockAgeingFIFOBasis", 0, "ALL", 3, "ALL", 6, T, 7, "Y", 8, "Name", 9, "Main")))
-            ' The gate pass registers of one party.
+            Assert.Equal({"Bolt|105.00|525.00|Pcs| |10.00|95.00", "Nut|18.00|988.33|Pcs| |15.00|3.00"}, Rows(Runner.Run("InvRepModule", "LoadStockAgeingFIFOBasis", 0, "ALL", 3, "ALL", 6, T, 7, "Y", 8, "Name", 9, "Main")))
+            ' Shop alone: Bolt its 40 opening less S/3's 5 (35 at 5); Nut no opening, P/1's 10 (15
+            ' days old) less S/2's 3 (7 at 60).
+            Assert.Equal({"Bolt|35.00|175.00|Pcs| | |35.00", "Nut|7.00|420.00|Pcs| |7.00| "}, Rows(Runner.Run("InvRepModule", "LoadStockAgeingFIFOBasis", 0, "ALL", 3, "ONE", 5, "Shop", 6, T, 7, "Y", 8, "Name", 9, "Main")))
+            ' The gate pass registers of one party, and of a party group.
             Assert.Equal({"18-06-2024|GPI/2|Ram Traders||1.00|Pcs|60.00"}, Rows(Runner.Run("InvRepModule", "loadGatePassRegister", 0, "ONE", 2, "Ram Traders", 3, "--All Series--", 4, F, 5, T, 6, "Name", 8, "Y")))
             Assert.Equal({"18-06-2024|GPO/1|Ram Traders||1.00|Pcs|60.00"}, Rows(Runner.Run("InvRepModule", "loadGatePassOutRegister", 0, "ONE", 2, "Ram Traders", 3, "--All Series--", 4, F, 5, T, 6, "Name", 8, "Y")))
-            ' Nut sold from both stores is one item: 7 for 560.
+            Assert.Equal({"17-06-2024|GPI/1|Shyam and Sons||2.00|Pcs|120.00"}, Rows(Runner.Run("InvRepModule", "loadGatePassRegister", 0, "GROUP", 1, "Sundry Creditors", 3, "--All Series--", 4, F, 5, T, 6, "Name", 8, "Y")))
+            Assert.Equal({"18-06-2024|GPO/1|Ram Traders||1.00|Pcs|60.00"}, Rows(Runner.Run("InvRepModule", "loadGatePassOutRegister", 0, "GROUP", 1, "Sundry Debtors", 3, "--All Series--", 4, F, 5, T, 6, "Name", 8, "Y")))
+            ' Nut sold from both stores is one line for its party: 7 for 560; Bolt's August sale
+            ' (S/4) is out of June's range.
             L = Runner.Run("SalePurchaseModule", "loadItemWise_PartyWise", 0, "ALL", 3, "ALL", 6, "ALL", 9, F, 10, T, 11, "Y", 12, "Main", 13, "ItemWise", 14, "Net Sale")
-            Assert.Equal({"********  Nut  ********  ||||", "Ram Traders|Pcs|4.00|320.00|80.00", "Ram Traders|Pcs|3.00|240.00|80.00"}, Rows(L))
-            Assert.Equal({"7.00", "560.00"}, {Runner.Footer(2), Runner.Footer(3)})
-            Assert.Equal({"Nut|Pcs|7.00|560.00|80.00"}, Rows(Runner.Run("SalePurchaseModule", "loadItemWise_PartyWise", 0, "ALL", 3, "ALL", 6, "ALL", 9, F, 10, T, 11, "Y", 12, "Main", 13, "Summarized", 14, "Net Sale")))
+            Assert.Equal({"********  Nut  ********  ||||", "Ram Traders|Pcs|7.00|560.00|80.00", "********  Bolt  ********  ||||", "Ram Traders|Pcs|5.00|40.00|8.00"}, Rows(L))
+            Assert.Equal({"12.00", "600.00"}, {Runner.Footer(2), Runner.Footer(3)})
+            Assert.Equal({"Nut|Pcs|7.00|560.00|80.00", "Bolt|Pcs|5.00|40.00|8.00"}, Rows(Runner.Run("SalePurchaseModule", "loadItemWise_PartyWise", 0, "ALL", 3, "ALL", 6, "ALL", 9, F, 10, T, 11, "Y", 12, "Main", 13, "Summarized", 14, "Net Sale")))
+            ' Party wise, item wise: one line for each of Ram Traders' items.
+            Assert.Equal({"Ram Traders|Bolt|5.00|Pcs|8.00|40.00", "|Nut|7.00|Pcs|80.00|560.00"}, Rows(Runner.Run("SaleAnalysRepModule", "loadPartyWise_ItemWise", 0, "ALL", 3, "ALL", 6, "ALL", 9, F, 10, T, 11, "Y", 12, "N", 13, "N", 15, "Item Basic Amount")))
         End Using
         Threading.Thread.CurrentThread.CurrentCulture = Culture
     End Sub

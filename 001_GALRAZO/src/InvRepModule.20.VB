@@ -95,13 +95,14 @@ Partial Public Class InvRepModule
         rsunit = New ADODB.Recordset
         rsunit = QueryExec.RunSqlQueryReturn("select v1 as munit, v4 as  aunit , v8 as  sunit  from master1 as m where m.code=" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & "" & "", 1)
 
-        If rs.RecordCount > 0 Then
-            tmpdailybal1 = rs.Fields("v1").Value
-            tmpaltdailybal1 = rs.Fields("v2").Value
-            tmpsubdailybal1 = rs.Fields("v3").Value
-            tmpdailyamount1 = rs.Fields("v4").Value
-            MaterialCentre = MasterServ.MasterCode2Name(rs.Fields("mastercode2").Value)
-        End If
+        While Not rs.EOF
+            tmpdailybal1 = tmpdailybal1 + rs.Fields("v1").Value
+            tmpaltdailybal1 = tmpaltdailybal1 + rs.Fields("v2").Value
+            tmpsubdailybal1 = tmpsubdailybal1 + rs.Fields("v3").Value
+            tmpdailyamount1 = tmpdailyamount1 + rs.Fields("v4").Value
+            MaterialCentre = If(MaterialCentre = "", MasterServ.MasterCode2Name(rs.Fields("mastercode2").Value), "ALL")
+            rs.MoveNext()
+        End While
         If rsunit.RecordCount > 0 Then
             Mainunitname = MasterServ.MasterCode2Name(rsunit.Fields("munit").Value)
             Aunitname = MasterServ.MasterCode2Name(rsunit.Fields("aunit").Value)

@@ -45,7 +45,7 @@ Partial Public Class InvRepModule
             ElseIf ReportFilters(0) = "ALL" Then
                 SQuery = SQuery & " "
             ElseIf ReportFilters(0) = "GROUP" Then
-                SQuery = SQuery & " and v1 in (" & ClsMaster.MasterName2Code(ReportFilters(1), 5, 0) & ")"
+                SQuery = SQuery & " and v1 in (select code from master1 where mastertype=2 and parentgrp in (" & ConvertStringToModuleLevelAdv(ReportFilters(1), False) & "-1))"
             ElseIf ReportFilters(0) = "SELECTED" Then
                 SQuery = SQuery & " and v1 in (" & SelectedMaster(1) & ")"
             End If
@@ -141,7 +141,7 @@ Partial Public Class InvRepModule
             ElseIf ReportFilters(0) = "ALL" Then
                 SQuery = SQuery & " "
             ElseIf ReportFilters(0) = "GROUP" Then
-                SQuery = SQuery & " and v1 in (" & ClsMaster.MasterName2Code(ReportFilters(1), 5, 0) & ")"
+                SQuery = SQuery & " and v1 in (select code from master1 where mastertype=2 and parentgrp in (" & ConvertStringToModuleLevelAdv(ReportFilters(1), False) & "-1))"
             ElseIf ReportFilters(0) = "SELECTED" Then
                 SQuery = SQuery & " and v1 in (" & SelectedMaster(1) & ")"
             End If

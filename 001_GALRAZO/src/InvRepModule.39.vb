@@ -141,22 +141,31 @@ Partial Public Class InvRepModule
             Dim VarAlternateVal As String = "N"
             Dim VarSubUnitVal As String = "N"
 
+            ' The store condition of the transaction query below, for the opening too.
+            Dim OpnMC As String = ""
+            If ReportFilters(3) = "GROUP" Then
+                OpnMC = " and  mastercode2 in (select code from master1 where parentgrp in (" & filterCommaGroup(ReportFilters(4)) & "-1))"
+            ElseIf ReportFilters(3) = "ONE" Then
+                OpnMC = " and mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(5), 11, 0) & " "
+            ElseIf ReportFilters(3) = "SELECTED" Then
+                OpnMC = " and mastercode2 in ( " & TempSelectedMC & ") "
+            End If
             MasterStr = "select name," & ReportFilters(8) & " as iname,code"
 
             If ReportFilters(9) = "Main" Then
                 VarMainUnitVal = "Y"
                 MasterStr = MasterStr & " ,(select sum(v1) from masteropnitem  where  "
-                MasterStr = MasterStr & "   mastercode1=master1.code) as qty"
+                MasterStr = MasterStr & "   mastercode1=master1.code" & OpnMC & ") as qty"
             ElseIf ReportFilters(9) = "Alternate" Then
                 VarAlternateVal = "Y"
                 MasterStr = MasterStr & " ,(select sum(v2) from masteropnitem  where  "
-                MasterStr = MasterStr & "  mastercode1=master1.code) as qty"
+                MasterStr = MasterStr & "  mastercode1=master1.code" & OpnMC & ") as qty"
             Else
                 VarSubUnitVal = "Y"
                 MasterStr = MasterStr & " ,(select sum(v3) from masteropnitem  where  "
-                MasterStr = MasterStr & "  mastercode1=master1.code) as qty"
+                MasterStr = MasterStr & "  mastercode1=master1.code" & OpnMC & ") as qty"
             End If
-            MasterStr = MasterStr & " ,(select sum(v4) from masteropnitem as m3 where m3.mastercode1=master1.code) as amt"
+            MasterStr = MasterStr & " ,(select sum(v4) from masteropnitem as m3 where m3.mastercode1=master1.code" & OpnMC & ") as amt"
             MasterStr = MasterStr & " , (select name from master1 as m where m.code=master1.v1 and m.mastertype=8) as mainunit "
             MasterStr = MasterStr & " , (select name from master1 as m where m.code=master1.v4 and m.mastertype=8) as altunit "
             MasterStr = MasterStr & " , (select name from master1 as m where m.code=master1.v8 and m.mastertype=8) as subunit "

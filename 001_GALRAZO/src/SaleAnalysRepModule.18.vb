@@ -8,7 +8,7 @@ Partial Public Class SaleAnalysRepModule
 
 
     ''' <summary>
-    ''' Fills MastList with one row per party, item, cost centre and unit combination of sales in
+    ''' Fills MastList with one row per party, item and unit combination of sales in
     ''' the date range. ReportFilters is read by index: 0–2 party mode, group and name; 3–5 item
     ''' mode, group and name or category; 6–8 cost centre mode, group and name; 9–10 from and to
     ''' dates; 11–13 price, alternate-unit and sub-unit flags; 15 amount basis.
@@ -145,7 +145,7 @@ Partial Public Class SaleAnalysRepModule
 
         ' The inner query resolves names per tran2 row. The outer query sums quantities and
         ' amounts per group.
-        Dim tmpqrystring As String = " select mastercode1,TranType,Iname,mastercode2,MCname,pCode,Pname"
+        Dim tmpqrystring As String = " select mastercode1,TranType,Iname,pCode,Pname"
         tmpqrystring = tmpqrystring & " ,sum(v151) as CostAmt,sum(v11) as BaseAmt "
         tmpqrystring = tmpqrystring & " ,v4,MUnit,sum(v145) as Mqty"
         If ReportFilters(12) = "Y" Then
@@ -216,7 +216,7 @@ Partial Public Class SaleAnalysRepModule
 
         ' Every non-aggregated column in the outer select must appear here. The alternate and sub
         ' unit columns added to the select are added again below for that reason.
-        tmpqrystring = tmpqrystring & "  group by mastercode1,Iname,mastercode2,MCname,v4,MUnit,pCode,Pname,TranType"
+        tmpqrystring = tmpqrystring & "  group by mastercode1,Iname,v4,MUnit,pCode,Pname,TranType"
 
         If ReportFilters(12) = "Y" Then
             tmpqrystring = tmpqrystring & ",v7,AUnit"

@@ -186,9 +186,8 @@ Partial Public Class SalePurchaseModule
                 Dim sum_netvch As Double = 0
                 Dim temp1 As String
                 ' The outer query returns one row per item (mastercode1) that has a sale or
-                ' sale-return line. Each item gets a blue header row and its own detail query,
-                ' whose rows are split by MC. In this method vchtype 9 is used for sales and
-                ' vchtype 3 for sale returns.
+                ' sale-return line. Each item gets a blue header row and its own detail query.
+                ' In this method vchtype 9 is used for sales and vchtype 3 for sale returns.
                 temp1 = " select mastercode1,(select name from master1 as m where m.code=tran2.mastercode1) as iname from tran2 where trantype=1 and vchtype in (9,3)"
                 If ReportFilters(0) = "ONE" Then
                     ' Single quotes are doubled so that a name containing an apostrophe stays
@@ -252,11 +251,12 @@ Partial Public Class SalePurchaseModule
                     mlisrno = New ListViewItem(ttmp)
                     mlisrno.ForeColor = Color.Blue
                     MastList.Items.Add(mlisrno)
-                    ' The detail query returns one row per party (v80), unit codes, voucher type
-                    ' and MC for the current item. Each row carries the summed v145 quantity, the
-                    ' v151 amount, the v138+v139+v140 GST and a count of voucher lines.
+                    ' The detail query returns one row per party (v80), unit codes and voucher
+                    ' type for the current item in the date range, over the MCs the filter takes.
+                    ' Each row carries the summed v145 quantity, the v151 amount, the
+                    ' v138+v139+v140 GST and a count of voucher lines.
                     iname = "    select (select name from master1 as m where m.code=tran2.mastercode1) as item,v80,mastercode1,vchtype,"
-                    iname = iname & " (select name from master1 as m where m.code=tran2.v80) as party,mastercode2,"
+                    iname = iname & " (select name from master1 as m where m.code=tran2.v80) as party,max(tran2.mastercode2) as mastercode2,"
                     iname = iname & "  sum(v145)  as qty,"
                     iname = iname & "  sum(v151) as amt,"
                     iname = iname & "   count(vchcode) as vch1,   sum(v138 + v139 + v140) as gst1,"
@@ -274,6 +274,7 @@ Partial Public Class SalePurchaseModule
                         iname = iname & "   and vchtype in (9,3)"
                     End If
                     iname = iname & " and mastercode1 = " & rsTemp.Fields("mastercode1").Value & ""
+                    iname = iname & " and dated >= " & FormatDateString(CDate(ReportFilters(9)), 0, False) & "  and dated <= " & FormatDateString(CDate(ReportFilters(10)), 0, False) & " "
                     If ReportFilters(0) = "ONE" Then
                         iname = iname & " and mastercode1 in (select code from master1 where  mastertype=6  and (name='" & Replace(CStr(ReportFilters(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(2)), "'", "''") & "') ) "
                     ElseIf ReportFilters(0) = "GROUP" Then
@@ -303,7 +304,7 @@ Partial Public Class SalePurchaseModule
                     ' Grouping by vchtype keeps sale and return figures on separate rows. Each row
                     ' therefore fills either the sale variables or the return variables below, and
                     ' the other side stays 0 from the reset.
-                    iname = iname & "  group by mastercode1,v80,v4,v7,v10,vchtype,mastercode2"
+                    iname = iname & "  group by mastercode1,v80,v4,v7,v10,vchtype"
 
                     rsTemp2 = New Recordset
                     rsTemp2 = GetRecordSet1.RunSqlQueryReturn(iname, 1)
