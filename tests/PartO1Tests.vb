@@ -149,6 +149,11 @@ Public Class PartO1Tests
         ' Running totals up to the line.
         Assert.Equal({"9,000.00", "17,000.00"}, {P.Amount_Before_GST_Tax_Sub_Total(P1, 1), P.Amount_Before_GST_Tax_Sub_Total(P1, 2)})
         Assert.Equal("Trouser", P.Item_Name_Second(V("S/1"), 1))
+        ' The line amounts print above zero on a sale as on a purchase: S/1's 5 x 600 and 2 x 1000,
+        ' P/1's 20 x 450; before markup the amount and the price, 3000 + 600 and 9000 + 450.
+        Dim S1 As Long = V("S/1")
+        Assert.Equal({"3,000.00", "2,000.00", "9,000.00"}, {P.Item_Amount_First(S1, 1), P.Item_Amount_Second(S1, 1), P.Item_Amount_First(P1, 1)})
+        Assert.Equal({"3,600.00", "9,450.00"}, {P.Amount_Before_Markup(S1, 1), P.Amount_Before_Markup(P1, 1)})
         ' By master code.
         Dim Shirt As Long = Co.Code("Shirt")
         Assert.Equal("Shirt", P.Item_Name_Master(Shirt))

@@ -229,8 +229,9 @@ Partial Public Class PrintFuntions
 
         Item_Amount_First = ""
         Dim TMPQUERY1, TMPFIELD1 As String
-        ' The amount is negated like the quantities, so a stored -1875.5 is passed on as 1875.5.
-        TMPQUERY1 = "SELECT V3 * -1 FROM TRAN2 WHERE TRANTYPE=1 AND SRNO=1 AND VCHCODE= " & TMPVCHCODE & " "
+        ' The amount prints above zero whichever sign it is stored with (a sale's as a purchase's):
+        ' a stored -1875.5 or 1875.5 is passed on as 1875.5.
+        TMPQUERY1 = "SELECT IIF(V3 < 0, V3 * -1, V3) FROM TRAN2 WHERE TRANTYPE=1 AND SRNO=1 AND VCHCODE= " & TMPVCHCODE & " "
         If CacheRecordset.State = 1 Then CacheRecordset.Close()
         CacheRecordset.Open(TMPQUERY1, CacheConnection, 2, 3)
         TMPFIELD1 = ""
@@ -245,7 +246,7 @@ Partial Public Class PrintFuntions
 
         Item_Amount_Second = ""
         Dim TMPQUERY1, TMPFIELD1 As String
-        TMPQUERY1 = "SELECT V3 * -1 FROM TRAN2 WHERE TRANTYPE=1 AND SRNO=2 AND VCHCODE= " & TMPVCHCODE & " "
+        TMPQUERY1 = "SELECT IIF(V3 < 0, V3 * -1, V3) FROM TRAN2 WHERE TRANTYPE=1 AND SRNO=2 AND VCHCODE= " & TMPVCHCODE & " "
         If CacheRecordset.State = 1 Then CacheRecordset.Close()
         CacheRecordset.Open(TMPQUERY1, CacheConnection, 2, 3)
         TMPFIELD1 = ""
@@ -258,7 +259,7 @@ Partial Public Class PrintFuntions
 
         Item_Amount_Third = ""
         Dim TMPQUERY1, TMPFIELD1 As String
-        TMPQUERY1 = "SELECT V3 * -1 FROM TRAN2 WHERE TRANTYPE=1 AND SRNO=3 AND VCHCODE= " & TMPVCHCODE & " "
+        TMPQUERY1 = "SELECT IIF(V3 < 0, V3 * -1, V3) FROM TRAN2 WHERE TRANTYPE=1 AND SRNO=3 AND VCHCODE= " & TMPVCHCODE & " "
         If CacheRecordset.State = 1 Then CacheRecordset.Close()
         CacheRecordset.Open(TMPQUERY1, CacheConnection, 2, 3)
         TMPFIELD1 = ""
@@ -271,7 +272,7 @@ Partial Public Class PrintFuntions
 
         Item_Amount_Fourth = ""
         Dim TMPQUERY1, TMPFIELD1 As String
-        TMPQUERY1 = "SELECT V3 * -1 FROM TRAN2 WHERE TRANTYPE=1 AND SRNO=4 AND VCHCODE= " & TMPVCHCODE & " "
+        TMPQUERY1 = "SELECT IIF(V3 < 0, V3 * -1, V3) FROM TRAN2 WHERE TRANTYPE=1 AND SRNO=4 AND VCHCODE= " & TMPVCHCODE & " "
         If CacheRecordset.State = 1 Then CacheRecordset.Close()
         CacheRecordset.Open(TMPQUERY1, CacheConnection, 2, 3)
         TMPFIELD1 = ""
@@ -284,7 +285,7 @@ Partial Public Class PrintFuntions
 
         Item_Amount_Fifth = ""
         Dim TMPQUERY1, TMPFIELD1 As String
-        TMPQUERY1 = "SELECT V3 * -1 FROM TRAN2 WHERE TRANTYPE=1 AND SRNO=5 AND VCHCODE= " & TMPVCHCODE & " "
+        TMPQUERY1 = "SELECT IIF(V3 < 0, V3 * -1, V3) FROM TRAN2 WHERE TRANTYPE=1 AND SRNO=5 AND VCHCODE= " & TMPVCHCODE & " "
         If CacheRecordset.State = 1 Then CacheRecordset.Close()
         CacheRecordset.Open(TMPQUERY1, CacheConnection, 2, 3)
         TMPFIELD1 = ""

@@ -277,9 +277,9 @@ Partial Public Class PrintFuntions
     Public Function Amount_Before_Markup(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long, Optional ByVal TMPDESCNO As Long = 0) As String
         Dim STR, RSTEMP As String
         Amount_Before_Markup = ""
-        ' The result is V43 minus V3, so V3 = 80 and V43 = 100 gives 20. The sign is kept, so this
-        ' can print a negative amount.
-        RSTEMP = "SELECT (V3 * -1)  + V43 FROM TRAN2 WHERE TRANTYPE=1 AND SRNO = " & TMPSRNO & " AND VCHCODE= " & TMPVCHCODE & " "
+        ' The amount V3 above zero (a sale's as a purchase's) plus V43, so V3 = 80 or -80 and
+        ' V43 = 100 give 180.
+        RSTEMP = "SELECT IIF(V3 < 0, V3 * -1, V3)  + V43 FROM TRAN2 WHERE TRANTYPE=1 AND SRNO = " & TMPSRNO & " AND VCHCODE= " & TMPVCHCODE & " "
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(RSTEMP, DatabaseHandles.Connection2, 2, 3)
         STR = ""
