@@ -266,10 +266,10 @@ Public Class TallyTests
                          Return True
                      End Function
         ImportVouchers(A, Data("TallyVouchers.xml"), Sub(V)
-                                                           V.CheckBoxInv1.Checked = True : V.CheckBoxInv2.Checked = True
+                                                           V.CheckBoxInv1.Checked = True : V.CheckBoxInv2.Checked = True : V.CheckBoxInv4.Checked = True
                                                        End Sub)
         ' The tax regenerated from the items' GST 18%: S/1's 90 CGST to CGST, PU/1's 1600 at 9%, 144,
-        ' to Input CGST.
+        ' to Input CGST, and the debit note DN/1's 160 at 9%, 14.40, back out of Input CGST.
         Dim Lines As New List(Of String)
         Dim Posts As ADODB.Recordset = Run(Year, "SELECT T.VchNo, M.Name, T.V8 FROM Tran2 T INNER JOIN Master1 M ON M.Code = T.MasterCode1 WHERE T.TranType = 0 ORDER BY T.VchNo DESC, T.SrNo")
         Do While Not Posts.EOF
@@ -277,15 +277,28 @@ Public Class TallyTests
             Posts.MoveNext()
         Loop
         Assert.Equal({"S/1 Ramesh Traders:-1180", "S/1 Sales:1000", "S/1 CGST:90", "S/1 SGST:90",
-                      "PU/1 Sharma Suppliers:1888", "PU/1 Purchases:-1600", "PU/1 Input CGST:-144", "PU/1 SGST:-144"}, Lines)
-        ' The result window: the three vouchers met (S/0 lies before the dates), under its column headings.
-        Assert.Equal(3, A.ErrorList.Count)
+                      "PU/1 Sharma Suppliers:1888", "PU/1 Purchases:-1600", "PU/1 Input CGST:-144", "PU/1 SGST:-144",
+                      "DN/1 Sharma Suppliers:-188.8", "DN/1 Purchases:160", "DN/1 Input CGST:14.4", "DN/1 SGST:14.4"}, Lines)
+        ' The result window: the four vouchers met (S/0 lies before the dates), under its column headings.
+        Assert.Equal(4, A.ErrorList.Count)
         Assert.DoesNotContain(A.ErrorList, Function(L) L.EndsWith("| Status"))
         Using L As New FrmErrorList
             L.P_Type = 2
             L.Show()
-            Assert.Equal("Vouchers Imported  (3)", L.lblTitle.Text)
+            Assert.Equal("Vouchers Imported  (4)", L.lblTitle.Text)
         End Using
+        ' The program run again, importing from the XML's tax lines: a debit note's CGST 7.20 (on 80)
+        ' also goes to Input CGST.
+        Assert.True(StartModule.OpenDollarCompany(Fx.CompanyCode))
+        SaveSalePurchaseTypes()
+        ImportVouchers(New Answerer, Data("TallyDebitNote.xml"), Sub(V) V.CheckBoxInv4.Checked = True)
+        Lines.Clear()
+        Posts = Run(Year, "SELECT M.Name, T.V8 FROM Tran2 T INNER JOIN Master1 M ON M.Code = T.MasterCode1 WHERE T.TranType = 0 AND T.VchNo = 'DN/2' ORDER BY T.SrNo")
+        Do While Not Posts.EOF
+            Lines.Add(Posts.Fields(0).Value & ":" & CDbl(Posts.Fields(1).Value))
+            Posts.MoveNext()
+        Loop
+        Assert.Equal({"Sharma Suppliers:-94.4", "Purchases:80", "Input CGST:7.2", "SGST:7.2"}, Lines)
     End Sub
 
     <Fact>

@@ -585,7 +585,7 @@ Partial Public Class FrmImportVouchers
                         ElseIf UDTbs.SaleAdjustInAmt = True Then
                             PrftCntr1 = 0
                         End If
-                    ElseIf _VchType = 2 Or _VchType = 8 Or _VchType = 6 Then
+                    ElseIf _VchType = 2 Or _VchType = 8 Or _VchType = 6 Or _VchType = 10 Then
                         If UDTbs.PurSpcAccHere = True Then
                             If UDTbs.PurAdjustInAmt = False Then
                                 PrftCntr1 = UDTbs.PurAccHeadPost
@@ -685,7 +685,7 @@ NXSUMRY:
                     ElseIf UDTbs.SaleAdjustInAmt = True Then
                         PrftCntr = 0
                     End If
-                ElseIf _VchType = 2 Or _VchType = 8 Or _VchType = 6 Then
+                ElseIf _VchType = 2 Or _VchType = 8 Or _VchType = 6 Or _VchType = 10 Then
                     If UDTbs.PurSpcAccHere = True Then
                         If UDTbs.PurAdjustInAmt = False Then
                             PrftCntr = UDTbs.PurAccHeadPost
