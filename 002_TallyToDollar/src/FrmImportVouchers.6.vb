@@ -289,7 +289,7 @@ Partial Public Class FrmImportVouchers
             udtPVSC.udtBillingDetail.EmailName = XML.GetChildContent("CONSIGNEEEMAIL")
             udtPVSC.udtBillingDetail.ITPan = XML.GetChildContent("CONSIGNEESITPAN")
             udtPVSC.udtBillingDetail.GSTTin = XML.GetChildContent("CONSIGNEEGSTIN")
-            udtPVSC.udtBillingDetail.AadharNo = XML.GetChildContent("CONSIGNEESTATENAME")
+            udtPVSC.udtBillingDetail.AadharNo = ""
             udtPVSC.udtBillingDetail.GSTReportBasis = 1
 
             Dim LastItemNUnit As String = ""
