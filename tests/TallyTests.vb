@@ -417,4 +417,40 @@ Public Class TallyTests
         End Using
         Assert.Equal({"Can't Read Tally XML File " & NotXml}, A.Messages)
     End Sub
+
+    <Fact>
+    Public Sub EachSaleTakesItsConsigneesStateAndTheGSTDetailsNameThePlaceOfSupply()
+        ImportMastersWithBin()
+        SaveSalePurchaseTypes()
+        ' TallyStates.xml: Patel Agencies, a ledger in Gujarat (24), and April's sales S/11 to it
+        ' (consignee in Gujarat), S/12 to Ramesh Traders (Delhi, 7) and S/13 to Patel Agencies with
+        ' the consignee's state misspelt "Gujrat", which the company lacks: it takes Delhi. The
+        ' billing details keep the state master's code; their Aadhaar number, which the export
+        ' does not give, stays blank.
+        Using New Answerer
+            Assert.True(StartModule.ImportMasters(Data("TallyStates.xml")))
+        End Using
+        ImportVouchers(New Answerer, Data("TallyStates.xml"), Sub(V) V.CheckBoxInv1.Checked = True)
+        Dim Rs As ADODB.Recordset = Run(Year, "SELECT T.VchNo, M.Name, M.V2, B.AadharNo FROM (BillSettlement B INNER JOIN Tran1 T ON T.VchCode = B.VchCode) INNER JOIN Master1 M ON M.Code = B.StateName WHERE M.MasterType = 56 ORDER BY T.VchNo")
+        Dim Lines As New List(Of String)
+        Do While Not Rs.EOF
+            Lines.Add(Trim(Rs.Fields(0).Value) & " " & Rs.Fields(1).Value & " " & CDbl(Rs.Fields(2).Value) & " [" & Rs.Fields(3).Value & "]")
+            Rs.MoveNext()
+        Loop
+        Assert.Equal({"S/11 Gujarat 24 []", "S/12 Delhi 7 []", "S/13 Delhi 7 []"}, Lines)
+
+        ' The GSTR-1 details: the import leaves the place of supply to the party's ledger (GST
+        ' report basis 1), named with its state code.
+        Fx.Activate()
+        AppGlobals.LoadCompanySettings()
+        If ReportConnection.State = 0 Then ReportConnection.Open()
+        Call New ReportRunner().Run("GSTRepModule", "loadReconcileGSTR1_Details", 0, #4/1/2024#, 1, #4/30/2024#, 5, "N")
+        Rs = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn("SELECT T1, T3, T4, V9 FROM ReportLoadData ORDER BY T1", 1)
+        Lines.Clear()
+        Do While Not Rs.EOF
+            Lines.Add(Rs.Fields(0).Value & " " & Rs.Fields(1).Value & " " & Rs.Fields(2).Value & " " & CDbl(Rs.Fields(3).Value))
+            Rs.MoveNext()
+        Loop
+        Assert.Equal({"S/11 Patel Agencies Gujarat 24", "S/12 Ramesh Traders Delhi 7", "S/13 Patel Agencies Gujarat 24"}, Lines)
+    End Sub
 End Class

@@ -3,8 +3,9 @@
 ''' (CreateCompDB.ACCDatabase, its InsertDefault… procedures and TmpDatabase); AddCompanyInfo and
 ''' AddMasters then do the part the library leaves to its caller: the company's record and the
 ''' masters the library's reports and TallyToDollar's imports look up, by the codes and names they
-''' look them up by. The masters go through MasterConfig's Set…Master calls; the company record and
-''' the voucher series, which nothing in the library writes, by parameterized INSERTs.
+''' look them up by. The masters go through MasterConfig's Set…Master calls; the company record,
+''' the voucher series and the states' GST codes, which nothing in the library writes, by
+''' parameterized SQL.
 ''' </summary>
 Public Module WorkingCompany
     Private Const User As String = "Admin"
@@ -46,6 +47,25 @@ Public Module WorkingCompany
         New Object() {16, "Jrnl", "Journal"}, New Object() {17, "DrNt", "Debit Note"},
         New Object() {18, "CrNt", "Credit Note"}, New Object() {19, "Pymt", "Payment"},
         New Object() {26, "SQtn", "Sales Quotation"}, New Object() {27, "PQtn", "Purchase Quotation"}}
+
+    ''' <summary>
+    ''' The states and union territories of India with their GST state codes (name, code): state
+    ''' masters (type 56), which TallyToDollar looks up by name (a voucher's consignee state, a
+    ''' ledger's state) and the GST reports and print fields read the code of (V2).
+    ''' </summary>
+    Public ReadOnly States As Object()() = {
+        New Object() {"Jammu and Kashmir", 1}, New Object() {"Himachal Pradesh", 2}, New Object() {"Punjab", 3},
+        New Object() {"Chandigarh", 4}, New Object() {"Uttarakhand", 5}, New Object() {"Haryana", 6},
+        New Object() {"Delhi", 7}, New Object() {"Rajasthan", 8}, New Object() {"Uttar Pradesh", 9},
+        New Object() {"Bihar", 10}, New Object() {"Sikkim", 11}, New Object() {"Arunachal Pradesh", 12},
+        New Object() {"Nagaland", 13}, New Object() {"Manipur", 14}, New Object() {"Mizoram", 15},
+        New Object() {"Tripura", 16}, New Object() {"Meghalaya", 17}, New Object() {"Assam", 18},
+        New Object() {"West Bengal", 19}, New Object() {"Jharkhand", 20}, New Object() {"Odisha", 21},
+        New Object() {"Chhattisgarh", 22}, New Object() {"Madhya Pradesh", 23}, New Object() {"Gujarat", 24},
+        New Object() {"Dadra and Nagar Haveli and Daman and Diu", 26}, New Object() {"Maharashtra", 27}, New Object() {"Karnataka", 29},
+        New Object() {"Goa", 30}, New Object() {"Lakshadweep", 31}, New Object() {"Kerala", 32},
+        New Object() {"Tamil Nadu", 33}, New Object() {"Puducherry", 34}, New Object() {"Andaman and Nicobar Islands", 35},
+        New Object() {"Telangana", 36}, New Object() {"Andhra Pradesh", 37}, New Object() {"Ladakh", 38}}
 
     ''' <summary>
     ''' Makes a new company under the registry's data folder as the program does: ACCDatabase, the
@@ -161,6 +181,14 @@ Public Module WorkingCompany
         Dim Rupee As New MasterConfig.udtMasterCurrency
         Rupee.MasterCode = 1391 : Rupee.Name = "Rs." : Rupee.PrintName = "Rupees" : Rupee.SubString = "Paise"
         Save("Currency", Rupee.Name, Config.SetCurrencyMaster(Rupee, User))
+
+        ' The states; a state's GST code (V2), which no Set…Master call writes, by SQL.
+        For Each S As Object() In States
+            Dim State As New MasterConfig.udtMasterGeneral
+            State.Name = S(0) : State.PrintName = S(0) : State.MasterType = MasterConfig.eMasterType.State
+            Save("State", State.Name, Config.SetGeneralMaster(State, User))
+            Run(YearConn, "UPDATE Master1 SET V2 = ? WHERE Code = ?", S(1), Config.AfterSaveMasterCode)
+        Next
 
         ' Nothing in the library writes a voucher type or series master.
         For Each V As Object() In VoucherTypes
