@@ -626,20 +626,24 @@ Public Class ParameterRepModuleTests
         Assert.Equal("Saved", C.SetUnitMaster(Unit, "Admin")) : Co.Code("Pcs") = C.AfterSaveMasterCode
         Dim Grp As New MasterConfig.udtMasterItemGrp With {.Name = "Garments", .PrimaryGrp = True}
         Assert.Equal("Saved", C.SetItemGrpMaster(Grp, "Admin")) : Co.Code("Garments") = C.AfterSaveMasterCode
-        For Each Name As String In {"Shirt", "Jeans"}
+        For Each Name As String In {"Shirt", "Jeans", "Cap"}
             Dim Itm As New MasterConfig.udtMasterItem With {.Name = Name, .PrintName = Name, .UnderGrp = Co.Code("Garments"), .MainUnit = Co.Code("Pcs"),
                                                          .TaxCategory = Co.Code("GST 12%"), .MaintainStk = True, .ParameterDet = True}
             Assert.Equal("Saved", C.SetItemMaster(Itm, "Admin")) : Co.Code(Name) = C.AfterSaveMasterCode
         Next
         Dim Party As New MasterConfig.udtMasterAcc With {.Name = "Ravi Traders", .PrintName = "Ravi Traders", .UnderGrp = 117}
         Assert.Equal("Saved", C.SetAccountMaster(Party, "Admin")) : Co.Code("Ravi Traders") = C.AfterSaveMasterCode
+        Dim Shop As New MasterConfig.udtMasterMC With {.Name = "Shop", .PrintName = "Shop", .Group = Co.Code("General")}
+        Assert.Equal("Saved", C.SetMCMaster(Shop, "Admin")) : Co.Code("Shop") = C.AfterSaveMasterCode
         ' Each line's parameter lines: colour, size, barcode, quantity, MRP, sale price 1. P/1 (10-Jun)
-        ' buys 3 Red M and 2 Blue L Shirts and 4 Black 32 Jeans; S/1 (15-Jun) sells 3 Red M and
-        ' 4 Blue L Shirts and 1 Jeans; S/2 (25-Jun, after the report date) 2 Jeans.
+        ' buys 3 Red M and 2 Blue L Shirts and 4 Black 32 Jeans; P/2 (12-Jun) 5 Grey Free Caps into
+        ' Shop; S/1 (15-Jun) sells 3 Red M and 4 Blue L Shirts and 1 Jeans; S/2 (25-Jun, after the
+        ' report date) 2 Jeans.
         Dim P As Func(Of String, String, String, Double, Double, Double, NewMasterService.udtItmParameterDetails) =
             Function(Colour, Size, BCN, Qty, MRP, SP) New NewMasterService.udtItmParameterDetails With {.Para1 = Colour, .Para2 = Size, .BCN = BCN, .MainQty = Qty, .MRP = MRP, .SalePrice1 = SP}
         For Each V As Object() In {New Object() {PURCHASE, "P/1", #6/10/2024#, New Object() {"Shirt", 5.0, 500.0, P("Red", "M", "SH-RM", 3, 799, 699), P("Blue", "L", "SH-BL", 2, 849, 749)},
                                                  New Object() {"Jeans", 4.0, 900.0, P("Black", "32", "JN-B32", 4, 1499, 1299)}},
+                                   New Object() {PURCHASE, "P/2", #6/12/2024#, New Object() {"Cap", 5.0, 200.0, P("Grey", "Free", "CP-GF", 5, 399, 349)}},
                                    New Object() {SALE, "S/1", #6/15/2024#, New Object() {"Shirt", 7.0, 700.0, P("Red", "M", "SH-RM", -3, 0, 0), P("Blue", "L", "SH-BL", -4, 0, 0)},
                                                  New Object() {"Jeans", 1.0, 1300.0, P("Black", "32", "JN-B32", -1, 0, 0)}},
                                    New Object() {SALE, "S/2", #6/25/2024#, New Object() {"Jeans", 2.0, 1300.0, P("Black", "32", "JN-B32", -2, 0, 0)}}}
@@ -649,11 +653,13 @@ Public Class ParameterRepModuleTests
             For I As Integer = 0 To Items.Length - 1
                 H.GridInfo(I).udtVchItemMCBinRef(0).udtItmParameterRef = Items(I).Skip(3).Cast(Of NewMasterService.udtItmParameterDetails).ToArray()
             Next
+            If V(1) = "P/2" Then H.MatCent = Co.Code("Shop") : H.GridInfo(0).MatCentCode = H.MatCent : H.GridInfo(0).udtVchItemMCBinRef(0).MCCode = H.MatCent
             Call New InventryVoucherUDT().SaveInvVoucher(H, V(0), Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
         Next
         Dim Runner As New ReportRunner
-        Dim PST As Func(Of Integer, String()) = Function(Type As Integer)
-                                                     Runner.Run("ParameterRepModule", "barCode_onEnterPST", 0, "ALL", 3, "ALL", 6, "ALL", 9, #6/20/2024#, 10, "Name", 11, "Main", 20, "Closing Bal.", "type", Type)
+        ' Type, then any filters that differ from all items, all stores, closing balance to 20-Jun.
+        Dim PST As Func(Of Integer, Object(), String()) = Function(Type As Integer, Filters As Object())
+                                                     Runner.Run("ParameterRepModule", "barCode_onEnterPST", New Object() {0, "ALL", 3, "ALL", 6, "ALL", 9, #6/20/2024#, 10, "Name", 11, "Main", 20, "Closing Bal.", "type", Type}.Concat(Filters).ToArray())
                                                      Dim Rs As ADODB.Recordset = ReportConnection.Execute("SELECT ItemCode, ItemGrp, MCCode, MainUnit, Para1, Para2, BCN, MainQty, MRP, SP1, SP2 FROM PST ORDER BY BCN")
                                                      Dim Rows As New List(Of String)
                                                      While Not Rs.EOF
@@ -663,9 +669,14 @@ Public Class ParameterRepModuleTests
                                                      Return Rows.ToArray()
                                                  End Function
         ' To 20-Jun: Red M 3 - 3 = 0 (never written), Blue L 2 - 4 = -2, Jeans 4 - 1 = 3 (S/2 comes
-        ' later); each at its purchase's MRP and sale price; the centre the filter names (ALL: 201).
-        Dim Jeans As String = Co.Code("Jeans") & "|" & Co.Code("Garments") & "|201|" & Co.Code("Pcs") & "|Black|32|JN-B32|3|1499|1299|0"
-        Assert.Equal({Jeans}, PST(1))
-        Assert.Equal({Jeans, Co.Code("Shirt") & "|" & Co.Code("Garments") & "|201|" & Co.Code("Pcs") & "|Blue|L|SH-BL|-2|849|749|0"}, PST(3))
+        ' later), Caps 5; each at its purchase's MRP and sale price; the centre the filter names (ALL: 201).
+        Dim Line As Func(Of String, Long, String, String) = Function(Item, MC, Rest) Co.Code(Item) & "|" & Co.Code("Garments") & "|" & MC & "|" & Co.Code("Pcs") & "|" & Rest
+        Dim Cap As String = Line("Cap", 201, "Grey|Free|CP-GF|5|399|349|0"), Jeans As String = Line("Jeans", 201, "Black|32|JN-B32|3|1499|1299|0")
+        Assert.Equal({Cap, Jeans}, PST(1, {}))
+        Assert.Equal({Cap, Jeans, Line("Shirt", 201, "Blue|L|SH-BL|-2|849|749|0")}, PST(3, {}))
+        ' The opening before 20-Jun (any choice but closing) is the same stock, and keeps to the
+        ' item and the store asked for: Jeans alone; in Shop, the Caps alone, under Shop.
+        Assert.Equal({Jeans}, PST(3, {0, "ONE", 2, "Jeans", 20, "Opening Bal."}))
+        Assert.Equal({Line("Cap", Co.Code("Shop"), "Grey|Free|CP-GF|5|399|349|0")}, PST(3, {3, "ONE", 5, "Shop", 20, "Opening Bal."}))
     End Sub
 End Class

@@ -448,8 +448,8 @@ Public Class ParameterRepModule
         If ReportFilters.Item(20) = "Closing Bal." Then
             strSQLQuery = strSQLQuery + " and vchdate<=" & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(9)), 0, False) & " "
         Else
-            strSQLQuery = strSQLQuery + " and vchdate <" & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(9)), 0, False) & ""
-            strSQLQuery = strSQLQuery + " or (vchdate <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(9)), 0, False) & "  and vchtype=0)"
+            strSQLQuery = strSQLQuery + " and (vchdate <" & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(9)), 0, False) & ""
+            strSQLQuery = strSQLQuery + " or (vchdate <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(9)), 0, False) & "  and vchtype=0))"
         End If
 
         ' The -1 is appended straight after the returned text, so that text must be empty or end
