@@ -544,13 +544,12 @@ End Class
 
 ''' <summary>
 ''' The gate pass, indent, weighment, quality check, packing and job work reports
-''' (AdvInvRepModule), and the voucher listing of MisRepModule, on the fixture.
+''' (AdvInvRepModule) on the fixture.
 ''' </summary>
 Public Class PartIInventoryTests
     Inherits PartIReportTests
     Implements IClassFixture(Of PartICompany)
     Private ReadOnly Co As MastersFixture.MastersCompany
-    Private ClassName As String = "AdvInvRepModule"
 
     Public Sub New(ByVal Fixture As PartICompany)
         Co = Fixture.Co
@@ -558,7 +557,7 @@ Public Class PartIInventoryTests
 
     Protected Overrides ReadOnly Property Cls As String
         Get
-            Return ClassName
+            Return "AdvInvRepModule"
         End Get
     End Property
 
@@ -672,16 +671,84 @@ Public Class PartIInventoryTests
         List = Run("Loadjob_work_statementfg2", 0, "Ram Traders", 1, "Shirt", 2, "01-06-2024", 3, "30-06-2024", 4, "N", 5, "Y", 6, "Y", 7, "JW-1", 8, "Y", 9, "Both", 10, "Both")
         Assert.Equal("18-06-2024|DN/1 ; |Ram Traders|Shirt|Pcs|2.00|0.00|0.00|JW-1", Row(List, 0))
     End Sub
+End Class
+
+''' <summary>
+''' The library example's company (CompanyFixture.MakeWorking) with, through MasterConfig, unit Pcs,
+''' item group Garments, item Kurta (GST 5%), account Cash (Cash-in-Hand) and debtor Ram Traders
+''' (bill by bill, 30 days' credit); through the voucher saves, in the Local Sale type: sale
+''' S/201 of 18-Apr-2024 (97 Kurta at 100: 9700 + 242.50 + 242.50 = 10185, due 18-May), receipt
+''' R/201 of 25-Apr settling 4000 of it (its adjusting row due that day and in the company's
+''' currency, as the Tally import gives one), sale S/202 of 25-Jun (10 at 100: 1050, due 25-Jul); journals J/1 (10-May) and J/2
+''' (15-May), 200 from Cash to Purchases, and J/3 (20-May), 300 to Purchases from Cash (200) and
+''' Sales (100). Then, by SQL, J/2's cash line cut to 150 and J/3's cash line pointed at an account
+''' that does not exist: the damage the mismatch list is there to find, which no save makes.
+''' </summary>
+Public Class IWorkingCompany
+    Inherits CompanyFixture
+    Public ReadOnly Co As New MastersFixture.MastersCompany
+
+    Public Sub New()
+        Co.Config = Config : Co.Code = MakeWorking()
+        Save("Pcs", Config.SetUnitMaster(New MasterConfig.udtMasterUnit With {.Name = "Pcs", .PrintName = "Pcs"}, "Admin"))
+        Save("Garments", Config.SetItemGrpMaster(New MasterConfig.udtMasterItemGrp With {.Name = "Garments", .PrimaryGrp = True}, "Admin"))
+        Save("Kurta", Config.SetItemMaster(New MasterConfig.udtMasterItem With {.Name = "Kurta", .PrintName = "Kurta", .UnderGrp = Co.Code("Garments"), .MainUnit = Co.Code("Pcs"),
+                                                                               .TaxCategory = Co.Code("GST 5%"), .MaintainStk = True}, "Admin"))
+        Save("Cash", Config.SetAccountMaster(New MasterConfig.udtMasterAcc With {.Name = "Cash", .PrintName = "Cash", .UnderGrp = 111}, "Admin"))
+        Save("Ram Traders", Config.SetAccountMaster(New MasterConfig.udtMasterAcc With {.Name = "Ram Traders", .PrintName = "Ram Traders", .UnderGrp = 116, .BillByBill = True, .CreditDaySale = 30}, "Admin"))
+        Dim Ram As Long = Co.Code("Ram Traders"), Cash As Long = Co.Code("Cash"), Purchases As Long = Co.Code("Purchases")
+
+        VoucherFixture.SaveInv(Co, SALE, "S/201", #4/18/2024#, Ram, Co.Code("Local Sale"), {New Object() {Co.Code("Kurta"), 97.0, 100.0}}, Nothing)
+        Dim Bill As AccountingVoucherUDT.udtMasterOpn = VoucherFixture.NewBill(Ram, "Adj. Ref.", "S/201", 2, 4000.0)
+        Bill.DueDate = #4/25/2024# : Bill.CurrencyCode = AccountingVoucherUDT.CompanyCurrency()
+        VoucherFixture.SaveAcc(Co, RECEIPT, "R/201", #4/25/2024#, {New Object() {Cash, -4000.0}, New Object() {Ram, 4000.0}}, {Bill})
+        VoucherFixture.SaveInv(Co, SALE, "S/202", #6/25/2024#, Ram, Co.Code("Local Sale"), {New Object() {Co.Code("Kurta"), 10.0, 100.0}}, Nothing)
+        VoucherFixture.SaveAcc(Co, JOURNAL, "J/1", #5/10/2024#, {New Object() {Purchases, -200.0}, New Object() {Cash, 200.0}}, Nothing)
+        Dim J2 As Long = VoucherFixture.SaveAcc(Co, JOURNAL, "J/2", #5/15/2024#, {New Object() {Purchases, -200.0}, New Object() {Cash, 200.0}}, Nothing)
+        Dim J3 As Long = VoucherFixture.SaveAcc(Co, JOURNAL, "J/3", #5/20/2024#, {New Object() {Purchases, -300.0}, New Object() {Cash, 200.0}, New Object() {Co.Code("Sales"), 100.0}}, Nothing)
+        DatabaseHandles.Connection2.Execute("UPDATE Tran2 SET V2 = 150, V3 = 150, V7 = 150, V8 = 150 WHERE TranType = 0 AND VchCode = " & J2 & " AND Mastercode1 = " & Cash)
+        DatabaseHandles.Connection2.Execute("UPDATE Tran2 SET Mastercode1 = 999999 WHERE TranType = 0 AND VchCode = " & J3 & " AND Mastercode1 = " & Cash)
+    End Sub
+
+    Private Sub Save(ByVal Name As String, ByVal Ack As String)
+        Assert.Equal("Saved", Ack)
+        Co.Code(Name) = Config.AfterSaveMasterCode
+    End Sub
+End Class
+
+''' <summary>The bills receivable summary and the mismatched vouchers on IWorkingCompany, April to June 2024.</summary>
+Public Class PartIWorkingCompanyTests
+    Inherits PartIReportTests
+    Implements IClassFixture(Of IWorkingCompany)
+    Private ReadOnly April As Date = #4/1/2024#
+
+    Public Sub New(ByVal Fixture As IWorkingCompany)
+        AppGlobals.ReportBranchName = "ALL"
+    End Sub
+
+    Protected Overrides ReadOnly Property Cls As String
+        Get
+            Return "OutStandRepModule"
+        End Get
+    End Property
 
     <Fact>
-    Public Sub MismatchListingShowsEachVoucherWithItsLines()
-        ClassName = "MisRepModule"
-        Dim List As Windows.Forms.ListView = Run("Load_MisMatchAccVch_FullVoucher", 0, #6/20/2024#, 1, #6/21/2024#, 2, "Name", 3, "Y", 4, "Y", 5, "Y", 6, "Y",
-                                                 "Columns", {"Date", "Series", "Vch No.", "Account", "Debit", "Credit", "Short"})
-        Assert.Equal("From : 20-06-2024 To : 21-06-2024", Label("Lbl_Header2"))
-        Assert.Equal("20-06-2024||R/2|Cash|500.00||", Row(List, 0))
-        Assert.Equal("|||Hari Stores||500.00|", Row(List, 1))
-        Assert.Equal("|||Adj. Ref. :S/2     Amt. 500.00 Cr.     Due Date : 20-06-2024|||", Row(List, 3))
-        Assert.Equal("9,500.00|9,500.00", Footer(4, 5))
+    Public Sub BillsReceivableSummaryJudgesAReceiptByTheDueDateOfTheBillItSettles()
+        ' As on 30-Apr: S/201 10185 less R/201's 4000 is pending, all of it due on 18-May, so none
+        ' over due; S/202 is billed in the range (11235 in all) but not yet on that day.
+        Dim List As Windows.Forms.ListView = Run("LoadBillsReceivableSummary", 0, "ALL", 3, April, 4, T, 5, #4/30/2024#, 6, "name", 7, "Y", 8, "N", 9, "N", 10, "N", 11, "N", 12, "N")
+        Assert.Equal({"Ram Traders|11,235.00|6,185.00|0.00|6,185.00"}, Rows(List))
+    End Sub
+
+    <Fact>
+    Public Sub MismatchListingShowsOnlyTheVouchersThatDoNotBalanceOrLackAnAccount()
+        ' S/201, R/201, J/1 and S/202 balance and are left out. J/2: 200 debit against 150 credit.
+        ' J/3 balances but its second line names no account: all its lines, that one blank.
+        Dim List As Windows.Forms.ListView = R.Run("MisRepModule", "Load_MisMatchAccVch_FullVoucher", 0, April, 1, T, 2, "Name", 3, "Y", 4, "Y", 5, "Y", 6, "Y",
+                                                   "Columns", {"Date", "Series", "Vch No.", "Account", "Debit", "Credit", "Short"})
+        Assert.Equal("From : 01-04-2024 To : 30-06-2024", Label("Lbl_Header2"))
+        Assert.Equal({"15-05-2024||J/2|Purchases|200.00||", "|||Cash||150.00|", "|||Voucher J/2|||",
+                      "20-05-2024||J/3|Purchases|300.00||", "||| ||200.00|", "|||Sales||100.00|", "|||Voucher J/3|||"}, Rows(List))
+        Assert.Equal("500.00|450.00", Footer(4, 5))
     End Sub
 End Class

@@ -82,8 +82,8 @@ Public Class MisRepModule
         ' the one before it, so a voucher's rows must stay adjacent in this order.
         SqlStr = SqlStr & "   order by dated,vchno,vchcode,srno "
 
-        ' Changes only during the step-back at 101. A row whose vchcode equals it goes to
-        ' EndofTheLoop without being listed.
+        ' Changes only during the step-back below. A row whose vchcode equals it is listed without
+        ' being checked again.
         vchcode = -99999
         Billrs = New ADODB.Recordset
         Billrs = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
@@ -118,8 +118,8 @@ Public Class MisRepModule
                 ' so every row of a voucher carries the same pair.
                 If CDbl(FormatAmount(CDbl(Billrs.Fields("val6").Value) - CDbl(Billrs.Fields("val7").Value), 2)) <> 0 Or IsDBNull(Billrs.Fields("Account").Value) = True Or Format(CDate(Billrs.Fields("dated").Value), "dd-MMM-yyyy") = Format(CDate("1/4/1900"), "dd-MMM-yyyy") Then
                     ' A row with no account, outside the 1-Apr-1900 rows, makes the loop step back
-                    ' to srno 1 of that voucher. It records the voucher in vchcode, so its later
-                    ' rows are skipped on the way forward.
+                    ' to srno 1 of that voucher, whose earlier rows were skipped as balanced. It
+                    ' records the voucher in vchcode, so all its rows are listed on the way forward.
                     If IsDBNull(Billrs.Fields("Account").Value) = True AndAlso Format(CDate(Billrs.Fields("dated").Value), "dd-MMM-yyyy") <> Format(CDate("1/4/1900"), "dd-MMM-yyyy") Then
 
                         If Billrs.Fields("vchcode").Value <> vchcode Then
@@ -138,9 +138,9 @@ recordCorrect:
 
                     End If
 
+                Else
+                    GoTo EndofTheLoop
                 End If
-            Else
-                GoTo EndofTheLoop
             End If
 
             ' Runs on the first row of each new voucher. Before writing that row, it writes the

@@ -206,7 +206,8 @@ Partial Public Class OutStandRepModule
 
                 ' One query per account. a1 sums each row's reference's new, append and advance
                 ' amounts dated up to the as-on date, and a2 sums its Adj. Ref. amounts to that
-                ' date. a3 and a4 do the same for entries due by the as-on date. The subqueries
+                ' date. a3 and a4 do the same for a bill due by the as-on date: an adjustment goes
+                ' by the due date of the bill it settles, as undue does. The subqueries
                 ' match by refcode, not by row, and are summed over every outer row of the
                 ' account.
                 qry = " Select mastercode,sum(amount) as refAmt,sum(amt1) as a1,sum(amt2) as a2,sum(amt3) as a3,sum(amt4) as a4,sum(pending) as pendAmt,sum(unDue) as unDueAmt,sum(ovrDue) as ovrDueAmt from "
@@ -215,7 +216,7 @@ Partial Public Class OutStandRepModule
                 qry = qry & " (select sum(amount) from masteropening as m1 where m1.refcode=masteropening.refcode and m1.method in('Adj. Ref.') " & " and dated <= " & PeriodTo_Date(CDate(ReportFilters(5)), 0, False) & ") as amt2,"
 
                 qry = qry & " (select sum(amount) from masteropening as m1 where m1.refcode=masteropening.refcode and m1.method in('new ref.','Append Ref.','Advance')" & " and duedate <= " & PeriodTo_Date(CDate(ReportFilters(5)), 0, False) & ") as amt3,"
-                qry = qry & " (select sum(amount) from masteropening as m1 where m1.refcode=masteropening.refcode and m1.method in('Adj. Ref.') " & " and dated <= " & PeriodTo_Date(CDate(ReportFilters(5)), 0, False) & " and duedate <= " & PeriodTo_Date(CDate(ReportFilters(5)), 0, False) & ") as amt4,"
+                qry = qry & " (select sum(amount) from masteropening as m1 where m1.refcode=masteropening.refcode and m1.method in('Adj. Ref.') " & " and dated <= " & PeriodTo_Date(CDate(ReportFilters(5)), 0, False) & " and masteropening.duedate <= " & PeriodTo_Date(CDate(ReportFilters(5)), 0, False) & ") as amt4,"
 
 
                 qry = qry & " (select sum(amount) from masteropening as m1 where m1.CurrCode=masteropening.CurrCode and m1.refcode=masteropening.refcode "
@@ -227,7 +228,7 @@ Partial Public Class OutStandRepModule
                 If ReportFilters(11) = "N" Then
                     qry = qry & " and (m1.vchcode in(select m.vchcode from tran1 as m where m.v21=0) or m1.vchcode=0) "
                 End If
-                qry = qry & " and dated >= " & PeriodTo_Date(CDate(ReportFilters(3)), 0, False) & " and dated <= " & PeriodTo_Date(CDate(ReportFilters(4)), 0, False) & "" & " and dated <= " & PeriodTo_Date(CDate(ReportFilters(5)), 0, False) & " and duedate > " & PeriodTo_Date(CDate(ReportFilters(5)), 0, False) & ") as unDue,"
+                qry = qry & " and dated >= " & PeriodTo_Date(CDate(ReportFilters(3)), 0, False) & " and dated <= " & PeriodTo_Date(CDate(ReportFilters(4)), 0, False) & "" & " and dated <= " & PeriodTo_Date(CDate(ReportFilters(5)), 0, False) & " and masteropening.duedate > " & PeriodTo_Date(CDate(ReportFilters(5)), 0, False) & ") as unDue,"
                 qry = qry & " (select sum(amount) from masteropening as m1 where m1.CurrCode=masteropening.CurrCode and m1.refcode=masteropening.refcode"
                 If ReportFilters(11) = "N" Then
                     qry = qry & " and (m1.vchcode in(select m.vchcode from tran1 as m where m.v21=0) or m1.vchcode=0)   "
@@ -292,8 +293,8 @@ Partial Public Class OutStandRepModule
                     If IsDBNull(ObjTran.Fields("a3").Value) = False Then s = ObjTran.Fields("a3").Value
                     If IsDBNull(ObjTran.Fields("a4").Value) = False Then t = ObjTran.Fields("a4").Value
 
-                    ' Overdue is a3 + a4 on the same sign rule: billed and adjusted amounts whose
-                    ' due date is on or before the as-on date.
+                    ' Overdue is a3 + a4 on the same sign rule: the bills due on or before the
+                    ' as-on date, less what was adjusted against them by then.
                     v = s + t
 
                     ' Accounts whose pending nets to exactly zero get no row and add nothing to
