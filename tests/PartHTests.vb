@@ -575,9 +575,13 @@ End Class
 ''' Pcs, buyer Asha Buyers and supplier Gita Mills, and, through the voucher save in the Local
 ''' types (which post the tax to the CGST and SGST ledgers): P/1 10-May (10 Pen at 100, 20 Ink at
 ''' 50), S/1 20-May (2 Pen at 150), S/2 5-Jun (10 Ink at 80, 1 Pen at 150), P/2 10-Jun (5 Pen at
-''' 100), fixed-mode orders PO/1 12-Jun (4 Pen at 100) and SO/1 14-Jun (6 Ink at 80); and indent
-''' IN/1's reference (7-Jun, 10 Pen for 1000), which the indent screens outside this project write,
-''' under the record types the two indent statements read (37 and 38).
+''' 100), fixed-mode orders PO/1 12-Jun (4 Pen at 100) and SO/1 14-Jun (6 Ink at 80); in July, in
+''' the Local types or, marked Central, the Central types (their lines taxed in IGST at the item's
+''' rate): P/3 2-Jul (10 Pen at 100, 20 Ink at 50), P/4 3-Jul Central (20 Ink at 60), PR/1 8-Jul
+''' (4 Ink at 50), PR/2 9-Jul Central (5 Ink at 60), S/3 15-Jul (5 Pen at 150), S/4 16-Jul Central
+''' (10 Ink at 80), SR/1 20-Jul (1 Pen at 150); and indent IN/1's reference (7-Jun, 10 Pen for
+''' 1000), which the indent screens outside this project write, under the record types the two
+''' indent statements read (37 and 38).
 ''' </summary>
 Public Class HWorkingCompany
     Inherits CompanyFixture
@@ -607,9 +611,25 @@ Public Class HWorkingCompany
                                    New Object() {SALE, "S/2", #6/5/2024#, New Object() {New Object() {Ink, 10.0, 80.0}, New Object() {Pen, 1.0, 150.0}}},
                                    New Object() {PURCHASE, "P/2", #6/10/2024#, New Object() {New Object() {Pen, 5.0, 100.0}}},
                                    New Object() {PURCHASE_ORDER, "PO/1", #6/12/2024#, New Object() {New Object() {Pen, 4.0, 100.0}}},
-                                   New Object() {SALE_ORDER, "SO/1", #6/14/2024#, New Object() {New Object() {Ink, 6.0, 80.0}}}}
-            Dim Sale As Boolean = V(0) = SALE Or V(0) = SALE_ORDER
-            Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, V(0), V(1), V(2), Co.Code(If(Sale, "Asha Buyers", "Gita Mills")), Co.Code(If(Sale, "Local Sale", "Local Purchase")), V(3), Nothing)
+                                   New Object() {SALE_ORDER, "SO/1", #6/14/2024#, New Object() {New Object() {Ink, 6.0, 80.0}}},
+                                   New Object() {PURCHASE, "P/3", #7/2/2024#, New Object() {New Object() {Pen, 10.0, 100.0}, New Object() {Ink, 20.0, 50.0}}},
+                                   New Object() {PURCHASE, "P/4", #7/3/2024#, New Object() {New Object() {Ink, 20.0, 60.0}}, "Central"},
+                                   New Object() {PURCHASE_RETURN, "PR/1", #7/8/2024#, New Object() {New Object() {Ink, 4.0, 50.0}}},
+                                   New Object() {PURCHASE_RETURN, "PR/2", #7/9/2024#, New Object() {New Object() {Ink, 5.0, 60.0}}, "Central"},
+                                   New Object() {SALE, "S/3", #7/15/2024#, New Object() {New Object() {Pen, 5.0, 150.0}}},
+                                   New Object() {SALE, "S/4", #7/16/2024#, New Object() {New Object() {Ink, 10.0, 80.0}}, "Central"},
+                                   New Object() {SALE_RETURN, "SR/1", #7/20/2024#, New Object() {New Object() {Pen, 1.0, 150.0}}}}
+            Dim Selling As Boolean = V(0) = SALE Or V(0) = SALE_ORDER Or V(0) = SALE_RETURN
+            Dim Region As String = If(V.Length > 4, V(4), "Local")
+            Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, V(0), V(1), V(2), Co.Code(If(Selling, "Asha Buyers", "Gita Mills")), Co.Code(Region & If(Selling, " Sale", " Purchase")), V(3), Nothing)
+            If Region = "Central" Then
+                For I As Integer = 0 To H.GridInfo.Length - 1
+                    With H.GridInfo(I)
+                        .IGSTPer = .CGSTPer + .SGSTPer : .IGSTAmt = .CGSTAmt + .SGSTAmt
+                        .CGSTPer = 0 : .SGSTPer = 0 : .CGSTAmt = 0 : .SGSTAmt = 0
+                    End With
+                Next
+            End If
             H.Rectype = Const_Management.GetVchRectypeID(V(0), "Fixed Mode", "").newRectypeID
             Call New InventryVoucherUDT().SaveInvVoucher(H, V(0), Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
         Next
@@ -624,7 +644,7 @@ Public Class HWorkingCompany
     End Sub
 End Class
 
-''' <summary>Tax and order reports on HWorkingCompany, in June 2024.</summary>
+''' <summary>Tax and order reports on HWorkingCompany, in June and July 2024.</summary>
 Public Class PartHWorkingCompanyTests
     Implements IClassFixture(Of HWorkingCompany), IDisposable
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
@@ -653,6 +673,18 @@ Public Class PartHWorkingCompanyTests
         ' May leaves 67 of CGST and of SGST in hand (85 bought less 18 sold); June adds 30 - 29.
         L = R.Run("MixReport", "loadGSTSummary_old1", 0, F, 1, T, 2, "N", 3, "V")
         Assert.Equal({"Opening Balance||0.00|67.00|67.00|134.00", "GST Payable||0.00|68.00|68.00|136.00"}, {RowOf(L, "Opening Balance"), RowOf(L, "GST Payable")})
+    End Sub
+
+    <Fact>
+    Public Sub PurchaseReturnRegistersKeepToTheOnePurchaseTypeAsked()
+        Dim JulF As Date = #7/1/2024#, JulT As Date = #7/31/2024#
+        ' PR/1: 4 Ink at 50, 200 + 5 + 5; PR/2: 5 Ink at 60, 300 + 15.
+        For Each E As String() In {New String() {"Local Purchase", "08-07-2024|PR/1", "210.00", "4.00"}, New String() {"Central Purchase", "09-07-2024|PR/2", "315.00", "5.00"}}
+            Assert.Equal({E(1) & "|Gita Mills|" & E(0) & "|" & E(2)}, Rows(R.Run("AccRepModule", "loadPurchaseReturnRegister", 0, "ALL", 3, "ONE", 4, E(0), 5, "--All Series--", 6, JulF, 7, JulT, 8, "Name")))
+            Assert.Equal({E(1) & "|Gita Mills|" & E(0) & "|" & E(2)}, Rows(R.Run("AccRepModule", "loadPurchaseReturnRegister", 0, "ONE", 2, "Gita Mills", 3, "ONE", 4, E(0), 5, "--All Series--", 6, JulF, 7, JulT, 8, "Name")))
+            Assert.Equal({E(1) & "|Gita Mills|" & E(0) & "|" & E(2)}, Rows(R.Run("MixReport", "loadPurchaseReturnRegister2", 0, "ALL", 3, "ONE", 4, E(0), 5, "--All Series--", 6, JulF, 7, JulT, 8, "Name", 17, "N")))
+            Assert.Equal({E(1) & "|Gita Mills|Ink|" & E(0) & "|" & E(3) & "|Pcs"}, Rows(R.Run("InvRepModule", "loadInvRegStdPurchaseReturnRegister", 0, "ALL", 3, "ONE", 4, E(0), 5, "--All Series--", 6, JulF, 7, JulT, 8, "Name")))
+        Next
     End Sub
 
     <Fact>

@@ -283,12 +283,12 @@ Partial Public Class AccRepModule
                 SqlStr = SqlStr & " and v1 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 2, 0) & ")"
 
                 If ReportFilters(3) = "ONE" Then
-                    SqlStr = SqlStr & " and v3 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 13, 0) & ")"
+                    SqlStr = SqlStr & " and v3 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 14, 0) & ")"
                 End If
 
             ElseIf ReportFilters(0) = "ALL" Then
                 If ReportFilters(3) = "ONE" Then
-                    SqlStr = SqlStr & " and v3 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 13, 0) & ")"
+                    SqlStr = SqlStr & " and v3 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 14, 0) & ")"
                 End If
             ElseIf ReportFilters(0) = "GROUP" Then
                 ' The -1 closes the code list returned for the group, so that string must be empty
@@ -296,14 +296,14 @@ Partial Public Class AccRepModule
                 ' group becomes "v1 in (-1)".
                 SqlStr = SqlStr & " and v1 in (" & StockValuationReport.GetAcGrpOrHdGrpCodeStr(ReportFilters(2), False) & "-1)"
                 If ReportFilters(3) = "ONE" Then
-                    SqlStr = SqlStr & " and v3 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 13, 0) & ")"
+                    SqlStr = SqlStr & " and v3 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 14, 0) & ")"
                 End If
             ElseIf ReportFilters(0) = "SELECTED" Then
                 ' TempSelectedAccount goes into the SQL as it stands. It must be a non-empty
                 ' comma-separated code list, or "v1 in ()" does not parse.
                 SqlStr = SqlStr & " and v1 in (" & StockValuationReport.ReportOptions.TempSelectedAccount & ")"
                 If ReportFilters(3) = "ONE" Then
-                    SqlStr = SqlStr & " and v3 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 13, 0) & ")"
+                    SqlStr = SqlStr & " and v3 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 14, 0) & ")"
                 End If
             ElseIf ReportFilters(0) = "CATEGORY" Then
 
@@ -312,7 +312,7 @@ Partial Public Class AccRepModule
                 SqlStr = SqlStr & " and v1 in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 101, 0) & ")"
 
                 If ReportFilters(3) = "ONE" Then
-                    SqlStr = SqlStr & " and v3 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 13, 0) & ")"
+                    SqlStr = SqlStr & " and v3 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 14, 0) & ")"
                 End If
 
             End If

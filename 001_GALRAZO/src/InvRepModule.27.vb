@@ -19,19 +19,19 @@ Partial Public Class InvRepModule
             Dim rsMain As ADODB.Recordset
             If ReportFilters(0) = "ONE" Then
                 LStr = LStr & " and mastercode1 in (" & objMasterService.MasterName2Code(ReportFilters(2), 6, 0) & ")"
-                If ReportFilters(3) = "ONE" Then LStr = LStr & " and vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 13, 0) & "))"
+                If ReportFilters(3) = "ONE" Then LStr = LStr & " and vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 14, 0) & "))"
             ElseIf ReportFilters(0) = "ALL" Then
                 LStr = LStr & " "
-                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 13, 0) & "))"
+                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 14, 0) & "))"
             ElseIf ReportFilters(0) = "GROUP" Then
                 LStr = LStr & " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & objMasterService.MasterName2Code(ReportFilters(1), 5, 0) & ") and m.mastertype=6)"
-                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 13, 0) & "))"
+                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 14, 0) & "))"
             ElseIf ReportFilters(0) = "SELECTED" Then
                 LStr = LStr & " and mastercode1 in (" & GlobalInfo.TempSelectedItem & ")"
-                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 13, 0) & "))"
+                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 14, 0) & "))"
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 LStr = LStr & " and mastercode1 in (select mastercode from mastercategory where catecode=" & objMasterService.MasterName2Code(ReportFilters(2), 121, 0) & ")"
-                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 13, 0) & "))"
+                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 14, 0) & "))"
             End If
             If ReportFilters(5) = "--All Series--" Then
                 LStr = LStr & ""
@@ -462,19 +462,19 @@ Partial Public Class InvRepModule
             LStr = LStr & " from tran2 where trantype in (1,1001)    and vchtype=10  "
             If ReportFilters(0) = "ONE" Then
                 LStr = LStr & " and mastercode1 in (" & objMasterService.MasterName2Code(ReportFilters(2), 6, 0) & ")"
-                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 13, 0) & "))"
+                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 14, 0) & "))"
             ElseIf ReportFilters(0) = "ALL" Then
                 LStr = LStr & " "
-                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 13, 0) & "))"
+                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 14, 0) & "))"
             ElseIf ReportFilters(0) = "GROUP" Then
                 LStr = LStr & " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & objMasterService.MasterName2Code(ReportFilters(1), 5, 0) & ") and m.mastertype=6)"
-                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 13, 0) & "))"
+                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 14, 0) & "))"
             ElseIf ReportFilters(0) = "SELECTED" Then
                 LStr = LStr & " and mastercode1 in (" & GlobalInfo.TempSelectedItem & ")"
-                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 13, 0) & "))"
+                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 14, 0) & "))"
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 LStr = LStr & " and mastercode1 in (select mastercode from mastercategory where catecode=" & objMasterService.MasterName2Code(ReportFilters(2), 121, 0) & ")"
-                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 13, 0) & "))"
+                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 14, 0) & "))"
             End If
             If ReportFilters(5) = "--All Series--" Then
                 LStr = LStr & ""

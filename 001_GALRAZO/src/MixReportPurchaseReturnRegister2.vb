@@ -140,17 +140,17 @@ Partial Public Class MixReport
                 'Add the Account Restriction in the Query
                 strSqlQuery = strSqlQuery & " and v1 in (" & MasterSrv.MasterName2Code(ReportFilters(2), 2, 0) & ")"
                 If ReportFilters(3) = "ONE" Then
-                    strSqlQuery = strSqlQuery & " and v3 in (" & MasterSrv.MasterName2Code(ReportFilters(4), 13, 0) & ")"
+                    strSqlQuery = strSqlQuery & " and v3 in (" & MasterSrv.MasterName2Code(ReportFilters(4), 14, 0) & ")"
                 End If
             ElseIf ReportFilters(0) = "ALL" Then
                 If ReportFilters(3) = "ONE" Then
-                    strSqlQuery = strSqlQuery & " and v3 in (" & MasterSrv.MasterName2Code(ReportFilters(4), 13, 0) & ")"
+                    strSqlQuery = strSqlQuery & " and v3 in (" & MasterSrv.MasterName2Code(ReportFilters(4), 14, 0) & ")"
                 End If
             ElseIf ReportFilters(0) = "GROUP" Then
                 'Add the Account Group Restriction in the Query
                 strSqlQuery = strSqlQuery & " and v1 in (" & AddMasterCodeOfSubGrouped(ReportFilters(2), False) & "-1)"
                 If ReportFilters(3) = "ONE" Then
-                    strSqlQuery = strSqlQuery & " and v3 in (" & MasterSrv.MasterName2Code(ReportFilters(4), 13, 0) & ")"
+                    strSqlQuery = strSqlQuery & " and v3 in (" & MasterSrv.MasterName2Code(ReportFilters(4), 14, 0) & ")"
                 End If
 
                 ''SELECTED
@@ -158,14 +158,14 @@ Partial Public Class MixReport
                 'Add the Selected Accounts Restriction in the Query
                 strSqlQuery = strSqlQuery & " and v1 in (" & AppGlobals.TempSelectedAccount & ")"
                 If ReportFilters(3) = "ONE" Then
-                    strSqlQuery = strSqlQuery & " and v3 in (" & MasterSrv.MasterName2Code(ReportFilters(4), 13, 0) & ")"
+                    strSqlQuery = strSqlQuery & " and v3 in (" & MasterSrv.MasterName2Code(ReportFilters(4), 14, 0) & ")"
                 End If
 
                 ''CATEGORY WISE
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 strSqlQuery = strSqlQuery & " and v1 in (select mastercode from mastercategory where catecode=" & MasterSrv.MasterName2Code(ReportFilters(2), 101, 0) & ")"
                 If ReportFilters(3) = "ONE" Then
-                    strSqlQuery = strSqlQuery & " and v3 in (" & MasterSrv.MasterName2Code(ReportFilters(4), 13, 0) & ")"
+                    strSqlQuery = strSqlQuery & " and v3 in (" & MasterSrv.MasterName2Code(ReportFilters(4), 14, 0) & ")"
                 End If
             End If
             ' Both ends of the date range are inclusive.
