@@ -365,9 +365,9 @@ Public Class PartHTests
     Public Sub MonthlyVATRegisterCountsTheMonthsInvoices()
         Dim List As Windows.Forms.ListView = Run("VATReportModule", "LoadMonthlyVATRegister", 0, "Purchase Register", 1, F, 2, T, 3, "Y")
         Assert.Equal("Monthly VAT Register - Purchase", Labels("LableHading").Text)
-        Assert.Equal("June|2|16,200.00|0.00|0.00|0.00|16,200.00|0.00|0.00|0.00", Row(List, 0))
+        Assert.Equal("June|2|16,200.00|0.00|16,200.00|972.00|0.00|0.00|0.00|0.00", Row(List, 0))
         List = Run("VATReportModule", "LoadMonthlyVATRegister", 0, "Sales Register", 1, F, 2, T, 3, "Y")
-        Assert.Equal("June|2|4,400.00|0.00|0.00|0.00|4,400.00|0.00|0.00|0.00", Row(List, 0))
+        Assert.Equal("June|2|4,400.00|0.00|4,400.00|264.00|0.00|0.00|0.00|0.00", Row(List, 0))
         ' The row opens the bill-wise register for the month.
         Assert.StartsWith("VATRegister_SaleBillWise;01-Jun-2024;30-Jun-2024;Y;", CStr(List.Items(0).Tag))
     End Sub
@@ -393,9 +393,9 @@ Public Class PartHTests
         Dim List As Windows.Forms.ListView = Run("VATReportModule", "LoadVATSummaries_PurchaseVATSummary", 0, F, 1, T)
         Assert.Equal("Purchase VAT Summary", Labels("LableHading").Text)
         Assert.Equal(1, List.Items.Count)
-        Assert.Equal("Local-12%|17,000.00|1,020.00|800.00|48.00|16,200.00|972.00", Row(List, 0))
+        Assert.Equal("Local-12%|17,000.00|2,040.00|800.00|96.00|16,200.00|1,944.00", Row(List, 0))
         List = Run("VATReportModule", "LoadVATSummaries_SaleVATSummary", 0, F, 1, T)
-        Assert.Equal("Local-12%|5,000.00|300.00|600.00|36.00|4,400.00|264.00", Row(List, 0))
+        Assert.Equal("Local-12%|5,000.00|600.00|600.00|72.00|4,400.00|528.00", Row(List, 0))
         List = Run("VATReportModule", "LoadVATSummaries_PurchaseTypeWiseSummary", 0, F, 1, T)
         Assert.Equal("GST Purchase|17,000.00|1,020.00|800.00|48.00|16,200.00|972.00", Row(List, 0))
         List = Run("VATReportModule", "LoadVATSummaries_SaleTypeWiseSummary", 0, F, 1, T)
@@ -668,8 +668,10 @@ Public Class PartHWorkingCompanyTests
         Assert.Equal({"VAT 12%|500.00|60.00|0.00|0.00|500.00|60.00", "VAT 5%|800.00|40.00|0.00|0.00|800.00|40.00"}, {Row(L, 4), Row(L, 8)})
         Assert.Equal("2.00", R.Footer(6))
         L = R.Run("VATReportModule", "LoadVATSummaries_SaleVATSummary", 0, F, 1, T)
-        Assert.Equal({"Local-5%|800.00|20.00|||800.00|20.00", "Local-12%|150.00|9.00|||150.00|9.00"}, Rows(L))
-        Assert.Equal("950.00|29.00", String.Join("|", R.Footer.Skip(1).Take(2)))
+        Assert.Equal({"Local-5%|800.00|40.00|||800.00|40.00", "Local-12%|150.00|18.00|||150.00|18.00"}, Rows(L))
+        Assert.Equal("950.00|58.00", String.Join("|", R.Footer.Skip(1).Take(2)))
+        ' A range with purchases and no return: P/2's 500 and its 60.
+        Assert.Equal({"Local-12%|500.00|60.00|||500.00|60.00"}, Rows(R.Run("VATReportModule", "LoadVATSummaries_PurchaseVATSummary", 0, F, 1, T)))
         ' May leaves 67 of CGST and of SGST in hand (85 bought less 18 sold); June adds 30 - 29.
         L = R.Run("MixReport", "loadGSTSummary_old1", 0, F, 1, T, 2, "N", 3, "V")
         Assert.Equal({"Opening Balance||0.00|67.00|67.00|134.00", "GST Payable||0.00|68.00|68.00|136.00"}, {RowOf(L, "Opening Balance"), RowOf(L, "GST Payable")})
@@ -685,6 +687,34 @@ Public Class PartHWorkingCompanyTests
             Assert.Equal({E(1) & "|Gita Mills|" & E(0) & "|" & E(2)}, Rows(R.Run("MixReport", "loadPurchaseReturnRegister2", 0, "ALL", 3, "ONE", 4, E(0), 5, "--All Series--", 6, JulF, 7, JulT, 8, "Name", 17, "N")))
             Assert.Equal({E(1) & "|Gita Mills|Ink|" & E(0) & "|" & E(3) & "|Pcs"}, Rows(R.Run("InvRepModule", "loadInvRegStdPurchaseReturnRegister", 0, "ALL", 3, "ONE", 4, E(0), 5, "--All Series--", 6, JulF, 7, JulT, 8, "Name")))
         Next
+    End Sub
+
+    <Fact>
+    Public Sub JulysVATReportsTakeEachVoucherByItsRegionRateAndRange()
+        Dim JulF As Date = #7/1/2024#, JulT As Date = #7/31/2024#
+        ' Sales: S/3 750 local (SGST 45), SR/1 150 back (SGST 9), S/4 800 inter-state (IGST 40).
+        Dim L As Windows.Forms.ListView = R.Run("VATReportModule", "LoadMonthlyVATRegister", 0, "Sales Register", 1, JulF, 2, JulT, 3, "Y")
+        Assert.Equal({"July|3|1,400.00|0.00|600.00|36.00|800.00|40.00|0.00|0.00"}, Rows(L))
+        ' Purchases: P/3 2000 local (SGST 60 + 25), PR/1 200 back (SGST 5); P/4 1200 inter-state
+        ' (IGST 60), PR/2 300 back (IGST 15).
+        L = R.Run("VATReportModule", "LoadMonthlyVATRegister", 0, "Purchase Register", 1, JulF, 2, JulT, 3, "Y")
+        Assert.Equal({"July|4|2,700.00|0.00|1,800.00|80.00|900.00|45.00|0.00|0.00"}, Rows(L))
+        ' The purchase return book: PR/1 local (210 with its tax, SGST 5), PR/2 inter-state (300, IGST 15).
+        L = R.Run("VATReportModule", "LoadVATRegister_PurchaseReturnBillWise", 0, JulF, 1, JulT, 4, "N")
+        Assert.Equal({"08-07-2024|PR/1|Gita Mills||210.00|0.00|210.00|5.00|0.00|0.00|0.00|0.00", "09-07-2024|PR/2|Gita Mills||300.00|0.00|0.00|0.00|300.00|15.00|0.00|0.00"}, Rows(L))
+        L = R.Run("VATReportModule", "LoadVATRegister_PurchaseReturnBillWise", 0, JulF, 1, JulT, 4, "Y")
+        Assert.Equal({"08-07-2024|PR/1|Gita Mills||Ink|-4.00|Pcs|200.00|0.00|200.00|5.00|0.00|0.00|0.00|0.00", "09-07-2024|PR/2|Gita Mills||Ink|-5.00|Pcs|300.00|0.00|0.00|0.00|300.00|15.00|0.00|0.00"}, Rows(L))
+
+        ' Each type and rate with its own July purchases and returns, tax CGST + SGST or IGST.
+        L = R.Run("VATReportModule", "LoadVATSummaries_PurchaseVATSummary", 0, JulF, 1, JulT)
+        Assert.Equal({"Local-5%|1,000.00|50.00|200.00|10.00|800.00|40.00", "Local-12%|1,000.00|120.00|||1,000.00|120.00", "Import-5%|1,200.00|60.00|300.00|15.00|900.00|45.00"}, Rows(L))
+        Assert.Equal("3,200.00|230.00|500.00|25.00|2,700.00|205.00", String.Join("|", R.Footer.Skip(1).Take(6)))
+        ' Days with returns only.
+        L = R.Run("VATReportModule", "LoadVATSummaries_PurchaseVATSummary", 0, #7/8/2024#, 1, #7/9/2024#)
+        Assert.Equal({"Local-5%|||200.00|10.00|-200.00|-10.00", "Import-5%|||300.00|15.00|-300.00|-15.00"}, Rows(L))
+        L = R.Run("VATReportModule", "LoadVATSummaries_SaleVATSummary", 0, JulF, 1, JulT)
+        Assert.Equal({"Local-12%|750.00|90.00|150.00|18.00|600.00|72.00", "Import-5%|800.00|40.00|||800.00|40.00"}, Rows(L))
+        Assert.Equal("1,550.00|130.00|150.00|18.00|1,400.00|112.00", String.Join("|", R.Footer.Skip(1).Take(6)))
     End Sub
 
     <Fact>

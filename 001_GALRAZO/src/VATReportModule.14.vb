@@ -104,7 +104,7 @@ Partial Public Class VATReportModule
             SqlString = SqlString & "   SUM(gs.IGSTAmt) AS IAmt, "
             SqlString = SqlString & "   SUM(gs.SGSTAmt) AS SAmt,"
             SqlString = SqlString & "  (SELECT B8 FROM master1 WHERE code = gs.STPTCode) AS CPEnable,"
-            SqlString = SqlString & " (SELECT V5 FROM master1 WHERE code = gs.STPTCode) AS STPTRegion,"
+            SqlString = SqlString & " (SELECT V6 FROM master1 WHERE code = gs.STPTCode) AS STPTRegion,"
             SqlString = SqlString & " (SELECT name FROM master1 WHERE code = gs.PartyCode) AS PartyName,"
             SqlString = SqlString & " (SELECT name FROM master1 WHERE code = (SELECT V20 FROM master1 WHERE code = gs.PartyCode)) AS Partycountry,"
             SqlString = SqlString & " (SELECT t12 FROM master1 WHERE code = gs.PartyCode) AS Party_pan"
@@ -123,7 +123,7 @@ Partial Public Class VATReportModule
             SqlString = SqlString & ",sum(TaxAmt) as TaxableAmt,sum(ItmMainQty) as Qty,sum(ActualAmt) as PurAmt,sum(IGSTAmt) as IAmt,sum(SGSTAmt) as SAmt"
             SqlString = SqlString & ",(select V2+V3+V4 from master1 where code=GSTSummary.TaxCat) as ExemptType"
             SqlString = SqlString & ",(select B8 from master1 where code=GSTSummary.STPTCode) as CPEnable"
-            SqlString = SqlString & ",(select V5 from master1 where code=GSTSummary.STPTCode) as STPTRegion"
+            SqlString = SqlString & ",(select V6 from master1 where code=GSTSummary.STPTCode) as STPTRegion"
             SqlString = SqlString & ",(select name from master1 as m where m.code=GSTSummary.partycode) as PartyName "
             SqlString = SqlString & ",(select name from master1 as m1 where m1.code = (select V20 from master1 as m where m.code=GSTSummary.partycode)) as Partycountry "
             SqlString = SqlString & ",(select t12 from master1 as m where m.code=GSTSummary.PartyCode) as Party_pan"
@@ -208,12 +208,12 @@ Partial Public Class VATReportModule
                     If IsDBNull(rsBillwise_a("PurAmt1").value) = False Then
                         iSalesRetVatAmt = rsBillwise_a("PurAmt1").value
                     End If
-                    If IsDBNull(rsBillwise_a("PurAmt2").value) = False Then
-                        iSalesRetVatAmt2 = rsBillwise_a("PurAmt2").value
-                    End If
-                    ' A region of 0 books the SGST as ordinary VAT. Any other region sends the
-                    ' taxable amount and the IGST to the import columns.
+                    ' A region of 0 books the amount and the SGST as ordinary VAT. Any other region
+                    ' sends the taxable amount and the IGST to the import columns.
                     If rsBillwise_a("STPTRegion").value = 0 Then
+                        If IsDBNull(rsBillwise_a("PurAmt2").value) = False Then
+                            iSalesRetVatAmt2 = rsBillwise_a("PurAmt2").value
+                        End If
                         iSalesRetVatAmt3 = Purchasetaxamt
                     Else
                         iSalesRetTaxAble = iTaxableAmt

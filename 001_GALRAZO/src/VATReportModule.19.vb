@@ -62,12 +62,14 @@ Partial Public Class VATReportModule
         End If
 
         ' VchType 2 fills the Purchase columns and VchType 10 fills the Purchase Return columns.
+        ' Each total is the type's at the row's rate within the range.
+        Dim RateInRange As String = " and m.taxrate=GSTSummary.taxrate and m.dated >= " & SqlDate(CDate(ReportFilters(0)), 0, False) & " and m.dated <= " & SqlDate(CDate(ReportFilters(1)), 0, False)
         tmpsql = " select STPTCode,taxrate,taxrate,localinterstate,"
         tmpsql = tmpsql + " (select name from Master1 where Master1.Code=GSTSummary.STPTCode) as name,"
-        tmpsql = tmpsql + " (select SUM(taxamt) from GSTSummary as m where m.STPTCode =GSTSummary.STPTCode and VchType=2) as sale_amt,"
-        tmpsql = tmpsql + " (select SUM(cgstamt) from GSTSummary as m where m.STPTCode=GSTSummary.STPTCode and VchType=2)  as tax_amt,"
-        tmpsql = tmpsql + " (select  SUM(taxamt) from GSTSummary as m where m.STPTCode =GSTSummary.STPTCode and VchType=10) as salereturn_amt,"
-        tmpsql = tmpsql + " (select SUM(cgstamt) from GSTSummary as m where m.STPTCode=GSTSummary.STPTCode and VchType=10)  as salereturntax_amt "
+        tmpsql = tmpsql + " (select SUM(taxamt) from GSTSummary as m where m.STPTCode =GSTSummary.STPTCode and VchType=2" & RateInRange & ") as sale_amt,"
+        tmpsql = tmpsql + " (select SUM(igstamt+cgstamt+sgstamt) from GSTSummary as m where m.STPTCode=GSTSummary.STPTCode and VchType=2" & RateInRange & ")  as tax_amt,"
+        tmpsql = tmpsql + " (select  SUM(taxamt) from GSTSummary as m where m.STPTCode =GSTSummary.STPTCode and VchType=10" & RateInRange & ") as salereturn_amt,"
+        tmpsql = tmpsql + " (select SUM(igstamt+cgstamt+sgstamt) from GSTSummary as m where m.STPTCode=GSTSummary.STPTCode and VchType=10" & RateInRange & ")  as salereturntax_amt "
         tmpsql = tmpsql + " from GSTSummary where vchtype in(2,10) "
 
         ' Both ends of the date range are inclusive.
@@ -127,7 +129,7 @@ Partial Public Class VATReportModule
 
             ColCnt = ColCnt + 1
 
-            If IsDBNull(rs!sale_amt) = False Then
+            If IsDBNull(rs!sale_amt.Value) = False Then
                 MasterArr(ColCnt) = RoundWithTax(rs!sale_amt, CompCurrency.CurrencyDecimalPlace)
                 SaleShareAmt = rs!sale_amt
                 ' An empty footer slot is treated as 0 before adding. Footer indexes match column
@@ -139,7 +141,7 @@ Partial Public Class VATReportModule
             ColCnt = ColCnt + 1
 
 
-            If IsDBNull(rs!tax_amt) = False Then
+            If IsDBNull(rs!tax_amt.Value) = False Then
                 MasterArr(ColCnt) = RoundWithTax(rs!tax_amt, CompCurrency.CurrencyDecimalPlace)
                 TaxShareAmt = rs!tax_amt
                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = 0
@@ -147,7 +149,7 @@ Partial Public Class VATReportModule
             End If
             ColCnt = ColCnt + 1
 
-            If IsDBNull(rs!salereturn_amt) = False Then
+            If IsDBNull(rs!salereturn_amt.Value) = False Then
                 ' Returns are shown and totalled as negatives. A return sum of 200 shows as -200
                 ' and lowers the footer by 200.
                 MasterArr(ColCnt) = RoundWithTax(rs!salereturn_amt * -1, CompCurrency.CurrencyDecimalPlace)
@@ -157,7 +159,7 @@ Partial Public Class VATReportModule
             End If
             ColCnt = ColCnt + 1
 
-            If IsDBNull(rs!salereturntax_amt) = False Then
+            If IsDBNull(rs!salereturntax_amt.Value) = False Then
                 MasterArr(ColCnt) = RoundWithTax(rs!salereturntax_amt * -1, CompCurrency.CurrencyDecimalPlace)
                 SalereturntaxAmt = rs!salereturntax_amt
                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = 0

@@ -67,9 +67,9 @@ Partial Public Class VATReportModule
         StrSql = " select STPTCode,taxrate,localinterstate,"
         StrSql += " (select name from Master1 where Master1.Code=GSTSummary.STPTCode) as name,"
         StrSql += " (select SUM(taxamt) from GSTSummary as m where m.STPTCode =GSTSummary.STPTCode and VchType=9" & RateInRange & ") as sale_amt,"
-        StrSql += " (select SUM(cgstamt) from GSTSummary as m where m.STPTCode=GSTSummary.STPTCode and VchType=9" & RateInRange & ")  as tax_amt,"
+        StrSql += " (select SUM(igstamt+cgstamt+sgstamt) from GSTSummary as m where m.STPTCode=GSTSummary.STPTCode and VchType=9" & RateInRange & ")  as tax_amt,"
         StrSql += " (select  SUM(taxamt) from GSTSummary as m where m.STPTCode =GSTSummary.STPTCode and VchType=3" & RateInRange & ") as salereturn_amt,"
-        StrSql += " (select SUM(cgstamt) from GSTSummary as m where m.STPTCode=GSTSummary.STPTCode and VchType=3" & RateInRange & ")  as salereturntax_amt "
+        StrSql += " (select SUM(igstamt+cgstamt+sgstamt) from GSTSummary as m where m.STPTCode=GSTSummary.STPTCode and VchType=3" & RateInRange & ")  as salereturntax_amt "
         StrSql += " from GSTSummary where vchtype in(9,3) "
         ' Both ends of the date range are inclusive.
         StrSql += " and dated >= " & funcGetDate(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & funcGetDate(CDate(ReportFilters(1)), 0, False) & ""

@@ -115,7 +115,7 @@ Partial Public Class VATReportModule
         LQuery = LQuery & " ,sum(IGSTAmt) as IAmt,sum(SGSTAmt) as SAmt "
         LQuery = LQuery & " ,(select V2+V3+V4 from master1 where code=GSTSummary.TaxCat) as ExemptType"
         LQuery = LQuery & " ,(select B8 from master1 where code=GSTSummary.STPTCode) as CPEnable"
-        LQuery = LQuery & " ,(select V5 from master1 where code=GSTSummary.STPTCode) as STPTRegion"
+        LQuery = LQuery & " ,(select V6 from master1 where code=GSTSummary.STPTCode) as STPTRegion"
         LQuery = LQuery & " from GSTSummary where "
         ' Purchase uses vchtype 2, adding 10 when returns are included; sales uses 9, adding 3
         ' when returns are included. These are the codes the sign rule below treats as returns.
