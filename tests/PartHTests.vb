@@ -365,9 +365,9 @@ Public Class PartHTests
     Public Sub MonthlyVATRegisterCountsTheMonthsInvoices()
         Dim List As Windows.Forms.ListView = Run("VATReportModule", "LoadMonthlyVATRegister", 0, "Purchase Register", 1, F, 2, T, 3, "Y")
         Assert.Equal("Monthly VAT Register - Purchase", Labels("LableHading").Text)
-        Assert.Equal("June|2|16,200.00|0.00|0.00|0.00|16,200.00|0.00|0.00|0.00", Row(List, 0))
+        Assert.Equal("June|2|16,200.00|0.00|16,200.00|972.00|0.00|0.00|0.00|0.00", Row(List, 0))
         List = Run("VATReportModule", "LoadMonthlyVATRegister", 0, "Sales Register", 1, F, 2, T, 3, "Y")
-        Assert.Equal("June|2|4,400.00|0.00|0.00|0.00|4,400.00|0.00|0.00|0.00", Row(List, 0))
+        Assert.Equal("June|2|4,400.00|0.00|4,400.00|264.00|0.00|0.00|0.00|0.00", Row(List, 0))
         ' The row opens the bill-wise register for the month.
         Assert.StartsWith("VATRegister_SaleBillWise;01-Jun-2024;30-Jun-2024;Y;", CStr(List.Items(0).Tag))
     End Sub
@@ -393,9 +393,9 @@ Public Class PartHTests
         Dim List As Windows.Forms.ListView = Run("VATReportModule", "LoadVATSummaries_PurchaseVATSummary", 0, F, 1, T)
         Assert.Equal("Purchase VAT Summary", Labels("LableHading").Text)
         Assert.Equal(1, List.Items.Count)
-        Assert.Equal("Local-12%|17,000.00|1,020.00|800.00|48.00|16,200.00|972.00", Row(List, 0))
+        Assert.Equal("Local-12%|17,000.00|2,040.00|800.00|96.00|16,200.00|1,944.00", Row(List, 0))
         List = Run("VATReportModule", "LoadVATSummaries_SaleVATSummary", 0, F, 1, T)
-        Assert.Equal("Local-12%|5,000.00|300.00|600.00|36.00|4,400.00|264.00", Row(List, 0))
+        Assert.Equal("Local-12%|5,000.00|600.00|600.00|72.00|4,400.00|528.00", Row(List, 0))
         List = Run("VATReportModule", "LoadVATSummaries_PurchaseTypeWiseSummary", 0, F, 1, T)
         Assert.Equal("GST Purchase|17,000.00|1,020.00|800.00|48.00|16,200.00|972.00", Row(List, 0))
         List = Run("VATReportModule", "LoadVATSummaries_SaleTypeWiseSummary", 0, F, 1, T)
@@ -575,9 +575,13 @@ End Class
 ''' Pcs, buyer Asha Buyers and supplier Gita Mills, and, through the voucher save in the Local
 ''' types (which post the tax to the CGST and SGST ledgers): P/1 10-May (10 Pen at 100, 20 Ink at
 ''' 50), S/1 20-May (2 Pen at 150), S/2 5-Jun (10 Ink at 80, 1 Pen at 150), P/2 10-Jun (5 Pen at
-''' 100), fixed-mode orders PO/1 12-Jun (4 Pen at 100) and SO/1 14-Jun (6 Ink at 80); and indent
-''' IN/1's reference (7-Jun, 10 Pen for 1000), which the indent screens outside this project write,
-''' under the record types the two indent statements read (37 and 38).
+''' 100), fixed-mode orders PO/1 12-Jun (4 Pen at 100) and SO/1 14-Jun (6 Ink at 80); in July, in
+''' the Local types or, marked Central, the Central types (their lines taxed in IGST at the item's
+''' rate): P/3 2-Jul (10 Pen at 100, 20 Ink at 50), P/4 3-Jul Central (20 Ink at 60), PR/1 8-Jul
+''' (4 Ink at 50), PR/2 9-Jul Central (5 Ink at 60), S/3 15-Jul (5 Pen at 150), S/4 16-Jul Central
+''' (10 Ink at 80), SR/1 20-Jul (1 Pen at 150); and indent IN/1's reference (7-Jun, 10 Pen for
+''' 1000), which the indent screens outside this project write, under the record types the two
+''' indent statements read (37 and 38).
 ''' </summary>
 Public Class HWorkingCompany
     Inherits CompanyFixture
@@ -607,9 +611,25 @@ Public Class HWorkingCompany
                                    New Object() {SALE, "S/2", #6/5/2024#, New Object() {New Object() {Ink, 10.0, 80.0}, New Object() {Pen, 1.0, 150.0}}},
                                    New Object() {PURCHASE, "P/2", #6/10/2024#, New Object() {New Object() {Pen, 5.0, 100.0}}},
                                    New Object() {PURCHASE_ORDER, "PO/1", #6/12/2024#, New Object() {New Object() {Pen, 4.0, 100.0}}},
-                                   New Object() {SALE_ORDER, "SO/1", #6/14/2024#, New Object() {New Object() {Ink, 6.0, 80.0}}}}
-            Dim Sale As Boolean = V(0) = SALE Or V(0) = SALE_ORDER
-            Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, V(0), V(1), V(2), Co.Code(If(Sale, "Asha Buyers", "Gita Mills")), Co.Code(If(Sale, "Local Sale", "Local Purchase")), V(3), Nothing)
+                                   New Object() {SALE_ORDER, "SO/1", #6/14/2024#, New Object() {New Object() {Ink, 6.0, 80.0}}},
+                                   New Object() {PURCHASE, "P/3", #7/2/2024#, New Object() {New Object() {Pen, 10.0, 100.0}, New Object() {Ink, 20.0, 50.0}}},
+                                   New Object() {PURCHASE, "P/4", #7/3/2024#, New Object() {New Object() {Ink, 20.0, 60.0}}, "Central"},
+                                   New Object() {PURCHASE_RETURN, "PR/1", #7/8/2024#, New Object() {New Object() {Ink, 4.0, 50.0}}},
+                                   New Object() {PURCHASE_RETURN, "PR/2", #7/9/2024#, New Object() {New Object() {Ink, 5.0, 60.0}}, "Central"},
+                                   New Object() {SALE, "S/3", #7/15/2024#, New Object() {New Object() {Pen, 5.0, 150.0}}},
+                                   New Object() {SALE, "S/4", #7/16/2024#, New Object() {New Object() {Ink, 10.0, 80.0}}, "Central"},
+                                   New Object() {SALE_RETURN, "SR/1", #7/20/2024#, New Object() {New Object() {Pen, 1.0, 150.0}}}}
+            Dim Selling As Boolean = V(0) = SALE Or V(0) = SALE_ORDER Or V(0) = SALE_RETURN
+            Dim Region As String = If(V.Length > 4, V(4), "Local")
+            Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, V(0), V(1), V(2), Co.Code(If(Selling, "Asha Buyers", "Gita Mills")), Co.Code(Region & If(Selling, " Sale", " Purchase")), V(3), Nothing)
+            If Region = "Central" Then
+                For I As Integer = 0 To H.GridInfo.Length - 1
+                    With H.GridInfo(I)
+                        .IGSTPer = .CGSTPer + .SGSTPer : .IGSTAmt = .CGSTAmt + .SGSTAmt
+                        .CGSTPer = 0 : .SGSTPer = 0 : .CGSTAmt = 0 : .SGSTAmt = 0
+                    End With
+                Next
+            End If
             H.Rectype = Const_Management.GetVchRectypeID(V(0), "Fixed Mode", "").newRectypeID
             Call New InventryVoucherUDT().SaveInvVoucher(H, V(0), Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
         Next
@@ -624,7 +644,7 @@ Public Class HWorkingCompany
     End Sub
 End Class
 
-''' <summary>Tax and order reports on HWorkingCompany, in June 2024.</summary>
+''' <summary>Tax and order reports on HWorkingCompany, in June and July 2024.</summary>
 Public Class PartHWorkingCompanyTests
     Implements IClassFixture(Of HWorkingCompany), IDisposable
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
@@ -648,11 +668,53 @@ Public Class PartHWorkingCompanyTests
         Assert.Equal({"VAT 12%|500.00|60.00|0.00|0.00|500.00|60.00", "VAT 5%|800.00|40.00|0.00|0.00|800.00|40.00"}, {Row(L, 4), Row(L, 8)})
         Assert.Equal("2.00", R.Footer(6))
         L = R.Run("VATReportModule", "LoadVATSummaries_SaleVATSummary", 0, F, 1, T)
-        Assert.Equal({"Local-5%|800.00|20.00|||800.00|20.00", "Local-12%|150.00|9.00|||150.00|9.00"}, Rows(L))
-        Assert.Equal("950.00|29.00", String.Join("|", R.Footer.Skip(1).Take(2)))
+        Assert.Equal({"Local-5%|800.00|40.00|||800.00|40.00", "Local-12%|150.00|18.00|||150.00|18.00"}, Rows(L))
+        Assert.Equal("950.00|58.00", String.Join("|", R.Footer.Skip(1).Take(2)))
+        ' A range with purchases and no return: P/2's 500 and its 60.
+        Assert.Equal({"Local-12%|500.00|60.00|||500.00|60.00"}, Rows(R.Run("VATReportModule", "LoadVATSummaries_PurchaseVATSummary", 0, F, 1, T)))
         ' May leaves 67 of CGST and of SGST in hand (85 bought less 18 sold); June adds 30 - 29.
         L = R.Run("MixReport", "loadGSTSummary_old1", 0, F, 1, T, 2, "N", 3, "V")
         Assert.Equal({"Opening Balance||0.00|67.00|67.00|134.00", "GST Payable||0.00|68.00|68.00|136.00"}, {RowOf(L, "Opening Balance"), RowOf(L, "GST Payable")})
+    End Sub
+
+    <Fact>
+    Public Sub PurchaseReturnRegistersKeepToTheOnePurchaseTypeAsked()
+        Dim JulF As Date = #7/1/2024#, JulT As Date = #7/31/2024#
+        ' PR/1: 4 Ink at 50, 200 + 5 + 5; PR/2: 5 Ink at 60, 300 + 15.
+        For Each E As String() In {New String() {"Local Purchase", "08-07-2024|PR/1", "210.00", "4.00"}, New String() {"Central Purchase", "09-07-2024|PR/2", "315.00", "5.00"}}
+            Assert.Equal({E(1) & "|Gita Mills|" & E(0) & "|" & E(2)}, Rows(R.Run("AccRepModule", "loadPurchaseReturnRegister", 0, "ALL", 3, "ONE", 4, E(0), 5, "--All Series--", 6, JulF, 7, JulT, 8, "Name")))
+            Assert.Equal({E(1) & "|Gita Mills|" & E(0) & "|" & E(2)}, Rows(R.Run("AccRepModule", "loadPurchaseReturnRegister", 0, "ONE", 2, "Gita Mills", 3, "ONE", 4, E(0), 5, "--All Series--", 6, JulF, 7, JulT, 8, "Name")))
+            Assert.Equal({E(1) & "|Gita Mills|" & E(0) & "|" & E(2)}, Rows(R.Run("MixReport", "loadPurchaseReturnRegister2", 0, "ALL", 3, "ONE", 4, E(0), 5, "--All Series--", 6, JulF, 7, JulT, 8, "Name", 17, "N")))
+            Assert.Equal({E(1) & "|Gita Mills|Ink|" & E(0) & "|" & E(3) & "|Pcs"}, Rows(R.Run("InvRepModule", "loadInvRegStdPurchaseReturnRegister", 0, "ALL", 3, "ONE", 4, E(0), 5, "--All Series--", 6, JulF, 7, JulT, 8, "Name")))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub JulysVATReportsTakeEachVoucherByItsRegionRateAndRange()
+        Dim JulF As Date = #7/1/2024#, JulT As Date = #7/31/2024#
+        ' Sales: S/3 750 local (SGST 45), SR/1 150 back (SGST 9), S/4 800 inter-state (IGST 40).
+        Dim L As Windows.Forms.ListView = R.Run("VATReportModule", "LoadMonthlyVATRegister", 0, "Sales Register", 1, JulF, 2, JulT, 3, "Y")
+        Assert.Equal({"July|3|1,400.00|0.00|600.00|36.00|800.00|40.00|0.00|0.00"}, Rows(L))
+        ' Purchases: P/3 2000 local (SGST 60 + 25), PR/1 200 back (SGST 5); P/4 1200 inter-state
+        ' (IGST 60), PR/2 300 back (IGST 15).
+        L = R.Run("VATReportModule", "LoadMonthlyVATRegister", 0, "Purchase Register", 1, JulF, 2, JulT, 3, "Y")
+        Assert.Equal({"July|4|2,700.00|0.00|1,800.00|80.00|900.00|45.00|0.00|0.00"}, Rows(L))
+        ' The purchase return book: PR/1 local (210 with its tax, SGST 5), PR/2 inter-state (300, IGST 15).
+        L = R.Run("VATReportModule", "LoadVATRegister_PurchaseReturnBillWise", 0, JulF, 1, JulT, 4, "N")
+        Assert.Equal({"08-07-2024|PR/1|Gita Mills||210.00|0.00|210.00|5.00|0.00|0.00|0.00|0.00", "09-07-2024|PR/2|Gita Mills||300.00|0.00|0.00|0.00|300.00|15.00|0.00|0.00"}, Rows(L))
+        L = R.Run("VATReportModule", "LoadVATRegister_PurchaseReturnBillWise", 0, JulF, 1, JulT, 4, "Y")
+        Assert.Equal({"08-07-2024|PR/1|Gita Mills||Ink|-4.00|Pcs|200.00|0.00|200.00|5.00|0.00|0.00|0.00|0.00", "09-07-2024|PR/2|Gita Mills||Ink|-5.00|Pcs|300.00|0.00|0.00|0.00|300.00|15.00|0.00|0.00"}, Rows(L))
+
+        ' Each type and rate with its own July purchases and returns, tax CGST + SGST or IGST.
+        L = R.Run("VATReportModule", "LoadVATSummaries_PurchaseVATSummary", 0, JulF, 1, JulT)
+        Assert.Equal({"Local-5%|1,000.00|50.00|200.00|10.00|800.00|40.00", "Local-12%|1,000.00|120.00|||1,000.00|120.00", "Import-5%|1,200.00|60.00|300.00|15.00|900.00|45.00"}, Rows(L))
+        Assert.Equal("3,200.00|230.00|500.00|25.00|2,700.00|205.00", String.Join("|", R.Footer.Skip(1).Take(6)))
+        ' Days with returns only.
+        L = R.Run("VATReportModule", "LoadVATSummaries_PurchaseVATSummary", 0, #7/8/2024#, 1, #7/9/2024#)
+        Assert.Equal({"Local-5%|||200.00|10.00|-200.00|-10.00", "Import-5%|||300.00|15.00|-300.00|-15.00"}, Rows(L))
+        L = R.Run("VATReportModule", "LoadVATSummaries_SaleVATSummary", 0, JulF, 1, JulT)
+        Assert.Equal({"Local-12%|750.00|90.00|150.00|18.00|600.00|72.00", "Import-5%|800.00|40.00|||800.00|40.00"}, Rows(L))
+        Assert.Equal("1,550.00|130.00|150.00|18.00|1,400.00|112.00", String.Join("|", R.Footer.Skip(1).Take(6)))
     End Sub
 
     <Fact>
