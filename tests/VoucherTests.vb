@@ -751,6 +751,38 @@ Public Class VoucherTests
         ' Two lines in different units total under "Unit".
         Assert.Equal({"Unit", "Unit"}, {P.Alt_Unit_Total(Sales("Cap+Shirt"), 2), P.Unit_Total_Sub(Sales("Cap+Shirt"), 2)})
     End Sub
+
+    <Fact>
+    Public Sub GatePassesOutAgainstASaleLeaveTheRestPendingAndTheSaleAsItIs()
+        Dim Ram As Long = Co.Code("Ram Traders"), Shirt As Long = Co.Code("Shirt"), Trouser As Long = Co.Code("Trouser")
+        ' S/9 (15-Jun) raises gate pass references for its 5 Shirt (3000) and 2 Trouser (2000);
+        ' GPO/1 (16-Jun) takes 3 Shirt out against them, GPO/2 (17-Jun) 4 Shirt, of which 2 are pending.
+        ' The Shirt are Blue (the company's one parameter, Colour, which its parameter screen sets).
+        DatabaseHandles.Connection2.Execute("INSERT INTO ParameterConfig (ItemGrpCode, NumberOfParameter, P1) VALUES (-1, 1, 'Colour')")
+        Dim Invoice As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, SALE, "S/9", VoucherFixture.JunDate, Ram, Co.Code("GST Sale"),
+                                                                                                  {New Object() {Shirt, 5.0, 600.0}, New Object() {Trouser, 2.0, 1000.0}}, Nothing)
+        Invoice.Rectype = InventryVoucherUDT.GatePassRecType
+        Invoice.GridInfo(0).udtVchItemMCBinRef(0).udtItmParameterRef = {New NewMasterService.udtItmParameterDetails With {.Para1 = "Blue", .MainQty = -5}}
+        Dim Code As Long = New InventryVoucherUDT().SaveInvVoucher(Invoice, SALE)
+        For Each G As Object() In {New Object() {"GPO/1", 1, 3.0}, New Object() {"GPO/2", 2, 4.0}}
+            Dim GatePass As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, GATE_PASS_OUT, G(0), VoucherFixture.JunDate.AddDays(G(1)), Ram, 0, {New Object() {Shirt, G(2), 600.0}}, Nothing)
+            GatePass.RectypeAdjustID = InventryVoucherUDT.GatePassRecType
+            Call New InventryVoucherUDT().SaveInvVoucher(GatePass, GATE_PASS_OUT)
+        Next
+
+        ' Once adjusted, S/9 is refused (6 Shirt) and stays as it was.
+        Invoice.GridInfo(0).MainQty = 6
+        Dim Saver As New InventryVoucherUDT
+        Dim Refused As InvalidOperationException = Assert.Throws(Of InvalidOperationException)(Sub() Saver.SaveInvVoucher(Invoice, SALE, Nothing, Code))
+        Assert.Equal("References are Adjusted in Vchtype :   Vchno: GPO/1  Dated : 16-06-2024 .Can't Allow to Modify. ", Refused.Message)
+
+        ' Shirt: 5 out on the sale, 3 + 2 adjusted (1800 + 1200), none pending; Trouser's 2 pending.
+        Dim L = Report("AdvInvRepModule", "loadGatePassStatement", 0, "ALL", 3, "--All Series--", 4, #6/1/2024#, 5, #6/30/2024#, 6, "Name", 7, "Y", 8, "Y", 9, "Y", 10, "Y")
+        Assert.Equal({"15-06-2024|S/9|Ram Traders|Shirt|Main Store|Blue|5.00|5.00|0.00|Pcs|600|3,000.00||||",
+                      "||||||||||||16-06-2024|GPO/1/|3.00|1,800.00", "||||||||||||17-06-2024|GPO/2/|2.00|1,200.00",
+                      "15-06-2024|S/9|Ram Traders|Trouser|Main Store||2.00|0.00|2.00|Pcs|1000|2,000.00||||"}, Rows(L))
+        Assert.Equal("7.00|5.00|2.00", String.Join("|", Runner.Footer.Skip(6).Take(3)))
+    End Sub
 End Class
 
 ''' <summary>

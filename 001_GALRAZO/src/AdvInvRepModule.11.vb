@@ -379,13 +379,13 @@ Partial Public Class AdvInvRepModule
             End If
             MastList.Items.Add(itm)
 
-            ' Adjusting vouchers are read from vchitemref (method 2, rectype 8) by refcode only,
-            ' with no date or item condition. Each one becomes its own row under the main row.
+            ' Adjusting vouchers are read from VchItemRef_GatePass (method 2, rectype 14) by refcode
+            ' only, with no date or item condition. Each one becomes its own row under the main row.
             If ReportFilters(9) = "Y" Then
                 Dim tmpArrayRecAdjust As New Recordset
                 Dim sqlstradjust As String = ""
                 ' refcode is spliced in unquoted, so it must be numeric.
-                sqlstradjust = "     select vchno as adjvchno,vchcode as adjvchcode,vchtype as adjvchtype,dated as adjdated,mainqty as adjqty,amount as adjamt,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series from vchitemref where method=2 and rectype=8 and refcode=" & tmpArrayRecords.Fields("refcode").Value & ""
+                sqlstradjust = "     select vchno as adjvchno,vchcode as adjvchcode,vchtype as adjvchtype,dated as adjdated,mainqty as adjqty,amount as adjamt,(select seriescode from tran1 as t where t.vchcode=VchItemRef_GatePass.vchcode) as series from VchItemRef_GatePass where method=2 and rectype=14 and refcode=" & tmpArrayRecords.Fields("refcode").Value & ""
                 tmpArrayRecAdjust = QueryExecutor.RunSqlQueryReturn(sqlstradjust, 1)
                 Do While tmpArrayRecAdjust.EOF = False
                     ' An abort inside the adjustment loop jumps straight to the cleanup and skips

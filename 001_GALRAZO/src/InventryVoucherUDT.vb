@@ -45,9 +45,16 @@ End Enum
 ''' Inventory voucher as callers hand it in, and SaveInvVoucher, which writes it into the voucher
 ''' tables: tran1 (header), tran2 (TranType 1 item lines, 2 bill sundries, 0 ledger postings),
 ''' MasterBinItem (stock per bin), ItemParameterDetails (its parameter lines), GSTSummary, MasterOpening (party reference), BillSettlement,
-''' VchTransport and VchItemRef (item references of orders, challans and quotations).
+''' VchTransport and VchItemRef (item references of orders, challans and quotations; a sale's gate
+''' pass references in VchItemRef_GatePass).
 ''' </summary>
 Public Class InventryVoucherUDT
+
+    ''' <summary>
+    ''' The rec type of a sale's gate pass references, which a gate pass out adjusts: the gate pass
+    ''' statement and MasterService.RistrictRefModify read them in VchItemRef_GatePass under it.
+    ''' </summary>
+    Public Const GatePassRecType As Integer = 14
 
     Public Structure udtVchItemMCBinRefDetails
         Dim SrNo As Integer
@@ -274,7 +281,7 @@ Public Class InventryVoucherUDT
             rs = AccountingVoucherUDT.RunParamQuery("SELECT RefCode FROM MasterOpening WHERE VchCode = ? AND Method = 'New Ref.'", New Object() {VchCode})
             If Not rs.EOF Then RefCode = RecalculateBalance.Num(rs.Fields(0).Value)
             AppGlobals.BalanceRecalculator.LedgerMasters(VchCode, Touched)
-            For Each Tbl As String In New String() {"Tran1", "Tran2", "MasterBinItem", "ItemParameterDetails", "MasterOpening", "GSTSummary", "GSTSummaryOtherVch", "BillSettlement", "VchTransport", "VchItemRef"}
+            For Each Tbl As String In New String() {"Tran1", "Tran2", "MasterBinItem", "ItemParameterDetails", "MasterOpening", "GSTSummary", "GSTSummaryOtherVch", "BillSettlement", "VchTransport", "VchItemRef", "VchItemRef_GatePass"}
                 AccountingVoucherUDT.RunParamQuery("DELETE FROM " & Tbl & " WHERE VchCode = ?", New Object() {VchCode})
             Next
         Else
@@ -447,18 +454,19 @@ Public Class InventryVoucherUDT
     ''' number, its quantities and amount). One adjusted against a rec type (RectypeAdjustID) takes
     ''' the line's quantity out of the party's references of that type for the item still pending,
     ''' the oldest first (Method 2, negative, under the reference's RefCode and RefNo, RecType and
-    ''' AdjRecType the type adjusted).
+    ''' AdjRecType the type adjusted). References of the gate pass rec type (a sale's, which a gate
+    ''' pass out adjusts) stand in VchItemRef_GatePass.
     ''' </summary>
     Private Sub SaveItemRef(ByRef VchHead As TranSaleVchHeaderDetails, ByVal Line As TranSaleVchBodyDetails)
         Dim Qty As Double = Math.Abs(Line.MainQty), Part As Double
         Dim k As Integer = 0
         Dim rs As Recordset
         If VchHead.Rectype <> 0 Then
-            rs = AccountingVoucherUDT.RunParamQuery("SELECT MAX(RefCode) FROM VchItemRef", New Object() {})
+            rs = AccountingVoucherUDT.RunParamQuery("SELECT MAX(RefCode) FROM " & RefTable(VchHead.Rectype), New Object() {})
             ItemRefRow(VchHead, Line, RecalculateBalance.Num(rs.Fields(0).Value) + 1, VchHead.Rectype, VchHead.RectypeAdjustID, 1, 1, "" & VchHead.Vchno, 1)
         End If
         If VchHead.RectypeAdjustID = 0 Or Qty = 0 Then Exit Sub
-        rs = AccountingVoucherUDT.RunParamQuery("SELECT RefCode, SUM(MainQty), MAX(IIF(Method = 1, RefNo, '')) FROM VchItemRef WHERE RecType = ? AND PartyCode = ? AND ItemCode = ? GROUP BY RefCode HAVING SUM(MainQty) > 0 ORDER BY MIN(Dated), RefCode",
+        rs = AccountingVoucherUDT.RunParamQuery("SELECT RefCode, SUM(MainQty), MAX(IIF(Method = 1, RefNo, '')) FROM " & RefTable(VchHead.RectypeAdjustID) & " WHERE RecType = ? AND PartyCode = ? AND ItemCode = ? GROUP BY RefCode HAVING SUM(MainQty) > 0 ORDER BY MIN(Dated), RefCode",
                                                 New Object() {VchHead.RectypeAdjustID, VchHead.Party, Line.ItemCode})
         While Not rs.EOF And Qty > 0
             Part = Math.Min(Qty, rs.Fields(1).Value)
@@ -469,14 +477,25 @@ Public Class InventryVoucherUDT
         End While
     End Sub
 
-    ''' <summary>One VchItemRef row of a line, Share of its quantities and amount (below zero out of a reference).</summary>
+    ''' <summary>The table of the item references of a rec type.</summary>
+    Private Shared Function RefTable(ByVal RecType As Long) As String
+        Return IIf(RecType = GatePassRecType, "VchItemRef_GatePass", "VchItemRef")
+    End Function
+
+    ''' <summary>
+    ''' One item reference row of a line (in RecType's table), Share of its quantities and amount
+    ''' (below zero out of a reference), with the bin and parameters of its first bin line.
+    ''' </summary>
     Private Sub ItemRefRow(ByRef VchHead As TranSaleVchHeaderDetails, ByVal Line As TranSaleVchBodyDetails, ByVal RefCode As Long, ByVal RecType As Long, ByVal AdjRecType As Long,
                            ByVal Method As Integer, ByVal SrNo As Integer, ByVal RefNo As String, ByVal Share As Double)
-        AccountingVoucherUDT.SaveRow("VchItemRef", New Object() {"RefCode", RefCode, "RecType", RecType, "AdjRecType", AdjRecType, "ItemSrNo", Line.SrNo, "Method", Method, "VchCode", VchHead.VchCode,
-                "VchNo", "" & VchHead.Vchno, "VchType", VchHead.VchType, "PartyCode", VchHead.Party, "ItemCode", Line.ItemCode, "MCCode", Line.MatCentCode, "SrNo", SrNo,
+        Dim Bin As New udtVchItemMCBinRefDetails, P As New NewMasterService.udtItmParameterDetails
+        If Line.udtVchItemMCBinRef IsNot Nothing Then Bin = Line.udtVchItemMCBinRef(0)
+        If Bin.udtItmParameterRef IsNot Nothing Then P = Bin.udtItmParameterRef(0)
+        AccountingVoucherUDT.SaveRow(RefTable(RecType), New Object() {"RefCode", RefCode, "RecType", RecType, "AdjRecType", AdjRecType, "ItemSrNo", Line.SrNo, "Method", Method, "VchCode", VchHead.VchCode,
+                "VchNo", "" & VchHead.Vchno, "VchType", VchHead.VchType, "PartyCode", VchHead.Party, "ItemCode", Line.ItemCode, "MCCode", Line.MatCentCode, "BinCode", Bin.Bin, "SrNo", SrNo,
                 "Dated", AccountingVoucherUDT.ParamDate(VchHead.VchDate), "DueDate", AccountingVoucherUDT.ParamDate(VchHead.VchDate), "RefNo", RefNo,
                 "MainQty", Share * Math.Abs(Line.MainQty), "AltQty", Share * Math.Abs(Line.AltQty), "SubQty", Share * Math.Abs(Line.SubQty), "Amount", Share * Math.Abs(Line.Amount),
-                "NepaliDate", "" & VchHead.NepaliDate, "NepaliFY", "" & VchHead.NepaliFY})
+                "Para1", "" & P.Para1, "Para2", "" & P.Para2, "Para3", "" & P.Para3, "Para4", "" & P.Para4, "Para5", "" & P.Para5, "NepaliDate", "" & VchHead.NepaliDate, "NepaliFY", "" & VchHead.NepaliFY})
     End Sub
 
     ''' <summary>
