@@ -814,6 +814,46 @@ Public Class WorkingCompanyReportTests
     End Sub
 
     <Fact>
+    Public Sub RegistersWithItemLinesListTheItemsOnly()
+        Dim Co As New MastersFixture.MastersCompany With {.Config = Fx.Config, .Code = Fx.MakeWorking()}
+        Dim Save = Sub(Name As String, Ack As String)
+                       Assert.Equal("Saved", Ack)
+                       Co.Code(Name) = Co.Config.AfterSaveMasterCode
+                   End Sub
+        Save("Pcs", Co.Config.SetUnitMaster(New MasterConfig.udtMasterUnit With {.Name = "Pcs", .PrintName = "Pcs"}, "Admin"))
+        Save("Stationery", Co.Config.SetItemGrpMaster(New MasterConfig.udtMasterItemGrp With {.Name = "Stationery", .PrimaryGrp = True}, "Admin"))
+        For Each I As String() In {New String() {"Pen", "GST 12%"}, New String() {"Ink", "GST 5%"}}
+            Save(I(0), Co.Config.SetItemMaster(New MasterConfig.udtMasterItem With {.Name = I(0), .PrintName = I(0), .UnderGrp = Co.Code("Stationery"), .MainUnit = Co.Code("Pcs"), .TaxCategory = Co.Code(I(1)), .MaintainStk = True}, "Admin"))
+        Next
+        Save("Asha Buyers", Co.Config.SetAccountMaster(New MasterConfig.udtMasterAcc With {.Name = "Asha Buyers", .PrintName = "Asha Buyers", .UnderGrp = 116}, "Admin"))
+        Save("Gita Mills", Co.Config.SetAccountMaster(New MasterConfig.udtMasterAcc With {.Name = "Gita Mills", .PrintName = "Gita Mills", .UnderGrp = 117}, "Admin"))
+        ' Each voucher has a Pen line at 12% and an Ink line at 5%, and posts Sales or Purchases,
+        ' CGST and SGST for each line (the party in Mastercode2), which are no item lines.
+        ' P/1: 10 x 100 = 1000 + 120, 20 x 50 = 1000 + 50: 2170; S/1: 2 x 150 = 300 + 36, 4 x 80 = 320 + 16: 672;
+        ' SR/1: 1 x 150 = 150 + 18, 2 x 80 = 160 + 8: 336; PR/1: 2 x 100 = 200 + 24, 4 x 50 = 200 + 10: 434.
+        For Each V As Object() In {New Object() {PURCHASE, "P/1", #5/5/2024#, "Gita Mills", "Local Purchase", 10.0, 20.0, 100.0, 50.0},
+                                   New Object() {SALE, "S/1", #5/10/2024#, "Asha Buyers", "Local Sale", 2.0, 4.0, 150.0, 80.0},
+                                   New Object() {SALE_RETURN, "SR/1", #5/20/2024#, "Asha Buyers", "Local Sale", 1.0, 2.0, 150.0, 80.0},
+                                   New Object() {PURCHASE_RETURN, "PR/1", #5/22/2024#, "Gita Mills", "Local Purchase", 2.0, 4.0, 100.0, 50.0}}
+            VoucherFixture.SaveInv(Co, V(0), V(1), V(2), Co.Code(V(3)), Co.Code(V(4)), {New Object() {Co.Code("Pen"), V(5), V(7)}, New Object() {Co.Code("Ink"), V(6), V(8)}}, Nothing)
+        Next
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        AppGlobals.ReportBranchName = "ALL"
+        Dim R As New ReportRunner
+        ' Two item rows a voucher; the footer sums the bill, the quantities and the rates (the sale
+        ' register shows no store or type with these options).
+        For Each E As String() In {New String() {"AccRepModule", "loadSaleRegister2", "10-05-2024||S/1|Asha Buyers|672.00|Pen|2.00|150.00", "|||||Ink|4.00|80.00", "||||672.00||6.00|230.00"},
+                                   New String() {"AccRepModule", "loadPurchaseRegister2", "05-05-2024|P/1|Gita Mills|Local Purchase|2,170.00|Pen|Main Store|10.00|100.00", "|||||Ink|Main Store|20.00|50.00", "||||2,170.00|||30.00|150.00"},
+                                   New String() {"AccRepModule", "loadSalesReturnRegister", "20-05-2024|SR/1|Asha Buyers|Local Sale|336.00|Pen|Main Store|1.00|150.00", "|||||Ink|Main Store|2.00|80.00", "||||336.00|||3.00|230.00"},
+                                   New String() {"AccRepModule", "loadPurchaseReturnRegister", "22-05-2024|PR/1|Gita Mills|Local Purchase|434.00|Pen|Main Store|2.00|100.00", "|||||Ink|Main Store|4.00|50.00", "||||434.00|||6.00|150.00"},
+                                   New String() {"MixReport", "loadPurchaseReturnRegister2", "22-05-2024|PR/1|Gita Mills|Local Purchase|434.00|Pen|Main Store|2.00|100.00", "|||||Ink|Main Store|4.00|50.00", "||||434.00|||6.00|150.00"}}
+            Dim L As Windows.Forms.ListView = R.Run(E(0), E(1), 0, "ALL", 3, "ALL", 5, "--All Series--", 6, #5/1/2024#, 7, #5/31/2024#, 8, "Name", 12, "Y", 17, "N")
+            Assert.Equal({E(2), E(3)}, Rows(L))
+            Assert.Equal(E(4), String.Join("|", R.Footer.Take(L.Columns.Count)))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub ReportsKeepToTheTypeTheStoreAndTheAsOnDateTheyAreGiven()
         Dim Co As New MastersFixture.MastersCompany With {.Config = Fx.Config, .Code = Fx.MakeWorking()}
         Dim Save = Sub(Name As String, Ack As String)

@@ -365,9 +365,9 @@ Partial Public Class AccRepModule
                         ' masters named by the line's v82 and v83.
                         ItemQuery = ItemQuery & ",(select v1 from master1 where code = (select v82 from tran2 as t2 where vchcode=tran2.vchcode and mastercode1=tran2.mastercode1 and t2.srno=tran2.srno)) as disfields"
                         ItemQuery = ItemQuery & ",(select v1 from master1 where code = (select v83 from tran2 as t2 where vchcode=tran2.vchcode and mastercode1=tran2.mastercode1 and t2.srno=tran2.srno)) as markfields"
-                        ' Only tran2 lines of voucher type 9 with mastercode2 above 0 become item
-                        ' rows. A voucher with no such line produces no item rows at all.
-                        ItemQuery = ItemQuery & " from tran2 where vchtype=9 and mastercode2 > 0 " & " and vchcode=" & Rs_Data.Fields("vchcode").Value & " "
+                        ' Only item lines (trantype 1) of voucher type 9 with mastercode2 above 0 become
+                        ' item rows. A voucher with no such line produces no item rows at all.
+                        ItemQuery = ItemQuery & " from tran2 where vchtype=9 and mastercode2 > 0 and trantype=1 " & " and vchcode=" & Rs_Data.Fields("vchcode").Value & " "
                         RsSale = AppGlobals.QueryExecutor.RunSqlQueryReturn(ItemQuery, 1)
                         If RsSale.RecordCount > 0 Then
                             While Not (RsSale.EOF)

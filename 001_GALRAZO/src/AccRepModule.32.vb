@@ -177,7 +177,7 @@ Partial Public Class AccRepModule
                         strqy = strqy & "select vchcode,(select Name from master1 where code =tran2.mastercode2) as MaterialCentre "
                         strqy = strqy & ",(select name from master1 where code=tran2.mastercode1) as ItemName "
                         strqy = strqy & ",v145   as qty,v43 as price "
-                        strqy = strqy & " from tran2 where vchtype=2 and mastercode2 > 0  and vchcode=" & rsSale.Fields("vchcode").Value & " "
+                        strqy = strqy & " from tran2 where vchtype=2 and mastercode2 > 0 and trantype=1 and vchcode=" & rsSale.Fields("vchcode").Value & " "
 
                         Dim rsItem As New ADODB.Recordset
                         rsItem = QueryExecutor2.RunSqlQueryReturn(strqy, 1)

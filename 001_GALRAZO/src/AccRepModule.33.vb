@@ -304,10 +304,10 @@ Partial Public Class AccRepModule
                     SqlItemInfo = SqlItemInfo & "select vchcode,(select Name from master1 where code =tran2.mastercode2) as MaterialCentre "
                     SqlItemInfo = SqlItemInfo & ",(select name from master1 where code=tran2.mastercode1) as ItemName "
                     SqlItemInfo = SqlItemInfo & ",v145   as qty,v2 as price "
-                    ' This runs one query per voucher, and only tran2 lines with a positive
-                    ' mastercode2 become item rows. ItemName and MaterialCentre are read below
+                    ' This runs one query per voucher, and only item lines (trantype 1) with a
+                    ' positive mastercode2 become item rows. ItemName and MaterialCentre are read below
                     ' without a DBNull check, so both codes must resolve to master1 names.
-                    SqlItemInfo = SqlItemInfo & " from tran2 where vchtype=3 and mastercode2 > 0  and vchcode=" & RsMasterMain.Fields("vchcode").Value & " "
+                    SqlItemInfo = SqlItemInfo & " from tran2 where vchtype=3 and mastercode2 > 0 and trantype=1 and vchcode=" & RsMasterMain.Fields("vchcode").Value & " "
                     Dim RsItemInfo As ADODB.Recordset
                     RsItemInfo = New ADODB.Recordset
                     RsItemInfo = AppGlobals.QueryExecutor2.RunSqlQueryReturn(SqlItemInfo, 1)

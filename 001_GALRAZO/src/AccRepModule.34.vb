@@ -381,8 +381,8 @@ Partial Public Class AccRepModule
 
 
                     If ReportFilters(12) = "Y" Then
-                        ' Item lines are read per voucher. Only tran2 lines with a material centre
-                        ' (mastercode2 > 0) count as items.
+                        ' Item lines are read per voucher. Only item lines (trantype 1) with a
+                        ' material centre (mastercode2 > 0) count as items.
                         ItemStr = " "
                         'item details
                         ItemStr = ItemStr & "select vchcode,(select Name from master1 where code =tran2.mastercode2) as MaterialCentre "
@@ -393,7 +393,7 @@ Partial Public Class AccRepModule
                         ' shown as 3.00.
                         ItemStr = ItemStr & ",v145 * -1  as qty,v2 as price "
 
-                        ItemStr = ItemStr & " from tran2 where vchtype=" & 10 & " and mastercode2 > 0  and vchcode=" & Rsmain("vchcode").Value & " "
+                        ItemStr = ItemStr & " from tran2 where vchtype=" & 10 & " and mastercode2 > 0 and trantype=1 and vchcode=" & Rsmain("vchcode").Value & " "
 
                         RsItem = New ADODB.Recordset
                         RsItem = AppGlobals.QueryExecutor.RunSqlQueryReturn(ItemStr, 1)

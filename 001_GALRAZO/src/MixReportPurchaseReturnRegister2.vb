@@ -224,9 +224,9 @@ Partial Public Class MixReport
                             strqrygstlist = strqrygstlist & ",(select name from master1 where code =(select top 1 t1.mastercode1 from tran2 as t1 where t1.mastercode1 in (select code from master1 where parentgrp =118) and t1.vchcode=tran2.vchcode and t1.trantype=0  )) as taxaccount"
                             strqrygstlist = strqrygstlist & ",(select sum(t1.v3) from tran2 as t1 where t1.mastercode1 in (select code from master1 where parentgrp =118) and t1.vchcode=tran2.vchcode  and t1.trantype=0  ) as taxamount "
                         End If
-                        ' Only tran2 rows with mastercode2 > 0 are read. A voucher with no such
+                        ' Only item lines (trantype 1) with mastercode2 > 0 are read. A voucher with no such
                         ' row adds no list row and its GrandTotal is not added to the footer.
-                        strqrygstlist = strqrygstlist & " from tran2 where vchtype=10 and mastercode2>0 and vchcode=" & tmpRs.Fields("vchcode").value & " "
+                        strqrygstlist = strqrygstlist & " from tran2 where vchtype=10 and mastercode2>0 and trantype=1 and vchcode=" & tmpRs.Fields("vchcode").value & " "
                         ' Without item columns the rows are grouped to one per voucher. With them
                         ' there is one row per item line, in srno order.
                         If ReportFilters(12) = "N" Then  '' FOR IF ITEM & QTY & RATE N
