@@ -394,6 +394,17 @@ Public Class PartFStoresTests
             ' Shop alone: Bolt its 40 opening less S/3's 5 (35 at 5); Nut no opening, P/1's 10 (15
             ' days old) less S/2's 3 (7 at 60).
             Assert.Equal({"Bolt|35.00|175.00|Pcs| | |35.00", "Nut|7.00|420.00|Pcs| |7.00| "}, Rows(Runner.Run("InvRepModule", "LoadStockAgeingFIFOBasis", 0, "ALL", 3, "ONE", 5, "Shop", 6, T, 7, "Y", 8, "Name", 9, "Main")))
+            ' On 31 July Nut's 7 in Shop, of P/1 (46 days old), are beyond the slabs.
+            Assert.Equal({"Bolt|35.00|175.00|Pcs| | |35.00", "Nut|7.00|420.00|Pcs| | |7.00"}, Rows(Runner.Run("InvRepModule", "LoadStockAgeingFIFOBasis", 0, "ALL", 3, "ONE", 5, "Shop", 6, #7/31/2024#, 7, "Y", 8, "Name", 9, "Main")))
+            ' No slabs, on 15 June: Bolt 60 + 10 (P/3) = 70 at 5 in Main Store and, unmoved, its 40
+            ' opening in Shop at 5: 110 for 550; Nut 10 + 5 (P/2) for 775 and 10 (P/1) for 600 in Shop.
+            AppGlobals.NoOfSlab = 0
+            Assert.Equal({"Bolt|110.00|550.00|Pcs", "Nut|25.00|1,375.00|Pcs"}, Rows(Runner.Run("InvRepModule", "LoadStockAgeingFIFOBasis", 0, "ALL", 3, "ALL", 6, #6/15/2024#, 7, "Y", 8, "Name", 9, "Main")))
+            ' The day book from August opens with June's movement: Bolt 105 (Main Store 70 and Shop 35,
+            ' at 5: 525), less S/4's 10: 95 for 475.
+            L = Runner.Run("InvRepModule", "loadItemDayBook", 0, "Bolt", 1, #8/1/2024#, 2, #8/31/2024#, 3, "Name")
+            Assert.Equal({"S/4|95.00"}, L.Items.Cast(Of Windows.Forms.ListViewItem).Select(Function(I) I.SubItems(2).Text & "|" & I.SubItems(6).Text).ToArray())
+            Assert.Equal({"Opening Balance : 105.00(Pcs) , Amount : 525.00", "Closing Balance : 95.00(Pcs) , Amount : 475.00"}, {Runner.Labels("Lbl_Header5").Text, Runner.Labels("Lbl_Footer2").Text})
             ' The gate pass registers of one party, and of a party group.
             Assert.Equal({"18-06-2024|GPI/2|Ram Traders||1.00|Pcs|60.00"}, Rows(Runner.Run("InvRepModule", "loadGatePassRegister", 0, "ONE", 2, "Ram Traders", 3, "--All Series--", 4, F, 5, T, 6, "Name", 8, "Y")))
             Assert.Equal({"18-06-2024|GPO/1|Ram Traders||1.00|Pcs|60.00"}, Rows(Runner.Run("InvRepModule", "loadGatePassOutRegister", 0, "ONE", 2, "Ram Traders", 3, "--All Series--", 4, F, 5, T, 6, "Name", 8, "Y")))

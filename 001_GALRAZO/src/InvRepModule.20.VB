@@ -103,6 +103,17 @@ Partial Public Class InvRepModule
             MaterialCentre = If(MaterialCentre = "", MasterServ.MasterCode2Name(rs.Fields("mastercode2").Value), "ALL")
             rs.MoveNext()
         End While
+        ' The movement before From is in the opening, valued the day before From, as the item ledger (InvRepModule.16) opens.
+        rs = AccountingVoucherUDT.RunParamQuery("select sum(v145) as v1,sum(v146) as v2,sum(v147) as v3 from tran2 where " & vchview & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)or t.SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) and vchcode in (select vchcode from tran1 where v40 <> 0) and trantype<>0 and mastercode1 = ? and dated < ?", New Object() {MasterServ.MasterName2Code(ReportFilters(0), 6, 0), CDate(ReportFilters(1))})
+        If Not IsDBNull(rs.Fields("v1").Value) Then
+            tmpdailybal1 = tmpdailybal1 + rs.Fields("v1").Value : tmpaltdailybal1 = tmpaltdailybal1 + rs.Fields("v2").Value : tmpsubdailybal1 = tmpsubdailybal1 + rs.Fields("v3").Value
+            tmpdailyamount1 = 0
+            rs = QueryExec.RunSqlQueryReturn("select code from master1 where mastertype = 11", 1)
+            While Not rs.EOF
+                tmpdailyamount1 = tmpdailyamount1 + MasterServ.ItemCostingValue(MasterServ.MasterName2Code(ReportFilters(0), 6, 0), rs.Fields("code").Value, DateAdd(DateInterval.Day, -1, CDate(ReportFilters(1))))
+                rs.MoveNext()
+            End While
+        End If
         If rsunit.RecordCount > 0 Then
             Mainunitname = MasterServ.MasterCode2Name(rsunit.Fields("munit").Value)
             Aunitname = MasterServ.MasterCode2Name(rsunit.Fields("aunit").Value)
@@ -157,7 +168,7 @@ Partial Public Class InvRepModule
 
             Dim dummyqry As String
             dummyqry = "select sum(dailymainbal) as bal1,sum(adailymainbal) as bal2,sum(sdailymainbal) as bal3,sum(dlamt) as dt from(select sum(v145) as dailymainbal,sum(v146) as adailymainbal,sum(v147) as sdailymainbal,sum(v19) as dlamt from tran2 where  " & vchview & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)or t.SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) and vchcode in (select vchcode from tran1 where v40 <> 0) and trantype<>0 and mastercode1 = " & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & " "
-            dummyqry = dummyqry & " and dated >= " & ConvertDatetoString(CDate(ReportFilters(1)), 0, False) & " and dated <= " & ConvertDatetoString(CDate(ReportFilters(2)), 0, False) & " "
+            dummyqry = dummyqry & " and dated <= " & ConvertDatetoString(CDate(ReportFilters(2)), 0, False) & " "
             dummyqry = dummyqry & " union all "
             dummyqry = dummyqry & "select sum(v1) as dailymainbal,sum(v2) as adailymainbal,sum(v3) as sdailymainbal,sum(v4) as dlamt from masteropnitem where mastercode1=" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & ") as m"
             Dim rsdummydailybalance As ADODB.Recordset

@@ -262,6 +262,7 @@ Partial Public Class InvRepModule
                 Dim ClosingValue1 As Double
 
                 ClosingValue1 = 0
+                Dim ValuedMC As New List(Of Long)
 
                 While rs.EOF = False
 
@@ -269,7 +270,7 @@ Partial Public Class InvRepModule
 
                         ClosingValue1 = ClosingValue1 + objMasterService.ItemCostingValue(rs.Fields("mastercode1").Value, rs.Fields("mastercode2").Value,
                                                                           ReportFilters(6))
-
+                        ValuedMC.Add(rs.Fields("mastercode2").Value)
                     End If
                     movingcode = rs.Fields("mastercode2").Value
 
@@ -367,8 +368,16 @@ Partial Public Class InvRepModule
                             If Not IsDBNull(rs.Fields("qty1").Value) Then B6 = B6 + rs.Fields("qty1").Value
                         End If
 
+                    Else
+                        If Not IsDBNull(rs.Fields("qty").Value) Then A1 = A1 + rs.Fields("qty").Value
                     End If
 
+                    rs.MoveNext()
+                End While
+                ' A store holding an opening and no movement to the date is valued too.
+                rs = AccountingVoucherUDT.RunParamQuery("select distinct mastercode2 from masteropnitem where mastercode1 = ?" & OpnMC, New Object() {rsstk.Fields("code").Value})
+                While Not rs.EOF
+                    If Not ValuedMC.Contains(rs.Fields("mastercode2").Value) Then ClosingValue1 = ClosingValue1 + objMasterService.ItemCostingValue(rsstk.Fields("code").Value, rs.Fields("mastercode2").Value, ReportFilters(6))
                     rs.MoveNext()
                 End While
 
@@ -425,7 +434,7 @@ Partial Public Class InvRepModule
 
                     PrevQty = ItemTotalQty
                     ItemTotalQty = ItemTotalQty - B2
-                    If ItemTotalQty > 0 Then
+                    If PrevQty > 0 Then
                         strArr(K) = CurrencyFormat(PrevQty, CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(K))) = 0 Then Throw_Total_Footer(K) = 0
                         Throw_Total_Footer(K) = CurrencyFormat(CDbl(Throw_Total_Footer(K)) + PrevQty, CurrencyDecimalPlace)
@@ -474,7 +483,7 @@ Partial Public Class InvRepModule
 
                     PrevQty = ItemTotalQty
                     ItemTotalQty = ItemTotalQty - B3
-                    If ItemTotalQty > 0 Then
+                    If PrevQty > 0 Then
                         strArr(K) = CurrencyFormat(PrevQty, CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(K))) = 0 Then Throw_Total_Footer(K) = 0
                         Throw_Total_Footer(K) = CurrencyFormat(CDbl(Throw_Total_Footer(K)) + PrevQty, CurrencyDecimalPlace)
@@ -541,7 +550,7 @@ Partial Public Class InvRepModule
 
                     PrevQty = ItemTotalQty
                     ItemTotalQty = ItemTotalQty - B4
-                    If ItemTotalQty > 0 Then
+                    If PrevQty > 0 Then
                         strArr(K) = CurrencyFormat(PrevQty, CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(K))) = 0 Then Throw_Total_Footer(K) = 0
                         Throw_Total_Footer(K) = CurrencyFormat(CDbl(Throw_Total_Footer(K)) + PrevQty, CurrencyDecimalPlace)
@@ -624,7 +633,7 @@ Partial Public Class InvRepModule
 
                     PrevQty = ItemTotalQty
                     ItemTotalQty = ItemTotalQty - B5
-                    If ItemTotalQty > 0 Then
+                    If PrevQty > 0 Then
                         strArr(K) = CurrencyFormat(PrevQty, CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(K))) = 0 Then Throw_Total_Footer(K) = 0
                         Throw_Total_Footer(K) = CurrencyFormat(CDbl(Throw_Total_Footer(K)) + PrevQty, CurrencyDecimalPlace)
@@ -726,7 +735,7 @@ Partial Public Class InvRepModule
 
                     PrevQty = ItemTotalQty
                     ItemTotalQty = ItemTotalQty - B6
-                    If ItemTotalQty > 0 Then
+                    If PrevQty > 0 Then
                         strArr(K) = CurrencyFormat(PrevQty, CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(K))) = 0 Then Throw_Total_Footer(K) = 0
                         Throw_Total_Footer(K) = CurrencyFormat(CDbl(Throw_Total_Footer(K)) + PrevQty, CurrencyDecimalPlace)
