@@ -681,7 +681,9 @@ End Class
 ''' R/201 of 25-Apr settling 4000 of it (its adjusting row due that day and in the company's
 ''' currency, as the Tally import gives one), sale S/202 of 25-Jun (10 at 100: 1050, due 25-Jul); journals J/1 (10-May) and J/2
 ''' (15-May), 200 from Cash to Purchases, and J/3 (20-May), 300 to Purchases from Cash (200) and
-''' Sales (100). Then, by SQL, J/2's cash line cut to 150 and J/3's cash line pointed at an account
+''' Sales (100); creditor Gopal Suppliers (bill by bill, 30 days' credit) with purchase P/201 of 18-Apr
+''' (Local Purchase, 20 Kurta at 100: 2000 + 50 + 50 = 2100, due 18-May) and payment PY/201 of 25-Apr
+''' settling 1500 of it (its adjusting row due that day), purchase P/202 of 25-Jun (10 at 100: 1050). Then, by SQL, J/2's cash line cut to 150 and J/3's cash line pointed at an account
 ''' that does not exist: the damage the mismatch list is there to find, which no save makes.
 ''' </summary>
 Public Class IWorkingCompany
@@ -703,6 +705,13 @@ Public Class IWorkingCompany
         Bill.DueDate = #4/25/2024# : Bill.CurrencyCode = AccountingVoucherUDT.CompanyCurrency()
         VoucherFixture.SaveAcc(Co, RECEIPT, "R/201", #4/25/2024#, {New Object() {Cash, -4000.0}, New Object() {Ram, 4000.0}}, {Bill})
         VoucherFixture.SaveInv(Co, SALE, "S/202", #6/25/2024#, Ram, Co.Code("Local Sale"), {New Object() {Co.Code("Kurta"), 10.0, 100.0}}, Nothing)
+        Save("Gopal Suppliers", Config.SetAccountMaster(New MasterConfig.udtMasterAcc With {.Name = "Gopal Suppliers", .PrintName = "Gopal Suppliers", .UnderGrp = 117, .BillByBill = True, .CreditDayPur = 30}, "Admin"))
+        Dim Gopal As Long = Co.Code("Gopal Suppliers")
+        VoucherFixture.SaveInv(Co, PURCHASE, "P/201", #4/18/2024#, Gopal, Co.Code("Local Purchase"), {New Object() {Co.Code("Kurta"), 20.0, 100.0}}, Nothing)
+        Bill = VoucherFixture.NewBill(Gopal, "Adj. Ref.", "P/201", 1, 1500.0)
+        Bill.DebitAmt = 1500 : Bill.CreditAmt = 0 : Bill.Amount = 1500 : Bill.DC_Nature = 1 : Bill.DueDate = #4/25/2024# : Bill.CurrencyCode = AccountingVoucherUDT.CompanyCurrency()
+        VoucherFixture.SaveAcc(Co, PAYMENT, "PY/201", #4/25/2024#, {New Object() {Gopal, -1500.0}, New Object() {Cash, 1500.0}}, {Bill})
+        VoucherFixture.SaveInv(Co, PURCHASE, "P/202", #6/25/2024#, Gopal, Co.Code("Local Purchase"), {New Object() {Co.Code("Kurta"), 10.0, 100.0}}, Nothing)
         VoucherFixture.SaveAcc(Co, JOURNAL, "J/1", #5/10/2024#, {New Object() {Purchases, -200.0}, New Object() {Cash, 200.0}}, Nothing)
         Dim J2 As Long = VoucherFixture.SaveAcc(Co, JOURNAL, "J/2", #5/15/2024#, {New Object() {Purchases, -200.0}, New Object() {Cash, 200.0}}, Nothing)
         Dim J3 As Long = VoucherFixture.SaveAcc(Co, JOURNAL, "J/3", #5/20/2024#, {New Object() {Purchases, -300.0}, New Object() {Cash, 200.0}, New Object() {Co.Code("Sales"), 100.0}}, Nothing)
@@ -733,11 +742,16 @@ Public Class PartIWorkingCompanyTests
     End Property
 
     <Fact>
-    Public Sub BillsReceivableSummaryJudgesAReceiptByTheDueDateOfTheBillItSettles()
+    Public Sub BillsSummariesJudgeAnAdjustmentByTheDueDateOfTheBillItSettles()
         ' As on 30-Apr: S/201 10185 less R/201's 4000 is pending, all of it due on 18-May, so none
         ' over due; S/202 is billed in the range (11235 in all) but not yet on that day.
         Dim List As Windows.Forms.ListView = Run("LoadBillsReceivableSummary", 0, "ALL", 3, April, 4, T, 5, #4/30/2024#, 6, "name", 7, "Y", 8, "N", 9, "N", 10, "N", 11, "N", 12, "N")
         Assert.Equal({"Ram Traders|11,235.00|6,185.00|0.00|6,185.00"}, Rows(List))
+        List = Run("LoadBillsReceivableSummary_070224", 0, "ALL", 3, April, 4, T, 5, #4/30/2024#, 6, "name", 7, "Y", 8, "N", 9, "N", 10, "N", 11, "N")
+        Assert.Equal({"Ram Traders|11,235.00|6,185.00|0.00|6,185.00"}, Rows(List))
+        ' P/201 2100 less PY/201's 1500 = 600 pending, due 18-May: none over due; P/202 as S/202 (3150 in all).
+        List = Run("LoadBillsPayableSummary", 0, "ALL", 3, April, 4, T, 5, #4/30/2024#, 6, "name", 7, "Y", 8, "N", 9, "N", 10, "N", 11, "N")
+        Assert.Equal({"Gopal Suppliers|3,150.00|600.00|0.00|600.00"}, Rows(List))
     End Sub
 
     <Fact>

@@ -44,7 +44,7 @@ Partial Public Class OutStandRepModule
 
 
         sql += " (select sum(amount) from masteropening as m1 where m1.refcode=masteropening.refcode and m1.method in('Adj. Ref.') "
-        sql += " and dated <= " & FormatDateDB(CDate(ReportFilters(5)), 0, False) & " and duedate <= " & FormatDateDB(CDate(ReportFilters(5)), 0, False) & ") as amt4,"
+        sql += " and dated <= " & FormatDateDB(CDate(ReportFilters(5)), 0, False) & " and masteropening.duedate <= " & FormatDateDB(CDate(ReportFilters(5)), 0, False) & ") as amt4,"
 
         sql += " (select sum(amount) from masteropening as m1 where m1.refno=masteropening.refno and m1.mastercode=masteropening.mastercode"
         sql += " and m1.CurrCode=masteropening.CurrCode and m1.refcode=masteropening.refcode"
@@ -56,7 +56,7 @@ Partial Public Class OutStandRepModule
         sql += " (select sum(amount) from masteropening as m1 where m1.refno=masteropening.refno and m1.mastercode=masteropening.mastercode"
         sql += " and m1.CurrCode=masteropening.CurrCode and m1.refcode=masteropening.refcode"
         If ReportFilters(11) = "N" Then sql += " and (m1.vchcode in(select m.vchcode from tran1 as m where m.v21=0) or m1.vchcode=0) " '@352
-        sql += " and dated >= " & FormatDateDB(CDate(ReportFilters(3)), 0, False) & " and dated <= " & FormatDateDB(CDate(ReportFilters(4)), 0, False) & " and duedate > " & FormatDateDB(CDate(ReportFilters(5)), 0, False) & ") as unDue,"
+        sql += " and dated >= " & FormatDateDB(CDate(ReportFilters(3)), 0, False) & " and dated <= " & FormatDateDB(CDate(ReportFilters(4)), 0, False) & " and dated <= " & FormatDateDB(CDate(ReportFilters(5)), 0, False) & " and masteropening.duedate > " & FormatDateDB(CDate(ReportFilters(5)), 0, False) & ") as unDue,"
 
         sql += " (select sum(amount) from masteropening as m1 where m1.refno=masteropening.refno and m1.mastercode=masteropening.mastercode"
         sql += " and m1.CurrCode=masteropening.CurrCode and m1.refcode=masteropening.refcode"

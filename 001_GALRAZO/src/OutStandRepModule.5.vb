@@ -111,7 +111,7 @@ Partial Public Class OutStandRepModule
         sqlstr = sqlstr & " (select sum(amount) from masteropening as m1 where m1.refcode=masteropening.refcode and m1.method in('new ref.','Append Ref.','Advance')"
         sqlstr = sqlstr & " and duedate <= " & FormatedDate(CDate(ReportFilters(5)), 0, False) & ") as amt3,"
         sqlstr = sqlstr & " (select sum(amount) from masteropening as m1 where m1.refcode=masteropening.refcode and m1.method in('Adj. Ref.') "
-        sqlstr = sqlstr & " and dated <= " & FormatedDate(CDate(ReportFilters(5)), 0, False) & " and duedate <= " & FormatedDate(CDate(ReportFilters(5)), 0, False) & ") as amt4,"
+        sqlstr = sqlstr & " and dated <= " & FormatedDate(CDate(ReportFilters(5)), 0, False) & " and masteropening.duedate <= " & FormatedDate(CDate(ReportFilters(5)), 0, False) & ") as amt4,"
 
         sqlstr = sqlstr & " (select sum(amount) from masteropening as m1 where m1.refcode=masteropening.refcode"
         If ReportFilters(11) = "N" Then
@@ -128,7 +128,7 @@ Partial Public Class OutStandRepModule
         End If
         sqlstr = sqlstr & " and dated >= " & FormatedDate(CDate(ReportFilters(3)), 0, False)
         sqlstr = sqlstr & " and dated <= " & FormatedDate(CDate(ReportFilters(4)), 0, False)
-        sqlstr = sqlstr & " and duedate > " & FormatedDate(CDate(ReportFilters(5)), 0, False) & ") as unDue,"
+        sqlstr = sqlstr & " and dated <= " & FormatedDate(CDate(ReportFilters(5)), 0, False) & " and masteropening.duedate > " & FormatedDate(CDate(ReportFilters(5)), 0, False) & ") as unDue,"
 
         sqlstr = sqlstr & " (select sum(amount) from masteropening as m1 where m1.refno=masteropening.refno and m1.mastercode=masteropening.mastercode"
         sqlstr = sqlstr & " and m1.CurrCode=masteropening.CurrCode and m1.refcode=masteropening.refcode"
