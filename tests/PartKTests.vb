@@ -602,7 +602,7 @@ End Class
 
 ''' <summary>
 ''' SalesmanReports' ParameterRepModule on the library example's company (CompanyFixture.MakeWorking)
-''' with items kept by parameter (colour, size) and barcode, bought and sold through SaveInvVoucher's
+''' with items kept by parameter (colour, size) and barcode, opened (type 0), bought and sold through SaveInvVoucher's
 ''' parameter lines; the settings screen's rows (two parameters, MRP and one sale price) by SQL.
 ''' </summary>
 Public Class ParameterRepModuleTests
@@ -638,7 +638,7 @@ Public Class ParameterRepModuleTests
         ' Each line's parameter lines: colour, size, barcode, quantity, MRP, sale price 1. P/1 (10-Jun)
         ' buys 3 Red M and 2 Blue L Shirts and 4 Black 32 Jeans; P/2 (12-Jun) 5 Grey Free Caps into
         ' Shop; S/1 (15-Jun) sells 3 Red M and 4 Blue L Shirts and 1 Jeans; S/2 (25-Jun, after the
-        ' report date) 2 Jeans.
+        ' report date) 2 Jeans. O/1, an opening (type 0) on the books' first day, 4 Green S Shirts.
         Dim P As Func(Of String, String, String, Double, Double, Double, NewMasterService.udtItmParameterDetails) =
             Function(Colour, Size, BCN, Qty, MRP, SP) New NewMasterService.udtItmParameterDetails With {.Para1 = Colour, .Para2 = Size, .BCN = BCN, .MainQty = Qty, .MRP = MRP, .SalePrice1 = SP}
         For Each V As Object() In {New Object() {PURCHASE, "P/1", #6/10/2024#, New Object() {"Shirt", 5.0, 500.0, P("Red", "M", "SH-RM", 3, 799, 699), P("Blue", "L", "SH-BL", 2, 849, 749)},
@@ -646,9 +646,10 @@ Public Class ParameterRepModuleTests
                                    New Object() {PURCHASE, "P/2", #6/12/2024#, New Object() {"Cap", 5.0, 200.0, P("Grey", "Free", "CP-GF", 5, 399, 349)}},
                                    New Object() {SALE, "S/1", #6/15/2024#, New Object() {"Shirt", 7.0, 700.0, P("Red", "M", "SH-RM", -3, 0, 0), P("Blue", "L", "SH-BL", -4, 0, 0)},
                                                  New Object() {"Jeans", 1.0, 1300.0, P("Black", "32", "JN-B32", -1, 0, 0)}},
-                                   New Object() {SALE, "S/2", #6/25/2024#, New Object() {"Jeans", 2.0, 1300.0, P("Black", "32", "JN-B32", -2, 0, 0)}}}
+                                   New Object() {SALE, "S/2", #6/25/2024#, New Object() {"Jeans", 2.0, 1300.0, P("Black", "32", "JN-B32", -2, 0, 0)}},
+                                   New Object() {0, "O/1", #4/1/2024#, New Object() {"Shirt", 4.0, 500.0, P("Green", "S", "SH-GS", 4, 899, 799)}}}
             Dim Items As Object()() = V.Skip(3).Cast(Of Object()).ToArray()
-            Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, V(0), V(1), V(2), Co.Code("Ravi Traders"), Co.Code(If(V(0) = SALE, "Local Sale", "Local Purchase")),
+            Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, V(0), V(1), V(2), If(V(0) = 0, 0, Co.Code("Ravi Traders")), If(V(0) = 0, 0, Co.Code(If(V(0) = SALE, "Local Sale", "Local Purchase"))),
                                                                                                 Items.Select(Function(L) New Object() {Co.Code(L(0)), L(1), L(2)}).ToArray(), Nothing)
             For I As Integer = 0 To Items.Length - 1
                 H.GridInfo(I).udtVchItemMCBinRef(0).udtItmParameterRef = Items(I).Skip(3).Cast(Of NewMasterService.udtItmParameterDetails).ToArray()
@@ -669,11 +670,14 @@ Public Class ParameterRepModuleTests
                                                      Return Rows.ToArray()
                                                  End Function
         ' To 20-Jun: Red M 3 - 3 = 0 (never written), Blue L 2 - 4 = -2, Jeans 4 - 1 = 3 (S/2 comes
-        ' later), Caps 5; each at its purchase's MRP and sale price; the centre the filter names (ALL: 201).
+        ' later), Caps 5, Green S 4 (O/1); each at its purchase's or opening's MRP and sale price; the centre the filter names (ALL: 201).
         Dim Line As Func(Of String, Long, String, String) = Function(Item, MC, Rest) Co.Code(Item) & "|" & Co.Code("Garments") & "|" & MC & "|" & Co.Code("Pcs") & "|" & Rest
         Dim Cap As String = Line("Cap", 201, "Grey|Free|CP-GF|5|399|349|0"), Jeans As String = Line("Jeans", 201, "Black|32|JN-B32|3|1499|1299|0")
-        Assert.Equal({Cap, Jeans}, PST(1, {}))
-        Assert.Equal({Cap, Jeans, Line("Shirt", 201, "Blue|L|SH-BL|-2|849|749|0")}, PST(3, {}))
+        Dim Green As String = Line("Shirt", 201, "Green|S|SH-GS|4|899|799|0")
+        Assert.Equal({Cap, Jeans, Green}, PST(1, {}))
+        Assert.Equal({Cap, Jeans, Line("Shirt", 201, "Blue|L|SH-BL|-2|849|749|0"), Green}, PST(3, {}))
+        ' The opening as on its own day: its 4 Shirts at its MRP and sale price.
+        Assert.Equal({Green}, PST(3, {0, "ONE", 2, "Shirt", 9, #4/1/2024#, 20, "Opening Bal."}))
         ' The opening before 20-Jun (any choice but closing) is the same stock, and keeps to the
         ' item and the store asked for: Jeans alone; in Shop, the Caps alone, under Shop.
         Assert.Equal({Jeans}, PST(3, {0, "ONE", 2, "Jeans", 20, "Opening Bal."}))

@@ -263,7 +263,7 @@ Public Class ParameterRepModule
             If ReportFilters.Item(20) = "Closing Bal." Then
                 strSQLQuery = strSQLQuery & " and IP1.vchdate<= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(9)), 0, False) & ""
             Else
-                strSQLQuery = strSQLQuery & " and IP1.vchdate <" & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(9)), 0, False) & ""
+                strSQLQuery = strSQLQuery & " and (IP1.vchdate <" & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(9)), 0, False) & " or (IP1.vchdate <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(9)), 0, False) & " and IP1.vchtype=0))"
             End If
             ' The alias MRP is the field name read when the row is copied. SP1, SP2 and SP3 below
             ' follow the same rule.
@@ -318,7 +318,7 @@ Public Class ParameterRepModule
                 strSQLQuery = strSQLQuery & " and IP1.vchdate<= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(9)), 0, False) & ""
             Else
 
-                strSQLQuery = strSQLQuery & " and IP1.vchdate <" & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(9)), 0, False) & ""
+                strSQLQuery = strSQLQuery & " and (IP1.vchdate <" & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(9)), 0, False) & " or (IP1.vchdate <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(9)), 0, False) & " and IP1.vchtype=0))"
             End If
             strSQLQuery = strSQLQuery + " group by saleprice1,vchdate  order by vchdate,saleprice1 desc) as SP1"
         End If
@@ -370,7 +370,7 @@ Public Class ParameterRepModule
             If ReportFilters.Item(20) = "Closing Bal." Then
                 strSQLQuery = strSQLQuery & " and IP1.vchdate<= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(9)), 0, False) & ""
             Else
-                strSQLQuery = strSQLQuery & " and IP1.vchdate <" & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(9)), 0, False) & ""
+                strSQLQuery = strSQLQuery & " and (IP1.vchdate <" & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(9)), 0, False) & " or (IP1.vchdate <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(9)), 0, False) & " and IP1.vchtype=0))"
             End If
             strSQLQuery = strSQLQuery + " group by saleprice2,vchdate  order by vchdate,saleprice2 desc) as SP2"
         End If
@@ -422,7 +422,7 @@ Public Class ParameterRepModule
                 strSQLQuery = strSQLQuery & " and IP1.vchdate<= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(9)), 0, False) & ""
             Else
 
-                strSQLQuery = strSQLQuery & " and IP1.vchdate <" & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(9)), 0, False) & ""
+                strSQLQuery = strSQLQuery & " and (IP1.vchdate <" & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(9)), 0, False) & " or (IP1.vchdate <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(9)), 0, False) & " and IP1.vchtype=0))"
             End If
             strSQLQuery = strSQLQuery + " group by saleprice3,vchdate  order by vchdate,saleprice3 desc) as SP3"
         End If
