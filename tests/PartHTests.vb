@@ -342,14 +342,15 @@ Public Class PartHTests
     Public Sub VATRegistersListEachBillsItems()
         Dim List As Windows.Forms.ListView = Run("VATReportModule", "LoadVATRegister_PurchaseBillWise", 0, F, 1, T, 2, "Y", 5, "Y")
         Assert.Equal("Purchase Register", Labels("LableHading").Text)
-        Assert.Equal("15-06-2024|P/1||Shyam and Sons||Shirt|20.00|Pcs|9,000.00|0.00|0.00|0.00|9,000.00|0.00|0.00|0.00", Row(List, 0))
+        ' GST Purchase is a local type (region 0): 20 Shirt at 450, taxable purchase with its SGST of 6%.
+        Assert.Equal("15-06-2024|P/1||Shyam and Sons||Shirt|20.00|Pcs|9,000.00|0.00|9,000.00|540.00|0.00|0.00|0.00|0.00", Row(List, 0))
         Assert.StartsWith("17-06-2024|PR/1||Shyam and Sons||Trouser|1.00|Pcs|-800.00|", Row(List, 2))
         Assert.Equal("16,200.00", Footer(8))
 
         List = Run("VATReportModule", "LoadVATRegister_SaleBillWise", 0, F, 1, T, 2, "Y", 5, "Y")
         Assert.Equal("Sales Register", Labels("LableHading").Text)
-        ' GST Sale is no local (VAT) sale type, so its sales are zero rated.
-        Assert.StartsWith("16-06-2024|S/1||Ram Traders||Shirt|-5.00|Pcs|3,000.00|0.00|0.00|0.00|3,000.00|", Row(List, 0))
+        ' GST Sale is local too: 5 Shirt at 600 taxable, SGST 180.
+        Assert.StartsWith("16-06-2024|S/1||Ram Traders||Shirt|-5.00|Pcs|3,000.00|0.00|3,000.00|180.00|0.00|", Row(List, 0))
         Assert.Equal("4,400.00", Footer(8))
 
         List = Run("VATReportModule", "LoadVATRegister_PurchaseReturnBillWise", 0, F, 1, T, 4, "Y")
@@ -397,10 +398,10 @@ Public Class PartHTests
         List = Run("VATReportModule", "LoadVATSummaries_SaleVATSummary", 0, F, 1, T)
         Assert.Equal("Local-12%|5,000.00|600.00|600.00|72.00|4,400.00|528.00", Row(List, 0))
         List = Run("VATReportModule", "LoadVATSummaries_PurchaseTypeWiseSummary", 0, F, 1, T)
-        Assert.Equal("GST Purchase|17,000.00|1,020.00|800.00|48.00|16,200.00|972.00", Row(List, 0))
+        Assert.Equal("GST Purchase|17,000.00|2,040.00|800.00|96.00|16,200.00|1,944.00", Row(List, 0))
         List = Run("VATReportModule", "LoadVATSummaries_SaleTypeWiseSummary", 0, F, 1, T)
         Assert.Equal(1, List.Items.Count)
-        Assert.Equal("GST Sale|5,000.00|300.00|600.00|36.00|4,400.00|264.00", Row(List, 0))
+        Assert.Equal("GST Sale|5,000.00|600.00|600.00|72.00|4,400.00|528.00", Row(List, 0))
 
         List = Run("VATReportModule", "LoadVATSummaries_Purchase", 0, F, 1, T, 2, "0", 3, "12")
         Assert.Equal("15-06-2024|P/1|Shyam and Sons|10,080.00|540.00|Main Store", Row(List, 0))
@@ -699,9 +700,9 @@ Public Class PartHWorkingCompanyTests
         ' (IGST 60), PR/2 300 back (IGST 15).
         L = R.Run("VATReportModule", "LoadMonthlyVATRegister", 0, "Purchase Register", 1, JulF, 2, JulT, 3, "Y")
         Assert.Equal({"July|4|2,700.00|0.00|1,800.00|80.00|900.00|45.00|0.00|0.00"}, Rows(L))
-        ' The purchase return book: PR/1 local (210 with its tax, SGST 5), PR/2 inter-state (300, IGST 15).
+        ' The purchase return book: PR/1 local (200 without its tax, SGST 5), PR/2 inter-state (300, IGST 15).
         L = R.Run("VATReportModule", "LoadVATRegister_PurchaseReturnBillWise", 0, JulF, 1, JulT, 4, "N")
-        Assert.Equal({"08-07-2024|PR/1|Gita Mills||210.00|0.00|210.00|5.00|0.00|0.00|0.00|0.00", "09-07-2024|PR/2|Gita Mills||300.00|0.00|0.00|0.00|300.00|15.00|0.00|0.00"}, Rows(L))
+        Assert.Equal({"08-07-2024|PR/1|Gita Mills||200.00|0.00|200.00|5.00|0.00|0.00|0.00|0.00", "09-07-2024|PR/2|Gita Mills||300.00|0.00|0.00|0.00|300.00|15.00|0.00|0.00"}, Rows(L))
         L = R.Run("VATReportModule", "LoadVATRegister_PurchaseReturnBillWise", 0, JulF, 1, JulT, 4, "Y")
         Assert.Equal({"08-07-2024|PR/1|Gita Mills||Ink|-4.00|Pcs|200.00|0.00|200.00|5.00|0.00|0.00|0.00|0.00", "09-07-2024|PR/2|Gita Mills||Ink|-5.00|Pcs|300.00|0.00|0.00|0.00|300.00|15.00|0.00|0.00"}, Rows(L))
 
@@ -715,6 +716,27 @@ Public Class PartHWorkingCompanyTests
         L = R.Run("VATReportModule", "LoadVATSummaries_SaleVATSummary", 0, JulF, 1, JulT)
         Assert.Equal({"Local-12%|750.00|90.00|150.00|18.00|600.00|72.00", "Import-5%|800.00|40.00|||800.00|40.00"}, Rows(L))
         Assert.Equal("1,550.00|130.00|150.00|18.00|1,400.00|112.00", String.Join("|", R.Footer.Skip(1).Take(6)))
+    End Sub
+
+    <Fact>
+    Public Sub JulysBillWiseRegistersAndTypeSummariesTakeEachVoucherByItsRegion()
+        Dim JulF As Date = #7/1/2024#, JulT As Date = #7/31/2024#
+        ' Local P/3 2000 (SGST 60 + 25) and PR/1 200 (SGST 5) taxable; Central P/4 1200 (IGST 60) and PR/2 300 (IGST 15) imports.
+        Dim L As Windows.Forms.ListView = R.Run("VATReportModule", "LoadVATRegister_PurchaseBillWise", 0, JulF, 1, JulT, 2, "Y", 5, "N")
+        Assert.Equal({"02-07-2024|P/3|Purc|Gita Mills||2,000.00|0.00|2,000.00|85.00|0.00|0.00|0.00|0.00", "03-07-2024|P/4|Purc|Gita Mills||1,200.00|0.00|0.00|0.00|1,200.00|60.00|0.00|0.00",
+                      "08-07-2024|PR/1|PRtn|Gita Mills||-200.00|0.00|-200.00|-5.00|0.00|0.00|0.00|0.00", "09-07-2024|PR/2|PRtn|Gita Mills||-300.00|0.00|0.00|0.00|-300.00|-15.00|0.00|0.00"}, Rows(L))
+        ' Local S/3 750 (SGST 45) and SR/1 150 (SGST 9) taxable; Central S/4 800 zero rated, its
+        ' buyer holding no country.
+        L = R.Run("VATReportModule", "LoadVATRegister_SaleBillWise", 0, JulF, 1, JulT, 2, "Y", 5, "N")
+        Assert.Equal({"15-07-2024|S/3|Sale|Asha Buyers||750.00|0.00|750.00|45.00|0.00|||", "16-07-2024|S/4|Sale|Asha Buyers||800.00|0.00|0.00|0.00|800.00|||",
+                      "20-07-2024|SR/1|SRtn|Asha Buyers||-150.00|0.00|-150.00|-9.00|0.00|||"}, Rows(L))
+        Assert.Equal({"20-07-2024|SR/1|Asha Buyers||150.00|0.00|150.00|9.00|0.00|||"}, Rows(R.Run("VATReportModule", "LoadVATRegister_SaleReturnBillWise", 0, JulF, 1, JulT, 4, "N")))
+        ' July's only, tax CGST + SGST + IGST: Local 2000 / 170 less 200 / 10; Central 1200 / 60 less 300 / 15.
+        L = R.Run("VATReportModule", "LoadVATSummaries_PurchaseTypeWiseSummary", 0, JulF, 1, JulT)
+        Assert.Equal({"Local Purchase|2,000.00|170.00|200.00|10.00|1,800.00|160.00", "Central Purchase|1,200.00|60.00|300.00|15.00|900.00|45.00"}, Rows(L))
+        ' Local 750 / 90 less 150 / 18; Central 800 / 40.
+        L = R.Run("VATReportModule", "LoadVATSummaries_SaleTypeWiseSummary", 0, JulF, 1, JulT)
+        Assert.Equal({"Local Sale|750.00|90.00|150.00|18.00|600.00|72.00", "Central Sale|800.00|40.00|||800.00|40.00"}, Rows(L))
     End Sub
 
     <Fact>

@@ -465,5 +465,9 @@ Public Class TallyTests
             Rs.MoveNext()
         Loop
         Assert.Equal({"S/11 Patel Agencies Gujarat 24", "S/12 Ramesh Traders Delhi 7", "S/13 Patel Agencies Gujarat 24"}, Lines)
+        ' The sale register lists the inter-state sales to Patel Agencies, whose ledger names no country
+        ' the company holds: 500 and 100 zero rated (Central Sale), the country blank.
+        Dim L As ListView = New ReportRunner().Run("VATReportModule", "LoadVATRegister_SaleBillWise", 0, #4/1/2024#, 1, #4/30/2024#)
+        Assert.Equal({"12-04-2024|S/11|Patel Agencies||500.00|0.00|0.00|0.00|500.00|||", "14-04-2024|S/13|Patel Agencies||100.00|0.00|0.00|0.00|100.00|||"}, {Row(L, 0), Row(L, 2)})
     End Sub
 End Class

@@ -91,9 +91,9 @@ Partial Public Class VATReportModule
                 TmpstrQuery = TmpstrQuery & "  gs.STPTCode ,  gs.PartyCode ,   gs.localinterstate ,  gs.ZeroTaxType ,  SUM(gs.TaxAmt) AS TaxableAmt,"
                 ' Example: a line of 200 at rate 0 and one of 1000 at a nonzero rate give PurAmt1
                 ' = 200, PurAmt2 = 1000 and PurAmt = 1200.
-                TmpstrQuery = TmpstrQuery & "  SUM(gs.ItmMainQty) AS Qty,  SUM(IIF(gs.TaxRate = 0, gs.ActualAmt, 0)) AS PurAmt1,  SUM(IIF(gs.TaxRate <> 0, gs.ActualAmt, 0)) AS PurAmt2,"
+                TmpstrQuery = TmpstrQuery & "  SUM(gs.ItmMainQty) AS Qty,  SUM(IIF(gs.TaxRate = 0, gs.TaxAmt, 0)) AS PurAmt1,  SUM(IIF(gs.TaxRate <> 0, gs.TaxAmt, 0)) AS PurAmt2,"
                 TmpstrQuery = TmpstrQuery & " SUM(gs.ActualAmt) AS PurAmt,  SUM(gs.IGSTAmt) AS IAmt,  SUM(gs.SGSTAmt) AS SAmt, m1.V2 + m1.V3 + m1.V4 AS ExemptType,"
-                TmpstrQuery = TmpstrQuery & "  m2.B8 AS CPEnable,  m2.V5 AS STPTRegion, m4.name AS PartyName,  m4.t12 AS Party_pan , "
+                TmpstrQuery = TmpstrQuery & "  m2.B8 AS CPEnable,  m2.V6 AS STPTRegion, m4.name AS PartyName,  m4.t12 AS Party_pan , "
                 ' Partycountry is the name of the master whose code is held in the party's V20
                 ' field. It is Null when no such master matches.
                 TmpstrQuery = TmpstrQuery & " (select name from master1  as m  where m.code =(SELECT  V20 FROM master1 WHERE code = gs.PartyCode)) as  Partycountry "
@@ -107,14 +107,14 @@ Partial Public Class VATReportModule
                 ' TaxCat and ZeroTaxType are grouped on, so one voucher gives several rows when
                 ' its lines differ in either.
                 TmpstrQuery = TmpstrQuery & " GROUP BY   gs.dated, gs.vchcode, gs.seriescode, gs.vchtype, gs.vchno, gs.STPTCode, gs.PartyCode, gs.localinterstate, "
-                TmpstrQuery = TmpstrQuery & " m1.V2, m1.V3, m1.V4, m2.B8, m2.V5, m4.name, m4.t12, gs.TaxCat, gs.ZeroTaxType"
+                TmpstrQuery = TmpstrQuery & " m1.V2, m1.V3, m1.V4, m2.B8, m2.V6, m4.name, m4.t12, gs.TaxCat, gs.ZeroTaxType"
                 TmpstrQuery = TmpstrQuery & "  ORDER BY  gs.dated, gs.vchcode, gs.vchno "
             Else
                 TmpstrQuery = " select dated,vchcode,seriescode,vchtype,vchno as billno,TaxCat,STPTCode,PartyCode,ItemCode,localinterstate,ZeroTaxType"
                 TmpstrQuery = TmpstrQuery & ",sum(TaxAmt) as TaxableAmt,sum(ItmMainQty) as Qty,sum(ActualAmt) as PurAmt,sum(IGSTAmt) as IAmt,sum(SGSTAmt) as SAmt"
                 TmpstrQuery = TmpstrQuery & ",(select V2+V3+V4 from master1 where code=GSTSummary.TaxCat) as ExemptType"
                 TmpstrQuery = TmpstrQuery & ",(select B8 from master1 where code=GSTSummary.STPTCode) as CPEnable"
-                TmpstrQuery = TmpstrQuery & ",(select V5 from master1 where code=GSTSummary.STPTCode) as STPTRegion"
+                TmpstrQuery = TmpstrQuery & ",(select V6 from master1 where code=GSTSummary.STPTCode) as STPTRegion"
                 TmpstrQuery = TmpstrQuery & ",(select name from master1 as m where m.code=GSTSummary.partycode) as PartyName "
                 TmpstrQuery = TmpstrQuery & ",(select name from master1 as m1 where m1.code = (select V20 from master1 as m where m.code=GSTSummary.partycode)) as Partycountry "
                 TmpstrQuery = TmpstrQuery & ",(select t12 from master1 as m where m.code=GSTSummary.PartyCode) as Party_pan"
@@ -195,7 +195,7 @@ Partial Public Class VATReportModule
 
 
                 ' In bill-wise mode, a region of 1 puts the whole TaxableAmt in the export column.
-                ' Otherwise ActualAmt is split by rate into non-VAT (rate 0) and taxable (other
+                ' Otherwise TaxAmt is split by rate into non-VAT (rate 0) and taxable (other
                 ' rates), and VAT is SGST plus IGST.
                 If ReportFilters(4) <> "Y" Then
                     If subRecordSet.Fields("STPTRegion").Value = 1 Then
@@ -302,7 +302,7 @@ Partial Public Class VATReportModule
                 ' count. Only localinterstate = 1 fills the country; document number and date stay
                 ' blank either way.
                 If subRecordSet.Fields("localinterstate").Value = 1 Then
-                    RowData(ColoumNo) = subRecordSet.Fields("Partycountry").Value
+                    RowData(ColoumNo) = subRecordSet.Fields("Partycountry").Value & ""
                     ColoumNo = ColoumNo + 1
                     RowData(ColoumNo) = ""
                     ColoumNo = ColoumNo + 1

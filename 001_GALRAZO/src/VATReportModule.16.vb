@@ -91,7 +91,7 @@ Partial Public Class VATReportModule
             sql = sql & " gs.STPTCode , gs.PartyCode ,"
             sql = sql & " SUM(gs.TaxAmt) AS TaxableAmt, SUM(gs.ItmMainQty) AS Qty, SUM(IIF(gs.TaxRate = 0, gs.TaxAmt, 0)) AS PurAmt1, SUM(IIF(gs.TaxRate <> 0, gs.TaxAmt, 0)) AS PurAmt2,"
             sql = sql & " SUM(gs.ActualAmt) AS PurAmt,  SUM(gs.IGSTAmt) AS IAmt,  SUM(gs.SGSTAmt) AS SAmt,  sum(m1.V2 + m1.V3 + m1.V4) AS ExemptType,"
-            sql = sql & " m2.B8 AS CPEnable, m2.V5 AS STPTRegion, m3.name AS PartyName, m3.t12 AS Party_pan,"
+            sql = sql & " m2.B8 AS CPEnable, m2.V6 AS STPTRegion, m3.name AS PartyName, m3.t12 AS Party_pan,"
             sql = sql & " (select name from master1 where code in (SELECT TOP 1 V20 FROM master1 WHERE code = gs.PartyCode) )  AS PartyCountry"
             sql = sql & " FROM  (((  GSTSummary as gs"
             sql = sql & " LEFT JOIN  master1 as  m1 ON m1.code = gs.TaxCat)"
@@ -101,7 +101,7 @@ Partial Public Class VATReportModule
             sql = sql & " WHERE  gs.vchtype IN (" & vchType & ") AND gs.dated >= " & funcDBDate(CType(ReportFilters(0), Date), 0, False) & " AND gs.dated <= " & funcDBDate(CType(ReportFilters(1), Date), 0, False)
             sql = sql & " GROUP BY"
             sql = sql & " gs.dated, gs.vchcode, gs.seriescode, gs.vchtype, gs.vchno,  gs.STPTCode, gs.PartyCode, "
-            sql = sql & "  m2.B8, m2.V5, m3.name, m3.t12 "
+            sql = sql & "  m2.B8, m2.V6, m3.name, m3.t12 "
             sql = sql & " ORDER BY   gs.dated, gs.vchcode, gs.vchno"
         Else
             ' Item-wise query. It groups by item, rate and ZeroTaxType and has no PurAmt1 or
@@ -111,7 +111,7 @@ Partial Public Class VATReportModule
             sql = sql & ",sum(TaxAmt) as TaxableAmt,sum(ItmMainQty) as Qty,sum(actualamt) as PurAmt,sum(IGSTAmt) as IAmt,sum(SGSTAmt) as SAmt"
             sql = sql & ",(select V2+V3+V4 from master1 where code=GSTSummary.TaxCat) as ExemptType"
             sql = sql & ",(select B8 from master1 where code=GSTSummary.STPTCode) as CPEnable"
-            sql = sql & ",(select V5 from master1 where code=GSTSummary.STPTCode) as STPTRegion"
+            sql = sql & ",(select V6 from master1 where code=GSTSummary.STPTCode) as STPTRegion"
             sql = sql & ",(select name from master1 as m where m.code=GSTSummary.partycode) as PartyName "
             sql = sql & ",(select name from master1 as m1 where m1.code = (select V20 from master1 as m where m.code=GSTSummary.partycode)) as Partycountry "
             sql = sql & ",(select t12 from master1 as m where m.code=GSTSummary.PartyCode) as Party_pan"

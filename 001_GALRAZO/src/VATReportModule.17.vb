@@ -104,7 +104,7 @@ Partial Public Class VATReportModule
             SQLQuery = SQLQuery & " SUM(gs.TaxAmt) AS TaxableAmt, SUM(gs.ItmMainQty) AS Qty, SUM(IIf(gs.TaxRate = 0, gs.TaxAmt, 0)) AS PurAmt1,"
             SQLQuery = SQLQuery & " SUM(IIf(gs.TaxRate <> 0, gs.TaxAmt, 0)) AS PurAmt2,  SUM(gs.actualamt) AS PurAmt,"
             SQLQuery = SQLQuery & " SUM(gs.IGSTAmt) AS IAmt, SUM(gs.SGSTAmt) AS SAmt, SUM(m1.V2 + m1.V3 + m1.V4) AS ExemptType,"
-            SQLQuery = SQLQuery & " m2.B8 AS CPEnable, m2.V5 AS STPTRegion, p1.name AS PartyName, p1.t12 AS Party_pan,"
+            SQLQuery = SQLQuery & " m2.B8 AS CPEnable, m2.V6 AS STPTRegion, p1.name AS PartyName, p1.t12 AS Party_pan,"
             ' TOP 1 keeps this subquery to a single value, even if more than one master row
             ' matches the party code.
             SQLQuery = SQLQuery & " (select name from master1  as m  where m.code =(select top 1 V20 from master1 as n where n.code=  gs.PartyCode )) as Partycountry"
@@ -115,7 +115,7 @@ Partial Public Class VATReportModule
             ' Both ends of the date range are inclusive.
             SQLQuery = SQLQuery & " WHERE gs.vchtype in (" & VchForSQL & ") and gs.dated >=  " & GetSQLDate(CDate(ReportFilters(0)), 0, False) & "   and gs.dated <=  " & GetSQLDate(CDate(ReportFilters(1)), 0, False)
             SQLQuery = SQLQuery & " GROUP BY  gs.dated,gs.vchcode,gs.seriescode,gs.vchtype,gs.vchno,gs.STPTCode,gs.PartyCode,gs.localinterstate,"
-            SQLQuery = SQLQuery & " m2.B8,m2.V5,p1.name,p1.t12 "
+            SQLQuery = SQLQuery & " m2.B8,m2.V6,p1.name,p1.t12 "
             SQLQuery = SQLQuery & " ORDER BY  gs.dated, gs.vchcode,  gs.vchno"
         Else
             SQLQuery = " select dated,vchcode,seriescode,vchtype,vchno as billno,TaxCat,STPTCode,PartyCode"
@@ -123,7 +123,7 @@ Partial Public Class VATReportModule
             SQLQuery = SQLQuery & ",sum(TaxAmt) as TaxableAmt,sum(ItmMainQty) as Qty,sum(IGSTAmt) as IAmt,sum(SGSTAmt) as SAmt ,sum(actualamt) as PurAmt"
             SQLQuery = SQLQuery & ",(select V2+V3+V4 from master1 where code=GSTSummary.TaxCat) as ExemptType"
             SQLQuery = SQLQuery & ",(select B8 from master1 where code=GSTSummary.STPTCode) as CPEnable"
-            SQLQuery = SQLQuery & ",(select V5 from master1 where code=GSTSummary.STPTCode) as STPTRegion"
+            SQLQuery = SQLQuery & ",(select V6 from master1 where code=GSTSummary.STPTCode) as STPTRegion"
             SQLQuery = SQLQuery & ",(select name from master1 as m where m.code=GSTSummary.partycode) as PartyName "
             SQLQuery = SQLQuery & ",(select name from master1 as m1 where m1.code = (select V20 from master1 as m where m.code=GSTSummary.partycode)) as Partycountry "
             SQLQuery = SQLQuery & ",(select t12 from master1 as m where m.code=GSTSummary.PartyCode) as Party_pan"
@@ -304,7 +304,7 @@ Partial Public Class VATReportModule
             ' Only rows with localinterstate 1 get the party's country. Export document number and
             ' date are always left blank here.
             If RS.Fields("localinterstate").Value = 1 Then
-                FieldValues(ColCount) = RS.Fields("Partycountry").Value
+                FieldValues(ColCount) = RS.Fields("Partycountry").Value & ""
                 ColCount = ColCount + 1
                 FieldValues(ColCount) = ""
                 ColCount = ColCount + 1

@@ -60,13 +60,14 @@ Partial Public Class VATReportModule
         Dim sql As String
 
         ' There is one result row per STPTCode. Type 2 feeds the purchase columns and type 10
-        ' feeds the return columns.
+        ' feeds the return columns, each the type's within the range, tax CGST + SGST + IGST.
+        Dim InRange As String = " and m.dated >= " & Date_ConvertToString(CDate(ReportFilters(0)), 0, False) & " and m.dated <= " & Date_ConvertToString(CDate(ReportFilters(1)), 0, False)
         sql = " select STPTCode,"
         sql = sql & " (select name from Master1 where Master1.Code=GSTSummary.STPTCode) as name,"
-        sql = sql & " (select SUM(taxamt) from GSTSummary as m where m.STPTCode =GSTSummary.STPTCode and VchType=2) as sale_amt,"
-        sql = sql & " (select SUM(cgstamt) from GSTSummary as m where m.STPTCode=GSTSummary.STPTCode and VchType=2)  as tax_amt,"
-        sql = sql & " (select  SUM(taxamt) from GSTSummary as m where m.STPTCode =GSTSummary.STPTCode and VchType=10) as salereturn_amt,"
-        sql = sql & " (select SUM(cgstamt) from GSTSummary as m where m.STPTCode=GSTSummary.STPTCode and VchType=10)  as salereturntax_amt "
+        sql = sql & " (select SUM(taxamt) from GSTSummary as m where m.STPTCode =GSTSummary.STPTCode and VchType=2" & InRange & ") as sale_amt,"
+        sql = sql & " (select SUM(igstamt+cgstamt+sgstamt) from GSTSummary as m where m.STPTCode=GSTSummary.STPTCode and VchType=2" & InRange & ")  as tax_amt,"
+        sql = sql & " (select  SUM(taxamt) from GSTSummary as m where m.STPTCode =GSTSummary.STPTCode and VchType=10" & InRange & ") as salereturn_amt,"
+        sql = sql & " (select SUM(igstamt+cgstamt+sgstamt) from GSTSummary as m where m.STPTCode=GSTSummary.STPTCode and VchType=10" & InRange & ")  as salereturntax_amt "
         sql = sql & " from GSTSummary where vchtype in(2,10) "
         ' Both date bounds are inclusive and are inlined as text built by Date_ConvertToString.
         sql = sql & " and dated >= " & Date_ConvertToString(CDate(ReportFilters(0)), 0, False)

@@ -62,14 +62,15 @@ Partial Public Class VATReportModule
 
             Dim aitm As ListViewItem
 
-            ' VchType 9 feeds the sales columns and VchType 3 the sales return columns. Amounts
-            ' come from taxamt and taxes from cgstamt.
+            ' VchType 9 feeds the sales columns and VchType 3 the sales return columns, each the
+            ' type's within the range. Amounts come from taxamt and taxes from CGST + SGST + IGST.
+            Dim InRange As String = " and m.dated >= " & FormatDateTime(CDate(ReportFilters(0)), 0, False) & " and m.dated <= " & FormatDateTime(CDate(ReportFilters(1)), 0, False)
             Dim Qry As String = " select STPTCode,"
             Qry = Qry & "(select name from Master1 where Master1.Code=GSTSummary.STPTCode) as name,"
-            Qry = Qry & "(select SUM(taxamt) from GSTSummary as m where m.STPTCode =GSTSummary.STPTCode and VchType=9) as sale_amt,"
-            Qry = Qry & "(select SUM(cgstamt) from GSTSummary as m where m.STPTCode=GSTSummary.STPTCode and VchType=9)  as tax_amt,"
-            Qry = Qry & "(select  SUM(taxamt) from GSTSummary as m where m.STPTCode =GSTSummary.STPTCode and VchType=3) as salereturn_amt,"
-            Qry = Qry & "(select SUM(cgstamt) from GSTSummary as m where m.STPTCode=GSTSummary.STPTCode and VchType=3)  as salereturntax_amt"
+            Qry = Qry & "(select SUM(taxamt) from GSTSummary as m where m.STPTCode =GSTSummary.STPTCode and VchType=9" & InRange & ") as sale_amt,"
+            Qry = Qry & "(select SUM(igstamt+cgstamt+sgstamt) from GSTSummary as m where m.STPTCode=GSTSummary.STPTCode and VchType=9" & InRange & ")  as tax_amt,"
+            Qry = Qry & "(select  SUM(taxamt) from GSTSummary as m where m.STPTCode =GSTSummary.STPTCode and VchType=3" & InRange & ") as salereturn_amt,"
+            Qry = Qry & "(select SUM(igstamt+cgstamt+sgstamt) from GSTSummary as m where m.STPTCode=GSTSummary.STPTCode and VchType=3" & InRange & ")  as salereturntax_amt"
             Qry = Qry & " from GSTSummary where vchtype in(9,3) "
 
 
