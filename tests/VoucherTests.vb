@@ -859,4 +859,43 @@ Public Class WorkingCompanyReportTests
         ' Main Store's purchases: P/1's 10 at 100.
         Assert.StartsWith("Shirt|Pcs|0.00|0.00|0.00|10.00|100.00|1,000.00|", Row(R.Run("InvRepModule", "loadStockStatusDetailes", 0, "ALL", 3, "ONE", 5, "Main Store", 6, #4/1/2024#, 7, #7/31/2024#, 8, "Name", 9, "ALL", 10, "Y", 11, "Y", 16, "Main", "NewMasterType", "StockStatusDetailed"), 0))
     End Sub
+
+    <Fact>
+    Public Sub TheSeriesGiveTheQualityCheckStatusAndTheGatePassOutItsTypeName()
+        Dim Co As New MastersFixture.MastersCompany With {.Config = Fx.Config, .Code = Fx.MakeWorking()}
+        Dim Save = Sub(Name As String, Ack As String)
+                       Assert.Equal("Saved", Ack)
+                       Co.Code(Name) = Co.Config.AfterSaveMasterCode
+                   End Sub
+        Save("Pcs", Co.Config.SetUnitMaster(New MasterConfig.udtMasterUnit With {.Name = "Pcs", .PrintName = "Pcs"}, "Admin"))
+        Save("Hardware", Co.Config.SetItemGrpMaster(New MasterConfig.udtMasterItemGrp With {.Name = "Hardware", .PrimaryGrp = True}, "Admin"))
+        Save("Nut", Co.Config.SetItemMaster(New MasterConfig.udtMasterItem With {.Name = "Nut", .PrintName = "Nut", .UnderGrp = Co.Code("Hardware"), .MainUnit = Co.Code("Pcs"), .TaxCategory = Co.Code("GST 12%"), .MaintainStk = True}, "Admin"))
+        Save("Ram Traders", Co.Config.SetAccountMaster(New MasterConfig.udtMasterAcc With {.Name = "Ram Traders", .PrintName = "Ram Traders", .UnderGrp = 116}, "Admin"))
+        Save("Shyam and Sons", Co.Config.SetAccountMaster(New MasterConfig.udtMasterAcc With {.Name = "Shyam and Sons", .PrintName = "Shyam and Sons", .UnderGrp = 117}, "Admin"))
+        Dim Nut As Long = Co.Code("Nut"), Ram As Long = Co.Code("Ram Traders")
+        ' A second purchase series, Checked, whose configuration asks for a quality check (B87), as the series screen saves it.
+        DatabaseHandles.Connection2.Execute("INSERT INTO Master1 (Code, MasterType, Name, V1) VALUES (4102, 21, 'Checked', 2)")
+        DatabaseHandles.Connection2.Execute("INSERT INTO SeriesConfig (Code, B87) VALUES (4102, -1)")
+        ' P/1 (10-Jun) in the example's series Main, which asks for none; P/2 (11-Jun) in Checked, not yet checked.
+        For Each P As Object() In {New Object() {"P/1", #6/10/2024#, 4002}, New Object() {"P/2", #6/11/2024#, 4102}}
+            Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, PURCHASE, P(0), P(1), Co.Code("Shyam and Sons"), Co.Code("Local Purchase"), {New Object() {Nut, 10.0, 5.0}}, Nothing)
+            H.SeriesCode = P(2)
+            Call New InventryVoucherUDT().SaveInvVoucher(H, PURCHASE)
+        Next
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        Dim L = New ReportRunner().Run("AdvInvRepModule", "LoadQualityCheckStatus", 0, "--All Series--", 1, #6/1/2024#, 2, #6/30/2024#, 3, "Name", 4, "Name", 5, "N", 6, "N", 7, "N", 8, "Purchase")
+        Assert.Equal({"10-06-2024|Main|P/1|Shyam and Sons|Not Required", "11-06-2024|Checked|P/2|Shyam and Sons|Pending"}, Rows(L))
+
+        ' S/1 (15-Jun, series Main) raises gate pass references for its 5 Nut, which GPO/1 (16-Jun,
+        ' the gate pass out's series Main) takes out; S/1 changed to 6 Nut is refused, naming GPO/1's type.
+        Dim Invoice As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, SALE, "S/1", #6/15/2024#, Ram, Co.Code("Local Sale"), {New Object() {Nut, 5.0, 8.0}}, Nothing)
+        Invoice.SeriesCode = 4000 + SALE : Invoice.Rectype = InventryVoucherUDT.GatePassRecType
+        Dim Code As Long = New InventryVoucherUDT().SaveInvVoucher(Invoice, SALE)
+        Dim GatePass As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, GATE_PASS_OUT, "GPO/1", #6/16/2024#, Ram, 0, {New Object() {Nut, 5.0, 8.0}}, Nothing)
+        GatePass.SeriesCode = 4000 + GATE_PASS_OUT : GatePass.RectypeAdjustID = InventryVoucherUDT.GatePassRecType
+        Call New InventryVoucherUDT().SaveInvVoucher(GatePass, GATE_PASS_OUT)
+        Invoice.GridInfo(0).MainQty = 6
+        Dim Refused As InvalidOperationException = Assert.Throws(Of InvalidOperationException)(Sub() Call New InventryVoucherUDT().SaveInvVoucher(Invoice, SALE, Nothing, Code))
+        Assert.Equal("References are Adjusted in Vchtype : Gate Pass Out  Vchno: GPO/1  Dated : 16-06-2024 .Can't Allow to Modify. ", Refused.Message)
+    End Sub
 End Class

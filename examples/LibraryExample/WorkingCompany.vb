@@ -4,8 +4,8 @@
 ''' AddMasters then do the part the library leaves to its caller: the company's record and the
 ''' masters the library's reports and TallyToDollar's imports look up, by the codes and names they
 ''' look them up by. The masters go through MasterConfig's Set…Master calls; the company record,
-''' the voucher series and the states' GST codes, which nothing in the library writes, by
-''' parameterized SQL.
+''' the voucher series with their configuration and the states' GST codes, which nothing in the
+''' library writes, by parameterized SQL.
 ''' </summary>
 Public Module WorkingCompany
     Private Const User As String = "Admin"
@@ -31,11 +31,12 @@ Public Module WorkingCompany
         New Object() {128, "Bank O/D Account", 106}}
 
     ''' <summary>
-    ''' The voucher types TallyToDollar imports (type, short name, name). Each gets one master of
-    ''' type 21 with V1 its type, under a code below 5000: the voucher type whose short name (Alias)
-    ''' and name (PrintName) the ledgers and registers print, and the series "Main" its vouchers are
-    ''' saved in, which the day book prints by its Alias and the import takes as the one series of
-    ''' the type.
+    ''' The voucher types TallyToDollar imports and the gate passes in and out (type, short name,
+    ''' name). Each gets one master of type 21 with V1 its type, under a code below 5000: the voucher
+    ''' type whose short name (Alias) and name (PrintName) the ledgers, registers and messages print,
+    ''' and the series "Main" its vouchers are saved in, which the day book prints by its Alias and
+    ''' the import takes as the one series of the type; and the series' configuration row
+    ''' (SeriesConfig, by its code) with the table's defaults, which the quality check reports read.
     ''' </summary>
     Public ReadOnly VoucherTypes As Object()() = {
         New Object() {2, "Purc", "Purchase"}, New Object() {3, "SRtn", "Sales Return"},
@@ -46,7 +47,8 @@ Public Module WorkingCompany
         New Object() {14, "Rcpt", "Receipt"}, New Object() {15, "Cntr", "Contra"},
         New Object() {16, "Jrnl", "Journal"}, New Object() {17, "DrNt", "Debit Note"},
         New Object() {18, "CrNt", "Credit Note"}, New Object() {19, "Pymt", "Payment"},
-        New Object() {26, "SQtn", "Sales Quotation"}, New Object() {27, "PQtn", "Purchase Quotation"}}
+        New Object() {26, "SQtn", "Sales Quotation"}, New Object() {27, "PQtn", "Purchase Quotation"},
+        New Object() {28, "GPIn", "Gate Pass In"}, New Object() {29, "GPOut", "Gate Pass Out"}}
 
     ''' <summary>
     ''' The states and union territories of India with their GST state codes (name, code): state
@@ -190,10 +192,11 @@ Public Module WorkingCompany
             Run(YearConn, "UPDATE Master1 SET V2 = ? WHERE Code = ?", S(1), Config.AfterSaveMasterCode)
         Next
 
-        ' Nothing in the library writes a voucher type or series master.
+        ' Nothing in the library writes a voucher type or series master, nor a series' configuration.
         For Each V As Object() In VoucherTypes
             Dim VchCode As Long = 4000 + V(0)
             Run(YearConn, "INSERT INTO Master1 (Code, MasterType, Name, Alias, PrintName, V1) VALUES (?, 21, ?, ?, ?, ?)", VchCode, "Main", V(1), V(2), V(0))
+            Run(YearConn, "INSERT INTO SeriesConfig (Code) VALUES (?)", VchCode)
             If Log IsNot Nothing Then Log.WriteLine("Voucher type " & V(2) & ", series Main (" & VchCode & ")")
         Next
         Return Code
