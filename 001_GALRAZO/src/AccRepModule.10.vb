@@ -132,7 +132,11 @@ Partial Public Class AccRepModule
 
 
             ' Abort leaves the method at once, and the rows added so far stay in the list.
-            If ReportOptions.reportAbort Then Exit Sub
+            If ReportOptions.reportAbort Then
+                MastList.EndUpdate()
+                PrgressBar.Visible = False
+                Exit Sub
+            End If
 
             ' Progress is the share of rows done, e.g. the 50th of 200 rows gives 25.
             PrgressBar.Value = ProgressCounter / rs1.RecordCount * 100
@@ -170,8 +174,8 @@ Partial Public Class AccRepModule
             ' lines and before the new voucher's first line.
             If Vouchervalue <> rs1("vchcode").Value Then
 
-                vchSercode = rs1("seriescode").Value
-                vchtype = rs1("vchtype").Value
+                Dim vchStar As String = List_View_Item_String(0)
+                List_View_Item_String(0) = ""
                 If ReportFilters(3) = "Y" Then 'narration1 of tran1 not for master
 
 
@@ -201,7 +205,7 @@ Partial Public Class AccRepModule
                                 lvi.ForeColor = Color.Blue
                                 ' The tag holds vchcode, seriescode and vchtype separated by
                                 ' semicolons.
-                                lvi.Tag = rs1("vchcode").Value & ";" & rs1("SeriesCode").Value & ";" & rs1("vchtype").Value & ";"
+                                lvi.Tag = CStr(Vouchervalue) & ";" & CStr(vchSercode) & ";" & CStr(vchtype) & ";"
 
                                 MastList.Items.Add(lvi)
 
@@ -272,7 +276,7 @@ Partial Public Class AccRepModule
 
                             lvi = New ListViewItem(List_View_Item_String)
                             lvi.ForeColor = Color.Chocolate
-                            lvi.Tag = rs1("vchcode").Value & ";" & rs1("seriescode").Value & ";" & rs1("vchtype").Value & ";"
+                            lvi.Tag = CStr(Vouchervalue) & ";" & CStr(vchSercode) & ";" & CStr(vchtype) & ";"
 
                             MastList.Items.Add(lvi)
                             rs.MoveNext()
@@ -311,7 +315,7 @@ Partial Public Class AccRepModule
 
                             lvi = New ListViewItem(List_View_Item_String)
                             lvi.ForeColor = Color.Chocolate
-                            lvi.Tag = rs1("vchcode").Value & ";" & rs1("seriescode").Value & ";" & rs1("vchtype").Value & ";"
+                            lvi.Tag = CStr(Vouchervalue) & ";" & CStr(vchSercode) & ";" & CStr(vchtype) & ";"
 
                             MastList.Items.Add(lvi)
                             rs.MoveNext()
@@ -363,7 +367,7 @@ Partial Public Class AccRepModule
 
                             lvi = New ListViewItem(List_View_Item_String)
                             lvi.ForeColor = Color.CornflowerBlue
-                            lvi.Tag = rs1("vchcode").Value & ";" & rs1("seriescode").Value & ";" & rs1("vchtype").Value & ";"
+                            lvi.Tag = CStr(Vouchervalue) & ";" & CStr(vchSercode) & ";" & CStr(vchtype) & ";"
 
                             MastList.Items.Add(lvi)
                             rs.MoveNext()
@@ -380,7 +384,7 @@ Partial Public Class AccRepModule
 
                         ItemHead = New ADODB.Recordset
                         Qrystr1 = "select srno,caption  from  masteroptional"
-                        Qrystr1 = Qrystr1 & " where  mastercode=" & rs1("seriescode").Value & "  "
+                        Qrystr1 = Qrystr1 & " where  mastercode=" & CStr(vchSercode) & "  "
 
 
                         ItemHead = QueryExecutor.RunSqlQueryReturn(Qrystr1, 1)
@@ -414,7 +418,7 @@ Partial Public Class AccRepModule
 
                                 lvi = New ListViewItem(List_View_Item_String)
                                 lvi.ForeColor = Color.Brown
-                                lvi.Tag = rs1("vchcode").Value & ";" & rs1("seriescode").Value & ";" & rs1("vchtype").Value & ";"
+                                lvi.Tag = CStr(Vouchervalue) & ";" & CStr(vchSercode) & ";" & CStr(vchtype) & ";"
 
                                 MastList.Items.Add(lvi)
 
@@ -428,6 +432,9 @@ Partial Public Class AccRepModule
                 End If
                 ' From here on, every voucher change emits the details of the voucher it closes.
                 Throw_BoldHead = True
+                List_View_Item_String(0) = vchStar
+                vchSercode = rs1("seriescode").Value
+                vchtype = rs1("vchtype").Value
 
 
                 ' Date, series alias and voucher number appear only on a voucher's first row, and
@@ -558,7 +565,7 @@ Partial Public Class AccRepModule
 
             If Throw_BoldHead Then
                 rs = New ADODB.Recordset
-                Qrystr1 = "select narration1 from tran1"
+                Qrystr1 = "select narration2 from tran1"
                 Qrystr1 = Qrystr1 & " where  vchcode=" & CStr(Vouchervalue) & "  "
                 rs = QueryExecutor.RunSqlQueryReturn(Qrystr1, 1)
 
@@ -572,8 +579,8 @@ Partial Public Class AccRepModule
                     List_View_Item_String(5 + Throw_IsDr) = ""
                     List_View_Item_String(6 + Throw_IsDr) = ""
 
-                    If Len(rs("narration1").Value) <> 0 Then
-                        List_View_Item_String(3 + Throw_IsDr) = rs("narration1").Value
+                    If Len(rs("narration2").Value) <> 0 Then
+                        List_View_Item_String(3 + Throw_IsDr) = rs("narration2").Value
                         lvi = New ListViewItem(List_View_Item_String)
                         lvi.ForeColor = Color.Blue
                         ' After the loop, the tag is built from the last voucher's saved values,
@@ -629,7 +636,7 @@ Partial Public Class AccRepModule
 
                         If rs.Fields("v7").Value = 0 Then
 
-                            List_View_Item_String(3 + Throw_IsDr) = rs.Fields("ItemName").Value & "  =  " & CStr(FormatAmount(rs.Fields("v1").Value + (rs.Fields("v2").Value * -1), 2))
+                            List_View_Item_String(3 + Throw_IsDr) = rs.Fields("ItemName").Value & "  =  " & CStr(FormatAmount(rs.Fields("v1").Value + rs.Fields("v2").Value, 2))
 
                         ElseIf rs.Fields("v7").Value <> 0 Then
 
