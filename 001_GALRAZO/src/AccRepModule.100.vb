@@ -67,10 +67,10 @@ Partial Public Class AccRepModule
                 If ActiveModel = "Acc_Model" Then
                     ' Under Acc_Model the date literal is wrapped in #. Other models get a quoted
                     ' string.
-                    BalDate = "dated < #" & DateAdd(DateInterval.Month, i_1, Bal_Dat) & "# "
+                    BalDate = "dated < #" & Format(DateAdd(DateInterval.Month, i_1, Bal_Dat), "MM\/dd\/yyyy") & "# "
                     Exit For
                 Else
-                    BalDate = "dated < '" & DateAdd(DateInterval.Month, i_1, Bal_Dat) & "' "
+                    BalDate = "dated < '" & Format(DateAdd(DateInterval.Month, i_1, Bal_Dat), "yyyyMMdd") & "' "
                     Exit For
                 End If
             End If
@@ -95,18 +95,22 @@ Partial Public Class AccRepModule
             OpenBal = 0
         End If
 
-        OpeningBal = rsMaster.Fields("v12").Value
+        If rsMaster.EOF Then
+            OpeningBal = 0
+        Else
+            OpeningBal = rsMaster.Fields("v12").Value
+        End If
         Lbl_Header4.Text = "AccountName : " & ReportFilters(0)
-        Lbl_Header5.Text = "Opening Bal : " & DisplayDrCr((rsMaster.Fields("v12").Value), Label11)
+        Lbl_Header5.Text = "Opening Bal : " & DisplayDrCr((OpeningBal), Label11)
 
         BalDate = ""
         For j = 0 To 11
             If ReportFilters(1) = MonthName(Month(DateAdd(DateInterval.Month, j, Bal_Dat)), False) Then
                 If ActiveModel = "Acc_Model" Then
-                    BalDate = " dated < " & "#" & DateAdd(DateInterval.Month, j, Bal_Dat) & "# "
+                    BalDate = " dated < " & "#" & Format(DateAdd(DateInterval.Month, j, Bal_Dat), "MM\/dd\/yyyy") & "# "
                     Exit For
                 Else
-                    BalDate = " dated < " & "'" & DateAdd(DateInterval.Month, j, Bal_Dat) & "' "
+                    BalDate = " dated < " & "'" & Format(DateAdd(DateInterval.Month, j, Bal_Dat), "yyyyMMdd") & "' "
                     Exit For
                 End If
             End If
