@@ -70,9 +70,9 @@ Partial Public Class AccRepModule
 
                     If ReportFilters(1) = MonthName(Month(DateAdd(DateInterval.Month, i1, d2)), False) Then
                         If Database.ActiveModel = "Acc_Model" Then
-                            c = "dated < #" & DateAdd(DateInterval.Month, i1 + 1, d2) & "# "
+                            c = "dated < #" & Format(DateAdd(DateInterval.Month, i1, d2), "MM\/dd\/yyyy") & "# "
                         Else
-                            c = "dated < '" & DateAdd(DateInterval.Month, i1 + 1, d2) & "' "
+                            c = "dated < '" & Format(DateAdd(DateInterval.Month, i1, d2), "yyyyMMdd") & "' "
                         End If
                         Exit For
                     End If
@@ -105,15 +105,18 @@ Partial Public Class AccRepModule
             Else
                 hold_opening = 0
             End If
-            ' At least one account must match the name or alias, since v12 is read from the
-            ' current row without an EOF check.
-            holdVar2 = RS2.Fields("v12").Value
+            ' With no account of that name or alias, the opening v12 is 0.
+            If RS2.EOF Then
+                holdVar2 = 0
+            Else
+                holdVar2 = RS2.Fields("v12").Value
+            End If
 
             Lbl_Header4.Text = "AccountName : " & ReportFilters(0)
 
-            ' The header opening balance comes from v12, the same value that seeds the running
-            ' balance.
-            Lbl_Header5.Text = "Opening Bal : " & ReportHelper.ReportBalance(CDbl(RS2.Fields("v12").Value), Label11)
+            ' The header opening balance is v12 plus the postings before the start month, the
+            ' same value that seeds the running balance.
+            Lbl_Header5.Text = "Opening Bal : " & ReportHelper.ReportBalance(CDbl(holdVar2) + CDbl(hold_opening), Label11)
 
             Dim d1 As String = ""
             Dim d4 As String = ""
@@ -137,9 +140,9 @@ Partial Public Class AccRepModule
 
                     If ReportFilters(1) = MonthName(Month(DateAdd(DateInterval.Month, i1, d2)), False) Then
                         If Database.ActiveModel = "Acc_Model" Then
-                            d1 = " dated >= #" & (DateAdd(DateInterval.Month, i1, d2)) & "# "
+                            d1 = " dated >= #" & Format(DateAdd(DateInterval.Month, i1, d2), "MM\/dd\/yyyy") & "# "
                         Else
-                            d1 = " dated >= '" & (DateAdd(DateInterval.Month, i1, d2)) & "' "
+                            d1 = " dated >= '" & Format(DateAdd(DateInterval.Month, i1, d2), "yyyyMMdd") & "' "
                         End If
                         Exit For
                     End If
@@ -165,9 +168,9 @@ Partial Public Class AccRepModule
 
                     If ReportFilters(2) = MonthName(Month(DateAdd(DateInterval.Month, i1, d2)), False) Then
                         If Database.ActiveModel = "Acc_Model" Then
-                            d4 = " dated < #" & DateAdd(DateInterval.Month, i1 + 1, d2) & "# "
+                            d4 = " dated < #" & Format(DateAdd(DateInterval.Month, i1 + 1, d2), "MM\/dd\/yyyy") & "# "
                         Else
-                            d4 = " dated < '" & DateAdd(DateInterval.Month, i1 + 1, d2) & "' "
+                            d4 = " dated < '" & Format(DateAdd(DateInterval.Month, i1 + 1, d2), "yyyyMMdd") & "' "
                         End If
                         Exit For
                     End If
@@ -220,11 +223,11 @@ Partial Public Class AccRepModule
                 End If
 
 
-                ' The first row seeds the running balance with v12 of the account row before
-                ' adding its own month. itmcnt2 becomes 2 after that row, so every later month
-                ' only adds its own balance.
+                ' The first row seeds the running balance with v12 of the account row and the
+                ' postings before the start month before adding its own month. itmcnt2 becomes 2
+                ' after that row, so every later month only adds its own balance.
                 If itmcnt2 = 1 Then
-                    TotalRate = TotalRate + holdVar2 + LSec
+                    TotalRate = TotalRate + holdVar2 + CDbl(hold_opening) + LSec
 
 
                 Else
