@@ -201,10 +201,12 @@ Partial Public Class AccRepModule
                 ' and repeats the voucher fields, taxable amount and tax amounts of that line.
                 strsql = "Select para1,para2,para3,para4,para5,bcn,lotNo, itemsrno,mrp,saleprice1,saleprice2,saleprice3,mainqty,listprice,discount,v4,v5 from itemparameterdetails"
                 strsql = strsql & " where vchcode=" & rsEntry.Fields("vchcode").Value & "  and itemsrno=" & rsEntry.Fields("srno").Value & " "
-                ' The date range from slots 5 and 7 applies here even in Voucher-Wise mode. Detail
+                ' The date range from slots 5 and 7 applies here except in Voucher-Wise mode. Detail
                 ' rows dated outside it are skipped, and if none are left the line falls back to
                 ' the single row without details.
-                strsql = strsql & " and dated >= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(5)), 0, False) & "  and dated <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(7)), 0, False) & ""
+                If ReportFilters.Item(3) <> "Voucher-Wise" Then
+                    strsql = strsql & " and dated >= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(5)), 0, False) & "  and dated <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(7)), 0, False) & ""
+                End If
 
                 rsTemp = AppGlobals.QueryExecutor.RunSqlQueryReturn(strsql, 1)
                 If rsTemp.RecordCount > 0 Then
