@@ -46,6 +46,7 @@ Partial Public Class AccRepModule
         Dim seriesCode As Double = 0.0#
         Dim partyCode As Double = 0.0#
         Dim amtflds As String
+        Dim GrpList As String = ""
         ' These exclusions apply only to the opening sum in the account query below, not to the
         ' voucher rows. Voucher type 39 is counted only when the job work transfer setting is on.
         If AppContext.AppSettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
@@ -65,11 +66,14 @@ Partial Public Class AccRepModule
         ElseIf ReportFilters.Item(0) = "Cash-In-Hand" Then
             ' The group code list is joined straight onto " -1", so it must be empty or end with a
             ' separator. The trailing -1 keeps the IN list valid when it is empty.
-            statement = statement & "where parentgrp in (" & ReportHelper.GetGroupCodeList(111) & " -1)   and mastertype = 2    order by name"
+            GrpList = ReportHelper.GetGroupCodeList(111)
+            statement = statement & "where parentgrp in (" & GrpList & " -1)   and mastertype = 2    order by name"
         ElseIf ReportFilters.Item(0) = "Bank Accounts" Then
-            statement = statement & " where parentgrp in (" & ReportHelper.GetGroupCodeList(112) & " -1)   and mastertype = 2   order by name"
+            GrpList = ReportHelper.GetGroupCodeList(112)
+            statement = statement & " where parentgrp in (" & GrpList & " -1)   and mastertype = 2   order by name"
         ElseIf ReportFilters.Item(0) = "Bank O/D Account" Then
-            statement = statement & " where parentgrp in (" & ReportHelper.GetGroupCodeList(128) & " -1)   and mastertype = 2   order by name"
+            GrpList = ReportHelper.GetGroupCodeList(128)
+            statement = statement & " where parentgrp in (" & GrpList & " -1)   and mastertype = 2   order by name"
         End If
 
         rsMast = AppContext.QueryExecutor2.RunSqlQueryReturn(statement, 1)
@@ -156,10 +160,9 @@ Partial Public Class AccRepModule
         ' This starting value cannot match a real vchcode. The EntryCount check also keeps the
         ' first row from flushing an empty buffer.
         Dim ItemColCnt As Double = -10000000000000000
-        ' The buffer holds indexes 0 to 30, so the grid can have at most 31 columns. With 4 fixed
-        ' columns and 2 per account, that allows at most 13 shown accounts, with or without the
-        ' narration column.
-        tmpinv = New String(30) {}
+        ' The buffer holds at least indexes 0 to 30, and one cell per grid column: 4 fixed
+        ' columns, 2 per account and the narration column.
+        tmpinv = New String(Math.Max(30, MastList.Columns.Count - 1)) {}
         Dim LedgerFldName As String
         LedgerFldName = ""
         If Database.ActiveModel = "Acc_Model" Then
@@ -209,6 +212,7 @@ Partial Public Class AccRepModule
         statement = statement & " ) as v  " & _
         " left join master1 as m2 on m2.code =  v.dracr) left join master1 as m3 on m3.code =  v.cracr) order by  v.dated, v.vchcode, v.vchno, v.vchtype"
 
+        rsMast.Close()
         rsMast = AppContext.QueryExecutor2.RunSqlQueryReturn(statement, 1)
 
         ReportHelper.ProgressCounter = 1
@@ -217,6 +221,9 @@ Partial Public Class AccRepModule
         If Not rsMast.EOF Then
             Do While Not rsMast.EOF
                 If ReportHelper.ReportState.reportAbort = True Then
+                    rsMast.Close()
+                    MastList.EndUpdate()
+                    PrgressBar.Visible = False
                     Exit Sub
                 End If
 
@@ -225,9 +232,9 @@ Partial Public Class AccRepModule
                 PrgressBar.Value = (ReportHelper.ProgressCounter / rsMast.RecordCount) * 100
                 ReportHelper.ProgressCounter = ReportHelper.ProgressCounter + 1
 
-                ' Only lines whose parentgrp is exactly 111, 112 or 128 fill the grid. Lines from
-                ' subgroups returned by GetGroupCodeList are skipped.
-                If (rsMast.Fields("parentgrp").Value = 111) Or (rsMast.Fields("parentgrp").Value = 112) Or (rsMast.Fields("parentgrp").Value = 128) Then
+                ' Under ALL only lines whose parentgrp is exactly 111, 112 or 128 fill the grid. A
+                ' single group takes the lines of its subgroups too, as its columns do.
+                If (rsMast.Fields("parentgrp").Value = 111) Or (rsMast.Fields("parentgrp").Value = 112) Or (rsMast.Fields("parentgrp").Value = 128) Or InGroupList(GrpList, rsMast.Fields("parentgrp").Value) Then
                     If EntryCount <> 0 Then
                         ' A grid row is written only when vchcode changes. All cash and bank lines
                         ' of one voucher share one row, each filling its own account column.
@@ -295,7 +302,7 @@ Partial Public Class AccRepModule
                                     End If
                                 ElseIf MastList.Columns(cnt).Text = "Short Narration" Then
                                     If ReportFilters.Item(3) = "Y" Then
-                                        tmpinv(cnt) = rsMast.Fields("narration").Value
+                                        tmpinv(cnt) = rsMast.Fields("narration").Value & ""
                                         Throw_to_Footer = cnt + 1
                                     End If
                                 End If
@@ -304,9 +311,9 @@ Partial Public Class AccRepModule
 
                     Else
                         ' Each single-group filter fills the row only for lines whose parentgrp
-                        ' equals that group's code.
+                        ' is that group's code or one of its subgroups.
                         If ReportFilters.Item(0) = "Cash-In-Hand" Then
-                            If rsMast.Fields("parentgrp").Value = 111 Then
+                            If InGroupList(GrpList, rsMast.Fields("parentgrp").Value) Then
                                 If ReportHelper.ReportState.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
                                     tmpinv(0) = ReportHelper.FormatReportDate(rsMast.Fields("dated").Value)
                                 Else
@@ -315,7 +322,7 @@ Partial Public Class AccRepModule
 
                                 tmpinv(1) = AppContext.Masters.Vchtype2ShortName(rsMast.Fields("vchtype").Value)
                                 tmpinv(2) = Trim(rsMast.Fields("vchno").Value)
-                                tmpinv(3) = rsMast.Fields("pname").Value
+                                tmpinv(3) = Convert.ToString(rsMast.Fields("pname").Value)
                                 Throw_to_Footer = 4
                                 For cnt As Integer = 4 To MastList.Columns.Count - 1
                                     If MastList.Columns(cnt).Text = rsMast.Fields("accname").Value & " Rcpt." Then
@@ -338,7 +345,7 @@ Partial Public Class AccRepModule
                                         End If
                                     ElseIf MastList.Columns(cnt).Text = "Short Narration" Then
                                         If ReportFilters.Item(3) = "Y" Then
-                                            tmpinv(cnt) = rsMast.Fields("narration").Value
+                                            tmpinv(cnt) = rsMast.Fields("narration").Value & ""
                                             Throw_to_Footer = Throw_to_Footer + 1
                                         End If
                                     End If
@@ -346,7 +353,7 @@ Partial Public Class AccRepModule
                                 Next cnt
                             End If
                         ElseIf ReportFilters.Item(0) = "Bank Accounts" Then
-                            If rsMast.Fields("parentgrp").Value = 112 Then
+                            If InGroupList(GrpList, rsMast.Fields("parentgrp").Value) Then
                                 If ReportHelper.ReportState.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
                                     tmpinv(0) = ReportHelper.FormatReportDate(rsMast.Fields("dated").Value)
                                 Else
@@ -354,7 +361,7 @@ Partial Public Class AccRepModule
                                 End If
                                 tmpinv(1) = AppContext.Masters.Vchtype2ShortName(rsMast.Fields("vchtype").Value)
                                 tmpinv(2) = Trim(rsMast.Fields("vchno").Value)
-                                tmpinv(3) = rsMast.Fields("pname").Value
+                                tmpinv(3) = Convert.ToString(rsMast.Fields("pname").Value)
                                 Throw_to_Footer = 4
                                 For cnt As Integer = 4 To MastList.Columns.Count - 1
                                     If MastList.Columns(cnt).Text = rsMast.Fields("accname").Value & " Rcpt." Then
@@ -377,14 +384,14 @@ Partial Public Class AccRepModule
                                         End If
                                     ElseIf MastList.Columns(cnt).Text = "Short Narration" Then
                                         If ReportFilters.Item(3) = "Y" Then
-                                            tmpinv(cnt) = rsMast.Fields("narration").Value
+                                            tmpinv(cnt) = rsMast.Fields("narration").Value & ""
                                             Throw_to_Footer = Throw_to_Footer + 1
                                         End If
                                     End If
                                 Next cnt
                             End If
                         ElseIf ReportFilters.Item(0) = "Bank O/D Account" Then
-                            If rsMast.Fields("parentgrp").Value = 128 Then
+                            If InGroupList(GrpList, rsMast.Fields("parentgrp").Value) Then
                                 If ReportHelper.ReportState.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
                                     tmpinv(0) = ReportHelper.FormatReportDate(rsMast.Fields("dated").Value)
                                 Else
@@ -392,7 +399,7 @@ Partial Public Class AccRepModule
                                 End If
                                 tmpinv(1) = AppContext.Masters.Vchtype2ShortName(rsMast.Fields("vchtype").Value)
                                 tmpinv(2) = Trim(rsMast.Fields("vchno").Value)
-                                tmpinv(3) = rsMast.Fields("pname").Value
+                                tmpinv(3) = Convert.ToString(rsMast.Fields("pname").Value)
                                 Throw_to_Footer = 4
                                 For cnt As Integer = 4 To MastList.Columns.Count - 1
                                     If MastList.Columns(cnt).Text = rsMast.Fields("accname").Value & " Rcpt." Then
@@ -415,7 +422,7 @@ Partial Public Class AccRepModule
                                         End If
                                     ElseIf MastList.Columns(cnt).Text = "Short Narration" Then
                                         If ReportFilters.Item(3) = "Y" Then
-                                            tmpinv(cnt) = rsMast.Fields("narration").Value
+                                            tmpinv(cnt) = rsMast.Fields("narration").Value & ""
                                             Throw_to_Footer = Throw_to_Footer + 1
                                         End If
                                     End If
@@ -445,6 +452,7 @@ Partial Public Class AccRepModule
             tmpItemforList.Tag = CStr(obDate) & ";" & partyCode & ";" & seriesCode & ";"
             MastList.Items.Add(tmpItemforList)
         End If
+        rsMast.Close()
         ' setFooterValue returns a new footer array, which replaces the one the caller passed in.
         Throw_Total_Footer = ReportHelper.setFooterValue(MastList, Throw_Total_Footer)
         MastList.EndUpdate()
