@@ -14,6 +14,7 @@ Partial Public Class AccRepModule
         Dim AFld As Integer
         Dim pkey As Guid
         Dim ColOrder As Integer
+        Dim GrpList As String = ""
 
         ' With refresh checked, a call made while ReportReload is True raises the abort flags and
         ' returns instead of loading. Otherwise ReportReload is set True, and this method never
@@ -59,13 +60,16 @@ Partial Public Class AccRepModule
             " order by name"
         Else
             If ReportFilters.Item(0) = "Cash-In-Hand" Then
-                SQL = SQL & "where parentgrp in (" & ReportHelper.AG(111) & " -1)   and mastertype = 2    order by name"
+                GrpList = ReportHelper.AG(111)
+                SQL = SQL & "where parentgrp in (" & GrpList & " -1)   and mastertype = 2    order by name"
             Else
                 If ReportFilters.Item(0) = "Bank Accounts" Then
-                    SQL = SQL & " where parentgrp in (" & ReportHelper.AG(112) & " -1)   and mastertype = 2   order by name"
+                    GrpList = ReportHelper.AG(112)
+                    SQL = SQL & " where parentgrp in (" & GrpList & " -1)   and mastertype = 2   order by name"
                 Else
                     If ReportFilters.Item(0) = "Bank O/D Account" Then
-                        SQL = SQL & " where parentgrp in (" & ReportHelper.AG(128) & " -1)   and mastertype = 2   order by name"
+                        GrpList = ReportHelper.AG(128)
+                        SQL = SQL & " where parentgrp in (" & GrpList & " -1)   and mastertype = 2   order by name"
                     End If
                 End If
             End If
@@ -160,10 +164,9 @@ Partial Public Class AccRepModule
         ReportHelper.FormatListView("CashAndBankBook", MastList)
 
 
-        ' RepHdng holds 31 cells, indexes 0 to 30. There are four fixed columns, two per account
-        ' and an optional narration, so at most 13 accounts fit. A 14th shown account pushes an
-        ' index past 30.
-        ReDim RepHdng(30)
+        ' RepHdng holds at least 31 cells, indexes 0 to 30, and at least one cell per list column:
+        ' four fixed columns, two per account and an optional narration.
+        ReDim RepHdng(Math.Max(30, MastList.Columns.Count - 1))
 
         ' Particulars come from the other lines of the same voucher. A negative amount takes the
         ' first positive line by srno (dracr), and any other amount takes the first negative line
@@ -176,7 +179,7 @@ Partial Public Class AccRepModule
         SQL = SQL & " (select top 1 t2.mastercode1 from tran2 as t2 where trantype in (0) and t2.vchcode=tran2.vchcode and t2.srno<>tran2.srno and t2.v8<0 order by t2.srno) as cracr"
         ' The inner query returns every trantype 0 line of receipts and payments in the period,
         ' whatever the account. Rows outside the chosen group are dropped in the loop by their
-        ' direct parentgrp.
+        ' parentgrp.
         SQL = SQL & " from tran2 where trantype=0 "
         ' Both dates are inclusive.
         SQL = SQL & " and dated >= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(1)), 0, False) & " and dated <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(2)), 0, False) & ""
@@ -184,6 +187,7 @@ Partial Public Class AccRepModule
         ' Sorting by vchcode after date keeps the lines of one voucher together.
         SQL = SQL & " order by dated,vchcode,vchno "
 
+        mrs.Close()
         mrs = AppGlobals.QueryExecutor.RunSqlQueryReturn(SQL, 1)
 
         ReportHelper.to1 = 1
@@ -199,6 +203,7 @@ Partial Public Class AccRepModule
             If ReportHelper.tp.reportAbort = True Then
                 ' This exit leaves the progress bar visible and tmpentercnt unchanged, unlike the
                 ' normal end of the loop.
+                mrs.Close()
                 Exit Sub
             End If
 
@@ -232,7 +237,7 @@ Partial Public Class AccRepModule
 
                     RepHdng(1) = AppGlobals.MasterData.Vchtype2ShortName(mrs.Fields("vchtype").Value)
                     RepHdng(2) = Trim(mrs.Fields("vchno").Value)
-                    RepHdng(3) = mrs.Fields("pname").Value
+                    RepHdng(3) = mrs.Fields("pname").Value & ""
 
                     ' temp starts at 4 and steps with AFld. RepHdng(temp) and
                     ' Throw_Total_Footer(temp) therefore always address the same list column as
@@ -283,7 +288,7 @@ Partial Public Class AccRepModule
                     ' narration column and overwrites the blank the loop put there.
                     If ReportFilters.Item(3) = "Y" Then
                         temp = temp - 1
-                        RepHdng(temp) = mrs.Fields("narration").Value
+                        RepHdng(temp) = mrs.Fields("narration").Value & ""
                         temp = temp + 1
                     End If
 
@@ -297,7 +302,7 @@ Partial Public Class AccRepModule
                 End If
             Else
                 If ReportFilters.Item(0) = "Cash-In-Hand" Then
-                    If mrs.Fields("parentgrp").Value = 111 Then
+                    If InGroupList(GrpList, mrs.Fields("parentgrp").Value) Then
 
                         If ReportHelper.tp.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
                             RepHdng(0) = ReportHelper.dspDate1(mrs.Fields("dated").Value)
@@ -307,7 +312,7 @@ Partial Public Class AccRepModule
 
                         RepHdng(1) = AppGlobals.MasterData.Vchtype2ShortName(mrs.Fields("vchtype").Value)
                         RepHdng(2) = Trim(mrs.Fields("vchno").Value)
-                        RepHdng(3) = mrs.Fields("pname").Value
+                        RepHdng(3) = mrs.Fields("pname").Value & ""
 
                         temp = 4
                         For AFld = 4 To MastList.Columns.Count - 1
@@ -348,7 +353,7 @@ Partial Public Class AccRepModule
 
                         If ReportFilters.Item(3) = "Y" Then
                             temp = temp - 1
-                            RepHdng(temp) = mrs.Fields("narration").Value
+                            RepHdng(temp) = mrs.Fields("narration").Value & ""
                             temp = temp + 1
                         End If
 
@@ -361,7 +366,7 @@ Partial Public Class AccRepModule
                     End If
                 Else
                     If ReportFilters.Item(0) = "Bank Accounts" Then
-                        If mrs.Fields("parentgrp").Value = 112 Then
+                        If InGroupList(GrpList, mrs.Fields("parentgrp").Value) Then
 
                             If ReportHelper.tp.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
                                 RepHdng(0) = ReportHelper.dspDate1(mrs.Fields("dated").Value)
@@ -371,7 +376,7 @@ Partial Public Class AccRepModule
 
                             RepHdng(1) = AppGlobals.MasterData.Vchtype2ShortName(mrs.Fields("vchtype").Value)
                             RepHdng(2) = Trim(mrs.Fields("vchno").Value)
-                            RepHdng(3) = mrs.Fields("pname").Value
+                            RepHdng(3) = mrs.Fields("pname").Value & ""
 
                             temp = 4
                             For AFld = 4 To MastList.Columns.Count - 1
@@ -411,7 +416,7 @@ Partial Public Class AccRepModule
 
                             If ReportFilters.Item(3) = "Y" Then
                                 temp = temp - 1
-                                RepHdng(temp) = mrs.Fields("narration").Value
+                                RepHdng(temp) = mrs.Fields("narration").Value & ""
                                 temp = temp + 1
                             End If
 
@@ -423,7 +428,7 @@ Partial Public Class AccRepModule
                         End If
                     Else
                         If ReportFilters.Item(0) = "Bank O/D Account" Then
-                            If mrs.Fields("parentgrp").Value = 128 Then
+                            If InGroupList(GrpList, mrs.Fields("parentgrp").Value) Then
 
                                 If ReportHelper.tp.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
                                     RepHdng(0) = ReportHelper.dspDate1(mrs.Fields("dated").Value)
@@ -433,7 +438,7 @@ Partial Public Class AccRepModule
 
                                 RepHdng(1) = AppGlobals.MasterData.Vchtype2ShortName(mrs.Fields("vchtype").Value)
                                 RepHdng(2) = Trim(mrs.Fields("vchno").Value)
-                                RepHdng(3) = mrs.Fields("pname").Value
+                                RepHdng(3) = mrs.Fields("pname").Value & ""
 
                                 temp = 4
                                 For AFld = 4 To MastList.Columns.Count - 1
@@ -473,7 +478,7 @@ Partial Public Class AccRepModule
 
                                 If ReportFilters.Item(3) = "Y" Then
                                     temp = temp - 1
-                                    RepHdng(temp) = mrs.Fields("narration").Value
+                                    RepHdng(temp) = mrs.Fields("narration").Value & ""
                                     temp = temp + 1
                                 End If
 
@@ -491,6 +496,8 @@ Partial Public Class AccRepModule
             mrs.MoveNext()
         Loop
 
+        mrs.Close()
+
         ReportHelper.tp.tmpentercnt = True
         ReportHelper.tp.reportAbort = True
 
@@ -498,5 +505,14 @@ Partial Public Class AccRepModule
         Application.DoEvents()
 
     End Sub
+
+    Private Function InGroupList(ByVal GrpList As String, ByVal Grp As Object) As Boolean
+        Dim GrpText As String = Trim(Grp & "")
+        If GrpText = "" Then Return False
+        For Each Part As String In Split(GrpList, ",")
+            If Trim(Part) = GrpText Then Return True
+        Next
+        Return False
+    End Function
 
 End Class
