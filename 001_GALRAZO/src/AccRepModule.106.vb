@@ -47,7 +47,7 @@ Partial Public Class AccRepModule
         Do Until rs.EOF
             ' An abort leaves the rows added so far in the grid. The progress bar stays visible,
             ' and the view settings and column sizing below are skipped.
-            If reportAbort = True Then Exit Sub
+            If reportAbort = True Then rs.Close() : Exit Sub
             ' Math.Round rounds halves to even: the 1st of 8 records gives 1/8*100 = 12.5, shown
             ' as 12, and the 3rd of 12 gives 25. ctr starts at 1, so the last record shows 100. An
             ' empty table never enters the loop, so this division never runs with a count of zero.
@@ -65,6 +65,7 @@ Partial Public Class AccRepModule
             rs.MoveNext()
 
         Loop
+        rs.Close()
         ' Details view is what shows the column headers and the sub-item text added above.
         MastList.View = View.Details
         MastList.GridLines = True
@@ -245,7 +246,7 @@ Partial Public Class AccRepModule
         MastList.Items.Add(itmx)
         ' Rows can carry text in more than one column. This one has both an Alt entry and a Ctrl
         ' entry.
-        mastrows(0) = "Search In Report" : mastrows(1) = "Alt + S" : mastrows(2) = "" : mastrows(3) = "Ctrl + S"
+        mastrows(0) = "Search In Report" : mastrows(1) = "Alt + S" : mastrows(2) = "Ctrl + S" : mastrows(3) = ""
         itmx = New ListViewItem(mastrows)
         MastList.Items.Add(itmx)
         mastrows(0) = "Select BOM In Inv Vch" : mastrows(1) = "" : mastrows(2) = "Ctrl + S" : mastrows(3) = "F11"
