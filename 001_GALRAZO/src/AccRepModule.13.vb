@@ -125,14 +125,14 @@ Partial Public Class AccRepModule
                     " and v2>0" & _
                     " and  vchcode in (select distinct vchcode from tran2 where mastercode1 in (select code from master1 where parentgrp in (" & tmpgrpcode & "-1)))" & _
                     " and mastercode1 not in (select distinct code from master1 where mastertype=2 and parentgrp in (" & tmpgrpcode & "-1))" & _
-                    " and dated = " & DateFormatter.FormatDate(CDate(Format(rs.Fields("dated").Value, "dd-MM-yyyy")), 0, False) & ""
+                    " and dated = " & DateFormatter.FormatDate(CDate(rs.Fields("dated").Value), 0, False) & ""
 
                 SqlTemp = SqlTemp & " union all"
                 SqlTemp = SqlTemp & " select dated,vchcode "
                 SqlTemp = SqlTemp & " from tran2 where trantype=0 " & _
                      " and v2>0" & _
                      " and  vchcode not in (select distinct vchcode from tran2 where mastercode1 in (select code from master1 where parentgrp in (" & tmpgrpcode & "-1))) "
-                SqlTemp = SqlTemp & " and dated = " & DateFormatter.FormatDate(CDate(Format(rs.Fields("dated").Value, "dd-MM-yyyy")), 0, False) & ""
+                SqlTemp = SqlTemp & " and dated = " & DateFormatter.FormatDate(CDate(rs.Fields("dated").Value), 0, False) & ""
                 SqlTemp = SqlTemp & " ) as mm ) as v group by dated order by dated"
 
                 Sql = "select dated from(select * from (select dated,vchcode "
@@ -140,14 +140,14 @@ Partial Public Class AccRepModule
                     " and v1>0" & _
                     " and  vchcode in (select distinct vchcode from tran2 where mastercode1 in (select code from master1 where parentgrp in (" & tmpgrpcode & "-1)))" & _
                     " and mastercode1 not in (select distinct code from master1 where mastertype=2 and parentgrp in (" & tmpgrpcode & "-1))" & _
-                    " and dated = " & DateFormatter.FormatDate(CDate(Format(rs.Fields("dated").Value, "dd-MM-yyyy")), 0, False) & ""
+                    " and dated = " & DateFormatter.FormatDate(CDate(rs.Fields("dated").Value), 0, False) & ""
 
                 Sql = Sql & " union all"
                 Sql = Sql & " select dated,vchcode "
                 Sql = Sql & " from tran2 where trantype=0 " & _
                      " and v1>0" & _
                      " and  vchcode not in (select distinct vchcode from tran2 where mastercode1 in (select code from master1 where parentgrp in (" & tmpgrpcode & "-1))) "
-                Sql = Sql & " and dated = " & DateFormatter.FormatDate(CDate(Format(rs.Fields("dated").Value, "dd-MM-yyyy")), 0, False) & ""
+                Sql = Sql & " and dated = " & DateFormatter.FormatDate(CDate(rs.Fields("dated").Value), 0, False) & ""
                 Sql = Sql & " ) as mm  ) as v group by dated order by dated"
 
                 rsTemp = New Recordset()
@@ -283,7 +283,7 @@ Partial Public Class AccRepModule
                 ' type-2 masters. The outer select sums both union branches into one value, which
                 ' is negated below so that a positive opening lands on the left.
                 Sql = "select sum(opn) as opnamt from (select sum(v3) as opn  from tran2 where trantype=0 and vchcode in (select distinct vchcode from tran2 where mastercode1 in (select code from master1 where parentgrp in (" & tmpgrpcode & "-1))) and mastercode1 not in (select distinct code from master1 where mastertype=2 and parentgrp in (" & tmpgrpcode & "-1)) "
-                Sql = Sql & " and dated < " & DateFormatter.FormatDate(CDate(Format(rs.Fields("dated").Value, "dd-MM-yyyy")), 0, False) & " "
+                Sql = Sql & " and dated < " & DateFormatter.FormatDate(CDate(rs.Fields("dated").Value), 0, False) & " "
                 Sql = Sql & " union all select sum(v12) from master1 where code in (select distinct code from master1 where mastertype=2 and parentgrp in (" & tmpgrpcode & "-1))) as v "
                 rs6 = AppContext.QueryExecutor2.RunSqlQueryReturn(Sql, 1)
                 If rs6.RecordCount > 0 Then
@@ -354,7 +354,7 @@ Partial Public Class AccRepModule
                     lvi = New ListViewItem(ArrColHead)
                     MastList.Items.Add(lvi)
                     TotColl1 = 0
-                    TotColl2 = TotOpnBal
+                    TotColl2 = TotOpnBal * -1
                 End If
 
                 tmpCredit = 0
@@ -377,14 +377,14 @@ Partial Public Class AccRepModule
                     " and v2>0" & _
                     " and  vchcode in (select distinct vchcode from tran2 where mastercode1 in (select code from master1 where parentgrp in (" & tmpgrpcode & "-1)))" & _
                     " and mastercode1 not in (select distinct code from master1 where mastertype=2 and parentgrp in (" & tmpgrpcode & "-1))" & _
-                    " and dated = " & DateFormatter.FormatDate(CDate(Format(rs.Fields("dated").Value, "dd-MM-yyyy")), 0, False) & ""
+                    " and dated = " & DateFormatter.FormatDate(CDate(rs.Fields("dated").Value), 0, False) & ""
 
                 vchfield_cr = vchfield_cr & " union all"
                 vchfield_cr = vchfield_cr & " select dated,vchcode,vchtype,seriescode,srno,vchno,t1,(select " & ReportFilters(2) & " from master1 where code = tran2.mastercode1) as nme,0 as cash,v2 as gen "
                 vchfield_cr = vchfield_cr & " from tran2 where trantype=0 " & _
                      " and v2>0" & _
                      " and  vchcode not in (select distinct vchcode from tran2 where mastercode1 in (select code from master1 where parentgrp in (" & tmpgrpcode & "-1))) "
-                vchfield_cr = vchfield_cr & " and dated = " & DateFormatter.FormatDate(CDate(Format(rs.Fields("dated").Value, "dd-MM-yyyy")), 0, False) & ""
+                vchfield_cr = vchfield_cr & " and dated = " & DateFormatter.FormatDate(CDate(rs.Fields("dated").Value), 0, False) & ""
                 ' Ordering by vchtype, vchcode and srno keeps each voucher's lines together in
                 ' line order. It also fixes which line counts as last for the footer.
                 vchfield_cr = vchfield_cr & " ) as mm order by dated,vchtype,vchcode,srno"
@@ -394,14 +394,14 @@ Partial Public Class AccRepModule
                     " and v1>0" & _
                     " and  vchcode in (select distinct vchcode from tran2 where mastercode1 in (select code from master1 where parentgrp in (" & tmpgrpcode & "-1)))" & _
                     " and mastercode1 not in (select distinct code from master1 where mastertype=2 and parentgrp in (" & tmpgrpcode & "-1))" & _
-                    " and dated = " & DateFormatter.FormatDate(CDate(Format(rs.Fields("dated").Value, "dd-MM-yyyy")), 0, False) & ""
+                    " and dated = " & DateFormatter.FormatDate(CDate(rs.Fields("dated").Value), 0, False) & ""
 
                 vchfield_dr = vchfield_dr & " union all"
                 vchfield_dr = vchfield_dr & " select dated,vchcode,vchtype,seriescode,srno,vchno,t1,(select " & ReportFilters(2) & " from master1 where code = tran2.mastercode1) as nme,0 as cash,v1 as gen "
                 vchfield_dr = vchfield_dr & " from tran2 where trantype=0 " & _
                      " and v1>0" & _
                      " and  vchcode not in (select distinct vchcode from tran2 where mastercode1 in (select code from master1 where parentgrp in (" & tmpgrpcode & "-1))) "
-                vchfield_dr = vchfield_dr & " and dated = " & DateFormatter.FormatDate(CDate(Format(rs.Fields("dated").Value, "dd-MM-yyyy")), 0, False) & ""
+                vchfield_dr = vchfield_dr & " and dated = " & DateFormatter.FormatDate(CDate(rs.Fields("dated").Value), 0, False) & ""
                 vchfield_dr = vchfield_dr & " ) as mm order by dated,vchtype,vchcode,srno"
 
                 rsTemp = New Recordset()
@@ -417,6 +417,8 @@ Partial Public Class AccRepModule
                 TotRecoResultLen3 = 0
                 tmpcnt1 = 0
                 tmpcnt2 = 0
+                MainVchcode = 0
+                MainVchcode1 = 0
                 TotRecoResultLen2 = rsTemp.RecordCount
                 TotRecoResultLen3 = resultgen.RecordCount
                 If rsTemp.RecordCount > resultgen.RecordCount Then
@@ -626,7 +628,7 @@ Partial Public Class AccRepModule
                         lvi = New ListViewItem(ArrColHead)
                     End If
                     If MainVchcode1 <> 0 Then
-                        ArrColHead(5) = "Narr. " & Trim(MainNarr1)
+                        ArrColHead(4) = "Narr. " & Trim(MainNarr1)
                         ArrColHead(6) = ""
                         ArrColHead(7) = ""
                         ArrColHead(8) = ""
