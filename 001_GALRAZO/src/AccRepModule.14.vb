@@ -235,10 +235,12 @@ Partial Public Class AccRepModule
                 Dim sql As String
 
                 ' Each day's balance is recalculated from scratch as master v12 plus every tran2
-                ' v8 up to and including that date. Voucher types in VchtypeStr are left out. This
-                ' runs one query per listed day.
+                ' v8 up to and including that date, for profit and loss accounts only from the
+                ' books start, as in the brought-forward row. Voucher types in VchtypeStr are left
+                ' out. This runs one query per listed day.
                 sql = "select sum(v12) as Cls from (select v12 from master1 where code=" & rsmainstk.Fields("mastercode1").Value & " union all select v8 from tran2 where mastercode1=" & rsmainstk.Fields("mastercode1").Value & " and " & VchtypeStr & ""
                 sql = sql & " and dated <=" & SqlFormatter.FormatDateLiteral(CDate(rsmainstk.Fields("dated").Value), 0, False) & ""
+                sql = sql & " and (dated > " & SqlFormatter.FormatDateLiteral(DateAdd(DateInterval.Day, -1, ReportOptions.Comp_BooksFrom_Roman), 0, False) & " or mastercode1 not in (select code from master1 where parentgrp in (" & ProfitLossStr & ")))"
                 sql = sql & ") as v"
 
 
