@@ -156,6 +156,7 @@ Partial Public Class AccRepModule
 
                 RsTemp3.MoveNext()
             End While
+            RsTemp3.Close()
 
             ' Closing starts equal to the opening. That value remains on screen when no vouchers
             ' fall in the range.
@@ -206,7 +207,10 @@ Partial Public Class AccRepModule
 
                     ' Leaving here skips the cleanup at the end, so the progress bar and the flags
                     ' stay as they are.
-                    If ReportOptions.reportAbort Then Exit Sub
+                    If ReportOptions.reportAbort Then
+                        AccountSales.Close()
+                        Exit Sub
+                    End If
 
                     ' RecordCount is the divisor here, and the check above keeps it positive. The
                     ' counter starts at 1, so the last row gives 100. The third of eight rows
@@ -427,6 +431,7 @@ Partial Public Class AccRepModule
                             End If
                             RsTemp4.MoveNext()
                         End While
+                        RsTemp4.Close()
                     End If
                     ' The footer is updated after each row, so the closing amount always equals
                     ' the balance of the last row listed.
@@ -444,6 +449,7 @@ Partial Public Class AccRepModule
                     End If
                 End While
             End If
+            AccountSales.Close()
 
             ' These are the same flags the stop branch sets. reportAbort stays True after a
             ' finished run, so it must be cleared before the next build reaches the per-row check.
