@@ -326,6 +326,7 @@ Partial Public Class AccRepModule
             ' An abort set from another call ends the fill here. Rows already added stay, and the
             ' total column and end-of-run resets below are not reached.
             If ReportOptions.reportAbort = True Then
+                dbLoad.Close()
                 Exit Sub
             End If
 
@@ -540,6 +541,7 @@ Partial Public Class AccRepModule
             dbLoad.MoveNext()
 
         Loop
+        dbLoad.Close()
 
         ' The array returned by AddTotalColumn replaces the running totals.
         Throw_Total_Footer = AddTotalColumn(MastList, Throw_Total_Footer)
