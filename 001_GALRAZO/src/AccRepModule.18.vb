@@ -615,7 +615,7 @@ Partial Public Class AccRepModule
                         End If
 
                         If CardRs.Fields.Item("b46").Value <> 0 Then
-                            ItmVal(TotalColm) = FormatAmount(rs.Fields.Item("cheque").Value, 2)
+                            ItmVal(TotalColm) = FormatAmount(rs.Fields.Item("cheque").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(TotalColm))) = 0 Then
                                 Throw_Total_Footer(TotalColm) = 0
                             End If
@@ -623,7 +623,7 @@ Partial Public Class AccRepModule
                             TotalColm = TotalColm + 1
                         End If
                         If VoucherSeries.udtConfigEnaSettle.EnableSettlementPartyAccount = True Then
-                            ItmVal(TotalColm) = FormatAmount(rs.Fields.Item("party").Value, 2)
+                            ItmVal(TotalColm) = FormatAmount(rs.Fields.Item("party").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(TotalColm))) = 0 Then
                                 Throw_Total_Footer(TotalColm) = 0
                             End If
