@@ -100,7 +100,7 @@ Partial Public Class AccRepModule
                 msqlstringmac = "select b36,b37,b38,b39,b40,b41,b42,b43,b44,b45 from seriesconfig where code=" & AppGlobals.MasterData.MasterSeriesName2Code((ReportFilters(0)), 9) & " "
                 rsmac = New Recordset
                 rsmac = AppGlobals.QueryExecutor.RunSqlQueryReturn(msqlstringmac, 1)
-                ' Columns are added here only when the series has a seriesconfig row. The order of
+                ' Card columns are added only when the series has a seriesconfig row. The order of
                 ' columns must match the order in which the row loop fills MasterListItems.
                 If rsmac.RecordCount <> 0 Then
                     If ReportFilters(3) = "Y" Then
@@ -140,6 +140,19 @@ Partial Public Class AccRepModule
 
                     End If
 
+                Else
+                    If ReportFilters(3) = "Y" Then
+                        MastList.Columns.Add("Series", CInt(17.25 * 8), HorizontalAlignment.Left)
+                        MastList.Columns.Add("Total Bills", CInt(17.25 * 8), HorizontalAlignment.Left)
+                        MastList.Columns.Add("Cash Amt", CInt(17.25 * 8), HorizontalAlignment.Right)
+                        MastList.Columns.Add("Cheque Amt", CInt(17.25 * 8), HorizontalAlignment.Right)
+                        MastList.Columns.Add("Amt Dr to Party", CInt((17.25 * 8) + 1), HorizontalAlignment.Right)
+                    Else
+                        MastList.Columns.Add("Series", CInt(19.75 * 8), HorizontalAlignment.Left)
+                        MastList.Columns.Add("Cash Amt", CInt(19.75 * 8), HorizontalAlignment.Right)
+                        MastList.Columns.Add("Cheque Amt", CInt(19.75 * 8), HorizontalAlignment.Right)
+                        MastList.Columns.Add("Amt Dr to Party", 20 * 8, HorizontalAlignment.Right)
+                    End If
                 End If
             End If
             MastList.View = View.Details
@@ -406,16 +419,15 @@ Partial Public Class AccRepModule
 
                 End If
 
-                ' Cheque and party cells are formatted to 2 places, not the currency decimal
-                ' setting used for cash and cards.
-                MasterListItems(Mrecptnocol) = NumberToWords.FormatAmount(Mrs.Fields("cheque").Value, 2)
+                ' Cheque and party cells use the currency decimal setting, as cash and cards do.
+                MasterListItems(Mrecptnocol) = NumberToWords.FormatAmount(Mrs.Fields("cheque").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(Mrecptnocol))) = 0 Then
                     Throw_Total_Footer(Mrecptnocol) = 0
                 End If
                 Throw_Total_Footer(Mrecptnocol) = NumberToWords.FormatAmount(Throw_Total_Footer(Mrecptnocol) + CDbl(Mrs.Fields("cheque").Value), 2)
                 Mrecptnocol = Mrecptnocol + 1
                 ' Party is always the last column, so the cursor is not advanced after it.
-                MasterListItems(Mrecptnocol) = NumberToWords.FormatAmount(Mrs.Fields("party").Value, 2)
+                MasterListItems(Mrecptnocol) = NumberToWords.FormatAmount(Mrs.Fields("party").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(Mrecptnocol))) = 0 Then
                     Throw_Total_Footer(Mrecptnocol) = 0
                 End If
