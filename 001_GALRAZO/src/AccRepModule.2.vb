@@ -100,6 +100,7 @@ Partial Public Class AccRepModule
         Dim TotalClosingCr As Double
 
         Dim TotalOpDr As Double
+        Dim MonMatch As String
 
         ' When RefreshReport is checked and ReportReload is already set, the call only raises the
         ' abort flags and hides the progress bar. It does not rebuild the list.
@@ -567,20 +568,22 @@ Partial Public Class AccRepModule
                         ' gives 7, and day 20 gives 8. Nep_Month_No then maps that number to a
                         ' fiscal slot. January dates on or before day 15 give 0.
                         BroughtForward = " select  iif( day(dated) <= 15,month(dated) -1,month(dated) )  as mon,  "
+                        MonMatch = "iif( day(m.dated) <= 15,month(m.dated) -1,month(m.dated) ) = iif( day(tran2.dated) <= 15,month(tran2.dated) -1,month(tran2.dated) )"
 
                     Else
                         BroughtForward = " select month(dated) as mon, "
+                        MonMatch = "month(m.dated) = month(tran2.dated)"
 
                     End If
 
 
                     ' Debits are stored as negative v8 and credits as positive, so this subquery
                     ' returns a negative or NULL sum and the next one returns a positive or NULL
-                    ' sum. A zero v8 falls in neither. Both subqueries match on month number alone
-                    ' within DateFilter, so the period must not cover the same month number in two
-                    ' years.
-                    BroughtForward = BroughtForward & " (select sum(v8) from tran2 as m where  m.v8<0 and m.trantype=0 and month(m.dated) = month(tran2.dated) and " & DateFilter & " and m." & ExclVchType & " and m.mastercode1 in (" & clsRs.Fields("mastercode1").Value & ") ) as Dr,"
-                    BroughtForward = BroughtForward & " (select sum(v8) from tran2 as m where  m.v8>0 and m.trantype=0 and month(m.dated) = month(tran2.dated) and " & DateFilter & " and m." & ExclVchType & " and m.mastercode1 in (" & clsRs.Fields("mastercode1").Value & ") ) as Cr"
+                    ' sum. A zero v8 falls in neither. Both subqueries match on the same month number
+                    ' as the mon column (with the day-15 split in Nepali mode) alone within
+                    ' DateFilter, so the period must not cover the same month number in two years.
+                    BroughtForward = BroughtForward & " (select sum(v8) from tran2 as m where  m.v8<0 and m.trantype=0 and " & MonMatch & " and " & DateFilter & " and m." & ExclVchType & " and m.mastercode1 in (" & clsRs.Fields("mastercode1").Value & ") ) as Dr,"
+                    BroughtForward = BroughtForward & " (select sum(v8) from tran2 as m where  m.v8>0 and m.trantype=0 and " & MonMatch & " and " & DateFilter & " and m." & ExclVchType & " and m.mastercode1 in (" & clsRs.Fields("mastercode1").Value & ") ) as Cr"
 
                     ' The outer query decides which months get a row. A month without transactions
                     ' returns nothing, and its slot stays 0. trantype and the voucher filter are
@@ -589,7 +592,7 @@ Partial Public Class AccRepModule
 
                     BroughtForward = BroughtForward & " group by month(dated)"
                     ' Grouping by day as well gives one row per posting day. Each row still
-                    ' carries its whole month's Dr and Cr from the subqueries. The day grouping is
+                    ' carries its whole report month's Dr and Cr from the subqueries. The day grouping is
                     ' what the day-15 rule above works on.
                     BroughtForward = BroughtForward & ",day(dated)"
                     BroughtForward = BroughtForward & " order by month(dated) "
