@@ -304,7 +304,7 @@ Partial Public Class AccRepModule
 
             arrval(RowNo) = RecDetails.Fields("seriesname").Value
             RowNo = RowNo + 1
-            arrval(RowNo) = RecDetails.Fields("username").Value
+            arrval(RowNo) = If(IsDBNull(RecDetails.Fields("username").Value), "", CStr(RecDetails.Fields("username").Value))
             RowNo = RowNo + 1
             If ReportFilters(4) = "Y" Then '##for total bills
                 arrval(RowNo) = RecDetails.Fields("totalbil").Value
