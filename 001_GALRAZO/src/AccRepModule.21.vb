@@ -155,12 +155,12 @@ Partial Public Class AccRepModule
             ' captions, account names and the party flag below come from it. In the all-series
             ' branch VoucherSeries is not reloaded, so those columns follow whatever configuration
             ' it already holds.
-            VoucherSeries = Configuration.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 9), "", 0)
+            VoucherSeries = Configuration.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(ReportFilters.Item(1), VoucherTypeCode(ReportFilters.Item(0))), "", 0)
             Dim rscheckconfig As Recordset, SqlConfig As String
 
             ' b35 to b46 drive, in order, the cash, card 1 to card 10 and cheque columns for this
             ' series. The party column still follows VoucherSeries.
-            SqlConfig = "select b35,b36,b37,b38,b39,b40,b41,b42,b43,b44,b45,b46 from seriesconfig where code=" & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 9) & " "
+            SqlConfig = "select b35,b36,b37,b38,b39,b40,b41,b42,b43,b44,b45,b46 from seriesconfig where code=" & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), VoucherTypeCode(ReportFilters.Item(0))) & " "
             rscheckconfig = New ADODB.Recordset
             rscheckconfig = QueryExecutor.RunSqlQueryReturn(SqlConfig, 1)
 
@@ -370,7 +370,7 @@ Partial Public Class AccRepModule
 
                 pFields(Itmloop) = RsResult.Fields("seriesname").Value
                 Itmloop = Itmloop + 1
-                pFields(Itmloop) = RsResult.Fields("username").Value
+                pFields(Itmloop) = RsResult.Fields("username").Value & ""
                 Itmloop = Itmloop + 1
 
                 If ReportFilters.Item(4) = "Y" Then
@@ -499,7 +499,7 @@ Partial Public Class AccRepModule
 
                 ' This is re-read for every result row and must match the header query above. The
                 ' cells follow these flags, not the columns already on the list.
-                SqlConfig = "select b35,b36,b37,b38,b39,b40,b41,b42,b43,b44,b45,b46 from seriesconfig where code=" & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 9) & " "
+                SqlConfig = "select b35,b36,b37,b38,b39,b40,b41,b42,b43,b44,b45,b46 from seriesconfig where code=" & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), VoucherTypeCode(ReportFilters.Item(0))) & " "
                 rscheckconfig = New ADODB.Recordset
                 rscheckconfig = QueryExecutor.RunSqlQueryReturn(SqlConfig, 1)
 
@@ -507,7 +507,7 @@ Partial Public Class AccRepModule
 
                     pFields(Itmloop) = RsResult.Fields("seriesname").Value
                     Itmloop = Itmloop + 1
-                    pFields(Itmloop) = RsResult.Fields("username").Value
+                    pFields(Itmloop) = RsResult.Fields("username").Value & ""
                     Itmloop = Itmloop + 1
 
                     If ReportFilters.Item(4) = "Y" Then
@@ -610,7 +610,7 @@ Partial Public Class AccRepModule
                         Itmloop = Itmloop + 1
                     End If
                     If rscheckconfig.Fields("b46").Value <> 0 Then
-                        pFields(Itmloop) = FormatAmount(CDbl(RsResult.Fields("cheque").Value), 2)
+                        pFields(Itmloop) = FormatAmount(CDbl(RsResult.Fields("cheque").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(Itmloop))) = 0 Then
                             Throw_Total_Footer(Itmloop) = 0
                         End If
@@ -618,7 +618,7 @@ Partial Public Class AccRepModule
                         Itmloop = Itmloop + 1
                     End If
                     If VoucherSeries.udtConfigEnaSettle.EnableSettlementPartyAccount = True Then
-                        pFields(Itmloop) = FormatAmount(CDbl(RsResult.Fields("party").Value), 2)
+                        pFields(Itmloop) = FormatAmount(CDbl(RsResult.Fields("party").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(Itmloop))) = 0 Then
                             Throw_Total_Footer(Itmloop) = 0
                         End If
