@@ -340,6 +340,7 @@ Partial Public Class AccRepModule
             Else
                 ' A single series uses the caption from its configuration, falling back to the
                 ' account name when the caption is empty, just as in the all-modes branch.
+                _voucherSeriesConfig = Configuration.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(ReportFilters.Item(1), G_VchType(ReportFilters.Item(0))), "", 0)
                 If ReportFilters.Item(3) = "Cash Amt" Then
                     If _voucherSeriesConfig.udtConfigEnaSettle.CaptionCash = "" Then
                         MastList.Columns.Add("""" & MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCash) & """", 138, HorizontalAlignment.Right)
@@ -874,7 +875,7 @@ Partial Public Class AccRepModule
             ' The tag holds the voucher code, series code and voucher type separated by ";", with
             ' a trailing ";". For example: "1234;56;3;".
             ListItm.Tag = RSet.Fields("vchcode").Value & ";" & RSet.Fields("seriescode").Value & ";" & RSet.Fields("vchtype").Value & ";"
-            If ReportFilters.Item(7) = "Y" And RSet.Fields("vchcode").Value = 0 Then
+            If ReportFilters.Item(7) = "Y" And RSet.Fields("Vchaproval").Value = 0 Then
                 ListItm.ForeColor = Color.Maroon
             End If
             MastList.Items.Add(ListItm)
