@@ -320,6 +320,7 @@ Partial Public Class AccRepModule
                     ElseIf ReportFilters(3) = "Amt Dr to Party" Then
                     End If
                 Else
+                    _voucherSeriesConfig = AppGlobals.Configuration.LoadVoucherSeriesConfig(AppGlobals.MasterData.MasterSeriesName2Code(CStr(ReportFilters(1)), StockValuationReport.getQueryConversionForVchType(CStr(ReportFilters(0)))), "", 0)
 
                     'Cash  |
                     If ReportFilters(3) = "Cash Amt" Then
@@ -523,7 +524,10 @@ Partial Public Class AccRepModule
 
                 ' The abort flag is checked once per row. Exit Sub keeps the rows added so far and
                 ' skips the legend, the footer recalculation and the flag reset at the end.
-                If StockValuationReport.ReportOptions.reportAbort = True Then Exit Sub
+                If StockValuationReport.ReportOptions.reportAbort = True Then
+                    VchRs.Close()
+                    Exit Sub
+                End If
 
                 ' Example: row 50 of 200 gives 50 / 200 * 100 = 25. The counter starts at 1 and is
                 ' raised after use, so the last row reaches 100.
@@ -918,6 +922,7 @@ Partial Public Class AccRepModule
 
                 VchRs.MoveNext()
             Loop
+            VchRs.Close()
 
             ' The legend appears only when unapproved vouchers can be present in the list.
             If ReportFilters(7) = "Y" Then
