@@ -175,8 +175,8 @@ Partial Public Class AccRepModule
                 ' In this branch captions and accounts come from the selected series' own config.
                 ' Which columns appear is decided by the seriesconfig flags read just below, not
                 ' by the Enable fields used for all series.
-                _voucherSeriesConfig = AppGlobals.Configuration.LoadVoucherSeriesConfig(AppGlobals.MasterData.MasterSeriesName2Code(CStr(ReportFilters(1)), 9), "", 0)
-                sqlstring = "select b35,b36,b37,b38,b39,b40,b41,b42,b43,b44,b45,b46 from seriesconfig where code=" & AppGlobals.MasterData.MasterSeriesName2Code(CStr(ReportFilters(1)), 9) & " "
+                _voucherSeriesConfig = AppGlobals.Configuration.LoadVoucherSeriesConfig(AppGlobals.MasterData.MasterSeriesName2Code(CStr(ReportFilters(1)), CInt(StockValuationReport.vchTypes(CStr(ReportFilters(0))))), "", 0)
+                sqlstring = "select b35,b36,b37,b38,b39,b40,b41,b42,b43,b44,b45,b46 from seriesconfig where code=" & AppGlobals.MasterData.MasterSeriesName2Code(CStr(ReportFilters(1)), CInt(StockValuationReport.vchTypes(CStr(ReportFilters(0))))) & " "
                 RsSeriesConfig = New ADODB.Recordset
                 RsSeriesConfig = AppGlobals.QueryExecutor.RunSqlQueryReturn(sqlstring, 1)
 
@@ -598,7 +598,7 @@ Partial Public Class AccRepModule
                     ' This query runs once per row with the same SQL text as the header query
                     ' above. The flags it returns must agree with the ones used to build the
                     ' columns, or cells and headers shift.
-                    sqlstring = "select b35,b36,b37,b38,b39,b40,b41,b42,b43,b44,b45,b46 from seriesconfig where code=" & AppGlobals.MasterData.MasterSeriesName2Code(CStr(ReportFilters(1)), 9) & " "
+                    sqlstring = "select b35,b36,b37,b38,b39,b40,b41,b42,b43,b44,b45,b46 from seriesconfig where code=" & AppGlobals.MasterData.MasterSeriesName2Code(CStr(ReportFilters(1)), CInt(StockValuationReport.vchTypes(CStr(ReportFilters(0))))) & " "
                     RsLed2 = New ADODB.Recordset
                     RsLed2 = AppGlobals.QueryExecutor.RunSqlQueryReturn(sqlstring, 1)
 
@@ -706,8 +706,8 @@ Partial Public Class AccRepModule
                             columncount = columncount + 1
                         End If
 
-                        If AppGlobals.VoucherSeries.udtConfigEnaSettle.EnableSettlementPartyAccount Then
-                            Footer(columncount) = NumberToWords.FormatAmount(RsLed1.Fields("partyamt").Value, 2)
+                        If _voucherSeriesConfig.udtConfigEnaSettle.EnableSettlementPartyAccount Then
+                            Footer(columncount) = NumberToWords.FormatAmount(RsLed1.Fields("partyamt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(columncount))) = 0 Then
                                 Throw_Total_Footer(columncount) = 0
                             End If
@@ -805,7 +805,7 @@ Partial Public Class AccRepModule
                     Throw_Total_Footer(columncount) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(columncount)) + CDbl(RsLed1.Fields("chequeamt").Value), 2)
                     columncount = columncount + 1
                 ElseIf ReportFilters(3) = "Amt Dr to Party" Then
-                    Footer(columncount) = NumberToWords.FormatAmount(RsLed1.Fields("partyamt").Value, 2)
+                    Footer(columncount) = NumberToWords.FormatAmount(RsLed1.Fields("partyamt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(columncount))) = 0 Then
                         Throw_Total_Footer(columncount) = 0
                     End If
@@ -830,7 +830,7 @@ Partial Public Class AccRepModule
             ' example "120;45;7;".
             MastItm.Tag = RsLed1.Fields("vchcode").Value & ";" & RsLed1.Fields("seriescode").Value & ";" & RsLed1.Fields("vchtype").Value & ";"
 
-            If ReportFilters(7) = "Y" And RsLed1.Fields("vchcode").Value = 0 Then
+            If ReportFilters(7) = "Y" And RsLed1.Fields("Vchaproval").Value = 0 Then
                 MastItm.ForeColor = Color.Maroon
             End If
 
