@@ -458,7 +458,7 @@ Partial Public Class AccRepModule
             tmpSelStr = tmpSelStr & ",t2.v22,t2.v23,t2.v24,t2.v25,t2.v26,t2.v27,t2.v28,t2.v29,t2.v30,t2.v31,t2.v82,t2.v83"
         End If
 
-        strQuery += ",(select sum(t2.v3) from tran2 as t2 where t2.vchcode=t2.vchcode  and trantype=2) as OtherAmt5"
+        strQuery += ",(select sum(t3.v3) from tran2 as t3 where t3.vchcode=t2.vchcode  and t3.trantype=2) as OtherAmt5"
 
         If ReportFilters(24) = "Y" Then
             strQuery += ",(select top 1 UserName from CheckList where Vchcode = t2.vchcode and method=1 and Type=2 and TranMastType=t2.vchtype) as uname"
@@ -707,7 +707,7 @@ Partial Public Class AccRepModule
                 ' cleanup at the end. Both the cancel path and normal completion leave reportAbort
                 ' set to True, so the caller has to clear it before the next load, or the loop
                 ' stops on its first row.
-                If ReportState.reportAbort = True Then Exit Sub
+                If ReportState.reportAbort = True Then rssales.Close() : Exit Sub
                 ' ProgressCounter starts at 1, so with 4 rows the bar shows 25, 50, 75 and then
                 ' 100.
                 PrgressBar.Value = (ProgressCounter / rssales.RecordCount) * 100
@@ -828,6 +828,7 @@ Partial Public Class AccRepModule
                                 rssales1.MoveNext()
                             Loop
                         End If
+                        rssales1.Close()
 
 
                         SalesMatRSal = "select mastercode1,(select name from master1 where code=tran2.mastercode1) as taxaccount,sum(v3) as taxamount from tran2 where vchcode=" & rssales.Fields("vchcode").Value & "  and trantype=0 and mastercode1 in (select code from master1 where parentgrp =118) group by mastercode1"
@@ -839,6 +840,7 @@ Partial Public Class AccRepModule
                                 rssales1.MoveNext()
                             Loop
                         End If
+                        rssales1.Close()
                     End If
                 End If
 
@@ -1011,6 +1013,8 @@ Partial Public Class AccRepModule
                                     fieldvalue(ColNo) = ""
                                     ColNo += 1
                                 End If
+                            Else
+                                ColNo += 1
                             End If
                         End If
                         If AppSettings.EnableItemWiseMarkup = True Then
@@ -1028,6 +1032,8 @@ Partial Public Class AccRepModule
                                     fieldvalue(ColNo) = ""
                                     ColNo += 1
                                 End If
+                            Else
+                                ColNo += 1
                             End If
                         End If
                     End If
@@ -1272,8 +1278,10 @@ Partial Public Class AccRepModule
 
                         If Not IsDBNull(salesmasterAmt) Then
                             fieldvalue(ColNo) = FormatAmount2(salesmasterAmt, CompanyInfo2.CurrencyDecimalPlace)
-                            If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
-                            Throw_Total_Footer(ColNo) = FormatAmount2(CDbl(Throw_Total_Footer(ColNo)) + salesmasterAmt, 2)
+                            If startvchcode <> rssales.Fields("Vchcode").Value Then
+                                If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
+                                Throw_Total_Footer(ColNo) = FormatAmount2(CDbl(Throw_Total_Footer(ColNo)) + salesmasterAmt, 2)
+                            End If
                             ColNo += 1
                         Else
                             fieldvalue(ColNo) = ""
@@ -1291,8 +1299,10 @@ Partial Public Class AccRepModule
 
                         If Not IsDBNull(TaxmasterAmt) Then
                             fieldvalue(ColNo) = FormatAmount2(TaxmasterAmt, CompanyInfo2.CurrencyDecimalPlace)
-                            If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
-                            Throw_Total_Footer(ColNo) = FormatAmount2(CDbl(Throw_Total_Footer(ColNo)) + TaxmasterAmt, 2)
+                            If startvchcode <> rssales.Fields("Vchcode").Value Then
+                                If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
+                                Throw_Total_Footer(ColNo) = FormatAmount2(CDbl(Throw_Total_Footer(ColNo)) + TaxmasterAmt, 2)
+                            End If
                             ColNo += 1
                         Else
                             fieldvalue(ColNo) = ""
@@ -1300,6 +1310,18 @@ Partial Public Class AccRepModule
                         End If
 
                     End If
+                Else
+                    If ReportFilters(11) = "Y" Then
+                        If ReportState.Comp_Country = "Pakistan" Then
+                            ColNo += 4
+                        Else
+                            ColNo += 4
+                            If ReportState.Comp_Country = "India" Then ColNo += 1
+                            If ReportState.Comp_EnableCess Or CompanyOptions.EnableCess Then ColNo += 1
+                            If ReportState.Comp_EnableACess Or CompanyOptions.EnableAddCess Then ColNo += 1
+                        End If
+                    End If
+                    If ReportFilters(13) = "Y" Then ColNo += 4
                 End If
 
                 If newparty Then
@@ -1417,6 +1439,7 @@ Partial Public Class AccRepModule
 
             Loop
         End If
+        rssales.Close()
 
         ReportState.tmpentercnt = True
         ReportState.reportAbort = True
