@@ -132,7 +132,7 @@ Partial Public Class AccRepModule
             ElseIf ReportFilters.Item(0) = "ALL" Then
                 Lbl_Header2.Text = "Account Name   : All"
             ElseIf ReportFilters.Item(0) = "GROUP" Then
-                Lbl_Header2.Text = "Account Group : " & ReportFilters.Item(1)
+                Lbl_Header2.Text = "Account Group : " & ReportFilters.Item(2)
             ElseIf ReportFilters.Item(0) = "SELECTED" Then
                 Lbl_Header2.Text = "Account Name   : Selected"
             ElseIf ReportFilters.Item(0) = "CATEGORY" Then
@@ -369,7 +369,7 @@ Partial Public Class AccRepModule
                         ' item rows. A voucher with no such line produces no item rows at all.
                         ItemQuery = ItemQuery & " from tran2 where vchtype=9 and mastercode2 > 0 and trantype=1 " & " and vchcode=" & Rs_Data.Fields("vchcode").Value & " "
                         RsSale = AppGlobals.QueryExecutor.RunSqlQueryReturn(ItemQuery, 1)
-                        If RsSale.RecordCount > 0 Then
+                        If RsSale.RecordCount > 0 And Rs_Data.Fields("Cancelled").Value = 0 Then
                             While Not (RsSale.EOF)
                                 Throw_row(0) = ""
                                 Throw_row(1) = ""
@@ -1096,11 +1096,13 @@ Partial Public Class AccRepModule
                         MastList.Items.Add(lvlist)
                     End If
 
-                    ' In item mode a cancelled voucher also gets a separate row. It is written
-                    ' after any item lines of that voucher and holds the date, the voucher number
-                    ' and "Cancelled".
+                    ' In item mode a cancelled voucher gets no item lines, only a separate row
+                    ' that holds the date, the voucher number and "Cancelled".
                     If ReportFilters.Item(12) = "Y" Then
                         If Rs_Data.Fields("Cancelled").Value <> 0 Then
+                            For I = 0 To Throw_row.Length - 1
+                                Throw_row(I) = ""
+                            Next
                             If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
                                 Throw_row(0) = FormatCompanyDate(Rs_Data.Fields("dated").Value)
                             Else
