@@ -235,6 +235,7 @@ Partial Public Class AccRepModule
 
                         SqlOpn = SqlOpn & " and dated < " & SqlFormatter.FormatDateLiteral(bcode, 0, False) & ") as v"
                         CLSRst = AppGlobals.QueryExecutor.RunSqlQueryReturn(SqlOpn, 1)
+                        COpnBal = 0
 
                         Do While Not CLSRst.EOF
                             If Not IsDBNull(CLSRst.Fields("opn").Value) Then
