@@ -94,6 +94,12 @@ Partial Public Class AccRepModule
                         Else
                             MastList.Columns.Add("SGST Amt", 120, HorizontalAlignment.Right)
                         End If
+                        If ReportHelper.ReportState.Comp_EnableCess Or AppContext.CompanyOptions.EnableCess = True Then
+                            MastList.Columns.Add("Cess Amt", 120, HorizontalAlignment.Right)
+                        End If
+                        If ReportHelper.ReportState.Comp_EnableACess Or AppContext.CompanyOptions.EnableAddCess = True Then
+                            MastList.Columns.Add("Acess Amt", 120, HorizontalAlignment.Right)
+                        End If
                         MastList.Columns.Add("Other Amt", 120, HorizontalAlignment.Right)
                     End If
                 End If
@@ -636,9 +642,9 @@ Partial Public Class AccRepModule
             MastList.GridLines = True
             MastList.FullRowSelect = True
             ReportHelper.LoadColumnWidths("PurchaseRegister", MastList)
-            ' 31 cells, indices 0 to 30, one per column in the order the headers were added. A row
-            ' that needs more than 31 cells raises IndexOutOfRangeException.
-            Dim ItemArray(30) As String
+            ' 42 cells, indices 0 to 41, one per column in the order the headers were added. A row
+            ' that needs more than 42 cells raises IndexOutOfRangeException.
+            Dim ItemArray(41) As String
             Dim PurchaseType As String = "1"
             If ReportFilters.Item(19) = "Y" Then
                 PurchaseType = "1,1001"
@@ -1154,6 +1160,9 @@ Partial Public Class AccRepModule
                     ItemArray(28) = ""
                     ItemArray(29) = ""
                     ItemArray(30) = ""
+                    For ClearIndex As Integer = 31 To ItemArray.Length - 1
+                        ItemArray(ClearIndex) = ""
+                    Next
 
                     ' Reset on each row so a voucher whose OtherAmt5 is NULL shows 0 rather than
                     ' the previous voucher's amount.
@@ -1655,11 +1664,13 @@ Partial Public Class AccRepModule
                                 ' othamount of -1000 shows as 1000. The tax account amount below
                                 ' follows the same rule.
                                 ItemArray(Colindex) = NumberFormatter.FormatAmount2(othamount * (-1), AppContext.AppSettings.ItemPriceDecimal)
-                                If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
-                                    Throw_Total_Footer(Colindex) = 0
-                                End If
+                                If LastVoucher <> rs.Fields("Vchcode").Value Then
+                                    If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
+                                        Throw_Total_Footer(Colindex) = 0
+                                    End If
 
-                                Throw_Total_Footer(Colindex) = NumberFormatter.FormatAmount2(Throw_Total_Footer(Colindex) + othamount * (-1), 2)
+                                    Throw_Total_Footer(Colindex) = NumberFormatter.FormatAmount2(Throw_Total_Footer(Colindex) + othamount * (-1), 2)
+                                End If
                                 Colindex = Colindex + 1
                             Else
                                 ItemArray(Colindex) = ""
@@ -1676,17 +1687,38 @@ Partial Public Class AccRepModule
 
                             If Not IsDBNull(taxAmount) Then
                                 ItemArray(Colindex) = NumberFormatter.FormatAmount2(taxAmount * (-1), AppContext.AppSettings.ItemPriceDecimal)
-                                If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
-                                    Throw_Total_Footer(Colindex) = 0
-                                End If
+                                If LastVoucher <> rs.Fields("Vchcode").Value Then
+                                    If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
+                                        Throw_Total_Footer(Colindex) = 0
+                                    End If
 
-                                Throw_Total_Footer(Colindex) = NumberFormatter.FormatAmount2(Throw_Total_Footer(Colindex) + taxAmount * (-1), 2)
+                                    Throw_Total_Footer(Colindex) = NumberFormatter.FormatAmount2(Throw_Total_Footer(Colindex) + taxAmount * (-1), 2)
+                                End If
                                 Colindex = Colindex + 1
                             Else
                                 ItemArray(Colindex) = ""
                                 Colindex = Colindex + 1
                             End If
 
+                        End If
+                    Else
+                        If ReportFilters.Item(11) = "Y" Then
+                            If ReportHelper.ReportState.Comp_Country = "Pakistan" Then
+                                Colindex = Colindex + 4
+                            ElseIf ReportHelper.ReportState.Comp_Country <> "India" Then
+                                Colindex = Colindex + 3
+                            Else
+                                Colindex = Colindex + 5
+                                If ReportHelper.ReportState.Comp_EnableCess Or AppContext.CompanyOptions.EnableCess = True Then
+                                    Colindex = Colindex + 1
+                                End If
+                                If ReportHelper.ReportState.Comp_EnableACess Or AppContext.CompanyOptions.EnableAddCess = True Then
+                                    Colindex = Colindex + 1
+                                End If
+                            End If
+                        End If
+                        If ReportFilters.Item(13) = "Y" Then
+                            Colindex = Colindex + 4
                         End If
                     End If
 
