@@ -85,6 +85,8 @@ Partial Public Class AccRepModule
                 MastList.Columns.Add("IGST Amt", 120, HorizontalAlignment.Right)
                 MastList.Columns.Add("CGST Amt", 120, HorizontalAlignment.Right)
                 If ReportState.Comp_UTState = True Then MastList.Columns.Add("UTGST Amt", 120, HorizontalAlignment.Right) Else MastList.Columns.Add("SGST Amt", 120, HorizontalAlignment.Right)
+                If ReportState.Comp_EnableCess = True Or CompanyOptions.EnableCess = True Then MastList.Columns.Add("Cess Amt", 120, HorizontalAlignment.Right)
+                If ReportState.Comp_EnableACess = True Or CompanyOptions.EnableAddCess = True Then MastList.Columns.Add("Acess Amt", 120, HorizontalAlignment.Right)
                 MastList.Columns.Add("Other Amt", 120, HorizontalAlignment.Right)
             End If
         End If
@@ -626,8 +628,10 @@ Partial Public Class AccRepModule
                         End If
                         If Not IsDBNull(salamt) Then
                             var(updpos) = FormatAmount2(salamt * -1, AppSettings.ItemPriceDecimal)
-                            If Len(Trim(Throw_Total_Footer(updpos))) = 0 Then Throw_Total_Footer(updpos) = 0
-                            Throw_Total_Footer(updpos) = FormatAmount2(Throw_Total_Footer(updpos) + salamt * -1, 2)
+                            If prevvchcode <> RecACM.Fields("Vchcode").Value Then
+                                If Len(Trim(Throw_Total_Footer(updpos))) = 0 Then Throw_Total_Footer(updpos) = 0
+                                Throw_Total_Footer(updpos) = FormatAmount2(Throw_Total_Footer(updpos) + salamt * -1, 2)
+                            End If
                             updpos = updpos + 1
                         Else
                             var(updpos) = ""
@@ -643,8 +647,10 @@ Partial Public Class AccRepModule
                         End If
                         If Not IsDBNull(taxamt) Then
                             var(updpos) = FormatAmount2(taxamt * -1, AppSettings.ItemPriceDecimal)
-                            If Len(Trim(Throw_Total_Footer(updpos))) = 0 Then Throw_Total_Footer(updpos) = 0
-                            Throw_Total_Footer(updpos) = FormatAmount2(Throw_Total_Footer(updpos) + taxamt * -1, 2)
+                            If prevvchcode <> RecACM.Fields("Vchcode").Value Then
+                                If Len(Trim(Throw_Total_Footer(updpos))) = 0 Then Throw_Total_Footer(updpos) = 0
+                                Throw_Total_Footer(updpos) = FormatAmount2(Throw_Total_Footer(updpos) + taxamt * -1, 2)
+                            End If
                             updpos = updpos + 1
                         Else
                             var(updpos) = ""
