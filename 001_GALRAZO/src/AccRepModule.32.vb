@@ -144,7 +144,7 @@ Partial Public Class AccRepModule
             ProgressCounter = 1
             If rsSale.RecordCount > 0 Then
                 Do While Not rsSale.EOF
-                    If ReportState.reportAbort = True Then Exit Sub
+                    If ReportState.reportAbort = True Then rsSale.Close() : Exit Sub
                     PrgressBar.Value = (ProgressCounter / rsSale.RecordCount) * 100
                     ProgressCounter = ProgressCounter + 1
                     tmpArr(0) = ""
@@ -181,7 +181,7 @@ Partial Public Class AccRepModule
 
                         Dim rsItem As New ADODB.Recordset
                         rsItem = QueryExecutor2.RunSqlQueryReturn(strqy, 1)
-                        If rsItem.RecordCount > 0 Then
+                        If rsItem.RecordCount > 0 And rsSale.Fields("Cancelled").Value = 0 Then
                             Do While Not rsItem.EOF
 
                                 tmpArr(0) = ""
@@ -211,7 +211,10 @@ Partial Public Class AccRepModule
                                 If ReportFilters.Item(16) = "Y" Then
                                     'repeat for each item of the bill.
                                     Dim paCount As Double = 0
-                                    OtherAmt = rsSale.Fields("OtherAmt").Value
+                                    OtherAmt = 0
+                                    If Not IsDBNull(rsSale.Fields("OtherAmt").Value) Then
+                                        OtherAmt = rsSale.Fields("OtherAmt").Value
+                                    End If
 
                                     If ReportState.Comp_CompanyDateType = DateFormatTag Then
                                         tmpArr(paCount) = tmTrnDtTime(rsSale.Fields("dated").Value)
@@ -267,23 +270,33 @@ Partial Public Class AccRepModule
 
                                     If ReportFilters.Item(11) = "Y" Then
                                         Dim OtherAmt5 As Double = 0
-                                        tmpArr(paCount) = NumberToWords.FormatAmount(rsSale.Fields("TotalTaxableAmt").Value, 2)
-                                        If Len(Trim(Throw_Total_Footer(paCount))) = 0 Then Throw_Total_Footer(paCount) = 0
-                                        Throw_Total_Footer(paCount) = NumberToWords.FormatAmount(Throw_Total_Footer(paCount) + CDbl(rsSale.Fields("TotalTaxableAmt").Value), 2)
+                                        If Not IsDBNull(rsSale.Fields("TotalTaxableAmt").Value) Then
+                                            tmpArr(paCount) = NumberToWords.FormatAmount(rsSale.Fields("TotalTaxableAmt").Value, 2)
+                                            If Len(Trim(Throw_Total_Footer(paCount))) = 0 Then Throw_Total_Footer(paCount) = 0
+                                            Throw_Total_Footer(paCount) = NumberToWords.FormatAmount(Throw_Total_Footer(paCount) + CDbl(rsSale.Fields("TotalTaxableAmt").Value), 2)
+                                        End If
                                         paCount = paCount + 1
-                                        tmpArr(paCount) = NumberToWords.FormatAmount(rsSale.Fields("TotalIgstAmt").Value, 2)
-                                        If Len(Trim(Throw_Total_Footer(paCount))) = 0 Then Throw_Total_Footer(paCount) = 0
-                                        Throw_Total_Footer(paCount) = NumberToWords.FormatAmount(Throw_Total_Footer(paCount) + CDbl(rsSale.Fields("TotalIgstAmt").Value), 2)
+                                        If Not IsDBNull(rsSale.Fields("TotalIgstAmt").Value) Then
+                                            tmpArr(paCount) = NumberToWords.FormatAmount(rsSale.Fields("TotalIgstAmt").Value, 2)
+                                            If Len(Trim(Throw_Total_Footer(paCount))) = 0 Then Throw_Total_Footer(paCount) = 0
+                                            Throw_Total_Footer(paCount) = NumberToWords.FormatAmount(Throw_Total_Footer(paCount) + CDbl(rsSale.Fields("TotalIgstAmt").Value), 2)
+                                        End If
                                         paCount = paCount + 1
-                                        tmpArr(paCount) = NumberToWords.FormatAmount(rsSale.Fields("TotalCgstAmt").Value, 2)
-                                        If Len(Trim(Throw_Total_Footer(paCount))) = 0 Then Throw_Total_Footer(paCount) = 0
-                                        Throw_Total_Footer(paCount) = NumberToWords.FormatAmount(Throw_Total_Footer(paCount) + CDbl(rsSale.Fields("TotalCgstAmt").Value), 2)
+                                        If Not IsDBNull(rsSale.Fields("TotalCgstAmt").Value) Then
+                                            tmpArr(paCount) = NumberToWords.FormatAmount(rsSale.Fields("TotalCgstAmt").Value, 2)
+                                            If Len(Trim(Throw_Total_Footer(paCount))) = 0 Then Throw_Total_Footer(paCount) = 0
+                                            Throw_Total_Footer(paCount) = NumberToWords.FormatAmount(Throw_Total_Footer(paCount) + CDbl(rsSale.Fields("TotalCgstAmt").Value), 2)
+                                        End If
                                         paCount = paCount + 1
-                                        tmpArr(paCount) = NumberToWords.FormatAmount(rsSale.Fields("TotalSgstAmt").Value, 2)
-                                        If Len(Trim(Throw_Total_Footer(paCount))) = 0 Then Throw_Total_Footer(paCount) = 0
-                                        Throw_Total_Footer(paCount) = NumberToWords.FormatAmount(Throw_Total_Footer(paCount) + CDbl(rsSale.Fields("TotalSgstAmt").Value), 2)
+                                        If Not IsDBNull(rsSale.Fields("TotalSgstAmt").Value) Then
+                                            tmpArr(paCount) = NumberToWords.FormatAmount(rsSale.Fields("TotalSgstAmt").Value, 2)
+                                            If Len(Trim(Throw_Total_Footer(paCount))) = 0 Then Throw_Total_Footer(paCount) = 0
+                                            Throw_Total_Footer(paCount) = NumberToWords.FormatAmount(Throw_Total_Footer(paCount) + CDbl(rsSale.Fields("TotalSgstAmt").Value), 2)
+                                        End If
                                         paCount = paCount + 1
-                                        OtherAmt5 = rsSale.Fields("GrandTotal").Value - OtherAmt
+                                        If Not IsDBNull(rsSale.Fields("GrandTotal").Value) Then
+                                            OtherAmt5 = rsSale.Fields("GrandTotal").Value - OtherAmt
+                                        End If
                                         tmpArr(paCount) = NumberToWords.FormatAmount(OtherAmt5, 2)
                                         If Len(Trim(Throw_Total_Footer(paCount))) = 0 Then Throw_Total_Footer(paCount) = 0
                                         Throw_Total_Footer(paCount) = NumberToWords.FormatAmount(Throw_Total_Footer(paCount) + OtherAmt5, 2)
@@ -332,6 +345,7 @@ Partial Public Class AccRepModule
                                 Else
                                     Dim pACount As Double = 0
                                     If tmp <> rsItem.Fields("vchcode").Value Then
+                                        OtherAmt = 0
                                         If Not IsDBNull(rsSale.Fields("OtherAmt").Value) Then
                                             OtherAmt = rsSale.Fields("OtherAmt").Value
                                         End If
@@ -349,11 +363,15 @@ Partial Public Class AccRepModule
                                         pACount = pACount + 1
 
                                         If ReportFilters.Item(9) = "Y" Then
-                                            tmpArr(pACount) = rsSale.Fields("GstNo").Value
+                                            If Not IsDBNull(rsSale.Fields("GstNo").Value) Then
+                                                tmpArr(pACount) = rsSale.Fields("GstNo").Value
+                                            End If
                                             pACount = pACount + 1
                                         End If
                                         If ReportFilters.Item(10) = "Y" Then
-                                            tmpArr(pACount) = rsSale.Fields("MobileNo").Value
+                                            If Not IsDBNull(rsSale.Fields("MobileNo").Value) Then
+                                                tmpArr(pACount) = rsSale.Fields("MobileNo").Value
+                                            End If
                                             pACount = pACount + 1
                                         End If
                                         tmpArr(pACount) = rsSale.Fields("SalePurType").Value
@@ -506,6 +524,7 @@ Partial Public Class AccRepModule
                                 End If
                             Loop
                         End If
+                        rsItem.Close()
                     Else
 
                         'otherwise show bill amount only in bill amount column.
@@ -700,10 +719,12 @@ Partial Public Class AccRepModule
                             LI.ForeColor = Color.Green
                             MastList.Items.Add(LI)
                         End If
+                        rsOthrInfoBK.Close()
                     End If
                     rsSale.MoveNext()
                 Loop
             End If
+            rsSale.Close()
             ReportState.tmpentercnt = True
             ReportState.reportAbort = True
             PrgressBar.Visible = False
