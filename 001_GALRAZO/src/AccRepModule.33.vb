@@ -265,6 +265,7 @@ Partial Public Class AccRepModule
                 ' the run at the first voucher. Leaving here returns without hiding the progress
                 ' bar or setting tmpentercnt.
                 If StockValuationReport.ReportState.reportAbort = True Then
+                    RsMasterMain.Close()
                     Exit Sub
                 Else
                     PrgressBar.Value = (ProgressCounter / RsMasterMain.RecordCount) * 100
@@ -312,8 +313,8 @@ Partial Public Class AccRepModule
                     RsItemInfo = New ADODB.Recordset
                     RsItemInfo = AppGlobals.QueryExecutor2.RunSqlQueryReturn(SqlItemInfo, 1)
 
-                    ' A voucher with no such lines adds no item row.
-                    If RsItemInfo.RecordCount > 0 Then
+                    ' A voucher with no such lines, or a cancelled voucher, adds no item row.
+                    If RsItemInfo.RecordCount > 0 And RsMasterMain.Fields("Cancelled").Value = 0 Then
                         Do While Not (RsItemInfo.EOF)
 
                             TmpStrArr(0) = ""
@@ -349,7 +350,7 @@ Partial Public Class AccRepModule
                                 TmpCurCol = 0
 
                                 ' setting  OtherAmt
-                                tmpOtherAmt = NumberToWords.FormatAmount(RsMasterMain.Fields("OtherAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                tmpOtherAmt = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("OtherAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
 
                                 If StockValuationReport.ReportState.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
                                     TmpStrArr(0 + TmpCurCol) = FormatCompanyDate(RsMasterMain.Fields("dated").Value)
@@ -442,14 +443,14 @@ Partial Public Class AccRepModule
                                     If StockValuationReport.ReportState.Comp_Country <> "India" Then
                                         ' Outside India the three tax columns are Taxable, Tax and
                                         ' Other. Tax takes the summed SGST field.
-                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("TotalTaxableAmt").Value, AppGlobals.AppSettings.ItemPriceDecimal)
+                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.AppSettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                        Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + CDbl(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
+                                        Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
 
                                         TmpCurCol = TmpCurCol + 1
-                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("TotalSgstAmt").Value, AppGlobals.AppSettings.ItemPriceDecimal)
+                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.AppSettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                        Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + CDbl(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
+                                        Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
 
                                         TmpCurCol = TmpCurCol + 1
                                         ' Other Amt is GrandTotal minus the gstsummary sum.
@@ -463,24 +464,24 @@ Partial Public Class AccRepModule
 
                                         TmpCurCol = TmpCurCol + 1
                                     Else
-                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("TotalTaxableAmt").Value, AppGlobals.AppSettings.ItemPriceDecimal)
+                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.AppSettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                        Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + CDbl(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
+                                        Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
 
                                         TmpCurCol = TmpCurCol + 1
-                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("TotalIgstAmt").Value, AppGlobals.AppSettings.ItemPriceDecimal)
+                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalIgstAmt").Value), AppGlobals.AppSettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                        Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + CDbl(RsMasterMain.Fields("TotalIgstAmt").Value), 2)
+                                        Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalIgstAmt").Value), 2)
 
                                         TmpCurCol = TmpCurCol + 1
-                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("TotalCgstAmt").Value, AppGlobals.AppSettings.ItemPriceDecimal)
+                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalCgstAmt").Value), AppGlobals.AppSettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                        Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + CDbl(RsMasterMain.Fields("TotalCgstAmt").Value), 2)
+                                        Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalCgstAmt").Value), 2)
 
                                         TmpCurCol = TmpCurCol + 1
-                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("TotalSgstAmt").Value, AppGlobals.AppSettings.ItemPriceDecimal)
+                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.AppSettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                        Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + CDbl(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
+                                        Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
 
                                         TmpCurCol = TmpCurCol + 1
                                         TmpCgstSgstAmt = RsMasterMain.Fields("GrandTotal").Value - tmpOtherAmt
@@ -542,8 +543,8 @@ Partial Public Class AccRepModule
                                 ' Every row kind except the green other-info row uses this format.
                                 mlsvt1.Tag = RsMasterMain.Fields("Vchcode").Value & ";" & RsMasterMain.Fields("seriescode").Value & ";"
                                 ' In per-line mode, a row is maroon when unapproved vouchers are
-                                ' included and v40 is 0.
-                                If ReportFilters(18) = "Y" And RsMasterMain.Fields("vchaproval").Value = 0 Then
+                                ' included, v40 is 0 and ApprovalStatus is nonzero.
+                                If ReportFilters(18) = "Y" And RsMasterMain.Fields("vchaproval").Value = 0 And RsMasterMain.Fields("vchaproval1").Value <> 0 Then
                                     mlsvt1.ForeColor = Color.Maroon
                                 End If
                                 MastList.Items.Add(mlsvt1)
@@ -562,7 +563,8 @@ Partial Public Class AccRepModule
                                 ' either all filled or all blank.
                                 If TempVchCode <> RsItemInfo.Fields("vchcode").Value Then
                                     ' setting  OtherAmt
-                                    tmpOtherAmt = RsMasterMain.Fields("OtherAmt").Value
+                                    tmpOtherAmt = 0
+                                    If Not IsDBNull(RsMasterMain.Fields("OtherAmt").Value) Then tmpOtherAmt = RsMasterMain.Fields("OtherAmt").Value
 
                                     If StockValuationReport.ReportState.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
                                         TmpStrArr(0 + TmpCurCol) = FormatCompanyDate(RsMasterMain.Fields("dated").Value)
@@ -664,13 +666,13 @@ Partial Public Class AccRepModule
                                     If ReportFilters(11) = "Y" Then
                                         Dim TmpCgstSgstAmt As Double = 0
                                         If StockValuationReport.ReportState.Comp_Country <> "India" Then
-                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("TotalTaxableAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                            Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + CDbl(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
+                                            Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
                                             TmpCurCol = TmpCurCol + 1
-                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("TotalSgstAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                            Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + CDbl(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
+                                            Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
                                             TmpCurCol = TmpCurCol + 1
                                             TmpCgstSgstAmt = RsMasterMain.Fields("GrandTotal").Value - tmpOtherAmt
                                             If TmpCgstSgstAmt < 0 Then TmpCgstSgstAmt = NumberToWords.FormatAmount(TmpCgstSgstAmt, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
@@ -679,21 +681,21 @@ Partial Public Class AccRepModule
                                             Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + TmpCgstSgstAmt, 2)
                                             TmpCurCol = TmpCurCol + 1
                                         Else
-                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("TotalTaxableAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                            Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + CDbl(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
+                                            Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
                                             TmpCurCol = TmpCurCol + 1
-                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("TotalIgstAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalIgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                            Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + CDbl(RsMasterMain.Fields("TotalIgstAmt").Value), 2)
+                                            Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalIgstAmt").Value), 2)
                                             TmpCurCol = TmpCurCol + 1
-                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("TotalCgstAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalCgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                            Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + CDbl(RsMasterMain.Fields("TotalCgstAmt").Value), 2)
+                                            Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalCgstAmt").Value), 2)
                                             TmpCurCol = TmpCurCol + 1
-                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("TotalSgstAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                            Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + CDbl(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
+                                            Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
                                             TmpCurCol = TmpCurCol + 1
                                             TmpCgstSgstAmt = RsMasterMain.Fields("GrandTotal").Value - tmpOtherAmt
                                             If TmpCgstSgstAmt < 0 Then TmpCgstSgstAmt = NumberToWords.FormatAmount(TmpCgstSgstAmt, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
@@ -731,9 +733,9 @@ Partial Public Class AccRepModule
                                         End If
 
                                         If Not IsDBNull(RsMasterMain.Fields("taxamount").Value) Then
-                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("taxamount").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("taxamount").Value * (-1), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                            Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + CDbl(RsMasterMain.Fields("taxamount").Value), 2)
+                                            Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + CDbl(RsMasterMain.Fields("taxamount").Value * (-1)), 2)
                                             TmpCurCol = TmpCurCol + 1
                                         Else
                                             TmpStrArr(0 + TmpCurCol) = ""
@@ -795,6 +797,7 @@ Partial Public Class AccRepModule
                             End If
                         Loop
                     End If
+                    RsItemInfo.Close()
                 Else
 
                     TmpCurCol = 0
@@ -873,14 +876,14 @@ Partial Public Class AccRepModule
                         If ReportFilters(11) = "Y" Then
                             Dim TmpCgstSgstAmt As Double = 0
                             If StockValuationReport.ReportState.Comp_Country <> "India" Then
-                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("TotalTaxableAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + CDbl(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
+                                Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
 
                                 TmpCurCol = TmpCurCol + 1
-                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("TotalSgstAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + CDbl(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
+                                Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
 
                                 TmpCurCol = TmpCurCol + 1
                                 TmpCgstSgstAmt = RsMasterMain.Fields("GrandTotal").Value - tmpOtherAmt
@@ -891,24 +894,24 @@ Partial Public Class AccRepModule
 
                                 TmpCurCol = TmpCurCol + 1
                             Else
-                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("TotalTaxableAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + CDbl(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
+                                Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
 
                                 TmpCurCol = TmpCurCol + 1
-                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("TotalIgstAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalIgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + CDbl(RsMasterMain.Fields("TotalIgstAmt").Value), 2)
+                                Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalIgstAmt").Value), 2)
 
                                 TmpCurCol = TmpCurCol + 1
-                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("TotalCgstAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalCgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + CDbl(RsMasterMain.Fields("TotalCgstAmt").Value), 2)
+                                Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalCgstAmt").Value), 2)
 
                                 TmpCurCol = TmpCurCol + 1
-                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("TotalSgstAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + CDbl(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
+                                Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
 
                                 TmpCurCol = TmpCurCol + 1
                                 TmpCgstSgstAmt = RsMasterMain.Fields("GrandTotal").Value - tmpOtherAmt
@@ -976,8 +979,8 @@ Partial Public Class AccRepModule
 
                 End If
 
-                ' In item mode, a cancelled voucher gets a Cancelled row after its item rows, so
-                ' it is still listed when it has no item lines.
+                ' In item mode, a cancelled voucher gets only this Cancelled row, since its item
+                ' lines are skipped above.
                 If ReportFilters(12) = "Y" Then
                     If RsMasterMain.Fields("Cancelled").Value <> 0 Then
                         If StockValuationReport.ReportState.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
@@ -1064,6 +1067,7 @@ Partial Public Class AccRepModule
                         mlsvt1.ForeColor = Color.Green
                         MastList.Items.Add(mlsvt1)
                     End If
+                    RsOtherInfo.Close()
 
                 End If
 
@@ -1071,6 +1075,7 @@ Partial Public Class AccRepModule
                 RsMasterMain.MoveNext()
             Loop
         End If
+        RsMasterMain.Close()
 
 
         ' The run ends in the same state as the early exit at the top: tmpentercnt and reportAbort
@@ -1080,4 +1085,12 @@ Partial Public Class AccRepModule
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
+
+    ''' <summary>A summed amount of the query, 0 where the voucher has no rows to sum (NULL).</summary>
+    Private Function DbAmount(ByVal Value As Object) As Double
+        If IsDBNull(Value) Then
+            Return 0
+        End If
+        Return CDbl(Value)
+    End Function
 End Class
