@@ -344,6 +344,7 @@ Partial Public Class AccRepModule
                     ' bottom of the method, so the progress bar stays visible and tmpentercnt is
                     ' left as it was.
                     If StockValuationReport.ReportOptions.reportAbort = True Then
+                        Rsmain.Close()
                         Exit Sub
                     End If
 
@@ -401,7 +402,7 @@ Partial Public Class AccRepModule
 
                         ' In item mode a non-cancelled voucher with no item lines adds no row at
                         ' all. Its amounts do not reach the footer totals either.
-                        If RsItem.RecordCount > 0 Then
+                        If RsItem.RecordCount > 0 And Rsmain.Fields("Cancelled").Value = 0 Then
 
                             Do While Not RsItem.EOF
 
@@ -438,6 +439,8 @@ Partial Public Class AccRepModule
                                     ' Each row starts filling at column 0.
                                     CurOrder = 0
 
+
+                                    saleincometot = 0
 
                                     If Not IsDBNull(Rsmain("OtherAmt").Value) Then
                                         saleincometot = NumberToWords.FormatAmount(Rsmain("OtherAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
@@ -587,23 +590,23 @@ Partial Public Class AccRepModule
                                             ' Outside India only three tax figures are shown. The
                                             ' "Tax Amt" column takes TotalSgstAmt, and "Other Amt"
                                             ' is the bill total plus OtherAmt.
-                                            Header_Value(CurOrder) = NumberToWords.FormatAmount((Rsmain("TotalTaxableAmt").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+                                            Header_Value(CurOrder) = NumberToWords.FormatAmount(NegDbAmount(Rsmain("TotalTaxableAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                                             If Len(Trim(Throw_Total_Footer(CurOrder))) = 0 Then
                                                 Throw_Total_Footer(CurOrder) = 0
                                             End If
 
-                                            Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + CDbl(Rsmain("TotalTaxableAmt").Value * -1), 2)
+                                            Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + NegDbAmount(Rsmain("TotalTaxableAmt").Value), 2)
 
                                             CurOrder = CurOrder + 1
 
-                                            Header_Value(CurOrder) = NumberToWords.FormatAmount((Rsmain("TotalSgstAmt").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+                                            Header_Value(CurOrder) = NumberToWords.FormatAmount(NegDbAmount(Rsmain("TotalSgstAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                                             If Len(Trim(Throw_Total_Footer(CurOrder))) = 0 Then
                                                 Throw_Total_Footer(CurOrder) = 0
                                             End If
 
-                                            Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + CDbl(Rsmain("TotalSgstAmt").Value * -1), 2)
+                                            Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + NegDbAmount(Rsmain("TotalSgstAmt").Value), 2)
 
                                             CurOrder = CurOrder + 1
 
@@ -629,44 +632,44 @@ Partial Public Class AccRepModule
                                         Else
 
 
-                                            Header_Value(CurOrder) = NumberToWords.FormatAmount((Rsmain("TotalTaxableAmt").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+                                            Header_Value(CurOrder) = NumberToWords.FormatAmount(NegDbAmount(Rsmain("TotalTaxableAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                                             If Len(Trim(Throw_Total_Footer(CurOrder))) = 0 Then
                                                 Throw_Total_Footer(CurOrder) = 0
                                             End If
 
-                                            Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + CDbl(Rsmain("TotalTaxableAmt").Value * -1), 2)
+                                            Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + NegDbAmount(Rsmain("TotalTaxableAmt").Value), 2)
 
                                             CurOrder = CurOrder + 1
 
-                                            Header_Value(CurOrder) = NumberToWords.FormatAmount((Rsmain("TotalIgstAmt").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+                                            Header_Value(CurOrder) = NumberToWords.FormatAmount(NegDbAmount(Rsmain("TotalIgstAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                                             If Len(Trim(Throw_Total_Footer(CurOrder))) = 0 Then
                                                 Throw_Total_Footer(CurOrder) = 0
                                             End If
 
-                                            Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + CDbl(Rsmain("TotalIgstAmt").Value * -1), 2)
+                                            Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + NegDbAmount(Rsmain("TotalIgstAmt").Value), 2)
 
                                             CurOrder = CurOrder + 1
 
-                                            Header_Value(CurOrder) = NumberToWords.FormatAmount((Rsmain("TotalCgstAmt").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+                                            Header_Value(CurOrder) = NumberToWords.FormatAmount(NegDbAmount(Rsmain("TotalCgstAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                                             If Len(Trim(Throw_Total_Footer(CurOrder))) = 0 Then
                                                 Throw_Total_Footer(CurOrder) = 0
                                             End If
 
-                                            Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + CDbl(Rsmain("TotalCgstAmt").Value * -1), 2)
+                                            Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + NegDbAmount(Rsmain("TotalCgstAmt").Value), 2)
 
                                             CurOrder = CurOrder + 1
 
 
-                                            Header_Value(CurOrder) = NumberToWords.FormatAmount((Rsmain("TotalSgstAmt").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+                                            Header_Value(CurOrder) = NumberToWords.FormatAmount(NegDbAmount(Rsmain("TotalSgstAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                                             If Len(Trim(Throw_Total_Footer(CurOrder))) = 0 Then
                                                 Throw_Total_Footer(CurOrder) = 0
                                             End If
 
-                                            Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + CDbl(Rsmain("TotalSgstAmt").Value * -1), 2)
+                                            Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + NegDbAmount(Rsmain("TotalSgstAmt").Value), 2)
 
                                             CurOrder = CurOrder + 1
 
@@ -777,6 +780,8 @@ Partial Public Class AccRepModule
                                     ' line of each voucher. Later lines of the same voucher get
                                     ' blanks, so each voucher is counted once in the footer.
                                     If lastvch <> RsItem.Fields("Vchcode").Value Then
+
+                                        saleincometot = 0
 
                                         If Not IsDBNull(Rsmain("OtherAmt").Value) Then
                                             saleincometot = NumberToWords.FormatAmount(Rsmain("OtherAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
@@ -942,23 +947,23 @@ Partial Public Class AccRepModule
 
                                             If StockValuationReport.ReportOptions.Comp_Country <> "India" Then
 
-                                                Header_Value(CurOrder) = NumberToWords.FormatAmount((Rsmain("TotalTaxableAmt").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+                                                Header_Value(CurOrder) = NumberToWords.FormatAmount(NegDbAmount(Rsmain("TotalTaxableAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                                                 If Len(Trim(Throw_Total_Footer(CurOrder))) = 0 Then
                                                     Throw_Total_Footer(CurOrder) = 0
                                                 End If
 
-                                                Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + CDbl(Rsmain("TotalTaxableAmt").Value * -1), 2)
+                                                Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + NegDbAmount(Rsmain("TotalTaxableAmt").Value), 2)
 
                                                 CurOrder = CurOrder + 1
 
-                                                Header_Value(CurOrder) = NumberToWords.FormatAmount((Rsmain("TotalSgstAmt").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+                                                Header_Value(CurOrder) = NumberToWords.FormatAmount(NegDbAmount(Rsmain("TotalSgstAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                                                 If Len(Trim(Throw_Total_Footer(CurOrder))) = 0 Then
                                                     Throw_Total_Footer(CurOrder) = 0
                                                 End If
 
-                                                Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + CDbl(Rsmain("TotalSgstAmt").Value * -1), 2)
+                                                Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + NegDbAmount(Rsmain("TotalSgstAmt").Value), 2)
 
                                                 CurOrder = CurOrder + 1
 
@@ -981,44 +986,44 @@ Partial Public Class AccRepModule
 
                                             Else
 
-                                                Header_Value(CurOrder) = NumberToWords.FormatAmount((Rsmain("TotalTaxableAmt").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+                                                Header_Value(CurOrder) = NumberToWords.FormatAmount(NegDbAmount(Rsmain("TotalTaxableAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                                                 If Len(Trim(Throw_Total_Footer(CurOrder))) = 0 Then
                                                     Throw_Total_Footer(CurOrder) = 0
                                                 End If
 
-                                                Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + CDbl(Rsmain("TotalTaxableAmt").Value * -1), 2)
+                                                Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + NegDbAmount(Rsmain("TotalTaxableAmt").Value), 2)
 
                                                 CurOrder = CurOrder + 1
 
-                                                Header_Value(CurOrder) = NumberToWords.FormatAmount((Rsmain("TotalIgstAmt").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+                                                Header_Value(CurOrder) = NumberToWords.FormatAmount(NegDbAmount(Rsmain("TotalIgstAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                                                 If Len(Trim(Throw_Total_Footer(CurOrder))) = 0 Then
                                                     Throw_Total_Footer(CurOrder) = 0
                                                 End If
 
-                                                Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + CDbl(Rsmain("TotalIgstAmt").Value * -1), 2)
+                                                Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + NegDbAmount(Rsmain("TotalIgstAmt").Value), 2)
 
                                                 CurOrder = CurOrder + 1
 
-                                                Header_Value(CurOrder) = NumberToWords.FormatAmount((Rsmain("TotalCgstAmt").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+                                                Header_Value(CurOrder) = NumberToWords.FormatAmount(NegDbAmount(Rsmain("TotalCgstAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                                                 If Len(Trim(Throw_Total_Footer(CurOrder))) = 0 Then
                                                     Throw_Total_Footer(CurOrder) = 0
                                                 End If
 
-                                                Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + CDbl(Rsmain("TotalCgstAmt").Value * -1), 2)
+                                                Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + NegDbAmount(Rsmain("TotalCgstAmt").Value), 2)
 
                                                 CurOrder = CurOrder + 1
 
 
-                                                Header_Value(CurOrder) = NumberToWords.FormatAmount((Rsmain("TotalSgstAmt").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+                                                Header_Value(CurOrder) = NumberToWords.FormatAmount(NegDbAmount(Rsmain("TotalSgstAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                                                 If Len(Trim(Throw_Total_Footer(CurOrder))) = 0 Then
                                                     Throw_Total_Footer(CurOrder) = 0
                                                 End If
 
-                                                Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + CDbl(Rsmain("TotalSgstAmt").Value * -1), 2)
+                                                Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + NegDbAmount(Rsmain("TotalSgstAmt").Value), 2)
 
                                                 CurOrder = CurOrder + 1
 
@@ -1054,6 +1059,7 @@ Partial Public Class AccRepModule
                                             End If
 
                                             If Not IsDBNull(Rsmain("salesamt").Value) Then
+                                                Header_Value(CurOrder) = NumberToWords.FormatAmount(Rsmain("salesamt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                                                 If Len(Trim(Throw_Total_Footer(CurOrder))) = 0 Then
                                                     Throw_Total_Footer(CurOrder) = 0
@@ -1082,6 +1088,8 @@ Partial Public Class AccRepModule
 
 
                                             If Not IsDBNull(Rsmain("taxamount").Value) Then
+                                                Header_Value(CurOrder) = NumberToWords.FormatAmount(Rsmain("taxamount").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+
                                                 If Len(Trim(Throw_Total_Footer(CurOrder))) = 0 Then
                                                     Throw_Total_Footer(CurOrder) = 0
                                                 End If
@@ -1159,6 +1167,7 @@ Partial Public Class AccRepModule
 
                             Loop
                         End If
+                        RsItem.Close()
 
                     Else
 
@@ -1270,24 +1279,24 @@ Partial Public Class AccRepModule
 
                                 If StockValuationReport.ReportOptions.Comp_Country <> "India" Then
 
-                                    Header_Value(CurOrder) = NumberToWords.FormatAmount((Rsmain("TotalTaxableAmt").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+                                    Header_Value(CurOrder) = NumberToWords.FormatAmount(NegDbAmount(Rsmain("TotalTaxableAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                                     If Len(Trim(Throw_Total_Footer(CurOrder))) = 0 Then
                                         Throw_Total_Footer(CurOrder) = 0
                                     End If
 
-                                    Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + CDbl(Rsmain("TotalTaxableAmt").Value * -1), 2)
+                                    Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + NegDbAmount(Rsmain("TotalTaxableAmt").Value), 2)
 
                                     CurOrder = CurOrder + 1
 
 
-                                    Header_Value(CurOrder) = NumberToWords.FormatAmount((Rsmain("TotalSgstAmt").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+                                    Header_Value(CurOrder) = NumberToWords.FormatAmount(NegDbAmount(Rsmain("TotalSgstAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                                     If Len(Trim(Throw_Total_Footer(CurOrder))) = 0 Then
                                         Throw_Total_Footer(CurOrder) = 0
                                     End If
 
-                                    Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + CDbl(Rsmain("TotalSgstAmt").Value * -1), 2)
+                                    Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + NegDbAmount(Rsmain("TotalSgstAmt").Value), 2)
 
                                     CurOrder = CurOrder + 1
 
@@ -1306,45 +1315,45 @@ Partial Public Class AccRepModule
 
 
                                 Else
-                                    Header_Value(CurOrder) = NumberToWords.FormatAmount((Rsmain("TotalTaxableAmt").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+                                    Header_Value(CurOrder) = NumberToWords.FormatAmount(NegDbAmount(Rsmain("TotalTaxableAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                                     If Len(Trim(Throw_Total_Footer(CurOrder))) = 0 Then
                                         Throw_Total_Footer(CurOrder) = 0
                                     End If
 
-                                    Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + CDbl(Rsmain("TotalTaxableAmt").Value * -1), 2)
+                                    Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + NegDbAmount(Rsmain("TotalTaxableAmt").Value), 2)
 
                                     CurOrder = CurOrder + 1
 
-                                    Header_Value(CurOrder) = NumberToWords.FormatAmount((Rsmain("TotalIgstAmt").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+                                    Header_Value(CurOrder) = NumberToWords.FormatAmount(NegDbAmount(Rsmain("TotalIgstAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                                     If Len(Trim(Throw_Total_Footer(CurOrder))) = 0 Then
                                         Throw_Total_Footer(CurOrder) = 0
                                     End If
 
-                                    Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + CDbl(Rsmain("TotalIgstAmt").Value * -1), 2)
-
-                                    CurOrder = CurOrder + 1
-
-
-                                    Header_Value(CurOrder) = NumberToWords.FormatAmount((Rsmain("TotalCgstAmt").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
-
-                                    If Len(Trim(Throw_Total_Footer(CurOrder))) = 0 Then
-                                        Throw_Total_Footer(CurOrder) = 0
-                                    End If
-
-                                    Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + CDbl(Rsmain("TotalCgstAmt").Value * -1), 2)
+                                    Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + NegDbAmount(Rsmain("TotalIgstAmt").Value), 2)
 
                                     CurOrder = CurOrder + 1
 
 
-                                    Header_Value(CurOrder) = NumberToWords.FormatAmount((Rsmain("TotalSgstAmt").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+                                    Header_Value(CurOrder) = NumberToWords.FormatAmount(NegDbAmount(Rsmain("TotalCgstAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                                     If Len(Trim(Throw_Total_Footer(CurOrder))) = 0 Then
                                         Throw_Total_Footer(CurOrder) = 0
                                     End If
 
-                                    Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + CDbl(Rsmain("TotalSgstAmt").Value * -1), 2)
+                                    Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + NegDbAmount(Rsmain("TotalCgstAmt").Value), 2)
+
+                                    CurOrder = CurOrder + 1
+
+
+                                    Header_Value(CurOrder) = NumberToWords.FormatAmount(NegDbAmount(Rsmain("TotalSgstAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+
+                                    If Len(Trim(Throw_Total_Footer(CurOrder))) = 0 Then
+                                        Throw_Total_Footer(CurOrder) = 0
+                                    End If
+
+                                    Throw_Total_Footer(CurOrder) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(CurOrder)) + NegDbAmount(Rsmain("TotalSgstAmt").Value), 2)
 
                                     CurOrder = CurOrder + 1
 
@@ -1446,8 +1455,8 @@ Partial Public Class AccRepModule
 
                     If ReportFilters(12) = "Y" Then
 
-                        ' In item mode a cancelled voucher adds its own "Cancelled" row after any
-                        ' item lines. Only slots 0 to 2 are set for that row.
+                        ' In item mode a cancelled voucher lists no item lines and adds only its
+                        ' own "Cancelled" row. Only slots 0 to 2 are set for that row.
                         If Rsmain.Fields("Cancelled").Value <> 0 Then
 
                             If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
@@ -1556,6 +1565,7 @@ Partial Public Class AccRepModule
 
 
                         End If
+                        RsOTran.Close()
 
                     End If
 
@@ -1564,6 +1574,7 @@ Partial Public Class AccRepModule
                 Loop
 
             End If
+            Rsmain.Close()
 
             ' Both ways out of this method leave reportAbort True, and nothing here sets it back
             ' to False. The caller must clear it before the next build. Otherwise the abort check
@@ -1580,5 +1591,12 @@ Partial Public Class AccRepModule
         End If
 
     End Sub
+
+    Private Function NegDbAmount(ByVal Value As Object) As Double
+        If IsDBNull(Value) Then
+            Return 0
+        End If
+        Return CDbl(Value) * -1
+    End Function
 
 End Class
