@@ -79,7 +79,7 @@ Partial Public Class AccRepModule
             If ReportFilters.Item(8) = "Y" Then
                 strQuery = strQuery & "  union all "
 
-                strQuery = strQuery & "  select seriescode,dated,vchcode,vchno,'',v1,0 as srno,1 as cc,t1,narration1,narration2,v40 as vchaproval,ApprovalStatus as  vchaproval1, "
+                strQuery = strQuery & "  select seriescode,dated,vchcode,vchno,'',v1,0 as srno,1 as cc,v40 as vchaproval,ApprovalStatus as  vchaproval1,t1,narration1,narration2, "
                 strQuery = strQuery & " (select " & ReportFilters.Item(3) & " from master1 where code=tran1.v1) as AccName ,  "
                 strQuery = strQuery & " (select t18 from master1 where code=tran1.v1) as mobileno ,Amount "
 
@@ -116,7 +116,7 @@ Partial Public Class AccRepModule
             While rsetLedger.EOF = False
                 ' An abort leaves the grid part-filled and skips the last voucher's narrations and
                 ' the closing flag settings.
-                If StockValuationReport.ReportOptions.reportAbort = True Then Exit Sub
+                If StockValuationReport.ReportOptions.reportAbort = True Then rsetLedger.Close() : Exit Sub
                 ' The bar shows the share of rows read, for example row 50 of 200 gives 25.
                 PrgressBar.Value = (ProgressCounter / rsetLedger.RecordCount) * 100
                 ProgressCounter = ProgressCounter + 1
@@ -243,6 +243,7 @@ Partial Public Class AccRepModule
                 tag = rsetLedger.Fields("vchcode").Value
                 rsetLedger.MoveNext()
             End While
+            rsetLedger.Close()
             ' The last voucher never sees a change of vchcode, so its narrations are added here.
             itmCollection(0) = ""
             itmCollection(1) = ""
