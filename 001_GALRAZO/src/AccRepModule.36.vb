@@ -103,6 +103,8 @@ ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lb
                     SqlStr = SqlStr & " and (Approvalstatus = 0 or v40 <> 0) "
                 End If
                 SqlStr = SqlStr & " ) "
+            ElseIf ReportFilters(10) = "N" Then
+                SqlStr = SqlStr & "  and vchcode in (select vchcode from Tran1 where (Approvalstatus = 0 or v40 <> 0)) "
             End If
 
             ' Adds one header row per voucher taken from tran1, but only for vouchers that have no
@@ -150,6 +152,8 @@ ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lb
 
             Do While masterrs.EOF = False
                 If tcd.reportAbort = True Then
+                    MastList.EndUpdate()
+                    masterrs.Close()
                     Exit Sub
                 End If
                 ' Example: row 3 of 200 gives 1.5, which CInt rounds to 2 percent.
@@ -306,6 +310,7 @@ ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lb
             ' are added.
             Throw_Total_Footer = Total_Lable_footer_Sum1(MastList, Throw_Total_Footer)
             MastList.EndUpdate()
+            masterrs.Close()
             ' Leaves the same flag state as the stop branch at the top.
             tcd.tmpentercnt = True
             tcd.reportAbort = True
