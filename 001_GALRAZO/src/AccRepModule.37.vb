@@ -51,6 +51,9 @@ Partial Public Class AccRepModule
         Dim lstitem As ListViewItem
         Dim temp_check As Long
         Dim temp_seriescode As Long
+        Dim temp_cancelled As Object = Nothing
+        Dim temp_vchaproval As Object = Nothing
+        Dim temp_vchaproval1 As Object = Nothing
 
         MastList.Columns.Add("Date", 157, HorizontalAlignment.Center)
         MastList.Columns.Add("Vch No", 157, HorizontalAlignment.Center)
@@ -101,6 +104,10 @@ Partial Public Class AccRepModule
         ' cancelled 0.
         If ReportFilters(8) = "N" Then
             str = str & " and Cancelled = 0 "
+        End If
+
+        If ReportFilters(5) <> "All" Then
+            str = str & "  and t1='" & Replace(CStr(ReportFilters(5)), "'", "''") & "' "
         End If
 
 
@@ -158,7 +165,10 @@ Partial Public Class AccRepModule
         MastList.BeginUpdate()
 
         Do While RdoBal.EOF = False
-            If ReportHelper.ReportOptions.reportAbort = True Then Exit Sub
+            If ReportHelper.ReportOptions.reportAbort = True Then
+                MastList.EndUpdate()
+                Exit Sub
+            End If
             ' Percent done, e.g. row 50 of 200 gives 25.
             PrgressBar.Value = (ReportHelper.ProgressCounter / (RdoBal.RecordCount)) * 100
             ReportHelper.ProgressCounter = ReportHelper.ProgressCounter + 1
@@ -203,14 +213,14 @@ Partial Public Class AccRepModule
                         If ReportFilters(4) = "Y" Then
                             j = j + 1
                         End If
-                        listarr(j) = R1!narration1
+                        listarr(j) = R1!narration1 & ""
                         lstitem = New ListViewItem(listarr)
-                        If RdoBal!cancelled <> 0 Then
-                            Call ReportHelper.PlLoadDN(MastList, listarr, R1!Vchcode, 1, 1, 1, 0)
+                        If temp_cancelled <> 0 Then
+                            Call ReportHelper.PlLoadDN(MastList, listarr, temp_check, 1, 1, 1, 0)
                             lstitem.ForeColor = Color.Chocolate
                         End If
                         lstitem.Tag = temp_check & ";" & temp_seriescode & ";"
-                        If ReportFilters(9) = "Y" And RdoBal!vchaproval = 0 And RdoBal!vchaproval1 <> 0 Then
+                        If ReportFilters(9) = "Y" And temp_vchaproval = 0 And temp_vchaproval1 <> 0 Then
                             lstitem.ForeColor = Color.Maroon
                         End If
                         MastList.Items.Add(lstitem)
@@ -239,15 +249,15 @@ Partial Public Class AccRepModule
                         If ReportFilters(4) = "Y" Then
                             k = k + 1
                         End If
-                        listarr(k) = R1!narration2
+                        listarr(k) = R1!narration2 & ""
                         lstitem = New ListViewItem(listarr)
-                        If RdoBal!cancelled <> 0 Then
+                        If temp_cancelled <> 0 Then
                             lstitem.ForeColor = Color.Chocolate
 
                         End If
                         ' Narration2 rows carry voucher type 16 as a third tag field.
                         lstitem.Tag = temp_check & ";" & temp_seriescode & ";" & 16 & ";"
-                        If ReportFilters(9) = "Y" And RdoBal!vchaproval = 0 And RdoBal!vchaproval1 <> 0 Then
+                        If ReportFilters(9) = "Y" And temp_vchaproval = 0 And temp_vchaproval1 <> 0 Then
                             lstitem.ForeColor = Color.Maroon
                         End If
                         MastList.Items.Add(lstitem)
@@ -267,7 +277,7 @@ Partial Public Class AccRepModule
                 listarr(1) = Trim(RdoBal!vchno)
                 Ch_1 = 2
                 If ReportFilters(6) = "Y" Then
-                    listarr(Ch_1) = RdoBal!gstNature
+                    listarr(Ch_1) = RdoBal!gstNature & ""
                     Ch_1 = Ch_1 + 1
                 End If
                 If ReportFilters(4) = "Y" Then
@@ -296,9 +306,12 @@ Partial Public Class AccRepModule
             ' voucher changes or after the loop.
             temp_seriescode = RdoBal!SeriesCode
             temp_check = RdoBal!vchcode
+            temp_cancelled = RdoBal!cancelled
+            temp_vchaproval = RdoBal!vchaproval
+            temp_vchaproval1 = RdoBal!vchaproval1
 
             ColInteger = RdoBal!vchcode
-            listarr(Ch_1) = RdoBal!AccName
+            listarr(Ch_1) = RdoBal!AccName & ""
 
             ' Ch_1 now points at Debit. For example, with no optional columns, Account is 2, Debit
             ' 3, Credit 4 and Narration 5.
@@ -330,7 +343,7 @@ Partial Public Class AccRepModule
 
 
             ' t1 is blank for vouchers without lines.
-            listarr(Ch_1) = RdoBal!t1
+            listarr(Ch_1) = RdoBal!t1 & ""
 
             Call ReportHelper.PlLoadDN(MastList, listarr, RdoBal!Vchcode, 1, 1, 1, 0)
 
@@ -372,7 +385,7 @@ Partial Public Class AccRepModule
                 If ReportFilters(4) = "Y" Then
                     j = j + 1
                 End If
-                listarr(j) = R1!narration1
+                listarr(j) = R1!narration1 & ""
                 lstitem = New ListViewItem(listarr)
                 lstitem.Tag = temp_check & ";" & temp_seriescode & ";"
                 MastList.Items.Add(lstitem)
@@ -401,7 +414,7 @@ Partial Public Class AccRepModule
                 If ReportFilters(4) = "Y" Then
                     k = k + 1
                 End If
-                listarr(k) = R1!narration2
+                listarr(k) = R1!narration2 & ""
                 Call ReportHelper.PlLoadDN(MastList, listarr, 0, 1, 1, 1, 0)
                 lstitem = New ListViewItem(listarr)
                 lstitem.Tag = temp_check & ";" & temp_seriescode & ";"
