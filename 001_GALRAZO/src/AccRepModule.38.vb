@@ -17,6 +17,7 @@ Partial Public Class AccRepModule
         Dim RSSec, RSThird As Recordset
         Dim lastCol1, lastCol2 As Long
         Dim Previous_VchCode As Long
+        Dim Previous_Cancelled As Boolean
         Dim seriesCode As Long
         Dim rowaprovalstatus As Integer
         Dim VchRecQry12 As String
@@ -158,6 +159,8 @@ Partial Public Class AccRepModule
             While Not VchRS.EOF = True
 
                 If ReportOptions.reportAbort = True Then
+                    VchRS.Close()
+                    MastList.EndUpdate()
                     Exit Sub
                 End If
 
@@ -207,12 +210,12 @@ Partial Public Class AccRepModule
 
                             lastCol1 = 2
 
-                            UseMenua(lastCol1) = RSSec.Fields("narration1").Value
+                            UseMenua(lastCol1) = RSSec.Fields("narration1").Value & ""
 
                             Add_To_ListView(MastList, UseMenua, 0, 1, 1, 1, 0)
 
                             LstItmeX = New ListViewItem(UseMenua)
-                            If VchRS.Fields("Cancelled").Value <> 0 Then
+                            If Previous_Cancelled Then
                                 LstItmeX.ForeColor = Color.Chocolate
                             End If
                             LstItmeX.Tag = Previous_VchCode & ";" & seriesCode & ""
@@ -220,6 +223,7 @@ Partial Public Class AccRepModule
 
                             RSSec.MoveNext()
                         End While
+                        RSSec.Close()
 
                         VchRecQry = "select narration2 from tran1 "
                         VchRecQry += " where  vchcode=" & Previous_VchCode & ""
@@ -242,10 +246,10 @@ Partial Public Class AccRepModule
 
                             lastCol2 = 2
 
-                            UseMenua(lastCol2) = RSThird.Fields("narration2").Value
+                            UseMenua(lastCol2) = RSThird.Fields("narration2").Value & ""
 
                             LstItmeX = New ListViewItem(UseMenua)
-                            If VchRS.Fields("Cancelled").Value <> 0 Then
+                            If Previous_Cancelled Then
                                 LstItmeX.ForeColor = Color.Chocolate
                             End If
                             LstItmeX.Tag = Previous_VchCode & ";" & seriesCode & ""
@@ -253,6 +257,7 @@ Partial Public Class AccRepModule
 
                             RSThird.MoveNext()
                         End While
+                        RSThird.Close()
 
                     End If
 
@@ -278,9 +283,10 @@ Partial Public Class AccRepModule
 
                 seriesCode = VchRS.Fields("seriescode").Value
                 Previous_VchCode = VchRS.Fields("vchcode").Value
+                Previous_Cancelled = (VchRS.Fields("Cancelled").Value <> 0)
 
                 PrvVchCode1 = VchRS.Fields("vchcode").Value
-                UseMenua(LastColm) = VchRS.Fields("AccName").Value
+                UseMenua(LastColm) = VchRS.Fields("AccName").Value & ""
 
 
                 LastColm += 1
@@ -306,7 +312,7 @@ Partial Public Class AccRepModule
 
                 LastColm += 1
 
-                UseMenua(LastColm) = VchRS.Fields("narration1").Value
+                UseMenua(LastColm) = VchRS.Fields("narration1").Value & ""
                 Add_To_ListView(MastList, UseMenua, VchRS.Fields("Vchcode").Value, 1, 1, 1, 0)
 
                 LstItmeX = New ListViewItem(UseMenua)
@@ -329,6 +335,7 @@ Partial Public Class AccRepModule
                 VchRS.MoveNext()
 
             End While
+            VchRS.Close()
 
             ' The loop writes narrations only when the next voucher begins, so the last voucher's
             ' narrations are written here. This also runs when the recordset is empty, with
@@ -358,7 +365,7 @@ Partial Public Class AccRepModule
 
                     lastCol9 = 2
 
-                    UseMenua(lastCol9) = RSSec.Fields("narration1").Value
+                    UseMenua(lastCol9) = RSSec.Fields("narration1").Value & ""
 
                     Add_To_ListView(MastList, UseMenua, 0, 1, 1, 1, 0)
 
@@ -368,6 +375,7 @@ Partial Public Class AccRepModule
 
                     RSSec.MoveNext()
                 End While
+                RSSec.Close()
 
                 VchRecQry12 = "select narration2 from tran1 "
                 VchRecQry12 += " where  vchcode=" & Previous_VchCode & ""
@@ -392,7 +400,7 @@ Partial Public Class AccRepModule
 
                     lastCol9 = 2
 
-                    UseMenua(lastCol9) = RSThird.Fields("narration2").Value
+                    UseMenua(lastCol9) = RSThird.Fields("narration2").Value & ""
 
                     LstItmeX = New ListViewItem(UseMenua)
                     LstItmeX.Tag = Previous_VchCode & ";" & seriesCode & ";"
@@ -400,6 +408,7 @@ Partial Public Class AccRepModule
 
                     RSThird.MoveNext()
                 End While
+                RSThird.Close()
 
             End If
 
