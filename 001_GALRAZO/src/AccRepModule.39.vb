@@ -10,6 +10,7 @@ Partial Public Class AccRepModule
         Dim Dbtype As String
         Dim CellValue() As String
         Dim rsTemp As ADODB.Recordset
+        Dim VchCancelled As Boolean
 
         ' A second call while Refresh is ticked and a report is already loaded only sets the abort
         ' flags and hides the progress bar. The running loop sees reportAbort and exits, so this
@@ -140,7 +141,7 @@ Partial Public Class AccRepModule
 
             i = 1
             While Not rsTemp.EOF
-                If ReportOptions.reportAbort Then Exit Sub
+                If ReportOptions.reportAbort Then Exit While
                 ' Percent done, for example row 50 of 200 gives 25.
                 PrgressBar.Value = (i / rsTemp.RecordCount) * 100
                 i = i + 1
@@ -189,7 +190,7 @@ Partial Public Class AccRepModule
                                 CellValue(ShortNarrVchCode) = rsNarr.Fields("narration1").Value
                                 Call MastList_AddRows(MastList, CellValue, 0, 1, 1, 1, 0)
                                 Dim lvsNarr As ListViewItem = New ListViewItem(CellValue)
-                                If rsTemp.Fields("Cancelled").Value <> 0 Then
+                                If VchCancelled Then
                                     lvsNarr.ForeColor = Color.Chocolate
                                 Else
                                     lvsNarr.ForeColor = Color.Blue
@@ -203,7 +204,7 @@ Partial Public Class AccRepModule
                                 CellValue(ShortNarrVchCode) = rsNarr.Fields("narration2").Value
                                 Call MastList_AddRows(MastList, CellValue, 0, 1, 1, 1, 0)
                                 Dim lvsNarr As ListViewItem = New ListViewItem(CellValue)
-                                If rsTemp.Fields("Cancelled").Value <> 0 Then
+                                If VchCancelled Then
                                     lvsNarr.ForeColor = Color.Chocolate
                                 Else
                                     lvsNarr.ForeColor = Color.Blue
@@ -226,12 +227,12 @@ Partial Public Class AccRepModule
                     CellValue(1) = Trim(rsTemp.Fields("vchno").Value) & ""
                     JVvalue = 2
                     If ReportFilters(9) = "Y" Then
-                        CellValue(JVvalue) = rsTemp.Fields("gstNature").Value
+                        CellValue(JVvalue) = rsTemp.Fields("gstNature").Value & ""
                         JVvalue = JVvalue + 1
                     End If
 
                     If ReportFilters(7) = "Y" Then
-                        CellValue(JVvalue) = rsTemp.Fields("mobileno").Value
+                        CellValue(JVvalue) = rsTemp.Fields("mobileno").Value & ""
                         JVvalue = JVvalue + 1
                     End If
                 Else
@@ -255,8 +256,9 @@ Partial Public Class AccRepModule
                 SeriesCode = rsTemp.Fields("seriescode").Value
                 Vchcode = rsTemp.Fields("vchcode").Value
                 VchCodeTemp = rsTemp.Fields("vchcode").Value
+                VchCancelled = rsTemp.Fields("Cancelled").Value <> 0
 
-                CellValue(JVvalue) = rsTemp.Fields("AccName").Value
+                CellValue(JVvalue) = rsTemp.Fields("AccName").Value & ""
                 JVvalue = JVvalue + 1
 
                 CellValue(JVvalue) = NumberToWords.FormatAmount(rsTemp.Fields("Amount").Value, DefaultInfoSettings.CurrencyDecimalPlace)
@@ -269,7 +271,7 @@ Partial Public Class AccRepModule
                 Throw_Total_Footer(JVvalue) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(JVvalue)) + CDbl(rsTemp.Fields("Amount").Value), 2)
 
                 JVvalue = JVvalue + 1
-                CellValue(JVvalue) = CStr(rsTemp.Fields("shornarr").Value)
+                CellValue(JVvalue) = rsTemp.Fields("shornarr").Value & ""
 
                 Call MastList_AddRows(MastList, CellValue, rsTemp.Fields("Vchcode").Value, 1, 1, 1, 0)
                 Dim lvs As ListViewItem = New ListViewItem(CellValue)
@@ -316,12 +318,14 @@ Partial Public Class AccRepModule
                     End If
 
 
-                    CellValue(ShortNarrVchCode) = rsNarr.Fields("narration1").Value
-                    Call MastList_AddRows(MastList, CellValue, 0, 1, 1, 1, 0)
-                    Dim lvs As ListViewItem = New ListViewItem(CellValue)
-                    lvs.ForeColor = Color.Blue
-                    lvs.Tag = Vchcode & ";" & SeriesCode & ";"
-                    MastList.Items.Add(lvs)
+                    If Not IsDBNull(rsNarr.Fields("narration1").Value) AndAlso Len(Trim(rsNarr.Fields("narration1").Value)) > 0 Then
+                        CellValue(ShortNarrVchCode) = rsNarr.Fields("narration1").Value
+                        Call MastList_AddRows(MastList, CellValue, 0, 1, 1, 1, 0)
+                        Dim lvs As ListViewItem = New ListViewItem(CellValue)
+                        lvs.ForeColor = Color.Blue
+                        lvs.Tag = Vchcode & ";" & SeriesCode & ";"
+                        MastList.Items.Add(lvs)
+                    End If
                     rsNarr.MoveNext()
                 End While
 
@@ -349,12 +353,14 @@ Partial Public Class AccRepModule
                     End If
 
 
-                    CellValue(ShortNarrVchCode2) = rsTemp2.Fields("narration2").Value
-                    Call MastList_AddRows(MastList, CellValue, 0, 1, 1, 1, 0)
-                    Dim lvs As ListViewItem = New ListViewItem(CellValue)
-                    lvs.ForeColor = Color.Blue
-                    lvs.Tag = Vchcode & ";" & SeriesCode & ";"
-                    MastList.Items.Add(lvs)
+                    If Not IsDBNull(rsTemp2.Fields("narration2").Value) AndAlso Len(Trim(rsTemp2.Fields("narration2").Value)) > 0 Then
+                        CellValue(ShortNarrVchCode2) = rsTemp2.Fields("narration2").Value
+                        Call MastList_AddRows(MastList, CellValue, 0, 1, 1, 1, 0)
+                        Dim lvs As ListViewItem = New ListViewItem(CellValue)
+                        lvs.ForeColor = Color.Blue
+                        lvs.Tag = Vchcode & ";" & SeriesCode & ";"
+                        MastList.Items.Add(lvs)
+                    End If
                     rsTemp2.MoveNext()
                 End While
 
