@@ -45,6 +45,7 @@ Partial Public Class AccRepModule
         Dim narstr As String
         Dim SeriesCode As Long = 0
         Dim rs As Recordset, tempvchcode As Long = 0
+        Dim tempcancelled As Boolean = False
         Dim i As Double
 
         Dim Sqlstr As String
@@ -102,7 +103,12 @@ Partial Public Class AccRepModule
         ProgressCounter = 1
 
         While rs.EOF = False
-            If ReportOptions.reportAbort = True Then Exit Sub
+            If ReportOptions.reportAbort = True Then
+                MastList.EndUpdate()
+                ReportOptions.tmpentercnt = True
+                PrgressBar.Visible = False
+                Exit Sub
+            End If
             PrgressBar.Value = (ProgressCounter / rs.RecordCount) * 100
             ProgressCounter = ProgressCounter + 1
             item(0) = ""
@@ -139,20 +145,20 @@ Partial Public Class AccRepModule
                         If ReportFilters(9) = "Y" Then narctr = narctr + 1
                         If ReportFilters.Item(7) = "Y" Then narctr = narctr + 1
 
-                        If Not (IsDBNull(narrs.Fields("narration1").Value)) And Len(Trim(narrs.Fields("narration1").Value)) > 0 Then
+                        If Not (IsDBNull(narrs.Fields("narration1").Value)) AndAlso Len(Trim(narrs.Fields("narration1").Value)) > 0 Then
                             item(narctr) = narrs.Fields("narration1").Value
                             MastList_Click(MastList, item, 0, 1, 1, 1, 0)
                             itmx = New ListViewItem(item)
-                            If rs.Fields("Cancelled").Value <> 0 Then itmx.ForeColor = Color.Chocolate Else itmx.ForeColor = Color.Blue
+                            If tempcancelled Then itmx.ForeColor = Color.Chocolate Else itmx.ForeColor = Color.Blue
                             itmx.Tag = tempvchcode & ";" & SeriesCode & ";"
                             MastList.Items.Add(itmx)
                         End If
 
-                        If Not (IsDBNull(narrs.Fields("narration2").Value)) And Len(Trim(narrs.Fields("narration2").Value)) > 0 Then
+                        If Not (IsDBNull(narrs.Fields("narration2").Value)) AndAlso Len(Trim(narrs.Fields("narration2").Value)) > 0 Then
                             item(narctr) = narrs.Fields("narration2").Value
                             MastList_Click(MastList, item, 0, 1, 1, 1, 0)
                             itmx = New ListViewItem(item)
-                            If rs.Fields("Cancelled").Value <> 0 Then itmx.ForeColor = Color.Chocolate Else itmx.ForeColor = Color.Blue
+                            If tempcancelled Then itmx.ForeColor = Color.Chocolate Else itmx.ForeColor = Color.Blue
                             itmx.Tag = tempvchcode & ";" & SeriesCode & ";"
                             MastList.Items.Add(itmx)
                         End If
@@ -169,11 +175,11 @@ Partial Public Class AccRepModule
                 item(1) = Trim(rs("vchno").Value)
                 i = 2
                 If ReportFilters.Item(9) = "Y" Then
-                    item(i) = rs("gstNature").Value
+                    item(i) = rs("gstNature").Value & ""
                     i = i + 1
                 End If
                 If ReportFilters.Item(7) = "Y" Then
-                    item(i) = rs("mobileno").Value
+                    item(i) = rs("mobileno").Value & ""
                     i = i + 1
                 End If
             Else
@@ -193,11 +199,12 @@ Partial Public Class AccRepModule
 
             SeriesCode = rs.Fields("seriescode").Value
             tempvchcode = rs.Fields("vchcode").Value
+            tempcancelled = (rs.Fields("Cancelled").Value <> 0)
             vsTotalCNAmount = rs("vchcode").Value
 
 
 
-            item(i) = rs.Fields("AccName").Value
+            item(i) = rs.Fields("AccName").Value & ""
             i = i + 1
 
             item(i) = FormatAmount(CDbl(rs.Fields("Amount").Value), DefaultInfoSettings.CurrencyDecimalPlace)
@@ -206,7 +213,7 @@ Partial Public Class AccRepModule
             Throw_Total_Footer(i) = FormatAmount(CDbl(Throw_Total_Footer(i)) + CDbl(rs("Amount").Value), 2)
             i += 1
 
-            item(i) = rs.Fields("shornarr").Value
+            If Not IsDBNull(rs.Fields("shornarr").Value) Then item(i) = rs.Fields("shornarr").Value
 
             MastList_Click(MastList, item, 0, 1, 1, 1, 0)
             itmx = New ListViewItem(item)
@@ -241,11 +248,13 @@ Partial Public Class AccRepModule
                 If ReportFilters(9) = "Y" Then narctr += 1
                 If ReportFilters.Item(7) = "Y" Then narctr += 1
 
-                item(narctr) = narrs.Fields("narration1").Value
-                itmx = New ListViewItem(item)
-                itmx.Tag = tempvchcode & ";" & SeriesCode
+                If Not IsDBNull(narrs.Fields("narration1").Value) AndAlso Len(Trim(narrs.Fields("narration1").Value)) > 0 Then
+                    item(narctr) = narrs.Fields("narration1").Value
+                    itmx = New ListViewItem(item)
+                    itmx.Tag = tempvchcode & ";" & SeriesCode
 
-                MastList.Items.Add(itmx)
+                    MastList.Items.Add(itmx)
+                End If
                 narrs.MoveNext()
             End While
             narSqlstr = "select narration2 from tran1 "
@@ -265,10 +274,12 @@ Partial Public Class AccRepModule
                 narctr = 2
                 If ReportFilters(9) = "Y" Then narctr += 1
                 If ReportFilters.Item(7) = "Y" Then narctr += 1
-                item(narctr) = narrs.Fields("narration2").Value
-                itmx = New ListViewItem(item)
-                itmx.Tag = tempvchcode & ";" & SeriesCode
-                MastList.Items.Add(itmx)
+                If Not IsDBNull(narrs.Fields("narration2").Value) AndAlso Len(Trim(narrs.Fields("narration2").Value)) > 0 Then
+                    item(narctr) = narrs.Fields("narration2").Value
+                    itmx = New ListViewItem(item)
+                    itmx.Tag = tempvchcode & ";" & SeriesCode
+                    MastList.Items.Add(itmx)
+                End If
                 narrs.MoveNext()
             End While
         End If
