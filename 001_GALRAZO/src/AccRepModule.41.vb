@@ -304,7 +304,7 @@ Partial Public Class AccRepModule
                     Else
                         t(0) = ""
                         t(1) = "" : t(2) = ""
-                        t(3) = RS("pname1").Value
+                        If Not IsDBNull(RS("pname1").Value) Then t(3) = RS("pname1").Value
 
                         If NumberToWords.FormatAmount(CDbl(RS("deposit").Value), 2) = 0 Then
                             t(4) = ""
