@@ -78,6 +78,7 @@ Partial Public Class AccRepModule
         Sqlstr = Sqlstr & " and entrydate >= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(1)), 0, False) & "  and entrydate <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(2)), 0, False) & ""
         ' Ordering by type lists every type 0 (deposit) opening row before the type 1 rows.
         Sqlstr = Sqlstr & " order by type,srno"
+        Try
         CSet1 = New ADODB.Recordset
         CSet1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(Sqlstr, 1)
         If CSet1.RecordCount > 0 Then
@@ -218,7 +219,11 @@ Partial Public Class AccRepModule
         If CSet3.RecordCount > 0 Then
             Do While Not CSet3.EOF
                 ' Checked once per row, so an abort stops between rows.
-                If StockValuationReport.ReportOptions.reportAbort = True Then Exit Sub
+                If StockValuationReport.ReportOptions.reportAbort = True Then
+                    MastList.EndUpdate()
+                    PrgressBar.Visible = False
+                    Exit Sub
+                End If
                 PrgressBar.Value = (StockValuationReport.to1 / CSet3.RecordCount) * 100
                 StockValuationReport.to1 = StockValuationReport.to1 + 1
                 TotalHeader(0) = ""
@@ -243,7 +248,7 @@ Partial Public Class AccRepModule
                     End If
                     TotalHeader(1) = AppGlobals.MasterData.Vchtype2ShortName(CSet3.Fields("vchtype").Value)
                     TotalHeader(2) = Trim(CSet3.Fields("vchno").Value)
-                    TotalHeader(3) = CSet3.Fields("pname1").Value
+                    If Not IsDBNull(CSet3.Fields("pname1").Value) Then TotalHeader(3) = CSet3.Fields("pname1").Value
 
 
                     ' An amount that formats to zero leaves the cell blank and is not added to the
@@ -412,6 +417,10 @@ Partial Public Class AccRepModule
         StockValuationReport.ReportOptions.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
+        Finally
+            If CSet1 IsNot Nothing AndAlso CSet1.State = ADODB.ObjectStateEnum.adStateOpen Then CSet1.Close()
+            If CSet3 IsNot Nothing AndAlso CSet3.State = ADODB.ObjectStateEnum.adStateOpen Then CSet3.Close()
+        End Try
     End Sub
 
 
