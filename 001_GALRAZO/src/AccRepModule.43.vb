@@ -6,8 +6,8 @@ Partial Public Class AccRepModule
     ''' Fills MastList with the uncleared entries for one bank account. Opening entries from
     ''' bankrcopn come first, then tran2 vouchers. Deposit, withdrawal and bank totals go into
     ''' Throw_Total_Footer slots 4, 5 and 7. ReportFilters holds the account name at 0, the date
-    ''' range at 1 and 2, and the report date at 3. Indices 4 to 6 carry the "Y" switches for the
-    ''' optional columns.
+    ''' range at 1 and 2, the "Y" switches for the optional columns at 4 and 5, and the entries
+    ''' label at 6.
     ''' </summary>
     Public Sub LoadBankUnclearEntries(ByRef LableHading As Windows.Forms.Label, ByVal PrgressBar As Windows.Forms.ProgressBar, ByRef MastList As Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
 
@@ -39,10 +39,10 @@ Partial Public Class AccRepModule
             MastList.Columns.Add("Bank Amt (" & DefaultInfoSettings.CurrencySymbol & ")", 150, HorizontalAlignment.Right)
             ' Optional columns are added after Bank Amt, so columns 0 to 7 keep the same positions
             ' whatever the filter settings.
-            If ReportFilters(5) = "Y" Then
+            If ReportFilters(4) = "Y" Then
                 MastList.Columns.Add("Narration", 150, HorizontalAlignment.Left)
             End If
-            If ReportFilters(6) = "Y" Then
+            If ReportFilters(5) = "Y" Then
                 MastList.Columns.Add("Inst. Type", 100, HorizontalAlignment.Left)
                 MastList.Columns.Add("Inst. No.", 150, HorizontalAlignment.Left)
             End If
@@ -53,7 +53,6 @@ Partial Public Class AccRepModule
             Dim mrs As ADODB.Recordset
             Dim trs As ADODB.Recordset
             Dim strSql As String
-            Dim disp_fmt As String
             Dim InstTypeColum As Integer
             FillListViewHeaders("BankUnclearEntries", MastList)
             MastList.View = View.Details
@@ -104,17 +103,10 @@ Partial Public Class AccRepModule
                     MlistRowT(8) = ""
                     MlistRowT(9) = ""
                     MlistRowT(10) = ""
-                    If ReportOptions.Comp_CompanyDateType = DateFormatTag Then
-                        ' This converts the report date into the same display form as the clear
-                        ' date, for the comparison below.
-                        disp_fmt = FormatDate(ReportFilters(3))
-                    Else
-                        disp_fmt = ReportFilters(3)
-                    End If
                     ' An opening entry with status -1 is cleared. It is listed only when its
-                    ' formatted clear date compares greater than the report date in disp_fmt.
+                    ' clear date is after the report end date in ReportFilters(2).
                     ' Status 0 entries are handled in the ElseIf below and always listed.
-                    If mrs.Fields("status").Value = -1 And Format(mrs.Fields("cleardate").Value, "dd-MM-yyyy") > disp_fmt Then
+                    If mrs.Fields("status").Value = -1 AndAlso CDate(mrs.Fields("cleardate").Value) > CDate(ReportFilters(2)) Then
                         If ReportOptions.Comp_CompanyDateType = DateFormatTag Then
                             MlistRowT(0) = FormatDateFN(mrs.Fields("entrydate").Value)
                         Else
@@ -283,6 +275,7 @@ Partial Public Class AccRepModule
                     mrs.MoveNext()
                 Loop
             End If
+            mrs.Close()
             strSql = "   select vv.*,mm.name as pname1 from (select seriescode,dated,vchtype,vchno,v6,t2,vchcode,mastercode1,v2 as withdraw ,v1 as deposit,t1,srno,clrdated,clrvch,t.v8, "
             ' This picks the counter party for the voucher. When this row's v8 is negative, it
             ' takes the first row by srno of the same voucher and date with a positive v8;
@@ -305,9 +298,14 @@ Partial Public Class AccRepModule
             Dim mangeclr As Boolean = False
             If trs.RecordCount > 0 Then
                 Do While Not trs.EOF
-                    ' A stop request leaves the method at once, before the closing steps below.
+                    ' A stop request ends the list update, closes the voucher rows and leaves the
+                    ' method, before the flag steps below.
                     ' The stop branch at the top hides the progress bar itself.
-                    If ReportOptions.reportAbort = True Then Exit Sub
+                    If ReportOptions.reportAbort = True Then
+                        MastList.EndUpdate()
+                        trs.Close()
+                        Exit Sub
+                    End If
                     ' The value runs from 1/RecordCount up to 100 on the last row. With 12 rows,
                     ' the third row sets 25. The RecordCount > 0 check above keeps the division
                     ' from seeing zero.
@@ -326,8 +324,7 @@ Partial Public Class AccRepModule
                     MlistRowT(10) = ""
                     mangeclr = False
                     ' A voucher row counts as uncleared when clrvch is 0, or when its clear date
-                    ' is after the report end date in ReportFilters(2). Opening entries are
-                    ' checked against ReportFilters(3) instead.
+                    ' is after the report end date in ReportFilters(2), as opening entries are.
                     If trs.Fields("clrvch").Value = 0 Then
                         mangeclr = True
                     ElseIf trs.Fields("clrdated").Value > ReportFilters(2) Then
@@ -347,7 +344,7 @@ Partial Public Class AccRepModule
                             End If
                             MlistRowT(1) = MasterData.Vchtype2ShortName(CLng(trs.Fields("vchtype").Value))
                             MlistRowT(2) = Trim(trs.Fields("vchno").Value)
-                            MlistRowT(3) = trs.Fields("pname1").Value
+                            MlistRowT(3) = If(IsDBNull(trs.Fields("pname1").Value), "", CStr(trs.Fields("pname1").Value))
                             ' An amount that rounds to zero at 2 places is shown blank and not
                             ' totalled.
                             If FormatAmount(trs.Fields("deposit").Value, 2) = 0 Then
@@ -425,7 +422,7 @@ Partial Public Class AccRepModule
                             MlistRowT(0) = ""
                             MlistRowT(1) = ""
                             MlistRowT(2) = ""
-                            MlistRowT(3) = trs.Fields("pname1").Value
+                            MlistRowT(3) = If(IsDBNull(trs.Fields("pname1").Value), "", CStr(trs.Fields("pname1").Value))
                             If FormatAmount(trs.Fields("deposit").Value, 2) = 0 Then
                                 MlistRowT(4) = ""
                             Else
@@ -501,6 +498,7 @@ Partial Public Class AccRepModule
                     trs.MoveNext()
                 Loop
             End If
+            trs.Close()
             MastList.EndUpdate()
             ' This leaves the same flag state as the stop branch at the top.
             ReportOptions.reportAbort = True
