@@ -115,7 +115,10 @@ Partial Public Class AccRepModule
         If BankAcRs.RecordCount > 0 Then
             Do While Not BankAcRs.EOF
                 ' This is the only loop that checks reportAbort.
-                If ReportOptions.reportAbort = True Then Exit Sub
+                If ReportOptions.reportAbort = True Then
+                    BankAcRs.Close()
+                    Exit Sub
+                End If
                 ' The sum query returns one row, so the bar goes straight to 100. When the account
                 ' has no rows, the sum is DBNull and the ledger balance stays 0.
                 PrgressBar.Value = (ProgressCounter / BankAcRs.RecordCount) * 100
@@ -127,6 +130,7 @@ Partial Public Class AccRepModule
                 BankAcRs.MoveNext()
             Loop
         End If
+        BankAcRs.Close()
         strArr(0) = ""
         strArr(1) = ""
         strArr(0) = "Bank Balance as per ledger as on " & ReportFilters.Item(2)
@@ -180,6 +184,7 @@ Partial Public Class AccRepModule
                 ChqDepRs.MoveNext()
             Loop
         End If
+        ChqDepRs.Close()
 
         '==================   To Add uncleared cheques 31-08-2007
         strChqPaymentQry = " select v1,type,status,cleardate "
@@ -224,6 +229,7 @@ Partial Public Class AccRepModule
                 BkRconRs.MoveNext()
             Loop
         End If
+        BkRconRs.Close()
 
         strArr(0) = ""
         strArr(1) = ""
@@ -300,6 +306,7 @@ Partial Public Class AccRepModule
                 WithDrwRs.MoveNext()
             Loop
         End If
+        WithDrwRs.Close()
 
         '==================   To Add uncleared cheques 31-08-2007
         strChqIssue = " select v1,type,status,cleardate "
@@ -318,8 +325,8 @@ Partial Public Class AccRepModule
                 Else
                     eED = ReportFilters.Item(2)
                 End If
-                If ChkIssRs.Fields("status").Value = -1 And Format(ChkIssRs.Fields("cleardate").Value, "dd-MM-yyyy") > eED Then
-                    If ChkIssRs.Fields("type").Value = 0 Then
+                If ChkIssRs.Fields("status").Value = -1 AndAlso IsDBNull(ChkIssRs.Fields("cleardate").Value) = False AndAlso CDate(ChkIssRs.Fields("cleardate").Value) > CDate(eED) Then
+                    If ChkIssRs.Fields("type").Value = 1 Then
                         If IsDBNull(ChkIssRs.Fields("v1").Value) = False Then
                             dblWithdrawles = dblWithdrawles + ChkIssRs.Fields("v1").Value
                         End If
@@ -334,6 +341,7 @@ Partial Public Class AccRepModule
                 ChkIssRs.MoveNext()
             Loop
         End If
+        ChkIssRs.Close()
 
         strArr(0) = ""
         strArr(1) = ""
