@@ -77,6 +77,7 @@ Partial Public Class AccRepModule
                 ' The abort flag is checked between rows, so a cancel raised during DoEvents stops
                 ' the load here.
                 If ReportState.reportAbort Then
+                    MastList.EndUpdate()
                     Exit Sub
                 End If
                 If Not IsDBNull(Records.Fields("ledgerbal").Value) Then mBnkAmount = Records.Fields("ledgerbal").Value
@@ -320,7 +321,7 @@ Partial Public Class AccRepModule
 
         MastList.Items.Add(Item)
         QuryStr3 = " select sum(dps2) as withdrawls from (select iif(Cvch  = -1 and IntervalResult < 0,dps1, iif(Cvch  = 0,dps1,0)) as dps2 "
-        QuryStr3 += " from (select dps1,cDate,Cvch,DateDiff(" & SqlFindDateEnd & ", cDate, " & FormatDate(CDate(ReportFilters(1)), 0, False) & " ) AS IntervalResult "
+        QuryStr3 += " from (select dps1,cDate,Cvch,DateDiff(" & SqlFindDateEnd & ", cDate, " & FormatDate(CDate(ReportFilters(2)), 0, False) & " ) AS IntervalResult "
         QuryStr3 += " from (select v8   as dps1,clrdated   as cDate,clrvch as cvch  from tran2 where vchtype in (9,14,19,15,16)  "
         QuryStr3 += " and dated <  " & FormatDate(CDate(ReportFilters(1)), 0, False) & "  and trantype =  0 and mastercode1 = " & _
         Masters.MasterName2Code(ReportFilters(0), 2, 0) & " and v8 > 0 ) as vv1) as vv2 "
