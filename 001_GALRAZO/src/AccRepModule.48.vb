@@ -263,9 +263,9 @@ Partial Public Class AccRepModule
             ' These trackers start at -1, which matches no real voucher or salesman key. The first
             ' row of the report always counts as new.
             Dim TmpLedgVchCode As Long = -1
-            Dim SMCode As Long = -1
-            Dim SM1VchCode As Long = -1
-            Dim SM2VchCode As Long = -1
+            Dim SMCode As String = "-1"
+            Dim SM1VchCode As String = "-1"
+            Dim SM2VchCode As String = "-1"
 
             Dim SM1Flag As Boolean = False
             Dim SM2Flag As Boolean = False
@@ -891,11 +891,11 @@ Partial Public Class AccRepModule
                                 ElseIf SMCount = 2 Then
 
                                     ' SMCode keys the last salesman-1 block written, built by
-                                    ' joining vchcode and v84 as text. For example, vchcode 40
-                                    ' with v84 7 gives 407. While the next detail row of the same
+                                    ' joining vchcode, a semicolon and v84 as text. For example,
+                                    ' vchcode 40 with v84 7 gives 40;7. While the next detail row of the same
                                     ' voucher has the same first salesman, his four cells are left
                                     ' blank and his amounts are not added to the footer again.
-                                    If SMCode <> rstsearchser.Fields("vchcode").Value & rstOPSearchDb.Fields("v84").Value Then
+                                    If SMCode <> rstsearchser.Fields("vchcode").Value & ";" & rstOPSearchDb.Fields("v84").Value Then
 
                                         If IsDBNull(rstOPSearchDb.Fields("s1name").Value) = False Then
                                             tmpColStr(ColCount) = rstOPSearchDb.Fields("s1name").Value
@@ -969,14 +969,14 @@ Partial Public Class AccRepModule
                                     ' The key is updated after every detail row, whether its block
                                     ' was written or blanked. The comparison always runs against
                                     ' the row just before.
-                                    SMCode = rstsearchser.Fields("vchcode").Value & rstOPSearchDb.Fields("v84").Value
+                                    SMCode = rstsearchser.Fields("vchcode").Value & ";" & rstOPSearchDb.Fields("v84").Value
 
                                     ' SM1VchCode plays the same role for the second salesman
                                     ' (vchcode joined to v85). SM2VchCode does it for the third
                                     ' (v86), so each salesman's block is printed and totalled once
                                     ' per voucher. The other salesmen's blocks can still change
                                     ' from row to row.
-                                    If SM1VchCode <> rstsearchser.Fields("vchcode").Value & rstOPSearchDb.Fields("v85").Value Then
+                                    If SM1VchCode <> rstsearchser.Fields("vchcode").Value & ";" & rstOPSearchDb.Fields("v85").Value Then
 
                                         If IsDBNull(rstOPSearchDb.Fields("s2name").Value) = False Then
                                             tmpColStr(ColCount) = rstOPSearchDb.Fields("s2name").Value
@@ -993,11 +993,11 @@ Partial Public Class AccRepModule
                                             tmpColStr(ColCount) = tmpsub1commbasis & "%"
                                             ColCount = ColCount + 1
                                             If SMSepComm <> 0 Then
-                                                tmpColStr(ColCount) = FormatAmount((rstOPSearchDb.Fields("s2commamt").Value * -1), DefaultInfoSettings.CurrencyDecimalPlace)
+                                                tmpColStr(ColCount) = FormatAmount(rstOPSearchDb.Fields("s2commamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                                 If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then
                                                     Throw_Total_Footer(ColCount) = 0
                                                 End If
-                                                Throw_Total_Footer(ColCount) = FormatAmount(Throw_Total_Footer(ColCount) + CDbl(rstOPSearchDb.Fields("s2commamt").Value * -1), 2)
+                                                Throw_Total_Footer(ColCount) = FormatAmount(Throw_Total_Footer(ColCount) + CDbl(rstOPSearchDb.Fields("s2commamt").Value), 2)
 
                                             Else
                                                 tmpColStr(ColCount) = FormatAmount(CDbl(rstOPSearchDb.Fields("s2saleamt").Value * (tmpsub1commbasis / 100) * -1), 2)
@@ -1046,12 +1046,12 @@ Partial Public Class AccRepModule
                                         ColCount = ColCount + 1
                                     End If
 
-                                    SM1VchCode = rstsearchser.Fields("vchcode").Value & rstOPSearchDb.Fields("v85").Value
+                                    SM1VchCode = rstsearchser.Fields("vchcode").Value & ";" & rstOPSearchDb.Fields("v85").Value
 
 
                                 ElseIf SMCount = 3 Then
 
-                                    If SMCode <> rstsearchser.Fields("vchcode").Value & rstOPSearchDb.Fields("v84").Value Then
+                                    If SMCode <> rstsearchser.Fields("vchcode").Value & ";" & rstOPSearchDb.Fields("v84").Value Then
 
                                         If IsDBNull(rstOPSearchDb.Fields("s1name").Value) = False Then
                                             tmpColStr(ColCount) = rstOPSearchDb.Fields("s1name").Value
@@ -1120,9 +1120,9 @@ Partial Public Class AccRepModule
                                         tmpColStr(ColCount) = ""
                                         ColCount = ColCount + 1
                                     End If
-                                    SMCode = rstsearchser.Fields("vchcode").Value & rstOPSearchDb.Fields("v84").Value
+                                    SMCode = rstsearchser.Fields("vchcode").Value & ";" & rstOPSearchDb.Fields("v84").Value
 
-                                    If SM1VchCode <> rstsearchser.Fields("vchcode").Value & rstOPSearchDb.Fields("v85").Value Then
+                                    If SM1VchCode <> rstsearchser.Fields("vchcode").Value & ";" & rstOPSearchDb.Fields("v85").Value Then
 
                                         If IsDBNull(rstOPSearchDb.Fields("s2name").Value) = False Then
                                             tmpColStr(ColCount) = rstOPSearchDb.Fields("s2name").Value
@@ -1139,11 +1139,11 @@ Partial Public Class AccRepModule
                                             tmpColStr(ColCount) = tmpsub1commbasis & "%"
                                             ColCount = ColCount + 1
                                             If SMSepComm <> 0 Then
-                                                tmpColStr(ColCount) = FormatAmount((rstOPSearchDb.Fields("s2commamt").Value * -1), DefaultInfoSettings.CurrencyDecimalPlace)
+                                                tmpColStr(ColCount) = FormatAmount(rstOPSearchDb.Fields("s2commamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                                 If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then
                                                     Throw_Total_Footer(ColCount) = 0
                                                 End If
-                                                Throw_Total_Footer(ColCount) = FormatAmount(Throw_Total_Footer(ColCount) + CDbl(rstOPSearchDb.Fields("s2commamt").Value * -1), 2)
+                                                Throw_Total_Footer(ColCount) = FormatAmount(Throw_Total_Footer(ColCount) + CDbl(rstOPSearchDb.Fields("s2commamt").Value), 2)
                                             Else
                                                 tmpColStr(ColCount) = FormatAmount(CDbl(rstOPSearchDb.Fields("s2saleamt").Value * (tmpsub1commbasis / 100) * -1), 2)
                                                 If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then
@@ -1188,9 +1188,9 @@ Partial Public Class AccRepModule
                                         tmpColStr(ColCount) = ""
                                         ColCount = ColCount + 1
                                     End If
-                                    SM1VchCode = rstsearchser.Fields("vchcode").Value & rstOPSearchDb.Fields("v85").Value
+                                    SM1VchCode = rstsearchser.Fields("vchcode").Value & ";" & rstOPSearchDb.Fields("v85").Value
 
-                                    If SM2VchCode <> rstsearchser.Fields("vchcode").Value & rstOPSearchDb.Fields("v86").Value Then
+                                    If SM2VchCode <> rstsearchser.Fields("vchcode").Value & ";" & rstOPSearchDb.Fields("v86").Value Then
 
                                         If IsDBNull(rstOPSearchDb.Fields("s3name").Value) = False Then
                                             tmpColStr(ColCount) = rstOPSearchDb.Fields("s3name").Value
@@ -1207,11 +1207,11 @@ Partial Public Class AccRepModule
                                             tmpColStr(ColCount) = tmpsub2commbasis & "%"
                                             ColCount = ColCount + 1
                                             If SMSepComm <> 0 Then
-                                                tmpColStr(ColCount) = FormatAmount(rstOPSearchDb.Fields("s3commamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
+                                                tmpColStr(ColCount) = FormatAmount(tmpsub2commamt, DefaultInfoSettings.CurrencyDecimalPlace)
                                                 If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then
                                                     Throw_Total_Footer(ColCount) = 0
                                                 End If
-                                                Throw_Total_Footer(ColCount) = FormatAmount(Throw_Total_Footer(ColCount) + CDbl(rstOPSearchDb.Fields("s3commamt").Value), 2)
+                                                Throw_Total_Footer(ColCount) = FormatAmount(Throw_Total_Footer(ColCount) + CDbl(tmpsub2commamt), 2)
                                             Else
                                                 tmpColStr(ColCount) = FormatAmount(CDbl(rstOPSearchDb.Fields("s3saleamt").Value * (tmpsub2commbasis / 100) * -1), 2)
                                                 If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then
@@ -1230,11 +1230,11 @@ Partial Public Class AccRepModule
                                             tmpColStr(ColCount) = tmpsub2commbasis & "%"
                                             ColCount = ColCount + 1
                                             If SMSepComm <> 0 Then
-                                                tmpColStr(ColCount) = FormatAmount(rstOPSearchDb.Fields("s3commamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
+                                                tmpColStr(ColCount) = FormatAmount(tmpsub2commamt, DefaultInfoSettings.CurrencyDecimalPlace)
                                                 If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then
                                                     Throw_Total_Footer(ColCount) = 0
                                                 End If
-                                                Throw_Total_Footer(ColCount) = FormatAmount(Throw_Total_Footer(ColCount) + CDbl(rstOPSearchDb.Fields("s3commamt").Value), 2)
+                                                Throw_Total_Footer(ColCount) = FormatAmount(Throw_Total_Footer(ColCount) + CDbl(tmpsub2commamt), 2)
                                             Else
                                                 tmpColStr(ColCount) = FormatAmount(CDbl(rstOPSearchDb.Fields("s3saleamt").Value * (tmpsub2commbasis / 100)), 2)
                                                 If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then
@@ -1255,7 +1255,7 @@ Partial Public Class AccRepModule
                                         tmpColStr(ColCount) = ""
                                         ColCount = ColCount + 1
                                     End If
-                                    SM2VchCode = rstsearchser.Fields("vchcode").Value & rstOPSearchDb.Fields("v86").Value
+                                    SM2VchCode = rstsearchser.Fields("vchcode").Value & ";" & rstOPSearchDb.Fields("v86").Value
 
                                 End If
                             Else
@@ -1388,11 +1388,11 @@ Partial Public Class AccRepModule
                                         tmpColStr(ColCount) = tmpsub2commbasis & "%"
                                         ColCount = ColCount + 1
                                         If SMSepComm <> 0 Then
-                                            tmpColStr(ColCount) = FormatAmount(rstOPSearchDb.Fields("s3commamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
+                                            tmpColStr(ColCount) = FormatAmount(tmpsub2commamt, DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then
                                                 Throw_Total_Footer(ColCount) = 0
                                             End If
-                                            Throw_Total_Footer(ColCount) = FormatAmount(Throw_Total_Footer(ColCount) + CDbl(rstOPSearchDb.Fields("s3commamt").Value), 2)
+                                            Throw_Total_Footer(ColCount) = FormatAmount(Throw_Total_Footer(ColCount) + CDbl(tmpsub2commamt), 2)
                                         Else
                                             tmpColStr(ColCount) = FormatAmount(CDbl(rstOPSearchDb.Fields("s3saleamt").Value * (tmpsub2commbasis / 100) * -1), 2)
                                             If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then
@@ -1411,11 +1411,11 @@ Partial Public Class AccRepModule
                                         tmpColStr(ColCount) = tmpsub2commbasis & "%"
                                         ColCount = ColCount + 1
                                         If SMSepComm <> 0 Then
-                                            tmpColStr(ColCount) = FormatAmount(rstOPSearchDb.Fields("s3commamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
+                                            tmpColStr(ColCount) = FormatAmount(tmpsub2commamt, DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then
                                                 Throw_Total_Footer(ColCount) = 0
                                             End If
-                                            Throw_Total_Footer(ColCount) = FormatAmount(Throw_Total_Footer(ColCount) + CDbl(rstOPSearchDb.Fields("s3commamt").Value), 2)
+                                            Throw_Total_Footer(ColCount) = FormatAmount(Throw_Total_Footer(ColCount) + CDbl(tmpsub2commamt), 2)
                                         Else
                                             tmpColStr(ColCount) = FormatAmount(CDbl(rstOPSearchDb.Fields("s3saleamt").Value * (tmpsub2commbasis / 100)), 2)
                                             If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then
