@@ -199,6 +199,7 @@ Partial Public Class AccRepModule
                 ' Leaving here keeps the rows added so far, skips the closing flags at the end and
                 ' leaves the progress bar visible.
                 If ReportOptions.ReportAbort Then
+                    Rs.Close()
                     Exit Sub
                 End If
                 ' Set before the counter moves, so with four rows the bar shows 25, 50, 75 and
@@ -212,7 +213,7 @@ Partial Public Class AccRepModule
                 spamt = 0
                 amt = 0
                 outstanding = 0
-                isblnok = True
+                isblnok = False
                 ' The profile name drives both the slot filter and the choice of salesman fields
                 ' below; a null profile gives an empty name.
                 If Not IsDBNull(Rs.Fields("v8").Value) Then
@@ -441,6 +442,20 @@ Partial Public Class AccRepModule
                                     End If
 
                                     If (rs2.Fields("vchtype").Value = 3) Or (rs2.Fields("vchtype").Value = 10) Then
+                                        ' The cell uses the company currency decimals, while its
+                                        ' footer total is always kept to two places.
+                                        RowItmStr(Masterstr) = FormatAmount(rs2.Fields("taxableval").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
+                                        If Len(Trim(Throw_Total_Footer(Masterstr))) = 0 Then Throw_Total_Footer(Masterstr) = 0
+                                        Throw_Total_Footer(Masterstr) = FormatAmount(Throw_Total_Footer(Masterstr) + (rs2.Fields("taxableval").Value * -1), 2)
+                                        Masterstr = Masterstr + 1
+                                    Else
+                                        RowItmStr(Masterstr) = FormatAmount(rs2.Fields("taxableval").Value, DefaultInfoSettings.CurrencyDecimalPlace)
+                                        If Len(Trim(Throw_Total_Footer(Masterstr))) = 0 Then Throw_Total_Footer(Masterstr) = 0
+                                        Throw_Total_Footer(Masterstr) = FormatAmount(Throw_Total_Footer(Masterstr) + rs2.Fields("taxableval").Value, 2)
+                                        Masterstr = Masterstr + 1
+                                    End If
+
+                                    If (rs2.Fields("vchtype").Value = 3) Or (rs2.Fields("vchtype").Value = 10) Then
                                         If Not IsDBNull(rs2.Fields("spamt").Value) Then
                                             RowItmStr(Masterstr) = FormatAmount(rs2.Fields("spamt").Value * -1, 2)
                                             If Len(Trim(Throw_Total_Footer(Masterstr))) = 0 Then Throw_Total_Footer(Masterstr) = 0
@@ -460,20 +475,6 @@ Partial Public Class AccRepModule
                                             RowItmStr(Masterstr) = ""
                                             Masterstr = Masterstr + 1
                                         End If
-                                    End If
-
-                                    If (rs2.Fields("vchtype").Value = 3) Or (rs2.Fields("vchtype").Value = 10) Then
-                                        ' The cell uses the company currency decimals, while its
-                                        ' footer total is always kept to two places.
-                                        RowItmStr(Masterstr) = FormatAmount(rs2.Fields("taxableval").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
-                                        If Len(Trim(Throw_Total_Footer(Masterstr))) = 0 Then Throw_Total_Footer(Masterstr) = 0
-                                        Throw_Total_Footer(Masterstr) = FormatAmount(Throw_Total_Footer(Masterstr) + (rs2.Fields("taxableval").Value * -1), 2)
-                                        Masterstr = Masterstr + 1
-                                    Else
-                                        RowItmStr(Masterstr) = FormatAmount(rs2.Fields("taxableval").Value, DefaultInfoSettings.CurrencyDecimalPlace)
-                                        If Len(Trim(Throw_Total_Footer(Masterstr))) = 0 Then Throw_Total_Footer(Masterstr) = 0
-                                        Throw_Total_Footer(Masterstr) = FormatAmount(Throw_Total_Footer(Masterstr) + rs2.Fields("taxableval").Value, 2)
-                                        Masterstr = Masterstr + 1
                                     End If
                                 Else
                                     RowItmStr(Masterstr) = ""
@@ -577,6 +578,8 @@ Partial Public Class AccRepModule
                                             Masterstr = Masterstr + 1
                                         End If
 
+                                    Else
+                                        Masterstr = Masterstr + 1
                                     End If
                                     If rs2.Fields("VchType").Value = 2 Or rs2.Fields("VchType").Value = 10 Then
                                         If IsDBNull(Commperc) Then
@@ -588,6 +591,8 @@ Partial Public Class AccRepModule
                                             Throw_Total_Footer(Masterstr) = FormatAmount(Throw_Total_Footer(Masterstr) + Commperc, 2)
                                             Masterstr = Masterstr + 1
                                         End If
+                                    Else
+                                        Masterstr = Masterstr + 1
                                     End If
                                     If rs2.Fields("VchType").Value = 14 Then
                                         If IsDBNull(Commperc) Then
@@ -599,6 +604,8 @@ Partial Public Class AccRepModule
                                             Throw_Total_Footer(Masterstr) = FormatAmount(Throw_Total_Footer(Masterstr) + Commperc, 2)
                                             Masterstr = Masterstr + 1
                                         End If
+                                    Else
+                                        Masterstr = Masterstr + 1
                                     End If
                                     If rs2.Fields("VchType").Value = 19 Then
                                         If IsDBNull(Commperc) Then
@@ -628,6 +635,7 @@ Partial Public Class AccRepModule
                             End While
 
                         End If
+                        rs2.Close()
                     End If
                 End If
 
@@ -635,6 +643,7 @@ Partial Public Class AccRepModule
 
             End While
         End If
+        Rs.Close()
 
         ' ReportAbort is left True when the build ends, and the loop above leaves at once while it
         ' is True. The caller must therefore set it back to False before the next build, or
