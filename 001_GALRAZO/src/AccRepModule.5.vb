@@ -91,7 +91,10 @@ Partial Public Class AccRepModule
             MastList.BeginUpdate()
             While Not RecSAccs.EOF
                 ' The abort flag is checked once per account.
-                If ReportState.reportAbort Then Exit Sub
+                If ReportState.reportAbort Then
+                    MastList.EndUpdate()
+                    Exit Sub
+                End If
                 ' Percent of accounts read so far. For example, row 3 of 12 gives 25.
                 PrgressBar.Value = (ProgressCounter / RecSAccs.RecordCount) * 100
                 ProgressCounter = ProgressCounter + 1
