@@ -298,6 +298,7 @@ Partial Public Class AccRepModule
 
             adoRs = New ADODB.Recordset
             adoRs = AppGlobals.QueryExecutor.RunSqlQueryReturn(strSQL, 1)
+            Try
             slmancode = 0
             colcount = 0
             If adoRs.RecordCount > 0 Then
@@ -400,6 +401,9 @@ Partial Public Class AccRepModule
                     adoRs.MoveNext()
                 End While
             End If
+            Finally
+                If adoRs IsNot Nothing AndAlso (adoRs.State And ADODB.ObjectStateEnum.adStateOpen) <> 0 Then adoRs.Close()
+            End Try
 
             ' Same finish flags as the early exit, so both paths leave the report options in the
             ' same state.
