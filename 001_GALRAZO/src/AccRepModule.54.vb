@@ -248,7 +248,7 @@ Partial Public Class AccRepModule
                         ' yield several rows per item, one for each basis % and voucher type. mqty
                         ' and sqty both sum v145.
                         tmpcode3 = "  select sname,sm,vchtype,value1 as value3,sum(v145) as mqty,sum(v146) as aqty,sum(v145) as sqty,sum(amt) as amt1 ,sum(v99) as itemamt,sum(v99) as vchamt from(select vchtype,dated,1 as sm,(select m1.name from master1 as m1 where m1.code=tran2.v84) as sname,v145,v146,v147,v87,v90 as value1,v93 as amt,v96,v61,v99  from tran2 "
-                        tmpcode3 = tmpcode3 & " where v84<>0 and mastercode1=" & tmpRs.Fields("mastercode1").Value & " "
+                        tmpcode3 = tmpcode3 & " where v84<>0 and mastercode1=" & tmpRs.Fields("mastercode1").Value & " and trantype=1 "
 
                         tmpcode3 = tmpcode3 & "  and dated >= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(2)), 0, False) & " and dated <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(3)), 0, False) & ""
 
@@ -493,6 +493,9 @@ Partial Public Class AccRepModule
                         StrArr(6) = ""
                         StrArr(7) = ""
                         StrArr(8) = ""
+                        StrArr(9) = ""
+                        StrArr(10) = ""
+                        StrArr(11) = ""
 
                         ' Column layout rule: itemindex must advance exactly once per list column,
                         ' in the order the columns were added above, because StrArr and
@@ -700,6 +703,7 @@ Partial Public Class AccRepModule
                                 itemindex = itemindex + 1
                             End If
                             If tmprsSaleman.Fields("vchtype").Value = 2 Then
+                                itemindex = itemindex + 1
                                 StrArr(itemindex) = NumberToWords.FormatAmount(tmprsSaleman.Fields("amt1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(itemindex))) = 0 Then Throw_Total_Footer(itemindex) = 0
                                 Throw_Total_Footer(itemindex) = NumberToWords.FormatAmount((CDbl(Throw_Total_Footer(itemindex)) + CDbl(tmprsSaleman.Fields("amt1").Value)), 2)
