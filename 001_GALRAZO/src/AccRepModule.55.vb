@@ -93,13 +93,14 @@ Partial Public Class AccRepModule
                 ' drcr = 1 counts as debit and is negated, so a negative total means Dr and a
                 ' positive one Cr. For example, 500 with drcr 1 and 200 otherwise gives -300,
                 ' shown as "300.00 Dr".
-                If rstemp.Fields("drcr").Value = 1 Then
+                If Not IsDBNull(rstemp.Fields("drcr").Value) AndAlso rstemp.Fields("drcr").Value = 1 Then
                     OpeningBalance = CDbl(OpeningBalance) + CDbl(rstemp.Fields("opnbal").Value * -1)
                 Else
                     OpeningBalance = CDbl(OpeningBalance) + CDbl(rstemp.Fields("opnbal").Value)
                 End If
                 rstemp.MoveNext()
             Loop
+            rstemp.Close()
             If OpeningBalance < 0 Then
                 Lbl_Header5.Text = "Opening Bal. = " & NumberToWords.FormatAmount(OpeningBalance * -1, 2) & " Dr"
             ElseIf OpeningBalance > 0 Then
@@ -148,7 +149,10 @@ Partial Public Class AccRepModule
             Do While Not rssublevel2.EOF
                 ' Leaving here keeps the rows already added but skips the closing balance, the
                 ' footer alignment and the end-of-report flags.
-                If StockValuationReport.ReportOptions.reportAbort = True Then Exit Sub
+                If StockValuationReport.ReportOptions.reportAbort = True Then
+                    rssublevel2.Close()
+                    Exit Sub
+                End If
                 ' ProgressCounter starts at 1, so the bar reaches 100 on the last row. With 4 rows
                 ' it shows 25, 50, 75 and 100.
                 PrgressBar.Value = CInt(ProgressCounter / rssublevel2.RecordCount * 100)
@@ -221,7 +225,7 @@ Partial Public Class AccRepModule
                     eachaccarry(6) = NumberToWords.FormatAmount(cl, 2)
                 End If
 
-                eachaccarry(7) = rssublevel2.Fields("narration").Value
+                eachaccarry(7) = If(IsDBNull(rssublevel2.Fields("narration").Value), "", CStr(rssublevel2.Fields("narration").Value))
 
                 StockValuationReport.PrepareReportRow(MastList, eachaccarry, CLng(rssublevel2.Fields("vchcode").Value), 1, 1, 1, 0)
                 lvi = New ListViewItem(eachaccarry)
@@ -231,6 +235,7 @@ Partial Public Class AccRepModule
                 MastList.Items.Add(lvi)
                 rssublevel2.MoveNext()
             Loop
+            rssublevel2.Close()
             Dim bal
             If cl < 0 Then
                 bal = cl * (-1)
