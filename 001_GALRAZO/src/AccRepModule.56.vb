@@ -93,8 +93,9 @@ Partial Public Class AccRepModule
 
             ' One row per account, cost centre and drcr, so an account with both debit and credit
             ' opening entries yields two rows and two report lines. Rows with a blank account code
-            ' are left out.
-            TranSql1 = "select mastercode2 as code,mastercode,(select name from master1 as m where m.code=costcenterdetails.mastercode2) as nm,(select name from master1 as m where m.code=costcenterdetails.mastercode) as Inm,sum(amount) as opnbal,drcr from costcenterdetails where mastercode=" & MastRecordset.Fields("code").Value & " and len(mastercode2)<>0  "
+            ' are left out. In a cost centre with opening rows, an account with transactions up to
+            ' the date but no opening row joins with a zero opening.
+            TranSql1 = "select mastercode2 as code,mastercode,(select name from master1 as m where m.code=costcenterdetails.mastercode2) as nm,(select name from master1 as m where m.code=costcenterdetails.mastercode) as Inm,sum(amount) as opnbal,drcr from (select mastercode,mastercode2,amount,drcr from costcenterdetails union all select distinct t.mastercode2,t.mastercode1,0,0 from trancostcenter as t where t.mastercode2=" & MastRecordset.Fields("code").Value & " and t.dated <= " & FormatDateLiteral(CDate(ReportFilters(6)), 0, False) & " and not exists (select 1 from costcenterdetails as c where c.mastercode=t.mastercode2 and c.mastercode2=t.mastercode1) and exists (select 1 from costcenterdetails as c2 where c2.mastercode=t.mastercode2 and len(c2.mastercode2)<>0)) as costcenterdetails where mastercode=" & MastRecordset.Fields("code").Value & " and len(mastercode2)<>0  "
             If ReportFilters.Item(3) = "ONE" Then
                 ' Single quotes are doubled so a name or alias containing an apostrophe stays
                 ' inside the string literal. The match is on either name or alias.
@@ -122,7 +123,7 @@ Partial Public Class AccRepModule
                         OpeningBal = 0
                     Else
 
-                        If TranRec.Fields("drcr").Value = 1 Then
+                        If Not IsDBNull(TranRec.Fields("drcr").Value) AndAlso TranRec.Fields("drcr").Value = 1 Then
                             OpeningBal = TranRec.Fields("opnbal").Value * -1
                         Else
                             OpeningBal = TranRec.Fields("opnbal").Value
