@@ -25,7 +25,7 @@ Partial Public Class AccRepModule
         Dim rs4 As ADODB.Recordset, sb4 As String
         Dim ro4 As Double
 
-        Dim lal As String, lro1 As Double, lro2 As Double, lro3 As Double, lro4 As Double
+        Dim lal As String, ccrest As String, lro1 As Double, lro2 As Double, lro3 As Double, lro4 As Double
 
         ' A call made while RefreshReport is checked and a build has already started acts as a
         ' stop request. It raises the abort flag that the inner loops poll, hides the progress bar
@@ -87,6 +87,11 @@ Partial Public Class AccRepModule
                 Lbl_Header4.Text = "From : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy")
             End If
             Lbl_Header5.Text = "All Cost Centres"
+            If ReportFilters(0) = "One Cost Centre" Then
+                Lbl_Header5.Text = "Cost Centre Name : " & ReportFilters(2)
+            ElseIf ReportFilters(0) = "Group of Cost Centres" Then
+                Lbl_Header5.Text = "Cost Centre Group : " & ReportFilters(1)
+            End If
             ' Eleven slots (0 to 10) cover the widest layout, which uses eight columns: Account,
             ' Parent Group and six amounts.
             Dim des(10) As String
@@ -123,7 +128,7 @@ Partial Public Class AccRepModule
                     sql = "select mastercode2 as code,(select name from master1 as m where m.code=costcenterdetails.mastercode2) as nm," & _
                         "(select name from master1 as m where m.code=costcenterdetails.mastercode) as Inm," & _
                         "(select name from master1 as mt where mt.code in(select parentgrp from master1 as m where m.code=mastercode2)) as grpname," & _
-                        "amount as opnbal,drcr from costcenterdetails where  mastercode2=" & mrs.Fields("code").Value & ""
+                        "amount as opnbal,drcr,mastercode as cccode from costcenterdetails where  mastercode2=" & mrs.Fields("code").Value & ""
 
                 ElseIf ReportFilters(0) = "One Cost Centre" Then
                     sql = "select mastercode2 as code,(select name from master1 as m where m.code=costcenterdetails.mastercode2) as nm," & _
@@ -139,7 +144,7 @@ Partial Public Class AccRepModule
                         sql = "select mastercode2 as code,(select name from master1 as m where m.code=costcenterdetails.mastercode2) as nm," & _
                             "(select name from master1 as m where m.code=costcenterdetails.mastercode) as Inm," & _
                             "(select name from master1 as mt where mt.code in(select parentgrp from master1 as m where m.code=mastercode2)) as grpname," & _
-                            "amount as opnbal,drcr from costcenterdetails " & _
+                            "amount as opnbal,drcr,mastercode as cccode from costcenterdetails " & _
                            "where mastercode in(select code from master1 as m1 where m1.parentgrp=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 3, 0) & ") and mastercode2=" & mrs.Fields("code").Value & ""
 
 
@@ -156,6 +161,7 @@ Partial Public Class AccRepModule
                 ' down. RecordCount must be a real count here, since ADO returns -1 when the
                 ' cursor cannot count, and that would send every account to the no-opening branch.
                 If rs1.RecordCount > 0 Then
+                    ccrest = " or mastercode2 not in (select mastercode from costcenterdetails where mastercode2=" & mrs.Fields("code").Value & ")"
                     Do While rs1.EOF = False
 
                         ' A NULL amount counts as a zero opening.
@@ -166,7 +172,7 @@ Partial Public Class AccRepModule
                             ' it is negated to fit the negative-is-debit convention used
                             ' throughout. Any other drcr value is treated as credit. For example,
                             ' amount 1000 with drcr 1 gives Opnbal -1000, shown as 1000 Dr.
-                            If rs1.Fields("drcr").Value = 1 Then
+                            If Not IsDBNull(rs1.Fields("drcr").Value) AndAlso rs1.Fields("drcr").Value = 1 Then
                                 Opnbal = rs1.Fields("opnbal").Value * -1
                             Else
                                 Opnbal = rs1.Fields("opnbal").Value
@@ -180,11 +186,12 @@ Partial Public Class AccRepModule
                         ' ends inclusive.
                         sb4 = "SELECT mastercode1,mastercode2,sum(value1) as amount from trancostcenter"
                         sb4 = sb4 & " where " & " dated >= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(6)), 0, False) & " and dated <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(7)), 0, False) & " "
-                        ' In "ALL Cost Centres" mode the period sum is filtered by the account
-                        ' only, not by the cost centre of the current opening record, so every
-                        ' opening record of the account gets the same tro.
+                        ' The period sum is filtered by the account and by the cost centre of the
+                        ' current opening record, so each row carries only that cost centre's
+                        ' movement. The first record also carries the movement in cost centres
+                        ' where the account has no opening record.
                         If ReportFilters(0) = "ALL Cost Centres" Then
-                            sb4 = sb4 & " and mastercode1 = " & mrs.Fields("code").Value & "  group by mastercode1,mastercode2"
+                            sb4 = sb4 & " and mastercode1 = " & mrs.Fields("code").Value & " and (mastercode2 = " & rs1.Fields("cccode").Value & ccrest & ")  group by mastercode1,mastercode2"
 
                         ElseIf ReportFilters(0) = "One Cost Centre" Then
                             sb4 = sb4 & " and mastercode1 = " & mrs.Fields("code").Value & " and mastercode2 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 4, 0) & " group by mastercode1,mastercode2"
@@ -192,10 +199,11 @@ Partial Public Class AccRepModule
                         Else
                             If ReportFilters(0) = "Group of Cost Centres" Then
 
-                                sb4 = sb4 & " and mastercode1 = " & mrs.Fields("code").Value & " and mastercode2 in(select code from master1 as m1 where m1.parentgrp=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 3, 0) & ") group by mastercode1,mastercode2"
+                                sb4 = sb4 & " and mastercode1 = " & mrs.Fields("code").Value & " and mastercode2 in(select code from master1 as m1 where m1.parentgrp=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 3, 0) & ") and (mastercode2 = " & rs1.Fields("cccode").Value & ccrest & ") group by mastercode1,mastercode2"
 
                             End If
                         End If
+                        ccrest = ""
                         rs4 = New ADODB.Recordset
                         rs4 = AppGlobals.QueryExecutor.RunSqlQueryReturn(sb4, 1)
                         lal = ""
@@ -354,6 +362,7 @@ Partial Public Class AccRepModule
                                         Throw_Total_Footer(ival) = NumberToWords.FormatAmount(Throw_Total_Footer(ival) + (totfig * -1), 2)
                                         ival = ival + 1
                                     Else
+                                        des(ival) = NumberToWords.FormatAmount(0, 2)
                                         If Len(Trim(Throw_Total_Footer(ival))) = 0 Then
                                             Throw_Total_Footer(ival) = 0
                                         End If
@@ -370,6 +379,7 @@ Partial Public Class AccRepModule
                                         Throw_Total_Footer(ival) = NumberToWords.FormatAmount(Throw_Total_Footer(ival) + (totfig), 2)
                                         ival = ival + 1
                                     Else
+                                        des(ival) = NumberToWords.FormatAmount(0, 2)
                                         If Len(Trim(Throw_Total_Footer(ival))) = 0 Then
                                             Throw_Total_Footer(ival) = 0
                                         End If
@@ -662,7 +672,7 @@ Partial Public Class AccRepModule
                     tot = 0 : lro1 = 0 : lro3 = 0
 
                     ' This is the same period query as the one built for opening records, with the
-                    ' same scope filters.
+                    ' same scope filters but no per-record cost-centre filter.
                     sb = "SELECT mastercode1,mastercode2,sum(value1) as amount from trancostcenter"
                     sb = sb & " where " & " dated >= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(6)), 0, False) & " and dated <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(7)), 0, False) & " "
                     If ReportFilters(0) = "ALL Cost Centres" Then
