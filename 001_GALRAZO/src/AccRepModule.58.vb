@@ -61,16 +61,16 @@ Partial Public Class AccRepModule
             MastList.FullRowSelect = True
 
 
-            ' ReportFilters(0) is matched against different strings here than in the cost centre
-            ' filter below. A value matching none of these leaves Lbl_Header4 as
+            ' ReportFilters(3) holds the account mode, matched here against the same strings as in the
+            ' account filter below. A value matching none of these leaves Lbl_Header4 as
             ' DefineReportHDFRLabels set it.
-            If ReportFilters(0) = "ONE" Then
-                Lbl_Header4.Text = "AccountName : " & ReportFilters(2)
-            ElseIf ReportFilters(0) = "GROUP" Then
-                Lbl_Header4.Text = "AccountGroup : " & ReportFilters(1)
-            ElseIf ReportFilters(0) = "ALL" Then
+            If ReportFilters(3) = "ONE" Then
+                Lbl_Header4.Text = "AccountName : " & ReportFilters(5)
+            ElseIf ReportFilters(3) = "GROUP" Then
+                Lbl_Header4.Text = "AccountGroup : " & ReportFilters(4)
+            ElseIf ReportFilters(3) = "ALL" Then
                 Lbl_Header4.Text = "Account:- All Accounts "
-            ElseIf ReportFilters(0) = "SELECTED" Then
+            ElseIf ReportFilters(3) = "SELECTED" Then
                 Lbl_Header4.Text = "Account:- Selected"
             End If
             If ReportOptions.Comp_CompanyDateType = DateFormatTag Then
@@ -138,7 +138,7 @@ Partial Public Class AccRepModule
                             Else
                                 ' A drcr of 1 flips the stored opening amount's sign. Any other
                                 ' drcr value, including null, keeps it as stored.
-                                If rs3.Fields("drcr").Value <> 1 Then
+                                If IsDBNull(rs3.Fields("drcr").Value) OrElse rs3.Fields("drcr").Value <> 1 Then
                                     OpDrAmount = CDbl(FormatAmount(rs3.Fields("opnbal").Value, DefaultInfoSettings.CurrencyDecimalPlace))
                                 Else
                                     OpDrAmount = CDbl(FormatAmount(rs3.Fields("opnbal").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace))
@@ -310,8 +310,8 @@ Partial Public Class AccRepModule
                                 RowData(2) = FormatAmount(OpDrAmount * (-1), DefaultInfoSettings.CurrencyDecimalPlace)
 
                                 If TranAmount < 0 Then
-                                    Dramount = Dramount + TranAmount
-                                    RowData(3) = FormatAmount(Dramount * (-1), 2)
+                                    Dramount = Dramount + (TranAmount * (-1))
+                                    RowData(3) = FormatAmount(Dramount, 2)
                                 End If
 
 
@@ -319,11 +319,11 @@ Partial Public Class AccRepModule
                                     Cramount = Cramount + TranAmount
                                     RowData(4) = FormatAmount(Cramount, DefaultInfoSettings.CurrencyDecimalPlace)
                                 End If
-                                ' Closing is the negated opening, plus the negated debit, plus the
-                                ' credit. For example, OpDrAmount 100, Dramount 30 and Cramount 50
-                                ' give -100 - 30 + 50 = -80, shown as "80.00 Dr" if FormatAmount
-                                ' yields two decimals.
-                                ClosingAmount = (OpDrAmount * (-1)) + (Dramount * (-1)) + Cramount
+                                ' Closing is the opening (a debit negative), plus the negated debit,
+                                ' plus the credit. For example, OpDrAmount -100, Dramount 30 and
+                                ' Cramount 50 give -100 - 30 + 50 = -80, shown as "80.00 Dr" if
+                                ' FormatAmount yields two decimals.
+                                ClosingAmount = OpDrAmount + (Dramount * (-1)) + Cramount
 
                                 ' Zero counts as Cr. The footer adds the magnitude either way, so
                                 ' Dr and Cr closings never offset: 80 Dr plus 50 Cr adds 130.
@@ -352,8 +352,8 @@ Partial Public Class AccRepModule
                                 MastList.Items.Add(Lvi)
                             Else
                                 ' With no transactions in range, one blue row carries only the
-                                ' cost centre name. Its Tag's fifth field is the code from rs3,
-                                ' not a name.
+                                ' cost centre name. Its Tag's fifth field is the account name from
+                                ' Rs2.
                                 RowData(0) = ""
                                 RowData(1) = ""
                                 RowData(2) = ""
@@ -371,7 +371,7 @@ Partial Public Class AccRepModule
 
                                 Lvi = New ListViewItem(RowData)
                                 Lvi.ForeColor = Color.Blue
-                                Lvi.Tag = "costcentreledger" & ";" & Rs1.Fields("name").Value & ";" & "ONE" & ";" & "" & ";" & rs3.Fields("Code").Value & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";"
+                                Lvi.Tag = "costcentreledger" & ";" & Rs1.Fields("name").Value & ";" & "ONE" & ";" & "" & ";" & Rs2.Fields("name").Value & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";"
                                 MastList.Items.Add(Lvi)
 
 
@@ -529,8 +529,8 @@ Partial Public Class AccRepModule
                             RowData(1) = "**** Total ****"
                             RowData(2) = FormatAmount(OpDrAmount * (-1), DefaultInfoSettings.CurrencyDecimalPlace)
                             If clAmount < 0 Then
-                                Dramount = Dramount + clAmount
-                                RowData(3) = FormatAmount(Dramount * (-1), DefaultInfoSettings.CurrencyDecimalPlace)
+                                Dramount = Dramount + (clAmount * (-1))
+                                RowData(3) = FormatAmount(Dramount, DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             If clAmount > 0 Then
                                 Cramount = Cramount + clAmount
