@@ -53,8 +53,8 @@ Partial Public Class AccRepModule
         Dim calc1, calc2, leftint, cumuleft As Double
         Dim conditionstr As String
         ' Negative value1 entries are debits and non-negative ones are credits. These per-centre
-        ' sums feed the total row and have no date filter.
-        strQuery = "select name,code,(select sum(value1) from trancostcenter as t where t.mastercode2=m.code and t.value1<0) as drbal,(select sum(value1) from trancostcenter as t where t.mastercode2=m.code and t.value1>=0) as crbal from master1 as m where m.mastertype=4"
+        ' sums feed the total row and cover the same date range as the detail rows.
+        strQuery = "select name,code,(select sum(value1) from trancostcenter as t where t.mastercode2=m.code and t.value1<0 and t.dated >= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(3)), 0, False) & " and t.dated <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(4)), 0, False) & ") as drbal,(select sum(value1) from trancostcenter as t where t.mastercode2=m.code and t.value1>=0 and t.dated >= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(3)), 0, False) & " and t.dated <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(4)), 0, False) & ") as crbal from master1 as m where m.mastertype=4"
         ' ReportFilters(0) picks the scope: every cost centre, one centre named in
         ' ReportFilters(2), or all centres whose parent group is named in ReportFilters(1).
         If ReportFilters(0) = "ALL Cost Centres" Then
