@@ -184,6 +184,7 @@ Partial Public Class AccRepModule
             ' Checked once per row, so an abort leaves the list holding only the rows added so
             ' far.
             If ReportOptions.reportAbort = True Then
+                temprs.Close()
                 Exit Sub
 
             End If
@@ -266,6 +267,7 @@ Partial Public Class AccRepModule
                 End If
                 temprs2.MoveNext()
             End While
+            temprs2.Close()
 
 
             TotOpBalCr = CurrOpbal
@@ -349,6 +351,7 @@ Partial Public Class AccRepModule
             temprs.MoveNext()
 
         End While
+        temprs.Close()
 
 
         If ReportFilters.Item(7) = "Y" Then
