@@ -98,7 +98,7 @@ Partial Public Class AccRepModule
                             If IsDBNull(rsTotDrCr.Fields("opnbal").Value) Then
                                 TotOpnBal = 0
                             Else
-                                If rsTotDrCr.Fields("drcr").Value <> 1 Then
+                                If IsDBNull(rsTotDrCr.Fields("drcr").Value) OrElse rsTotDrCr.Fields("drcr").Value <> 1 Then
                                     TotOpnBal = FormatAmount(rsTotDrCr.Fields("opnbal").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 Else
                                     TotOpnBal = FormatAmount(rsTotDrCr.Fields("opnbal").Value * (-1), DefaultInfoSettings.CurrencyDecimalPlace)
@@ -210,14 +210,14 @@ Partial Public Class AccRepModule
                                 ColItemArr(1) = "**** " & "Total " & "****"
                                 ColItemArr(2) = FormatAmount(TotOpnBal * (-1), DefaultInfoSettings.CurrencyDecimalPlace)
                                 If DwnTot < 0 Then
-                                    TotDrAmt = TotDrAmt + DwnTot
-                                    ColItemArr(3) = FormatAmount(TotDrAmt * (-1), DefaultInfoSettings.CurrencyDecimalPlace)
+                                    TotDrAmt = TotDrAmt + (DwnTot * (-1))
+                                    ColItemArr(3) = FormatAmount(TotDrAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                 End If
                                 If DwnTot > 0 Then
                                     TotcrAmt = TotcrAmt + DwnTot
                                     ColItemArr(4) = FormatAmount(TotcrAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                 End If
-                                Dwntotamt = (TotOpnBal * (-1)) + (TotDrAmt * (-1)) + TotcrAmt
+                                Dwntotamt = TotOpnBal + (TotDrAmt * (-1)) + TotcrAmt
                                 If Dwntotamt >= 0 Then
                                     ColItemArr(5) = FormatAmount(Dwntotamt, DefaultInfoSettings.CurrencyDecimalPlace) & " Cr"
                                     If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
@@ -333,8 +333,8 @@ Partial Public Class AccRepModule
                             ColItemArr(2) = FormatAmount(TotOpnBal * (-1), DefaultInfoSettings.CurrencyDecimalPlace)
                             If TotAmount < 0 Then
 
-                                TotDrAmt = TotDrAmt + TotAmount
-                                ColItemArr(3) = FormatAmount(TotDrAmt * (-1), DefaultInfoSettings.CurrencyDecimalPlace)
+                                TotDrAmt = TotDrAmt + (TotAmount * (-1))
+                                ColItemArr(3) = FormatAmount(TotDrAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             If TotAmount > 0 Then
                                 TotcrAmt = TotcrAmt + TotAmount
