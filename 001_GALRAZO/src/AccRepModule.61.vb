@@ -65,7 +65,7 @@ Partial Public Class AccRepModule
 		credit = 0
 		' A negative value1 counts as debit and a zero or positive value1 counts as credit. The
 		' same sign rule drives the Dr/Cr columns and the running balance below.
-		sqlstring = "select vchtype as name,(select sum(value1) from trancostcenter as t where t.vchtype=trancostcenter.vchtype and t.value1<0) as drbal,(select sum(value1) from trancostcenter as t where t.vchtype=trancostcenter.vchtype and t.value1>=0) as crbal from trancostcenter"
+		sqlstring = "select vchtype as name,(select sum(value1) from trancostcenter as t where t.vchtype=trancostcenter.vchtype and t.value1<0 and t.dated >= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(0)), 0, False) & " and t.dated <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(1)), 0, False) & ") as drbal,(select sum(value1) from trancostcenter as t where t.vchtype=trancostcenter.vchtype and t.value1>=0 and t.dated >= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(0)), 0, False) & " and t.dated <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(1)), 0, False) & ") as crbal from trancostcenter"
 		' Both ends of the date range are inclusive.
 		sqlstring = sqlstring & " where" & " dated >= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(0)), 0, False) & " and dated <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(1)), 0, False) & ""
 		sqlstring = sqlstring & " group by vchtype"
@@ -110,7 +110,11 @@ Partial Public Class AccRepModule
 				While Not Rs_Master.EOF
 					' This is the point where a stop request takes effect. Rows already added stay
 					' in the list, and no total row is written for the current voucher type.
-					If StockValuationReport.ReportOptions.reportAbort Then Exit Sub
+					If StockValuationReport.ReportOptions.reportAbort Then
+						Rs_Master.Close()
+						Rs_card.Close()
+						Exit Sub
+					End If
 					
 					PrgressBar.Value = CInt(ProgressCounter / Rs_Master.RecordCount * 100)
 					ProgressCounter = ProgressCounter + 1
@@ -229,6 +233,7 @@ Partial Public Class AccRepModule
 				l_lst_Printlist.Tag = "costcentreledger" & ";" & Rs_Master.Fields("accname").Value & ";" & "ALL" & ";" & "" & ";" & "" & ";" & ReportFilters.Item(0) & ";" & ReportFilters.Item(1) & ";"
 				MastList.Items.Add(l_lst_Printlist)
 			End If
+			Rs_Master.Close()
 			
 			display(0) = ""
 			
@@ -242,6 +247,7 @@ Partial Public Class AccRepModule
 			
 			Rs_card.MoveNext()
 		End While
+		Rs_card.Close()
 		' A normal finish sets the same flags as a stop, so the next call starts a fresh load.
 		StockValuationReport.ReportOptions.tmpentercnt = True
 		StockValuationReport.ReportOptions.reportAbort = True
