@@ -101,12 +101,12 @@ Partial Public Class AccRepModule
                 Lbl_Header5.Text = "Credit Days : " & ObjRD1.Fields("daysdr").Value & " Dr " & ObjRD1.Fields("dayscr").Value & " Cr " & " , " & " Grace Days : " & ReportFilters(4) & " Dr " & ReportFilters(6) & " Cr"
             ElseIf ReportFilters(9) = "Debit" Then
                 Lbl_Header4.Text = "Interest Rate : " & ReportFilters(3)
-                If ReportFilters(6) <> 0 Then
+                If ReportFilters(4) <> 0 Then
                     Lbl_Header5.Text = "Credit Days : " & ObjRD1.Fields("daysdr").Value & "," & "Grace Days : " & ReportFilters(4)
                 End If
             ElseIf ReportFilters(9) = "Credit" Then
                 Lbl_Header4.Text = "Interest Rate : " & ReportFilters(5)
-                If ReportFilters(4) <> 0 Then
+                If ReportFilters(6) <> 0 Then
                     Lbl_Header5.Text = "Credit Days : " & ObjRD1.Fields("dayscr").Value & "," & "Grace Days : " & ReportFilters(6)
                 End If
             End If
@@ -117,12 +117,12 @@ Partial Public Class AccRepModule
                 Lbl_Header5.Text = "Grace Days : " & ReportFilters(4) & " Dr " & ReportFilters(6) & " Cr"
             ElseIf ReportFilters(9) = "Debit" Then
                 Lbl_Header4.Text = "Interest Rate : " & ReportFilters(3)
-                If ReportFilters(6) <> 0 Then
+                If ReportFilters(4) <> 0 Then
                     Lbl_Header5.Text = "Grace Days : " & ReportFilters(4)
                 End If
             ElseIf ReportFilters(9) = "Credit" Then
                 Lbl_Header4.Text = "Interest Rate : " & ReportFilters(5)
-                If ReportFilters(4) <> 0 Then
+                If ReportFilters(6) <> 0 Then
                     Lbl_Header5.Text = "Grace Days : " & ReportFilters(6)
                 End If
             End If
@@ -190,7 +190,7 @@ Partial Public Class AccRepModule
             While Not ObjRD.EOF
 
 
-                ClsBooksFrm = Format(StockValuationReport.ReportOptions.Comp_BooksFrom_Roman, "dd-MM-yyyy")
+                ClsBooksFrm = Format(StockValuationReport.ReportOptions.Comp_BooksFrom_Roman, "yyyy-MM-dd")
                 If ReportFilters(13) = "Y" Then
                     ' Days run from the books start date to the To date with both ends counted,
                     ' less the credit or grace days for that side. Example: books from 1 Apr, To
@@ -330,14 +330,14 @@ Partial Public Class AccRepModule
                                 End If
                                 Throw_Total_Footer(8) = NumberToWords.FormatAmount(Throw_Total_Footer(8) + Math.Round(calinttotal), AppGlobals.InventorySettings.ItemPriceDecimal)
                                 TotITBal = TotITBal + Math.Round(calinttotal)
-                            ElseIf ReportFilters(11) = "Always Lower" Then
+                            ElseIf ReportFilters(11) = "Always Upper" Then
                                 Temp(8) = NumberToWords.FormatAmount(Math.Ceiling(calinttotal), AppGlobals.InventorySettings.ItemPriceDecimal)
                                 If Len(Trim(Throw_Total_Footer(8))) = 0 Then
                                     Throw_Total_Footer(8) = 0
                                 End If
                                 Throw_Total_Footer(8) = NumberToWords.FormatAmount(Throw_Total_Footer(8) + Math.Ceiling(calinttotal), AppGlobals.InventorySettings.ItemPriceDecimal)
                                 TotITBal = TotITBal + Math.Ceiling(calinttotal)
-                            ElseIf ReportFilters(11) = "Always Upper" Then
+                            ElseIf ReportFilters(11) = "Always Lower" Then
                                 Temp(8) = NumberToWords.FormatAmount(Math.Floor(calinttotal), AppGlobals.InventorySettings.ItemPriceDecimal)
                                 If Len(Trim(Throw_Total_Footer(8))) = 0 Then
                                     Throw_Total_Footer(8) = 0
@@ -379,7 +379,7 @@ Partial Public Class AccRepModule
                                 If Len(Trim(Throw_Total_Footer(7))) = 0 Then
                                     Throw_Total_Footer(7) = 0
                                 End If
-                                Throw_Total_Footer(7) = NumberToWords.FormatAmount(Throw_Total_Footer(7) + calinttotal, 2)
+                                Throw_Total_Footer(7) = NumberToWords.FormatAmount(Throw_Total_Footer(7) + calinttotal, AppGlobals.InventorySettings.ItemPriceDecimal)
                                 TotITBal = TotITBal + calinttotal
                             ElseIf ReportFilters(11) = "Automatic" Then
                                 Temp(7) = NumberToWords.FormatAmount(Math.Round(calinttotal), AppGlobals.InventorySettings.ItemPriceDecimal)
@@ -388,14 +388,14 @@ Partial Public Class AccRepModule
                                 End If
                                 Throw_Total_Footer(7) = NumberToWords.FormatAmount(Throw_Total_Footer(7) + Math.Round(calinttotal), AppGlobals.InventorySettings.ItemPriceDecimal)
                                 TotITBal = TotITBal + Math.Round(calinttotal)
-                            ElseIf ReportFilters(11) = "Always Lower" Then
+                            ElseIf ReportFilters(11) = "Always Upper" Then
                                 Temp(7) = NumberToWords.FormatAmount(Math.Ceiling(calinttotal), AppGlobals.InventorySettings.ItemPriceDecimal)
                                 If Len(Trim(Throw_Total_Footer(7))) = 0 Then
                                     Throw_Total_Footer(7) = 0
                                 End If
                                 Throw_Total_Footer(7) = NumberToWords.FormatAmount(Throw_Total_Footer(7) + Math.Ceiling(calinttotal), AppGlobals.InventorySettings.ItemPriceDecimal)
                                 TotITBal = TotITBal + Math.Ceiling(calinttotal)
-                            ElseIf ReportFilters(11) = "Always Upper" Then
+                            ElseIf ReportFilters(11) = "Always Lower" Then
                                 Temp(7) = NumberToWords.FormatAmount(Math.Floor(calinttotal), AppGlobals.InventorySettings.ItemPriceDecimal)
                                 If Len(Trim(Throw_Total_Footer(7))) = 0 Then
                                     Throw_Total_Footer(7) = 0
@@ -536,7 +536,7 @@ Partial Public Class AccRepModule
             ' that side's credit or grace days. Example: dated 10 Apr, To 30 Apr, 5 days gives 20
             ' + 1 - 5 = 16. If the deduction exceeds the days left, the count turns negative and
             ' flips the sign of the interest, so the row takes a different branch below.
-            ClsBooksFrm = Format(CDate(Mastrec.Fields("dated").Value), "dd-MM-yyyy")
+            ClsBooksFrm = Format(CDate(Mastrec.Fields("dated").Value), "yyyy-MM-dd")
             If ReportFilters(13) = "Y" Then
                 ClosBal = DateDiff("d", ClsBooksFrm, CDate(ReportFilters(2)))
                 ClosBal = ClosBal + 1 - ObjRD1.Fields("daysdr").Value
@@ -646,14 +646,14 @@ Partial Public Class AccRepModule
                         End If
                         Throw_Total_Footer(8) = NumberToWords.FormatAmount(Throw_Total_Footer(8) + Math.Round(calinttotal), AppGlobals.InventorySettings.ItemPriceDecimal)
                         TotITBal = TotITBal + Math.Round(calinttotal)
-                    ElseIf ReportFilters(11) = "Always Lower" Then
+                    ElseIf ReportFilters(11) = "Always Upper" Then
                         Temp(8) = NumberToWords.FormatAmount(Math.Ceiling(calinttotal), AppGlobals.InventorySettings.ItemPriceDecimal)
                         If Len(Trim(Throw_Total_Footer(8))) = 0 Then
                             Throw_Total_Footer(8) = 0
                         End If
                         Throw_Total_Footer(8) = NumberToWords.FormatAmount(Throw_Total_Footer(8) + Math.Ceiling(calinttotal), AppGlobals.InventorySettings.ItemPriceDecimal)
                         TotITBal = TotITBal + Math.Ceiling(calinttotal)
-                    ElseIf ReportFilters(11) = "Always Upper" Then
+                    ElseIf ReportFilters(11) = "Always Lower" Then
                         Temp(8) = NumberToWords.FormatAmount(Math.Floor(calinttotal), AppGlobals.InventorySettings.ItemPriceDecimal)
                         If Len(Trim(Throw_Total_Footer(8))) = 0 Then
                             Throw_Total_Footer(8) = 0
@@ -694,14 +694,14 @@ Partial Public Class AccRepModule
                         End If
                         Throw_Total_Footer(7) = NumberToWords.FormatAmount(Throw_Total_Footer(7) + Math.Round(calinttotal), AppGlobals.InventorySettings.ItemPriceDecimal)
                         TotITBal = TotITBal + Math.Round(calinttotal)
-                    ElseIf ReportFilters(11) = "Always Lower" Then
+                    ElseIf ReportFilters(11) = "Always Upper" Then
                         Temp(7) = NumberToWords.FormatAmount(Math.Ceiling(calinttotal), AppGlobals.InventorySettings.ItemPriceDecimal)
                         If Len(Trim(Throw_Total_Footer(7))) = 0 Then
                             Throw_Total_Footer(7) = 0
                         End If
                         Throw_Total_Footer(7) = NumberToWords.FormatAmount(Throw_Total_Footer(7) + Math.Ceiling(calinttotal), AppGlobals.InventorySettings.ItemPriceDecimal)
                         TotITBal = TotITBal + Math.Ceiling(calinttotal)
-                    ElseIf ReportFilters(11) = "Always Upper" Then
+                    ElseIf ReportFilters(11) = "Always Lower" Then
                         Temp(7) = NumberToWords.FormatAmount(Math.Floor(calinttotal), AppGlobals.InventorySettings.ItemPriceDecimal)
                         If Len(Trim(Throw_Total_Footer(7))) = 0 Then
                             Throw_Total_Footer(7) = 0
