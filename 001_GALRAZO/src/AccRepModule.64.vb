@@ -130,7 +130,7 @@ Partial Public Class AccRepModule
                 Do While Not (Rst_Report.EOF)
                     ' The opening row is dated from the books start, not the from date. Its
                     ' interest therefore runs from the books start up to the to date.
-                    DtmStr = Format(StockValuationReport.ReportOptions.Comp_BooksFrom_Roman, "dd-MM-yyyy")  'SET TO DEFAULT SOLJAMA DATE
+                    DtmStr = Format(StockValuationReport.ReportOptions.Comp_BooksFrom_Roman, "yyyy-MM-dd")  'SET TO DEFAULT SOLJAMA DATE
                     'First day diff
                     DTF = DateDiff("d", DtmStr, CDate(ReportFilters(2)))
                     DTF = DTF + 1 - ReportFilters(4)
@@ -261,14 +261,14 @@ Partial Public Class AccRepModule
                                     End If
                                     Throw_Total_Footer(8) = NumberToWords.FormatAmount(Throw_Total_Footer(8) + Math.Round(InterestCrAmt1), 2)
                                     dgstitem = dgstitem + (Math.Round(InterestCrAmt1))
-                                ElseIf ReportFilters(11) = "Always Lower" Then
+                                ElseIf ReportFilters(11) = "Always Upper" Then
                                     results(8) = NumberToWords.FormatAmount((Math.Ceiling(InterestCrAmt1)), AppGlobals.InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(8))) = 0 Then
                                         Throw_Total_Footer(8) = 0
                                     End If
                                     Throw_Total_Footer(8) = NumberToWords.FormatAmount(Throw_Total_Footer(8) + Math.Ceiling(InterestCrAmt1), 2)
                                     dgstitem = dgstitem + (Math.Ceiling(InterestCrAmt1))
-                                ElseIf ReportFilters(11) = "Always Upper" Then
+                                ElseIf ReportFilters(11) = "Always Lower" Then
                                     results(8) = NumberToWords.FormatAmount((Math.Floor(InterestCrAmt1)), AppGlobals.InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(8))) = 0 Then
                                         Throw_Total_Footer(8) = 0
@@ -314,14 +314,14 @@ Partial Public Class AccRepModule
                                     End If
                                     Throw_Total_Footer(7) = NumberToWords.FormatAmount(Throw_Total_Footer(7) + Math.Round(InterestCrAmt1), 2)
                                     dgstitem = dgstitem + (Math.Round(InterestCrAmt1))
-                                ElseIf ReportFilters(11) = "Always Lower" Then
+                                ElseIf ReportFilters(11) = "Always Upper" Then
                                     results(7) = NumberToWords.FormatAmount((Math.Ceiling(InterestCrAmt1)), AppGlobals.InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(7))) = 0 Then
                                         Throw_Total_Footer(7) = 0
                                     End If
                                     Throw_Total_Footer(7) = NumberToWords.FormatAmount(Throw_Total_Footer(7) + Math.Ceiling(InterestCrAmt1), 2)
                                     dgstitem = dgstitem + (Math.Ceiling(InterestCrAmt1))
-                                ElseIf ReportFilters(11) = "Always Upper" Then
+                                ElseIf ReportFilters(11) = "Always Lower" Then
                                     results(7) = NumberToWords.FormatAmount((Math.Floor(InterestCrAmt1)), AppGlobals.InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(7))) = 0 Then
                                         Throw_Total_Footer(7) = 0
@@ -389,6 +389,7 @@ Partial Public Class AccRepModule
                     Rst_Report.MoveNext()
                 Loop
             End If
+            Rst_Report.Close()
             'closing
             strSQL = " select * ,iif(Vchamt<0 ,(select name from master1 where code=v.dracr),(select name from master1 where code=v.cracr)) as pname "
             strSQL = strSQL & " from (select seriescode,vchcode,vchno,dated,vchtype,srno,mastercode1,trantype, v8 as Vchamt,"
@@ -419,7 +420,10 @@ Partial Public Class AccRepModule
             Do While Not (Rst_Report.EOF = True)
                 ' Polled on every row so the abort branch above can stop a build that is running.
                 ' Leaving here skips the footers and the final flag and bar reset.
-                If StockValuationReport.ReportOptions.reportAbort = True Then Exit Sub
+                If StockValuationReport.ReportOptions.reportAbort = True Then
+                    Rst_Report.Close()
+                    Exit Sub
+                End If
                 PrgressBar.Value = (ProgressCounter / Rst_Report.RecordCount) * 100
                 ProgressCounter = ProgressCounter + 1
                 ' One array serves every row, so all nine cells are blanked first. Some branches
@@ -451,7 +455,7 @@ Partial Public Class AccRepModule
                 InterestCapMonth = Month(Rst_Report.Fields("dated").Value)
                 InterestCapYear = Year(Rst_Report.Fields("dated").Value)
 
-                DtmStr = Format(CDate(Rst_Report.Fields("dated").Value), "dd-MM-yyyy")
+                DtmStr = Format(CDate(Rst_Report.Fields("dated").Value), "yyyy-MM-dd")
                 ' A voucher on 21-04 with the to date 30-04 gives 9 + 1 = 10 days before grace is
                 ' taken off.
                 DTF = DateDiff("d", DtmStr, CDate(ReportFilters(2)))
@@ -556,14 +560,14 @@ Partial Public Class AccRepModule
                             End If
                             Throw_Total_Footer(8) = NumberToWords.FormatAmount(Throw_Total_Footer(8) + Math.Round(InterestCrAmt1), 2)
                             dgstitem = dgstitem + (Math.Round(InterestCrAmt1))
-                        ElseIf ReportFilters(11) = "Always Lower" Then
+                        ElseIf ReportFilters(11) = "Always Upper" Then
                             results(8) = NumberToWords.FormatAmount((Math.Ceiling(InterestCrAmt1)), AppGlobals.InventorySettings.ItemPriceDecimal)
                             If Len(Trim(Throw_Total_Footer(8))) = 0 Then
                                 Throw_Total_Footer(8) = 0
                             End If
                             Throw_Total_Footer(8) = NumberToWords.FormatAmount(Throw_Total_Footer(8) + Math.Ceiling(InterestCrAmt1), 2)
                             dgstitem = dgstitem + (Math.Ceiling(InterestCrAmt1))
-                        ElseIf ReportFilters(11) = "Always Upper" Then
+                        ElseIf ReportFilters(11) = "Always Lower" Then
                             results(8) = NumberToWords.FormatAmount((Math.Floor(InterestCrAmt1)), AppGlobals.InventorySettings.ItemPriceDecimal)
                             If Len(Trim(Throw_Total_Footer(8))) = 0 Then
                                 Throw_Total_Footer(8) = 0
@@ -604,14 +608,14 @@ Partial Public Class AccRepModule
                             End If
                             Throw_Total_Footer(7) = NumberToWords.FormatAmount(Throw_Total_Footer(7) + Math.Round(InterestCrAmt1), 2)
                             dgstitem = dgstitem + (Math.Round(InterestCrAmt1))
-                        ElseIf ReportFilters(11) = "Always Lower" Then
+                        ElseIf ReportFilters(11) = "Always Upper" Then
                             results(7) = NumberToWords.FormatAmount((Math.Ceiling(InterestCrAmt1)), AppGlobals.InventorySettings.ItemPriceDecimal)
                             If Len(Trim(Throw_Total_Footer(7))) = 0 Then
                                 Throw_Total_Footer(7) = 0
                             End If
                             Throw_Total_Footer(7) = NumberToWords.FormatAmount(Throw_Total_Footer(7) + Math.Ceiling(InterestCrAmt1), 2)
                             dgstitem = dgstitem + (Math.Ceiling(InterestCrAmt1))
-                        ElseIf ReportFilters(11) = "Always Upper" Then
+                        ElseIf ReportFilters(11) = "Always Lower" Then
                             results(7) = NumberToWords.FormatAmount((Math.Floor(InterestCrAmt1)), AppGlobals.InventorySettings.ItemPriceDecimal)
                             If Len(Trim(Throw_Total_Footer(7))) = 0 Then
                                 Throw_Total_Footer(7) = 0
@@ -678,6 +682,7 @@ Partial Public Class AccRepModule
 
 
             Loop
+            Rst_Report.Close()
             Dim Credit, Debit, EffectiveBal As Double
             Debit = 0
             Credit = 0
