@@ -113,9 +113,9 @@ Partial Public Class AccRepModule
 
                     OpBal = 0
                     Dim LastdateSql As String
-                    ' This is the first transaction date strictly after the From date; the opening
+                    ' This is the first transaction date on or after the From date; the opening
                     ' row's day count ends there.
-                    LastdateSql = "select top 1 dated from tran2 where mastercode1=" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and dated > " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(1)), 0, False) & " and vchcode in (select vchcode from tran1 where  (Approvalstatus = 0 or v40 <> 0) ) group by dated order by dated"
+                    LastdateSql = "select top 1 dated from tran2 where mastercode1=" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and dated >= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(1)), 0, False) & " and vchcode in (select vchcode from tran1 where  (Approvalstatus = 0 or v40 <> 0) ) group by dated order by dated"
                     LastdateRs = New ADODB.Recordset
                     LastdateRs = AppGlobals.QueryExecutor.RunSqlQueryReturn(LastdateSql, 1)
                     If LastdateRs.RecordCount > 0 Then
@@ -125,19 +125,20 @@ Partial Public Class AccRepModule
                         ' day itself is included.
                         LastdateStr = Format(CDate(ReportFilters.Item(2)).AddDays(1), "dd-MM-yyyy")
                     End If
+                    LastdateRs.Close()
                     DayVal = 0
                     ' Days for the opening row are counted from the books-from date in
                     ' ReportOptions, not from the From date in ReportFilters(1).
                     lastDATVAL = Format((StockValuationReport.ReportOptions.Comp_BooksFrom_Roman), "dd-MM-yyyy")
-                    ' DateDiff turns the dd-MM-yyyy text back into a date using the current
-                    ' culture, so this count relies on a day-first date setting. Example: books
-                    ' from the 1st and next transaction on the 11th of the same month give 10
+                    ' DateDiff reads the dd-MM-yyyy text back with that exact pattern, so this
+                    ' count does not depend on the date setting. Example: books from the 1st and
+                    ' next transaction on the 11th of the same month give 10 days.
+                    DayVal = DateDiff("d", Date.ParseExact(lastDATVAL, "dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture), Date.ParseExact(LastdateStr, "dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture))
+                    ' Grace days come straight off the count, with a floor at zero. A gap shorter
+                    ' than the grace days gives a count of zero, so no interest for those
                     ' days.
-                    DayVal = DateDiff("d", lastDATVAL, CDate(LastdateStr))
-                    ' Grace days come straight off the count with no floor at zero. A gap shorter
-                    ' than the grace days gives a negative count, which flips the sign of the
-                    ' interest.
                     DayVal = DayVal - ((ReportFilters.Item(7)))
+                    If DayVal < 0 Then DayVal = 0
 
                     ' A NULL sum leaves OpBal at 0, and the opening row is then skipped.
                     If Not IsDBNull(BalRs.Fields("opnBal").Value) Then
@@ -159,7 +160,7 @@ Partial Public Class AccRepModule
                     If OpBal <> 0 Then
                         If ReportFilters.Item(6) = "All" Then
                             'set date
-                            Calc_Var(0) = StockValuationReport.ConvertTo_Roman(lastDATVAL)
+                            Calc_Var(0) = StockValuationReport.ConvertTo_Roman(Date.ParseExact(lastDATVAL, "dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture))
                             'set opening 
                             Calc_Var(1) = StockValuationReport.ConvertToAmountString(OpBal, Label11)
                             'set Days
@@ -170,8 +171,8 @@ Partial Public Class AccRepModule
                             If InterestAmount > 0 Then
                                 ' Rounding modes as coded: "Not Reqd" keeps the raw amount.
                                 ' "Automatic" uses Math.Round with banker's rounding, so 12.5
-                                ' becomes 12 and 13.5 becomes 14. "Always Lower" uses Math.Ceiling
-                                ' (12.3 to 13), and "Always Upper" uses Math.Floor (12.3 to 12).
+                                ' becomes 12 and 13.5 becomes 14. "Always Lower" uses Math.Floor
+                                ' (12.3 to 12), and "Always Upper" uses Math.Ceiling (12.3 to 13).
                                 ' Any other mode leaves the cell blank and the total unchanged,
                                 ' but the row is still added.
                                 If ReportFilters.Item(9) = "Not Reqd" Then
@@ -194,14 +195,14 @@ Partial Public Class AccRepModule
                                     End If
                                     Throw_Total_Footer(4) = NumberToWords.FormatAmount((Throw_Total_Footer(4) + System.Math.Round(InterestAmount)), 2)
                                     NetValue = NetValue + System.Math.Round(InterestAmount)
-                                ElseIf ReportFilters.Item(9) = "Always Lower" Then
+                                ElseIf ReportFilters.Item(9) = "Always Upper" Then
                                     Calc_Var(4) = NumberToWords.FormatAmount(System.Math.Ceiling(InterestAmount), AppGlobals.InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(4))) = 0 Then
                                         Throw_Total_Footer(4) = 0
                                     End If
                                     Throw_Total_Footer(4) = NumberToWords.FormatAmount((Throw_Total_Footer(4) + System.Math.Ceiling(InterestAmount)), 2)
                                     NetValue = NetValue + (System.Math.Ceiling(InterestAmount))
-                                ElseIf ReportFilters.Item(9) = "Always Upper" Then
+                                ElseIf ReportFilters.Item(9) = "Always Lower" Then
                                     Calc_Var(4) = NumberToWords.FormatAmount(System.Math.Floor(InterestAmount), AppGlobals.InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(4))) = 0 Then
                                         Throw_Total_Footer(4) = 0
@@ -264,7 +265,7 @@ Partial Public Class AccRepModule
                             lvwItms.Tag = "Rep5026" & ";" & ReportFilters.Item(0) & ";" & lastDATVAL & ";" & lastDATVAL & ";" & "Name" & ";" & "Single Account (Auto)" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "All Entries;" & "N;" & "N;" & "N;" & "N;" & "N" & ";"
                             MastList.Items.Add(lvwItms)
                         ElseIf ReportFilters.Item(6) = "Credit" Then
-                            Calc_Var(0) = StockValuationReport.ConvertTo_Roman(lastDATVAL)
+                            Calc_Var(0) = StockValuationReport.ConvertTo_Roman(Date.ParseExact(lastDATVAL, "dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture))
                             'set opening 
                             Calc_Var(1) = StockValuationReport.ConvertToAmountString(OpBal, Label11)
                             'set Days
@@ -286,14 +287,14 @@ Partial Public Class AccRepModule
                                     End If
                                     Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + System.Math.Round(InterestAmount), 2)
                                     NetValue = NetValue + System.Math.Round(InterestAmount)
-                                ElseIf ReportFilters.Item(9) = "Always Lower" Then
+                                ElseIf ReportFilters.Item(9) = "Always Upper" Then
                                     Calc_Var(3) = NumberToWords.FormatAmount(System.Math.Ceiling(InterestAmount), AppGlobals.InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                                         Throw_Total_Footer(3) = 0
                                     End If
                                     Throw_Total_Footer(3) = NumberToWords.FormatAmount((Throw_Total_Footer(3) + System.Math.Ceiling(InterestAmount)), 2)
                                     NetValue = NetValue + (System.Math.Ceiling(InterestAmount))
-                                ElseIf ReportFilters.Item(9) = "Always Upper" Then
+                                ElseIf ReportFilters.Item(9) = "Always Lower" Then
                                     Calc_Var(3) = NumberToWords.FormatAmount(System.Math.Floor(InterestAmount), AppGlobals.InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                                         Throw_Total_Footer(3) = 0
@@ -313,7 +314,7 @@ Partial Public Class AccRepModule
                             MastList.Items.Add(lvwItms)
 
                         ElseIf ReportFilters.Item(6) = "Debit" Then
-                            Calc_Var(0) = StockValuationReport.ConvertTo_Roman(lastDATVAL)
+                            Calc_Var(0) = StockValuationReport.ConvertTo_Roman(Date.ParseExact(lastDATVAL, "dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture))
                             'set opening 
                             Calc_Var(1) = StockValuationReport.ConvertToAmountString(OpBal, Label11)
                             'set Days
@@ -370,6 +371,7 @@ Partial Public Class AccRepModule
                     BalRs.MoveNext()
                 End While
             End If
+            BalRs.Close()
 
 
             'Now we will goto next 
@@ -431,6 +433,7 @@ Partial Public Class AccRepModule
                         ' To itself is counted.
                         chequedate = Format(CDate(ReportFilters.Item(2)).AddDays(1), "dd-MM-yyyy")
                     End If
+                    DtRs.Close()
 
                     DayVal = 0
                     ToDac = Format(CDate(MRs.Fields("dated").Value), "dd-MM-yyyy")
@@ -443,12 +446,13 @@ Partial Public Class AccRepModule
                         Countfortotrecord = Countfortotrecord + 1
                     End If
                     If Countfortotrecord <> RecCount Then
-                        DayVal = DateDiff("d", ToDac, CDate(chequedate))
+                        DayVal = DateDiff("d", Date.ParseExact(ToDac, "dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture), Date.ParseExact(chequedate, "dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture))
                         DayVal = DayVal - ((ReportFilters.Item(7)))
                     Else
-                        DayVal = DateDiff("d", ToDac, CDate(chequedate))
+                        DayVal = DateDiff("d", Date.ParseExact(ToDac, "dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture), Date.ParseExact(chequedate, "dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture))
                         DayVal = (DayVal - ((ReportFilters.Item(7))) - (1))
                     End If
+                    If DayVal < 0 Then DayVal = 0
 
                     ' This is a one-row aggregate. A NULL sum leaves IntValueDouble at 0, and it
                     ' was reset above, so the previous row's value cannot carry over.
@@ -459,6 +463,7 @@ Partial Public Class AccRepModule
                         End If
                         OpBRs.MoveNext()
                     End While
+                    OpBRs.Close()
 
                     ' Example: 1000 before the date plus 500 moved on it gives 1500 for the days
                     ' that follow.
@@ -506,14 +511,14 @@ Partial Public Class AccRepModule
                                 End If
                                 Throw_Total_Footer(4) = NumberToWords.FormatAmount((Throw_Total_Footer(4) + System.Math.Round(ItrstAmt)), 2)
                                 NetValue = NetValue + System.Math.Round(ItrstAmt)
-                            ElseIf ReportFilters.Item(9) = "Always Lower" Then
+                            ElseIf ReportFilters.Item(9) = "Always Upper" Then
                                 Calc_Var(4) = NumberToWords.FormatAmount(System.Math.Ceiling(ItrstAmt), AppGlobals.InventorySettings.ItemPriceDecimal)
                                 If Len(Trim(Throw_Total_Footer(4))) = 0 Then
                                     Throw_Total_Footer(4) = 0
                                 End If
                                 Throw_Total_Footer(4) = NumberToWords.FormatAmount((Throw_Total_Footer(4) + System.Math.Ceiling(ItrstAmt)), 2)
                                 NetValue = NetValue + (System.Math.Ceiling(ItrstAmt))
-                            ElseIf ReportFilters.Item(9) = "Always Upper" Then
+                            ElseIf ReportFilters.Item(9) = "Always Lower" Then
                                 Calc_Var(4) = NumberToWords.FormatAmount(System.Math.Floor(ItrstAmt), AppGlobals.InventorySettings.ItemPriceDecimal)
                                 If Len(Trim(Throw_Total_Footer(4))) = 0 Then
                                     Throw_Total_Footer(4) = 0
@@ -586,14 +591,14 @@ Partial Public Class AccRepModule
                                 End If
                                 Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + System.Math.Round(ItrstAmt), 2)
                                 NetValue = NetValue + System.Math.Round(ItrstAmt)
-                            ElseIf ReportFilters.Item(9) = "Always Lower" Then
+                            ElseIf ReportFilters.Item(9) = "Always Upper" Then
                                 Calc_Var(3) = NumberToWords.FormatAmount(System.Math.Ceiling(ItrstAmt), AppGlobals.InventorySettings.ItemPriceDecimal)
                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                                     Throw_Total_Footer(3) = 0
                                 End If
                                 Throw_Total_Footer(3) = NumberToWords.FormatAmount((Throw_Total_Footer(3) + System.Math.Ceiling(ItrstAmt)), 2)
                                 NetValue = NetValue + (System.Math.Ceiling(ItrstAmt))
-                            ElseIf ReportFilters.Item(9) = "Always Upper" Then
+                            ElseIf ReportFilters.Item(9) = "Always Lower" Then
                                 Calc_Var(3) = NumberToWords.FormatAmount(System.Math.Floor(ItrstAmt), AppGlobals.InventorySettings.ItemPriceDecimal)
                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                                     Throw_Total_Footer(3) = 0
@@ -667,6 +672,7 @@ Partial Public Class AccRepModule
                     MRs.MoveNext()
                 End While
             End If
+            MRs.Close()
 
             ' This runs once, after all rows are added; the returned array replaces
             ' Throw_Total_Footer.
