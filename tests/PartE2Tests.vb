@@ -567,3 +567,70 @@ Public Class PartE2Tests
         Assert.Equal("|June|10,000.00 Dr|0.00|20,500.00|10,500.00 Cr", Row(List, 2))
     End Sub
 End Class
+
+''' <summary>
+''' A company of its own for the columnar cash and bank books: VoucherFixture's masters, the
+''' company record inserted as E2ReportsCompany does, group Cash-in-Hand under its fixed code 111
+''' with Till 1 to Till 13 and, in its sub-group Counters, Counter Till; and receipt R/9 of 300
+''' from Ram Traders into Counter Till on 10-Jul-2024.
+''' </summary>
+Public Class CashBookCompany
+    Implements IDisposable
+    Public ReadOnly Co As MastersFixture.MastersCompany = VoucherFixture.NewCompanyWithVoucherMasters()
+
+    Public Sub New()
+        DatabaseHandles.CompanyConnection.Execute("INSERT INTO CompanyInfo (Name, Country, State, FYBegin, BooksFrom, CurrSymbol, CurrFormat, DateType) VALUES ('Asha Traders', 'India', 'Delhi', #01-Apr-2024#, #01-Apr-2024#, 'Rs.', '##,##,##0.00', '')")
+        AppGlobals.LoadCompanySettings()
+        Dim Grp As New MasterConfig.udtMasterAccGrp
+        Grp.MasterCode = 111 : Grp.Name = "Cash-in-Hand" : Grp.PrimaryGrp = True
+        Save(Grp.Name, Co.Config.SetAccountGrpMaster(Grp, "Admin"))
+        Grp = New MasterConfig.udtMasterAccGrp
+        Grp.Name = "Counters" : Grp.UnderGrp = 111
+        Save(Grp.Name, Co.Config.SetAccountGrpMaster(Grp, "Admin"))
+        For I As Integer = 1 To 14
+            Dim Acc As New MasterConfig.udtMasterAcc
+            Acc.Name = If(I = 14, "Counter Till", "Till " & I) : Acc.PrintName = Acc.Name : Acc.UnderGrp = If(I = 14, Co.Code("Counters"), 111)
+            Save(Acc.Name, Co.Config.SetAccountMaster(Acc, "Admin"))
+        Next
+        Co.Code("R/9") = VoucherFixture.SaveAcc(Co, RECEIPT, "R/9", #7/10/2024#, {New Object() {Co.Code("Counter Till"), -300.0}, New Object() {Co.Code("Ram Traders"), 300.0}}, Nothing)
+    End Sub
+
+    Private Sub Save(ByVal Name As String, ByVal Ack As String)
+        Assert.Equal("Saved", Ack)
+        Co.Code(Name) = Co.Config.AfterSaveMasterCode
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Co.Config.DeActivateAddOn()
+    End Sub
+End Class
+
+Public Class PartE2CashBookTests
+    Implements IClassFixture(Of CashBookCompany), IDisposable
+
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly Runner As New ReportRunner(LabelsOnly:=True, Kind:="")
+
+    Public Sub New(ByVal Fixture As CashBookCompany)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub CashAndBankBooksShowTheTillsOfASubGroup()
+        For Each P As String In {"loadCashAndBankBook", "loadCashAndBankBook1"}
+            ' Only the accounts with entries: Counter Till, in sub-group Counters.
+            Dim List As Windows.Forms.ListView = Runner.Run("AccRepModule", P, 0, "Cash-In-Hand", 1, #7/1/2024#, 2, #7/31/2024#, 3, "N", 4, "Y")
+            Assert.Equal("Date|Type|Vch No.|Particulars|Counter Till Rcpt.|Counter Till Pymt.", Columns(List))
+            Assert.Equal({"10-07-2024||R/9|Ram Traders|300.00|"}, Rows(List))
+            Assert.Equal("300.00", Runner.Footer(4))
+            ' All fourteen tills, two columns each, and the narration.
+            List = Runner.Run("AccRepModule", P, 0, "Cash-In-Hand", 1, #7/1/2024#, 2, #7/31/2024#, 3, "Y", 4, "N")
+            Assert.Equal(33, List.Columns.Count)
+            Assert.StartsWith("10-07-2024||R/9|Ram Traders|300.00||", Row(List, 0))
+        Next
+    End Sub
+End Class
