@@ -853,6 +853,70 @@ Public Class WorkingCompanyReportTests
         Next
     End Sub
 
+    ''' <summary>
+    ''' The masters of RegistersWithItemLinesListTheItemsOnly and, in May 2024, purchase P/1 (10 Pen at
+    ''' 100, 20 Ink at 50: 2000 + 170 GST = 2170) and sales S/1 (2 Pen at 150, 4 Ink at 80: 620 + 52 =
+    ''' 672) and S/2 (1 Pen, 1 Ink: 230 + 22 = 252), each with two item lines.
+    ''' </summary>
+    Private Function TwoLineBills() As MastersFixture.MastersCompany
+        Dim Co As New MastersFixture.MastersCompany With {.Config = Fx.Config, .Code = Fx.MakeWorking()}
+        Dim Save = Sub(Name As String, Ack As String)
+                       Assert.Equal("Saved", Ack)
+                       Co.Code(Name) = Co.Config.AfterSaveMasterCode
+                   End Sub
+        Save("Pcs", Co.Config.SetUnitMaster(New MasterConfig.udtMasterUnit With {.Name = "Pcs", .PrintName = "Pcs"}, "Admin"))
+        Save("Stationery", Co.Config.SetItemGrpMaster(New MasterConfig.udtMasterItemGrp With {.Name = "Stationery", .PrimaryGrp = True}, "Admin"))
+        For Each I As String() In {New String() {"Pen", "GST 12%"}, New String() {"Ink", "GST 5%"}}
+            Save(I(0), Co.Config.SetItemMaster(New MasterConfig.udtMasterItem With {.Name = I(0), .PrintName = I(0), .UnderGrp = Co.Code("Stationery"), .MainUnit = Co.Code("Pcs"), .TaxCategory = Co.Code(I(1)), .MaintainStk = True}, "Admin"))
+        Next
+        Save("Asha Buyers", Co.Config.SetAccountMaster(New MasterConfig.udtMasterAcc With {.Name = "Asha Buyers", .PrintName = "Asha Buyers", .UnderGrp = 116}, "Admin"))
+        Save("Gita Mills", Co.Config.SetAccountMaster(New MasterConfig.udtMasterAcc With {.Name = "Gita Mills", .PrintName = "Gita Mills", .UnderGrp = 117}, "Admin"))
+        For Each V As Object() In {New Object() {PURCHASE, "P/1", #5/5/2024#, "Gita Mills", "Local Purchase", 10.0, 20.0, 100.0, 50.0},
+                                   New Object() {SALE, "S/1", #5/10/2024#, "Asha Buyers", "Local Sale", 2.0, 4.0, 150.0, 80.0},
+                                   New Object() {SALE, "S/2", #5/12/2024#, "Asha Buyers", "Local Sale", 1.0, 1.0, 150.0, 80.0}}
+            Co.Code(V(1)) = VoucherFixture.SaveInv(Co, V(0), V(1), V(2), Co.Code(V(3)), Co.Code(V(4)), {New Object() {Co.Code("Pen"), V(5), V(7)}, New Object() {Co.Code("Ink"), V(6), V(8)}}, Nothing)
+        Next
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        AppGlobals.ReportBranchName = "ALL"
+        Return Co
+    End Function
+
+    <Fact>
+    Public Sub RegistersRepeatingTheBillOnEveryItemLineCountItOnce()
+        Dim Co As MastersFixture.MastersCompany = TwoLineBills()
+        ' Cess and additional cess on, and P/1's optional fields (the last one "Truck 7"), which the
+        ' company and voucher screens outside this project write.
+        DatabaseHandles.CompanyConnection.Execute("UPDATE CompanyInfo SET EnableCess = 1, EnableACess = 1")
+        DatabaseHandles.Connection2.Execute("INSERT INTO VchOtherInfo (Vchcode, Op20) VALUES (" & Co.Code("P/1") & ", 'Truck 7')")
+        AppGlobals.LoadCompanySettings()
+        Dim R As New ReportRunner
+        ' The sales and GST ledgers of S/1 (620, 52) and S/2 (230, 22), once a bill.
+        Dim L As Windows.Forms.ListView = R.Run("AccRepModule", "loadSaleRegister", 0, "ALL", 3, "ALL", 5, "--All Series--", 6, #5/1/2024#, 7, #5/31/2024#, 8, "Name", 12, "Y", 13, "Y", 16, "Y")
+        Assert.Equal("10-05-2024|S/1|Asha Buyers|672.00|Ink|4.00|80.00|Sales|620.00|SGST|52.00", Row(L, 1))
+        Assert.Equal("|||924.00||8.00|||850.00||74.00", String.Join("|", R.Footer.Take(L.Columns.Count)))
+        ' Every column at once (GST no., mobile, items, GST with cess, ledgers and, in the register
+        ' that gives them columns, the twenty optional fields of all series): P/1's purchase and GST
+        ' ledgers (2000, 170) once.
+        For Each P As String In {"loadPurchaseRegister", "loadPurchaseRegister69"}
+            L = R.Run("AccRepModule", P, 0, "ALL", 3, "ALL", 5, "--All Series--", 6, #5/1/2024#, 7, #5/31/2024#, 8, "Name", 9, "Y", 10, "Y", 11, "Y", 12, "Y", 13, "Y", 14, If(P = "loadPurchaseRegister", "Y", "N"), 16, "Y")
+            Assert.StartsWith("Date|Vch No|Party Name|GST No.|Mobile No.|Purchase Type|Bill Amount|Item Name|Material Centre|Qty|Rate|Taxable Amount|IGST Amt|CGST Amt|SGST Amt|Cess Amt|Acess Amt|Other Amt|Purchase Acc.|Purchase Amt.|Tax Acc.|Tax Amt.", Columns(L))
+            Assert.StartsWith("05-05-2024|P/1|Gita Mills|||Local Purchase|2,170.00|Ink|Main Store|20.00|50.00|2,000.00|0.00|85.00|85.00|0.00|0.00|0.00|Purchases|2,000.00|SGST|170.00", Row(L, 1))
+            Assert.StartsWith("||||||2,170.00|||30.00|150.00|2,000.00|0.00|85.00|85.00|0.00|0.00|0.00||2,000.00||170.00", String.Join("|", R.Footer.Take(L.Columns.Count)))
+            If P = "loadPurchaseRegister" Then Assert.EndsWith("|170.00" & New String("|"c, 20) & "Truck 7", Row(L, 1))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ACancelledBillListsNoItemsAndAddsNothingToTheTotals()
+        Dim Co As MastersFixture.MastersCompany = TwoLineBills()
+        ' S/2 cancelled; nothing in this project cancels a voucher.
+        DatabaseHandles.Connection2.Execute("UPDATE Tran1 SET Cancelled = 1 WHERE VchCode = " & Co.Code("S/2"))
+        Dim R As New ReportRunner
+        Dim L As Windows.Forms.ListView = R.Run("AccRepModule", "loadSaleRegister2", 0, "ALL", 3, "ALL", 5, "--All Series--", 6, #5/1/2024#, 7, #5/31/2024#, 8, "Name", 12, "Y", 17, "Y")
+        Assert.Equal({"10-05-2024||S/1|Asha Buyers|672.00|Pen|2.00|150.00", "|||||Ink|4.00|80.00", "12-05-2024||S/2|Cancelled||||"}, Rows(L))
+        Assert.Equal("||||672.00||6.00|230.00", String.Join("|", R.Footer.Take(L.Columns.Count)))
+    End Sub
+
     <Fact>
     Public Sub ReportsKeepToTheTypeTheStoreAndTheAsOnDateTheyAreGiven()
         Dim Co As New MastersFixture.MastersCompany With {.Config = Fx.Config, .Code = Fx.MakeWorking()}
