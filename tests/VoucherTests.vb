@@ -851,6 +851,30 @@ Public Class WorkingCompanyReportTests
             Assert.Equal({E(2), E(3)}, Rows(L))
             Assert.Equal(E(4), String.Join("|", R.Footer.Take(L.Columns.Count)))
         Next
+        ' With the posting accounts, a return's first item row holds its accounts and amounts, signed
+        ' as the registers show them: SR/1 posts -310 to Sales and -26 of tax, PR/1 400 and 34.
+        For Each E As String() In {New String() {"loadSalesReturnRegister", "20-05-2024|SR/1|Asha Buyers|Local Sale|336.00|Pen|Main Store|1.00|150.00|Sales|310.00|CGST|26.00", "||||336.00|||3.00|230.00||310.00||26.00"},
+                                   New String() {"loadPurchaseReturnRegister", "22-05-2024|PR/1|Gita Mills|Local Purchase|434.00|Pen|Main Store|2.00|100.00|Purchases|400.00|CGST|34.00", "||||434.00|||6.00|150.00||400.00||34.00"}}
+            Dim L As Windows.Forms.ListView = R.Run("AccRepModule", E(0), 0, "ALL", 3, "ALL", 5, "--All Series--", 6, #5/1/2024#, 7, #5/31/2024#, 8, "Name", 12, "Y", 13, "Y", 17, "N")
+            Assert.Equal(E(1), Row(L, 0))
+            Assert.Equal(E(2), String.Join("|", R.Footer.Take(L.Columns.Count)))
+        Next
+        ' Returns of freight alone (SR/2 40, PR/2 60) have no GST summary: no tax, Other Amt the bill.
+        Save("Freight", Co.Config.SetBillSundryMaster(New MasterConfig.udtMasterBillSundry With {.Name = "Freight", .PrintName = "Freight", .SubTotalHeading = "Total", .SaleSpcAccHere = True, .SaleAccHeadPost = Co.Code("Sales"), .PurSpcAccHere = True, .PurAccHeadPost = Co.Code("Purchases")}, "Admin"))
+        VoucherFixture.SaveInv(Co, SALE_RETURN, "SR/2", #5/25/2024#, Co.Code("Asha Buyers"), Co.Code("Local Sale"), {}, {New Object() {Co.Code("Freight"), 40.0}})
+        VoucherFixture.SaveInv(Co, PURCHASE_RETURN, "PR/2", #5/26/2024#, Co.Code("Gita Mills"), Co.Code("Local Purchase"), {}, {New Object() {Co.Code("Freight"), 60.0}})
+        For Each E As String() In {New String() {"loadSalesReturnRegister", "25-05-2024|SR/2|Asha Buyers|Local Sale|40.00|0.00|0.00|0.00|0.00|40.00"},
+                                   New String() {"loadPurchaseReturnRegister", "26-05-2024|PR/2|Gita Mills|Local Purchase|60.00|0.00|0.00|0.00|0.00|60.00"}}
+            Assert.Equal(E(1), Row(R.Run("AccRepModule", E(0), 0, "ALL", 3, "ALL", 5, "--All Series--", 6, #5/1/2024#, 7, #5/31/2024#, 8, "Name", 11, "Y", 17, "N"), 1))
+        Next
+        ' Cancelled (by the voucher screen, which is outside this project), P/1, SR/1 and PR/1 show in
+        ' item mode as one Cancelled row each and add nothing to the totals.
+        DatabaseHandles.Connection2.Execute("UPDATE Tran1 SET Cancelled = 1 WHERE VchNo IN ('P/1', 'SR/1', 'PR/1')")
+        For Each E As String() In {New String() {"loadPurchaseRegister2", "05-05-2024|P/1"}, New String() {"loadSalesReturnRegister", "20-05-2024|SR/1"}, New String() {"loadPurchaseReturnRegister", "22-05-2024|PR/1"}}
+            Dim L As Windows.Forms.ListView = R.Run("AccRepModule", E(0), 0, "ALL", 3, "ALL", 5, "--All Series--", 6, #5/1/2024#, 7, #5/31/2024#, 8, "Name", 12, "Y", 17, "Y")
+            Assert.Equal({E(1) & "|Cancelled||||||"}, Rows(L))
+            Assert.Equal("||||||||", String.Join("|", R.Footer.Take(L.Columns.Count)))
+        Next
     End Sub
 
     ''' <summary>
