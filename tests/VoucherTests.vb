@@ -276,6 +276,44 @@ Public Class VoucherTests
     End Sub
 
     <Fact>
+    Public Sub ChequesClearedAfterThePeriodEndAreLeftUncleared()
+        Dim Bank As Long = Co.Code("Bank"), Shyam As Long = Co.Code("Shyam and Sons")
+        ' Payments to Shyam and Sons before June: PY/6 of 300 on 25-May, which the bank cleared
+        ' on 10-Jun, and PY/7 of 200 on 28-May, not cleared yet.
+        VoucherFixture.SaveAcc(Co, PAYMENT, "PY/6", #5/25/2024#, {New Object() {Shyam, -300.0}, New Object() {Bank, 300.0, #6/10/2024#}}, Nothing)
+        VoucherFixture.SaveAcc(Co, PAYMENT, "PY/7", #5/28/2024#, {New Object() {Shyam, -200.0}, New Object() {Bank, 200.0}}, Nothing)
+        ' At the end of June only PY/7 is still to be cleared.
+        Dim List As Windows.Forms.ListView = Report("AccRepModule", "LoadReconciliationStatement", 0, "Bank", 1, #6/1/2024#, 2, #6/30/2024#)
+        Assert.Equal("Cheque Issue Before 01-06-2024  but not cleared |200.00", Row(List, 8))
+
+        ' An opening cheque of 400 issued to Shyam and Sons on 10-Jun, which the bank cleared on
+        ' 5-Jul (the bank reconciliation screen keeps these): uncleared at the end of June.
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO BankRCOpn (SrNo, MasterCode1, MasterCode2, V1, Type, Narration, Vchno, EntryDate, ClearDate, InstType, InstNo, Status) VALUES (1, ?, ?, 400, 1, 'Cheque issued', 'OB/2', ?, ?, '3', '000124', -1)",
+            New Object() {Bank, Shyam, #6/10/2024#, #7/5/2024#})
+        List = Report("AccRepModule", "LoadReconciliationStatement__Old1", 0, "Bank", 1, #6/1/2024#, 2, #6/30/2024#)
+        Assert.Equal("Cheque Issue From 01-06-2024 To 30-06-2024 but not cleared |400.00", Row(List, 6))
+        List = Report("AccRepModule", "LoadBankUnclearEntries", 0, "Bank", 1, #6/1/2024#, 2, #6/30/2024#, 3, "Name", 4, "Y", 6, "Uncleared Entries")
+        Assert.Equal({"10-06-2024|Opn|OB/2|Shyam and Sons||400.00|05-07-2024||Cheque issued"}, Rows(List))
+    End Sub
+
+    <Fact>
+    Public Sub AJournalWithoutLinesIsListedInTheJournalRegisterUnderItsNarration()
+        ' Journal J/1 of 300 from Cash to Purchase on 10-Jun, and J/2 on 12-Jun kept without lines
+        ' (as a cancelled voucher is).
+        VoucherFixture.SaveAcc(Co, JOURNAL, "J/1", #6/10/2024#, {New Object() {Co.Code("Purchase"), -300.0}, New Object() {Co.Code("Cash"), 300.0}}, Nothing)
+        Dim V As New AccountingVoucherUDT.udtAccountingVch
+        V.VchType = JOURNAL : V.VchNo = "J/2" : V.VchDate = #6/12/2024# : V.Narr1 = "Voucher J/2" : V.GstNature = "Not Applicable" : V.CurrencyRate = 1
+        Call New AccountingVoucherUDT().SetAccvchDetails(V, JOURNAL, "Admin", #4/1/2024#, Date.MinValue)
+
+        ' With narrations, each voucher's narrations follow its lines.
+        Dim List As Windows.Forms.ListView = Report("AccRepModule", "loadJournalReg", 0, "--All Series--", 1, #6/1/2024#, 2, #6/30/2024#, 3, "Name", 5, "All", 7, "Y")
+        Assert.Equal({"10-06-2024|J/1|Purchase|300.00||", "||Cash||300.00|", "||Voucher J/1|||", "|||||",
+                      "12-06-2024|J/2|||0.00|", "||Voucher J/2|||", "|||||"}, Rows(List))
+        ' Neither voucher is of the GST nature asked for.
+        Assert.Equal(0, Report("AccRepModule", "loadJournalReg", 0, "--All Series--", 1, #6/1/2024#, 2, #6/30/2024#, 3, "Name", 5, "Registered").Items.Count)
+    End Sub
+
+    <Fact>
     Public Sub AJournalWithTDSDetailsIsListedByTheTDSReports()
         Dim Category As New MasterConfig.udtMasterGeneral
         Category.Name = "Contractors" : Category.PrintName = Category.Name : Category.MasterType = 201
