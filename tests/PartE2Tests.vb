@@ -394,6 +394,36 @@ Public Class PartE2Tests
     End Sub
 
     <Fact>
+    Public Sub InterestLedgersReadTheirDatesUnderAMonthFirstSetting()
+        ' Under a month-first setting (en-US) the day-first dates the ledgers build are still
+        ' read day first: the same rows as under en-IN.
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Dim List As Windows.Forms.ListView = Run("loadInterestLedgerEntry", 0, "Ram Traders", 1, #6/1/2024#, 2, #6/30/2024#, 3, 12, 4, 0, 5, 12, 6, 0, 7, "Annually", 8, 365, 9, "All", 11, "Not Reqd", 13, "N")
+        Assert.Equal("01-04-2024|Opng||Opening Bal.|1,500.00||91|44.88|", Row(List, 0))
+        Assert.Equal("16-06-2024||S/1|Sales|5,700.00||15|28.11|", Row(List, 1))
+
+        List = Run("loadInterestLedger", 0, "Ram Traders", 1, #6/1/2024#, 2, #6/30/2024#, 3, 12, 4, "Annually", 5, 365, 6, "All", 7, 0, 9, "Not Reqd", 11, "N")
+        Assert.Equal("01-04-2024|1,500.00 Dr|76|37.48|", Row(List, 0))
+        Assert.Equal("55.56", Footer(3))
+    End Sub
+
+    <Fact>
+    Public Sub InterestLedgerOnProductsTakesOffGraceDaysAndRoundsAsChosen()
+        ' Seven grace days: 76 - 7 = 69 days for the opening 1500 (34.03), and none for the 7200
+        ' that stood a single day after the sale of 16 June.
+        Dim List As Windows.Forms.ListView = Run("loadInterestLedger", 0, "Ram Traders", 1, #6/1/2024#, 2, #6/30/2024#, 3, 12, 4, "Annually", 5, 365, 6, "All", 7, 7, 9, "Not Reqd", 11, "N")
+        Assert.Equal("1,500.00 Dr|69|34.03|", String.Join("|", Row(List, 0).Split("|"c).Skip(1)))
+        Assert.Equal("7,200.00 Dr|0||", String.Join("|", Row(List, 1).Split("|"c).Skip(1)))
+
+        ' From the day of the purchase of 15 June: Shyam and Sons' 700 Cr stands 75 days, to
+        ' that purchase, earning 17.26 of credit interest, rounded down to 17; the purchase's
+        ' own row takes the 19940 from the 15th to the return of the 17th (13.11, to 13).
+        List = Run("loadInterestLedger", 0, "Shyam and Sons", 1, #6/15/2024#, 2, #6/30/2024#, 3, 12, 4, "Annually", 5, 365, 6, "All", 7, 0, 9, "Always Lower", 11, "N")
+        Assert.Equal("700.00 Cr|75||17.00", String.Join("|", Row(List, 0).Split("|"c).Skip(1)))
+        Assert.Equal("19,940.00 Cr|2||13.00", String.Join("|", Row(List, 1).Split("|"c).Skip(1)))
+    End Sub
+
+    <Fact>
     Public Sub OpeningStockGivesEachItemsStockBeforeTheDate()
         ' The purchase of 15 June brings 20 shirts and 10 trousers; the sale of the 16th is after.
         Dim List As Windows.Forms.ListView = Run("loadOpeningStockHierarchical", 0, "ALL", 2, "ALL", 4, #6/16/2024#, 5, "name", 6, "Y", 7, "N", 8, "N")
