@@ -321,11 +321,12 @@ Public Class PartE2Tests
 
     <Fact>
     Public Sub CostCentreTrialsGiveTheBalanceOfEachAllocation()
-        ' A cost centre with opening allocations lists those accounts; one without lists its total.
+        ' A cost centre with opening allocations lists each account it holds; one without lists its total.
         Dim List As Windows.Forms.ListView = Run("loadcostcentretrialalpha", 0, "ALL Cost Centres", 3, "ALL", 6, #6/30/2024#, 7, "N")
         Assert.Equal("Cost Center Wise Trial - Alphabetically", Labels("LableHading").Text)
         Assert.Equal("Ram Traders||2,500.00", Row(List, 0))
-        Assert.Equal("Mumbai Office|100.00|", Row(List, 1))
+        Assert.Equal("Sales||3,000.00", Row(List, 1))
+        Assert.Equal("Mumbai Office|100.00|", Row(List, 3))
 
         List = Run("loadcostcentretrialdet", 0, "ALL Cost Centres", 3, "ALL", 6, #6/1/2024#, 7, #6/30/2024#)
         Assert.Equal("Cost Center Wise Trial - Detailed", Labels("LableHading").Text)
@@ -339,12 +340,14 @@ Public Class PartE2Tests
         Assert.Equal("Cost Centre - Account Summary", Labels("LableHading").Text)
         Assert.Equal("Delhi Office|Ram Traders|1,500.00||4,000.00|2,500.00 Cr", Row(List, 0))
         Assert.Equal("Mumbai Office|Purchase|0.00|100.00||100.00 Dr", RowOf(List, "Mumbai Office"))
+        Assert.Equal("|**** Total ****|0.00|100.00||100.00 Dr", Row(List, 11))
         Assert.Equal("300.00|7,000.00", Totals(3, 2))
 
         List = Run("loadcostcentreacc", 0, "ALL", 3, "ALL Cost Centres", 6, #6/1/2024#, 7, #6/30/2024#, 8, "name")
         Assert.Equal("Account- Cost Centre Summary", Labels("LableHading").Text)
         Assert.Equal("Ram Traders|Delhi Office|1,500.00||4,000.00|2,500.00 Cr", Row(List, 0))
         Assert.Equal("Purchase|Delhi Office|0.00|200.00||200.00 Dr", RowOf(List, "Purchase"))
+        Assert.Equal("|**** Total ****|0.00|200.00||200.00 Dr", Row(List, 7))
 
         ' By voucher type, within each cost centre and across them.
         List = Run("loadcostcentrevchsumry", 0, "ALL Cost Centres", 3, #6/1/2024#, 4, #6/30/2024#)
@@ -356,6 +359,39 @@ Public Class PartE2Tests
         Assert.Equal("Voucher Type - Cost Centre Summary", Labels("LableHading").Text)
         Assert.Equal("|Mumbai Office|100.00||300.00 Dr", Row(List, 9))
         Assert.Equal("300.00|7,000.00", Totals(2, 2))
+    End Sub
+
+    <Fact>
+    Public Sub CostCentreReportsTakeOnlyTheirRangeAndEachCentresMovement()
+        ' July allocations of Ram Traders: 250 in Mumbai Office (receipt R/4) and 100 Dr in Delhi
+        ' Office (journal J/4), where it has its 1500 Dr opening.
+        For Each R As Object() In {New Object() {9001, Co.Code("Mumbai Office"), 14, "R/4", "15-Jul-2024", 250}, New Object() {9002, Co.Code("Delhi Office"), 16, "J/4", "20-Jul-2024", -100}}
+            DatabaseHandles.Connection2.Execute("INSERT INTO TranCostCenter (VchCode, MasterCode1, MasterCode2, SrNo, VchType, Vchno, Dated, SeriesCode, Value1) VALUES (" &
+                                                R(0) & "," & Co.Code("Ram Traders") & "," & R(1) & ",1," & R(2) & ",'" & R(3) & "',#" & R(4) & "#,0," & R(5) & ")")
+        Next
+        ' Openings of Purchase in both centres: 1000 Dr in Delhi Office and 500 Dr in Mumbai Office.
+        DatabaseHandles.Connection2.Execute("INSERT INTO CostCenterDetails (Mastercode, SrNo, Mastercode2, Amount, DrCr) VALUES (" & Co.Code("Delhi Office") & ", 2, " & Co.Code("Purchase") & ", 1000, 1)")
+        DatabaseHandles.Connection2.Execute("INSERT INTO CostCenterDetails (Mastercode, SrNo, Mastercode2, Amount, DrCr) VALUES (" & Co.Code("Mumbai Office") & ", 1, " & Co.Code("Purchase") & ", 500, 1)")
+        Try
+            ' The opening's row carries Delhi's 100 Dr and Mumbai's 250, where Ram Traders has no opening.
+            Dim List As Windows.Forms.ListView = Run("loadcostcentretrialdet", 0, "ALL Cost Centres", 3, "ALL", 6, #7/1/2024#, 7, #7/31/2024#)
+            Assert.Equal("Ram Traders|1,500.00 Dr|0.00|150.00|1,350.00 Dr", RowOf(List, "Ram Traders"))
+            ' Each opening row of Purchase carries its own centre's June movement, 200 and 100 Dr.
+            List = Run("loadcostcentretrialdet", 0, "ALL Cost Centres", 3, "ALL", 6, #6/1/2024#, 7, #6/30/2024#)
+            Assert.Equal("300.00|7,000.00", Totals(2, 2))
+
+            List = Run("loadcostcentreaccsumry", 0, "ALL Cost Centres", 3, "ALL", 6, #7/1/2024#, 7, #7/31/2024#, 8, "name")
+            Assert.Equal("|**** Total ****|1,500.00|100.00||1,600.00 Dr", Row(List, 1))
+
+            ' June's totals leave July out.
+            List = Run("loadcostcentrevchsumry", 0, "ALL Cost Centres", 3, #6/1/2024#, 4, #6/30/2024#)
+            Assert.Equal("|**** Total ****|200.00|7,000.00|6,800.00 Cr", Row(List, 3))
+            List = Run("loadcostcentrevch", 0, #6/1/2024#, 1, #6/30/2024#)
+            Assert.Equal("|**** Total ****|300.00|0.00|300.00 Dr", Row(List, 10))
+        Finally
+            DatabaseHandles.Connection2.Execute("DELETE FROM TranCostCenter WHERE VchCode IN (9001, 9002)")
+            DatabaseHandles.Connection2.Execute("DELETE FROM CostCenterDetails WHERE Mastercode2 = " & Co.Code("Purchase"))
+        End Try
     End Sub
 
     <Fact>
