@@ -159,9 +159,9 @@ Partial Public Class AccRepModule
                 ' captions, account names and party flag used below, and any code run after this
                 ' method, see this series. In the all series branch, VoucherSeries is used as it
                 ' stands when the method is called.
-                VoucherSeries = Configuration.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 9), "", 0)
+                VoucherSeries = Configuration.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(ReportFilters.Item(1), DecideVchType(ReportFilters.Item(0))), "", 0)
 
-                newsubqri = "select b35,b36,b37,b38,b39,b40,b41,b42,b43,b44,b45,b46 from seriesconfig where code=" & MasterData.MasterSeriesName2Code((ReportFilters.Item(1)), 9) & " "
+                newsubqri = "select b35,b36,b37,b38,b39,b40,b41,b42,b43,b44,b45,b46 from seriesconfig where code=" & MasterData.MasterSeriesName2Code((ReportFilters.Item(1)), DecideVchType(ReportFilters.Item(0))) & " "
 
                 CardRs = New ADODB.Recordset
 
@@ -504,7 +504,7 @@ Partial Public Class AccRepModule
                 Else
                     ' Reads the same flags as the header step, so each row picks the same columns
                     ' the header did. Any change to the header test must be made here too.
-                    newsubqri = "select b35,b36,b37,b38,b39,b40,b41,b42,b43,b44,b45,b46 from seriesconfig where code=" & MasterData.MasterSeriesName2Code((ReportFilters.Item(1)), 9) & " "
+                    newsubqri = "select b35,b36,b37,b38,b39,b40,b41,b42,b43,b44,b45,b46 from seriesconfig where code=" & MasterData.MasterSeriesName2Code((ReportFilters.Item(1)), DecideVchType(ReportFilters.Item(0))) & " "
 
 
                     CardRs = New ADODB.Recordset
