@@ -29,9 +29,9 @@ Partial Public Class AccRepModule
     Dim SalesManComm1Amt As Double
     Dim SalesManComm2Amt As Double
     Dim SalesManComm3Amt As Double
-    Dim smID1 As Long
-    Dim smID2 As Long
-    Dim smID3 As Long
+    Dim smID1 As String
+    Dim smID2 As String
+    Dim smID3 As String
     Dim CommAppLevel1 As Boolean
     Dim CommAppLevel2 As Boolean
     Dim CommAppLevel3 As Boolean
@@ -255,9 +255,9 @@ Partial Public Class AccRepModule
     If AppGlobals.AccountSettings.udtAccountSalesManConfigDet.CommissionApp1 = "Voucher Level" Then CommAppLevel1 = True
     If AppGlobals.AccountSettings.udtAccountSalesManConfigDet.CommissionApp2 = "Voucher Level" Then CommAppLevel2 = True
     If AppGlobals.AccountSettings.udtAccountSalesManConfigDet.CommissionApp3 = "Voucher Level" Then CommAppLevel3 = True
-    smID1 = -1
-    smID2 = -1
-    smID3 = -1
+    smID1 = "-1"
+    smID2 = "-1"
+    smID3 = "-1"
     SalesMan1 = False
     SalesMan2 = False
     SalesMan3 = False
@@ -810,11 +810,11 @@ Partial Public Class AccRepModule
 
                 ' With two or more salesmen, one voucher can return several rows that differ only
                 ' in salesman 2 or 3, so salesman 1 can repeat on consecutive rows. The key joins
-                ' the voucher code and the salesman code as digits, e.g. voucher 125 with salesman
-                ' 7 gives 1257. While the key is unchanged, the four salesman-1 cells are left
+                ' the voucher code, a semicolon and the salesman code, e.g. voucher 125 with salesman
+                ' 7 gives 125;7. While the key is unchanged, the four salesman-1 cells are left
                 ' blank, so that salesman's sale and commission reach the footer once. smID1
                 ' starts at -1, so the first row always prints.
-                If smID1 <> RecMaster.Fields("vchcode").Value & RecTran.Fields("v84").Value Then
+                If smID1 <> RecMaster.Fields("vchcode").Value & ";" & RecTran.Fields("v84").Value Then
 
                   If Not IsDBNull(RecTran.Fields("s1name").Value) Then EntryLine(TotalCol) = RecTran.Fields("s1name").Value
                   TotalCol = TotalCol + 1
@@ -857,13 +857,13 @@ Partial Public Class AccRepModule
                 ' Set after both branches so the next row of the same voucher compares against
                 ' this one. The key is not reset between vouchers; a new voucher code changes it
                 ' anyway.
-                smID1 = CLng(RecMaster.Fields("vchcode").Value & RecTran.Fields("v84").Value)
+                smID1 = RecMaster.Fields("vchcode").Value & ";" & RecTran.Fields("v84").Value
 
 
                 ' Same repeat check as for salesman 1, keyed on vchcode joined with v85. Each
                 ' salesman's block is blanked on its own, so a row can show salesman 2 while
                 ' salesman 1 is blank.
-                If smID2 <> RecMaster.Fields("vchcode").Value & RecTran.Fields("v85").Value Then
+                If smID2 <> RecMaster.Fields("vchcode").Value & ";" & RecTran.Fields("v85").Value Then
 
                   If Not IsDBNull(RecTran.Fields("s2name").Value) Then EntryLine(TotalCol) = RecTran.Fields("s2name").Value
                   TotalCol = TotalCol + 1
@@ -903,11 +903,11 @@ Partial Public Class AccRepModule
                   TotalCol = TotalCol + 1
                 End If
 
-                smID2 = CLng(RecMaster.Fields("vchcode").Value & RecTran.Fields("v85").Value)
+                smID2 = RecMaster.Fields("vchcode").Value & ";" & RecTran.Fields("v85").Value
 
               ElseIf NoOfSaleman = 3 Then
 
-                If smID1 <> RecMaster.Fields("vchcode").Value & RecTran.Fields("v84").Value Then
+                If smID1 <> RecMaster.Fields("vchcode").Value & ";" & RecTran.Fields("v84").Value Then
                   If Not IsDBNull(RecTran.Fields("s1name").Value) Then EntryLine(TotalCol) = RecTran.Fields("s1name").Value
                   TotalCol = TotalCol + 1
 
@@ -946,9 +946,9 @@ Partial Public Class AccRepModule
                   TotalCol = TotalCol + 1
                 End If
 
-                smID1 = CLng(RecMaster.Fields("vchcode").Value & RecTran.Fields("v84").Value)
+                smID1 = RecMaster.Fields("vchcode").Value & ";" & RecTran.Fields("v84").Value
 
-                If smID2 <> RecMaster.Fields("vchcode").Value & RecTran.Fields("v85").Value Then
+                If smID2 <> RecMaster.Fields("vchcode").Value & ";" & RecTran.Fields("v85").Value Then
 
 
                   If Not IsDBNull(RecTran.Fields("s2name").Value) Then EntryLine(TotalCol) = RecTran.Fields("s2name").Value
@@ -988,10 +988,10 @@ Partial Public Class AccRepModule
                   EntryLine(TotalCol) = ""
                   TotalCol = TotalCol + 1
                 End If
-                smID2 = CLng(RecMaster.Fields("vchcode").Value & RecTran.Fields("v85").Value)
+                smID2 = RecMaster.Fields("vchcode").Value & ";" & RecTran.Fields("v85").Value
 
                 ' Third repeat check, keyed on vchcode joined with v86.
-                If smID3 <> RecMaster.Fields("vchcode").Value & RecTran.Fields("v86").Value Then
+                If smID3 <> RecMaster.Fields("vchcode").Value & ";" & RecTran.Fields("v86").Value Then
 
                   If Not IsDBNull(RecTran.Fields("s3name").Value) Then EntryLine(TotalCol) = RecTran.Fields("s3name").Value
                   TotalCol = TotalCol + 1
@@ -1030,7 +1030,7 @@ Partial Public Class AccRepModule
                   TotalCol = TotalCol + 1
                 End If
 
-                smID3 = CLng(RecMaster.Fields("vchcode").Value & RecTran.Fields("v86").Value)
+                smID3 = RecMaster.Fields("vchcode").Value & ";" & RecTran.Fields("v86").Value
               End If
             Else
               ' Single-salesman filter: the query groups only by this salesman, so rows are not
