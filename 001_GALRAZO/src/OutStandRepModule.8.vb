@@ -167,12 +167,11 @@ Partial Public Class OutStandRepModule
             GrpStr1(5) = dr2no(MasterRel.Fields("pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
             If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
             Throw_Total_Footer(5) = dr2no(CDbl(Throw_Total_Footer(5)) + CDbl(MasterRel.Fields("pending").Value), 2)
-            ' Formatting to dd-MM-yyyy and reading the result back drops any time of day. DateDiff
-            ' then counts whole days only.
+            ' Taking the date part drops any time of day. DateDiff then counts whole days only.
             If ReportFilters(3) = "B" Then
-                AgeDate = CDate(Format(MasterRel.Fields("dated").Value, "dd-MM-yyyy"))
+                AgeDate = CDate(MasterRel.Fields("dated").Value).Date
             Else
-                AgeDate = CDate(Format(MasterRel.Fields("Duedate").Value, "dd-MM-yyyy"))
+                AgeDate = CDate(MasterRel.Fields("Duedate").Value).Date
             End If
             ' Age in days is the as-on date minus the age date. For example, a bill dated 01-03
             ' with an as-on date of 31-03 gives 30. Under "B" a bill dated after the as-on date
