@@ -168,11 +168,10 @@ Partial Public Class OutStandRepModule
             ' When ReportFilters(1) is "B", ageing runs from the bill date; otherwise it runs from
             ' the due date.
             If ReportFilters(1) = "B" Then
-                ' Going through a dd-MM-yyyy string and back with CDate removes the time of day.
-                ' CDate reads that string using the current culture.
-                DueDate = CDate(Format(MastRecordSet1.Fields("dated").Value, "dd-MM-yyyy"))
+                ' Taking the date part removes the time of day.
+                DueDate = CDate(MastRecordSet1.Fields("dated").Value).Date
             Else
-                DueDate = CDate(Format(MastRecordSet1.Fields("Duedate").Value, "dd-MM-yyyy"))
+                DueDate = CDate(MastRecordSet1.Fields("Duedate").Value).Date
             End If
             ' DaysDiff is the as-on date minus the base date, in days. For example, base 1 Mar and
             ' as-on 31 Mar give 30. Bills not yet due give a negative value.
