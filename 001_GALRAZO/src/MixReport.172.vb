@@ -242,7 +242,7 @@ Partial Public Class MixReport
 
         PdqAndDraCrNarr = ""
 
-        If CDate(GetCurrentDate()) = CDate(Format(AppState.Comp_BooksFrom_Roman, "dd-MM-yyyy")) Then
+        If Date.ParseExact(GetCurrentDate(), "dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture) = AppState.Comp_BooksFrom_Roman.Date Then
 
             MyAdd7 = ""
 
