@@ -107,7 +107,7 @@ Partial Public Class AccRepModule
                 TotalCramt = 0
 
                 '-------------START. LOGIC TO CHECK IF AN ENTRY EXISTS BETWEEN SELECTED DATES. IF ENTRY FOUND CALCULATE INTEREST AMOUNT AND DAYS UPTO THE NEXT BOOKMARK DATE--------------'
-                MonthSql = "select top 1 dated from tran2 where mastercode1=" + CStr(AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 2, 0)) + " and dated > " + SqlFormatter.FormatDateLiteral(CDate(ReportFilters(1)), 0, False) + " and vchcode in (select vchcode from tran1 where  (Approvalstatus = 0 or v40 <> 0) ) group by dated order by dated"
+                MonthSql = "select top 1 dated from tran2 where mastercode1=" + CStr(AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 2, 0)) + " and dated >= " + SqlFormatter.FormatDateLiteral(CDate(ReportFilters(1)), 0, False) + " and vchcode in (select vchcode from tran1 where  (Approvalstatus = 0 or v40 <> 0) ) group by dated order by dated"
                 MonthRS = New Recordset
                 MonthRS = AppGlobals.QueryExecutor.RunSqlQueryReturn(MonthSql, 1)
 
@@ -116,7 +116,7 @@ Partial Public Class AccRepModule
                 Else
                     ' With no later entry, the day after the To date is used, so the balance earns
                     ' interest through the To date. For example, with To = 31-03 the end is 01-04.
-                    TmpValue = Format(CDate(ReportFilters(2)).AddDays(1), "dd-MM-yyyy")
+                    TmpValue = CDate(ReportFilters(2)).AddDays(1)
                 End If
                 TmpDays = 0
 
@@ -125,7 +125,7 @@ Partial Public Class AccRepModule
                 Recvcpyfrom = Format(StockValuationReport.ReportOptions.Comp_BooksFrom_Roman, "dd-MM-yyyy")
                 ' DateDiff "d" counts whole days from start to end, excluding the end date. For
                 ' example, 01-04 to 01-05 gives 30.
-                TmpDays = DateDiff("d", Recvcpyfrom, CDate(TmpValue))
+                TmpDays = DateDiff("d", Date.ParseExact(Recvcpyfrom, "dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture), CDate(TmpValue))
 
                 '-------------END. LOGIC TO CHECK IF AN ENTRY EXISTS BETWEEN SELECTED DATES. IF ENTRY FOUND CALCULATE INTEREST AMOUNT AND DAYS UPTO THE NEXT BOOKMARK DATE--------------'
 
@@ -159,10 +159,10 @@ Partial Public Class AccRepModule
 
                     If ReportFilters(6) = "All" Then
                         If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                            Colindex(0) = ADDate(CDate(Recvcpyfrom))
+                            Colindex(0) = ADDate(Date.ParseExact(Recvcpyfrom, "dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture))
 
                         Else
-                            Colindex(0) = Format(CDate(Recvcpyfrom), "dd-MM-yyyy")
+                            Colindex(0) = Recvcpyfrom
 
                         End If
                         Colindex(1) = StockValuationReport.ADAmt(TotalCramt, Label11)
@@ -194,8 +194,8 @@ Partial Public Class AccRepModule
                                 Throw_Total_Footer(4) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(4)) + System.Math.Round(TmpInterest), 2)
                                 DcAmt = DcAmt + System.Math.Round(TmpInterest)
 
-                            ElseIf ReportFilters(9) = "Always Lower" Then
-                                ' "Always Lower" applies Math.Ceiling, which gives the next whole
+                            ElseIf ReportFilters(9) = "Always Upper" Then
+                                ' "Always Upper" applies Math.Ceiling, which gives the next whole
                                 ' number at or above the value. For example, 12.1 becomes 13.
                                 Colindex(4) = NumberToWords.FormatAmount(System.Math.Ceiling(TmpInterest), AppGlobals.InventorySettings.ItemPriceDecimal)
                                 If Len(Trim(Throw_Total_Footer(4))) = 0 Then
@@ -204,8 +204,8 @@ Partial Public Class AccRepModule
                                 Throw_Total_Footer(4) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(4)) + System.Math.Ceiling(TmpInterest), 2)
                                 DcAmt = DcAmt + System.Math.Ceiling(TmpInterest)
 
-                            ElseIf ReportFilters(9) = "Always Upper" Then
-                                ' "Always Upper" applies Math.Floor, which gives the next whole
+                            ElseIf ReportFilters(9) = "Always Lower" Then
+                                ' "Always Lower" applies Math.Floor, which gives the next whole
                                 ' number at or below the value. For example, 12.9 becomes 12.
                                 Colindex(4) = NumberToWords.FormatAmount(System.Math.Floor(TmpInterest), AppGlobals.InventorySettings.ItemPriceDecimal)
                                 If Len(Trim(Throw_Total_Footer(4))) = 0 Then
@@ -284,10 +284,10 @@ Partial Public Class AccRepModule
                     ElseIf ReportFilters(6) = "Credit" Then
 
                         If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                            Colindex(0) = ADDate(CDate(Recvcpyfrom))
+                            Colindex(0) = ADDate(Date.ParseExact(Recvcpyfrom, "dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture))
 
                         Else
-                            Colindex(0) = Format(CDate(Recvcpyfrom), "dd-MM-yyyy")
+                            Colindex(0) = Recvcpyfrom
 
                         End If
                         Colindex(1) = StockValuationReport.ADAmt(TotalCramt, Label11)
@@ -315,7 +315,7 @@ Partial Public Class AccRepModule
                                 Throw_Total_Footer(3) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(3)) + System.Math.Round(TmpInterest), 2)
                                 DcAmt = DcAmt + System.Math.Round(TmpInterest)
 
-                            ElseIf ReportFilters(9) = "Always Lower" Then
+                            ElseIf ReportFilters(9) = "Always Upper" Then
 
                                 Colindex(3) = NumberToWords.FormatAmount(System.Math.Ceiling(TmpInterest), AppGlobals.InventorySettings.ItemPriceDecimal)
                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then
@@ -324,7 +324,7 @@ Partial Public Class AccRepModule
                                 Throw_Total_Footer(3) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(3)) + System.Math.Ceiling(TmpInterest), 2)
                                 DcAmt = DcAmt + System.Math.Ceiling(TmpInterest)
 
-                            ElseIf ReportFilters(9) = "Always Upper" Then
+                            ElseIf ReportFilters(9) = "Always Lower" Then
 
                                 Colindex(3) = NumberToWords.FormatAmount(System.Math.Floor(TmpInterest), AppGlobals.InventorySettings.ItemPriceDecimal)
                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then
@@ -354,10 +354,10 @@ Partial Public Class AccRepModule
 
                     ElseIf ReportFilters(6) = "Debit" Then
                         If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
-                            Colindex(0) = ADDate(CDate(Recvcpyfrom))
+                            Colindex(0) = ADDate(Date.ParseExact(Recvcpyfrom, "dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture))
 
                         Else
-                            Colindex(0) = Format(CDate(Recvcpyfrom), "dd-MM-yyyy")
+                            Colindex(0) = Recvcpyfrom
 
                         End If
 
@@ -502,7 +502,7 @@ Partial Public Class AccRepModule
                 ' Rows other than the last get the full gap minus grace days. For example, an
                 ' entry on 01-03 followed by one on 11-03 with grace 2 gives 10 - 2 = 8.
                 If bookmarkindex <> I Then
-                    TmpDays = DateDiff("d", TmpFromDate, CDate(TmpValue))
+                    TmpDays = DateDiff("d", Date.ParseExact(TmpFromDate, "dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture), Date.ParseExact(TmpValue, "dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture))
                     '-------------Start. Subtract grace days fromentry days. Eg. if an entry exists between 1 to 30 days then subrct grace days from noof days 30 to get actual interest period of entry. i... 30-grace days-----------------------
                     TmpDays = TmpDays - ReportFilters(7)
                     '-------------End. Subtract grace days fromentry days. Eg. if an entry exists between 1 to 30 days then subrct grace days from noof days 30 to get actual interest period of entry. i... 30-grace days-----------------------
@@ -510,7 +510,7 @@ Partial Public Class AccRepModule
                     ' The last row loses one more day than the others. For example, an entry on
                     ' 25-03 with To = 31-03 gives 01-04 as the end, and 7 - 0 - 1 = 6 with no
                     ' grace days.
-                    TmpDays = DateDiff("d", TmpFromDate, CDate(TmpValue))
+                    TmpDays = DateDiff("d", Date.ParseExact(TmpFromDate, "dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture), Date.ParseExact(TmpValue, "dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture))
                     '-------------Start. Subtract grace days fromentry days. Eg. if an entry exists between 1 to 30 days then subrct grace days from noof days 30 to get actual interest period of entry. i... 30-grace days-----------------------
                     TmpDays = TmpDays - ReportFilters(7) - 1
                     '-------------End. Subtract grace days fromentry days. Eg. if an entry exists between 1 to 30 days then subrct grace days from noof days 30 to get actual interest period of entry. i... 30-grace days-----------------------
@@ -588,9 +588,9 @@ Partial Public Class AccRepModule
                             Throw_Total_Footer(4) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(4)) + System.Math.Round(TmpInterest), 2)
                             DcAmt = DcAmt + System.Math.Round(TmpInterest)
 
-                        ElseIf ReportFilters(9) = "Always Lower" Then
-                            ' Math.Ceiling is applied for "Always Lower", and Math.Floor for
-                            ' "Always Upper" below.
+                        ElseIf ReportFilters(9) = "Always Upper" Then
+                            ' Math.Ceiling is applied for "Always Upper", and Math.Floor for
+                            ' "Always Lower" below.
                             Colindex(4) = NumberToWords.FormatAmount(System.Math.Ceiling(TmpInterest), AppGlobals.InventorySettings.ItemPriceDecimal)
                             If Len(Trim(Throw_Total_Footer(4))) = 0 Then
                                 Throw_Total_Footer(4) = 0
@@ -598,7 +598,7 @@ Partial Public Class AccRepModule
                             Throw_Total_Footer(4) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(4)) + System.Math.Ceiling(TmpInterest), 2)
                             DcAmt = DcAmt + System.Math.Ceiling(TmpInterest)
 
-                        ElseIf ReportFilters(9) = "Always Upper" Then
+                        ElseIf ReportFilters(9) = "Always Lower" Then
                             Colindex(4) = NumberToWords.FormatAmount(System.Math.Floor(TmpInterest), AppGlobals.InventorySettings.ItemPriceDecimal)
                             If Len(Trim(Throw_Total_Footer(4))) = 0 Then
                                 Throw_Total_Footer(4) = 0
@@ -693,7 +693,7 @@ Partial Public Class AccRepModule
                             Throw_Total_Footer(3) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(3)) + System.Math.Round(TmpInterest), 2)
                             DcAmt = DcAmt + System.Math.Round(TmpInterest)
 
-                        ElseIf ReportFilters(9) = "Always Lower" Then
+                        ElseIf ReportFilters(9) = "Always Upper" Then
                             Colindex(3) = NumberToWords.FormatAmount(System.Math.Ceiling(TmpInterest), AppGlobals.InventorySettings.ItemPriceDecimal)
                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                                 Throw_Total_Footer(3) = 0
@@ -701,7 +701,7 @@ Partial Public Class AccRepModule
                             Throw_Total_Footer(3) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(3)) + System.Math.Ceiling(TmpInterest), 2)
                             DcAmt = DcAmt + System.Math.Ceiling(TmpInterest)
 
-                        ElseIf ReportFilters(9) = "Always Upper" Then
+                        ElseIf ReportFilters(9) = "Always Lower" Then
                             Colindex(3) = NumberToWords.FormatAmount(System.Math.Floor(TmpInterest), AppGlobals.InventorySettings.ItemPriceDecimal)
                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                                 Throw_Total_Footer(3) = 0
