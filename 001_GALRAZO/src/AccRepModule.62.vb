@@ -246,7 +246,7 @@ Partial Public Class AccRepModule
                 Throw_Total_Footer(ItemCount) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(ItemCount)) + Round(Total), 2)
                 Interest = Interest + Round(Total)
             End If
-            If ReportFilters.Item(10) = "Always Lower" Then
+            If ReportFilters.Item(10) = "Always Upper" Then
                 ' Ceiling turns 98.63 into 99.
                 ReDueValue(ItemCount) = NumberToWords.FormatAmount(Ceiling(Total), AppGlobals.InventorySettings.ItemPriceDecimal)
                 If Len(Trim(Throw_Total_Footer(ItemCount))) = 0 Then
@@ -255,7 +255,7 @@ Partial Public Class AccRepModule
                 Throw_Total_Footer(ItemCount) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(ItemCount)) + CDbl(Ceiling(Total)), 2)
                 Interest = Interest + CDbl(Ceiling(Total))
             End If
-            If ReportFilters.Item(10) = "Always Upper" Then
+            If ReportFilters.Item(10) = "Always Lower" Then
                 ' Floor turns 98.63 into 98.
                 ReDueValue(ItemCount) = NumberToWords.FormatAmount(Floor(Total), AppGlobals.InventorySettings.ItemPriceDecimal)
                 If Len(Trim(Throw_Total_Footer(ItemCount))) = 0 Then
