@@ -296,7 +296,7 @@ Partial Public Class AccRepModule
                                     InterestTillDate = InterestTillDate + Math.Round(interestAmt)
 
 
-                                ElseIf ReportFilters(9) = "Always Lower" Then
+                                ElseIf ReportFilters(9) = "Always Upper" Then
 
                                     Listarray(3) = NumberFormatter.FormatAmount(Math.Ceiling(interestAmt), AppContext.InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
@@ -304,7 +304,7 @@ Partial Public Class AccRepModule
                                     Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Ceiling(interestAmt)), 2)
                                     InterestTillDate = InterestTillDate + Math.Ceiling(interestAmt)
 
-                                ElseIf ReportFilters(9) = "Always Upper" Then
+                                ElseIf ReportFilters(9) = "Always Lower" Then
 
                                     Listarray(3) = NumberFormatter.FormatAmount(Math.Floor(interestAmt), AppContext.InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
@@ -395,7 +395,7 @@ Partial Public Class AccRepModule
                                         InterestTillDate = InterestTillDate + Math.Round(interestAmt)
 
 
-                                    ElseIf ReportFilters(9) = "Always Lower" Then
+                                    ElseIf ReportFilters(9) = "Always Upper" Then
 
                                         Listarray(3) = NumberFormatter.FormatAmount(Math.Ceiling(interestAmt), AppContext.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
@@ -403,7 +403,7 @@ Partial Public Class AccRepModule
                                         Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Ceiling(interestAmt)), 2)
                                         InterestTillDate = InterestTillDate + Math.Ceiling(interestAmt)
 
-                                    ElseIf ReportFilters(9) = "Always Upper" Then
+                                    ElseIf ReportFilters(9) = "Always Lower" Then
 
                                         Listarray(3) = NumberFormatter.FormatAmount(Math.Floor(interestAmt), AppContext.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
@@ -460,7 +460,7 @@ Partial Public Class AccRepModule
                                     InterestTillDate = InterestTillDate + Math.Round(interestAmt)
 
 
-                                ElseIf ReportFilters(9) = "Always Lower" Then
+                                ElseIf ReportFilters(9) = "Always Upper" Then
 
                                     Listarray(3) = NumberFormatter.FormatAmount(Math.Ceiling(interestAmt), AppContext.InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
@@ -468,7 +468,7 @@ Partial Public Class AccRepModule
                                     Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Ceiling(interestAmt)), 2)
                                     InterestTillDate = InterestTillDate + Math.Ceiling(interestAmt)
 
-                                ElseIf ReportFilters(9) = "Always Upper" Then
+                                ElseIf ReportFilters(9) = "Always Lower" Then
 
                                     Listarray(3) = NumberFormatter.FormatAmount(Math.Floor(interestAmt), AppContext.InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
@@ -517,7 +517,7 @@ Partial Public Class AccRepModule
                                         InterestTillDate = InterestTillDate + Math.Round(interestAmt)
 
 
-                                    ElseIf ReportFilters(9) = "Always Lower" Then
+                                    ElseIf ReportFilters(9) = "Always Upper" Then
 
                                         Listarray(3) = NumberFormatter.FormatAmount(Math.Ceiling(interestAmt), AppContext.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
@@ -525,7 +525,7 @@ Partial Public Class AccRepModule
                                         Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Ceiling(interestAmt)), 2)
                                         InterestTillDate = InterestTillDate + Math.Ceiling(interestAmt)
 
-                                    ElseIf ReportFilters(9) = "Always Upper" Then
+                                    ElseIf ReportFilters(9) = "Always Lower" Then
 
                                         Listarray(3) = NumberFormatter.FormatAmount(Math.Floor(interestAmt), AppContext.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
