@@ -240,14 +240,14 @@ Partial Public Class AccRepModule
                                     If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
                                     Throw_Total_Footer(ColNo) = FormatAmount2(Throw_Total_Footer(ColNo) + Math.Round(diff), AppSettings.ItemPriceDecimal)
                                     DiffInt += Math.Round(diff)
-                                ElseIf ReportFilters(9) = "Always Lower" Then
+                                ElseIf ReportFilters(9) = "Always Upper" Then
                                     ' For a credit amount, Ceiling moves up to the next whole
                                     ' number: 12.3 becomes 13.
                                     ListRow(ColNo) = FormatAmount2(Math.Ceiling(diff), AppSettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
                                     Throw_Total_Footer(ColNo) = FormatAmount2(Throw_Total_Footer(ColNo) + Math.Ceiling(diff), AppSettings.ItemPriceDecimal)
                                     DiffInt += Math.Ceiling(diff)
-                                ElseIf ReportFilters(9) = "Always Upper" Then
+                                ElseIf ReportFilters(9) = "Always Lower" Then
                                     ' For a credit amount, Floor drops the fraction: 12.3 becomes
                                     ' 12.
                                     ListRow(ColNo) = FormatAmount2(Math.Floor(diff), AppSettings.ItemPriceDecimal)
@@ -375,12 +375,12 @@ Partial Public Class AccRepModule
                                             If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                             Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + Math.Round(diff), AppSettings.ItemPriceDecimal)
                                             DiffInt += Math.Round(diff)
-                                        ElseIf ReportFilters(9) = "Always Lower" Then
+                                        ElseIf ReportFilters(9) = "Always Upper" Then
                                             ListRow(4) = FormatAmount2(Math.Ceiling(diff), AppSettings.ItemPriceDecimal)
                                             If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                             Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + Math.Ceiling(diff), AppSettings.ItemPriceDecimal)
                                             DiffInt += Math.Ceiling(diff)
-                                        ElseIf ReportFilters(9) = "Always Upper" Then
+                                        ElseIf ReportFilters(9) = "Always Lower" Then
                                             ListRow(4) = FormatAmount2(Math.Floor(diff), AppSettings.ItemPriceDecimal)
                                             If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                             Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + Math.Floor(diff), AppSettings.ItemPriceDecimal)
@@ -435,12 +435,12 @@ Partial Public Class AccRepModule
                                                 If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                                 Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + Math.Round(diff), AppSettings.ItemPriceDecimal)
                                                 DiffInt += Math.Round(diff)
-                                            ElseIf ReportFilters(9) = "Always Lower" Then
+                                            ElseIf ReportFilters(9) = "Always Upper" Then
                                                 ListRow(4) = FormatAmount2(Math.Ceiling(diff), AppSettings.ItemPriceDecimal)
                                                 If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                                 Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + Math.Ceiling(diff), AppSettings.ItemPriceDecimal)
                                                 DiffInt += Math.Ceiling(diff)
-                                            ElseIf ReportFilters(9) = "Always Upper" Then
+                                            ElseIf ReportFilters(9) = "Always Lower" Then
                                                 ListRow(4) = FormatAmount2(Math.Floor(diff), AppSettings.ItemPriceDecimal)
                                                 If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                                 Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + Math.Floor(diff), AppSettings.ItemPriceDecimal)
@@ -499,12 +499,12 @@ Partial Public Class AccRepModule
                                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                                             Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Round(diff), AppSettings.ItemPriceDecimal)
                                             DiffInt += Math.Round(diff)
-                                        ElseIf ReportFilters(9) = "Always Lower" Then
+                                        ElseIf ReportFilters(9) = "Always Upper" Then
                                             ListRow(3) = FormatAmount2(Math.Ceiling(diff), AppSettings.ItemPriceDecimal)
                                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                                             Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Ceiling(diff), AppSettings.ItemPriceDecimal)
                                             DiffInt += Math.Ceiling(diff)
-                                        ElseIf ReportFilters(9) = "Always Upper" Then
+                                        ElseIf ReportFilters(9) = "Always Lower" Then
                                             ListRow(3) = FormatAmount2(Math.Floor(diff), AppSettings.ItemPriceDecimal)
                                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                                             Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Floor(diff), AppSettings.ItemPriceDecimal)
@@ -533,12 +533,12 @@ Partial Public Class AccRepModule
                                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                                                 Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Round(diff), AppSettings.ItemPriceDecimal)
                                                 DiffInt += Math.Round(diff)
-                                            ElseIf ReportFilters(9) = "Always Lower" Then
+                                            ElseIf ReportFilters(9) = "Always Upper" Then
                                                 ListRow(3) = FormatAmount2(Math.Ceiling(diff), AppSettings.ItemPriceDecimal)
                                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                                                 Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Ceiling(diff), AppSettings.ItemPriceDecimal)
                                                 DiffInt += Math.Ceiling(diff)
-                                            ElseIf ReportFilters(9) = "Always Upper" Then
+                                            ElseIf ReportFilters(9) = "Always Lower" Then
                                                 ListRow(3) = FormatAmount2(Math.Floor(diff), AppSettings.ItemPriceDecimal)
                                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                                                 Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Floor(diff), AppSettings.ItemPriceDecimal)
@@ -688,12 +688,12 @@ Partial Public Class AccRepModule
                                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                         Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + Math.Round(diff), AppSettings.ItemPriceDecimal)
                                         DiffInt += Math.Round(diff)
-                                    ElseIf ReportFilters(9) = "Always Lower" Then
+                                    ElseIf ReportFilters(9) = "Always Upper" Then
                                         ListRow(4) = FormatAmount2(Math.Ceiling(diff), AppSettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                         Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + Math.Ceiling(diff), AppSettings.ItemPriceDecimal)
                                         DiffInt += Math.Ceiling(diff)
-                                    ElseIf ReportFilters(9) = "Always Upper" Then
+                                    ElseIf ReportFilters(9) = "Always Lower" Then
                                         ListRow(4) = FormatAmount2(Math.Floor(diff), AppSettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                         Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + Math.Floor(diff), AppSettings.ItemPriceDecimal)
@@ -749,12 +749,12 @@ Partial Public Class AccRepModule
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                                         Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Round(diff), AppSettings.ItemPriceDecimal)
                                         DiffInt += Math.Round(diff)
-                                    ElseIf ReportFilters(9) = "Always Lower" Then
+                                    ElseIf ReportFilters(9) = "Always Upper" Then
                                         ListRow(3) = FormatAmount2(Math.Ceiling(diff), AppSettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                                         Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Ceiling(diff), AppSettings.ItemPriceDecimal)
                                         DiffInt += Math.Ceiling(diff)
-                                    ElseIf ReportFilters(9) = "Always Upper" Then
+                                    ElseIf ReportFilters(9) = "Always Lower" Then
                                         ListRow(3) = FormatAmount2(Math.Floor(diff), AppSettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                                         Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Floor(diff), AppSettings.ItemPriceDecimal)
@@ -1038,9 +1038,9 @@ Partial Public Class AccRepModule
                                 ElseIf ReportFilters(9) = "Automatic" Then
                                     diff1 = diff1 + Math.Round(mulresult)
                                 ElseIf ReportFilters(9) = "Always Lower" Then
-                                    diff1 = diff1 + Math.Ceiling(mulresult)
+                                    diff1 = diff1 + IIf(mulresult > 0, Math.Floor(mulresult), Math.Ceiling(mulresult))
                                 ElseIf ReportFilters(9) = "Always Upper" Then
-                                    diff1 = diff1 + Math.Floor(mulresult)
+                                    diff1 = diff1 + IIf(mulresult > 0, Math.Ceiling(mulresult), Math.Floor(mulresult))
                                 End If
 
                                 DbRs2.MoveNext()
@@ -1074,9 +1074,9 @@ Partial Public Class AccRepModule
                             ElseIf ReportFilters(9) = "Automatic" Then
                                 diff1 = diff1 + Math.Round(mulresult)
                             ElseIf ReportFilters(9) = "Always Lower" Then
-                                diff1 = diff1 + Math.Ceiling(mulresult)
+                                diff1 = diff1 + IIf(mulresult > 0, Math.Floor(mulresult), Math.Ceiling(mulresult))
                             ElseIf ReportFilters(9) = "Always Upper" Then
-                                diff1 = diff1 + Math.Floor(mulresult)
+                                diff1 = diff1 + IIf(mulresult > 0, Math.Ceiling(mulresult), Math.Floor(mulresult))
                             End If
 
                             DbRs4.MoveNext()
