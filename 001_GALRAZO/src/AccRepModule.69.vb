@@ -159,14 +159,14 @@ Partial Public Class AccRepModule
                                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                         Throw_Total_Footer(4) = NumberToWords.FormatAmount((CDbl(Throw_Total_Footer(4)) + Math.Round(NewInt)), 2)
                                         SumInterest = SumInterest + Math.Round(NewInt)
-                                    ElseIf ReportFilters(9) = "Always Lower" Then
+                                    ElseIf ReportFilters(9) = "Always Upper" Then
                                         ' Math.Ceiling moves toward positive infinity, so a credit
                                         ' of 12.4 becomes 13.
                                         ColumnList(4) = NumberToWords.FormatAmount(Math.Ceiling(NewInt), AppGlobals.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                         Throw_Total_Footer(4) = NumberToWords.FormatAmount((CDbl(Throw_Total_Footer(4)) + Math.Ceiling(NewInt)), 2)
                                         SumInterest = SumInterest + Math.Ceiling(NewInt)
-                                    ElseIf ReportFilters(9) = "Always Upper" Then
+                                    ElseIf ReportFilters(9) = "Always Lower" Then
                                         ' Math.Floor moves toward negative infinity, so a credit
                                         ' of 12.4 becomes 12.
                                         ColumnList(4) = NumberToWords.FormatAmount(Math.Floor(NewInt), AppGlobals.InventorySettings.ItemPriceDecimal)
@@ -230,12 +230,12 @@ Partial Public Class AccRepModule
                                             If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                             Throw_Total_Footer(4) = NumberToWords.FormatAmount((CDbl(Throw_Total_Footer(4)) + Math.Round(NewInt)), 2)
                                             SumInterest = SumInterest + Math.Round(NewInt)
-                                        ElseIf ReportFilters(9) = "Always Lower" Then
+                                        ElseIf ReportFilters(9) = "Always Upper" Then
                                             ColumnList(4) = NumberToWords.FormatAmount(Math.Ceiling(NewInt), AppGlobals.InventorySettings.ItemPriceDecimal)
                                             If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                             Throw_Total_Footer(4) = NumberToWords.FormatAmount((CDbl(Throw_Total_Footer(4)) + Math.Ceiling(NewInt)), 2)
                                             SumInterest = SumInterest + Math.Ceiling(NewInt)
-                                        ElseIf ReportFilters(9) = "Always Upper" Then
+                                        ElseIf ReportFilters(9) = "Always Lower" Then
                                             ColumnList(4) = NumberToWords.FormatAmount(Math.Floor(NewInt), AppGlobals.InventorySettings.ItemPriceDecimal)
                                             If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                             Throw_Total_Footer(4) = NumberToWords.FormatAmount((CDbl(Throw_Total_Footer(4)) + Math.Floor(NewInt)), 2)
@@ -289,12 +289,12 @@ Partial Public Class AccRepModule
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                                         Throw_Total_Footer(3) = NumberToWords.FormatAmount((CDbl(Throw_Total_Footer(3)) + Math.Round(NewInt)), 2)
                                         SumInterest = SumInterest + Math.Round(NewInt)
-                                    ElseIf ReportFilters(9) = "Always Lower" Then
+                                    ElseIf ReportFilters(9) = "Always Upper" Then
                                         ColumnList(3) = NumberToWords.FormatAmount(Math.Ceiling(NewInt), AppGlobals.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                                         Throw_Total_Footer(3) = NumberToWords.FormatAmount((CDbl(Throw_Total_Footer(3)) + Math.Ceiling(NewInt)), 2)
                                         SumInterest = SumInterest + Math.Ceiling(NewInt)
-                                    ElseIf ReportFilters(9) = "Always Upper" Then
+                                    ElseIf ReportFilters(9) = "Always Lower" Then
                                         ColumnList(3) = NumberToWords.FormatAmount(Math.Floor(NewInt), AppGlobals.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                                         Throw_Total_Footer(3) = NumberToWords.FormatAmount((CDbl(Throw_Total_Footer(3)) + Math.Floor(NewInt)), 2)
@@ -321,12 +321,12 @@ Partial Public Class AccRepModule
                                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                                             Throw_Total_Footer(3) = NumberToWords.FormatAmount((CDbl(Throw_Total_Footer(3)) + Math.Round(NewInt)), 2)
                                             SumInterest = SumInterest + Math.Round(NewInt)
-                                        ElseIf ReportFilters(9) = "Always Lower" Then
+                                        ElseIf ReportFilters(9) = "Always Upper" Then
                                             ColumnList(3) = NumberToWords.FormatAmount(Math.Ceiling(NewInt), AppGlobals.InventorySettings.ItemPriceDecimal)
                                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                                             Throw_Total_Footer(3) = NumberToWords.FormatAmount((CDbl(Throw_Total_Footer(3)) + Math.Ceiling(NewInt)), 2)
                                             SumInterest = SumInterest + Math.Ceiling(NewInt)
-                                        ElseIf ReportFilters(9) = "Always Upper" Then
+                                        ElseIf ReportFilters(9) = "Always Lower" Then
                                             ColumnList(3) = NumberToWords.FormatAmount(Math.Floor(NewInt), AppGlobals.InventorySettings.ItemPriceDecimal)
                                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                                             Throw_Total_Footer(3) = NumberToWords.FormatAmount((CDbl(Throw_Total_Footer(3)) + Math.Floor(NewInt)), 2)
@@ -461,12 +461,12 @@ Partial Public Class AccRepModule
                                 If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                 Throw_Total_Footer(4) = NumberToWords.FormatAmount((CDbl(Throw_Total_Footer(4)) + Math.Round(partyBal)), 2)
                                 SumInterest = SumInterest + Math.Round(partyBal)
-                            ElseIf ReportFilters(9) = "Always Lower" Then
+                            ElseIf ReportFilters(9) = "Always Upper" Then
                                 ColumnList(4) = NumberToWords.FormatAmount(Math.Ceiling(partyBal), AppGlobals.InventorySettings.ItemPriceDecimal)
                                 If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                 Throw_Total_Footer(4) = NumberToWords.FormatAmount((CDbl(Throw_Total_Footer(4)) + Math.Ceiling(partyBal)), 2)
                                 SumInterest = SumInterest + Math.Ceiling(partyBal)
-                            ElseIf ReportFilters(9) = "Always Upper" Then
+                            ElseIf ReportFilters(9) = "Always Lower" Then
                                 ColumnList(4) = NumberToWords.FormatAmount(Math.Floor(partyBal), AppGlobals.InventorySettings.ItemPriceDecimal)
                                 If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                 Throw_Total_Footer(4) = NumberToWords.FormatAmount((CDbl(Throw_Total_Footer(4)) + Math.Floor(partyBal)), 2)
@@ -516,12 +516,12 @@ Partial Public Class AccRepModule
                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                                 Throw_Total_Footer(3) = NumberToWords.FormatAmount((CDbl(Throw_Total_Footer(3)) + Math.Round(partyBal)), 2)
                                 SumInterest = SumInterest + Math.Round(partyBal)
-                            ElseIf ReportFilters(9) = "Always Lower" Then
+                            ElseIf ReportFilters(9) = "Always Upper" Then
                                 ColumnList(3) = NumberToWords.FormatAmount(Math.Ceiling(partyBal), AppGlobals.InventorySettings.ItemPriceDecimal)
                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                                 Throw_Total_Footer(3) = NumberToWords.FormatAmount((CDbl(Throw_Total_Footer(3)) + Math.Ceiling(partyBal)), 2)
                                 SumInterest = SumInterest + Math.Ceiling(partyBal)
-                            ElseIf ReportFilters(9) = "Always Upper" Then
+                            ElseIf ReportFilters(9) = "Always Lower" Then
                                 ColumnList(3) = NumberToWords.FormatAmount(Math.Floor(partyBal), AppGlobals.InventorySettings.ItemPriceDecimal)
                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                                 Throw_Total_Footer(3) = NumberToWords.FormatAmount((CDbl(Throw_Total_Footer(3)) + Math.Floor(partyBal)), 2)
@@ -685,9 +685,9 @@ Partial Public Class AccRepModule
                             ElseIf ReportFilters(9) = "Automatic" Then
                                 NewIntSum = NewIntSum + Math.Round(NewInt)
                             ElseIf ReportFilters(9) = "Always Lower" Then
-                                NewIntSum = NewIntSum + Math.Ceiling(NewInt)
+                                NewIntSum = NewIntSum + IIf(NewInt > 0, Math.Floor(NewInt), Math.Ceiling(NewInt))
                             ElseIf ReportFilters(9) = "Always Upper" Then
-                                NewIntSum = NewIntSum + Math.Floor(NewInt)
+                                NewIntSum = NewIntSum + IIf(NewInt > 0, Math.Ceiling(NewInt), Math.Floor(NewInt))
                             End If
                             rsBal.MoveNext()
                         End While
@@ -711,9 +711,9 @@ Partial Public Class AccRepModule
                         ElseIf ReportFilters(9) = "Automatic" Then
                             NewIntSum = NewIntSum + Math.Round(partyBal)
                         ElseIf ReportFilters(9) = "Always Lower" Then
-                            NewIntSum = NewIntSum + Math.Ceiling(partyBal)
+                            NewIntSum = NewIntSum + IIf(partyBal > 0, Math.Floor(partyBal), Math.Ceiling(partyBal))
                         ElseIf ReportFilters(9) = "Always Upper" Then
-                            NewIntSum = NewIntSum + Math.Floor(partyBal)
+                            NewIntSum = NewIntSum + IIf(partyBal > 0, Math.Ceiling(partyBal), Math.Floor(partyBal))
                         End If
                         rsBal.MoveNext()
                     End While
