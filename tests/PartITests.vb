@@ -265,6 +265,13 @@ Public Class PartIOutstandingTests
         List = Run("LoadOnEnterAgeingPayable", 0, "Gopal Suppliers", 1, "B", 2, "01-06-2024", 3, "30-06-2024", 4, "30-06-2024", 5, "name", 6, "Y")
         Assert.Equal("P/2||10-06-2024|10-06-2024|1,120.00|720.00| |720.00| | ", Row(List, 0))
         Assert.Equal(2, List.Items.Count)
+        ' The same on a machine that reads dates month first: J/3 of the 14th is aged from the 14th.
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            Assert.Equal("J/3||14-06-2024|14-06-2024|150.00|150.00| |150.00| | ", Row(Run("LoadOnEnterAgeingPayable", 0, "Gopal Suppliers", 1, "B", 2, F, 3, T, 4, T, 5, "name", 6, "Y"), 1))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        End Try
     End Sub
 
     <Fact>
@@ -281,6 +288,14 @@ Public Class PartIOutstandingTests
         List = Run("LoadOnEnterAgeingReceivables", 0, "Hari Stores", 1, "B", 2, "01-06-2024", 3, "30-06-2024", 4, "30-06-2024", 5, "name", 6, "Y")
         Assert.Equal("S/2||05-06-2024|05-06-2024|1,680.00|1,180.00| | |1,180.00| ", Row(List, 0))
         Assert.Equal("1,980.00|1,480.00||300.00|1,180.00", Footer(4, 8))
+        ' The one-account form on a machine that reads dates month first: S/2 of 5 June is 25 days old, J/2 of the 12th 18.
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            Run("AgeingReceivablesOne", 2, "Hari Stores", 3, "B", 4, F, 5, T, 6, T)
+            Assert.Equal("1,980.00|1,480.00||300.00|1,180.00", Footer(4, 8))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        End Try
     End Sub
 
     <Fact>
