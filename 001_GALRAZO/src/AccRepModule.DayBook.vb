@@ -150,7 +150,11 @@ Partial Public Class AccRepModule
             Do While TmpTran2.EOF = False
                 ' Another call with RefreshReport checked sets this flag, which ends generation at
                 ' the next row.
-                If StockValuationReport.ReportOptions.reportAbort Then Exit Sub
+                If StockValuationReport.ReportOptions.reportAbort Then
+                    MastList.EndUpdate()
+                    PrgressBar.Visible = False
+                    Exit Sub
+                End If
                 ' The counter starts at 1, so the last row gives exactly 100. Row 50 of 200 sets
                 ' 25, and row 1 of 200 gives 0.5, which rounds to 0. With no rows the loop is
                 ' never entered, so a RecordCount of zero is never divided by.
@@ -167,10 +171,6 @@ Partial Public Class AccRepModule
                 LineValue(5 + KeyCode) = ""
                 LineValue(6 + KeyCode) = ""
 
-                ' Kept as an SQL date literal because it is only spliced into the detail queries
-                ' below.
-                CurrentVchDate = SqlFormatter.FormatDateLiteral(CDate(TmpTran2("Dated").Value), 0, False)
-
                 If ReportFilters(8) = "Y" Then
                     LineValue(0) = ""
 
@@ -186,8 +186,8 @@ Partial Public Class AccRepModule
                 ' lines and before the first line of the new voucher. BlnFirstPass is False until
                 ' one voucher has started, so nothing is written at the first break.
                 If CurrentVchCode <> TmpTran2.Fields("vchcode").Value Then
-                    CurrentSeriesCode = TmpTran2.Fields("seriescode").Value
-                    CurrentSeriesType = TmpTran2.Fields("vchtype").Value
+                    Dim VchMarker As String = LineValue(0)
+                    LineValue(0) = ""
 
                     If ReportFilters(3) = "Y" Then
                         If BlnFirstPass Then
@@ -263,7 +263,7 @@ Partial Public Class AccRepModule
                                 End If
                                 LineItem = New System.Windows.Forms.ListViewItem(LineValue)
                                 LineItem.ForeColor = Drawing.Color.Chocolate
-                                LineItem.Tag = TmpTran2.Fields("vchcode").Value & ";" & TmpTran2.Fields("seriescode").Value & ";" & TmpTran2.Fields("vchtype").Value & ";"
+                                LineItem.Tag = CurrentVchCode & ";" & CurrentSeriesCode & ";" & CurrentSeriesType & ";"
                                 MastList.Items.Add(LineItem)
                                 tmpRecSet4.MoveNext()
                             Loop
@@ -295,7 +295,7 @@ Partial Public Class AccRepModule
                                 End If
                                 LineItem = New System.Windows.Forms.ListViewItem(LineValue)
                                 LineItem.ForeColor = Drawing.Color.Chocolate
-                                LineItem.Tag = TmpTran2.Fields("vchcode").Value & ";" & TmpTran2.Fields("seriescode").Value & ";" & TmpTran2.Fields("vchtype").Value & ";"
+                                LineItem.Tag = CurrentVchCode & ";" & CurrentSeriesCode & ";" & CurrentSeriesType & ";"
                                 MastList.Items.Add(LineItem)
                                 tmpRecSet5.MoveNext()
                             Loop
@@ -327,7 +327,7 @@ Partial Public Class AccRepModule
                                 LineValue(3 + KeyCode) = tmpRecSet1("method").Value & " :" & tmpRecSet1("refno").Value & "     Amt. " & RefAmt & "     Due Date : " & tmpRecSet1("duedate").Value
                                 LineItem = New System.Windows.Forms.ListViewItem(LineValue)
                                 LineItem.ForeColor = Drawing.Color.CornflowerBlue
-                                LineItem.Tag = TmpTran2.Fields("vchcode").Value & ";" & TmpTran2.Fields("seriescode").Value & ";" & TmpTran2.Fields("vchtype").Value & ";"
+                                LineItem.Tag = CurrentVchCode & ";" & CurrentSeriesCode & ";" & CurrentSeriesType & ";"
                                 MastList.Items.Add(LineItem)
                                 tmpRecSet1.MoveNext()
                             Loop
@@ -338,7 +338,7 @@ Partial Public Class AccRepModule
                         If BlnFirstPass Then
                             tmpRecSet2 = New ADODB.Recordset
                             SqlRecSet2 = "select srno,caption  from  masteroptional"
-                            SqlRecSet2 = SqlRecSet2 & " where  mastercode=" & TmpTran2.Fields("seriescode").Value & "  "
+                            SqlRecSet2 = SqlRecSet2 & " where  mastercode=" & CStr(CurrentSeriesCode) & "  "
 
                             tmpRecSet2 = AppGlobals.QueryExecutor.RunSqlQueryReturn(SqlRecSet2, 1)
                             ' Placeholder only; it is overwritten from srno before any query uses
@@ -364,7 +364,7 @@ Partial Public Class AccRepModule
                                     LineValue(3 + KeyCode) = tmpRecSet2("caption").Value & " : " & AppGlobals.MasterData.MasterOptFldCode2Name(tmpRecSet3("opt").Value)
                                     LineItem = New System.Windows.Forms.ListViewItem(LineValue)
                                     LineItem.ForeColor = Drawing.Color.Brown
-                                    LineItem.Tag = TmpTran2.Fields("vchcode").Value & ";" & TmpTran2.Fields("seriescode").Value & ";" & TmpTran2.Fields("vchtype").Value & ";"
+                                    LineItem.Tag = CurrentVchCode & ";" & CurrentSeriesCode & ";" & CurrentSeriesType & ";"
                                     MastList.Items.Add(LineItem)
                                     tmpRecSet3.MoveNext()
                                 Loop
@@ -375,6 +375,9 @@ Partial Public Class AccRepModule
                     ' From here on BlnFirstPass stays True, so every later voucher break writes
                     ' the trailing lines of the voucher before it.
                     BlnFirstPass = True
+                    LineValue(0) = VchMarker
+                    CurrentSeriesCode = TmpTran2.Fields("seriescode").Value
+                    CurrentSeriesType = TmpTran2.Fields("vchtype").Value
                     ' Date, series alias and voucher number appear only on a voucher's first entry
                     ' line. Later entries leave these columns blank.
                     LineValue(0 + KeyCode) = StockValuationReport.CVarDate(TmpTran2.Fields("dated").Value)
@@ -387,8 +390,10 @@ Partial Public Class AccRepModule
                 End If
 
                 ' Updated only after the trailing-line blocks above, so at a voucher break those
-                ' blocks still query with the previous voucher's code.
+                ' blocks still query with the previous voucher's code and date.
                 CurrentVchCode = CDbl(TmpTran2.Fields("vchcode").Value)
+                ' Kept as an SQL date literal because it is only spliced into the detail queries.
+                CurrentVchDate = SqlFormatter.FormatDateLiteral(CDate(TmpTran2("Dated").Value), 0, False)
                 CurrentSeriesCode = TmpTran2.Fields("seriescode").Value
                 If IsDBNull(TmpTran2.Fields("account").Value) Then
                     LineValue(3 + KeyCode) = " "
@@ -516,7 +521,7 @@ Partial Public Class AccRepModule
                             End If
                         ElseIf TmpTran1("trantype").Value = 2 Then
                             If TmpTran1("v7").Value = 0 Then
-                                LineValue(3 + KeyCode) = TmpTran1("ItemName").Value & "  =  " & NumberToWords.FormatAmount(TmpTran1("v1").Value + (TmpTran1("v2").Value * -1), 2)
+                                LineValue(3 + KeyCode) = TmpTran1("ItemName").Value & "  =  " & NumberToWords.FormatAmount(TmpTran1("v1").Value + TmpTran1("v2").Value, 2)
                             ElseIf TmpTran1("v7").Value <> 0 Then
                                 If TmpTran1("v1").Value + TmpTran1("v2").Value > 0 Then
                                     LineValue(3 + KeyCode) = TmpTran1("ItemName").Value & "       @   " & NumberToWords.FormatAmount(TmpTran1("v7").Value, 2) & "  %     =  " & NumberToWords.FormatAmount(TmpTran1("v1").Value + TmpTran1("v2").Value, 2)
