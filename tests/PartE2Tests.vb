@@ -574,6 +574,10 @@ Public Class PartE2Tests
         Assert.Equal("|||City Bank||20,000.00|", Row(List, 1))
         Assert.Equal(6, List.Items.Count)
         Assert.Equal("20,650.00|20,650.00", Totals(4, 2))
+        ' With bill references, J/3's bill follows J/3 and opens J/3, though R/3 comes two days later.
+        List = Run("Load_Day_Book", 0, #6/26/2024#, 1, #6/28/2024#, 2, "name", 6, "Y", 7, "Full Voucher Details")
+        Assert.StartsWith("|||New Ref. :H/1 ", Row(List, 2))
+        Assert.Equal(Co.Code("J/3") & ";" & Co.Code("Main") & ";" & JOURNAL & ";", List.Items(2).Tag)
         Assert.Equal(0, Run("Load_Day_Book", 0, #7/1/2024#, 1, #7/31/2024#, 2, "name", 7, "Full Voucher Details").Items.Count)
     End Sub
 
