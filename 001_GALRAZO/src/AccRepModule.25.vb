@@ -943,7 +943,7 @@ Partial Public Class AccRepModule
 
         ' The contact value comes from Tran1 through the voucher code and is shown by name at
         ' 1188.
-        SQLReport = SQLReport & ",(select sum(t2.v3) from tran2 as t2 where t2.vchcode=t2.vchcode  and trantype=2) as OtherAmt5 ,(select ContactCode from Tran1 t1 where t1.vchcode = t2.vchcode  ) as contact "
+        SQLReport = SQLReport & ",(select sum(t3.v3) from tran2 as t3 where t3.vchcode=t2.vchcode  and t3.trantype=2) as OtherAmt5 ,(select ContactCode from Tran1 t1 where t1.vchcode = t2.vchcode  ) as contact "
         If ReportFilters.Item(24) = "Y" Then
             SQLReport = SQLReport & ",(select top 1 UserName from CheckList where Vchcode = t2.vchcode and method=1 and Type=2 and TranMastType=t2.vchtype) as uname"
             SQLReport = SQLReport & ",(select top 1 EntryDate from CheckList where Vchcode = t2.vchcode and method=1 and Type=2 and TranMastType=t2.vchtype) as EntryDate1"
