@@ -464,7 +464,7 @@ Partial Public Class AccRepModule
             AcctQry = AcctQry & ",t2.v83,(select v1 from master1 where code = t2.v83) as markfields"
             AddVch = AddVch & ",t2.v22,t2.v23,t2.v24,t2.v25,t2.v26,t2.v27,t2.v28,t2.v29,t2.v30,t2.v31,t2.v82,t2.v83"
         End If
-        AcctQry = AcctQry & ",(select sum(t2.v3) from tran2 as t2 where t2.vchcode=t2.vchcode  and trantype=2) as OtherAmt5"
+        AcctQry = AcctQry & ",(select sum(t3.v3) from tran2 as t3 where t3.vchcode=t2.vchcode  and t3.trantype=2) as OtherAmt5"
 
         If ReportFilters(24) = "Y" Then
             AcctQry = AcctQry & ",(select top 1 UserName from CheckList where Vchcode = t2.vchcode and method=1 and Type=2 and TranMastType=t2.vchtype) as uname"
