@@ -403,10 +403,9 @@ Partial Public Class AccRepModule
                                 Throw_row(29) = ""
                                 Throw_row(30) = ""
                                 ' Flag 16 repeats the voucher, tax and ledger columns on every
-                                ' item line. Each item line therefore adds that voucher's
-                                ' GrandTotal, taxes and ledger amounts to the footers again. A
-                                ' three-line voucher of 1,000 adds 3,000 to the Bill Amount total.
-                                ' The else branch below writes them once per voucher.
+                                ' item line, but only the voucher's first item line adds its
+                                ' GrandTotal, taxes and ledger amounts to the footers. The else
+                                ' branch below writes them once per voucher.
                                 If ReportFilters.Item(16) = "Y" Then
 
                                     Dim Col1 As Double = 0
@@ -466,8 +465,10 @@ Partial Public Class AccRepModule
                                     ' number to start from. The footer then holds the formatted
                                     ' total, which is read back as a number on the next addition
                                     ' to the same column.
-                                    If Len(Trim(Throw_Total_Footer(Col1))) = 0 Then Throw_Total_Footer(Col1) = 0
-                                    Throw_Total_Footer(Col1) = NumberToWords.FormatAmount(Throw_Total_Footer(Col1) + CDbl(Rs_Data.Fields("GrandTotal").Value), 2)
+                                    If tmpvchcode <> RsSale.Fields("vchcode").Value Then
+                                        If Len(Trim(Throw_Total_Footer(Col1))) = 0 Then Throw_Total_Footer(Col1) = 0
+                                        Throw_Total_Footer(Col1) = NumberToWords.FormatAmount(Throw_Total_Footer(Col1) + CDbl(Rs_Data.Fields("GrandTotal").Value), 2)
+                                    End If
 
                                     Col1 = Col1 + 1
 
@@ -536,37 +537,47 @@ Partial Public Class AccRepModule
                                             ' The gstsummary sums are negated for display and for
                                             ' the footer. A stored -1,000 shows as 1,000.00.
                                             Throw_row(Col1) = NumberToWords.FormatAmount(Rs_Data.Fields("TotalTaxableAmt").Value * -1, 2)
-                                            If Len(Trim(Throw_Total_Footer(Col1))) = 0 Then Throw_Total_Footer(Col1) = 0
-                                            Throw_Total_Footer(Col1) = NumberToWords.FormatAmount(Throw_Total_Footer(Col1) + CDbl(Rs_Data.Fields("TotalTaxableAmt").Value * -1), 2)
+                                            If tmpvchcode <> RsSale.Fields("vchcode").Value Then
+                                                If Len(Trim(Throw_Total_Footer(Col1))) = 0 Then Throw_Total_Footer(Col1) = 0
+                                                Throw_Total_Footer(Col1) = NumberToWords.FormatAmount(Throw_Total_Footer(Col1) + CDbl(Rs_Data.Fields("TotalTaxableAmt").Value * -1), 2)
+                                            End If
                                         End If
                                         Col1 = Col1 + 1
 
                                         If Not IsDBNull(Rs_Data.Fields("TotalIgstAmt").Value) Then
                                             Throw_row(Col1) = NumberToWords.FormatAmount(Rs_Data.Fields("TotalIgstAmt").Value * -1, 2)
-                                            If Len(Trim(Throw_Total_Footer(Col1))) = 0 Then Throw_Total_Footer(Col1) = 0
-                                            Throw_Total_Footer(Col1) = NumberToWords.FormatAmount(Throw_Total_Footer(Col1) + CDbl(Rs_Data.Fields("TotalIgstAmt").Value * -1), 2)
+                                            If tmpvchcode <> RsSale.Fields("vchcode").Value Then
+                                                If Len(Trim(Throw_Total_Footer(Col1))) = 0 Then Throw_Total_Footer(Col1) = 0
+                                                Throw_Total_Footer(Col1) = NumberToWords.FormatAmount(Throw_Total_Footer(Col1) + CDbl(Rs_Data.Fields("TotalIgstAmt").Value * -1), 2)
+                                            End If
                                         End If
                                         Col1 = Col1 + 1
 
                                         If Not IsDBNull(Rs_Data.Fields("TotalCgstAmt").Value) Then
                                             Throw_row(Col1) = NumberToWords.FormatAmount(Rs_Data.Fields("TotalCgstAmt").Value * -1, 2)
-                                            If Len(Trim(Throw_Total_Footer(Col1))) = 0 Then Throw_Total_Footer(Col1) = 0
-                                            Throw_Total_Footer(Col1) = NumberToWords.FormatAmount(Throw_Total_Footer(Col1) + CDbl(Rs_Data.Fields("TotalCgstAmt").Value * -1), 2)
+                                            If tmpvchcode <> RsSale.Fields("vchcode").Value Then
+                                                If Len(Trim(Throw_Total_Footer(Col1))) = 0 Then Throw_Total_Footer(Col1) = 0
+                                                Throw_Total_Footer(Col1) = NumberToWords.FormatAmount(Throw_Total_Footer(Col1) + CDbl(Rs_Data.Fields("TotalCgstAmt").Value * -1), 2)
+                                            End If
                                         End If
                                         Col1 = Col1 + 1
 
                                         If Not IsDBNull(Rs_Data.Fields("TotalSgstAmt").Value) Then
                                             Throw_row(Col1) = NumberToWords.FormatAmount(Rs_Data.Fields("TotalSgstAmt").Value * -1, 2)
-                                            If Len(Trim(Throw_Total_Footer(Col1))) = 0 Then Throw_Total_Footer(Col1) = 0
-                                            Throw_Total_Footer(Col1) = NumberToWords.FormatAmount(Throw_Total_Footer(Col1) + CDbl(Rs_Data.Fields("TotalSgstAmt").Value * -1), 2)
+                                            If tmpvchcode <> RsSale.Fields("vchcode").Value Then
+                                                If Len(Trim(Throw_Total_Footer(Col1))) = 0 Then Throw_Total_Footer(Col1) = 0
+                                                Throw_Total_Footer(Col1) = NumberToWords.FormatAmount(Throw_Total_Footer(Col1) + CDbl(Rs_Data.Fields("TotalSgstAmt").Value * -1), 2)
+                                            End If
                                         End If
                                         Col1 = Col1 + 1
 
                                         If StockValuationReport.ReportOptions.Comp_EnableCess = True Or AppGlobals.GstInfoSettings.EnableCess = True Then
                                             If Not IsDBNull(Rs_Data.Fields("TotalCessAmt").Value) Then
                                                 Throw_row(Col1) = NumberToWords.FormatAmount(Rs_Data.Fields("TotalCessAmt").Value * -1, 2)
-                                                If Len(Trim(Throw_Total_Footer(Col1))) = 0 Then Throw_Total_Footer(Col1) = 0
-                                                Throw_Total_Footer(Col1) = NumberToWords.FormatAmount(Throw_Total_Footer(Col1) + CDbl(Rs_Data.Fields("TotalCessAmt").Value * -1), 2)
+                                                If tmpvchcode <> RsSale.Fields("vchcode").Value Then
+                                                    If Len(Trim(Throw_Total_Footer(Col1))) = 0 Then Throw_Total_Footer(Col1) = 0
+                                                    Throw_Total_Footer(Col1) = NumberToWords.FormatAmount(Throw_Total_Footer(Col1) + CDbl(Rs_Data.Fields("TotalCessAmt").Value * -1), 2)
+                                                End If
                                             End If
                                             Col1 = Col1 + 1
                                         End If
@@ -574,8 +585,10 @@ Partial Public Class AccRepModule
                                         If StockValuationReport.ReportOptions.Comp_EnableACess = True Or AppGlobals.GstInfoSettings.EnableAddCess = True Then
                                             If Not IsDBNull(Rs_Data.Fields("TotalAcessAmt").Value) Then
                                                 Throw_row(Col1) = NumberToWords.FormatAmount(Rs_Data.Fields("TotalAcessAmt").Value * -1, 2)
-                                                If Len(Trim(Throw_Total_Footer(Col1))) = 0 Then Throw_Total_Footer(Col1) = 0
-                                                Throw_Total_Footer(Col1) = NumberToWords.FormatAmount(Throw_Total_Footer(Col1) + CDbl(Rs_Data.Fields("TotalAcessAmt").Value * -1), 2)
+                                                If tmpvchcode <> RsSale.Fields("vchcode").Value Then
+                                                    If Len(Trim(Throw_Total_Footer(Col1))) = 0 Then Throw_Total_Footer(Col1) = 0
+                                                    Throw_Total_Footer(Col1) = NumberToWords.FormatAmount(Throw_Total_Footer(Col1) + CDbl(Rs_Data.Fields("TotalAcessAmt").Value * -1), 2)
+                                                End If
                                             End If
                                             Col1 = Col1 + 1
                                         End If
@@ -591,8 +604,10 @@ Partial Public Class AccRepModule
                                             gtotalamt = gtotalamt
                                         End If
                                         Throw_row(Col1) = NumberToWords.FormatAmount(gtotalamt, 2)
-                                        If Len(Trim(Throw_Total_Footer(Col1))) = 0 Then Throw_Total_Footer(Col1) = 0
-                                        Throw_Total_Footer(Col1) = NumberToWords.FormatAmount(Throw_Total_Footer(Col1) + gtotalamt, 2)
+                                        If tmpvchcode <> RsSale.Fields("vchcode").Value Then
+                                            If Len(Trim(Throw_Total_Footer(Col1))) = 0 Then Throw_Total_Footer(Col1) = 0
+                                            Throw_Total_Footer(Col1) = NumberToWords.FormatAmount(Throw_Total_Footer(Col1) + gtotalamt, 2)
+                                        End If
                                         Col1 = Col1 + 1
                                     End If
 
@@ -607,8 +622,10 @@ Partial Public Class AccRepModule
 
                                         If Not IsDBNull(SalesAmt) Then
                                             Throw_row(Col1) = NumberToWords.FormatAmount(SalesAmt, 2)
-                                            If Len(Trim(Throw_Total_Footer(Col1))) = 0 Then Throw_Total_Footer(Col1) = 0
-                                            Throw_Total_Footer(Col1) = NumberToWords.FormatAmount(Throw_Total_Footer(Col1) + SalesAmt, 2)
+                                            If tmpvchcode <> RsSale.Fields("vchcode").Value Then
+                                                If Len(Trim(Throw_Total_Footer(Col1))) = 0 Then Throw_Total_Footer(Col1) = 0
+                                                Throw_Total_Footer(Col1) = NumberToWords.FormatAmount(Throw_Total_Footer(Col1) + SalesAmt, 2)
+                                            End If
                                             Col1 = Col1 + 1
                                         Else
                                             Throw_row(Col1) = ""
@@ -624,14 +641,17 @@ Partial Public Class AccRepModule
                                         End If
                                         If Not IsDBNull(taxamt) Then
                                             Throw_row(Col1) = NumberToWords.FormatAmount(taxamt, 2)
-                                            If Len(Trim(Throw_Total_Footer(Col1))) = 0 Then Throw_Total_Footer(Col1) = 0
-                                            Throw_Total_Footer(Col1) = NumberToWords.FormatAmount(Throw_Total_Footer(Col1) + taxamt, 2)
+                                            If tmpvchcode <> RsSale.Fields("vchcode").Value Then
+                                                If Len(Trim(Throw_Total_Footer(Col1))) = 0 Then Throw_Total_Footer(Col1) = 0
+                                                Throw_Total_Footer(Col1) = NumberToWords.FormatAmount(Throw_Total_Footer(Col1) + taxamt, 2)
+                                            End If
                                             Col1 = Col1 + 1
                                         Else
                                             Throw_row(Col1) = ""
                                             Col1 = Col1 + 1
                                         End If
                                     End If
+                                    tmpvchcode = RsSale.Fields("vchcode").Value
                                     Dim lvlist As New ListViewItem(Throw_row)
                                     ' The Tag is "vchcode;seriescode;", with a trailing separator.
                                     ' Every voucher and item row carries it in the same form.
@@ -904,10 +924,9 @@ Partial Public Class AccRepModule
                                             Col1 = Col1 + 1
                                         End If
                                     End If
-                                    ' This is only updated in the grouped path. It is kept across
-                                    ' vouchers, so the test above depends on item lines of one
-                                    ' voucher arriving together, which the per-voucher query
-                                    ' ensures.
+                                    ' tmpvchcode is kept across vouchers, so the test above
+                                    ' depends on item lines of one voucher arriving together,
+                                    ' which the per-voucher query ensures.
                                     tmpvchcode = RsSale.Fields("vchcode").Value
                                     Dim lvlist As New ListViewItem(Throw_row)
                                     lvlist.Tag = Rs_Data.Fields("Vchcode").Value & ";" & Rs_Data.Fields("seriescode").Value & ";"
