@@ -956,6 +956,9 @@ Public Class WorkingCompanyReportTests
         Dim L As Windows.Forms.ListView = R.Run("AccRepModule", "loadSaleRegister", 0, "ALL", 3, "ALL", 5, "--All Series--", 6, #5/1/2024#, 7, #5/31/2024#, 8, "Name", 12, "Y", 13, "Y", 16, "Y")
         Assert.Equal("10-05-2024|S/1|Asha Buyers|672.00|Ink|4.00|80.00|Sales|620.00|SGST|52.00", Row(L, 1))
         Assert.Equal("|||924.00||8.00|||850.00||74.00", String.Join("|", R.Footer.Take(L.Columns.Count)))
+        ' The other sale register, with its GST columns too: each bill's GST once as well.
+        L = R.Run("AccRepModule", "loadSaleRegister2", 0, "ALL", 3, "ALL", 5, "--All Series--", 6, #5/1/2024#, 7, #5/31/2024#, 8, "Name", 11, "Y", 12, "Y", 13, "Y", 16, "Y")
+        Assert.Equal("||||924.00||8.00|460.00|850.00|0.00|37.00|37.00|0.00|0.00|0.00||850.00||74.00", String.Join("|", R.Footer.Take(L.Columns.Count)))
         ' Every column at once (GST no., mobile, items, GST with cess, ledgers and, in the register
         ' that gives them columns, the twenty optional fields of all series): P/1's purchase and GST
         ' ledgers (2000, 170) once.
