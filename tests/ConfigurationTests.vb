@@ -1,5 +1,4 @@
 Imports GALRAZO
-Imports Microsoft.Win32
 
 ''' <summary>
 ''' ConfigurationInfo: the settings of a company made by CreateCompDB.ACCDatabase under a fresh data
@@ -11,7 +10,7 @@ Public Class ConfigurationTests
     Private ReadOnly Config As New ConfigurationInfo
 
     Public Sub New()
-        Registry.SetValue("HKEY_CURRENT_USER\DollarERP", "SetDataDir", CompanyFile.NewFolder())
+        CompanyFixture.SetDataDir(CompanyFile.NewFolder())
         Dim Creator As New CreateCompDB
         Assert.True(Creator.ACCDatabase("2024"))
         ' The seeding CreateCompDB has for these tables, where the new company lacks it.
