@@ -61,9 +61,8 @@ Partial Public Class MixReport
                 MastList.Columns.Add("W.O. No.", 80, HorizontalAlignment.Left)
                 MastList.Columns.Add("Vch. Type", 80, HorizontalAlignment.Left)
                 ' The header count comes from this parameterconfig row. The cells below count
-                ' parameters from objGlobal.gblPCS.udtInvParameterDet.NumberofParameter instead.
-                ' The two must agree, or every quantity cell shifts sideways. Values outside 1 to
-                ' 5 add no parameter columns.
+                ' parameters from the same field, so every quantity cell stays under its header.
+                ' Values outside 1 to 5 add no parameter columns.
                 If pRSet.Fields("numberofparameter").Value = 1 Then
                     MastList.Columns.Add("P1" & "(" & pRSet.Fields("p1").Value & ")", 100, HorizontalAlignment.Left)
                 ElseIf pRSet.Fields("numberofparameter").Value = 2 Then
@@ -182,13 +181,16 @@ Partial Public Class MixReport
                     ' v4 the alternate and v8 the sub unit.
                     strbillno = " ,sum(mqty1) as mqty  ,sum(aqty1) as aqty ,sum(sqty1) as sqty,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                 ElseIf ReportFilters(5) = "Both" Then
-                    ' With both AltUnit and SubUnit set, the SubUnit assignment below replaces
-                    ' this one, so the query carries main and sub quantities only.
+                    ' With both AltUnit and SubUnit set, the SubUnit block below appends the sub
+                    ' quantity to this one, so the query carries main, alternate and sub quantities.
                     If objGlobal.gblPCS.AltUnit = True Then
                         SQryfield1 = ",V1.MainQty as mqty1,V1.AltQty as aqty1"
                         strbillno = " ,sum(mqty1) as mqty  ,sum(aqty1) as aqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit"
                     End If
-                    If objGlobal.gblPCS.SubUnit = True Then
+                    If objGlobal.gblPCS.SubUnit = True And objGlobal.gblPCS.AltUnit = True Then
+                        SQryfield1 = SQryfield1 & ",V1.SubQty as sqty1"
+                        strbillno = strbillno & " ,sum(sqty1) as sqty ,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
+                    ElseIf objGlobal.gblPCS.SubUnit = True Then
                         SQryfield1 = ",V1.MainQty as mqty1,V1.SubQty as sqty1"
                         strbillno = " ,sum(mqty1) as mqty ,sum(sqty1) as sqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                     End If
@@ -213,7 +215,10 @@ Partial Public Class MixReport
                         SQryfield2 = ",V2.MainQty as mqty1,V2.AltQty as aqty1"
                         qty31item = " ,sum(mqty1)*-1 as mqty  ,sum(aqty1)*-1 as aqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit"
                     End If
-                    If objGlobal.gblPCS.SubUnit = True Then
+                    If objGlobal.gblPCS.SubUnit = True And objGlobal.gblPCS.AltUnit = True Then
+                        SQryfield2 = SQryfield2 & ",V2.SubQty as sqty1"
+                        qty31item = qty31item & " ,sum(sqty1)*-1 as sqty ,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
+                    ElseIf objGlobal.gblPCS.SubUnit = True Then
                         SQryfield2 = ",V2.MainQty as mqty1,V2.SubQty as sqty1"
                         qty31item = " ,sum(mqty1)*-1 as mqty ,sum(sqty1)*-1 as sqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                     End If
@@ -275,7 +280,10 @@ Partial Public Class MixReport
                 While drs.EOF <> True
                     ' Exit Do leaves the enclosing parameterconfig loop as well, so an abort ends
                     ' the whole build and goes straight to the final list settings.
-                    If oGlobFun.reportAbort = True Then Exit Do
+                    If oGlobFun.reportAbort = True Then
+                        drs.Close()
+                        Exit Do
+                    End If
                     ' Gives the percentage of order rows reached, for example row 3 of 12 gives
                     ' 25. The ProgressBar keeps its default 0 to 100 range, and a value outside it
                     ' throws.
@@ -329,9 +337,14 @@ Partial Public Class MixReport
                     ' The order's summed quantities are kept as the starting point for the running
                     ' pending figure on its entry rows.
                     If ReportFilters(5) = "All" Or ReportFilters(5) = "Both" Then
-                        If objGlobal.gblPCS.AltUnit = True Then
+                        If ReportFilters(5) = "All" Then
                             Qty11 = drs.Fields("mqty").Value
                             Qty21 = drs.Fields("aqty").Value
+                            Qty31 = drs.Fields("sqty").Value
+                        ElseIf objGlobal.gblPCS.AltUnit = True Then
+                            Qty11 = drs.Fields("mqty").Value
+                            Qty21 = drs.Fields("aqty").Value
+                            If objGlobal.gblPCS.SubUnit = True Then Qty31 = drs.Fields("sqty").Value
                         ElseIf objGlobal.gblPCS.SubUnit = True Then
                             Qty11 = drs.Fields("mqty").Value
                             Qty31 = drs.Fields("sqty").Value
@@ -370,13 +383,13 @@ Partial Public Class MixReport
 
                     ' Parameter cells hold names looked up from the stored codes, one per
                     ' configured parameter.
-                    If (objGlobal.gblPCS.udtInvParameterDet.NumberofParameter = 1) Then
+                    If (pRSet.Fields("numberofparameter").Value = 1) Then
 
                         strSql(mVctr) = objMasterService.MasterParameterCode2Name(drs.Fields("para1").Value)
                         mVctr = mVctr + 1
 
 
-                    ElseIf (objGlobal.gblPCS.udtInvParameterDet.NumberofParameter = 2) Then
+                    ElseIf (pRSet.Fields("numberofparameter").Value = 2) Then
                         strSql(mVctr) = objMasterService.MasterParameterCode2Name(drs.Fields("para1").Value)
                         mVctr = mVctr + 1
 
@@ -384,7 +397,7 @@ Partial Public Class MixReport
                         mVctr = mVctr + 1
 
 
-                    ElseIf (objGlobal.gblPCS.udtInvParameterDet.NumberofParameter = 3) Then
+                    ElseIf (pRSet.Fields("numberofparameter").Value = 3) Then
                         strSql(mVctr) = objMasterService.MasterParameterCode2Name(drs.Fields("para1").Value)
                         mVctr = mVctr + 1
 
@@ -395,7 +408,7 @@ Partial Public Class MixReport
                         mVctr = mVctr + 1
 
 
-                    ElseIf (objGlobal.gblPCS.udtInvParameterDet.NumberofParameter = 4) Then
+                    ElseIf (pRSet.Fields("numberofparameter").Value = 4) Then
                         strSql(mVctr) = objMasterService.MasterParameterCode2Name(drs.Fields("para1").Value)
                         mVctr = mVctr + 1
 
@@ -409,7 +422,7 @@ Partial Public Class MixReport
                         mVctr = mVctr + 1
 
 
-                    ElseIf (objGlobal.gblPCS.udtInvParameterDet.NumberofParameter = 5) Then
+                    ElseIf (pRSet.Fields("numberofparameter").Value = 5) Then
                         strSql(mVctr) = objMasterService.MasterParameterCode2Name(drs.Fields("para1").Value)
                         mVctr = mVctr + 1
 
@@ -892,17 +905,17 @@ Partial Public Class MixReport
                         strSql(mVctr) = objMasterService.Vchtype2ShortName(vchdrs.Fields("vchtype").Value)
                         mVctr = mVctr + 1
 
-                        If (objGlobal.gblPCS.udtInvParameterDet.NumberofParameter = 1) Then
+                        If (pRSet.Fields("numberofparameter").Value = 1) Then
                             strSql(mVctr) = objMasterService.MasterParameterCode2Name(vchdrs.Fields("para1").Value)
                             mVctr = mVctr + 1
-                        ElseIf (objGlobal.gblPCS.udtInvParameterDet.NumberofParameter = 2) Then
+                        ElseIf (pRSet.Fields("numberofparameter").Value = 2) Then
 
                             strSql(mVctr) = objMasterService.MasterParameterCode2Name(vchdrs.Fields("para1").Value)
                             mVctr = mVctr + 1
 
                             strSql(mVctr) = objMasterService.MasterParameterCode2Name(vchdrs.Fields("para2").Value)
                             mVctr = mVctr + 1
-                        ElseIf (objGlobal.gblPCS.udtInvParameterDet.NumberofParameter = 3) Then
+                        ElseIf (pRSet.Fields("numberofparameter").Value = 3) Then
                             strSql(mVctr) = objMasterService.MasterParameterCode2Name(vchdrs.Fields("para1").Value)
                             mVctr = mVctr + 1
 
@@ -913,7 +926,7 @@ Partial Public Class MixReport
                             mVctr = mVctr + 1
 
 
-                        ElseIf (objGlobal.gblPCS.udtInvParameterDet.NumberofParameter = 4) Then
+                        ElseIf (pRSet.Fields("numberofparameter").Value = 4) Then
 
                             strSql(mVctr) = objMasterService.MasterParameterCode2Name(vchdrs.Fields("para1").Value)
                             mVctr = mVctr + 1
@@ -928,7 +941,7 @@ Partial Public Class MixReport
                             mVctr = mVctr + 1
 
 
-                        ElseIf (objGlobal.gblPCS.udtInvParameterDet.NumberofParameter = 5) Then
+                        ElseIf (pRSet.Fields("numberofparameter").Value = 5) Then
 
                             strSql(mVctr) = objMasterService.MasterParameterCode2Name(vchdrs.Fields("para1").Value)
                             mVctr = mVctr + 1
@@ -967,17 +980,18 @@ Partial Public Class MixReport
                                 ' returned entry quantity in turn. Example: order 100, entries 30
                                 ' then 50 show pending 70 then 20.
                                 Qty11 = Qty11 - vchdrs.Fields("mqty").Value
+                                Lqty11 = Qty11
                                 ' A negative pending figure is shown as its absolute value.
                                 ' Example: order 100, entries 60 then 50 give 40, then -10, which
                                 ' is shown as 10.
-                                If Qty11 < 0 Then Qty11 = Qty11 * -1
-                                strSql(mVctr) = GF.Format(Qty11, 2)
+                                If Lqty11 < 0 Then Lqty11 = Lqty11 * -1
+                                strSql(mVctr) = GF.Format(Lqty11, 2)
                                 If Len(Trim(Throw_Total_Footer(mVctr))) = 0 Then
                                     Throw_Total_Footer(mVctr) = 0
                                 End If
                                 ' The Pending footer adds every entry's running figure. Two
                                 ' entries showing 70 and 20 add 90.
-                                Throw_Total_Footer(mVctr) = GF.Format(Throw_Total_Footer(mVctr) + Qty11, 2)
+                                Throw_Total_Footer(mVctr) = GF.Format(Throw_Total_Footer(mVctr) + Lqty11, 2)
                                 mVctr = mVctr + 1
 
                             Else
@@ -1008,12 +1022,13 @@ Partial Public Class MixReport
                                 ' The alternate-unit pending runs separately from the main-unit
                                 ' figure but follows the same rule.
                                 Qty21 = Qty21 - vchdrs.Fields("aqty").Value
-                                If Qty21 < 0 Then Qty21 = Qty21 * -1
-                                strSql(mVctr) = GF.Format(Qty21, 2)
+                                Lqty21 = Qty21
+                                If Lqty21 < 0 Then Lqty21 = Lqty21 * -1
+                                strSql(mVctr) = GF.Format(Lqty21, 2)
                                 If Len(Trim(Throw_Total_Footer(mVctr))) = 0 Then
                                     Throw_Total_Footer(mVctr) = 0
                                 End If
-                                Throw_Total_Footer(mVctr) = GF.Format(Throw_Total_Footer(mVctr) + Qty21, 2)
+                                Throw_Total_Footer(mVctr) = GF.Format(Throw_Total_Footer(mVctr) + Lqty21, 2)
                                 mVctr = mVctr + 1
                             Else
                                 strSql(mVctr) = ""
@@ -1042,12 +1057,13 @@ Partial Public Class MixReport
                                 ' The sub-unit pending also runs on its own, starting from the
                                 ' order's sqty.
                                 Qty31 = Qty31 - vchdrs.Fields("sqty").Value
-                                If Qty31 < 0 Then Qty31 = Qty31 * -1
-                                strSql(mVctr) = GF.Format(Qty31, 2)
+                                Lqty31 = Qty31
+                                If Lqty31 < 0 Then Lqty31 = Lqty31 * -1
+                                strSql(mVctr) = GF.Format(Lqty31, 2)
                                 If Len(Trim(Throw_Total_Footer(mVctr))) = 0 Then
                                     Throw_Total_Footer(mVctr) = 0
                                 End If
-                                Throw_Total_Footer(mVctr) = GF.Format(Throw_Total_Footer(mVctr) + Qty31, 2)
+                                Throw_Total_Footer(mVctr) = GF.Format(Throw_Total_Footer(mVctr) + Lqty31, 2)
                                 mVctr = mVctr + 1
                             Else
                                 strSql(mVctr) = ""
@@ -1078,12 +1094,13 @@ Partial Public Class MixReport
                                     Throw_Total_Footer(mVctr) = GF.Format(Throw_Total_Footer(mVctr) + CDbl(vchdrs.Fields("mqty").Value), 2)
                                     mVctr = mVctr + 1
                                     Qty11 = Qty11 - vchdrs.Fields("mqty").Value
-                                    If Qty11 < 0 Then Qty11 = Qty11 * -1
-                                    strSql(mVctr) = GF.Format(Qty11, 2)
+                                    Lqty11 = Qty11
+                                    If Lqty11 < 0 Then Lqty11 = Lqty11 * -1
+                                    strSql(mVctr) = GF.Format(Lqty11, 2)
                                     If Len(Trim(Throw_Total_Footer(mVctr))) = 0 Then
                                         Throw_Total_Footer(mVctr) = 0
                                     End If
-                                    Throw_Total_Footer(mVctr) = GF.Format(Throw_Total_Footer(mVctr) + Qty11, 2)
+                                    Throw_Total_Footer(mVctr) = GF.Format(Throw_Total_Footer(mVctr) + Lqty11, 2)
                                     mVctr = mVctr + 1
                                 Else
                                     strSql(mVctr) = ""
@@ -1110,12 +1127,13 @@ Partial Public Class MixReport
                                     Throw_Total_Footer(mVctr) = GF.Format(Throw_Total_Footer(mVctr) + CDbl(vchdrs.Fields("aqty").Value), 2)
                                     mVctr = mVctr + 1
                                     Qty21 = Qty21 - vchdrs.Fields("aqty").Value
-                                    If Qty21 < 0 Then Qty21 = Qty21 * -1
-                                    strSql(mVctr) = GF.Format(Qty21, 2)
+                                    Lqty21 = Qty21
+                                    If Lqty21 < 0 Then Lqty21 = Lqty21 * -1
+                                    strSql(mVctr) = GF.Format(Lqty21, 2)
                                     If Len(Trim(Throw_Total_Footer(mVctr))) = 0 Then
                                         Throw_Total_Footer(mVctr) = 0
                                     End If
-                                    Throw_Total_Footer(mVctr) = GF.Format(Throw_Total_Footer(mVctr) + Qty21, 2)
+                                    Throw_Total_Footer(mVctr) = GF.Format(Throw_Total_Footer(mVctr) + Lqty21, 2)
                                     mVctr = mVctr + 1
                                 Else
                                     strSql(mVctr) = ""
@@ -1146,12 +1164,13 @@ Partial Public Class MixReport
                                     Throw_Total_Footer(mVctr) = GF.Format(Throw_Total_Footer(mVctr) + CDbl(vchdrs.Fields("mqty").Value), 2)
                                     mVctr = mVctr + 1
                                     Qty11 = Qty11 - vchdrs.Fields("mqty").Value
-                                    If Qty11 < 0 Then Qty11 = Qty11 * -1
-                                    strSql(mVctr) = GF.Format(Qty11, 2)
+                                    Lqty11 = Qty11
+                                    If Lqty11 < 0 Then Lqty11 = Lqty11 * -1
+                                    strSql(mVctr) = GF.Format(Lqty11, 2)
                                     If Len(Trim(Throw_Total_Footer(mVctr))) = 0 Then
                                         Throw_Total_Footer(mVctr) = 0
                                     End If
-                                    Throw_Total_Footer(mVctr) = GF.Format(Throw_Total_Footer(mVctr) + Qty11, 2)
+                                    Throw_Total_Footer(mVctr) = GF.Format(Throw_Total_Footer(mVctr) + Lqty11, 2)
                                     mVctr = mVctr + 1
                                 Else
                                     strSql(mVctr) = ""
@@ -1178,12 +1197,13 @@ Partial Public Class MixReport
                                     Throw_Total_Footer(mVctr) = GF.Format(Throw_Total_Footer(mVctr) + CDbl(vchdrs.Fields("sqty").Value), 2)
                                     mVctr = mVctr + 1
                                     Qty31 = Qty31 - vchdrs.Fields("sqty").Value
-                                    If Qty31 < 0 Then Qty31 = Qty31 * -1
-                                    strSql(mVctr) = GF.Format(Qty31, 2)
+                                    Lqty31 = Qty31
+                                    If Lqty31 < 0 Then Lqty31 = Lqty31 * -1
+                                    strSql(mVctr) = GF.Format(Lqty31, 2)
                                     If Len(Trim(Throw_Total_Footer(mVctr))) = 0 Then
                                         Throw_Total_Footer(mVctr) = 0
                                     End If
-                                    Throw_Total_Footer(mVctr) = GF.Format(Throw_Total_Footer(mVctr) + Qty31, 2)
+                                    Throw_Total_Footer(mVctr) = GF.Format(Throw_Total_Footer(mVctr) + Lqty31, 2)
                                     mVctr = mVctr + 1
                                 Else
                                     strSql(mVctr) = ""
@@ -1214,12 +1234,13 @@ Partial Public Class MixReport
                                 Throw_Total_Footer(mVctr) = GF.Format(Throw_Total_Footer(mVctr) + CDbl(vchdrs.Fields("qty").Value), 2)
                                 mVctr = mVctr + 1
                                 Qty11 = Qty11 - vchdrs.Fields("qty").Value
-                                If Qty11 < 0 Then Qty11 = Qty11 * -1
-                                strSql(mVctr) = GF.Format(Qty11, 2)
+                                Lqty11 = Qty11
+                                If Lqty11 < 0 Then Lqty11 = Lqty11 * -1
+                                strSql(mVctr) = GF.Format(Lqty11, 2)
                                 If Len(Trim(Throw_Total_Footer(mVctr))) = 0 Then
                                     Throw_Total_Footer(mVctr) = 0
                                 End If
-                                Throw_Total_Footer(mVctr) = GF.Format(Throw_Total_Footer(mVctr) + Qty11, 2)
+                                Throw_Total_Footer(mVctr) = GF.Format(Throw_Total_Footer(mVctr) + Lqty11, 2)
                                 mVctr = mVctr + 1
                             Else
                                 strSql(mVctr) = ""
@@ -1243,13 +1264,16 @@ Partial Public Class MixReport
                         MastList.Items.Add(nRow)
                         vchdrs.MoveNext()
                     Loop
+                    vchdrs.Close()
 
                     drs.MoveNext()
 
                 End While
+                drs.Close()
                 ' Moving to the next parameterconfig row repeats the column and row build for it.
                 pRSet.MoveNext()
             Loop
+            pRSet.Close()
         End If
         ' These run on both paths, after a finished build and after a stop request. They mark the
         ' report as done and hide the progress bar.
