@@ -38,6 +38,7 @@ Partial Public Class MixReport
                 Condstr = " and ip.vchtype not in(12,13,26,27,30,31,32,39,5,36) and ip.type<>4 and ip.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) "
                 Cond = " and vchtype not in(12,13,26,27,30,31,32,39,5,36) and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) "
             End If
+            Condstr = Condstr & " and ip.dated >= " & GetSQLDate1(CDate(ReportFilters(6)), 0, False) & " and ip.dated <= " & GetSQLDate1(CDate(ReportFilters(7)), 0, False) & " "
             If (ReportFilters(0) = "ALL" Or ReportFilters(0) = "GROUP" Or ReportFilters(0) = "SELECTED" Or ReportFilters(0) = "CATEGORY") Then
                 MastList.Columns.Add("Item Details", 330, System.Windows.Forms.HorizontalAlignment.Left)
                 If ReportFilters(11) = "Y" Then
@@ -386,8 +387,8 @@ Partial Public Class MixReport
                         If ReportFilters(11) = "Y" Then
                             If Not IsDBNull((rs.Fields("pname").Value)) Then
                                 ArrayHead(K) = rs.Fields("pname").Value
-                                K = K + 1
                             End If
+                            K = K + 1
                         End If
                         If ReportFilters(9) = "All" Then
                             ArrayHead(K) = rs.Fields("munit").Value
@@ -457,7 +458,7 @@ Partial Public Class MixReport
                                 End If
                                 K = K + 1
                             End If
-                            ArrayHead(K) = rs.Fields("aunit").Value
+                            ArrayHead(K) = IIf(IsDBNull(rs.Fields("aunit").Value), "", rs.Fields("aunit").Value)
                             K = K + 1
                             If Not IsDBNull(rs.Fields("aptqty1").Value) Then
                                 ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("aptqty1").Value), InvSettings.QtyDecimal)
@@ -524,7 +525,7 @@ Partial Public Class MixReport
                                 End If
                                 K = K + 1
                             End If
-                            ArrayHead(K) = rs.Fields("sunit").Value
+                            ArrayHead(K) = IIf(IsDBNull(rs.Fields("sunit").Value), "", rs.Fields("sunit").Value)
                             K = K + 1
                             If Not IsDBNull(rs.Fields("sptqty1").Value) Then
                                 ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("sptqty1").Value), InvSettings.QtyDecimal)
@@ -673,7 +674,9 @@ Partial Public Class MixReport
                         ArrayHead(K) = ""
                         K = K + 1
                         If ReportFilters(11) = "Y" Then
-                            ArrayHead(K) = rs.Fields("pname").Value
+                            If Not IsDBNull(rs.Fields("pname").Value) Then
+                                ArrayHead(K) = rs.Fields("pname").Value
+                            End If
                             K = K + 1
                         End If
                         If ReportFilters(9) = "All" Then
@@ -940,11 +943,11 @@ Partial Public Class MixReport
                                 Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("stqty1").Value * -1), InvSettings.QtyDecimal)
                                 K = K + 1
                                 If Not IsDBNull(rs.Fields("sqty1").Value) Then
-                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("sqty1").Value), InvSettings.QtyDecimal)
+                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("sqty1").Value * -1), InvSettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                         Throw_Total_Footer(K) = 0
                                     End If
-                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("sqty1").Value), InvSettings.QtyDecimal)
+                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("sqty1").Value * -1), InvSettings.QtyDecimal)
                                     K = K + 1
                                 End If
                             Else
@@ -1039,11 +1042,11 @@ Partial Public Class MixReport
                                 ArrayHead(K) = ""
                                 K = K + 1
                             Else
-                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("msqty1").Value), InvSettings.QtyDecimal)
+                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("msqty1").Value * -1), InvSettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                     Throw_Total_Footer(K) = 0
                                 End If
-                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("msqty1").Value), InvSettings.QtyDecimal)
+                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("msqty1").Value * -1), InvSettings.QtyDecimal)
                                 K = K + 1
                             End If
                         Else
@@ -1109,11 +1112,11 @@ Partial Public Class MixReport
                                 ArrayHead(K) = ""
                                 K = K + 1
                             Else
-                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("asqty1").Value), InvSettings.QtyDecimal)
+                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("asqty1").Value * -1), InvSettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                     Throw_Total_Footer(K) = 0
                                 End If
-                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("asqty1").Value), InvSettings.QtyDecimal)
+                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("asqty1").Value * -1), InvSettings.QtyDecimal)
                                 K = K + 1
                             End If
                         Else
@@ -1145,11 +1148,11 @@ Partial Public Class MixReport
                         ArrayHead(K) = rs.Fields("sunit").Value
                         K = K + 1
                         If Not IsDBNull(rs.Fields("sptqty1").Value) Then
-                            ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("sptqty1").Value), CurSettings.CurrencyDecimalPlace)
+                            ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("sptqty1").Value), InvSettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                 Throw_Total_Footer(K) = 0
                             End If
-                            Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("sptqty1").Value), CurSettings.CurrencyDecimalPlace)
+                            Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("sptqty1").Value), InvSettings.QtyDecimal)
                             K = K + 1
                             If IsDBNull(rs.Fields("spqty1").Value) Then
                                 ArrayHead(K) = ""
@@ -1179,11 +1182,11 @@ Partial Public Class MixReport
                                 ArrayHead(K) = ""
                                 K = K + 1
                             Else
-                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("ssqty1").Value), 2)
+                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("ssqty1").Value * -1), 2)
                                 If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                     Throw_Total_Footer(K) = 0
                                 End If
-                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("ssqty1").Value), InvSettings.QtyDecimal)
+                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("ssqty1").Value * -1), InvSettings.QtyDecimal)
                                 K = K + 1
                             End If
                         Else
@@ -1280,11 +1283,11 @@ Partial Public Class MixReport
                             If Not IsDBNull(rs.Fields("samt").Value) Then
                                 Mstqty = CDbl(rs.Fields("samt").Value)
                             End If
-                            ArrayHead(K) = FormatDecimal(CDbl((Mstqty) * -1), CurSettings.CurrencyDecimalPlace)
+                            ArrayHead(K) = FormatDecimal(CDbl(Mstqty), CurSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                 Throw_Total_Footer(K) = 0
                             End If
-                            Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl((Mstqty) * -1), CurSettings.CurrencyDecimalPlace)
+                            Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(Mstqty), CurSettings.CurrencyDecimalPlace)
                             K = K + 1
                         End If
                     End If
