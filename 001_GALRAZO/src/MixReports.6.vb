@@ -322,6 +322,7 @@ Partial Public Class MixReport
 
 1000:
         ' This cleanup is reached after a full run, after an abort and on a skipped refresh.
+        If tmpRS1 IsNot Nothing AndAlso (tmpRS1.State And ADODB.ObjectStateEnum.adStateOpen) <> 0 Then tmpRS1.Close()
         AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
