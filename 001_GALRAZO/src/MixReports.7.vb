@@ -221,6 +221,7 @@ Partial Public Class MixReport
                 MastList.Items.Add(lvtmp)
                 rs.MoveNext()
             Loop
+            rs.Close()
         End If
         ' Both the stop path and the normal path end here. Each marks the report as finished,
         ' hides the progress bar and lets the form repaint.
