@@ -116,7 +116,7 @@ Partial Public Class MixReport
                     ItmArr(7) = ""
                     Currentrow = 8
                     If ReportFilters(4) = "Y" Then
-                        ItmArr(Currentrow) = RsExpr.Fields("narration").Value  'Narration
+                        ItmArr(Currentrow) = If(IsDBNull(RsExpr.Fields("narration").Value), "", RsExpr.Fields("narration").Value)  'Narration
                         Currentrow = Currentrow + 1
                     End If
                     If ReportFilters(5) = "Y" Then
@@ -263,7 +263,7 @@ Partial Public Class MixReport
                                 ItmArr(Currentrow) = "N.A"
                             End If
                             Currentrow = Currentrow + 1
-                            ItmArr(Currentrow) = Rs.Fields("t2").Value 'instno
+                            ItmArr(Currentrow) = If(IsDBNull(Rs.Fields("t2").Value), "", Rs.Fields("t2").Value) 'instno
                         End If
                     Else
                         ItmArr(0) = "" 'date
@@ -326,7 +326,7 @@ Partial Public Class MixReport
                                 ItmArr(Currentrow) = "N.A"
                             End If
                             Currentrow = Currentrow + 1
-                            ItmArr(Currentrow) = Rs.Fields("t2").Value 'instno
+                            ItmArr(Currentrow) = If(IsDBNull(Rs.Fields("t2").Value), "", Rs.Fields("t2").Value) 'instno
                         End If
                     End If
                     ConcatKey = Rs.Fields("vchcode").Value
