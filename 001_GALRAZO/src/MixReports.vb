@@ -130,7 +130,7 @@ Partial Public Class MixReport
             Dim rsRowdetail As New ADODB.Recordset
             rsRowdetail = DbQuery.RunSqlQueryReturn(query, 1)
 
-            ' These codes go into each row's Tag and are kept from row to row between assignments.
+            ' These codes go into each row's Tag and are set again for each row from its lot.
             Dim prodVchcode, jobOrderVchcode, jobRecVchcode, packIssueVchcode, saleVchcode As Long
             Dim prodSeries, jobOrderSeries, jobRecSeries, packIssueSeries, saleSeries As Long
             Dim totcon As Double
@@ -188,6 +188,8 @@ Partial Public Class MixReport
                 query += " where    lotno =  " & QuoteSqlString(lot)
 
                 rsRow = DbQuery.RunSqlQueryReturn(query, 1)
+                prodVchcode = 0 : jobOrderVchcode = 0 : jobRecVchcode = 0 : packIssueVchcode = 0 : saleVchcode = 0
+                prodSeries = 0 : jobOrderSeries = 0 : jobRecSeries = 0 : packIssueSeries = 0 : saleSeries = 0
 
                 For i As Integer = 0 To rsRow.RecordCount - 1
                     If rsRow("vchtype").Value = 6 Then
@@ -208,6 +210,7 @@ Partial Public Class MixReport
                     End If
                     rsRow.MoveNext()
                 Next
+                rsRow.Close()
                 ' The first row of a lot fills every column. Later rows of the same lot blank the
                 ' lot, date, grey item and consumed quantity, and blank any number equal to the
                 ' one on the row before. Only the numbers shown are added to the footer, so a
@@ -534,6 +537,7 @@ Partial Public Class MixReport
                 MastList.Items.Add(Itemx)
                 rsRowdetail.MoveNext()
             End While
+            rsRowdetail.Close()
         End If
         ' Both branches end here. The abort flags are left set and the progress bar hidden,
         ' whether the report finished or was stopped.
