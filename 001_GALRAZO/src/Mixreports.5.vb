@@ -172,6 +172,8 @@ Partial Public Class MixReport
                     ' remaining accounts and lands on the shared cleanup. Rows already added stay
                     ' in the grid, and the footer keeps its partial totals.
                     If Common.reportAbort = True Then
+                        rsTranGrp.Close()
+                        rsSubgroupMaster.Close()
                         GoTo ReportEnd
                     Else
                         ' cntr is reset to 1 for every account, and each query returns at most one
@@ -820,9 +822,11 @@ Partial Public Class MixReport
                         rsTranGrp.MoveNext()
                     End If
                 End While
+                rsTranGrp.Close()
                 ' Advanced only after this account's rows have been drained by the inner loop.
                 rsSubgroupMaster.MoveNext()
             End While
+            rsSubgroupMaster.Close()
         End If
 ReportEnd:
         Common.tmpentercnt = True
