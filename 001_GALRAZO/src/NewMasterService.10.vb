@@ -741,6 +741,8 @@ Partial Public Class NewMasterService
                 End If
             End If
         End If
+        If rsTran.State = 1 Then rsTran.Close()
+        If rsDiscntMark.State = 1 Then rsDiscntMark.Close()
         Return Price
     End Function
 
