@@ -94,7 +94,7 @@ Partial Public Class NewMasterService
                 If ValuationMethod = 1 Then
                     ' This is the opening average rate, for example 500 / 50 = 10. Method 1 falls
                     ' back to it when no later row sets a rate.
-                    If Not IsDBNull(RS.Fields("MainOpnStock").Value) Then Price4 = CDbl(RS.Fields("MainOpnAmt").Value) / CDbl(RS.Fields("MainOpnStock").Value)
+                    If Not IsDBNull(RS.Fields("MainOpnStock").Value) AndAlso Not IsDBNull(RS.Fields("MainOpnAmt").Value) AndAlso CDbl(RS.Fields("MainOpnStock").Value) <> 0 Then Price4 = CDbl(RS.Fields("MainOpnAmt").Value) / CDbl(RS.Fields("MainOpnStock").Value)
                 End If
             End If
 
@@ -133,7 +133,7 @@ Partial Public Class NewMasterService
                 Call RS.Open(SqlStr, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                 If RS.RecordCount > 0 Then
                     While Not RS.EOF
-                        If Not IsDBNull(RS.Fields("v145").Value) And CDbl(RS.Fields("v145").Value * -1) Then
+                        If Not IsDBNull(RS.Fields("v145").Value) AndAlso CDbl(RS.Fields("v145").Value * -1) Then
                             Price4 = CDbl(RS.Fields("v151").Value) / CDbl(RS.Fields("v145").Value)
                         End If
                         RS.MoveNext()
@@ -179,7 +179,7 @@ Partial Public Class NewMasterService
         ElseIf ValuationMethod = 0 Then
             Dim StkQty As Double
             StkQty = 0 : OPQty = 0 : OpAmt = 0 : OpRate = 0 : QtyPartConsume = 0 : NegQty = 0 : RemRate = 0
-            ' Layers are stored at indices 0 to 1000. The loops below read only 0 to 999.
+            ' Layers start at indices 0 to 1000, and the arrays grow when more are stored.
             ReDim QtyArr(1000)
             ReDim Rate_Main_Purch(1000)
             ReDim Purch_value(1000)
@@ -291,6 +291,11 @@ Partial Public Class NewMasterService
 
                         If OPQty > 0 Then
                             NegQty = 0
+                            If NoofTrans >= UBound(QtyArr) Then
+                                ReDim Preserve QtyArr(UBound(QtyArr) + 1000)
+                                ReDim Preserve Rate_Main_Purch(UBound(Rate_Main_Purch) + 1000)
+                                ReDim Preserve Purch_value(UBound(Purch_value) + 1000)
+                            End If
                             QtyArr(NoofTrans) = OPQty
                             Rate_Main_Purch(NoofTrans) = OpRate
                             Purch_value(NoofTrans) = OpAmt
@@ -307,12 +312,12 @@ Partial Public Class NewMasterService
             If StkQty > 0 Then
                 ''many transaction fall in this case so use for
                 OPQty = StkQty : OpAmt = 0 : OpRate = 0 : QtyPartConsume = 0 : RemRate = 0
-                ' Costs StkQty from the layers. The first layer is taken whole, and the remainder
+                ' Costs StkQty from the layers. Layers are taken whole in order, and the remainder
                 ' is priced at the next layer's rate. Example: layers 15 at 4 (60) and 20 at 5
                 ' with StkQty 25 give 60 + 10 × 5 = 110, and 110 / 25 = 4.4.
-                For NoofTrans = 0 To 999
-                    If QtyArr(NoofTrans) - OPQty < 0 Then
-                        OPQty = QtyArr(NoofTrans) - OPQty
+                For NoofTrans = 0 To UBound(QtyArr)
+                    If QtyArr(NoofTrans) <> 0 AndAlso QtyArr(NoofTrans) - OPQty < 0 Then
+                        OPQty = OPQty - QtyArr(NoofTrans)
                         OpAmt = OpAmt + Purch_value(NoofTrans)
                         RemRate = Rate_Main_Purch(NoofTrans)
                     Else
@@ -426,7 +431,7 @@ Partial Public Class NewMasterService
                                     prevprice1 = prevprice1
                                     ' Types 9 and 3 revalue the new balance at the previous
                                     ' average rather than adding their own amount.
-                                    prevprice1 = CDbl(NumberToWords.FormatAmount(prevprice1 / balqty2, StkM)) * balqty
+                                    If balqty2 <> 0 Then prevprice1 = CDbl(NumberToWords.FormatAmount(prevprice1 / balqty2, StkM)) * balqty
                                 Else
                                     ' A receipt larger than the resulting balance has covered a
                                     ' negative stock. The combined value per received unit then
@@ -487,6 +492,7 @@ Partial Public Class NewMasterService
 
         End If
 
+        If RS.State = 1 Then RS.Close()
         ' Both branches pass through FormatAmount with StkM, the item price decimal setting, so
         ' zero is formatted the same way.
         If LastPrice1stpurch <> 0 Then
