@@ -209,10 +209,10 @@ Partial Public Class NewMasterService
             If RsCo2.RecordCount > 0 Then
                 Do While Not RsCo2.EOF
                     ' runningamt2 and ThisAvgQty both start at 0, so the first row with a
-                    ' non-negative v2 sets the rate to v4 / v2 and the GoTo ends the scan. For
+                    ' positive v2 sets the rate to v4 / v2 and the GoTo ends the scan. For
                     ' example, an opening row with v2 100 and v4 2500 gives 25. If no row
                     ' qualifies, the result is 0.
-                    If CDbl(RsCo2.Fields("v2").Value) - runningamt2 >= 0 Then
+                    If CDbl(RsCo2.Fields("v2").Value) - runningamt2 > 0 Then
                         AvgAmt = CDbl(RsCo2.Fields("v4").Value) / CDbl(RsCo2.Fields("v2").Value)
                         ThisAvgAmt = 0
                         GoTo issuev1
@@ -342,7 +342,7 @@ issuev1:
                                 ' For vchtype 9 or 3, the old rate is carried over to the new
                                 ' balance. For example, a value of 1000 over a previous stock of
                                 ' 40 gives 25, and a new stock of 50 gives 1250.
-                                BalValue = BalValue / LastRate * BalStock
+                                If LastRate <> 0 Then BalValue = BalValue / LastRate * BalStock
                             Else
                                 If TtlSold > BalStock Then
                                     BalValue = BalValue + ThisAmount
@@ -390,6 +390,7 @@ issuev1:
 
         End If
         'end of CostingTypes
+        If RsCo2.State = 1 Then RsCo2.Close()
 
         If ItemCost <> 0 Then
             ' FormatAmount2 applies here too, and so does CoRate from v8. Method 3 results may
