@@ -86,7 +86,7 @@ Partial Public Class NewMasterService
                 MRS.Open(strSql, DatabaseHandles.Connection2, 2, 3)
                 If MRS.RecordCount > 0 Then
                     Do While MRS.EOF = False
-                        If Not IsDBNull(MRS.Fields("MQty").Value) Then
+                        If Not IsDBNull(MRS.Fields("MQty").Value) AndAlso CDbl(MRS.Fields("MQty").Value) <> 0 Then
                             OpnVRate = CDbl(MRS.Fields("MAmt").Value) / CDbl(MRS.Fields("MQty").Value)
                         End If
                         MRS.MoveNext()
@@ -239,7 +239,7 @@ Partial Public Class NewMasterService
                     If BalQty <> 0 Then
                         DPR = FormatAmount(BalAmt / BalQty, IRD)
                     Else
-                        DPR = MRS.Fields("Price").Value
+                        If Not IsDBNull(MRS.Fields("Price").Value) Then DPR = MRS.Fields("Price").Value
                     End If
                     MRS.MoveNext()
                 Loop
@@ -294,7 +294,7 @@ Partial Public Class NewMasterService
                             Else
                                 If MRS.Fields("vchtype").Value = 9 Or MRS.Fields("vchtype").Value = 3 Then
                                     OpnValue = OpnValue
-                                    OpnValue = (OpnValue / MainOpnStock) * OpnStock
+                                    If MainOpnStock <> 0 Then OpnValue = (OpnValue / MainOpnStock) * OpnStock
                                 ElseIf T_Main > OpnStock Then
                                     OpnValue = OpnValue + Sale_Val
                                     OpnValue = FormatAmount(OpnValue / T_Main, 2) * OpnStock
@@ -334,6 +334,7 @@ Partial Public Class NewMasterService
                 End If
             End If
         End If
+        If MRS.State = 1 Then MRS.Close()
         ' Every path, including zero, is rounded to IRD places.
         If DPR <> 0 Then ItemCosting_Sub = FormatAmount(DPR, IRD) Else ItemCosting_Sub = FormatAmount(0, IRD)
 
@@ -354,6 +355,7 @@ Partial Public Class NewMasterService
         If Rs.RecordCount > 0 Then
             Tax_Categ_Cod = Rs.Fields("v40").Value
         End If
+        If Rs.State = 1 Then Rs.Close()
         Return Tax_Categ_Cod
     End Function
 
