@@ -203,9 +203,9 @@ Partial Public Class NewMasterService
             ' account's v19, v5 or v9. A code with no matching row yields NULL.
             rs.Open("SELECT (select name from Master1 as M where M.code= master1.v19) as StateNameString,(select name from Master1 as M where M.code= master1.v5) as DefaultSaleTypeName,(select name from Master1 as M where M.code= master1.v9) as DefaultPurcTypeName  FROM Master1 where Code = " & Master_Code & " ", DatabaseHandles.Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic, -1)
             While Not rs.EOF
-                ' Only this name is read without an IsDBNull guard. The two type names below keep
-                ' their previous values when the lookup finds no row.
-                udtTempMasterDetail.StateNameString = rs.Fields("StateNameString").Value
+                ' Each name is read with an IsDBNull guard, so it keeps its previous value when the
+                ' lookup finds no row.
+                If Not IsDBNull(rs.Fields("StateNameString").Value) Then udtTempMasterDetail.StateNameString = rs.Fields("StateNameString").Value
                 If Not IsDBNull(rs.Fields("DefaultSaleTypeName").Value) Then udtTempMasterDetail.DefaultSaleTypeName = rs.Fields("DefaultSaleTypeName").Value
                 If Not IsDBNull(rs.Fields("DefaultPurcTypeName").Value) Then udtTempMasterDetail.DefaultPurcTypeName = rs.Fields("DefaultPurcTypeName").Value
                 rs.MoveNext()
@@ -303,6 +303,8 @@ Partial Public Class NewMasterService
             rs.Open(qrystr, DatabaseHandles.Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic, -1)
             i = 0
         Catch ex As Exception
+        Finally
+            If rs IsNot Nothing AndAlso rs.State = 1 Then rs.Close()
         End Try
         ' The same structure is returned whether loading finished, stopped early through the
         ' Catch, or found no Master1 row.
