@@ -895,29 +895,30 @@ Partial Public Class NewMasterService
         ' code is followed by ", ". The string therefore ends in a separator that must be trimmed
         ' before use in an IN list. A group 5 with no sub-groups gives "5 ,".
         strCode = tempGrpName & " ,"
-        ' There are exactly 21 passes, so groups nested deeper than that are never reached.
-        ' Example: if 10 has child 11 and 11 has child 12, the result is "10 ,12, 11, 12, ", with
-        ' 12 listed twice.
+        ' There are at most 21 passes, each adding two levels, so groups nested more than 42
+        ' levels down are never reached.
+        ' Example: if 10 has child 11 and 11 has child 12, the result is "10 ,12, 11, ".
         For iCounter = 0 To 20
             rsPop = New ADODB.Recordset
             ' Codes are concatenated into the SQL text. tmpBrowseParent holds either the Long
-            ' argument or a code read back from master1.
+            ' argument or codes read back from master1.
             tmpQry = "select code from master1 where  mastertype=1 and parentgrp in(" & tmpBrowseParent & " )"
             rsPop = AppGlobals.QueryExecutor.RunSqlQueryReturn(tmpQry, 1)
             ' An ADO RecordCount of -1 (count unknown) also passes this test; the EOF loop is what
-            ' stops on an empty result. When no row is found, tmpBrowseParent is unchanged, so the
-            ' remaining passes repeat the same query and add no codes.
+            ' stops on an empty result. When no row is found, no further codes are added.
             If rsPop.RecordCount <> 0 Then
+                ' This collects the grandchild codes found in this pass, under which the next
+                ' pass queries.
+                tmpBrowseParent = ""
                 While rsPop.EOF = False
-                    ' This is overwritten on every row. After the loop it holds only the code of
-                    ' the last row read, so the next pass queries that group's children alone.
-                    tmpBrowseParent = rsPop.Fields("Code").Value
                     Dim rsPopUnderParent As ADODB.Recordset
                     rsPopUnderParent = New ADODB.Recordset
                     Dim tmpQryUnderParent As String
                     tmpQryUnderParent = "select code from master1 where  mastertype=1 and parentgrp in(" & rsPop.Fields("Code").Value & " )"
                     rsPopUnderParent = AppGlobals.QueryExecutor.RunSqlQueryReturn(tmpQryUnderParent, 1)
                     While rsPopUnderParent.EOF = False
+                        If tmpBrowseParent <> "" Then tmpBrowseParent = tmpBrowseParent & ", "
+                        tmpBrowseParent = tmpBrowseParent & rsPopUnderParent.Fields("Code").Value
                         ' Grandchild codes are appended before their parent's own code at 844, so
                         ' the list is not in tree order.
                         strCode = strCode & rsPopUnderParent.Fields("Code").Value & ", "
@@ -928,6 +929,7 @@ Partial Public Class NewMasterService
 
                     rsPop.MoveNext()
                 End While
+                If tmpBrowseParent = "" Then Exit For
             End If
         Next
 
@@ -955,14 +957,16 @@ Partial Public Class NewMasterService
             tmpQry = "select code from master1 where  mastertype=5 and parentgrp in(" & tmpBrowseParent & " )"
             rsPop = AppGlobals.QueryExecutor.RunSqlQueryReturn(tmpQry, 1)
             If rsPop.RecordCount <> 0 Then
+                tmpBrowseParent = ""
                 While rsPop.EOF = False
-                    tmpBrowseParent = rsPop.Fields("Code").Value
                     Dim rsPopUnderParent As ADODB.Recordset
                     rsPopUnderParent = New ADODB.Recordset
                     Dim tmpQryUnderParent As String
                     tmpQryUnderParent = "select code from master1 where  mastertype=5 and parentgrp in(" & rsPop.Fields("Code").Value & " )"
                     rsPopUnderParent = AppGlobals.QueryExecutor.RunSqlQueryReturn(tmpQryUnderParent, 1)
                     While rsPopUnderParent.EOF = False
+                        If tmpBrowseParent <> "" Then tmpBrowseParent = tmpBrowseParent & ", "
+                        tmpBrowseParent = tmpBrowseParent & rsPopUnderParent.Fields("Code").Value
                         strCode = strCode & rsPopUnderParent.Fields("Code").Value & ", "
                         rsPopUnderParent.MoveNext()
                     End While
@@ -971,6 +975,7 @@ Partial Public Class NewMasterService
 
                     rsPop.MoveNext()
                 End While
+                If tmpBrowseParent = "" Then Exit For
             End If
         Next
 
