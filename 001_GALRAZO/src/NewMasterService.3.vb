@@ -13,16 +13,18 @@ Partial Public Class NewMasterService
 
         rsDelcode = New ADODB.Recordset
         rsDelcode.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-        If rsDelcode.State = ADODB.ObjectStateEnum.adStateOpen Then rsDelcode.Close()
-        rsDelcode.Open("Delete from  ItemParameterDetails  where bincode = " & vcode & "  ", DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic, ADODB.ExecuteOptionEnum.adOptionUnspecified)
 
 
         rssrnoAdo = New ADODB.Recordset
+        rssrnoAdo.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         FINDInAddo = "SELECT *  FROM ItemParameterDetails  where vchcode = 0 and  bincode = " & vcode & " and ItemCode = " & Itemcode & "  order by Srno "
         i = 0
 
         If rssrnoAdo.State = ADODB.ObjectStateEnum.adStateOpen Then rssrnoAdo.Close()
         rssrnoAdo.Open(FINDInAddo, DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic, ADODB.ExecuteOptionEnum.adOptionUnspecified)
+
+        If rsDelcode.State = ADODB.ObjectStateEnum.adStateOpen Then rsDelcode.Close()
+        rsDelcode.Open("Delete from  ItemParameterDetails  where bincode = " & vcode & "  ", DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic, ADODB.ExecuteOptionEnum.adOptionUnspecified)
 
         Do While Not rssrnoAdo.EOF
 
