@@ -15,20 +15,18 @@ Partial Public Class NewMasterService
         Dim i As Integer
         rsOpening.CursorLocation = ADODB.CursorLocationEnum.adUseClient
 
-        ' State 1 means the recordset is open, and ADODB raises an error when Open is called on an
-        ' open recordset. That is why every reuse of rsOpening is preceded by this check.
-        If rsOpening.State = 1 Then rsOpening.Close()
-        ' Deletes every row for this bin code, whatever its item or voucher. The select below is
-        ' narrower: only voucher 0 and the given item.
-        rsOpening.Open("Delete from  ItemSerialNumer  where   bincode = " & BinCode & "  ", DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
-
         rsOpeningSub = New ADODB.Recordset
+        rsOpeningSub.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         ' If ItemCode is omitted it is Nothing, which is 0 for a Long, so the query matches
         ' ItemCode = 0.
         SQLQuery = "SELECT *  FROM ItemSerialNumer  where vchcode = 0 and BinCode = " & BinCode & " and ItemCode = " & ItemCode & " order by GridSN "
         i = 0
+        rsOpeningSub.Open(SQLQuery, DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
+        ' State 1 means the recordset is open, and ADODB raises an error when Open is called on an
+        ' open recordset. That is why every reuse of rsOpening is preceded by this check.
         If rsOpening.State = 1 Then rsOpening.Close()
-        rsOpening.Open(SQLQuery, DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
+        ' Deletes the rows just read by the select above: voucher 0, this bin code and the given item.
+        rsOpening.Open("Delete from  ItemSerialNumer  where vchcode = 0 and bincode = " & BinCode & " and ItemCode = " & ItemCode & "  ", DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
         With udtItemBin
             Do While Not rsOpeningSub.EOF
                 ' Sizes the array to i + 1, leaving one spare slot past the last filled entry. For
@@ -155,17 +153,16 @@ Partial Public Class NewMasterService
         Dim i As Integer
         rsOpening.CursorLocation = ADODB.CursorLocationEnum.adUseClient
 
-        If rsOpening.State = 1 Then rsOpening.Close()
-        ' mcno is zero-based and MCSrNo is one-based: mcno 0 targets MCSrNo 1. This delete filters
-        ' only on MCSrNo, not on the master code.
-        rsOpening.Open("Delete from  MasterBinItem  where MCSrNo = " & mcno + 1, DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
-
         rsOpeningSub = New ADODB.Recordset
+        rsOpeningSub.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         ' If mcode is omitted it is 0 for a Long, so only rows with mastercode = 0 match.
         SQLQuery = "SELECT *  FROM MasterBinItem  where mastercode = " & mcode & " and  MCSrNo = " & (mcno + 1) & " and vchcode = 0 and vchtype = 0 order by SrNo "
         i = 0
+        rsOpeningSub.Open(SQLQuery, DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
         If rsOpening.State = 1 Then rsOpening.Close()
-        rsOpening.Open(SQLQuery, DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
+        ' mcno is zero-based and MCSrNo is one-based: mcno 0 targets MCSrNo 1. This delete uses
+        ' the same filter as the select above.
+        rsOpening.Open("Delete from  MasterBinItem  where mastercode = " & mcode & " and MCSrNo = " & (mcno + 1) & " and vchcode = 0 and vchtype = 0", DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
         With udtItem
             Do While Not rsOpeningSub.EOF
                 ' Same growth rule as for serial numbers: one spare empty slot after the last bin.
@@ -224,16 +221,15 @@ Partial Public Class NewMasterService
         Dim i As Integer
         rsOpening.CursorLocation = ADODB.CursorLocationEnum.adUseClient
 
-        If rsOpening.State = 1 Then rsOpening.Close()
-        ' Deletes every MRP row for this bin code, with no filter on item or voucher, unlike the
-        ' select below.
-        rsOpening.Open("Delete from  ItemMRPWiseDetails  where   bincode = " & BinCode & "  ", DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
-
         rsOpeningSub = New ADODB.Recordset
+        rsOpeningSub.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         SQLQuery = "SELECT *  FROM ItemMRPWiseDetails  where vchcode = 0 and BinCode = " & BinCode & " and ItemCode = " & ItemCode & " order by SrNo "
         i = 0
+        rsOpeningSub.Open(SQLQuery, DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
         If rsOpening.State = 1 Then rsOpening.Close()
-        rsOpening.Open(SQLQuery, DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
+        ' Deletes the MRP rows just read by the select above: voucher 0, this bin code and the
+        ' given item.
+        rsOpening.Open("Delete from  ItemMRPWiseDetails  where vchcode = 0 and bincode = " & BinCode & " and ItemCode = " & ItemCode & "  ", DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
         With udtItemBin
             Do While Not rsOpeningSub.EOF
                 If rsOpening.State = 1 Then rsOpening.Close()
