@@ -50,6 +50,7 @@ Partial Public Class NewMasterService
         If RsChk.RecordCount > 0 Then
             If Not IsDBNull(RsChk.Fields(0).Value) Then BooksFromDate = RsChk.Fields(0).Value
         End If
+        RsChk.Close()
         ' When the series has no voucher in that year, or its date is null, the start of the book
         ' year is returned unchanged.
         GetLastVchDate = BooksFromDate
@@ -70,6 +71,7 @@ Partial Public Class NewMasterService
         If RsChk.RecordCount > 0 Then
             If Not IsDBNull(RsChk.Fields(1).Value) Then GetLastVchMCName = RsChk.Fields(1).Value
         End If
+        RsChk.Close()
     End Function
 
     Public Function GetLastVchSTPTName(SelectVchSeriesCode As Long) As String
@@ -83,6 +85,7 @@ Partial Public Class NewMasterService
         If RsChk.RecordCount > 0 Then
             If Not IsDBNull(RsChk.Fields(1).Value) Then GetLastVchSTPTName = RsChk.Fields(1).Value
         End If
+        RsChk.Close()
     End Function
 
     ''' <summary>
