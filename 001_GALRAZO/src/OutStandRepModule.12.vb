@@ -153,7 +153,7 @@ Partial Public Class OutStandRepModule
         DateDiff = 0
         Do While coaRs.EOF = False
             ' Checked once per row, so an abort stops the loop before the next row is added.
-            If ReportSettings.ReportAbort Then Exit Sub
+            If ReportSettings.ReportAbort Then Exit Do
             PrgressBar.Value = (ReportProgressCount / coaRs.RecordCount) * 100
             ReportProgressCount = ReportProgressCount + 1
 
@@ -212,11 +212,10 @@ Partial Public Class OutStandRepModule
                 ' Only basis "B" ages from the bill date; every other basis, including "D", ages
                 ' from the due date.
                 If ReportFilters.Item(3) = "B" Then
-                    ' The date goes through a dd-MM-yyyy string and back into a Date before the
-                    ' day count.
-                    refdate = Format(coaRs.Fields("dated").Value, "dd-MM-yyyy")
+                    ' The time part of the date is dropped before the day count.
+                    refdate = CDate(coaRs.Fields("dated").Value).Date
                 Else
-                    refdate = Format(coaRs.Fields("Duedate").Value, "dd-MM-yyyy")
+                    refdate = CDate(coaRs.Fields("Duedate").Value).Date
                 End If
                 ' Days from the reference date to the as-on date, positive once overdue. For
                 ' example, a due date of 1 March with an as-on date of 31 March gives 30.
@@ -335,6 +334,7 @@ Partial Public Class OutStandRepModule
 
             coaRs.MoveNext()
         Loop
+        coaRs.Close()
         MastList.EndUpdate()
 
         ' ReportAbort is left set when the report finishes. A later run reaches rows only if the
