@@ -115,7 +115,7 @@ Partial Public Class OutStandRepModule
         Do While MastRecordSet1.EOF = False
             ' The abort flag is checked once per row. Leaving here keeps the rows added so far and
             ' leaves the progress bar visible.
-            If objGlobals.reportAbort = True Then Exit Sub
+            If objGlobals.reportAbort = True Then MastRecordSet1.Close() : Exit Sub
             PrgressBar.Value = CInt((totalrows / MastRecordSet1.RecordCount * 100))
             totalrows = totalrows + 1
             ' FldArrayitem is reused for every row, so each slot is reset here. Without this, a
@@ -280,6 +280,7 @@ Partial Public Class OutStandRepModule
             MastList.Items.Add(newitem)
             MastRecordSet1.MoveNext()
         Loop
+        MastRecordSet1.Close()
         ' This ends in the same state as the early exit. DoEvents lets the hidden progress bar and
         ' the new rows repaint before control returns.
         objGlobals.tmpentercnt = True
