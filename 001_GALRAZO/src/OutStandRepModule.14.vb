@@ -104,6 +104,9 @@ Partial Public Class OutStandRepModule
 
 		Do While RSet.EOF = False
 			If ReportState.reportAbort = True Then
+				RSet.Close()
+				MastList.EndUpdate()
+				PrgressBar.Visible = False
 				Exit Sub
 
 			End If
@@ -307,12 +310,13 @@ Partial Public Class OutStandRepModule
 
 			RSet.MoveNext()
 		Loop
+		RSet.Close()
 		If ReportFilters(0) = "Y" Then
 			Dim RSet2 As New ADODB.Recordset
 			' The closing balance is the signed sum of the amounts, unlike the column totals of
 			' absolute values. Entries of +5000 and -3000 give a closing of 2000 while the columns
 			' show 5000 and 3000.
-			RSet2 = AppGlobals.QueryExec.RunSqlQueryReturn("select sum(amount) as closing ,refno from masteropening where refno = '" & Replace(ReportFilters(2), "'", "''") & "' and mastercode in (" & AppGlobals.MasterSrv.MasterName2Code(ReportFilters(1), 2) & ")  group by refno ")
+			RSet2 = AppGlobals.QueryExec.RunSqlQueryReturn("select sum(amount) as closing ,refno from masteropening where refno = '" & Replace(ReportFilters(2), "'", "''") & "' and mastercode in (" & AppGlobals.MasterSrv.MasterName2Code(ReportFilters(1), 2) & ") " & BranchFilter & " group by refno ")
 			Do While RSet2.EOF = False
 
 				If IsDBNull(RSet2.Fields("refno").Value) Then
@@ -330,6 +334,7 @@ Partial Public Class OutStandRepModule
 				RSet2.MoveNext()
 
 			Loop
+			RSet2.Close()
 		End If
 
 		' The footer array is replaced by the totals computed from the list, and the caller
