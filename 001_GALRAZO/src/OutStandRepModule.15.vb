@@ -167,7 +167,7 @@ Partial Public Class OutStandRepModule
 
                 ' Checked once per row. Rows already added stay in the list when the loop is left
                 ' here.
-                If StockReportEntry.reportAbort Then Exit Sub
+                If StockReportEntry.reportAbort Then Exit Do
 
                 ' Example: at the 50th row of 200, the bar shows CInt(0.25 * 100) = 25.
                 PrgressBar.Value = CInt((tmpxcnt / msRs.RecordCount) * 100)
@@ -412,7 +412,7 @@ Partial Public Class OutStandRepModule
             tmpxcnt = 1
             Do While Not msRs.EOF
 
-                If StockReportEntry.reportAbort Then Exit Sub
+                If StockReportEntry.reportAbort Then Exit Do
 
                 PrgressBar.Value = CInt((tmpxcnt / msRs.RecordCount) * 100)
                 tmpxcnt = tmpxcnt + 1
