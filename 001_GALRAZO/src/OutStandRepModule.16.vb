@@ -123,6 +123,10 @@ Partial Public Class OutStandRepModule
         tmpint = 1
         While Not RstObj0101.EOF
             If GlobalVars.reportAbort = True Then
+                MastList.EndUpdate()
+                GlobalVars.tmpentercnt = True
+                PrgressBar.Visible = False
+                System.Windows.Forms.Application.DoEvents()
                 Exit Sub
             End If
 
