@@ -79,6 +79,8 @@ Partial Public Class OutStandRepModule
                 payablebal = 0
                 recvablebal = 0
                 If ReportGlobals.reportAbort = True Then
+                    MastList.EndUpdate()
+                    PrgressBar.Visible = False
                     Exit Sub
                 End If
                 PrgressBar.Value = (hppp / rst.RecordCount) * 100
@@ -144,7 +146,7 @@ Partial Public Class OutStandRepModule
                 strSQL = " select vchcode,vchtype,(select seriescode from tran1 where vchcode=MasterOpening.vchcode) as scode,"
                 strSQL = strSQL & " refno,refcode,amount from MasterOpening  where method='Adj. Ref.' "
                 strSQL = strSQL & " and refcode not in (select m1.refcode from MasterOpening as m1 where m1.Method <>'Adj. Ref.' and mastercode=" & rst.Fields("code").Value & " )"
-                strSQL = strSQL & " and mastercode=" & rst.Fields("code").Value & " "
+                strSQL = strSQL & " and mastercode=" & rst.Fields("code").Value & " and amount<>0 "
                 strSQL = strSQL & "  and dated >= " & GetSQLDateMMDDYYYY(CDate(ReportFilters(3)), 0, False) & " and dated <= " & GetSQLDateMMDDYYYY(CDate(ReportFilters(4)), 0, False) & " " & branchcode
                 rst_id = XQuery.RunSqlQueryReturn(strSQL, 1)
                 If rst_id.RecordCount > 0 Then
