@@ -106,7 +106,7 @@ Partial Public Class OutStandRepModule
             Do While RSMast.EOF = False
                 ' Leaving here skips the closing steps at the end, so the progress bar stays
                 ' visible.
-                If GlobalVars.reportAbort = True Then Exit Sub
+                If GlobalVars.reportAbort = True Then RSMast.Close() : Exit Sub
                 ' With 3 records the bar shows 33, 67 and 100.
                 PrgressBar.Value = CInt(cnt / RSMast.RecordCount * 100) : cnt = cnt + 1
                 DSP(0) = "" : DSP(1) = "" : DSP(2) = "" : DSP(3) = ""
@@ -156,6 +156,7 @@ Partial Public Class OutStandRepModule
             Loop
 
         End If
+        RSMast.Close()
         ' Same end-of-report state as the early return at the top.
         GlobalVars.tmpentercnt = True
         GlobalVars.reportAbort = True
