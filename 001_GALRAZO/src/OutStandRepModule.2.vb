@@ -170,6 +170,8 @@ Partial Public Class OutStandRepModule
             Do Until rsOutStand.EOF
                 ' Polled once per row so a cancel from a second call stops the load between rows.
                 If objGlobalVar.reportAbort = True Then
+                    MastList.EndUpdate()
+                    PrgressBar.Visible = False
                     Exit Sub
                 End If
                 ' i starts at 1, so the first row already shows progress; for example, row 50 of
