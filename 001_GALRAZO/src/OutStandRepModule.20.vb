@@ -320,8 +320,8 @@ Partial Public Class OutStandRepModule
                 If ReportFilters.Item(7) = "Y" Then
                     If IsDBNull(rs.Fields("mobNo").Value) = False Then
                         MastStr(totalLen) = rs.Fields("mobNo").Value
-                        totalLen = totalLen + 1
                     End If
+                    totalLen = totalLen + 1
                 End If
 
                 ' The amount goes in the column after the name and optional mobile number. The
