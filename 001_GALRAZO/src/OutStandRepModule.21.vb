@@ -122,6 +122,8 @@ Partial Public Class OutStandRepModule
         While RsTmpMainParty.EOF = False
 
             If gloPubreportCriteria.reportAbort = True Then
+                MastList.EndUpdate()
+                PrgressBar.Visible = False
                 Exit Sub
             End If
 
@@ -157,6 +159,8 @@ Partial Public Class OutStandRepModule
             While rstmpsundry.EOF = False
 
                 If gloPubreportCriteria.reportAbort = True Then
+                    MastList.EndUpdate()
+                    PrgressBar.Visible = False
                     Exit Sub
                 End If
 
@@ -202,6 +206,8 @@ Partial Public Class OutStandRepModule
                     While RsTmpBill.EOF = False
 
                         If gloPubreportCriteria.reportAbort = True Then
+                            MastList.EndUpdate()
+                            PrgressBar.Visible = False
                             Exit Sub
                         End If
 
@@ -261,10 +267,10 @@ Partial Public Class OutStandRepModule
                                     SelectArr(3) = dateconversion(gloPubreportCriteria.Comp_BooksFrom)
                                     ' Days for the opening row run from the books start date to
                                     ' the To date.
-                                    ledgDayDiff = DateDiff("d", Format(gloPubreportCriteria.Comp_BooksFrom, "dd-MM-yyyy"), dateconversion(CDate(ReportFilters.Item(4))))
+                                    ledgDayDiff = DateDiff("d", gloPubreportCriteria.Comp_BooksFrom, CDate(ReportFilters.Item(4)))
                                 Else
                                     SelectArr(3) = Format(gloPubreportCriteria.Comp_BooksFrom, "dd-MM-yyyy")
-                                    ledgDayDiff = DateDiff("d", Format(gloPubreportCriteria.Comp_BooksFrom, "dd-MM-yyyy"), CDate(ReportFilters.Item(4)))
+                                    ledgDayDiff = DateDiff("d", gloPubreportCriteria.Comp_BooksFrom, CDate(ReportFilters.Item(4)))
                                 End If
                                 SelectArr(4) = FormatAmount(BillEffAmt * -1, gloBankBookProp.CurrencyDecimalPlace)
                                 ' A blank footer cell is treated as 0 before the amount is added.
@@ -318,6 +324,8 @@ Partial Public Class OutStandRepModule
                     While RsTmpBill.EOF = False
 
                         If gloPubreportCriteria.reportAbort = True Then
+                            MastList.EndUpdate()
+                            PrgressBar.Visible = False
                             Exit Sub
                         End If
 
