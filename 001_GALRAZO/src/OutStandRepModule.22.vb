@@ -92,7 +92,7 @@ Partial Public Class OutStandRepModule
         Dim days As Double = 0
         Dim Qry As String
         While account.EOF = False
-            If GlobalVars.reportAbort = True Then Exit Sub
+            If GlobalVars.reportAbort = True Then GoTo FinishReport
             ' v12 holds the enterprise size: Other=0, MSME=1, SME=2, Large=3. Any other filter
             ' value adds no condition. When no master2 row matches, the inner loop never runs and
             ' the account is skipped.
@@ -112,7 +112,7 @@ Partial Public Class OutStandRepModule
             otherinfo = New ADODB.Recordset
             otherinfo = QryExec.RunSqlQueryReturn(Qry, 1)
             While otherinfo.EOF = False
-                If GlobalVars.reportAbort = True Then Exit Sub
+                If GlobalVars.reportAbort = True Then GoTo FinishReport
                 ' The closing balance is the master opening value (master1.v12) plus every counted
                 ' tran2 amount up to the period end. A NULL sum leaves CloseBal at 0.
                 Qry = "select sum(v12) as Cls from (select v12 from master1 where code=" & account.Fields.Item("code").Value & " union all select v8 from tran2 where mastercode1=" & account.Fields.Item("code").Value & " and " & FilterVchtypeStr & ""
@@ -151,7 +151,7 @@ Partial Public Class OutStandRepModule
                     ' DummyBill 200 and OB -200, so the 400 bill is 200 pending. If the first bill
                     ' alone exceeds CloseBal, DummyBill stays 0.
                     While bill_transaction.EOF = False 'BILL CALCULATION
-                        If GlobalVars.reportAbort = True Then Exit Sub
+                        If GlobalVars.reportAbort = True Then GoTo FinishReport
                         amount = 0
                         If Not IsDBNull(bill_transaction.Fields.Item("amt").Value) Then
                             amount = bill_transaction.Fields.Item("amt").Value
@@ -199,7 +199,7 @@ Partial Public Class OutStandRepModule
                                 End If
                                 ' Age of the opening row is counted from the books start date to
                                 ' the period end.
-                                days = DateDiff("d", Format(GlobalVars.Comp_BooksFrom, "dd-MM-yyyy"), CType(ReportFilters.Item(4), Date))
+                                days = DateDiff("d", CType(GlobalVars.Comp_BooksFrom, Date), CType(ReportFilters.Item(4), Date))
 
                                 SubItems(4) = ConvDbl2Str(Opn, CompSetup.CurrencyDecimalPlace)
                                 ' An empty footer total is treated as 0 before adding.
@@ -240,7 +240,7 @@ Partial Public Class OutStandRepModule
                     Dim counter As Integer = 0
 
                     While Pendelbill.EOF = False
-                        If GlobalVars.reportAbort = True Then Exit Sub
+                        If GlobalVars.reportAbort = True Then GoTo FinishReport
                         ' Progress counts this account's matched bills only, so the bar restarts
                         ' for each account.
                         PrgressBar.Value = ((tmp_counter / Pendelbill.RecordCount) * 100)
@@ -350,6 +350,7 @@ Partial Public Class OutStandRepModule
             End While
             account.MoveNext()
         End While
+FinishReport:
         Throw_Total_Footer = ReportDisplayStockFooter(MastList, Throw_Total_Footer)
         MastList.EndUpdate()
         ' The same flags as the early exit are set, so the next refresh sees a finished run.
