@@ -162,8 +162,8 @@ Partial Public Class OutStandRepModule
         Do While Not MyRecordSet1.EOF
             ' The abort flag is checked for each account and each bill, so a long run can be
             ' stopped between rows.
-            If reportAbort = True Then Exit Sub
-            If reportAbort = True Then Exit Sub
+            If reportAbort = True Then GoTo ReportFinish
+            If reportAbort = True Then GoTo ReportFinish
             ' The progress value is the share of accounts reached so far. For example, the 3rd of
             ' 12 accounts gives 25. It needs the recordset to report a real RecordCount.
             PrgressBar.Value = (tmpRecordCnt / MyRecordSet1.RecordCount) * 100
@@ -197,7 +197,7 @@ Partial Public Class OutStandRepModule
             MyRecordSet2 = New ADODB.Recordset
             MyRecordSet2 = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
             Do While Not MyRecordSet2.EOF
-                If reportAbort = True Then Exit Sub
+                If reportAbort = True Then GoTo ReportFinish
                 ' The closing balance is the account's v12 in master1 plus every v8 in tran2 up to
                 ' the To date. The excluded voucher types are left out. The branch filter narrows
                 ' only the tran2 rows; the master1 value is always included. SUM over no rows
@@ -245,7 +245,7 @@ Partial Public Class OutStandRepModule
                     CurBillAmt = ClosingBalance
                     PRECurBillAmt = 0.00
                     Do While Not MyRecordSet3.EOF
-                        If reportAbort = True Then Exit Sub
+                        If reportAbort = True Then GoTo ReportFinish
                         PreVchAmt = 0.00
                         If Not IsDBNull(MyRecordSet3.Fields("amt").Value) Then
                             PreVchAmt = MyRecordSet3.Fields("amt").Value
@@ -782,6 +782,7 @@ Partial Public Class OutStandRepModule
 
             MyRecordSet1.MoveNext()
         Loop
+ReportFinish:
         ' The footer array is replaced by the result, which includes this run's column totals.
         Throw_Total_Footer = AddFooterTotal(MastList, Throw_Total_Footer)
         MastList.EndUpdate()
