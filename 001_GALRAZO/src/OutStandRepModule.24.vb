@@ -169,11 +169,11 @@ Partial Public Class OutStandRepModule
         ' ends mid-way with only the rows added so far.
         While rs.EOF = False
             If GlobalVars.reportAbort Then
-                Exit Sub
+                GoTo LoadFinished
             End If
 
             If GlobalVars.reportAbort = True Then
-                Exit Sub
+                GoTo LoadFinished
             End If
             PrgressBar.Value = CInt((ReportRowCounter / rs.RecordCount) * 100)
             ReportRowCounter = ReportRowCounter + 1
@@ -209,7 +209,7 @@ Partial Public Class OutStandRepModule
             record3 = QueryExecutor.RunSqlQueryReturn(condstr, 1)
             While record3.EOF = False
                 If GlobalVars.reportAbort Then
-                    Exit Sub
+                    GoTo LoadFinished
                 End If
 
                 ' The closing balance is the master1 opening value plus every v8 posting up to the
@@ -235,9 +235,9 @@ Partial Public Class OutStandRepModule
                     ' paid first, whatever is still owed sits in the latest bills. Only positive
                     ' v8 rows with trantype 0, dated inside the From-To range, count as bills
                     ' here.
-                    confirmstring = " select dated,vchcode, v8 as amt from tran2 where v8>0 and mastercode1 =" & rs.Fields("code").Value & " and trantype = 0 "
+                    confirmstring = " select dated,vchcode, sum(v8) as amt from tran2 where v8>0 and mastercode1 =" & rs.Fields("code").Value & " and trantype = 0 "
                     confirmstring = confirmstring & " and dated >= " & CDate2(CDate(ReportFilters.Item(3)), 0, False) & " and dated <= " & CDate2(CDate(ReportFilters.Item(4)), 0, False) & ""
-                    confirmstring = confirmstring & " order by dated desc,vchcode desc "
+                    confirmstring = confirmstring & " group by dated,vchcode order by dated desc,vchcode desc "
 
 
                     Dim RecordAdvAmt As New ADODB.Recordset
@@ -258,7 +258,7 @@ Partial Public Class OutStandRepModule
                     ' because it is set only after a bill that leaves InvAmt positive.
                     While RecordAdvAmt.EOF = False
                         If GlobalVars.reportAbort Then
-                            Exit Sub
+                            GoTo LoadFinished
                         End If
                         TRVchAmt = 0
                         If IsDBNull(RecordAdvAmt.Fields("amt").Value) = False Then TRVchAmt = RecordAdvAmt.Fields("amt").Value
@@ -366,7 +366,7 @@ Partial Public Class OutStandRepModule
                     confirmstring = confirmstring & " sum(v8) as Vchamt from tran2 " & " where v8>0 and trantype = 0 "
                     confirmstring = confirmstring & " and mastercode1 =" & rs.Fields("code").Value & " and vchcode in (" & LastInvNo & ") " & SeriesCondition
                     confirmstring = confirmstring & " and dated >= " & CDate2(CDate(ReportFilters.Item(3)), 0, False) & " and dated <= " & CDate2(CDate(ReportFilters.Item(4)), 0, False) & ""
-                    confirmstring = confirmstring & " group by dated,mastercode1,vchcode order by dated"
+                    confirmstring = confirmstring & " group by dated,mastercode1,vchcode order by dated,vchcode"
                     Dim record6 As New ADODB.Recordset
                     record6 = QueryExecutor.RunSqlQueryReturn(confirmstring, 1)
                     DateDiffCalc = 0
@@ -750,6 +750,7 @@ Partial Public Class OutStandRepModule
         End While
 
 
+LoadFinished:
         ' The returned array replaces the caller's footer array through the ByRef parameter.
         Throw_Total_Footer = AddTotalFooter(MastList, Throw_Total_Footer)
         MastList.EndUpdate()
