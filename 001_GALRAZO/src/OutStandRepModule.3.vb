@@ -208,10 +208,11 @@ Partial Public Class OutStandRepModule
                 ' amounts dated up to the as-on date, and a2 sums its Adj. Ref. amounts to that
                 ' date. a3 and a4 do the same for a bill due by the as-on date: an adjustment goes
                 ' by the due date of the bill it settles, as undue does. The subqueries
-                ' match by refcode, not by row, and are summed over every outer row of the
-                ' account.
+                ' match by refcode, not by row, and each reference's values are counted once
+                ' for the account.
                 qry = " Select mastercode,sum(amount) as refAmt,sum(amt1) as a1,sum(amt2) as a2,sum(amt3) as a3,sum(amt4) as a4,sum(pending) as pendAmt,sum(unDue) as unDueAmt,sum(ovrDue) as ovrDueAmt from "
-                qry = qry & " (select mastercode,MasterOpening.vchcode,MasterOpening.vchtype,refno,MasterOpening.dated,duedate,MasterOpening.amount,orginalbillamt,"
+                qry = qry & " (select mastercode,refcode,CurrCode,sum(amount) as amount,max(amt1) as amt1,max(amt2) as amt2,max(amt3) as amt3,max(amt4) as amt4,max(pending) as pending,max(unDue) as unDue,max(ovrDue) as ovrDue from "
+                qry = qry & " (select mastercode,MasterOpening.refcode,MasterOpening.CurrCode,MasterOpening.vchcode,MasterOpening.vchtype,refno,MasterOpening.dated,duedate,MasterOpening.amount,orginalbillamt,"
                 qry = qry & " (select sum(amount) from masteropening as m1 where m1.refcode=masteropening.refcode and m1.method in('new ref.','Append Ref.','Advance')" & " and dated <= " & PeriodTo_Date(CDate(ReportFilters(5)), 0, False) & ") as amt1,"
                 qry = qry & " (select sum(amount) from masteropening as m1 where m1.refcode=masteropening.refcode and m1.method in('Adj. Ref.') " & " and dated <= " & PeriodTo_Date(CDate(ReportFilters(5)), 0, False) & ") as amt2,"
 
@@ -253,7 +254,7 @@ Partial Public Class OutStandRepModule
                 End If
 
 
-                qry = qry & " ) as v group by mastercode "
+                qry = qry & " ) as v0 group by mastercode,refcode,CurrCode ) as v group by mastercode "
                 w = 0
 
                 ObjTran = MDL.RunSqlQueryReturn(qry, 1)
