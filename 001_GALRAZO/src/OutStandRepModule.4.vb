@@ -102,7 +102,7 @@ Partial Public Class OutStandRepModule
         Dim unDueAmt As Double = 0
         While OutStandSummRep.EOF = False
             ' The abort flag can be set while this loop runs. Rows already added stay in the list.
-            If reportAbort Then Exit Sub '@471 @440
+            If reportAbort Then OutStandSummRep.Close() : Exit Sub '@471 @440
             ' The progress bar reaches 100 on the last record, because i starts at 1.
             PrgressBar.Value = CInt((i / OutStandSummRep.RecordCount) * 100) : i = i + 1
             ' Rowdata is reset on every pass because the ListViewItem is built from the whole
@@ -176,6 +176,7 @@ Partial Public Class OutStandRepModule
             End If
             OutStandSummRep.MoveNext()
         End While
+        OutStandSummRep.Close()
         '----------------------------------------------------------------------
         MastList.View = View.Details : MastList.GridLines = True : MastList.FullRowSelect = True
 
