@@ -196,7 +196,7 @@ Partial Public Class OutStandRepModule
 
             ' Checked on each row so a long load can be stopped midway.
             If GblVars.reportAbort = True Then
-                Exit Sub
+                Exit While
             End If
 
 
