@@ -127,7 +127,7 @@ Partial Public Class OutStandRepModule
             Dim SlabAmt1 As Double = 0, SlabAmt2 As Double = 0, SlabAmt3 As Double = 0, SlabAmt4 As Double = 0, SlabAmt5 As Double = 0, SlabAmt6 As Double = 0, TotCLAmt As Double = 0
             Dim NoOfDaysDiff As Object
 
-            If GlobalVar.reportAbort Then Exit Sub
+            If GlobalVar.reportAbort Then Exit While
             PrgressBar.Value = ((tmpint / Mastrs.RecordCount) * 100)
             tmpint += 1
 
@@ -148,7 +148,7 @@ Partial Public Class OutStandRepModule
             Brs = QueryS.RunSqlQueryReturn(MastSQLcmd, 1)
             NoOfDaysDiff = 0
             While Not Brs.EOF
-                If ReportFilters(3) = "B" Then ReportDate = Format(Brs.Fields("dated").Value, "dd-MM-yyyy") Else ReportDate = Format(Brs.Fields("Duedate").Value, "dd-MM-yyyy")
+                If ReportFilters(3) = "B" Then ReportDate = CDate(Brs.Fields("dated").Value) Else ReportDate = CDate(Brs.Fields("Duedate").Value)
                 NoOfDaysDiff = DateDiff(DateInterval.Day, ReportDate, CDate(ReportFilters(6)))
                 If AgeingSlabS.NoOfSlab = 1 Then
                     If NoOfDaysDiff >= FieldValue(0) And NoOfDaysDiff <= FieldValue(1) Then
@@ -328,13 +328,16 @@ Partial Public Class OutStandRepModule
                 Mitm1.Tag = "OnEnterAgeingReceivables;" & Mastrs.Fields("name").Value & ";" & ReportFilters(3) & ";" & ReportFilters(4) & ";" & ReportFilters(5) & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(8) & ";"
                 MastList.Items.Add(Mitm1)
                 If ReportFilters(10) = "Y" Then
-                    MastSQLcmd = "select mastercode,vchcode,vchtype,refno,dated,duedate,debitamt,(select name from master1 as m where m.code=masteropening.vchcode) as name,(select seriescode from tran1 where vchcode=masteropening.vchcode) as seri"
+                    MastSQLcmd = "select mastercode,vchcode,vchtype,refno,dated,duedate,debitamt,(select name from master1 as m where m.code=masteropening.mastercode) as name,(select seriescode from tran1 where vchcode=masteropening.vchcode) as seri"
                     MastSQLcmd += ",(select sum(m.amount)   from masteropening as m where m.refno=masteropening.refno and m.mastercode=masteropening.mastercode and m.refcode=masteropening.refcode) as pending"
-                    MastSQLcmd = MastSQLcmd & " from masteropening where debitamt>0 and method in('new ref.','Adj. Ref.','Append Ref.','Advance') and mastercode=" & MasterS.MasterName2Code(Mastrs.Fields("PartyName").Value, 2, 0) & " "
+                    MastSQLcmd = MastSQLcmd & " from masteropening where debitamt>0 and method in('new ref.','Adj. Ref.','Append Ref.','Advance') and mastercode=" & Mastrs.Fields("code").Value & " "
                     MastSQLcmd = MastSQLcmd & "  and dated >= " & FromDateFormat(CDate(ReportFilters(4)), 0, False) & " and dated <= " & FromDateFormat(CDate(ReportFilters(5)), 0, False)
+                    If ReportFilters(9) = "N" Then MastSQLcmd = MastSQLcmd & " and (vchcode in (select m.vchcode from tran1 as m where m.v21=0) or vchcode=0) "
+                    If ReportFilters(3) = "D" Then MastSQLcmd = MastSQLcmd & " and duedate <= " & FromDateFormat(CDate(ReportFilters(6)), 0, False) & "  "
                     MastSQLcmd = MastSQLcmd & " order by dated,vchcode"
 
                     Dim Artrs As New Recordset, DueDate As Date
+                    Dim FooterBeforeBills() As String = CType(Throw_Total_Footer.Clone(), String())
                     Artrs = QueryS.RunSqlQueryReturn(MastSQLcmd, 1)
                     While Not Artrs.EOF
                         If FGCV(Artrs.Fields("Pending").Value, CompanyS.CurrencyDecimalPlace) = 0 Then
@@ -363,7 +366,7 @@ Partial Public Class OutStandRepModule
                             FieldName(UpIDt) = Artrs.Fields("refno").Value
                             UpIDt = UpIDt + 1
 
-                            If ReportFilters(3) = "B" Then DueDate = Format(Artrs.Fields("dated").Value, "dd-MM-yyyy") Else DueDate = Format(Artrs.Fields("Duedate").Value, "dd-MM-yyyy")
+                            If ReportFilters(3) = "B" Then DueDate = CDate(Artrs.Fields("dated").Value) Else DueDate = CDate(Artrs.Fields("Duedate").Value)
 
                             FieldName(UpIDt) = Format((DueDate), "dd-MM-yyyy")
                             UpIDt = UpIDt + 1
@@ -510,6 +513,9 @@ Partial Public Class OutStandRepModule
 
                         Artrs.MoveNext()
                     End While
+                    ' The bill rows repeat the account row's amounts, so the footer goes back to the
+                    ' totals it held before them.
+                    Array.Copy(FooterBeforeBills, Throw_Total_Footer, FooterBeforeBills.Length)
                     FieldName(0) = ""
                     FieldName(1) = ""
                     FieldName(2) = ""
