@@ -124,7 +124,10 @@ Partial Public Class OutStandRepModule
         Do While AgeingRS.EOF = False
             ' Stops at once and leaves the rows added so far in the list. The closing steps at the
             ' end of this method do not run on this path.
-            If gRsr.reportAbort = True Then Exit Sub
+            If gRsr.reportAbort = True Then
+                AgeingRS.Close()
+                Exit Sub
+            End If
             PrgressBar.Value = (gRecNo / AgeingRS.RecordCount) * 100
             gRecNo = gRecNo + 1
             ' Needed because ListData is reused. Without the reset, a bracket amount from the
@@ -178,9 +181,9 @@ Partial Public Class OutStandRepModule
             Dim ReportAsOnDate As DateTime
 
             If ReportFilters(1) = "B" Then
-                ReportAsOnDate = Format(AgeingRS.Fields("dated").Value, "dd-MM-yyyy")
+                ReportAsOnDate = CDate(AgeingRS.Fields("dated").Value)
             Else
-                ReportAsOnDate = Format(AgeingRS.Fields("Duedate").Value, "dd-MM-yyyy")
+                ReportAsOnDate = CDate(AgeingRS.Fields("Duedate").Value)
             End If
 
             ' Positive when the as-on date is later. For example, a start date of 15-03 and an
@@ -289,6 +292,7 @@ Partial Public Class OutStandRepModule
             AgeingRS.MoveNext()
 
         Loop
+        AgeingRS.Close()
         ' A normal finish sets the same flags and hides the bar exactly as the stop branch at the
         ' top does.
         gRsr.tmpentercnt = True
