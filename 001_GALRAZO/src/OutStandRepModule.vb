@@ -781,6 +781,8 @@ Partial Public Class OutStandRepModule
       While Not Rs_Report.EOF
 
         If reportAbort = True Then
+          MastList.EndUpdate()
+          If Rs_Report.State = ADODB.ObjectStateEnum.adStateOpen Then Rs_Report.Close()
           Exit Sub
         End If
 
@@ -834,6 +836,7 @@ Partial Public Class OutStandRepModule
           ' With nothing overdue, the To date stands in as the due date.
           duedays = CDate(ReportFilters.Item(4))
         End If
+        If Rs_Pending.State = ADODB.ObjectStateEnum.adStateOpen Then Rs_Pending.Close()
 
         If Not IsDBNull(Rs_Report.Fields("accOPNbal").Value) Then
           mBalance = Rs_Report.Fields("accOPNbal").Value
@@ -971,6 +974,7 @@ Partial Public Class OutStandRepModule
     End If
 
     MastList.EndUpdate()
+    If Rs_Report.State = ADODB.ObjectStateEnum.adStateOpen Then Rs_Report.Close()
     ' Normal completion leaves the same flags and progress bar state as the abort path at the top.
     tmpentercnt = True
     reportAbort = True
