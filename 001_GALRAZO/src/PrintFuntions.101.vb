@@ -253,6 +253,8 @@ Partial Public Class PrintFuntions
             End While
         End If
         ' Returns an empty string when no column rows were found.
+        If rsParameterValues.State = ObjectStateEnum.adStateOpen Then rsParameterValues.Close()
+        If rsParameterConfig.State = ObjectStateEnum.adStateOpen Then rsParameterConfig.Close()
         ColumnerParameters = ParametersPerRow
     End Function
 
