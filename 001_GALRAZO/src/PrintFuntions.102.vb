@@ -48,7 +48,10 @@ Partial Public Class PrintFuntions
             ' select and the grouping, so quantities are summed across its values. Its column is
             ' also skipped in the header and in the rows. The twelve checks run in order, and each
             ' one overwrites ProgramNo and rtest, so when several names match, the
-            ' highest-numbered one wins.
+            ' highest-numbered one wins. When no name matches, ProgramNo stays 0 and every
+            ' parameter is grouped and shown.
+            ProgramNo = 0
+            rtest = "Select    Para1,Para2,Para3,Para4,Para5,Para6,Para7,Para8,Para9,Para10,Para11,Para12,Sum(MainQty) as MQ,ListPrice,Discount,V4,sum((MainQty)*V4) as Amt From ItemParameterDetails Where  VchCode=" & TMPVCHCODE & " and ItemSrNo=" & TMPSRNO & " Group By Para1,Para2,Para3,Para4,Para5,Para6,Para7,Para8,Para9,Para10,Para11,Para12,ListPrice,Discount,V4,Amount  Order By Para1,Para2,Para3,Para4,Para5,Para6,Para7,Para8,Para9,Para10,Para11,Para12 "
             If CN.Fields("P1").Value = DatabaseHandles.Recordset2.Fields("CnfgParam").Value Then
                 ProgramNo = 1
                 ' Rows group by the eleven remaining parameters plus ListPrice, Discount, V4 and
@@ -301,6 +304,8 @@ Partial Public Class PrintFuntions
         End If
 
 
+        If CN1.State = 1 Then CN1.Close()
+        If CN.State = 1 Then CN.Close()
         Return RepString
 
     End Function
