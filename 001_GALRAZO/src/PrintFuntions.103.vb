@@ -226,6 +226,8 @@ Partial Public Class PrintFuntions
         End If
         ' The result holds one CRLF-terminated line for the header and one for each variant, each
         ' indented by BLANK_SPACE,4.
+        If A.State = 1 Then A.Close()
+        If DTItemPara.State = 1 Then DTItemPara.Close()
         Return TMPPara
     End Function
 
