@@ -183,16 +183,15 @@ Partial Public Class PrintFuntions
                 ElseIf CacheRecordset.Fields("SrNo").Value = 180 Then
                     If (RecParamItem.Fields("NumberOfParameter").Value >= 12) And CDbl(TMPGridCode) <> 12 Then CmndParam = CmndParam & "{VERTICAL_LINE_FULL}{TEXT," & RecParamItem.Fields("P12").Value & "," & CacheRecordset.Fields("Width").Value / 13 & ",C}"
                 ElseIf CacheRecordset.Fields("SrNo").Value = 196 Then
-                    ' Fixed columns divide Width by 15 and are written unrounded here. A Width of
-                    ' 200 writes 13.3333333333333, while the data rows for the same column round
-                    ' with FormatNumber to 13.
-                    CmndParam = CmndParam & "{VERTICAL_LINE_FULL}{TEXT," & "Qty" & "," & CacheRecordset.Fields("Width").Value / 15 & ",C}"
+                    ' Fixed columns divide Width by 15 and are rounded with FormatNumber here, as
+                    ' in the data rows for the same column. A Width of 200 writes 13.
+                    CmndParam = CmndParam & "{VERTICAL_LINE_FULL}{TEXT," & "Qty" & "," & FormatNumber(CacheRecordset.Fields("Width").Value / 15, 0) & ",C}"
                 ElseIf CacheRecordset.Fields("SrNo").Value = 203 Then
-                    CmndParam = CmndParam & "{VERTICAL_LINE_FULL}{TEXT," & "L.Price" & "," & CacheRecordset.Fields("Width").Value / 15 & ",C}"
+                    CmndParam = CmndParam & "{VERTICAL_LINE_FULL}{TEXT," & "L.Price" & "," & FormatNumber(CacheRecordset.Fields("Width").Value / 15, 0) & ",C}"
                 ElseIf CacheRecordset.Fields("SrNo").Value = 204 Then
-                    CmndParam = CmndParam & "{VERTICAL_LINE_FULL}{TEXT," & "Discount" & "," & CacheRecordset.Fields("Width").Value / 15 & ",C}"
+                    CmndParam = CmndParam & "{VERTICAL_LINE_FULL}{TEXT," & "Discount" & "," & FormatNumber(CacheRecordset.Fields("Width").Value / 15, 0) & ",C}"
                 ElseIf CacheRecordset.Fields("SrNo").Value = 207 Then
-                    CmndParam = CmndParam & "{VERTICAL_LINE_FULL}{TEXT," & "Amt" & "," & CacheRecordset.Fields("Width").Value / 15 & ",C}"
+                    CmndParam = CmndParam & "{VERTICAL_LINE_FULL}{TEXT," & "Amt" & "," & FormatNumber(CacheRecordset.Fields("Width").Value / 15, 0) & ",C}"
                 ElseIf Not {197, 198, 199, 200, 201, 202, 205, 206}.Contains(pos) Then
                     CmndParam = CmndParam & "{VERTICAL_LINE_FULL}{TEXT," & CacheRecordset.Fields("Name").Value & "," & CacheRecordset.Fields("Width").Value / 15 & ",C}"
                 End If
@@ -278,6 +277,8 @@ Partial Public Class PrintFuntions
                 RecParam.MoveNext()
             Loop
         End If
+        If RecParam.State = 1 Then RecParam.Close()
+        If RecParamItem.State = 1 Then RecParamItem.Close()
         Return CmndParam
     End Function
 End Class
