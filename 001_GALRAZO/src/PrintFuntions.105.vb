@@ -24,6 +24,7 @@ Partial Public Class PrintFuntions
         ' code is greater than -1.
         StrSql = "  Select  Top 1   Code From  ParamColumnConfig as Tb2   Where    GridNo=-1 and SrNo=-1 and    (Tb2.Code=-1  or" & _
                  "      Tb2.Code In (      Select ParentGrp From Master1   Where   Code In (  Select Mastercode1  From Tran2 Where  TranType=1 and  vchcode=" & TMPVCHCODE & "  and SrNo=" & TMPSRNO & "  ) ) )  Order By Tb2.Code Desc"
+        Try
         RsTemp.Open(StrSql, DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
         ' The Code field is read into the SQL text before RsTemp is closed and reused for
@@ -183,6 +184,10 @@ Partial Public Class PrintFuntions
             End While
         End If
         ColumnerParameters_With_PriceOLD = Itm
+        Finally
+            If Rs1.State = 1 Then Rs1.Close()
+            If RsTemp.State = 1 Then RsTemp.Close()
+        End Try
     End Function
 
 End Class
