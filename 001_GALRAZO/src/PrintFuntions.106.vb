@@ -64,6 +64,8 @@ ErrExit:  ' Error-handling routine.
             If MR.RecordCount > 0 Then
                 MasterOptFldCode2Name = MR.Fields(0).Value
             End If
+            MR.Close()
+            MR = Nothing
         Else
             MasterOptFldCode2Name = Master_Code
         End If
@@ -316,6 +318,8 @@ ErrExit:  ' Error-handling routine.
                 End If
             End If
         End If
+        MR1.Close()
+        MR1 = Nothing
         Return bal
     End Function
 
