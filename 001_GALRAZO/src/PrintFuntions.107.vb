@@ -214,8 +214,10 @@ Partial Public Class PrintFuntions
         If CacheRecordset.RecordCount > 0 Then
             While Not CacheRecordset.EOF
                 If CacheRecordset.RecordCount = 1 Then
-                    TMPSTR = NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value), 2)
-                    If CacheRecordset.Fields(0).Value < 0 Then TMPSTR = NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value) * -1, 2)
+                    If Not IsDBNull(CacheRecordset.Fields(0).Value) Then
+                        TMPSTR = NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value), 2)
+                        If CacheRecordset.Fields(0).Value < 0 Then TMPSTR = NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value) * -1, 2)
+                    End If
                 Else
                     If Not IsDBNull(CacheRecordset.Fields(0).Value) Then
                         If Len(Trim(TMPSTR)) = 0 Then TMPSTR = NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value), 2)
@@ -239,8 +241,10 @@ Partial Public Class PrintFuntions
         If CacheRecordset.RecordCount > 0 Then
             While Not CacheRecordset.EOF
                 If CacheRecordset.RecordCount = 1 Then
-                    TMPSTR = NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value), 2)
-                    If CacheRecordset.Fields(0).Value < 0 Then TMPSTR = NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value) * -1, 2)
+                    If Not IsDBNull(CacheRecordset.Fields(0).Value) Then
+                        TMPSTR = NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value), 2)
+                        If CacheRecordset.Fields(0).Value < 0 Then TMPSTR = NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value) * -1, 2)
+                    End If
                 Else
                     If Not IsDBNull(CacheRecordset.Fields(0).Value) Then
                         If Len(Trim(TMPSTR)) = 0 Then TMPSTR = NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value), 2)
@@ -264,8 +268,10 @@ Partial Public Class PrintFuntions
         If CacheRecordset.RecordCount > 0 Then
             While Not CacheRecordset.EOF
                 If CacheRecordset.RecordCount = 1 Then
-                    TMPSTR = NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value), 2)
-                    If CacheRecordset.Fields(0).Value < 0 Then TMPSTR = NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value) * -1, 2)
+                    If Not IsDBNull(CacheRecordset.Fields(0).Value) Then
+                        TMPSTR = NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value), 2)
+                        If CacheRecordset.Fields(0).Value < 0 Then TMPSTR = NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value) * -1, 2)
+                    End If
                 Else
                     If Not IsDBNull(CacheRecordset.Fields(0).Value) Then
                         If Len(Trim(TMPSTR)) = 0 Then TMPSTR = NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value), 2)
