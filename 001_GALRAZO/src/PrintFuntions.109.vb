@@ -170,10 +170,10 @@ Partial Public Class PrintFuntions
                 Loop
             Else
 
-                ' Both subqueries use Top 1 with the same condition and no ordering, and the refno
-                ' and the date are picked separately.
-                TmpStr31 = " select  distinct  (select Top 1 refno  from vchitemref as q  where  q.vchcode = a.refcode or q.vchcode =  a.vchcode  and q.method=2) as ref" _
-                  & " , (select Top 1 dueDate  from vchitemref as q  where  q.vchcode = a.refcode or q.vchcode =  a.vchcode  and q.method=2) as refda "
+                ' Both subqueries use Top 1 with the same condition and the same ordering, so the
+                ' refno and the date come from the same row.
+                TmpStr31 = " select  distinct  (select Top 1 refno  from vchitemref as q  where  q.vchcode = a.refcode or q.vchcode =  a.vchcode  and q.method=2 order by q.refno, q.dueDate) as ref" _
+                  & " , (select Top 1 dueDate  from vchitemref as q  where  q.vchcode = a.refcode or q.vchcode =  a.vchcode  and q.method=2 order by q.refno, q.dueDate) as refda "
                 TmpStr31 = TmpStr31 & " from  vchitemref as a  where vchcode= " & TMPVCHCODE & " and rectype = adjrectype"
                 If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
                 DatabaseHandles.Recordset2.Open(TmpStr31, DatabaseHandles.Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
