@@ -225,7 +225,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(TMPRSTR, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            TMPMAIN = DatabaseHandles.Recordset2.Fields(0).Value
+            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then TMPMAIN = DatabaseHandles.Recordset2.Fields(0).Value
         End If
         Return (TMPMAIN)
     End Function
@@ -240,7 +240,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(TMPRSTR, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            TMPMAIN = DatabaseHandles.Recordset2.Fields(0).Value
+            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then TMPMAIN = DatabaseHandles.Recordset2.Fields(0).Value
         End If
         Return (TMPMAIN)
     End Function
