@@ -62,6 +62,10 @@ Partial Public Class PrintFuntions
                 If DatabaseHandles.Recordset2.Fields("v1").Value < 0 Then
                     qty = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields("v1").Value * -1, 2)
                 End If
+                TMPProcess = ""
+                TMPITEM = ""
+                TMPDueDate = ""
+                tmpTRACKID = ""
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields("ProcessName").Value) Then
                     TMPProcess = DatabaseHandles.Recordset2.Fields("ProcessName").Value
                 End If
@@ -152,6 +156,10 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             While Not DatabaseHandles.Recordset2.EOF
                 qty = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields("v2").Value, 2)
+                TMPProcess = ""
+                TMPITEM = ""
+                TMPDueDate = ""
+                tmpTRACKID = ""
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields("ProcessName").Value) Then
                     TMPProcess = DatabaseHandles.Recordset2.Fields("ProcessName").Value
                 End If
@@ -237,6 +245,10 @@ Partial Public Class PrintFuntions
                 If DatabaseHandles.Recordset2.Fields("v3").Value < 0 Then
                     qty = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields("v3").Value * -1, 2)
                 End If
+                TMPProcess = ""
+                TMPITEM = ""
+                TMPDueDate = ""
+                tmpTRACKID = ""
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields("ProcessName").Value) Then
                     TMPProcess = DatabaseHandles.Recordset2.Fields("ProcessName").Value
                 End If
@@ -268,7 +280,7 @@ Partial Public Class PrintFuntions
         TMPFOOTER1 = TMPFOOTER1 & "{BOLD_OFF}{HLINE2,10,121} " & vbCrLf
         Dim TOTMT As Double = 0
 
-        TMPSQLSTRING = "select sum(v3) as MT  from trackfinishgoods where vchcode=" & TMPVCHCODE & ""
+        TMPSQLSTRING = "select sum(abs(v3)) as MT  from trackfinishgoods where vchcode=" & TMPVCHCODE & ""
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(TMPSQLSTRING, DatabaseHandles.Connection2, 2, 3)
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
