@@ -82,7 +82,7 @@ Partial Public Class PrintFuntions
 
                 ' Widths only grow, so each column fits its longest value. For example, process
                 ' names of 7 and 15 characters give T2 = 15, and 17 after padding.
-                If T1 <= Len(TMPDOUBLE1) Then T1 = Len(TMPDOUBLE1)
+                If T1 <= Len(CStr(TMPDOUBLE1)) Then T1 = Len(CStr(TMPDOUBLE1))
                 If T2 <= Len(TMPprocessname) Then T2 = Len(TMPprocessname)
                 If T3 <= Len(TMPitemname) Then T3 = Len(TMPitemname)
 
@@ -111,6 +111,7 @@ Partial Public Class PrintFuntions
                         TMPRS2.MoveNext()
                     Loop
                 End If
+                If TMPRS2.State = 1 Then TMPRS2.Close()
 
                 DatabaseHandles.Recordset2.MoveNext()
 
@@ -138,8 +139,9 @@ Partial Public Class PrintFuntions
             Do Until DatabaseHandles.Recordset2.EOF
                 ' The quantity is printed to 2 decimals as an absolute value, so -5 prints as
                 ' 5.00.
-                TMPDOUBLE1 = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields("v1").Value, 2)
-                If DatabaseHandles.Recordset2.Fields("v1").Value < 0 Then
+                TMPDOUBLE1 = 0
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("v1").Value) Then TMPDOUBLE1 = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields("v1").Value, 2)
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("v1").Value) AndAlso DatabaseHandles.Recordset2.Fields("v1").Value < 0 Then
                     TMPDOUBLE1 = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields("v1").Value * -1, 2)
                 End If
 
@@ -244,6 +246,7 @@ Partial Public Class PrintFuntions
                         TMPRS2.MoveNext()
                     Loop
                 End If
+                If TMPRS2.State = 1 Then TMPRS2.Close()
 
 
 
