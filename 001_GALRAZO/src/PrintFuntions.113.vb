@@ -98,7 +98,7 @@ Partial Public Class PrintFuntions
                 If Not (IsDBNull(Recordset2.Fields("par5").Value)) Then tmpPara5 = MasterParameterCode2Name(Recordset2.Fields("par5").Value)
                 If Not (IsDBNull(Recordset2.Fields("TrackingNo").Value)) Then tmpTrackingNo = Recordset2.Fields("TrackingNo").Value
 
-                If CWidth <= Len(QtyTot) Then CWidth = Len(QtyTot)
+                If CWidth <= Len(CStr(QtyTot)) Then CWidth = Len(CStr(QtyTot))
                 If ProcessCWidth <= Len(tmpProName) Then ProcessCWidth = Len(tmpProName)
                 If ItemCWidth <= Len(tmpItmName) Then ItemCWidth = Len(tmpItmName)
                 If tmpPCWidth1 <= Len(tmpPara1) Then tmpPCWidth1 = Len(tmpPara1)
@@ -134,17 +134,17 @@ Partial Public Class PrintFuntions
                 ' so negative rows still reduce it.
                 If Recordset2.Fields("v2").Value < 0 Then QtyTot = FormatAmount2((Recordset2.Fields("v2").Value * (-1)), 2)
 
-                If Not (IsDBNull(Recordset2.Fields("ProcessName").Value)) Then tmpProName = Recordset2.Fields("ProcessName").Value
-                If Not (IsDBNull(Recordset2.Fields("ItemName").Value)) Then tmpItmName = Recordset2.Fields("ItemName").Value
-                If Not (IsDBNull(Recordset2.Fields("DueDated").Value)) Then tmpDueDated = Format(Recordset2.Fields("DueDated").Value, "dd-MM-yyyy")
+                If Not (IsDBNull(Recordset2.Fields("ProcessName").Value)) Then tmpProName = Recordset2.Fields("ProcessName").Value Else tmpProName = ""
+                If Not (IsDBNull(Recordset2.Fields("ItemName").Value)) Then tmpItmName = Recordset2.Fields("ItemName").Value Else tmpItmName = ""
+                If Not (IsDBNull(Recordset2.Fields("DueDated").Value)) Then tmpDueDated = Format(Recordset2.Fields("DueDated").Value, "dd-MM-yyyy") Else tmpDueDated = ""
 
-                If Not (IsDBNull(Recordset2.Fields("par1").Value)) Then tmpPara1 = MasterParameterCode2Name(Recordset2.Fields("par1").Value)
-                If Not (IsDBNull(Recordset2.Fields("par2").Value)) Then tmpPara2 = MasterParameterCode2Name(Recordset2.Fields("par2").Value)
-                If Not (IsDBNull(Recordset2.Fields("par3").Value)) Then tmpPara3 = MasterParameterCode2Name(Recordset2.Fields("par3").Value)
-                If Not (IsDBNull(Recordset2.Fields("par4").Value)) Then tmpPara4 = MasterParameterCode2Name(Recordset2.Fields("par4").Value)
-                If Not (IsDBNull(Recordset2.Fields("par5").Value)) Then tmpPara5 = MasterParameterCode2Name(Recordset2.Fields("par5").Value)
+                If Not (IsDBNull(Recordset2.Fields("par1").Value)) Then tmpPara1 = MasterParameterCode2Name(Recordset2.Fields("par1").Value) Else tmpPara1 = ""
+                If Not (IsDBNull(Recordset2.Fields("par2").Value)) Then tmpPara2 = MasterParameterCode2Name(Recordset2.Fields("par2").Value) Else tmpPara2 = ""
+                If Not (IsDBNull(Recordset2.Fields("par3").Value)) Then tmpPara3 = MasterParameterCode2Name(Recordset2.Fields("par3").Value) Else tmpPara3 = ""
+                If Not (IsDBNull(Recordset2.Fields("par4").Value)) Then tmpPara4 = MasterParameterCode2Name(Recordset2.Fields("par4").Value) Else tmpPara4 = ""
+                If Not (IsDBNull(Recordset2.Fields("par5").Value)) Then tmpPara5 = MasterParameterCode2Name(Recordset2.Fields("par5").Value) Else tmpPara5 = ""
 
-                If Not (IsDBNull(Recordset2.Fields("TrackingNo").Value)) Then tmpTrackingNo = Recordset2.Fields("TrackingNo").Value
+                If Not (IsDBNull(Recordset2.Fields("TrackingNo").Value)) Then tmpTrackingNo = Recordset2.Fields("TrackingNo").Value Else tmpTrackingNo = ""
 
 
                 tmpStr = tmpStr & "{TEXT," & tmpTrackingNo & "," & TrackingCWidth & ",L}"
