@@ -128,8 +128,8 @@ Partial Public Class PrintFuntions
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields("TrackingNo").Value) Then
                     TrackingNo = DatabaseHandles.Recordset2.Fields("TrackingNo").Value
                 End If
-                If Gross8 <= Len(Qty) Then
-                    Gross8 = Len(Qty)
+                If Gross8 <= Len(CStr(Qty)) Then
+                    Gross8 = Len(CStr(Qty))
                 End If
 
                 If Gross2 <= Len(ProcessName) Then
@@ -183,6 +183,15 @@ Partial Public Class PrintFuntions
             Do While DatabaseHandles.Recordset2.EOF = False
                 Qty = CDbl(NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields("v3").Value), 2))
 
+                ProcessName = ""
+                TMPItemName = ""
+                TMPDueDate = ""
+                par11 = ""
+                par12 = ""
+                par13 = ""
+                par14 = ""
+                par15 = ""
+                TrackingNo = ""
                 ' Row quantities print as their absolute value, so -3.5 prints as 3.5.
                 If DatabaseHandles.Recordset2.Fields("v3").Value < 0 Then Qty = CDbl(NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields("v3").Value * -1), 2))
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields("ProcessName").Value) Then
@@ -316,7 +325,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(str8, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic, -1)
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             Do While DatabaseHandles.Recordset2.EOF = False
-                TMPTotalqty = CDbl(NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields("MT").Value), 2))
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("MT").Value) Then TMPTotalqty = CDbl(NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields("MT").Value), 2))
                 DatabaseHandles.Recordset2.MoveNext()
             Loop
 
