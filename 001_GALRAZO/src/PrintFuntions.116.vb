@@ -354,6 +354,7 @@ Partial Public Class PrintFuntions
                 KP_Rs.MoveNext()
             Loop
         End If
+        KP_Rs.Close()
         Return NumberFormatter.FormatAmount2(AmtValue, v7)
     End Function
     ''' <summary>
@@ -376,6 +377,7 @@ Partial Public Class PrintFuntions
                 KP_Rs.MoveNext()
             Loop
         End If
+        KP_Rs.Close()
         Return NumberFormatter.FormatAmount2(AmtValue, v7)
     End Function
 
