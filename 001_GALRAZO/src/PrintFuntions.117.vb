@@ -29,6 +29,7 @@ Partial Public Class PrintFuntions
             Loop
         End If
 
+        RsTemp.Close()
         KPSubQtyFormat = NumberFormatter.FormatAmount2(AmtValue, mPoint)
     End Function
     ''' <summary>
@@ -57,6 +58,7 @@ Partial Public Class PrintFuntions
             Loop
         End If
 
+        RsTemp.Close()
         KPPriceFormat = NumberFormatter.FormatAmount2(AmtValue, mPoint)
     End Function
     ''' <summary>
