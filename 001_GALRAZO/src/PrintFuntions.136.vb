@@ -346,8 +346,10 @@ Partial Public Class PrintFuntions
         If Recordset2.State = 1 Then Recordset2.Close()
         Recordset2.Open(SqlStr, Connection2, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
         If Recordset2.RecordCount > 0 Then
-            ' This assignment is not guarded by an IsDBNull test, unlike the Tran1 lookups above.
-            FG_Job_Id = Recordset2.Fields(0).Value
+            ' This assignment is guarded by an IsDBNull test, like the Tran1 lookups above.
+            If Not IsDBNull(Recordset2.Fields(0).Value) Then
+                FG_Job_Id = Recordset2.Fields(0).Value
+            End If
         End If
 
     End Function
