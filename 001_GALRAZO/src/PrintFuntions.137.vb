@@ -299,7 +299,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(TmpStr, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic, ADODB.CommandTypeEnum.adCmdUnspecified)
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             ' The narration is returned as stored, with no formatting.
-            FG_Param_Narration = DatabaseHandles.Recordset2.Fields(0).Value
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then FG_Param_Narration = DatabaseHandles.Recordset2.Fields(0).Value
         End If
     End Function
 
