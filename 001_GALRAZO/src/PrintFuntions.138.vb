@@ -303,7 +303,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(Q1, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         Dim CUSTCODE As String = ""
         If DatabaseHandles.Recordset2.RecordCount = 1 Then
-            oSl = DatabaseHandles.Recordset2.Fields(0).Value
+            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then oSl = DatabaseHandles.Recordset2.Fields(0).Value
         Else
             oSl = "Unit"
         End If
@@ -323,7 +323,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(tmpcmd, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         Dim CUSTCODE As String = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            PriceText = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then PriceText = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
         End If
 
         Return PriceText
@@ -385,8 +385,10 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(Q1, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             While Not DatabaseHandles.Recordset2.EOF
-                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("RefNo").Value) Then RefNo = RefNo & "" & DatabaseHandles.Recordset2.Fields("RefNo").Value
-                If DatabaseHandles.Recordset2.RecordCount > 1 Then RefNo = RefNo & " ; "
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("RefNo").Value) Then
+                    If RefNo <> "" Then RefNo = RefNo & " ; "
+                    RefNo = RefNo & "" & DatabaseHandles.Recordset2.Fields("RefNo").Value
+                End If
                 DatabaseHandles.Recordset2.MoveNext()
             End While
         End If
