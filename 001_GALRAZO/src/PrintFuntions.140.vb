@@ -44,7 +44,7 @@ Partial Public Class PrintFuntions
                 ' differing sub unit is dropped whenever main and alternate units match.
                 If DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
                     RefNo_Adj_Item_Qty = RefNo_Adj_Item_Qty & ", " & KPAltQtyFormat(DatabaseHandles.Recordset2.Fields("AltQty").Value * -1) & "(" & DatabaseHandles.Recordset2.Fields("AU").Value & ")"
-                    If DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
+                    If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SU").Value) AndAlso DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
                         RefNo_Adj_Item_Qty = RefNo_Adj_Item_Qty & ", " & KPSubQtyFormat(DatabaseHandles.Recordset2.Fields("SubQty").Value * -1) & "(" & DatabaseHandles.Recordset2.Fields("SU").Value & ")"
                     End If
                 End If
@@ -85,7 +85,7 @@ Partial Public Class PrintFuntions
                 RefNo_Adj_Item_Qty_DueDate = RefNo_Adj_Item_Qty_DueDate & ", " & KPMainQtyFormat(DatabaseHandles.Recordset2.Fields("MainQty").Value * -1) & "(" & DatabaseHandles.Recordset2.Fields("MU").Value & ")"
                 If DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
                     RefNo_Adj_Item_Qty_DueDate = RefNo_Adj_Item_Qty_DueDate & ", " & KPAltQtyFormat(DatabaseHandles.Recordset2.Fields("AltQty").Value * -1) & "(" & DatabaseHandles.Recordset2.Fields("AU").Value & ")"
-                    If DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
+                    If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SU").Value) AndAlso DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
                         RefNo_Adj_Item_Qty_DueDate = RefNo_Adj_Item_Qty_DueDate & ", " & KPSubQtyFormat(DatabaseHandles.Recordset2.Fields("SubQty").Value * -1) & "(" & DatabaseHandles.Recordset2.Fields("SU").Value & ")"
                     End If
                 End If
@@ -134,7 +134,7 @@ Partial Public Class PrintFuntions
                 RefNo_Adj_Item_Qty_TrackId = RefNo_Adj_Item_Qty_TrackId & ", " & KPMainQtyFormat(DatabaseHandles.Recordset2.Fields("MainQty").Value * -1) & "(" & DatabaseHandles.Recordset2.Fields("MU").Value & ")"
                 If DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
                     RefNo_Adj_Item_Qty_TrackId = RefNo_Adj_Item_Qty_TrackId & ", " & KPAltQtyFormat(DatabaseHandles.Recordset2.Fields("AltQty").Value * -1) & "(" & DatabaseHandles.Recordset2.Fields("AU").Value & ")"
-                    If DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
+                    If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SU").Value) AndAlso DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
                         RefNo_Adj_Item_Qty_TrackId = RefNo_Adj_Item_Qty_TrackId & ", " & KPSubQtyFormat(DatabaseHandles.Recordset2.Fields("SubQty").Value * -1) & "(" & DatabaseHandles.Recordset2.Fields("SU").Value & ")"
                     End If
                 End If
@@ -180,7 +180,7 @@ Partial Public Class PrintFuntions
                 RefNo_Adj_Item_Qty_DueDate_TrackId = RefNo_Adj_Item_Qty_DueDate_TrackId & ", " & KPMainQtyFormat(DatabaseHandles.Recordset2.Fields("MainQty").Value * -1) & "(" & DatabaseHandles.Recordset2.Fields("MU").Value & ")"
                 If DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
                     RefNo_Adj_Item_Qty_DueDate_TrackId = RefNo_Adj_Item_Qty_DueDate_TrackId & ", " & KPAltQtyFormat(DatabaseHandles.Recordset2.Fields("AltQty").Value * -1) & "(" & DatabaseHandles.Recordset2.Fields("AU").Value & ")"
-                    If DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
+                    If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SU").Value) AndAlso DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
                         RefNo_Adj_Item_Qty_DueDate_TrackId = RefNo_Adj_Item_Qty_DueDate_TrackId & ", " & KPSubQtyFormat(DatabaseHandles.Recordset2.Fields("SubQty").Value * -1) & "(" & DatabaseHandles.Recordset2.Fields("SU").Value & ")"
                     End If
                 End If
