@@ -26,7 +26,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             ' The group's own count replaces the default only when the group has V11 = 1.
             If DatabaseHandles.Recordset2.Fields("V11").Value = 1 Then
-                TopParameterCount = DatabaseHandles.Recordset2.Fields("pno").Value
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("pno").Value) Then TopParameterCount = DatabaseHandles.Recordset2.Fields("pno").Value
             End If
         End If
         ' Counts 1 to 5 switch on that many leading parameter columns. Any other value, including
@@ -103,7 +103,7 @@ Partial Public Class PrintFuntions
                 ReturnValue = ReturnValue & ", " & KPMainQtyFormat(DatabaseHandles.Recordset2.Fields("MainQty").Value * -1) & "(" & DatabaseHandles.Recordset2.Fields("MU").Value & ")"
                 ' The alternate quantity is shown only when its unit name differs from the main
                 ' unit's. Units are compared by name, not by code.
-                If DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("AU").Value) AndAlso DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
 
 
                     ReturnValue = ReturnValue & ", " & KPAltQtyFormat(DatabaseHandles.Recordset2.Fields("AltQty").Value * -1) & "(" & DatabaseHandles.Recordset2.Fields("AU").Value & ")"
@@ -144,7 +144,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             ' As above, the group's count replaces the V25 default only when V11 = 1.
             If DatabaseHandles.Recordset2.Fields("V11").Value = 1 Then
-                TopParameterCount = DatabaseHandles.Recordset2.Fields("pno").Value
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("pno").Value) Then TopParameterCount = DatabaseHandles.Recordset2.Fields("pno").Value
             End If
         End If
         ' Only 1 to 5 enable parameter columns. Other values print none.
@@ -215,7 +215,7 @@ Partial Public Class PrintFuntions
                 End If
                 ' Sign is flipped as in the first function, so -5 prints as 5.
                 ReturnValue = ReturnValue & ", " & KPMainQtyFormat(DatabaseHandles.Recordset2.Fields("MainQty").Value * -1) & "(" & DatabaseHandles.Recordset2.Fields("MU").Value & ")"
-                If DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("AU").Value) AndAlso DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
 
 
                     ReturnValue = ReturnValue & ", " & KPAltQtyFormat(DatabaseHandles.Recordset2.Fields("AltQty").Value * -1) & "(" & DatabaseHandles.Recordset2.Fields("AU").Value & ")"
