@@ -37,7 +37,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(query, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If DatabaseHandles.Recordset2.Fields("V11").Value = 1 Then
+            If DatabaseHandles.Recordset2.Fields("V11").Value = 1 AndAlso IsDBNull(DatabaseHandles.Recordset2.Fields("pno").Value) = False Then
                 iNoOfParam = DatabaseHandles.Recordset2.Fields("pno").Value
             End If
         End If
@@ -198,7 +198,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(query, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If DatabaseHandles.Recordset2.Fields("V11").Value = 1 Then
+            If DatabaseHandles.Recordset2.Fields("V11").Value = 1 AndAlso IsDBNull(DatabaseHandles.Recordset2.Fields("pno").Value) = False Then
                 iNoOfParam = DatabaseHandles.Recordset2.Fields("pno").Value
             End If
         End If
