@@ -29,7 +29,7 @@ Partial Public Class PrintFuntions
         Recordset2.Open(sql3, Connection2, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
         If Recordset2.RecordCount > 0 Then
             If Recordset2.Fields("V11").Value = 1 Then
-                NumberOfParamenter = Recordset2.Fields("pno").Value
+                If Not IsDBNull(Recordset2.Fields("pno").Value) Then NumberOfParamenter = Recordset2.Fields("pno").Value
             End If
         End If
 
@@ -151,7 +151,7 @@ Partial Public Class PrintFuntions
         Recordset2.Open(sql3, Connection2, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
         If Recordset2.RecordCount > 0 Then
             If Recordset2.Fields("V11").Value = 1 Then
-                NumberOfParamenter = Recordset2.Fields("pno").Value
+                If Not IsDBNull(Recordset2.Fields("pno").Value) Then NumberOfParamenter = Recordset2.Fields("pno").Value
             End If
         End If
 
