@@ -31,8 +31,8 @@ Partial Public Class PrintFuntions
         If Recordset2.RecordCount > 0 Then
             If Recordset2.Fields("V11").Value = 1 Then
                 ' The group count replaces the configured default, not the other way round. A null
-                ' pno here is assigned straight into an Integer.
-                PNO = Recordset2.Fields("pno").Value
+                ' pno keeps the configured default.
+                If Not IsDBNull(Recordset2.Fields("pno").Value) Then PNO = Recordset2.Fields("pno").Value
             End If
         End If
 
