@@ -45,12 +45,12 @@ Partial Public Class PrintFuntions
                 tmpret = tmpret & ", " & KPMainQtyFormat(DatabaseHandles.Recordset2.Fields("MainQty").Value) & "(" & DatabaseHandles.Recordset2.Fields("MU").Value & ")"
                 ' The alternate quantity prints only when its unit name differs from the main
                 ' unit's.
-                If DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("AU").Value) AndAlso DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
                     tmpret = tmpret & ", " & KPAltQtyFormat(DatabaseHandles.Recordset2.Fields("AltQty").Value) & "(" & DatabaseHandles.Recordset2.Fields("AU").Value & ")"
                     ' The sub quantity is checked only inside the alternate branch. If main and
                     ' alternate units match, the sub quantity is never printed, even when its unit
                     ' differs.
-                    If DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
+                    If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SU").Value) AndAlso DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
                         tmpret = tmpret & ", " & KPSubQtyFormat(DatabaseHandles.Recordset2.Fields("SubQty").Value) & "(" & DatabaseHandles.Recordset2.Fields("SU").Value & ")"
                     End If
                 End If
@@ -105,9 +105,9 @@ Partial Public Class PrintFuntions
                     tmpret = tmpret & ", "
                 End If
                 tmpret = tmpret & ", " & KPMainQtyFormat(DatabaseHandles.Recordset2.Fields("MainQty").Value) & "(" & DatabaseHandles.Recordset2.Fields("MU").Value & ")"
-                If DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("AU").Value) AndAlso DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
                     tmpret = tmpret & ", " & KPAltQtyFormat(DatabaseHandles.Recordset2.Fields("AltQty").Value) & "(" & DatabaseHandles.Recordset2.Fields("AU").Value & ")"
-                    If DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
+                    If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SU").Value) AndAlso DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
                         tmpret = tmpret & ", " & KPSubQtyFormat(DatabaseHandles.Recordset2.Fields("SubQty").Value) & "(" & DatabaseHandles.Recordset2.Fields("SU").Value & ")"
                     End If
                 End If
@@ -158,9 +158,9 @@ Partial Public Class PrintFuntions
                     tmpret = tmpret & ", "
                 End If
                 tmpret = tmpret & ", " & KPMainQtyFormat(DatabaseHandles.Recordset2.Fields("MainQty").Value) & "(" & DatabaseHandles.Recordset2.Fields("MU").Value & ")"
-                If DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("AU").Value) AndAlso DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
                     tmpret = tmpret & ", " & KPAltQtyFormat(DatabaseHandles.Recordset2.Fields("AltQty").Value) & "(" & DatabaseHandles.Recordset2.Fields("AU").Value & ")"
-                    If DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
+                    If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SU").Value) AndAlso DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
                         tmpret = tmpret & ", " & KPSubQtyFormat(DatabaseHandles.Recordset2.Fields("SubQty").Value) & "(" & DatabaseHandles.Recordset2.Fields("SU").Value & ")"
                     End If
                 End If
@@ -211,7 +211,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             ' Only the first group row is checked. The override applies only when that group's V11
             ' is 1.
-            If DatabaseHandles.Recordset2.Fields("V11").Value = 1 Then noopara = DatabaseHandles.Recordset2.Fields("pno").Value
+            If DatabaseHandles.Recordset2.Fields("V11").Value = 1 AndAlso Not IsDBNull(DatabaseHandles.Recordset2.Fields("pno").Value) Then noopara = DatabaseHandles.Recordset2.Fields("pno").Value
         End If
         ' The flags are cumulative: a count of 3 prints Para1 to Para3. Counts of 0 or above 5
         ' leave every flag False, so no parameter columns print.
@@ -298,9 +298,9 @@ Partial Public Class PrintFuntions
                 ' The quantities come after the parameters, with the same alternate and sub unit
                 ' rules as the other builders.
                 tmpret = tmpret & ", " & KPMainQtyFormat(DatabaseHandles.Recordset2.Fields("MainQty").Value) & "(" & DatabaseHandles.Recordset2.Fields("MU").Value & ")"
-                If DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("AU").Value) AndAlso DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
                     tmpret = tmpret & ", " & KPAltQtyFormat(DatabaseHandles.Recordset2.Fields("AltQty").Value) & "(" & DatabaseHandles.Recordset2.Fields("AU").Value & ")"
-                    If DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
+                    If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SU").Value) AndAlso DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
                         tmpret = tmpret & ", " & KPSubQtyFormat(DatabaseHandles.Recordset2.Fields("SubQty").Value) & "(" & DatabaseHandles.Recordset2.Fields("SU").Value & ")"
                     End If
                 End If
