@@ -27,9 +27,9 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(SQL, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            ' Only the first parent-group row is read. When its V11 is 1, that group's parameter
-            ' count (pno) replaces the company-wide count read from V25.
-            If DatabaseHandles.Recordset2.Fields("V11").Value = 1 Then N1 = DatabaseHandles.Recordset2.Fields("pno").Value
+            ' Only the first parent-group row is read. When its V11 is 1 and it has a pno, that
+            ' group's parameter count (pno) replaces the company-wide count read from V25.
+            If DatabaseHandles.Recordset2.Fields("V11").Value = 1 AndAlso Not IsDBNull(DatabaseHandles.Recordset2.Fields("pno").Value) Then N1 = DatabaseHandles.Recordset2.Fields("pno").Value
         End If
 
 
