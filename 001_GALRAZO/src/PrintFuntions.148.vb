@@ -34,7 +34,7 @@ Partial Public Class PrintFuntions
         ' This must run after the V25 read, because the group value is meant to override the
         ' default, not the reverse.
         If Recordset2.RecordCount > 0 Then
-            If Recordset2.Fields("V11").Value = 1 Then
+            If Recordset2.Fields("V11").Value = 1 AndAlso Not IsDBNull(Recordset2.Fields("pno").Value) Then
                 ParameterNo = Recordset2.Fields("pno").Value
             End If
         End If
