@@ -266,7 +266,7 @@ Partial Public Class PrintFuntions
 
         ' Lone LF breaks are turned into CRLF, so text saved with either line ending splits into
         ' lines.
-        inputStr = Replace(inputStr, vbLf, vbCrLf)
+        inputStr = Replace(Replace(inputStr, vbCrLf, vbLf), vbLf, vbCrLf)
         Dim inputStringArray() As String = Split(inputStr, vbCrLf)
         ReturnString = ""
         For Each SegmentString In inputStringArray
