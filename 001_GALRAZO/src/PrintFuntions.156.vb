@@ -316,10 +316,10 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             ' The value goes through KPMainQtyFormat and back to Double, so the split below works
             ' on the formatted figure, not the raw column.
-            ab = CDbl(KPMainQtyFormat(CDbl(DatabaseHandles.Recordset2.Fields("V145").Value)))
+            If IsDBNull(DatabaseHandles.Recordset2.Fields("V145").Value) = False Then ab = CDbl(KPMainQtyFormat(CDbl(DatabaseHandles.Recordset2.Fields("V145").Value)))
         End If
         ' Truncate, not CInt, so 2999 gives 2 rather than rounding up to 3. A missing row leaves
-        ' ab at 0 and returns "0". A row whose V145 is null is not filtered before CDbl.
+        ' ab at 0 and returns "0". A row whose V145 is null also leaves ab at 0.
         Dim abc As Integer = CInt(Math.Truncate(ab / 1000))
         ' The sign is dropped so a negative quantity prints the same kg figure as a positive one.
         If abc < 0 Then abc = abc * -1
@@ -337,7 +337,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(SqlStr, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         Dim ab As Double = 0
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            ab = CDbl(KPMainQtyFormat(CDbl(DatabaseHandles.Recordset2.Fields("V145").Value)))
+            If IsDBNull(DatabaseHandles.Recordset2.Fields("V145").Value) = False Then ab = CDbl(KPMainQtyFormat(CDbl(DatabaseHandles.Recordset2.Fields("V145").Value)))
         End If
         ' Mod on a Double keeps the fraction, and Truncate then drops it. 2500.75 Mod 1000 =
         ' 500.75, giving 500. -2500.75 gives -500.75 and then -500, and the next line makes that
@@ -358,7 +358,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(SqlStr, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         Dim ab As Double = 0
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            ab = CDbl(KPMainQtyFormat(CDbl(DatabaseHandles.Recordset2.Fields("V145").Value)))
+            If IsDBNull(DatabaseHandles.Recordset2.Fields("V145").Value) = False Then ab = CDbl(KPMainQtyFormat(CDbl(DatabaseHandles.Recordset2.Fields("V145").Value)))
         End If
         ' The fraction is read from the text, not computed, so it carries exactly the digits
         ' KPMainQtyFormat prints. "2500.750" gives 750, and "2500.050" gives 50 because CInt drops
