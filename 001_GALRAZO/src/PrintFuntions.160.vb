@@ -249,7 +249,7 @@ Partial Public Class PrintFuntions
         Item_Sub_Unit_Alias_AL = ""
         Dim TMP1 As String
         Dim TMP2 As String
-        TMP1 = "SELECT T2  FROM MasterSecondLang WHERE Mastercode IN (SELECT V8 FROM MASTER1 WHERE CODE IN (SELECT MASTERCODE1 FROM TRAN2 WHERE TRANTYPE=1 AND SRNO = " & TMPSRNO & " AND VCHCODE= " & TMPVCHCODE & " )) "
+        TMP1 = "SELECT T2  FROM MasterSecondLang WHERE Mastercode IN (SELECT V8 FROM MASTER1 WHERE CODE IN (SELECT MASTERCODE1 FROM TRAN2 WHERE TRANTYPE in (1,5) AND SRNO = " & TMPSRNO & " AND VCHCODE= " & TMPVCHCODE & " )) "
         If TMPSRNO < 0 Then TMP1 = "SELECT T2  FROM MasterSecondLang WHERE Mastercode IN (SELECT V8 FROM MASTER1 WHERE CODE = " & TMPVCHCODE & " )"
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(TMP1, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
