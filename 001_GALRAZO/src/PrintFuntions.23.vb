@@ -74,8 +74,8 @@ Partial Public Class PrintFuntions
         End If
     End Function
     ''' <summary>
-    ''' Returns the account GST number (T10). The voucher branch reads TRAN1.V1 and ignores TMPSRNO,
-    ''' so it gives the same value as Party_GSTNo. Only the bulk-print branch is keyed by serial.
+    ''' Returns the account GST number (T10). The voucher branch reads the TRAN2 account row with
+    ''' trantype 0 for this serial. The bulk-print branch uses the BulkUBCPrint row for the serial.
     ''' </summary>
     Public Function Account_GSTNo(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
         Account_GSTNo = ""
@@ -83,7 +83,7 @@ Partial Public Class PrintFuntions
         Dim partycode As Long
         Dim rs1 As ADODB.Recordset
         If TMPVCHCODE <> 0 Then
-            SqlStr = "SELECT T10 FROM MASTER1 WHERE CODE IN (SELECT V1 FROM TRAN1 WHERE  VCHCODE=" & TMPVCHCODE & ") "
+            SqlStr = "SELECT T10 FROM MASTER1 WHERE CODE IN (SELECT mastercode1 FROM TRAN2 WHERE trantype=0 and srno=" & TMPSRNO & " and VCHCODE=" & TMPVCHCODE & ") "
             If Recordset2.State = 1 Then Recordset2.Close()
             Recordset2.Open(SqlStr, Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             Dim PartyName As String
@@ -401,10 +401,12 @@ Partial Public Class PrintFuntions
         OrderNo = ""
         If Recordset2.RecordCount > 0 Then
             If Not IsDBNull(Recordset2.Fields(0).Value) Then
-                ' Unlike Party_Payee_Catogery, this returns the V36 code itself passed through
-                ' FormatAmount2 with 2 decimals, not the category label. CDbl raises an exception
-                ' if the field holds non-numeric text.
-                Account_Payee_Catogery = NumberFormatter.FormatAmount2(CDbl(Recordset2.Fields(0).Value), 2)
+                ' V36 holds a category code from 0 to 11, mapped to the same labels as
+                ' Party_Payee_Catogery. Any other value leaves the result as an empty string.
+                ' CDbl raises an exception if the field holds non-numeric text.
+                Dim Labels() As String = {"Domestic Company", "Partnership Firm", "Individual - Residents", "Individual - Non Residents", "Co-operative Society", "Govt. Body", "Foreign Company", "Body of Individuals", "Association of Persons", "Hindu Undivided Family", "Trust", "Others"}
+                Dim CatCode As Double = CDbl(Recordset2.Fields(0).Value)
+                If CatCode >= 0 And CatCode <= 11 And CatCode = Fix(CatCode) Then Account_Payee_Catogery = Labels(CInt(CatCode))
             End If
         End If
     End Function
