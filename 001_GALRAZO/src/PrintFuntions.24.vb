@@ -43,15 +43,15 @@ Partial Public Class PrintFuntions
     End Function
 
     ''' <summary>
-    ''' Reads T38 of the master on voucher line TMPSRNO, taking the TRAN2 row with trantype=2.
+    ''' Reads T38 of the master on voucher line TMPSRNO, taking the TRAN2 row with trantype=0.
     ''' </summary>
     Public Function Account_Bank_Branch(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
         Account_Bank_Branch = ""
         Dim S As String
         Dim TEMP As String
-        ' This lookup selects the TRAN2 line with trantype=2. The account number and IFSC lookups
-        ' use trantype=0, so branch and IFSC for one srno may come from different TRAN2 rows.
-        S = "SELECT T38 FROM MASTER1 WHERE CODE IN (SELECT mastercode1 FROM TRAN2 WHERE trantype=2 and srno=" & TMPSRNO & " and VCHCODE=" & TMPVCHCODE & ") "
+        ' This lookup selects the TRAN2 line with trantype=0. The account number and IFSC lookups
+        ' use trantype=0 too, so branch and IFSC for one srno come from the same TRAN2 row.
+        S = "SELECT T38 FROM MASTER1 WHERE CODE IN (SELECT mastercode1 FROM TRAN2 WHERE trantype=0 and srno=" & TMPSRNO & " and VCHCODE=" & TMPVCHCODE & ") "
         If Recordset2.State = 1 Then Recordset2.Close()
         Recordset2.Open(S, Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         TEMP = ""
