@@ -324,8 +324,9 @@ Partial Public Class PrintFuntions
             If rs1.RecordCount > 0 Then
                 ' If masteroptional holds more than one caption for the same series and srno, only
                 ' the first row is taken.
-                vch_opt_fld_name = rs1.Fields(0).Value
+                If IsDBNull(rs1.Fields(0).Value) = False Then vch_opt_fld_name = rs1.Fields(0).Value
             End If
+            rs1.Close()
         End If
         Return vch_opt_fld_name
     End Function
