@@ -203,20 +203,20 @@ Partial Public Class PrintFuntions
     Public Function Taxable_Value_Invoice(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
         Dim retStr As String = ""
         Dim tmpSTR As String, tmpQry As String
-        ' SUM over no matching rows still gives one row, holding NULL, and a NULL leaves the
-        ' result as an empty string.
+        ' SUM over no matching rows still gives one row, holding NULL, and a NULL sends the
+        ' lookup on to GSTSummaryOtherVch.
         tmpQry = "SELECT sum(TaxAmt) as tamt FROM gstsummary WHERE VCHCODE= " & TMPVCHCODE & " "
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(tmpQry, DatabaseHandles.Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         tmpSTR = ""
-        If DatabaseHandles.Recordset2.RecordCount > 0 Then
+        If DatabaseHandles.Recordset2.RecordCount > 0 AndAlso IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
                 ' The sign is dropped, so a sum of -1250.5 is formatted as 1250.5 and a negative
                 ' total prints the same as a positive one.
                 If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         Else
-            ' GSTSummaryOtherVch is read only when the gstsummary query reports no rows. Keep both
+            ' GSTSummaryOtherVch is read only when the gstsummary query gives no total. Keep both
             ' queries alike, since the printed figure may come from either table.
             tmpQry = "SELECT sum(TaxAmt) as tamt FROM GSTSummaryOtherVch WHERE VCHCODE= " & TMPVCHCODE & " "
             If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
@@ -242,7 +242,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(tmpQry, DatabaseHandles.Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         tmpSTR = ""
-        If DatabaseHandles.Recordset2.RecordCount > 0 Then
+        If DatabaseHandles.Recordset2.RecordCount > 0 AndAlso IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
                 If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
@@ -271,7 +271,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(tmpQry, DatabaseHandles.Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         tmpSTR = ""
-        If DatabaseHandles.Recordset2.RecordCount > 0 Then
+        If DatabaseHandles.Recordset2.RecordCount > 0 AndAlso IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
                 If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
@@ -296,13 +296,13 @@ Partial Public Class PrintFuntions
         Dim retStr As String = ""
         Dim tmpSTR As String, tmpQry As String
         ' In SQL, adding a NULL gives NULL. If one of the three columns is NULL on every matching
-        ' row, the whole total is NULL and an empty string is returned, even when the other two
-        ' sums have values.
+        ' row, the whole total is NULL and GSTSummaryOtherVch is read instead, even when the other
+        ' two sums have values.
         tmpQry = "SELECT SUM(cgstamt)+sum(sgstamt)+sum(igstamt) FROM gstsummary WHERE VCHCODE= " & TMPVCHCODE & " "
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(tmpQry, DatabaseHandles.Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         tmpSTR = ""
-        If DatabaseHandles.Recordset2.RecordCount > 0 Then
+        If DatabaseHandles.Recordset2.RecordCount > 0 AndAlso IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
                 If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
@@ -330,7 +330,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(tmpQry, DatabaseHandles.Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         tmpSTR = ""
-        If DatabaseHandles.Recordset2.RecordCount > 0 Then
+        If DatabaseHandles.Recordset2.RecordCount > 0 AndAlso IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
                 If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
@@ -356,7 +356,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(tmpQry, DatabaseHandles.Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         tmpSTR = ""
-        If DatabaseHandles.Recordset2.RecordCount > 0 Then
+        If DatabaseHandles.Recordset2.RecordCount > 0 AndAlso IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
                 If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
