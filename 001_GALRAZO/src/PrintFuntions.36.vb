@@ -212,6 +212,7 @@ Partial Public Class PrintFuntions
                     proname = rs.Fields(0).Value
                 End If
             End If
+            rs.Close()
         End If
         Place_Of_Supply = proname
     End Function
