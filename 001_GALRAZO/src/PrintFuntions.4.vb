@@ -34,8 +34,9 @@ Partial Public Class PrintFuntions
             If TMPRS.State = ObjectStateEnum.adStateOpen Then TMPRS.Close()
             TMPRS.Open(TMPDataFinal, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
             If TMPRS.RecordCount > 0 Then
-                TMPData = TMPRS.Fields(0).Value
+                If Not IsDBNull(TMPRS.Fields(0).Value) Then TMPData = TMPRS.Fields(0).Value
             End If
+            TMPRS.Close()
         End If
         Voucher_Optional_Field_Name10 = TMPData
     End Function
@@ -59,8 +60,9 @@ Partial Public Class PrintFuntions
             If TMPRS.State = ObjectStateEnum.adStateOpen Then TMPRS.Close()
             TMPRS.Open(TMPDataFinal, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
             If TMPRS.RecordCount > 0 Then
-                TMPData = TMPRS.Fields(0).Value
+                If Not IsDBNull(TMPRS.Fields(0).Value) Then TMPData = TMPRS.Fields(0).Value
             End If
+            TMPRS.Close()
         End If
         Voucher_Optional_Field_Name11 = TMPData
     End Function
@@ -84,8 +86,9 @@ Partial Public Class PrintFuntions
             If TMPRS.State = ObjectStateEnum.adStateOpen Then TMPRS.Close()
             TMPRS.Open(TMPDataFinal, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
             If TMPRS.RecordCount > 0 Then
-                TMPData = TMPRS.Fields(0).Value
+                If Not IsDBNull(TMPRS.Fields(0).Value) Then TMPData = TMPRS.Fields(0).Value
             End If
+            TMPRS.Close()
         End If
         Voucher_Optional_Field_Name12 = TMPData
     End Function
@@ -109,8 +112,9 @@ Partial Public Class PrintFuntions
             If TMPRS.State = ObjectStateEnum.adStateOpen Then TMPRS.Close()
             TMPRS.Open(TMPDataFinal, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
             If TMPRS.RecordCount > 0 Then
-                TMPData = TMPRS.Fields(0).Value
+                If Not IsDBNull(TMPRS.Fields(0).Value) Then TMPData = TMPRS.Fields(0).Value
             End If
+            TMPRS.Close()
         End If
         Voucher_Optional_Field_Name13 = TMPData
     End Function
@@ -134,8 +138,9 @@ Partial Public Class PrintFuntions
             If TMPRS.State = ObjectStateEnum.adStateOpen Then TMPRS.Close()
             TMPRS.Open(TMPDataFinal, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
             If TMPRS.RecordCount > 0 Then
-                TMPData = TMPRS.Fields(0).Value
+                If Not IsDBNull(TMPRS.Fields(0).Value) Then TMPData = TMPRS.Fields(0).Value
             End If
+            TMPRS.Close()
         End If
         Voucher_Optional_Field_Name14 = TMPData
     End Function
@@ -159,8 +164,9 @@ Partial Public Class PrintFuntions
             If TMPRS.State = ObjectStateEnum.adStateOpen Then TMPRS.Close()
             TMPRS.Open(TMPDataFinal, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
             If TMPRS.RecordCount > 0 Then
-                TMPData = TMPRS.Fields(0).Value
+                If Not IsDBNull(TMPRS.Fields(0).Value) Then TMPData = TMPRS.Fields(0).Value
             End If
+            TMPRS.Close()
         End If
         Voucher_Optional_Field_Name15 = TMPData
     End Function
@@ -184,8 +190,9 @@ Partial Public Class PrintFuntions
             If TMPRS.State = ObjectStateEnum.adStateOpen Then TMPRS.Close()
             TMPRS.Open(TMPDataFinal, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
             If TMPRS.RecordCount > 0 Then
-                TMPData = TMPRS.Fields(0).Value
+                If Not IsDBNull(TMPRS.Fields(0).Value) Then TMPData = TMPRS.Fields(0).Value
             End If
+            TMPRS.Close()
         End If
         Voucher_Optional_Field_Name16 = TMPData
     End Function
@@ -209,8 +216,9 @@ Partial Public Class PrintFuntions
             If TMPRS.State = ObjectStateEnum.adStateOpen Then TMPRS.Close()
             TMPRS.Open(TMPDataFinal, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
             If TMPRS.RecordCount > 0 Then
-                TMPData = TMPRS.Fields(0).Value
+                If Not IsDBNull(TMPRS.Fields(0).Value) Then TMPData = TMPRS.Fields(0).Value
             End If
+            TMPRS.Close()
         End If
         Voucher_Optional_Field_Name17 = TMPData
     End Function
@@ -234,8 +242,9 @@ Partial Public Class PrintFuntions
             If TMPRS.State = ObjectStateEnum.adStateOpen Then TMPRS.Close()
             TMPRS.Open(TMPDataFinal, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
             If TMPRS.RecordCount > 0 Then
-                TMPData = TMPRS.Fields(0).Value
+                If Not IsDBNull(TMPRS.Fields(0).Value) Then TMPData = TMPRS.Fields(0).Value
             End If
+            TMPRS.Close()
         End If
         Voucher_Optional_Field_Name18 = TMPData
     End Function
@@ -259,8 +268,9 @@ Partial Public Class PrintFuntions
             If TMPRS.State = ObjectStateEnum.adStateOpen Then TMPRS.Close()
             TMPRS.Open(TMPDataFinal, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
             If TMPRS.RecordCount > 0 Then
-                TMPData = TMPRS.Fields(0).Value
+                If Not IsDBNull(TMPRS.Fields(0).Value) Then TMPData = TMPRS.Fields(0).Value
             End If
+            TMPRS.Close()
         End If
         Voucher_Optional_Field_Name19 = TMPData
     End Function
@@ -284,8 +294,9 @@ Partial Public Class PrintFuntions
             If TMPRS.State = ObjectStateEnum.adStateOpen Then TMPRS.Close()
             TMPRS.Open(TMPDataFinal, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
             If TMPRS.RecordCount > 0 Then
-                TMPData = TMPRS.Fields(0).Value
+                If Not IsDBNull(TMPRS.Fields(0).Value) Then TMPData = TMPRS.Fields(0).Value
             End If
+            TMPRS.Close()
         End If
         Voucher_Optional_Field_Name20 = TMPData
     End Function
@@ -331,12 +342,14 @@ Partial Public Class PrintFuntions
                         If TMPRS1.State = ObjectStateEnum.adStateOpen Then TMPRS1.Close()
                         TMPRS1.Open(TMPSQL2, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
                         If TMPRS1.RecordCount > 0 Then
-                            TMPData = TMPRS1.Fields(0).Value
+                            If Not IsDBNull(TMPRS1.Fields(0).Value) Then TMPData = TMPRS1.Fields(0).Value
                         End If
                     End If
                 End If
             End If
         End If
+        If TMPRS.State = ObjectStateEnum.adStateOpen Then TMPRS.Close()
+        If TMPRS1.State = ObjectStateEnum.adStateOpen Then TMPRS1.Close()
         Vch_Opt_Field = TMPData
     End Function
 
@@ -388,12 +401,14 @@ Partial Public Class PrintFuntions
                         If TMPRS1.State = ObjectStateEnum.adStateOpen Then TMPRS1.Close()
                         TMPRS1.Open(TMPSQL2, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
                         If TMPRS1.RecordCount > 0 Then
-                            TMPData = TMPRS1.Fields(0).Value
+                            If Not IsDBNull(TMPRS1.Fields(0).Value) Then TMPData = TMPRS1.Fields(0).Value
                         End If
                     End If
                 End If
             End If
         End If
+        If TMPRS.State = ObjectStateEnum.adStateOpen Then TMPRS.Close()
+        If TMPRS1.State = ObjectStateEnum.adStateOpen Then TMPRS1.Close()
         Voucher_Optional_Field = TMPData
     End Function
 
