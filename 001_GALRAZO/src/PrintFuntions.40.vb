@@ -238,9 +238,9 @@ Partial Public Class PrintFuntions
 
         BS_Sales_Account_Name = ""
         Dim SQLQUERY As String
-        ' Same query as BS_Sale_Party_Account_Name: both read v5 of the sundry's master. Changing
-        ' the column here changes only this function.
-        SQLQUERY = "select name from master1 where code in (SELECT v5 FROM MASTER1 WHERE CODE IN (SELECT MASTERCODE1 FROM TRAN2" & _
+        ' Same two-hop lookup as BS_Sale_Party_Account_Name, following v4 of the sundry's master.
+        ' Changing the column here changes only this function.
+        SQLQUERY = "select name from master1 where code in (SELECT v4 FROM MASTER1 WHERE CODE IN (SELECT MASTERCODE1 FROM TRAN2" & _
         " WHERE TRANTYPE=2 AND SRNO=" & TMPSRNO & "  AND VCHCODE=" & TMPVCHCODE & ")) "
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(SQLQUERY, DatabaseHandles.Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
