@@ -148,7 +148,7 @@ Partial Public Class PrintFuntions
         TMPs1 = ""
         ' The first matching row's value is taken as is; "" stays when the voucher has no such
         ' charge.
-        If CacheRecordset.RecordCount > 0 Then BS_Narration = CacheRecordset.Fields(0).Value
+        If CacheRecordset.RecordCount > 0 Then If Not IsDBNull(CacheRecordset.Fields(0).Value) Then BS_Narration = CacheRecordset.Fields(0).Value
 
     End Function
 
@@ -166,7 +166,7 @@ Partial Public Class PrintFuntions
         TMPs1 = ""
         ' The Else binds to the "> 0" test: a code above zero calls BS_SubTotal with the same
         ' voucher and serial, zero or below gives "0.0", and no row or a null code leaves "".
-        If CacheRecordset.RecordCount > 0 Then If Not IsDBNull(CacheRecordset.Fields(0).Value) Then If CacheRecordset.Fields(0).Value > 0 Then BS_SubTotal(TMPVCHCODE, TMPSRNO) Else BS_CalculatedOn = "0.0"
+        If CacheRecordset.RecordCount > 0 Then If Not IsDBNull(CacheRecordset.Fields(0).Value) Then If CacheRecordset.Fields(0).Value > 0 Then BS_CalculatedOn = BS_SubTotal(TMPVCHCODE, TMPSRNO) Else BS_CalculatedOn = "0.0"
     End Function
 
     ''' <summary>
