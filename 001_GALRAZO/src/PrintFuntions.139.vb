@@ -44,9 +44,9 @@ Partial Public Class PrintFuntions
                 ' unit name. The sub quantity is added only when its unit name also differs from
                 ' the alternate one. With units Pcs, Box, Box the line shows the main and
                 ' alternate quantities only.
-                If Recordset2.Fields("MU").Value <> Recordset2.Fields("AU").Value Then
+                If Not IsDBNull(Recordset2.Fields("AU").Value) AndAlso Recordset2.Fields("MU").Value <> Recordset2.Fields("AU").Value Then
                     RefNo_Adj_Qty = RefNo_Adj_Qty & ", " & KPAltQtyFormat((Recordset2.Fields("AltQty").Value * -1)) & "(" & Recordset2.Fields("AU").Value & ")"
-                    If Recordset2.Fields("AU").Value <> Recordset2.Fields("SU").Value Then
+                    If Not IsDBNull(Recordset2.Fields("SU").Value) AndAlso Recordset2.Fields("AU").Value <> Recordset2.Fields("SU").Value Then
                         RefNo_Adj_Qty = RefNo_Adj_Qty & ", " & KPSubQtyFormat((Recordset2.Fields("SubQty").Value * -1)) & "(" & Recordset2.Fields("SU").Value & ")"
                     End If
                 End If
@@ -228,9 +228,9 @@ Partial Public Class PrintFuntions
                 If Not IsDBNull(Recordset2.Fields("RefNo").Value) Then RefNo_Adj_Qty_DueDate = RefNo_Adj_Qty_DueDate & "" & Recordset2.Fields("RefNo").Value
 
                 RefNo_Adj_Qty_DueDate = RefNo_Adj_Qty_DueDate & ", " & KPMainQtyFormat((Recordset2.Fields("MainQty").Value * -1)) & "(" & Recordset2.Fields("MU").Value & ")"
-                If Recordset2.Fields("MU").Value <> Recordset2.Fields("AU").Value Then
+                If Not IsDBNull(Recordset2.Fields("AU").Value) AndAlso Recordset2.Fields("MU").Value <> Recordset2.Fields("AU").Value Then
                     RefNo_Adj_Qty_DueDate = RefNo_Adj_Qty_DueDate & ", " & KPAltQtyFormat((Recordset2.Fields("AltQty").Value * -1)) & "(" & Recordset2.Fields("AU").Value & ")"
-                    If Recordset2.Fields("AU").Value <> Recordset2.Fields("SU").Value Then
+                    If Not IsDBNull(Recordset2.Fields("SU").Value) AndAlso Recordset2.Fields("AU").Value <> Recordset2.Fields("SU").Value Then
                         RefNo_Adj_Qty_DueDate = RefNo_Adj_Qty_DueDate & ", " & KPSubQtyFormat((Recordset2.Fields("SubQty").Value * -1)) & "(" & Recordset2.Fields("SU").Value & ")"
                     End If
                 End If
@@ -272,9 +272,9 @@ Partial Public Class PrintFuntions
                 If Not IsDBNull(Recordset2.Fields("RefNo").Value) Then RefNo_Adj_Qty_TrackId = RefNo_Adj_Qty_TrackId & "" & Recordset2.Fields("RefNo").Value
 
                 RefNo_Adj_Qty_TrackId = RefNo_Adj_Qty_TrackId & ", " & KPMainQtyFormat((Recordset2.Fields("MainQty").Value * -1)) & "(" & Recordset2.Fields("MU").Value & ")"
-                If Recordset2.Fields("MU").Value <> Recordset2.Fields("AU").Value Then
+                If Not IsDBNull(Recordset2.Fields("AU").Value) AndAlso Recordset2.Fields("MU").Value <> Recordset2.Fields("AU").Value Then
                     RefNo_Adj_Qty_TrackId = RefNo_Adj_Qty_TrackId & ", " & KPAltQtyFormat((Recordset2.Fields("AltQty").Value * -1)) & "(" & Recordset2.Fields("AU").Value & ")"
-                    If Recordset2.Fields("AU").Value <> Recordset2.Fields("SU").Value Then
+                    If Not IsDBNull(Recordset2.Fields("SU").Value) AndAlso Recordset2.Fields("AU").Value <> Recordset2.Fields("SU").Value Then
                         RefNo_Adj_Qty_TrackId = RefNo_Adj_Qty_TrackId & ", " & KPSubQtyFormat((Recordset2.Fields("SubQty").Value * -1)) & "(" & Recordset2.Fields("SU").Value & ")"
                     End If
                 End If
@@ -314,9 +314,9 @@ Partial Public Class PrintFuntions
                 If Not IsDBNull(Recordset2.Fields("RefNo").Value) Then RefNo_Adj_Qty_DueDate_TrackId = RefNo_Adj_Qty_DueDate_TrackId & "" & Recordset2.Fields("RefNo").Value
 
                 RefNo_Adj_Qty_DueDate_TrackId = RefNo_Adj_Qty_DueDate_TrackId & ", " & KPMainQtyFormat((Recordset2.Fields("MainQty").Value * -1)) & "(" & Recordset2.Fields("MU").Value & ")"
-                If Recordset2.Fields("MU").Value <> Recordset2.Fields("AU").Value Then
+                If Not IsDBNull(Recordset2.Fields("AU").Value) AndAlso Recordset2.Fields("MU").Value <> Recordset2.Fields("AU").Value Then
                     RefNo_Adj_Qty_DueDate_TrackId = RefNo_Adj_Qty_DueDate_TrackId & ", " & KPAltQtyFormat((Recordset2.Fields("AltQty").Value * -1)) & "(" & Recordset2.Fields("AU").Value & ")"
-                    If Recordset2.Fields("AU").Value <> Recordset2.Fields("SU").Value Then
+                    If Not IsDBNull(Recordset2.Fields("SU").Value) AndAlso Recordset2.Fields("AU").Value <> Recordset2.Fields("SU").Value Then
                         RefNo_Adj_Qty_DueDate_TrackId = RefNo_Adj_Qty_DueDate_TrackId & ", " & KPSubQtyFormat((Recordset2.Fields("SubQty").Value * -1)) & "(" & Recordset2.Fields("SU").Value & ")"
                     End If
                 End If

@@ -42,7 +42,7 @@ Partial Public Class PrintFuntions
                 ' The alternate unit is printed only when it differs from the main unit. The sub
                 ' unit is printed only when it also differs from the alternate unit, so a
                 ' differing sub unit is dropped whenever main and alternate units match.
-                If DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("AU").Value) AndAlso DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
                     RefNo_Adj_Item_Qty = RefNo_Adj_Item_Qty & ", " & KPAltQtyFormat(DatabaseHandles.Recordset2.Fields("AltQty").Value * -1) & "(" & DatabaseHandles.Recordset2.Fields("AU").Value & ")"
                     If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SU").Value) AndAlso DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
                         RefNo_Adj_Item_Qty = RefNo_Adj_Item_Qty & ", " & KPSubQtyFormat(DatabaseHandles.Recordset2.Fields("SubQty").Value * -1) & "(" & DatabaseHandles.Recordset2.Fields("SU").Value & ")"
@@ -83,7 +83,7 @@ Partial Public Class PrintFuntions
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields("IName").Value) Then RefNo_Adj_Item_Qty_DueDate = RefNo_Adj_Item_Qty_DueDate & ", " & DatabaseHandles.Recordset2.Fields("IName").Value
                 If IsDBNull(DatabaseHandles.Recordset2.Fields("IName").Value) Then RefNo_Adj_Item_Qty_DueDate = RefNo_Adj_Item_Qty_DueDate & ", "
                 RefNo_Adj_Item_Qty_DueDate = RefNo_Adj_Item_Qty_DueDate & ", " & KPMainQtyFormat(DatabaseHandles.Recordset2.Fields("MainQty").Value * -1) & "(" & DatabaseHandles.Recordset2.Fields("MU").Value & ")"
-                If DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("AU").Value) AndAlso DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
                     RefNo_Adj_Item_Qty_DueDate = RefNo_Adj_Item_Qty_DueDate & ", " & KPAltQtyFormat(DatabaseHandles.Recordset2.Fields("AltQty").Value * -1) & "(" & DatabaseHandles.Recordset2.Fields("AU").Value & ")"
                     If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SU").Value) AndAlso DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
                         RefNo_Adj_Item_Qty_DueDate = RefNo_Adj_Item_Qty_DueDate & ", " & KPSubQtyFormat(DatabaseHandles.Recordset2.Fields("SubQty").Value * -1) & "(" & DatabaseHandles.Recordset2.Fields("SU").Value & ")"
@@ -132,7 +132,7 @@ Partial Public Class PrintFuntions
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields("IName").Value) Then RefNo_Adj_Item_Qty_TrackId = RefNo_Adj_Item_Qty_TrackId & ", " & DatabaseHandles.Recordset2.Fields("IName").Value
                 If IsDBNull(DatabaseHandles.Recordset2.Fields("IName").Value) Then RefNo_Adj_Item_Qty_TrackId = RefNo_Adj_Item_Qty_TrackId & ", "
                 RefNo_Adj_Item_Qty_TrackId = RefNo_Adj_Item_Qty_TrackId & ", " & KPMainQtyFormat(DatabaseHandles.Recordset2.Fields("MainQty").Value * -1) & "(" & DatabaseHandles.Recordset2.Fields("MU").Value & ")"
-                If DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("AU").Value) AndAlso DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
                     RefNo_Adj_Item_Qty_TrackId = RefNo_Adj_Item_Qty_TrackId & ", " & KPAltQtyFormat(DatabaseHandles.Recordset2.Fields("AltQty").Value * -1) & "(" & DatabaseHandles.Recordset2.Fields("AU").Value & ")"
                     If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SU").Value) AndAlso DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
                         RefNo_Adj_Item_Qty_TrackId = RefNo_Adj_Item_Qty_TrackId & ", " & KPSubQtyFormat(DatabaseHandles.Recordset2.Fields("SubQty").Value * -1) & "(" & DatabaseHandles.Recordset2.Fields("SU").Value & ")"
@@ -178,7 +178,7 @@ Partial Public Class PrintFuntions
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields("IName").Value) Then RefNo_Adj_Item_Qty_DueDate_TrackId = RefNo_Adj_Item_Qty_DueDate_TrackId & ", " & DatabaseHandles.Recordset2.Fields("IName").Value
                 If IsDBNull(DatabaseHandles.Recordset2.Fields("IName").Value) Then RefNo_Adj_Item_Qty_DueDate_TrackId = RefNo_Adj_Item_Qty_DueDate_TrackId & ", "
                 RefNo_Adj_Item_Qty_DueDate_TrackId = RefNo_Adj_Item_Qty_DueDate_TrackId & ", " & KPMainQtyFormat(DatabaseHandles.Recordset2.Fields("MainQty").Value * -1) & "(" & DatabaseHandles.Recordset2.Fields("MU").Value & ")"
-                If DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("AU").Value) AndAlso DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
                     RefNo_Adj_Item_Qty_DueDate_TrackId = RefNo_Adj_Item_Qty_DueDate_TrackId & ", " & KPAltQtyFormat(DatabaseHandles.Recordset2.Fields("AltQty").Value * -1) & "(" & DatabaseHandles.Recordset2.Fields("AU").Value & ")"
                     If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SU").Value) AndAlso DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
                         RefNo_Adj_Item_Qty_DueDate_TrackId = RefNo_Adj_Item_Qty_DueDate_TrackId & ", " & KPSubQtyFormat(DatabaseHandles.Recordset2.Fields("SubQty").Value * -1) & "(" & DatabaseHandles.Recordset2.Fields("SU").Value & ")"

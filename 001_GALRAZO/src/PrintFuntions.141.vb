@@ -111,7 +111,7 @@ Partial Public Class PrintFuntions
                     ' The sub quantity is checked only inside the alternate branch. It is
                     ' therefore never printed without the alternate quantity, and it is skipped
                     ' when its unit name matches the alternate unit's.
-                    If DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
+                    If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SU").Value) AndAlso DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
                         ReturnValue = ReturnValue & ", " & KPSubQtyFormat(DatabaseHandles.Recordset2.Fields("SubQty").Value * -1) & "(" & DatabaseHandles.Recordset2.Fields("SU").Value & ")"
                     End If
                 End If
@@ -222,7 +222,7 @@ Partial Public Class PrintFuntions
 
                     ' Nested so that the sub quantity appears only together with the alternate
                     ' quantity.
-                    If DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
+                    If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SU").Value) AndAlso DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
                         ReturnValue = ReturnValue & ", " & KPSubQtyFormat(DatabaseHandles.Recordset2.Fields("SubQty").Value * -1) & "(" & DatabaseHandles.Recordset2.Fields("SU").Value & ")"
                     End If
                 End If

@@ -144,11 +144,11 @@ Partial Public Class PrintFuntions
                 TMPREFNO = TMPREFNO + ", " + KPMainQtyFormat(DatabaseHandles.Recordset2.Fields("MainQty").Value * (-1)) + "(" & DatabaseHandles.Recordset2.Fields("MU").Value & ")"
                 ' The alternate quantity appears only when its unit name differs from the main
                 ' unit's name. Units that share a name are treated as one unit.
-                If DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("AU").Value) AndAlso DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
                     TMPREFNO = TMPREFNO + ", " + KPAltQtyFormat(DatabaseHandles.Recordset2.Fields("AltQty").Value * (-1)) + "(" & DatabaseHandles.Recordset2.Fields("AU").Value & ")"
                     ' This check is nested, so the sub quantity appears only when the alternate
                     ' quantity was shown and the sub unit name differs from the alternate one.
-                    If DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
+                    If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SU").Value) AndAlso DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
                         TMPREFNO = TMPREFNO + ", " + KPSubQtyFormat(DatabaseHandles.Recordset2.Fields("SubQty").Value * (-1)) + "(" & DatabaseHandles.Recordset2.Fields("SU").Value & ")"
                     End If
                 End If
@@ -294,9 +294,9 @@ Partial Public Class PrintFuntions
                     End If
                 End If
                 TMPREFNO = TMPREFNO + ", " + KPMainQtyFormat(DatabaseHandles.Recordset2.Fields("MainQty").Value * (-1)) + "(" & DatabaseHandles.Recordset2.Fields("MU").Value & ")"
-                If DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("AU").Value) AndAlso DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
                     TMPREFNO = TMPREFNO + ", " + KPAltQtyFormat(DatabaseHandles.Recordset2.Fields("AltQty").Value * (-1)) + "(" & DatabaseHandles.Recordset2.Fields("AU").Value & ")"
-                    If DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
+                    If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SU").Value) AndAlso DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
                         TMPREFNO = TMPREFNO + ", " + KPSubQtyFormat(DatabaseHandles.Recordset2.Fields("SubQty").Value * (-1)) + "(" & DatabaseHandles.Recordset2.Fields("SU").Value & ")"
                     End If
                 End If

@@ -106,11 +106,11 @@ Partial Public Class PrintFuntions
                 ' The alternate quantity prints only when its unit name differs from the main
                 ' unit's name. Because the sub check is nested inside this one, the sub quantity
                 ' never prints when the main and alternate units match.
-                If DatabaseHandles.Recordset2.Fields("MU").value <> DatabaseHandles.Recordset2.Fields("AU").value Then
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("AU").value) AndAlso DatabaseHandles.Recordset2.Fields("MU").value <> DatabaseHandles.Recordset2.Fields("AU").value Then
                     dam = dam & ", " & KPAltQtyFormat(DatabaseHandles.Recordset2.Fields("AltQty").value * -1) & "(" & DatabaseHandles.Recordset2.Fields("AU").value & ")"
                     ' The sub quantity additionally needs its unit name to differ from the
                     ' alternate unit's name.
-                    If DatabaseHandles.Recordset2.Fields("AU").value <> DatabaseHandles.Recordset2.Fields("SU").value Then dam = dam & ", " & KPSubQtyFormat(DatabaseHandles.Recordset2.Fields("SubQty").value * -1) & "(" & DatabaseHandles.Recordset2.Fields("SU").value & ")"
+                    If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SU").value) AndAlso DatabaseHandles.Recordset2.Fields("AU").value <> DatabaseHandles.Recordset2.Fields("SU").value Then dam = dam & ", " & KPSubQtyFormat(DatabaseHandles.Recordset2.Fields("SubQty").value * -1) & "(" & DatabaseHandles.Recordset2.Fields("SU").value & ")"
 
                 End If
                 ' Every entry ends with " ; ", including the last one. Callers get a trailing
@@ -213,9 +213,9 @@ Partial Public Class PrintFuntions
                 ' The quantity sign is flipped as in the single-line variant. A stored -2 prints
                 ' as 2.
                 dam = dam & ", " & KPMainQtyFormat(DatabaseHandles.Recordset2.Fields("MainQty").value * -1) & "(" & DatabaseHandles.Recordset2.Fields("MU").value & ")"
-                If DatabaseHandles.Recordset2.Fields("MU").value <> DatabaseHandles.Recordset2.Fields("AU").value Then
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("AU").value) AndAlso DatabaseHandles.Recordset2.Fields("MU").value <> DatabaseHandles.Recordset2.Fields("AU").value Then
                     dam = dam & ", " & KPAltQtyFormat(DatabaseHandles.Recordset2.Fields("AltQty").value * -1) & "(" & DatabaseHandles.Recordset2.Fields("AU").value & ")"
-                    If DatabaseHandles.Recordset2.Fields("AU").value <> DatabaseHandles.Recordset2.Fields("SU").value Then dam = dam & ", " & KPSubQtyFormat(DatabaseHandles.Recordset2.Fields("SubQty").value * -1) & "(" & DatabaseHandles.Recordset2.Fields("SU").value & ")"
+                    If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SU").value) AndAlso DatabaseHandles.Recordset2.Fields("AU").value <> DatabaseHandles.Recordset2.Fields("SU").value Then dam = dam & ", " & KPSubQtyFormat(DatabaseHandles.Recordset2.Fields("SubQty").value * -1) & "(" & DatabaseHandles.Recordset2.Fields("SU").value & ")"
 
                 End If
                 ' Since " ; " is always appended, dam is never blank after a row, so the check at
@@ -309,9 +309,9 @@ Partial Public Class PrintFuntions
                 End If
                 ' A stored MainQty of -12 prints as 12, with the main unit name in brackets.
                 dam = dam & ", " & KPMainQtyFormat(DatabaseHandles.Recordset2.Fields("MainQty").value * -1) & "(" & DatabaseHandles.Recordset2.Fields("MU").value & ")"
-                If DatabaseHandles.Recordset2.Fields("MU").value <> DatabaseHandles.Recordset2.Fields("AU").value Then
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("AU").value) AndAlso DatabaseHandles.Recordset2.Fields("MU").value <> DatabaseHandles.Recordset2.Fields("AU").value Then
                     dam = dam & ", " & KPAltQtyFormat(DatabaseHandles.Recordset2.Fields("AltQty").value * -1) & "(" & DatabaseHandles.Recordset2.Fields("AU").value & ")"
-                    If DatabaseHandles.Recordset2.Fields("AU").value <> DatabaseHandles.Recordset2.Fields("SU").value Then dam = dam & ", " & KPSubQtyFormat(DatabaseHandles.Recordset2.Fields("SubQty").value * -1) & "(" & DatabaseHandles.Recordset2.Fields("SU").value & ")"
+                    If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SU").value) AndAlso DatabaseHandles.Recordset2.Fields("AU").value <> DatabaseHandles.Recordset2.Fields("SU").value Then dam = dam & ", " & KPSubQtyFormat(DatabaseHandles.Recordset2.Fields("SubQty").value * -1) & "(" & DatabaseHandles.Recordset2.Fields("SU").value & ")"
 
                 End If
                 ' The due date is printed day first, so a date of the 5th of March 2024 appears as

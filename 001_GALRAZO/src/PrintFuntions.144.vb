@@ -110,10 +110,10 @@ Partial Public Class PrintFuntions
                 ' unit's. The sub quantity check is nested inside this one, so it never prints
                 ' when the main and alternate units match. For units Box/Box/Pcs, only the main
                 ' quantity appears.
-                If Recordset2.Fields("MU").Value <> Recordset2.Fields("AU").Value Then
+                If Not IsDBNull(Recordset2.Fields("AU").Value) AndAlso Recordset2.Fields("MU").Value <> Recordset2.Fields("AU").Value Then
                     RefNo_Adj_Param_Qty_TrackId = _
                        RefNo_Adj_Param_Qty_TrackId & ", " & KPAltQtyFormat(Recordset2.Fields("AltQty").Value * (-1)) & "(" & Recordset2.Fields("AU").Value & ")"
-                    If Recordset2.Fields("AU").Value <> Recordset2.Fields("SU").Value Then
+                    If Not IsDBNull(Recordset2.Fields("SU").Value) AndAlso Recordset2.Fields("AU").Value <> Recordset2.Fields("SU").Value Then
                         RefNo_Adj_Param_Qty_TrackId = _
                             RefNo_Adj_Param_Qty_TrackId & ", " & KPSubQtyFormat(Recordset2.Fields("SubQty").Value * (-1)) & "(" & Recordset2.Fields("SU").Value & ")"
                     End If
@@ -218,10 +218,10 @@ Partial Public Class PrintFuntions
                 ' -10.
                 RefNo_Adj_Param_Qty_DueDate_TrackId = _
                     RefNo_Adj_Param_Qty_DueDate_TrackId & ", " & KPMainQtyFormat(Recordset2.Fields("MainQty").Value * (-1)) & "(" & Recordset2.Fields("MU").Value & ")"
-                If Recordset2.Fields("MU").Value <> Recordset2.Fields("AU").Value Then
+                If Not IsDBNull(Recordset2.Fields("AU").Value) AndAlso Recordset2.Fields("MU").Value <> Recordset2.Fields("AU").Value Then
                     RefNo_Adj_Param_Qty_DueDate_TrackId = _
                        RefNo_Adj_Param_Qty_DueDate_TrackId & ", " & KPAltQtyFormat(Recordset2.Fields("AltQty").Value * (-1)) & "(" & Recordset2.Fields("AU").Value & ")"
-                    If Recordset2.Fields("AU").Value <> Recordset2.Fields("SU").Value Then
+                    If Not IsDBNull(Recordset2.Fields("SU").Value) AndAlso Recordset2.Fields("AU").Value <> Recordset2.Fields("SU").Value Then
                         RefNo_Adj_Param_Qty_DueDate_TrackId = _
                             RefNo_Adj_Param_Qty_DueDate_TrackId & ", " & KPSubQtyFormat(Recordset2.Fields("SubQty").Value * (-1)) & "(" & Recordset2.Fields("SU").Value & ")"
                     End If
@@ -311,10 +311,10 @@ Partial Public Class PrintFuntions
                 ' The same unit-name rule applies: the alternate quantity prints only if its unit
                 ' differs from the main unit, and the sub quantity only if its unit also differs
                 ' from the alternate unit.
-                If Recordset2.Fields("MU").Value <> Recordset2.Fields("AU").Value Then
+                If Not IsDBNull(Recordset2.Fields("AU").Value) AndAlso Recordset2.Fields("MU").Value <> Recordset2.Fields("AU").Value Then
                     RefNo_Qty = _
                        RefNo_Qty & ", " & KPAltQtyFormat(Recordset2.Fields("AltQty").Value) & "(" & Recordset2.Fields("AU").Value & ")"
-                    If Recordset2.Fields("AU").Value <> Recordset2.Fields("SU").Value Then
+                    If Not IsDBNull(Recordset2.Fields("SU").Value) AndAlso Recordset2.Fields("AU").Value <> Recordset2.Fields("SU").Value Then
                         RefNo_Qty = _
                             RefNo_Qty & ", " & KPSubQtyFormat(Recordset2.Fields("SubQty").Value) & "(" & Recordset2.Fields("SU").Value & ")"
                     End If

@@ -191,9 +191,9 @@ Partial Public Class PrintFuntions
                 ' alternate. Example: units Pcs/Box/Box with quantities 10/1/1 print "10(Pcs),
                 ' 1(Box)". Units Pcs/Pcs/Kg print only "10(Pcs)", because the sub check is nested
                 ' inside the alternate check.
-                If Recordset2.Fields("MU").Value <> Recordset2.Fields("AU").Value Then
+                If Not IsDBNull(Recordset2.Fields("AU").Value) AndAlso Recordset2.Fields("MU").Value <> Recordset2.Fields("AU").Value Then
                     RefNo_Qty_DueDate = RefNo_Qty_DueDate & ", " & KPAltQtyFormat(Recordset2.Fields("AltQty").Value) & "(" & Recordset2.Fields("AU").Value & ")"
-                    If Recordset2.Fields("AU").Value <> Recordset2.Fields("SU").Value Then
+                    If Not IsDBNull(Recordset2.Fields("SU").Value) AndAlso Recordset2.Fields("AU").Value <> Recordset2.Fields("SU").Value Then
                         RefNo_Qty_DueDate = RefNo_Qty_DueDate & ", " & KPSubQtyFormat(Recordset2.Fields("SubQty").Value) & "(" & Recordset2.Fields("SU").Value & ")"
                     End If
                 End If
@@ -234,9 +234,9 @@ Partial Public Class PrintFuntions
                 If Not IsDBNull(Recordset2.Fields("RefNo").Value) Then RefNo_Qty_TrackId = RefNo_Qty_TrackId & "" & Recordset2.Fields("RefNo").Value
 
                 RefNo_Qty_TrackId = RefNo_Qty_TrackId & ", " & KPMainQtyFormat(Recordset2.Fields("MainQty").Value) & "(" & Recordset2.Fields("MU").Value & ")"
-                If Recordset2.Fields("MU").Value <> Recordset2.Fields("AU").Value Then
+                If Not IsDBNull(Recordset2.Fields("AU").Value) AndAlso Recordset2.Fields("MU").Value <> Recordset2.Fields("AU").Value Then
                     RefNo_Qty_TrackId = RefNo_Qty_TrackId & ", " & KPAltQtyFormat(Recordset2.Fields("AltQty").Value) & "(" & Recordset2.Fields("AU").Value & ")"
-                    If Recordset2.Fields("AU").Value <> Recordset2.Fields("SU").Value Then
+                    If Not IsDBNull(Recordset2.Fields("SU").Value) AndAlso Recordset2.Fields("AU").Value <> Recordset2.Fields("SU").Value Then
                         RefNo_Qty_TrackId = RefNo_Qty_TrackId & ", " & KPSubQtyFormat(Recordset2.Fields("SubQty").Value) & "(" & Recordset2.Fields("SU").Value & ")"
                     End If
                 End If
@@ -277,9 +277,9 @@ Partial Public Class PrintFuntions
                 If Not IsDBNull(Recordset2.Fields("RefNo").Value) Then RefNo_Qty_DueDate_TrackId = RefNo_Qty_DueDate_TrackId & "" & Recordset2.Fields("RefNo").Value
 
                 RefNo_Qty_DueDate_TrackId = RefNo_Qty_DueDate_TrackId & ", " & KPMainQtyFormat(Recordset2.Fields("MainQty").Value) & "(" & Recordset2.Fields("MU").Value & ")"
-                If Recordset2.Fields("MU").Value <> Recordset2.Fields("AU").Value Then
+                If Not IsDBNull(Recordset2.Fields("AU").Value) AndAlso Recordset2.Fields("MU").Value <> Recordset2.Fields("AU").Value Then
                     RefNo_Qty_DueDate_TrackId = RefNo_Qty_DueDate_TrackId & ", " & KPAltQtyFormat(Recordset2.Fields("AltQty").Value) & "(" & Recordset2.Fields("AU").Value & ")"
-                    If Recordset2.Fields("AU").Value <> Recordset2.Fields("SU").Value Then
+                    If Not IsDBNull(Recordset2.Fields("SU").Value) AndAlso Recordset2.Fields("AU").Value <> Recordset2.Fields("SU").Value Then
                         RefNo_Qty_DueDate_TrackId = RefNo_Qty_DueDate_TrackId & ", " & KPSubQtyFormat(Recordset2.Fields("SubQty").Value) & "(" & Recordset2.Fields("SU").Value & ")"
                     End If
                 End If
@@ -328,9 +328,9 @@ Partial Public Class PrintFuntions
                 If IsDBNull(Recordset2.Fields("IName").Value) Then RefNo_Item_Qty = RefNo_Item_Qty & ", "
 
                 RefNo_Item_Qty = RefNo_Item_Qty & ", " & KPMainQtyFormat(Recordset2.Fields("MainQty").Value) & "(" & Recordset2.Fields("MU").Value & ")"
-                If Recordset2.Fields("MU").Value <> Recordset2.Fields("AU").Value Then
+                If Not IsDBNull(Recordset2.Fields("AU").Value) AndAlso Recordset2.Fields("MU").Value <> Recordset2.Fields("AU").Value Then
                     RefNo_Item_Qty = RefNo_Item_Qty & ", " & KPAltQtyFormat(Recordset2.Fields("AltQty").Value) & "(" & Recordset2.Fields("AU").Value & ")"
-                    If Recordset2.Fields("AU").Value <> Recordset2.Fields("SU").Value Then
+                    If Not IsDBNull(Recordset2.Fields("SU").Value) AndAlso Recordset2.Fields("AU").Value <> Recordset2.Fields("SU").Value Then
                         RefNo_Item_Qty = RefNo_Item_Qty & ", " & KPSubQtyFormat(Recordset2.Fields("SubQty").Value) & "(" & Recordset2.Fields("SU").Value & ")"
                     End If
                 End If

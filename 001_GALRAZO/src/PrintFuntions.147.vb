@@ -108,9 +108,9 @@ Partial Public Class PrintFuntions
                 ' unit's. The sub quantity is printed only when the alternate was printed and the
                 ' sub unit differs from the alternate. For example, units Pcs/Box/Box give
                 ' "qty(Pcs), qty(Box)", and Pcs/Pcs/Box give only "qty(Pcs)".
-                If DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("AU").Value) AndAlso DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
                     R = R & ", " & KPAltQtyFormat(DatabaseHandles.Recordset2.Fields("AltQty").Value) & "(" & DatabaseHandles.Recordset2.Fields("AU").Value & ")"
-                    If DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
+                    If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SU").Value) AndAlso DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
                         R = R & ", " & KPSubQtyFormat(DatabaseHandles.Recordset2.Fields("SubQty").Value) & "(" & DatabaseHandles.Recordset2.Fields("SU").Value & ")"
                     End If
                 End If
@@ -214,9 +214,9 @@ Partial Public Class PrintFuntions
 
 
                 R = R & ", " & KPMainQtyFormat(DatabaseHandles.Recordset2.Fields("MainQty").Value) & "(" & DatabaseHandles.Recordset2.Fields("MU").Value & ")"
-                If DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("AU").Value) AndAlso DatabaseHandles.Recordset2.Fields("MU").Value <> DatabaseHandles.Recordset2.Fields("AU").Value Then
                     R = R & ", " & KPAltQtyFormat(DatabaseHandles.Recordset2.Fields("AltQty").Value) & "(" & DatabaseHandles.Recordset2.Fields("AU").Value & ")"
-                    If DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
+                    If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SU").Value) AndAlso DatabaseHandles.Recordset2.Fields("AU").Value <> DatabaseHandles.Recordset2.Fields("SU").Value Then
                         R = R & ", " & KPSubQtyFormat(DatabaseHandles.Recordset2.Fields("SubQty").Value) & "(" & DatabaseHandles.Recordset2.Fields("SU").Value & ")"
                     End If
                 End If

@@ -149,9 +149,9 @@ Partial Public Class PrintFuntions
                 ' name differs from the main unit. The sub quantity appears only when the
                 ' alternate quantity was shown and the sub unit differs again. With MU=AU, only
                 ' the main quantity prints, whatever SU is.
-                If Recordset2.Fields("MU").Value <> Recordset2.Fields("AU").Value Then
+                If Not IsDBNull(Recordset2.Fields("AU").Value) AndAlso Recordset2.Fields("MU").Value <> Recordset2.Fields("AU").Value Then
                     RefNo_Item_Param_Qty_DueDate_TrackId &= ", " & KPAltQtyFormat(Recordset2.Fields("AltQty").Value) & "(" & Recordset2.Fields("AU").Value & ")"
-                    If Recordset2.Fields("AU").Value <> Recordset2.Fields("SU").Value Then
+                    If Not IsDBNull(Recordset2.Fields("SU").Value) AndAlso Recordset2.Fields("AU").Value <> Recordset2.Fields("SU").Value Then
                         RefNo_Item_Param_Qty_DueDate_TrackId &= ", " & KPSubQtyFormat(Recordset2.Fields("SubQty").Value) & "(" & Recordset2.Fields("SU").Value & ")"
                     End If
                 End If
@@ -305,9 +305,9 @@ Partial Public Class PrintFuntions
                 ' The alternate and sub quantities print only when their unit names differ from
                 ' the unit before them. The sub quantity can only appear after an alternate
                 ' quantity.
-                If Recordset2.Fields("MU").Value <> Recordset2.Fields("AU").Value Then
+                If Not IsDBNull(Recordset2.Fields("AU").Value) AndAlso Recordset2.Fields("MU").Value <> Recordset2.Fields("AU").Value Then
                     RefNo_Param_Qty &= ", " & KPAltQtyFormat(Recordset2.Fields("AltQty").Value) & "(" & Recordset2.Fields("AU").Value & ")"
-                    If Recordset2.Fields("AU").Value <> Recordset2.Fields("SU").Value Then
+                    If Not IsDBNull(Recordset2.Fields("SU").Value) AndAlso Recordset2.Fields("AU").Value <> Recordset2.Fields("SU").Value Then
                         RefNo_Param_Qty &= ", " & KPSubQtyFormat(Recordset2.Fields("SubQty").Value) & "(" & Recordset2.Fields("SU").Value & ")"
                     End If
                 End If
@@ -434,9 +434,9 @@ Partial Public Class PrintFuntions
 
                 ' Alternate and sub quantities follow the same unit-name rules as the other
                 ' summaries.
-                If Recordset2.Fields("MU").Value <> Recordset2.Fields("AU").Value Then
+                If Not IsDBNull(Recordset2.Fields("AU").Value) AndAlso Recordset2.Fields("MU").Value <> Recordset2.Fields("AU").Value Then
                     RefNo_Param_Qty_DueDate &= ", " & KPAltQtyFormat(Recordset2.Fields("AltQty").Value) & "(" & Recordset2.Fields("AU").Value & ")"
-                    If Recordset2.Fields("AU").Value <> Recordset2.Fields("SU").Value Then
+                    If Not IsDBNull(Recordset2.Fields("SU").Value) AndAlso Recordset2.Fields("AU").Value <> Recordset2.Fields("SU").Value Then
                         RefNo_Param_Qty_DueDate &= ", " & KPSubQtyFormat(Recordset2.Fields("SubQty").Value) & "(" & Recordset2.Fields("SU").Value & ")"
                     End If
                 End If
