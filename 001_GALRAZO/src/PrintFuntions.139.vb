@@ -83,7 +83,7 @@ Partial Public Class PrintFuntions
         Recordset2.Open(strVchSql, Connection2, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
         If Recordset2.RecordCount > 0 Then
             If Recordset2.Fields("V11").Value = 1 Then
-                Pcount = Recordset2.Fields("pno").Value
+                If Not IsDBNull(Recordset2.Fields("pno").Value) Then Pcount = Recordset2.Fields("pno").Value
             End If
         End If
 

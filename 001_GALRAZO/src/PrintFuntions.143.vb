@@ -27,7 +27,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             ' The group's own count replaces the default only when its V11 is 1. Only the first
             ' group row is read.
-            If DatabaseHandles.Recordset2.Fields("V11").value = 1 Then KPNoOfPara = DatabaseHandles.Recordset2.Fields("pno").value
+            If DatabaseHandles.Recordset2.Fields("V11").value = 1 AndAlso Not IsDBNull(DatabaseHandles.Recordset2.Fields("pno").value) Then KPNoOfPara = DatabaseHandles.Recordset2.Fields("pno").value
         End If
         ' A count of N turns on parameters 1 to N. Any value outside 1 to 5 leaves every flag
         ' False, so only the reference number and quantities print.
@@ -139,7 +139,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(TMPSTR, DatabaseHandles.Connection2, 1, 3)
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If DatabaseHandles.Recordset2.Fields("V11").value = 1 Then KPNoOfPara = DatabaseHandles.Recordset2.Fields("pno").value
+            If DatabaseHandles.Recordset2.Fields("V11").value = 1 AndAlso Not IsDBNull(DatabaseHandles.Recordset2.Fields("pno").value) Then KPNoOfPara = DatabaseHandles.Recordset2.Fields("pno").value
         End If
 
         If KPNoOfPara = 1 Then
@@ -243,7 +243,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(TMPSTR, DatabaseHandles.Connection2, 1, 3)
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If DatabaseHandles.Recordset2.Fields("V11").value = 1 Then KPNoOfPara = DatabaseHandles.Recordset2.Fields("pno").value
+            If DatabaseHandles.Recordset2.Fields("V11").value = 1 AndAlso Not IsDBNull(DatabaseHandles.Recordset2.Fields("pno").value) Then KPNoOfPara = DatabaseHandles.Recordset2.Fields("pno").value
         End If
         If KPNoOfPara = 1 Then
             BOOLPARA1 = True

@@ -149,7 +149,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(SQL, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If DatabaseHandles.Recordset2.Fields("V11").Value = 1 Then N1 = DatabaseHandles.Recordset2.Fields("pno").Value
+            If DatabaseHandles.Recordset2.Fields("V11").Value = 1 AndAlso Not IsDBNull(DatabaseHandles.Recordset2.Fields("pno").Value) Then N1 = DatabaseHandles.Recordset2.Fields("pno").Value
         End If
 
 

@@ -35,7 +35,7 @@ Partial Public Class PrintFuntions
         ' default, not the reverse.
         If Recordset2.RecordCount > 0 Then
             If Recordset2.Fields("V11").Value = 1 AndAlso Not IsDBNull(Recordset2.Fields("pno").Value) Then
-                ParameterNo = Recordset2.Fields("pno").Value
+                If Not IsDBNull(Recordset2.Fields("pno").Value) Then ParameterNo = Recordset2.Fields("pno").Value
             End If
         End If
 
@@ -207,7 +207,7 @@ Partial Public Class PrintFuntions
         Recordset2.Open(DbQuery, Connection2, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
         If Recordset2.RecordCount > 0 Then
             If Recordset2.Fields("V11").Value = 1 Then
-                ParameterNo = Recordset2.Fields("pno").Value
+                If Not IsDBNull(Recordset2.Fields("pno").Value) Then ParameterNo = Recordset2.Fields("pno").Value
             End If
         End If
 
@@ -341,7 +341,7 @@ Partial Public Class PrintFuntions
         Recordset2.Open(DbQuery, Connection2, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
         If Recordset2.RecordCount > 0 Then
             If Recordset2.Fields("V11").Value = 1 Then
-                ParameterNo = Recordset2.Fields("pno").Value
+                If Not IsDBNull(Recordset2.Fields("pno").Value) Then ParameterNo = Recordset2.Fields("pno").Value
             End If
         End If
 

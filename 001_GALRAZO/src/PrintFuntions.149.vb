@@ -30,7 +30,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(gs, DatabaseHandles.Connection2, 1, 3)
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If DatabaseHandles.Recordset2.Fields("V11").Value = 1 Then
-                mcr = DatabaseHandles.Recordset2.Fields("pno").Value
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("pno").Value) Then mcr = DatabaseHandles.Recordset2.Fields("pno").Value
             End If
         End If
         Dim s21 As Boolean
@@ -197,7 +197,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(gs, DatabaseHandles.Connection2, 1, 3)
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If DatabaseHandles.Recordset2.Fields("V11").Value = 1 Then
-                mcr = DatabaseHandles.Recordset2.Fields("pno").Value
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("pno").Value) Then mcr = DatabaseHandles.Recordset2.Fields("pno").Value
             End If
         End If
         Dim s21 As Boolean

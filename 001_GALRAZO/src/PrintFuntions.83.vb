@@ -198,7 +198,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             ' Only the first group row is read. When that group has V11 = 1, its own
             ' NumberOfParameter from ParameterConfig replaces the count read from Configuration2.
-            If DatabaseHandles.Recordset2.Fields("V11").Value = 1 Then mNumberOfParameter = DatabaseHandles.Recordset2.Fields("pno").Value
+            If DatabaseHandles.Recordset2.Fields("V11").Value = 1 AndAlso Not IsDBNull(DatabaseHandles.Recordset2.Fields("pno").Value) Then mNumberOfParameter = DatabaseHandles.Recordset2.Fields("pno").Value
         End If
         mSql = "select BCN,LotNo,BatchNo,Para1,Para2,Para3,Para4,Para5,MRP,SalePrice1,SalePrice2,SalePrice3,MainQty,"
         mSql = mSql & "AltQty,SubQty,V4,V5,TrackingID,vchtype,itemcode"

@@ -43,7 +43,7 @@ Partial Public Class PrintFuntions
         ' parameter count from ParameterConfig replaces the configured one.
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If DatabaseHandles.Recordset2.Fields("V11").Value = 1 Then
-                PoNO = DatabaseHandles.Recordset2.Fields("pno").Value
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("pno").Value) Then PoNO = DatabaseHandles.Recordset2.Fields("pno").Value
             End If
         End If
 

@@ -47,7 +47,7 @@ Partial Public Class PrintFuntions
         Recordset2.Open(TmpStr, Connection2, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
         If Recordset2.RecordCount > 0 Then
             If Recordset2.Fields("V11").Value = 1 Then
-                TMP_PARA_COUNT = Recordset2.Fields("pno").Value
+                If Not IsDBNull(Recordset2.Fields("pno").Value) Then TMP_PARA_COUNT = Recordset2.Fields("pno").Value
             End If
         End If
 

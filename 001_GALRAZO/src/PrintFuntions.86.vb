@@ -48,7 +48,7 @@ Partial Public Class PrintFuntions
             ' The item's parent group can override the settings read above. If its V11 is 1, the
             ' group's parameter count replaces V25, and its B7 always replaces b69. These queries
             ' must therefore stay after the two Configuration2 reads.
-            If DatabaseHandles.Recordset2.Fields("V11").Value = 1 Then VB2 = DatabaseHandles.Recordset2.Fields("pno").Value
+            If DatabaseHandles.Recordset2.Fields("V11").Value = 1 AndAlso Not IsDBNull(DatabaseHandles.Recordset2.Fields("pno").Value) Then VB2 = DatabaseHandles.Recordset2.Fields("pno").Value
             B69 = DatabaseHandles.Recordset2.Fields("B7").Value
         End If
 

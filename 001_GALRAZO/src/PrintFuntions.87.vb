@@ -57,7 +57,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             ' When the group's V11 is 1, its own parameter count replaces the global V25 setting
             ' as the number of Para columns to print.
-            If DatabaseHandles.Recordset2.Fields("V11").Value = 1 Then GTYPE = DatabaseHandles.Recordset2.Fields("pno").Value
+            If DatabaseHandles.Recordset2.Fields("V11").Value = 1 AndAlso Not IsDBNull(DatabaseHandles.Recordset2.Fields("pno").Value) Then GTYPE = DatabaseHandles.Recordset2.Fields("pno").Value
             ' Overwrites the b69 setting read above whenever a parent group row exists. From here
             ' on, barcode and batch visibility follow the group's B7.
             MSHWQTY = DatabaseHandles.Recordset2.Fields("B7").Value

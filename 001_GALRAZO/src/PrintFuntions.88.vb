@@ -40,7 +40,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(Strsql1, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If DatabaseHandles.Recordset2.Fields("V11").Value = 1 Then
-                TrackMethod = CInt(DatabaseHandles.Recordset2.Fields("pno").Value)
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("pno").Value) Then TrackMethod = CInt(DatabaseHandles.Recordset2.Fields("pno").Value)
             End If
         End If
         Strsql = "select BCN,LotNo,BatchNo,Para1,Para2,Para3,Para4,Para5,MRP,SalePrice1,SalePrice2,SalePrice3,MainQty,"

@@ -52,7 +52,7 @@ Partial Public Class PrintFuntions
         ' the first returned row decides.
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If DatabaseHandles.Recordset2.Fields("V11").Value = 1 Then
-                ParaNo = DatabaseHandles.Recordset2.Fields("pno").Value
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("pno").Value) Then ParaNo = DatabaseHandles.Recordset2.Fields("pno").Value
             End If
         End If
         Dim STR2 As String

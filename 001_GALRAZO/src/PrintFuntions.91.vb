@@ -51,7 +51,7 @@ Partial Public Class PrintFuntions
         ' Only the first matching item group is read. When its V11 is 1, that group's own
         ' parameter count replaces the global V25.
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If DatabaseHandles.Recordset2.Fields("V11").Value = 1 Then Itempcount = DatabaseHandles.Recordset2.Fields("pno").Value
+            If DatabaseHandles.Recordset2.Fields("V11").Value = 1 AndAlso Not IsDBNull(DatabaseHandles.Recordset2.Fields("pno").Value) Then Itempcount = DatabaseHandles.Recordset2.Fields("pno").Value
         End If
         tmpSQry = "select BCN,LotNo,BatchNo,Para1,Para2,Para3,Para4,Para5,MRP,SalePrice1,SalePrice2,SalePrice3,MainQty,"
         tmpSQry = tmpSQry & "AltQty,SubQty,V4,V3,TrackingID,vchtype from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & " "

@@ -67,7 +67,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.CacheRecordset.Open(J, DatabaseHandles.CacheConnection, adOpenKeyset, adLockOptimistic)
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             If DatabaseHandles.CacheRecordset.Fields("V11").Value = 1 Then
-                Parafltr = DatabaseHandles.CacheRecordset.Fields("pno").Value
+                If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields("pno").Value) Then Parafltr = DatabaseHandles.CacheRecordset.Fields("pno").Value
             End If
             MainQty = DatabaseHandles.CacheRecordset.Fields("B7").Value
         End If
