@@ -86,8 +86,7 @@ Partial Public Class PrintFuntions
 
     End Function
     ''' <summary>
-    ''' Returns the alias of the unit in V1. This filter and Item_Sub_Unit_Alias match a TRANTYPE 5
-    ''' line differently.
+    ''' Returns the alias of the unit in V1, for a TRANTYPE 1 or 5 line.
     ''' </summary>
     Public Function Item_Main_Unit_Alias(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
         Item_Main_Unit_Alias = ""
@@ -108,13 +107,12 @@ Partial Public Class PrintFuntions
     End Function
 
     ''' <summary>
-    ''' Returns the alias of the unit in V8. Only TRANTYPE 1 lines match here, so a TRANTYPE 5 line
-    ''' gives an empty string even where Item_Sub_Unit finds a name.
+    ''' Returns the alias of the unit in V8, for a TRANTYPE 1 or 5 line as Item_Sub_Unit reads it.
     ''' </summary>
     Public Function Item_Sub_Unit_Alias(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
         Item_Sub_Unit_Alias = ""
         Dim strSql1 As String
-        strSql1 = "SELECT ALIAS FROM  MASTER1 WHERE CODE IN (SELECT V8 FROM MASTER1 WHERE CODE IN (SELECT MASTERCODE1 FROM TRAN2 WHERE TRANTYPE=1 AND SRNO = " & TMPSRNO & " AND VCHCODE= " & TMPVCHCODE & " )) "
+        strSql1 = "SELECT ALIAS FROM  MASTER1 WHERE CODE IN (SELECT V8 FROM MASTER1 WHERE CODE IN (SELECT MASTERCODE1 FROM TRAN2 WHERE TRANTYPE in (1,5) AND SRNO = " & TMPSRNO & " AND VCHCODE= " & TMPVCHCODE & " )) "
         If TMPSRNO < 0 Then
             strSql1 = "SELECT ALIAS FROM MASTER1 WHERE CODE IN (SELECT V8 FROM MASTER1 WHERE CODE = " & TMPVCHCODE & " )"
         End If
