@@ -274,3 +274,50 @@ Public Class PartO2Tests
         Assert.Equal({"0", "0.00", " ", "Unit"}, {P.Item_Count(None, 1), P.Quantity_Total_As_Per_Vch(None, 1), P.Price_As_Per_Vch(None, 1), P.Unit_Total_As_Per_Vch(None, 1)})
     End Sub
 End Class
+
+''' <summary>
+''' Print fields of PrintFuntions .136 to .151 on rows a voucher's print meets as another program
+''' stores them (empty columns, Windows line breaks, several references), on a company of their own.
+''' </summary>
+Public Class PartO2StoredRowsTests
+    Implements IClassFixture(Of PartO1Company)
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly P As New PrintFuntions
+
+    Public Sub New(ByVal Company As PartO1Company)
+        Co = Company.Co
+    End Sub
+
+    <Fact>
+    Public Sub FinishedGoodsRowsWithEmptyColumnsPrintBlanks()
+        ' Nothing in a voucher's save writes TrackFinishGoods or FGParameterDetails: MR/1's Shirt
+        ' line tracked with no job id, and its parameter row with no narration.
+        Dim MR1 As Long = Co.Code("MR/1")
+        DatabaseHandles.Connection2.Execute("INSERT INTO TrackFinishGoods (Srno, vchcode, JobId, Method, vchtype, ItemCode) VALUES (1, " & MR1 & ", NULL, 1, " & MATERIAL_RECEIPT & ", " & Co.Code("Shirt") & ")")
+        DatabaseHandles.Connection2.Execute("INSERT INTO FGParameterDetails (Vchcode, Vchtype, ItemCode, ItemSrno, Srno, Narration) VALUES (" & MR1 & ", " & MATERIAL_RECEIPT & ", " & Co.Code("Shirt") & ", 1, 1, NULL)")
+        Assert.Equal({"", "Shirt", ""}, {P.FG_Job_Id(MR1, 1), P.FG_Item_Name(MR1, 1), P.FG_Param_Narration(MR1, 1)})
+    End Sub
+
+    <Fact>
+    Public Sub TermsTypedOnTwoLinesPrintTwoLines()
+        ' Nothing in the program writes VchNotesTerms: a term typed on two lines (CR LF).
+        Dim S1 As Long = Co.Code("S/1")
+        DatabaseHandles.Connection2.Execute("INSERT INTO VchNotesTerms (vchcode, SrNo, Mastercode, NotesTerms) VALUES (" & S1 & ", 1, " & Co.Code("Ram Traders") & ", 'No returns" & vbCrLf & "No exchange')")
+        P.CharSize = 20 : P.CharAlign = "L"
+        Assert.Equal("{FONT_ON,Tahoma,10}{BOLD_ON}{Text,Ram Traders,20,L}{BOLD_OFF}" & vbCrLf &
+                     "{FONT_ON,Tahoma,10}{Text,No returns,20,L}" & vbCrLf & "{FONT_ON,Tahoma,10}{Text,No exchange,20,L}" & vbCrLf,
+                     P.Voucher_Add_Terms_1(S1, 1))
+    End Sub
+
+    <Fact>
+    Public Sub ALineThatTakesFromTwoOrdersListsBoth()
+        ' S/1's Shirt line takes 3 from order ORD-1 and 2 from ORD-2 (saved under no rec type, so inserted).
+        Dim S1 As Long = Co.Code("S/1")
+        For Each R As Object() In {New Object() {81, "ORD-1", -3}, New Object() {82, "ORD-2", -2}}
+            DatabaseHandles.Connection2.Execute("INSERT INTO VchItemRef (RefCode, RecType, ItemSrNo, Method, VchCode, VchNo, VchType, ItemCode, SrNo, Dated, RefNo, MainQty) VALUES (" &
+                R(0) & ", 1, 1, 2, " & S1 & ", 'S/1', 9, " & Co.Code("Shirt") & ", 1, '2024-06-16', '" & R(1) & "', " & R(2) & ")")
+        Next
+        Assert.Equal("ORD-1 ; ORD-2", P.RefNo_Adj(S1, 1))
+    End Sub
+End Class
