@@ -43,7 +43,10 @@ Partial Public Class PrintFuntions
             ' Finds which of P1 to P12 is the columnar attribute, the one whose name equals the
             ' header Name in CnfgParam. That attribute is spread across columns, so it is dropped
             ' from the grouping and from the slot columns. Each test runs, so a later match
-            ' overrides an earlier one.
+            ' overrides an earlier one. When no name matches, NumberOfParameter stays 0 and every
+            ' attribute is grouped and shown.
+            NumberOfParameter = 0
+            strSql = "Select    Para1,Para2,Para3,Para4,Para5,Para6,Para7,Para8,Para9,Para10,Para11,Para12,Sum(MainQty) as MQ   From ItemParameterDetails Where  VchCode=" & TMPVCHCODE & " and ItemSrNo=" & TMPSRNO & " Group By Para1,Para2,Para3,Para4,Para5,Para6,Para7,Para8,Para9,Para10,Para11,Para12  Order By Para1,Para2,Para3,Para4,Para5,Para6,Para7,Para8,Para9,Para10,Para11,Para12 "
             If rsParameterConfig.Fields("P1").Value = Recordset2.Fields("CnfgParam").Value Then
                 NumberOfParameter = 1
                 ' Groups by the eleven other attributes and sums MainQty, giving one printed row
