@@ -44,7 +44,10 @@ Partial Public Class PrintFuntions
             ' Each block below tests one of P1 to P12 against CnfgParam. If more than one matches,
             ' the last match sets CnfgPara and the query. The chosen query leaves ParaN out of the
             ' select list, the grouping and the ordering, so variants are summed across the
-            ' group-defining parameter.
+            ' group-defining parameter. When no name matches, CnfgPara stays 0 and every
+            ' parameter is grouped and shown.
+            CnfgPara = 0
+            tmpSQL = "Select    Para1,Para2,Para3,Para4,Para5,Para6,Para7,Para8,Para9,Para10,Para11,Para12,Sum(MainQty) as MQ,ListPrice,Discount,V4,sum((MainQty)*V4) as Amt From ItemParameterDetails Where  VchCode=" & TMPVCHCODE & " and ItemSrNo=" & TMPSRNO & " Group By Para1,Para2,Para3,Para4,Para5,Para6,Para7,Para8,Para9,Para10,Para11,Para12,ListPrice,Discount,V4,Amount  Order By Para1,Para2,Para3,Para4,Para5,Para6,Para7,Para8,Para9,Para10,Para11,Para12 "
             If DTItemPara("P1").Value = Recordset2("CnfgParam").Value Then
                 CnfgPara = 1
                 ' Amount is in the Group By although it is not selected, so rows that differ only
