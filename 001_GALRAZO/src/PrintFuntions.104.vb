@@ -46,8 +46,9 @@ Partial Public Class PrintFuntions
             ' and the Where fixes Code, so every row carries the same value. The Pn that equals it
             ' becomes the grid parameter, and its values are spread across columns instead of
             ' rows. If two Pn match, the later check overwrites TMPGridCode and qry. If none
-            ' match, TMPGridCode stays empty, qry still holds the column query, and
-            ' CDbl(TMPGridCode) raises at the first parameter slot.
+            ' match, TMPGridCode stays 0 and every parameter is grouped and shown.
+            TMPGridCode = CStr(0)
+            qry = "Select    Para1,Para2,Para3,Para4,Para5,Para6,Para7,Para8,Para9,Para10,Para11,Para12,Sum(MainQty) as MQ,ListPrice,Discount,V4,sum((MainQty)*V4) as Amt From ItemParameterDetails Where  VchCode=" & TMPVCHCODE & " and ItemSrNo=" & TMPSRNO & " Group By Para1,Para2,Para3,Para4,Para5,Para6,Para7,Para8,Para9,Para10,Para11,Para12,ListPrice,Discount,V4,Amount  Order By Para1,Para2,Para3,Para4,Para5,Para6,Para7,Para8,Para9,Para10,Para11,Para12 "
             If RecParamItem.Fields("P1").Value = CacheRecordset.Fields("CnfgParam").Value Then
                 TMPGridCode = CStr(1)
                 ' The grid parameter is left out of Select, Group By and Order By, so each result
