@@ -47,6 +47,11 @@ Partial Public Class PrintFuntions
             ' The parameter whose name matches CnfgParam is the one spread across columns. It is
             ' left out of the GROUP BY, so each Rs1 row is one combination of the other four
             ' parameters. P1 records which one it is, and if several match, the last one wins.
+            ' When none matches, P1 stays 0 and all five parameters are grouped and shown.
+            P1 = 0
+            StrSql = "Select    Para1,Para2,Para3,Para4,Para5,Sum(MainQty) as MQ , sum(v4) as price , sum(v3) as amt   " & _
+                     " From ItemParameterDetails Where  VchCode=" & TMPVCHCODE & " and ItemSrNo=" & TMPSRNO & " " & _
+                     "Group By Para1,Para2,Para3,Para4,Para5  Order By Para1,Para2,Para3,Para4,Para5 "
             If RsTemp.Fields("P1").Value = DatabaseHandles.CacheRecordset.Fields("CnfgParam").Value Then
                 P1 = 1
                 StrSql = "Select    Para2,Para3,Para4,Para5,Sum(MainQty) as MQ , sum(v4) as price , sum(v3) as amt   " & _
