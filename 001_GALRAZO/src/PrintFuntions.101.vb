@@ -166,7 +166,7 @@ Partial Public Class PrintFuntions
                     End If
                 ElseIf Recordset2.Fields("SrNo").Value = 196 Then
                     ' The quantity column's header is fixed as Qty, whatever its stored Name.
-                    ParametersPerRow = ParametersPerRow & "{VERTICAL_LINE_FULL}{TEXT," & "Qty" & "," & Recordset2.Fields("Width").Value / 16 & ",C}"
+                    ParametersPerRow = ParametersPerRow & "{VERTICAL_LINE_FULL}{TEXT," & "Qty" & "," & FormatNumber(Recordset2.Fields("Width").Value / 16, 0) & ",C}"
                 Else
                     ' Header of one columnar-value column, taken from its stored Name.
                     ParametersPerRow = ParametersPerRow & "{VERTICAL_LINE_FULL}{TEXT," & Recordset2.Fields("Name").Value & "," & Recordset2.Fields("Width").Value / 16 & ",C}"
