@@ -168,15 +168,15 @@ Partial Public Class PrintFuntions
                 ElseIf DatabaseHandles.Recordset2.Fields("SrNo").Value = 196 Then
                     ' These are fixed captions for the value columns: 196 is quantity, 203 list
                     ' price, 204 discount, 206 price and 207 amount.
-                    RepString = RepString & "{VERTICAL_LINE_FULL}{TEXT," & "Qty" & "," & DatabaseHandles.Recordset2.Fields("Width").Value / 15 & ",C}"
+                    RepString = RepString & "{VERTICAL_LINE_FULL}{TEXT," & "Qty" & "," & FormatNumber(DatabaseHandles.Recordset2.Fields("Width").Value / 15, 0) & ",C}"
                 ElseIf DatabaseHandles.Recordset2.Fields("SrNo").Value = 203 Then
-                    RepString = RepString & "{VERTICAL_LINE_FULL}{TEXT," & "L.Price" & "," & DatabaseHandles.Recordset2.Fields("Width").Value / 15 & ",C}"
+                    RepString = RepString & "{VERTICAL_LINE_FULL}{TEXT," & "L.Price" & "," & FormatNumber(DatabaseHandles.Recordset2.Fields("Width").Value / 15, 0) & ",C}"
                 ElseIf DatabaseHandles.Recordset2.Fields("SrNo").Value = 204 Then
-                    RepString = RepString & "{VERTICAL_LINE_FULL}{TEXT," & "Discount" & "," & DatabaseHandles.Recordset2.Fields("Width").Value / 15 & ",C}"
+                    RepString = RepString & "{VERTICAL_LINE_FULL}{TEXT," & "Discount" & "," & FormatNumber(DatabaseHandles.Recordset2.Fields("Width").Value / 15, 0) & ",C}"
                 ElseIf DatabaseHandles.Recordset2.Fields("SrNo").Value = 206 Then
-                    RepString = RepString & "{VERTICAL_LINE_FULL}{TEXT," & "Price" & "," & DatabaseHandles.Recordset2.Fields("Width").Value / 15 & ",C}"
+                    RepString = RepString & "{VERTICAL_LINE_FULL}{TEXT," & "Price" & "," & FormatNumber(DatabaseHandles.Recordset2.Fields("Width").Value / 15, 0) & ",C}"
                 ElseIf DatabaseHandles.Recordset2.Fields("SrNo").Value = 207 Then
-                    RepString = RepString & "{VERTICAL_LINE_FULL}{TEXT," & "Amt" & "," & DatabaseHandles.Recordset2.Fields("Width").Value / 15 & ",C}"
+                    RepString = RepString & "{VERTICAL_LINE_FULL}{TEXT," & "Amt" & "," & FormatNumber(DatabaseHandles.Recordset2.Fields("Width").Value / 15, 0) & ",C}"
                 Else
                     ' SrNo 197 to 202 and 205 never get a column, in the header or in the rows.
                     ' Every other slot in range prints its configured Name.
