@@ -137,13 +137,13 @@ Partial Public Class PrintFuntions
                     If DTItemPara("NumberOfParameter").Value >= 12 And Not CnfgPara = 12 Then TMPPara = TMPPara & "{VERTICAL_LINE_FULL}{TEXT," & DTItemPara("P12").Value & "," & Recordset2("Width").Value / 13 & ",C}"
                 ElseIf Recordset2("SrNo").Value = 196 Then
                     ' The fixed columns are 196 Qty, 203 L.Price, 204 Discount and 206 Price.
-                    TMPPara = TMPPara & "{VERTICAL_LINE_FULL}{TEXT," & "Qty" & "," & Recordset2("Width").Value / 15 & ",C}"
+                    TMPPara = TMPPara & "{VERTICAL_LINE_FULL}{TEXT," & "Qty" & "," & FormatNumber(Recordset2("Width").Value / 15, 0) & ",C}"
                 ElseIf Recordset2("SrNo").Value = 203 Then
-                    TMPPara = TMPPara & "{VERTICAL_LINE_FULL}{TEXT," & "L.Price" & "," & Recordset2("Width").Value / 15 & ",C}"
+                    TMPPara = TMPPara & "{VERTICAL_LINE_FULL}{TEXT," & "L.Price" & "," & FormatNumber(Recordset2("Width").Value / 15, 0) & ",C}"
                 ElseIf Recordset2("SrNo").Value = 204 Then
-                    TMPPara = TMPPara & "{VERTICAL_LINE_FULL}{TEXT," & "Discount" & "," & Recordset2("Width").Value / 15 & ",C}"
+                    TMPPara = TMPPara & "{VERTICAL_LINE_FULL}{TEXT," & "Discount" & "," & FormatNumber(Recordset2("Width").Value / 15, 0) & ",C}"
                 ElseIf Recordset2("SrNo").Value = 206 Then
-                    TMPPara = TMPPara & "{VERTICAL_LINE_FULL}{TEXT," & "Price" & "," & Recordset2("Width").Value / 15 & ",C}"
+                    TMPPara = TMPPara & "{VERTICAL_LINE_FULL}{TEXT," & "Price" & "," & FormatNumber(Recordset2("Width").Value / 15, 0) & ",C}"
                 ElseIf Not ({197, 198, 199, 200, 201, 202, 205, 207}).Contains(ColSrNo) Then
                     TMPPara = TMPPara & "{VERTICAL_LINE_FULL}{TEXT," & Recordset2("Name").Value & "," & Recordset2("Width").Value / 15 & ",C}"
                 End If
