@@ -107,7 +107,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             While Not DatabaseHandles.Recordset2.EOF
                 ' The aggregate returns a single row, so this loop sets TOTMT once.
-                TOTMT = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields("MT").Value, 2)
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("MT").Value) Then TOTMT = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields("MT").Value, 2)
                 DatabaseHandles.Recordset2.MoveNext()
             End While
         End If
@@ -196,7 +196,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(TMPSQLSTRING, DatabaseHandles.Connection2, 2, 3)
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             While Not DatabaseHandles.Recordset2.EOF
-                TOTMT = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields("MT").Value, 2)
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("MT").Value) Then TOTMT = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields("MT").Value, 2)
                 DatabaseHandles.Recordset2.MoveNext()
             End While
         End If
@@ -285,7 +285,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(TMPSQLSTRING, DatabaseHandles.Connection2, 2, 3)
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             While Not DatabaseHandles.Recordset2.EOF
-                TOTMT = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields("MT").Value, 2)
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("MT").Value) Then TOTMT = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields("MT").Value, 2)
                 DatabaseHandles.Recordset2.MoveNext()
             End While
         End If
