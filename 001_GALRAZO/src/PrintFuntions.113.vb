@@ -225,7 +225,7 @@ Partial Public Class PrintFuntions
         Recordset2.Open(tmpSQL, Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         If Recordset2.RecordCount > 0 Then
             Do While Recordset2.EOF = False
-                TRCODE = FormatAmount2(Recordset2.Fields("MT").Value, 2)
+                If Not IsDBNull(Recordset2.Fields("MT").Value) Then TRCODE = FormatAmount2(Recordset2.Fields("MT").Value, 2)
                 Recordset2.MoveNext()
             Loop
         End If
