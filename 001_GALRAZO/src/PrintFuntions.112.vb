@@ -145,6 +145,7 @@ Partial Public Class PrintFuntions
                     TMPDOUBLE1 = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields("v1").Value * -1, 2)
                 End If
 
+                TMPprocessname = "" : TMPitemname = "" : TMPpdate = ""
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields("ProcessName").Value) Then
                     TMPprocessname = DatabaseHandles.Recordset2.Fields("ProcessName").Value
                 End If
@@ -196,6 +197,7 @@ Partial Public Class PrintFuntions
                 TMPRS2.Open(TMPSTR, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
                 If TMPRS2.RecordCount > 0 Then
                     Do Until TMPRS2.EOF
+                        TMPPARA1 = "" : TMPPARA2 = "" : TMPPARA3 = "" : TMPPARA4 = "" : TMPPARA5 = "" : TMPLOTNO = ""
                         If Not IsDBNull(TMPRS2.Fields("para1").Value) Then TMPPARA1 = MasterParameterCode2Name(TMPRS2.Fields("para1").Value)
                         If Not IsDBNull(TMPRS2.Fields("para2").Value) Then TMPPARA2 = MasterParameterCode2Name(TMPRS2.Fields("para2").Value)
                         If Not IsDBNull(TMPRS2.Fields("para3").Value) Then TMPPARA3 = MasterParameterCode2Name(TMPRS2.Fields("para3").Value)
