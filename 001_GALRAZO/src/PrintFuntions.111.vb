@@ -101,7 +101,7 @@ Partial Public Class PrintFuntions
 
         ' The total is read by a separate SUM over every line of the voucher. It is not added up
         ' from the rows printed above.
-        TMPSQLSTRING = "select sum(v1) as MT  from trackfinishgoods where vchcode=" & TMPVCHCODE & ""
+        TMPSQLSTRING = "select sum(abs(v1)) as MT  from trackfinishgoods where vchcode=" & TMPVCHCODE & ""
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(TMPSQLSTRING, DatabaseHandles.Connection2, 2, 3)
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
