@@ -324,9 +324,9 @@ Partial Public Class PrintFuntions
         End If
         Dim totalcap As Double = 0
         ' TMPSTR3 is reused here, which is only possible after the second pass has reopened the
-        ' item query. The total is the database sum of v1, not a sum of the printed absolute
-        ' values. A null sum leaves the total at 0.
-        TMPSTR3 = "select sum(v1) as MT  from trackfinishgoods where vchcode=" & TMPVCHCODE & ""
+        ' item query. The total is the database sum of the absolute v1 values, as the rows print
+        ' them. A null sum leaves the total at 0.
+        TMPSTR3 = "select sum(abs(v1)) as MT  from trackfinishgoods where vchcode=" & TMPVCHCODE & ""
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(TMPSTR3, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
