@@ -130,8 +130,8 @@ Partial Public Class PrintFuntions
         If Recordset2.RecordCount > 0 Then
             Do While Recordset2.EOF = False
                 QtyTot = FormatAmount2(Recordset2.Fields("v2").Value, 2)
-                ' Rows show the quantity without its sign. The total below sums v2 with its sign,
-                ' so negative rows still reduce it.
+                ' Rows show the quantity without its sign, and the total below sums the same
+                ' absolute values.
                 If Recordset2.Fields("v2").Value < 0 Then QtyTot = FormatAmount2((Recordset2.Fields("v2").Value * (-1)), 2)
 
                 If Not (IsDBNull(Recordset2.Fields("ProcessName").Value)) Then tmpProName = Recordset2.Fields("ProcessName").Value Else tmpProName = ""
@@ -220,7 +220,7 @@ Partial Public Class PrintFuntions
         TRCODE = 0
         ' This sums over the whole voucher, not over the printed rows. A single aggregate row is
         ' expected back.
-        tmpSQL = "select sum(v2) as MT  from trackfinishgoods where vchcode=" & TMPVCHCODE & ""
+        tmpSQL = "select sum(abs(v2)) as MT  from trackfinishgoods where vchcode=" & TMPVCHCODE & ""
         If Recordset2.State = 1 Then Recordset2.Close()
         Recordset2.Open(tmpSQL, Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         If Recordset2.RecordCount > 0 Then
