@@ -319,8 +319,8 @@ Partial Public Class PrintFuntions
         PrintStrTotal = PrintStrTotal & "{BOLD_OFF}{HORIZ_LINE_FULL} " & vbCrLf
 
         Dim TMPTotalqty As Double = 0
-        ' Sums v3 as stored, signs included, across all rows of the voucher.
-        str8 = "select sum(v3) as MT " & " from trackfinishgoods where vchcode=" & TMPVCHCODE & ""
+        ' Sums the absolute v3 values, as the rows print them, across all rows of the voucher.
+        str8 = "select sum(abs(v3)) as MT " & " from trackfinishgoods where vchcode=" & TMPVCHCODE & ""
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(str8, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic, -1)
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
