@@ -276,8 +276,9 @@ Public Class PartO2Tests
 End Class
 
 ''' <summary>
-''' Print fields of PrintFuntions .136 to .151 on rows a voucher's print meets as another program
-''' stores them (empty columns, Windows line breaks, several references), on a company of their own.
+''' Print fields of PrintFuntions .101 to .151 on rows a voucher's print meets as another program
+''' stores them (empty columns, Windows line breaks, several references, no job or finished goods,
+''' a table heading that names no parameter), on a company of their own.
 ''' </summary>
 Public Class PartO2StoredRowsTests
     Implements IClassFixture(Of PartO1Company)
@@ -319,5 +320,83 @@ Public Class PartO2StoredRowsTests
                 R(0) & ", 1, 1, 2, " & S1 & ", 'S/1', 9, " & Co.Code("Shirt") & ", 1, '2024-06-16', '" & R(1) & "', " & R(2) & ")")
         Next
         Assert.Equal("ORD-1 ; ORD-2", P.RefNo_Adj(S1, 1))
+    End Sub
+
+    <Fact>
+    Public Sub ALineWithoutJobsAndAVoucherWithoutFinishedGoods()
+        ' S/1 has no job rows and no finished goods, so every SUM comes back null.
+        Dim S1 As Long = Co.Code("S/1")
+        Assert.Equal({"", "", ""}, {P.Job_Id_Wastage_Per(S1, 1), P.Job_Id_Wastage_Qty(S1, 1), P.Job_Id_Wastage_Amt(S1, 1)})
+        For Each Block As String In {P.FG_Items_Receivable_With_Process_Main_Qty(S1, 1), P.FG_Items_Receivable_With_Process_Alt_Qty(S1, 1), P.FG_Items_Receivable_With_Process_Sub_Qty(S1, 1)}
+            Assert.Contains("{TEXT,Total,30,L}{TEXT,,30,L}{TEXT,,30,L}{TEXT,0,16,R}", Block)
+        Next
+        For Each Block As String In {P.FG_Items_Receivable_With_Process_Parameter_Alt_Qty(S1, 1), P.FG_Items_Receivable_With_Process_Parameter_Sub_Qty(S1, 1)}
+            Assert.Contains("{TEXT,0,12,R}{TEXT,,15,C}", Block)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub FinishedGoodsRowWithoutProcessOrDueDate()
+        ' Nothing in the program writes TrackFinishGoods: P/1 brings back 2 Shirts through
+        ' Stitching (due 1-Jul) and then 3 Trousers through no process and with no due date, both
+        ' kept as negative quantities.
+        Dim M As New MasterConfig.udtMasterGeneral
+        M.Name = "Stitching" : M.PrintName = M.Name : M.MasterType = MasterConfig.eMasterType.ProcessMaster
+        Assert.Equal("Saved", Co.Config.SetGeneralMaster(M, "Admin"))
+        Dim Stitching As Long = Co.Config.AfterSaveMasterCode, P1 As Long = Co.Code("P/1")
+        For Each F As Object() In {New Object() {1, Co.Code("Shirt"), Stitching, -2, "'2024-07-01'"}, New Object() {2, Co.Code("Trouser"), 0, -3, "NULL"}}
+            DatabaseHandles.Connection2.Execute("INSERT INTO TrackFinishGoods (Srno, vchcode, JobId, Method, DueDated, Dated, vchtype, PartyCode, ItemCode, ProcessCode, v1, v2, v3, v4) VALUES (" &
+                F(0) & ", " & P1 & ", 'JB-7', 1, " & F(4) & ", '2024-06-18', " & MATERIAL_RECEIPT & ", " & Co.Code("Shyam and Sons") & ", " & F(1) & ", " & F(2) & ", " & F(3) & ", " & F(3) & ", " & F(3) & ", " & Co.Code("Pcs") & ")")
+        Next
+        Assert.Equal({"Stitching", ""}, {P.Recieve_Finish_Goods_Process_Name(P1, 1), P.Recieve_Finish_Goods_Process_Name(P1, 2)})
+        ' The Trouser row prints no process and no date, and the totals add the quantities as the
+        ' rows print them: 2 + 3.
+        For Each Block As String In {P.FG_Items_Receivable_With_Process_Main_Qty(P1, 1), P.FG_Items_Receivable_With_Process_Sub_Qty(P1, 1)}
+            Assert.Contains("{TEXT,,30,L}{TEXT,,30,L}{TEXT,Trouser,30,L}{TEXT,3,16,R}{TEXT,,15,C}", Block)
+            Assert.Contains("{TEXT,Total,30,L}{TEXT,,30,L}{TEXT,,30,L}{TEXT,5,16,R}", Block)
+        Next
+        Dim Main As String = P.FG_Items_Receivable_With_Process_Parameter_Main_Qty(P1, 1)
+        Assert.Contains("{TEXT,,14,L}{TEXT,Trouser,12,L}{TEXT,,13,L}{TEXT,,2,L}{TEXT,3,12,R}{TEXT,,12,R}{TEXT,,15,C}", Main)
+        Assert.Contains("{TEXT,5,12,R}{TEXT,,12,R}", Main)
+        For Each Block As String In {P.FG_Items_Receivable_With_Process_Parameter_Alt_Qty(P1, 1), P.FG_Items_Receivable_With_Process_Parameter_Sub_Qty(P1, 1)}
+            Assert.Contains("{TEXT,,13,L}{TEXT,,14,L}{TEXT,Trouser,12,L}{TEXT,,2,L}{TEXT,3,12,R}{TEXT,,15,C}", Block)
+            Assert.Contains("{TEXT,5,12,R}{TEXT,,15,C}", Block)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ParameterTableWhoseHeadingNamesNoParameter()
+        ' Knitwear's Sweater, ordered on SO/4. Nothing in the program writes ParameterConfig,
+        ' ParamColumnConfig or an order's ItemParameterDetails: Knitwear's parameters are Colour
+        ' and Size, its table is headed Fabric (neither of them, so nothing is spread across
+        ' columns), and SO/4's 5 Sweaters are 3 Red M and 2 Blue L.
+        Dim Grp As New MasterConfig.udtMasterItemGrp
+        Grp.Name = "Knitwear" : Grp.PrimaryGrp = True
+        Assert.Equal("Saved", Co.Config.SetItemGrpMaster(Grp, "Admin"))
+        Dim Knit As Long = Co.Config.AfterSaveMasterCode
+        Dim Itm As New MasterConfig.udtMasterItem
+        Itm.Name = "Sweater" : Itm.PrintName = Itm.Name : Itm.UnderGrp = Knit : Itm.MainUnit = Co.Code("Pcs") : Itm.TaxCategory = Co.Code("GST 12%")
+        Assert.Equal("Saved", Co.Config.SetItemMaster(Itm, "Admin"))
+        Dim Sweater As Long = Co.Config.AfterSaveMasterCode
+        Dim SO4 As Long = VoucherFixture.SaveInv(Co, SALE_ORDER, "SO/4", VoucherFixture.JunDate.AddDays(12), Co.Code("Ram Traders"), Co.Code("GST Sale"), {New Object() {Sweater, 5.0, 500.0}}, Nothing)
+        DatabaseHandles.Connection2.Execute("INSERT INTO ParameterConfig (ItemGrpCode, NumberOfParameter, P1, P2) VALUES (" & Knit & ", 2, 'Colour', 'Size')")
+        For Each C As Object() In {New Object() {-1, -1, 0, "Fabric"}, New Object() {2, 4, 130, "Colour"}, New Object() {2, 20, 130, "Size"}, New Object() {2, 84, 100, "Qty"}, New Object() {2, 196, 220, "Qty"}}
+            DatabaseHandles.Connection2.Execute("INSERT INTO ParamColumnConfig (Code, GridNo, SrNo, Width, Name) VALUES (" & Knit & ", " & C(0) & ", " & C(1) & ", " & C(2) & ", '" & C(3) & "')")
+        Next
+        For Each R As Object() In {New Object() {1, 3, "Red", "M"}, New Object() {2, 2, "Blue", "L"}}
+            DatabaseHandles.Connection2.Execute("INSERT INTO ItemParameterDetails (Vchcode, Vchtype, VchNo, ItemCode, ItemSrno, Srno, MainQty, V4, Para1, Para2) VALUES (" &
+                SO4 & ", " & SALE_ORDER & ", 'SO/4', " & Sweater & ", 1, " & R(0) & ", " & R(1) & ", 500, '" & R(2) & "', '" & R(3) & "')")
+        Next
+        ' Both parameters and the quantity; 130 / 13 = 10, and the Qty heading rounds 220 / 15 to
+        ' 15 as its cells do.
+        Dim Table As String = "{BLANK_SPACE,4}{START_H_LINE}{BOLD_OFF}{VERTICAL_LINE_FULL}{TEXT,Colour,10,C}{VERTICAL_LINE_FULL}{TEXT,Size,10,C}{VERTICAL_LINE_FULL}{TEXT,Qty,15,C}{BOLD_OFF}{END_H_LINE}{VERTICAL_LINE_FULL}" & vbCrLf &
+            "{BLANK_SPACE,4}{VERTICAL_LINE_FULL}{TEXT,Blue,10,C}{VERTICAL_LINE_FULL}{TEXT,L,10,C}{VERTICAL_LINE_FULL}{TEXT,2.00,15,C}{VERTICAL_LINE_FULL}" & vbCrLf &
+            "{BLANK_SPACE,4}{VERTICAL_LINE_FULL}{TEXT,Red,10,C}{VERTICAL_LINE_FULL}{TEXT,M,10,C}{VERTICAL_LINE_FULL}{TEXT,3.00,15,C}{VERTICAL_LINE_FULL}" & vbCrLf
+        Assert.Equal({Table, Table, Table}, {P.ColumnerParameters_With_Price(SO4, 1), P.ColumnerParameters_With_Price_Only(SO4, 1), P.ColumnerParameters_With_Amount_Only(SO4, 1)})
+        ' The plain table divides by 16 (220 / 16 = 13.75, so 14); the old one by 10 and only to SrNo 84.
+        Dim Plain As String = P.ColumnerParameters(SO4, 1)
+        Assert.Contains("{TEXT,Qty,14,C}", Plain)
+        Assert.Contains("{TEXT,M,8.125,C}{VERTICAL_LINE_FULL}{TEXT,3.00,14,C}", Plain)
+        Assert.Contains("{TEXT,Red,13,C}{VERTICAL_LINE_FULL}{TEXT,M,13,C}{VERTICAL_LINE_FULL}{TEXT,3,10,C}", P.ColumnerParameters_With_PriceOLD(SO4, 1))
     End Sub
 End Class
