@@ -124,7 +124,7 @@ Partial Public Class OutStandRepModule
         Dim AgeDate As Date
         Do Until MasterRel.EOF = True
             ' The stop flag is checked before each row, so the run ends part way through the list.
-            If GlobalVars.reportAbort Then Exit Sub
+            If GlobalVars.reportAbort Then MastList.EndUpdate() : Exit Sub
             ' Progress is rows visited divided by RecordCount. For example, the 10th of 50 rows
             ' shows 20. This needs RecordCount to give the real row count. The counter also moves
             ' on for skipped rows, so the bar can reach 100.
