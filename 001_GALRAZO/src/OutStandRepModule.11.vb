@@ -159,7 +159,7 @@ Partial Public Class OutStandRepModule
             TotalAmount = 0
 
             If reportAbort = True Then
-                Exit Sub
+                Exit Do
             End If
 
             PrgressBar.Value = ReportProgressCount / rsMaster.RecordCount * 100
@@ -193,9 +193,9 @@ Partial Public Class OutStandRepModule
             Dim OutStandingDays As Object = 0
             Do While rsBill.EOF = False
                 If ReportFilters.Item(3) = "B" Then
-                    DefaultDate = Format(rsBill.Fields("dated").Value, "dd-MM-yyyy")
+                    DefaultDate = CDate(rsBill.Fields("dated").Value)
                 Else
-                    DefaultDate = Format(rsBill.Fields("Duedate").Value, "dd-MM-yyyy")
+                    DefaultDate = CDate(rsBill.Fields("Duedate").Value)
                 End If
                 OutStandingDays = DateDiff(DateInterval.Day, DefaultDate, ReportFilters.Item(6))
                 If NoOfSlab = 1 Then
@@ -368,10 +368,12 @@ Partial Public Class OutStandRepModule
                 If ReportFilters.Item(10) = "Y" Then
                     Dim Where2, qrypro1, qrypro2, qrypro3 As String
                     Dim DefaultDate1 As Date
-                    qrypro1 = "select mastercode,vchcode,vchtype,refno,dated,duedate,creditamount,(select name from master1 as m where m.code=masteropening.vchcode) as name,(select seriescode from tran1 where vchcode=masteropening.vchcode) as seri"
+                    qrypro1 = "select mastercode,vchcode,vchtype,refno,dated,duedate,creditamount,(select name from master1 as m where m.code=masteropening.mastercode) as name,(select seriescode from tran1 where vchcode=masteropening.vchcode) as seri"
                     qrypro2 = ",(select sum(m.amount*-1) from masteropening as m where m.refno=masteropening.refno and m.mastercode=masteropening.mastercode and m.refcode=masteropening.refcode) as pending"
-                    qrypro3 = " from masteropening where CreditAmount>0 and method in('new ref.','Adj. Ref.','Append Ref.','Advance') and mastercode=" & AppGlobals.MasterService.MasterName2Code(rsMaster.Fields("PartyName").Value, 2, 0) & " "
+                    qrypro3 = " from masteropening where CreditAmount>0 and method in('new ref.','Adj. Ref.','Append Ref.','Advance') and mastercode=" & rsMaster.Fields("code").Value & " "
                     Where2 = qrypro1 & qrypro2 & qrypro3 & "  and dated >= " & DateDelimit(CDate(ReportFilters.Item(4)), 0, False) & " and dated <= " & DateDelimit(CDate(ReportFilters.Item(5)), 0, False) & "" & ""
+                    If ReportFilters.Item(9) = "N" Then Where2 = Where2 & " and (vchcode in (select m.vchcode from tran1 as m where m.v21=0) or vchcode=0) "
+                    If ReportFilters.Item(3) = "D" Then Where2 = Where2 & " and duedate <= " & DateDelimit(CDate(ReportFilters.Item(6)), 0, False) & "  "
                     Where2 = Where2 & " order by dated,vchcode"
                     rspro = New ADODB.Recordset
                     rspro = QueryExecutor.RunSqlQueryReturn(Where2, 1)
@@ -390,9 +392,9 @@ Partial Public Class OutStandRepModule
                             If ReportFilters.Item(10) = "Y" Then
                                 ListArray(cnt) = rspro.Fields("refno").Value : cnt = cnt + 1
                                 If ReportFilters.Item(3) = "B" Then
-                                    DefaultDate1 = Format(rspro.Fields("dated").Value, "dd-MM-yyyy")
+                                    DefaultDate1 = CDate(rspro.Fields("dated").Value)
                                 Else
-                                    DefaultDate1 = Format(rspro.Fields("Duedate").Value, "dd-MM-yyyy")
+                                    DefaultDate1 = CDate(rspro.Fields("Duedate").Value)
                                 End If
                                 ListArray(cnt) = Format(DefaultDate1, "dd-MM-yyyy") : cnt = cnt + 1
                             End If
