@@ -105,7 +105,7 @@ Partial Public Class OutStandRepModule
         End If
 
         SetListViewResolution(MastList) : MastList.View = View.Details : MastList.GridLines = True : MastList.FullRowSelect = True
-        Dim SqlQryStr As String = "select mastercode,mo.vchcode,mo.vchtype,refno,mo.dated,duedate,debitamt,(select name from master1 as m where m.code=mo.vchcode) as name,(select seriescode from tran1 where vchcode=mo.vchcode) as seri"
+        Dim SqlQryStr As String = "select mastercode,mo.vchcode,mo.vchtype,refno,mo.dated,duedate,debitamt,(select name from master1 as m where m.code=mo.mastercode) as name,(select seriescode from tran1 where vchcode=mo.vchcode) as seri"
         ' Pending is the sum of amount over every masteropening row with the same refno,
         ' mastercode and refcode. It is the net left on the reference, not this row's own amount.
         SqlQryStr = SqlQryStr & ",(select sum(m.amount) from masteropening as m where m.refno=mo.refno and m.mastercode=mo.mastercode and m.refcode=mo.refcode) as pending"

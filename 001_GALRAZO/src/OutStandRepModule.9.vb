@@ -102,7 +102,7 @@ Partial Public Class OutStandRepModule
             Lbl_Header5.Text = "Report as on : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
         End If
 
-        Dim Sql = "select mastercode,vchcode,vchtype,refno,dated,duedate,debitamt,(select name from master1 as m where m.code=masteropening.vchcode) as name" & _
+        Dim Sql = "select mastercode,vchcode,vchtype,refno,dated,duedate,debitamt,(select name from master1 as m where m.code=masteropening.mastercode) as name" & _
             ",(select seriescode from tran1 where vchcode=masteropening.vchcode) as seri"
         ' Pending is the sum of every masteropening amount with the same refno, mastercode and
         ' refcode. It therefore includes the bill's own row as well as any later entries against
