@@ -114,7 +114,7 @@ Partial Public Class OutStandRepModule
         Cur_Item_MasterCode = 0
 
         While rs.EOF <> True
-            If CurSession.reportAbort = True Then Exit Sub
+            If CurSession.reportAbort = True Then Exit While
             PrgressBar.Value = (tcnt / rs.RecordCount) * 100
             tcnt = tcnt + 1
 
