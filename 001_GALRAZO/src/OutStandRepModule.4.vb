@@ -27,12 +27,13 @@ Partial Public Class OutStandRepModule
         '-----------------------------------------------------------------
         Dim Rowdata(30) As String : Dim Lvi As ListViewItem
         Dim sql As String = " Select mastercode,pname,accgrp,sum(amount) as refAmt,sum(amt1) as a1,sum(amt2) as a2,sum(amt3) as a3,sum(amt4) as a4,sum(pending) as pendAmt,sum(unDue) as unDueAmt,sum(ovrDue) as ovrDueAmt from "
-        sql += " (select mastercode,vchcode,vchtype,refno,dated,duedate,amount,orginalbillamt,"
+        sql += " (select mastercode,pname,accgrp,refcode,CurrCode,sum(amount) as amount,max(amt1) as amt1,max(amt2) as amt2,max(amt3) as amt3,max(amt4) as amt4,max(pending) as pending,max(unDue) as unDue,max(ovrDue) as ovrDue from "
+        sql += " (select mastercode,refcode,CurrCode,vchcode,vchtype,refno,dated,duedate,amount,orginalbillamt,"
         sql += " (select Name from master1 where code=masteropening.mastercode) as pname,"
         sql += " (select name from master1 as m where m.code in (select parentgrp from master1 where code=masteropening.mastercode)) as accgrp,"
 
-        ' Each subquery runs once per inner bill row. The outer query then sums those results per
-        ' account, so a1..a4 are totals over the account's rows.
+        ' Each subquery runs once per inner bill row. The middle query keeps one value per
+        ' reference and the outer query sums those per account, so each reference counts once.
         sql += " (select sum(amount) from masteropening as m1 where m1.refcode=masteropening.refcode and m1.method in('new ref.','Append Ref.','Advance')" '@382
         sql += " and dated <= " & FormatDateDB(CDate(ReportFilters(5)), 0, False) & ") as amt1,"
 
@@ -90,7 +91,7 @@ Partial Public Class OutStandRepModule
         sql += " and dated >= " & FormatDateDB(CDate(ReportFilters(3)), 0, False) & " and dated <= " & FormatDateDB(CDate(ReportFilters(4)), 0, False) & ""
         If ReportFilters(11) = "N" Then sql += " and (vchcode in (select m.vchcode from tran1 as m where m.v21=0) or vchcode=0)  "  '@352
 
-        sql += " ) as v group by mastercode,pname,accgrp "
+        sql += " ) as v0 group by mastercode,pname,accgrp,refcode,CurrCode ) as v group by mastercode,pname,accgrp "
 
         '--------------------------------------------------------------------
         Dim cnt2 As Integer = 0

@@ -94,11 +94,12 @@ Partial Public Class OutStandRepModule
         Dim Itemx As ListViewItem
 
         Dim sqlstr As String
-        ' The outer query sums the per-bill figures of the derived table into one line per
+        ' The outer query sums the per-reference figures of the derived table into one line per
         ' mastercode. Payable amounts are stored negative, so they are multiplied by -1 for
         ' display.
         sqlstr = " Select mastercode,pname,accgrp,sum(amount) as refAmt,sum(amt1) as a1,sum(amt2) as a2,sum(amt3) as a3,sum(amt4) as a4,sum(pending) as pendAmt,sum(unDue) as unDueAmt,sum(ovrDue) as ovrDueAmt from "
-        sqlstr = sqlstr & " (select mastercode,vchcode,vchtype,refno,dated,duedate,amount,orginalbillamt,"
+        sqlstr = sqlstr & " (select mastercode,pname,accgrp,refcode,CurrCode,sum(amount) as amount,max(amt1) as amt1,max(amt2) as amt2,max(amt3) as amt3,max(amt4) as amt4,max(pending) as pending,max(unDue) as unDue,max(ovrDue) as ovrDue from "
+        sqlstr = sqlstr & " (select mastercode,refcode,CurrCode,vchcode,vchtype,refno,dated,duedate,amount,orginalbillamt,"
         sqlstr = sqlstr & " (select Name from master1 where code=masteropening.mastercode) as pname,"
         sqlstr = sqlstr & " (select name from master1 as m where m.code in (select parentgrp from master1 where code=masteropening.mastercode)) as accgrp,"
         ' amt1 covers bills raised up to the as-on date and amt2 covers adjustments up to that
@@ -177,7 +178,7 @@ Partial Public Class OutStandRepModule
         End If
         ' pname and accgrp are grouped along with mastercode because they are selected
         ' unaggregated.
-        sqlstr = sqlstr & " ) as v group by mastercode,pname,accgrp "
+        sqlstr = sqlstr & " ) as v0 group by mastercode,pname,accgrp,refcode,CurrCode ) as v group by mastercode,pname,accgrp "
         Dim clmncnt As Integer
         clmncnt = 0
         Dim mrs As New ADODB.Recordset
