@@ -225,13 +225,13 @@ Partial Public Class OutStandRepModule
                     ' branch filter and dated from the From date to the To date. Bills dated
                     ' before the From date can never absorb any of the balance, even though the
                     ' closing balance counts all history.
-                    SqlStr = " select dated,vchcode, v8 as amt from tran2 where v8<0 and mastercode1 =" & MyRecordSet1.Fields("code").Value & " and trantype = 0 " & BranchCond
+                    SqlStr = " select dated,vchcode, sum(v8) as amt from tran2 where v8<0 and mastercode1 =" & MyRecordSet1.Fields("code").Value & " and trantype = 0 " & BranchCond
                     SqlStr = SqlStr & " and dated >= " & Format_Date(CDate(ReportFilters(3)), 0, False) & ""
                     SqlStr = SqlStr & " and dated <= " & Format_Date(CDate(ReportFilters(4)), 0, False) & ""
                     ' Newest first: under FIFO, earlier receipts settle the oldest bills, so
                     ' whatever is still outstanding belongs to the most recent bills. The loop
                     ' below walks back in time until those bills cover the closing balance.
-                    SqlStr = SqlStr & " order by dated desc,vchcode desc "
+                    SqlStr = SqlStr & " group by dated,vchcode order by dated desc,vchcode desc "
 
                     MyRecordSet3 = New ADODB.Recordset
                     MyRecordSet3 = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
@@ -257,9 +257,9 @@ Partial Public Class OutStandRepModule
                         ' still owed 200 of its 400.
                         CurBillAmt = CurBillAmt - PreVchAmt
                         ' Every bill read is added to the list, including the one that takes
-                        ' CurBillAmt to zero or above. A voucher with several rows is listed more
-                        ' than once, which does not change the IN list. The "-9999" seed keeps the
-                        ' list non-empty when no bill is read.
+                        ' CurBillAmt to zero or above. A voucher with several rows is read once,
+                        ' with their sum. The "-9999" seed keeps the list non-empty when no bill
+                        ' is read.
                         PrevVchCode = PrevVchCode & ", " & MyRecordSet3.Fields("vchcode").Value & ""
                         If CurBillAmt >= 0.00 Then
                             Exit Do
@@ -368,7 +368,7 @@ Partial Public Class OutStandRepModule
                     QryStr = QryStr & " and mastercode1 =" & MyRecordSet1.Fields("code").Value & " and vchcode in (" & PrevVchCode & ") "
                     QryStr = QryStr & " and dated >= " & Format_Date(CDate(ReportFilters(3)), 0, False) & ""
                     QryStr = QryStr & " and dated <= " & Format_Date(CDate(ReportFilters(4)), 0, False) & ""
-                    QryStr = QryStr & " group by dated,mastercode1,vchcode order by dated"
+                    QryStr = QryStr & " group by dated,mastercode1,vchcode order by dated,vchcode"
 
                     MyRecordSet3 = New ADODB.Recordset
                     MyRecordSet3 = QueryExecutor.RunSqlQueryReturn(QryStr, 1)
