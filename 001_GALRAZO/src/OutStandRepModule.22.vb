@@ -133,9 +133,9 @@ Partial Public Class OutStandRepModule
                 If CloseBal > 0 Then
                     ' The period's debit bills are read newest first, so the closing balance is
                     ' matched against the latest bills and the older bills count as paid.
-                    Qry = " select dated,vchcode, v8 as amt from tran2 where v8>0 and mastercode1 =" & account.Fields.Item("code").Value & " and trantype = " & TranType.Dr & " "
+                    Qry = " select dated,vchcode, sum(v8) as amt from tran2 where v8>0 and mastercode1 =" & account.Fields.Item("code").Value & " and trantype = " & TranType.Dr & " "
                     Qry = Qry + " and dated >= " & ConvDateSqlite(CType(ReportFilters.Item(3), Date), 0, False) & " and dated <= " & ConvDateSqlite(CType(ReportFilters.Item(4), Date), 0, False) & ""
-                    Qry = Qry + " order by dated desc,vchcode desc "
+                    Qry = Qry + " group by dated,vchcode order by dated desc,vchcode desc "
                     Dim bill_transaction As Recordset
                     bill_transaction = New ADODB.Recordset
                     bill_transaction = QryExec.RunSqlQueryReturn(Qry, 1)
@@ -222,14 +222,14 @@ Partial Public Class OutStandRepModule
                     End If
                     Qry = " select seriescode,vchcode,vchno,dated,vchtype,mastercode1,"
                     Qry = Qry + " (select name from master1 where code=tran2.mastercode1) as pname,"
-                    Qry = Qry + " v8 as Vchamt  from tran2 " & _
+                    Qry = Qry + " sum(v8) as Vchamt  from tran2 " & _
                                 " where v8>0 And trantype = " & TranType.Dr & " " & SeriesStr
                     ' Only the bills matched above are read again, now oldest first. The first row
                     ' shown is then the oldest matched bill, which is the one that may be only
                     ' partly pending.
                     Qry = Qry + " and mastercode1 =" & account.Fields.Item("code").Value & " and vchcode in (" & vchcode & ") "
                     Qry = Qry + " and dated >= " & ConvDateSqlite(CType(ReportFilters.Item(3), Date), 0, False) & " and dated <= " & ConvDateSqlite(CType(ReportFilters.Item(4), Date), 0, False) & ""
-                    Qry = Qry + " order by dated,vchcode"
+                    Qry = Qry + " group by seriescode,vchcode,vchno,dated,vchtype,mastercode1 order by dated,vchcode"
                     Dim Pendelbill As Recordset
                     Pendelbill = New ADODB.Recordset
                     Pendelbill = QryExec.RunSqlQueryReturn(Qry, 1)
