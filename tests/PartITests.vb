@@ -781,3 +781,125 @@ Public Class PartIWorkingCompanyTests
         Assert.Equal("500.00|450.00", Footer(4, 5))
     End Sub
 End Class
+
+''' <summary>
+''' The ageing reports' bill rows on the part I fixture: with bill details, each account's bills
+''' are listed under it (Hari Stores S/2 1180 and J/2 300, Ram Traders S/1 1700, Shyam and Sons
+''' PR/1 896, as on 30-Jun-2024) and counted once in the footer; and on a machine that reads dates
+''' month first.
+''' </summary>
+Public Class PartIAgeingBillRowTests
+    Inherits PartIReportTests
+    Implements IClassFixture(Of PartICompany)
+
+    Public Sub New(ByVal Fixture As PartICompany)
+    End Sub
+
+    Protected Overrides ReadOnly Property Cls As String
+        Get
+            Return "OutStandRepModule"
+        End Get
+    End Property
+
+    <Fact>
+    Public Sub AgeingReceivablesWithBillDetailsCountsEachBillOnceUnderAnyNameShown()
+        ' Accounts shown by print name: Hari Stores is "Hari Stores Pvt", its bills still found.
+        Dim List As Windows.Forms.ListView = Run("LoadAgeingReceivables", 0, "ALL", 3, "B", 4, F, 5, T, 6, T, 7, "printname", 8, "N", 9, "N", 10, "Y")
+        Assert.Equal({"Hari Stores Pvt|||1,480.00|0.00|300.00|1,180.00|0.00", "|S/2|05-06-2024||||1,180.00|", "|J/2|12-06-2024|||300.00||", "|||||||"}, Rows(List).Take(4).ToArray())
+        ' 1480 + 1700 + 896; S/2 alone is 21-30 days old.
+        Assert.Equal("4,076.00|0.00|2,896.00|1,180.00|0.00", Footer(3, 7))
+    End Sub
+
+    <Fact>
+    Public Sub AgeingReportsAgeEachBillFromItsDateOnAMonthFirstMachine()
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            ' S/2 of 5 June is 25 days old, J/2 of the 12th 18, Ram Traders' S/1 of the 16th 14.
+            Dim List As Windows.Forms.ListView = Run("LoadAgeingReceivables", 0, "ALL", 3, "B", 4, F, 5, T, 6, T, 7, "name", 8, "N", 9, "N", 10, "N")
+            Assert.Equal({"Hari Stores|1,480.00|0.00|300.00|1,180.00|0.00", "Ram Traders|1,700.00|0.00|1,700.00|0.00|0.00"}, Rows(List).Take(2).ToArray())
+            Assert.Equal("S/2||05-06-2024|05-06-2024|1,680.00|1,180.00| | |1,180.00| ", Row(Run("LoadOnEnterAgeingReceivables", 0, "Hari Stores", 1, "B", 2, F, 3, T, 4, T, 5, "name", 6, "Y"), 0))
+            ' Gopal Suppliers' P/2 of 10 June is 20 days old, J/3 of the 14th 16.
+            List = Run("LoadAgeingPayable", 0, "ALL", 3, "B", 4, F, 5, T, 6, T, 7, "name", 8, "N", 9, "N", 10, "N")
+            Assert.Equal("Gopal Suppliers|870.00|0.00|870.00|0.00|0.00", Row(List, 0))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        End Try
+    End Sub
+End Class
+
+''' <summary>
+''' A company (the library example's) whose bills come in parts, June 2024: journal J/1 (10-Jun)
+''' debits Ram Traders 300 and 200 on two lines, receipt R/1 (20-Jun) takes 100 on account;
+''' journal J/2 (12-Jun) credits Gopal Suppliers 300 and 200, payment PY/1 (20-Jun) pays 100 on
+''' account. Hari Stores has bill J/3 of 1000 (5-Jun), to which J/4 (8-Jun) appends 200; Shyam
+''' and Sons bill J/5 of 1000 (5-Jun), to which J/6 (8-Jun) appends 200; each bill due on its day.
+''' </summary>
+Public Class IBillPartsCompany
+    Inherits CompanyFixture
+    Public ReadOnly Co As New MastersFixture.MastersCompany
+
+    Public Sub New()
+        Co.Config = Config : Co.Code = MakeWorking()
+        Save("Cash", Config.SetAccountMaster(New MasterConfig.udtMasterAcc With {.Name = "Cash", .PrintName = "Cash", .UnderGrp = 111}, "Admin"))
+        For Each P As Object() In {New Object() {"Ram Traders", 116}, New Object() {"Hari Stores", 116}, New Object() {"Gopal Suppliers", 117}, New Object() {"Shyam and Sons", 117}}
+            Save(P(0), Config.SetAccountMaster(New MasterConfig.udtMasterAcc With {.Name = P(0), .PrintName = P(0), .UnderGrp = P(1), .BillByBill = True}, "Admin"))
+        Next
+        Dim Cash As Long = Co.Code("Cash"), Sales As Long = Co.Code("Sales"), Purchases As Long = Co.Code("Purchases")
+        Dim Ram As Long = Co.Code("Ram Traders"), Gopal As Long = Co.Code("Gopal Suppliers")
+        VoucherFixture.SaveAcc(Co, JOURNAL, "J/1", #6/10/2024#, {New Object() {Ram, -300.0}, New Object() {Ram, -200.0}, New Object() {Sales, 500.0}}, Nothing)
+        VoucherFixture.SaveAcc(Co, RECEIPT, "R/1", #6/20/2024#, {New Object() {Cash, -100.0}, New Object() {Ram, 100.0}}, Nothing)
+        VoucherFixture.SaveAcc(Co, JOURNAL, "J/2", #6/12/2024#, {New Object() {Purchases, -500.0}, New Object() {Gopal, 300.0}, New Object() {Gopal, 200.0}}, Nothing)
+        VoucherFixture.SaveAcc(Co, PAYMENT, "PY/1", #6/20/2024#, {New Object() {Gopal, -100.0}, New Object() {Cash, 100.0}}, Nothing)
+        ' A bill and an addition appended to it, which joins the bill's reference (its RefCode).
+        For Each B As Object() In {New Object() {"Hari Stores", Sales, "J/3", "J/4", 1}, New Object() {"Shyam and Sons", Purchases, "J/5", "J/6", -1}}
+            Dim RefCode As Long = 0
+            For Each Part As Object() In {New Object() {B(2), #6/5/2024#, 1000.0, "New Ref."}, New Object() {B(3), #6/8/2024#, 200.0, "Append Ref."}}
+                Dim Party As Long = Co.Code(B(0)), Sign As Integer = B(4)
+                Dim Bill As AccountingVoucherUDT.udtMasterOpn = VoucherFixture.NewBill(Party, Part(3), B(2), If(Sign = 1, 1, 2), Part(2))
+                If Sign = 1 Then Bill.DebitAmt = Part(2) : Bill.CreditAmt = 0 : Bill.Amount = Part(2) : Bill.DC_Nature = 1
+                Bill.DueDate = Part(1) : Bill.RefCode = RefCode
+                VoucherFixture.SaveAcc(Co, JOURNAL, Part(0), Part(1), {New Object() {If(Sign = 1, Party, B(1)), -Part(2)}, New Object() {If(Sign = 1, B(1), Party), Part(2)}}, {Bill})
+                RefCode = MastersFixture.ReadValue("SELECT RefCode FROM MasterOpening WHERE Method = 'New Ref.' AND MasterCode = " & Party)
+            Next
+        Next
+    End Sub
+
+    Private Sub Save(ByVal Name As String, ByVal Ack As String)
+        Assert.Equal("Saved", Ack)
+        Co.Code(Name) = Config.AfterSaveMasterCode
+    End Sub
+End Class
+
+''' <summary>The FIFO reports and the bills summaries on IBillPartsCompany, as on 30-Jun-2024.</summary>
+Public Class PartIBillPartsTests
+    Inherits PartIReportTests
+    Implements IClassFixture(Of IBillPartsCompany)
+
+    Public Sub New(ByVal Fixture As IBillPartsCompany)
+        AppGlobals.ReportBranchName = "ALL"
+    End Sub
+
+    Protected Overrides ReadOnly Property Cls As String
+        Get
+            Return "OutStandRepModule"
+        End Get
+    End Property
+
+    <Fact>
+    Public Sub FifoReportsTakeAVoucherOfSeveralLinesAsOneBill()
+        ' The 400 left is all on J/1 (J/2), 20 (18) days old: 11-20 days.
+        Assert.Equal({"Ram Traders|400.00|0.00|400.00|0.00|0.00"}, Rows(Run("loadAgeingReceivableFIFO", 0, "ONE", 2, "Ram Traders", 3, F, 4, T, 5, "All")))
+        Assert.Equal({"Gopal Suppliers|400.00|0.00|400.00|0.00|0.00"}, Rows(Run("loadAgeingPayableFIFO", 0, "ONE", 2, "Gopal Suppliers", 3, F, 4, T, 5, "All")))
+        Assert.Equal({"Gopal Suppliers|J/2|Jrnl|12-06-2024|500.00|400.00|18"}, Rows(Run("loadBillsPayableFIFO", 0, "ONE", 2, "Gopal Suppliers", 3, F, 4, T, 5, "All", 6, 0)))
+    End Sub
+
+    <Fact>
+    Public Sub BillsSummariesCountAnAppendedBillOnce()
+        ' J/3's 1000 and J/4's 200: 1200 billed, all pending and over due.
+        Dim Filters As Object() = {0, "ONE", 2, "Hari Stores", 3, F, 4, T, 5, T, 6, "name", 7, "Y", 8, "N", 9, "N", 10, "N", 11, "N", 12, "N"}
+        Assert.Equal({"Hari Stores|1,200.00|1,200.00|1,200.00|0.00"}, Rows(Run("LoadBillsReceivableSummary", Filters)))
+        Assert.Equal({"Hari Stores|1,200.00|1,200.00|1,200.00|0.00"}, Rows(Run("LoadBillsReceivableSummary_070224", Filters)))
+        Filters(3) = "Shyam and Sons"
+        Assert.Equal({"Shyam and Sons|1,200.00|1,200.00|1,200.00|0.00"}, Rows(Run("LoadBillsPayableSummary", Filters)))
+    End Sub
+End Class
