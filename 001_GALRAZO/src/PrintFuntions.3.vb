@@ -350,8 +350,9 @@ Partial Public Class PrintFuntions
             If rs1.State = 1 Then rs1.Close()
             rs1.Open(SSQL1, DatabaseHandles.CacheConnection, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
             If rs1.RecordCount > 0 Then
-                vch_opt_fld_name = rs1.Fields(0).Value
+                If IsDBNull(rs1.Fields(0).Value) = False Then vch_opt_fld_name = rs1.Fields(0).Value
             End If
+            rs1.Close()
         End If
         Return vch_opt_fld_name
     End Function
@@ -374,8 +375,9 @@ Partial Public Class PrintFuntions
             If rs1.State = 1 Then rs1.Close()
             rs1.Open(SSQL1, DatabaseHandles.CacheConnection, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
             If rs1.RecordCount > 0 Then
-                vch_opt_fld_name = rs1.Fields(0).Value
+                If IsDBNull(rs1.Fields(0).Value) = False Then vch_opt_fld_name = rs1.Fields(0).Value
             End If
+            rs1.Close()
         End If
         Return vch_opt_fld_name
     End Function
@@ -398,8 +400,9 @@ Partial Public Class PrintFuntions
             If rs1.State = 1 Then rs1.Close()
             rs1.Open(SSQL1, DatabaseHandles.CacheConnection, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
             If rs1.RecordCount > 0 Then
-                vch_opt_fld_name = rs1.Fields(0).Value
+                If IsDBNull(rs1.Fields(0).Value) = False Then vch_opt_fld_name = rs1.Fields(0).Value
             End If
+            rs1.Close()
         End If
         Return vch_opt_fld_name
     End Function
@@ -422,8 +425,9 @@ Partial Public Class PrintFuntions
             If rs1.State = 1 Then rs1.Close()
             rs1.Open(SSQL1, DatabaseHandles.CacheConnection, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
             If rs1.RecordCount > 0 Then
-                vch_opt_fld_name = rs1.Fields(0).Value
+                If IsDBNull(rs1.Fields(0).Value) = False Then vch_opt_fld_name = rs1.Fields(0).Value
             End If
+            rs1.Close()
         End If
         Return vch_opt_fld_name
     End Function
@@ -446,8 +450,9 @@ Partial Public Class PrintFuntions
             If rs1.State = 1 Then rs1.Close()
             rs1.Open(SSQL1, DatabaseHandles.CacheConnection, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
             If rs1.RecordCount > 0 Then
-                vch_opt_fld_name = rs1.Fields(0).Value
+                If IsDBNull(rs1.Fields(0).Value) = False Then vch_opt_fld_name = rs1.Fields(0).Value
             End If
+            rs1.Close()
         End If
         Return vch_opt_fld_name
     End Function
@@ -470,8 +475,9 @@ Partial Public Class PrintFuntions
             If rs1.State = 1 Then rs1.Close()
             rs1.Open(SSQL1, DatabaseHandles.CacheConnection, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
             If rs1.RecordCount > 0 Then
-                vch_opt_fld_name = rs1.Fields(0).Value
+                If IsDBNull(rs1.Fields(0).Value) = False Then vch_opt_fld_name = rs1.Fields(0).Value
             End If
+            rs1.Close()
         End If
         Return vch_opt_fld_name
     End Function
@@ -494,8 +500,9 @@ Partial Public Class PrintFuntions
             If rs1.State = 1 Then rs1.Close()
             rs1.Open(SSQL1, DatabaseHandles.CacheConnection, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
             If rs1.RecordCount > 0 Then
-                vch_opt_fld_name = rs1.Fields(0).Value
+                If IsDBNull(rs1.Fields(0).Value) = False Then vch_opt_fld_name = rs1.Fields(0).Value
             End If
+            rs1.Close()
         End If
         Return vch_opt_fld_name
     End Function
@@ -519,8 +526,9 @@ Partial Public Class PrintFuntions
             If rs1.State = 1 Then rs1.Close()
             rs1.Open(SSQL1, DatabaseHandles.CacheConnection, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
             If rs1.RecordCount > 0 Then
-                vch_opt_fld_name = rs1.Fields(0).Value
+                If IsDBNull(rs1.Fields(0).Value) = False Then vch_opt_fld_name = rs1.Fields(0).Value
             End If
+            rs1.Close()
         End If
         Return vch_opt_fld_name
     End Function
