@@ -145,9 +145,9 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(sSql, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         str = ""
-        If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            ' An aggregate with no matching rows still returns one row of nulls, so this check is
-            ' what leaves the result empty for such a voucher.
+        If DatabaseHandles.Recordset2.RecordCount > 0 AndAlso IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
+            ' An aggregate with no matching rows still returns one row of nulls; such a voucher is
+            ' totalled from GSTSummaryOtherVch below.
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
                 If TMPSRNO = 1 Then
                     ' Layout 1 has five columns with the rule length 50. Indices 2, 3 and 4 here
