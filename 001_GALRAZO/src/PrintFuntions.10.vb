@@ -189,8 +189,8 @@ Partial Public Class PrintFuntions
 
         FLDVALUE = ""
         ' An aggregate with no GROUP BY returns one row even when nothing matches, with every sum
-        ' null. The null check on the first sum is what detects an empty voucher.
-        If DatabaseHandles.Recordset2.RecordCount > 0 Then
+        ' null. The null check on the first sum sends such a voucher to GSTSummaryOtherVch.
+        If DatabaseHandles.Recordset2.RecordCount > 0 AndAlso IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
                 If TMPSRNO = 1 Then
                     ' Field sizes match the type 1 rate lines (15, 9, then four of 10) so the
