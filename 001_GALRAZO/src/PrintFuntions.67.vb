@@ -215,12 +215,12 @@ Partial Public Class PrintFuntions
         Dim ccstring As String
         Dim SQLSTRING As String
         ' Without GROUP BY or HAVING, the sum over no rows comes back as one NULL row, and the
-        ' IsDBNull check turns that row into empty text.
+        ' IsDBNull check sends that voucher on to GSTSummaryOtherVch.
         SQLSTRING = "SELECT sum(ACessAmt) FROM gstsummary WHERE VCHCODE= " & TMPVCHCODE & " "
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(SQLSTRING, DatabaseHandles.Connection2, 2, 3)
         ccstring = ""
-        If DatabaseHandles.Recordset2.RecordCount > 0 Then
+        If DatabaseHandles.Recordset2.RecordCount > 0 AndAlso IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
                 ReturnVal = NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value, 2)
                 If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then
@@ -251,7 +251,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(SQLSTRING, DatabaseHandles.Connection2, 2, 3)
         ccstring = ""
-        If DatabaseHandles.Recordset2.RecordCount > 0 Then
+        If DatabaseHandles.Recordset2.RecordCount > 0 AndAlso IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
                 ReturnVal = NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value, 2)
                 If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then
@@ -275,7 +275,7 @@ Partial Public Class PrintFuntions
     End Function
     ''' <summary>
     ''' IGST is read from gstsummary first, and this query has no HAVING, so a voucher with no rows
-    ''' yields a NULL row and empty text.
+    ''' yields a NULL row and is read from GSTSummaryOtherVch instead.
     ''' </summary>
     Function IGST_Value_Invoice(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
         Dim ReturnVal As String = ""
@@ -285,7 +285,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(SQLSTRING, DatabaseHandles.Connection2, 2, 3)
         ccstring = ""
-        If DatabaseHandles.Recordset2.RecordCount > 0 Then
+        If DatabaseHandles.Recordset2.RecordCount > 0 AndAlso IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
                 ReturnVal = NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value, 2)
                 If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then
@@ -328,12 +328,12 @@ Partial Public Class PrintFuntions
             ccstring1 = DatabaseHandles.Recordset2.Fields("ccsubstring").Value
         End If
         ' Without HAVING, an ungrouped SUM returns one row even for a voucher with no gstsummary
-        ' rows. A NULL in that row gives an empty result.
+        ' rows. A NULL in that row sends the lookup on to GSTSummaryOtherVch.
         SQLSTRING = "SELECT sum(igstamt) FROM gstsummary WHERE VCHCODE= " & TMPVCHCODE & " "
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(SQLSTRING, DatabaseHandles.Connection2, 2, 3)
         ccstring2 = ""
-        If DatabaseHandles.Recordset2.RecordCount > 0 Then
+        If DatabaseHandles.Recordset2.RecordCount > 0 AndAlso IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
                 ReturnVal = NumberToWords.ToCurrencyWords((DatabaseHandles.Recordset2.Fields(0).Value), ccstring, ccstring1)
             End If
@@ -343,8 +343,8 @@ Partial Public Class PrintFuntions
             DatabaseHandles.Recordset2.Open(SQLSTRING, DatabaseHandles.Connection2, 2, 3)
             If DatabaseHandles.Recordset2.RecordCount > 0 Then
                 If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                    ' GSTSummaryOtherVch supplies the amount when gstsummary returns no row at
-                    ' all, and the same currency names are used.
+                    ' GSTSummaryOtherVch supplies the amount when gstsummary gives no total, and
+                    ' the same currency names are used.
                     ReturnVal = NumberToWords.ToCurrencyWords((DatabaseHandles.Recordset2.Fields(0).Value), ccstring, ccstring1)
                 End If
             End If
