@@ -66,7 +66,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.CacheRecordset.Open(SQLSTRING, DatabaseHandles.CacheConnection, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         Dim massage As String
         massage = ""
-        If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
+        If DatabaseHandles.CacheRecordset.RecordCount > 0 AndAlso IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) = False Then
             If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) = False Then
                 ' The sum is passed with its sign, whereas CGST_Grand_Total prints the magnitude.
                 CGST_In_Words = NumberToWords.ToCurrencyWords(DatabaseHandles.CacheRecordset.Fields(0).Value, CCStr, SUCCStr)
@@ -136,7 +136,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.CacheRecordset.Open(SQLSTRING, DatabaseHandles.CacheConnection, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         Dim massage As String
         massage = ""
-        If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
+        If DatabaseHandles.CacheRecordset.RecordCount > 0 AndAlso IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) = False Then
             If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) = False Then
                 SGST_In_Words = NumberToWords.ToCurrencyWords(DatabaseHandles.CacheRecordset.Fields(0).Value, CCStr, SUCCStr)
             End If
@@ -189,7 +189,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.CacheRecordset.Open(SQLSTRING, DatabaseHandles.CacheConnection, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         Dim massage As String
         massage = ""
-        If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
+        If DatabaseHandles.CacheRecordset.RecordCount > 0 AndAlso IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) = False Then
             If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) = False Then
                 Cess_Sub_Total = NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
                 If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then
@@ -223,7 +223,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.CacheRecordset.Open(SQLSTRING, DatabaseHandles.CacheConnection, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         Dim massage As String
         massage = ""
-        If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
+        If DatabaseHandles.CacheRecordset.RecordCount > 0 AndAlso IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) = False Then
             If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) = False Then
                 Add_Cess_Sub_Total = NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
                 If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then
