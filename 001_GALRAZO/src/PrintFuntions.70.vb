@@ -349,7 +349,7 @@ Partial Public Class PrintFuntions
         Recordset2.Open(tmpstr, Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         Dim tmpres As String
         tmpres = ""
-        If Recordset2.RecordCount > 0 Then
+        If Recordset2.RecordCount > 0 AndAlso IsDBNull(Recordset2.Fields(0).Value) = False Then
             If IsDBNull(Recordset2.Fields(0).Value) = False Then
                 IGST_Total = FormatAmount2(Recordset2.Fields(0).Value, 2)
             End If
