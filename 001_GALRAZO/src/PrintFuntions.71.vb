@@ -14,12 +14,12 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(QRY, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         TEMPSTR = ""
-        If DatabaseHandles.Recordset2.RecordCount > 0 Then
+        If DatabaseHandles.Recordset2.RecordCount > 0 AndAlso IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
                 CGST_Total = NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value, 2)
             End If
         Else
-            ' GSTSummaryOtherVch is read only when the gstsummary query reports no rows.
+            ' GSTSummaryOtherVch is read only when the gstsummary query gives no total.
             QRY = "SELECT sum(cgstamt) FROM GSTSummaryOtherVch WHERE SRNO <= " & TMPSRNO & " AND VCHCODE= " & TMPVCHCODE & " "
             If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close() 'Closing the recordset if it is open.
             DatabaseHandles.Recordset2.Open(QRY, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
@@ -38,7 +38,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close() 'Closing the recordset if it is open.
         DatabaseHandles.Recordset2.Open(QRY, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         SGST_Total = ""
-        If DatabaseHandles.Recordset2.RecordCount > 0 Then
+        If DatabaseHandles.Recordset2.RecordCount > 0 AndAlso IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
                 TEMPSTR = NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value, 2)
             End If
@@ -165,7 +165,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close() 'Closing the recordset if it is open.
         DatabaseHandles.Recordset2.Open(QRY, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         TEMPSTR = ""
-        If DatabaseHandles.Recordset2.RecordCount > 0 Then
+        If DatabaseHandles.Recordset2.RecordCount > 0 AndAlso IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
                 GST_Total = NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value, 2)
             End If
@@ -186,8 +186,8 @@ Partial Public Class PrintFuntions
         Dim TEMPSTR As String
         ' The HAVING clause makes the query return no row, rather than one NULL row, when the
         ' voucher has no gstsummary lines. That is what lets the GSTSummaryOtherVch branch run
-        ' here; GST_Total has no such clause. A NULL sum in any one of the three columns makes the
-        ' whole sum NULL, so 9 CGST + 9 SGST with every IGST NULL prints "".
+        ' here, as GST_Total's null test does there. A NULL sum in any one of the three columns
+        ' makes the whole sum NULL, so 9 CGST + 9 SGST with every IGST NULL prints "".
         QRY = "SELECT sum(igstamt)+sum(cgstamt)+sum(sgstamt) FROM gstsummary WHERE  VCHCODE= " & TMPVCHCODE & " having  (sum(igstamt)+sum(cgstamt)+sum(sgstamt)) is  not null "
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close() 'Closing the recordset if it is open.
         DatabaseHandles.Recordset2.Open(QRY, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
