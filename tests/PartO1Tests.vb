@@ -269,4 +269,57 @@ Public Class PartO1Tests
         Assert.Equal(" ", P.Voucher_Type(None, 1))
         Assert.Equal(" ", P.Item_Current_Stock(None, 1))
     End Sub
+
+    <Fact>
+    Public Sub AnOrdersTaxTotalsAndAnAccountLinesOwnTaxDetails()
+        ' SO/1's GST summary is kept with other vouchers': 17000 before tax at 12%, 1020 CGST and as much SGST.
+        Dim SO1 As Long = V("SO/1")
+        Assert.Equal({"17,000.00", "17,000.00", "2,040.00", "1,020.00", "1,020.00"},
+                     {P.Taxable_Value_Invoice(SO1, 1), P.Taxable_Value_WO_ZeroTax(SO1, 1), P.GST_Value_Invoice(SO1, 1), P.CGST_Value_Invoice(SO1, 1), P.SGST_Value_Invoice(SO1, 1)})
+        Assert.Equal("{BOLD_ON}{TEXT,Total,9,L}{TEXT,17,000.00,10,R}{TEXT,1,020.00,10,R}{TEXT,1,020.00,10,R}{TEXT,2,040.00,10,R}{BOLD_OFF}{HLINE2,10,50}", P.Tax_Summary_Total(SO1, 1))
+        ' R/1's second line is Ram Traders, its header Cash: Ram Traders' GSTIN and payee category 0.
+        Dim R1 As Long = V("R/1")
+        Assert.Equal({"", "07AAACR1234A1Z5"}, {P.Account_GSTNo(R1, 1), P.Account_GSTNo(R1, 2)})
+        Assert.Equal("Domestic Company", P.Account_Payee_Catogery(R1, 2))
+    End Sub
+End Class
+
+''' <summary>
+''' VoucherFixture's masters plus an account Mehta Bros banking at the Karol Bagh branch, its
+''' receipt R/9 of 1000 in cash, and a sale S/9 to it (Shirt 10 x 500) whose Packing Charges are
+''' worked as 2% (basis 3) on the items.
+''' </summary>
+Public Class PartO1SundryCompany
+    Public ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New()
+        Co = VoucherFixture.NewCompanyWithVoucherMasters()
+        Dim Acc As New MasterConfig.udtMasterAcc
+        Acc.Name = "Mehta Bros" : Acc.PrintName = Acc.Name : Acc.UnderGrp = Co.Code("Local Debtors") : Acc.BranchName = "Karol Bagh"
+        Assert.Equal("Saved", Co.Config.SetAccountMaster(Acc, "Admin"))
+        Dim Mehta As Long = Co.Config.AfterSaveMasterCode
+        Co.Code("R/9") = VoucherFixture.SaveAcc(Co, RECEIPT, "R/9", VoucherFixture.JunDate, {New Object() {Co.Code("Cash"), -1000.0}, New Object() {Mehta, 1000.0}}, Nothing)
+        Dim S9 As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, SALE, "S/9", VoucherFixture.JunDate, Mehta, Co.Code("GST Sale"),
+            {New Object() {Co.Code("Shirt"), 10.0, 500.0}}, {New Object() {Co.Code("Packing Charges"), 100.0}})
+        S9.GridBSInfo(0).Percentage = 2 : S9.GridBSInfo(0).Calculate = "3"
+        Co.Code("S/9") = New InventryVoucherUDT().SaveInvVoucher(S9, SALE, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+    End Sub
+End Class
+
+Public Class PartO1SundryTests
+    Implements IClassFixture(Of PartO1SundryCompany)
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly P As New PrintFuntions
+
+    Public Sub New(ByVal Company As PartO1SundryCompany)
+        Co = Company.Co
+    End Sub
+
+    <Fact>
+    Public Sub APercentSundryPrintsWhatItIsWorkedOnAndAnAccountLineItsBankBranch()
+        ' S/9's Packing Charges, 2% of the items' 5000; R/9's second line, Mehta Bros.
+        Assert.Equal("5,000.00", P.BS_CalculatedOn(Co.Code("S/9"), 1))
+        Assert.Equal("Karol Bagh", P.Account_Bank_Branch(Co.Code("R/9"), 2))
+    End Sub
 End Class
