@@ -756,7 +756,7 @@ Partial Public Class MixReport
                                     K = K + 1
                                 End If
                             End If
-                            ArrayHead(K) = rs.Fields("aunit").Value
+                            ArrayHead(K) = IIf(IsDBNull(rs.Fields("aunit").Value), "", rs.Fields("aunit").Value)
                             K = K + 1
                             If Not IsDBNull(rs.Fields("aptqty1").Value) Then
                                 ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("aptqty1").Value), 2)
@@ -832,7 +832,7 @@ Partial Public Class MixReport
                                     K = K + 1
                                 End If
                             End If
-                            ArrayHead(K) = rs.Fields("sunit").Value
+                            ArrayHead(K) = IIf(IsDBNull(rs.Fields("sunit").Value), "", rs.Fields("sunit").Value)
                             K = K + 1
                             If Not IsDBNull(rs.Fields("sptqty1").Value) Then
                                 ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("sptqty1").Value), InvSettings.QtyDecimal)
@@ -1075,7 +1075,7 @@ Partial Public Class MixReport
                             End If
                             K = K + 1
                         End If
-                        ArrayHead(K) = rs.Fields("aunit").Value
+                        ArrayHead(K) = IIf(IsDBNull(rs.Fields("aunit").Value), "", rs.Fields("aunit").Value)
                         K = K + 1
                         If Not IsDBNull(rs.Fields("aptqty1").Value) Then
                             ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("aptqty1").Value), InvSettings.QtyDecimal)
@@ -1145,7 +1145,7 @@ Partial Public Class MixReport
                             End If
                             K = K + 1
                         End If
-                        ArrayHead(K) = rs.Fields("sunit").Value
+                        ArrayHead(K) = IIf(IsDBNull(rs.Fields("sunit").Value), "", rs.Fields("sunit").Value)
                         K = K + 1
                         If Not IsDBNull(rs.Fields("sptqty1").Value) Then
                             ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("sptqty1").Value), InvSettings.QtyDecimal)
