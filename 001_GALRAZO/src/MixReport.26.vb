@@ -888,20 +888,17 @@ Partial Public Class MixReport
                             ' example, with 100 generated and issues of 30 then 50, the rows show
                             ' 70 then 20.
                             qty = qty - rsm.Fields("mqty").Value
-                            ' A negative balance is shown as its absolute value, and the flipped
-                            ' value is what the next issue subtracts from. For example, from 20,
-                            ' an issue of 40 gives -20, which is shown and kept as 20.
-                            If qty < 0 Then
-                                qty = qty * -1
-                            End If
-                            arr(i) = FormatDecimal(qty, 2)
+                            ' A negative balance is shown as its absolute value, and the next issue
+                            ' subtracts from the signed balance. For example, from 20, an issue of
+                            ' 40 gives -20, which is shown as 20; a further issue of 5 shows 25.
+                            arr(i) = FormatDecimal(Math.Abs(qty), 2)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                                 Throw_Total_Footer(i) = 0
                             End If
                             ' The Pending footer adds the balance of every issue row, not just the
                             ' last one per document. With balances of 70 and 20, this column's
                             ' total grows by 90.
-                            Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + qty, 2)
+                            Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + Math.Abs(qty), 2)
 
                             i = i + 1
 
@@ -936,14 +933,11 @@ Partial Public Class MixReport
                             Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + CDbl(rsm.Fields("aqty").Value), 2)
                             i = i + 1
                             aqty = aqty - rsm.Fields("aqty").Value
-                            If aqty < 0 Then
-                                aqty = aqty * -1
-                            End If
-                            arr(i) = FormatDecimal(aqty, 2)
+                            arr(i) = FormatDecimal(Math.Abs(aqty), 2)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                                 Throw_Total_Footer(i) = 0
                             End If
-                            Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + aqty, 2)
+                            Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + Math.Abs(aqty), 2)
                             i = i + 1
 
                         Else
@@ -977,14 +971,11 @@ Partial Public Class MixReport
                             Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + CDbl(rsm.Fields("sqty").Value), 2)
                             i = i + 1
                             subqty = subqty - rsm.Fields("sqty").Value
-                            If subqty < 0 Then
-                                subqty = subqty * -1
-                            End If
-                            arr(i) = FormatDecimal(subqty, 2)
+                            arr(i) = FormatDecimal(Math.Abs(subqty), 2)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                                 Throw_Total_Footer(i) = 0
                             End If
-                            Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + subqty, 2)
+                            Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + Math.Abs(subqty), 2)
                             i = i + 1
 
                         Else
@@ -1017,14 +1008,11 @@ Partial Public Class MixReport
 
                                 i = i + 1
                                 qty = qty - rsm.Fields("mqty").Value
-                                If qty < 0 Then
-                                    qty = qty * -1
-                                End If
-                                arr(i) = FormatDecimal(qty, 2)
+                                arr(i) = FormatDecimal(Math.Abs(qty), 2)
                                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                                     Throw_Total_Footer(i) = 0
                                 End If
-                                Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + qty, 2)
+                                Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + Math.Abs(qty), 2)
                                 i = i + 1
                             Else
                                 arr(i) = ""
@@ -1057,14 +1045,11 @@ Partial Public Class MixReport
 
                                 i = i + 1
                                 aqty = aqty - rsm.Fields("aqty").Value
-                                If aqty < 0 Then
-                                    aqty = aqty * -1
-                                End If
-                                arr(i) = FormatDecimal(aqty, 2)
+                                arr(i) = FormatDecimal(Math.Abs(aqty), 2)
                                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                                     Throw_Total_Footer(i) = 0
                                 End If
-                                Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + aqty, 2)
+                                Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + Math.Abs(aqty), 2)
                                 i = i + 1
                             Else
                                 arr(i) = ""
@@ -1097,14 +1082,11 @@ Partial Public Class MixReport
 
                                 i = i + 1
                                 qty = qty - rsm.Fields("mqty").Value
-                                If qty < 0 Then
-                                    qty = qty * -1
-                                End If
-                                arr(i) = FormatDecimal(qty, 2)
+                                arr(i) = FormatDecimal(Math.Abs(qty), 2)
                                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                                     Throw_Total_Footer(i) = 0
                                 End If
-                                Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + qty, 2)
+                                Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + Math.Abs(qty), 2)
                                 i = i + 1
                             Else
                                 arr(i) = ""
@@ -1135,14 +1117,11 @@ Partial Public Class MixReport
                                 Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + CDbl(rsm.Fields("sqty").Value), 2)
                                 i = i + 1
                                 subqty = subqty - rsm.Fields("sqty").Value
-                                If subqty < 0 Then
-                                    subqty = subqty * -1
-                                End If
-                                arr(i) = FormatDecimal(subqty, 2)
+                                arr(i) = FormatDecimal(Math.Abs(subqty), 2)
                                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                                     Throw_Total_Footer(i) = 0
                                 End If
-                                Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + subqty, 2)
+                                Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + Math.Abs(subqty), 2)
                                 i = i + 1
                             Else
                                 arr(i) = ""
@@ -1174,14 +1153,11 @@ Partial Public Class MixReport
                             Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + CDbl(rsm.Fields("qty").Value), 2)
                             i = i + 1
                             qty = qty - rsm.Fields("qty").Value
-                            If qty < 0 Then
-                                qty = qty * -1
-                            End If
-                            arr(i) = FormatDecimal(qty, 2)
+                            arr(i) = FormatDecimal(Math.Abs(qty), 2)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                                 Throw_Total_Footer(i) = 0
                             End If
-                            Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + qty, 2)
+                            Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + Math.Abs(qty), 2)
                             i = i + 1
 
                         Else
