@@ -873,18 +873,15 @@ Partial Public Class MixReport
                             ' then 20.
                             Mainqty = Mainqty - ts.Fields("mqty").Value
                             ' Pending is shown without its sign. If the running value reaches -5,
-                            ' the cell shows 5, and the next receipt subtracts from 5.
-                            If Mainqty < 0 Then
-                                Mainqty = Mainqty * -1
-                            End If
-                            ReceiptData(p) = FormatNum(Mainqty, 2)
+                            ' the cell shows 5, and the next receipt subtracts from -5.
+                            ReceiptData(p) = FormatNum(Math.Abs(Mainqty), 2)
 
                             If Len(Trim(Throw_Total_Footer(p))) = 0 Then
                                 Throw_Total_Footer(p) = 0
                             End If
                             ' The footer adds the pending value shown on every receipt row, so the
                             ' pending total is a sum of running figures, not a final balance.
-                            Throw_Total_Footer(p) = FormatNum(Throw_Total_Footer(p) + Mainqty, 2)
+                            Throw_Total_Footer(p) = FormatNum(Throw_Total_Footer(p) + Math.Abs(Mainqty), 2)
                             p = p + 1
                         Else
                             ReceiptData(p) = ""
@@ -914,14 +911,11 @@ Partial Public Class MixReport
                             Throw_Total_Footer(p) = FormatNum(Throw_Total_Footer(p) + CDbl(ts.Fields("aqty").Value), 2)
                             p = p + 1
                             Altqty = Altqty - ts.Fields("aqty").Value
-                            If Altqty < 0 Then
-                                Altqty = Altqty * -1
-                            End If
-                            ReceiptData(p) = FormatNum(Altqty, 2)
+                            ReceiptData(p) = FormatNum(Math.Abs(Altqty), 2)
                             If Len(Trim(Throw_Total_Footer(p))) = 0 Then
                                 Throw_Total_Footer(p) = 0
                             End If
-                            Throw_Total_Footer(p) = FormatNum(Throw_Total_Footer(p) + Altqty, 2)
+                            Throw_Total_Footer(p) = FormatNum(Throw_Total_Footer(p) + Math.Abs(Altqty), 2)
                             p = p + 1
 
                         Else
@@ -953,14 +947,11 @@ Partial Public Class MixReport
                             Throw_Total_Footer(p) = FormatNum(Throw_Total_Footer(p) + CDbl(ts.Fields("sqty").Value), 2)
                             p = p + 1
                             Subqty = Subqty - ts.Fields("sqty").Value
-                            If Subqty < 0 Then
-                                Subqty = Subqty * -1
-                            End If
-                            ReceiptData(p) = FormatNum(Subqty, 2)
+                            ReceiptData(p) = FormatNum(Math.Abs(Subqty), 2)
                             If Len(Trim(Throw_Total_Footer(p))) = 0 Then
                                 Throw_Total_Footer(p) = 0
                             End If
-                            Throw_Total_Footer(p) = FormatNum(Throw_Total_Footer(p) + Subqty, 2)
+                            Throw_Total_Footer(p) = FormatNum(Throw_Total_Footer(p) + Math.Abs(Subqty), 2)
                             p = p + 1
 
                         Else
@@ -992,14 +983,11 @@ Partial Public Class MixReport
                                 Throw_Total_Footer(p) = FormatNum(Throw_Total_Footer(p) + CDbl(ts.Fields("mqty").Value), 2)
                                 p = p + 1
                                 Mainqty = Mainqty - ts.Fields("mqty").Value
-                                If Mainqty < 0 Then
-                                    Mainqty = Mainqty * -1
-                                End If
-                                ReceiptData(p) = FormatNum(Mainqty, 2)
+                                ReceiptData(p) = FormatNum(Math.Abs(Mainqty), 2)
                                 If Len(Trim(Throw_Total_Footer(p))) = 0 Then
                                     Throw_Total_Footer(p) = 0
                                 End If
-                                Throw_Total_Footer(p) = FormatNum(Throw_Total_Footer(p) + Mainqty, 2)
+                                Throw_Total_Footer(p) = FormatNum(Throw_Total_Footer(p) + Math.Abs(Mainqty), 2)
                                 p = p + 1
                             Else
                                 ReceiptData(p) = ""
@@ -1027,14 +1015,11 @@ Partial Public Class MixReport
                                 Throw_Total_Footer(p) = FormatNum(Throw_Total_Footer(p) + CDbl(ts.Fields("aqty").Value), 2)
                                 p = p + 1
                                 Altqty = Altqty - ts.Fields("aqty").Value
-                                If Altqty < 0 Then
-                                    Altqty = Altqty * -1
-                                End If
-                                ReceiptData(p) = FormatNum(Altqty, 2)
+                                ReceiptData(p) = FormatNum(Math.Abs(Altqty), 2)
                                 If Len(Trim(Throw_Total_Footer(p))) = 0 Then
                                     Throw_Total_Footer(p) = 0
                                 End If
-                                Throw_Total_Footer(p) = FormatNum(Throw_Total_Footer(p) + Altqty, 2)
+                                Throw_Total_Footer(p) = FormatNum(Throw_Total_Footer(p) + Math.Abs(Altqty), 2)
                                 p = p + 1
                             Else
                                 ReceiptData(p) = ""
@@ -1067,14 +1052,11 @@ Partial Public Class MixReport
                                 Throw_Total_Footer(p) = FormatNum(Throw_Total_Footer(p) + CDbl(ts.Fields("mqty").Value), 2)
                                 p = p + 1
                                 Mainqty = Mainqty - ts.Fields("mqty").Value
-                                If Mainqty < 0 Then
-                                    Mainqty = Mainqty * -1
-                                End If
-                                ReceiptData(p) = FormatNum(Mainqty, 2)
+                                ReceiptData(p) = FormatNum(Math.Abs(Mainqty), 2)
                                 If Len(Trim(Throw_Total_Footer(p))) = 0 Then
                                     Throw_Total_Footer(p) = 0
                                 End If
-                                Throw_Total_Footer(p) = FormatNum(Throw_Total_Footer(p) + Mainqty, 2)
+                                Throw_Total_Footer(p) = FormatNum(Throw_Total_Footer(p) + Math.Abs(Mainqty), 2)
                                 p = p + 1
                             Else
                                 ReceiptData(p) = ""
@@ -1103,14 +1085,11 @@ Partial Public Class MixReport
                                 Throw_Total_Footer(p) = FormatNum(Throw_Total_Footer(p) + CDbl(ts.Fields("sqty").Value), 2)
                                 p = p + 1
                                 Subqty = Subqty - ts.Fields("sqty").Value
-                                If Subqty < 0 Then
-                                    Subqty = Subqty * -1
-                                End If
-                                ReceiptData(p) = FormatNum(Subqty, 2)
+                                ReceiptData(p) = FormatNum(Math.Abs(Subqty), 2)
                                 If Len(Trim(Throw_Total_Footer(p))) = 0 Then
                                     Throw_Total_Footer(p) = 0
                                 End If
-                                Throw_Total_Footer(p) = FormatNum(Throw_Total_Footer(p) + Subqty, 2)
+                                Throw_Total_Footer(p) = FormatNum(Throw_Total_Footer(p) + Math.Abs(Subqty), 2)
                                 p = p + 1
                             Else
                                 ReceiptData(p) = ""
@@ -1143,14 +1122,11 @@ Partial Public Class MixReport
                             ' In single-unit modes the chosen unit's running pending lives in
                             ' Mainqty. Its start value was read from the qty column.
                             Mainqty = Mainqty - ts.Fields("qty").Value
-                            If Mainqty < 0 Then
-                                Mainqty = Mainqty * -1
-                            End If
-                            ReceiptData(p) = FormatNum(Mainqty, 2)
+                            ReceiptData(p) = FormatNum(Math.Abs(Mainqty), 2)
                             If Len(Trim(Throw_Total_Footer(p))) = 0 Then
                                 Throw_Total_Footer(p) = 0
                             End If
-                            Throw_Total_Footer(p) = FormatNum(Throw_Total_Footer(p) + Mainqty, 2)
+                            Throw_Total_Footer(p) = FormatNum(Throw_Total_Footer(p) + Math.Abs(Mainqty), 2)
                             p = p + 1
                         Else
 
