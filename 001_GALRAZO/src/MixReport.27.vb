@@ -758,16 +758,14 @@ Partial Public Class MixReport
                             ItmStkConsumed = ItmStkConsumed - ReportRecordcount1.Fields("mqty").Value
                             ' A negative remainder is flipped to positive, so over-consumption
                             ' shows as the size of the gap and not its sign. In the example above,
-                            ' -10 is shown as 10, and the next child subtracts from 10, not from
-                            ' -10.
-                            If ItmStkConsumed < 0 Then ItmStkConsumed = ItmStkConsumed * -1
-                            Value(x) = RoundOff(ItmStkConsumed, 2)
+                            ' -10 is shown as 10, and the next child subtracts from -10.
+                            Value(x) = RoundOff(Math.Abs(ItmStkConsumed), 2)
 
                             If Len(VB.Trim(Throw_Total_Footer(x))) = 0 Then Throw_Total_Footer(x) = 0
                             ' The footer for the pending column adds each running value, not only
                             ' the last one. Pending values of 70 and then 40 under one parent add
                             ' 110 to this total.
-                            Throw_Total_Footer(x) = RoundOff(CDbl(Throw_Total_Footer(x)) + ItmStkConsumed, 2)
+                            Throw_Total_Footer(x) = RoundOff(CDbl(Throw_Total_Footer(x)) + Math.Abs(ItmStkConsumed), 2)
                             x = x + 1
 
                         Else
@@ -799,10 +797,9 @@ Partial Public Class MixReport
                             ' follows the same subtract-then-flip rule as the main unit at 684 and
                             ' 685.
                             ItmStkAdjustment = ItmStkAdjustment - ReportRecordcount1.Fields("aqty").Value
-                            If ItmStkAdjustment < 0 Then ItmStkAdjustment = ItmStkAdjustment * -1
-                            Value(x) = RoundOff(ItmStkAdjustment, 2)
+                            Value(x) = RoundOff(Math.Abs(ItmStkAdjustment), 2)
                             If Len(VB.Trim(Throw_Total_Footer(x))) = 0 Then Throw_Total_Footer(x) = 0
-                            Throw_Total_Footer(x) = RoundOff(CDbl(Throw_Total_Footer(x)) + ItmStkAdjustment, 2)
+                            Throw_Total_Footer(x) = RoundOff(CDbl(Throw_Total_Footer(x)) + Math.Abs(ItmStkAdjustment), 2)
                             x = x + 1
 
                         Else
@@ -834,10 +831,9 @@ Partial Public Class MixReport
                             ' ItmStkClosing holds the running pending in the sub unit. It follows
                             ' the same subtract-then-flip rule.
                             ItmStkClosing = ItmStkClosing - ReportRecordcount1.Fields("sqty").Value
-                            If ItmStkClosing < 0 Then ItmStkClosing = ItmStkClosing * -1
-                            Value(x) = RoundOff(ItmStkClosing, 2)
+                            Value(x) = RoundOff(Math.Abs(ItmStkClosing), 2)
                             If Len(VB.Trim(Throw_Total_Footer(x))) = 0 Then Throw_Total_Footer(x) = 0
-                            Throw_Total_Footer(x) = RoundOff(CDbl(Throw_Total_Footer(x)) + ItmStkClosing, 2)
+                            Throw_Total_Footer(x) = RoundOff(CDbl(Throw_Total_Footer(x)) + Math.Abs(ItmStkClosing), 2)
                             x = x + 1
 
                         Else
@@ -870,11 +866,10 @@ Partial Public Class MixReport
                                 Throw_Total_Footer(x) = RoundOff(CDbl(Throw_Total_Footer(x)) + CDbl(ReportRecordcount1.Fields("mqty").Value), 2)
                                 x = x + 1
                                 ItmStkConsumed = ItmStkConsumed - ReportRecordcount1.Fields("mqty").Value
-                                If ItmStkConsumed < 0 Then ItmStkConsumed = ItmStkConsumed * -1
-                                Value(x) = RoundOff(ItmStkConsumed, 2)
+                                Value(x) = RoundOff(Math.Abs(ItmStkConsumed), 2)
 
                                 If Len(VB.Trim(Throw_Total_Footer(x))) = 0 Then Throw_Total_Footer(x) = 0
-                                Throw_Total_Footer(x) = RoundOff(CDbl(Throw_Total_Footer(x)) + ItmStkConsumed, 2)
+                                Throw_Total_Footer(x) = RoundOff(CDbl(Throw_Total_Footer(x)) + Math.Abs(ItmStkConsumed), 2)
                                 x = x + 1
 
                             Else
@@ -902,10 +897,9 @@ Partial Public Class MixReport
                                 Throw_Total_Footer(x) = RoundOff(CDbl(Throw_Total_Footer(x)) + CDbl(ReportRecordcount1.Fields("aqty").Value), 2)
                                 x = x + 1
                                 ItmStkAdjustment = ItmStkAdjustment - ReportRecordcount1.Fields("aqty").Value
-                                If ItmStkAdjustment < 0 Then ItmStkAdjustment = ItmStkAdjustment * -1
-                                Value(x) = RoundOff(ItmStkAdjustment, 2)
+                                Value(x) = RoundOff(Math.Abs(ItmStkAdjustment), 2)
                                 If Len(VB.Trim(Throw_Total_Footer(x))) = 0 Then Throw_Total_Footer(x) = 0
-                                Throw_Total_Footer(x) = RoundOff(CDbl(Throw_Total_Footer(x)) + ItmStkAdjustment, 2)
+                                Throw_Total_Footer(x) = RoundOff(CDbl(Throw_Total_Footer(x)) + Math.Abs(ItmStkAdjustment), 2)
                                 x = x + 1
 
                             Else
@@ -936,11 +930,10 @@ Partial Public Class MixReport
                                 Throw_Total_Footer(x) = RoundOff(CDbl(Throw_Total_Footer(x)) + CDbl(ReportRecordcount1.Fields("mqty").Value), 2)
                                 x = x + 1
                                 ItmStkConsumed = ItmStkConsumed - ReportRecordcount1.Fields("mqty").Value
-                                If ItmStkConsumed < 0 Then ItmStkConsumed = ItmStkConsumed * -1
-                                Value(x) = RoundOff(ItmStkConsumed, 2)
+                                Value(x) = RoundOff(Math.Abs(ItmStkConsumed), 2)
 
                                 If Len(VB.Trim(Throw_Total_Footer(x))) = 0 Then Throw_Total_Footer(x) = 0
-                                Throw_Total_Footer(x) = RoundOff(CDbl(Throw_Total_Footer(x)) + ItmStkConsumed, 2)
+                                Throw_Total_Footer(x) = RoundOff(CDbl(Throw_Total_Footer(x)) + Math.Abs(ItmStkConsumed), 2)
                                 x = x + 1
 
                             Else
@@ -968,10 +961,9 @@ Partial Public Class MixReport
                                 Throw_Total_Footer(x) = RoundOff(CDbl(Throw_Total_Footer(x)) + CDbl(ReportRecordcount1.Fields("sqty").Value), 2)
                                 x = x + 1
                                 ItmStkClosing = ItmStkClosing - ReportRecordcount1.Fields("sqty").Value
-                                If ItmStkClosing < 0 Then ItmStkClosing = ItmStkClosing * -1
-                                Value(x) = RoundOff(ItmStkClosing, 2)
+                                Value(x) = RoundOff(Math.Abs(ItmStkClosing), 2)
                                 If Len(VB.Trim(Throw_Total_Footer(x))) = 0 Then Throw_Total_Footer(x) = 0
-                                Throw_Total_Footer(x) = RoundOff(CDbl(Throw_Total_Footer(x)) + ItmStkClosing, 2)
+                                Throw_Total_Footer(x) = RoundOff(CDbl(Throw_Total_Footer(x)) + Math.Abs(ItmStkClosing), 2)
                                 x = x + 1
 
                             Else
@@ -1006,11 +998,10 @@ Partial Public Class MixReport
                             Throw_Total_Footer(x) = RoundOff(CDbl(Throw_Total_Footer(x)) + CDbl(ReportRecordcount1.Fields("qty").Value), 2)
                             x = x + 1
                             ItmStkConsumed = ItmStkConsumed - ReportRecordcount1.Fields("qty").Value
-                            If ItmStkConsumed < 0 Then ItmStkConsumed = ItmStkConsumed * -1
-                            Value(x) = RoundOff(ItmStkConsumed, 2)
+                            Value(x) = RoundOff(Math.Abs(ItmStkConsumed), 2)
 
                             If Len(VB.Trim(Throw_Total_Footer(x))) = 0 Then Throw_Total_Footer(x) = 0
-                            Throw_Total_Footer(x) = RoundOff(CDbl(Throw_Total_Footer(x)) + ItmStkConsumed, 2)
+                            Throw_Total_Footer(x) = RoundOff(CDbl(Throw_Total_Footer(x)) + Math.Abs(ItmStkConsumed), 2)
                             x = x + 1
 
 
