@@ -948,8 +948,8 @@ Partial Public Class MixReport
                                         Throw_Total_Footer(K) = 0
                                     End If
                                     Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("sqty1").Value * -1), InvSettings.QtyDecimal)
-                                    K = K + 1
                                 End If
+                                K = K + 1
                             Else
                                 ArrayHead(K) = ""
                                 K = K + 1
