@@ -377,4 +377,28 @@ Public Class PartLTests
     Private Function Totals(ByVal List As Windows.Forms.ListView) As String
         Return String.Join("|", Footer.Take(List.Columns.Count))
     End Function
+    <Fact>
+    Public Sub WorkOrderStatementPendingRunsOnPastTheOrder()
+        ' WO/1's 2 Blue Kurta: SJ/1 made 1, SJ/2 (20-Jun) 3 more and SJ/3 (21-Jun) 1 more, so the
+        ' pending runs 1, -2, -3 and shows 1, 2, 3. The company keeps two parameters while Kurtas
+        ' keep one (Colour), and with both alternate and sub units "Both" shows each unit beside the main.
+        Dim Inv As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Try
+            For Each E As Object() In {New Object() {"SJ/2", #6/20/2024#, -3.0}, New Object() {"SJ/3", #6/21/2024#, -1.0}}
+                AccountingVoucherUDT.RunParamQuery("INSERT INTO VchItemRef (RefCode, RecType, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, MCCode, ItemSrNo, SrNo, Dated, DueDate, RefNo, MainQty, Amount, PostApprovalStatus, V4, V5, V6, T1, T3, Para1, Para2, Para3, Para4, Para5) VALUES (8, 41, 2, ?, ?, ?, ?, ?, ?, 1, 1, ?, ?, ?, ?, 0, 1, ?, 0, 1, '', '', 'Blue', '', '', '', '')",
+                    New Object() {Fx.Co.Code("SJ/1"), E(0), STOCK_JOURNAL, Fx.Co.Code("Ram Traders"), Fx.Co.Code("Kurta"), Fx.Co.Code("Main Store"), E(1), #6/30/2024#, E(0), E(2), Fx.Co.Code("Stitching")})
+            Next
+            AppGlobals.InventorySettings.udtInvParameterDet.NumberofParameter = 2
+            Dim L = Run("loadWorkOrderStatementParadet", 0, "Kurta", 1, CStr(Fx.Co.Code("Stitching")), 8, "0", 7, "WO/1", 2, F, 3, T, 4, "Name", 5, "Main", 6, "Date", 9, "Y")
+            Assert.Equal({"18-06-2024|WO/1||WO/1||Blue|Pcs|2.00|||", "19-06-2024|SJ/1||SJ/1||Blue|Pcs|||1.00|1.00", "20-06-2024|SJ/2||SJ/2||Blue|Pcs|||3.00|2.00", "21-06-2024|SJ/3||SJ/3||Blue|Pcs|||1.00|3.00"}, Rows(L))
+            Assert.Equal("|||||||2.00||5.00|6.00", Totals(L))
+            AppGlobals.InventorySettings.AltUnit = True : AppGlobals.InventorySettings.SubUnit = True
+            L = Run("loadWorkOrderStatementParadet", 0, "Kurta", 1, CStr(Fx.Co.Code("Stitching")), 8, "0", 7, "WO/1", 2, F, 3, T, 4, "Name", 5, "Both", 6, "Date", 9, "Y")
+            Assert.Equal(26, L.Columns.Count)
+            Assert.Equal({"18-06-2024|WO/1||WO/1||Blue|Pcs|2.00|||", "19-06-2024|SJ/1||SJ/1||Blue|Pcs|||1.00|1.00"}, Rows(L).Take(2).Select(Function(R) String.Join("|", R.Split("|"c).Take(11))).ToArray())
+        Finally
+            AppGlobals.InventorySettings = Inv
+            DatabaseHandles.Connection2.Execute("DELETE FROM VchItemRef WHERE RefCode = 8 AND VchNo IN ('SJ/2', 'SJ/3')")
+        End Try
+    End Sub
 End Class
