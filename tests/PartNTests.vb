@@ -286,8 +286,7 @@ Public Class PartNTests
         Assert.Equal({"P/1", "S/1", "SR/1", "DN/1", "MR/1", "ST/1", "ST/1", "SJ/1"}, Rows(L).Select(Function(R) R.Split("|"c)(1)).ToArray())
         Assert.Equal({"20.00", "15.00", "16.00", "14.00", "17.00", "21.00", "17.00", "18.00"}, Rows(L).Select(Function(R) R.Split("|"c)(11)).ToArray())
         Assert.Equal("||||29.00|||11.00|||20,350.00||", Totals(L))
-        ' Billed quantities in and out (stock transfers left out), at their line amounts. (The
-        ' sums take every date; the period picks the items, so Trouser's row has S/3 too.)
+        ' Billed quantities in and out (stock transfers left out), at their line amounts.
         L = Run("MixReport", "loadFreeQtyDetailsItemWise", 0, "ALL", 3, "ALL", 6, F, 7, T, 8, "Name", 9, "Main", 10, "Y")
         Assert.Equal({"Shirt", "Trouser"}, Rows(L).Select(Function(R) R.Split("|"c)(0)).ToArray())
         Assert.Equal("Shirt|Pcs|25.00||7.00||12,550.00|4,200.00", Row(L, 0))
@@ -418,5 +417,18 @@ Public Class PartNTests
         ' MR/1 3, ST/1 -4, SJ/1 1) against its 19 in parameter lines.
         L = Run("MixReport3", "loadItemVsParameter", 0, "ALL", 3, "ALL", 6, T, 7, "Main", 8, "Y", 9, "Y")
         Assert.Equal({"Shirt|Main Store|14.00|19.00"}, Rows(L).Select(Function(R) String.Join("|", R.Split("|"c).Where(Function(X, i) i <> 3 And i <> 5))).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub FreeQuantityReportSumsOnlyThePeriod()
+        ' Trouser in June: in P/1 10 (8000) and MR/1 3 (2400); out S/1 2 (2000), PR/1 1 (800),
+        ' DN/1 1 (1000) and SJ/1 2 (1600). S/3's 1 (1000) is July's.
+        Dim L = Run("MixReport", "loadFreeQtyDetailsItemWise", 0, "ALL", 3, "ALL", 6, F, 7, T, 8, "Name", 9, "Main", 10, "Y")
+        Assert.Equal("Trouser|Pcs|13.00||6.00||10,400.00|5,400.00", Row(L, 1))
+        ' By party: the stock journal SJ/1 has none.
+        L = Run("MixReport", "loadFreeQtyDetailsItemWise", 0, "ALL", 3, "ALL", 6, F, 7, T, 8, "Name", 9, "Main", 10, "Y", 11, "Y")
+        Assert.Equal({"Shirt||Pcs|1.00||||1,600.00|", "|Ram Traders|Pcs|1.00||7.00||600.00|4,200.00", "|Shyam and Sons|Pcs|23.00||||10,350.00|",
+                      "Trouser||Pcs|||2.00|||1,600.00", "|Ram Traders|Pcs|||3.00|||3,000.00", "|Shyam and Sons|Pcs|13.00||1.00||10,400.00|800.00"}, Rows(L))
+        Assert.Equal("|||38.00||13.00||22,950.00|9,600.00", Totals(L))
     End Sub
 End Class
