@@ -142,7 +142,10 @@ Partial Public Class MixReport
                     SQL4 = " ,sum(mqty1) as mqty  ,sum(aqty1) as aqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit"
 
                 End If
-                If mdlGeneral.SubUnit = True Then
+                If mdlGeneral.SubUnit = True And mdlGeneral.AltUnit = True Then
+                    SQL3 = SQL3 & ",V1.SubQty as sqty1"
+                    SQL4 = SQL4 & " ,sum(sqty1) as sqty ,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
+                ElseIf mdlGeneral.SubUnit = True Then
                     SQL3 = ",V1.MainQty as mqty1,V1.SubQty as sqty1"
                     SQL4 = " ,sum(mqty1) as mqty ,sum(sqty1) as sqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                 End If
@@ -165,7 +168,10 @@ Partial Public Class MixReport
                     SQL6 = " ,sum(mqty1) as mqty  ,sum(aqty1) as aqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit"
 
                 End If
-                If mdlGeneral.SubUnit = True Then
+                If mdlGeneral.SubUnit = True And mdlGeneral.AltUnit = True Then
+                    SQL5 = SQL5 & ",V2.SubQty as sqty1"
+                    SQL6 = SQL6 & " ,sum(sqty1) as sqty ,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
+                ElseIf mdlGeneral.SubUnit = True Then
                     SQL5 = ",V2.MainQty as mqty1,V2.SubQty as sqty1"
                     SQL6 = " ,sum(mqty1) as mqty ,sum(sqty1) as sqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                 End If

@@ -215,7 +215,10 @@ Partial Public Class MixReport
                     ql2 = " ,sum(mqty1) as mqty  ,sum(aqty1) as aqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit"
                 End If
 
-                If Frmstk.SubUnit = True Then
+                If Frmstk.SubUnit = True And Frmstk.AltUnit = True Then
+                    ql1 = ql1 & ",V1.SubQty as sqty1"
+                    ql2 = ql2 & " ,sum(sqty1) as sqty ,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
+                ElseIf Frmstk.SubUnit = True Then
                     ql1 = ",V1.MainQty as mqty1,V1.SubQty as sqty1"
                     ql2 = " ,sum(mqty1) as mqty ,sum(sqty1) as sqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
 
@@ -245,7 +248,10 @@ Partial Public Class MixReport
                     ql6 = " ,sum(mqty1) as mqty  ,sum(aqty1) as aqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit"
                 End If
 
-                If Frmstk.SubUnit = True Then
+                If Frmstk.SubUnit = True And Frmstk.AltUnit = True Then
+                    ql5 = ql5 & ",V2.SubQty as sqty1"
+                    ql6 = ql6 & " ,sum(sqty1) as sqty ,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
+                ElseIf Frmstk.SubUnit = True Then
                     ql5 = ",V2.MainQty as mqty1,V2.SubQty as sqty1"
                     ql6 = " ,sum(mqty1) as mqty ,sum(sqty1) as sqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                 End If

@@ -179,7 +179,10 @@ Partial Public Class MixReport
                     two = " ,sum(mqty1) as mqty  ,sum(aqty1) as aqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit"
                 End If
 
-                If CurrentCompany.SubUnit = True Then
+                If CurrentCompany.SubUnit = True And CurrentCompany.AltUnit = True Then
+                    one = one & ",V1.SubQty as sqty1"
+                    two = two & " ,sum(sqty1) as sqty ,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
+                ElseIf CurrentCompany.SubUnit = True Then
                     one = ",V1.MainQty as mqty1,V1.SubQty as sqty1"
                     two = " ,sum(mqty1) as mqty ,sum(sqty1) as sqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                 End If
@@ -206,7 +209,10 @@ Partial Public Class MixReport
 
                 End If
 
-                If CurrentCompany.SubUnit = True Then
+                If CurrentCompany.SubUnit = True And CurrentCompany.AltUnit = True Then
+                    mqty1 = mqty1 & ",V2.SubQty as sqty1"
+                    aqty1 = aqty1 & " ,sum(sqty1)*-1 as sqty ,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
+                ElseIf CurrentCompany.SubUnit = True Then
                     mqty1 = ",V2.MainQty as mqty1,V2.SubQty as sqty1"
                     aqty1 = " ,sum(mqty1)*-1 as mqty ,sum(sqty1)*-1 as sqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                 End If

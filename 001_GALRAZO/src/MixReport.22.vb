@@ -189,7 +189,10 @@ Partial Public Class MixReport
                         parametergspecial = " ,sum(mqty1) as mqty  ,sum(aqty1) as aqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit"
                     End If
 
-                    If Sitting.SubUnit = True Then
+                    If Sitting.SubUnit = True And Sitting.AltUnit = True Then
+                        parametergcmd = parametergcmd & ",V1.SubQty as sqty1"
+                        parametergspecial = parametergspecial & " ,sum(sqty1) as sqty ,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
+                    ElseIf Sitting.SubUnit = True Then
                         parametergcmd = ",V1.MainQty as mqty1,V1.SubQty as sqty1"
                         parametergspecial = " ,sum(mqty1) as mqty ,sum(sqty1) as sqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                     End If
@@ -216,7 +219,10 @@ Partial Public Class MixReport
                         parameterspecial = " ,sum(mqty1) as mqty  ,sum(aqty1) as aqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit"
                     End If
 
-                    If Sitting.SubUnit = True Then
+                    If Sitting.SubUnit = True And Sitting.AltUnit = True Then
+                        parametercmd = parametercmd & ",V2.SubQty as sqty1"
+                        parameterspecial = parameterspecial & " ,sum(sqty1) as sqty ,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
+                    ElseIf Sitting.SubUnit = True Then
                         parametercmd = ",V2.MainQty as mqty1,V2.SubQty as sqty1"
                         parameterspecial = " ,sum(mqty1) as mqty ,sum(sqty1) as sqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                     End If
@@ -1057,7 +1063,10 @@ Partial Public Class MixReport
                     parameter1special = " ,sum(mqty1) as mqty  ,sum(aqty1) as aqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit"
                 End If
 
-                If Sitting.SubUnit = True Then
+                If Sitting.SubUnit = True And Sitting.AltUnit = True Then
+                    parameter1cmd = parameter1cmd & ",V1.SubQty as sqty1"
+                    parameter1special = parameter1special & " ,sum(sqty1) as sqty ,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
+                ElseIf Sitting.SubUnit = True Then
                     parameter1cmd = ",V1.MainQty as mqty1,V1.SubQty as sqty1"
                     parameter1special = " ,sum(mqty1) as mqty ,sum(sqty1) as sqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                 End If
@@ -1082,7 +1091,10 @@ Partial Public Class MixReport
                     parameterspecial = " ,sum(mqty1) as mqty  ,sum(aqty1) as aqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit"
                 End If
 
-                If Sitting.SubUnit = True Then
+                If Sitting.SubUnit = True And Sitting.AltUnit = True Then
+                    parametercmd = parametercmd & ",V2.SubQty as sqty1"
+                    parameterspecial = parameterspecial & " ,sum(sqty1) as sqty ,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
+                ElseIf Sitting.SubUnit = True Then
                     parametercmd = ",V2.MainQty as mqty1,V2.SubQty as sqty1"
                     parameterspecial = " ,sum(mqty1) as mqty ,sum(sqty1) as sqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                 End If

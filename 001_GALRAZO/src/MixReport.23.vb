@@ -153,7 +153,10 @@ Partial Public Class MixReport
                     AltFields = ",V1.MainQty as mqty1,V1.AltQty as aqty1"
                     AltQueryString = " ,sum(mqty1) as mqty  ,sum(aqty1) as aqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit"
                 End If
-                If (bc.SubUnit = True) Then
+                If (bc.SubUnit = True And bc.AltUnit = True) Then
+                    AltFields = AltFields & ",V1.SubQty as sqty1"
+                    AltQueryString = AltQueryString & " ,sum(sqty1) as sqty ,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
+                ElseIf (bc.SubUnit = True) Then
                     AltFields = ",V1.MainQty as mqty1,V1.SubQty as sqty1"
                     AltQueryString = " ,sum(mqty1) as mqty ,sum(sqty1) as sqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                 End If
@@ -181,7 +184,10 @@ Partial Public Class MixReport
                     AltFieldsTar = ",V2.MainQty as mqty1,V2.AltQty as aqty1"
                     AltQueryStringTar = " ,sum(mqty1) as mqty  ,sum(aqty1) as aqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit"
                 End If
-                If (bc.SubUnit = True) Then
+                If (bc.SubUnit = True And bc.AltUnit = True) Then
+                    AltFieldsTar = AltFieldsTar & ",V2.SubQty as sqty1"
+                    AltQueryStringTar = AltQueryStringTar & " ,sum(sqty1) as sqty ,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
+                ElseIf (bc.SubUnit = True) Then
                     AltFieldsTar = ",V2.MainQty as mqty1,V2.SubQty as sqty1"
                     AltQueryStringTar = " ,sum(mqty1) as mqty ,sum(sqty1) as sqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                 End If

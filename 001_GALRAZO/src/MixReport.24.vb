@@ -168,7 +168,11 @@ Partial Public Class MixReport
                           ",(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit" & _
                           ",(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit"
                 End If
-                If UnitSetup.SubUnit Then
+                If UnitSetup.SubUnit And UnitSetup.AltUnit Then
+                    MainQty = MainQty & ",V1.SubQty as sqty1"
+                    DispTotQTYMF = DispTotQTYMF & " ,sum(sqty1) as sqty" & _
+                                  ",(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
+                ElseIf UnitSetup.SubUnit Then
                     MainQty = ",V1.MainQty as mqty1,V1.SubQty as sqty1"
                     DispTotQTYMF = " ,sum(mqty1) as mqty" & _
                                    " ,sum(sqty1) as sqty  " & _
@@ -204,7 +208,11 @@ Partial Public Class MixReport
                           ",(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit" & _
                           ",(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit"
                 End If
-                If UnitSetup.SubUnit Then
+                If UnitSetup.SubUnit And UnitSetup.AltUnit Then
+                    AltQty = AltQty & ",V2.SubQty as sqty1"
+                    DispTotQTYAF = DispTotQTYAF & " ,sum(sqty1) as sqty" & _
+                                  ",(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
+                ElseIf UnitSetup.SubUnit Then
                     AltQty = ",V2.MainQty as mqty1,V2.SubQty as sqty1"
                     DispTotQTYAF = " ,sum(mqty1) as mqty" & _
                                    " ,sum(sqty1) as sqty  " & _

@@ -173,7 +173,10 @@ Partial Public Class MixReport
                     msqtystr = ",V1.MainQty as mqty1,V1.AltQty as aqty1"
                     msqty = " ,sum(mqty1) as mqty  ,sum(aqty1) as aqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit"
                 End If
-                If CompanyConfig.SubUnit = True Then
+                If CompanyConfig.SubUnit = True And CompanyConfig.AltUnit = True Then
+                    msqtystr = msqtystr & ",V1.SubQty as sqty1"
+                    msqty = msqty & " ,sum(sqty1) as sqty ,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
+                ElseIf CompanyConfig.SubUnit = True Then
                     msqtystr = ",V1.MainQty as mqty1,V1.SubQty as sqty1"
                     msqty = " ,sum(mqty1) as mqty ,sum(sqty1) as sqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                 End If
@@ -203,7 +206,10 @@ Partial Public Class MixReport
                     msqtystrm = ",V2.MainQty as mqty1,V2.AltQty as aqty1"
                     msqtym = " ,sum(mqty1)*-1 as mqty  ,sum(aqty1)*-1 as aqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit"
                 End If
-                If CompanyConfig.SubUnit = True Then
+                If CompanyConfig.SubUnit = True And CompanyConfig.AltUnit = True Then
+                    msqtystrm = msqtystrm & ",V2.SubQty as sqty1"
+                    msqtym = msqtym & " ,sum(sqty1)*-1 as sqty ,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
+                ElseIf CompanyConfig.SubUnit = True Then
                     msqtystrm = ",V2.MainQty as mqty1,V2.SubQty as sqty1"
                     msqtym = " ,sum(mqty1)*-1 as mqty ,sum(sqty1)*-1 as sqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                 End If

@@ -153,7 +153,10 @@ Partial Public Class MixReport
                     select1 = ",V1.MainQty as mqty1,V1.AltQty as aqty1"
                     select2 = " ,sum(mqty1) as mqty  ,sum(aqty1) as aqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit"
                 End If
-                If Cmp_BillRef.SubUnit = True Then
+                If Cmp_BillRef.SubUnit = True And Cmp_BillRef.AltUnit = True Then
+                    select1 = select1 & ",V1.SubQty as sqty1"
+                    select2 = select2 & " ,sum(sqty1) as sqty ,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
+                ElseIf Cmp_BillRef.SubUnit = True Then
                     select1 = ",V1.MainQty as mqty1,V1.SubQty as sqty1"
                     select2 = " ,sum(mqty1) as mqty ,sum(sqty1) as sqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                 End If
@@ -178,7 +181,10 @@ Partial Public Class MixReport
                     select3 = ",V2.MainQty as mqty1,V2.AltQty as aqty1"
                     select4 = " ,sum(mqty1)*-1 as mqty  ,sum(aqty1)*-1 as aqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit"
                 End If
-                If Cmp_BillRef.SubUnit = True Then
+                If Cmp_BillRef.SubUnit = True And Cmp_BillRef.AltUnit = True Then
+                    select3 = select3 & ",V2.SubQty as sqty1"
+                    select4 = select4 & " ,sum(sqty1)*-1 as sqty ,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
+                ElseIf Cmp_BillRef.SubUnit = True Then
                     select3 = ",V2.MainQty as mqty1,V2.SubQty as sqty1"
                     select4 = " ,sum(mqty1)*-1 as mqty ,sum(sqty1)*-1 as sqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                 End If
