@@ -335,9 +335,14 @@ Partial Public Class MixReport
                 ' These reads seed the balances that the issue rows reduce. The field names must
                 ' exist in the select built from msqty for the chosen unit mode.
                 If ReportFilters(5) = "All" Or ReportFilters(5) = "Both" Then
-                    If CompanyConfig.AltUnit = True Then
+                    If ReportFilters(5) = "All" Then
                         qty = rs.Fields("mqty").Value
                         aqty = rs.Fields("aqty").Value
+                        subqty = rs.Fields("sqty").Value
+                    ElseIf CompanyConfig.AltUnit = True Then
+                        qty = rs.Fields("mqty").Value
+                        aqty = rs.Fields("aqty").Value
+                        If CompanyConfig.SubUnit = True Then subqty = rs.Fields("sqty").Value
 
                     ElseIf CompanyConfig.SubUnit = True Then
                         qty = rs.Fields("mqty").Value
