@@ -430,5 +430,8 @@ Public Class PartNTests
         Assert.Equal({"Shirt||Pcs|1.00||||1,600.00|", "|Ram Traders|Pcs|1.00||7.00||600.00|4,200.00", "|Shyam and Sons|Pcs|23.00||||10,350.00|",
                       "Trouser||Pcs|||2.00|||1,600.00", "|Ram Traders|Pcs|||3.00|||3,000.00", "|Shyam and Sons|Pcs|13.00||1.00||10,400.00|800.00"}, Rows(L))
         Assert.Equal("|||38.00||13.00||22,950.00|9,600.00", Totals(L))
+        ' Trouser alone: its amount out as in the list of all items.
+        L = Run("MixReport", "loadFreeQtyDetailsItemWise", 0, "ONE", 2, "Trouser", 3, "ALL", 6, F, 7, T, 8, "Name", 9, "Main", 10, "Y")
+        Assert.Equal({"Pcs|13.00||6.00||10,400.00|5,400.00"}, Rows(L))
     End Sub
 End Class
