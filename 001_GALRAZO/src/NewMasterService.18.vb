@@ -101,7 +101,7 @@ Partial Public Class NewMasterService
                 RsCo2.Open(SqlStr, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                 If RsCo2.RecordCount > 0 Then
                     Do While Not RsCo2.EOF
-                        If Not IsDBNull(RsCo2.Fields("MQty").Value) Then
+                        If Not IsDBNull(RsCo2.Fields("MQty").Value) AndAlso CDbl(RsCo2.Fields("MQty").Value) <> 0 Then
                             ItemCostingRate = CDbl(RsCo2.Fields("MAmt").Value) / CDbl(RsCo2.Fields("MQty").Value)
                         End If
 
@@ -276,7 +276,7 @@ issuev1:
                     If LedgerQtyAlt <> 0 Then
                         ItemCost = NumberFormatter.FormatAmount2(LedgerAmt / LedgerQtyAlt, CoRate)
                     Else
-                        ItemCost = RsCo2.Fields("Price").Value
+                        If Not IsDBNull(RsCo2.Fields("Price").Value) Then ItemCost = RsCo2.Fields("Price").Value
                     End If
                     RsCo2.MoveNext()
                 Loop
