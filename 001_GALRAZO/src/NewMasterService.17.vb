@@ -367,7 +367,7 @@ Partial Public Class NewMasterService
                     If balqty <> 0 Then
                         LastPrice1stpurch = CDbl(NumberToWords.FormatAmount(balamt / balqty, StkM))
                     Else
-                        LastPrice1stpurch = RS.Fields("Price").Value
+                        If Not IsDBNull(RS.Fields("Price").Value) Then LastPrice1stpurch = RS.Fields("Price").Value
                     End If
                     RS.MoveNext()
                 End While
