@@ -184,10 +184,10 @@ Partial Public Class NewMasterService
             OpnvQty = 0 : WO_Opnval = 0 : WO_Qty = 0 : WO_OpnQty = 0
             If MRS.RecordCount > 0 Then
                 Do While MRS.EOF = False
-                    ' WO_Qty is still 0 here, so the first row whose quantity is not negative sets
+                    ' WO_Qty is still 0 here, so the first row whose quantity is positive sets
                     ' the rate v4 / v3 and ends the loop. Example: an opening of 20 units worth
                     ' 900 gives 45. Despite its name, OpnvQty holds that rate.
-                    If CDbl(MRS.Fields("v3").Value) - WO_Qty >= 0 Then
+                    If CDbl(MRS.Fields("v3").Value) - WO_Qty > 0 Then
                         OpnvQty = CDbl(MRS.Fields("v4").Value) / CDbl(MRS.Fields("v3").Value)
                         WO_Opnval = 0
                         Exit Do
