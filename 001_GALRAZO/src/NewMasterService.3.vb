@@ -24,7 +24,7 @@ Partial Public Class NewMasterService
         rssrnoAdo.Open(FINDInAddo, DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic, ADODB.ExecuteOptionEnum.adOptionUnspecified)
 
         If rsDelcode.State = ADODB.ObjectStateEnum.adStateOpen Then rsDelcode.Close()
-        rsDelcode.Open("Delete from  ItemParameterDetails  where bincode = " & vcode & "  ", DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic, ADODB.ExecuteOptionEnum.adOptionUnspecified)
+        rsDelcode.Open("Delete from  ItemParameterDetails  where vchcode = 0 and  bincode = " & vcode & " and ItemCode = " & Itemcode & "  ", DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic, ADODB.ExecuteOptionEnum.adOptionUnspecified)
 
         Do While Not rssrnoAdo.EOF
 
