@@ -10,17 +10,14 @@ Partial Public Class NewMasterService
         mBinBatchRst.CursorLocation = ADODB.CursorLocationEnum.adUseClient
 
 
-        If mBinBatchRst.State = ADODB.ObjectStateEnum.adStateOpen Then mBinBatchRst.Close()
-
-        mBinBatchRst.Open("Delete from  BatchDetails  where bincode = " & pMasterCode1 & "  ", DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
-
-
         mBinBatchQty = New ADODB.Recordset
+        mBinBatchQty.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         strQry = "SELECT *  FROM BatchDetails  where bincode = " & pMasterCode1 & " and MasterCode2 = " & pMasteCode2 & "  order by Srno "
 
         mRowIndex = 0
+        mBinBatchQty.Open(strQry, DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
         If mBinBatchRst.State = ADODB.ObjectStateEnum.adStateOpen Then mBinBatchRst.Close()
-        mBinBatchRst.Open(strQry, DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
+        mBinBatchRst.Open("Delete from  BatchDetails  where bincode = " & pMasterCode1 & " and MasterCode2 = " & pMasteCode2 & "  ", DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
         Do While mBinBatchQty.EOF = False
 
             ReDim Preserve mOpnItemMCBin.udtItemBatchRef(mRowIndex + 1)
