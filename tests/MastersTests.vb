@@ -381,3 +381,64 @@ Public Class MastersTests
         End Using
     End Sub
 End Class
+
+''' <summary>
+''' NewMasterService's item costing, group walk and account loading, each on a company of its own
+''' (MastersFixture, VoucherFixture), so the shared companies keep their masters and vouchers.
+''' </summary>
+Public Class NewMasterServiceTests
+    Implements IDisposable
+
+    Private Co As MastersFixture.MastersCompany
+    Private ReadOnly Method As Integer = AppGlobals.InventorySettings.StkValueMethod
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        AppGlobals.InventorySettings.StkValueMethod = Method
+        If Co IsNot Nothing Then Co.Config.DeActivateAddOn()
+    End Sub
+
+    <Fact>
+    Public Sub FifoCostTakesEveryReceiptLayerInTurn()
+        Co = VoucherFixture.NewCompanyWithVoucherMasters()
+        Assert.Equal("Saved", Co.Config.SetItemMaster(MastersFixture.GarmentItem(Co, "Jacket", 0, 900.0), "Admin"))
+        Dim Jacket As Long = Co.Config.AfterSaveMasterCode
+        For Each P As Object() In {New Object() {"P/1", 1, 4.0}, New Object() {"P/2", 2, 5.0}, New Object() {"P/3", 3, 6.0}}
+            VoucherFixture.SaveInv(Co, PURCHASE, P(0), VoucherFixture.JunDate.AddDays(P(1)), Co.Code("Shyam and Sons"), Co.Code("GST Purchase"), {New Object() {Jacket, 10.0, P(2)}}, Nothing)
+        Next
+        ' First in, first out (method 0): 10 at 4, 10 at 5 and 10 at 6 cost the 30 in stock
+        ' 40 + 50 + 60 = 150, 5 each, as the stock issue screen loads the item.
+        AppGlobals.InventorySettings.StkValueMethod = 0
+        Dim Item As MasterConfig.udtMasterItem = Co.Config.LoadItemInfo_Vch(Jacket, VchTypeCode:=VchType.RawMaterialsInward, VchDated:=VoucherFixture.JunDate.AddDays(5), MCCode:=Co.Code("Main Store"))
+        Assert.Equal(5.0, Item.MainPurPrice)
+    End Sub
+
+    <Fact>
+    Public Sub ItemGroupCodesHoldEveryGroupUnderItOnce()
+        ' Garments holds Men and Women; Men holds Shirts, which holds Formal: Formal is two levels
+        ' under a group that is not the last of its row.
+        Co = MastersFixture.NewCompany()
+        Dim Codes As New Dictionary(Of String, Long)
+        For Each G As String() In {New String() {"Garments", ""}, New String() {"Men", "Garments"}, New String() {"Women", "Garments"},
+                                   New String() {"Shirts", "Men"}, New String() {"Formal", "Shirts"}}
+            Dim Grp As New MasterConfig.udtMasterItemGrp
+            Grp.Name = G(0) : Grp.PrimaryGrp = G(1) = ""
+            If G(1) <> "" Then Grp.UnderGrp = Codes(G(1))
+            Assert.Equal("Saved", Co.Config.SetItemGrpMaster(Grp, "Admin"))
+            Codes(G(0)) = Co.Config.AfterSaveMasterCode
+        Next
+        Dim Found As String() = NewMasterService.getItemGrpCode(Codes("Garments")).Split(","c).Select(Function(C) C.Trim).Where(Function(C) C <> "").ToArray
+        Assert.Equal(Codes.Values.Select(Function(C) C.ToString).OrderBy(Function(C) C), Found.OrderBy(Function(C) C))
+    End Sub
+
+    <Fact>
+    Public Sub AnAccountWithoutAStateLoadsItsTaxDetails()
+        Co = MastersFixture.NewCompany()
+        Dim Acc As New MasterConfig.udtMasterAcc
+        Acc.Name = "Gopal Stores" : Acc.PrintName = Acc.Name : Acc.UnderGrp = 116 : Acc.TDSTCSApplicable = True : Acc.TDS194Q = 2
+        Assert.Equal("Saved", Co.Config.SetAccountMaster(Acc, "Admin"))
+        Acc = Co.Config.LoadAccMaster(Co.Config.AfterSaveMasterCode, 0, "")
+        Assert.Equal("Gopal Stores", Acc.Name)
+        Assert.True(Acc.TDSTCSApplicable)
+        Assert.Equal(2, Acc.TDS194Q)
+    End Sub
+End Class
