@@ -105,7 +105,7 @@ Partial Public Class MasterService
             r.Open(Csql, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
             If r.RecordCount > 0 Then
                 While Not r.EOF
-                    If Not IsDBNull(r.Fields("MQty").Value) Then OneAvgRate = NumberToWords.FormatAmount(CDbl(r.Fields("MAmt").Value) / CDbl(r.Fields("MQty").Value), Decimals)
+                    If Not IsDBNull(r.Fields("MQty").Value) AndAlso CDbl(r.Fields("MQty").Value) <> 0 Then OneAvgRate = NumberToWords.FormatAmount(CDbl(r.Fields("MAmt").Value) / CDbl(r.Fields("MQty").Value), Decimals)
                     r.MoveNext()
                 End While
 
@@ -289,6 +289,7 @@ Partial Public Class MasterService
                         ' has, every outflow is covered, so negstk goes back to 0.
                         If Two1 > 0 Then
                             negstk = 0
+                            If rnopi >= UBound(vchqty) Then ReDim Preserve vchqty(UBound(vchqty) + 1000), vchrate(UBound(vchrate) + 1000), vchamt(UBound(vchamt) + 1000)
                             vchqty(rnopi) = Two1
                             vchrate(rnopi) = OneAvgRate1
                             vchamt(rnopi) = Two
@@ -312,7 +313,7 @@ Partial Public Class MasterService
                 One = 0
                 One1 = 0
                 rno = 0
-                Do While rno <= 999
+                Do While rno <= UBound(vchqty)
                     ' Layers are spent oldest first until BalStk is covered. For example, with
                     ' BalStk 12 and layers 5@5 and 20@6, the whole first layer adds 25 and leaves
                     ' 7, then 7 * 6 = 42 adds to it, giving 67.
@@ -332,9 +333,9 @@ Partial Public Class MasterService
 
                             Two = Two + One
 
-                            ' Setting rno to 999 makes the increment below end the loop after this
-                            ' pass.
-                            rno = 999
+                            ' Setting rno to the last index makes the increment below end the loop after
+                            ' this pass.
+                            rno = UBound(vchqty)
                         Else
                             If Two1 < 0 Then
                                 One = Two1 * -1 * One1
@@ -343,7 +344,7 @@ Partial Public Class MasterService
                             End If
                             Two = Two + One
 
-                            rno = 999
+                            rno = UBound(vchqty)
                         End If
                     End If
                     rno = rno + 1

@@ -68,7 +68,7 @@ Partial Public Class MasterService
                     OpnStk = rsTmp.Fields("MainOpnStock").Value
                 End If
                 If StkValueMethod = 1 Then
-                    If Not IsDBNull(rsTmp.Fields("MainOpnStock").Value) Then
+                    If Not IsDBNull(rsTmp.Fields("MainOpnStock").Value) AndAlso CDbl(rsTmp.Fields("MainOpnStock").Value) <> 0 Then
                         ' The opening rate is total opening amount over total opening quantity,
                         ' for example 500 / 50 = 10.
                         OpnPrice = CDbl(rsTmp.Fields("MainOpnAmt").Value) / CDbl(rsTmp.Fields("MainOpnStock").Value)
@@ -255,7 +255,7 @@ Partial Public Class MasterService
                 .Open(Strn, DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             End With
 
-            ' The layer arrays hold 1000 entries, and h must stay below 1000.
+            ' The layer arrays start at 1001 entries and grow when more layers are stored.
             Dim h As Integer
             h = 0
             For h = 0 To 999
@@ -287,6 +287,7 @@ Partial Public Class MasterService
                         End If
                         If AdjItmQty > 0 Then
                             Negstk = 0
+                            If h >= UBound(AdjQty1) Then ReDim Preserve AdjQty1(UBound(AdjQty1) + 1000), AdjRate1(UBound(AdjRate1) + 1000), AdjAmt1(UBound(AdjAmt1) + 1000)
                             AdjQty1(h) = AdjItmQty
                             AdjRate1(h) = CompRate
                             AdjAmt1(h) = CompQty
@@ -310,7 +311,7 @@ Partial Public Class MasterService
                 ' Whole layers are added in full, and the last one is taken only in part. For
                 ' example, stored layers 15 at 6 and 10 at 7 with ItmStk 20 give 90 + 5 × 7 = 125,
                 ' so the unit cost is 6.25.
-                For h = 0 To 999
+                For h = 0 To UBound(AdjQty1)
                     If (AdjQty1(h) - AdjItmQty) < 0 Then
                         AdjItmQty = AdjQty1(h) - AdjItmQty
                         If AdjItmQty < 0 Then

@@ -112,7 +112,7 @@ Partial Public Class MasterService
                 .Open(SqlMainOpn, DatabaseHandles.CacheConnection, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
                 If .RecordCount > 0 Then
                     Do While .EOF = False
-                        If IsDBNull(.Fields("MQty").Value) = False Then
+                        If IsDBNull(.Fields("MQty").Value) = False AndAlso CDbl(.Fields("MQty").Value) <> 0 Then
                             CostRate = CDbl(.Fields("MAmt").Value) / CDbl(.Fields("MQty").Value)
                         End If
                         .MoveNext()
@@ -182,7 +182,7 @@ Partial Public Class MasterService
                 Dim NegStk As Double = 0
                 Dim Act_Rate As Double = 0
 
-                ' Only indices 0 to 999 are cleared and scanned below.
+                ' The arrays grow when more layers are stored, and the scan below reads them all.
                 Dim Qty(1000) As Double
                 Dim Rate(1000) As Double
                 Dim Amt(1000) As Double
@@ -280,6 +280,7 @@ Partial Public Class MasterService
                             ' absorbed, so later layers are stored whole.
                             If Pur_Qty > 0 Then
                                 NegStk = 0
+                                If i >= UBound(Qty) Then ReDim Preserve Qty(UBound(Qty) + 1000), Rate(UBound(Rate) + 1000), Amt(UBound(Amt) + 1000)
                                 Qty(i) = Pur_Qty
                                 Rate(i) = Pur_Rate
                                 Amt(i) = Act_Qty
@@ -302,7 +303,7 @@ Partial Public Class MasterService
                     Pur_Amt = 0
                     Act_Rate = 0
 
-                    For i = 0 To 999
+                    For i = 0 To UBound(Qty)
                         If Qty(i) - Pur_Qty < 0 Then
                             Pur_Qty = Qty(i) - Pur_Qty
                             If Pur_Qty < 0 Then Pur_Qty = Pur_Qty * -1
