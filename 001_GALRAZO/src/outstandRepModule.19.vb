@@ -378,8 +378,8 @@ Partial Public Class OutStandRepModule
                 If ReportFilters.Item(7) = "Y" Then
                     If Not IsDBNull(SpRs_AccEntry.Fields("mobNo").Value) Then
                         SpAccList(SpAccColCnt) = SpRs_AccEntry.Fields("mobNo").Value
-                        SpAccColCnt = SpAccColCnt + 1
                     End If
+                    SpAccColCnt = SpAccColCnt + 1
                 End If
 
                 SpAccList(SpAccColCnt) = FormatDecimal(fldColVal, 2)
