@@ -433,6 +433,22 @@ Public Class PartIOutstandingTests
 
         Assert.Equal(0, Run("loadSalesmanReceivables", 0, "ONE", 1, "Nobody", 2, F, 3, T, 4, T, 5, "Due", 7, "N", 8, "SaleMan 1", 9, "N").Items.Count)
     End Sub
+
+    <Fact>
+    Public Sub AgeingCountsDaysFromTheRightDateOnAMonthFirstMachine()
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            ' From the bill date: P/2 of 10 June is 20 days old, J/3 of the 14th 16, both 11-20.
+            Run("AgeingPayableOne", 2, "Gopal Suppliers", 3, "B", 4, F, 5, T, 6, T)
+            Assert.Equal("1,270.00|870.00||870.00", Footer(4, 7))
+            ' From 29 June Hari Stores has no bill in range: its 1280 is on the opening row, aged
+            ' from the books' start, 1 April, 90 days.
+            Dim List As Windows.Forms.ListView = Run("loadBillsReceivableFIFO", 0, "ONE", 2, "Hari Stores", 3, #6/29/2024#, 4, T, 5, "All", 6, 0)
+            Assert.Equal({"Hari Stores||Opn|01-04-2024|1,280.00|1,280.00|90"}, Rows(List))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        End Try
+    End Sub
 End Class
 
 ''' <summary>
