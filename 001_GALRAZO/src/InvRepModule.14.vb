@@ -645,7 +645,7 @@ Partial Public Class InvRepModule
                                             ' older than the report date shows 10.
                                             Report(multiunit) = DateDiff("D", billvaluess.Fields("dated").Value, ReportFilters.Item(6))
                                         Else
-                                            Report(multiunit) = DateDiff("D", Format(billvaluess.Fields("dated").Value, "dd-MM-yyyy"), ReportFilters.Item(6))
+                                            Report(multiunit) = DateDiff("D", billvaluess.Fields("dated").Value, ReportFilters.Item(6))
                                         End If
 
                                         multiunit = multiunit + 1
@@ -933,7 +933,7 @@ Partial Public Class InvRepModule
                                     If SessionVars.Comp_CompanyDateType = NEPALI_DATE Then
                                         Report(multiunit) = DateDiff("D", billvaluess.Fields("dated").Value, ReportFilters.Item(6))
                                     Else
-                                        Report(multiunit) = DateDiff("D", Format(billvaluess.Fields("dated").Value, "dd-MM-yyyy"), ReportFilters.Item(6))
+                                        Report(multiunit) = DateDiff("D", billvaluess.Fields("dated").Value, ReportFilters.Item(6))
                                     End If
 
                                     multiunit = multiunit + 1
