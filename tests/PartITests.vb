@@ -438,12 +438,16 @@ Public Class PartIOutstandingTests
     Public Sub AgeingCountsDaysFromTheRightDateOnAMonthFirstMachine()
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
         Try
-            ' From the bill date: P/2 of 10 June is 20 days old, J/3 of the 14th 16, both 11-20.
+            ' From the bill date: P/2 of 10 June is 20 days old, J/3 of the 14th 16, both 11-20, for
+            ' one account and for all.
             Run("AgeingPayableOne", 2, "Gopal Suppliers", 3, "B", 4, F, 5, T, 6, T)
             Assert.Equal("1,270.00|870.00||870.00", Footer(4, 7))
+            Dim List As Windows.Forms.ListView = Run("LoadAgeingPayable", 0, "ALL", 3, "B", 4, F, 5, T, 6, T, 7, "name", 8, "Y", 9, "N", 10, "Y")
+            Assert.Equal("Gopal Suppliers|9811100022|||870.00|0.00|870.00|0.00|0.00", Row(List, 0))
+            Assert.Equal("||J/3|14-06-2024|||150.00||", Row(List, 2))
             ' From 29 June Hari Stores has no bill in range: its 1280 is on the opening row, aged
             ' from the books' start, 1 April, 90 days.
-            Dim List As Windows.Forms.ListView = Run("loadBillsReceivableFIFO", 0, "ONE", 2, "Hari Stores", 3, #6/29/2024#, 4, T, 5, "All", 6, 0)
+            List = Run("loadBillsReceivableFIFO", 0, "ONE", 2, "Hari Stores", 3, #6/29/2024#, 4, T, 5, "All", 6, 0)
             Assert.Equal({"Hari Stores||Opn|01-04-2024|1,280.00|1,280.00|90"}, Rows(List))
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
