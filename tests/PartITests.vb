@@ -923,3 +923,53 @@ Public Class PartIBillPartsTests
         Assert.Equal({"Shyam and Sons|1,200.00|1,200.00|1,200.00|0.00"}, Rows(Run("LoadBillsPayableSummary", Filters)))
     End Sub
 End Class
+
+''' <summary>
+''' The library example's company (CompanyFixture.MakeWorking) with account Cash (Cash-in-Hand)
+''' and debtor Ram Traders (bill by bill), and receipt R/1 of 10-Jun-2024, 100 from Ram Traders,
+''' whose bills adjust references no bill of Ram's holds: X/1 by 0, then X/2 by 100.
+''' </summary>
+Public Class IOnAccountCompany
+    Inherits CompanyFixture
+    Public ReadOnly Co As New MastersFixture.MastersCompany
+
+    Public Sub New()
+        Co.Config = Config : Co.Code = MakeWorking()
+        Save("Cash", Config.SetAccountMaster(New MasterConfig.udtMasterAcc With {.Name = "Cash", .PrintName = "Cash", .UnderGrp = 111}, "Admin"))
+        Save("Ram Traders", Config.SetAccountMaster(New MasterConfig.udtMasterAcc With {.Name = "Ram Traders", .PrintName = "Ram Traders", .UnderGrp = 116, .BillByBill = True}, "Admin"))
+        Dim Ram As Long = Co.Code("Ram Traders")
+        Dim X1 As AccountingVoucherUDT.udtMasterOpn = VoucherFixture.NewBill(Ram, "Adj. Ref.", "X/1", 2, 0.0)
+        Dim X2 As AccountingVoucherUDT.udtMasterOpn = VoucherFixture.NewBill(Ram, "Adj. Ref.", "X/2", 2, 100.0)
+        X2.SrNo = 2
+        VoucherFixture.SaveAcc(Co, RECEIPT, "R/1", #6/10/2024#, {New Object() {Co.Code("Cash"), -100.0}, New Object() {Ram, 100.0}}, {X1, X2})
+    End Sub
+
+    Private Sub Save(ByVal Name As String, ByVal Ack As String)
+        Assert.Equal("Saved", Ack)
+        Co.Code(Name) = Config.AfterSaveMasterCode
+    End Sub
+End Class
+
+''' <summary>The on-account entries on IOnAccountCompany, June 2024.</summary>
+Public Class PartIOnAccountTests
+    Inherits PartIReportTests
+    Implements IClassFixture(Of IOnAccountCompany)
+
+    Public Sub New(ByVal Fixture As IOnAccountCompany)
+        AppGlobals.ReportBranchName = "ALL"
+    End Sub
+
+    Protected Overrides ReadOnly Property Cls As String
+        Get
+            Return "OutStandRepModule"
+        End Get
+    End Property
+
+    <Fact>
+    Public Sub OnAccountEntriesListAnAdjustmentAfterAZeroOne()
+        ' R/1's bills net its ledger line, so Ram has no summary row; X/2 is listed under him,
+        ' the zero X/1 is not.
+        Dim List As Windows.Forms.ListView = Run("LoadOnAccountEntries", 0, "ALL", 3, F, 4, T, 5, "name")
+        Assert.Equal({"Ram Traders||", "X/2||100.00"}, Rows(List))
+    End Sub
+End Class
