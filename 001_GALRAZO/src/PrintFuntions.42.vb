@@ -457,7 +457,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(sSQL, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic, -1)
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             ' The second lookup runs only when this value is not 0.
-            If DatabaseHandles.Recordset2.Fields(0).Value = 0 Then
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False AndAlso DatabaseHandles.Recordset2.Fields(0).Value = 0 Then
                 BS_Type_Add_Less = "*"
             Else
                 ' The master code is found through a subquery on the same charge line, so no value
@@ -498,7 +498,7 @@ Partial Public Class PrintFuntions
 
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             ' A zero V26 means "*" is returned and MASTER1 is not read.
-            If DatabaseHandles.Recordset2.Fields(0).Value = 0 Then
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False AndAlso DatabaseHandles.Recordset2.Fields(0).Value = 0 Then
                 Bill_Sundry1_Type_Add_Less = "*"
             Else
                 ' sSQL is overwritten for the second query. The first query's text is not needed
