@@ -15,7 +15,7 @@ Partial Public Class PrintFuntions
         TMPSQLSTR = "SELECT T4 FROM MASTER1 WHERE CODE IN (SELECT MASTERCODE1 FROM TRAN2 WHERE TRANTYPE=1 AND SRNO = " & TMPSRNO & " AND VCHCODE= " & TMPVCHCODE & " ) "
 
         If TMPSRNO < 0 Then
-            TMPSQLSTR = "SELECT T5 FROM MASTER1 WHERE CODE = " & TMPVCHCODE & " "
+            TMPSQLSTR = "SELECT T4 FROM MASTER1 WHERE CODE = " & TMPVCHCODE & " "
         End If
 
         ' Recordset2 is shared through DatabaseHandles. Closing it here discards any rows a caller
