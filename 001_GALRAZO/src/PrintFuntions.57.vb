@@ -94,6 +94,7 @@ Partial Public Class PrintFuntions
                 If t2.State = 1 Then t2.Close()
             End If
         End If
+        If t1.State = 1 Then t1.Close()
     End Function
     Public Function Para_Current_Stock(TMPVCHCODE As Long, TMPSRNO As Long) As String
         Dim tmpstr As String
@@ -122,10 +123,11 @@ Partial Public Class PrintFuntions
             A = A &
                 "   and " &
                 " vchcode in (select vchcode from ItemParameterDetails where " & _
-                " mastercode1 = " & t1.Fields("mc").Value & "  and itemcode  = a.itemcode )  "
+                " mastercode1 = " & If(IsDBNull(t1.Fields("mc").Value), "NULL", t1.Fields("mc").Value) & "  and itemcode  = a.itemcode )  "
 
 
 
+            If t1.State = 1 Then t1.Close()
             If t2.State = 1 Then t2.Close()
             t2.Open(A, Connection2, 1, 3)
             If t2.RecordCount <> 0 Then
@@ -133,6 +135,7 @@ Partial Public Class PrintFuntions
                 If t2.State = 1 Then t2.Close()
             End If
         End If
+        If t1.State = 1 Then t1.Close()
     End Function
 
     Public Function Bin_Current_Stock(TMPVCHCODE As Long, TMPSRNO As Long) As String
@@ -164,6 +167,7 @@ Partial Public Class PrintFuntions
                 If t1.State = 1 Then t1.Close()
             End If
         End If
+        If t2.State = 1 Then t2.Close()
 
 
     End Function
