@@ -180,6 +180,7 @@ Partial Public Class PrintFuntions
 
         End If
 
+        If Discount.StartsWith("+") Then Discount = Discount.Substring(1)
         ' Discount holds whatever was appended above, or "" when no row was read.
         Discount_Percentage_All = Discount
     End Function
