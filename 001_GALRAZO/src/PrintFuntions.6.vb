@@ -51,6 +51,7 @@ Partial Public Class PrintFuntions
                     strto = DatabaseHandles.Recordset2.Fields(0).Value
                     ' AM and PM are removed so that only the trimmed length decides where the time
                     ' starts. The space left before the marker is taken off by Trim.
+                    ExtractString = If(strto.Contains("PM"), " PM", If(strto.Contains("AM"), " AM", ""))
                     strto = strto.Replace("AM", "")
                     strto = strto.Replace("PM", "")
                     ' Text shorter than 19 characters after trimming returns an empty time.
@@ -58,9 +59,9 @@ Partial Public Class PrintFuntions
                     ' more character in the date part pushes the 8-character time to position 13.
                     If Len(Trim(strto)) >= 19 Then
                         If Len(Trim(strto)) > 19 Then
-                            Voucher_Creation_Time = Mid(Trim(strto), 13, 8)
+                            Voucher_Creation_Time = Mid(Trim(strto), 13, 8) & ExtractString
                         Else
-                            Voucher_Creation_Time = Mid(Trim(strto), 12, 8)
+                            Voucher_Creation_Time = Mid(Trim(strto), 12, 8) & ExtractString
                         End If
                     End If
                 End If
@@ -417,7 +418,7 @@ Partial Public Class PrintFuntions
     End Function
 
     ''' <summary>
-    ''' Unlike Unit_Total, this reads the single row's name without a null check, and it falls back
+    ''' Like Unit_Total, this skips a null name on the single row, but it falls back
     ''' to "Unit" with a capital U.
     ''' </summary>
     Public Function Unit_Total_Alt(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
@@ -431,7 +432,9 @@ Partial Public Class PrintFuntions
         STR = ""
         If DatabaseHandles.Recordset2.RecordCount = 1 Then
             'TM00040 20/05/2016
-            Unit_Total_Alt = DatabaseHandles.Recordset2.Fields(0).Value
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
+                Unit_Total_Alt = DatabaseHandles.Recordset2.Fields(0).Value
+            End If
 
         Else
             Unit_Total_Alt = "Unit"
