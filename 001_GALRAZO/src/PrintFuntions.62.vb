@@ -93,7 +93,7 @@ Partial Public Class PrintFuntions
 
     ''' <summary>
     ''' Reads V27 to V31 of the matching TRAN2 row as one column. The SQL joins them with " + "
-    ''' before the result reaches the formatter.
+    ''' and the joined text is returned as it is.
     ''' </summary>
     Public Function Multiple_Markup_Basis_Item_Total(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long, Optional ByVal TMPDESCNO As Long = 0) As String
         Multiple_Markup_Basis_Item_Total = ""
@@ -108,7 +108,7 @@ Partial Public Class PrintFuntions
         Multiple_Markup_Basis_Item_Total = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             ' An empty string comes back when no row matches or the combined column is null.
-            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Multiple_Markup_Basis_Item_Total = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Multiple_Markup_Basis_Item_Total = CStr(DatabaseHandles.Recordset2.Fields(0).Value)
 
         End If
     End Function
