@@ -256,8 +256,8 @@ Partial Public Class PrintFuntions
             CacheRecordset.Open(TMPs, CacheConnection, adOpenDynamic, adLockOptimistic)
             If CacheRecordset.RecordCount > 0 Then
                 If Not IsDBNull(CacheRecordset.Fields(0).Value) Then
-                    SGST_UTGST_Perc = NumberFormatter.FormatAmount(CDbl(CacheRecordset.Fields(0).Value), 2)
-                    If (CacheRecordset.Fields(0).Value) < 0 Then SGST_UTGST_Perc = NumberFormatter.FormatAmount(CDbl(CacheRecordset.Fields(0).Value * -1), 2)
+                    SGST_UTGST_Perc = CacheRecordset.Fields(0).Value
+                    If (CacheRecordset.Fields(0).Value) < 0 Then SGST_UTGST_Perc = CacheRecordset.Fields(0).Value * -1
                 End If
             End If
         End If
