@@ -96,7 +96,8 @@ Partial Public Class PrintFuntions
                     ' Tax rate is a percentage taken from the master1 row of mastertype 25 that
                     ' the item's V40 points to. For example, V45 = 1000, tax = 18 and V1 = 4 gives
                     ' (1000 + 180) / 4 = 295.
-                    ItmArr = CDbl(DatabaseHandles.Recordset2.Fields(0).Value) + CDbl(DatabaseHandles.Recordset2.Fields(0).Value) * (CDbl(DatabaseHandles.Recordset2.Fields(2).Value) / 100)
+                    ItmArr = CDbl(DatabaseHandles.Recordset2.Fields(0).Value)
+                    If Not IsDBNull(DatabaseHandles.Recordset2.Fields(2).Value) Then ItmArr = ItmArr + ItmArr * (CDbl(DatabaseHandles.Recordset2.Fields(2).Value) / 100)
                     ItmArr = ItmArr / CDbl(DatabaseHandles.Recordset2.Fields(1).Value)
                 End If
                 If ItmArr < 0 Then
@@ -242,25 +243,27 @@ Partial Public Class PrintFuntions
     End Function
 
     ''' <summary>
-    ''' Total GST divided by itmmainqty, absolute, 2 places. For example, 180 / 4 = 45.00. The
-    ''' division runs in SQL, so a zero itmmainqty is handled by the database, not here.
+    ''' Total GST divided by itmmainqty, absolute, 2 places. For example, 180 / 4 = 45.00. For
+    ''' gstsummary the division runs here and a zero itmmainqty returns ""; for the other-voucher
+    ''' summary it runs in SQL.
     ''' </summary>
     Public Function GST_Per_Unit(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long, Optional ByVal TMPDESCNO As Long = 0) As String
         Dim tmpStr As String = ""
         Dim TmpPrt As String
         Dim SQLSTR As String
-        SQLSTR = "SELECT ((igstamt+cgstamt+sgstamt)/itmmainqty) FROM gstsummary WHERE SRNO = " & TMPSRNO & " AND VCHCODE= " & TMPVCHCODE & " "
+        SQLSTR = "SELECT (igstamt+cgstamt+sgstamt), itmmainqty FROM gstsummary WHERE SRNO = " & TMPSRNO & " AND VCHCODE= " & TMPVCHCODE & " "
 
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(SQLSTR, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         TmpPrt = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
 
-            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then
-                    tmpStr = NumberFormatter.Rounded(DatabaseHandles.Recordset2.Fields(0).Value * (-1), 2)
+            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) AndAlso Not IsDBNull(DatabaseHandles.Recordset2.Fields(1).Value) AndAlso CDbl(DatabaseHandles.Recordset2.Fields(1).Value) <> 0 Then
+                Dim PerUnit As Double = CDbl(DatabaseHandles.Recordset2.Fields(0).Value) / CDbl(DatabaseHandles.Recordset2.Fields(1).Value)
+                If PerUnit < 0 Then
+                    tmpStr = NumberFormatter.Rounded(PerUnit * (-1), 2)
                 Else
-                    tmpStr = NumberFormatter.Rounded(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+                    tmpStr = NumberFormatter.Rounded(PerUnit, 2)
                 End If
             End If
         Else
