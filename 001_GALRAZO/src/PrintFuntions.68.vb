@@ -58,8 +58,8 @@ Partial Public Class PrintFuntions
         ' Only the first TRAN1 row is read. With no row, CCStr and SUCCStr are still Nothing when
         ' passed to ToCurrencyWords.
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
-            CCStr = DatabaseHandles.CacheRecordset.Fields("ccstring").Value
-            SUCCStr = DatabaseHandles.CacheRecordset.Fields("ccsubstring").Value
+            CCStr = If(IsDBNull(DatabaseHandles.CacheRecordset.Fields("ccstring").Value), Nothing, CStr(DatabaseHandles.CacheRecordset.Fields("ccstring").Value))
+            SUCCStr = If(IsDBNull(DatabaseHandles.CacheRecordset.Fields("ccsubstring").Value), Nothing, CStr(DatabaseHandles.CacheRecordset.Fields("ccsubstring").Value))
         End If
         SQLSTRING = "SELECT sum(cgstamt) FROM gstsummary WHERE VCHCODE= " & TMPVCHCODE & " "
         If DatabaseHandles.CacheRecordset.State = ObjectStateEnum.adStateOpen Then DatabaseHandles.CacheRecordset.Close()
@@ -128,8 +128,8 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.CacheRecordset.State = ObjectStateEnum.adStateOpen Then DatabaseHandles.CacheRecordset.Close()
         DatabaseHandles.CacheRecordset.Open(SQLSTRING, DatabaseHandles.CacheConnection, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
-            CCStr = DatabaseHandles.CacheRecordset.Fields("ccstring").Value
-            SUCCStr = DatabaseHandles.CacheRecordset.Fields("ccsubstring").Value
+            CCStr = If(IsDBNull(DatabaseHandles.CacheRecordset.Fields("ccstring").Value), Nothing, CStr(DatabaseHandles.CacheRecordset.Fields("ccstring").Value))
+            SUCCStr = If(IsDBNull(DatabaseHandles.CacheRecordset.Fields("ccsubstring").Value), Nothing, CStr(DatabaseHandles.CacheRecordset.Fields("ccsubstring").Value))
         End If
         SQLSTRING = "SELECT SUM(sgstamt)  FROM gstsummary WHERE VCHCODE= " & TMPVCHCODE & " "
         If DatabaseHandles.CacheRecordset.State = ObjectStateEnum.adStateOpen Then DatabaseHandles.CacheRecordset.Close()
