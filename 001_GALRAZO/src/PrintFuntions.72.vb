@@ -28,8 +28,8 @@ Partial Public Class PrintFuntions
         ' If the voucher has no TRAN1 row, ccstring and ccsubstring stay Nothing and are passed on
         ' as they are.
         If CacheRecordset.RecordCount > 0 Then
-            ccstring = CacheRecordset.Fields("ccstring").Value
-            ccsubstring = CacheRecordset.Fields("ccsubstring").Value
+            ccstring = If(IsDBNull(CacheRecordset.Fields("ccstring").Value), Nothing, CacheRecordset.Fields("ccstring").Value)
+            ccsubstring = If(IsDBNull(CacheRecordset.Fields("ccsubstring").Value), Nothing, CacheRecordset.Fields("ccsubstring").Value)
         End If
         ' The amount is the sum of V3 over the TRAN2 rows with this SRNO in the voucher, so each
         ' serial number of one voucher gets its own amount.
@@ -77,8 +77,8 @@ Partial Public Class PrintFuntions
         If CacheRecordset.State = ADODB.ObjectStateEnum.adStateOpen Then CacheRecordset.Close()
         CacheRecordset.Open(strSQLQuery, CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         If CacheRecordset.RecordCount > 0 Then
-            ccstring = CacheRecordset.Fields("ccstring").Value
-            ccsubstring = CacheRecordset.Fields("ccsubstring").Value
+            ccstring = If(IsDBNull(CacheRecordset.Fields("ccstring").Value), Nothing, CacheRecordset.Fields("ccstring").Value)
+            ccsubstring = If(IsDBNull(CacheRecordset.Fields("ccsubstring").Value), Nothing, CacheRecordset.Fields("ccsubstring").Value)
         End If
         strSQLQuery = "SELECT sum(V3) FROM TRAN2 WHERE SRNO = " & TMPSRNO & " AND VCHCODE= " & TMPVCHCODE & " "
         If CacheRecordset.State = ADODB.ObjectStateEnum.adStateOpen Then CacheRecordset.Close()
@@ -113,8 +113,8 @@ Partial Public Class PrintFuntions
         If CacheRecordset.State = ADODB.ObjectStateEnum.adStateOpen Then CacheRecordset.Close()
         CacheRecordset.Open(strSQLQuery, CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         If CacheRecordset.RecordCount > 0 Then
-            ccstring = CacheRecordset.Fields("ccstring").Value
-            ccsubstring = CacheRecordset.Fields("ccsubstring").Value
+            ccstring = If(IsDBNull(CacheRecordset.Fields("ccstring").Value), Nothing, CacheRecordset.Fields("ccstring").Value)
+            ccsubstring = If(IsDBNull(CacheRecordset.Fields("ccsubstring").Value), Nothing, CacheRecordset.Fields("ccsubstring").Value)
         End If
         strSQLQuery = "SELECT sum(V3) FROM TRAN2 WHERE SRNO = " & TMPSRNO & " AND VCHCODE= " & TMPVCHCODE & " "
         If CacheRecordset.State = ADODB.ObjectStateEnum.adStateOpen Then CacheRecordset.Close()
