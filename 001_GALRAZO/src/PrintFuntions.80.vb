@@ -55,7 +55,7 @@ Partial Public Class PrintFuntions
     Function Param1_Alias_Continue(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long, Optional ByVal ParaSrno As Long = 1) As String
         Param1_Alias_Continue = ""
         Dim TMPSQL As String
-        TMPSQL = "select Para1 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & ""
+        TMPSQL = "select Para1 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & " order by srno"
         If Recordset2.State = 1 Then Recordset2.Close()
         Recordset2.Open(TMPSQL, Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         Dim TMPALIAS As String = ""
@@ -249,7 +249,7 @@ Partial Public Class PrintFuntions
         Param1_Value_Continue = ""
         Dim TMPSQL As String
         Dim TMPVALUE As String = ""
-        TMPSQL = "select Para1 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & ""
+        TMPSQL = "select Para1 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & " order by srno"
         If Recordset2.State = 1 Then Recordset2.Close()
         Recordset2.Open(TMPSQL, Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         Dim TMPALIAS As String = ""
