@@ -33,11 +33,11 @@ Partial Public Class PrintFuntions
                     ' TMPSRNO 1 prints six fields: HSN, rate with a percent sign, taxable value,
                     ' central tax, state tax and total tax. The HSN field is tagged L and the
                     ' others R.
-                    TMPSTR = "{TEXT," & FormatAmount(Recordset2.Fields(0).Value, 2) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(4).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(5).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
+                    TMPSTR = "{TEXT," & CStr(Recordset2.Fields(0).Value) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(4).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(5).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
                 ElseIf TMPSRNO = 2 Then
                     ' TMPSRNO 2 prints five fields, with integrated tax in place of central and
                     ' state tax. Both layouts take the total from the same summed column.
-                    TMPSTR = "{TEXT," & FormatAmount(Recordset2.Fields(0).Value, 2) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(3).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
+                    TMPSTR = "{TEXT," & CStr(Recordset2.Fields(0).Value) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(3).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
                 End If
             End If
         Else
@@ -50,9 +50,9 @@ Partial Public Class PrintFuntions
             If Recordset2.RecordCount > 0 Then
                 If Not (IsDBNull(Recordset2.Fields(0).Value)) Then
                     If TMPSRNO = 1 Then
-                        TMPSTR = "{TEXT," & FormatAmount(Recordset2.Fields(0).Value, 2) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(4).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(5).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
+                        TMPSTR = "{TEXT," & CStr(Recordset2.Fields(0).Value) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(4).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(5).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
                     ElseIf TMPSRNO = 2 Then
-                        TMPSTR = "{TEXT," & FormatAmount(Recordset2.Fields(0).Value, 2) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(3).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
+                        TMPSTR = "{TEXT," & CStr(Recordset2.Fields(0).Value) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(3).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
                     End If
                 End If
             End If
@@ -81,9 +81,9 @@ Partial Public Class PrintFuntions
         If Recordset2.RecordCount > 0 Then
             If Not (IsDBNull(Recordset2.Fields(0).Value)) Then
                 If TMPSRNO = 1 Then
-                    TMPSTR = "{TEXT," & FormatAmount(Recordset2.Fields(0).Value, 2) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(4).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(5).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
+                    TMPSTR = "{TEXT," & CStr(Recordset2.Fields(0).Value) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(4).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(5).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
                 ElseIf TMPSRNO = 2 Then
-                    TMPSTR = "{TEXT," & FormatAmount(Recordset2.Fields(0).Value, 2) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(3).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
+                    TMPSTR = "{TEXT," & CStr(Recordset2.Fields(0).Value) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(3).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
                 End If
             End If
         Else
@@ -96,9 +96,9 @@ Partial Public Class PrintFuntions
             If Recordset2.RecordCount > 0 Then
                 If Not (IsDBNull(Recordset2.Fields(0).Value)) Then
                     If TMPSRNO = 1 Then
-                        TMPSTR = "{TEXT," & FormatAmount(Recordset2.Fields(0).Value, 2) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(4).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(5).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
+                        TMPSTR = "{TEXT," & CStr(Recordset2.Fields(0).Value) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(4).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(5).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
                     ElseIf TMPSRNO = 2 Then
-                        TMPSTR = "{TEXT," & FormatAmount(Recordset2.Fields(0).Value, 2) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(3).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
+                        TMPSTR = "{TEXT," & CStr(Recordset2.Fields(0).Value) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(3).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
                     End If
                 End If
             End If
@@ -123,9 +123,9 @@ Partial Public Class PrintFuntions
         If Recordset2.RecordCount > 0 Then
             If Not (IsDBNull(Recordset2.Fields(0).Value)) Then
                 If TMPSRNO = 1 Then
-                    TMPSTR = "{TEXT," & FormatAmount(Recordset2.Fields(0).Value, 2) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(4).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(5).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
+                    TMPSTR = "{TEXT," & CStr(Recordset2.Fields(0).Value) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(4).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(5).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
                 ElseIf TMPSRNO = 2 Then
-                    TMPSTR = "{TEXT," & FormatAmount(Recordset2.Fields(0).Value, 2) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(3).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
+                    TMPSTR = "{TEXT," & CStr(Recordset2.Fields(0).Value) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(3).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
                 End If
             End If
         Else
@@ -136,9 +136,9 @@ Partial Public Class PrintFuntions
             If Recordset2.RecordCount > 0 Then
                 If Not (IsDBNull(Recordset2.Fields(0).Value)) Then
                     If TMPSRNO = 1 Then
-                        TMPSTR = "{TEXT," & FormatAmount(Recordset2.Fields(0).Value, 2) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(4).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(5).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
+                        TMPSTR = "{TEXT," & CStr(Recordset2.Fields(0).Value) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(4).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(5).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
                     ElseIf TMPSRNO = 2 Then
-                        TMPSTR = "{TEXT," & FormatAmount(Recordset2.Fields(0).Value, 2) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(3).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
+                        TMPSTR = "{TEXT," & CStr(Recordset2.Fields(0).Value) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(3).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
                     End If
                 End If
             End If
@@ -164,9 +164,9 @@ Partial Public Class PrintFuntions
         If Recordset2.RecordCount > 0 Then
             If Not (IsDBNull(Recordset2.Fields(0).Value)) Then
                 If TMPSRNO = 1 Then
-                    TMPSTR = "{TEXT," & FormatAmount(Recordset2.Fields(0).Value, 2) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(4).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(5).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
+                    TMPSTR = "{TEXT," & CStr(Recordset2.Fields(0).Value) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(4).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(5).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
                 ElseIf TMPSRNO = 2 Then
-                    TMPSTR = "{TEXT," & FormatAmount(Recordset2.Fields(0).Value, 2) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(3).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
+                    TMPSTR = "{TEXT," & CStr(Recordset2.Fields(0).Value) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(3).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
                 End If
             End If
         Else
@@ -177,9 +177,9 @@ Partial Public Class PrintFuntions
             If Recordset2.RecordCount > 0 Then
                 If Not (IsDBNull(Recordset2.Fields(0).Value)) Then
                     If TMPSRNO = 1 Then
-                        TMPSTR = "{TEXT," & FormatAmount(Recordset2.Fields(0).Value, 2) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(4).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(5).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
+                        TMPSTR = "{TEXT," & CStr(Recordset2.Fields(0).Value) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(4).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(5).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
                     ElseIf TMPSRNO = 2 Then
-                        TMPSTR = "{TEXT," & FormatAmount(Recordset2.Fields(0).Value, 2) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(3).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
+                        TMPSTR = "{TEXT," & CStr(Recordset2.Fields(0).Value) & ",15,L}" & "{TEXT," & FormatAmount(Recordset2.Fields(1).Value, 2) & "%,9,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(2).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(3).Value, 2) & ",10,R}" & "{TEXT," & FormatAmount(Recordset2.Fields(6).Value, 2) & ",10,R}"
                     End If
                 End If
 
