@@ -99,6 +99,7 @@ Partial Public Class PrintFuntions
 
                     If Not IsDBNull(DatabaseHandles.Recordset2.Fields("Para5").Value) Then tmpVal = tmpVal & MasterParameterCode2Name(DatabaseHandles.Recordset2.Fields("Para5").Value)
                 End If
+                If tmpVal.EndsWith(" , ") Then tmpVal = tmpVal.Substring(0, tmpVal.Length - 3)
                 ' MRP prints only when the setting is on and the value is non-zero.
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields("MRP").Value) And TmpMRP = True Then
                     If DatabaseHandles.Recordset2.Fields("MRP").Value <> 0 Then tmpVal = tmpVal & " , " & NumberFormatter.NumberFormat(DatabaseHandles.Recordset2.Fields("MRP").Value, 2)
