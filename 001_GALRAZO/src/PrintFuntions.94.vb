@@ -264,7 +264,7 @@ Partial Public Class PrintFuntions
                 ' A negative quantity prints as its absolute value, so -5 in batch B7 shows as "B7
                 ' : 5". A row whose batch is null adds no row at all. The other fields instead add
                 ' an empty row for a null value.
-                If DatabaseHandles.CacheRecordset.Fields(1).Value < 0 Then
+                If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(1).Value) AndAlso DatabaseHandles.CacheRecordset.Fields(1).Value < 0 Then
                     If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then V = V & DatabaseHandles.CacheRecordset.Fields(0).Value & " : " & DatabaseHandles.CacheRecordset.Fields(1).Value * -1 & "<NewRow>"
                 Else
                     If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then V = V & DatabaseHandles.CacheRecordset.Fields(0).Value & " : " & DatabaseHandles.CacheRecordset.Fields(1).Value & "<NewRow>"
@@ -344,7 +344,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
 
             Do Until DatabaseHandles.CacheRecordset.EOF
-                If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then V = V & DatabaseHandles.CacheRecordset.Fields(0).Value & ",40,L}" & "<NewRow>"
+                If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then V = V & DatabaseHandles.CacheRecordset.Fields(0).Value & "<NewRow>"
                 If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then V = V & "<NewRow>"
                 DatabaseHandles.CacheRecordset.MoveNext()
             Loop
