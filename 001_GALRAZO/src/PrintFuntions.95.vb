@@ -159,6 +159,7 @@ Partial Public Class PrintFuntions
         ' The empty handler makes any error return "". That covers a non-numeric code after the
         ' prefix, a failed query, or a null Name that cannot be assigned to a String.
         On Error GoTo ER
+        Dim E As Object = Nothing
         MasterParameterCode2Name = ""
         ' Only codes starting with "@#@#@#" are looked up. Any other value is returned unchanged
         ' as the name.
@@ -166,7 +167,6 @@ Partial Public Class PrintFuntions
             ' Replace removes every "@#@#@#" and CLng converts what remains, so "@#@#@#25" queries
             ' MasterCode 25.
             Dim Q As String = "Select Name  from PreDefineParameter where [MasterCode] = " & CLng(Replace(Master_Code, "@#@#@#", "")) & ""
-            Dim E
             E = CreateObject("ADODB.Recordset")
             E.CursorLocation = 3
             If E.State = 1 Then E.Close()
@@ -176,19 +176,21 @@ Partial Public Class PrintFuntions
                 ' If several rows match, only the first one's Name is used.
                 MasterParameterCode2Name = E.Fields(0).Value
             End If
+            E.Close()
         Else
             MasterParameterCode2Name = Master_Code
         End If
         Exit Function
 ER:
+        If E IsNot Nothing AndAlso E.State = 1 Then E.Close()
     End Function
     Public Function MasterParameterCode2Alias(ByVal Master_Code As String) As String
         ' Same rules as MasterParameterCode2Name, but it reads the Alias column.
         On Error GoTo ER
+        Dim E As Object = Nothing
         MasterParameterCode2Alias = ""
         If Left(Master_Code, 6) = "@#@#@#" Then
             Dim Q As String = "Select Alias  from PreDefineParameter where [MasterCode] = " & CLng(Replace(Master_Code, "@#@#@#", "")) & ""
-            Dim E
             E = CreateObject("ADODB.Recordset")
             E.CursorLocation = 3
             If E.State = 1 Then E.Close()
@@ -197,11 +199,13 @@ ER:
             If E.RecordCount > 0 Then
                 MasterParameterCode2Alias = E.Fields(0).Value
             End If
+            E.Close()
         Else
             MasterParameterCode2Alias = Master_Code
         End If
         Exit Function
 ER:
+        If E IsNot Nothing AndAlso E.State = 1 Then E.Close()
     End Function
     Public Function Batch_No(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
         Dim TMPQRY As String
@@ -334,12 +338,13 @@ ER:
             Do While Not Recordset2.EOF
                 If Not IsDBNull(Recordset2.Fields(0).Value) Then
                     ' A negative quantity prints as its absolute value. A quantity of exactly 0
-                    ' matches neither branch and adds no row, so that record has no line in the
-                    ' block.
+                    ' adds an empty row, so the rows stay aligned with the other batch columns.
                     If Recordset2.Fields("MainQty").Value > 0 Then
                         TMPSTR = TMPSTR & NumberFormatter.FormatNumber(CDbl(Recordset2.Fields("MainQty").Value), 2) & "<NewRow>"
                     ElseIf Recordset2.Fields("MainQty").Value < 0 Then
                         TMPSTR = TMPSTR & NumberFormatter.FormatNumber(CDbl(Recordset2.Fields("MainQty").Value * -1), 2) & "<NewRow>"
+                    Else
+                        TMPSTR = TMPSTR & "<NewRow>"
                     End If
                 End If
                 If IsDBNull(Recordset2.Fields(0).Value) Then
