@@ -366,8 +366,8 @@ Partial Public Class PrintFuntions
         Batch_Expiry_Date = ""
         Dim PrintLn As String
         Dim TMPQUERY As String = ""
-        ' The filter uses the voucher code and Srno = 1 only; TMPSRNO does not appear in it.
-        TMPQUERY = "select ExpDated from BatchDetails where  Vchcode=" & TMPVCHCODE & "  and Srno = 1 "
+        ' The filter uses the voucher code, the item line TMPSRNO and Srno = 1.
+        TMPQUERY = "select ExpDated from BatchDetails where  Vchcode=" & TMPVCHCODE & " and  ItemSrno=" & TMPSRNO & " and Srno = 1 "
         If Recordset2.State = 1 Then Recordset2.Close()
         Recordset2.Open(TMPQUERY, Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         PrintLn = ""
