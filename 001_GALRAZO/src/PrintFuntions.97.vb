@@ -2,8 +2,8 @@ Partial Public Class PrintFuntions
 
     ''' <summary>
     ''' Returns the manufacturing date of the voucher's batch line as day-month-year text, or an
-    ''' empty string when no row or no date is found. This query filters on the voucher code and
-    ''' Srno only, so every matching line of the voucher is read.
+    ''' empty string when no row or no date is found. This query filters on the voucher code,
+    ''' item serial and Srno, so only the lines of that item are read.
     ''' </summary>
     Public Function Batch_Mfg_Date(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
         Dim Result As String = ""
@@ -11,7 +11,7 @@ Partial Public Class PrintFuntions
         Dim SSQL1 As String
 
         ' Both keys are Long, so they enter the SQL text as plain digits.
-        SSQL1 = "select MfgDated from BatchDetails where  Vchcode=" & TMPVCHCODE & "  and Srno = 1 "
+        SSQL1 = "select MfgDated from BatchDetails where  Vchcode=" & TMPVCHCODE & " and  ItemSrno=" & TMPSRNO & " and Srno = 1 "
 
         ' CacheRecordset is shared by every helper here. It is closed first because opening a
         ' recordset that is already open raises an error. Any rows a caller still held on it are
