@@ -107,6 +107,7 @@ Partial Public Class ProdRepModule
 
             If GlobalVars.reportAbort = True Then
 
+                MyRsIT_IB.Close()
                 Exit Sub
             End If
 
@@ -208,6 +209,7 @@ Partial Public Class ProdRepModule
             MastList.Items.Add(lv_item)
             MyRsIT_IB.MoveNext()
         Loop
+        MyRsIT_IB.Close()
         ' A completed load sets the same flags as the abort path above.
         GlobalVars.tmpentercnt = True
         GlobalVars.reportAbort = True
