@@ -351,7 +351,7 @@ Partial Public Class ProdRepModule
         Do Until Recs.EOF
 
             ' A set reportAbort ends the load at once, keeping the rows added so far.
-            If gblClass.reportAbort = True Then Exit Sub
+            If gblClass.reportAbort = True Then Recs.Close() : Exit Sub
             ' Example: record 25 of 200 gives 12.5, which is rounded to a whole number for the
             ' bar.
             PrgressBar.Value = gblProgValue / Recs.RecordCount * 100
@@ -703,6 +703,7 @@ Partial Public Class ProdRepModule
             Recs.MoveNext()
 
         Loop
+        Recs.Close()
 
         ' This ends in the same state as the refresh exit at the top: both flags set and the
         ' progress bar hidden.
