@@ -165,7 +165,7 @@ Partial Public Class ProdRepModule
         tempCount = 1
         Do Until rs.EOF
             ' An abort stops at once, and the rows already added stay in the list.
-            If udtCompany.reportAbort = True Then Exit Sub
+            If udtCompany.reportAbort = True Then rs.Close() : Exit Sub
             ' Percent of records done. For example, record 50 of 200 sets the value to 25.
             PrgressBar.Value = (tempCount / rs.RecordCount) * 100 : tempCount = tempCount + 1
             ' Cleared on every row so a null field does not show the previous row's value.
@@ -180,10 +180,11 @@ Partial Public Class ProdRepModule
             mLI = New ListViewItem(ItemsList)
             ' The Tag layout "ProcessWisePendency2;vchcode;vchno;filter 14;" is what the detail
             ' view reads when the row is opened.
-            mLI.Tag = "ProcessWisePendency2;" & rs("Vchcode").Value & ";" & Trim(rs("vchno").Value) & ";" & ReportFilters(14) & ";"
+            mLI.Tag = "ProcessWisePendency2;" & rs("Vchcode").Value & ";" & ItemsList(1) & ";" & ReportFilters(14) & ";"
             MastList.Items.Add(mLI)
             rs.MoveNext()
         Loop
+        rs.Close()
         udtCompany.tmpentercnt = True : udtCompany.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
     End Sub
 
