@@ -167,7 +167,10 @@ Partial Public Class ProdRepModule
         sn = 1
         Do While Not Rs.EOF
             ' Leaves the rows added so far in the list. The stop path has already hidden the bar.
-            If ReportVars.reportAbort Then Exit Sub
+            If ReportVars.reportAbort Then
+                Rs.Close()
+                Exit Sub
+            End If
             ' Percentage of rows processed, for example row 3 of 12 gives CInt(25) = 25. With no
             ' rows the loop never runs, so RecordCount is never a zero divisor.
             PrgressBar.Value = CInt(sn / Rs.RecordCount * 100) : sn = sn + 1
@@ -188,10 +191,11 @@ Partial Public Class ProdRepModule
             LvItm = New ListViewItem(Vchfld)
             ' Tag layout is "ProcessWisePendencyInOut2;vchcode;vchno;ReportFilters(14);", with a
             ' trailing semicolon.
-            LvItm.Tag = "ProcessWisePendencyInOut2" & ";" & Rs.Fields("Vchcode").Value & ";" & Trim(Rs.Fields("vchno").Value) & ";" & ReportFilters(14) & ";"
+            LvItm.Tag = "ProcessWisePendencyInOut2" & ";" & Rs.Fields("Vchcode").Value & ";" & Vchfld(1) & ";" & ReportFilters(14) & ";"
             MastList.Items.Add(LvItm)
             Rs.MoveNext()
         Loop
+        Rs.Close()
         ' Both flags are left True on completion, the same state the stop path sets.
         ReportVars.tmpentercnt = True : ReportVars.reportAbort = True
         PrgressBar.Visible = False
