@@ -731,9 +731,9 @@ Partial Public Class ProdRepModule
                                 If Not IsDBNull(rsworkorder.Fields("aqty").Value) Then
                                     ' aqty is shown negated, so an aqty of -30 appears as 30; a
                                     ' Null aqty leaves the cell blank. The quantity decimals used
-                                    ' here are bc.AltQtyDecimal, while process cells use
-                                    ' bc.QtyDecimal.
-                                    ColItems(SelectedSandingItem) = FormatNumber(rsworkorder.Fields("aqty").Value * -1, bc.AltQtyDecimal)
+                                    ' here are those of the chosen unit: bc.AltQtyDecimal,
+                                    ' bc.SubUnitDecimal or bc.QtyDecimal.
+                                    ColItems(SelectedSandingItem) = FormatNumber(rsworkorder.Fields("aqty").Value * -1, If(ReportFilters(10) = "Alternate", bc.AltQtyDecimal, If(ReportFilters(10) = "Sub", bc.SubUnitDecimal, bc.QtyDecimal)))
                                     SelectedSandingItem = SelectedSandingItem + 1
                                 Else
                                     ColItems(SelectedSandingItem) = ""
@@ -749,7 +749,7 @@ Partial Public Class ProdRepModule
                                 ' A Null pqty leaves Pending. Qty blank; otherwise it shows qty
                                 ' plus aqty as built in the query.
                                 If Not IsDBNull(rsworkorder.Fields("pqty").Value) Then
-                                    ColItems(SelectedSandingItem) = FormatNumber(rsworkorder.Fields("pqty").Value, bc.AltQtyDecimal)
+                                    ColItems(SelectedSandingItem) = FormatNumber(rsworkorder.Fields("pqty").Value, If(ReportFilters(10) = "Alternate", bc.AltQtyDecimal, If(ReportFilters(10) = "Sub", bc.SubUnitDecimal, bc.QtyDecimal)))
                                     SelectedSandingItem = SelectedSandingItem + 1
                                 Else
                                     ColItems(SelectedSandingItem) = ""
