@@ -141,6 +141,7 @@ Partial Public Class ProdRepModule
                 ' Checked once per row, so a raised reportAbort ends the load before the next row
                 ' is added.
                 If gGlobalVars.reportAbort Then
+                    rs.Close()
                     Exit Sub
                 End If
 
@@ -163,9 +164,11 @@ Partial Public Class ProdRepModule
                 EntryData(10) = ""
                 EntryData(11) = ""
 
-                ' When the worker name is null, the name from the previous row is kept.
+                ' When the worker name is null, the worker is left blank.
                 If IsDBNull(rs.Fields("worker").Value) = False Then
                     worker = rs.Fields("worker").Value
+                Else
+                    worker = ""
                 End If
 
                 ' Quantity is shown and totalled as its absolute value, so -4 becomes 4. The
@@ -191,11 +194,11 @@ Partial Public Class ProdRepModule
                     ColIndx = ColIndx + 1
                     EntryData(ColIndx) = Trim(rs.Fields("vchno").Value)
                     ColIndx = ColIndx + 1
-                    EntryData(ColIndx) = Trim(rs.Fields("TrackingID").Value)
+                    EntryData(ColIndx) = Trim(Convert.ToString(rs.Fields("TrackingID").Value))
                     ColIndx = ColIndx + 1
                     EntryData(ColIndx) = worker
                     ColIndx = ColIndx + 1
-                    EntryData(ColIndx) = rs.Fields("process").Value
+                    EntryData(ColIndx) = Convert.ToString(rs.Fields("process").Value)
                     ColIndx = ColIndx + 1
                     EntryData(ColIndx) = GetPrintableNumString(Qty, 2)
                     ' Footer slots use the same index as the columns: 5 holds total quantity and 7
@@ -207,13 +210,13 @@ Partial Public Class ProdRepModule
                     ColIndx = ColIndx + 1
                     ' Rate is amount over quantity. For example, an amount of 150 over 12 gives
                     ' 12.50.
-                    EntryData(ColIndx) = GetPrintableNumString(rs.Fields("amt").Value / Qty, 2)
+                    If Qty <> 0 Then EntryData(ColIndx) = GetPrintableNumString(rs.Fields("amt").Value / Qty, 2)
                     ColIndx = ColIndx + 1
                     EntryData(ColIndx) = GetPrintableNumString((rs.Fields("amt").Value), 2)
                     If Len(Trim(Throw_Total_Footer(ColIndx))) = 0 Then Throw_Total_Footer(ColIndx) = 0
                     Throw_Total_Footer(ColIndx) = GetPrintableNumString((CDbl(Throw_Total_Footer(ColIndx)) + CDbl(rs.Fields("amt").Value)), 2)
                     ColIndx = ColIndx + 1
-                    EntryData(ColIndx) = Trim(rs.Fields("Remarks").Value)
+                    EntryData(ColIndx) = Trim(Convert.ToString(rs.Fields("Remarks").Value))
 
                     ColIndx = ColIndx + 1
 
@@ -223,23 +226,23 @@ Partial Public Class ProdRepModule
                     ColIndx = ColIndx + 1
                     EntryData(ColIndx) = ""
                     ColIndx = ColIndx + 1
-                    EntryData(ColIndx) = Trim(rs.Fields("TrackingID").Value)
+                    EntryData(ColIndx) = Trim(Convert.ToString(rs.Fields("TrackingID").Value))
                     ColIndx = ColIndx + 1
                     EntryData(ColIndx) = worker
                     ColIndx = ColIndx + 1
-                    EntryData(ColIndx) = rs.Fields("process").Value
+                    EntryData(ColIndx) = Convert.ToString(rs.Fields("process").Value)
                     ColIndx = ColIndx + 1
                     EntryData(ColIndx) = GetPrintableNumString(Qty, 2)
                     If Len(Trim(Throw_Total_Footer(ColIndx))) = 0 Then Throw_Total_Footer(ColIndx) = 0
                     Throw_Total_Footer(ColIndx) = GetPrintableNumString(Throw_Total_Footer(ColIndx) + Qty, 2)
                     ColIndx = ColIndx + 1
-                    EntryData(ColIndx) = GetPrintableNumString(((rs.Fields("amt").Value) / Qty), 2)
+                    If Qty <> 0 Then EntryData(ColIndx) = GetPrintableNumString(((rs.Fields("amt").Value) / Qty), 2)
                     ColIndx = ColIndx + 1
                     EntryData(ColIndx) = GetPrintableNumString((rs.Fields("amt").Value), 2)
                     If Len(Trim(Throw_Total_Footer(ColIndx))) = 0 Then Throw_Total_Footer(ColIndx) = 0
                     Throw_Total_Footer(ColIndx) = GetPrintableNumString((CDbl(Throw_Total_Footer(ColIndx)) + CDbl(rs.Fields("amt").Value)), 2)
                     ColIndx = ColIndx + 1
-                    EntryData(ColIndx) = Trim(rs.Fields("Remarks").Value)
+                    EntryData(ColIndx) = Trim(Convert.ToString(rs.Fields("Remarks").Value))
                     ColIndx = ColIndx + 1
 
                 End If
@@ -323,10 +326,12 @@ Partial Public Class ProdRepModule
 
                         ParaRS.MoveNext()
                     Loop
+                    ParaRS.Close()
                 End If
 
                 rs.MoveNext()
             Loop
+            rs.Close()
             ' Same closing steps as the early exit: raise the flags, hide the progress bar and let
             ' the UI update.
             gGlobalVars.tmpentercnt = True
