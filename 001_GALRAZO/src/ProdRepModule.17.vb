@@ -134,6 +134,7 @@ Partial Public Class ProdRepModule
             ' Aborting returns at once, leaving the rows added so far and the progress bar
             ' visible.
             If GlobalSettings.reportAbort Then
+                TRANRs.Close()
                 Exit Sub
             End If
             ' Percent done, e.g. row 5 of 20 gives 25. An empty recordset never enters the loop,
@@ -171,7 +172,7 @@ Partial Public Class ProdRepModule
 
 
                 LcCol = 3
-                ColData(LcCol) = TRANRs.Fields("unit").Value()
+                ColData(LcCol) = If(IsDBNull(TRANRs.Fields("unit").Value), "", TRANRs.Fields("unit").Value())
                 LcCol = LcCol + 1
                 ColData(LcCol) = FormatAmount(ColValue, 2)
 
@@ -214,7 +215,7 @@ Partial Public Class ProdRepModule
 
 
                 LcCol = 3
-                ColData(LcCol) = TRANRs.Fields("unit").Value()
+                ColData(LcCol) = If(IsDBNull(TRANRs.Fields("unit").Value), "", TRANRs.Fields("unit").Value())
                 LcCol = LcCol + 1
                 ColData(LcCol) = FormatAmount(ColValue, 2)
 
@@ -252,6 +253,7 @@ Partial Public Class ProdRepModule
             TRANRs.MoveNext()
 
         Loop
+        TRANRs.Close()
 
         ' A finished load leaves the same flags as the early return at the top.
         GlobalSettings.tmpentercnt = True
