@@ -156,7 +156,7 @@ Partial Public Class ProdRepModule
             If Len(Trim(Throw_Total_Footer(FieldCnt))) = 0 Then Throw_Total_Footer(FieldCnt) = CStr(0)
             ' Main, internal and follow-up rows all add to this same footer slot. The footer
             ' therefore shows one combined quantity for the whole report.
-            Throw_Total_Footer(FieldCnt) = FormatNumber(CDbl(Throw_Total_Footer(FieldCnt)) + CDbl(rsPlan.Fields("mainqty").Value), 2)
+            If IsDBNull(rsPlan.Fields("mainqty").Value) = False Then Throw_Total_Footer(FieldCnt) = FormatNumber(CDbl(Throw_Total_Footer(FieldCnt)) + CDbl(rsPlan.Fields("mainqty").Value), 2)
             FieldCnt = FieldCnt + 1
             If IsDBNull(rsPlan.Fields("mcname").Value) = False Then
                 TBal(FieldCnt) = rsPlan.Fields("mcname").Value
