@@ -223,7 +223,7 @@ Partial Public Class ProdRepModule
                     MastList.Columns.Add("BOM", 100, HorizontalAlignment.Right)
                 End If
             End If
-            If CommonFeaturePresent.EnableManufactureFeatures And CommonFeaturePresent.EnableProcessManagement Then
+            If CommonFeaturePresent.udtInvJobCardDet.TagProcessBom = True Then
                 If ReportFilters(5) = "Y" Then
                     MastList.Columns.Add("Process BOM", 100, HorizontalAlignment.Right)
                 End If
@@ -385,7 +385,7 @@ Partial Public Class ProdRepModule
                                                 rowval = 0
                                             End If
                                         Else
-                                            rowval = 0
+                                            rowval = 1
                                         End If
                                     End If
 
@@ -461,6 +461,21 @@ Partial Public Class ProdRepModule
                 ' every column added above, whether or not a value was written, or later cells
                 ' shift under the wrong headers.
                 Dim indx As Integer = 0
+                strBill2 = ""
+                strBill3 = ""
+                strBill4 = ""
+                strBill5 = ""
+                strBill6 = ""
+                strBill7 = ""
+                strBill8 = ""
+                strBill9 = ""
+                strBill10 = ""
+                strBill11 = ""
+                strBill12 = ""
+                strBill13 = ""
+                dblbillqty = 0
+                strTrackId = ""
+                strLotno = ""
                 If IsDBNull(Dt2.Fields("Para1").Value) = False Then
                     strBill2 = objMasterService.MasterParameterCode2Name(Dt2.Fields("Para1").Value)
                 End If
@@ -497,8 +512,8 @@ Partial Public Class ProdRepModule
                 If IsDBNull(Dt2.Fields("Para12").Value) = False Then
                     strBill13 = objMasterService.MasterParameterCode2Name(Dt2.Fields("Para12").Value)
                 End If
-                ' dblbillqty, like the strBill2 to strBill13 values, is only overwritten when the
-                ' field is not null.
+                ' dblbillqty, like the strBill2 to strBill13 values, is cleared above and set only
+                ' when the field is not null.
                 If IsDBNull(Dt2.Fields("paraqty").Value) = False Then
                     dblbillqty = Dt2.Fields("paraqty").Value
                 End If
@@ -552,7 +567,7 @@ Partial Public Class ProdRepModule
                         ' The running total is kept as formatted text and parsed back for each
                         ' voucher. For example, an empty slot, then 12.5, then 7.5 gives 20 before
                         ' FormatQty is applied.
-                        Throw_Total_Footer(indx) = FormatQty(CDbl(Throw_Total_Footer(indx)) + CDbl(Dt2.Fields("mainqty").Value), 2)
+                        If IsDBNull(Dt2.Fields("mainqty").Value) = False Then Throw_Total_Footer(indx) = FormatQty(CDbl(Throw_Total_Footer(indx)) + CDbl(Dt2.Fields("mainqty").Value), 2)
                         indx = indx + 1
                         If IsDBNull(Dt2.Fields("mainunit").Value) = False Then
                             Pstr(indx) = Dt2.Fields("mainunit").Value
@@ -566,7 +581,7 @@ Partial Public Class ProdRepModule
                         If Len(Trim(Throw_Total_Footer(indx))) = 0 Then
                             Throw_Total_Footer(indx) = 0
                         End If
-                        Throw_Total_Footer(indx) = FormatQty(CDbl(Throw_Total_Footer(indx)) + CDbl(Dt2.Fields("altqty").Value), 2)
+                        If IsDBNull(Dt2.Fields("altqty").Value) = False Then Throw_Total_Footer(indx) = FormatQty(CDbl(Throw_Total_Footer(indx)) + CDbl(Dt2.Fields("altqty").Value), 2)
                         indx = indx + 1
                         If IsDBNull(Dt2.Fields("altunit").Value) = False Then
                             Pstr(indx) = (Dt2.Fields("altunit").Value)
@@ -580,7 +595,7 @@ Partial Public Class ProdRepModule
                         If Len(Trim(Throw_Total_Footer(indx))) = 0 Then
                             Throw_Total_Footer(indx) = 0
                         End If
-                        Throw_Total_Footer(indx) = FormatQty(CDbl(Throw_Total_Footer(indx)) + CDbl(Dt2.Fields("subqty").Value), 2)
+                        If IsDBNull(Dt2.Fields("subqty").Value) = False Then Throw_Total_Footer(indx) = FormatQty(CDbl(Throw_Total_Footer(indx)) + CDbl(Dt2.Fields("subqty").Value), 2)
                         indx = indx + 1
                         If IsDBNull(Dt2.Fields("subunit").Value) = False Then
                             Pstr(indx) = Dt2.Fields("subunit").Value
@@ -595,7 +610,7 @@ Partial Public Class ProdRepModule
                     indx = indx + 1
                     Pstr(indx) = ""
                     indx = indx + 1
-                    If ReportFilters(3) = "Y" Then
+                    If ReportFilters(3) = "Y" And Common_Procedures.CommonFeaturePresent.udtInvJobCardDet.TagParty = True Then
                         Pstr(indx) = ""
                         indx = indx + 1
                     End If
@@ -641,6 +656,34 @@ Partial Public Class ProdRepModule
                     End If
                     If para5visible Then
                         Pstr(indx) = strBill6
+                        indx = indx + 1
+                    End If
+                    If para6visible Then
+                        Pstr(indx) = strBill7
+                        indx = indx + 1
+                    End If
+                    If para7visible Then
+                        Pstr(indx) = strBill8
+                        indx = indx + 1
+                    End If
+                    If para8visible Then
+                        Pstr(indx) = strBill9
+                        indx = indx + 1
+                    End If
+                    If para9visible Then
+                        Pstr(indx) = strBill10
+                        indx = indx + 1
+                    End If
+                    If para10visible Then
+                        Pstr(indx) = strBill11
+                        indx = indx + 1
+                    End If
+                    If para11visible Then
+                        Pstr(indx) = strBill12
+                        indx = indx + 1
+                    End If
+                    If para12visible Then
+                        Pstr(indx) = strBill13
                         indx = indx + 1
                     End If
                     ' Converted to text by default conversion rather than FormatQty, unlike the
@@ -835,7 +878,7 @@ Partial Public Class ProdRepModule
                     MastList.Columns.Add("BOM", 100, HorizontalAlignment.Right)
                 End If
             End If
-            If CommonFeaturePresent.EnableManufactureFeatures And CommonFeaturePresent.EnableProcessManagement Then
+            If CommonFeaturePresent.udtInvJobCardDet.TagProcessBom = True Then
                 If ReportFilters(5) = "Y" Then
                     MastList.Columns.Add("Process BOM", 100, HorizontalAlignment.Right)
                 End If
@@ -965,7 +1008,7 @@ Partial Public Class ProdRepModule
                                                 rowval = 0
                                             End If
                                         Else
-                                            rowval = 0
+                                            rowval = 1
                                         End If
                                     End If
 
@@ -1062,7 +1105,7 @@ Partial Public Class ProdRepModule
                         Throw_Total_Footer(indx) = 0
                     End If
                     ' Same text-based running total as above, added once per tran1 line.
-                    Throw_Total_Footer(indx) = FormatQty(CDbl(Throw_Total_Footer(indx)) + CDbl(Dt2.Fields("mainqty").Value), 2)
+                    If IsDBNull(Dt2.Fields("mainqty").Value) = False Then Throw_Total_Footer(indx) = FormatQty(CDbl(Throw_Total_Footer(indx)) + CDbl(Dt2.Fields("mainqty").Value), 2)
                     indx = indx + 1
                     If IsDBNull(Dt2.Fields("mainunit").Value) = False Then
                         Pstr(indx) = Dt2.Fields("mainunit").Value
@@ -1076,7 +1119,7 @@ Partial Public Class ProdRepModule
                     If Len(Trim(Throw_Total_Footer(indx))) = 0 Then
                         Throw_Total_Footer(indx) = 0
                     End If
-                    Throw_Total_Footer(indx) = FormatQty(CDbl(Throw_Total_Footer(indx)) + CDbl(Dt2.Fields("altqty").Value), 2)
+                    If IsDBNull(Dt2.Fields("altqty").Value) = False Then Throw_Total_Footer(indx) = FormatQty(CDbl(Throw_Total_Footer(indx)) + CDbl(Dt2.Fields("altqty").Value), 2)
                     indx = indx + 1
                     If IsDBNull(Dt2.Fields("altunit").Value) = False Then
                         Pstr(indx) = (Dt2.Fields("altunit").Value)
@@ -1090,7 +1133,7 @@ Partial Public Class ProdRepModule
                     If Len(Trim(Throw_Total_Footer(indx))) = 0 Then
                         Throw_Total_Footer(indx) = 0
                     End If
-                    Throw_Total_Footer(indx) = FormatQty(CDbl(Throw_Total_Footer(indx)) + CDbl(Dt2.Fields("subqty").Value), 2)
+                    If IsDBNull(Dt2.Fields("subqty").Value) = False Then Throw_Total_Footer(indx) = FormatQty(CDbl(Throw_Total_Footer(indx)) + CDbl(Dt2.Fields("subqty").Value), 2)
                     indx = indx + 1
                     If IsDBNull(Dt2.Fields("subunit").Value) = False Then
                         Pstr(indx) = Dt2.Fields("subunit").Value
@@ -1127,7 +1170,9 @@ Partial Public Class ProdRepModule
 
                 If CommonFeaturePresent.udtInvWorkOrderDet.ShowItemTrackingNo = True Then
                     If ReportFilters(7) = "N" Then
-                        Pstr(indx) = Dt2.Fields("trackid").Value
+                        If IsDBNull(Dt2.Fields("trackid").Value) = False Then
+                            Pstr(indx) = Dt2.Fields("trackid").Value
+                        End If
                         indx = indx + 1
                     End If
 
