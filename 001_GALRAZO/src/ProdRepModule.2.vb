@@ -105,6 +105,8 @@ Partial Public Class ProdRepModule
         ' Starts at 0 and gathers the percentage bases across every BOM and row of the run.
         Dim Vartotgen As Double
         Dim tmpCompStr As Integer
+        If ReportFilters(4) = "Y" Then tmpCompStr = MastList.Columns.Count - 1
+        Dim DateSTR As String = " and dated >= " & SetDateFormatForSql(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & SetDateFormatForSql(CDate(ReportFilters(2)), 0, False) & " "
 
         ' With multi-BOM production, the produced quantity comes from MultiProdBOM. Taking
         ' distinct bomcode, vchcode and qty keeps the same voucher quantity from being summed
@@ -220,11 +222,11 @@ Partial Public Class ProdRepModule
                 tstr1 = " SELECT v1,v2,(select m1.name from master1 as m1 where m1.code=master1.v1) as Iname  "
                 tstr1 = tstr1 & " ,(select m1.name from master1 as m1 where m1.code=master1.v2) as Uname  "
                 If CompanySetup.udtInvManufFeatureDet.EnableMultiBomProduction Then
-                    tstr1 = tstr1 & " ,(select sum(v145) from tran2 where mastercode1=master1.v1 and srno<1000 " & " and vchtype = 6 and trantype = 1 and vchcode in (select vchcode from MultiProdBOM where bomcode = master1.code )) as GenQty "
-                    tstr1 = tstr1 & " ,(select sum(v151) from tran2 where mastercode1=master1.v1 and srno<1000 " & " and vchtype = 6 and trantype = 1 and vchcode in (select vchcode from MultiProdBOM where bomcode = master1.code )) as GenAmt "
+                    tstr1 = tstr1 & " ,(select sum(v145) from tran2 where mastercode1=master1.v1 and srno<1000 " & " and vchtype = 6 and trantype = 1 and vchcode in (select vchcode from MultiProdBOM where bomcode = master1.code and vchcode in (select vchcode from tran1 where vchtype = 6 " & DateSTR & SeriesSTR & "))) as GenQty "
+                    tstr1 = tstr1 & " ,(select sum(v151) from tran2 where mastercode1=master1.v1 and srno<1000 " & " and vchtype = 6 and trantype = 1 and vchcode in (select vchcode from MultiProdBOM where bomcode = master1.code and vchcode in (select vchcode from tran1 where vchtype = 6 " & DateSTR & SeriesSTR & "))) as GenAmt "
                 Else
-                    tstr1 = tstr1 & " ,(select sum(v145) from tran2 where mastercode1=master1.v1 and srno<1000 " & " and vchcode in (select vchcode from tran1 where v35 = master1.code and vchtype = 6)) as GenQty "
-                    tstr1 = tstr1 & " ,(select sum(v151) from tran2 where mastercode1=master1.v1 and srno<1000 " & " and vchcode in (select vchcode from tran1 where v35 = master1.code and vchtype = 6)) as GenAmt "
+                    tstr1 = tstr1 & " ,(select sum(v145) from tran2 where mastercode1=master1.v1 and srno<1000 " & " and vchcode in (select vchcode from tran1 where v35 = master1.code and vchtype = 6" & DateSTR & " and seriescode = " & Mastrs.Fields("seriescode").Value & ")) as GenQty "
+                    tstr1 = tstr1 & " ,(select sum(v151) from tran2 where mastercode1=master1.v1 and srno<1000 " & " and vchcode in (select vchcode from tran1 where v35 = master1.code and vchtype = 6" & DateSTR & " and seriescode = " & Mastrs.Fields("seriescode").Value & ")) as GenAmt "
                 End If
 
                 tstr1 = tstr1 & " from master1 where   code=" & Mastrs.Fields("v35").Value & ""
@@ -348,9 +350,9 @@ Partial Public Class ProdRepModule
                     tstr1 = tstr1 & "  (select sum(qty) from BomMaster as b where b.MasterCode=BomMaster.MasterCode and b.type=2 and b.BomCode=BomMaster.BomCode) as bomgenerted_qty,"
                     tstr1 = tstr1 & "  (select name from master1 as m where m.code=BomMaster.MasterCode) as itemname,"
                     tstr1 = tstr1 & "  (select name from master1 as m where m.code=BomMaster.unit) as bomunit,"
-                    tstr1 = tstr1 & "  (select sum(v145) from tran2 where mastercode1=BomMaster.mastercode and srno > 1000 and vchcode in (select vchcode from MultiProdBOM where bomcode = bommaster.bomcode )) as consumed_qty,"
-                    tstr1 = tstr1 & "  (select sum(v151) from tran2 where mastercode1=BomMaster.mastercode and srno > 1000 and vchcode in (select vchcode from MultiProdBOM where bomcode = bommaster.bomcode )) as consumed_amt, "
-                    tstr1 = tstr1 & "  (select sum(v145) from tran2 where mastercode1=BomMaster.mastercode and srno < 1000 and vchcode in (select vchcode from MultiProdBOM where bomcode = bommaster.bomcode )) as gen_qty "
+                    tstr1 = tstr1 & "  (select sum(v145) from tran2 where mastercode1=BomMaster.mastercode and srno > 1000 and vchcode in (select vchcode from MultiProdBOM where bomcode = bommaster.bomcode and vchcode in (select vchcode from tran1 where vchtype = 6 " & DateSTR & SeriesSTR & "))) as consumed_qty,"
+                    tstr1 = tstr1 & "  (select sum(v151) from tran2 where mastercode1=BomMaster.mastercode and srno > 1000 and vchcode in (select vchcode from MultiProdBOM where bomcode = bommaster.bomcode and vchcode in (select vchcode from tran1 where vchtype = 6 " & DateSTR & SeriesSTR & "))) as consumed_amt, "
+                    tstr1 = tstr1 & "  (select sum(v145) from tran2 where mastercode1=BomMaster.mastercode and srno < 1000 and vchcode in (select vchcode from MultiProdBOM where bomcode = bommaster.bomcode and vchcode in (select vchcode from tran1 where vchtype = 6 " & DateSTR & SeriesSTR & "))) as gen_qty "
                     tstr1 = tstr1 & "  from BomMaster where not type = 3  and  BomCode=" & Mastrs.Fields("v35").Value & ") as v order by v.MasterCode"
                 Else
                     tstr1 = " select * from  (select BomCode,ItemProduce,srno,mastercode,type,"
@@ -362,9 +364,9 @@ Partial Public Class ProdRepModule
                     tstr1 = tstr1 & "  (select sum(qty) from BomMaster as b where b.MasterCode=BomMaster.MasterCode and b.type=2 and b.BomCode=BomMaster.BomCode) as bomgenerted_qty,"
                     tstr1 = tstr1 & "  (select name from master1 as m where m.code=BomMaster.MasterCode) as itemname,"
                     tstr1 = tstr1 & "  (select name from master1 as m where m.code=BomMaster.unit) as bomunit,"
-                    tstr1 = tstr1 & "  (select sum(v145) from tran2 where mastercode1=BomMaster.mastercode and srno > 1000 and vchcode in (select vchcode from tran1 where v35 = bommaster.bomcode and vchtype = 6)) as consumed_qty,"
-                    tstr1 = tstr1 & "  (select sum(v151) from tran2 where mastercode1=BomMaster.mastercode and srno > 1000 and vchcode in (select vchcode from tran1 where v35 = bommaster.bomcode and vchtype = 6)) as consumed_amt, "
-                    tstr1 = tstr1 & "  (select sum(v145) from tran2 where mastercode1=BomMaster.mastercode and srno < 1000 and vchcode in (select vchcode from tran1 where v35 = bommaster.bomcode and vchtype = 6)) as gen_qty "
+                    tstr1 = tstr1 & "  (select sum(v145) from tran2 where mastercode1=BomMaster.mastercode and srno > 1000 and vchcode in (select vchcode from tran1 where v35 = bommaster.bomcode and vchtype = 6" & DateSTR & " and seriescode = " & Mastrs.Fields("seriescode").Value & ")) as consumed_qty,"
+                    tstr1 = tstr1 & "  (select sum(v151) from tran2 where mastercode1=BomMaster.mastercode and srno > 1000 and vchcode in (select vchcode from tran1 where v35 = bommaster.bomcode and vchtype = 6" & DateSTR & " and seriescode = " & Mastrs.Fields("seriescode").Value & ")) as consumed_amt, "
+                    tstr1 = tstr1 & "  (select sum(v145) from tran2 where mastercode1=BomMaster.mastercode and srno < 1000 and vchcode in (select vchcode from tran1 where v35 = bommaster.bomcode and vchtype = 6" & DateSTR & " and seriescode = " & Mastrs.Fields("seriescode").Value & ")) as gen_qty "
                     tstr1 = tstr1 & "  from BomMaster where not type = 3  and  BomCode=" & Mastrs.Fields("v35").Value & ") as v order by v.MasterCode"
                 End If
                 Mastrs1 = RsQuery.RunSqlQueryReturn(tstr1, 1)
