@@ -53,7 +53,7 @@ Partial Public Class ProdRepModule
                 MastList.Columns.Add("BOM", 100, HorizontalAlignment.Right)
             End If
         End If
-        If gst.EnableManufactureFeatures = True And gst.EnableProcessManagement = True And ReportFilters(5) = "Y" Then
+        If gst.udtInvJobCardDet.TagProcessBom = True And ReportFilters(5) = "Y" Then
             MastList.Columns.Add("Process BOM", 100, HorizontalAlignment.Right)
         End If
         If ReportFilters(9) = "Y" Then
@@ -180,7 +180,7 @@ Partial Public Class ProdRepModule
                 ' accumulates it. A blank slot starts at "0". The running total is rounded to 2
                 ' places after each row is added.
                 If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = CStr(0)
-                Throw_Total_Footer(cnt) = RoundToDecimalPlace(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsLst.Fields("mainqty").Value), 2)
+                If Not IsDBNull(rsLst.Fields("mainqty").Value) Then Throw_Total_Footer(cnt) = RoundToDecimalPlace(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsLst.Fields("mainqty").Value), 2)
                 cnt = cnt + 1
                 If Not IsDBNull(rsLst.Fields("mainunit").Value) Then
                     LItems(cnt) = rsLst.Fields("mainunit").Value
@@ -192,7 +192,7 @@ Partial Public Class ProdRepModule
                     LItems(cnt) = RoundToDecimalPlace(CDbl(rsLst.Fields("altqty").Value), 2)
                 End If
                 If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = CStr(0)
-                Throw_Total_Footer(cnt) = RoundToDecimalPlace(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsLst.Fields("altqty").Value), 2)
+                If Not IsDBNull(rsLst.Fields("altqty").Value) Then Throw_Total_Footer(cnt) = RoundToDecimalPlace(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsLst.Fields("altqty").Value), 2)
                 cnt = cnt + 1
                 If Not IsDBNull(rsLst.Fields("altunit").Value) Then
                     LItems(cnt) = rsLst.Fields("altunit").Value
@@ -204,7 +204,7 @@ Partial Public Class ProdRepModule
                     LItems(cnt) = RoundToDecimalPlace(CDbl(rsLst.Fields("subqty").Value), 2)
                 End If
                 If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = CStr(0)
-                Throw_Total_Footer(cnt) = RoundToDecimalPlace(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsLst.Fields("subqty").Value), 2)
+                If Not IsDBNull(rsLst.Fields("subqty").Value) Then Throw_Total_Footer(cnt) = RoundToDecimalPlace(CDbl(Throw_Total_Footer(cnt)) + CDbl(rsLst.Fields("subqty").Value), 2)
                 cnt = cnt + 1
                 If Not IsDBNull(rsLst.Fields("subunit").Value) Then
                     LItems(cnt) = rsLst.Fields("subunit").Value
@@ -281,8 +281,8 @@ Partial Public Class ProdRepModule
                     LItems(3) = ""
                     LItems(4) = ""
                     LItems(5) = ""
-                    LItems(6) = rsPara.Fields("LotNo").Value
-                    LItems(7) = rsPara.Fields("TrackId").Value
+                    If Not IsDBNull(rsPara.Fields("LotNo").Value) Then LItems(6) = rsPara.Fields("LotNo").Value Else LItems(6) = ""
+                    If Not IsDBNull(rsPara.Fields("TrackId").Value) Then LItems(7) = rsPara.Fields("TrackId").Value Else LItems(7) = ""
                     LItems(8) = ""
                     LItems(9) = ""
                     LItems(10) = ""
@@ -317,8 +317,11 @@ Partial Public Class ProdRepModule
                     LItems(1) = ""
                     LItems(2) = rsPro.Fields("process_name").Value
                     ' A status type of 0 shows Pending. Any other value shows Completed.
-                    If rsPro.Fields("statustype1").Value = 0 Then LItems(3) = "Pending" Else LItems(3) = "Completed"
-                    LItems(4) = rsPro.Fields("remarks1").Value
+                    LItems(3) = ""
+                    If Not IsDBNull(rsPro.Fields("statustype1").Value) Then
+                        If rsPro.Fields("statustype1").Value = 0 Then LItems(3) = "Pending" Else LItems(3) = "Completed"
+                    End If
+                    If Not IsDBNull(rsPro.Fields("remarks1").Value) Then LItems(4) = rsPro.Fields("remarks1").Value Else LItems(4) = ""
                     LItems(5) = ""
                     LItems(6) = ""
                     LItems(7) = ""
