@@ -128,6 +128,7 @@ Partial Public Class ProdRepModule
             RowData(16) = "" : RowData(17) = ""
 
             mainrowcnt = 0
+            para1Caption = "" : para2Caption = "" : para3Caption = "" : para4Caption = "" : para5Caption = ""
             If Not IsDBNull(rst.Fields("para1").Value) Then para1Caption = MasterServ.MasterParameterCode2Name(rst.Fields("para1").Value)
             If Not IsDBNull(rst.Fields("para2").Value) Then para2Caption = MasterServ.MasterParameterCode2Name(rst.Fields("para2").Value)
             If Not IsDBNull(rst.Fields("para3").Value) Then para3Caption = MasterServ.MasterParameterCode2Name(rst.Fields("para3").Value)
