@@ -183,6 +183,7 @@ Partial Public Class ProdRepModule
         While Not ds_StatusupReport.EOF
             ' Exits at once and skips the end-of-report steps at the bottom.
             If GlobalVars.reportAbort = True Then
+                ds_StatusupReport.Close()
                 Exit Sub
             End If
 
@@ -210,6 +211,7 @@ Partial Public Class ProdRepModule
             dude_row(16) = ""
             dude_row(17) = ""
             I = 0
+            fldpara1 = "" : fldpara2 = "" : fldpara3 = "" : fldpara4 = "" : fldpara5 = ""
 
             If Not IsDBNull(ds_StatusupReport.Fields("para1").Value) Then
                 fldpara1 = C_STM.MasterParameterCode2Name(CStr(ds_StatusupReport.Fields("para1").Value))
@@ -376,6 +378,7 @@ Partial Public Class ProdRepModule
 
             ds_StatusupReport.MoveNext()
         End While
+        ds_StatusupReport.Close()
 
         ' This is the same end state as the early exit at the top of the method.
         GlobalVars.tmpentercnt = True
