@@ -165,7 +165,7 @@ Partial Public Class ProdRepModule
                                             AltCnt = 0
                                         End If
                                     Else
-                                        AltCnt = 0
+                                        AltCnt = 1
                                     End If
                                 End If
                             End If
@@ -230,7 +230,9 @@ LL2:
                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then
                     Throw_Total_Footer(ColCnt) = 0
                 End If
-                Throw_Total_Footer(ColCnt) = funcFormatAmount(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(rsTrans.Fields("mainqty").Value), 2)
+                If IsDBNull(rsTrans.Fields("mainqty").Value) = False Then
+                    Throw_Total_Footer(ColCnt) = funcFormatAmount(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(rsTrans.Fields("mainqty").Value), 2)
+                End If
                 ColCnt = ColCnt + 1
 
 
@@ -248,7 +250,9 @@ LL2:
                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then
                     Throw_Total_Footer(ColCnt) = 0
                 End If
-                Throw_Total_Footer(ColCnt) = funcFormatAmount(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(rsTrans.Fields("altqty").Value), 2)
+                If IsDBNull(rsTrans.Fields("altqty").Value) = False Then
+                    Throw_Total_Footer(ColCnt) = funcFormatAmount(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(rsTrans.Fields("altqty").Value), 2)
+                End If
                 ColCnt = ColCnt + 1
 
                 If IsDBNull(rsTrans.Fields("altunit").Value) = False Then
@@ -265,7 +269,9 @@ LL2:
                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then
                     Throw_Total_Footer(ColCnt) = 0
                 End If
-                Throw_Total_Footer(ColCnt) = funcFormatAmount(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(rsTrans.Fields("SubQty").Value), 2)
+                If IsDBNull(rsTrans.Fields("SubQty").Value) = False Then
+                    Throw_Total_Footer(ColCnt) = funcFormatAmount(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(rsTrans.Fields("SubQty").Value), 2)
+                End If
                 ColCnt = ColCnt + 1
 
                 If IsDBNull(rsTrans.Fields("subunit").Value) = False Then
