@@ -377,6 +377,13 @@ Partial Public Class ProdRepModule
                                     If p3 = True Then srno = srno + 1
                                     If p4 = True Then srno = srno + 1
                                     If p5 = True Then srno = srno + 1
+                                    If p6 = True Then srno = srno + 1
+                                    If p7 = True Then srno = srno + 1
+                                    If p8 = True Then srno = srno + 1
+                                    If p9 = True Then srno = srno + 1
+                                    If p10 = True Then srno = srno + 1
+                                    If p11 = True Then srno = srno + 1
+                                    If p12 = True Then srno = srno + 1
                                 End If
 
                                 srno = srno + 1 : itms(srno) = FormatNum(FinalRate, 2)
@@ -454,6 +461,13 @@ Partial Public Class ProdRepModule
                                     If p3 = True Then srno = srno + 1
                                     If p4 = True Then srno = srno + 1
                                     If p5 = True Then srno = srno + 1
+                                    If p6 = True Then srno = srno + 1
+                                    If p7 = True Then srno = srno + 1
+                                    If p8 = True Then srno = srno + 1
+                                    If p9 = True Then srno = srno + 1
+                                    If p10 = True Then srno = srno + 1
+                                    If p11 = True Then srno = srno + 1
+                                    If p12 = True Then srno = srno + 1
                                 End If
 
                                 ' Cost factors have no unit cost, so the Cost cell stays blank.
@@ -521,6 +535,13 @@ Partial Public Class ProdRepModule
                                     If p3 = True Then srno = srno + 1
                                     If p4 = True Then srno = srno + 1
                                     If p5 = True Then srno = srno + 1
+                                    If p6 = True Then srno = srno + 1
+                                    If p7 = True Then srno = srno + 1
+                                    If p8 = True Then srno = srno + 1
+                                    If p9 = True Then srno = srno + 1
+                                    If p10 = True Then srno = srno + 1
+                                    If p11 = True Then srno = srno + 1
+                                    If p12 = True Then srno = srno + 1
                                 End If
 
                                 srno = srno + 1 : itms(srno) = FormatNum(OthQty, 2)
@@ -555,6 +576,13 @@ Partial Public Class ProdRepModule
                                 If p3 = True Then srno = srno + 1
                                 If p4 = True Then srno = srno + 1
                                 If p5 = True Then srno = srno + 1
+                                If p6 = True Then srno = srno + 1
+                                If p7 = True Then srno = srno + 1
+                                If p8 = True Then srno = srno + 1
+                                If p9 = True Then srno = srno + 1
+                                If p10 = True Then srno = srno + 1
+                                If p11 = True Then srno = srno + 1
+                                If p12 = True Then srno = srno + 1
                             End If
 
                             srno = srno + 1
@@ -585,6 +613,13 @@ Partial Public Class ProdRepModule
                                 If p3 = True Then srno = srno + 1
                                 If p4 = True Then srno = srno + 1
                                 If p5 = True Then srno = srno + 1
+                                If p6 = True Then srno = srno + 1
+                                If p7 = True Then srno = srno + 1
+                                If p8 = True Then srno = srno + 1
+                                If p9 = True Then srno = srno + 1
+                                If p10 = True Then srno = srno + 1
+                                If p11 = True Then srno = srno + 1
+                                If p12 = True Then srno = srno + 1
                             End If
 
                             srno = srno + 1
