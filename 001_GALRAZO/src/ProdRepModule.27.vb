@@ -339,7 +339,7 @@ Partial Public Class ProdRepModule
                     ' row, not multiplied by quantity. costcal 0 outputs are shown at 0.
                     Dim UCostO As Double = 0
                     If rs1.Fields("costcal").Value = 1 Then
-                        If rs1.Fields("ItmV31").Value <> 0 Then
+                        If Not IsDBNull(rs1.Fields("ItmV31").Value) AndAlso rs1.Fields("ItmV31").Value <> 0 Then
                             UCostO = rs1.Fields("ItmV31").Value
                         End If
                     End If
