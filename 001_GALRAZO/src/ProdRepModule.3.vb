@@ -224,11 +224,12 @@ Partial Public Class ProdRepModule
             Do While Not rs.EOF
                 ' Leaves at once, without hiding the progress bar, and the rows added so far stay
                 ' in the list.
-                If udtGlobalVar.reportAbort = True Then Exit Sub
+                If udtGlobalVar.reportAbort = True Then rs.Close() : Exit Sub
                 ' The counter starts at 1, so the bar reaches 100 on the last row. For example,
                 ' row 3 of 12 gives 3 / 12 * 100 = 25.
                 PrgressBar.Value = ReportRowCounter / rs.RecordCount * 100 : ReportRowCounter = ReportRowCounter + 1
                 strArr(0) = "" : strArr(1) = "" : strArr(2) = "" : strArr(3) = "" : strArr(4) = "" : strArr(5) = "" : strArr(6) = "" : strArr(7) = "" : strArr(8) = "" : strArr(9) = "" : strArr(10) = "" : strArr(11) = "" : strArr(12) = "" : strArr(13) = "" : strArr(14) = "" : strArr(15) = ""
+                For k As Integer = 16 To 40 : strArr(k) = "" : Next
                 i = 0
                 If udtGlobalVar.Comp_CompanyDateType = CompanyDateTypeAD Then
                     strArr(i) = GetADDate(rs.Fields("dated").Value)
@@ -346,6 +347,7 @@ Partial Public Class ProdRepModule
                             strArr(i) = objMasterService.MasterOptFldCode2Name(rs_optfld.Fields("op20").Value) : i = i + 1
                         End If
                     End If
+                    rs_optfld.Close()
                 End If
                 Item = New System.Windows.Forms.ListViewItem(strArr)
                 ' The tag has the form vchcode;seriescode;vchtype; with a trailing semicolon.
@@ -366,8 +368,9 @@ Partial Public Class ProdRepModule
                 Query = Query & " from master1 where   code=" & rs.Fields("v35").Value & ""
                 rs32 = objExecuteQuery.RunSqlQueryReturn(Query, 1)
                 Do While Not rs32.EOF
-                    If udtGlobalVar.reportAbort = True Then Exit Sub
+                    If udtGlobalVar.reportAbort = True Then rs32.Close() : rs.Close() : Exit Sub
                     strArr(0) = "" : strArr(1) = "" : strArr(2) = "" : strArr(3) = "" : strArr(4) = "" : strArr(5) = "" : strArr(6) = "" : strArr(7) = "" : strArr(8) = "" : strArr(9) = "" : strArr(10) = "" : strArr(11) = "" : strArr(12) = "" : strArr(13) = "" : strArr(14) = "" : strArr(15) = ""
+                    For k As Integer = 16 To 40 : strArr(k) = "" : Next
                     i = 0
                     Ival_Iname = "" : Ival_Uname = "" : Ival_BomQty = 0 : Ival_GenQty1 = 0 : Ival_GenAmt = 0 : Ival_ConsumedQty1 = 0 : Ival_ConsumedQty = 0 : Ival_VariQty = 0 : Ival_VariPer = 0
                     If Not IsDBNull(rs32.Fields("Iname").Value) Then Ival_Iname = rs32.Fields("Iname").Value
@@ -429,6 +432,7 @@ Partial Public Class ProdRepModule
                     MastList.Items.Add(Item)
                     rs32.MoveNext()
                 Loop
+                rs32.Close()
                 ' Lists every BOM line except type 3. Consumed and generated figures are summed
                 ' per item, both from the BOM and from this voucher's tran2 lines. The lines are
                 ' ordered by item code.
@@ -449,8 +453,9 @@ Partial Public Class ProdRepModule
                 ' read to the end.
                 rs32 = objExecuteQuery.RunSqlQueryReturn(Query, 1)
                 Do While Not rs32.EOF
-                    If udtGlobalVar.reportAbort = True Then Exit Sub
+                    If udtGlobalVar.reportAbort = True Then rs32.Close() : rs.Close() : Exit Sub
                     strArr(0) = "" : strArr(1) = "" : strArr(2) = "" : strArr(3) = "" : strArr(4) = "" : strArr(5) = "" : strArr(6) = "" : strArr(7) = "" : strArr(8) = "" : strArr(9) = "" : strArr(10) = "" : strArr(11) = "" : strArr(12) = "" : strArr(13) = "" : strArr(14) = "" : strArr(15) = ""
+                    For k As Integer = 16 To 40 : strArr(k) = "" : Next
                     i = 0
                     Ival_Iname = "" : Ival_Uname = "" : Ival_BomQty = 0 : Ival_GenQty1 = 0 : Ival_ConsumedQty1 = 0 : Ival_ConsumedAmt1 = 0 : Ival_ConsumedQty = 0 : Ival_VariQty = 0 : Ival_GenQty = 0
                     If Not IsDBNull(rs32.Fields("itemname").Value) Then Ival_Iname = rs32.Fields("itemname").Value
@@ -560,6 +565,7 @@ Partial Public Class ProdRepModule
                     MastList.Items.Add(Item)
                     rs32.MoveNext()
                 Loop
+                rs32.Close()
                 rs.MoveNext()
             Loop
             ' The footer percentage is total variance over the summed bases, and it keeps its
@@ -572,6 +578,7 @@ Partial Public Class ProdRepModule
                 Throw_Total_Footer(IColNo) = FormatDecimal(CDbl(Throw_Total_Footer(IColNo - 1)) / Itotalvariance * 100, 2) & "%"
             End If
         End If
+        rs.Close()
         ' A finished run sets the same flags as the abort path, so a following call with refresh
         ' checked returns at once.
         udtGlobalVar.tmpentercnt = True : udtGlobalVar.reportAbort = True
