@@ -252,7 +252,7 @@ Partial Public Class ProdRepModule
                                 List(ln1) = .Fields("Partyname").Value
                                 ln1 = ln1 + 1
                                 'item
-                                List(ln1) = .Fields("itemname").Value
+                                If Not IsDBNull(.Fields("itemname").Value) Then List(ln1) = .Fields("itemname").Value
                                 ln1 = ln1 + 1
 
                                 'parameters
@@ -313,7 +313,7 @@ Partial Public Class ProdRepModule
                                         Throw_Total_Footer(ln1) = Rnd2(CDbl(Throw_Total_Footer(ln1)) + CDbl(.Fields("mainclearqty").Value * -1), 2)
                                     End If
                                     ln1 = ln1 + 1
-                                    List(ln1) = .Fields("M_unit").Value
+                                    If Not IsDBNull(.Fields("M_unit").Value) Then List(ln1) = .Fields("M_unit").Value
                                     ln1 = ln1 + 1
                                 End If
 
@@ -338,7 +338,7 @@ Partial Public Class ProdRepModule
                                         Throw_Total_Footer(ln1) = Rnd2(CDbl(Throw_Total_Footer(ln1)) + CDbl(.Fields("altclearqty").Value * -1), 2)
                                     End If
                                     ln1 = ln1 + 1
-                                    List(ln1) = .Fields("A_unit").Value
+                                    If Not IsDBNull(.Fields("A_unit").Value) Then List(ln1) = .Fields("A_unit").Value
                                     ln1 = ln1 + 1
                                 End If
 
@@ -363,7 +363,7 @@ Partial Public Class ProdRepModule
                                         Throw_Total_Footer(ln1) = Rnd2(CDbl(Throw_Total_Footer(ln1)) + CDbl(.Fields("subclearqty").Value * -1), 2)
                                     End If
                                     ln1 = ln1 + 1
-                                    List(ln1) = .Fields("S_unit").Value
+                                    If Not IsDBNull(.Fields("S_unit").Value) Then List(ln1) = .Fields("S_unit").Value
                                     ln1 = ln1 + 1
                                 End If
 
