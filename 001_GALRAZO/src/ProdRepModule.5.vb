@@ -132,6 +132,7 @@ Partial Public Class ProdRepModule
                 ' Exit Sub leaves the rows already added in place. It also skips the closing
                 ' steps, so the progress bar stays visible.
                 If reportAbort = True Then
+                    ourRs.Close()
                     Exit Sub
                 End If
                 PrgressBar.Value = (REcCount / ourRs.RecordCount) * 100
@@ -176,9 +177,9 @@ Partial Public Class ProdRepModule
                 ' A blank footer slot is seeded with 0 before adding. With a blank slot and rows
                 ' of 12.5 and 3, the total becomes "12.50" and then "15.50".
                 If ReportFilters(3) = "Main" Then
-                    ColumnsData(colindex) = FormatDecimals(ourRs.Fields("mainqty").Value, 2)
+                    ColumnsData(colindex) = FormatDecimals(If(IsDBNull(ourRs.Fields("mainqty").Value), 0, ourRs.Fields("mainqty").Value), 2)
                     If Len(Trim(Throw_Total_Footer(colindex))) = 0 Then Throw_Total_Footer(colindex) = 0
-                    Throw_Total_Footer(colindex) = FormatDecimals(CDbl(Throw_Total_Footer(colindex)) + CDbl(ourRs.Fields("mainqty").Value), 2)
+                    Throw_Total_Footer(colindex) = FormatDecimals(CDbl(Throw_Total_Footer(colindex)) + CDbl(If(IsDBNull(ourRs.Fields("mainqty").Value), 0, ourRs.Fields("mainqty").Value)), 2)
 
                     colindex = colindex + 1
                     ' COLIndex, ColIndex and colindex are one variable, since Visual Basic names
@@ -292,12 +293,14 @@ Partial Public Class ProdRepModule
             SQLQuery = SQLQuery & "   from VchItemRef where method=2 and vchtype in(2) and rectype in(29)  and vchno=" & vchnoFilter & " "
             SQLQuery = SQLQuery & " and dated >= " & get_datestring(CDate(ReportFilters(0)), 0, False) & " and dated <= " & get_datestring(CDate(ReportFilters(1)), 0, False) & " "
             SQLQuery = SQLQuery & "  ) as v order by dated"
+            ourRs.Close()
             ourRs = New ADODB.Recordset
 
             ourRs = QueryRunner.RunSqlQueryReturn(SQLQuery, 1)
             REcCount = 1
             Do While Not ourRs.EOF
                 If reportAbort = True Then
+                    ourRs.Close()
                     Exit Sub
                 End If
                 ' The count restarts at 1, so the bar runs 0 to 100 again for this pass.
@@ -420,6 +423,7 @@ Partial Public Class ProdRepModule
                 MastList.Items.Add(LvItem)
                 ourRs.MoveNext()
             Loop
+            ourRs.Close()
             ' Reached only when both passes run to the end. The progress bar is hidden and the
             ' flags are set as in the stop branch.
             tmpentercnt = True
