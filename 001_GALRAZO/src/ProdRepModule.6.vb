@@ -183,12 +183,12 @@ Partial Public Class ProdRepModule
                 '---------------------------------------------------------------------
                 coll = coll + 1
                 If ReportFilters(3) = "Main" Then
-                    MainDet(coll) = FormatNum(AL_Rsmaster.Fields("mainqty").Value, 2)
+                    MainDet(coll) = FormatNum(ZeroIfNull(AL_Rsmaster.Fields("mainqty").Value), 2)
                     ' Totals are stored back as formatted text and read again with CDbl on the
                     ' next row, so FormatNum output has to stay parseable by CDbl. A blank slot is
                     ' seeded with 0 first, because CDbl of an empty string throws.
                     If Len(Trim(Throw_Total_Footer(coll))) = 0 Then Throw_Total_Footer(coll) = 0
-                    Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + CDbl(AL_Rsmaster.Fields("mainqty").Value), 2)
+                    Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + CDbl(ZeroIfNull(AL_Rsmaster.Fields("mainqty").Value)), 2)
                     coll = coll + 1
                     ' Outgoing rows always show zero pending and zero cleared. The footer slots
                     ' are still seeded so these columns carry a total.
@@ -205,9 +205,9 @@ Partial Public Class ProdRepModule
                 End If
                 '-----------------------------------------------------------------------
                 If ReportFilters(3) = "Alternate" Then
-                    MainDet(coll) = FormatNum(AL_Rsmaster.Fields("Altqty").Value, 2)
+                    MainDet(coll) = FormatNum(ZeroIfNull(AL_Rsmaster.Fields("Altqty").Value), 2)
                     If Len(Trim(Throw_Total_Footer(coll))) = 0 Then Throw_Total_Footer(coll) = 0
-                    Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + CDbl(AL_Rsmaster.Fields("Altqty").Value), 2)
+                    Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + CDbl(ZeroIfNull(AL_Rsmaster.Fields("Altqty").Value)), 2)
                     coll = coll + 1
                     MainDet(coll) = FormatNum(0, 2)
                     If Len(Trim(Throw_Total_Footer(coll))) = 0 Then Throw_Total_Footer(coll) = 0
@@ -222,9 +222,9 @@ Partial Public Class ProdRepModule
                 End If
                 '--------------------------------------------------------------
                 If ReportFilters(3) = "Sub" Then
-                    MainDet(coll) = FormatNum(AL_Rsmaster.Fields("SubQty").Value, 2)
+                    MainDet(coll) = FormatNum(ZeroIfNull(AL_Rsmaster.Fields("SubQty").Value), 2)
                     If Len(Trim(Throw_Total_Footer(coll))) = 0 Then Throw_Total_Footer(coll) = 0
-                    Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + CDbl(AL_Rsmaster.Fields("SubQty").Value), 2)
+                    Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + CDbl(ZeroIfNull(AL_Rsmaster.Fields("SubQty").Value)), 2)
                     coll = coll + 1
                     MainDet(coll) = FormatNum(0, 2)
                     If Len(Trim(Throw_Total_Footer(coll))) = 0 Then Throw_Total_Footer(coll) = 0
@@ -340,19 +340,19 @@ Partial Public Class ProdRepModule
             '---------------------------------------------------------------------
             coll = coll + 1
             If ReportFilters(3) = "Main" Then
-                MainDet(coll) = FormatNum(AL_Rsmaster1.Fields("mainqty").Value, 2)
+                MainDet(coll) = FormatNum(ZeroIfNull(AL_Rsmaster1.Fields("mainqty").Value), 2)
                 If Len(Trim(Throw_Total_Footer(coll))) = 0 Then Throw_Total_Footer(coll) = 0
-                Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + CDbl(AL_Rsmaster1.Fields("mainqty").Value), 2)
+                Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + CDbl(ZeroIfNull(AL_Rsmaster1.Fields("mainqty").Value)), 2)
                 coll = coll + 1
                 'pending rel.
-                MainDet(coll) = FormatNum(AL_Rsmaster1.Fields("M_Pqty").Value, 2)
+                MainDet(coll) = FormatNum(ZeroIfNull(AL_Rsmaster1.Fields("M_Pqty").Value), 2)
                 If Len(Trim(Throw_Total_Footer(coll))) = 0 Then Throw_Total_Footer(coll) = 0
-                Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + CDbl(AL_Rsmaster1.Fields("M_Pqty").Value), 2)
+                Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + CDbl(ZeroIfNull(AL_Rsmaster1.Fields("M_Pqty").Value)), 2)
                 coll = coll + 1
                 'cleared rel.
-                MainDet(coll) = FormatNum(AL_Rsmaster1.Fields("M_clqty").Value * -1, 2)
+                MainDet(coll) = FormatNum(ZeroIfNull(AL_Rsmaster1.Fields("M_clqty").Value) * -1, 2)
                 If Len(Trim(Throw_Total_Footer(coll))) = 0 Then Throw_Total_Footer(coll) = 0
-                Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + CDbl(AL_Rsmaster1.Fields("M_clqty").Value * -1), 2)
+                Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + CDbl(ZeroIfNull(AL_Rsmaster1.Fields("M_clqty").Value) * -1), 2)
                 coll = coll + 1
 
                 MainDet(coll) = AL_Rsmaster1.Fields("M_unit").Value
@@ -360,18 +360,18 @@ Partial Public Class ProdRepModule
             End If
             '-----------------------------------------------------------------------
             If ReportFilters(3) = "Alternate" Then
-                MainDet(coll) = FormatNum(AL_Rsmaster1.Fields("Altqty").Value, 2)
+                MainDet(coll) = FormatNum(ZeroIfNull(AL_Rsmaster1.Fields("Altqty").Value), 2)
                 If Len(Trim(Throw_Total_Footer(coll))) = 0 Then Throw_Total_Footer(coll) = 0
-                Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + CDbl(AL_Rsmaster1.Fields("Altqty").Value), 2)
+                Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + CDbl(ZeroIfNull(AL_Rsmaster1.Fields("Altqty").Value)), 2)
                 coll = coll + 1
 
-                MainDet(coll) = FormatNum(AL_Rsmaster1.Fields("A_Pqty").Value, 2)
+                MainDet(coll) = FormatNum(ZeroIfNull(AL_Rsmaster1.Fields("A_Pqty").Value), 2)
                 If Len(Trim(Throw_Total_Footer(coll))) = 0 Then Throw_Total_Footer(coll) = 0
-                Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + CDbl(AL_Rsmaster1.Fields("A_Pqty").Value), 2)
+                Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + CDbl(ZeroIfNull(AL_Rsmaster1.Fields("A_Pqty").Value)), 2)
                 coll = coll + 1
-                MainDet(coll) = FormatNum(AL_Rsmaster1.Fields("A_clqty").Value * -1, 2)
+                MainDet(coll) = FormatNum(ZeroIfNull(AL_Rsmaster1.Fields("A_clqty").Value) * -1, 2)
                 If Len(Trim(Throw_Total_Footer(coll))) = 0 Then Throw_Total_Footer(coll) = 0
-                Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + CDbl(AL_Rsmaster1.Fields("A_clqty").Value * -1), 2)
+                Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + CDbl(ZeroIfNull(AL_Rsmaster1.Fields("A_clqty").Value) * -1), 2)
                 coll = coll + 1
 
                 MainDet(coll) = AL_Rsmaster1.Fields("A_unit").Value
@@ -379,19 +379,19 @@ Partial Public Class ProdRepModule
             End If
             '--------------------------------------------------------------
             If ReportFilters(3) = "Sub" Then
-                MainDet(coll) = FormatNum(AL_Rsmaster1.Fields("SubQty").Value, 2)
+                MainDet(coll) = FormatNum(ZeroIfNull(AL_Rsmaster1.Fields("SubQty").Value), 2)
                 If Len(Trim(Throw_Total_Footer(coll))) = 0 Then Throw_Total_Footer(coll) = 0
-                Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + CDbl(AL_Rsmaster1.Fields("SubQty").Value), 2)
+                Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + CDbl(ZeroIfNull(AL_Rsmaster1.Fields("SubQty").Value)), 2)
                 coll = coll + 1
                 'pending rel.
-                MainDet(coll) = FormatNum(AL_Rsmaster1.Fields("S_Pqty").Value, 2)
+                MainDet(coll) = FormatNum(ZeroIfNull(AL_Rsmaster1.Fields("S_Pqty").Value), 2)
                 If Len(Trim(Throw_Total_Footer(coll))) = 0 Then Throw_Total_Footer(coll) = 0
-                Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + CDbl(AL_Rsmaster1.Fields("S_Pqty").Value), 2)
+                Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + CDbl(ZeroIfNull(AL_Rsmaster1.Fields("S_Pqty").Value)), 2)
                 coll = coll + 1
                 'cleared rel.
-                MainDet(coll) = FormatNum(AL_Rsmaster1.Fields("S_clqty").Value * -1, 2)
+                MainDet(coll) = FormatNum(ZeroIfNull(AL_Rsmaster1.Fields("S_clqty").Value) * -1, 2)
                 If Len(Trim(Throw_Total_Footer(coll))) = 0 Then Throw_Total_Footer(coll) = 0
-                Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + CDbl(AL_Rsmaster1.Fields("S_clqty").Value * -1), 2)
+                Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + CDbl(ZeroIfNull(AL_Rsmaster1.Fields("S_clqty").Value) * -1), 2)
                 coll = coll + 1
                 MainDet(coll) = AL_Rsmaster1.Fields("S_unit").Value
                 coll = coll + 1
@@ -420,5 +420,11 @@ Partial Public Class ProdRepModule
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
+
+    ' An empty summed subquery comes back as DBNull and is read as 0.
+    Private Function ZeroIfNull(ByVal value As Object) As Object
+        If IsDBNull(value) Then Return 0
+        Return value
+    End Function
 
 End Class
