@@ -164,7 +164,7 @@ Partial Public Class ProdRepModule
                 query1 = query1 & "    )"
                 query1 = query1 & "  order by dated,jobid,vchcode,refcode"
 
-                ' These are reset once before the delivery loop, not for each delivery.
+                ' These are reset once before the delivery loop; only d_qty is reset again for each delivery.
                 total_qty = 0
                 d_qty = 0
                 g_d_qty = 0
@@ -319,9 +319,8 @@ Partial Public Class ProdRepModule
                     MastList.Items.Add(newListItem)
 
 
-                    ' Clearing entries are matched on jobid alone, not on refcode, item, party or
-                    ' date. Every delivery row of the same job is therefore followed by the same
-                    ' set of clearing rows.
+                    ' Clearing entries are fetched by jobid, and only those with the refcode of the
+                    ' delivery row above are listed. Item, party and date are not matched.
                     query2 = "   select dated,refcode,vchcode,vchtype,jobid,seriescode,trackid,"
                     query2 = query2 & "     (select vchno from tran1 as t where t.vchcode=TrackFinishGoods.vchcode) as tempvchno,"
                     query2 = query2 & "  (select name from master1 as m where m.code=TrackFinishGoods.itemcode) as Itemname,"
@@ -346,6 +345,7 @@ Partial Public Class ProdRepModule
 
                     query2 = query2 & "   order by dated,vchcode,refcode"
 
+                    d_qty = 0
                     RS2 = New ADODB.Recordset
                     RS2 = g_ExecuteQuery.RunSqlQueryReturn(query2, 1)
 
@@ -357,7 +357,7 @@ Partial Public Class ProdRepModule
 
                         ' In this layout, clearing entries with a v1 of 0 are left out. The layout
                         ' without parameters lists them.
-                        If CDbl(RS2.Fields("v1").Value) <> 0 Then
+                        If CDbl(RS2.Fields("v1").Value) <> 0 And RS2.Fields("refcode").Value & "" = RS1.Fields("refcode").Value & "" Then
                             ' txtArr is not blanked for clearing rows; each cell that is used is
                             ' written again.
                             cnt = 0
@@ -441,9 +441,9 @@ Partial Public Class ProdRepModule
                                 g_d_qty = RS2.Fields("d_qty").Value
                             End If
 
-                            ' d_qty works as a flag here. The first clearing entry of the whole
-                            ' report seeds the balance from its delivery quantity plus v1. Every
-                            ' later entry, under any delivery, adds its v1 to that same balance.
+                            ' d_qty works as a flag here. The first clearing entry under each
+                            ' delivery seeds the balance from its delivery quantity plus v1. Every
+                            ' later entry under that delivery adds its v1 to that same balance.
                             ' With d_qty 100 and v1 values of -30 then -20, the cell shows 70 then
                             ' 50.
                             If (d_qty = 0) Then
@@ -465,12 +465,14 @@ Partial Public Class ProdRepModule
                                 txtArr(cnt) = FormatQty(total_qty, 2)
                                 cnt = cnt + 1
                             End If
-                            txtArr(cnt) = FormatQty(clear_qty, 2)
-                            If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then
-                                Throw_Total_Footer(cnt) = 0
+                            If (ReportFilters.Item(6) <> "Y") Then
+                                txtArr(cnt) = FormatQty(clear_qty, 2)
+                                If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then
+                                    Throw_Total_Footer(cnt) = 0
+                                End If
+                                Throw_Total_Footer(cnt) = FormatQty(Throw_Total_Footer(cnt) + clear_qty, 2)
+                                cnt = cnt + 1
                             End If
-                            Throw_Total_Footer(cnt) = FormatQty(Throw_Total_Footer(cnt) + clear_qty, 2)
-                            cnt = cnt + 1
 
                             pending_qty = pending_qty + clear_qty
 
@@ -658,6 +660,7 @@ Partial Public Class ProdRepModule
 
                 query2 = query2 & "   order by dated,vchcode,refcode"
 
+                d_qty = 0
                 RS2 = New ADODB.Recordset
                 RS2 = g_ExecuteQuery.RunSqlQueryReturn(query2, 1)
 
@@ -665,6 +668,11 @@ Partial Public Class ProdRepModule
 
                     If (g_AppGlobals.reportAbort = True) Then
                         Exit Sub
+                    End If
+
+                    If RS2.Fields("refcode").Value & "" <> RS1.Fields("refcode").Value & "" Then
+                        RS2.MoveNext()
+                        Continue Do
                     End If
 
                     cnt = 0
@@ -706,7 +714,7 @@ Partial Public Class ProdRepModule
                     End If
 
                     ' This is the same running balance as in the parameter layout: seeded once per
-                    ' report from d_qty, then extended by each v1.
+                    ' delivery from d_qty, then extended by each v1.
                     If (d_qty = 0) Then
                         total_qty = g_d_qty + RS2.Fields("v1").Value
                         d_qty = 1
@@ -724,12 +732,14 @@ Partial Public Class ProdRepModule
                         cnt = cnt + 1
                     End If
 
-                    txtArr(cnt) = FormatQty(pending_qty, 2)
-                    If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then
-                        Throw_Total_Footer(cnt) = 0
+                    If (ReportFilters.Item(6) <> "Y") Then
+                        txtArr(cnt) = FormatQty(pending_qty, 2)
+                        If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then
+                            Throw_Total_Footer(cnt) = 0
+                        End If
+                        Throw_Total_Footer(cnt) = FormatQty(Throw_Total_Footer(cnt) + pending_qty, 2)
+                        cnt = cnt + 1
                     End If
-                    Throw_Total_Footer(cnt) = FormatQty(Throw_Total_Footer(cnt) + pending_qty, 2)
-                    cnt = cnt + 1
 
                     g_pending_qty = pending_qty + g_pending_qty
 
