@@ -210,14 +210,15 @@ Partial Public Class ProdRepModule
                     tmpPartyname = ""
 
                     If tmpPartyname <> Qsresult2.Fields("jobid").Value Then
+                        leaddays = 0
                         If Not IsDBNull(Qsresult2.Fields("Dated").Value) Then
                             If Comp_CompanyDateType = CalendarType_AD Then
                                 ReportData(RowCnt) = ConvDateDMY(CDate(Qsresult2.Fields("Dated").Value))
                             Else
                                 ReportData(RowCnt) = Format(Qsresult2.Fields("Dated").Value, ("dd-MM-yyyy"))
                             End If
+                            leaddays = DateDiff("D", CDate(Qsresult2.Fields("Dated").Value), CDate(ReportFilters(7)))
                         End If
-                        leaddays = DateDiff("D", (ReportData(RowCnt)), CDate(ReportFilters(7)))
                         RowCnt = RowCnt + 1
                         ReportData(RowCnt) = Trim(Qsresult2.Fields("jobid").Value)
                         RowCnt = RowCnt + 1
