@@ -380,7 +380,7 @@ Public Class PartGTests
     Public Sub WorkOrderReportsShowWhatIsMadeAndWhatIsPending()
         Dim List As Windows.Forms.ListView = Run("ProdRepModule", "loadWorkOrderStatement", 0, "ALL", 3, "ALL", 6, F, 7, T, 8, "Name", 9, "Main", 10, "Y", 12, "N", 13, "All", 14, "Y", 15, "Y", 16, "N", 17, "N", 28, "All")
         Assert.Equal("Work Order Statement", Labels("LableHading").Text)
-        Assert.Equal("15-06-2024|WO/1|Stitching|Shirt|Pcs|6.00||2.00|4.00|0.00|||", Row(List, 0))
+        Assert.Equal("15-06-2024|WO/1|Stitching|Shirt|Pcs|6.00||2.00|4.00||||0.00", Row(List, 0))
         Assert.StartsWith("|||||||||23-06-2024|PD/1", Row(List, 1))
 
         List = Run("ProdRepModule", "loadWorkOrderReport", 0, "ALL", 3, "--All Series--", 4, "Date-Wise", 6, F, 8, T, 10, "Main", 11, "Dated", 12, "Output Goods", 13, "N", 14, "N", 16, "N", 17, "N")

@@ -475,7 +475,7 @@ Partial Public Class ProdRepModule
                     ' BuildValue is reused for every row, so the cells are cleared first. This
                     ' keeps values from the previous record out of columns this record leaves
                     ' blank.
-                    For i = 0 To 31
+                    For i = 0 To UBound(BuildValue)
                         BuildValue(i) = ""
                     Next i
 
@@ -1227,6 +1227,7 @@ Partial Public Class ProdRepModule
                     ' The short-close cell is always written, 0 when there is none. It uses
                     ' QtyDecimal even in Alternate or Sub mode, because the figure comes from
                     ' MainQty.
+                    k = MastList.Columns.Count - 1
                     If tmpbaladjqty <> 0 Then
                         BuildValue(k) = GTSTQ(CStr(tmpbaladjqty), CompSetting.QtyDecimal)
                         k = k + 1
@@ -1267,7 +1268,7 @@ Partial Public Class ProdRepModule
 
                                 ' The same reset for each clearing row, since the array still
                                 ' holds the parent row's values.
-                                For i = 0 To 31
+                                For i = 0 To UBound(BuildValue)
                                     BuildValue(i) = ""
                                 Next i
 
