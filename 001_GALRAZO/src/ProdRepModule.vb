@@ -65,6 +65,7 @@ Partial Public Class ProdRepModule
 
         Dim OldMasterCode As String = ""
         cnt = 1
+        Try
         Do Until dbRec.EOF
             ' cnt starts at 1, so with 4 records the bar shows 25, 50, 75, then 100.
             PrgressBar.Value = (cnt / dbRec.RecordCount) * 100
@@ -77,9 +78,9 @@ Partial Public Class ProdRepModule
             detailedH(4) = ""
 
             '~~~~~~~~~~~~~~     Master Name
-            detailedH(0) = dbRec.Fields("Name").Value
+            detailedH(0) = Convert.ToString(dbRec.Fields("Name").Value)
 
-            detailedH(1) = dbRec.Fields("alias").Value
+            detailedH(1) = Convert.ToString(dbRec.Fields("alias").Value)
             Lvt = New ListViewItem(detailedH)
             ' The code is kept only in Tag and is not shown in any column.
             Lvt.Tag = dbRec.Fields("code").Value ' store the listviewItem Tag getfromDB
@@ -87,6 +88,9 @@ Partial Public Class ProdRepModule
             MastList.Items.Add(Lvt)
             dbRec.MoveNext()
         Loop
+        Finally
+            If dbRec.State = ADODB.ObjectStateEnum.adStateOpen Then dbRec.Close()
+        End Try
 
         ' These are the same flags as the early exit. DoEvents lets the form repaint the hidden
         ' bar before returning.
