@@ -57,6 +57,8 @@ Partial Public Class PurAnalysRepModule
 
         Dim Throw_Records() As String
 
+        Dim FooterBase() As String
+
         ' ************************************************************************************************************
         ' **************************************    GROUP VALUES ARE PASSED IF CHOOSEN     ***************************
         ' ************************************************************************************************************
@@ -280,9 +282,9 @@ Partial Public Class PurAnalysRepModule
 
 
         ' Months whose quantity sums to zero are dropped, even when their amount is not zero. The
-        ' loop assumes all of a party's rows arrive one after another, and sorting by name is what
-        ' keeps them adjacent.
-        QueryString = QueryString & "   ) as v where qty<>0 ORDER BY party"
+        ' loop assumes all of a party's rows arrive one after another, and sorting by name, then
+        ' code, is what keeps them adjacent.
+        QueryString = QueryString & "   ) as v where qty<>0 ORDER BY party, partycode"
 
 
         RS1 = gRsExecuteQuery.RunSqlQueryReturn(QueryString, 1)
@@ -302,6 +304,8 @@ Partial Public Class PurAnalysRepModule
             Do While RS1.EOF <> True
 
                 If reportAbort = True Then
+                    MastList.EndUpdate()
+                    PrgressBar.Visible = False
                     Exit Sub
                 End If
 
@@ -345,6 +349,7 @@ Partial Public Class PurAnalysRepModule
                     TotQtyCol4 = 0.0
                     TotalQuantity = 0.0
                     TotalAmount = 0.0
+                    FooterBase = CType(Throw_Total_Footer.Clone(), String())
                 End If
 
                 ' The name and tax ID come from the first row of each party. Later month rows of
@@ -384,6 +389,8 @@ Partial Public Class PurAnalysRepModule
                 ' 5. N/Y: quantity and amount pairs in 1-8, totals in 9-10. Y/N and Y/Y are the
                 ' same shifted one slot right for the tax ID. A zero total leaves its cell blank
                 ' rather than "0.00".
+                ' The footer is rebuilt from its value before this party plus the party's running totals.
+                Array.Copy(FooterBase, Throw_Total_Footer, FooterBase.Length)
                 If ReportFilters(11) = "N" And ReportFilters(12) = "N" Then
                     If Column1total <> 0.0 Then
                         Throw_Records(1) = FormatDecimal(Column1total, 2)
