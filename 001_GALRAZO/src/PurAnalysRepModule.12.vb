@@ -3,7 +3,7 @@ Partial Public Class PurAnalysRepModule
 
 
     ''' <summary>
-    ''' Fills MastList with one row per ledger under each account group, with monthly purchase
+    ''' Fills MastList with one row per account group, summing its ledgers, with monthly purchase
     ''' figures across the financial year. ReportFilters is read by position: (0) "Y" turns on the
     ''' material centre filter, (1) is the material centre name, (2) is only copied into each row's
     ''' Tag, (3) "Y" or "N" chooses quantity-and-amount or amount-only columns, (4) "ALL" or a
@@ -144,7 +144,11 @@ Partial Public Class PurAnalysRepModule
         While (Not rssales.EOF)
             ' Checked once per group and once per month row, so setting GlobalVars.reportAbort
             ' elsewhere stops the report part way.
-            If GlobalVars.reportAbort = True Then Exit Sub
+            If GlobalVars.reportAbort = True Then
+                MastList.EndUpdate()
+                PrgressBar.Visible = False
+                Exit Sub
+            End If
             PrgressBar.Value = (cnt / rssales.RecordCount) * 100
             cnt = cnt + 1
             ' Takes mastertype 2 ledgers under this group that appear as v150 in tran2 rows with
@@ -154,7 +158,6 @@ Partial Public Class PurAnalysRepModule
             rs_ledgers = objExecuteQuery.RunSqlQueryReturn(allitems, 1)
             ' A group with none of those ledgers adds no row at all.
             If rs_ledgers.RecordCount > 0 Then
-                While Not rs_ledgers.EOF
                     Dim query As String = "select * from(select "
                     ' Under "Acc_Model" the month column has no alias. It is therefore always read
                     ' by position as Fields(0), never by name.
@@ -163,11 +166,11 @@ Partial Public Class PurAnalysRepModule
                     Else
                         query = query & " month(tran2.dated) as m "
                     End If
-                    ' amt sums v151 and qty sums v145. party and partycode are subselects on the
-                    ' current ledger's code.
+                    ' amt sums v151 and qty sums v145 over all those ledgers, so the group gets one
+                    ' row. party and partycode are subselects on its first ledger's code.
                     query = query & ", sum(v151) as amt, sum(v145) as qty, (select name from master1 as m where m.code in (" & rs_ledgers.Fields("code").Value & "))as party,"
                     query = query & "(select code from master1 as m where m.code in (" & rs_ledgers.Fields("code").Value & "))as partycode "
-                    query = query & "from tran2 where vchtype in (2,10) and trantype=1 "
+                    query = query & "from tran2 where vchtype in (2,10) and trantype=1 and v150 in (" & allitems & ") "
                     ' The material centre name is turned into its code with type 11 and matched
                     ' against mastercode2.
                     If ReportFilters(0) = "Y" Then
@@ -186,7 +189,11 @@ Partial Public Class PurAnalysRepModule
 
                     If recSet.RecordCount <> 0 Then
                         While (Not recSet.EOF)
-                            If GlobalVars.reportAbort = True Then Exit Sub
+                            If GlobalVars.reportAbort = True Then
+                                MastList.EndUpdate()
+                                PrgressBar.Visible = False
+                                Exit Sub
+                            End If
                             If oldaccnum = 999999999999999999 Or oldaccnum <> rssales.Fields("code").Value Then
                                 If Not oldaccnum = 999999999999999999 Then
                                     MastList.Items.Add(lvitem)
@@ -229,6 +236,7 @@ Partial Public Class PurAnalysRepModule
                             If oldaccnum <> rssales.Fields("code").Value Then
                                 ItemArr(0) = rssales.Fields("name").Value
                             End If
+                            oldaccnum = rssales.Fields("code").Value
 
                             ' The month number is matched to its position in the financial year,
                             ' not the calendar. month_no holds each of the months 1 to 12 exactly
@@ -464,18 +472,19 @@ Partial Public Class PurAnalysRepModule
                             If ReportFilters(3) = "Y" Then
                                 ItemArr(25) = FormatDecimal(qty_amt, 2)
                                 If Len(Trim(Throw_Total_Footer(25))) = 0 Then Throw_Total_Footer(25) = 0
-                                Throw_Total_Footer(25) = FormatDecimal(Throw_Total_Footer(25) + qty_amt, 2)
+                                Throw_Total_Footer(25) = FormatDecimal(Throw_Total_Footer(25) + CDbl(recSet.Fields("qty").Value), 2)
                                 ItemArr(26) = FormatDecimal(another_qty_amt, 2)
                                 If Len(Trim(Throw_Total_Footer(26))) = 0 Then Throw_Total_Footer(26) = 0
-                                Throw_Total_Footer(26) = FormatDecimal(Throw_Total_Footer(26) + another_qty_amt, 2)
+                                Throw_Total_Footer(26) = FormatDecimal(Throw_Total_Footer(26) + CDbl(recSet.Fields("amt").Value), 2)
                             Else
                                 ItemArr(13) = FormatDecimal(another_qty_amt, 2)
                                 If Len(Trim(Throw_Total_Footer(13))) = 0 Then Throw_Total_Footer(13) = 0
-                                Throw_Total_Footer(13) = FormatDecimal(Throw_Total_Footer(13) + another_qty_amt, 2)
+                                Throw_Total_Footer(13) = FormatDecimal(Throw_Total_Footer(13) + CDbl(recSet.Fields("amt").Value), 2)
                             End If
                             recSet.MoveNext()
                         End While
                     End If
+                    If recSet.RecordCount <> 0 Then
                     Call MaterialCenterAmountAdd(MastList, ItemArr, 0, 1, 1, 1, rssales.Fields("code").Value)
                     lvitem = New ListViewItem(ItemArr)
                     ' The Tag is a ";"-separated list in a fixed order: report id, filters 0 to 3,
@@ -487,9 +496,10 @@ Partial Public Class PurAnalysRepModule
                         MastList.Items.Add(lvitem)
                     End If
                     MastList.Items.Add(lvitem)
-                    rs_ledgers.MoveNext()
-                End While
+                    End If
+                    recSet.Close()
             End If
+            rs_ledgers.Close()
 
             rssales.MoveNext()
         End While
