@@ -133,6 +133,7 @@ Partial Public Class PurAnalysRepModule
                 ' The flag is checked once per group and once per month row. A stop request ends
                 ' the build part-way and keeps the rows already added.
                 If bkj.reportAbort = True Then
+                    MastList.EndUpdate()
                     Exit Sub
                 End If
                 ' For example, with 3 groups the bar reads 33, 67 and then 100. The counter starts
@@ -220,6 +221,7 @@ Partial Public Class PurAnalysRepModule
                         If rs.RecordCount <> 0 Then
                             While Not rs.EOF
                                 If bkj.reportAbort = True Then
+                                    MastList.EndUpdate()
                                     Exit Sub
                                 End If
 
@@ -254,6 +256,7 @@ Partial Public Class PurAnalysRepModule
 
                             End While
                         End If
+                        rs.Close()
 
                         rs_vouchercode.MoveNext()
                     End While
@@ -407,9 +410,11 @@ Partial Public Class PurAnalysRepModule
 
                     MastList.Items.Add(ListItm)
                 End If
+                rs_vouchercode.Close()
 
                 rs_pgrp.MoveNext()
             End While
+            rs_pgrp.Close()
             MastList.EndUpdate()
 
             ' A finished build leaves the same flags and hidden progress bar as a stop request.
