@@ -166,7 +166,11 @@ Partial Public Class PurAnalysRepModule
         While Not rs.EOF  ''till the number of master is finish
             ' reportAbort must be False when the loop starts, or the report stops at the first
             ' party. It is checked once per party so a stop request takes effect between rows.
-            If reportAbort = True Then Exit Sub
+            If reportAbort = True Then
+                MastList.EndUpdate()
+                PrgressBar.Visible = False
+                Exit Sub
+            End If
 
             ' Example: the 3rd of 12 parties sets the bar to 3 / 12 * 100 = 25.
             PrgressBar.Value = (tran_count / rs.RecordCount) * 100
