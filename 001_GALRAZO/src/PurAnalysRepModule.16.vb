@@ -32,10 +32,12 @@ Partial Public Class PurAnalysRepModule
             MastList.Columns.Add("Party Name", 330, HorizontalAlignment.Left)
         End If
 
-        If GlobalSettings.Comp_GSTType <> "VAT" Then
-            MastList.Columns.Add("GSTIN No.", 100, HorizontalAlignment.Left)
-        Else
-            MastList.Columns.Add("TIN No.", 100, HorizontalAlignment.Left)
+        If ReportFilters(8) = "Y" Then
+            If GlobalSettings.Comp_GSTType <> "VAT" Then
+                MastList.Columns.Add("GSTIN No.", 100, HorizontalAlignment.Left)
+            Else
+                MastList.Columns.Add("TIN No.", 100, HorizontalAlignment.Left)
+            End If
         End If
 
         If ReportFilters(5) = "Nett Purchase" Then
@@ -135,6 +137,9 @@ Partial Public Class PurAnalysRepModule
         RecordCounter = 1
         While SelectedMasterRecordset.EOF = False
             If GlobalSettings.reportAbort = True Then
+                SelectedMasterRecordset.Close()
+                MastList.EndUpdate()
+                PrgressBar.Visible = False
                 Exit Sub
             End If
             PrgressBar.Value = CInt(RecordCounter / SelectedMasterRecordset.RecordCount * 100)
@@ -299,6 +304,7 @@ Partial Public Class PurAnalysRepModule
                 End If
                 SelectedMasterRecordset1.MoveNext()
             End While
+            SelectedMasterRecordset1.Close()
             artotal(0) = ""
             artotal(1) = ""
             artotal(2) = ""
@@ -816,6 +822,7 @@ Partial Public Class PurAnalysRepModule
 
             SelectedMasterRecordset.MoveNext()
         End While
+        SelectedMasterRecordset.Close()
         MastList.EndUpdate()
         GlobalSettings.tmpentercnt = True
         GlobalSettings.reportAbort = True
