@@ -153,9 +153,9 @@ Partial Public Class PurAnalysRepModule
         ' This runs only once the column set for the current options is complete, under the key
         ' "PurchaseOnePartyGroupAllItems".
         Call LoadColumnLayout("PurchaseOnePartyGroupAllItems", MastList)
-        ' Indices 0 to 13 give 14 cells. Each column added above takes one cell, in the same
+        ' Indices 0 to 16 give 17 cells. Each column added above takes one cell, in the same
         ' order.
-        Dim listarray(13) As String
+        Dim listarray(16) As String
         Dim lvdate As System.Windows.Forms.ListViewItem
         Dim Str As String
         MastList.BeginUpdate()
@@ -193,7 +193,11 @@ Partial Public Class PurAnalysRepModule
             ' leaves the rows already added in the list. Nothing in this method sets the flag back
             ' to False, so the caller must clear it before calling, or the loop leaves at the
             ' first item.
-            If AppGlobals.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then
+                MastList.EndUpdate()
+                PrgressBar.Visible = False
+                Exit Sub
+            End If
             ' ProgressIndex starts at 1 and is raised after use, so the bar reaches 100 on the
             ' last item. For example, the 3rd of 12 items sets 3/12*100 = 25. Option Strict Off
             ' converts the Double to the Integer Value implicitly.
@@ -385,7 +389,7 @@ Partial Public Class PurAnalysRepModule
 
             ' The row array is cleared for each item, so cells of columns not written this time
             ' are blank rather than left over from the previous item.
-            For i1 As Integer = 0 To 13
+            For i1 As Integer = 0 To 16
                 listarray(i1) = ""
             Next
             ' Zero balance checkbox
