@@ -394,7 +394,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
                         Throw_Total_Footer(5) = FormatValue(Throw_Total_Footer(5) + CDbl(dtMaster.Fields("amt").Value), 2)
                         amtcount1 += dtMaster.Fields("amt").Value
-                    ElseIf ReportFilters(13) = "N" And ReportFilters(14) = "N" Then
+                    ElseIf ReportFilters(13) = "N" Then
                         If ReportFilters(12) = "Main" Then
                             MyRow(3) = FormatValue(dtMaster.Fields("qty").Value, 2)
                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
@@ -479,7 +479,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
                         Throw_Total_Footer(7) = FormatValue(Throw_Total_Footer(7) + CDbl(dtMaster.Fields("amt").Value), 2)
                         amtcount1 += dtMaster.Fields("amt").Value
-                    ElseIf ReportFilters(13) = "N" And ReportFilters(14) = "N" Then
+                    ElseIf ReportFilters(13) = "N" Then
                         If ReportFilters(12) = "Main" Then
                             MyRow(4) = FormatValue(dtMaster.Fields("qty").Value, 2)
                             If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
@@ -564,7 +564,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
                         Throw_Total_Footer(9) = FormatValue(Throw_Total_Footer(9) + CDbl(dtMaster.Fields("amt").Value), 2)
                         amtcount1 += dtMaster.Fields("amt").Value
-                    ElseIf ReportFilters(13) = "N" And ReportFilters(14) = "N" Then
+                    ElseIf ReportFilters(13) = "N" Then
                         If ReportFilters(12) = "Main" Then
                             MyRow(5) = FormatValue(dtMaster.Fields("qty").Value, 2)
                             If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
@@ -648,7 +648,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(11))) = 0 Then Throw_Total_Footer(11) = 0
                         Throw_Total_Footer(11) = FormatValue(Throw_Total_Footer(11) + CDbl(dtMaster.Fields("amt").Value), 2)
                         amtcount1 += dtMaster.Fields("amt").Value
-                    ElseIf ReportFilters(13) = "N" And ReportFilters(14) = "N" Then
+                    ElseIf ReportFilters(13) = "N" Then
                         If ReportFilters(12) = "Main" Then
                             MyRow(6) = FormatValue(dtMaster.Fields("qty").Value, 2)
                             If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
@@ -734,7 +734,7 @@ Partial Public Class PurAnalysRepModule
                         Throw_Total_Footer(13) = FormatValue(Throw_Total_Footer(13) + CDbl(dtMaster.Fields("amt").Value), 2)
                         amtcount1 += dtMaster.Fields("amt").Value
 
-                    ElseIf ReportFilters(13) = "N" And ReportFilters(14) = "N" Then
+                    ElseIf ReportFilters(13) = "N" Then
 
 
                         If ReportFilters(12) = "Main" Then
@@ -825,7 +825,7 @@ Partial Public Class PurAnalysRepModule
                         Throw_Total_Footer(15) = FormatValue(Throw_Total_Footer(15) + CDbl(dtMaster.Fields("amt").Value), 2)
                         amtcount1 += dtMaster.Fields("amt").Value
 
-                    ElseIf ReportFilters(13) = "N" And ReportFilters(14) = "N" Then
+                    ElseIf ReportFilters(13) = "N" Then
                         If ReportFilters(12) = "Main" Then
                             MyRow(8) = FormatValue(dtMaster.Fields("qty").Value, 2)
                             If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
@@ -915,7 +915,7 @@ Partial Public Class PurAnalysRepModule
                         amtcount1 += dtMaster.Fields("amt").Value
 
 
-                    ElseIf ReportFilters(13) = "N" And ReportFilters(14) = "N" Then
+                    ElseIf ReportFilters(13) = "N" Then
                         If ReportFilters(12) = "Main" Then
                             MyRow(9) = FormatValue(dtMaster.Fields("qty").Value, 2)
                             If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
@@ -1004,7 +1004,7 @@ Partial Public Class PurAnalysRepModule
                         Throw_Total_Footer(19) = FormatValue(Throw_Total_Footer(19) + CDbl(dtMaster.Fields("amt").Value), 2)
                         amtcount1 += dtMaster.Fields("amt").Value
 
-                    ElseIf ReportFilters(13) = "N" And ReportFilters(14) = "N" Then
+                    ElseIf ReportFilters(13) = "N" Then
                         If ReportFilters(12) = "Main" Then
                             MyRow(10) = FormatValue(dtMaster.Fields("qty").Value, 2)
                             If Len(Trim(Throw_Total_Footer(10))) = 0 Then Throw_Total_Footer(10) = 0
@@ -1090,7 +1090,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(21))) = 0 Then Throw_Total_Footer(21) = 0
                         Throw_Total_Footer(21) = FormatValue(Throw_Total_Footer(21) + CDbl(dtMaster.Fields("amt").Value), 2)
                         amtcount1 += dtMaster.Fields("amt").Value
-                    ElseIf ReportFilters(13) = "N" And ReportFilters(14) = "N" Then
+                    ElseIf ReportFilters(13) = "N" Then
                         If ReportFilters(12) = "Main" Then
                             MyRow(11) = FormatValue(dtMaster.Fields("qty").Value, 2)
                             If Len(Trim(Throw_Total_Footer(11))) = 0 Then Throw_Total_Footer(11) = 0
@@ -1175,7 +1175,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(23))) = 0 Then Throw_Total_Footer(23) = 0
                         Throw_Total_Footer(23) = FormatValue(Throw_Total_Footer(23) + CDbl(dtMaster.Fields("amt").Value), 2)
                         amtcount1 += dtMaster.Fields("amt").Value
-                    ElseIf ReportFilters(13) = "N" And ReportFilters(14) = "N" Then
+                    ElseIf ReportFilters(13) = "N" Then
                         If ReportFilters(12) = "Main" Then
                             MyRow(12) = FormatValue(dtMaster.Fields("qty").Value, 2)
                             If Len(Trim(Throw_Total_Footer(12))) = 0 Then Throw_Total_Footer(12) = 0
@@ -1262,7 +1262,7 @@ Partial Public Class PurAnalysRepModule
                         Throw_Total_Footer(25) = FormatValue(Throw_Total_Footer(25) + CDbl(dtMaster.Fields("amt").Value), 2)
                         amtcount1 += dtMaster.Fields("amt").Value
 
-                    ElseIf ReportFilters(13) = "N" And ReportFilters(14) = "N" Then
+                    ElseIf ReportFilters(13) = "N" Then
                         If ReportFilters(12) = "Main" Then
                             MyRow(13) = FormatValue(dtMaster.Fields("qty").Value, 2)
                             If Len(Trim(Throw_Total_Footer(13))) = 0 Then Throw_Total_Footer(13) = 0
@@ -1298,7 +1298,7 @@ Partial Public Class PurAnalysRepModule
                     MyRow(27) = FormatValue(amtcount1, 2)
                     If Len(Trim(Throw_Total_Footer(27))) = 0 Then Throw_Total_Footer(27) = 0
                     Throw_Total_Footer(27) = FormatValue(Throw_Total_Footer(27) + amtcount1, 2)
-                ElseIf ReportFilters(13) = "N" And ReportFilters(14) = "N" Then
+                ElseIf ReportFilters(13) = "N" Then
                     MyRow(14) = FormatValue(count1, 2)
                     If Len(Trim(Throw_Total_Footer(14))) = 0 Then Throw_Total_Footer(14) = 0
                     Throw_Total_Footer(14) = FormatValue(Throw_Total_Footer(14) + count1, 2)
