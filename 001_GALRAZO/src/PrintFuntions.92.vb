@@ -165,6 +165,7 @@ Partial Public Class PrintFuntions
                     End If
                 End If
 
+                If TmpStr.EndsWith(" , ") Then TmpStr = TmpStr.Substring(0, TmpStr.Length - 3)
                 ' MRP prints only when the MRP flag is set and the stored value is nonzero.
                 If Not (IsDBNull(DatabaseHandles.CacheRecordset.Fields("MRP").Value)) And MRP = True Then
                     If DatabaseHandles.CacheRecordset.Fields("MRP").Value <> 0 Then
