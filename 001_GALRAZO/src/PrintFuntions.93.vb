@@ -40,7 +40,7 @@ Partial Public Class PrintFuntions
     ''' <summary>
     ''' Builds one TEXT block from the MainQty of every parameter row of one voucher item. Each row
     ''' ends with "&lt;NewRow&gt;", the last one included. For example, values 5, -2, NULL and 0
-    ''' give rows for 5, 2 and 0, and none for the stored 0. ParaSrno has no effect on the result.
+    ''' give rows for 5, 2, 0 and 0. ParaSrno has no effect on the result.
     ''' </summary>
     Public Function Param_Qty_Main_Continue(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long, Optional ByVal ParaSrno As Long = 1) As String
         Dim RStemp As String
@@ -55,9 +55,9 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             While DatabaseHandles.CacheRecordset.EOF = False
                 If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
-                    ' A stored zero matches neither this test nor the negative one, so it adds no
-                    ' row. A NULL adds a formatted zero row, so zero and NULL print differently.
-                    If DatabaseHandles.CacheRecordset.Fields(0).Value > 0 Then
+                    ' A stored zero adds a formatted zero row, as a NULL does, so the rows stay
+                    ' aligned with the other parameter columns.
+                    If DatabaseHandles.CacheRecordset.Fields(0).Value >= 0 Then
                         RSTEMP1 = RSTEMP1 + KPMainQtyFormat(DatabaseHandles.CacheRecordset.Fields(0).Value) + "<NewRow>"
                     End If
                     ' Negative quantities are printed as their magnitude, so the sign never
@@ -76,7 +76,7 @@ Partial Public Class PrintFuntions
 
     ''' <summary>
     ''' Same rules as Param_Qty_Main_Continue for the AltQty column, formatted by KPAltQtyFormat.
-    ''' Zero adds no row, negatives print as magnitude and NULL prints as zero.
+    ''' Negatives print as magnitude and NULL prints as zero.
     ''' </summary>
     Public Function Param_Qty_Alt_Continue(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long, Optional ByVal ParaSrno As Long = 1) As String
         Dim RStemp, RSTEMP1 As String
@@ -88,7 +88,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             While DatabaseHandles.CacheRecordset.EOF = False
                 If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
-                    If DatabaseHandles.CacheRecordset.Fields(0).Value > 0 Then
+                    If DatabaseHandles.CacheRecordset.Fields(0).Value >= 0 Then
                         RStemp = RStemp + KPAltQtyFormat(DatabaseHandles.CacheRecordset.Fields(0).Value) + "<NewRow>"
                     End If
                     If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then RStemp = RStemp + KPAltQtyFormat(DatabaseHandles.CacheRecordset.Fields(0).Value * -1) + "<NewRow>"
@@ -119,7 +119,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             While DatabaseHandles.CacheRecordset.EOF = False
                 If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
-                    If DatabaseHandles.CacheRecordset.Fields(0).Value > 0 Then
+                    If DatabaseHandles.CacheRecordset.Fields(0).Value >= 0 Then
                         RStemp = RStemp + KPSubQtyFormat(DatabaseHandles.CacheRecordset.Fields(0).Value) + "<NewRow>"
                     End If
                     If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then RStemp = RStemp + KPSubQtyFormat(DatabaseHandles.CacheRecordset.Fields(0).Value * -1) + "<NewRow>"
@@ -150,7 +150,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             While DatabaseHandles.CacheRecordset.EOF = False
                 If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
-                    If DatabaseHandles.CacheRecordset.Fields(0).Value > 0 Then
+                    If DatabaseHandles.CacheRecordset.Fields(0).Value >= 0 Then
                         ' The sign is dropped for all price and amount columns, so a credit and a
                         ' debit of the same size print alike.
                         RStemp = RStemp + NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2) + "<NewRow>"
@@ -180,7 +180,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             While DatabaseHandles.CacheRecordset.EOF = False
                 If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
-                    If DatabaseHandles.CacheRecordset.Fields(0).Value > 0 Then
+                    If DatabaseHandles.CacheRecordset.Fields(0).Value >= 0 Then
                         RStemp = RStemp + NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2) + "<NewRow>"
                     End If
                     If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then RStemp = RStemp + NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2) + "<NewRow>"
@@ -208,7 +208,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             While DatabaseHandles.CacheRecordset.EOF = False
                 If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
-                    If DatabaseHandles.CacheRecordset.Fields(0).Value > 0 Then
+                    If DatabaseHandles.CacheRecordset.Fields(0).Value >= 0 Then
                         RStemp = RStemp + NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2) + "<NewRow>"
                     End If
                     If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then RStemp = RStemp + NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2) + "<NewRow>"
@@ -266,7 +266,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             While DatabaseHandles.CacheRecordset.EOF = False
                 If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
-                    If DatabaseHandles.CacheRecordset.Fields(0).Value > 0 Then
+                    If DatabaseHandles.CacheRecordset.Fields(0).Value >= 0 Then
                         RStemp = RStemp + NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2) + "<NewRow>"
                     End If
                     If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then RStemp = RStemp + NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2) + "<NewRow>"
@@ -294,7 +294,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             While DatabaseHandles.CacheRecordset.EOF = False
                 If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
-                    If DatabaseHandles.CacheRecordset.Fields(0).Value > 0 Then
+                    If DatabaseHandles.CacheRecordset.Fields(0).Value >= 0 Then
                         RStemp = RStemp + NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2) + "<NewRow>"
                     End If
                     If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then RStemp = RStemp + NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2) + "<NewRow>"
@@ -322,7 +322,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             While DatabaseHandles.CacheRecordset.EOF = False
                 If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
-                    If DatabaseHandles.CacheRecordset.Fields(0).Value > 0 Then
+                    If DatabaseHandles.CacheRecordset.Fields(0).Value >= 0 Then
                         RStemp = RStemp + NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2) + "<NewRow>"
                     End If
                     If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then RStemp = RStemp + NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2) + "<NewRow>"
