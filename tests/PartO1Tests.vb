@@ -213,6 +213,13 @@ Public Class PartO1Tests
     End Sub
 
     <Fact>
+    Public Sub TheHSNSummaryLinePrintsTheCodeAsStored()
+        ' P/1's HSN 6205 at 12%: 17000, 1020 CGST and as much SGST, 2040 tax.
+        Assert.Equal("{TEXT,6205,15,L}{TEXT,12.00%,9,R}{TEXT,17,000.00,10,R}{TEXT,1,020.00,10,R}{TEXT,1,020.00,10,R}{TEXT,2,040.00,10,R}",
+            P.Tax_Summary_With_HSN_Line1(V("P/1"), 1, "6205"))
+    End Sub
+
+    <Fact>
     Public Sub BillSundries()
         Dim S1 As Long = V("S/1")
         Assert.Equal("Packing Charges", P.Bill_Sundry1_Name(S1, 1))
