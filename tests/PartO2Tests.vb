@@ -113,6 +113,18 @@ Public Class PartO2Tests
     End Sub
 
     <Fact>
+    Public Sub BatchDatesOfEachLine()
+        ' Nothing in a voucher's save writes BatchDetails: one batch on each of P/1's two lines,
+        ' each with its own dates.
+        Dim P1 As Long = V("P/1")
+        For Each B As Object() In {New Object() {1, Co.Code("Shirt"), "2025-12-31", "2024-01-10"}, New Object() {2, Co.Code("Trouser"), "2026-03-31", "2024-02-20"}}
+            DatabaseHandles.Connection2.Execute("INSERT INTO BatchDetails (Vchcode, Vchtype, VchNo, Dated, ExpDated, MfgDated, BatchNo, MasterCode1, MasterCode2, ItemSrno, Srno, MainQty) VALUES (" &
+                P1 & ", " & PURCHASE & ", 'P/1', '2024-06-16', '" & B(2) & "', '" & B(3) & "', 'PB-" & B(0) & "', " & Co.Code("Main Store") & ", " & B(1) & ", " & B(0) & ", 1, 10)")
+        Next
+        Assert.Equal({"31-12-2025", "10-01-2024", "31-03-2026", "20-02-2024"}, {P.Batch_Expiry_Date(P1, 1), P.Batch_Mfg_Date(P1, 1), P.Batch_Expiry_Date(P1, 2), P.Batch_Mfg_Date(P1, 2)})
+    End Sub
+
+    <Fact>
     Public Sub ParametersOfALine()
         ' S/1's parameter lines (ItemParameterDetails; R/1 has settled its bill, so S/1 is not saved
         ' again): its 5 Shirts as 3 Red M and 2 Blue L, going out (negative quantity) as a sale keeps them.
