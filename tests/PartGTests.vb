@@ -521,3 +521,64 @@ Public Class PartGTests
     End Function
 
 End Class
+
+''' <summary>
+''' Production reports on GReportsCompany with, in June 2024, job card JC/1 (27-Jun) of 3 Shirt for
+''' Ram Traders through Stitching with one parameter line, before any status is given. Job cards,
+''' their reference rows (OpenJobCardRef) and the entries that work them (Tran1.JCrdVchcode, JobCard)
+''' are kept by screens outside this project, so they are put in here.
+''' </summary>
+Public Class PartGTestsJobCards
+    Implements IClassFixture(Of GReportsCompany), IDisposable
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
+    Private ReadOnly Runner As New ReportRunner()
+
+    Public Sub New(ByVal Fixture As GReportsCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO Tran1 (VchCode, VchType, Dated, VchNo, V1, V5, V8, V10) SELECT MAX(VchCode) + 1, 42, ?, 'JC/1', ?, ?, ?, 3 FROM Tran1",
+            New Object() {#6/27/2024#, Co.Code("Ram Traders"), Co.Code("Shirt"), Co.Code("Pcs")})
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO Tran2 (VchCode, VchType, MasterCode1) SELECT VchCode, 42, ? FROM Tran1 WHERE VchNo = 'JC/1'", New Object() {Co.Code("Stitching")})
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO ItemParameterDetails (VchCode, VchType, ItemCode, MainQty, Para1, Para2, Para3, Para4, Para5) SELECT VchCode, 42, ?, 3, 'Red', 'XL', '', '', '' FROM Tran1 WHERE VchNo = 'JC/1'", New Object() {Co.Code("Shirt")})
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each Tbl As String In {"ItemParameterDetails", "Tran2", "OpenJobCardRef", "JobCard", "Tran1"}
+            DatabaseHandles.Connection2.Execute("DELETE FROM " & Tbl & " WHERE VchCode IN (SELECT VchCode FROM Tran1 WHERE VchNo IN ('JC/1', 'JP/1'))")
+        Next
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub JobCardStatementShowsTheProcessesOfACardWithNoStatusYet()
+        Dim List As Windows.Forms.ListView = Runner.Run("ProdRepModule", "loadOpenJobCardSatusReport12", 0, F, 1, T, 2, "Main", 7, "Y", 8, "Y")
+        Assert.Equal({"27-06-2024|JC/1|Shirt|3.00|Pcs", "||Parameters : Red||", "||Stitching||"}, Rows(List))
+    End Sub
+
+    <Fact>
+    Public Sub JobCardStatusIsCompleteOnceTheEntryThatWorksItIsDone()
+        ' Reference 201 of JC/1, worked by production JP/1 (28-Jun), not yet done.
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO OpenJobCardRef (Dated, RefCode, VchNo, VchCode, VchType, Srno, ItemCode, ProcessCode, MainQty, MainUnit) SELECT Dated, 201, VchNo, VchCode, 42, 1, V5, ?, V10, V8 FROM Tran1 WHERE VchNo = 'JC/1'", New Object() {Co.Code("Stitching")})
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO Tran1 (VchCode, VchType, Dated, VchNo, JCrdVchcode, JCrdRequire) SELECT MAX(VchCode) + 1, ?, ?, 'JP/1', 201, 1 FROM Tran1", New Object() {PRODUCTION, #6/28/2024#})
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO JobCard (VchCode, VchNo, ItemCode, Status) SELECT VchCode, VchNo, ?, 0 FROM Tran1 WHERE VchNo = 'JP/1'", New Object() {Co.Code("Shirt")})
+        Assert.Equal("27-06-2024|JC/1|Shirt|3.00|Pcs|Working", Row(Runner.Run("ProdRepModule", "loadOpenJobCardDetailed", 0, F, 1, T, 2, "Main"), 0))
+        DatabaseHandles.Connection2.Execute("UPDATE JobCard SET Status = 1 WHERE VchNo = 'JP/1'")
+        Assert.Equal("27-06-2024|JC/1|Shirt|3.00|Pcs|Complete", Row(Runner.Run("ProdRepModule", "loadOpenJobCardDetailed", 0, F, 1, T, 2, "Main"), 0))
+    End Sub
+
+    <Fact>
+    Public Sub CostSheetWithSixParametersKeepsItsTotalUnderAmount()
+        Dim Inv As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Try
+            AppGlobals.InventorySettings.udtInvParameterDet.NumberofParameter = 6
+            Dim List As Windows.Forms.ListView = Runner.Run("ProdRepModule", "loadcostsheetbillmaterial", 0, "Shirt Kit", 1, T, 2, "Weighted Average", 3, "1", 4, "All Location", 5, "Y", 6, "Y")
+            Assert.Equal("Amount", List.Columns(12).Text)
+            Assert.Equal("Grand Total||||||||||||1,334.00", Row(List, 3))
+        Finally
+            AppGlobals.InventorySettings = Inv
+        End Try
+    End Sub
+End Class
