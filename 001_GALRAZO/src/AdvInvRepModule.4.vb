@@ -125,9 +125,8 @@ Partial Public Class AdvInvRepModule
                 ' 41 slots, more than the widest row needs. The ListViewItem gets all of them, and
                 ' subitems beyond the last column have no header and are not shown.
                 ReDim Throw_Vch_Rcds(40)
-                ' SignOnce is set once per config row, not once per issue row. Only the very first
-                ' return row in the whole listing seeds totdelivery from d_qty. Later return rows,
-                ' even under other issues, keep adding to the same running value.
+                ' SignOnce is cleared again for each issue row, so the first return row under each
+                ' issue seeds totdelivery from d_qty. Later return rows under it add to that value.
                 SignOnce = False
 
                 Dim itemamt As Double
@@ -381,6 +380,7 @@ Partial Public Class AdvInvRepModule
                     ' therefore follows posting order.
                     SQLStr2 = SQLStr2 & "   order by dated,vchcode,refcode"
 
+                    SignOnce = False
                     RsTemp = New ADODB.Recordset()
                     RsTemp = ExecuteQuery.RunSqlQueryReturn(SQLStr2, 1)
 
@@ -552,13 +552,15 @@ Partial Public Class AdvInvRepModule
                         End If
 
 
-                        Throw_Vch_Rcds(fillindex) = ToTwoDigitRounded(totadjusted, 2)
-                        If Len(Trim(Throw_Total_Footer(fillindex))) = 0 Then
-                            Throw_Total_Footer(fillindex) = 0
-                        End If
+                        If ReportFilters(6) <> "Y" Then
+                            Throw_Vch_Rcds(fillindex) = ToTwoDigitRounded(totadjusted, 2)
+                            If Len(Trim(Throw_Total_Footer(fillindex))) = 0 Then
+                                Throw_Total_Footer(fillindex) = 0
+                            End If
 
-                        Throw_Total_Footer(fillindex) = ToTwoDigitRounded(Throw_Total_Footer(fillindex) + totadjusted, 2)
-                        fillindex = fillindex + 1
+                            Throw_Total_Footer(fillindex) = ToTwoDigitRounded(Throw_Total_Footer(fillindex) + totadjusted, 2)
+                            fillindex = fillindex + 1
+                        End If
                         cum_total_adjusted = cum_total_adjusted + totadjusted
 
 
@@ -776,6 +778,7 @@ Partial Public Class AdvInvRepModule
                 SQLStr1 = SQLStr1 & "    )"
                 SQLStr2 = SQLStr2 & "   order by dated,vchcode,refcode"
 
+                SignOnce = False
                 RsTemp = New ADODB.Recordset()
                 RsTemp = ExecuteQuery.RunSqlQueryReturn(SQLStr2, 1)
 
@@ -845,8 +848,8 @@ Partial Public Class AdvInvRepModule
                     End If
 
                     ' Same running pending as the parameter branch, built from v1. For example,
-                    ' d_qty 10 with v1 = -3 gives 7, and a next v1 of -2 gives 5. SignOnce is not
-                    ' reset per issue, so the value carries across issues.
+                    ' d_qty 10 with v1 = -3 gives 7, and a next v1 of -2 gives 5. SignOnce is
+                    ' cleared for each issue, as in the parameter branch.
                     If SignOnce = False Then
                         totdelivery = Delivery_found + RsTemp.Fields("v1").Value
                         SignOnce = True
@@ -870,13 +873,15 @@ Partial Public Class AdvInvRepModule
                     End If
 
 
-                    Throw_Vch_Rcds(fillindex) = ToTwoDigitRounded(totadjusted, 2)
-                    If Len(Trim(Throw_Total_Footer(fillindex))) = 0 Then
-                        Throw_Total_Footer(fillindex) = 0
-                    End If
+                    If ReportFilters(6) <> "Y" Then
+                        Throw_Vch_Rcds(fillindex) = ToTwoDigitRounded(totadjusted, 2)
+                        If Len(Trim(Throw_Total_Footer(fillindex))) = 0 Then
+                            Throw_Total_Footer(fillindex) = 0
+                        End If
 
-                    Throw_Total_Footer(fillindex) = ToTwoDigitRounded(Throw_Total_Footer(fillindex) + totadjusted, 2)
-                    fillindex = fillindex + 1
+                        Throw_Total_Footer(fillindex) = ToTwoDigitRounded(Throw_Total_Footer(fillindex) + totadjusted, 2)
+                        fillindex = fillindex + 1
+                    End If
                     cum_total_adjusted = cum_total_adjusted + totadjusted
 
 
