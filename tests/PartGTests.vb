@@ -582,3 +582,83 @@ Public Class PartGTestsJobCards
         End Try
     End Sub
 End Class
+
+''' <summary>
+''' The job charges and in-house finished goods job work statements on part G's company. The
+''' finished goods tracking rows (TrackFinishGoods), which screens outside this project write, are
+''' put in by SQL for job FG-1 of Shyam and Sons: Shirts received on MRN/2 (6, tracking T-6) and
+''' PCR/1 (3, T-3), of which JW/2 clears 2 of the first and RRI/1 1 of the second; each case takes
+''' them out again.
+''' </summary>
+Public Class PartGTestsJobWork
+    Implements IClassFixture(Of GReportsCompany), IDisposable
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
+    Private ReadOnly Runner As New ReportRunner()
+
+    Public Sub New(ByVal Fixture As GReportsCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub JobChargesStatementListsAChallanDueAfterTheRange()
+        ' JT/1 (22-Jun, 2 Shirt, charges 60) numbered 7, and its billing by P/1 (charges 30), both
+        ' due 5-Jul: nothing of the reference falls due in June, so its quantities show 0.
+        DatabaseHandles.Connection2.Execute("UPDATE VchItemRef SET VchNo = '7', DueDate = #05-Jul-2024# WHERE RefCode = 103")
+        Try
+            Dim List As Windows.Forms.ListView = Runner.Run("ProdRepModule", "LoadPending_job_charges_statement3", 0, F, 1, T, 2, "7", 3, "Main", 4, "Y")
+            Assert.Equal({"22-06-2024|7||Shyam and Sons|Shirt|0.00|0.00|0.00|Pcs|60.00|R103", "15-06-2024|7||Shyam and Sons|Shirt|0.00|0.00|0.00|Pcs|-30.00|R103"}, Rows(List))
+        Finally
+            DatabaseHandles.Connection2.Execute("UPDATE VchItemRef SET VchNo = 'JT/1', DueDate = Dated WHERE RefCode = 103 AND Method = 1")
+            DatabaseHandles.Connection2.Execute("UPDATE VchItemRef SET VchNo = 'P/1', DueDate = Dated WHERE RefCode = 103 AND Method = 2")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub InHouseJobStatementListsEachDeliveryWithItsOwnClearings()
+        Tracking()
+        Try
+            ' Each receipt is followed by its own clearing only, with that receipt's pending and tracking ID.
+            Dim List As Windows.Forms.ListView = Runner.Run("ProdRepModule", "LoadPending_job_charges_statement_sale1", 0, "Shyam and Sons", 1, "Shirt", 2, F, 3, T, 5, "Y", 6, "Y", 7, "FG-1")
+            Assert.Equal({"11-06-2024|MRN/2 ; |Shyam and Sons|Shirt|Pcs|6.00|2.00|4.00|T-6", "19-06-2024|JW/2 ; |Shyam and Sons|Shirt|Pcs|0.00|2.00|4.00|T-6",
+                          "18-06-2024|PCR/1 ; |Shyam and Sons|Shirt|Pcs|3.00|1.00|2.00|T-3", "21-06-2024|RRI/1 ; |Shyam and Sons|Shirt|Pcs|0.00|1.00|2.00|T-3"}, Rows(List))
+        Finally
+            Untrack()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub InHouseJobSummaryCountsDaysFromTheReceipt()
+        ' Days runs from each receipt to 30-Jun, also where the regional settings put the month first.
+        Tracking()
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            Dim List As Windows.Forms.ListView = Runner.Run("ProdRepModule", "LoadPending_job_charges_statement_sale", 0, "ALL", 3, "ALL", 6, F, 7, T, 8, "Name", 9, "Y", 10, "Y", 11, "Y")
+            Assert.Equal({"11-06-2024|FG-1||Shyam and Sons|Shirt|Blue|M|Pcs|6.00|2.00|4.00|T-6|19", "18-06-2024|FG-1||Shyam and Sons|Shirt|Blue|M|Pcs|3.00|1.00|2.00|T-3|12"}, Rows(List))
+        Finally
+            Untrack()
+        End Try
+    End Sub
+
+    Private Sub Tracking()
+        For Each R As Object() In {New Object() {"MRN/2", 1, 201, 6, "T-6"}, New Object() {"PCR/1", 1, 202, 3, "T-3"}, New Object() {"JW/2", 2, 201, -2, ""}, New Object() {"RRI/1", 2, 202, -1, ""}}
+            AccountingVoucherUDT.RunParamQuery("INSERT INTO TrackFinishGoods (Srno, VchCode, JobId, Method, Dated, DueDated, VchType, SeriesCode, PartyCode, ItemCode, V1, V4, RefCode, TrackID) " &
+                "SELECT 1, VchCode, 'FG-1', ?, Dated, Dated, VchType, SeriesCode, ?, ?, ?, ?, ?, ? FROM Tran1 WHERE VchNo = ?",
+                New Object() {R(1), Co.Code("Shyam and Sons"), Co.Code("Shirt"), R(3), Co.Code("Pcs"), R(2), R(4), R(0)})
+            ' A receipt's item parameters (colour Blue, size M), kept by a screen outside this project.
+            If R(1) = 1 Then AccountingVoucherUDT.RunParamQuery("INSERT INTO FGParameterDetails (Vchcode, Vchtype, ItemCode, ItemSrno, Srno, Para1, Para2, TrackingID) SELECT VchCode, VchType, ?, 1, 1, 'Blue', 'M', ? FROM Tran1 WHERE VchNo = ?", New Object() {Co.Code("Shirt"), R(4), R(0)})
+        Next
+    End Sub
+
+    Private Sub Untrack()
+        DatabaseHandles.Connection2.Execute("DELETE FROM TrackFinishGoods WHERE JobId = 'FG-1'")
+        DatabaseHandles.Connection2.Execute("DELETE FROM FGParameterDetails WHERE TrackingID IN ('T-6', 'T-3')")
+    End Sub
+End Class
