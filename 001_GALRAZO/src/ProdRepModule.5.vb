@@ -205,9 +205,9 @@ Partial Public Class ProdRepModule
                     colindex = colindex + 1
                 End If
                 If ReportFilters(3) = "Alternate" Then
-                    ColumnsData(COLIndex) = FormatDecimals(ourRs.Fields("Altqty").Value, 2)
+                    ColumnsData(COLIndex) = FormatDecimals(If(IsDBNull(ourRs.Fields("Altqty").Value), 0, ourRs.Fields("Altqty").Value), 2)
                     If Len(Trim(Throw_Total_Footer(colindex))) = 0 Then Throw_Total_Footer(colindex) = 0
-                    Throw_Total_Footer(colindex) = FormatDecimals(CDbl(Throw_Total_Footer(colindex)) + CDbl(ourRs.Fields("Altqty").Value), 2)
+                    Throw_Total_Footer(colindex) = FormatDecimals(CDbl(Throw_Total_Footer(colindex)) + CDbl(If(IsDBNull(ourRs.Fields("Altqty").Value), 0, ourRs.Fields("Altqty").Value)), 2)
                     colindex = colindex + 1
                     ColumnsData(COLIndex) = FormatDecimals(0, 2)
                     If Len(Trim(Throw_Total_Footer(colindex))) = 0 Then
@@ -225,9 +225,9 @@ Partial Public Class ProdRepModule
                     colindex = colindex + 1
                 End If
                 If ReportFilters(3) = "Sub" Then
-                    ColumnsData(COLIndex) = FormatDecimals(ourRs.Fields("SubQty").Value, 2)
+                    ColumnsData(COLIndex) = FormatDecimals(If(IsDBNull(ourRs.Fields("SubQty").Value), 0, ourRs.Fields("SubQty").Value), 2)
                     If Len(Trim(Throw_Total_Footer(colindex))) = 0 Then Throw_Total_Footer(colindex) = 0
-                    Throw_Total_Footer(colindex) = FormatDecimals(CDbl(Throw_Total_Footer(colindex)) + CDbl(ourRs.Fields("SubQty").Value), 2)
+                    Throw_Total_Footer(colindex) = FormatDecimals(CDbl(Throw_Total_Footer(colindex)) + CDbl(If(IsDBNull(ourRs.Fields("SubQty").Value), 0, ourRs.Fields("SubQty").Value)), 2)
                     colindex = colindex + 1
                     ColumnsData(COLIndex) = FormatDecimals(0, 2)
 
@@ -341,59 +341,59 @@ Partial Public Class ProdRepModule
                 colindex = colindex + 1
 
                 If ReportFilters(3) = "Main" Then
-                    ColumnsData(colindex) = FormatDecimals(ourRs.Fields("mainqty").Value, 2)
+                    ColumnsData(colindex) = FormatDecimals(If(IsDBNull(ourRs.Fields("mainqty").Value), 0, ourRs.Fields("mainqty").Value), 2)
                     If Len(Trim(Throw_Total_Footer(colindex))) = 0 Then Throw_Total_Footer(colindex) = 0
-                    Throw_Total_Footer(colindex) = FormatDecimals(CDbl(Throw_Total_Footer(colindex)) + CDbl(ourRs.Fields("mainqty").Value), 2)
+                    Throw_Total_Footer(colindex) = FormatDecimals(CDbl(Throw_Total_Footer(colindex)) + CDbl(If(IsDBNull(ourRs.Fields("mainqty").Value), 0, ourRs.Fields("mainqty").Value)), 2)
                     'pending
                     colindex = colindex + 1
-                    ColumnsData(colindex) = FormatDecimals(ourRs.Fields("M_Pqty").Value, 2)
+                    ColumnsData(colindex) = FormatDecimals(If(IsDBNull(ourRs.Fields("M_Pqty").Value), 0, ourRs.Fields("M_Pqty").Value), 2)
                     If Len(Trim(Throw_Total_Footer(colindex))) = 0 Then Throw_Total_Footer(colindex) = 0
-                    Throw_Total_Footer(colindex) = FormatDecimals(CDbl(Throw_Total_Footer(colindex)) + CDbl(ourRs.Fields("M_Pqty").Value), 2)
+                    Throw_Total_Footer(colindex) = FormatDecimals(CDbl(Throw_Total_Footer(colindex)) + CDbl(If(IsDBNull(ourRs.Fields("M_Pqty").Value), 0, ourRs.Fields("M_Pqty").Value)), 2)
                     'clear
                     colindex = colindex + 1
                     ' Cleared is negated both in the cell and in the footer, so the cell and its
                     ' total show the same sign.
-                    ColumnsData(colindex) = FormatDecimals(ourRs.Fields("M_clqty").Value * -1, 2)
+                    ColumnsData(colindex) = FormatDecimals(If(IsDBNull(ourRs.Fields("M_clqty").Value), 0, ourRs.Fields("M_clqty").Value) * -1, 2)
                     If Len(Trim(Throw_Total_Footer(colindex))) = 0 Then Throw_Total_Footer(colindex) = 0
-                    Throw_Total_Footer(colindex) = FormatDecimals(CDbl(Throw_Total_Footer(colindex)) + CDbl(ourRs.Fields("M_clqty").Value * -1), 2)
+                    Throw_Total_Footer(colindex) = FormatDecimals(CDbl(Throw_Total_Footer(colindex)) + CDbl(If(IsDBNull(ourRs.Fields("M_clqty").Value), 0, ourRs.Fields("M_clqty").Value) * -1), 2)
                     ColIndex = ColIndex + 1
                     ColumnsData(ColIndex) = ourRs.Fields("M_unit").Value
                     colindex = colindex + 1
                 End If
                 If ReportFilters(3) = "Alternate" Then
 
-                    ColumnsData(colindex) = FormatDecimals(ourRs.Fields("Altqty").Value, 2)
+                    ColumnsData(colindex) = FormatDecimals(If(IsDBNull(ourRs.Fields("Altqty").Value), 0, ourRs.Fields("Altqty").Value), 2)
                     If Len(Trim(Throw_Total_Footer(colindex))) = 0 Then Throw_Total_Footer(colindex) = 0
-                    Throw_Total_Footer(colindex) = FormatDecimals(CDbl(Throw_Total_Footer(colindex)) + CDbl(ourRs.Fields("Altqty").Value), 2)
+                    Throw_Total_Footer(colindex) = FormatDecimals(CDbl(Throw_Total_Footer(colindex)) + CDbl(If(IsDBNull(ourRs.Fields("Altqty").Value), 0, ourRs.Fields("Altqty").Value)), 2)
 
                     colindex = colindex + 1
-                    ColumnsData(colindex) = FormatDecimals(ourRs.Fields("A_Pqty").Value, 2)
+                    ColumnsData(colindex) = FormatDecimals(If(IsDBNull(ourRs.Fields("A_Pqty").Value), 0, ourRs.Fields("A_Pqty").Value), 2)
                     If Len(Trim(Throw_Total_Footer(colindex))) = 0 Then Throw_Total_Footer(colindex) = 0
-                    Throw_Total_Footer(colindex) = FormatDecimals(CDbl(Throw_Total_Footer(colindex)) + CDbl(ourRs.Fields("A_Pqty").Value), 2)
+                    Throw_Total_Footer(colindex) = FormatDecimals(CDbl(Throw_Total_Footer(colindex)) + CDbl(If(IsDBNull(ourRs.Fields("A_Pqty").Value), 0, ourRs.Fields("A_Pqty").Value)), 2)
                     'clear
                     colindex = colindex + 1
-                    ColumnsData(colindex) = FormatDecimals(ourRs.Fields("A_clqty").Value * -1, 2)
+                    ColumnsData(colindex) = FormatDecimals(If(IsDBNull(ourRs.Fields("A_clqty").Value), 0, ourRs.Fields("A_clqty").Value) * -1, 2)
                     If Len(Trim(Throw_Total_Footer(colindex))) = 0 Then Throw_Total_Footer(colindex) = 0
-                    Throw_Total_Footer(colindex) = FormatDecimals(CDbl(Throw_Total_Footer(colindex)) + CDbl(ourRs.Fields("A_clqty").Value * -1), 2)
+                    Throw_Total_Footer(colindex) = FormatDecimals(CDbl(Throw_Total_Footer(colindex)) + CDbl(If(IsDBNull(ourRs.Fields("A_clqty").Value), 0, ourRs.Fields("A_clqty").Value) * -1), 2)
                     ColIndex = ColIndex + 1
                     ColumnsData(ColIndex) = ourRs.Fields("A_unit").Value
                     colindex = colindex + 1
                 End If
 
                 If ReportFilters(3) = "Sub" Then
-                    ColumnsData(colindex) = FormatDecimals(ourRs.Fields("SubQty").Value, 2)
+                    ColumnsData(colindex) = FormatDecimals(If(IsDBNull(ourRs.Fields("SubQty").Value), 0, ourRs.Fields("SubQty").Value), 2)
                     If Len(Trim(Throw_Total_Footer(colindex))) = 0 Then Throw_Total_Footer(colindex) = 0
-                    Throw_Total_Footer(colindex) = FormatDecimals(CDbl(Throw_Total_Footer(colindex)) + CDbl(ourRs.Fields("SubQty").Value), 2)
+                    Throw_Total_Footer(colindex) = FormatDecimals(CDbl(Throw_Total_Footer(colindex)) + CDbl(If(IsDBNull(ourRs.Fields("SubQty").Value), 0, ourRs.Fields("SubQty").Value)), 2)
 
                     colindex = colindex + 1
-                    ColumnsData(colindex) = FormatDecimals(ourRs.Fields("S_Pqty").Value, 2)
+                    ColumnsData(colindex) = FormatDecimals(If(IsDBNull(ourRs.Fields("S_Pqty").Value), 0, ourRs.Fields("S_Pqty").Value), 2)
                     If Len(Trim(Throw_Total_Footer(colindex))) = 0 Then Throw_Total_Footer(colindex) = 0
-                    Throw_Total_Footer(colindex) = FormatDecimals(CDbl(Throw_Total_Footer(colindex)) + CDbl(ourRs.Fields("S_Pqty").Value), 2)
+                    Throw_Total_Footer(colindex) = FormatDecimals(CDbl(Throw_Total_Footer(colindex)) + CDbl(If(IsDBNull(ourRs.Fields("S_Pqty").Value), 0, ourRs.Fields("S_Pqty").Value)), 2)
                     'clear
                     colindex = colindex + 1
-                    ColumnsData(colindex) = FormatDecimals(ourRs.Fields("S_clqty").Value * -1, 2)
+                    ColumnsData(colindex) = FormatDecimals(If(IsDBNull(ourRs.Fields("S_clqty").Value), 0, ourRs.Fields("S_clqty").Value) * -1, 2)
                     If Len(Trim(Throw_Total_Footer(colindex))) = 0 Then Throw_Total_Footer(colindex) = 0
-                    Throw_Total_Footer(colindex) = FormatDecimals(CDbl(Throw_Total_Footer(colindex)) + CDbl(ourRs.Fields("S_clqty").Value * -1), 2)
+                    Throw_Total_Footer(colindex) = FormatDecimals(CDbl(Throw_Total_Footer(colindex)) + CDbl(If(IsDBNull(ourRs.Fields("S_clqty").Value), 0, ourRs.Fields("S_clqty").Value) * -1), 2)
 
                     ColIndex = ColIndex + 1
                     ColumnsData(ColIndex) = ourRs.Fields("S_unit").Value
