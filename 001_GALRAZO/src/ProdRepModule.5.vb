@@ -170,7 +170,7 @@ Partial Public Class ProdRepModule
                 colindex = colindex + 1
                 ColumnsData(colindex) = ourRs.Fields("Partyname").Value
                 colindex = colindex + 1
-                ColumnsData(colindex) = ourRs.Fields("itemname").Value
+                If Not IsDBNull(ourRs.Fields("itemname").Value) Then ColumnsData(colindex) = ourRs.Fields("itemname").Value
 
 
                 colindex = colindex + 1
@@ -201,7 +201,7 @@ Partial Public Class ProdRepModule
                     ' The unit column gets no total. The index moves past it so the next column
                     ' starts in the right slot.
                     ColIndex = ColIndex + 1
-                    ColumnsData(ColIndex) = ourRs.Fields("M_unit").Value
+                    If Not IsDBNull(ourRs.Fields("M_unit").Value) Then ColumnsData(ColIndex) = ourRs.Fields("M_unit").Value
                     colindex = colindex + 1
                 End If
                 If ReportFilters(3) = "Alternate" Then
@@ -221,7 +221,7 @@ Partial Public Class ProdRepModule
                     End If
                     Throw_Total_Footer(colindex) = FormatDecimals(Throw_Total_Footer(colindex) + 0, 2)
                     ColIndex = ColIndex + 1
-                    ColumnsData(ColIndex) = ourRs.Fields("A_unit").Value
+                    If Not IsDBNull(ourRs.Fields("A_unit").Value) Then ColumnsData(ColIndex) = ourRs.Fields("A_unit").Value
                     colindex = colindex + 1
                 End If
                 If ReportFilters(3) = "Sub" Then
@@ -245,7 +245,7 @@ Partial Public Class ProdRepModule
                     Throw_Total_Footer(colindex) = FormatDecimals(Throw_Total_Footer(colindex) + 0, 2)
 
                     ColIndex = ColIndex + 1
-                    ColumnsData(ColIndex) = ourRs.Fields("S_unit").Value
+                    If Not IsDBNull(ourRs.Fields("S_unit").Value) Then ColumnsData(ColIndex) = ourRs.Fields("S_unit").Value
                     colindex = colindex + 1
                 End If
                 ' Charges come from this row's own MarkupPrice, not from the summed opamt or amt
@@ -337,7 +337,7 @@ Partial Public Class ProdRepModule
                 colindex = colindex + 1
                 ColumnsData(colindex) = ourRs.Fields("Partyname").Value
                 colindex = colindex + 1
-                ColumnsData(colindex) = ourRs.Fields("itemname").Value
+                If Not IsDBNull(ourRs.Fields("itemname").Value) Then ColumnsData(colindex) = ourRs.Fields("itemname").Value
                 colindex = colindex + 1
 
                 If ReportFilters(3) = "Main" Then
@@ -357,7 +357,7 @@ Partial Public Class ProdRepModule
                     If Len(Trim(Throw_Total_Footer(colindex))) = 0 Then Throw_Total_Footer(colindex) = 0
                     Throw_Total_Footer(colindex) = FormatDecimals(CDbl(Throw_Total_Footer(colindex)) + CDbl(If(IsDBNull(ourRs.Fields("M_clqty").Value), 0, ourRs.Fields("M_clqty").Value) * -1), 2)
                     ColIndex = ColIndex + 1
-                    ColumnsData(ColIndex) = ourRs.Fields("M_unit").Value
+                    If Not IsDBNull(ourRs.Fields("M_unit").Value) Then ColumnsData(ColIndex) = ourRs.Fields("M_unit").Value
                     colindex = colindex + 1
                 End If
                 If ReportFilters(3) = "Alternate" Then
@@ -376,7 +376,7 @@ Partial Public Class ProdRepModule
                     If Len(Trim(Throw_Total_Footer(colindex))) = 0 Then Throw_Total_Footer(colindex) = 0
                     Throw_Total_Footer(colindex) = FormatDecimals(CDbl(Throw_Total_Footer(colindex)) + CDbl(If(IsDBNull(ourRs.Fields("A_clqty").Value), 0, ourRs.Fields("A_clqty").Value) * -1), 2)
                     ColIndex = ColIndex + 1
-                    ColumnsData(ColIndex) = ourRs.Fields("A_unit").Value
+                    If Not IsDBNull(ourRs.Fields("A_unit").Value) Then ColumnsData(ColIndex) = ourRs.Fields("A_unit").Value
                     colindex = colindex + 1
                 End If
 
@@ -396,7 +396,7 @@ Partial Public Class ProdRepModule
                     Throw_Total_Footer(colindex) = FormatDecimals(CDbl(Throw_Total_Footer(colindex)) + CDbl(If(IsDBNull(ourRs.Fields("S_clqty").Value), 0, ourRs.Fields("S_clqty").Value) * -1), 2)
 
                     ColIndex = ColIndex + 1
-                    ColumnsData(ColIndex) = ourRs.Fields("S_unit").Value
+                    If Not IsDBNull(ourRs.Fields("S_unit").Value) Then ColumnsData(ColIndex) = ourRs.Fields("S_unit").Value
                     colindex = colindex + 1
 
 
