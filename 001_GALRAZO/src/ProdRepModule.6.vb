@@ -179,7 +179,7 @@ Partial Public Class ProdRepModule
                 coll = coll + 1
                 MainDet(coll) = AL_Rsmaster.Fields("Partyname").Value
                 coll = coll + 1
-                MainDet(coll) = AL_Rsmaster.Fields("itemname").Value
+                If Not IsDBNull(AL_Rsmaster.Fields("itemname").Value) Then MainDet(coll) = AL_Rsmaster.Fields("itemname").Value
                 '---------------------------------------------------------------------
                 coll = coll + 1
                 If ReportFilters(3) = "Main" Then
@@ -200,7 +200,7 @@ Partial Public Class ProdRepModule
                     If Len(Trim(Throw_Total_Footer(coll))) = 0 Then Throw_Total_Footer(coll) = 0
                     Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + 0, 2)
                     coll = coll + 1
-                    MainDet(coll) = AL_Rsmaster.Fields("M_unit").Value
+                    If Not IsDBNull(AL_Rsmaster.Fields("M_unit").Value) Then MainDet(coll) = AL_Rsmaster.Fields("M_unit").Value
                     coll = coll + 1
                 End If
                 '-----------------------------------------------------------------------
@@ -217,7 +217,7 @@ Partial Public Class ProdRepModule
                     If Len(Trim(Throw_Total_Footer(coll))) = 0 Then Throw_Total_Footer(coll) = 0
                     Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + 0, 2)
                     coll = coll + 1
-                    MainDet(coll) = AL_Rsmaster.Fields("A_unit").Value
+                    If Not IsDBNull(AL_Rsmaster.Fields("A_unit").Value) Then MainDet(coll) = AL_Rsmaster.Fields("A_unit").Value
                     coll = coll + 1
                 End If
                 '--------------------------------------------------------------
@@ -234,7 +234,7 @@ Partial Public Class ProdRepModule
                     If Len(Trim(Throw_Total_Footer(coll))) = 0 Then Throw_Total_Footer(coll) = 0
                     Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + 0, 2)
                     coll = coll + 1
-                    MainDet(coll) = AL_Rsmaster.Fields("S_unit").Value
+                    If Not IsDBNull(AL_Rsmaster.Fields("S_unit").Value) Then MainDet(coll) = AL_Rsmaster.Fields("S_unit").Value
                     coll = coll + 1
                 End If
                 '-------------------------''-------------------------------
@@ -336,7 +336,7 @@ Partial Public Class ProdRepModule
             coll = coll + 1
             MainDet(coll) = AL_Rsmaster1.Fields("Partyname").Value
             coll = coll + 1
-            MainDet(coll) = AL_Rsmaster1.Fields("itemname").Value
+            If Not IsDBNull(AL_Rsmaster1.Fields("itemname").Value) Then MainDet(coll) = AL_Rsmaster1.Fields("itemname").Value
             '---------------------------------------------------------------------
             coll = coll + 1
             If ReportFilters(3) = "Main" Then
@@ -355,7 +355,7 @@ Partial Public Class ProdRepModule
                 Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + CDbl(ZeroIfNull(AL_Rsmaster1.Fields("M_clqty").Value) * -1), 2)
                 coll = coll + 1
 
-                MainDet(coll) = AL_Rsmaster1.Fields("M_unit").Value
+                If Not IsDBNull(AL_Rsmaster1.Fields("M_unit").Value) Then MainDet(coll) = AL_Rsmaster1.Fields("M_unit").Value
                 coll = coll + 1
             End If
             '-----------------------------------------------------------------------
@@ -374,7 +374,7 @@ Partial Public Class ProdRepModule
                 Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + CDbl(ZeroIfNull(AL_Rsmaster1.Fields("A_clqty").Value) * -1), 2)
                 coll = coll + 1
 
-                MainDet(coll) = AL_Rsmaster1.Fields("A_unit").Value
+                If Not IsDBNull(AL_Rsmaster1.Fields("A_unit").Value) Then MainDet(coll) = AL_Rsmaster1.Fields("A_unit").Value
                 coll = coll + 1
             End If
             '--------------------------------------------------------------
@@ -393,7 +393,7 @@ Partial Public Class ProdRepModule
                 If Len(Trim(Throw_Total_Footer(coll))) = 0 Then Throw_Total_Footer(coll) = 0
                 Throw_Total_Footer(coll) = FormatNum(CDbl(Throw_Total_Footer(coll)) + CDbl(ZeroIfNull(AL_Rsmaster1.Fields("S_clqty").Value) * -1), 2)
                 coll = coll + 1
-                MainDet(coll) = AL_Rsmaster1.Fields("S_unit").Value
+                If Not IsDBNull(AL_Rsmaster1.Fields("S_unit").Value) Then MainDet(coll) = AL_Rsmaster1.Fields("S_unit").Value
                 coll = coll + 1
             End If
             '-------------------------''-------------------------------
