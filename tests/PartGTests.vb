@@ -662,3 +662,39 @@ Public Class PartGTestsJobWork
         DatabaseHandles.Connection2.Execute("DELETE FROM FGParameterDetails WHERE TrackingID IN ('T-6', 'T-3')")
     End Sub
 End Class
+
+''' <summary>
+''' Production reports on a company of their own (GReportsCompany again), so that what a case adds
+''' changes no figure of PartGTests.
+''' </summary>
+Public Class PartGTestsProduction
+    Implements IClassFixture(Of GReportsCompany), IDisposable
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
+    Private ReadOnly Runner As New ReportRunner()
+
+    Public Sub New(ByVal Fixture As GReportsCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub ProductionVarianceSummaryCountsOnlyTheProductionOfTheRange()
+        ' PD/2 of 2-Jul-2024 makes 3 Shirt from 6 Trouser by Shirt Kit; June still has only PD/1,
+        ' 2 Shirt at 1,700 made from 4 Trouser at 850, just as the bill of material asks.
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, PRODUCTION, "PD/2", #7/2/2024#, Co.Code("Main Store"), 0, {New Object() {Co.Code("Shirt"), 3.0, 1700.0}}, Nothing, 0, {New Object() {Co.Code("Trouser"), 6.0, 850.0}})
+        H.BOMCode = Co.Code("Shirt Kit") : H.BOMQty = 3 : H.BomUnitCode = Co.Code("Pcs")
+        Co.Code("PD/2") = New InventryVoucherUDT().SaveInvVoucher(H, PRODUCTION, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        Dim List As Windows.Forms.ListView = Runner.Run("ProdRepModule", "LoadProductionVariance_Summary", 0, "Shirt Kit", 1, F, 2, T, 3, "--All Series--", 4, "Y", 5, "Y")
+        Assert.Equal("Shirt Kit|Pcs|2.00|||||||", Row(List, 0))
+        Assert.Equal("Shirt|Pcs||2.00|||1,700.00|3,400.00|0.00|0.00%", Row(List, 1))
+        Assert.Equal("Trouser||||4.00|4.00|850.00|3,400.00|0.00|0.00%", Row(List, 2))
+    End Sub
+
+End Class
