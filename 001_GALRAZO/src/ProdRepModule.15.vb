@@ -1336,7 +1336,7 @@ Partial Public Class ProdRepModule
                                 End If
                             End If
                             If Not IsDBNull(rsworkorder_MonthWise.Fields("aqty").Value) Then
-                                ColItems1(SelectedSandingItem) = FormatNumber(rsworkorder_MonthWise.Fields("aqty").Value * -1, bc.AltQtyDecimal)
+                                ColItems1(SelectedSandingItem) = FormatNumber(rsworkorder_MonthWise.Fields("aqty").Value * -1, If(ReportFilters(10) = "Alternate", bc.AltQtyDecimal, If(ReportFilters(10) = "Sub", bc.SubUnitDecimal, bc.QtyDecimal)))
                                 SelectedSandingItem = SelectedSandingItem + 1
                             Else
                                 ColItems1(SelectedSandingItem) = ""
@@ -1348,7 +1348,7 @@ Partial Public Class ProdRepModule
                                 SelectedSandingItem = SelectedSandingItem + 1
                             End If
                             If Not IsDBNull(rsworkorder_MonthWise.Fields("pqty").Value) Then
-                                ColItems1(SelectedSandingItem) = FormatNumber(rsworkorder_MonthWise.Fields("pqty").Value, bc.AltQtyDecimal)
+                                ColItems1(SelectedSandingItem) = FormatNumber(rsworkorder_MonthWise.Fields("pqty").Value, If(ReportFilters(10) = "Alternate", bc.AltQtyDecimal, If(ReportFilters(10) = "Sub", bc.SubUnitDecimal, bc.QtyDecimal)))
                                 SelectedSandingItem = SelectedSandingItem + 1
                             Else
                                 ColItems1(SelectedSandingItem) = ""
