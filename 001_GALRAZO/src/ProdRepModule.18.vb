@@ -271,7 +271,7 @@ Partial Public Class ProdRepModule
                                     TBal(FieldCnt) = CStr(FormatNumber((rsolpVchref1.Fields("mq").Value), 2))
                                 End If
                                 If Len(Trim(Throw_Total_Footer(FieldCnt))) = 0 Then Throw_Total_Footer(FieldCnt) = CStr(0)
-                                Throw_Total_Footer(FieldCnt) = FormatNumber(CDbl(Throw_Total_Footer(FieldCnt)) + CDbl(rsolpVchref1.Fields("mq").Value), 2)
+                                If IsDBNull(rsolpVchref1.Fields("mq").Value) = False Then Throw_Total_Footer(FieldCnt) = FormatNumber(CDbl(Throw_Total_Footer(FieldCnt)) + CDbl(rsolpVchref1.Fields("mq").Value), 2)
                                 FieldCnt = FieldCnt + 1
                                 If IsDBNull(rsolpVchref1.Fields("mcname").Value) = False Then
                                     TBal(FieldCnt) = rsolpVchref1.Fields("mcname").Value
@@ -354,7 +354,7 @@ Partial Public Class ProdRepModule
                                             TBal(FieldCnt) = CStr(FormatNumber((rsolpVchref2.Fields("mq").Value), 2))
                                         End If
                                         If Len(Trim(Throw_Total_Footer(FieldCnt))) = 0 Then Throw_Total_Footer(FieldCnt) = CStr(0)
-                                        Throw_Total_Footer(FieldCnt) = FormatNumber(CDbl(Throw_Total_Footer(FieldCnt)) + CDbl(rsolpVchref2.Fields("mq").Value), 2)
+                                        If IsDBNull(rsolpVchref2.Fields("mq").Value) = False Then Throw_Total_Footer(FieldCnt) = FormatNumber(CDbl(Throw_Total_Footer(FieldCnt)) + CDbl(rsolpVchref2.Fields("mq").Value), 2)
                                         FieldCnt = FieldCnt + 1
                                         If IsDBNull(rsolpVchref2.Fields("mcname").Value) = False Then
                                             TBal(FieldCnt) = rsolpVchref2.Fields("mcname").Value
