@@ -698,3 +698,51 @@ Public Class PartGTestsProduction
     End Sub
 
 End Class
+
+''' <summary>
+''' GReportsCompany plus labour charges and a job card, kept by screens outside this project and so
+''' inserted: on production PD/1, worker Ramesh on 2 Shirt at 50 in Stitching and a line of 1 at
+''' 30 in Washing with no worker, neither with a unit; job card JC/1 (27-Jun, 3 Shirt) with
+''' reference 121, against which PD/1 was made and its job card marked done.
+''' </summary>
+Public Class GJobCardCompany
+    Inherits GReportsCompany
+
+    Public Sub New()
+        For Each M As Object() In {New Object() {"Ramesh", 210}, New Object() {"Washing", MasterConfig.eMasterType.ProcessMaster}}
+            Dim Master As New MasterConfig.udtMasterGeneral
+            Master.Name = M(0) : Master.PrintName = Master.Name : Master.MasterType = M(1)
+            Assert.Equal("Saved", Co.Config.SetGeneralMaster(Master, "Admin"))
+            Co.Code(Master.Name) = Co.Config.AfterSaveMasterCode
+        Next
+        For Each L As Object() In {New Object() {1, Co.Code("Ramesh"), Co.Code("Stitching"), 2.0, 50.0, 100.0}, New Object() {2, 0, Co.Code("Washing"), 1.0, 30.0, 30.0}}
+            AccountingVoucherUDT.RunParamQuery("INSERT INTO LabourCharges (VchCode, VchType, VchNo, ItemSrno, SrNo, MasterCode, Dated, v1, v2, v3, v5, v6) SELECT VchCode, VchType, VchNo, ?, 1, ?, Dated, ?, ?, ?, ?, ? FROM Tran1 WHERE VchNo = 'PD/1'",
+                New Object() {L(0), Co.Code("Shirt"), L(1), L(2), L(3), L(4), L(5)})
+        Next
+        Challan(Job_Card_No, "JC/1", #6/27/2024#, Co.Code("Ram Traders"), 0, {New Object() {Co.Code("Shirt"), 3.0, 500.0}})
+        DatabaseHandles.Connection2.Execute("INSERT INTO OpenJobCardRef (Dated, RefCode, VchNo, VchCode, VchType) VALUES (#27-Jun-2024#, 121, 'JC/1', " & Co.Code("JC/1") & ", 42)")
+        DatabaseHandles.Connection2.Execute("UPDATE Tran1 SET JCrdVchcode = 121, JCrdRequire = 1 WHERE VchNo = 'PD/1'")
+        DatabaseHandles.Connection2.Execute("INSERT INTO JobCard (Vchcode, VchNo, ItemSrNo, ItemCode, Status) VALUES (" & Co.Code("PD/1") & ", 'PD/1', 1, " & Co.Code("Shirt") & ", True)")
+    End Sub
+End Class
+
+Public Class PartGJobCardTests
+    Implements IClassFixture(Of GJobCardCompany)
+
+    Private ReadOnly Runner As New ReportRunner()
+
+    <Fact>
+    Public Sub LabourChargesShowALineWithoutUnitOrWorker()
+        Dim List As Windows.Forms.ListView = Runner.Run("ProdRepModule", "loadVoucherLabourChargesReport", 0, "ALL", 3, "ALL", 6, #6/1/2024#, 7, #6/30/2024#)
+        Assert.Equal({"23-06-2024|PD/1|Shirt||1.00|30.00|30.00", "||Shirt||2.00|50.00|100.00"}, Rows(List))
+        List = Runner.Run("ProdRepModule", "loadLabourChargesReport", 0, "ALL", 3, "ALL", 6, #6/1/2024#, 7, #6/30/2024#)
+        Assert.Equal("||||Washing|1.00|30.00|30.00|", Row(List, 1))
+    End Sub
+
+    <Fact>
+    Public Sub AJobCardWhoseLinkedCardIsDoneIsComplete()
+        Dim List As Windows.Forms.ListView = Runner.Run("ProdRepModule", "loadOpenJobCardSatusReport", 0, #6/1/2024#, 1, #6/30/2024#, 2, "Main", 9, "Y")
+        Assert.StartsWith("27-06-2024|JC/1|", Row(List, 0))
+        Assert.EndsWith("|Complete", Row(List, 0))
+    End Sub
+End Class
