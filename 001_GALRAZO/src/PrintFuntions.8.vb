@@ -9,9 +9,9 @@ Partial Public Class PrintFuntions
         Dim str As String
         Dim sSql As String
         ' The inner query keeps the five lowest distinct rates, and the outer one takes the
-        ' highest of those. Rates 0, 5, 12, 18 and 28 give 28. With only 5, 12 and 18, the row for
-        ' 18 comes back, so fewer than five rates still yield a line.
-        sSql = "select top 1 * from (SELECT top 5 taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from gstsummary where vchcode=" & TMPVCHCODE & "  group by taxrate order by taxrate asc ) as v order by taxrate desc"
+        ' highest of those. Rates 0, 5, 12, 18 and 28 give 28. With only 5, 12 and 18, no row comes
+        ' back, so fewer than five rates yield no line.
+        sSql = "select top 1 * from (SELECT top 5 taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from gstsummary where vchcode=" & TMPVCHCODE & "  group by taxrate order by taxrate asc ) as v where (select count(*) from (select taxrate from gstsummary where vchcode=" & TMPVCHCODE & " group by taxrate) as c)>=5 order by taxrate desc"
         ' Recordset2 is shared by every method here, and an ADO recordset must be closed before it
         ' can be opened again.
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
@@ -33,7 +33,7 @@ Partial Public Class PrintFuntions
             End If
         Else
             ' This is the same query as above, run against vouchers kept in GSTSummaryOtherVch.
-            sSql = "select top 1 * from (SELECT top 5 taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & "  group by taxrate order by taxrate asc ) as v order by taxrate desc"
+            sSql = "select top 1 * from (SELECT top 5 taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & "  group by taxrate order by taxrate asc ) as v where (select count(*) from (select taxrate from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & " group by taxrate) as c)>=5 order by taxrate desc"
             If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
             DatabaseHandles.Recordset2.Open(sSql, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             str = ""
@@ -60,9 +60,9 @@ Partial Public Class PrintFuntions
         Dim strmain As String = ""
         Dim str As String
         Dim sSql As String
-        ' Rates 0, 5, 12, 18, 28 and 40 give 40. With fewer than six rates, the highest rate
-        ' present is returned.
-        sSql = "select top 1 * from (SELECT top 6 taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from gstsummary where vchcode=" & TMPVCHCODE & "  group by taxrate order by taxrate asc ) as v order by taxrate desc"
+        ' Rates 0, 5, 12, 18, 28 and 40 give 40. With fewer than six rates, no row
+        ' is returned.
+        sSql = "select top 1 * from (SELECT top 6 taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from gstsummary where vchcode=" & TMPVCHCODE & "  group by taxrate order by taxrate asc ) as v where (select count(*) from (select taxrate from gstsummary where vchcode=" & TMPVCHCODE & " group by taxrate) as c)>=6 order by taxrate desc"
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(sSql, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         str = ""
@@ -76,7 +76,7 @@ Partial Public Class PrintFuntions
             End If
         Else
             ' This is the same query as above, run against GSTSummaryOtherVch.
-            sSql = "select top 1 * from (SELECT top 6 taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & "  group by taxrate order by taxrate asc ) as v order by taxrate desc"
+            sSql = "select top 1 * from (SELECT top 6 taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & "  group by taxrate order by taxrate asc ) as v where (select count(*) from (select taxrate from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & " group by taxrate) as c)>=6 order by taxrate desc"
             If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
             DatabaseHandles.Recordset2.Open(sSql, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             str = ""
@@ -100,8 +100,8 @@ Partial Public Class PrintFuntions
         Dim str As String
         Dim sSql As String
         ' The inner query keeps seven rates ascending and the outer query takes the last of them.
-        ' With fewer than seven rates, the highest rate present is returned.
-        sSql = "select top 1 * from (SELECT top 7 taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from gstsummary where vchcode=" & TMPVCHCODE & "  group by taxrate order by taxrate asc ) as v order by taxrate desc"
+        ' With fewer than seven rates, no row is returned.
+        sSql = "select top 1 * from (SELECT top 7 taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from gstsummary where vchcode=" & TMPVCHCODE & "  group by taxrate order by taxrate asc ) as v where (select count(*) from (select taxrate from gstsummary where vchcode=" & TMPVCHCODE & " group by taxrate) as c)>=7 order by taxrate desc"
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(sSql, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         str = ""
@@ -115,7 +115,7 @@ Partial Public Class PrintFuntions
             End If
         Else
             ' This is the same query as above, run against GSTSummaryOtherVch.
-            sSql = "select top 1 * from (SELECT top 7 taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & "  group by taxrate order by taxrate asc ) as v order by taxrate desc"
+            sSql = "select top 1 * from (SELECT top 7 taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & "  group by taxrate order by taxrate asc ) as v where (select count(*) from (select taxrate from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & " group by taxrate) as c)>=7 order by taxrate desc"
             If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
             DatabaseHandles.Recordset2.Open(sSql, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             str = ""
