@@ -65,7 +65,7 @@ Partial Public Class PrintFuntions
     Function Tax_Summary_Line2(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
         Dim rsTOT As String
         Dim STR As String = ""
-        Dim T As String = "select top 1 * from (SELECT top 2 taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from gstsummary where vchcode=" & TMPVCHCODE & "  group by taxrate order by taxrate asc ) as v order by taxrate desc"
+        Dim T As String = "select top 1 * from (SELECT top 2 taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from gstsummary where vchcode=" & TMPVCHCODE & "  group by taxrate order by taxrate asc ) as v where (select count(*) from (select taxrate from gstsummary where vchcode=" & TMPVCHCODE & " group by taxrate) as c)>=2 order by taxrate desc"
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(T, DatabaseHandles.Connection2, 2, 3)
         rsTOT = ""
@@ -80,7 +80,7 @@ Partial Public Class PrintFuntions
         Else
             ' Fallback to the other voucher table, taken only when gstsummary has no rows for this
             ' voucher.
-            T = "select top 1 * from (SELECT top 2 taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & "  group by taxrate order by taxrate asc ) as v order by taxrate desc"
+            T = "select top 1 * from (SELECT top 2 taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & "  group by taxrate order by taxrate asc ) as v where (select count(*) from (select taxrate from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & " group by taxrate) as c)>=2 order by taxrate desc"
             If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
             DatabaseHandles.Recordset2.Open(T, DatabaseHandles.Connection2, 2, 3)
             rsTOT = ""
@@ -103,8 +103,8 @@ Partial Public Class PrintFuntions
         Dim rsTOT As String
         Dim STR As String = ""
         ' Same nesting with top 3. For rates 5, 12, 18 and 28, the line shows 18. With only 5 and
-        ' 12 present, it shows 12, the highest rate available.
-        Dim T As String = "select top 1 * from (SELECT top 3 taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from gstsummary where vchcode=" & TMPVCHCODE & "  group by taxrate order by taxrate asc ) as v order by taxrate desc"
+        ' 12 present, no row comes back and the line stays empty.
+        Dim T As String = "select top 1 * from (SELECT top 3 taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from gstsummary where vchcode=" & TMPVCHCODE & "  group by taxrate order by taxrate asc ) as v where (select count(*) from (select taxrate from gstsummary where vchcode=" & TMPVCHCODE & " group by taxrate) as c)>=3 order by taxrate desc"
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(T, DatabaseHandles.Connection2, 2, 3)
         rsTOT = ""
@@ -117,7 +117,7 @@ Partial Public Class PrintFuntions
                 End If
             End If
         Else
-            T = "select top 1 * from (SELECT top 3 taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & "  group by taxrate order by taxrate asc ) as v order by taxrate desc"
+            T = "select top 1 * from (SELECT top 3 taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & "  group by taxrate order by taxrate asc ) as v where (select count(*) from (select taxrate from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & " group by taxrate) as c)>=3 order by taxrate desc"
             If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
             DatabaseHandles.Recordset2.Open(T, DatabaseHandles.Connection2, 2, 3)
             rsTOT = ""
@@ -142,8 +142,8 @@ Partial Public Class PrintFuntions
         Dim rsTOT As String
         Dim STR As String = ""
         ' With top 4 and rates 5, 12, 18, 28 and 40, the inner rows are 5 to 28, and the line
-        ' shows 28. With fewer than four rates, it shows the highest rate present.
-        Dim T As String = "select top 1 * from (SELECT top 4 taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from gstsummary where vchcode=" & TMPVCHCODE & "  group by taxrate order by taxrate asc ) as v order by taxrate desc"
+        ' shows 28. With fewer than four rates, no row comes back.
+        Dim T As String = "select top 1 * from (SELECT top 4 taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from gstsummary where vchcode=" & TMPVCHCODE & "  group by taxrate order by taxrate asc ) as v where (select count(*) from (select taxrate from gstsummary where vchcode=" & TMPVCHCODE & " group by taxrate) as c)>=4 order by taxrate desc"
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(T, DatabaseHandles.Connection2, 2, 3)
         rsTOT = ""
@@ -156,7 +156,7 @@ Partial Public Class PrintFuntions
                 End If
             End If
         Else
-            T = "select top 1 * from (SELECT top 4 taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & "  group by taxrate order by taxrate asc ) as v order by taxrate desc"
+            T = "select top 1 * from (SELECT top 4 taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & "  group by taxrate order by taxrate asc ) as v where (select count(*) from (select taxrate from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & " group by taxrate) as c)>=4 order by taxrate desc"
             If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
             DatabaseHandles.Recordset2.Open(T, DatabaseHandles.Connection2, 2, 3)
             rsTOT = ""
