@@ -15,10 +15,10 @@ Partial Public Class PrintFuntions
 
         ' The inner query keeps this code's five lowest rates in ascending order, and the outer
         ' query takes the highest of those, so the row returned is the fifth rate. With rates 0,
-        ' 5, 12, 18 and 28 it returns 28. With only 0, 5 and 12 the inner set has three rows and
-        ' 12 comes back again. Quotes in the code are doubled so it stays one SQL literal. The
+        ' 5, 12, 18 and 28 it returns 28. With only 0, 5 and 12 the count check leaves no row.
+        ' Quotes in the code are doubled so it stays one SQL literal. The
         ' voucher code is a Long, so it adds only digits.
-        SQLSTR = "select top 1 * from (SELECT top 5 hsncode,taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from gstsummary where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "'  group by taxrate,hsncode order by taxrate asc) as v order by taxrate desc"
+        SQLSTR = "select top 1 * from (SELECT top 5 hsncode,taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from gstsummary where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "'  group by taxrate,hsncode order by taxrate asc) as v where (select count(*) from (select taxrate from gstsummary where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "' group by taxrate) as c)>=5 order by taxrate desc"
         ' Recordset2 is shared by these functions, and ADO will not open a recordset that is
         ' already open, so it is closed first. It is left open on return.
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
@@ -44,8 +44,8 @@ Partial Public Class PrintFuntions
         Else
 
             ' Same pick against the table for other voucher types, so the same fifth-rate rule and
-            ' the same repeat on short lists apply.
-            SQLSTR = "select top 1 * from (SELECT top 5 hsncode,taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "'  group by taxrate,hsncode order by taxrate asc) as v order by taxrate desc"
+            ' the same empty result on short lists apply.
+            SQLSTR = "select top 1 * from (SELECT top 5 hsncode,taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "'  group by taxrate,hsncode order by taxrate asc) as v where (select count(*) from (select taxrate from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "' group by taxrate) as c)>=5 order by taxrate desc"
             If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
             DatabaseHandles.Recordset2.Open(SQLSTR, DatabaseHandles.Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
 
@@ -68,7 +68,7 @@ Partial Public Class PrintFuntions
 
     ''' <summary>
     ''' Same as the fifth-rate line, but the inner query keeps six rates, so it returns the sixth
-    ''' rate. When the code has fewer rates it returns the highest one.
+    ''' rate. When the code has fewer rates it returns "".
     ''' </summary>
     Public Function Tax_Summary_With_HSN_Line6(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long, ByVal TMPHSN As String) As String
 
@@ -78,9 +78,8 @@ Partial Public Class PrintFuntions
 
         RSTRING = ""
 
-        ' With rates 0, 5, 12, 18, 28 and 40 this returns 40. With five rates it returns 28, the
-        ' same row as the fifth-rate line.
-        SQLSTR = "select top 1 * from (SELECT top 6 hsncode,taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from gstsummary where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "'  group by taxrate,hsncode order by taxrate asc) as v order by taxrate desc"
+        ' With rates 0, 5, 12, 18, 28 and 40 this returns 40. With five rates it returns no row.
+        SQLSTR = "select top 1 * from (SELECT top 6 hsncode,taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from gstsummary where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "'  group by taxrate,hsncode order by taxrate asc) as v where (select count(*) from (select taxrate from gstsummary where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "' group by taxrate) as c)>=6 order by taxrate desc"
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(SQLSTR, DatabaseHandles.Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
 
@@ -97,7 +96,7 @@ Partial Public Class PrintFuntions
         Else
 
             ' Fallback to the other voucher table, with the same six-row pick.
-            SQLSTR = "select top 1 * from (SELECT top 6 hsncode,taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "'  group by taxrate,hsncode order by taxrate asc) as v order by taxrate desc"
+            SQLSTR = "select top 1 * from (SELECT top 6 hsncode,taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "'  group by taxrate,hsncode order by taxrate asc) as v where (select count(*) from (select taxrate from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "' group by taxrate) as c)>=6 order by taxrate desc"
             If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
             DatabaseHandles.Recordset2.Open(SQLSTR, DatabaseHandles.Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
 
@@ -120,7 +119,7 @@ Partial Public Class PrintFuntions
 
     ''' <summary>
     ''' Same as the fifth-rate line, but the inner query keeps seven rates, so it returns the
-    ''' seventh rate. When the code has fewer rates it returns the highest one.
+    ''' seventh rate. When the code has fewer rates it returns "".
     ''' </summary>
     Public Function Tax_Summary_With_HSN_Line7(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long, ByVal TMPHSN As String) As String
 
@@ -130,9 +129,8 @@ Partial Public Class PrintFuntions
 
         RSTRING = ""
 
-        ' With seven or more rates the seventh lowest comes back. With fewer, the highest rate
-        ' repeats an earlier line.
-        SQLSTR = "select top 1 * from (SELECT top 7 hsncode,taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from gstsummary where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "'  group by taxrate,hsncode order by taxrate asc) as v order by taxrate desc"
+        ' With seven or more rates the seventh lowest comes back. With fewer, no row does.
+        SQLSTR = "select top 1 * from (SELECT top 7 hsncode,taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from gstsummary where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "'  group by taxrate,hsncode order by taxrate asc) as v where (select count(*) from (select taxrate from gstsummary where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "' group by taxrate) as c)>=7 order by taxrate desc"
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(SQLSTR, DatabaseHandles.Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
 
@@ -149,7 +147,7 @@ Partial Public Class PrintFuntions
         Else
 
             ' Fallback to the other voucher table, with the same seven-row pick.
-            SQLSTR = "select top 1 * from (SELECT top 7 hsncode,taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "'  group by taxrate,hsncode order by taxrate asc) as v order by taxrate desc"
+            SQLSTR = "select top 1 * from (SELECT top 7 hsncode,taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "'  group by taxrate,hsncode order by taxrate asc) as v where (select count(*) from (select taxrate from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "' group by taxrate) as c)>=7 order by taxrate desc"
             If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
             DatabaseHandles.Recordset2.Open(SQLSTR, DatabaseHandles.Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
 

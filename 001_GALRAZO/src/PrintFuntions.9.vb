@@ -72,9 +72,9 @@ Partial Public Class PrintFuntions
         TMPSTR = ""
         ' The inner query takes the two lowest rates for this HSN in ascending order. The outer
         ' query reverses them and keeps one, so the row returned has the second lowest rate. With
-        ' rates 5, 12 and 18 this gives 12. If the HSN has only one rate, that same row comes
-        ' back, so Line1 and Line2 print identical values.
-        SQLSTR = "select top 1 * from (SELECT top 2 hsncode,taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from gstsummary where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "'  group by taxrate,hsncode order by taxrate asc) as v order by taxrate desc"
+        ' rates 5, 12 and 18 this gives 12. If the HSN has only one rate, no row comes back and
+        ' Line2 stays empty.
+        SQLSTR = "select top 1 * from (SELECT top 2 hsncode,taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from gstsummary where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "'  group by taxrate,hsncode order by taxrate asc) as v where (select count(*) from (select taxrate from gstsummary where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "' group by taxrate) as c)>=2 order by taxrate desc"
         If Recordset2.State = 1 Then Recordset2.Close()
         Recordset2.Open(SQLSTR, Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         TmpText = ""
@@ -88,8 +88,8 @@ Partial Public Class PrintFuntions
             End If
         Else
             ' The fallback repeats the second-lowest selection on GSTSummaryOtherVch, with the
-            ' same repeat-the-last-row behaviour when fewer rates exist.
-            SQLSTR = "select top 1 * from (SELECT top 2 hsncode,taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "'  group by taxrate,hsncode order by taxrate asc) as v order by taxrate desc"
+            ' same empty result when fewer rates exist.
+            SQLSTR = "select top 1 * from (SELECT top 2 hsncode,taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "'  group by taxrate,hsncode order by taxrate asc) as v where (select count(*) from (select taxrate from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "' group by taxrate) as c)>=2 order by taxrate desc"
             If Recordset2.State = 1 Then Recordset2.Close()
             Recordset2.Open(SQLSTR, Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             TmpText = ""
@@ -115,8 +115,8 @@ Partial Public Class PrintFuntions
         Dim TMPSTR As String
         TMPSTR = ""
         ' This uses the same pattern with top 3. With rates 5, 12 and 18 the row is 18. With only
-        ' 5 and 12 it is 12, which repeats the Line2 output.
-        SQLSTR = "select top 1 * from (SELECT top 3 hsncode,taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from gstsummary where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "'  group by taxrate,hsncode order by taxrate asc) as v order by taxrate desc"
+        ' 5 and 12 there is no row.
+        SQLSTR = "select top 1 * from (SELECT top 3 hsncode,taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from gstsummary where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "'  group by taxrate,hsncode order by taxrate asc) as v where (select count(*) from (select taxrate from gstsummary where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "' group by taxrate) as c)>=3 order by taxrate desc"
         If Recordset2.State = 1 Then Recordset2.Close()
         Recordset2.Open(SQLSTR, Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         TmpText = ""
@@ -129,7 +129,7 @@ Partial Public Class PrintFuntions
                 End If
             End If
         Else
-            SQLSTR = "select top 1 * from (SELECT top 3 hsncode,taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "'  group by taxrate,hsncode order by taxrate asc) as v order by taxrate desc"
+            SQLSTR = "select top 1 * from (SELECT top 3 hsncode,taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "'  group by taxrate,hsncode order by taxrate asc) as v where (select count(*) from (select taxrate from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "' group by taxrate) as c)>=3 order by taxrate desc"
             If Recordset2.State = 1 Then Recordset2.Close()
             Recordset2.Open(SQLSTR, Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             TmpText = ""
@@ -155,9 +155,9 @@ Partial Public Class PrintFuntions
         Dim TMPSTR As String
         TMPSTR = ""
         ' Taking the top 4 and then reversing gives the fourth lowest rate. With three rates 5, 12
-        ' and 18 it returns 18 again, the same line as Line3. Each position prints a distinct rate
-        ' only when the HSN has at least that many distinct rates.
-        SQLSTR = "select top 1 * from (SELECT top 4 hsncode,taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from gstsummary where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "'  group by taxrate,hsncode order by taxrate asc) as v order by taxrate desc"
+        ' and 18 it returns no row. Each position prints a line only when the HSN has at least
+        ' that many distinct rates.
+        SQLSTR = "select top 1 * from (SELECT top 4 hsncode,taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from gstsummary where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "'  group by taxrate,hsncode order by taxrate asc) as v where (select count(*) from (select taxrate from gstsummary where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "' group by taxrate) as c)>=4 order by taxrate desc"
         If Recordset2.State = 1 Then Recordset2.Close()
         Recordset2.Open(SQLSTR, Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         TmpText = ""
@@ -170,7 +170,7 @@ Partial Public Class PrintFuntions
                 End If
             End If
         Else
-            SQLSTR = "select top 1 * from (SELECT top 4 hsncode,taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "'  group by taxrate,hsncode order by taxrate asc) as v order by taxrate desc"
+            SQLSTR = "select top 1 * from (SELECT top 4 hsncode,taxrate,sum(taxamt),sum(igstamt),sum(cgstamt),sum(sgstamt),sum(igstamt)+sum(cgstamt)+sum(sgstamt) from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "'  group by taxrate,hsncode order by taxrate asc) as v where (select count(*) from (select taxrate from GSTSummaryOtherVch where vchcode=" & TMPVCHCODE & " and hsncode='" & Replace(TMPHSN, "'", "''") & "' group by taxrate) as c)>=4 order by taxrate desc"
             If Recordset2.State = 1 Then Recordset2.Close()
             Recordset2.Open(SQLSTR, Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             TmpText = ""
