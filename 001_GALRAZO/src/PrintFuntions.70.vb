@@ -17,10 +17,9 @@ Partial Public Class PrintFuntions
         Dim res As String
         res = ""
         If Recordset2.RecordCount > 0 Then
-            ' Only the first sum is checked for null; the other four columns must be non-null
-            ' whenever it is, or CDbl fails.
+            ' Only the first sum is checked for null; a null sum of another level counts as 0.
             If IsDBNull(Recordset2.Fields(0).Value) = False Then
-                Markup_Grand_Total = FormatAmount2(CDbl(Recordset2.Fields(0).Value) + CDbl(Recordset2.Fields(1).Value) + CDbl(Recordset2.Fields(2).Value) + CDbl(Recordset2.Fields(3).Value) + CDbl(Recordset2.Fields(4).Value), 2)
+                Markup_Grand_Total = FormatAmount2(CDbl(Recordset2.Fields(0).Value) + SumOrZero(Recordset2.Fields(1).Value) + SumOrZero(Recordset2.Fields(2).Value) + SumOrZero(Recordset2.Fields(3).Value) + SumOrZero(Recordset2.Fields(4).Value), 2)
             End If
         End If
     End Function
