@@ -26,10 +26,9 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.CacheRecordset.State = 1 Then DatabaseHandles.CacheRecordset.Close()
         DatabaseHandles.CacheRecordset.Open(vSQL, DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
-            ' A NULL printname or T1 is a DBNull, and assigning it to a String throws. Here that
-            ' lands on EXITING; in the other in-words helpers it propagates to the caller.
-            vCscString = DatabaseHandles.CacheRecordset.Fields("ccstring").Value
-            vCscSubString = DatabaseHandles.CacheRecordset.Fields("ccsubstring").Value
+            ' A NULL printname or T1 (a voucher without a currency) leaves the name Nothing.
+            vCscString = If(IsDBNull(DatabaseHandles.CacheRecordset.Fields("ccstring").Value), Nothing, DatabaseHandles.CacheRecordset.Fields("ccstring").Value)
+            vCscSubString = If(IsDBNull(DatabaseHandles.CacheRecordset.Fields("ccsubstring").Value), Nothing, DatabaseHandles.CacheRecordset.Fields("ccsubstring").Value)
         End If
 
         ' The currency names must be read before this query, because reopening the shared
@@ -72,8 +71,8 @@ EXITING:
         If DatabaseHandles.CacheRecordset.State = 1 Then DatabaseHandles.CacheRecordset.Close()
         DatabaseHandles.CacheRecordset.Open(vSQL, DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
-            vCscString = DatabaseHandles.CacheRecordset.Fields("ccstring").Value
-            vCscSubString = DatabaseHandles.CacheRecordset.Fields("ccsubstring").Value
+            vCscString = If(IsDBNull(DatabaseHandles.CacheRecordset.Fields("ccstring").Value), Nothing, DatabaseHandles.CacheRecordset.Fields("ccstring").Value)
+            vCscSubString = If(IsDBNull(DatabaseHandles.CacheRecordset.Fields("ccsubstring").Value), Nothing, DatabaseHandles.CacheRecordset.Fields("ccsubstring").Value)
         End If
 
         ' The account is the TRAN2 line with trantype 0 at the given serial number. If that line
@@ -139,8 +138,8 @@ EXITING:
         If DatabaseHandles.CacheRecordset.State = 1 Then DatabaseHandles.CacheRecordset.Close()
         DatabaseHandles.CacheRecordset.Open(vSQL, DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
-            vCscString = DatabaseHandles.CacheRecordset.Fields("ccstring").Value
-            vCscSubString = DatabaseHandles.CacheRecordset.Fields("ccsubstring").Value
+            vCscString = If(IsDBNull(DatabaseHandles.CacheRecordset.Fields("ccstring").Value), Nothing, DatabaseHandles.CacheRecordset.Fields("ccstring").Value)
+            vCscSubString = If(IsDBNull(DatabaseHandles.CacheRecordset.Fields("ccsubstring").Value), Nothing, DatabaseHandles.CacheRecordset.Fields("ccsubstring").Value)
         End If
 
         vSQL = "SELECT  V1,dated,VCHCODE FROM TRAN1 WHERE  VCHCODE=" & TMPVCHCODE & " "
@@ -195,8 +194,8 @@ EXITING:
         If DatabaseHandles.CacheRecordset.State = 1 Then DatabaseHandles.CacheRecordset.Close()
         DatabaseHandles.CacheRecordset.Open(vSQL, DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
-            vCscString = DatabaseHandles.CacheRecordset.Fields("ccstring").Value
-            vCscSubString = DatabaseHandles.CacheRecordset.Fields("ccsubstring").Value
+            vCscString = If(IsDBNull(DatabaseHandles.CacheRecordset.Fields("ccstring").Value), Nothing, DatabaseHandles.CacheRecordset.Fields("ccstring").Value)
+            vCscSubString = If(IsDBNull(DatabaseHandles.CacheRecordset.Fields("ccsubstring").Value), Nothing, DatabaseHandles.CacheRecordset.Fields("ccsubstring").Value)
         End If
 
         vSQL = "SELECT  mastercode1,dated FROM TRAN2  WHERE trantype=0 and srno=" & TMPSRNO & " and VCHCODE=" & TMPVCHCODE & " "

@@ -28,8 +28,8 @@ Partial Public Class PrintFuntions
 		DatabaseHandles.Recordset2.Open(tmpSQL, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 		If DatabaseHandles.Recordset2.RecordCount > 0 Then
 			' Only the first matching TRAN1 row supplies the two currency strings.
-			TMPCCSTRING = DatabaseHandles.Recordset2.Fields("ccstring").Value
-			TMPCCSTRINGSUB = DatabaseHandles.Recordset2.Fields("ccsubstring").Value
+			TMPCCSTRING = If(IsDBNull(DatabaseHandles.Recordset2.Fields("ccstring").Value), Nothing, DatabaseHandles.Recordset2.Fields("ccstring").Value)
+			TMPCCSTRINGSUB = If(IsDBNull(DatabaseHandles.Recordset2.Fields("ccsubstring").Value), Nothing, DatabaseHandles.Recordset2.Fields("ccsubstring").Value)
 		End If
 		' Cancelled = 0 makes a cancelled voucher return "", even though the currency names above
 		' are read without that filter.
@@ -66,8 +66,8 @@ Partial Public Class PrintFuntions
 		If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
 		DatabaseHandles.Recordset2.Open(tmpSQL, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 		If DatabaseHandles.Recordset2.RecordCount > 0 Then
-			TMPCCSTRING = DatabaseHandles.Recordset2.Fields("ccstring").Value
-			TMPCCSTRINGSUB = DatabaseHandles.Recordset2.Fields("ccsubstring").Value
+			TMPCCSTRING = If(IsDBNull(DatabaseHandles.Recordset2.Fields("ccstring").Value), Nothing, DatabaseHandles.Recordset2.Fields("ccstring").Value)
+			TMPCCSTRINGSUB = If(IsDBNull(DatabaseHandles.Recordset2.Fields("ccsubstring").Value), Nothing, DatabaseHandles.Recordset2.Fields("ccsubstring").Value)
 		End If
 		' Only TranType 1 rows with SrNo above 1000 count toward the sum. With no matching row SUM
 		' still returns one row holding NULL, and the IsDBNull check turns that into "".
@@ -108,7 +108,7 @@ Partial Public Class PrintFuntions
 				' The sign is dropped before conversion, so a negative tax total prints the same
 				' words as the positive one.
 				If TMPAMT < 0 Then TMPAMT = TMPAMT * -1
-				Tax_Amount_In_Words = NumberToWords.ToCurrencyWords(TMPAMT, DatabaseHandles.Recordset2.Fields(1).Value, DatabaseHandles.Recordset2.Fields(2).Value)
+				Tax_Amount_In_Words = NumberToWords.ToCurrencyWords(TMPAMT, DatabaseHandles.Recordset2.Fields(1).Value & "", DatabaseHandles.Recordset2.Fields(2).Value & "")
 			End If
 		End If
 	End Function
@@ -134,7 +134,7 @@ Partial Public Class PrintFuntions
 		TMPAMT = ""
 		If DatabaseHandles.Recordset2.RecordCount > 0 Then
 			If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-				Amount_In_Words_Acc_Vch = NumberToWords.ToCurrencyWords(DatabaseHandles.Recordset2.Fields(0).Value, DatabaseHandles.Recordset2.Fields(1).Value, DatabaseHandles.Recordset2.Fields(2).Value)
+				Amount_In_Words_Acc_Vch = NumberToWords.ToCurrencyWords(DatabaseHandles.Recordset2.Fields(0).Value, DatabaseHandles.Recordset2.Fields(1).Value & "", DatabaseHandles.Recordset2.Fields(2).Value & "")
 			End If
 		End If
 	End Function
@@ -159,7 +159,7 @@ Partial Public Class PrintFuntions
 				' same TempChar starts at TempChar + 1, so the two lines join with no character
 				' lost or repeated. For example, TempChar 60 on 85 characters gives 1 to 60 here
 				' and 61 to 85 there. A negative TempChar makes Mid throw.
-				Amount_In_Words_Line1_Acc_Vch = Mid(NumberToWords.ToCurrencyWords(DatabaseHandles.Recordset2.Fields(0).Value, DatabaseHandles.Recordset2.Fields(1).Value, DatabaseHandles.Recordset2.Fields(2).Value), 1, TempChar)
+				Amount_In_Words_Line1_Acc_Vch = Mid(NumberToWords.ToCurrencyWords(DatabaseHandles.Recordset2.Fields(0).Value, DatabaseHandles.Recordset2.Fields(1).Value & "", DatabaseHandles.Recordset2.Fields(2).Value & ""), 1, TempChar)
 			End If
 		End If
 	End Function
@@ -181,7 +181,7 @@ Partial Public Class PrintFuntions
 		TMPAMT = ""
 		If DatabaseHandles.Recordset2.RecordCount > 0 Then
 			If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-				Amount_In_Words_Line2_Acc_Vch = Mid(NumberToWords.ToCurrencyWords(DatabaseHandles.Recordset2.Fields(0).Value, DatabaseHandles.Recordset2.Fields(1).Value, DatabaseHandles.Recordset2.Fields(2).Value), TempChar + 1, 300)
+				Amount_In_Words_Line2_Acc_Vch = Mid(NumberToWords.ToCurrencyWords(DatabaseHandles.Recordset2.Fields(0).Value, DatabaseHandles.Recordset2.Fields(1).Value & "", DatabaseHandles.Recordset2.Fields(2).Value & ""), TempChar + 1, 300)
 			End If
 		End If
 	End Function
@@ -203,7 +203,7 @@ Partial Public Class PrintFuntions
 		TMPAMT = ""
 		If DatabaseHandles.Recordset2.RecordCount > 0 Then
 			If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-				Amount_In_Words = NumberToWords.ToCurrencyWords(DatabaseHandles.Recordset2.Fields(0).Value, DatabaseHandles.Recordset2.Fields(1).Value, DatabaseHandles.Recordset2.Fields(2).Value)
+				Amount_In_Words = NumberToWords.ToCurrencyWords(DatabaseHandles.Recordset2.Fields(0).Value, DatabaseHandles.Recordset2.Fields(1).Value & "", DatabaseHandles.Recordset2.Fields(2).Value & "")
 			End If
 		End If
 	End Function
@@ -225,7 +225,7 @@ Partial Public Class PrintFuntions
 		TMPAMT = ""
 		If DatabaseHandles.Recordset2.RecordCount > 0 Then
 			If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-				Amount_In_Words_Line1 = Mid(NumberToWords.ToCurrencyWords(DatabaseHandles.Recordset2.Fields(0).Value, DatabaseHandles.Recordset2.Fields(1).Value, DatabaseHandles.Recordset2.Fields(2).Value), 1, TempChar)
+				Amount_In_Words_Line1 = Mid(NumberToWords.ToCurrencyWords(DatabaseHandles.Recordset2.Fields(0).Value, DatabaseHandles.Recordset2.Fields(1).Value & "", DatabaseHandles.Recordset2.Fields(2).Value & ""), 1, TempChar)
 			End If
 		End If
 	End Function
@@ -247,7 +247,7 @@ Partial Public Class PrintFuntions
 		TMPAMT = ""
 		If DatabaseHandles.Recordset2.RecordCount > 0 Then
 			If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-				Amount_In_Words_Line2 = Mid(NumberToWords.ToCurrencyWords(DatabaseHandles.Recordset2.Fields(0).Value, DatabaseHandles.Recordset2.Fields(1).Value, DatabaseHandles.Recordset2.Fields(2).Value), TempChar + 1, 300)
+				Amount_In_Words_Line2 = Mid(NumberToWords.ToCurrencyWords(DatabaseHandles.Recordset2.Fields(0).Value, DatabaseHandles.Recordset2.Fields(1).Value & "", DatabaseHandles.Recordset2.Fields(2).Value & ""), TempChar + 1, 300)
 			End If
 		End If
 	End Function
