@@ -12,7 +12,7 @@ Partial Public Class PrintFuntions
 		Dim TMPSTR As String
 		
 		Param6_Value_Continue = ""
-		strSQL = "select Para6 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & "   "
+		strSQL = "select Para6 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & " order by srno"
 		' Recordset2 is one recordset shared by every function here, so it is closed before each
 		' reopen. A caller still reading it from another of these functions loses its rows once
 		' this runs.
@@ -92,7 +92,7 @@ Partial Public Class PrintFuntions
 		Dim TMPSTR As String
 		
 		Param7_Alias_Continue = ""
-		strSQL = "select Para7 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & "   "
+		strSQL = "select Para7 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & " order by srno"
 		If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
 		DatabaseHandles.Recordset2.Open(strSQL, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 		TMPSTR = ""
@@ -119,7 +119,7 @@ Partial Public Class PrintFuntions
 		Dim TMPSTR As String
 		
 		Param7_Value_Continue = ""
-		strSQL = "select Para7 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & "   "
+		strSQL = "select Para7 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & " order by srno"
 		If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
 		DatabaseHandles.Recordset2.Open(strSQL, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 		TMPSTR = ""
@@ -177,7 +177,7 @@ Partial Public Class PrintFuntions
 		Dim TMPSTR As String
 		
 		Param8_Alias_Continue = ""
-		strSQL = "select Para8 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & "   "
+		strSQL = "select Para8 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & " order by srno"
 		If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
 		DatabaseHandles.Recordset2.Open(strSQL, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 		TMPSTR = ""
@@ -204,7 +204,7 @@ Partial Public Class PrintFuntions
 		Dim TMPSTR As String
 		
 		Param8_Value_Continue = ""
-		strSQL = "select Para8 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & "   "
+		strSQL = "select Para8 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & " order by srno"
 		If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
 		DatabaseHandles.Recordset2.Open(strSQL, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 		TMPSTR = ""
@@ -262,7 +262,7 @@ Partial Public Class PrintFuntions
 		Dim TMPSTR As String
 		
 		Param9_Alias_Continue = ""
-		strSQL = "select Para9 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & "   "
+		strSQL = "select Para9 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & " order by srno"
 		If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
 		DatabaseHandles.Recordset2.Open(strSQL, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 		TMPSTR = ""
@@ -289,7 +289,7 @@ Partial Public Class PrintFuntions
 		Dim TMPSTR As String
 		
 		Param9_Value_Continue = ""
-		strSQL = "select Para9 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & "   "
+		strSQL = "select Para9 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & " order by srno"
 		If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
 		DatabaseHandles.Recordset2.Open(strSQL, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 		TMPSTR = ""
@@ -347,7 +347,7 @@ Partial Public Class PrintFuntions
 		Dim TMPSTR As String
 		
 		Param10_Alias_Continue = ""
-		strSQL = "select Para10 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & "   "
+		strSQL = "select Para10 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & " order by srno"
 		If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
 		DatabaseHandles.Recordset2.Open(strSQL, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 		TMPSTR = ""
@@ -374,7 +374,7 @@ Partial Public Class PrintFuntions
 		Dim TMPSTR As String
 		
 		Param10_Value_Continue = ""
-		strSQL = "select Para10 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & "   "
+		strSQL = "select Para10 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & " order by srno"
 		If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
 		DatabaseHandles.Recordset2.Open(strSQL, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 		TMPSTR = ""

@@ -46,7 +46,7 @@ Partial Public Class PrintFuntions
         Dim mSql As String
         Dim mVal As String
 
-        mSql = "select Para11 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & "   "
+        mSql = "select Para11 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & " order by srno"
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(mSql, DatabaseHandles.Connection2, 2, 3)
         mVal = ""
@@ -76,7 +76,7 @@ Partial Public Class PrintFuntions
         Dim mSql As String
         Dim mVal As String
 
-        mSql = "select Para11 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & "   "
+        mSql = "select Para11 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & " order by srno"
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(mSql, DatabaseHandles.Connection2, 2, 3)
         mVal = ""
@@ -126,7 +126,7 @@ Partial Public Class PrintFuntions
         Dim mSql As String
         Dim mVal As String
 
-        mSql = "select Para12 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & "   "
+        mSql = "select Para12 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & " order by srno"
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(mSql, DatabaseHandles.Connection2, 2, 3)
         mVal = ""
@@ -149,7 +149,7 @@ Partial Public Class PrintFuntions
         Dim mOResult As String = ""
         Dim mSql As String
         Dim mVal As String
-        mSql = "select Para12 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & "   "
+        mSql = "select Para12 from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & " order by srno"
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(mSql, DatabaseHandles.Connection2, 2, 3)
         mVal = ""
