@@ -289,6 +289,17 @@ Public Class PartO1Tests
         Assert.Equal({"", "07AAACR1234A1Z5"}, {P.Account_GSTNo(R1, 1), P.Account_GSTNo(R1, 2)})
         Assert.Equal("Domestic Company", P.Account_Payee_Catogery(R1, 2))
     End Sub
+
+    <Fact>
+    Public Sub AVoucherSavedBeforeTheCompanysCurrencyPrintsItsAmountsInWordsWithoutOne()
+        ' S/1 and R/1 were saved before the currency Rs. was made, so they carry currency code 0:
+        ' S/1's 5700 with 600 GST (300 CGST), its party's 7200 Dr, R/1's cash line of 4000 and
+        ' Ram Traders' 2528 Dr on R/1's date are worded with no name.
+        Dim S1 As Long = V("S/1"), R1 As Long = V("R/1")
+        Assert.Equal({" Six Hundred Only", " Three Hundred Only", " Five Thousand Seven Hundred Only", " Seven Thousand Two Hundred Only"},
+                     {P.GST_In_Words(S1, 1), P.CGST_In_Words(S1, 1), P.Amount_In_Words(S1, 1), P.Party_Balance_In_Words(S1, 1)})
+        Assert.Equal({" Four Thousand Only", " Two Thousand Five Hundred Twenty Eight Only"}, {P.Cheque_Amount_in_Words(R1, 1), P.Account_Balance_In_Words(R1, 2)})
+    End Sub
 End Class
 
 ''' <summary>
