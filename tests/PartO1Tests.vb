@@ -300,6 +300,13 @@ Public Class PartO1Tests
                      {P.GST_In_Words(S1, 1), P.CGST_In_Words(S1, 1), P.Amount_In_Words(S1, 1), P.Party_Balance_In_Words(S1, 1)})
         Assert.Equal({" Four Thousand Only", " Two Thousand Five Hundred Twenty Eight Only"}, {P.Cheque_Amount_in_Words(R1, 1), P.Account_Balance_In_Words(R1, 2)})
     End Sub
+
+    <Fact>
+    Public Sub TaxSummaryLinesPastTheVouchersLastRatePrintNothing()
+        ' P/1 has the one rate 12%, which line 1 prints; lines 2 to 7 have no rate to print.
+        Dim P1 As Long = V("P/1")
+        Assert.Equal({"", "", "", ""}, {P.Tax_Summary_Line2(P1, 1), P.Tax_Summary_Line5(P1, 1), P.Tax_Summary_Line7(P1, 1), P.Tax_Summary_With_HSN_Line5(P1, 1, "6205")})
+    End Sub
 End Class
 
 ''' <summary>
