@@ -307,6 +307,15 @@ Public Class PartO1Tests
         Dim P1 As Long = V("P/1")
         Assert.Equal({"", "", "", ""}, {P.Tax_Summary_Line2(P1, 1), P.Tax_Summary_Line5(P1, 1), P.Tax_Summary_Line7(P1, 1), P.Tax_Summary_With_HSN_Line5(P1, 1, "6205")})
     End Sub
+
+    <Fact>
+    Public Sub DiscountAndMarkupTotalsOfAVoucherWithOneLevel()
+        ' Nothing in the program writes DiscountMarkup: S/2's first line with a level 1 discount of
+        ' 50 and markup of 20, the other levels left empty.
+        Dim S2 As Long = V("S/2")
+        DatabaseHandles.Connection2.Execute("INSERT INTO DiscountMarkup (vchcode, ItemSrno, DiscountAmount1, MarkupAmount1) VALUES (" & S2 & ", 1, 50, 20)")
+        Assert.Equal({"50.00", "50.00", "20.00", "20.00"}, {P.Discount_Amt_Grand_Total(S2, 1), P.Multiple_Disc_Amt_Grand_Total(S2, 1), P.Multiple_Markup_Amt_Grand_Total(S2, 1), P.Markup_Grand_Total(S2, 1)})
+    End Sub
 End Class
 
 ''' <summary>
