@@ -104,8 +104,8 @@ Partial Public Class PrintFuntions
 
             ' The names are copied into strings before Recordset2 is closed and reopened for the
             ' tax sum, because reopening discards this result.
-            ccstring = DatabaseHandles.Recordset2.Fields("ccstring").Value
-            ccstring1 = DatabaseHandles.Recordset2.Fields("ccsubstring").Value
+            If IsDBNull(DatabaseHandles.Recordset2.Fields("ccstring").Value) = False Then ccstring = DatabaseHandles.Recordset2.Fields("ccstring").Value
+            If IsDBNull(DatabaseHandles.Recordset2.Fields("ccsubstring").Value) = False Then ccstring1 = DatabaseHandles.Recordset2.Fields("ccsubstring").Value
         End If
         SQLSTRING = "SELECT SUM(V15)+sum(v16)+sum(v17) FROM TRAN2 WHERE TRANTYPE=1  AND VCHCODE= " & TMPVCHCODE & " "
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
@@ -324,8 +324,8 @@ Partial Public Class PrintFuntions
         Dim ccstring1 As String
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
 
-            ccstring = DatabaseHandles.Recordset2.Fields("ccstring").Value
-            ccstring1 = DatabaseHandles.Recordset2.Fields("ccsubstring").Value
+            If IsDBNull(DatabaseHandles.Recordset2.Fields("ccstring").Value) = False Then ccstring = DatabaseHandles.Recordset2.Fields("ccstring").Value
+            If IsDBNull(DatabaseHandles.Recordset2.Fields("ccsubstring").Value) = False Then ccstring1 = DatabaseHandles.Recordset2.Fields("ccsubstring").Value
         End If
         ' Without HAVING, an ungrouped SUM returns one row even for a voucher with no gstsummary
         ' rows. A NULL in that row sends the lookup on to GSTSummaryOtherVch.
