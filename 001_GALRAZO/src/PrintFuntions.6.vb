@@ -452,7 +452,7 @@ Partial Public Class PrintFuntions
         STR = ""
         If DatabaseHandles.Recordset2.RecordCount = 1 Then
             'TM00040 20/05/2016
-            Unit_Total_Sub = DatabaseHandles.Recordset2.Fields(0).Value
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then Unit_Total_Sub = DatabaseHandles.Recordset2.Fields(0).Value
 
         Else
             Unit_Total_Sub = "Unit"
@@ -470,7 +470,7 @@ Partial Public Class PrintFuntions
         STR = ""
         If DatabaseHandles.Recordset2.RecordCount = 1 Then
             'TM00040 20/05/2016
-            Unit_Total_Main = DatabaseHandles.Recordset2.Fields(0).Value
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then Unit_Total_Main = DatabaseHandles.Recordset2.Fields(0).Value
         Else
             Unit_Total_Main = "Unit"
         End If
@@ -486,7 +486,7 @@ Partial Public Class PrintFuntions
         STR = ""
         If DatabaseHandles.Recordset2.RecordCount = 1 Then
             'TM00040 20/05/2016
-            Alt_Unit_Total = DatabaseHandles.Recordset2.Fields(0).Value
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then Alt_Unit_Total = DatabaseHandles.Recordset2.Fields(0).Value
         Else
             Alt_Unit_Total = "Unit"
         End If
@@ -502,7 +502,7 @@ Partial Public Class PrintFuntions
         STR = ""
         If DatabaseHandles.Recordset2.RecordCount = 1 Then
             'TM00040 20/05/2016
-            Sub_Unit_Total = DatabaseHandles.Recordset2.Fields(0).Value
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then Sub_Unit_Total = DatabaseHandles.Recordset2.Fields(0).Value
         Else
             Sub_Unit_Total = "Unit"
         End If
@@ -518,7 +518,7 @@ Partial Public Class PrintFuntions
         STR = ""
         If DatabaseHandles.Recordset2.RecordCount = 1 Then
             'TM00040 20/05/2016
-            Main_Unit_Total = DatabaseHandles.Recordset2.Fields(0).Value
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then Main_Unit_Total = DatabaseHandles.Recordset2.Fields(0).Value
         Else
             Main_Unit_Total = "Unit"
         End If
