@@ -243,9 +243,8 @@ Partial Public Class PrintFuntions
     End Function
 
     ''' <summary>
-    ''' Total GST divided by itmmainqty, absolute, 2 places. For example, 180 / 4 = 45.00. For
-    ''' gstsummary the division runs here and a zero itmmainqty returns ""; for the other-voucher
-    ''' summary it runs in SQL.
+    ''' Total GST divided by itmmainqty, absolute, 2 places. For example, 180 / 4 = 45.00. A zero
+    ''' itmmainqty returns "".
     ''' </summary>
     Public Function GST_Per_Unit(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long, Optional ByVal TMPDESCNO As Long = 0) As String
         Dim tmpStr As String = ""
@@ -269,7 +268,7 @@ Partial Public Class PrintFuntions
         Else
             ' Fallback to the other-voucher summary only when gstsummary has no row, as in
             ' GST_Amount.
-            SQLSTR = "SELECT ((igstamt+cgstamt+sgstamt)/itmmainqty) FROM GSTSummaryOtherVch WHERE SRNO = " & TMPSRNO & " AND VCHCODE= " & TMPVCHCODE & " "
+            SQLSTR = "SELECT ((igstamt+cgstamt+sgstamt)/itmmainqty) FROM GSTSummaryOtherVch WHERE SRNO = " & TMPSRNO & " AND VCHCODE= " & TMPVCHCODE & " AND itmmainqty <> 0 "
 
             If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
             DatabaseHandles.Recordset2.Open(SQLSTR, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
