@@ -316,6 +316,13 @@ Public Class PartO1Tests
         DatabaseHandles.Connection2.Execute("INSERT INTO DiscountMarkup (vchcode, ItemSrno, DiscountAmount1, MarkupAmount1) VALUES (" & S2 & ", 1, 50, 20)")
         Assert.Equal({"50.00", "50.00", "20.00", "20.00"}, {P.Discount_Amt_Grand_Total(S2, 1), P.Multiple_Disc_Amt_Grand_Total(S2, 1), P.Multiple_Markup_Amt_Grand_Total(S2, 1), P.Markup_Grand_Total(S2, 1)})
     End Sub
+
+    <Fact>
+    Public Sub TheUnitTotalsOfLinesThatNameNoAlternateOrSubUnitPrintABlank()
+        ' S/1's lines name only their main unit, Pcs.
+        Dim S1 As Long = V("S/1")
+        Assert.Equal({" ", " ", " ", " "}, {P.Unit_Total_Alt(S1, 2), P.Alt_Unit_Total(S1, 2), P.Sub_Unit_Total(S1, 2), P.Unit_Total_Sub(S1, 2)})
+    End Sub
 End Class
 
 ''' <summary>
