@@ -118,7 +118,7 @@ Partial Public Class PurAnalysRepModule
         MastList.FullRowSelect = True
         Call updatelistviewcolumnorder("PurchaseOnePartyGroupofItems", MastList)
 
-        Dim MasterValueArr(13) As String
+        Dim MasterValueArr(16) As String
 
         MastList.BeginUpdate()
         Dim lvi As ListViewItem
@@ -293,6 +293,9 @@ Partial Public Class PurAnalysRepModule
             MasterValueArr(11) = ""
             MasterValueArr(12) = ""
             MasterValueArr(13) = ""
+            MasterValueArr(14) = ""
+            MasterValueArr(15) = ""
+            MasterValueArr(16) = ""
             If ReportFilters(8) = "Y" Then
                 MasterValueArr(initialiseindex) = rs1.Fields("Itemname").Value
                 initialiseindex = initialiseindex + 1
