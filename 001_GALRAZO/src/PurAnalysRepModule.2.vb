@@ -278,6 +278,7 @@ Partial Public Class PurAnalysRepModule
                 End If
 
                 Dim tmprate As Object = 0
+                Dim count0 As Double = count1, amtcount0 As Double = amtcount1
                 If dtMaster.Fields(0).Value = MothCode(0) Then
                     If ReportFilters(12) = "Main" Then
                         MyRow(2) = FormatValue(dtMaster.Fields("qty").Value, 2)
@@ -1285,23 +1286,23 @@ Partial Public Class PurAnalysRepModule
                 If ReportFilters(13) = "Y" And ReportFilters(14) = "Y" Then
                     MyRow(38) = FormatValue(count1, 2)
                     If Len(Trim(Throw_Total_Footer(38))) = 0 Then Throw_Total_Footer(38) = 0
-                    Throw_Total_Footer(38) = FormatValue(Throw_Total_Footer(38) + count1, 2)
+                    Throw_Total_Footer(38) = FormatValue(Throw_Total_Footer(38) + count1 - count0, 2)
 
                     MyRow(39) = FormatValue(amtcount1, 2)
                     If Len(Trim(Throw_Total_Footer(39))) = 0 Then Throw_Total_Footer(39) = 0
-                    Throw_Total_Footer(39) = FormatValue(Throw_Total_Footer(39) + amtcount1, 2)
+                    Throw_Total_Footer(39) = FormatValue(Throw_Total_Footer(39) + amtcount1 - amtcount0, 2)
                 ElseIf ReportFilters(13) = "Y" Then
                     MyRow(26) = FormatValue(count1, 2)
                     If Len(Trim(Throw_Total_Footer(26))) = 0 Then Throw_Total_Footer(26) = 0
-                    Throw_Total_Footer(26) = FormatValue(Throw_Total_Footer(26) + count1, 2)
+                    Throw_Total_Footer(26) = FormatValue(Throw_Total_Footer(26) + count1 - count0, 2)
 
                     MyRow(27) = FormatValue(amtcount1, 2)
                     If Len(Trim(Throw_Total_Footer(27))) = 0 Then Throw_Total_Footer(27) = 0
-                    Throw_Total_Footer(27) = FormatValue(Throw_Total_Footer(27) + amtcount1, 2)
+                    Throw_Total_Footer(27) = FormatValue(Throw_Total_Footer(27) + amtcount1 - amtcount0, 2)
                 ElseIf ReportFilters(13) = "N" Then
                     MyRow(14) = FormatValue(count1, 2)
                     If Len(Trim(Throw_Total_Footer(14))) = 0 Then Throw_Total_Footer(14) = 0
-                    Throw_Total_Footer(14) = FormatValue(Throw_Total_Footer(14) + count1, 2)
+                    Throw_Total_Footer(14) = FormatValue(Throw_Total_Footer(14) + count1 - count0, 2)
                 End If
 
 
