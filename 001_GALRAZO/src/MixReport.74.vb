@@ -404,14 +404,14 @@ Partial Public Class MixReport
                         If ReportFilters(3) = "Y" Then
                             s(25) = FormatAmount(DiscSUM, 2)
                             If Len(Trim(Throw_Total_Footer(25))) = 0 Then Throw_Total_Footer(25) = 0
-                            Throw_Total_Footer(25) = FormatAmount(CDbl(Throw_Total_Footer(25)) + DiscSUM, 2)
+                            Throw_Total_Footer(25) = FormatAmount(CDbl(Throw_Total_Footer(25)) + CDbl(RSetCNT.Fields("qty").Value), 2)
                             s(26) = FormatAmount(RCMSUM, 2)
                             If Len(Trim(Throw_Total_Footer(26))) = 0 Then Throw_Total_Footer(26) = 0
-                            Throw_Total_Footer(26) = FormatAmount(CDbl(Throw_Total_Footer(26)) + RCMSUM, 2)
+                            Throw_Total_Footer(26) = FormatAmount(CDbl(Throw_Total_Footer(26)) + CDbl(RSetCNT.Fields("amt").Value), 2)
                         Else
                             s(13) = FormatAmount(RCMSUM, 2)
                             If Len(Trim(Throw_Total_Footer(13))) = 0 Then Throw_Total_Footer(13) = 0
-                            Throw_Total_Footer(13) = FormatAmount(CDbl(Throw_Total_Footer(13)) + RCMSUM, 2)
+                            Throw_Total_Footer(13) = FormatAmount(CDbl(Throw_Total_Footer(13)) + CDbl(RSetCNT.Fields("amt").Value), 2)
                         End If
                         ' A new item is built from s on every record. The one built from the last
                         ' record holds every filled month and is the one added after the loop.
