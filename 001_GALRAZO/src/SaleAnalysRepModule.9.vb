@@ -191,7 +191,6 @@ Partial Public Class SaleAnalysRepModule
             ACRecordSet = AppServices.Query.RunSqlQueryReturn(ACQuery, 1)
             ' A group with no matching accounts adds no row.
             If ACRecordSet.RecordCount > 0 Then
-                Do Until ACRecordSet.EOF
                     Dim sstr As String
                     sstr = "    select vchtype,"
                     ' Only the alias differs between the two forms; the month stays the second
@@ -201,8 +200,9 @@ Partial Public Class SaleAnalysRepModule
                     Else
                         sstr = sstr & " month(dated) as m,"
                     End If
-                    ' This subquery and partycode below depend only on the current account code,
-                    ' not on tran1, so every row carries the same party name and code.
+                    ' The vouchers are those of all the group's customers (tran1.v1), so the group
+                    ' gets one row. This subquery and partycode below depend only on its first
+                    ' account code, not on tran1, so every row carries the same party name and code.
                     sstr = sstr & " (select name from master1 as m where m.code in (" & ACRecordSet("code").Value & ")) as party,"
                     ' Amount and quantity are summed over all tran2 lines of the voucher, matched
                     ' on vchcode.
@@ -211,7 +211,7 @@ Partial Public Class SaleAnalysRepModule
                     ' here as 5.
                     sstr = sstr & " (select sum(v145 *-1) from tran2 as t where t.vchcode=tran1.vchcode) as qty, "
                     sstr = sstr & " (select code from master1 as m where m.code in(" & ACRecordSet("code").Value & ")) as partycode"
-                    sstr = sstr & " from tran1 where vchtype in (9,3)"
+                    sstr = sstr & " from tran1 where vchtype in (9,3) and v1 in (select code from master1 where mastertype=2 and parentgrp in (" & ACGroupRecordSet("code").Value & "))"
                     ' With group-wise filtering on, only vouchers whose v1 is the MC named in
                     ' ReportFilters(1), resolved as master type 11, are kept.
                     If ReportFilters(0) = "Y" Then 'Groupwise
@@ -225,9 +225,9 @@ Partial Public Class SaleAnalysRepModule
                     rsrcs = AppServices.Query.RunSqlQueryReturn(sstr, 1)
 
                     Dim Stitle_Str As String = ""
-                    ' The sentinel marks that no row has been started for this account yet. It
+                    ' The sentinel marks that no row has been started for this group yet. It
                     ' fits in a Long, whose maximum is about 9.22 × 10^18. Because the declaration
-                    ' has an initializer, it is reset on every pass of the account loop.
+                    ' has an initializer, it is reset on every pass of the group loop.
                     Dim Sitem_Code As Long = 999999999999999999
                     Dim TempVariable As Object = ""
                     ' Unlike Sitem_Code above, these have no initializer, so VB keeps their values
@@ -654,9 +654,7 @@ Partial Public Class SaleAnalysRepModule
 
                         Loop
                     End If
-                    MastList.Items.Add(mItem) 'last one
-                    ACRecordSet.MoveNext()
-                Loop
+                    If rsrcs.RecordCount <> 0 Then MastList.Items.Add(mItem) 'last one
             End If
             ACGroupRecordSet.MoveNext()
 
