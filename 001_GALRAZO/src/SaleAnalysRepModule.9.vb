@@ -324,6 +324,8 @@ Partial Public Class SaleAnalysRepModule
                             ' against MonthNumber. With books starting in April, the Jan_
                             ' variables and the first month columns collect April, and the Dec_
                             ' ones collect March.
+                            ' The footer adds what this voucher brings, not the row's running sums.
+                            Dim SignedAmt As Double = If(ReportFilters(3) = "Y" And rsrcs("qty").Value < 0, rsrcs("amt").Value * -1, rsrcs("amt").Value)
                             If rsrcs(1).Value = MonthNumber(0) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
                                     Jan_Sales_Qty = Jan_Sales_Qty + rsrcs("qty").Value
@@ -344,10 +346,10 @@ Partial Public Class SaleAnalysRepModule
                                     ' The footer keeps its totals as text. An empty slot is set to
                                     ' 0 first because CDbl of an empty or blank string throws.
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(1)) + CDbl(Jan_Sales_Qty), 2)
+                                    Throw_Total_Footer(1) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(1)) + CDbl(rsrcs("qty").Value), 2)
                                     MastArr(2) = NumberFormat.treatcurvalue(Jan_Sales_Value, 2)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(2)) + CDbl(Jan_Sales_Value), 2)
+                                    Throw_Total_Footer(2) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(2)) + SignedAmt, 2)
                                 Else
                                     ' Amount mode adds amt with its own sign; quantity plays no
                                     ' part.
@@ -355,7 +357,7 @@ Partial Public Class SaleAnalysRepModule
                                     Total_Sales_AC_Value = Total_Sales_AC_Value + rsrcs("amt").Value
                                     MastArr(1) = NumberFormat.treatcurvalue(Jan_Sales_Value, 2)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(1)) + CDbl(Jan_Sales_Value), 2)
+                                    Throw_Total_Footer(1) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(1)) + SignedAmt, 2)
                                 End If
                             ElseIf rsrcs(1).Value = MonthNumber(1) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
@@ -370,16 +372,16 @@ Partial Public Class SaleAnalysRepModule
                                     End If
                                     MastArr(3) = NumberFormat.treatcurvalue(Feb_Sales_Qty, 2)
                                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                    Throw_Total_Footer(3) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(3)) + CDbl(Feb_Sales_Qty), 2)
+                                    Throw_Total_Footer(3) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(3)) + CDbl(rsrcs("qty").Value), 2)
                                     MastArr(4) = NumberFormat.treatcurvalue(Feb_Sales_Value, 2)
                                     If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                                    Throw_Total_Footer(4) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(4)) + CDbl(Feb_Sales_Value), 2)
+                                    Throw_Total_Footer(4) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(4)) + SignedAmt, 2)
                                 Else
                                     Feb_Sales_Value = Feb_Sales_Value + rsrcs("amt").Value
                                     Total_Sales_AC_Value = Total_Sales_AC_Value + rsrcs("amt").Value
                                     MastArr(2) = NumberFormat.treatcurvalue(Feb_Sales_Value, 2)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(2)) + CDbl(Feb_Sales_Value), 2)
+                                    Throw_Total_Footer(2) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(2)) + SignedAmt, 2)
                                 End If
                             ElseIf rsrcs(1).Value = MonthNumber(2) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
@@ -394,10 +396,10 @@ Partial Public Class SaleAnalysRepModule
                                     End If
                                     MastArr(5) = NumberFormat.treatcurvalue(Mar_Sales_Qty, 2)
                                     If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
-                                    Throw_Total_Footer(5) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(5)) + CDbl(Mar_Sales_Qty), 2)
+                                    Throw_Total_Footer(5) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(5)) + CDbl(rsrcs("qty").Value), 2)
                                     MastArr(6) = NumberFormat.treatcurvalue(Mar_Sales_Value, 2)
                                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
-                                    Throw_Total_Footer(6) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(6)) + CDbl(Mar_Sales_Value), 2)
+                                    Throw_Total_Footer(6) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(6)) + SignedAmt, 2)
                                 Else
                                     Mar_Sales_Value = Mar_Sales_Value + rsrcs("amt").Value
                                     Total_Sales_AC_Value = Total_Sales_AC_Value + rsrcs("amt").Value
@@ -418,10 +420,10 @@ Partial Public Class SaleAnalysRepModule
                                     End If
                                     MastArr(7) = NumberFormat.treatcurvalue(Apr_Sales_Qty, 2)
                                     If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
-                                    Throw_Total_Footer(7) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(7)) + CDbl(Apr_Sales_Qty), 2)
+                                    Throw_Total_Footer(7) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(7)) + CDbl(rsrcs("qty").Value), 2)
                                     MastArr(8) = NumberFormat.treatcurvalue(Apr_Sales_Value, 2)
                                     If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
-                                    Throw_Total_Footer(8) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(8)) + CDbl(Apr_Sales_Value), 2)
+                                    Throw_Total_Footer(8) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(8)) + SignedAmt, 2)
                                 Else
                                     Apr_Sales_Value = Apr_Sales_Value + rsrcs("amt").Value
                                     Total_Sales_AC_Value = Total_Sales_AC_Value + rsrcs("amt").Value
@@ -442,16 +444,16 @@ Partial Public Class SaleAnalysRepModule
                                     End If
                                     MastArr(9) = NumberFormat.treatcurvalue(May_Sales_Qty, 2)
                                     If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
-                                    Throw_Total_Footer(9) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(9)) + CDbl(May_Sales_Qty), 2)
+                                    Throw_Total_Footer(9) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(9)) + CDbl(rsrcs("qty").Value), 2)
                                     MastArr(10) = NumberFormat.treatcurvalue(May_Sales_Value, 2)
                                     If Len(Trim(Throw_Total_Footer(10))) = 0 Then Throw_Total_Footer(10) = 0
-                                    Throw_Total_Footer(10) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(10)) + CDbl(May_Sales_Value), 2)
+                                    Throw_Total_Footer(10) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(10)) + SignedAmt, 2)
                                 Else
                                     May_Sales_Value = May_Sales_Value + rsrcs("amt").Value
                                     Total_Sales_AC_Value = Total_Sales_AC_Value + rsrcs("amt").Value
                                     MastArr(5) = NumberFormat.treatcurvalue(May_Sales_Value, 2)
                                     If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
-                                    Throw_Total_Footer(5) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(5)) + CDbl(May_Sales_Value), 2)
+                                    Throw_Total_Footer(5) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(5)) + SignedAmt, 2)
                                 End If
                             ElseIf rsrcs(1).Value = MonthNumber(5) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
@@ -466,16 +468,16 @@ Partial Public Class SaleAnalysRepModule
                                     End If
                                     MastArr(11) = NumberFormat.treatcurvalue(Jun_Sales_Qty, 2)
                                     If Len(Trim(Throw_Total_Footer(11))) = 0 Then Throw_Total_Footer(11) = 0
-                                    Throw_Total_Footer(11) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(11)) + CDbl(Jun_Sales_Qty), 2)
+                                    Throw_Total_Footer(11) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(11)) + CDbl(rsrcs("qty").Value), 2)
                                     MastArr(12) = NumberFormat.treatcurvalue(Jun_Sales_Value, 2)
                                     If Len(Trim(Throw_Total_Footer(12))) = 0 Then Throw_Total_Footer(12) = 0
-                                    Throw_Total_Footer(12) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(12)) + CDbl(Jun_Sales_Value), 2)
+                                    Throw_Total_Footer(12) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(12)) + SignedAmt, 2)
                                 Else
                                     Jun_Sales_Value = Jun_Sales_Value + rsrcs("amt").Value
                                     Total_Sales_AC_Value = Total_Sales_AC_Value + rsrcs("amt").Value
                                     MastArr(6) = NumberFormat.treatcurvalue(Jun_Sales_Value, 2)
                                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
-                                    Throw_Total_Footer(6) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(6)) + CDbl(Jun_Sales_Value), 2)
+                                    Throw_Total_Footer(6) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(6)) + SignedAmt, 2)
                                 End If
                             ElseIf rsrcs(1).Value = MonthNumber(6) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
@@ -490,16 +492,16 @@ Partial Public Class SaleAnalysRepModule
                                     End If
                                     MastArr(13) = NumberFormat.treatcurvalue(Jul_Sales_Qty, 2)
                                     If Len(Trim(Throw_Total_Footer(13))) = 0 Then Throw_Total_Footer(13) = 0
-                                    Throw_Total_Footer(13) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(13)) + CDbl(Jul_Sales_Qty), 2)
+                                    Throw_Total_Footer(13) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(13)) + CDbl(rsrcs("qty").Value), 2)
                                     MastArr(14) = NumberFormat.treatcurvalue(Jul_Sales_Value, 2)
                                     If Len(Trim(Throw_Total_Footer(14))) = 0 Then Throw_Total_Footer(14) = 0
-                                    Throw_Total_Footer(14) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(14)) + CDbl(Jul_Sales_Value), 2)
+                                    Throw_Total_Footer(14) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(14)) + SignedAmt, 2)
                                 Else
                                     Jul_Sales_Value = Jul_Sales_Value + rsrcs("amt").Value
                                     Total_Sales_AC_Value = Total_Sales_AC_Value + rsrcs("amt").Value
                                     MastArr(7) = NumberFormat.treatcurvalue(Jul_Sales_Value, 2)
                                     If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
-                                    Throw_Total_Footer(7) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(7)) + CDbl(Jul_Sales_Value), 2)
+                                    Throw_Total_Footer(7) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(7)) + SignedAmt, 2)
                                 End If
                             ElseIf rsrcs(1).Value = MonthNumber(7) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
@@ -514,16 +516,16 @@ Partial Public Class SaleAnalysRepModule
                                     End If
                                     MastArr(15) = NumberFormat.treatcurvalue(Aug_Sales_Qty, 2)
                                     If Len(Trim(Throw_Total_Footer(15))) = 0 Then Throw_Total_Footer(15) = 0
-                                    Throw_Total_Footer(15) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(15)) + CDbl(Aug_Sales_Qty), 2)
+                                    Throw_Total_Footer(15) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(15)) + CDbl(rsrcs("qty").Value), 2)
                                     MastArr(16) = NumberFormat.treatcurvalue(Aug_Sales_Value, 2)
                                     If Len(Trim(Throw_Total_Footer(16))) = 0 Then Throw_Total_Footer(16) = 0
-                                    Throw_Total_Footer(16) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(16)) + CDbl(Aug_Sales_Value), 2)
+                                    Throw_Total_Footer(16) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(16)) + SignedAmt, 2)
                                 Else
                                     Aug_Sales_Value = Aug_Sales_Value + rsrcs("amt").Value
                                     Total_Sales_AC_Value = Total_Sales_AC_Value + rsrcs("amt").Value
                                     MastArr(8) = NumberFormat.treatcurvalue(Aug_Sales_Value, 2)
                                     If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
-                                    Throw_Total_Footer(8) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(8)) + CDbl(Aug_Sales_Value), 2)
+                                    Throw_Total_Footer(8) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(8)) + SignedAmt, 2)
                                 End If
                             ElseIf rsrcs(1).Value = MonthNumber(8) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
@@ -538,16 +540,16 @@ Partial Public Class SaleAnalysRepModule
                                     End If
                                     MastArr(17) = NumberFormat.treatcurvalue(Sep_Sales_Qty, 2)
                                     If Len(Trim(Throw_Total_Footer(17))) = 0 Then Throw_Total_Footer(17) = 0
-                                    Throw_Total_Footer(17) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(17)) + CDbl(Sep_Sales_Qty), 2)
+                                    Throw_Total_Footer(17) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(17)) + CDbl(rsrcs("qty").Value), 2)
                                     MastArr(18) = NumberFormat.treatcurvalue(Sep_Sales_Value, 2)
                                     If Len(Trim(Throw_Total_Footer(18))) = 0 Then Throw_Total_Footer(18) = 0
-                                    Throw_Total_Footer(18) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(18)) + CDbl(Sep_Sales_Value), 2)
+                                    Throw_Total_Footer(18) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(18)) + SignedAmt, 2)
                                 Else
                                     Sep_Sales_Value = Sep_Sales_Value + rsrcs("amt").Value
                                     Total_Sales_AC_Value = Total_Sales_AC_Value + rsrcs("amt").Value
                                     MastArr(9) = NumberFormat.treatcurvalue(Sep_Sales_Value, 2)
                                     If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
-                                    Throw_Total_Footer(9) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(9)) + CDbl(Sep_Sales_Value), 2)
+                                    Throw_Total_Footer(9) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(9)) + SignedAmt, 2)
                                 End If
                             ElseIf rsrcs(1).Value = MonthNumber(9) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
@@ -562,16 +564,16 @@ Partial Public Class SaleAnalysRepModule
                                     End If
                                     MastArr(19) = NumberFormat.treatcurvalue(Oct_Sales_Qty, 2)
                                     If Len(Trim(Throw_Total_Footer(19))) = 0 Then Throw_Total_Footer(19) = 0
-                                    Throw_Total_Footer(19) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(19)) + CDbl(Oct_Sales_Qty), 2)
+                                    Throw_Total_Footer(19) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(19)) + CDbl(rsrcs("qty").Value), 2)
                                     MastArr(20) = NumberFormat.treatcurvalue(Oct_Sales_Value, 2)
                                     If Len(Trim(Throw_Total_Footer(20))) = 0 Then Throw_Total_Footer(20) = 0
-                                    Throw_Total_Footer(20) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(20)) + CDbl(Oct_Sales_Value), 2)
+                                    Throw_Total_Footer(20) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(20)) + SignedAmt, 2)
                                 Else
                                     Oct_Sales_Value = Oct_Sales_Value + rsrcs("amt").Value
                                     Total_Sales_AC_Value = Total_Sales_AC_Value + rsrcs("amt").Value
                                     MastArr(10) = NumberFormat.treatcurvalue(Oct_Sales_Value, 2)
                                     If Len(Trim(Throw_Total_Footer(10))) = 0 Then Throw_Total_Footer(10) = 0
-                                    Throw_Total_Footer(10) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(10)) + CDbl(Oct_Sales_Value), 2)
+                                    Throw_Total_Footer(10) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(10)) + SignedAmt, 2)
                                 End If
                             ElseIf rsrcs(1).Value = MonthNumber(10) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
@@ -586,16 +588,16 @@ Partial Public Class SaleAnalysRepModule
                                     End If
                                     MastArr(21) = NumberFormat.treatcurvalue(Nov_Sales_Qty, 2)
                                     If Len(Trim(Throw_Total_Footer(21))) = 0 Then Throw_Total_Footer(21) = 0
-                                    Throw_Total_Footer(21) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(21)) + CDbl(Nov_Sales_Qty), 2)
+                                    Throw_Total_Footer(21) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(21)) + CDbl(rsrcs("qty").Value), 2)
                                     MastArr(22) = NumberFormat.treatcurvalue(Nov_Sales_Value, 2)
                                     If Len(Trim(Throw_Total_Footer(22))) = 0 Then Throw_Total_Footer(22) = 0
-                                    Throw_Total_Footer(22) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(22)) + CDbl(Nov_Sales_Value), 2)
+                                    Throw_Total_Footer(22) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(22)) + SignedAmt, 2)
                                 Else
                                     Nov_Sales_Value = Nov_Sales_Value + rsrcs("amt").Value
                                     Total_Sales_AC_Value = Total_Sales_AC_Value + rsrcs("amt").Value
                                     MastArr(11) = NumberFormat.treatcurvalue(Nov_Sales_Value, 2)
                                     If Len(Trim(Throw_Total_Footer(11))) = 0 Then Throw_Total_Footer(11) = 0
-                                    Throw_Total_Footer(11) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(11)) + CDbl(Nov_Sales_Value), 2)
+                                    Throw_Total_Footer(11) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(11)) + SignedAmt, 2)
                                 End If
                             ElseIf rsrcs(1).Value = MonthNumber(11) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
@@ -610,16 +612,16 @@ Partial Public Class SaleAnalysRepModule
                                     End If
                                     MastArr(23) = NumberFormat.treatcurvalue(Dec_Sales_Qty, 2)
                                     If Len(Trim(Throw_Total_Footer(23))) = 0 Then Throw_Total_Footer(23) = 0
-                                    Throw_Total_Footer(23) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(23)) + CDbl(Dec_Sales_Qty), 2)
+                                    Throw_Total_Footer(23) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(23)) + CDbl(rsrcs("qty").Value), 2)
                                     MastArr(24) = NumberFormat.treatcurvalue(Dec_Sales_Value, 2)
                                     If Len(Trim(Throw_Total_Footer(24))) = 0 Then Throw_Total_Footer(24) = 0
-                                    Throw_Total_Footer(24) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(24)) + CDbl(Dec_Sales_Value), 2)
+                                    Throw_Total_Footer(24) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(24)) + SignedAmt, 2)
                                 Else
                                     Dec_Sales_Value = Dec_Sales_Value + rsrcs("amt").Value
                                     Total_Sales_AC_Value = Total_Sales_AC_Value + rsrcs("amt").Value
                                     MastArr(12) = NumberFormat.treatcurvalue(Dec_Sales_Value, 2)
                                     If Len(Trim(Throw_Total_Footer(12))) = 0 Then Throw_Total_Footer(12) = 0
-                                    Throw_Total_Footer(12) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(12)) + CDbl(Dec_Sales_Value), 2)
+                                    Throw_Total_Footer(12) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(12)) + SignedAmt, 2)
                                 End If
                             End If
                             ' The yearly total cells are rewritten after every voucher, so they
@@ -627,14 +629,14 @@ Partial Public Class SaleAnalysRepModule
                             If ReportFilters(3) = "Y" Then ' Qty wise
                                 MastArr(25) = NumberFormat.treatcurvalue(Total_Sales_AC_Qty, 2)
                                 If Len(Trim(Throw_Total_Footer(25))) = 0 Then Throw_Total_Footer(25) = 0
-                                Throw_Total_Footer(25) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(25)) + CDbl(Total_Sales_AC_Qty), 2)
+                                Throw_Total_Footer(25) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(25)) + CDbl(rsrcs("qty").Value * -1), 2)
                                 MastArr(26) = NumberFormat.treatcurvalue(Total_Sales_AC_Value, 2)
                                 If Len(Trim(Throw_Total_Footer(26))) = 0 Then Throw_Total_Footer(26) = 0
-                                Throw_Total_Footer(26) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(26)) + CDbl(Total_Sales_AC_Value), 2)
+                                Throw_Total_Footer(26) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(26)) + SignedAmt, 2)
                             Else
                                 MastArr(13) = NumberFormat.treatcurvalue(Total_Sales_AC_Value, 2)
                                 If Len(Trim(Throw_Total_Footer(13))) = 0 Then Throw_Total_Footer(13) = 0
-                                Throw_Total_Footer(13) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(13)) + CDbl(Total_Sales_AC_Value), 2)
+                                Throw_Total_Footer(13) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(13)) + SignedAmt, 2)
                             End If
                             ' A new item is built from the whole array after each voucher, so the
                             ' item that ends up in the list reflects the last voucher seen for the
