@@ -101,7 +101,11 @@ Partial Public Class PurAnalysRepModule
             ' its first group.
             While Not Rs_Pur.EOF
                 ' The flag is checked once per group. Rows already added stay in the list.
-                If GlobalVar.reportAbort = True Then Exit Sub
+                If GlobalVar.reportAbort = True Then
+                    MastList.EndUpdate()
+                    PrgressBar.Visible = False
+                    Exit Sub
+                End If
                 ' RecordCount cannot be zero here, because EOF would already have ended the loop.
                 ' J starts at 1, so with 5 groups the bar reads 20, 40, 60, 80, 100.
                 PrgressBar.Value = (J / Rs_Pur.RecordCount) * 100

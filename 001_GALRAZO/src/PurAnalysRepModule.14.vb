@@ -181,7 +181,11 @@ Partial Public Class PurAnalysRepModule
             ' This method only ever sets reportAbort to True and never back to False. It must be
             ' False on entry, otherwise the loop exits before the first party and MastList keeps
             ' only its new columns.
-            If AppState.reportAbort = True Then Exit Sub
+            If AppState.reportAbort = True Then
+                MastList.EndUpdate()
+                PrgressBar.Visible = False
+                Exit Sub
+            End If
             ' Progress is the share of parties reached. For example, the 3rd of 12 gives 3 / 12 *
             ' 100 = 25, which is converted to the Integer property, and the last party gives 100.
             PrgressBar.Value = (recordcount / RS.RecordCount) * 100

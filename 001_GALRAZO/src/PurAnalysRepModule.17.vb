@@ -132,7 +132,11 @@ Partial Public Class PurAnalysRepModule
         MasterRs = QueryExecutor.RunSqlQueryReturn(SqlQuery, 1)
         rsMaster = 1
         Do While Not MasterRs.EOF
-            If GlobalVars.reportAbort = True Then Exit Sub
+            If GlobalVars.reportAbort = True Then
+                MastList.EndUpdate()
+                PrgressBar.Visible = False
+                Exit Sub
+            End If
             PrgressBar.Value = rsMaster / MasterRs.RecordCount * 100 : rsMaster = rsMaster + 1
             Dim mPurchase As Double = 0 : Dim mPurchaseReturn As Double = 0 : Dim mPurchaseQty As Double = 0 : Dim mPurchaseRetQty As Double = 0 : Dim mNettPurQty As Double = 0
             Dim mPurchaseAmt As Double = 0 : Dim mPurchaseRetAmt As Double = 0 : Dim mNettPurAmt As Double = 0 : Dim mGSTAmt As Double = 0 : Dim mGSTretAmt As Double = 0

@@ -134,6 +134,8 @@ Partial Public Class PurAnalysRepModule
 
         While rs1.EOF = False
             If CompanyInfo.reportAbort = True Then
+                MastList.EndUpdate()
+                PrgressBar.Visible = False
                 Exit Sub
             End If
             PrgressBar.Value = (ReportRowIndex / rs1.RecordCount) * 100

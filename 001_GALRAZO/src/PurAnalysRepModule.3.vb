@@ -340,6 +340,8 @@ Partial Public Class PurAnalysRepModule
             Do While Not rsFilt.EOF
 
                 If reportAbort = True Then
+                    MastList.EndUpdate()
+                    PrgressBar.Visible = False
                     Exit Sub
                 End If
 

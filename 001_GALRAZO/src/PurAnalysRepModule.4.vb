@@ -267,7 +267,11 @@ Partial Public Class PurAnalysRepModule
 			While Not MyRecordSet.EOF
                 ' The method never clears reportAbort, and it sets it to True at the end. The
                 ' caller must reset it before each run, or the loop stops at the first record.
-                If GlobalVar.reportAbort = True Then Exit Sub
+                If GlobalVar.reportAbort = True Then
+                    MastList.EndUpdate()
+                    PrgressBar.Visible = False
+                    Exit Sub
+                End If
                 ' reccnt starts at 1 and counts up to RecordCount, so the value stays between 1
                 ' and 100. For example, record 25 of 50 gives 50.
                 PrgressBar.Value = (reccnt / MyRecordSet.RecordCount) * 100

@@ -143,7 +143,11 @@ Partial Public Class PurAnalysRepModule
         Dim fldcnt As Integer
         Dim Hsncode As String = ""
         While ItemFld.EOF = False
-            If CompInfo.reportAbort = True Then Exit Sub
+            If CompInfo.reportAbort = True Then
+                MastList.EndUpdate()
+                PrgressBar.Visible = False
+                Exit Sub
+            End If
             PrgressBar.Value = (Counter / ItemFld.RecordCount) * 100
             Counter = Counter + 1
             totpurch = 0.0

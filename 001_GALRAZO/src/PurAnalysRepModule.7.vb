@@ -116,7 +116,11 @@ Partial Public Class PurAnalysRepModule
         While Not MRs.EOF
 
             ' Abort is checked once per group, so a stop takes effect between groups.
-            If den21net.Den1Ledger.reportAbort = True Then Exit Sub
+            If den21net.Den1Ledger.reportAbort = True Then
+                MastList.EndUpdate()
+                PrgressBar.Visible = False
+                Exit Sub
+            End If
 
             ' MasterCount starts at 1, so with 4 groups the bar shows 25, 50, 75 and then 100.
             PrgressBar.Value = (den21net.MasterCount / MRs.RecordCount) * 100

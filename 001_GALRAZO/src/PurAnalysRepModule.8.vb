@@ -208,6 +208,8 @@ Partial Public Class PurAnalysRepModule
         Do While tmprs.EOF <> True
 
             If reportAbort = True Then
+                MastList.EndUpdate()
+                PrgressBar.Visible = False
                 Exit Sub
             End If
 

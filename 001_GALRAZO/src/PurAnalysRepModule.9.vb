@@ -332,7 +332,11 @@ Partial Public Class PurAnalysRepModule
 
                 ' Checked on every row so an abort raised by another call (see the guard at the
                 ' top) stops this loop between rows. The rows added so far stay in the list.
-                If AppGlobals.reportAbort = True Then Exit Sub
+                If AppGlobals.reportAbort = True Then
+                    MastList.EndUpdate()
+                    PrgressBar.Visible = False
+                    Exit Sub
+                End If
                 ' RecordCount has to be the real number of records. A value of 0 is excluded by
                 ' the check above.
                 PrgressBar.Value = CInt((ReportSrNo / mrsReport.RecordCount) * 100)

@@ -722,7 +722,11 @@ Partial Public Class PurAnalysRepModule
         TotalRecs = 1
         While Dsr.EOF = False
             ' Set by the re-entrant call above. Leaving here keeps the rows already added.
-            If GlobalVars.reportAbort = True Then Exit Sub
+            If GlobalVars.reportAbort = True Then
+                MastList.EndUpdate()
+                PrgressBar.Visible = False
+                Exit Sub
+            End If
             ' TotalRecs starts at 1, so the last record reaches 100. Record 3 of 40 gives 7.5,
             ' which is stored as 8 in the Integer Value.
             PrgressBar.Value = (TotalRecs / Dsr.RecordCount) * 100
