@@ -312,7 +312,7 @@ Partial Public Class PurAnalysRepModule
         ' Grouping by month number alone is enough because the date range never goes past twelve
         ' months from the books start, so each month number appears only once.
         SqlStr = SqlStr & " GROUP BY tran1.v1, month(tran2.dated) "
-        SqlStr = SqlStr & "   ) as v where qty<>0 ORDER BY party "
+        SqlStr = SqlStr & "   ) as v where qty<>0 ORDER BY party, partycode "
         mrsReport = ExecuteQueryObj.RunSqlQueryReturn(SqlStr, 1)
 
         Dim oldcode As String = ""
@@ -345,7 +345,7 @@ Partial Public Class PurAnalysRepModule
                 ' Start of a new party. The row built for the previous party is only complete once
                 ' the party code changes, so it is added to the list here. The sentinel check
                 ' skips that add on the very first record. This depends on all rows of one party
-                ' arriving one after another, which the ORDER BY party in the query relies on.
+                ' arriving one after another, which ORDER BY party, partycode in the query gives.
                 If oldcode1 = 999999999999999999 Or oldcode1 <> mrsReport.Fields("partycode").Value Then
                     If oldcode1 <> 999999999999999999 Then MastList.Items.Add(lvitm)
                     ' Cells 0-30 are blanked so that months a party has no purchases in show empty
