@@ -267,6 +267,13 @@ Public Class PartHTests
         List = Run("PurAnalysRepModule", "loadPurchasePartyGroupWiseStandardQuarterly", 0, "N", 3, "Y", 4, "ALL")
         Assert.StartsWith("Local Debtors|29.00|", RowOf(List, "Local Debtors"))
     End Sub
+
+    <Fact>
+    Public Sub PartyGroupMonthlySalesFooterCountsEachVoucherOnce()
+        ' June's sale (7 for 5000) and its return (1 for 600), the group's row and the footer alike.
+        Run("SaleAnalysRepModule", "loadSalesPartyGroupWiseStandardMonthly1", 0, "N", 3, "Y", 4, "ALL")
+        Assert.Equal("6.00|4,400.00", Foot(5, 2))
+    End Sub
     ' ---------------------------------------------------------------- Purchase analysis
     <Fact>
     Public Sub ItemAndPartyWisePurchasesForADateRange()
@@ -298,6 +305,13 @@ Public Class PartHTests
         Assert.Equal("Shyam and Sons|||17,000.00||||||||||17,000.00", Row(Parties, 0))
         Parties = Run("PurAnalysRepModule", "loadPurchasePartyWiseStandardQuarterly", 0, "ALL", 3, "ALL", 6, "ALL", 9, "Name", 10, "Main", 11, "Y", 12, "Y")
         Assert.Equal("Shyam and Sons|07AAACR1234A1Z5|30.00|17,000.00|||||||30.00|17,000.00", Row(Parties, 0))
+    End Sub
+
+    <Fact>
+    Public Sub MonthlyItemQuantitiesWithPriceButNoAmountsFillEveryMonth()
+        ' With the price (14) but not the amounts (13), only quantities: June's 20 Shirt and the total.
+        Dim List As Windows.Forms.ListView = Run("PurAnalysRepModule", "loadPurchaseItemWiseStandardMonthly_0033", 0, "ALL", 3, "ALL", 6, "ALL", 9, "April", 10, "June", 11, "Name", 12, "Main", 13, "N", 14, "Y", 15, "Item Basic Amount")
+        Assert.Equal("Shirt|Pcs|||20.00||||||||||20.00", Row(List, 0))
     End Sub
 
     <Fact>
@@ -336,6 +350,18 @@ Public Class PartHTests
         ' A party that bought nothing lists every item with nothing bought.
         List = Run("PurAnalysRepModule", "loadPurchaseOnePartyAllItems", 0, "Ram Traders", 1, "N", 3, F, 4, T, 5, "Purchase Only", 6, "Name", 7, "Y")
         Assert.Equal({"Shirt|Pcs|0.00", "Trouser|Pcs|0.00"}, {Row(List, 0), Row(List, 1)})
+    End Sub
+
+    <Fact>
+    Public Sub OnePartyGroupAnalysesShowAllSeventeenColumns()
+        ' Alt and sub quantity, purchases and returns, amounts, tax and voucher counts all on.
+        For Each P As Object() In {New Object() {"loadPurchaseOnePartyGroupAllItems", 0, "Local Debtors", 1, "N", 3, F, 4, T, 5, "Purchase And Purchase Return", 6, "Name", 7, "Y", 8, "Y", 9, "Y", 10, "Y", 12, "Y", 13, "Y"},
+                                   New Object() {"loadPurchaseOnePartyGroupofItems", 0, "Garments", 1, "Shyam and Sons", 2, "N", 4, F, 5, T, 6, "Purchase And Purchase Return", 7, "Name", 8, "Y", 9, "Y", 10, "Y", 11, "Y", 13, "Y", 14, "Y"}}
+            Dim List As Windows.Forms.ListView = Run("PurAnalysRepModule", CStr(P(0)), P.Skip(1).ToArray())
+            Assert.Equal(17, List.Columns.Count)
+            ' 20 Shirt at 450, none returned, GST 6% + 6% of 9000, in one purchase voucher.
+            Assert.EndsWith("|20.00|0.00|20.00|9,000.00|0.00|9,000.00|450.00|1,080.00|0.00|1.00|0.00", RowOf(List, "Shirt"))
+        Next
     End Sub
     ' ---------------------------------------------------------------- VAT registers and returns
     <Fact>
