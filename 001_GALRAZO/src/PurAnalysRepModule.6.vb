@@ -119,7 +119,7 @@ Partial Public Class PurAnalysRepModule
             ' The loop stops as soon as reportAbort is set, for example by the Refresh path above
             ' when it runs during DoEvents. Because this flag is set to True again at the end of
             ' every run, it must be cleared before the next call reaches this loop.
-            If objgen.reportAbort Then Exit Sub
+            If objgen.reportAbort Then mPrimaryRs.Close() : Exit Sub
             ' The percentage is based on the group count. Example: the 3rd of 12 groups gives 25.
             PrgressBar.Value = CInt((tmpI / mPrimaryRs.RecordCount) * 100)
             tmpI = tmpI + 1
@@ -299,6 +299,7 @@ Partial Public Class PurAnalysRepModule
                 ' zeros. Otherwise that group is left out.
                 If ReportFilters(4) = "Y" Then reportrowexists = True
             End If
+            mSecondaryRS.Close()
 
             ' masterrow is reused for every group, so it is blanked first. This keeps the previous
             ' group's figures out of the columns this row does not write.
@@ -535,6 +536,7 @@ Partial Public Class PurAnalysRepModule
             mPrimaryRs.MoveNext()
 
         Loop
+        mPrimaryRs.Close()
         MastList.EndUpdate()
 
         ' The same flags and cleanup as the Refresh exit at the top are used when a load finishes
