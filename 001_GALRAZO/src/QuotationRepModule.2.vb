@@ -285,6 +285,7 @@ Partial Public Class QuotationRepModule
         i = 1
         Do While rsTemp.EOF = False
             If GlobalVars.reportAbort = True Then
+                rsTemp.Close()
                 Exit Sub
             End If
             ' Progress is the row position over RecordCount, for example row 3 of 12 gives 25.
@@ -324,6 +325,8 @@ Partial Public Class QuotationRepModule
             EleString(29) = ""
             EleString(30) = ""
             EleString(31) = ""
+            EleString(32) = ""
+            EleString(33) = ""
             ReportRowcount = 0
             tmpQty = 0
             tmpAmount = 0
@@ -567,6 +570,8 @@ Partial Public Class QuotationRepModule
                     rsTemp1 = QueryExec.RunSqlQueryReturn(tString, 1)
                     Do While rsTemp1.EOF = False
                         If GlobalVars.reportAbort = True Then
+                            rsTemp1.Close()
+                            rsTemp.Close()
                             Exit Sub
                         End If
                         EleString(0) = ""
@@ -600,6 +605,9 @@ Partial Public Class QuotationRepModule
                         EleString(28) = ""
                         EleString(29) = ""
                         EleString(30) = ""
+                        EleString(31) = ""
+                        EleString(32) = ""
+                        EleString(33) = ""
                         ' An adjustment row leaves the quotation's columns blank, so its Date and
                         ' Adj. By land under the adjustment headers. The skipped count must match
                         ' the header layout exactly.
@@ -756,10 +764,12 @@ Partial Public Class QuotationRepModule
                         MastList.Items.Add(Item)
                         rsTemp1.MoveNext()
                     Loop
+                    rsTemp1.Close()
                 End If
             End If
             rsTemp.MoveNext()
         Loop
+        rsTemp.Close()
         ' Display settings are applied after all rows are added.
         MastList.View = View.Details
         MastList.GridLines = True
