@@ -51,6 +51,8 @@ Partial Public Class QuotationRepModule
             Lbl_Header2.Text = "Party Name : " & ReportFilters(2)
         ElseIf ReportFilters(0) = "CATEGORY" Then
             Lbl_Header2.Text = "Party Category : " & ReportFilters(2)
+        ElseIf ReportFilters(0) = "SELECTED" Then
+            Lbl_Header2.Text = "Selected Parties"
         Else
             Lbl_Header2.Text = "All Parties"
         End If
@@ -118,7 +120,7 @@ Partial Public Class QuotationRepModule
             ' This stops between parties once the abort flag is set elsewhere; rows added so far
             ' stay in the list.
             If RepGlobals.reportAbort = True Then
-                Exit Sub
+                Exit While
             End If
 
             PrgressBar.Value = CInt(ProgressCounter / RsType.RecordCount * 100)
@@ -241,6 +243,7 @@ Partial Public Class QuotationRepModule
                         MastList.Items.Add(ObjItem)
                         RsType1.MoveNext()
                     End While
+                    RsType1.Close()
 
 
                 End If
@@ -250,8 +253,10 @@ Partial Public Class QuotationRepModule
                 Salcode = CLng(RsType.Fields("partycode").Value)
                 rstype2.MoveNext()
             End While
+            rstype2.Close()
             RsType.MoveNext()
         End While
+        RsType.Close()
 
         'function to generate the footer of list box
         Throw_Total_Footer = Calculate_Footer_Values(MastList, Throw_Total_Footer)
