@@ -94,7 +94,7 @@ Partial Public Class QuotationRepModule
         Do While Not rs.EOF
             ' The abort flag is checked once per item and once per quotation row, so a stop takes
             ' effect part way through.
-            If ReportGlobals.reportAbort Then Exit Sub
+            If ReportGlobals.reportAbort Then MastList.EndUpdate() : Exit Sub
             ' The value stays within 0 to 100 while tcnt is at most the record count. For example,
             ' the 3rd of 12 items gives 25.
             PrgressBar.Value = (tcnt / rs.RecordCount) * 100
@@ -144,7 +144,7 @@ Partial Public Class QuotationRepModule
                     tcnt = 1
 
                     Do While Not rs_Main.EOF
-                        If ReportGlobals.reportAbort Then Exit Sub
+                        If ReportGlobals.reportAbort Then MastList.EndUpdate() : Exit Sub
                         PrgressBar.Value = (tcnt / rs_Main.RecordCount) * 100
                         tcnt = tcnt + 1
                         ' Bal is reused for every row, so these slots are cleared first. This
