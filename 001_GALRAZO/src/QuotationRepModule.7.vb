@@ -760,7 +760,6 @@ Partial Public Class QuotationRepModule
                 rsTran1A = cExecuteQuery.RunSqlQueryReturn(tempFilterstr, 1)
                 Dim iL1 As Integer
 
-                tmpProgressCnt = 1
                 If rsTran1A.RecordCount > 0 Then
                     tmpMastItems(0) = ""
                     tmpMastItems(1) = ""
@@ -911,10 +910,10 @@ Partial Public Class QuotationRepModule
             If ReportFilters.Item(13) = "Y" Then
                 Dim tmppara As Object
 
-                If mGlobalReports.LoadItemGrpMaster(cGlobalReports.MasterCode2ParGrpCode(cGlobalReports.MasterName2Code(rsCompany.Fields("mastercode1").Value, 6, 0))).ParameterConfigType = 0 Then
+                If mGlobalReports.LoadItemGrpMaster(cGlobalReports.MasterCode2ParGrpCode(rsCompany.Fields("mastercode1").Value)).ParameterConfigType = 0 Then
                     mtmpSQl = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                 Else
-                    mtmpSQl = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & cGlobalReports.MasterName2Code(rsCompany.Fields("mastercode1").Value, 6, 0) & ")"
+                    mtmpSQl = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rsCompany.Fields("mastercode1").Value & ")"
                 End If
 
                 Dim SrsMastItems As ADODB.Recordset
@@ -1099,6 +1098,7 @@ Partial Public Class QuotationRepModule
                         End If
 
                         tmpListItem = New ListViewItem(tmpMastItems)
+                        tmpListItem.Tag = rsCompany.Fields("Vchcode").Value & ";" & 26 & ";" & rsCompany.Fields("seriescode").Value & ";"
                         tmpListItem.ForeColor = Color.Chocolate
                         MastList.Items.Add(tmpListItem)
                     End If
