@@ -595,10 +595,10 @@ Partial Public Class QuotationRepModule
         End If
         Dim MasterItemRs1 As New ADODB.Recordset
         MasterItemRs1 = myquery.RunSqlQueryReturn(qrystr, 1)
-        ' reccount is shared state and is also reset by the detail sections below. The percentage
-        ' is reccount / RecordCount * 100, and ProgressBar.Value accepts only 0 to 100, so this
-        ' relies on the recordset reporting its true count. For example, the 3rd of 12 rows gives
-        ' 25.
+        ' reccount is shared state; the detail sections below reset it, and it is restored after
+        ' them. The percentage is reccount / RecordCount * 100, and ProgressBar.Value accepts only
+        ' 0 to 100, so this relies on the recordset reporting its true count. For example, the 3rd
+        ' of 12 rows gives 25.
         reccount = 1
         While MasterItemRs1.EOF = False
             ' An abort is checked once per voucher row. Leaving here skips the footer totals and
@@ -609,6 +609,7 @@ Partial Public Class QuotationRepModule
                 PrgressBar.Value = CInt((reccount / MasterItemRs1.RecordCount) * 100)
                 reccount = reccount + 1
             End If
+            Dim mainreccount As Integer = reccount
             Dim s As Integer
             ' Only the shown columns are cleared. Entries past Columns.Count keep older text, but
             ' those entries are never displayed.
@@ -821,6 +822,9 @@ Partial Public Class QuotationRepModule
                 lvwitem.Tag = MasterItemRs1.Fields("Vchcode").Value & ";" & 27 & ";" & MasterItemRs1.Fields("seriescode").Value & ";"
                 MastList.Items.Add(lvwitem)
             End If
+            For s = 0 To MastList.Columns.Count - 1
+                tmpStr(s) = ""
+            Next
             ' Serial details for this voucher row. A green caption row is added once when at least
             ' one serial exists, followed by one chocolate row per serial. Serial number, quantity
             ' and, with prices on, v3 are packed into the Item Name column, separated by a run of
@@ -1015,10 +1019,10 @@ Partial Public Class QuotationRepModule
             If ReportFilters.Item(13) = "Y" Then
                 '=================================for parameterized stock
                 Dim qrystr1 As String
-                If mymasterconfig.LoadItemGrpMaster(mymaster.MasterCode2ParGrpCode(mymaster.MasterName2Code(CStr(MasterItemRs1.Fields("mastercode1").Value), 6, 0))).ParameterConfigType = 0 Then
+                If mymasterconfig.LoadItemGrpMaster(mymaster.MasterCode2ParGrpCode(CLng(MasterItemRs1.Fields("mastercode1").Value))).ParameterConfigType = 0 Then
                     qrystr1 = "select numberofparameter, p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12  from parameterconfig where itemgrpcode in(-1)"
                 Else
-                    qrystr1 = "select numberofparameter, p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12  from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & mymaster.MasterName2Code(CStr(MasterItemRs1.Fields("mastercode1").Value), 6, 0) & ")"
+                    qrystr1 = "select numberofparameter, p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12  from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterItemRs1.Fields("mastercode1").Value & ")"
                 End If
                 Dim ParameterConfigRs As New ADODB.Recordset
                 ParameterConfigRs = myquery.RunSqlQueryReturn(qrystr1, 1)
@@ -1045,7 +1049,7 @@ Partial Public Class QuotationRepModule
                         tmpStr(1) = ""
                         tmpStr(2) = ""
                         ' The parameter caption row clears only cells 0 to 7 and does not use
-                        ' tmpcol. Cells past 7 keep whatever the voucher row left in them.
+                        ' tmpcol.
                         tmpStr(3) = "***** Parameter wise details *****"
                         tmpStr(4) = ""
                         tmpStr(5) = ""
@@ -1261,9 +1265,9 @@ Partial Public Class QuotationRepModule
                             tmpStr(tmpcol) = ""
                             tmpcol = tmpcol + 1
                         End If
-                        ' With optional fields on, exactly 20 cells are skipped here, the full
-                        ' optional field width, however many optional columns were actually added.
-                        If ReportFilters.Item(16) = "Y" Then
+                        ' With optional fields on, one cell is skipped here for each optional
+                        ' column that was added: all 20 for every series, else the series' OptFld.
+                        If ReportFilters.Item(16) = "Y" And ReportFilters.Item(5) = "--All Series--" Then
                             tmpStr(tmpcol) = ""
                             tmpcol = tmpcol + 1
                             tmpStr(tmpcol) = ""
@@ -1304,10 +1308,19 @@ Partial Public Class QuotationRepModule
                             tmpcol = tmpcol + 1
                             tmpStr(tmpcol) = ""
                             tmpcol = tmpcol + 1
+                        ElseIf ReportFilters.Item(16) = "Y" And optFld.OptFld >= 1 And optFld.OptFld <= 20 Then
+                            For s = 1 To optFld.OptFld
+                                tmpStr(tmpcol) = ""
+                                tmpcol = tmpcol + 1
+                            Next
                         End If
                         ' The bill date is written with CStr, not with the company date format
                         ' used for the voucher date.
-                        tmpStr(tmpcol) = CStr(billrs.Fields("PurcBillDate").Value)
+                        If IsDBNull(billrs.Fields("PurcBillDate").Value) = False Then
+                            tmpStr(tmpcol) = CStr(billrs.Fields("PurcBillDate").Value)
+                        Else
+                            tmpStr(tmpcol) = ""
+                        End If
                         tmpcol = tmpcol + 1
                         tmpStr(tmpcol) = CStr(billrs.Fields("PurcBillNo").Value)
                         tmpcol = tmpcol + 1
@@ -1321,6 +1334,7 @@ Partial Public Class QuotationRepModule
                     billrs.MoveNext()
                 End While
             End If
+            reccount = mainreccount
             ' This is the only advance of the main recordset. Any early Continue or Exit added
             ' inside the loop body must still reach it, or the loop never ends.
             MasterItemRs1.MoveNext()
