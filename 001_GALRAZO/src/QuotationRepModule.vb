@@ -211,7 +211,7 @@ Partial Public Class QuotationRepModule
             RsReport = gDbTransaction.RunSqlQueryReturn(SqlStr, 1)
             cnt = 1
             While RsReport.EOF = False
-                If gVar.reportAbort = True Then Exit Sub
+                If gVar.reportAbort = True Then MastList.EndUpdate() : Exit Sub
                 ' cnt starts at 1, so with 12 records the bar shows 8 after the first and 100 on
                 ' the last.
                 PrgressBar.Value = (cnt / RsReport.RecordCount) * 100
@@ -433,7 +433,7 @@ Partial Public Class QuotationRepModule
                         RsLineRef3 = New ADODB.Recordset
                         RsLineRef3 = gDbTransaction.RunSqlQueryReturn(SqlStr, 1)
                         While RsLineRef3.EOF = False
-                            If gVar.reportAbort = True Then Exit Sub
+                            If gVar.reportAbort = True Then MastList.EndUpdate() : Exit Sub
                             SqlStr = "   select dated,vchtype,vchcode, mainqty,itemcode,"
                             SqlStr = SqlStr & " (select sum(mainqty) from vchitemref as m where m.itemcode =vchitemref.itemcode and method=2) as mainAdj,  altqty,"
                             SqlStr = SqlStr & "   (select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,"
@@ -448,7 +448,7 @@ Partial Public Class QuotationRepModule
                             RsReport1 = New ADODB.Recordset
                             RsReport1 = gDbTransaction.RunSqlQueryReturn(SqlStr, 1)
                             While RsReport1.EOF = False
-                                If gVar.reportAbort = True Then Exit Sub
+                                If gVar.reportAbort = True Then MastList.EndUpdate() : Exit Sub
                                 PrnLine(0) = ""
                                 PrnLine(1) = ""
                                 PrnLine(2) = ""
@@ -593,9 +593,11 @@ Partial Public Class QuotationRepModule
                                 MastList.Items.Add(itmx)
                                 RsReport1.MoveNext()
                             End While
+                            RsReport1.Close()
 
                             RsLineRef3.MoveNext()
                         End While
+                        RsLineRef3.Close()
                     End If
                 End If
                 RsReport.MoveNext()
