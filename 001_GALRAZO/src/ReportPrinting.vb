@@ -137,7 +137,7 @@ Partial Public Class ReportPrinting
         ' LinePrinted. With 60 lines per page, 21 pieces and nothing printed yet, 39 blank lines
         ' are added. If text already fills or overruns the page, the range is empty and nothing is
         ' added.
-        For Int = 1 To (LinesPerPage - RowWithPending - LinePrinted)
+        For Int = 1 To (LinesPerPage - (RowWithPending - LinePrinted))
 
             Me.ColumnsText = Me.ColumnsText & "{BLANK_SPACE,1}" & vbCrLf
 
