@@ -568,7 +568,7 @@ Partial Public Class ReportTransactionList
                                 End If
                             End If
                             If ReportFilters.Item(5) = "Y" Then
-                                arrData(c1) = rsList.Fields("MC").Value
+                                arrData(c1) = If(IsDBNull(rsList.Fields("MC").Value), "", rsList.Fields("MC").Value)
                                 c1 = c1 + 1
                             End If
                         Else
@@ -684,6 +684,9 @@ Partial Public Class ReportTransactionList
                         ' that.
                         itmX.Tag = rsList.Fields("Vchcode").Value & ";" & rsList.Fields("SeriesCode").Value & ";" & 3 & ";" & tmpCntr1 & ";" & tmpCntr & ";"
                         MastList.Items.Add(itmX)
+                        For tmpClr As Integer = 10 To 90
+                            arrData(tmpClr) = ""
+                        Next
                         ' The serial, batch, parameter and MRP sections share one layout. Each
                         ' adds a green heading row, then one chocolate row per detail. All text
                         ' goes in the Item Name column after blank leading cells, directly under
@@ -694,7 +697,6 @@ Partial Public Class ReportTransactionList
                             tmpQuery = tmpQuery & " and dated >= " & d(CDate(ReportFilters.Item(1))) & "  and dated <= " & d(CDate(ReportFilters.Item(2))) & " "
                             Dim rsTemp1 As New Recordset
                             rsTemp1 = bq.RunSqlQueryReturn(tmpQuery, 1)
-                            tmpcnt = 1
                             ' The heading is added whenever any serial rows exist, even if all of
                             ' them have vchtype 0 and are skipped below.
                             If rsTemp1.RecordCount > 0 Then
@@ -786,7 +788,6 @@ Partial Public Class ReportTransactionList
                             tmpQuery = tmpQuery & " and dated >= " & d(CDate(ReportFilters.Item(1))) & "  and dated <= " & d(CDate(ReportFilters.Item(2))) & " "
                             Dim rsTemp1 As New Recordset
                             rsTemp1 = bq.RunSqlQueryReturn(tmpQuery, 1)
-                            tmpcnt = 1
                             If rsTemp1.RecordCount > 0 Then
                                 arrData(0) = ""
                                 arrData(1) = ""
@@ -871,11 +872,11 @@ Partial Public Class ReportTransactionList
                             ' The item group's ParameterConfigType decides which parameterconfig
                             ' applies. 0 uses the rows stored under item group code -1, and any
                             ' other value uses the item's parent group.
-                            tmpParGrpType = ig.LoadItemGrpMaster([as].MasterCode2ParGrpCode([as].MasterName2Code(rsList.Fields("mastercode1").Value, 6, 0)))
+                            tmpParGrpType = ig.LoadItemGrpMaster([as].MasterCode2ParGrpCode(rsList.Fields("mastercode1").Value))
                             If tmpParGrpType.ParameterConfigType = 0 Then
                                 tmpQuery = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                             Else
-                                tmpQuery = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & [as].MasterName2Code(rsList.Fields("mastercode1").Value, 6, 0) & ")"
+                                tmpQuery = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rsList.Fields("mastercode1").Value & ")"
                             End If
                             Dim rsParCfg As New Recordset
                             rsParCfg = bq.RunSqlQueryReturn(tmpQuery, 1)
@@ -1007,7 +1008,6 @@ Partial Public Class ReportTransactionList
                             tmpQuery = tmpQuery & " and dated >= " & d(CDate(ReportFilters.Item(1))) & "  and dated <= " & d(CDate(ReportFilters.Item(2))) & " "
                             Dim rsTemp1 As New Recordset
                             rsTemp1 = bq.RunSqlQueryReturn(tmpQuery, 1)
-                            tmpcnt = 1
                             If rsTemp1.RecordCount > 0 Then
                                 arrData(0) = ""
                                 arrData(1) = ""
