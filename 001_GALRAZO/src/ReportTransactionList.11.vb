@@ -63,7 +63,7 @@ Partial Public Class ReportTransactionList
 		' Any other value, and "--All Series--", leaves every flag False.
 		If ReportFilters(0) = "--All Series--" Then
 		Else
-			udtVchOptionalFld = VocherOptBox.LoadVoucherSeriesConfig(MasterService.MasterSeriesName2Code(ReportFilters(0), 4), "OptionalWindow", 0)
+			udtVchOptionalFld = VocherOptBox.LoadVoucherSeriesConfig(MasterService.MasterSeriesName2Code(ReportFilters(0), 27), "OptionalWindow", 0)
 			If udtVchOptionalFld.OptFld = 1 Then
 				Code2NameFlag1 = True
 			ElseIf udtVchOptionalFld.OptFld = 2 Then
@@ -561,6 +561,9 @@ Partial Public Class ReportTransactionList
 			Myitems(7) = ""
 			Myitems(8) = ""
 			Myitems(9) = ""
+			For i As Integer = 10 To 90
+				Myitems(i) = ""
+			Next
 
 			Vchrow = 0
 
@@ -604,7 +607,7 @@ Partial Public Class ReportTransactionList
 					End If
 
 					If ReportFilters(5) = "Y" Then
-						Myitems(Vchrow) = RsVch.Fields("MC").Value
+						Myitems(Vchrow) = If(IsDBNull(RsVch.Fields("MC").Value), "", RsVch.Fields("MC").Value)
 						Vchrow = Vchrow + 1
 					End If
 
@@ -715,17 +718,20 @@ Partial Public Class ReportTransactionList
 				MastList.Items.Add(Itemsindex)
 				' Parameter rows only follow live item lines, never cancelled vouchers.
 				If ReportFilters(8) = "Y" Then
+					For i As Integer = 9 To 90
+						Myitems(i) = ""
+					Next
 					'Parameter wise Settings
 					Dim udtItemGrp As MasterConfig.udtMasterItemGrp
 					' The item's group decides where the parameter setup is read from: type 0 uses
 					' the row with itemgrpcode -1, any other type uses the item's parent group.
-					udtItemGrp = SetObj.LoadItemGrpMaster(MasterService.MasterCode2ParGrpCode(MasterService.MasterName2Code(RsVch.Fields("mastercode1").Value, 6, 0)))
+					udtItemGrp = SetObj.LoadItemGrpMaster(MasterService.MasterCode2ParGrpCode(RsVch.Fields("mastercode1").Value))
 					Dim TmpValue As Object
 					Dim RsPara As Recordset
 					If udtItemGrp.ParameterConfigType = 0 Then
 						SqlStr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
 					Else
-						SqlStr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterService.MasterName2Code(RsVch.Fields("mastercode1").Value, 6, 0) & ")"
+						SqlStr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & RsVch.Fields("mastercode1").Value & ")"
 					End If
 					RsPara = New Recordset
 					RsPara = ExecQry.RunSqlQueryReturn(SqlStr, 1)
