@@ -217,7 +217,7 @@ Partial Public Class ReportTransactionList
                     End If
 
                     If ReportFilters(4) = "Y" Then
-                        Filter(m) = rsList.Fields("MC").Value
+                        Filter(m) = rsList.Fields("MC").Value.ToString()
                         m = m + 1
                     End If
                 Else
@@ -294,12 +294,12 @@ Partial Public Class ReportTransactionList
                     ' The parameter layout comes from the item's group. ParameterConfigType 0 uses
                     ' the parameterconfig row with itemgrpcode -1. Any other value uses the row
                     ' for the item's parent group.
-                    ItemGrp = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(rsList.Fields("mastercode1").Value, 6, 0)))
+                    ItemGrp = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(rsList.Fields("mastercode1").Value))
 
                     If ItemGrp.ParameterConfigType = 0 Then
                         QuerySelect = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
-                        QuerySelect = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & objMasterService.MasterName2Code(rsList.Fields("mastercode1").Value, 6, 0) & ")"
+                        QuerySelect = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rsList.Fields("mastercode1").Value & ")"
                     End If
 
                     ParaRS = New ADODB.Recordset
