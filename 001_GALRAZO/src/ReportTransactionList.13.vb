@@ -520,6 +520,9 @@ Partial Public Class ReportTransactionList
             MstArr(7) = ""
             MstArr(8) = ""
             MstArr(9) = ""
+            For opIdx As Integer = 10 To MstArr.Length - 1
+                MstArr(opIdx) = ""
+            Next
             Dim colcnt As Double
             colcnt = 0
 
@@ -658,11 +661,11 @@ Partial Public Class ReportTransactionList
                     Dim ItemGrp As MasterConfig.udtMasterItemGrp
                     Dim REPCODES5 As ADODB.Recordset
 
-                    ItemGrp = MasterCfg.LoadItemGrpMaster(MasterServ.MasterCode2ParGrpCode(MasterServ.MasterName2Code(RepRecSet.Fields("mastercode1").Value, 6, 0)))
+                    ItemGrp = MasterCfg.LoadItemGrpMaster(MasterServ.MasterCode2ParGrpCode(RepRecSet.Fields("mastercode1").Value))
                     If ItemGrp.ParameterConfigType = 0 Then
                         strQuery111 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
-                        strQuery111 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterServ.MasterName2Code(RepRecSet.Fields("mastercode1").Value, 6, 0) & ")"
+                        strQuery111 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & RepRecSet.Fields("mastercode1").Value & ")"
                     End If
                     REPCODES5 = New ADODB.Recordset
                     REPCODES5 = RsCompany.RunSqlQueryReturn(strQuery111, 1)
@@ -676,6 +679,9 @@ Partial Public Class ReportTransactionList
                         MstArr(6) = ""
                         MstArr(7) = ""
                         MstArr(8) = ""
+                        For parIdx As Integer = 9 To MstArr.Length - 1
+                            MstArr(parIdx) = ""
+                        Next
                         tmpcheck = REPCODES5.Fields("numberofparameter").Value
 
                         Dim strParaQuery As String = "Select para1,para2,para3,para4,para5, mainqty,(select name from master1 as ms where ms.code in(select v1 from master1 as m where m.code=" & RepRecSet.Fields("mastercode1").Value & ")) as munit from itemparameterdetails where itemcode=" & RepRecSet.Fields("mastercode1").Value & ""
