@@ -263,11 +263,11 @@ Partial Public Class ReportTransactionList
                     Dim mParameterDT As MasterConfig.udtMasterItemGrp
                     Dim mQStr1 As String
                     Dim DTtypeParameter As Object
-                    mParameterDT = objMasterConfig.LoadItemGrpMaster(MasterService1.MasterCode2ParGrpCode(MasterService1.MasterName2Code(mClsMaster4.Fields("mastercode1").Value, 6, 0)))
+                    mParameterDT = objMasterConfig.LoadItemGrpMaster(MasterService1.MasterCode2ParGrpCode(mClsMaster4.Fields("mastercode1").Value))
                     If mParameterDT.ParameterConfigType = 0 Then
                         mQStr1 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
-                        mQStr1 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterService1.MasterName2Code(mClsMaster4.Fields("mastercode1").Value, 6, 0) & ")"
+                        mQStr1 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & mClsMaster4.Fields("mastercode1").Value & ")"
                     End If
                     Dim SQLDTParameter As New ADODB.Recordset
                     SQLDTParameter = f.RunSqlQueryReturn(mQStr1, 1)
