@@ -98,7 +98,7 @@ Partial Public Class ReportTransactionList
         ' bln1 through blnN, so the first N captions become columns. Values outside 1 to 20 turn
         ' on none.
         If ReportFilters(0) <> "--All Series--" Then
-            udtVchSeriesSelected = LoadVoucherSeriesConfig(MasterSeriesName2Code(ReportFilters(0), 4), "OptionalWindow", 0)
+            udtVchSeriesSelected = LoadVoucherSeriesConfig(MasterSeriesName2Code(ReportFilters(0), 29), "OptionalWindow", 0)
 
             If udtVchSeriesSelected.OptFld = 1 Then
                 bln1 = True
@@ -413,6 +413,7 @@ Partial Public Class ReportTransactionList
         If totalentrycntrs.RecordCount > 0 Then
             totalentrycount = totalentrycntrs.Fields.Item("entryno").Value
         End If
+        totalentrycntrs.Close()
 
         'End of entry count calculation
 
@@ -517,7 +518,7 @@ Partial Public Class ReportTransactionList
         Do While Rsmast.EOF = False
             ' Checked on every row so a long load can be stopped part way. Rows added so far stay
             ' in the list.
-            If reportAbort = True Then Exit Sub
+            If reportAbort = True Then Rsmast.Close() : Exit Sub
             ' Row k of n sets k/n*100. For example, row 3 of 8 gives 37.5, which CInt rounds to
             ' 38, and the last row gives 100. With no rows the loop never runs, so RecordCount is
             ' never a zero divisor here.
@@ -525,6 +526,7 @@ Partial Public Class ReportTransactionList
             tmpLineCnt = tmpLineCnt + 1
             MastArr(0) = "" : MastArr(1) = "" : MastArr(2) = "" : MastArr(3) = "" : MastArr(4) = ""
             MastArr(5) = "" : MastArr(6) = "" : MastArr(7) = "" : MastArr(8) = "" : MastArr(9) = ""
+            For idxClear As Integer = 10 To UBound(MastArr) : MastArr(idxClear) = "" : Next
             Dim mqty As Double = 0
             Dim aqty As Double = 0
             Dim sqty As Double = 0
@@ -711,6 +713,7 @@ Partial Public Class ReportTransactionList
                     If Not IsDBNull(rsprefix.Fields.Item("op20").Value) Then MastArr(x) = rsprefix.Fields.Item("op20").Value
                     x = x + 1
                 End If
+                rsprefix.Close()
             End If
             Dim MastListItem As New ListViewItem(MastArr)
 
@@ -729,6 +732,7 @@ Partial Public Class ReportTransactionList
             Rsmast.MoveNext()
 
         Loop
+        Rsmast.Close()
 
         ' The progress bar is hidden only here and in the early exit at the top.
         tmpentercnt = True : reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
