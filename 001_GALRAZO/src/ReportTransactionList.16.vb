@@ -123,7 +123,7 @@ Partial Public Class ReportTransactionList
         strsql1 = strsql1 & " select SeriesCode ,dated ,vchcode ,0 as srno, vchno ,cancelled as cancel,   "
         strsql1 = strsql1 & " (select " & ReportFilters.Item(2) & " from master1 where code=tran1.v1) as partyName,"
         strsql1 = strsql1 & " '0' as itemName ,'' as unit,"
-        strsql1 = strsql1 & " (select name from master1 where code=tran1.v2) as MC,"
+        strsql1 = strsql1 & " tran1.v2 as MC,"
         strsql1 = strsql1 & " (select t10 from master1 where code = tran1.v1) as gstno,"
         strsql1 = strsql1 & " 0 as qty , 0 as amount"
         strsql1 = strsql1 & " from tran1 "
@@ -245,7 +245,11 @@ Partial Public Class ReportTransactionList
 
             If ReportFilters.Item(4) = "Y" Then
                 ' Price is derived as amount / qty, e.g. 250 / 4 = 62.5 before rounding.
-                Datas(J) = funcrndoff(CDbl(rssales1.Fields("amount").Value / rssales1.Fields("qty").Value), ItemSettings.ItemPriceDecimal)
+                If CDbl(rssales1.Fields("qty").Value) <> 0 Then
+                    Datas(J) = funcrndoff(CDbl(rssales1.Fields("amount").Value / rssales1.Fields("qty").Value), ItemSettings.ItemPriceDecimal)
+                Else
+                    Datas(J) = ""
+                End If
                 J = J + 1
 
                 Datas(J) = funcrndoff(rssales1.Fields("amount").Value, CurrencySettings.CurrencyDecimalPlace)
