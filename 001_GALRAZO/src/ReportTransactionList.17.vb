@@ -63,7 +63,7 @@ Partial Public Class ReportTransactionList
         ' values outside 1 to 20 turn on none. With all series no config is loaded and twenty
         ' generic headings are used below.
         If ReportFilters.Item(0) <> "--All Series--" Then
-            ReportTempVchSeriesConfig = dbproFields.LoadVoucherSeriesConfig(dbmaster.MasterSeriesName2Code(ReportFilters.Item(0), 4), "OptionalWindow", 0)
+            ReportTempVchSeriesConfig = dbproFields.LoadVoucherSeriesConfig(dbmaster.MasterSeriesName2Code(ReportFilters.Item(0), 28), "OptionalWindow", 0)
             If ReportTempVchSeriesConfig.OptFld = 1 Then
                 OptionalFld1 = True
             ElseIf ReportTempVchSeriesConfig.OptFld = 2 Then
@@ -401,6 +401,7 @@ Partial Public Class ReportTransactionList
             TmpStr(0) = "" : TmpStr(1) = "" : TmpStr(2) = "" : TmpStr(3) = ""
             TmpStr(4) = "" : TmpStr(5) = "" : TmpStr(6) = "" : TmpStr(7) = ""
             TmpStr(8) = "" : TmpStr(9) = ""
+            For tmpIdx As Integer = 10 To TmpStr.Length - 1 : TmpStr(tmpIdx) = "" : Next
 
             CurrentRow = 0
             ' Only the first row of a voucher shows date, number, party, tax number and store,
