@@ -21,6 +21,7 @@ Partial Public Class ReportTransactionList
             If VRS.RecordCount > 0 Then
                 GateType = VRS.Fields("p1").Value
             End If
+            VRS.Close()
         End If
         ReportReload = True
         LableHading.Text = "List of Gate Pass In Vouchers Open"
@@ -78,6 +79,7 @@ Partial Public Class ReportTransactionList
         If RS.RecordCount > 0 Then
             entrycnt = RS.Fields("entryno").Value
         End If
+        RS.Close()
 
 
         Dim sql2 As String
@@ -120,7 +122,7 @@ Partial Public Class ReportTransactionList
         End If
         ReportProgressCounter = 1
         While (RSL.EOF = False)
-            If GlobalSettings.reportAbort = True Then Exit Sub  '---- Aborting Report
+            If GlobalSettings.reportAbort = True Then RSL.Close() : Exit Sub  '---- Aborting Report
             PrgressBar.Value = ReportProgressCounter / RSL.RecordCount * 100
             ReportProgressCounter = ReportProgressCounter + 1
             '---- Progress Bar Display
@@ -191,7 +193,7 @@ Partial Public Class ReportTransactionList
             End If
             Throw_Total_Footer(_sum) = FormatDecimal(CDbl(Throw_Total_Footer(_sum)) + CDbl(RSL.Fields("qty").Value), 2)
             _sum = _sum + 1
-            BlankRow(_sum) = RSL.Fields("unit").Value
+            BlankRow(_sum) = If(IsDBNull(RSL.Fields("unit").Value), "", RSL.Fields("unit").Value)
             _sum = _sum + 1
             If ReportFilters(4) = "Y" Then
                 BlankRow(_sum) = FormatDecimal(RSL.Fields("amount").Value, CurrencySettings.CurrencyDecimalPlace)
@@ -208,6 +210,7 @@ Partial Public Class ReportTransactionList
 
             RSL.MoveNext()
         End While
+        RSL.Close()
         GlobalSettings.tmpentercnt = True
         GlobalSettings.reportAbort = True
         PrgressBar.Visible = False
