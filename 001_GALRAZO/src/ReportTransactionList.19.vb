@@ -695,8 +695,8 @@ Partial Public Class ReportTransactionList
             End If
 
 
-            ' Only slots 0 to 19 are blanked for each row. Slots from 20 up keep what the previous
-            ' row wrote until something overwrites them.
+            ' Slots 0 to 19 are blanked here for each row. Every slot is also cleared after each
+            ' main row is added.
             ThrowFieldsValue(0) = ""
             ThrowFieldsValue(1) = ""
             ThrowFieldsValue(2) = ""
@@ -765,7 +765,7 @@ Partial Public Class ReportTransactionList
                 End If
 
                 If ReportFilters.Item(5) = "Y" Then
-                    ThrowFieldsValue(ThrowFields) = rstmpreceipt.Fields("MC").Value
+                    ThrowFieldsValue(ThrowFields) = rstmpreceipt.Fields("MC").Value & ""
 
                     ThrowFields = ThrowFields + 1
                 End If
@@ -847,11 +847,11 @@ Partial Public Class ReportTransactionList
                 ThrowFields = ThrowFields + 1
             End If
             If ReportFilters.Item(14) = "Y" Then
-                ThrowFieldsValue(ThrowFields) = CStr(rstmpreceipt.Fields("ordernumber").Value)
+                ThrowFieldsValue(ThrowFields) = CStr(rstmpreceipt.Fields("ordernumber").Value & "")
                 ThrowFields = ThrowFields + 1
-                ThrowFieldsValue(ThrowFields) = CStr(rstmpreceipt.Fields("orderdate").Value)
+                ThrowFieldsValue(ThrowFields) = CStr(rstmpreceipt.Fields("orderdate").Value & "")
                 ThrowFields = ThrowFields + 1
-                ThrowFieldsValue(ThrowFields) = CStr(rstmpreceipt.Fields("desgoods").Value)
+                ThrowFieldsValue(ThrowFields) = CStr(rstmpreceipt.Fields("desgoods").Value & "")
                 ThrowFields = ThrowFields + 1
             End If
 
@@ -918,6 +918,9 @@ Partial Public Class ReportTransactionList
             ' "1052;17;4;3;40;" for the third of 40 vouchers.
             li.Tag = rstmpreceipt.Fields("Vchcode").Value & ";" & rstmpreceipt.Fields("SeriesCode").Value & ";" & 4 & ";" & lvwvchcount & ";" & lvwlastentryno & ";"
             MastList.Items.Add(li)
+            For clearIdx As Integer = 0 To ThrowFieldsValue.Length - 1
+                ThrowFieldsValue(clearIdx) = ""
+            Next
 
             ' The detail blocks run for cancelled-voucher rows too; there srno and mastercode1 are
             ' 0.
@@ -931,17 +934,16 @@ Partial Public Class ReportTransactionList
                 rsbatchserial = New Recordset
                 lmode = 1
                 rsbatchserial = objexecutequery.RunSqlQueryReturn(strSql, lmode)
-                vchlastentryno = 1
 
                 If rsbatchserial.RecordCount > 0 Then
 
-                    ' Detail rows start at slot 3 and add one slot for each of the tax and
-                    ' material-centre columns. With filter 12 off, the caption lands under Item
-                    ' Name.
+                    ' Detail rows start at slot 3, or 5 with filter 12 on, and add one slot for
+                    ' each of the tax and material-centre columns. With filter 12 off, the caption
+                    ' lands under Item Name.
                     ThrowFieldsValue(0) = ""
                     ThrowFieldsValue(1) = ""
                     ThrowFieldsValue(2) = ""
-                    ThrowFields = 3
+                    ThrowFields = If(CStr(ReportFilters.Item(12)) = "Y", 5, 3)
 
                     If ReportFilters.Item(7) = "Y" Then
                         ThrowFieldsValue(ThrowFields) = " "
@@ -980,7 +982,7 @@ Partial Public Class ReportTransactionList
                         ThrowFieldsValue(0) = ""
                         ThrowFieldsValue(1) = ""
                         ThrowFieldsValue(2) = ""
-                        ThrowFields = 3
+                        ThrowFields = If(CStr(ReportFilters.Item(12)) = "Y", 5, 3)
 
                         If ReportFilters.Item(7) = "Y" Then
                             ThrowFieldsValue(ThrowFields) = " "
@@ -1047,14 +1049,13 @@ Partial Public Class ReportTransactionList
                 rsbatchlno = New Recordset
                 lmode = 1
                 rsbatchlno = objexecutequery.RunSqlQueryReturn(strSqlbatchno, lmode)
-                vchlastentryno = 1
 
                 If rsbatchlno.RecordCount > 0 Then
 
                     ThrowFieldsValue(0) = ""
                     ThrowFieldsValue(1) = ""
                     ThrowFieldsValue(2) = ""
-                    ThrowFields = 3
+                    ThrowFields = If(CStr(ReportFilters.Item(12)) = "Y", 5, 3)
 
                     If ReportFilters.Item(7) = "Y" Then
                         ThrowFieldsValue(ThrowFields) = " "
@@ -1090,7 +1091,7 @@ Partial Public Class ReportTransactionList
                         ThrowFieldsValue(0) = ""
                         ThrowFieldsValue(1) = ""
                         ThrowFieldsValue(2) = ""
-                        ThrowFields = 3
+                        ThrowFields = If(CStr(ReportFilters.Item(12)) = "Y", 5, 3)
 
                         If ReportFilters.Item(7) = "Y" Then
                             ThrowFieldsValue(ThrowFields) = " "
@@ -1159,7 +1160,7 @@ Partial Public Class ReportTransactionList
 
                 ' The config is loaded for each main row before its parameterconfig query, so a
                 ' different item on the next line picks up its own group's settings.
-                itemgrpconfig = objmasterconfig.LoadItemGrpMaster(objmaster.MasterCode2ParGrpCode(objmaster.MasterName2Code(CStr(rstmpreceipt.Fields("mastercode1").Value), 6, lngRetCode)))
+                itemgrpconfig = objmasterconfig.LoadItemGrpMaster(objmaster.MasterCode2ParGrpCode(rstmpreceipt.Fields("mastercode1").Value))
 
                 ' ParameterConfigType 0 reads the parameterconfig rows stored under itemgrpcode
                 ' -1. Any other value reads the rows for the item's parent group.
@@ -1167,7 +1168,7 @@ Partial Public Class ReportTransactionList
                     strSqlitemproc = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                 Else
                     lngRetCode = 0
-                    strSqlitemproc = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & objmaster.MasterName2Code(CStr(rstmpreceipt.Fields("mastercode1").Value), 6, lngRetCode) & ")"
+                    strSqlitemproc = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rstmpreceipt.Fields("mastercode1").Value & ")"
                 End If
 
                 rsparacnt = New Recordset
@@ -1219,7 +1220,7 @@ Partial Public Class ReportTransactionList
                         ThrowFieldsValue(1) = ""
                         ThrowFieldsValue(2) = ""
 
-                        ThrowFields = 3
+                        ThrowFields = If(CStr(ReportFilters.Item(12)) = "Y", 5, 3)
 
                         If ReportFilters.Item(7) = "Y" Then
                             ThrowFieldsValue(ThrowFields) = " "
@@ -1256,7 +1257,7 @@ Partial Public Class ReportTransactionList
                             ThrowFieldsValue(1) = ""
                             ThrowFieldsValue(2) = ""
 
-                            ThrowFields = 3
+                            ThrowFields = If(CStr(ReportFilters.Item(12)) = "Y", 5, 3)
 
                             If ReportFilters.Item(7) = "Y" Then
                                 ThrowFieldsValue(ThrowFields) = " "
@@ -1350,14 +1351,13 @@ Partial Public Class ReportTransactionList
                 rsmrpwise = New Recordset
                 lmode = 1
                 rsmrpwise = objexecutequery.RunSqlQueryReturn(Strmrpwise, lmode)
-                vchlastentryno = 1
 
                 If rsmrpwise.RecordCount > 0 Then
 
                     ThrowFieldsValue(0) = ""
                     ThrowFieldsValue(1) = ""
                     ThrowFieldsValue(2) = ""
-                    ThrowFields = 3
+                    ThrowFields = If(CStr(ReportFilters.Item(12)) = "Y", 5, 3)
 
                     If ReportFilters.Item(7) = "Y" Then
                         ThrowFieldsValue(ThrowFields) = " "
@@ -1396,7 +1396,7 @@ Partial Public Class ReportTransactionList
                         ThrowFieldsValue(0) = ""
                         ThrowFieldsValue(1) = ""
                         ThrowFieldsValue(2) = ""
-                        ThrowFields = 3
+                        ThrowFields = If(CStr(ReportFilters.Item(12)) = "Y", 5, 3)
 
                         If ReportFilters.Item(7) = "Y" Then
                             ThrowFieldsValue(ThrowFields) = " "
