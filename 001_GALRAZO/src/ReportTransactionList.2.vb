@@ -36,6 +36,21 @@ Partial Public Class ReportTransactionList
 
         End If
 
+        Dim vchtype As Long = 0
+
+        ' Each ReportID selects one vchtype code used in every query below. An unknown ReportID
+        ' leaves vchtype 0 and the heading unchanged.
+        If ReportID = "SalesList" Then vchtype = 9
+        If ReportID = "SalesRetList" Then vchtype = 3
+        If ReportID = "SaleQuotationList" Then vchtype = 26
+        If ReportID = "SaleOrderList" Then vchtype = 12
+        If ReportID = "MatIssueList" Then vchtype = 11
+        If ReportID = "PurchQuotationList" Then vchtype = 27
+        If ReportID = "PurchOrderList" Then vchtype = 13
+        If ReportID = "MatRetList" Then vchtype = 4
+        If ReportID = "PurcList" Then vchtype = 2
+        If ReportID = "PurchReturnList" Then vchtype = 10
+
         Dim optFields1 As Boolean, optFields2 As Boolean, optFields3 As Boolean, optFields4 As Boolean
         Dim optFields5 As Boolean, optFields6 As Boolean, optFields7 As Boolean, optFields8 As Boolean
         Dim optFields9 As Boolean, optFields10 As Boolean, optFields11 As Boolean, optFields12 As Boolean
@@ -63,7 +78,7 @@ Partial Public Class ReportTransactionList
         If ReportFilters(0) <> "--All Series--" Then
             ' The series configuration is loaded only when a single series is chosen. With all
             ' series, the optional columns use generic captions instead.
-            VoucherSeriesConfig = ObjVoucherSeriesConfigService.LoadVoucherSeriesConfig(MasterService.MasterSeriesName2Code(ReportFilters(0), 4), "OptionalWindow", 0)
+            VoucherSeriesConfig = ObjVoucherSeriesConfigService.LoadVoucherSeriesConfig(MasterService.MasterSeriesName2Code(ReportFilters(0), vchtype), "OptionalWindow", 0)
             ' OptFld N switches on the first N optional fields, and their captions become column
             ' headers below. For example, OptFld 3 turns on optFields1 to 3 and adds the captions
             ' of udtMasterOptionalFld(0) to (2). A value outside 1 to 20 leaves all flags False
@@ -455,26 +470,11 @@ Partial Public Class ReportTransactionList
         MastList.FullRowSelect = True
         MastList.MultiSelect = True
 
-        Dim DisplayValue(35) As String
+        Dim DisplayValue(36) As String
         Dim RecordCount As Long = 0
         Dim serialNo As Long = 0
 
         Dim TimeDiff As Double = -9999
-        Dim vchtype As Long = 0
-
-        ' Each ReportID selects one vchtype code used in every query below. An unknown ReportID
-        ' leaves vchtype 0 and the heading unchanged.
-        If ReportID = "SalesList" Then vchtype = 9
-        If ReportID = "SalesRetList" Then vchtype = 3
-        If ReportID = "SaleQuotationList" Then vchtype = 26
-        If ReportID = "SaleOrderList" Then vchtype = 12
-        If ReportID = "MatIssueList" Then vchtype = 11
-        If ReportID = "PurchQuotationList" Then vchtype = 27
-        If ReportID = "PurchOrderList" Then vchtype = 13
-        If ReportID = "MatRetList" Then vchtype = 4
-        If ReportID = "PurcList" Then vchtype = 2
-        If ReportID = "PurchReturnList" Then vchtype = 10
-
         If ReportID = "SaleQuotationList" Then
             LableHading.Text = "Sale Quotation List"
         ElseIf ReportID = "SaleOrderList" Then
@@ -728,10 +728,25 @@ Partial Public Class ReportTransactionList
         ' Vouchers with no tran2 row at all are found by the left join and the null test. Their
         ' itemName carries the marker text 'DateMissingNT', and every amount and quantity is 0.
         If ReportFilters(17) = "Y" Then
-            sSQL = sSQL & "  union all Select t1.SeriesCode ,1 As vchcount ,t1.dated ,t1.vchcode , 0 As srno,t1.vchno As vchno ,0 As mastercode1,'' As cancel,  (select Name from master1 where code=t1.v1)   as "
-            sSQL = sSQL & " partyName, v40 As approval1 , Approvalstatus As approval2, 'DateMissingNT' as itemName ,  '' as unit, 0 as qty , 0 as price, '' as MC,'' as "
+            sSQL = sSQL & "  union all Select t1.SeriesCode ,1 As vchcount ,t1.dated ,t1.vchcode , 0 As srno,t1.vchno As vchno ,0 As mastercode1,0 As cancel,  (select Name from master1 where code=t1.v1)   as "
+            sSQL = sSQL & " partyName, t1.v40 As approval1 , t1.Approvalstatus As approval2, 'DateMissingNT' as itemName ,  '' as unit, 0 as qty , 0 as price,"
+            If AddAltQty = True Then sSQL = sSQL & " '' as aunit, 0 as aqty , 0 as aprice,"
+            If AddSubQty = True Then sSQL = sSQL & " '' as sunit, 0 as sqty , 0 as sprice,"
+            sSQL = sSQL & " '' as MC,'' as "
             sSQL = sSQL & " gstno, 0  As amount, '' as narr1, '' as narr2,'' as  Holdvch from tran1 as t1 left join tran2 as t2 on t2.vchcode = t1.vchcode "
             sSQL = sSQL & " where t2.vchcode Is null And t1.vchtype = " & vchtype & " "
+            If ReportFilters(15) = "N" Then
+                sSQL = sSQL & "  and   (t1.Approvalstatus = 0 or t1.Approvalstatus = 6) "
+            End If
+            If ReportFilters(0) = "--All Series--" Then
+                If Master1.GeneralDetails.EnableTagSeriesGroup = True Then
+                    sSQL = sSQL & " and t1.seriescode in (" & SeriesList & ") "
+                End If
+            Else
+                sSQL = sSQL & " and t1.seriescode = " & MasterService.MasterSeriesName2Code(ReportFilters(0), vchtype) & "  "
+            End If
+            sSQL = sSQL & " and t1.dated >= " & UFN_GetFyear(CDate(ReportFilters(1)), 0, False) & _
+                         "  and t1.dated <= " & UFN_GetFyear(CDate(ReportFilters(2)), 0, False) & " "
         End If
 
         ' The single ORDER BY covers every union part. Rows of one voucher come out together and
@@ -777,8 +792,7 @@ Partial Public Class ReportTransactionList
         MastList.BeginUpdate()
         Do While udtRecordset.EOF = False
 
-            ' Only cells 0 to 20 are cleared per row. Cells further right, used by the optional
-            ' fields, keep their last value until written again.
+            ' Every cell is cleared per row: 0 to 20 one by one and the rest in the loop below.
             DisplayValue(0) = ""
             DisplayValue(1) = ""
             DisplayValue(2) = ""
@@ -800,6 +814,9 @@ Partial Public Class ReportTransactionList
             DisplayValue(18) = ""
             DisplayValue(19) = ""
             DisplayValue(20) = ""
+            For ClearIndex As Integer = 21 To UBound(DisplayValue)
+                DisplayValue(ClearIndex) = ""
+            Next
 
             narration1 = ""
             narration2 = ""
@@ -1125,7 +1142,7 @@ Partial Public Class ReportTransactionList
                         ' get no Tag.
                         tmpitemList.Tag = udtRecordset.Fields("Vchcode").Value & ";" & udtRecordset.Fields("SeriesCode").Value & ";" & vchtype & ";" & serialNo & ";" & RecordCount & ";"
                         If ReportFilters(15) = "Y" And udtRecordset.Fields("approval2").Value <> 0 And udtRecordset.Fields("approval2").Value <> 6 Then tmpitemList.ForeColor = Color.Maroon
-                        If udtRecordset.Fields("itemname").Value = "DataMissingNT" And udtRecordset.Fields("cancel").Value = "1" Then tmpitemList.ForeColor = Color.Red
+                        If udtRecordset.Fields("itemname").Value = "DateMissingNT" Then tmpitemList.ForeColor = Color.Red
                         MastList.Items.Add(tmpitemList)
 
                         ' Cleared after the line is added, so the narration row below carries only
@@ -1225,7 +1242,7 @@ Partial Public Class ReportTransactionList
                     Dim tmpitemList As New ListViewItem(DisplayValue)
                     tmpitemList.Tag = udtRecordset.Fields("Vchcode").Value & ";" & udtRecordset.Fields("SeriesCode").Value & ";" & vchtype & ";" & serialNo & ";" & RecordCount & ";"
                     If ReportFilters(15) = "Y" And udtRecordset.Fields("approval2").Value <> 0 And udtRecordset.Fields("approval2").Value <> 6 Then tmpitemList.ForeColor = Color.Maroon
-                    If udtRecordset.Fields("itemname").Value = "DataMissingNT" And udtRecordset.Fields("cancel").Value = "1" Then tmpitemList.ForeColor = Color.Red
+                    If udtRecordset.Fields("itemname").Value = "DateMissingNT" Then tmpitemList.ForeColor = Color.Red
                     MastList.Items.Add(tmpitemList)
 
                 End If
@@ -1241,7 +1258,6 @@ Partial Public Class ReportTransactionList
                     Dim tmpsSQl As String = "select serialno,vchtype,mainqty,altqty,subqty,v3 from itemserialnumer where itemcode=" & udtRecordset.Fields("mastercode1").Value & " and vchtype=" & vchtype & " and vchcode=" & udtRecordset.Fields("vchcode").Value & ""
                     Dim tmpSeriesRec As Recordset = New ADODB.Recordset
                     tmpSeriesRec = ObjExecuteQuery.RunSqlQueryReturn(tmpsSQl, 1)
-                    ReportStatus = 1
                     If tmpSeriesRec.RecordCount > 0 Then
                         DisplayValue(0) = ""
                         DisplayValue(1) = ""
@@ -1361,7 +1377,6 @@ Partial Public Class ReportTransactionList
                                        " and dated<=" & UFN_GetFyear(CDate(ReportFilters(2)), 0, False) & ""
                     Dim tmpSeriesRec As Recordset = New ADODB.Recordset
                     tmpSeriesRec = ObjExecuteQuery.RunSqlQueryReturn(tmpsSQl, 1)
-                    ReportStatus = 1
                     If tmpSeriesRec.RecordCount > 0 Then
                         DisplayValue(0) = ""
                         DisplayValue(1) = ""
@@ -1455,13 +1470,13 @@ Partial Public Class ReportTransactionList
                 ' item's parent group. A heading and detail rows are added for each
                 ' parameterconfig row returned.
                 If ReportFilters(10) = "Y" Then
-                    Dim UdtParentCodeDetails As MasterConfig.udtMasterItemGrp = ObjMasterConfig.LoadItemGrpMaster(MasterService.MasterCode2ParGrpCode(MasterService.MasterName2Code(udtRecordset.Fields("mastercode1").Value, 6, 0)))
+                    Dim UdtParentCodeDetails As MasterConfig.udtMasterItemGrp = ObjMasterConfig.LoadItemGrpMaster(MasterService.MasterCode2ParGrpCode(udtRecordset.Fields("mastercode1").Value))
                     Dim strsqlpar As String
                     Dim parvalue As Recordset
                     If UdtParentCodeDetails.ParameterConfigType = 0 Then
                         strsqlpar = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(-1)"
                     Else
-                        strsqlpar = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterService.MasterName2Code(udtRecordset.Fields("mastercode1").Value, 6, 0) & ")"
+                        strsqlpar = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & udtRecordset.Fields("mastercode1").Value & ")"
                     End If
                     parvalue = New ADODB.Recordset
                     parvalue = ObjExecuteQuery.RunSqlQueryReturn(strsqlpar, 1)
@@ -1973,7 +1988,6 @@ Partial Public Class ReportTransactionList
 
                     Dim tmpSeriesRec As Recordset = New ADODB.Recordset
                     tmpSeriesRec = ObjExecuteQuery.RunSqlQueryReturn(tmpsSQl, 1)
-                    ReportStatus = 1
                     If tmpSeriesRec.RecordCount > 0 Then
                         DisplayValue(0) = ""
                         DisplayValue(1) = ""
@@ -2079,18 +2093,19 @@ Partial Public Class ReportTransactionList
                 End If
             Else
                 ' Cancelled rows, and held rows from the union, show only the date, the number and
-                ' the word "Cancelled" in the third cell. The blanks after it fill the item,
+                ' the word "Cancelled" after them. The blanks after it fill the item,
                 ' quantity and unit cells, plus two more when prices are shown. These rows get no
                 ' Tag.
                 If ReportFilters(12) = "Y" Then
+                    If ReportFilters(15) = "Y" Then Count = 1
                     If Cloud.Comp_CompanyDateType = ForienDateType Then
-                        DisplayValue(0) = ConvertorHijritoGregorian(CDate(udtRecordset.Fields("dated").Value))
+                        DisplayValue(Count) = ConvertorHijritoGregorian(CDate(udtRecordset.Fields("dated").Value))
                     Else
-                        DisplayValue(0) = Format(udtRecordset.Fields("dated").Value, "dd-MM-yyyy")
+                        DisplayValue(Count) = Format(udtRecordset.Fields("dated").Value, "dd-MM-yyyy")
                     End If
-                    DisplayValue(1) = Trim(udtRecordset.Fields("vchno").Value)
-                    DisplayValue(2) = "Cancelled"
-                    Count = 3
+                    DisplayValue(Count + 1) = Trim(udtRecordset.Fields("vchno").Value)
+                    DisplayValue(Count + 2) = "Cancelled"
+                    Count = Count + 3
                     DisplayValue(Count) = ""
                     Count = Count + 1
                     DisplayValue(Count) = ""
