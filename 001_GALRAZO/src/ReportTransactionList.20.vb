@@ -233,7 +233,7 @@ Partial Public Class ReportTransactionList
                         End If
                     End If
                     If ReportFilters.Item(4) = "Y" Then
-                        rowItemsAdd(i) = rsEntry.Fields("MC").Value
+                        If Not IsDBNull(rsEntry.Fields("MC").Value) Then rowItemsAdd(i) = rsEntry.Fields("MC").Value
                         i = i + 1
                     End If
                 Else
@@ -315,12 +315,12 @@ Partial Public Class ReportTransactionList
                     Dim qrytext1 As String = "select serialno,vchtype,mainqty,v3 from itemserialnumer where itemcode=" & rsEntry.Fields("mastercode1").Value & "  and serialno=" & rsEntry.Fields("srno").Value & " and vchtype=" & 4 & " and vchcode=" & rsEntry.Fields("vchcode").Value & " "
                     rsBatchNo = New ADODB.Recordset
                     rsBatchNo = QueryObj.RunSqlQueryReturn(qrytext1, 1)
-                    tmpcount = 1
                     If rsBatchNo.RecordCount > 0 Then
                         rowItemsAdd(0) = ""
                         rowItemsAdd(1) = ""
                         rowItemsAdd(2) = ""
                         i = 3
+                        If ReportFilters.Item(11) = "Y" Then rowItemsAdd(3) = "" : rowItemsAdd(4) = "" : i = 5
                         If ReportFilters.Item(6) = "Y" Then
                             rowItemsAdd(i) = " "
                             i = i + 1
@@ -351,6 +351,7 @@ Partial Public Class ReportTransactionList
                             rowItemsAdd(1) = ""
                             rowItemsAdd(2) = ""
                             i = 3
+                            If ReportFilters.Item(11) = "Y" Then rowItemsAdd(3) = "" : rowItemsAdd(4) = "" : i = 5
                             If ReportFilters.Item(6) = "Y" Then
                                 rowItemsAdd(i) = " "
                                 i = i + 1
@@ -403,12 +404,12 @@ Partial Public Class ReportTransactionList
                     Dim qrytext1 As String = "select batchno,vchtype,mainqty,v3 from batchdetails where mastercode2=" & rsEntry.Fields("mastercode1").Value & " and itemsrno=" & rsEntry.Fields("srno").Value & " and vchtype=" & 4 & " and vchcode=" & rsEntry.Fields("vchcode").Value & " "
                     rsBatchNo = New ADODB.Recordset
                     rsBatchNo = QueryObj.RunSqlQueryReturn(qrytext1, 1)
-                    tmpcount = 1
                     If rsBatchNo.RecordCount > 0 Then
                         rowItemsAdd(0) = ""
                         rowItemsAdd(1) = ""
                         rowItemsAdd(2) = ""
                         i = 3
+                        If ReportFilters.Item(11) = "Y" Then rowItemsAdd(3) = "" : rowItemsAdd(4) = "" : i = 5
                         If ReportFilters.Item(6) = "Y" Then
                             rowItemsAdd(i) = " "
                             i = i + 1
@@ -439,6 +440,7 @@ Partial Public Class ReportTransactionList
                             rowItemsAdd(1) = ""
                             rowItemsAdd(2) = ""
                             i = 3
+                            If ReportFilters.Item(11) = "Y" Then rowItemsAdd(3) = "" : rowItemsAdd(4) = "" : i = 5
                             If ReportFilters.Item(6) = "Y" Then
                                 rowItemsAdd(i) = " "
                                 i = i + 1
@@ -486,13 +488,13 @@ Partial Public Class ReportTransactionList
                     Dim qrytext1 As String
                     Dim rsPara As ADODB.Recordset
                     Dim ItemGroup As MasterConfig.udtMasterItemGrp
-                    ItemGroup = MasterConfigObj.LoadItemGrpMaster(MasterServiceObj.MasterCode2ParGrpCode(MasterServiceObj.MasterName2Code(rsEntry.Fields("mastercode1").Value, 6, 0)))
+                    ItemGroup = MasterConfigObj.LoadItemGrpMaster(MasterServiceObj.MasterCode2ParGrpCode(rsEntry.Fields("mastercode1").Value))
                     ' Type 0 reads the configuration stored under item group code -1 instead of
                     ' the item's parent group.
                     If ItemGroup.ParameterConfigType = 0 Then
                         qrytext1 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
-                        qrytext1 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterServiceObj.MasterName2Code(rsEntry.Fields("mastercode1").Value, 6, 0) & ")"
+                        qrytext1 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rsEntry.Fields("mastercode1").Value & ")"
                     End If
                     rsPara = New ADODB.Recordset
                     rsPara = QueryObj.RunSqlQueryReturn(qrytext1, 1)
@@ -531,6 +533,7 @@ Partial Public Class ReportTransactionList
                             rowItemsAdd(1) = ""
                             rowItemsAdd(2) = ""
                             i = 3
+                            If ReportFilters.Item(11) = "Y" Then rowItemsAdd(3) = "" : rowItemsAdd(4) = "" : i = 5
                             If ReportFilters.Item(6) = "Y" Then
                                 rowItemsAdd(i) = " "
                                 i = i + 1
@@ -559,6 +562,7 @@ Partial Public Class ReportTransactionList
                                 rowItemsAdd(1) = ""
                                 rowItemsAdd(2) = ""
                                 i = 3
+                                If ReportFilters.Item(11) = "Y" Then rowItemsAdd(3) = "" : rowItemsAdd(4) = "" : i = 5
                                 If ReportFilters.Item(6) = "Y" Then
                                     rowItemsAdd(i) = " "
                                     i = i + 1
@@ -630,12 +634,12 @@ Partial Public Class ReportTransactionList
                     Dim qrytext1 As String = "select mrp,vchtype,mainqty,v3 from itemmrpwisedetails where itemcode=" & rsEntry.Fields("mastercode1").Value & " and itemsrno=" & rsEntry.Fields("srno").Value & " and vchtype=" & 4 & " and vchcode=" & rsEntry.Fields("vchcode").Value & " "
                     rsBatchNo = New ADODB.Recordset
                     rsBatchNo = QueryObj.RunSqlQueryReturn(qrytext1, 1)
-                    tmpcount = 1
                     If rsBatchNo.RecordCount > 0 Then
                         rowItemsAdd(0) = ""
                         rowItemsAdd(1) = ""
                         rowItemsAdd(2) = ""
                         i = 3
+                        If ReportFilters.Item(11) = "Y" Then rowItemsAdd(3) = "" : rowItemsAdd(4) = "" : i = 5
                         If ReportFilters.Item(6) = "Y" Then
                             rowItemsAdd(i) = " "
                             i = i + 1
@@ -666,6 +670,7 @@ Partial Public Class ReportTransactionList
                             rowItemsAdd(1) = ""
                             rowItemsAdd(2) = ""
                             i = 3
+                            If ReportFilters.Item(11) = "Y" Then rowItemsAdd(3) = "" : rowItemsAdd(4) = "" : i = 5
                             If ReportFilters.Item(6) = "Y" Then
                                 rowItemsAdd(i) = " "
                                 i = i + 1
