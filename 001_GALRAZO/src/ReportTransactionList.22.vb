@@ -132,8 +132,8 @@ Partial Public Class ReportTransactionList
         End If
 
         ' One row per voucher. cmc is the mastercode2 of a line with srno below 1001, and gmc is
-        ' the mastercode2 of a line with srno of 1001 or more. No series filter is applied here;
-        ' the item query below applies it, so a voucher of another series yields no item rows.
+        ' the mastercode2 of a line with srno of 1001 or more. No series filter is applied to active
+        ' vouchers here; the item query below applies it, so a voucher of another series yields no item rows.
         Dim Query As String = "select dated,vchcode,vchno,seriescode,(select Cancelled from tran1 as t where t.vchcode=tran2.vchcode) as cancel,(select top 1 mastercode2 from tran2 as v where v.vchcode=tran2.vchcode and v.srno<1001) as cmc,(select top 1 mastercode2 from tran2 as v where v.vchcode=tran2.vchcode and v.srno>=1001) as gmc from tran2 where vchtype=" & 39 & ""
         If ReportFilters.Item(10) = "N" Then
             Query &= " and vchcode in (select vchcode from tran1 where (v40 <> 0 or approvalstatus=0) and vchtype=" & 39 & " ) "
@@ -146,6 +146,13 @@ Partial Public Class ReportTransactionList
         Query &= " select dated,vchcode,vchno,seriescode,cancelled as cancel,0 as cmc,0 as gmc from tran1 where vchtype=" & 39 & ""
         If ReportFilters.Item(10) = "N" Then
             Query &= " and (v40 <> 0 or approvalstatus=0) "
+        End If
+        If ReportFilters.Item(0) = "--All Series--" Then
+            If myCompanyDetails.GeneralDetails.EnableTagSeriesGroup = True Then
+                Query &= " and seriescode in (" & strAllGroups & ") "
+            End If
+        Else
+            Query &= " and seriescode = " & myMasters.MasterSeriesName2Code(ReportFilters.Item(0), 39) & "  "
         End If
         Query &= " and cancelled<>0 and dated >= " & (DateToString(CDate(ReportFilters.Item(1)), 0, False)) & "  and dated <= " & (DateToString(CDate(ReportFilters.Item(2)), 0, False)) & " group by dated,vchcode,vchno,seriescode,cancelled"
         Dim TrnRs As New ADODB.Recordset
@@ -302,7 +309,6 @@ Partial Public Class ReportTransactionList
                         SerialQry &= " and dated >= " & (DateToString(CDate(ReportFilters.Item(1)), 0, False)) & "  and dated <= " & (DateToString(CDate(ReportFilters.Item(2)), 0, False)) & " "
                         Dim TrnSerillRs As New ADODB.Recordset
                         TrnSerillRs = EmpReportCntrl.RunSqlQueryReturn(SerialQry, 1)
-                        entercnt = 1
                         ' The green heading row is added only when at least one serial row exists.
                         If TrnSerillRs.RecordCount > 0 Then
                             arrList(0) = ""
@@ -377,7 +383,6 @@ Partial Public Class ReportTransactionList
                         BatchQry &= " and dated >= " & (DateToString(CDate(ReportFilters.Item(1)), 0, False)) & "  and dated <= " & (DateToString(CDate(ReportFilters.Item(2)), 0, False)) & " "
                         Dim TrnBatchRs As New ADODB.Recordset
                         TrnBatchRs = EmpReportCntrl.RunSqlQueryReturn(BatchQry, 1)
-                        entercnt = 1
                         If TrnBatchRs.RecordCount > 0 Then
                             arrList(0) = ""
                             arrList(1) = ""
@@ -441,7 +446,7 @@ Partial Public Class ReportTransactionList
                     End If
                     If ReportFilters.Item(7) = "Y" Then
                         ' The item's group configuration decides where parameter labels come from.
-                        Dim isparavalue As MasterConfig.udtMasterItemGrp = myMasterConfig.LoadItemGrpMaster(myMasters.MasterCode2ParGrpCode(myMasters.MasterName2Code(TrnItemRS.Fields("mastercode1").Value, 6, 0)))
+                        Dim isparavalue As MasterConfig.udtMasterItemGrp = myMasterConfig.LoadItemGrpMaster(myMasters.MasterCode2ParGrpCode(TrnItemRS.Fields("mastercode1").Value))
                         Dim PQRY As String
                         Dim Valpoint As Object
                         ' ParameterConfigType 0 reads the parameterconfig row stored under
@@ -450,7 +455,7 @@ Partial Public Class ReportTransactionList
                         If isparavalue.ParameterConfigType = 0 Then
                             PQRY = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                         Else
-                            PQRY = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & myMasters.MasterName2Code(TrnItemRS.Fields("mastercode1").Value, 6, 0) & ")"
+                            PQRY = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & TrnItemRS.Fields("mastercode1").Value & ")"
                         End If
 
                         Dim TrnParameterRs As New ADODB.Recordset
@@ -562,7 +567,6 @@ Partial Public Class ReportTransactionList
                         MrpQry &= " and dated >= " & (DateToString(CDate(ReportFilters.Item(1)), 0, False)) & "  and dated <= " & (DateToString(CDate(ReportFilters.Item(2)), 0, False)) & " "
                         Dim TrnMrpRs As New ADODB.Recordset
                         TrnMrpRs = EmpReportCntrl.RunSqlQueryReturn(MrpQry, 1)
-                        entercnt = 1
                         If TrnMrpRs.RecordCount > 0 Then
                             arrList(0) = ""
                             arrList(1) = ""
