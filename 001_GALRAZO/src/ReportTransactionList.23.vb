@@ -366,6 +366,7 @@ Partial Public Class ReportTransactionList
             PStatusCount = PStatusCount + 1
             t1(0) = "" : t1(1) = "" : t1(2) = "" : t1(3) = "" : t1(4) = "" : t1(5) = ""
             t1(6) = "" : t1(7) = "" : t1(8) = "" : t1(9) = ""
+            For k As Integer = 10 To UBound(t1) : t1(k) = "" : Next
             i = 0
             ' A DBNull cancel means no tran1 row matched the voucher. It defaults to 1, so such a
             ' line is treated as cancelled and is shown only when ReportFilters(12) is "Y".
@@ -403,7 +404,7 @@ Partial Public Class ReportTransactionList
                     End If
                     If ReportFilters(5) = "Y" Then
                         ' MC is the name of the master in tran2.mastercode2.
-                        t1(i) = RsFilter.Fields("MC").Value
+                        If Not IsDBNull(RsFilter.Fields("MC").Value) Then t1(i) = RsFilter.Fields("MC").Value Else t1(i) = ""
                         i = i + 1
                     End If
 
@@ -519,6 +520,7 @@ Partial Public Class ReportTransactionList
                 ' Tag.
                 Lst.Tag = RsFilter.Fields("Vchcode").Value & ";" & RsFilter.Fields("SeriesCode").Value & ";" & 2 & ";" & MainNo & ";" & EntryNo & ";"
                 MastList.Items.Add(Lst)
+                For k As Integer = 0 To UBound(t1) : t1(k) = "" : Next
 
                 ' Serial numbers of this item in this voucher. A green heading row appears when
                 ' any record exists, then one chocolate row for each record with non-zero vchtype.
@@ -532,7 +534,6 @@ Partial Public Class ReportTransactionList
                     Dim Rsdet As New ADODB.Recordset
                     Rsdet = RsCompany.RunSqlQueryReturn(SQryRegister, 1)
 
-                    PStatusCount = 1
                     If Rsdet.RecordCount > 0 Then
                         t1(0) = "" : t1(1) = "" : t1(2) = ""
                         i = 3
@@ -622,7 +623,6 @@ Partial Public Class ReportTransactionList
 
                     Dim Rsdet As New ADODB.Recordset
                     Rsdet = RsCompany.RunSqlQueryReturn(SQryRegister, 1)
-                    PStatusCount = 1
                     If Rsdet.RecordCount > 0 Then
                         t1(0) = "" : t1(1) = "" : t1(2) = ""
                         i = 3
@@ -704,11 +704,11 @@ Partial Public Class ReportTransactionList
                     Dim tmpName As String
                     Dim strTmp12
                     Dim ItemGrp As MasterConfig.udtMasterItemGrp
-                    ItemGrp = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(RsFilter.Fields("mastercode1").Value, 6, 0)))
+                    ItemGrp = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(RsFilter.Fields("mastercode1").Value))
                     If ItemGrp.ParameterConfigType = 0 Then
                         tmpName = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
-                        tmpName = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & objMasterService.MasterName2Code(RsFilter.Fields("mastercode1").Value, 6, 0) & ")"
+                        tmpName = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & RsFilter.Fields("mastercode1").Value & ")"
                     End If
                     Dim Rsdet1 As New ADODB.Recordset
                     Rsdet1 = RsCompany.RunSqlQueryReturn(tmpName, 1)
@@ -837,7 +837,6 @@ Partial Public Class ReportTransactionList
 
                     Dim Rsdet As New ADODB.Recordset
                     Rsdet = RsCompany.RunSqlQueryReturn(SQryRegister, 1)
-                    PStatusCount = 1
                     If Rsdet.RecordCount > 0 Then
                         t1(0) = "" : t1(1) = "" : t1(2) = ""
                         i = 3
