@@ -36,6 +36,7 @@ Partial Public Class ReportTransactionList
             ' comma-separated list of series codes.
             p1 = gExecQuery.RunSqlQueryReturn(exequery, 1)
             If p1.RecordCount > 0 Then tmpSeries = p1.Fields("p1").Value
+            p1.Close()
         End If
         ' Marks a load as running, so an Enter-key refresh during this load takes the abort path
         ' above.
@@ -122,6 +123,8 @@ Partial Public Class ReportTransactionList
         progresscount = 1
         Do While icr1.EOF = False
             If gSession.reportAbort = True Then
+                icr1.Close()
+                PrgressBar.Visible = False
                 Exit Sub
             End If
             ' Percentage of rows done, e.g. the 3rd of 12 rows gives 25.
@@ -216,6 +219,7 @@ Partial Public Class ReportTransactionList
 
             icr1.MoveNext()
         Loop
+        icr1.Close()
 
 
         '********Reset which is used to do some on progress operation
