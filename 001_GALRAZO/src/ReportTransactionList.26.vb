@@ -79,7 +79,7 @@ Partial Public Class ReportTransactionList
         ' 1 to 20 leaves all flags False. This runs only for a single series, so under "--All
         ' Series--" every flag stays False.
         If ReportFilters(0) <> "--All Series--" Then
-            udtVchSeriesConfig = objVoucherSeriesConfig.LoadVoucherSeriesConfig(objMasterService.MasterSeriesName2Code(CStr(ReportFilters(0)), 4), "OptionalWindow", 0)
+            udtVchSeriesConfig = objVoucherSeriesConfig.LoadVoucherSeriesConfig(objMasterService.MasterSeriesName2Code(CStr(ReportFilters(0)), 10), "OptionalWindow", 0)
             If udtVchSeriesConfig.OptFld = 1 Then
                 bln1 = True
             ElseIf udtVchSeriesConfig.OptFld = 2 Then
@@ -648,7 +648,7 @@ Partial Public Class ReportTransactionList
                         End If
                     End If
                     If ReportFilters(5) = "Y" Then
-                        strArrInf(CInt(dblVch)) = rsPRList("MC").Value
+                        strArrInf(CInt(dblVch)) = If(IsDBNull(rsPRList("MC").Value), "", CStr(rsPRList("MC").Value))
                         dblVch = dblVch + 1
                     End If
                 Else
@@ -669,7 +669,7 @@ Partial Public Class ReportTransactionList
                 ' This is updated only for live rows.
                 dblTmpVchcode = rsPRList("vchcode").Value
                 'CODE FOR ITEM NAME
-                strArrInf(CInt(dblVch)) = rsPRList("itemName").Value
+                strArrInf(CInt(dblVch)) = If(IsDBNull(rsPRList("itemName").Value), "", CStr(rsPRList("itemName").Value))
                 dblVch = dblVch + 1
 
                 'qty
@@ -712,8 +712,7 @@ Partial Public Class ReportTransactionList
                 If ReportFilters(13) = "Y" Then
                     ' vchotherinfo is read again for every item line of the voucher. When a row
                     ' exists, all twenty op fields are written in order, however many optional
-                    ' columns were added above. With no row, those slots keep the previous row's
-                    ' values.
+                    ' columns were added above. With no row, those slots stay empty.
                     TmpString = "select * from vchotherinfo where vchcode=" & rsPRList("vchcode").Value & ""
                     Dim rsu As New ADODB.Recordset
                     rsu = objExecuteQuery.RunSqlQueryReturn(TmpString, 1)
@@ -766,6 +765,9 @@ Partial Public Class ReportTransactionList
                 ' rows and cancelled rows have none.
                 tmpitem.Tag = rsPRList("Vchcode").Value & ";" & rsPRList("SeriesCode").Value & ";" & 10 & ";" & tmpCnt & ";" & tmpentrycnt & ";"
                 MastList.Items.Add(tmpitem)
+                For intClr As Integer = 0 To UBound(strArrInf)
+                    strArrInf(intClr) = ""
+                Next
 
                 'serial no. details
                 If ReportFilters(8) = "Y" Then
@@ -954,11 +956,11 @@ Partial Public Class ReportTransactionList
                     ' The item group's ParameterConfigType picks the config row. 0 reads the row
                     ' stored under itemgrpcode -1, and any other value reads the row for the
                     ' item's parent group.
-                    Dim udtga As MasterConfig.udtMasterItemGrp = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(CStr(rsPRList("mastercode1").Value), 6, 0)))
+                    Dim udtga As MasterConfig.udtMasterItemGrp = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(CLng(rsPRList("mastercode1").Value)))
                     If udtga.ParameterConfigType = 0 Then
                         tmptblgrp = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
-                        tmptblgrp = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & objMasterService.MasterName2Code(CStr(rsPRList("mastercode1").Value), 6, 0) & ")"
+                        tmptblgrp = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & CLng(rsPRList("mastercode1").Value) & ")"
                     End If
                     Dim prsRS As ADODB.Recordset = New ADODB.Recordset
                     prsRS = objExecuteQuery.RunSqlQueryReturn(tmptblgrp, 1)
