@@ -39,7 +39,7 @@ Partial Public Class ReportTransactionList
 
         Dim ShowOpt0 As Boolean, ShowOpt1 As Boolean, ShowOpt2 As Boolean, ShowOpt3 As Boolean, ShowOpt4 As Boolean, ShowOpt5 As Boolean, ShowOpt6 As Boolean, ShowOpt7 As Boolean, ShowOpt8 As Boolean, ShowOpt9 As Boolean, ShowOpt10 As Boolean, ShowOpt11 As Boolean, ShowOpt12 As Boolean, ShowOpt13 As Boolean, ShowOpt14 As Boolean, ShowOpt15 As Boolean, ShowOpt16 As Boolean, ShowOpt17 As Boolean, ShowOpt18 As Boolean, ShowOpt19 As Boolean
         If ReportFilters(0) <> "--All Series--" Then
-            VocherSeriesConfig = SeriesConfigService.LoadVoucherSeriesConfig(SeriesMaster.MasterSeriesName2Code(ReportFilters(0), 4), "OptionalWindow", 0)
+            VocherSeriesConfig = SeriesConfigService.LoadVoucherSeriesConfig(SeriesMaster.MasterSeriesName2Code(ReportFilters(0), 14), "OptionalWindow", 0)
             ' OptFld = n turns on the first n flags, ShowOpt0 to ShowOpt(n-1); for example, 3
             ' shows captions 0, 1 and 2. Values outside 1 to 20 leave every flag off, so no
             ' optional columns are added for the series.
@@ -400,8 +400,8 @@ Partial Public Class ReportTransactionList
         MastList.FullRowSelect = True
         MastList.MultiSelect = True
 
-        ' This holds 71 slots; the widest row uses 28 (eight fixed plus twenty optional). Slots 0
-        ' to 7 hold the fixed columns and are cleared before each row.
+        ' This holds 71 slots; the widest row uses 28 (eight fixed plus twenty optional). Every
+        ' slot is cleared before each row.
         Dim DataLst(70) As String
         ApplyListColumnSettings("RecList", MastList)
 
@@ -493,14 +493,9 @@ Partial Public Class ReportTransactionList
             ' example, row 125 of 250 gives 50.
             PrgressBar.Value = CInt((ReportRowCount / rsTmp3.RecordCount) * 100)
             ReportRowCount = ReportRowCount + 1
-            DataLst(0) = ""
-            DataLst(1) = ""
-            DataLst(2) = ""
-            DataLst(3) = ""
-            DataLst(4) = ""
-            DataLst(5) = ""
-            DataLst(6) = ""
-            DataLst(7) = ""
+            For ClrIdx As Integer = 0 To DataLst.Length - 1
+                DataLst(ClrIdx) = ""
+            Next
 
             Tmpamt = 0
             ' On a new voucher, the previous voucher's narration lines are added before this
@@ -581,7 +576,7 @@ Partial Public Class ReportTransactionList
                     Tmpamt = Tmpamt + 1
                 End If
                 If ReportFilters(4) = "Y" Then
-                    DataLst(Tmpamt) = rsTmp3.Fields("mobileno").Value
+                    If Not IsDBNull(rsTmp3.Fields("mobileno").Value) Then DataLst(Tmpamt) = rsTmp3.Fields("mobileno").Value
                     Tmpamt = Tmpamt + 1
                 End If
             Else
@@ -714,6 +709,9 @@ Partial Public Class ReportTransactionList
         ' them.
         If ReportFilters(7) = "Y" And prevvchselected >= 0 Then
             Dim rsTmpNR As ADODB.Recordset, Nq As String
+            For ClrIdx As Integer = 0 To DataLst.Length - 1
+                DataLst(ClrIdx) = ""
+            Next
             Nq = "select narration1 from tran1 "
             Nq = Nq & " where  vchcode=" & prevvchselected
             Dim tmpsort1 As Long
