@@ -47,7 +47,7 @@ Partial Public Class ReportTransactionList
         If ReportFilters(0) <> "--All Series--" Then
             ' tmpOption is not declared in this method, and the caption loop at the optional
             ' columns reads it again.
-            tmpOption = SeriesConfig.LoadVoucherSeriesConfig(MasterCodes.MasterSeriesName2Code(ReportFilters(0), 4), "OptionalWindow", 0)
+            tmpOption = SeriesConfig.LoadVoucherSeriesConfig(MasterCodes.MasterSeriesName2Code(ReportFilters(0), 19), "OptionalWindow", 0)
             If tmpOption.OptFld = 1 Then
                 Op1 = True
             ElseIf tmpOption.OptFld = 2 Then
@@ -434,9 +434,14 @@ Partial Public Class ReportTransactionList
         ' Both bounds are inclusive.
         SqlStr9 = SqlStr9 & " and dated >= " & GetSQLDateString(CDate(ReportFilters(1)), 0, False) & _
                     "  and dated <= " & GetSQLDateString(CDate(ReportFilters(2)), 0, False) & " "
-        SqlStr9 = SqlStr9 & "  group by vchcode ) as v  "
         Dim Rec9 As New ADODB.Recordset
-        Rec9 = QueryExec.RunSqlQueryReturn(SqlStr9, 1)
+        If ReportFilters(5) <> "All" Then
+            SqlStr9 = SqlStr9 & "  and vchcode in (select vchcode from tran1 where t1=?)  group by vchcode ) as v  "
+            Rec9 = AccountingVoucherUDT.RunParamQuery(SqlStr9, New Object() {CStr(ReportFilters(5))})
+        Else
+            SqlStr9 = SqlStr9 & "  group by vchcode ) as v  "
+            Rec9 = QueryExec.RunSqlQueryReturn(SqlStr9, 1)
+        End If
         If Rec9.RecordCount > 0 Then
             CntEnt = Rec9.Fields("entryno").Value
         End If
@@ -515,6 +520,9 @@ Partial Public Class ReportTransactionList
             ColHd(5) = ""
             ColHd(6) = ""
             ColHd(7) = ""
+            For i As Integer = 8 To UBound(ColHd)
+                ColHd(i) = ""
+            Next
 
             ColCnt = 0
 
@@ -744,6 +752,9 @@ Partial Public Class ReportTransactionList
         ' Adds the full narrations of the final voucher, since the loop only emits them when the
         ' next voucher starts.
         If ReportFilters(7) = "Y" And LastVchCode >= 0 Then
+            For i As Integer = 8 To UBound(ColHd)
+                ColHd(i) = ""
+            Next
             Dim SqlNarr1 = "select narration1 from tran1 "
             SqlNarr1 = SqlNarr1 & " where  vchcode=" & LastVchCode
             Dim ColNarr1 As Long = 0
