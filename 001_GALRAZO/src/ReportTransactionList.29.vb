@@ -55,7 +55,7 @@ Partial Public Class ReportTransactionList
         ' Optional field settings are loaded only for a single series. With "--All Series--" the
         ' flags stay False and generic Op columns are used instead.
         If Not ReportFilters(0) = "--All Series--" Then
-            SeriesConfig = VoucherConfig.LoadVoucherSeriesConfig(SeriesMaster.MasterSeriesName2Code(ReportFilters(0), 4), "OptionalWindow", 0)
+            SeriesConfig = VoucherConfig.LoadVoucherSeriesConfig(SeriesMaster.MasterSeriesName2Code(ReportFilters(0), 16), "OptionalWindow", 0)
             ' OptFld N turns on the first N flags. For example, 3 enables fields 1 to 3. A value
             ' of 0 or above 20 enables none, so no caption columns are added.
             If SeriesConfig.OptFld = 1 Then
@@ -432,7 +432,7 @@ Partial Public Class ReportTransactionList
 
         ' Counts distinct vouchers, not lines, because the inner query groups by vchcode. The
         ' result is stored in each row's Tag as the total entry count. The GST nature filter in
-        ' ReportFilters(5) is not applied here.
+        ' ReportFilters(5) is applied here as in the listing below.
         Str = " select count(vchcode) as entryno from(select vchcode from tran2 where vchtype=" & 16 & " "
         If ReportFilters(9) = "N" Then
             ' With "N", vouchers are kept only if tran1 has v40 <> 0 or approvalstatus = 0.
@@ -449,10 +449,14 @@ Partial Public Class ReportTransactionList
 
         ' Both ends of the date range are inclusive.
         Str = Str & " and dated >= " & SqlDate(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & SqlDate(CDate(ReportFilters(2)), 0, False) & " "
-        Str = Str & "  group by vchcode ) as v  "
-
         RsTemp1 = New ADODB.Recordset
-        RsTemp1 = SqlExec.RunSqlQueryReturn(Str, 1)
+        If Not ReportFilters(5) = "All" Then
+            Str = Str & "  and vchcode in (select vchcode from tran1 where t1=?)  group by vchcode ) as v  "
+            RsTemp1 = AccountingVoucherUDT.RunParamQuery(Str, New Object() {Convert.ToString(ReportFilters(5))})
+        Else
+            Str = Str & "  group by vchcode ) as v  "
+            RsTemp1 = SqlExec.RunSqlQueryReturn(Str, 1)
+        End If
         If RsTemp1.RecordCount > 0 Then
             tmpEntryCount = RsTemp1.Fields("entryno").Value
         End If
