@@ -628,14 +628,9 @@ Partial Public Class ReportTransactionList
                     rs7 = ExecQuery.RunSqlQueryReturn(sSql7, 1)
                     Dim locali As Long = 0
                     Do While Not rs7.EOF
-                        tmpItemArr(0) = ""
-                        tmpItemArr(1) = ""
-                        tmpItemArr(2) = ""
-                        tmpItemArr(3) = ""
-                        tmpItemArr(4) = ""
-                        tmpItemArr(5) = ""
-                        tmpItemArr(6) = ""
-                        tmpItemArr(7) = ""
+                        For clr As Integer = 0 To UBound(tmpItemArr)
+                            tmpItemArr(clr) = ""
+                        Next
                         ' Blank narrations are skipped. The text goes at index 2 plus one each for
                         ' the GST nature and mobile columns. For example, with both shown it lands
                         ' at index 4.
@@ -667,14 +662,9 @@ Partial Public Class ReportTransactionList
                     Dim rs9 As New ADODB.Recordset
                     rs9 = ExecQuery.RunSqlQueryReturn(sSql9, 1)
                     Do While Not rs9.EOF
-                        tmpItemArr(0) = ""
-                        tmpItemArr(1) = ""
-                        tmpItemArr(2) = ""
-                        tmpItemArr(3) = ""
-                        tmpItemArr(4) = ""
-                        tmpItemArr(5) = ""
-                        tmpItemArr(6) = ""
-                        tmpItemArr(7) = ""
+                        For clr As Integer = 0 To UBound(tmpItemArr)
+                            tmpItemArr(clr) = ""
+                        Next
                         If Len(Trim(rs9.Fields("narration2").Value)) > 0 Then '--- ADD VALIDATION TO REMOVE BLANK NARRATION
                             localj = 2
                             If ReportFilters(6) = "Y" Then
@@ -871,6 +861,10 @@ Partial Public Class ReportTransactionList
                     tmpItemArr(Opcnt) = rs1.Fields("op20").Value
                     Opcnt = Opcnt + 1
 
+                Else
+                    For opi As Integer = 0 To 19
+                        tmpItemArr(Opcnt + opi) = ""
+                    Next
                 End If
             End If
 
@@ -901,14 +895,9 @@ Partial Public Class ReportTransactionList
 
             Do While Not rs6.EOF
 
-                tmpItemArr(0) = ""
-                tmpItemArr(1) = ""
-                tmpItemArr(2) = ""
-                tmpItemArr(3) = ""
-                tmpItemArr(4) = ""
-                tmpItemArr(5) = ""
-                tmpItemArr(6) = ""
-                tmpItemArr(7) = ""
+                For clr As Integer = 0 To UBound(tmpItemArr)
+                    tmpItemArr(clr) = ""
+                Next
                 If Len(Trim(rs6.Fields("narration1").Value)) > 0 Then '--- ADD VALIDATION TO REMOVE BLANK NARRATION
                     localk = 2
                     If ReportFilters(6) = "Y" Then
@@ -934,14 +923,9 @@ Partial Public Class ReportTransactionList
             Dim rs8 As New ADODB.Recordset
             rs8 = ExecQuery.RunSqlQueryReturn(sSql8, 1)
             Do While Not rs8.EOF
-                tmpItemArr(0) = ""
-                tmpItemArr(1) = ""
-                tmpItemArr(2) = ""
-                tmpItemArr(3) = ""
-                tmpItemArr(4) = ""
-                tmpItemArr(5) = ""
-                tmpItemArr(6) = ""
-                tmpItemArr(7) = ""
+                For clr As Integer = 0 To UBound(tmpItemArr)
+                    tmpItemArr(clr) = ""
+                Next
                 If Len(Trim(rs8.Fields("narration2").Value)) > 0 Then '--- ADD VALIDATION TO REMOVE BLANK NARRATION
 
                     localq = 2
