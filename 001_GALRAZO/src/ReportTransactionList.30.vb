@@ -95,7 +95,7 @@ Partial Public Class ReportTransactionList
 
             ' OptFld = n turns on F1..Fn, for example 3 gives F1, F2 and F3. Any value outside
             ' 1..20 leaves every flag False, so no captioned optional columns are added.
-            OptionalFields = VoucherConfig.LoadVoucherSeriesConfig(SeriesDetails.MasterSeriesName2Code(ReportFilters(0), 4), "OptionalWindow", 0)
+            OptionalFields = VoucherConfig.LoadVoucherSeriesConfig(SeriesDetails.MasterSeriesName2Code(ReportFilters(0), 15), "OptionalWindow", 0)
 
             'Optional Field Visible
             If OptionalFields.OptFld = 1 Then
@@ -536,6 +536,9 @@ Partial Public Class ReportTransactionList
             trow(5) = ""
             trow(6) = ""
             trow(7) = ""
+            For i As Integer = 8 To UBound(trow)
+                trow(i) = ""
+            Next
             Dim coulmcount As Double
             coulmcount = 0
             ' A change of vchcode starts a new voucher. The previous voucher's narration rows must
@@ -561,7 +564,7 @@ Partial Public Class ReportTransactionList
                         trow(5) = ""
                         trow(6) = ""
                         trow(7) = ""
-                        If Len(Trim(rsrepvfup.Fields("narration1").Value)) > 0 Then
+                        If Len(Trim(Convert.ToString(rsrepvfup.Fields("narration1").Value))) > 0 Then
                             ' A narration is placed in the Account column, which is index 2, or
                             ' index 3 when the mobile column is shown. An empty or blank narration
                             ' adds no row.
@@ -597,7 +600,7 @@ Partial Public Class ReportTransactionList
                         trow(5) = ""
                         trow(6) = ""
                         trow(7) = ""
-                        If Len(Trim(rsrepvfup11.Fields("narration2").Value)) > 0 Then
+                        If Len(Trim(Convert.ToString(rsrepvfup11.Fields("narration2").Value))) > 0 Then
                             narration2Column = 2
                             If ReportFilters(4) = "Y" Then
                                 narration2Column = narration2Column + 1
@@ -734,6 +737,9 @@ Partial Public Class ReportTransactionList
 
         ' The loop writes narrations only when a new voucher starts, so the last voucher's
         ' narrations are written here after the loop.
+        For i As Integer = 8 To UBound(trow)
+            trow(i) = ""
+        Next
         If ReportFilters(5) = "Y" And savevchcode >= 0 Then
             Dim strvfup As String
             strvfup = "select narration1 from tran1 "
@@ -751,7 +757,7 @@ Partial Public Class ReportTransactionList
                 trow(5) = ""
                 trow(6) = ""
                 trow(7) = ""
-                If Len(Trim(rsrepvfup.Fields("narration1").Value)) > 0 Then
+                If Len(Trim(Convert.ToString(rsrepvfup.Fields("narration1").Value))) > 0 Then
                     narrationColumn = 2
                     If ReportFilters(4) = "Y" Then
                         narrationColumn = narrationColumn + 1
@@ -781,7 +787,7 @@ Partial Public Class ReportTransactionList
                 trow(5) = ""
                 trow(6) = ""
                 trow(7) = ""
-                If Len(Trim(rsrepvfup11.Fields("narration2").Value)) > 0 Then
+                If Len(Trim(Convert.ToString(rsrepvfup11.Fields("narration2").Value))) > 0 Then
                     narration2Column = 2
                     If ReportFilters(4) = "Y" Then
                         narration2Column = narration2Column + 1
