@@ -298,23 +298,18 @@ Partial Public Class ReportTransactionList
             ' by zero.
             PrgressBar.Value = (tmpCnt / rsReportQuery.RecordCount) * 100
             tmpCnt = tmpCnt + 1
-            ' Only slots 0 to 6 are cleared for each row. Slots from 7 up keep whatever was last
-            ' written to them.
-            tmpArr(0) = "" & vbNullString
-            tmpArr(1) = "" & vbNullString
-            tmpArr(2) = "" & vbNullString
-            tmpArr(3) = "" & vbNullString
-            tmpArr(4) = "" & vbNullString
-            tmpArr(5) = "" & vbNullString
-            tmpArr(6) = "" & vbNullString
+            ' Every slot is cleared for each row.
+            For I = 0 To UBound(tmpArr)
+                tmpArr(I) = "" & vbNullString
+            Next
 
             cntrw = 0
 
             If (rsReportQuery.Fields("cancel").Value = 0) Then
 
-                ' A new vchcode starts a new voucher. Here tmp_vchid and tmp_serid still refer to
-                ' the previous voucher, because they are replaced further down. On the first row,
-                ' both are 0.
+                ' A new vchcode starts a new voucher. Here tmp_serid still refers to the previous
+                ' voucher and tmp_vchid is -1 once a posted voucher has been listed, because they
+                ' are replaced further down. On the first row, both are 0.
                 If vchamount <> rsReportQuery.Fields("vchcode").Value Then
 
                     serialno = serialno + 1
@@ -459,7 +454,7 @@ Partial Public Class ReportTransactionList
                 cntrw = cntrw + 1
 
                 ' Reads only the first vchotherinfo row for the voucher. With no row, the optional
-                ' cells are left as they were.
+                ' cells stay empty.
                 If ReportFilters.Item(8) = "Y" Then
                     cond = "select * from vchotherinfo where vchcode=" & rsReportQuery.Fields("vchcode").Value & ""
                     Dim rsvchoptional As ADODB.Recordset
@@ -521,6 +516,9 @@ Partial Public Class ReportTransactionList
                 End If
 
                 MastList.Items.Add(itmxx)
+                For I = 0 To UBound(tmpArr)
+                    tmpArr(I) = "" & vbNullString
+                Next
 
                 ' tmp_vchid now holds the current voucher, so its narration1 and narration2 rows
                 ' follow its main row.
@@ -594,6 +592,7 @@ Partial Public Class ReportTransactionList
                     Loop
 
                 End If
+                tmp_vchid = -1
 
 
             Else
