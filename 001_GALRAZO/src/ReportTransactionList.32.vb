@@ -69,7 +69,7 @@ Partial Public Class ReportTransactionList
             End If
         End If
         If ReportFilters.Item(0) <> "--All Series--" Then
-            cntLoadOptional = myPlaningCharts.LoadVoucherSeriesConfig(SelectMaster.MasterSeriesName2Code(ReportFilters.Item(0), 4), "OptionalWindow", 0) ' for creditNOte
+            cntLoadOptional = myPlaningCharts.LoadVoucherSeriesConfig(SelectMaster.MasterSeriesName2Code(ReportFilters.Item(0), 18), "OptionalWindow", 0) ' for creditNOte
             ' OptFld n turns on the first n optional columns. For example, 3 enables col1 to col3.
             ' Values outside 1 to 20, or a series of "--All Series--", leave every flag False.
             If cntLoadOptional.OptFld = 1 Then
@@ -382,8 +382,8 @@ Partial Public Class ReportTransactionList
             End If
         End If
         ' 61 slots cover the widest row: 2 fixed cells, 2 optional cells, Account, Amount, Short
-        ' Narration and 20 optional fields, which is 27 cells. Only slots 0 to 6 are blanked for
-        ' each row.
+        ' Narration and 20 optional fields, which is 27 cells. Every slot is blanked for each
+        ' row.
         Dim CoulmnValue(60) As String
         ' Saved widths are applied after every column exists, so the optional columns get their
         ' stored widths as well.
@@ -537,6 +537,9 @@ Partial Public Class ReportTransactionList
             CoulmnValue(4) = ""
             CoulmnValue(5) = ""
             CoulmnValue(6) = ""
+            For clrIdx As Integer = 7 To 60
+                CoulmnValue(clrIdx) = ""
+            Next
             Dim cntSkipCol As Double = 0
             ' A non-zero cancel marks a cancelled voucher. It gets a single row with no amount, no
             ' Tag and no addition to the footer total, and it is not counted in tmpcnt.
@@ -745,6 +748,9 @@ Partial Public Class ReportTransactionList
                     item1.ForeColor = Color.Maroon
                 End If
                 MastList.Items.Add(item1)
+                For clrIdx As Integer = 7 To 60
+                    CoulmnValue(clrIdx) = ""
+                Next
 
 
                 If ReportFilters(7) = "Y" And lastcol >= 0 Then
@@ -811,6 +817,7 @@ Partial Public Class ReportTransactionList
                         End If
                         RsType2.MoveNext()
                     Loop
+                    lastcol = -1
 
 
                 End If
