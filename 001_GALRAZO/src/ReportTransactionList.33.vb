@@ -491,7 +491,7 @@ Partial Public Class ReportTransactionList
             ' In this method reportAbort is only read here, and both exits set it to True. The
             ' caller therefore has to set it back to False before each load, or the loop stops on
             ' the first voucher.
-            If objGlobalVars.reportAbort = True Then Exit Sub
+            If objGlobalVars.reportAbort = True Then Exit While
             ' Progress is tmpcounter / RecordCount * 100. tmpcounter starts at 1, so with 4
             ' vouchers the first shows 25 and the last 100. The loop never runs on an empty
             ' result, so RecordCount is never 0 here.
@@ -768,6 +768,10 @@ Partial Public Class ReportTransactionList
                         ' and blanks the date, vch no, job card and W.O. cells before the location
                         ' and item cells.
                         tmpinc = 0
+                        If ReportFilters(13) = "Y" Then
+                            Vchdata(tmpinc) = ""
+                            tmpinc += 1
+                        End If
                         Vchdata(tmpinc) = ""
                         tmpinc += 1
                         Vchdata(tmpinc) = ""
@@ -840,45 +844,45 @@ Partial Public Class ReportTransactionList
                             Dim rsOpFld As New ADODB.Recordset
                             rsOpFld = objExecuteQuery.RunSqlQueryReturn(Sql, 1)
                             If rsOpFld.RecordCount > 0 Then
-                                Vchdata(tmpinc) = rsOpFld.Fields("op1").Value
+                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op1").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = rsOpFld.Fields("op2").Value
+                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op2").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = rsOpFld.Fields("op3").Value
+                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op3").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = rsOpFld.Fields("op4").Value
+                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op4").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = rsOpFld.Fields("op5").Value
+                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op5").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = rsOpFld.Fields("op6").Value
+                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op6").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = rsOpFld.Fields("op7").Value
+                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op7").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = rsOpFld.Fields("op8").Value
+                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op8").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = rsOpFld.Fields("op9").Value
+                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op9").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = rsOpFld.Fields("op10").Value
+                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op10").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = rsOpFld.Fields("op11").Value
+                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op11").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = rsOpFld.Fields("op12").Value
+                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op12").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = rsOpFld.Fields("op13").Value
+                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op13").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = rsOpFld.Fields("op14").Value
+                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op14").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = rsOpFld.Fields("op15").Value
+                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op15").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = rsOpFld.Fields("op16").Value
+                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op16").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = rsOpFld.Fields("op17").Value
+                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op17").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = rsOpFld.Fields("op18").Value
+                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op18").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = rsOpFld.Fields("op19").Value
+                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op19").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = rsOpFld.Fields("op20").Value
+                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op20").Value)
                                 tmpinc = tmpinc + 1
                             End If
                         End If
@@ -920,7 +924,6 @@ Partial Public Class ReportTransactionList
                         Dim rsSrialNumber As New ADODB.Recordset
                         rsSrialNumber = objExecuteQuery.RunSqlQueryReturn(Sql1, 1)
 
-                        tmpcounter = 1
                         If rsSrialNumber.RecordCount > 0 Then
                             tmpinc = 0
                             Vchdata(tmpinc) = ""
@@ -1012,7 +1015,6 @@ Partial Public Class ReportTransactionList
                         Sql1 = Sql1 & " and dated >= " & GetSysFormatDate(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & GetSysFormatDate(CDate(ReportFilters(2)), 0, False) & " "
                         Dim rsBatchNumber As New ADODB.Recordset
                         rsBatchNumber = objExecuteQuery.RunSqlQueryReturn(Sql1, 1)
-                        tmpcounter = 1
                         If rsBatchNumber.RecordCount > 0 Then
                             tmpinc = 0
                             Vchdata(tmpinc) = ""
@@ -1106,12 +1108,12 @@ Partial Public Class ReportTransactionList
                         ' The parameter config comes from the item's group. With
                         ' ParameterConfigType 0 the row stored under itemgrpcode -1 is used;
                         ' otherwise the row of the item's parent group is used.
-                        Dim vchgr As MasterConfig.udtMasterItemGrp = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(rsItem.Fields("mastercode1").Value, 6, 0)))
+                        Dim vchgr As MasterConfig.udtMasterItemGrp = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(rsItem.Fields("mastercode1").Value))
 
                         If vchgr.ParameterConfigType = 0 Then
                             sqlstring2 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                         Else
-                            sqlstring2 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & objMasterService.MasterName2Code(rsItem.Fields("mastercode1").Value, 6, 0) & ")"
+                            sqlstring2 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rsItem.Fields("mastercode1").Value & ")"
                         End If
                         Dim rsParaItem As New Recordset
                         rsParaItem = objExecuteQuery.RunSqlQueryReturn(sqlstring2, 1)
@@ -1252,7 +1254,6 @@ Partial Public Class ReportTransactionList
                         Sql1 = Sql1 & " and dated >= " & GetSysFormatDate(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & GetSysFormatDate(CDate(ReportFilters(2)), 0, False) & " "
                         Dim rsmrp As New ADODB.Recordset
                         rsmrp = objExecuteQuery.RunSqlQueryReturn(Sql1, 1)
-                        tmpcounter = 1
                         If rsmrp.RecordCount > 0 Then
                             tmpinc = 0
                             Vchdata(tmpinc) = ""
@@ -1343,6 +1344,10 @@ Partial Public Class ReportTransactionList
                 ' no totals and no detail rows, and tmpvchno does not advance.
                 If ReportFilters(9) = "Y" Then
                     Dim tmpinc As Double = 0
+                    If ReportFilters(13) = "Y" Then
+                        Vchdata(tmpinc) = ""
+                        tmpinc += 1
+                    End If
                     If objGlobalVars.Comp_CompanyDateType = vbBSInEn Then
                         Vchdata(tmpinc) = FromSysDate(rsEntry.Fields("dated").Value)
                     Else
