@@ -39,6 +39,7 @@ Partial Public Class ReportTransactionList
                 ' list.
                 mseries = rs2.Fields("p1").Value
             End If
+            rs2.Close()
         End If
 
 
@@ -156,7 +157,10 @@ Partial Public Class ReportTransactionList
 
         While PRS.EOF = False
             ' Aborting leaves the list partly filled and the progress bar visible.
-            If Compdb.reportAbort = True Then Exit Sub
+            If Compdb.reportAbort = True Then
+                PRS.Close()
+                Exit Sub
+            End If
             PrgressBar.Value = (rowindex / PRS.RecordCount) * 100
             rowindex = rowindex + 1
 
@@ -199,7 +203,7 @@ Partial Public Class ReportTransactionList
                     mrow = mrow + 1
                 End If
                 If ReportFilters(5) = "Y" Then
-                    istr(mrow) = PRS.Fields("mcname").Value
+                    If IsDBNull(PRS.Fields("mcname").Value) = False Then istr(mrow) = PRS.Fields("mcname").Value
                     mrow = mrow + 1
                 End If
 
@@ -267,6 +271,7 @@ Partial Public Class ReportTransactionList
             PRS.MoveNext()
 
         End While
+        PRS.Close()
 
 
         Compdb.tmpentercnt = True
