@@ -568,14 +568,13 @@ Partial Public Class ReportTransactionList
                 ' rows carry none.
                 ArrColumnContents.Tag = rsvoh.Fields("Vchcode").Value & ";" & rsvoh.Fields("SeriesCode").Value & ";" & 8 & ";" & tReftrnrowcount & ";" & entryCnt & ";"
                 MastList.Items.Add(ArrColumnContents)
-                If ReportFilters.Item(4) = "Y" Then
+                If ReportFilters.Item(5) = "Y" Then
 
                     Dim TstockjvSrno As String
                     TstockjvSrno = "select serialno,vchtype,mainqty,v3 from itemserialnumer where itemcode=" & rsvoh.Fields("mastercode1").Value & " and mccode=" & rsvoh.Fields("mastercode2").Value & " and vchtype=" & 8 & " and vchcode=" & rsvoh.Fields("vchcode").Value & " "
-                    RunSqlString = RunSqlString & " and dated >= " & FormatSqlDate(CDate(ReportFilters.Item(0)), 0, False) & "  and dated <= " & FormatSqlDate(CDate(ReportFilters.Item(1)), 0, False) & " "
+                    TstockjvSrno = TstockjvSrno & " and dated >= " & FormatSqlDate(CDate(ReportFilters.Item(0)), 0, False) & "  and dated <= " & FormatSqlDate(CDate(ReportFilters.Item(1)), 0, False) & " "
                     Dim rsMrp As New ADODB.Recordset
                     rsMrp = gDbTrans.RunSqlQueryReturn(TstockjvSrno, 1)
-                    gTmpEnterCnt = 1
                     ' The green heading row is added only when there are serial rows. The loop
                     ' below then adds one chocolate row per record and adds nothing for an empty
                     ' set.
@@ -701,7 +700,6 @@ Partial Public Class ReportTransactionList
                     tbatchSrno = tbatchSrno & " and dated >= " & FormatSqlDate(CDate(ReportFilters.Item(0)), 0, False) & "  and dated <= " & FormatSqlDate(CDate(ReportFilters.Item(1)), 0, False) & " "
                     Dim rsbatch As New ADODB.Recordset
                     rsbatch = gDbTrans.RunSqlQueryReturn(tbatchSrno, 1)
-                    gTmpEnterCnt = 1
                     ' The green heading row is added only when batch rows exist. Each batch row
                     ' then gets one chocolate line whose text sits in the Item Name column.
                     If rsbatch.RecordCount > 0 Then
@@ -818,14 +816,14 @@ Partial Public Class ReportTransactionList
                     Dim Tstr As String
                     Dim ParaNocode1 As Object
                     Dim ItemGrpMaster As MasterConfig.udtMasterItemGrp
-                    ItemGrpMaster = gMasterConfig.LoadItemGrpMaster(gCurrConAcName.MasterCode2ParGrpCode(gCurrConAcName.MasterName2Code(rsvoh.Fields("mastercode1").Value, 6, 0)))
+                    ItemGrpMaster = gMasterConfig.LoadItemGrpMaster(gCurrConAcName.MasterCode2ParGrpCode(rsvoh.Fields("mastercode1").Value))
                     If ItemGrpMaster.ParameterConfigType = 0 Then
                         ' With ParameterConfigType 0 the parameter labels come from the
                         ' parameterconfig row stored under item group -1. Otherwise they come from
                         ' the item's parent group.
                         Tstr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
-                        Tstr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & gCurrConAcName.MasterName2Code(rsvoh.Fields("mastercode1").Value, 6, 0) & ")"
+                        Tstr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rsvoh.Fields("mastercode1").Value & ")"
                     End If
 
                     Dim RSParameterconfig As New ADODB.Recordset
@@ -997,7 +995,6 @@ Partial Public Class ReportTransactionList
                     TMRPSrno = TMRPSrno & " and dated >= " & FormatSqlDate(CDate(ReportFilters.Item(0)), 0, False) & "  and dated <= " & FormatSqlDate(CDate(ReportFilters.Item(1)), 0, False) & " "
                     Dim rsMrp As New ADODB.Recordset
                     rsMrp = gDbTrans.RunSqlQueryReturn(TMRPSrno, 1)
-                    gTmpEnterCnt = 1
                     ' The green heading row is added only when MRP rows exist for this line, item
                     ' and material centre.
                     If rsMrp.RecordCount > 0 Then
