@@ -570,6 +570,8 @@ Partial Public Class ReportTransactionList
                 ' reportAbort is checked before each row, so a rebuild can be stopped between
                 ' rows.
                 If reportAbort = True Then
+                    MastList.EndUpdate()
+                    PrgressBar.Visible = False
                     Exit Sub
                 End If
                 ' Progress is the share of listing rows reached. For example, the 50th of 200 rows
@@ -577,6 +579,7 @@ Partial Public Class ReportTransactionList
                 PrgressBar.Value = CDbl(pcnt) / CDbl(rst.RecordCount) * 100
                 pcnt = pcnt + 1
                 Vch = ""
+                unit = ""
                 If ReportFilters(11) = "Y" Then
                     ' The W.O. number comes from the method=1 vchitemref rows whose refcode
                     ' matches any method=2 row of this voucher. When several match, only the first
@@ -591,8 +594,8 @@ Partial Public Class ReportTransactionList
                         End If
                     End If
                 End If
-                ' Only the first 17 slots are cleared per row. Every later cell a row uses is
-                ' written on its own path before the item is built.
+                ' Every slot is cleared per row before the row's own path writes its cells and
+                ' the item is built.
                 ReportArray(0) = ""
                 ReportArray(1) = ""
                 ReportArray(2) = ""
@@ -611,6 +614,9 @@ Partial Public Class ReportTransactionList
                 ReportArray(14) = ""
                 ReportArray(15) = ""
                 ReportArray(16) = ""
+                For clearIdx As Integer = 17 To UBound(ReportArray)
+                    ReportArray(clearIdx) = ""
+                Next
                 HoldStr = ""
                 ' Holdvch is T25 with null turned into ''. Only the exact value "HoldVch" adds the
                 ' " (Hold) " suffix to the voucher number.
@@ -1635,6 +1641,12 @@ Partial Public Class ReportTransactionList
                     ColIndex = 0
 
                     If ReportFilters(10) = "Y" Then
+                        If ReportFilters(14) = "Y" Then
+                            If rst.Fields("approvalstatus").Value = 0 Then
+                                ReportArray(ColIndex) = "*"
+                            End If
+                            ColIndex = ColIndex + 1
+                        End If
                         If Comp_CompanyDateType = EntryScreen Then
                             ReportArray(ColIndex) = FormatCompanyDate(CDate(rst.Fields("dated").Value))
                         Else
