@@ -255,7 +255,7 @@ Partial Public Class ReportTransactionList
                     cnt1 = cnt1 + 1
                 End If
                 If ReportFilters(5) = "Y" Then ' Y for show Mat center and for H hide Mat Center
-                    tmpStr(cnt1) = Reader.Fields("mcname").Value
+                    tmpStr(cnt1) = If(IsDBNull(Reader.Fields("mcname").Value), "", CStr(Reader.Fields("mcname").Value))
                     cnt1 = cnt1 + 1
                 End If
             Else
@@ -334,14 +334,14 @@ Partial Public Class ReportTransactionList
             ' 7 has no effect without filter 6.
             If ReportFilters(7) = "Y" And ReportFilters(6) = "Y" Then
 
-                Dim TmpMDC As MasterConfig.udtMasterItemGrp = lMC.LoadItemGrpMaster(lMS.MasterCode2ParGrpCode(lMS.MasterName2Code(Reader.Fields("mastercode1").Value, 6, 0)))
+                Dim TmpMDC As MasterConfig.udtMasterItemGrp = lMC.LoadItemGrpMaster(lMS.MasterCode2ParGrpCode(Reader.Fields("mastercode1").Value))
                 Dim tmpParaCmnd As String
                 ' ParameterConfigType 0 uses the configuration stored under itemgrpcode -1.
                 ' Otherwise the configuration of the item's parent group is used.
                 If TmpMDC.ParameterConfigType = 0 Then
                     tmpParaCmnd = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                 Else
-                    tmpParaCmnd = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & (lMS.MasterName2Code(Reader.Fields("mastercode1").Value, 6, 0)) & ")"
+                    tmpParaCmnd = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & (Reader.Fields("mastercode1").Value) & ")"
                 End If
                 Dim tmpRs As New ADODB.Recordset
 
