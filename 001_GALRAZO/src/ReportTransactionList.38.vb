@@ -875,6 +875,7 @@ Partial Public Class ReportTransactionList
                 End If
 
                 'end of voucher entries
+                Array.Clear(LvItmLst, 0, LvItmLst.Length)
 
                 If ReportFilters(6) = "Y" Then
 
@@ -884,7 +885,6 @@ Partial Public Class ReportTransactionList
 
                     Dim rsbt As New ADODB.Recordset
                     rsbt = ExecQuery.RunSqlQueryReturn(sqlbt, 1)
-                    ProgressCounter = 1
 
                     LvItmLst(0) = ""
                     LvItmLst(1) = ""
@@ -982,7 +982,6 @@ Partial Public Class ReportTransactionList
 
                     Dim rsbt As New ADODB.Recordset
                     rsbt = ExecQuery.RunSqlQueryReturn(sqlbt, 1)
-                    ProgressCounter = 1
 
                     LvItmLst(0) = ""
                     LvItmLst(1) = ""
@@ -1062,11 +1061,11 @@ Partial Public Class ReportTransactionList
                     Dim parano As Object
 
                     Dim tmpitemgrp As MasterConfig.udtMasterItemGrp
-                    tmpitemgrp = MasterCfg.LoadItemGrpMaster(MasterSvc.MasterCode2ParGrpCode(MasterSvc.MasterName2Code(rs.Fields("mastercode1").Value, 6, 0)))
+                    tmpitemgrp = MasterCfg.LoadItemGrpMaster(MasterSvc.MasterCode2ParGrpCode(rs.Fields("mastercode1").Value))
                     If tmpitemgrp.ParameterConfigType = 0 Then
                         sqlparanos = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
-                        sqlparanos = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterSvc.MasterName2Code(rs.Fields("mastercode1").Value, 6, 0) & ")"
+                        sqlparanos = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rs.Fields("mastercode1").Value & ")"
                     End If
 
                     Dim rsparanos As New ADODB.Recordset
@@ -1190,7 +1189,6 @@ Partial Public Class ReportTransactionList
 
                     Dim rsmrp As New ADODB.Recordset
                     rsmrp = ExecQuery.RunSqlQueryReturn(sqlmrp, 1)
-                    ProgressCounter = 1
 
                     LvItmLst(0) = ""
                     LvItmLst(1) = ""
@@ -1281,6 +1279,10 @@ Partial Public Class ReportTransactionList
                 'mrp
 
             Else
+
+                If ReportFilters(12) = "Y" Then
+                    LvItmIndx = LvItmIndx + 1
+                End If
 
                 If AppState.Comp_CompanyDateType = VoucherDateType Then
                     LvItmLst(LvItmIndx) = VoucherDate(rs.Fields("dated").Value)
