@@ -207,6 +207,11 @@ Partial Public Class ReportTransactionList
             SQLQuery = SQLQuery & " union all "
             SQLQuery = SQLQuery & " select dated,vchcode,vchno,seriescode,cancelled as cancel, v40 as approvalstatus, (select name from master1 where code=tran1.v1) as cmc,(select name from master1 where code=tran1.v2) as gmc from tran1 where vchtype=" & VchType & " and cancelled<>0 "
             If ReportFilters(11) = "N" Then SQLQuery = SQLQuery & " and (v40 <> 0 or approvalstatus=0) "
+            If ReportFilters(0) <> "--All Series--" Then
+                SQLQuery = SQLQuery & " and seriescode = " & MASPOBJ.MasterSeriesName2Code(ReportFilters(0), VchType) & " "
+            ElseIf REPGRPOBJ.GeneralDetails.EnableTagSeriesGroup = True Then
+                SQLQuery = SQLQuery & " and seriescode in (" & vchCodeList & ") "
+            End If
             SQLQuery = SQLQuery & " and dated >= " & FormatDateForQuery(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & FormatDateForQuery(CDate(ReportFilters(2)), 0, False) & " "
             SQLQuery = SQLQuery & " group by dated,vchcode,vchno,seriescode,cancelled,v1,v2 , v40 "
 
@@ -304,6 +309,8 @@ Partial Public Class ReportTransactionList
                                     RowData(tmpcolumn) = "Consumption" : tmpcolumn = tmpcolumn + 1
                                 ElseIf Rs2.Fields("MatIssRecType").Value = MIRECTYPE.JobIssue Then
                                     RowData(tmpcolumn) = "Job Issue" : tmpcolumn = tmpcolumn + 1
+                                Else
+                                    RowData(tmpcolumn) = "" : tmpcolumn = tmpcolumn + 1
                                 End If
                             Else
                                 ' Receipt vouchers take the mode from AdjRecType. Any other value
@@ -441,6 +448,10 @@ Partial Public Class ReportTransactionList
                         ' vouchers are included.
                         If ReportFilters(11) = "Y" And Rs1.Fields("approvalstatus").Value = 0 Then itmX.ForeColor = Color.Maroon
                         MastList.Items.Add(itmX)
+                        ' Cells from 8 on are blanked so later rows do not carry this row's values.
+                        For TmpIdx As Integer = 8 To UBound(RowData)
+                            RowData(TmpIdx) = ""
+                        Next
                         '2D Report
                         '#Serial Wise
                         If ReportFilters(5) = "Y" Then
@@ -450,7 +461,7 @@ Partial Public Class ReportTransactionList
                             TmpSQLquery1 = TmpSQLquery1 & " and dated >= " & FormatDateForQuery(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & FormatDateForQuery(CDate(ReportFilters(2)), 0, False) & " "
                             Dim Rs3 As New ADODB.Recordset
                             Rs3 = REPTRANQREYOBJ.RunSqlQueryReturn(TmpSQLquery1, 1)
-                            TmpSrNo = 1 : tmpcolumn = 0
+                            tmpcolumn = 0
 
                             ' The green heading is added whenever any row comes back, even if
                             ' every row is then skipped by the vchtype <> 0 test.
@@ -515,7 +526,6 @@ Partial Public Class ReportTransactionList
                             TmpSQLquery1 = TmpSQLquery1 & " and dated >= " & FormatDateForQuery(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & FormatDateForQuery(CDate(ReportFilters(2)), 0, False) & " "
                             Dim Rs3 As New ADODB.Recordset
                             Rs3 = REPTRANQREYOBJ.RunSqlQueryReturn(TmpSQLquery1, 1)
-                            TmpSrNo = 1
                             If Rs3.RecordCount > 0 Then
                                 tmpcolumn = 0
                                 RowData(tmpcolumn) = "" : tmpcolumn = tmpcolumn + 1
@@ -571,14 +581,14 @@ Partial Public Class ReportTransactionList
                             ' hides the field used for the progress bar, so the parameter count
                             ' kept in it does not touch the progress value.
                             Dim ParameterFlag As MasterConfig.udtMasterItemGrp, TmpSrNo As Object
-                            ParameterFlag = AllItemGrpMst.LoadItemGrpMaster(MASPOBJ.MasterCode2ParGrpCode(MASPOBJ.MasterName2Code(Rs2.Fields("mastercode1").Value, MasterType.Item, 0)))
+                            ParameterFlag = AllItemGrpMst.LoadItemGrpMaster(MASPOBJ.MasterCode2ParGrpCode(Rs2.Fields("mastercode1").Value))
                             ' ParameterConfigType 0 reads the configuration stored under
                             ' itemgrpcode -1. Any other value reads the configuration of the
                             ' item's parent group.
                             If ParameterFlag.ParameterConfigType = 0 Then
                                 TmpSqlQuery2 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                             Else
-                                TmpSqlQuery2 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MASPOBJ.MasterName2Code(Rs2.Fields("mastercode1").Value, MasterType.Item, 0) & ")"
+                                TmpSqlQuery2 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & Rs2.Fields("mastercode1").Value & ")"
                             End If
                             Dim Rs3 As New ADODB.Recordset
                             Rs3 = REPTRANQREYOBJ.RunSqlQueryReturn(TmpSqlQuery2, 1)
@@ -673,7 +683,6 @@ Partial Public Class ReportTransactionList
                             TmpSQLquery1 = TmpSQLquery1 & " and dated >= " & FormatDateForQuery(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & FormatDateForQuery(CDate(ReportFilters(2)), 0, False) & " "
                             Dim Rs3 As New ADODB.Recordset
                             Rs3 = REPTRANQREYOBJ.RunSqlQueryReturn(TmpSQLquery1, 1)
-                            TmpSrNo = 1
                             If Rs3.RecordCount > 0 Then
                                 tmpcolumn = 0
                                 RowData(tmpcolumn) = "" : tmpcolumn = tmpcolumn + 1
