@@ -59,7 +59,7 @@ Partial Public Class ReportTransactionList
 
 
         If ReportFilters.Item(0) <> "--All Series--" Then
-            RFDET = GetMasterSeries.LoadVoucherSeriesConfig(MasterServ.MasterSeriesName2Code(ReportFilters.Item(0), 4), "OptionalWindow", 0)
+            RFDET = GetMasterSeries.LoadVoucherSeriesConfig(MasterServ.MasterSeriesName2Code(ReportFilters.Item(0), 36), "OptionalWindow", 0)
             ' OptFld gives how many optional field captions the series uses. Flags 1 to OptFld are
             ' set. Any value outside 1 to 20 leaves every flag False, so no optional columns are
             ' added for that series.
@@ -433,8 +433,10 @@ Partial Public Class ReportTransactionList
                 ' here.
                 PrgressBar.Value = (TotReportLineItems / MasterData.RecordCount) * 100
                 TotReportLineItems = TotReportLineItems + 1
-                ' Only slots 0 to 9 are blanked before each row. Slots from 10 up are not reset
-                ' here.
+                ' Every slot is blanked before each row.
+                For SlotNo As Integer = 10 To UBound(ColArrayData)
+                    ColArrayData(SlotNo) = ""
+                Next
                 ColArrayData(0) = ""
                 ColArrayData(1) = ""
                 ColArrayData(2) = ""
@@ -561,17 +563,15 @@ Partial Public Class ReportTransactionList
 
                     Dim paramsno As Integer
                     Dim ItemGrp As MasterConfig.udtMasterItemGrp
-                    Dim MasterCodeOut As Long = 0
-                    ItemGrp = MasterCfg.LoadItemGrpMaster(MasterServ.MasterCode2ParGrpCode(MasterServ.MasterName2Code(CStr(MasterData.Fields("mastercode1").Value), 6, MasterCodeOut)))
+                    ItemGrp = MasterCfg.LoadItemGrpMaster(MasterServ.MasterCode2ParGrpCode(MasterData.Fields("mastercode1").Value))
                     Dim dr As String
                     ' With ParameterConfigType 0, the parameterconfig row stored under itemgrpcode
                     ' -1 is used. Otherwise the row for the item's parent group is used.
                     If ItemGrp.ParameterConfigType = 0 Then
                         dr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
-                        MasterCodeOut = 0
                         dr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(" & _
-                           "select parentgrp from master1 as m where m.code=" & MasterServ.MasterName2Code(CStr(MasterData.Fields("mastercode1").Value), 6, MasterCodeOut) & ")"
+                           "select parentgrp from master1 as m where m.code=" & MasterData.Fields("mastercode1").Value & ")"
                     End If
                     Dim dt As ADODB.Recordset = New ADODB.Recordset
                     dt = ExecQuery.RunSqlQueryReturn(dr, 1)
@@ -606,6 +606,9 @@ Partial Public Class ReportTransactionList
                     ColArrayData(7) = ""
                     ColArrayData(8) = ""
                     ColArrayData(9) = ""
+                    For ParSlotNo As Integer = 10 To UBound(ColArrayData)
+                        ColArrayData(ParSlotNo) = ""
+                    Next
                     ' A green marker row puts "Parameters" in the Location column.
                     ColArrayData(2) = "Parameters"
                     LstItem = New ListViewItem(ColArrayData)
@@ -792,6 +795,9 @@ Partial Public Class ReportTransactionList
                 End If
                 PrgressBar.Value = (TotReportLineItems / MasterData.RecordCount) * 100
                 TotReportLineItems = TotReportLineItems + 1
+                For SlotNo As Integer = 10 To UBound(ColArrayData)
+                    ColArrayData(SlotNo) = ""
+                Next
                 ColArrayData(0) = ""
                 ColArrayData(1) = ""
                 ColArrayData(2) = ""
@@ -823,6 +829,18 @@ Partial Public Class ReportTransactionList
                 If ReportFilters.Item(5) = "Y" Then
                     If IsDBNull(MasterData.Fields("narration1").Value) = False Then ColArrayData(4) = MasterData.Fields("narration1").Value
                     If IsDBNull(MasterData.Fields("narration2").Value) = False Then ColArrayData(5) = MasterData.Fields("narration2").Value
+                End If
+                If ReportFilters.Item(10) = "Y" Then
+                    CountNo = 4
+                    If ReportFilters.Item(5) = "Y" Then CountNo = 6
+                    SqlText = "select * from vchotherinfo where vchcode=" & MasterData.Fields("vchcode").Value & ""
+                    ObjectData = New ADODB.Recordset
+                    ObjectData = ExecQuery.RunSqlQueryReturn(SqlText, 1)
+                    If ObjectData.RecordCount > 0 Then
+                        For OpNo As Integer = 1 To 20
+                            ColArrayData(CountNo) = ObjectData.Fields("op" & OpNo).Value : CountNo = CountNo + 1
+                        Next
+                    End If
                 End If
 
                 LstItem = New ListViewItem(ColArrayData)
