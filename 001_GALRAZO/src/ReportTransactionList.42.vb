@@ -54,7 +54,7 @@ Partial Public Class ReportTransactionList
         ' The series configuration, and with it the optional-field captions, is loaded only for a
         ' single series. GroupSeriesCode set here is read again at 309.
         If ReportFilters(0) <> "--All Series--" Then
-            GroupSeriesCode = LoadVoucherSeriesConfig(MasterSeriesName2Code(ReportFilters(0), 4), "OptionalWindow", 0)
+            GroupSeriesCode = LoadVoucherSeriesConfig(MasterSeriesName2Code(ReportFilters(0), 35), "OptionalWindow", 0)
             ' An OptFld value of N turns on the first N optional fields. For example, 3 enables
             ' fields 1 to 3, which read udtMasterOptionalFld(0) to (2). A value outside 1 to 20
             ' enables none.
@@ -461,7 +461,7 @@ Partial Public Class ReportTransactionList
         Else
             ' A single series is filtered by the code looked up from its name, so the header at
             ' 433 and the rows refer to the same series.
-            Qry &= " and Series = " & MasterSeriesName2Code(ReportFilters(0), 35) & "  "
+            Qry &= " and seriescode = " & MasterSeriesName2Code(ReportFilters(0), 35) & "  "
         End If
         Qry = Qry & " and dated >= " & CDateSerpd(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & CDateSerpd(CDate(ReportFilters(2)), 0, False) & ""
         ' Sorting by date keeps the grid in date order.
