@@ -59,7 +59,7 @@ Partial Public Class ReportTransactionList
 
         'Fetching Header Details for fetching Header Information
         If ReportFilters.Item(0) <> "--All Series--" Then
-            tmpbackend = VoucherConfig.LoadVoucherSeriesConfig(MasterService.MasterSeriesName2Code(ReportFilters.Item(0), 4), "OptionalWindow", 0)
+            tmpbackend = VoucherConfig.LoadVoucherSeriesConfig(MasterService.MasterSeriesName2Code(ReportFilters.Item(0), 31), "OptionalWindow", 0)
             If tmpbackend.OptFld = 1 Then
                 bln_MasterOptionalChecked1 = True
             ElseIf tmpbackend.OptFld = 2 Then
@@ -539,6 +539,9 @@ Partial Public Class ReportTransactionList
                 MyArray(14) = ""
                 MyArray(15) = ""
                 MyArray(16) = ""
+                For tmpcnt1 = 17 To UBound(MyArray)
+                    MyArray(tmpcnt1) = ""
+                Next
                 tmpcnt = 0
 
 
@@ -692,12 +695,11 @@ Partial Public Class ReportTransactionList
 
                 'rpt sel --for if user want to print detail serial no and batch no entry in a new line from here
                 If ReportFilters.Item(5) = "Y" Then   'serial no
-                    Que1 = ("select serialno,vchtype,mainqty,v3 from itemserialnumer where itemcode=" & rs1.Fields("mastercode1").Value & " and vchtype=" & 5 & " and vchcode=" & rs1.Fields("vchcode").Value & " ")
+                    Que1 = ("select serialno,vchtype,mainqty,v3 from itemserialnumer where itemcode=" & rs1.Fields("mastercode1").Value & " and vchtype=" & 31 & " and vchcode=" & rs1.Fields("vchcode").Value & " ")
                     Que1 = (Que1 & " and dated >= " & PV(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & PV(CDate(ReportFilters.Item(2)), 0, False) & " ")
                     rsSerial = New ADODB.Recordset
 
                     rsSerial = ExecuteQuery.RunSqlQueryReturn(Que1, 1)
-                    cntrw = 1
                     If rsSerial.RecordCount > 0 Then
                         MyArray(0) = ""
                         MyArray(1) = ""
@@ -770,13 +772,12 @@ Partial Public Class ReportTransactionList
                 End If
 
                 If ReportFilters.Item(6) = "Y" Then  'Batch no
-                    que1 = ("select batchno,vchtype,mainqty,v3 from batchdetails where mastercode2=" & rs1.Fields("mastercode1").Value & " and vchtype=" & 5 & " and vchcode=" & rs1.Fields("vchcode").Value & "")
+                    que1 = ("select batchno,vchtype,mainqty,v3 from batchdetails where mastercode2=" & rs1.Fields("mastercode1").Value & " and vchtype=" & 31 & " and vchcode=" & rs1.Fields("vchcode").Value & "")
                     que1 = (que1 & " and dated >= " & PV(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & PV(CDate(ReportFilters.Item(2)), 0, False) & " ")
 
                     rsBatch = New ADODB.Recordset
 
                     rsBatch = ExecuteQuery.RunSqlQueryReturn(que1, 1)
-                    cntrw = 1
                     If rsBatch.RecordCount > 0 Then
 
                         MyArray(0) = ""
@@ -853,11 +854,11 @@ Partial Public Class ReportTransactionList
                     Dim nos As Object
                     Dim ItemGrp As MasterConfig.udtMasterItemGrp
 
-                    ItemGrp = MasterConfig.LoadItemGrpMaster(MasterService.MasterCode2ParGrpCode(MasterService.MasterName2Code(rs1.Fields("mastercode1").Value, 6, 0)))
+                    ItemGrp = MasterConfig.LoadItemGrpMaster(MasterService.MasterCode2ParGrpCode(rs1.Fields("mastercode1").Value))
                     If ItemGrp.ParameterConfigType = 0 Then
                         sql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
-                        sql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterService.MasterName2Code(rs1.Fields("mastercode1").Value, 6, 0) & ")"
+                        sql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rs1.Fields("mastercode1").Value & ")"
                     End If
                     Dim rsItemParameters As New Recordset
                     rsItemParameters = ExecuteQuery.RunSqlQueryReturn(sql, 1)
@@ -874,7 +875,7 @@ Partial Public Class ReportTransactionList
 
                         nos = rsItemParameters.Fields("numberofparameter").Value
                         sql = "Select para1,para2,para3,para4,para5, mainqty,(select name from master1 as ms where ms.code in(select v1 from master1 as m where m.code=" & rs1.Fields("mastercode1").Value & ")) as munit from itemparameterdetails where itemcode=" & rs1.Fields("mastercode1").Value & ""
-                        sql = (sql & " and vchcode=" & rs1.Fields("Vchcode").Value & " and vchtype=" & 5 & " ")
+                        sql = (sql & " and vchcode=" & rs1.Fields("Vchcode").Value & " and vchtype=" & 31 & " ")
                         sql = (sql & " and dated >= " & PV(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & PV(CDate(ReportFilters.Item(2)), 0, False) & " ")
 
                         rsParamDetails = New ADODB.Recordset
@@ -970,13 +971,12 @@ Partial Public Class ReportTransactionList
                     Loop
                 End If
                 If ReportFilters.Item(8) = "Y" Then  'MRP
-                    que1 = ("select mrp,vchtype,mainqty,v3 from itemmrpwisedetails where itemcode=" & rs1.Fields("mastercode1").Value & " and vchtype=" & 5 & " and vchcode=" & rs1.Fields("vchcode").Value & " ")
+                    que1 = ("select mrp,vchtype,mainqty,v3 from itemmrpwisedetails where itemcode=" & rs1.Fields("mastercode1").Value & " and vchtype=" & 31 & " and vchcode=" & rs1.Fields("vchcode").Value & " ")
                     que1 = (que1 & " and dated >= " & PV(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & PV(CDate(ReportFilters.Item(2)), 0, False) & " ")
 
                     rsMrp = New ADODB.Recordset
 
                     rsMrp = ExecuteQuery.RunSqlQueryReturn(que1, 1)
-                    cntrw = 1
                     If rsMrp.RecordCount > 0 Then
                         MyArray(0) = ""
                         MyArray(1) = ""
