@@ -606,8 +606,8 @@ Partial Public Class ReportTransactionList
             rd_serial = g_General.RunSqlQueryReturn(qrystr, 1)
 
             Do While rd_serial.EOF <> True
-                ' Only slots 0 to 16 are reset for each item line. Slots from 17 onward keep
-                ' whatever an earlier row wrote there.
+                ' Every slot is reset for each item line, so no value from an earlier row is
+                ' carried over.
                 lvItemArray(0) = ""
                 lvItemArray(1) = ""
                 lvItemArray(2) = ""
@@ -625,6 +625,9 @@ Partial Public Class ReportTransactionList
                 lvItemArray(14) = ""
                 lvItemArray(15) = ""
                 lvItemArray(16) = ""
+                For k As Integer = 17 To UBound(lvItemArray)
+                    lvItemArray(k) = ""
+                Next
                 j = 0
 
                 ' The marker slot is always left blank. Only the row colour marks an unapproved
@@ -793,8 +796,6 @@ Partial Public Class ReportTransactionList
                     Dim rs_serial As New ADODB.Recordset
                     rs_serial = g_General.RunSqlQueryReturn(tserialstr, 1)
 
-                    i = 1
-
                     ' The green heading is added whenever any row comes back, even if every row is
                     ' later skipped for having vchtype 0.
                     If rs_serial.RecordCount > 0 Then
@@ -877,7 +878,6 @@ Partial Public Class ReportTransactionList
                     Dim rs_batch As New ADODB.Recordset
                     rs_batch = g_General.RunSqlQueryReturn(tbatchstr, 1)
 
-                    i = 1
                     ' The batch block follows the same layout and skip rules as the serial block.
                     ' It matches the item through mastercode2 instead of itemcode.
                     If rs_batch.RecordCount > 0 Then
@@ -953,14 +953,14 @@ Partial Public Class ReportTransactionList
 
                     Dim tpara, tstr As String
                     Dim udtGrpinfo As MasterConfig.udtMasterItemGrp
-                    udtGrpinfo = g_MasterConfig.LoadItemGrpMaster(g_Master.MasterCode2ParGrpCode(g_Master.MasterName2Code(rd_serial.Fields("mastercode1").Value, 6, 0)))
+                    udtGrpinfo = g_MasterConfig.LoadItemGrpMaster(g_Master.MasterCode2ParGrpCode(rd_serial.Fields("mastercode1").Value))
 
                     ' ParameterConfigType 0 reads the config stored under itemgrpcode -1. Any
                     ' other value reads the config of the item's parent group.
                     If udtGrpinfo.ParameterConfigType = 0 Then
                         tstr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
-                        tstr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & g_Master.MasterName2Code(rd_serial.Fields("mastercode1").Value, 6, 0) & ")"
+                        tstr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rd_serial.Fields("mastercode1").Value & ")"
                     End If
 
                     varrs = New ADODB.Recordset
@@ -1095,7 +1095,6 @@ Partial Public Class ReportTransactionList
                     Dim rs_MRP As New ADODB.Recordset
                     rs_MRP = g_General.RunSqlQueryReturn(tMRPstr, 1)
 
-                    i = 1
                     If rs_MRP.RecordCount > 0 Then
                         lvItemArray(0) = ""
                         lvItemArray(1) = ""
