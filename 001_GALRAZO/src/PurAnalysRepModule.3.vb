@@ -341,6 +341,7 @@ Partial Public Class PurAnalysRepModule
 
                 If reportAbort = True Then
                     MastList.EndUpdate()
+                    rsFilt.Close()
                     PrgressBar.Visible = False
                     Exit Sub
                 End If
@@ -447,7 +448,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
                         Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += Itemqty(0)
+                        Totalqty += rsFilt.Fields("qty").Value
                         If Not Itemqty(0) = 0 Then
                             Price = Itemtotal(0) / Itemqty(0)
                         Else
@@ -459,7 +460,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
                         Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += itemaltqty(0)
+                        Totalqty += rsFilt.Fields("altqty").Value
                         If Not itemaltqty(0) = 0 Then
                             Price = Itemtotal(0) / itemaltqty(0)
                         Else
@@ -471,7 +472,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
                         Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += itemSubqty(0)
+                        Totalqty += rsFilt.Fields("subqty").Value
                         If Not itemSubqty(0) = 0 Then
                             Price = Itemtotal(0) / itemSubqty(0)
                         Else
@@ -491,7 +492,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
                         Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Itemtotal(0)), gAccSetting.CurrencyDecimalPlace)
                         index += 1
-                        Totalamt += Itemtotal(0)
+                        Totalamt += rsFilt.Fields("amt").Value
                     End If
 
                 Else
@@ -512,7 +513,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
                         Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += Itemqty(1)
+                        Totalqty += rsFilt.Fields("qty").Value
                         If Not Itemqty(1) = 0 Then
                             Price = Itemtotal(1) / Itemqty(1)
                         Else
@@ -524,7 +525,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
                         Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += itemaltqty(1)
+                        Totalqty += rsFilt.Fields("altqty").Value
                         If Not itemaltqty(1) = 0 Then
                             Price = Itemtotal(1) / itemaltqty(1)
                         Else
@@ -536,7 +537,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
                         Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += itemSubqty(1)
+                        Totalqty += rsFilt.Fields("subqty").Value
                         If Not itemSubqty(1) = 0 Then
                             Price = Itemtotal(1) / itemSubqty(1)
                         Else
@@ -555,7 +556,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
                         Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Itemtotal(1)), gAccSetting.CurrencyDecimalPlace)
                         index += 1
-                        Totalamt += Itemtotal(1)
+                        Totalamt += rsFilt.Fields("amt").Value
                     End If
                 Else
                     index += 1
@@ -571,11 +572,11 @@ Partial Public Class PurAnalysRepModule
                     Itemtotal(2) += rsFilt.Fields("amt").Value
                     If ReportFilters(12) = "Main" Then
                         Itemqty(2) += rsFilt.Fields("qty").Value
-                        items(index) = FormatDecimal(Itemqty(2), 2)
+                        items(index) = FormatDecimal(Itemqty(2), gInvSetting.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), 2)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += Itemqty(2)
+                        Totalqty += rsFilt.Fields("qty").Value
                         If Not Itemqty(2) = 0 Then
                             Price = Itemtotal(2) / Itemqty(2)
                         Else
@@ -587,7 +588,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
                         Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += itemaltqty(2)
+                        Totalqty += rsFilt.Fields("altqty").Value
                         If Not itemaltqty(2) = 0 Then
                             Price = Itemtotal(2) / itemaltqty(2)
                         Else
@@ -599,7 +600,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
                         Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += itemSubqty(2)
+                        Totalqty += rsFilt.Fields("subqty").Value
                         If Not itemSubqty(2) = 0 Then
                             Price = Itemtotal(2) / itemSubqty(2)
                         Else
@@ -617,7 +618,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
                         Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Itemtotal(2)), gAccSetting.CurrencyDecimalPlace)
                         index += 1
-                        Totalamt += Itemtotal(2)
+                        Totalamt += rsFilt.Fields("amt").Value
                     End If
                 Else
                     index += 1
@@ -637,7 +638,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
                         Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += Itemqty(3)
+                        Totalqty += rsFilt.Fields("qty").Value
                         If Not Itemqty(3) = 0 Then
                             Price = Itemtotal(3) / Itemqty(3)
                         Else
@@ -649,7 +650,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
                         Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += itemaltqty(3)
+                        Totalqty += rsFilt.Fields("altqty").Value
                         If Not itemaltqty(3) = 0 Then
                             Price = Itemtotal(3) / itemaltqty(3)
                         Else
@@ -661,7 +662,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
                         Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += itemSubqty(3)
+                        Totalqty += rsFilt.Fields("subqty").Value
                         If Not itemSubqty(3) = 0 Then
                             Price = Itemtotal(3) / itemSubqty(3)
                         Else
@@ -679,7 +680,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
                         Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Itemtotal(3)), gAccSetting.CurrencyDecimalPlace)
                         index += 1
-                        Totalamt += Itemtotal(3)
+                        Totalamt += rsFilt.Fields("amt").Value
                     End If
                 Else
                     index += 1
@@ -699,7 +700,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
                         Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += Itemqty(4)
+                        Totalqty += rsFilt.Fields("qty").Value
                         If Not Itemqty(4) = 0 Then
                             Price = Itemtotal(4) / Itemqty(4)
                         Else
@@ -711,7 +712,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
                         Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += itemaltqty(4)
+                        Totalqty += rsFilt.Fields("altqty").Value
                         If Not itemaltqty(4) = 0 Then
                             Price = Itemtotal(4) / itemaltqty(4)
                         Else
@@ -723,7 +724,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
                         Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += itemSubqty(4)
+                        Totalqty += rsFilt.Fields("subqty").Value
                         If Not itemSubqty(4) = 0 Then
                             Price = Itemtotal(4) / itemSubqty(4)
                         Else
@@ -741,7 +742,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
                         Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Itemtotal(4)), gAccSetting.CurrencyDecimalPlace)
                         index += 1
-                        Totalamt += Itemtotal(4)
+                        Totalamt += rsFilt.Fields("amt").Value
                     End If
                 Else
                     index += 1
@@ -761,7 +762,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
                         Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += Itemqty(5)
+                        Totalqty += rsFilt.Fields("qty").Value
                         If Not Itemqty(5) = 0 Then
                             Price = Itemtotal(5) / Itemqty(5)
                         Else
@@ -773,7 +774,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
                         Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += itemaltqty(5)
+                        Totalqty += rsFilt.Fields("altqty").Value
                         If Not itemaltqty(5) = 0 Then
                             Price = Itemtotal(5) / itemaltqty(5)
                         Else
@@ -785,7 +786,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
                         Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += itemSubqty(5)
+                        Totalqty += rsFilt.Fields("subqty").Value
                         If Not itemSubqty(5) = 0 Then
                             Price = Itemtotal(5) / itemSubqty(5)
                         Else
@@ -803,7 +804,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
                         Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Itemtotal(5)), gAccSetting.CurrencyDecimalPlace)
                         index += 1
-                        Totalamt += Itemtotal(5)
+                        Totalamt += rsFilt.Fields("amt").Value
                     End If
                 Else
                     index += 1
@@ -823,7 +824,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
                         Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += Itemqty(6)
+                        Totalqty += rsFilt.Fields("qty").Value
                         If Not Itemqty(6) = 0 Then
                             Price = Itemtotal(6) / Itemqty(6)
                         Else
@@ -835,7 +836,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
                         Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += itemaltqty(6)
+                        Totalqty += rsFilt.Fields("altqty").Value
                         If Not itemaltqty(6) = 0 Then
                             Price = Itemtotal(6) / itemaltqty(6)
                         Else
@@ -847,7 +848,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
                         Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += itemSubqty(6)
+                        Totalqty += rsFilt.Fields("subqty").Value
                         If Not itemSubqty(6) = 0 Then
                             Price = Itemtotal(6) / itemSubqty(6)
                         Else
@@ -865,7 +866,7 @@ Partial Public Class PurAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
                         Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Itemtotal(6)), gAccSetting.CurrencyDecimalPlace)
                         index += 1
-                        Totalamt += Itemtotal(6)
+                        Totalamt += rsFilt.Fields("amt").Value
                     End If
                 Else
                     index += 1
@@ -881,11 +882,11 @@ Partial Public Class PurAnalysRepModule
                     Itemtotal(7) += rsFilt.Fields("amt").Value
                     If ReportFilters(12) = "Main" Then
                         Itemqty(7) += rsFilt.Fields("qty").Value
-                        items(index) = FormatDecimal(Itemqty(7), 2)
+                        items(index) = FormatDecimal(Itemqty(7), gInvSetting.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), 2)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += Itemqty(7)
+                        Totalqty += rsFilt.Fields("qty").Value
                         If Not Itemqty(7) = 0 Then
                             Price = Itemtotal(7) / Itemqty(7)
                         Else
@@ -893,11 +894,11 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Alternate" Then
                         itemaltqty(7) += rsFilt.Fields("altqty").Value
-                        items(index) = FormatDecimal(itemaltqty(7), 2)
+                        items(index) = FormatDecimal(itemaltqty(7), gInvSetting.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), 2)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += itemaltqty(7)
+                        Totalqty += rsFilt.Fields("altqty").Value
                         If Not itemaltqty(7) = 0 Then
                             Price = Itemtotal(7) / itemaltqty(7)
                         Else
@@ -905,11 +906,11 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Sub" Then
                         itemSubqty(7) += rsFilt.Fields("subqty").Value
-                        items(index) = FormatDecimal(itemSubqty(7), 2)
+                        items(index) = FormatDecimal(itemSubqty(7), gInvSetting.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), 2)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += itemSubqty(7)
+                        Totalqty += rsFilt.Fields("subqty").Value
                         If Not itemSubqty(7) = 0 Then
                             Price = Itemtotal(7) / itemSubqty(7)
                         Else
@@ -918,16 +919,16 @@ Partial Public Class PurAnalysRepModule
                     End If
                     If ReportFilters(13) = "Y" Then
                         If ReportFilters(14) = "Y" Then
-                            items(index) = FormatDecimal(CDbl(Price), 2)
+                            items(index) = FormatDecimal(CDbl(Price), gInvSetting.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), 2)
+                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), gInvSetting.QtyDecimal)
                             index += 1
                         End If
-                        items(index) = FormatDecimal(Itemtotal(7), 2)
+                        items(index) = FormatDecimal(Itemtotal(7), gAccSetting.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Itemtotal(7)), 2)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Itemtotal(7)), gAccSetting.CurrencyDecimalPlace)
                         index += 1
-                        Totalamt += Itemtotal(7)
+                        Totalamt += rsFilt.Fields("amt").Value
                     End If
                 Else
                     index += 1
@@ -943,11 +944,11 @@ Partial Public Class PurAnalysRepModule
                     Itemtotal(8) += rsFilt.Fields("amt").Value
                     If ReportFilters(12) = "Main" Then
                         Itemqty(8) += rsFilt.Fields("qty").Value
-                        items(index) = FormatDecimal(Itemqty(8), 2)
+                        items(index) = FormatDecimal(Itemqty(8), gInvSetting.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), 2)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += Itemqty(8)
+                        Totalqty += rsFilt.Fields("qty").Value
                         If Not Itemqty(8) = 0 Then
                             Price = Itemtotal(8) / Itemqty(8)
                         Else
@@ -955,11 +956,11 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Alternate" Then
                         itemaltqty(8) += rsFilt.Fields("altqty").Value
-                        items(index) = FormatDecimal(itemaltqty(8), 2)
+                        items(index) = FormatDecimal(itemaltqty(8), gInvSetting.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), 2)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += itemaltqty(8)
+                        Totalqty += rsFilt.Fields("altqty").Value
                         If Not itemaltqty(8) = 0 Then
                             Price = Itemtotal(8) / itemaltqty(8)
                         Else
@@ -967,11 +968,11 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Sub" Then
                         itemSubqty(8) += rsFilt.Fields("subqty").Value
-                        items(index) = FormatDecimal(itemSubqty(8), 2)
+                        items(index) = FormatDecimal(itemSubqty(8), gInvSetting.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), 2)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += itemSubqty(8)
+                        Totalqty += rsFilt.Fields("subqty").Value
                         If Not itemSubqty(8) = 0 Then
                             Price = Itemtotal(8) / itemSubqty(8)
                         Else
@@ -980,16 +981,16 @@ Partial Public Class PurAnalysRepModule
                     End If
                     If ReportFilters(13) = "Y" Then
                         If ReportFilters(14) = "Y" Then
-                            items(index) = FormatDecimal(CDbl(Price), 2)
+                            items(index) = FormatDecimal(CDbl(Price), gInvSetting.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), 2)
+                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), gInvSetting.QtyDecimal)
                             index += 1
                         End If
-                        items(index) = FormatDecimal(Itemtotal(8), 2)
+                        items(index) = FormatDecimal(Itemtotal(8), gAccSetting.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Itemtotal(8)), 2)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Itemtotal(8)), gAccSetting.CurrencyDecimalPlace)
                         index += 1
-                        Totalamt += Itemtotal(8)
+                        Totalamt += rsFilt.Fields("amt").Value
                     End If
                 Else
                     index += 1
@@ -1005,11 +1006,11 @@ Partial Public Class PurAnalysRepModule
                     Itemtotal(9) += rsFilt.Fields("amt").Value
                     If ReportFilters(12) = "Main" Then
                         Itemqty(9) += rsFilt.Fields("qty").Value
-                        items(index) = FormatDecimal(Itemqty(9), 2)
+                        items(index) = FormatDecimal(Itemqty(9), gInvSetting.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), 2)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += Itemqty(9)
+                        Totalqty += rsFilt.Fields("qty").Value
                         If Not Itemqty(9) = 0 Then
                             Price = Itemtotal(9) / Itemqty(9)
                         Else
@@ -1017,11 +1018,11 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Alternate" Then
                         itemaltqty(9) += rsFilt.Fields("altqty").Value
-                        items(index) = FormatDecimal(itemaltqty(9), 2)
+                        items(index) = FormatDecimal(itemaltqty(9), gInvSetting.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), 2)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += itemaltqty(9)
+                        Totalqty += rsFilt.Fields("altqty").Value
                         If Not itemaltqty(9) = 0 Then
                             Price = Itemtotal(9) / itemaltqty(9)
                         Else
@@ -1029,11 +1030,11 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Sub" Then
                         itemSubqty(9) += rsFilt.Fields("subqty").Value
-                        items(index) = FormatDecimal(itemSubqty(9), 2)
+                        items(index) = FormatDecimal(itemSubqty(9), gInvSetting.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), 2)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += itemSubqty(9)
+                        Totalqty += rsFilt.Fields("subqty").Value
                         If Not itemSubqty(9) = 0 Then
                             Price = Itemtotal(9) / itemSubqty(9)
                         Else
@@ -1042,16 +1043,16 @@ Partial Public Class PurAnalysRepModule
                     End If
                     If ReportFilters(13) = "Y" Then
                         If ReportFilters(14) = "Y" Then
-                            items(index) = FormatDecimal(CDbl(Price), 2)
+                            items(index) = FormatDecimal(CDbl(Price), gInvSetting.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), 2)
+                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), gInvSetting.QtyDecimal)
                             index += 1
                         End If
-                        items(index) = FormatDecimal(Itemtotal(9), 2)
+                        items(index) = FormatDecimal(Itemtotal(9), gAccSetting.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Itemtotal(9)), 2)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Itemtotal(9)), gAccSetting.CurrencyDecimalPlace)
                         index += 1
-                        Totalamt += Itemtotal(9)
+                        Totalamt += rsFilt.Fields("amt").Value
                     End If
                 Else
                     index += 1
@@ -1067,11 +1068,11 @@ Partial Public Class PurAnalysRepModule
                     Itemtotal(10) += rsFilt.Fields("amt").Value
                     If ReportFilters(12) = "Main" Then
                         Itemqty(10) += rsFilt.Fields("qty").Value
-                        items(index) = FormatDecimal(Itemqty(10), 2)
+                        items(index) = FormatDecimal(Itemqty(10), gInvSetting.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), 2)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += Itemqty(10)
+                        Totalqty += rsFilt.Fields("qty").Value
                         If Not Itemqty(10) = 0 Then
                             Price = Itemtotal(10) / Itemqty(10)
                         Else
@@ -1079,11 +1080,11 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Alternate" Then
                         itemaltqty(10) += rsFilt.Fields("altqty").Value
-                        items(index) = FormatDecimal(itemaltqty(10), 2)
+                        items(index) = FormatDecimal(itemaltqty(10), gInvSetting.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), 2)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += itemaltqty(10)
+                        Totalqty += rsFilt.Fields("altqty").Value
                         If Not itemaltqty(10) = 0 Then
                             Price = Itemtotal(10) / itemaltqty(10)
                         Else
@@ -1091,11 +1092,11 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Sub" Then
                         itemSubqty(10) += rsFilt.Fields("subqty").Value
-                        items(index) = FormatDecimal(itemSubqty(10), 2)
+                        items(index) = FormatDecimal(itemSubqty(10), gInvSetting.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), 2)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += itemSubqty(10)
+                        Totalqty += rsFilt.Fields("subqty").Value
                         If Not itemSubqty(10) = 0 Then
                             Price = Itemtotal(10) / itemSubqty(10)
                         Else
@@ -1104,16 +1105,16 @@ Partial Public Class PurAnalysRepModule
                     End If
                     If ReportFilters(13) = "Y" Then
                         If ReportFilters(14) = "Y" Then
-                            items(index) = FormatDecimal(CDbl(Price), 2)
+                            items(index) = FormatDecimal(CDbl(Price), gInvSetting.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), 2)
+                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), gInvSetting.QtyDecimal)
                             index += 1
                         End If
-                        items(index) = FormatDecimal(Itemtotal(10), 2)
+                        items(index) = FormatDecimal(Itemtotal(10), gAccSetting.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Itemtotal(10)), 2)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Itemtotal(10)), gAccSetting.CurrencyDecimalPlace)
                         index += 1
-                        Totalamt += Itemtotal(10)
+                        Totalamt += rsFilt.Fields("amt").Value
                     End If
                 Else
                     index += 1
@@ -1129,11 +1130,11 @@ Partial Public Class PurAnalysRepModule
                     Itemtotal(11) += rsFilt.Fields("amt").Value
                     If ReportFilters(12) = "Main" Then
                         Itemqty(11) += rsFilt.Fields("qty").Value
-                        items(index) = FormatDecimal(Itemqty(11), 2)
+                        items(index) = FormatDecimal(Itemqty(11), gInvSetting.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), 2)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += Itemqty(11)
+                        Totalqty += rsFilt.Fields("qty").Value
                         If Not Itemqty(11) = 0 Then
                             Price = Itemtotal(11) / Itemqty(11)
                         Else
@@ -1141,11 +1142,11 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Alternate" Then
                         itemaltqty(11) += rsFilt.Fields("altqty").Value
-                        items(index) = FormatDecimal(itemaltqty(11), 2)
+                        items(index) = FormatDecimal(itemaltqty(11), gInvSetting.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), 2)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += itemaltqty(11)
+                        Totalqty += rsFilt.Fields("altqty").Value
                         If Not itemaltqty(11) = 0 Then
                             Price = Itemtotal(11) / itemaltqty(11)
                         Else
@@ -1153,11 +1154,11 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Sub" Then
                         itemSubqty(11) += rsFilt.Fields("subqty").Value
-                        items(index) = FormatDecimal(itemSubqty(11), 2)
+                        items(index) = FormatDecimal(itemSubqty(11), gInvSetting.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), 2)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), gInvSetting.QtyDecimal)
                         index += 1
-                        Totalqty += itemSubqty(11)
+                        Totalqty += rsFilt.Fields("subqty").Value
                         If Not itemSubqty(11) = 0 Then
                             Price = Itemtotal(11) / itemSubqty(11)
                         Else
@@ -1166,16 +1167,16 @@ Partial Public Class PurAnalysRepModule
                     End If
                     If ReportFilters(13) = "Y" Then
                         If ReportFilters(14) = "Y" Then
-                            items(index) = FormatDecimal(CDbl(Price), 2)
+                            items(index) = FormatDecimal(CDbl(Price), gInvSetting.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), 2)
+                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), gInvSetting.QtyDecimal)
                             index += 1
                         End If
-                        items(index) = FormatDecimal(Itemtotal(11), 2)
+                        items(index) = FormatDecimal(Itemtotal(11), gAccSetting.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Itemtotal(11)), 2)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Itemtotal(11)), gAccSetting.CurrencyDecimalPlace)
                         index += 1
-                        Totalamt += Itemtotal(11)
+                        Totalamt += rsFilt.Fields("amt").Value
                     End If
                 Else
                     index += 1
@@ -1225,6 +1226,7 @@ Partial Public Class PurAnalysRepModule
 
             MastList.Items.Add(ListItem)
         End If
+        rsFilt.Close()
 
         MastList.EndUpdate()
         tmpentercnt = True
