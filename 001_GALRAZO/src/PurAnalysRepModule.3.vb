@@ -490,7 +490,7 @@ Partial Public Class PurAnalysRepModule
 
                         items(index) = FormatDecimal(Itemtotal(0), gAccSetting.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Itemtotal(0)), gAccSetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("amt").Value), gAccSetting.CurrencyDecimalPlace)
                         index += 1
                         Totalamt += rsFilt.Fields("amt").Value
                     End If
@@ -554,7 +554,7 @@ Partial Public Class PurAnalysRepModule
                         End If
                         items(index) = FormatDecimal(Itemtotal(1), gAccSetting.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Itemtotal(1)), gAccSetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("amt").Value), gAccSetting.CurrencyDecimalPlace)
                         index += 1
                         Totalamt += rsFilt.Fields("amt").Value
                     End If
@@ -616,7 +616,7 @@ Partial Public Class PurAnalysRepModule
                         End If
                         items(index) = FormatDecimal(Itemtotal(2), gAccSetting.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Itemtotal(2)), gAccSetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("amt").Value), gAccSetting.CurrencyDecimalPlace)
                         index += 1
                         Totalamt += rsFilt.Fields("amt").Value
                     End If
@@ -678,7 +678,7 @@ Partial Public Class PurAnalysRepModule
                         End If
                         items(index) = FormatDecimal(Itemtotal(3), gAccSetting.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Itemtotal(3)), gAccSetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("amt").Value), gAccSetting.CurrencyDecimalPlace)
                         index += 1
                         Totalamt += rsFilt.Fields("amt").Value
                     End If
@@ -740,7 +740,7 @@ Partial Public Class PurAnalysRepModule
                         End If
                         items(index) = FormatDecimal(Itemtotal(4), gAccSetting.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Itemtotal(4)), gAccSetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("amt").Value), gAccSetting.CurrencyDecimalPlace)
                         index += 1
                         Totalamt += rsFilt.Fields("amt").Value
                     End If
@@ -802,7 +802,7 @@ Partial Public Class PurAnalysRepModule
                         End If
                         items(index) = FormatDecimal(Itemtotal(5), gAccSetting.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Itemtotal(5)), gAccSetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("amt").Value), gAccSetting.CurrencyDecimalPlace)
                         index += 1
                         Totalamt += rsFilt.Fields("amt").Value
                     End If
@@ -864,7 +864,7 @@ Partial Public Class PurAnalysRepModule
                         End If
                         items(index) = FormatDecimal(Itemtotal(6), gAccSetting.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Itemtotal(6)), gAccSetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("amt").Value), gAccSetting.CurrencyDecimalPlace)
                         index += 1
                         Totalamt += rsFilt.Fields("amt").Value
                     End If
@@ -926,7 +926,7 @@ Partial Public Class PurAnalysRepModule
                         End If
                         items(index) = FormatDecimal(Itemtotal(7), gAccSetting.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Itemtotal(7)), gAccSetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("amt").Value), gAccSetting.CurrencyDecimalPlace)
                         index += 1
                         Totalamt += rsFilt.Fields("amt").Value
                     End If
@@ -988,7 +988,7 @@ Partial Public Class PurAnalysRepModule
                         End If
                         items(index) = FormatDecimal(Itemtotal(8), gAccSetting.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Itemtotal(8)), gAccSetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("amt").Value), gAccSetting.CurrencyDecimalPlace)
                         index += 1
                         Totalamt += rsFilt.Fields("amt").Value
                     End If
@@ -1050,7 +1050,7 @@ Partial Public Class PurAnalysRepModule
                         End If
                         items(index) = FormatDecimal(Itemtotal(9), gAccSetting.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Itemtotal(9)), gAccSetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("amt").Value), gAccSetting.CurrencyDecimalPlace)
                         index += 1
                         Totalamt += rsFilt.Fields("amt").Value
                     End If
@@ -1112,7 +1112,7 @@ Partial Public Class PurAnalysRepModule
                         End If
                         items(index) = FormatDecimal(Itemtotal(10), gAccSetting.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Itemtotal(10)), gAccSetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("amt").Value), gAccSetting.CurrencyDecimalPlace)
                         index += 1
                         Totalamt += rsFilt.Fields("amt").Value
                     End If
@@ -1174,7 +1174,7 @@ Partial Public Class PurAnalysRepModule
                         End If
                         items(index) = FormatDecimal(Itemtotal(11), gAccSetting.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Itemtotal(11)), gAccSetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("amt").Value), gAccSetting.CurrencyDecimalPlace)
                         index += 1
                         Totalamt += rsFilt.Fields("amt").Value
                     End If
