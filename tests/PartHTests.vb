@@ -781,3 +781,44 @@ Public Class PartHWorkingCompanyTests
         Next
     End Sub
 End Class
+
+''' <summary>
+''' HReportsCompany plus P/2 of 15-Jul-2024 from Shyam and Sons: 2 Shirt at 450 in Pcs and 1 Shirt
+''' at 4000 in Box, so July holds Shirt in two units.
+''' </summary>
+Public Class HTwoUnitsCompany
+    Inherits HReportsCompany
+
+    Public Sub New()
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, PURCHASE, "P/2", #7/15/2024#, Co.Code("Shyam and Sons"), Co.Code("GST Purchase"),
+                                                                                            {New Object() {Co.Code("Shirt"), 2.0, 450.0}, New Object() {Co.Code("Shirt"), 1.0, 4000.0}}, Nothing)
+        H.GridInfo(1).MainUnit = Co.Code("Box") : H.GridInfo(1).PerUnitSelection = Co.Code("Box")
+        Call New InventryVoucherUDT().SaveInvVoucher(H, PURCHASE, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+    End Sub
+End Class
+
+''' <summary>Purchase analyses on HTwoUnitsCompany.</summary>
+Public Class PartHTestsH1
+    Implements IClassFixture(Of HTwoUnitsCompany), IDisposable
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly R As New ReportRunner()
+
+    Public Sub New(ByVal Fixture As HTwoUnitsCompany)
+        Dim C As New Globalization.CultureInfo("en-IN")
+        C.DateTimeFormat.ShortDatePattern = "dd-MMM-yyyy"
+        Threading.Thread.CurrentThread.CurrentCulture = C
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub MonthlyItemPurchasesTotalAMonthWithTwoUnitsOnce()
+        Dim L As Windows.Forms.ListView = R.Run("PurAnalysRepModule", "loadPurchaseItemWiseStandardMonthly", 0, "ALL", 3, "ALL", 6, "ALL", 9, "April", 10, "July", 11, "Name", 12, "Main", 13, "Y", 14, "Y", 15, "Item Basic Amount")
+        ' June 20 at 450; July 2 at 450 and 1 at 4000 (3 for 4900, 1633.33 each): 23 for 13900.
+        Assert.EndsWith("|20.00|450.00|9,000.00|3.00|1,633.33|4,900.00|23.00|13,900.00", RowOf(L, "Shirt"))
+        ' July's 4900 once in its footer; with Trouser's 9 (10 bought, 1 returned) 32 in all.
+        Assert.Equal({"4,900.00", "32.00"}, {R.Footer(13), R.Footer(14)})
+    End Sub
+End Class
