@@ -119,7 +119,7 @@ Partial Public Class PurAnalysRepModule
             ' The loop stops as soon as reportAbort is set, for example by the Refresh path above
             ' when it runs during DoEvents. Because this flag is set to True again at the end of
             ' every run, it must be cleared before the next call reaches this loop.
-            If objgen.reportAbort Then mPrimaryRs.Close() : Exit Sub
+            If objgen.reportAbort Then mPrimaryRs.Close() : MastList.EndUpdate() : PrgressBar.Visible = False : Exit Sub
             ' The percentage is based on the group count. Example: the 3rd of 12 groups gives 25.
             PrgressBar.Value = CInt((tmpI / mPrimaryRs.RecordCount) * 100)
             tmpI = tmpI + 1
