@@ -98,9 +98,9 @@ Partial Public Class PurAnalysRepModule
 
         den21net.ClearLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
         If ReportFilters(0) = "Y" Then
-            Lbl_Header2.Text = "All Groups , All MC "
-        Else
             Lbl_Header2.Text = "All Groups , MC : " & ReportFilters(1)
+        Else
+            Lbl_Header2.Text = "All Groups , All MC "
         End If
         Lbl_Header5.Text = "Quarterly"
 
@@ -119,6 +119,7 @@ Partial Public Class PurAnalysRepModule
             If den21net.Den1Ledger.reportAbort = True Then
                 MastList.EndUpdate()
                 PrgressBar.Visible = False
+                MRs.Close()
                 Exit Sub
             End If
 
@@ -202,6 +203,7 @@ Partial Public Class PurAnalysRepModule
                 PickItemRec = False
                 If ReportFilters(4) = "Y" Then PickItemRec = True
             End If
+            MasterListRs.Close()
 
 
             ' The array is reused for every row. Cells past the last used index stay blank when
@@ -299,6 +301,7 @@ Partial Public Class PurAnalysRepModule
             End If
             MRs.MoveNext()
         End While
+        MRs.Close()
 
         MastList.EndUpdate()
         ' On a normal finish, the same flags are set and the progress bar is hidden, as in the
