@@ -140,16 +140,16 @@ Partial Public Class PurAnalysRepModule
         sql = sql & " SELECT  (tran2.vchcode) as vchcode,  sum(tran2.v151) AS amt,  tran1.v1 as partycode ,    "
 
         If ReportFilters.Item(15) = "Main" Then
-            sql = sql & " sum(tran2.v145) AS qty, (select name from master1 where code = tran2.v4)as unit,"
+            sql = sql & " sum(tran2.v145) AS qty,"
         ElseIf ReportFilters.Item(15) = "Sub" Then
-            sql = sql & " sum(tran2.v147) AS qty,(select name from master1 where code = tran2.v7)as unit,"
+            sql = sql & " sum(tran2.v147) AS qty,"
         Else
-            sql = sql & " sum(tran2.v146) AS qty,(select name from master1 where code = tran2.v10)as unit,"
+            sql = sql & " sum(tran2.v146) AS qty,"
         End If
 
         sql = sql & " (select " & ReportFilters.Item(14) & " from master1 where code = tran1.v1) AS party,  "
 
-        sql = sql & " (select t10 from master1 where code=tran1.v1) AS Gstin "
+        sql = sql & " (select " & If(tmpGstFld = "", " t10 ", tmpGstFld) & " from master1 where code=tran1.v1) AS Gstin "
 
         sql = sql & " FROM tran2, tran1  "
         sql = sql & " WHERE tran2.vchcode=tran1.vchcode And tran2.vchtype in(2,10) And tran2.trantype=1  "
@@ -196,7 +196,7 @@ Partial Public Class PurAnalysRepModule
             sql = sql & " and ltrim(tran1.vchno)>='" & Replace(ReportFilters.Item(10), "'", "''") & "'  and  ltrim(tran1.vchno)<='" & Replace(ReportFilters.Item(12), "'", "''") & "' "
         End If
 
-        sql = sql & " GROUP BY tran1.v1 ,tran1.vchtype ,tran2.vchcode, tran2.v4 ,tran2.v7 , tran2.v10 ) as v group by v.partycode,v.Gstin,v.party  "
+        sql = sql & " GROUP BY tran1.v1 ,tran1.vchtype ,tran2.vchcode ) as v group by v.partycode,v.Gstin,v.party  "
 
         tmprs = queryExecutor.RunSqlQueryReturn(sql, 1)
 
@@ -209,6 +209,7 @@ Partial Public Class PurAnalysRepModule
 
             If reportAbort = True Then
                 MastList.EndUpdate()
+                tmprs.Close()
                 PrgressBar.Visible = False
                 Exit Sub
             End If
@@ -251,11 +252,15 @@ Partial Public Class PurAnalysRepModule
                 tmpcolno = tmpcolno + 1
 
 
-                tmparr(tmpcolno) = toIndCurr(tmprs.Fields("amt1").Value / tmprs.Fields("qty1").Value, 2)
+                Dim tmpPrice As Double = 0
+                If CDbl(tmprs.Fields("qty1").Value) <> 0 Then
+                    tmpPrice = CDbl(tmprs.Fields("amt1").Value) / CDbl(tmprs.Fields("qty1").Value)
+                End If
+                tmparr(tmpcolno) = toIndCurr(tmpPrice, 2)
                 If Len(Trim(Throw_Total_Footer(tmpcolno))) = 0 Then
                     Throw_Total_Footer(tmpcolno) = 0
                 End If
-                Throw_Total_Footer(tmpcolno) = toIndCurr(CDbl(Throw_Total_Footer(tmpcolno)) + CDbl(tmprs.Fields("amt1").Value / tmprs.Fields("qty1").Value), 2)
+                Throw_Total_Footer(tmpcolno) = toIndCurr(CDbl(Throw_Total_Footer(tmpcolno)) + tmpPrice, 2)
                 tmpcolno = tmpcolno + 1
 
             End If
