@@ -78,9 +78,9 @@ Partial Public Class PurAnalysRepModule
                     If LicenseType = "Acc_Model" Then
                         ' Lower bound is the first day of the matching month in the financial
                         ' year, counted from the books start.
-                        MonthWiseDateCriteria = "(tran2.dated >= #" & DateAdd(DateInterval.Month, mh1, vardt) & "# "
+                        MonthWiseDateCriteria = "(tran2.dated >= #" & Format(DateAdd(DateInterval.Month, mh1, vardt), "dd-MMM-yyyy") & "# "
                     Else
-                        MonthWiseDateCriteria = "(tran2.dated >= '" & DateAdd(DateInterval.Month, mh1, vardt) & "' "
+                        MonthWiseDateCriteria = "(tran2.dated >= '" & Format(DateAdd(DateInterval.Month, mh1, vardt), "dd-MMM-yyyy") & "' "
                     End If
                     Exit For
                 End If
@@ -91,10 +91,10 @@ Partial Public Class PurAnalysRepModule
                 If ToMonthEndDate = MonStartEndDate(Month(DateAdd(DateInterval.Month, mh1, vardt))) Then
                     If LicenseType = "Acc_Model" Then
                         ' Here the end date comes from MonthNameToDate on ReportFilters(10), not
-                        ' from the books start. It is also used with a strict <.
-                        MonthWiseDateCriteria = MonthWiseDateCriteria & " and tran2.dated < #" & Format(CDate(MonthNameToDate(ReportFilters(10))), "dd-MMM-yyyy") & "# )"
+                        ' from the books start. The bound is one month after it, used with a strict <.
+                        MonthWiseDateCriteria = MonthWiseDateCriteria & " and tran2.dated < #" & Format(DateAdd(DateInterval.Month, 1, CDate(MonthNameToDate(ReportFilters(10)))), "dd-MMM-yyyy") & "# )"
                     Else
-                        MonthWiseDateCriteria = MonthWiseDateCriteria & " and tran2.dated < '" & Format(CDate(MonthNameToDate(ReportFilters(10))), "dd-MMM-yyyy") & "' )"
+                        MonthWiseDateCriteria = MonthWiseDateCriteria & " and tran2.dated < '" & Format(DateAdd(DateInterval.Month, 1, CDate(MonthNameToDate(ReportFilters(10)))), "dd-MMM-yyyy") & "' )"
                     End If
                     Exit For
                 End If
@@ -105,9 +105,9 @@ Partial Public Class PurAnalysRepModule
                         ' compared with a strict <, so every day of the end month is included. For
                         ' example, books from 1 April with To = June gives mh1 = 2 and a bound of
                         ' 1 July.
-                        MonthWiseDateCriteria = MonthWiseDateCriteria & " and tran2.dated < #" & DateAdd(DateInterval.Month, mh1 + 1, vardt) & "# )"
+                        MonthWiseDateCriteria = MonthWiseDateCriteria & " and tran2.dated < #" & Format(DateAdd(DateInterval.Month, mh1 + 1, vardt), "dd-MMM-yyyy") & "# )"
                     Else
-                        MonthWiseDateCriteria = MonthWiseDateCriteria & " and tran2.dated < '" & DateAdd(DateInterval.Month, mh1 + 1, vardt) & "' )"
+                        MonthWiseDateCriteria = MonthWiseDateCriteria & " and tran2.dated < '" & Format(DateAdd(DateInterval.Month, mh1 + 1, vardt), "dd-MMM-yyyy") & "' )"
                     End If
                     Exit For
                 End If
@@ -335,6 +335,7 @@ Partial Public Class PurAnalysRepModule
                 If AppGlobals.reportAbort = True Then
                     MastList.EndUpdate()
                     PrgressBar.Visible = False
+                    mrsReport.Close()
                     Exit Sub
                 End If
                 ' RecordCount has to be the real number of records. A value of 0 is excluded by
@@ -395,7 +396,7 @@ Partial Public Class PurAnalysRepModule
                     lvitms(0) = mrsReport.Fields("party").Value
 
                     If ReportFilters(13) = "Y" Then
-                        lvitms(1) = mrsReport.Fields("Gstin").Value
+                        lvitms(1) = Convert.ToString(mrsReport.Fields("Gstin").Value)
                     End If
 
                 End If
@@ -895,6 +896,7 @@ Partial Public Class PurAnalysRepModule
             MastList.Items.Add(lvitm)
         End If
 
+        mrsReport.Close()
         MastList.EndUpdate()
 
 
