@@ -821,4 +821,23 @@ Public Class PartHTestsH1
         ' July's 4900 once in its footer; with Trouser's 9 (10 bought, 1 returned) 32 in all.
         Assert.Equal({"4,900.00", "32.00"}, {R.Footer(13), R.Footer(14)})
     End Sub
+
+    <Fact>
+    Public Sub PartyWisePurchasesCountAVoucherInTwoUnitsOnce()
+        ' July: P/2 alone, 3 Shirt for 4900 (1633.33 each).
+        Dim L As Windows.Forms.ListView = R.Run("PurAnalysRepModule", "loadPurchasePartyWiseStandardDateVoucherWise", 0, "ALL", 3, "ALL", 6, "ALL", 9, "Date-Wise", 11, #7/1/2024#, 13, #7/31/2024#, 14, "Name", 15, "Main", 16, "Y", 17, "Y", 18, "Y")
+        Assert.Equal({"Shyam and Sons|07AAACR1234A1Z5|3.00|1,633.33|4,900.00|1"}, Rows(L))
+    End Sub
+
+    <Fact>
+    Public Sub NepaliDatePartyMonthlyPurchasesTakeTheEndMonth()
+        ' April to June: June's P/1 of 9000 + 8000 for Shyam and Sons.
+        AppGlobals.Comp_CompanyDateType = CompanyDateTypeAD
+        Try
+            Dim L As Windows.Forms.ListView = R.Run("PurAnalysRepModule", "loadPurchasePartyWiseStandardMonthly", 0, "ALL", 3, "ALL", 6, "ALL", 9, "April", 10, "June", 11, "Name", 12, "Main", 13, "N", 14, "N")
+            Assert.Equal({"Shyam and Sons|||17,000.00||||||||||17,000.00"}, Rows(L))
+        Finally
+            AppGlobals.Comp_CompanyDateType = ""
+        End Try
+    End Sub
 End Class
