@@ -327,7 +327,7 @@ Partial Public Class QuotationRepModule
             ' 50, 75 and 100.
             RecordCount = 1
             While (RSet.EOF = False)
-                If reportAbort = True Then Exit Sub
+                If reportAbort = True Then MastList.EndUpdate() : Exit Sub
                 PrgressBar.Value = (RecordCount / RSet.RecordCount) * 100
                 RecordCount = RecordCount + 1
                 ' Cells skipped below are never written. These include a null cleared or pending
@@ -691,7 +691,7 @@ Partial Public Class QuotationRepModule
                         Dim tRSet As New ADODB.Recordset
                         tRSet = RunSqlQueryReturn(Qry, 1)
                         While tRSet.EOF = False
-                            If reportAbort = True Then Exit Sub
+                            If reportAbort = True Then MastList.EndUpdate() : Exit Sub
                             Qry = "   select dated,vchtype,vchcode, mainqty,itemcode,"
                             Qry = Qry & " (select sum(mainqty) from vchitemref as m where m.itemcode =vchitemref.itemcode and method=2) as mainAdj,  altqty,"
                             Qry = Qry & " (select sum(altqty) from vchitemref as m where m.itemcode =vchitemref.itemcode and method=2) as altAdj, subqty,"
@@ -702,7 +702,7 @@ Partial Public Class QuotationRepModule
                             Dim tRSet2 As New ADODB.Recordset
                             tRSet2 = RunSqlQueryReturn(Qry, 1)
                             While tRSet2.EOF = False
-                                If reportAbort = True Then Exit Sub
+                                If reportAbort = True Then MastList.EndUpdate() : Exit Sub
                                 ItemLists(0) = ""
                                 ItemLists(1) = ""
                                 ItemLists(2) = ""

@@ -500,7 +500,7 @@ Partial Public Class QuotationRepModule
         MastList.BeginUpdate()
         While Not ItemStockRs.EOF
             ' Polled once per row; when set, the method returns at once.
-            If WDREPModule.reportAbort = True Then Exit Sub
+            If WDREPModule.reportAbort = True Then MastList.EndUpdate() : Exit Sub
             ' Percent done; for example, row 3 of 12 gives 25. The Double result is rounded when
             ' stored in the Integer Value.
             PrgressBar.Value = (ProgressCounter / ItemStockRs.RecordCount) * 100
@@ -1253,7 +1253,7 @@ Partial Public Class QuotationRepModule
                     ' A second recordset, opened once per shown line.
                     ItemAdjRs = AgL.PubConn.RunSqlQueryReturn(qrystring, 1)
                     While Not ItemAdjRs.EOF
-                        If WDREPModule.reportAbort = True Then Exit Sub
+                        If WDREPModule.reportAbort = True Then MastList.EndUpdate() : Exit Sub
                         ' The same reset as in the main loop.
                         ItemDetail(0) = ""
                         ItemDetail(1) = ""
