@@ -961,8 +961,10 @@ Partial Public Class QuotationRepModule
                                 MastList.Items.Add(myItems)
                                 tRSet2.MoveNext()
                             End While
+                            tRSet2.Close()
                             tRSet.MoveNext()
                         End While
+                        tRSet.Close()
 
                     End If
                 End If

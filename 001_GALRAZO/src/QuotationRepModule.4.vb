@@ -1502,6 +1502,7 @@ Partial Public Class QuotationRepModule
                         MastList.Items.Add(Lvi)
                         ItemAdjRs.MoveNext()
                     End While
+                    ItemAdjRs.Close()
 
                 End If
             End If
