@@ -841,7 +841,6 @@ Partial Public Class QuotationRepModule
                 rsTran1A = cExecuteQuery.RunSqlQueryReturn(tempFilterstr, 1)
                 Dim iL1 As Integer
 
-                tmpProgressCnt = 1
                 If rsTran1A.RecordCount > 0 Then
                     tmpMastItems(0) = ""
                     tmpMastItems(1) = ""
@@ -1033,7 +1032,6 @@ Partial Public Class QuotationRepModule
                 rsTran1A = cExecuteQuery.RunSqlQueryReturn(tempFilterstr, 1)
                 Dim iL1 As Integer
 
-                tmpProgressCnt = 1
 
 
                 If rsTran1A.RecordCount > 0 Then
