@@ -50,6 +50,8 @@ Partial Public Class QuotationRepModule
 
         ElseIf ReportFilters(0) = "CATEGORY" Then
             Lbl_Header2.Text = "Item Category : " & ReportFilters(2)
+        ElseIf ReportFilters(0) = "SELECTED" Then
+            Lbl_Header2.Text = "Selected Items"
         Else
             Lbl_Header2.Text = "All Items"
         End If
