@@ -227,13 +227,16 @@ Partial Public Class QuotationRepModule
 
                         rs_Main.MoveNext()
                     Loop
+                    rs_Main.Close()
                 End If
                 lastParty = rs2.Fields("partycode").Value
                 lastItem = rs.Fields("itemcode").Value
                 rs2.MoveNext()
             Loop
+            rs2.Close()
             rs.MoveNext()
         Loop
+        rs.Close()
         ' Totals are taken only after every row has been added to the list.
         Throw_Total_Footer = getDetailListReportTotal(MastList, Throw_Total_Footer)
         MastList.EndUpdate()
