@@ -746,6 +746,9 @@ Partial Public Class QuotationRepModule
                 End If
 
             End If
+            For tmpcnt As Integer = 0 To MastList.Columns.Count - 1
+                tmpMastItems(tmpcnt) = ""
+            Next tmpcnt
             '================== For Printing Serial No,Batch No,Parameters ================
 
             If ReportFilters.Item(11) = "Y" Then
