@@ -746,3 +746,45 @@ Public Class PartGJobCardTests
         Assert.EndsWith("|Complete", Row(List, 0))
     End Sub
 End Class
+
+''' <summary>
+''' The quotation registers on GReportsCompany with the item parameters of Garments, its own
+''' parameter configuration (one parameter, Fit, put in as the configuration screen keeps it), and
+''' a purchase quotation PQ/2 and a sale quotation SQ/2 of 12-Jun, each of 3 pieces at 650 with one
+''' parameter line (Fit Slim), saved through InventryVoucherUDT.
+''' </summary>
+Public Class PartGTestsH2
+    Implements IClassFixture(Of GReportsCompany), IDisposable
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
+    Private ReadOnly Runner As New ReportRunner()
+
+    Public Sub New(ByVal Fixture As GReportsCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub QuotationRegistersShowTheParametersOfTheItemsOwnGroup()
+        DatabaseHandles.Connection2.Execute("INSERT INTO ParameterConfig (ItemGrpCode, NumberOfParameter, P1) VALUES (" & Co.Code("Garments") & ", 1, 'Fit')")
+        For Each Q As Object() In {New Object() {PURCHASE_QUOTATION, "PQ/2", "Shyam and Sons", "GST Purchase", "Trouser"}, New Object() {SALE_QUOTATION, "SQ/2", "Ram Traders", "GST Sale", "Shirt"}}
+            Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, Q(0), Q(1), #6/12/2024#, Co.Code(Q(2)), Co.Code(Q(3)), {New Object() {Co.Code(Q(4)), 3.0, 650.0}}, Nothing)
+            H.GridInfo(0).udtVchItemMCBinRef(0).udtItmParameterRef = {New NewMasterService.udtItmParameterDetails With {.Para1 = "Slim", .MainQty = 3}}
+            Co.Code(Q(1)) = New InventryVoucherUDT().SaveInvVoucher(H, Q(0), Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        Next
+
+        Dim List As Windows.Forms.ListView = Runner.Run("QuotationRepModule", "LoadPQ_Register", 0, "ALL", 3, "ALL", 5, "--All Series--", 6, F, 7, T, 8, "Name", 9, "Y", 13, "Y", 17, "Y")
+        Assert.Equal({"09-06-2024|PQ/1|Shyam and Sons|Trouser|Main Store|GST Purchase|8.00|Pcs", "12-06-2024|PQ/2|Shyam and Sons|Trouser|Main Store|GST Purchase|3.00|Pcs",
+                      "|||***** Parameter wise details *****||||", "|||P1(Fit) : Slim , Qty : 3.00(Pcs)||||"}, Rows(List))
+        ' The detail rows of the sale register leave the voucher's alternate and sub quantities out.
+        List = Runner.Run("QuotationRepModule", "LoadSQ_Register", 0, "ALL", 3, "ALL", 5, "--All Series--", 6, F, 7, T, 8, "Name", 9, "Y", 13, "Y", 16, "Y")
+        Assert.Equal({"08-06-2024|SQ/1|Ram Traders|Shirt|Main Store|GST Sale|-10.00|Pcs|0.00||0.00|", "12-06-2024|SQ/2|Ram Traders|Shirt|Main Store|GST Sale|-3.00|Pcs|0.00||0.00|",
+                      "|||***** Parameter wise details *****|| ||||||", "|||P1(Fit) : Slim , Qty : 3.00(Pcs)|| ||||||"}, Rows(List))
+    End Sub
+End Class
