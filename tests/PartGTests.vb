@@ -787,4 +787,20 @@ Public Class PartGTestsH2
         Assert.Equal({"08-06-2024|SQ/1|Ram Traders|Shirt|Main Store|GST Sale|-10.00|Pcs|0.00||0.00|", "12-06-2024|SQ/2|Ram Traders|Shirt|Main Store|GST Sale|-3.00|Pcs|0.00||0.00|",
                       "|||***** Parameter wise details *****|| ||||||", "|||P1(Fit) : Slim , Qty : 3.00(Pcs)|| ||||||"}, Rows(List))
     End Sub
+
+    <Fact>
+    Public Sub PurchaseQuotationRegisterOfOneSeriesShowsTheBillUnderItsHeaders()
+        ' Series Quotes of purchase quotations with two optional fields, as the series screen keeps
+        ' it, and PQ/3 in it on 1-Jul on supplier bill B-77 of 28-Jun.
+        DatabaseHandles.Connection2.Execute("INSERT INTO Master1 (Code, MasterType, Name, V1, V14) VALUES (4127, 21, 'Quotes', 27, 2)")
+        DatabaseHandles.Connection2.Execute("INSERT INTO MasterOptional (MasterCode, SrNo, Caption, Type) VALUES (4127, 1, 'Mode', 1)")
+        DatabaseHandles.Connection2.Execute("INSERT INTO MasterOptional (MasterCode, SrNo, Caption, Type) VALUES (4127, 2, 'Terms', 1)")
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, PURCHASE_QUOTATION, "PQ/3", #7/1/2024#, Co.Code("Shyam and Sons"), Co.Code("GST Purchase"), {New Object() {Co.Code("Trouser"), 3.0, 650.0}}, Nothing)
+        H.SeriesCode = 4127 : H.udtVchPurchaseGst.PurchaseBillNo = "B-77" : H.udtVchPurchaseGst.Dated = #6/28/2024#
+        Co.Code("PQ/3") = New InventryVoucherUDT().SaveInvVoucher(H, PURCHASE_QUOTATION, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+
+        Dim List As Windows.Forms.ListView = Runner.Run("QuotationRepModule", "LoadPQ_Register", 0, "ALL", 3, "ALL", 5, "Quotes", 6, #7/1/2024#, 7, #7/31/2024#, 8, "Name", 9, "Y", 15, "Y", 16, "Y", 17, "Y")
+        Assert.Equal("Date|Vch No|Party Name|Item Name|Location|Purchases Type|Quantity|Unit|Mode|Terms|Purchase Bill Date|Purchase Bill No.|Desc. Of Goods", Columns(List))
+        Assert.Equal({"01-07-2024|PQ/3|Shyam and Sons|Trouser|Main Store|GST Purchase|3.00|Pcs|||||", "||||||||||28-06-2024|B-77|"}, Rows(List))
+    End Sub
 End Class
