@@ -69,7 +69,7 @@ Partial Public Class ReportTransactionList
             ' A single chosen series has its optional-field setup loaded. For "--All Series--"
             ' nothing is loaded and every tb1lvl flag stays False.
             If ReportFilters.Item(0) <> "--All Series--" Then
-                tmpvchsercfg1 = ar.LoadVoucherSeriesConfig([as].MasterSeriesName2Code(ReportFilters.Item(0), 4), "OptionalWindow", 0)
+                tmpvchsercfg1 = ar.LoadVoucherSeriesConfig([as].MasterSeriesName2Code(ReportFilters.Item(0), 3), "OptionalWindow", 0)
                 ' OptFld = n turns on the first n flags. Each flag later adds the caption of the
                 ' matching udtMasterOptionalFld entry as a column. Example: OptFld 3 adds columns
                 ' from entries 0, 1 and 2. Any value outside 1 to 20 turns on none.

@@ -54,7 +54,7 @@ Partial Public Class ReportTransactionList
         Dim OP19Enbl As Boolean
         Dim OP20Enbl As Boolean
         If ReportFilters.Item(0) <> "--All Series--" Then
-            OptionalFields = VchConfig.LoadVoucherSeriesConfig(MasterServ.MasterSeriesName2Code(ReportFilters.Item(0), 4), "OptionalWindow", 0)
+            OptionalFields = VchConfig.LoadVoucherSeriesConfig(MasterServ.MasterSeriesName2Code(ReportFilters.Item(0), 13), "OptionalWindow", 0)
             If OptionalFields.OptFld = 1 Then
                 CrdOPEnbl = True
             ElseIf OptionalFields.OptFld = 2 Then
