@@ -552,7 +552,7 @@ Partial Public Class ReportTransactionList
                         End If
                     End If
                     If ReportFilters.Item(5) = "Y" Then
-                        MstArr(colcnt) = RepRecSet.Fields("MC").Value
+                        MstArr(colcnt) = If(IsDBNull(RepRecSet.Fields("MC").Value), "", RepRecSet.Fields("MC").Value)
                         colcnt = colcnt + 1
                     End If
                 Else

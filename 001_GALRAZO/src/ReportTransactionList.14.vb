@@ -201,7 +201,7 @@ Partial Public Class ReportTransactionList
                         End If
                     End If
                     If ReportFilters(4) = "Y" Then
-                        TmpArray(mcnwithqty) = mClsMaster4.Fields("MC").Value
+                        TmpArray(mcnwithqty) = If(IsDBNull(mClsMaster4.Fields("MC").Value), "", mClsMaster4.Fields("MC").Value)
                         mcnwithqty = mcnwithqty + 1
                     End If
                 Else
