@@ -240,7 +240,7 @@ Partial Public Class ReportTransactionList
             Throw_Total_Footer(J) = funcrndoff(CDbl(Throw_Total_Footer(J)) + CDbl(rssales1.Fields("qty").Value), 2)
             J = J + 1
 
-            Datas(J) = rssales1.Fields("unit").Value
+            Datas(J) = If(IsDBNull(rssales1.Fields("unit").Value), "", rssales1.Fields("unit").Value)
             J = J + 1
 
             If ReportFilters.Item(4) = "Y" Then
