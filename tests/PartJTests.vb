@@ -270,3 +270,128 @@ Public Class PartJTests
         Assert.Empty(List.Columns)
     End Sub
 End Class
+
+''' <summary>
+''' Part J's lists on lines the fixture's vouchers don't have: each case saves its own vouchers
+''' (from August 2024, a month for each test) through InventryVoucherUDT in JListsCompany's company.
+''' </summary>
+Public Class PartJTestsH4
+    Implements IClassFixture(Of JListsCompany), IDisposable
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+
+    Public Sub New(ByVal Fixture As JListsCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    ''' <summary>
+    ''' Runs list Proc as PartJTests.Run does (filters "index=value;..." over all "N", "S" for all
+    ''' series from From to To with the name columns, "O" for the open lists' dates and name
+    ''' columns), and returns the filled list.
+    ''' </summary>
+    Private Function Run(ByVal Proc As String, ByVal Spec As String, ByVal From As Date, ByVal [To] As Date) As Windows.Forms.ListView
+        Dim Reports As Type = GetType(AppGlobals).Assembly.GetType("GALRAZO.ReportTransactionList", True)
+        Dim M As Reflection.MethodInfo = Reports.GetMethod(Proc)
+        Dim RF As New ArrayList(Enumerable.Repeat(Of Object)("N", 30).ToArray())
+        For Each Part As String In Spec.Split(";"c)
+            If Part = "S" Then
+                RF(0) = "--All Series--" : RF(1) = From : RF(2) = [To] : RF(3) = "Name" : RF(4) = "Name"
+            ElseIf Part = "O" Then
+                RF(0) = From : RF(1) = [To] : RF(2) = "Name" : RF(3) = "Name"
+            ElseIf Part <> "" Then
+                RF(CInt(Part.Split("="c)(0))) = Part.Split("="c)(1)
+            End If
+        Next
+        Dim List As New Windows.Forms.ListView
+        Dim Ps() As Reflection.ParameterInfo = M.GetParameters()
+        Dim Args(Ps.Length - 1) As Object
+        For i As Integer = 0 To Ps.Length - 1
+            Select Case Ps(i).Name
+                Case "MastList" : Args(i) = List
+                Case "PrgressBar" : Args(i) = New Windows.Forms.ProgressBar
+                Case "ReportFilters" : Args(i) = RF
+                Case "Throw_Total_Footer" : Args(i) = New String(49) {}
+                Case "SelectedMaster" : Args(i) = New String() {}
+                Case "RefreshReport" : Args(i) = New Windows.Forms.CheckBox
+                Case "ReportReload" : Args(i) = False
+                Case "ReportID" : Args(i) = ""
+                Case Else : Args(i) = New Windows.Forms.Label
+            End Select
+        Next
+        AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedAccount = "" : AppGlobals.TempSelectedMC = ""
+        AppGlobals.reportAbort = False
+        M.Invoke(Activator.CreateInstance(Reports), Args)
+        Return List
+    End Function
+
+    ''' <summary>Saves an inventory voucher of Main Store, Trouser 3 at 850, in series Series, after Change (when given) has altered it; returns its code.</summary>
+    Private Function Save(ByVal VchType As Integer, ByVal VchNo As String, ByVal Dated As Date, ByVal Party As Long, ByVal Series As Long, Optional ByVal Change As Action(Of InventryVoucherUDT.TranSaleVchHeaderDetails) = Nothing) As Long
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, VchType, VchNo, Dated, Party, 0, {New Object() {Co.Code("Trouser"), 3.0, 850.0}}, Nothing)
+        H.SeriesCode = Series
+        If Change IsNot Nothing Then Change(H)
+        Co.Code(VchNo) = New InventryVoucherUDT().SaveInvVoucher(H, VchType, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        Return Co.Code(VchNo)
+    End Function
+
+    ''' <summary>
+    ''' A voucher line kept without a material centre (Trouser 3 at 850, no centre on the line or
+    ''' the voucher) is listed with the material centre column on: the centre's cell stays empty.
+    ''' </summary>
+    <Theory>
+    <InlineData("LoadSalesReturn", SALE_RETURN, "SR/8", 0, "S;5=Y", "Ram Traders")>
+    <InlineData("loadPurchQuotationList", PURCHASE_QUOTATION, "PQ/8", 0, "S;5=Y", "Shyam and Sons")>
+    <InlineData("loadPurchQuotationListOpen", PURCHASE_QUOTATION, "PQ/8O", 1485, "O;4=Y", "Shyam and Sons")>
+    <InlineData("loadPurchOrderList", PURCHASE_ORDER, "PO/8", 0, "S;5=Y", "Shyam and Sons")>
+    <InlineData("loadPurchOrderListOpen", PURCHASE_ORDER, "PO/8O", 1290, "O;4=Y", "Shyam and Sons")>
+    Public Sub ListShowsALineWithoutMaterialCentre(ByVal Proc As String, ByVal VchType As Integer, ByVal VchNo As String, ByVal Series As Long, ByVal Spec As String, ByVal Party As String)
+        Save(VchType, VchNo, #8/5/2024#, Co.Code(Party), Series, Sub(H)
+                                                                  H.MatCent = 0 : H.GridInfo(0).MatCentCode = 0 : H.GridInfo(0).udtVchItemMCBinRef(0).MCCode = 0
+                                                              End Sub)
+        Dim List As Windows.Forms.ListView = Run(Proc, Spec, #8/1/2024#, #8/31/2024#)
+        Assert.Equal(1, List.Items.Count)
+        Assert.Equal("05-08-2024|" & VchNo & "|" & Party & "||Trouser|3.00|Pcs", Row(List, 0))
+    End Sub
+
+    ''' <summary>
+    ''' An open gate pass whose line has no unit (Trouser 3 at 850, unit left empty) is listed
+    ''' with the material centre and amount columns on: the unit's cell stays empty.
+    ''' </summary>
+    <Theory>
+    <InlineData("LoadGatePassOutListOpen", GATE_PASS_OUT, "GPO/10O", 1487, "Ram Traders", "|850.00|2,550.00")>
+    <InlineData("LoadGatePassInListOpen", GATE_PASS_IN, "GPI/10O", 1486, "Shyam and Sons", "|2,550.00")>
+    Public Sub OpenGatePassShowsALineWithoutUnit(ByVal Proc As String, ByVal VchType As Integer, ByVal VchNo As String, ByVal Series As Long, ByVal Party As String, ByVal Amounts As String)
+        Save(VchType, VchNo, #10/5/2024#, Co.Code(Party), Series, Sub(H) H.GridInfo(0).MainUnit = 0)
+        Dim List As Windows.Forms.ListView = Run(Proc, "O;3=Y;4=Y", #10/1/2024#, #10/31/2024#)
+        Assert.Equal(1, List.Items.Count)
+        Assert.Equal("05-10-2024|" & VchNo & "|" & Party & "|Main Store||3.00|" & Amounts, Row(List, 0))
+    End Sub
+
+    ''' <summary>
+    ''' Two vouchers (Trouser 3 at 850 each) listed with tax number, material centre, price and
+    ''' optional fields on, for all series (columns Op1 to Op20 after the amount): the first has
+    ''' optional fields Urgent and By hand (VchOtherInfo, which no code of this project writes),
+    ''' the second none, so its optional cells stay empty.
+    ''' </summary>
+    <Theory>
+    <InlineData("LoadSalesReturn", SALE_RETURN, "SR", "S;5=Y;6=Y;7=Y;13=Y", "Ram Traders")>
+    <InlineData("loadPurchQuotationList", PURCHASE_QUOTATION, "PQ", "S;5=Y;6=Y;7=Y;10=Y", "Shyam and Sons")>
+    <InlineData("loadPurchOrderList", PURCHASE_ORDER, "PO", "S;5=Y;6=Y;7=Y;10=Y", "Shyam and Sons")>
+    <InlineData("LoadGatePassOutList", GATE_PASS_OUT, "GPO", "S;4=Y;5=Y;6=Y;7=Y;9=Main", "Ram Traders")>
+    <InlineData("LoadGatePassInList", GATE_PASS_IN, "GPI", "S;4=Y;5=Y;6=Y;7=Y;9=Main", "Shyam and Sons")>
+    Public Sub OptionalFieldsStayWithTheirVoucher(ByVal Proc As String, ByVal VchType As Integer, ByVal VchNo As String, ByVal Spec As String, ByVal Party As String)
+        Const Line As String = "Main Store|Trouser|3.00|Pcs|850.00|2,550.00"
+        Dim First As Long = Save(VchType, VchNo & "/9A", #9/5/2024#, Co.Code(Party), 0)
+        Save(VchType, VchNo & "/9B", #9/6/2024#, Co.Code(Party), 0)
+        DatabaseHandles.Connection2.Execute("INSERT INTO VchOtherInfo (Vchcode, Op1, Op2) VALUES (" & First & ", 'Urgent', 'By hand')")
+        Dim List As Windows.Forms.ListView = Run(Proc, Spec, #9/1/2024#, #9/30/2024#)
+        Assert.Equal(2, List.Items.Count)
+        Assert.Equal("05-09-2024|" & VchNo & "/9A|" & Party & "|07AAACR1234A1Z5|" & Line & "|Urgent|By hand" & New String("|"c, 18), Row(List, 0))
+        Assert.Equal("06-09-2024|" & VchNo & "/9B|" & Party & "|07AAACR1234A1Z5|" & Line & New String("|"c, 20), Row(List, 1))
+    End Sub
+End Class
