@@ -395,3 +395,107 @@ Public Class PartJTestsH4
         Assert.Equal("06-09-2024|" & VchNo & "/9B|" & Party & "|07AAACR1234A1Z5|" & Line & New String("|"c, 20), Row(List, 1))
     End Sub
 End Class
+
+''' <summary>
+''' The material receipt lists (loadMatRetList, loadMatRetListOpen) on JListsCompany's vouchers,
+''' with the columns a line or voucher may leave empty.
+''' </summary>
+Public Class PartJTestsH5
+    Implements IClassFixture(Of JListsCompany), IDisposable
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+
+    Public Sub New(ByVal Fixture As JListsCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    ''' <summary>
+    ''' Runs list Proc over From to To as a report window does, with the filters of Spec
+    ''' ("index=value;..." over all "N"; "S" for all series, the dates and the name columns 3 and
+    ''' 4, "O" for the open list's dates and name columns 2 and 3). Returns the filled list.
+    ''' </summary>
+    Private Function Run(ByVal Proc As String, ByVal Spec As String, ByVal From As Date, ByVal [To] As Date) As Windows.Forms.ListView
+        Dim Reports As Type = GetType(AppGlobals).Assembly.GetType("GALRAZO.ReportTransactionList", True)
+        Dim RF As New ArrayList(Enumerable.Repeat(Of Object)("N", 30).ToArray())
+        For Each Part As String In Spec.Split(";"c)
+            If Part = "S" Then
+                RF(0) = "--All Series--" : RF(1) = From : RF(2) = [To] : RF(3) = "Name" : RF(4) = "Name"
+            ElseIf Part = "O" Then
+                RF(0) = From : RF(1) = [To] : RF(2) = "Name" : RF(3) = "Name"
+            ElseIf Part <> "" Then
+                RF(CInt(Part.Split("="c)(0))) = Part.Split("="c)(1)
+            End If
+        Next
+        Dim List As New Windows.Forms.ListView
+        Dim L As New Windows.Forms.Label
+        AppGlobals.reportAbort = False
+        Reports.GetMethod(Proc).Invoke(Activator.CreateInstance(Reports), New Object() {L, New Windows.Forms.ProgressBar, List, RF, New String(49) {}, L, L, L, L, L, L, L, L,
+                                                                                          New String() {}, New Windows.Forms.CheckBox, False})
+        Return List
+    End Function
+
+    ''' <summary>
+    ''' Saves a material receipt of Shyam and Sons in Series on Dated: Shirt 2 at 450, its line in
+    ''' no material centre, with the line's parameter details Params.
+    ''' </summary>
+    Private Sub SaveReceipt(ByVal VchNo As String, ByVal Dated As Date, ByVal Series As Long, Optional ByVal Params As NewMasterService.udtItmParameterDetails() = Nothing)
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, MATERIAL_RECEIPT, VchNo, Dated, Co.Code("Shyam and Sons"), 0, {New Object() {Co.Code("Shirt"), 2.0, 450.0}}, Nothing)
+        H.SeriesCode = Series : H.MatCent = 0 : H.GridInfo(0).MatCentCode = 0 : H.GridInfo(0).udtVchItemMCBinRef(0).MCCode = 0
+        H.GridInfo(0).udtVchItemMCBinRef(0).udtItmParameterRef = Params
+        Co.Code(VchNo) = New InventryVoucherUDT().SaveInvVoucher(H, MATERIAL_RECEIPT, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+    End Sub
+
+    ''' <summary>
+    ''' With the material centre column on, a receipt whose line is in no material centre (a
+    ''' company that keeps none) lists with that cell blank; the open list (series 1374) too.
+    ''' </summary>
+    <Theory>
+    <InlineData("loadMatRetList", "S;5=Y", 0L, "MR/NM")>
+    <InlineData("loadMatRetListOpen", "O;4=Y", 1374L, "MR/NMO")>
+    Public Sub AReceiptWithoutMaterialCentreListsWithThatCellBlank(ByVal Proc As String, ByVal Spec As String, ByVal Series As Long, ByVal VchNo As String)
+        SaveReceipt(VchNo, #8/12/2024#, Series)
+        Dim L As Windows.Forms.ListView = Run(Proc, Spec, #8/1/2024#, #8/31/2024#)
+        Assert.Equal("Date|Vch No|Party Name|Material Centre|Item Name|Qty|Unit", Columns(L))
+        Assert.Equal({"12-08-2024|" & VchNo & "|Shyam and Sons||Shirt|2.00|Pcs"}, Rows(L))
+    End Sub
+
+    ''' <summary>
+    ''' With the work order columns on, a line's batch rows (BatchDetails, which no voucher save of
+    ''' this project writes) put their caption and batch under Item Name, and leave the item
+    ''' line's quantity, unit and party order cells blank.
+    ''' </summary>
+    <Theory>
+    <InlineData("loadMatRetList", "S;12=Y;9=Y;14=Y", "MR/1", "Shirt", "18-06-2024|MR/1|||Shyam and Sons|Shirt|3.00|Pcs||18-06-2024| / |||||***** Batch no. wise details *****||||| / |||||B-7       3.00||||| / |||||Trouser|3.00|Pcs||18-06-2024|")>
+    <InlineData("loadMatRetListOpen", "O;11=Y;8=Y", "MR/O", "Trouser", "21-06-2024|MR/O|||Shyam and Sons|Trouser|3.00|Pcs / |||||***** Batch no. wise details *****|| / |||||B-7       3.00||")>
+    Public Sub BatchRowsSitUnderItemNameBesideTheWorkOrderColumns(ByVal Proc As String, ByVal Spec As String, ByVal VchNo As String, ByVal Item As String, ByVal Expected As String)
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO BatchDetails (Vchcode, Vchtype, VchNo, Dated, BatchNo, MasterCode1, MasterCode2, ItemSrno, Srno, MainQty, MainPrice, V3) VALUES (?, 4, ?, #18-Jun-2024#, 'B-7', ?, ?, 1, 1, 3, 450, 1350)",
+                                           New Object() {Co.Code(VchNo), VchNo, Co.Code("Main Store"), Co.Code(Item)})
+        Dim L As Windows.Forms.ListView = Run(Proc, Spec, #6/1/2024#, #6/30/2024#)
+        Assert.Equal(Expected, String.Join(" / ", Rows(L)))
+    End Sub
+
+    ''' <summary>
+    ''' With parameter details on, a line of an item of Garments (whose parameters are set by
+    ''' group) shows its parameters under Garments' own configuration (ParameterConfig, which no
+    ''' screen of this project writes): P1 Fit.
+    ''' </summary>
+    <Theory>
+    <InlineData("loadMatRetList", "S;10=Y", 0L, "MR/P")>
+    <InlineData("loadMatRetListOpen", "O;9=Y", 1374L, "MR/PO")>
+    Public Sub ParameterRowsFollowTheItemGroupsConfiguration(ByVal Proc As String, ByVal Spec As String, ByVal Series As Long, ByVal VchNo As String)
+        SaveReceipt(VchNo, #9/5/2024#, Series, {New NewMasterService.udtItmParameterDetails With {.Para1 = "Slim", .MainQty = 2}})
+        DatabaseHandles.Connection2.Execute("INSERT INTO ParameterConfig (ItemGrpCode, NumberOfParameter, P1) VALUES (" & Co.Code("Garments") & ", 1, 'Fit')")
+        Try
+            Dim L As Windows.Forms.ListView = Run(Proc, Spec, #9/1/2024#, #9/30/2024#)
+            Assert.Equal({"05-09-2024|" & VchNo & "|Shyam and Sons|Shirt|2.00|Pcs", "|||***** Parameters wise details *****||", "|||P1(Fit) : Slim , Qty : 2.00(Pcs)||"}, Rows(L))
+        Finally
+            DatabaseHandles.Connection2.Execute("DELETE FROM ParameterConfig WHERE P1 = 'Fit'")
+        End Try
+    End Sub
+End Class
