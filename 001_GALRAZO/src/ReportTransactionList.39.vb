@@ -1035,13 +1035,13 @@ Partial Public Class ReportTransactionList
                     Dim ParaT As String
                     Dim RsSQL As String
                     Dim NoofPara As Object
-                    ItemGrp = MasterConfigObj.LoadItemGrpMaster(Master1.MasterCode2ParGrpCode(Master1.MasterName2Code(rsList.Fields("mastercode1").Value, 6, 0)))
+                    ItemGrp = MasterConfigObj.LoadItemGrpMaster(Master1.MasterCode2ParGrpCode(rsList.Fields("mastercode1").Value))
                     ' With ParameterConfigType 0, the config rows filed under itemgrpcode -1 are
                     ' used. Otherwise the rows for the item's parent group are used.
                     If ItemGrp.ParameterConfigType = 0 Then
                         ParaT = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
-                        ParaT = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & Master1.MasterName2Code(rsList.Fields("mastercode1").Value, 6, 0) & ")"
+                        ParaT = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rsList.Fields("mastercode1").Value & ")"
                     End If
 
                     Dim prsBatch As New ADODB.Recordset

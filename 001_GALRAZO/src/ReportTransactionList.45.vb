@@ -433,14 +433,14 @@ Partial Public Class ReportTransactionList
 
                 If ReportFilters.Item(6) = "Y" Then
                     Dim CnSql As String
-                    Dim ItemGrpInfo As MasterConfig.udtMasterItemGrp = MasterCfg.LoadItemGrpMaster(MasterSrv.MasterCode2ParGrpCode(MasterSrv.MasterName2Code(rsItemTemp.Fields("mastercode1").Value, 6, 0)))
+                    Dim ItemGrpInfo As MasterConfig.udtMasterItemGrp = MasterCfg.LoadItemGrpMaster(MasterSrv.MasterCode2ParGrpCode(rsItemTemp.Fields("mastercode1").Value))
                     ' A ParameterConfigType of 0 reads the parameter config stored under
                     ' itemgrpcode -1. Any other value reads the config of the item's parent group.
                     If ItemGrpInfo.ParameterConfigType = 0 Then
                         CnSql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
                         CnSql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & _
-                        MasterSrv.MasterName2Code(rsItemTemp.Fields("mastercode1").Value, 6, 0) & ")"
+                        rsItemTemp.Fields("mastercode1").Value & ")"
                     End If
                     Dim Rsset As New ADODB.Recordset
                     Rsset = Master1.RunSqlQueryReturn(CnSql, 1)

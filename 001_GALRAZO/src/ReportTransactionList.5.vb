@@ -856,12 +856,12 @@ Partial Public Class ReportTransactionList
 
                     ' ParameterConfigType 0 reads the parameter config stored under itemgrpcode
                     ' -1. Any other type reads the config of the item's parent group.
-                    udtItemGrp = mastcfg.LoadItemGrpMaster(mastsrv.MasterCode2ParGrpCode(mastsrv.MasterName2Code(rsVch.Fields("mastercode1").Value, 6, 0)))
+                    udtItemGrp = mastcfg.LoadItemGrpMaster(mastsrv.MasterCode2ParGrpCode(rsVch.Fields("mastercode1").Value))
                     If udtItemGrp.ParameterConfigType = 0 Then
                         stPara = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
                         stPara = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & _
-                            mastsrv.MasterName2Code(rsVch.Fields("mastercode1").Value, 6, 0) & ")"
+                            rsVch.Fields("mastercode1").Value & ")"
                     End If
                     Dim rsTmpPara As New ADODB.Recordset
                     rsTmpPara = bql.RunSqlQueryReturn(stPara, 1)

@@ -819,12 +819,12 @@ Partial Public Class ReportTransactionList
                         End If
 
                         If ReportFilters(7) = "Y" Then
-                            Dim ParaFlag As Object = LoadItemGrpMaster(MasterCode2ParGrpCode(MasterName2Code(rsTemp4.Fields("mastercode1").Value, 6, 0))).ParameterConfigType
+                            Dim ParaFlag As Object = LoadItemGrpMaster(MasterCode2ParGrpCode(rsTemp4.Fields("mastercode1").Value)).ParameterConfigType
                             Dim sqlpara As String
                             If ParaFlag = 0 Then
                                 sqlpara = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                             Else
-                                sqlpara = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterName2Code(rsTemp4.Fields("mastercode1").Value, 6, 0) & ")"
+                                sqlpara = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rsTemp4.Fields("mastercode1").Value & ")"
                             End If
 
                             Dim rsGrp As New ADODB.Recordset

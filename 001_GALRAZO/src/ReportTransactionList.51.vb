@@ -468,12 +468,12 @@ Partial Public Class ReportTransactionList
                         Dim itemGrp As MasterConfig.udtMasterItemGrp
                         ' A ParameterConfigType of 0 reads the parameterconfig rows stored under
                         ' group -1. Any other value reads the rows for the item's parent group.
-                        itemGrp = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(rs1.Fields("mastercode1").Value, 6, 0)))
+                        itemGrp = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(rs1.Fields("mastercode1").Value))
                         If itemGrp.ParameterConfigType = 0 Then
                             cmdPara = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                         Else
                             cmdPara = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(" & _
-                                      "select parentgrp from master1 as m where m.code=" & objMasterService.MasterName2Code(rs1.Fields("mastercode1").Value, 6, 0) & ")"
+                                      "select parentgrp from master1 as m where m.code=" & rs1.Fields("mastercode1").Value & ")"
                         End If
                         Dim rsPara As New ADODB.Recordset
                         rsPara = objDataSearch.RunSqlQueryReturn(cmdPara, 1)

@@ -848,13 +848,13 @@ Partial Public Class ReportTransactionList
                             Dim parRST As Recordset
                             Dim itemgrp As String
                             Dim ic As MasterConfig.udtMasterItemGrp
-                            ic = gMasterConfig.LoadItemGrpMaster(gMasterService.MasterCode2ParGrpCode(gMasterService.MasterName2Code(gen.Fields("mastercode1").Value, 6, 0)))
+                            ic = gMasterConfig.LoadItemGrpMaster(gMasterService.MasterCode2ParGrpCode(gen.Fields("mastercode1").Value))
                             If ic.ParameterConfigType = 0 Then
                                 ' With ParameterConfigType 0, the parameterconfig rows keyed -1
                                 ' are used instead of those for the item's parent group.
                                 itemgrp = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                             Else
-                                itemgrp = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & gMasterService.MasterName2Code(gen.Fields("mastercode1").Value, 6, 0) & ")"
+                                itemgrp = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & gen.Fields("mastercode1").Value & ")"
                             End If
                             parRST = New Recordset
                             parRST = gQuery.RunSqlQueryReturn(itemgrp, 1)

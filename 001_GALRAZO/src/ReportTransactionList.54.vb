@@ -742,12 +742,12 @@ Partial Public Class ReportTransactionList
                 MastList.Items.Add(LI)
                 If ReportFilters(8) = "Y" Then
 
-                    Dim PcSaleItemConfig As MasterConfig.udtMasterItemGrp = LoadItemGrpMaster(MasterCode2ParGrpCode(MasterName2Code(RecSet.Fields("mastercode1").Value(), 6, 0)))
+                    Dim PcSaleItemConfig As MasterConfig.udtMasterItemGrp = LoadItemGrpMaster(MasterCode2ParGrpCode(RecSet.Fields("mastercode1").Value()))
                     Dim PcSaleItemParamstr As String
                     If PcSaleItemConfig.ParameterConfigType = 0 Then
                         PcSaleItemParamstr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
-                        PcSaleItemParamstr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterName2Code(RecSet.Fields("mastercode1").Value(), 6, 0) & ")"
+                        PcSaleItemParamstr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & RecSet.Fields("mastercode1").Value() & ")"
                     End If
 
                     Dim PcSaleItemParamRecSet As New ADODB.Recordset

@@ -291,11 +291,11 @@ Partial Public Class ReportTransactionList
                         ' When the group's ParameterConfigType is 0, the config stored under item
                         ' group -1 is read. Otherwise the config of the item's parent group is
                         ' read.
-                        ipc = gMasterConfig.LoadItemGrpMaster(gmaster.MasterCode2ParGrpCode(gmaster.MasterName2Code(n.Fields("mastercode1").Value, 6, 0)))
+                        ipc = gMasterConfig.LoadItemGrpMaster(gmaster.MasterCode2ParGrpCode(n.Fields("mastercode1").Value))
                         If ipc.ParameterConfigType = 0 Then
                             sqlit = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                         Else
-                            sqlit = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & gmaster.MasterName2Code(n.Fields("mastercode1").Value, 6, 0) & ")"
+                            sqlit = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & n.Fields("mastercode1").Value & ")"
                         End If
                         Dim pm1 As New ADODB.Recordset
                         pm1 = gconn.RunSqlQueryReturn(sqlit, 1)

@@ -861,11 +861,11 @@ Partial Public Class ReportTransactionList
                     Dim ParConfig As MasterConfig.udtMasterItemGrp
                     ' ParameterConfigType 0 reads the parameter layout stored under itemgrpcode
                     ' -1. Any other value reads the layout of the item's parent group.
-                    ParConfig = MasterCnfg.LoadItemGrpMaster(masterSrv.MasterCode2ParGrpCode(masterSrv.MasterName2Code(rstInvoice1.Fields("mastercode1").Value, MasterType.Item, 0)))
+                    ParConfig = MasterCnfg.LoadItemGrpMaster(masterSrv.MasterCode2ParGrpCode(rstInvoice1.Fields("mastercode1").Value))
                     If ParConfig.ParameterConfigType = 0 Then
                         SubSql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
-                        SubSql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & masterSrv.MasterName2Code(rstInvoice1.Fields("mastercode1").Value, MasterType.Item, 0) & ")"
+                        SubSql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rstInvoice1.Fields("mastercode1").Value & ")"
                     End If
                     Dim rst1 As New ADODB.Recordset
                     rst1 = ExecQuery.RunSqlQueryReturn(SubSql, 1)

@@ -311,14 +311,14 @@ Partial Public Class ReportTransactionList
                             Dim ItemType1SQLStr As String
                             Dim I_NoPara As Object
                             Dim PrmCFUDT As MasterConfig.udtMasterItemGrp
-                            PrmCFUDT = gcMasterConfig.LoadItemGrpMaster(gcMasterService.MasterCode2ParGrpCode(gcMasterService.MasterName2Code(Transact.Fields("mastercode1").Value, 6, 0)))
+                            PrmCFUDT = gcMasterConfig.LoadItemGrpMaster(gcMasterService.MasterCode2ParGrpCode(Transact.Fields("mastercode1").Value))
                             ' A ParameterConfigType of 0 uses the configuration stored under group
                             ' code -1. Any other value uses the configuration of the item's parent
                             ' group.
                             If PrmCFUDT.ParameterConfigType = 0 Then
                                 ItemType1SQLStr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                             Else
-                                ItemType1SQLStr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & gcMasterService.MasterName2Code(Transact.Fields("mastercode1").Value, 6, 0) & ")"
+                                ItemType1SQLStr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & Transact.Fields("mastercode1").Value & ")"
                             End If
                             ItemType1RST = New ADODB.Recordset
                             ItemType1RST = SQLConn.RunSqlQueryReturn(ItemType1SQLStr, 1)

@@ -987,11 +987,11 @@ Partial Public Class ReportTransactionList
                     ' With ParameterConfigType 0, the parameter labels come from the
                     ' parameterconfig row stored under itemgrpcode -1. Otherwise they come from
                     ' the row for the item's parent group.
-                    tmpItemGrp = MasterConfig.LoadItemGrpMaster(MasterService.MasterCode2ParGrpCode(MasterService.MasterName2Code(rstGetMatIssueList.Fields("mastercode1").Value, 6, 0)))
+                    tmpItemGrp = MasterConfig.LoadItemGrpMaster(MasterService.MasterCode2ParGrpCode(rstGetMatIssueList.Fields("mastercode1").Value))
                     If tmpItemGrp.ParameterConfigType = 0 Then
                         strparalist = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
-                        strparalist = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterService.MasterName2Code(rstGetMatIssueList.Fields("mastercode1").Value, 6, 0) & ")"
+                        strparalist = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rstGetMatIssueList.Fields("mastercode1").Value & ")"
                     End If
                     rsparalist = New ADODB.Recordset
                     rsparalist = ExecuteQuery.RunSqlQueryReturn(strparalist, 1)

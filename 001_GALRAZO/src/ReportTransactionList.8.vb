@@ -683,11 +683,11 @@ Partial Public Class ReportTransactionList
                 ' ParameterConfigType 0 reads the config stored under itemgrpcode -1; any other
                 ' type reads the config of the item's parent group. Each config row adds its own
                 ' heading and detail rows.
-                ParameterConfig = ConfigMaster.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(rs.Fields("mastercode1").Value, 6, 0)))
+                ParameterConfig = ConfigMaster.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(rs.Fields("mastercode1").Value))
                 If ParameterConfig.ParameterConfigType = 0 Then
                     Sql1 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                 Else
-                    Sql1 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & objMasterService.MasterName2Code(rs.Fields("mastercode1").Value, 6, 0) & ")"
+                    Sql1 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rs.Fields("mastercode1").Value & ")"
                 End If
 
 

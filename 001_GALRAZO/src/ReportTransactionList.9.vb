@@ -767,14 +767,14 @@ Partial Public Class ReportTransactionList
                         Dim rs6 As ADODB.Recordset
                         Dim mgrp As MasterConfig.udtMasterItemGrp
 
-                        mgrp = MasterSettings.LoadItemGrpMaster(MasterLookup.MasterCode2ParGrpCode(MasterLookup.MasterName2Code(CStr(rs.Fields("mastercode1").Value), 6, 0)))
+                        mgrp = MasterSettings.LoadItemGrpMaster(MasterLookup.MasterCode2ParGrpCode(rs.Fields("mastercode1").Value))
                         ' A ParameterConfigType of 0 reads the parameterconfig rows stored under
                         ' itemgrpcode -1. Any other value reads the rows for the item's parent
                         ' group.
                         If mgrp.ParameterConfigType = 0 Then
                             t6 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                         Else
-                            t6 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterLookup.MasterName2Code(CStr(rs.Fields("mastercode1").Value), 6, 0) & ")"
+                            t6 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rs.Fields("mastercode1").Value & ")"
                         End If
                         rs6 = New ADODB.Recordset
                         rs6 = QueryExecutor.RunSqlQueryReturn(t6, 1)
