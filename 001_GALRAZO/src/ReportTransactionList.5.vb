@@ -707,7 +707,7 @@ Partial Public Class ReportTransactionList
                     End If
 
                     If ReportFilters(5) = "Y" Then
-                        udtLedStrSel(tmpcolcnt) = rsVch.Fields("MC").Value
+                        udtLedStrSel(tmpcolcnt) = rsVch.Fields("MC").Value & ""
                         tmpcolcnt = tmpcolcnt + 1.0
                     End If
 

@@ -558,7 +558,7 @@ Partial Public Class ReportTransactionList
                         End If
                     End If
                     If ReportFilters(5) = "Y" Then
-                        ReportCol(colmncnt) = (RecSet.Fields("MC").Value())
+                        ReportCol(colmncnt) = (RecSet.Fields("MC").Value() & "")
                         colmncnt = colmncnt + 1
                     End If
                 Else

@@ -236,7 +236,7 @@ Partial Public Class ReportTransactionList
                             End If
 
                             If ReportFilters.Item(4) = "Y" Then
-                                ArrFields(ActFlds) = Transact.Fields("MC").Value
+                                ArrFields(ActFlds) = Transact.Fields("MC").Value & ""
                                 ActFlds = ActFlds + 1
                             End If
                         Else

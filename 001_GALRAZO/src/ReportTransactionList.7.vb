@@ -669,7 +669,7 @@ Partial Public Class ReportTransactionList
                         ListArrayCount = ListArrayCount + 1
                     End If
                     If ReportFilters(5) = "Y" Then
-                        ListArray(ListArrayCount) = rstGetMatIssueList.Fields("MC").Value
+                        ListArray(ListArrayCount) = rstGetMatIssueList.Fields("MC").Value & ""
                         ListArrayCount = ListArrayCount + 1
                     End If
                 Else

@@ -333,7 +333,7 @@ Partial Public Class ReportTransactionList
 
                 End If
                 If ReportFilters(4) = "Y" Then
-                    ListItem(TmpCnt) = rs.Fields("MC").Value
+                    ListItem(TmpCnt) = rs.Fields("MC").Value & ""
                     TmpCnt = TmpCnt + 1
                 End If
 
