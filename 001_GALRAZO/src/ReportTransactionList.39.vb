@@ -839,7 +839,6 @@ Partial Public Class ReportTransactionList
 
                     Dim rsBatch As New ADODB.Recordset
                     rsBatch = ExecuteQueryObject.RunSqlQueryReturn(sqlBatchDet, 1)
-                    ProgressCounter = 1
                     ' A green header row is added only when at least one serial row exists. The
                     ' detail rows below it are chocolate.
                     If rsBatch.RecordCount > 0 Then
@@ -944,7 +943,6 @@ Partial Public Class ReportTransactionList
 
                     Dim rsBatch As New ADODB.Recordset
                     rsBatch = ExecuteQueryObject.RunSqlQueryReturn(sqlBatchDet, 1)
-                    ProgressCounter = 1
                     If rsBatch.RecordCount > 0 Then
                         ListArr(0) = ""
                         ListArr(1) = ""
@@ -1179,7 +1177,6 @@ Partial Public Class ReportTransactionList
 
                     Dim rsMrp As New ADODB.Recordset
                     rsMrp = ExecuteQueryObject.RunSqlQueryReturn(sqlMrpDet, 1)
-                    ProgressCounter = 1
                     If rsMrp.RecordCount > 0 Then
                         ListArr(0) = ""
                         ListArr(1) = ""

@@ -290,7 +290,6 @@ Partial Public Class ReportTransactionList
                     TmpSql = TmpSql & " and dated >= " & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & "  and dated <= " & DateToSql(CDate(ReportFilters.Item(1)), 0, False) & " "
                     rsItemUnderGroup = New ADODB.Recordset
                     rsItemUnderGroup = Master1.RunSqlQueryReturn(TmpSql, 1)
-                    CurIndex = 1
                     ' The green heading row appears when the query returns any row at all. Rows
                     ' with vchtype 0 are skipped below, so a heading can stand with no lines under
                     ' it.
@@ -368,7 +367,6 @@ Partial Public Class ReportTransactionList
                     TmpSql = TmpSql & " and dated >= " & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & "  and dated <= " & DateToSql(CDate(ReportFilters.Item(1)), 0, False) & " "
                     rsItemUnderGroup = New ADODB.Recordset
                     rsItemUnderGroup = Master1.RunSqlQueryReturn(TmpSql, 1)
-                    CurIndex = 1
                     If rsItemUnderGroup.RecordCount > 0 Then
                         Something(0) = ""
                         Something(1) = ""
@@ -565,7 +563,6 @@ Partial Public Class ReportTransactionList
                     TmpSql = TmpSql & " and dated >= " & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & "  and dated <= " & DateToSql(CDate(ReportFilters.Item(1)), 0, False) & " "
                     rsItemUnderGroup = New ADODB.Recordset
                     rsItemUnderGroup = Master1.RunSqlQueryReturn(TmpSql, 1)
-                    CurIndex = 1
                     If rsItemUnderGroup.RecordCount > 0 Then
                         Something(0) = ""
                         Something(1) = ""

@@ -679,7 +679,6 @@ Partial Public Class ReportTransactionList
                             SqlQuery5 = SqlQuery5 & " and dated >= " & EnableDate(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & EnableDate(CDate(ReportFilters(2)), 0, False) & " "
                             Dim rsTemp5 As New ADODB.Recordset
                             rsTemp5 = RunSqlQueryReturn(SqlQuery5, 1)
-                            recCnt = 1
                             Val8 = 0
                             If rsTemp5.RecordCount > 0 Then
                                 MastStr(Val8) = ""
@@ -751,7 +750,6 @@ Partial Public Class ReportTransactionList
                             SqlQuery6 = SqlQuery6 & " and dated >= " & EnableDate(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & EnableDate(CDate(ReportFilters(2)), 0, False) & " "
                             Dim rsTemp6 As New ADODB.Recordset
                             rsTemp6 = RunSqlQueryReturn(SqlQuery6, 1)
-                            recCnt = 1
                             If rsTemp6.RecordCount > 0 Then
                                 Val8 = 0
                                 MastStr(Val8) = ""
@@ -936,7 +934,6 @@ Partial Public Class ReportTransactionList
                             SqlQuery6 = SqlQuery6 & " and dated >= " & EnableDate(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & EnableDate(CDate(ReportFilters(2)), 0, False) & " "
                             Dim rsTemp6 As New ADODB.Recordset
                             rsTemp6 = RunSqlQueryReturn(SqlQuery6, 1)
-                            recCnt = 1
                             If rsTemp6.RecordCount > 0 Then
                                 Val8 = 0
                                 MastStr(Val8) = ""

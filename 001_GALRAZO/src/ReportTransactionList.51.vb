@@ -316,7 +316,6 @@ Partial Public Class ReportTransactionList
                         cmdtextitemserialno = cmdtextitemserialno & " and dated >= " & getDateForDB(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & getDateForDB(CDate(ReportFilters(1)), 0, False) & " "
                         Dim rs2 As New ADODB.Recordset
                         rs2 = objDataSearch.RunSqlQueryReturn(cmdtextitemserialno, 1)
-                        entercnt = 1
                         tmpval = 0
                         If rs2.RecordCount > 0 Then
                             tmpstring(tmpval) = ""
@@ -397,7 +396,6 @@ Partial Public Class ReportTransactionList
                         cmdtextbatchno = cmdtextbatchno & " and dated >= " & getDateForDB(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & getDateForDB(CDate(ReportFilters(1)), 0, False) & " "
                         Dim rs3 As New ADODB.Recordset
                         rs3 = objDataSearch.RunSqlQueryReturn(cmdtextbatchno, 1)
-                        entercnt = 1
                         If rs3.RecordCount > 0 Then
                             tmpval = 0
                             tmpstring(tmpval) = ""
@@ -622,7 +620,6 @@ Partial Public Class ReportTransactionList
                         cmdtextMrp1 = cmdtextMrp1 & " and dated >= " & getDateForDB(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & getDateForDB(CDate(ReportFilters(1)), 0, False) & " "
                         Dim rs4 As New ADODB.Recordset
                         rs4 = objDataSearch.RunSqlQueryReturn(cmdtextMrp1, 1)
-                        entercnt = 1
                         If rs4.RecordCount > 0 Then
                             tmpval = 0
                             tmpstring(tmpval) = ""

@@ -738,7 +738,6 @@ Partial Public Class ReportTransactionList
                             Dim serrst As Recordset
                             serrst = New Recordset
                             serrst = gQuery.RunSqlQueryReturn(qrystr, 1)
-                            cnt = 1
                             If serrst.RecordCount > 0 Then
                                 tempstr(0) = ""
                                 tempstr(1) = ""
@@ -799,7 +798,6 @@ Partial Public Class ReportTransactionList
                             Dim batchrst As Recordset
                             batchrst = New Recordset
                             batchrst = gQuery.RunSqlQueryReturn(qrystr, 1)
-                            cnt = 1
                             If batchrst.RecordCount > 0 Then
                                 tempstr(0) = ""
                                 tempstr(1) = ""
@@ -965,7 +963,6 @@ Partial Public Class ReportTransactionList
                             Dim mrprst As Recordset
                             mrprst = New Recordset
                             mrprst = gQuery.RunSqlQueryReturn(qrystr, 1)
-                            cnt = 1
                             If mrprst.RecordCount > 0 Then
                                 tempstr(0) = ""
                                 tempstr(1) = ""

@@ -653,7 +653,6 @@ Partial Public Class ReportTransactionList
                     SubSql = SubSql & " and dated>= " & DateInPageFormat(CDate(ReportFilters.Item(1)), 0, False) & " and dated<=" & DateInPageFormat(CDate(ReportFilters.Item(2)), 0, False) & "" & ""
                     Dim rst As New ADODB.Recordset
                     rst = ExecQuery.RunSqlQueryReturn(SubSql, 1)
-                    ctr = 1
                     ' Green marks a section heading and Chocolate the detail rows beneath it. The
                     ' heading is added only when the lookup returns at least one row.
                     If rst.RecordCount > 0 Then
@@ -777,7 +776,6 @@ Partial Public Class ReportTransactionList
                     SubSql = SubSql & " and dated>= " & DateInPageFormat(CDate(ReportFilters.Item(1)), 0, False) & " and dated<=" & DateInPageFormat(CDate(ReportFilters.Item(2)), 0, False) & "" & ""
                     Dim rst As New ADODB.Recordset
                     rst = ExecQuery.RunSqlQueryReturn(SubSql, 1)
-                    ctr = 1
                     If rst.RecordCount > 0 Then
                         ReportFields(0) = ""
                         ReportFields(1) = ""
@@ -1045,7 +1043,6 @@ Partial Public Class ReportTransactionList
                     SubSql = SubSql & " and dated >= " & DateInPageFormat(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & DateInPageFormat(CDate(ReportFilters.Item(2)), 0, False) & " "
                     Dim rst As New ADODB.Recordset
                     rst = ExecQuery.RunSqlQueryReturn(SubSql, 1)
-                    ctr = 1
                     If rst.RecordCount > 0 Then
                         ReportFields(0) = ""
                         ReportFields(1) = ""

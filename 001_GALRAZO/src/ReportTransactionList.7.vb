@@ -805,7 +805,6 @@ Partial Public Class ReportTransactionList
                     strItemSerial = strItemSerial & ""
                     Dim rsItemSerial As New ADODB.Recordset
                     rsItemSerial = ExecuteQuery.RunSqlQueryReturn(strItemSerial, 1)
-                    tmpPerformCalc = 1
                     ListArrayCount = 0
                     ' The green heading row is added only when at least one serial record exists,
                     ' so lines without serials add no rows.
@@ -901,7 +900,6 @@ Partial Public Class ReportTransactionList
                     strbatchnolist = strbatchnolist & ""
                     Dim rsbatchnolist As New ADODB.Recordset
                     rsbatchnolist = ExecuteQuery.RunSqlQueryReturn(strbatchnolist, 1)
-                    tmpPerformCalc = 1
                     ListArrayCount = 0
                     If rsbatchnolist.RecordCount > 0 Then
                         ListArray(0) = "" : ListArrayCount = ListArrayCount + 1
@@ -1120,7 +1118,6 @@ Partial Public Class ReportTransactionList
                     strmrplist = strmrplist & ""
                     Dim rsmrplist As New ADODB.Recordset
                     rsmrplist = ExecuteQuery.RunSqlQueryReturn(strmrplist, 1)
-                    tmpPerformCalc = 1
                     If rsmrplist.RecordCount > 0 Then
                         ListArrayCount = 0
                         ListArray(ListArrayCount) = "" : ListArrayCount = ListArrayCount + 1

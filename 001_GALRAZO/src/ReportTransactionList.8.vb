@@ -441,7 +441,6 @@ Partial Public Class ReportTransactionList
 
                 Dim Snrs As New ADODB.Recordset
                 Snrs = bq.RunSqlQueryReturn(SqlRs, 1)
-                arrayIndex = 1
                 TmpCnt = 0
                 ' A green heading row is added only when the query returned rows. Each detail row
                 ' after it is coloured chocolate.
@@ -566,7 +565,6 @@ Partial Public Class ReportTransactionList
 
                 Dim Strns As New ADODB.Recordset
                 Strns = bq.RunSqlQueryReturn(Strs, 1)
-                arrayIndex = 1
                 If Strns.RecordCount > 0 Then
                     TmpCnt = 0
                     ListItem(TmpCnt) = ""
@@ -860,7 +858,6 @@ Partial Public Class ReportTransactionList
 
                 Dim Strns3 As New ADODB.Recordset
                 Strns3 = bq.RunSqlQueryReturn(Sql3, 1)
-                arrayIndex = 1
                 If Strns3.RecordCount > 0 Then
                     TmpCnt = 0
                     ListItem(TmpCnt) = ""

@@ -569,7 +569,6 @@ Partial Public Class ReportTransactionList
                         Dim rs7 As ADODB.Recordset
                         rs7 = New ADODB.Recordset
                         rs7 = QueryExecutor.RunSqlQueryReturn(t7, 1)
-                        EntryCounter = 1
                         If rs7.RecordCount > 0 Then
                             ArrFieldValues(0) = ""
                             ArrFieldValues(1) = ""
@@ -674,7 +673,6 @@ Partial Public Class ReportTransactionList
                         Dim rs7 As ADODB.Recordset
                         rs7 = New ADODB.Recordset
                         rs7 = QueryExecutor.RunSqlQueryReturn(t7, 1)
-                        EntryCounter = 1
                         If rs7.RecordCount > 0 Then
                             ArrFieldValues(0) = ""
                             ArrFieldValues(1) = ""
@@ -931,7 +929,6 @@ Partial Public Class ReportTransactionList
                         rs7 = New ADODB.Recordset
 
                         rs7 = QueryExecutor.RunSqlQueryReturn(t7, 1)
-                        EntryCounter = 1
                         If rs7.RecordCount > 0 Then
                             ArrFieldValues(0) = ""
                             ArrFieldValues(1) = ""
@@ -1159,7 +1156,6 @@ Partial Public Class ReportTransactionList
 
                         rs7.MoveNext()
                     End While
-                    EntryCounter = 1
                 End If
 
                 rs.MoveNext()
