@@ -773,11 +773,11 @@ Partial Public Class ReportTransactionList
                     tmpcolcnt = tmpcolcnt + 1
                 End If
                 If ReportFilters(10) = "Y" Then
-                    udtLedStrSel(tmpcolcnt) = rsVch.Fields("ordernumber").Value
+                    udtLedStrSel(tmpcolcnt) = rsVch.Fields("ordernumber").Value & ""
                     tmpcolcnt = tmpcolcnt + 1
-                    udtLedStrSel(tmpcolcnt) = rsVch.Fields("orderdate").Value
+                    udtLedStrSel(tmpcolcnt) = rsVch.Fields("orderdate").Value & ""
                     tmpcolcnt = tmpcolcnt + 1
-                    udtLedStrSel(tmpcolcnt) = rsVch.Fields("desgoods").Value
+                    udtLedStrSel(tmpcolcnt) = rsVch.Fields("desgoods").Value & ""
                     tmpcolcnt = tmpcolcnt + 1
                 End If
 
