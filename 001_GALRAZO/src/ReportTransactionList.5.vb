@@ -787,7 +787,7 @@ Partial Public Class ReportTransactionList
                     Dim stSql1 As String
                     ' This runs one extra query per listed line. The same twenty op values are
                     ' written whenever a vchotherinfo row exists. If no row exists, nothing is
-                    ' written, and the slots keep whatever earlier rows left in them.
+                    ' written, and the slots stay blank.
                     stSql1 = "select * from vchotherinfo where vchcode=" & rsVch.Fields("vchcode").Value & ""
                     Dim rsVou As New ADODB.Recordset
                     rsVou = bql.RunSqlQueryReturn(stSql1, 1)
@@ -848,6 +848,9 @@ Partial Public Class ReportTransactionList
                                  rsVch.Fields("SeriesCode").Value & ";" & 12 & ";" & _
                                  linecnt & ";" & headercnt & ";"
                 MastList.Items.Add(ledShow)
+                For clearIdx As Integer = 0 To udtLedStrSel.Length - 1
+                    udtLedStrSel(clearIdx) = ""
+                Next
 
                 If ReportFilters(8) = "Y" Then
                     Dim stPara As String
