@@ -795,6 +795,9 @@ Partial Public Class ReportTransactionList
                 ' voucher rows get a Tag; the detail rows added below have none.
                 ListItem.Tag = rstGetMatIssueList.Fields("Vchcode").Value & ";" & rstGetMatIssueList.Fields("SeriesCode").Value & ";" & VchType.MatrialIssue & ";" & RecCnt & ";" & EntryCnt & ";"
                 MastList.Items.Add(ListItem)
+                For clearIdx As Integer = 0 To ListArray.Length - 1
+                    ListArray(clearIdx) = ""
+                Next
 
                 'Serial No Entry
                 If ReportFilters(8) = "Y" Then
