@@ -1106,7 +1106,7 @@ Partial Public Class ReportTransactionList
                     If ReportFilters(6) = "Y" Then
                         Dim serialSql As String = "select serialno,vchtype,mainqty,v3 from itemserialnumer where itemcode=" & rst.Fields("mastercode1").Value & " and mccode=" & rst.Fields("mastercode2").Value & " and vchtype=" & 8 & " and vchcode=" & rst.Fields("vchcode").Value & " "
 
-                        sqlText = sqlText & " and dated >= " & CDate1(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & CDate1(CDate(ReportFilters(2)), 0, False) & " "
+                        serialSql = serialSql & " and dated >= " & CDate1(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & CDate1(CDate(ReportFilters(2)), 0, False) & " "
                         rstSerial = New ADODB.Recordset
                         rstSerial = _g.RunSqlQueryReturn(serialSql, 1)
                         ' pcnt goes back to 1 here, so the progress bar restarts its count from

@@ -881,7 +881,7 @@ Partial Public Class ReportTransactionList
 
                     Dim sqlbt As String
                     sqlbt = "select serialno,vchtype,mainqty,v3 from itemserialnumer where itemcode=" & rs.Fields("mastercode1").Value & " and serialno='" & Replace(rs.Fields("srno").Value & "", "'", "''") & "' and vchtype=" & 6 & " and vchcode=" & rs.Fields("vchcode").Value & ""
-                    sql = sql & " and dated >= " & FormatDateTime(ReportFilters(1), 0, False) & "  and dated <= " & FormatDateTime(ReportFilters(2), 0, False) & " "
+                    sqlbt = sqlbt & " and dated >= " & FormatDateTime(ReportFilters(1), 0, False) & "  and dated <= " & FormatDateTime(ReportFilters(2), 0, False) & " "
 
                     Dim rsbt As New ADODB.Recordset
                     rsbt = ExecQuery.RunSqlQueryReturn(sqlbt, 1)
