@@ -1109,9 +1109,6 @@ Partial Public Class ReportTransactionList
                         serialSql = serialSql & " and dated >= " & CDate1(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & CDate1(CDate(ReportFilters(2)), 0, False) & " "
                         rstSerial = New ADODB.Recordset
                         rstSerial = _g.RunSqlQueryReturn(serialSql, 1)
-                        ' pcnt goes back to 1 here, so the progress bar restarts its count from
-                        ' this point.
-                        pcnt = 1
                         If rstSerial.RecordCount > 0 Then
                             ColIndex = 0
                             ReportArray(ColIndex) = ""
@@ -1234,7 +1231,6 @@ Partial Public Class ReportTransactionList
                         sqlText = sqlText & " and dated >= " & CDate1(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & CDate1(CDate(ReportFilters(2)), 0, False) & " "
                         rstbatch = New ADODB.Recordset
                         rstbatch = _g.RunSqlQueryReturn(sqlText, 1)
-                        pcnt = 1
                         If rstbatch.RecordCount > 0 Then
                             ColIndex = 0
                             ReportArray(ColIndex) = ""
@@ -1521,7 +1517,6 @@ Partial Public Class ReportTransactionList
                         sqlText = sqlText & " and dated >= " & CDate1(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & CDate1(CDate(ReportFilters(2)), 0, False) & " "
                         rstMRP = New ADODB.Recordset
                         rstMRP = _g.RunSqlQueryReturn(sqlText, 1)
-                        pcnt = 1
                         If rstMRP.RecordCount > 0 Then
                             ColIndex = 0
                             ReportArray(ColIndex) = ""
