@@ -1347,13 +1347,11 @@ Partial Public Class ReportTransactionList
                     If ReportFilters(8) = "Y" Then
                         Dim numberofparameter As Object
                         Dim ItemGrp As MasterConfig.udtMasterItemGrp
-                        Dim MastCode As Long = 0
-                        ItemGrp = _mc.LoadItemGrpMaster(_as.MasterCode2ParGrpCode(_as.MasterName2Code(rst.Fields("mastercode1").Value, 6, MastCode)))
+                        ItemGrp = _mc.LoadItemGrpMaster(_as.MasterCode2ParGrpCode(rst.Fields("mastercode1").Value))
                         If ItemGrp.ParameterConfigType = 0 Then
                             sqlText = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                         Else
-                            MastCode = 0
-                            sqlText = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & _as.MasterName2Code(rst.Fields("mastercode1").Value, 6, MastCode) & ")"
+                            sqlText = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rst.Fields("mastercode1").Value & ")"
                         End If
                         rstparameter = New ADODB.Recordset
                         rstparameter = _g.RunSqlQueryReturn(sqlText, 1)
