@@ -499,3 +499,89 @@ Public Class PartJTestsH5
         End Try
     End Sub
 End Class
+
+''' <summary>
+''' Part J's lists with more of their filters on, on JListsCompany's vouchers: the marker
+''' column of unapproved vouchers, the narrations of credit notes.
+''' </summary>
+Public Class PartJTestsH7
+    Implements IClassFixture(Of JListsCompany), IDisposable
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private Footer() As String
+
+    Public Sub New(ByVal Fixture As JListsCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    ''' <summary>
+    ''' Runs list Proc as PartJTests' Run does: filters of Spec ("index=value;..." over all "N",
+    ''' series "--All Series--" and the dates From and To in 1 and 2, name columns 3 and 4), the
+    ''' stop flag cleared. Returns the filled list.
+    ''' </summary>
+    Private Function Run(ByVal Proc As String, ByVal Spec As String, ByVal From As Date, ByVal [To] As Date) As Windows.Forms.ListView
+        Dim Reports As Type = GetType(ReportTransactionList)
+        Dim M As Reflection.MethodInfo = Reports.GetMethod(Proc)
+        Dim RF As New ArrayList(Enumerable.Repeat(Of Object)("N", 30).ToArray())
+        RF(0) = "--All Series--" : RF(1) = From : RF(2) = [To] : RF(3) = "Name" : RF(4) = "Name"
+        For Each Part As String In Spec.Split(";"c)
+            If Part <> "" Then RF(CInt(Part.Split("="c)(0))) = Part.Split("="c)(1)
+        Next
+        Dim List As New Windows.Forms.ListView
+        Dim Ps() As Reflection.ParameterInfo = M.GetParameters()
+        Dim Args(Ps.Length - 1) As Object
+        For i As Integer = 0 To Ps.Length - 1
+            Select Case Ps(i).Name
+                Case "MastList" : Args(i) = List
+                Case "PrgressBar" : Args(i) = New Windows.Forms.ProgressBar
+                Case "ReportFilters" : Args(i) = RF
+                Case "Throw_Total_Footer" : Args(i) = New String(49) {}
+                Case "SelectedMaster" : Args(i) = New String() {}
+                Case "RefreshReport" : Args(i) = New Windows.Forms.CheckBox
+                Case "ReportReload" : Args(i) = False
+                Case Else : Args(i) = New Windows.Forms.Label
+            End Select
+        Next
+        AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedAccount = "" : AppGlobals.TempSelectedMC = ""
+        AppGlobals.reportAbort = False
+        M.Invoke(Activator.CreateInstance(Reports), Args)
+        Footer = Args(Array.FindIndex(Ps, Function(P) P.Name = "Throw_Total_Footer"))
+        Return List
+    End Function
+
+    Private Function Totals() As String
+        Return String.Join(";", Footer.Select(Function(T, i) If(T = "", "", i & "=" & T)).Where(Function(T) T <> ""))
+    End Function
+
+    ''' <summary>
+    ''' With the marker column of unapproved vouchers shown, each line of a stock transfer stays
+    ''' under its heading, and the quantities add up under Quantity.
+    ''' </summary>
+    <Fact>
+    Public Sub StockTransferLinesKeepTheMarkerColumn()
+        Dim List As Windows.Forms.ListView = Run("loadStkTransList", "13=Y", #6/1/2024#, #6/30/2024#)
+        Assert.Equal(2, List.Items.Count)
+        Assert.Equal("|19-06-2024|ST/1|Main Store|Shop|Shirt|4.00|", Row(List, 0))
+        Assert.Equal("|||Main Store|Shop|Trouser|2.00|", Row(List, 1))
+        Assert.Equal("6=6.00", Totals())
+    End Sub
+
+    ''' <summary>
+    ''' With narrations shown, each credit note's narration follows it once: CR/1 and a second
+    ''' credit note CR/2 of 24-Jun-2024 (Sales debited 100, Ram Traders credited).
+    ''' </summary>
+    <Fact>
+    Public Sub CreditNoteNarrationsShowOnce()
+        VoucherFixture.SaveAcc(Co, CR_NOTE, "CR/2", #6/24/2024#, {New Object() {Co.Code("Sales"), -100.0}, New Object() {Co.Code("Ram Traders"), 100.0}}, Nothing)
+        Dim List As Windows.Forms.ListView = Run("loadCreditNoteList", "5=All;7=Y", #6/1/2024#, #6/30/2024#)
+        Assert.Equal({"23-06-2024|CR/1|Sales|-150.00|", "||Voucher CR/1||", "24-06-2024|CR/2|Sales|-100.00|", "||Voucher CR/2||"},
+                     Enumerable.Range(0, List.Items.Count).Select(Function(i) Row(List, i)).ToArray())
+        Assert.Equal("3=-250.00", Totals())
+    End Sub
+End Class
