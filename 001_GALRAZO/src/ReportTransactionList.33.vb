@@ -408,10 +408,10 @@ Partial Public Class ReportTransactionList
         SetColumnsInListView(MastList)
 
 
-        ' One buffer serves every row. It has 201 slots, and the widest layout uses 32. A row
-        ' overwrites only the slots it reaches, and the item line clears only 0 to 16, so a slot a
-        ' row skips keeps the previous row's text. ListViewItem(Vchdata) turns all 201 entries
-        ' into item text and subitems, and only those with a column are shown.
+        ' One buffer serves every row. It has 201 slots, and the widest layout uses 32. Item
+        ' lines and cancelled rows clear every slot first; a detail row overwrites only the slots
+        ' it reaches, so a slot it skips keeps its item line's text. ListViewItem(Vchdata) turns
+        ' all 201 entries into item text and subitems, and only those with a column are shown.
         Dim Vchdata(0 To 200) As String
 
         UpdateColPositions("StkTransList", MastList)
@@ -575,6 +575,9 @@ Partial Public Class ReportTransactionList
                     Vchdata(14) = ""
                     Vchdata(15) = ""
                     Vchdata(16) = ""
+                    For clearIdx As Integer = 17 To UBound(Vchdata)
+                        Vchdata(clearIdx) = ""
+                    Next
 
 
                     Dim tmpHold As String = ""
@@ -1344,6 +1347,9 @@ Partial Public Class ReportTransactionList
                 ' no totals and no detail rows, and tmpvchno does not advance.
                 If ReportFilters(9) = "Y" Then
                     Dim tmpinc As Double = 0
+                    For clearIdx As Integer = 0 To UBound(Vchdata)
+                        Vchdata(clearIdx) = ""
+                    Next
                     If ReportFilters(13) = "Y" Then
                         Vchdata(tmpinc) = ""
                         tmpinc += 1
