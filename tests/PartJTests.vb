@@ -502,7 +502,7 @@ End Class
 
 ''' <summary>
 ''' Part J's lists with more of their filters on, on JListsCompany's vouchers: the marker
-''' column of unapproved vouchers, the narrations of credit notes.
+''' column of unapproved vouchers, the narrations and optional fields of credit notes.
 ''' </summary>
 Public Class PartJTestsH7
     Implements IClassFixture(Of JListsCompany), IDisposable
@@ -511,9 +511,18 @@ Public Class PartJTestsH7
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private Footer() As String
 
+    ''' <summary>
+    ''' Adds to the company, once: a second credit note, CR/2 of 24-Jun-2024 (Sales debited 100,
+    ''' Ram Traders credited), and CR/1's optional fields 1 to 3 (VchOtherInfo, written by the
+    ''' voucher screen outside this project).
+    ''' </summary>
     Public Sub New(ByVal Fixture As JListsCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        If Not Co.Code.ContainsKey("CR/2") Then
+            Co.Code("CR/2") = VoucherFixture.SaveAcc(Co, CR_NOTE, "CR/2", #6/24/2024#, {New Object() {Co.Code("Sales"), -100.0}, New Object() {Co.Code("Ram Traders"), 100.0}}, Nothing)
+            DatabaseHandles.Connection2.Execute("INSERT INTO VchOtherInfo (Vchcode, Op1, Op2, Op3) VALUES (" & Co.Code("CR/1") & ", 'By road', 'Delhi', 'Urgent')")
+        End If
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -572,16 +581,24 @@ Public Class PartJTestsH7
         Assert.Equal("6=6.00", Totals())
     End Sub
 
-    ''' <summary>
-    ''' With narrations shown, each credit note's narration follows it once: CR/1 and a second
-    ''' credit note CR/2 of 24-Jun-2024 (Sales debited 100, Ram Traders credited).
-    ''' </summary>
+    ''' <summary>With narrations shown, each credit note's narration follows it once.</summary>
     <Fact>
     Public Sub CreditNoteNarrationsShowOnce()
-        VoucherFixture.SaveAcc(Co, CR_NOTE, "CR/2", #6/24/2024#, {New Object() {Co.Code("Sales"), -100.0}, New Object() {Co.Code("Ram Traders"), 100.0}}, Nothing)
         Dim List As Windows.Forms.ListView = Run("loadCreditNoteList", "5=All;7=Y", #6/1/2024#, #6/30/2024#)
         Assert.Equal({"23-06-2024|CR/1|Sales|-150.00|", "||Voucher CR/1||", "24-06-2024|CR/2|Sales|-100.00|", "||Voucher CR/2||"},
                      Enumerable.Range(0, List.Items.Count).Select(Function(i) Row(List, i)).ToArray())
         Assert.Equal("3=-250.00", Totals())
+    End Sub
+
+    ''' <summary>
+    ''' With the optional fields of all series shown, CR/1 shows its own and CR/2, which has
+    ''' none, shows them blank.
+    ''' </summary>
+    <Fact>
+    Public Sub CreditNoteOptionalFieldsStayWithTheirVoucher()
+        Dim List As Windows.Forms.ListView = Run("loadCreditNoteList", "5=All;8=Y", #6/1/2024#, #6/30/2024#)
+        Assert.Equal(2, List.Items.Count)
+        Assert.Equal("23-06-2024|CR/1|Sales|-150.00||By road|Delhi|Urgent" & New String("|"c, 17), Row(List, 0))
+        Assert.Equal("24-06-2024|CR/2|Sales|-100.00|" & New String("|"c, 20), Row(List, 1))
     End Sub
 End Class
