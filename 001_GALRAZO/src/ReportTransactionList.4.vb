@@ -31,8 +31,12 @@ Partial Public Class ReportTransactionList
                 End If
             End If
             Dim EnableOptional1 As Boolean, EnableOptional2 As Boolean, EnableOptional3 As Boolean, EnableOptional4 As Boolean, EnableOptional5 As Boolean, EnableOptional6 As Boolean, EnableOptional7 As Boolean, EnableOptional8 As Boolean, EnableOptional9 As Boolean, EnableOptional10 As Boolean, EnableOptional11 As Boolean, EnableOptional12 As Boolean, EnableOptional13 As Boolean, EnableOptional14 As Boolean, EnableOptional15 As Boolean, EnableOptional16 As Boolean, EnableOptional17 As Boolean, EnableOptional18 As Boolean, EnableOptional19 As Boolean, EnableOptional20 As Boolean
+            ' Any other ReportID leaves VchType at 0 and leaves the heading text unchanged.
+            Dim VchType As Long = 0
+            If ReportID = "IntChallanOutList" Then VchType = SOURCEFORMTYPE.frmintChallanOUT
+            If ReportID = "IntChallanInList" Then VchType = SOURCEFORMTYPE.frmintChallanin
             If ReportFilters(0) <> "--All Series--" Then
-                tmpCustomOptionalFld = SVRREPOBJ.LoadVoucherSeriesConfig(MASPOBJ.MasterSeriesName2Code(ReportFilters(0), 4), "OptionalWindow", 0)
+                tmpCustomOptionalFld = SVRREPOBJ.LoadVoucherSeriesConfig(MASPOBJ.MasterSeriesName2Code(ReportFilters(0), VchType), "OptionalWindow", 0)
                 ' OptFld = n turns on the first n flags. For example, 3 enables optional captions
                 ' 1 to 3. A value outside 1 to 20 leaves all flags off, and then no caption
                 ' columns are added for a named series.
@@ -79,10 +83,6 @@ Partial Public Class ReportTransactionList
                 End If
             End If
             ReportReload = True
-            ' Any other ReportID leaves VchType at 0 and leaves the heading text unchanged.
-            Dim VchType As Long = 0
-            If ReportID = "IntChallanOutList" Then VchType = SOURCEFORMTYPE.frmintChallanOUT
-            If ReportID = "IntChallanInList" Then VchType = SOURCEFORMTYPE.frmintChallanin
             If ReportID = "IntChallanOutList" Then
                 LableHading.Text = "List of Internal Challan Issue Vouchers"
             ElseIf ReportID = "IntChallanInList" Then
