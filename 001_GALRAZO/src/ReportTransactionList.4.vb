@@ -739,6 +739,7 @@ Partial Public Class ReportTransactionList
                     ' if the voucher is cancelled
                     If ReportFilters(9) = "Y" Then
                         tmpcolumn = 0
+                        If ReportFilters(11) = "Y" Then RowData(tmpcolumn) = "" : tmpcolumn = tmpcolumn + 1
                         If GlobalVars.Comp_CompanyDateType = EnglishDate Then
                             RowData(tmpcolumn) = GetDateInFormat(Rs1.Fields("dated").Value)
                         Else
