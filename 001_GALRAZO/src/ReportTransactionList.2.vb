@@ -1168,6 +1168,9 @@ Partial Public Class ReportTransactionList
                         DisplayValue(18) = ""
                         DisplayValue(19) = ""
                         DisplayValue(20) = ""
+                        For ClearIndex As Integer = 21 To UBound(DisplayValue)
+                            DisplayValue(ClearIndex) = ""
+                        Next
 
                         If udtRecordset.Fields("Vchcode").Value <> LastVchCode Then
                             If IsDBNull(udtRecordset.Fields("narr1").Value) = False Then
@@ -1248,6 +1251,9 @@ Partial Public Class ReportTransactionList
                 End If
                 ' Updated after the narration check, which needs the previous row's voucher.
                 LastVchCode = udtRecordset.Fields("Vchcode").Value
+                For ClearIndex As Integer = 0 To UBound(DisplayValue)
+                    DisplayValue(ClearIndex) = ""
+                Next
 
                 ' One itemserialnumer query runs per line, matched on item, voucher type and
                 ' voucher. A green heading row without a Tag is added only when rows exist. Each
