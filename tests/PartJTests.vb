@@ -602,3 +602,102 @@ Public Class PartJTestsH7
         Assert.Equal("24-06-2024|CR/2|Sales|-100.00|" & New String("|"c, 20), Row(List, 1))
     End Sub
 End Class
+
+''' <summary>
+''' More of part J's lists on JListsCompany, each test on vouchers of its own month saved through
+''' the program, with the optional fields a voucher keeps in VchOtherInfo (written by the optional
+''' window, outside this project).
+''' </summary>
+Public Class PartJTestsH3
+    Implements IClassFixture(Of JListsCompany), IDisposable
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly Runner As New ReportRunner
+
+    Public Sub New(ByVal Fixture As JListsCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    ''' <summary>Saves inventory voucher VchNo of Main Store, in no series, through the program; Items are {item, qty, price}. Returns its code.</summary>
+    Private Function Save(ByVal VchType As Integer, ByVal VchNo As String, ByVal Dated As Date, ByVal Party As Long, ByVal Items As Object(), Optional ByVal IssueMode As Long = 0) As Long
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, VchType, VchNo, Dated, Party, If(VchType = SALE, Co.Code("GST Sale"), 0L), Items, Nothing)
+        H.MatIssRecType = IssueMode
+        Return New InventryVoucherUDT().SaveInvVoucher(H, VchType, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+    End Function
+
+    ''' <summary>Gives voucher VchCode the optional fields Prefix1 to Prefix20.</summary>
+    Private Sub SaveOptionals(ByVal VchCode As Long, ByVal Prefix As String)
+        DatabaseHandles.Connection2.Execute("INSERT INTO VchOtherInfo (Vchcode, " & String.Join(", ", Enumerable.Range(1, 20).Select(Function(i) "Op" & i)) & ") VALUES (" & VchCode & ", " &
+                                            String.Join(", ", Enumerable.Range(1, 20).Select(Function(i) "'" & Prefix & i & "'")) & ")")
+    End Sub
+
+    ''' <summary>The sales list over From to To, all series, names as the name columns, all units, item amounts, the other filters as given.</summary>
+    Private Function SalesList(ByVal From As Date, ByVal [To] As Date, ByVal ParamArray Filters() As Object) As Windows.Forms.ListView
+        Return Runner.Run("ReportTransactionList", "loadInvReportList", New Object() {0, "--All Series--", 1, From, 2, [To], 3, "Name", 4, "Name", 16, "All", 18, "ITEM AMOUNT", "ReportID", "SalesList"}.Concat(Filters).ToArray())
+    End Function
+
+    ''' <summary>
+    ''' With vouchers without lines asked for, the sales list shows, in red, the sale of 5-Aug-2024
+    ''' saved without lines in August, and not in June; also with the alternate and sub units on.
+    ''' </summary>
+    <Fact>
+    Public Sub SalesListShowsASaleWithoutLinesInRedInItsMonthOnly()
+        Save(SALE, "S/E", #8/5/2024#, Co.Code("Ram Traders"), New Object() {})
+        Assert.Equal({"16-06-2024|S/1|Ram Traders|Shirt|5.00|Pcs", "|||Trouser|2.00|Pcs"}, Rows(SalesList(#6/1/2024#, #6/30/2024#, 17, "Y")))
+        Dim L As Windows.Forms.ListView = SalesList(#8/1/2024#, #8/31/2024#, 17, "Y")
+        Assert.Equal({"05-08-2024|S/E|Ram Traders|DateMissingNT|0.00|"}, Rows(L))
+        Assert.Equal(Drawing.Color.Red, L.Items(0).ForeColor)
+        Dim Inv As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Try
+            AppGlobals.InventorySettings.AltUnit = True : AppGlobals.InventorySettings.SubUnit = True
+            Assert.Equal({"05-08-2024|S/E|Ram Traders|DateMissingNT|0.00||0.00||0.00|"}, Rows(SalesList(#8/1/2024#, #8/31/2024#, 17, "Y")))
+        Finally
+            AppGlobals.InventorySettings = Inv
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' With every column of the sales list on (unapproved mark, tax number, material centre, prices,
+    ''' main, alternate and sub units, optional fields), September's sales S/A (Shirt 1 at 500, with
+    ''' optional fields V1 to V20) and S/B (Trouser 2 at 900, with none) fill all 37 columns, S/B's
+    ''' optional cells blank.
+    ''' </summary>
+    <Fact>
+    Public Sub SalesListWithEveryColumnOnShowsEachSalesOwnOptionalFields()
+        SaveOptionals(Save(SALE, "S/A", #9/5/2024#, Co.Code("Ram Traders"), {New Object() {Co.Code("Shirt"), 1.0, 500.0}}), "V")
+        Save(SALE, "S/B", #9/6/2024#, Co.Code("Ram Traders"), {New Object() {Co.Code("Trouser"), 2.0, 900.0}})
+        Dim Inv As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim L As Windows.Forms.ListView
+        Try
+            AppGlobals.InventorySettings.AltUnit = True : AppGlobals.InventorySettings.SubUnit = True
+            L = SalesList(#9/1/2024#, #9/30/2024#, 5, "Y", 6, "Y", 7, "Y", 13, "Y", 15, "Y")
+        Finally
+            AppGlobals.InventorySettings = Inv
+        End Try
+        Assert.Equal(37, L.Columns.Count)
+        Assert.Equal({"|05-09-2024|S/A|Ram Traders||Main Store|Shirt|1.00|Pcs|500.00|0.00||0.00|0.00||0.00|500.00|" & String.Join("|", Enumerable.Range(1, 20).Select(Function(i) "V" & i)),
+                      "|06-09-2024|S/B|Ram Traders||Main Store|Trouser|2.00|Pcs|900.00|0.00||0.00|0.00||0.00|1,800.00" & New String("|"c, 20)}, Rows(L))
+        Assert.Equal("3.00", Runner.Footer(7))
+        Assert.Equal("2,300.00", Runner.Footer(16))
+    End Sub
+
+    ''' <summary>
+    ''' With optional fields on, August's internal challans issued ICO/A (Shirt 1, with optional
+    ''' fields A1 to A20) and ICO/B (Trouser 2, with none) each show their own: ICO/B's are blank.
+    ''' </summary>
+    <Fact>
+    Public Sub InternalChallanListShowsEachVouchersOwnOptionalFields()
+        SaveOptionals(Save(INTERNAL_CHALLAN_OUT, "ICO/A", #8/5/2024#, Co.Code("Shop"), {New Object() {Co.Code("Shirt"), 1.0, 500.0}}, 19), "A")
+        Save(INTERNAL_CHALLAN_OUT, "ICO/B", #8/6/2024#, Co.Code("Shop"), {New Object() {Co.Code("Trouser"), 2.0, 900.0}}, 19)
+        Dim L As Windows.Forms.ListView = Runner.Run("ReportTransactionList", "loadIntChallanList", 0, "--All Series--", 1, #8/1/2024#, 2, #8/31/2024#, 3, "Name", 10, "Y", "ReportID", "IntChallanOutList")
+        Assert.Equal(28, L.Columns.Count)
+        Assert.Equal({"05-08-2024|ICO/A|Consumption|Main Store|Shop|Shirt|1.00||" & String.Join("|", Enumerable.Range(1, 20).Select(Function(i) "A" & i)),
+                      "06-08-2024|ICO/B|Consumption|Main Store|Shop|Trouser|2.00|" & New String("|"c, 20)}, Rows(L))
+    End Sub
+End Class
