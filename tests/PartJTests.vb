@@ -624,10 +624,10 @@ Public Class PartJTestsH3
         Threading.Thread.CurrentThread.CurrentCulture = Culture
     End Sub
 
-    ''' <summary>Saves inventory voucher VchNo of Main Store, in no series, through the program; Items are {item, qty, price}. Returns its code.</summary>
-    Private Function Save(ByVal VchType As Integer, ByVal VchNo As String, ByVal Dated As Date, ByVal Party As Long, ByVal Items As Object(), Optional ByVal IssueMode As Long = 0) As Long
+    ''' <summary>Saves inventory voucher VchNo of Main Store, in series Series, through the program; Items are {item, qty, price}. Returns its code.</summary>
+    Private Function Save(ByVal VchType As Integer, ByVal VchNo As String, ByVal Dated As Date, ByVal Party As Long, ByVal Items As Object(), Optional ByVal IssueMode As Long = 0, Optional ByVal Series As Long = 0) As Long
         Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, VchType, VchNo, Dated, Party, If(VchType = SALE, Co.Code("GST Sale"), 0L), Items, Nothing)
-        H.MatIssRecType = IssueMode
+        H.MatIssRecType = IssueMode : H.SeriesCode = Series
         Return New InventryVoucherUDT().SaveInvVoucher(H, VchType, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
     End Function
 
@@ -699,5 +699,25 @@ Public Class PartJTestsH3
         Assert.Equal(28, L.Columns.Count)
         Assert.Equal({"05-08-2024|ICO/A|Consumption|Main Store|Shop|Shirt|1.00||" & String.Join("|", Enumerable.Range(1, 20).Select(Function(i) "A" & i)),
                       "06-08-2024|ICO/B|Consumption|Main Store|Shop|Trouser|2.00|" & New String("|"c, 20)}, Rows(L))
+    End Sub
+
+    ''' <summary>
+    ''' The sales list of series Retail, a sales series whose settings (made by the series screen,
+    ''' outside this project) keep two optional fields, Vehicle No and Driver, heads its optional
+    ''' columns with them and shows October's sale S/R of that series with its fields R1 and R2.
+    ''' </summary>
+    <Fact>
+    Public Sub SalesListOfASeriesHeadsItsOptionalColumnsWithTheSeriesCaptions()
+        Dim Series As New MasterConfig.udtMasterGeneral
+        Series.Name = "Retail" : Series.PrintName = Series.Name : Series.MasterType = MasterConfig.eMasterType.Voucher_Type
+        Assert.Equal("Saved", Co.Config.SetGeneralMaster(Series, "Admin"))
+        Dim Code As Long = Co.Config.AfterSaveMasterCode
+        DatabaseHandles.Connection2.Execute("UPDATE Master1 SET V1 = " & SALE & ", V14 = 2 WHERE Code = " & Code)
+        DatabaseHandles.Connection2.Execute("INSERT INTO MasterOptional (MasterCode, SrNo, Caption, Type) VALUES (" & Code & ", 1, 'Vehicle No', 1)")
+        DatabaseHandles.Connection2.Execute("INSERT INTO MasterOptional (MasterCode, SrNo, Caption, Type) VALUES (" & Code & ", 2, 'Driver', 1)")
+        SaveOptionals(Save(SALE, "S/R", #10/5/2024#, Co.Code("Ram Traders"), {New Object() {Co.Code("Shirt"), 1.0, 500.0}}, 0, Code), "R")
+        Dim L As Windows.Forms.ListView = SalesList(#10/1/2024#, #10/31/2024#, 0, "Retail", 13, "Y")
+        Assert.Equal("Date|Vch No|Party Name|Item Name|Qty (Main)|Unit (Main)|Vehicle No|Driver", String.Join("|", L.Columns.Cast(Of Windows.Forms.ColumnHeader).Select(Function(C) C.Text)))
+        Assert.Equal({"05-10-2024|S/R|Ram Traders|Shirt|1.00|Pcs|R1|R2"}, Rows(L))
     End Sub
 End Class
