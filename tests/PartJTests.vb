@@ -618,6 +618,8 @@ Public Class PartJTestsH3
     Public Sub New(ByVal Fixture As JListsCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        ' No masters picked, as a report window starts.
+        AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedAccount = "" : AppGlobals.TempSelectedMC = ""
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
