@@ -78,7 +78,7 @@ Partial Public Class ReportTransactionList
         ' bFound3. A value outside 1 to 20 leaves every flag False, so no caption columns are
         ' added. This also replaces the shared g_VoucherSeries with this series' config.
         If ReportFilters.Item(0) <> "--All Series--" Then
-            g_VoucherSeries = g_VoucherSeriesTable.LoadVoucherSeriesConfig(g_Master.MasterSeriesName2Code(ReportFilters.Item(0), 4), "OptionalWindow", 0)
+            g_VoucherSeries = g_VoucherSeriesTable.LoadVoucherSeriesConfig(g_Master.MasterSeriesName2Code(ReportFilters.Item(0), 31), "OptionalWindow", 0)
             If g_VoucherSeries.OptFld = 1 Then
                 bFound1 = True
             ElseIf g_VoucherSeries.OptFld = 2 Then
@@ -592,8 +592,6 @@ Partial Public Class ReportTransactionList
                     qrystr = qrystr & " and seriescode <> 1488  "
                 End If
             Else
-                ' The single-series code is looked up with 31 here, while the optional field
-                ' config above used 4.
                 qrystr = qrystr & " and seriescode = " & g_Master.MasterSeriesName2Code(ReportFilters.Item(0), 31) & "  "
             End If
 
@@ -791,7 +789,7 @@ Partial Public Class ReportTransactionList
                 ' Detail rows follow straight after their item line. Their text goes in slot 4,
                 ' which is Item Name when filter 11 is "N" and To when it is "Y".
                 If ReportFilters.Item(5) = "Y" Then
-                    tserialstr = "select serialno,vchtype,mainqty,v3 from itemserialnumer where itemcode=" & rd_serial.Fields("mastercode1").Value & " and vchtype=" & 5 & " and vchcode=" & rd_serial.Fields("vchcode").Value & " "
+                    tserialstr = "select serialno,vchtype,mainqty,v3 from itemserialnumer where itemcode=" & rd_serial.Fields("mastercode1").Value & " and vchtype=" & 31 & " and vchcode=" & rd_serial.Fields("vchcode").Value & " "
                     tserialstr = tserialstr & " and dated >= " & getDateForDB(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & getDateForDB(CDate(ReportFilters.Item(2)), 0, False) & " "
                     Dim rs_serial As New ADODB.Recordset
                     rs_serial = g_General.RunSqlQueryReturn(tserialstr, 1)
@@ -873,7 +871,7 @@ Partial Public Class ReportTransactionList
 
                 If ReportFilters.Item(6) = "Y" Then
                     'rs_batch
-                    tbatchstr = "select batchno,vchtype,mainqty,v3 from batchdetails where mastercode2=" & rd_serial.Fields("mastercode1").Value & " and vchtype=" & 5 & " and vchcode=" & rd_serial.Fields("vchcode").Value & ""
+                    tbatchstr = "select batchno,vchtype,mainqty,v3 from batchdetails where mastercode2=" & rd_serial.Fields("mastercode1").Value & " and vchtype=" & 31 & " and vchcode=" & rd_serial.Fields("vchcode").Value & ""
                     tbatchstr = tbatchstr & " and dated >= " & getDateForDB(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & getDateForDB(CDate(ReportFilters.Item(2)), 0, False) & " "
                     Dim rs_batch As New ADODB.Recordset
                     rs_batch = g_General.RunSqlQueryReturn(tbatchstr, 1)
@@ -986,7 +984,7 @@ Partial Public Class ReportTransactionList
                         ptype = varrs.Fields("numberofparameter").Value
 
                         tpara = "Select para1,para2,para3,para4,para5, mainqty,(select name from master1 as ms where ms.code in(select v1 from master1 as m where m.code=" & rd_serial.Fields("mastercode1").Value & ")) as munit from itemparameterdetails where itemcode=" & rd_serial.Fields("mastercode1").Value & ""
-                        tpara = tpara & " and vchcode=" & rd_serial.Fields("Vchcode").Value & " and vchtype=" & 5 & " "
+                        tpara = tpara & " and vchcode=" & rd_serial.Fields("Vchcode").Value & " and vchtype=" & 31 & " "
 
                         tpara = tpara & " and dated >= " & getDateForDB(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & getDateForDB(CDate(ReportFilters.Item(2)), 0, False) & " "
 
@@ -1090,7 +1088,7 @@ Partial Public Class ReportTransactionList
                 ' "MRP:" in front of the value.
                 If ReportFilters.Item(8) = "Y" Then
                     'rs_MRP
-                    tMRPstr = "select mrp,vchtype,mainqty,v3 from itemmrpwisedetails where itemcode=" & rd_serial.Fields("mastercode1").Value & " and vchtype=" & 5 & " and vchcode=" & rd_serial.Fields("vchcode").Value & " "
+                    tMRPstr = "select mrp,vchtype,mainqty,v3 from itemmrpwisedetails where itemcode=" & rd_serial.Fields("mastercode1").Value & " and vchtype=" & 31 & " and vchcode=" & rd_serial.Fields("vchcode").Value & " "
                     tMRPstr = tMRPstr & " and dated >= " & getDateForDB(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & getDateForDB(CDate(ReportFilters.Item(2)), 0, False) & " "
                     Dim rs_MRP As New ADODB.Recordset
                     rs_MRP = g_General.RunSqlQueryReturn(tMRPstr, 1)
