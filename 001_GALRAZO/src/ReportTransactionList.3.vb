@@ -66,11 +66,21 @@ Partial Public Class ReportTransactionList
         Dim show19 As Boolean
         Dim show20 As Boolean
 
+        ' AccountType is the vchtype used in every query below. An unknown ReportID leaves it at
+        ' 0.
+        Dim AccountType As Long = 0
+        If ReportID = "RecList" Then AccountType = 14
+        If ReportID = "PayList" Then AccountType = 19
+        If ReportID = "JourList" Then AccountType = 16
+        If ReportID = "ContraList" Then AccountType = 15
+        If ReportID = "DrNoteList" Then AccountType = 17
+        If ReportID = "CrNoteList" Then AccountType = 18
+
         ' OptFld is the number of optional fields set up for the series. Fields 1 to OptFld are
         ' shown; for example, OptFld = 3 shows the first three. Any value outside 1 to 20 leaves
         ' all twenty hidden.
         If ReportFilters(0) <> "--All Series--" Then
-            tmpOptionalName = modVoucherConfig.LoadVoucherSeriesConfig(MasterHelper.MasterSeriesName2Code(ReportFilters(0), 4), "OptionalWindow", 0)
+            tmpOptionalName = modVoucherConfig.LoadVoucherSeriesConfig(MasterHelper.MasterSeriesName2Code(ReportFilters(0), AccountType), "OptionalWindow", 0)
             If tmpOptionalName.OptFld = 1 Then
                 show1 = True
             ElseIf tmpOptionalName.OptFld = 2 Then
@@ -318,16 +328,6 @@ Partial Public Class ReportTransactionList
 
         Dim i As Integer = 0
         Dim ColPos As Integer = 0
-
-        ' AccountType is the vchtype used in every query below. An unknown ReportID leaves it at
-        ' 0.
-        Dim AccountType As Long = 0
-        If ReportID = "RecList" Then AccountType = 14
-        If ReportID = "PayList" Then AccountType = 19
-        If ReportID = "JourList" Then AccountType = 16
-        If ReportID = "ContraList" Then AccountType = 15
-        If ReportID = "DrNoteList" Then AccountType = 17
-        If ReportID = "CrNoteList" Then AccountType = 18
 
         '----------------------------------------
         If ReportID = "RecList" Then
