@@ -723,3 +723,100 @@ Public Class PartJTestsH3
         Assert.Equal({"05-10-2024|S/R|Ram Traders|Shirt|1.00|Pcs|R1|R2"}, Rows(L))
     End Sub
 End Class
+
+''' <summary>
+''' The lists of ReportTransactionList that look further than PartJTests does: one series chosen,
+''' and the detail lines of an item. Each test adds its own vouchers to JListsCompany, in August
+''' 2024, when the fixture has none.
+''' </summary>
+Public Class PartJTestsH8
+    Implements IClassFixture(Of JListsCompany), IDisposable
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+
+    Public Sub New(ByVal Fixture As JListsCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    ''' <summary>Runs list Proc over August 2024 as PartJTests' Run does, series Series, the filters of Spec ("index=value;..." over all "N").</summary>
+    Private Function Run(ByVal Proc As String, ByVal Series As String, ByVal Spec As String) As Windows.Forms.ListView
+        Dim Reports As Type = GetType(AppGlobals).Assembly.GetType("GALRAZO.ReportTransactionList", True)
+        Dim M As Reflection.MethodInfo = Reports.GetMethod(Proc)
+        Dim RF As New ArrayList(Enumerable.Repeat(Of Object)("N", 30).ToArray())
+        RF(0) = Series : RF(1) = #8/1/2024# : RF(2) = #8/31/2024# : RF(3) = "Name" : RF(4) = "Name"
+        For Each Part As String In Spec.Split(";"c)
+            If Part <> "" Then RF(CInt(Part.Split("="c)(0))) = Part.Split("="c)(1)
+        Next
+        Dim List As New Windows.Forms.ListView
+        Dim Ps() As Reflection.ParameterInfo = M.GetParameters()
+        Dim Args(Ps.Length - 1) As Object
+        For i As Integer = 0 To Ps.Length - 1
+            Select Case Ps(i).Name
+                Case "MastList" : Args(i) = List
+                Case "PrgressBar" : Args(i) = New Windows.Forms.ProgressBar
+                Case "ReportFilters" : Args(i) = RF
+                Case "Throw_Total_Footer" : Args(i) = New String(49) {}
+                Case "SelectedMaster" : Args(i) = New String() {}
+                Case "RefreshReport" : Args(i) = New Windows.Forms.CheckBox
+                Case "ReportReload" : Args(i) = False
+                Case Else : Args(i) = New Windows.Forms.Label
+            End Select
+        Next
+        AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedAccount = "" : AppGlobals.TempSelectedMC = ""
+        AppGlobals.reportAbort = False
+        M.Invoke(Activator.CreateInstance(Reports), Args)
+        Return List
+    End Function
+
+    ''' <summary>
+    ''' Packing list PL/2 (5-Aug, Shirt 2 for Ram Traders, packing sale S/1) in series Packing Main
+    ''' (the series screen, outside this project, keeps its voucher type, 35, in V1): the list of that
+    ''' one series shows it.
+    ''' </summary>
+    <Fact>
+    Public Sub PackingListOfOneSeriesShowsItsVouchers()
+        Dim Series As New MasterConfig.udtMasterGeneral
+        Series.Name = "Packing Main" : Series.PrintName = Series.Name : Series.MasterType = MasterConfig.eMasterType.Voucher_Type
+        Assert.Equal("Saved", Co.Config.SetGeneralMaster(Series, "Admin"))
+        DatabaseHandles.Connection2.Execute("UPDATE Master1 SET V1 = " & PACKING_LIST & " WHERE Code = " & Co.Config.AfterSaveMasterCode)
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, PACKING_LIST, "PL/2", #8/5/2024#, Co.Code("Ram Traders"), 0, {New Object() {Co.Code("Shirt"), 2.0, 500.0}}, Nothing)
+        H.SeriesCode = Co.Config.AfterSaveMasterCode
+        Dim PL As Long = New InventryVoucherUDT().SaveInvVoucher(H, PACKING_LIST, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        ' What the packing screen, outside this project, adds: sale S/1 packed (Tran1 ExternalVchCode,
+        ' PackStatus 1), its 2 Shirt packed as 2 Pcs (V33, V34) in carton BOX-1 marked GS-01.
+        DatabaseHandles.Connection2.Execute("UPDATE Tran1 SET ExternalVchCode = " & Co.Code("S/1") & ", PackStatus = 1 WHERE VchCode = " & PL)
+        DatabaseHandles.Connection2.Execute("UPDATE Tran2 SET V33 = 2, V34 = " & Co.Code("Pcs") & ", T24 = 'BOX-1', T25 = 'GS-01' WHERE VchCode = " & PL)
+        Dim List As Windows.Forms.ListView = Run("LoadPackingListList", "Packing Main", "")
+        Assert.Equal(1, List.Items.Count)
+        ' Its sale's type has no short name here: no series of sales keeps one (V1 9, its Alias).
+        Assert.Equal("05-08-2024|PL/2|Ram Traders|Shirt|2.00|Pcs|2.00|Pcs|BOX-1|GS-01|Packed|S/1|", Row(List, 0))
+    End Sub
+
+    ''' <summary>
+    ''' Indent IN/2 (5-Aug, in-house): Shirt 6, all of colour Red, for Main Store out of Trouser 3.
+    ''' Garments, Shirt's group, keeps its own parameters (Colour; ParameterConfig, which only the
+    ''' setup screen writes). With the parameter details asked for, both indent lists show Shirt's
+    ''' colour line under it.
+    ''' </summary>
+    <Theory>
+    <InlineData("loadIndentList")>
+    <InlineData("loadIndentList_Old")>
+    Public Sub IndentListShowsTheParametersOfItsLines(ByVal Proc As String)
+        If Not Co.Code.ContainsKey("IN/2") Then
+            AccountingVoucherUDT.RunParamQuery("INSERT INTO ParameterConfig (ItemGrpCode, NumberOfParameter, P1) VALUES (?, 1, 'Colour')", New Object() {Co.Code("Garments")})
+            Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, INDENT, "IN/2", #8/5/2024#, 0, 0, {New Object() {Co.Code("Shirt"), 6.0, 500.0}}, Nothing, 0, {New Object() {Co.Code("Trouser"), 3.0, 850.0}})
+            H.Rectype = 37
+            H.GridInfo(0).udtVchItemMCBinRef(0).udtItmParameterRef = {New NewMasterService.udtItmParameterDetails With {.Para1 = "Red", .MainQty = 6}}
+            Co.Code("IN/2") = New InventryVoucherUDT().SaveInvVoucher(H, INDENT, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        End If
+        Dim List As Windows.Forms.ListView = Run(Proc, "--All Series--", "7=Y")
+        Assert.Equal("05-08-2024|IN/2|Main Store|Main Store|Shirt|6.00| / ||||***** Parameters wise details *****|| / ||||P1(Colour) : Red , Qty : 6.00(Pcs)||",
+                     String.Join(" / ", Enumerable.Range(0, List.Items.Count).Select(Function(i) Row(List, i))))
+    End Sub
+End Class
