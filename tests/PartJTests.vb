@@ -726,8 +726,8 @@ End Class
 
 ''' <summary>
 ''' The lists of ReportTransactionList that look further than PartJTests does: one series chosen,
-''' and the detail lines of an item. Each test adds its own vouchers to JListsCompany, in August
-''' 2024, when the fixture has none.
+''' the detail lines of an item, the optional fields. Each test adds its own vouchers to
+''' JListsCompany, in August or September 2024, when the fixture has none.
 ''' </summary>
 Public Class PartJTestsH8
     Implements IClassFixture(Of JListsCompany), IDisposable
@@ -744,12 +744,15 @@ Public Class PartJTestsH8
         Threading.Thread.CurrentThread.CurrentCulture = Culture
     End Sub
 
-    ''' <summary>Runs list Proc over August 2024 as PartJTests' Run does, series Series, the filters of Spec ("index=value;..." over all "N").</summary>
-    Private Function Run(ByVal Proc As String, ByVal Series As String, ByVal Spec As String) As Windows.Forms.ListView
+    ''' <summary>
+    ''' Runs list Proc over the month of 2024 Month (August unless given) as PartJTests' Run does,
+    ''' series Series, ReportID ReportID, the filters of Spec ("index=value;..." over all "N").
+    ''' </summary>
+    Private Function Run(ByVal Proc As String, ByVal Series As String, ByVal Spec As String, Optional ByVal Month As Integer = 8, Optional ByVal ReportID As String = "") As Windows.Forms.ListView
         Dim Reports As Type = GetType(AppGlobals).Assembly.GetType("GALRAZO.ReportTransactionList", True)
         Dim M As Reflection.MethodInfo = Reports.GetMethod(Proc)
         Dim RF As New ArrayList(Enumerable.Repeat(Of Object)("N", 30).ToArray())
-        RF(0) = Series : RF(1) = #8/1/2024# : RF(2) = #8/31/2024# : RF(3) = "Name" : RF(4) = "Name"
+        RF(0) = Series : RF(1) = New Date(2024, Month, 1) : RF(2) = New Date(2024, Month, 1).AddMonths(1).AddDays(-1) : RF(3) = "Name" : RF(4) = "Name"
         For Each Part As String In Spec.Split(";"c)
             If Part <> "" Then RF(CInt(Part.Split("="c)(0))) = Part.Split("="c)(1)
         Next
@@ -765,6 +768,7 @@ Public Class PartJTestsH8
                 Case "SelectedMaster" : Args(i) = New String() {}
                 Case "RefreshReport" : Args(i) = New Windows.Forms.CheckBox
                 Case "ReportReload" : Args(i) = False
+                Case "ReportID" : Args(i) = ReportID
                 Case Else : Args(i) = New Windows.Forms.Label
             End Select
         Next
@@ -819,4 +823,48 @@ Public Class PartJTestsH8
         Assert.Equal("05-08-2024|IN/2|Main Store|Main Store|Shirt|6.00| / ||||***** Parameters wise details *****|| / ||||P1(Colour) : Red , Qty : 6.00(Pcs)||",
                      String.Join(" / ", Enumerable.Range(0, List.Items.Count).Select(Function(i) Row(List, i))))
     End Sub
+    ''' <summary>
+    ''' In September two vouchers of a kind, the first with optional fields (the last, Op20, "Truck
+    ''' 7"; VchOtherInfo, which the voucher screen outside this project writes), the next without:
+    ''' receipts R/8 and R/9 (Cash 100 from Ram Traders), stock counts PS/2 and PS/3 (Shirt 1),
+    ''' indents IN/3 and IN/4 (Shirt 1 out of Trouser 1). With the optional fields shown, each row's
+    ''' last column (Op20) holds its own voucher's, blank for the second voucher and the narration
+    ''' rows (with and without narrations for the receipts, with and without item lines for the
+    ''' stock counts); Rows gives the rows as Shown does.
+    ''' </summary>
+    <Theory>
+    <InlineData("LoadInvReport_Rec_CrnoteList", "RecList", "5=All;8=Y", "02-09-2024|R/8|Cash|100.00|||..|Truck 7 / ||Ram Traders||100.00||..|Truck 7 / 03-09-2024|R/9|Cash|100.00|||..| / ||Ram Traders||100.00||..|")>
+    <InlineData("LoadInvReport_Rec_CrnoteList", "RecList", "5=All;7=Y;8=Y", "02-09-2024|R/8|Cash|100.00|||..|Truck 7 / ||Ram Traders||100.00||..|Truck 7 / ||Voucher R/8||||..| / 03-09-2024|R/9|Cash|100.00|||..| / ||Ram Traders||100.00||..| / ||Voucher R/9||||..|")>
+    <InlineData("LoadPStkVerificationList", "", "3=Y;10=Y", "02-09-2024|PS/2|Main Store|Item|Shirt|1.00|Pcs|..|Truck 7 / 03-09-2024|PS/3|Main Store|Item|Shirt|1.00|Pcs|..|")>
+    <InlineData("LoadPStkVerificationList", "", "10=Y", "02-09-2024|PS/2|Main Store|Item|..|Truck 7 / 03-09-2024|PS/3|Main Store|Item|..|")>
+    <InlineData("loadIndentList", "", "9=Y", "02-09-2024|IN/3|Main Store|Main Store|Shirt|1.00||..|Truck 7 / 03-09-2024|IN/4|Main Store|Main Store|Shirt|1.00||..|")>
+    <InlineData("loadIndentList_Old", "", "9=Y", "02-09-2024|IN/3|Main Store|Main Store|Shirt|1.00||..|Truck 7 / 03-09-2024|IN/4|Main Store|Main Store|Shirt|1.00||..|")>
+    Public Sub ListShowsEachVoucherItsOwnOptionalFields(ByVal Proc As String, ByVal ReportID As String, ByVal Spec As String, ByVal Rows As String)
+        If Not Co.Code.ContainsKey("R/8") Then
+            Dim Cash As Long = Co.Code("Cash"), Ram As Long = Co.Code("Ram Traders"), Shirt As Long = Co.Code("Shirt"), Trouser As Long = Co.Code("Trouser")
+            For Each No As String In {"R/8", "R/9"}
+                Co.Code(No) = VoucherFixture.SaveAcc(Co, RECEIPT, No, If(No = "R/8", #9/2/2024#, #9/3/2024#), {New Object() {Cash, -100.0}, New Object() {Ram, 100.0}}, Nothing)
+            Next
+            For Each No As String In {"PS/2", "PS/3"}
+                Co.Code(No) = VoucherFixture.SaveInv(Co, PSTK_VERIFICATION, No, If(No = "PS/2", #9/2/2024#, #9/3/2024#), 0, 0, {New Object() {Shirt, 1.0, 500.0}}, Nothing)
+            Next
+            For Each No As String In {"IN/3", "IN/4"}
+                Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, INDENT, No, If(No = "IN/3", #9/2/2024#, #9/3/2024#), 0, 0, {New Object() {Shirt, 1.0, 500.0}}, Nothing, 0, {New Object() {Trouser, 1.0, 850.0}})
+                H.Rectype = 37
+                Co.Code(No) = New InventryVoucherUDT().SaveInvVoucher(H, INDENT, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+            Next
+            For Each No As String In {"R/8", "PS/2", "IN/3"}
+                DatabaseHandles.Connection2.Execute("INSERT INTO VchOtherInfo (Vchcode, Op20) VALUES (" & Co.Code(No) & ", 'Truck 7')")
+            Next
+        End If
+        Dim List As Windows.Forms.ListView = Run(Proc, "--All Series--", Spec, 9, ReportID)
+        Assert.Equal(Rows, String.Join(" / ", Enumerable.Range(0, List.Items.Count).Select(Function(i) Shown(Row(List, i)))))
+    End Sub
+
+    ''' <summary>A row of a list ending in the 20 optional columns, with Op1 to Op19 as ".." where all are blank.</summary>
+    Private Shared Function Shown(ByVal Row As String) As String
+        Dim C() As String = Row.Split("|"c)
+        Dim Ops() As String = C.Skip(C.Length - 20).Take(19).ToArray()
+        Return String.Join("|", C.Take(C.Length - 20)) & "|" & If(Ops.All(Function(O) O = ""), "..", String.Join("|", Ops)) & "|" & C.Last()
+    End Function
 End Class
