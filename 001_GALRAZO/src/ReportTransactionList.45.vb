@@ -283,9 +283,9 @@ Partial Public Class ReportTransactionList
                 MastList.Items.Add(lvl1)
 
                 If ReportFilters.Item(4) = "Y" Then
-                    ' Serial lines are matched by item, voucher code, vchtype 5 and the same date
+                    ' Serial lines are matched by item, voucher code, vchtype 31 and the same date
                     ' range.
-                    TmpSql = "select serialno,vchtype,mainqty,v3 from itemserialnumer where itemcode=" & rsItemTemp.Fields("mastercode1").Value & " and vchtype=" & 5
+                    TmpSql = "select serialno,vchtype,mainqty,v3 from itemserialnumer where itemcode=" & rsItemTemp.Fields("mastercode1").Value & " and vchtype=" & 31
                     TmpSql = TmpSql & " and vchcode=" & rsItemTemp.Fields("vchcode").Value & " "
                     TmpSql = TmpSql & " and dated >= " & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & "  and dated <= " & DateToSql(CDate(ReportFilters.Item(1)), 0, False) & " "
                     rsItemUnderGroup = New ADODB.Recordset
@@ -361,8 +361,8 @@ Partial Public Class ReportTransactionList
                 End If
                 If ReportFilters.Item(5) = "Y" Then
                     ' Batch lines are matched on mastercode2 in batchdetails, not on itemcode,
-                    ' with the same voucher code, vchtype 5 and date range.
-                    TmpSql = "select batchno,vchtype,mainqty,v3 from batchdetails where mastercode2=" & rsItemTemp.Fields("mastercode1").Value & " and vchtype=" & 5
+                    ' with the same voucher code, vchtype 31 and date range.
+                    TmpSql = "select batchno,vchtype,mainqty,v3 from batchdetails where mastercode2=" & rsItemTemp.Fields("mastercode1").Value & " and vchtype=" & 31
                     TmpSql = TmpSql & " and vchcode=" & rsItemTemp.Fields("vchcode").Value & ""
                     TmpSql = TmpSql & " and dated >= " & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & "  and dated <= " & DateToSql(CDate(ReportFilters.Item(1)), 0, False) & " "
                     rsItemUnderGroup = New ADODB.Recordset
@@ -463,7 +463,7 @@ Partial Public Class ReportTransactionList
                         ' munit is the name of the master whose code is stored in the item's v1.
                         ' It is printed in brackets after the quantity.
                         TmpSql = "Select para1,para2,para3,para4,para5, mainqty,(select name from master1 as ms where ms.code in(select v1 from master1 as m where m.code=" & rsItemTemp.Fields("mastercode1").Value & ")) as munit from itemparameterdetails where itemcode=" & rsItemTemp.Fields("mastercode1").Value & ""
-                        TmpSql = TmpSql + " and vchcode=" & rsItemTemp.Fields("Vchcode").Value & " and vchtype=" & 5 & " "
+                        TmpSql = TmpSql + " and vchcode=" & rsItemTemp.Fields("Vchcode").Value & " and vchtype=" & 31 & " "
                         TmpSql = TmpSql + " and dated >= " & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & "  and dated <= " & DateToSql(CDate(ReportFilters.Item(1)), 0, False) & " "
                         Dim RsParaDetail As New ADODB.Recordset
 
@@ -558,7 +558,7 @@ Partial Public Class ReportTransactionList
                 If ReportFilters.Item(7) = "Y" Then
                     ' MRP lines use the same matching rules as the serial lines and are prefixed
                     ' with "MRP:".
-                    TmpSql = "select mrp,vchtype,mainqty,v3 from itemmrpwisedetails where itemcode=" & rsItemTemp.Fields("mastercode1").Value & " and vchtype=" & 5
+                    TmpSql = "select mrp,vchtype,mainqty,v3 from itemmrpwisedetails where itemcode=" & rsItemTemp.Fields("mastercode1").Value & " and vchtype=" & 31
                     TmpSql = TmpSql & " and vchcode=" & rsItemTemp.Fields("vchcode").Value & " "
                     TmpSql = TmpSql & " and dated >= " & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & "  and dated <= " & DateToSql(CDate(ReportFilters.Item(1)), 0, False) & " "
                     rsItemUnderGroup = New ADODB.Recordset
