@@ -803,27 +803,32 @@ Public Class PartJTestsH8
     End Sub
 
     ''' <summary>
-    ''' Indent IN/2 (5-Aug, in-house): Shirt 6, all of colour Red, for Main Store out of Trouser 3.
-    ''' Garments, Shirt's group, keeps its own parameters (Colour; ParameterConfig, which only the
-    ''' setup screen writes). With the parameter details asked for, both indent lists show Shirt's
-    ''' colour line under it.
+    ''' Indent IN/2 (5-Aug, in-house): Shirt 6, all of colour Red, for Main Store out of Trouser 3,
+    ''' and the same open (pending) as IN/O2, out of Shirt 6 (as the fixture's open indent), in the
+    ''' program's fixed series of open indents. Garments, Shirt's group, keeps its own parameters
+    ''' (Colour; ParameterConfig, which only the setup screen writes). With the parameter details
+    ''' asked for (Spec), the indent lists show Shirt's colour line under it.
     ''' </summary>
     <Theory>
-    <InlineData("loadIndentList")>
-    <InlineData("loadIndentList_Old")>
-    Public Sub IndentListShowsTheParametersOfItsLines(ByVal Proc As String)
+    <InlineData("loadIndentList", "7=Y", "IN/2")>
+    <InlineData("loadIndentList_Old", "7=Y", "IN/2")>
+    <InlineData("loadIndentListOpen", "0=01-08-2024;1=31-08-2024;2=Name;3=N;4=N;6=Y", "IN/O2")>
+    Public Sub IndentListShowsTheParametersOfItsLines(ByVal Proc As String, ByVal Spec As String, ByVal VchNo As String)
         If Not Co.Code.ContainsKey("IN/2") Then
             AccountingVoucherUDT.RunParamQuery("INSERT INTO ParameterConfig (ItemGrpCode, NumberOfParameter, P1) VALUES (?, 1, 'Colour')", New Object() {Co.Code("Garments")})
-            Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, INDENT, "IN/2", #8/5/2024#, 0, 0, {New Object() {Co.Code("Shirt"), 6.0, 500.0}}, Nothing, 0, {New Object() {Co.Code("Trouser"), 3.0, 850.0}})
-            H.Rectype = 37
-            H.GridInfo(0).udtVchItemMCBinRef(0).udtItmParameterRef = {New NewMasterService.udtItmParameterDetails With {.Para1 = "Red", .MainQty = 6}}
-            Co.Code("IN/2") = New InventryVoucherUDT().SaveInvVoucher(H, INDENT, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+            For Each No As String In {"IN/2", "IN/O2"}
+                Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, INDENT, No, #8/5/2024#, 0, 0, {New Object() {Co.Code("Shirt"), 6.0, 500.0}}, Nothing, 0,
+                                                                                                    {If(No = "IN/O2", New Object() {Co.Code("Shirt"), 6.0, 500.0}, New Object() {Co.Code("Trouser"), 3.0, 850.0})})
+                H.Rectype = 37 : H.SeriesCode = If(No = "IN/O2", 1488, 0)
+                H.GridInfo(0).udtVchItemMCBinRef(0).udtItmParameterRef = {New NewMasterService.udtItmParameterDetails With {.Para1 = "Red", .MainQty = 6}}
+                Co.Code(No) = New InventryVoucherUDT().SaveInvVoucher(H, INDENT, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+            Next
         End If
-        Dim List As Windows.Forms.ListView = Run(Proc, "--All Series--", "7=Y")
-        Assert.Equal("05-08-2024|IN/2|Main Store|Main Store|Shirt|6.00| / ||||***** Parameters wise details *****|| / ||||P1(Colour) : Red , Qty : 6.00(Pcs)||",
+        Dim List As Windows.Forms.ListView = Run(Proc, "--All Series--", Spec)
+        Assert.Equal("05-08-2024|" & VchNo & "|Main Store|Main Store|Shirt|6.00| / ||||***** Parameters wise details *****|| / ||||P1(Colour) : Red , Qty : 6.00(Pcs)||",
                      String.Join(" / ", Enumerable.Range(0, List.Items.Count).Select(Function(i) Row(List, i))))
     End Sub
-    ''' <summary>
+
     ''' In September two vouchers of a kind, the first with optional fields (the last, Op20, "Truck
     ''' 7"; VchOtherInfo, which the voucher screen outside this project writes), the next without:
     ''' receipts R/8 and R/9 (Cash 100 from Ram Traders), stock counts PS/2 and PS/3 (Shirt 1),
