@@ -69,7 +69,7 @@ Partial Public Class ReportTransactionList
             ' For a single series, OptFld gives the number of optional fields. The chain below
             ' turns on Opt1 up to OptN, so OptFld = 3 sets Opt1, Opt2 and Opt3. Values outside 1
             ' to 20 leave every flag False, so no caption columns are added.
-            MasterOptionalFieldTermDispatchChargeTerm = objVchSeriesConfig.LoadVoucherSeriesConfig(objMasterService.MasterSeriesName2Code(ReportFilters.Item(0), 4), "OptionalWindow", 0)
+            MasterOptionalFieldTermDispatchChargeTerm = objVchSeriesConfig.LoadVoucherSeriesConfig(objMasterService.MasterSeriesName2Code(ReportFilters.Item(0), 2), "OptionalWindow", 0)
             If MasterOptionalFieldTermDispatchChargeTerm.OptFld = 1 Then
                 Opt1 = True
             ElseIf MasterOptionalFieldTermDispatchChargeTerm.OptFld = 2 Then
