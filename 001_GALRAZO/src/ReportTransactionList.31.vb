@@ -75,7 +75,7 @@ Partial Public Class ReportTransactionList
         ' Optional field captions exist only for a single series. With "--All Series--", the flags
         ' stay False and fixed Op1 to Op20 headers are used instead.
         If ReportFilters(0) <> "--All Series--" Then
-            LoadVchOptionalItems = mDb.LoadVoucherSeriesConfig(strsqlstring.MasterSeriesName2Code(ReportFilters(0), 4), "OptionalWindow", 0)
+            LoadVchOptionalItems = mDb.LoadVoucherSeriesConfig(strsqlstring.MasterSeriesName2Code(ReportFilters(0), EnumVoucherType.DebitNote), "OptionalWindow", 0)
             ' OptFld = N turns on flags 1 to N. A value of 0 or above 20 turns none on.
             Select Case LoadVchOptionalItems.OptFld
                 Case 1 : IsOptional1 = True
