@@ -600,8 +600,6 @@ Partial Public Class ReportTransactionList
                 Exit Sub
             End If
             ' Progress is pbrCnt over all fetched rows; for example, the 3rd of 12 rows gives 25.
-            ' The serial, batch and MRP sections set pbrCnt back to 1, so the next value is
-            ' computed from 1 again.
             PrgressBar.Value = CInt((pbrCnt / rsPRList.RecordCount) * 100)
             pbrCnt = pbrCnt + 1
             'end progress bar
@@ -777,7 +775,6 @@ Partial Public Class ReportTransactionList
                         "  and dated <= " & FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                     Dim rssr As New ADODB.Recordset
                     rssr = objExecuteQuery.RunSqlQueryReturn(tmpsql1, 1)
-                    pbrCnt = 1
                     ' The heading row is added only when the detail query returns rows. Its text
                     ' goes in the Item column, with blanks for Qty, Unit and, when shown, Price
                     ' and Amount.
@@ -871,7 +868,6 @@ Partial Public Class ReportTransactionList
                         "  and dated <= " & FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                     Dim rssr As New ADODB.Recordset
                     rssr = objExecuteQuery.RunSqlQueryReturn(tmpsql1, 1)
-                    pbrCnt = 1
                     If rssr.RecordCount > 0 Then
                         strArrInf(0) = ""
                         strArrInf(1) = ""
@@ -1099,7 +1095,6 @@ Partial Public Class ReportTransactionList
                         "  and dated <= " & FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                     Dim rssr As New ADODB.Recordset
                     rssr = objExecuteQuery.RunSqlQueryReturn(tmpsql1, 1)
-                    pbrCnt = 1
                     If rssr.RecordCount > 0 Then
                         strArrInf(0) = ""
                         strArrInf(1) = ""
