@@ -436,9 +436,14 @@ Partial Public Class ReportTransactionList
         ' converted again for the heading.
         q4 = q4 & " and dated >= " & FromDate2Str(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & FromDate2Str(CDate(ReportFilters(2)), 0, False) & " "
 
-        q4 = q4 & "  group by vchcode ) as v  "
         rsTmp4 = New ADODB.Recordset
-        rsTmp4 = QueryExec.RunSqlQueryReturn(q4, 1)
+        If ReportFilters(5) <> "All" Then
+            q4 = q4 & "  and vchcode in (select vchcode from tran1 where t1=?)  group by vchcode ) as v  "
+            rsTmp4 = AccountingVoucherUDT.RunParamQuery(q4, New Object() {CStr(ReportFilters(5))})
+        Else
+            q4 = q4 & "  group by vchcode ) as v  "
+            rsTmp4 = QueryExec.RunSqlQueryReturn(q4, 1)
+        End If
         If rsTmp4.RecordCount > 0 Then
             tTotalEntry = rsTmp4.Fields("entryno").Value
         End If
