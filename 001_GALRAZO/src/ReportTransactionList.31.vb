@@ -199,6 +199,7 @@ Partial Public Class ReportTransactionList
         End If
         ' Both ends of the date range are inclusive.
         strTotalentry = strTotalentry & " and dated >= " & GetSQLDateString(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & GetSQLDateString(CDate(ReportFilters(2)), 0, False) & " "
+        If ReportFilters.Item(5) <> "All" Then strTotalentry = strTotalentry & "  and vchcode in (select vchcode from tran1 where t1=?) "
         strTotalentry = strTotalentry & "  group by vchcode "
         strTotalentry = strTotalentry & " union all "
         strTotalentry = strTotalentry & " select vchcode from tran1 where vchtype=" & EnumVoucherType.DebitNote & " and cancelled<>0"
@@ -209,9 +210,14 @@ Partial Public Class ReportTransactionList
             strTotalentry &= " and seriescode = " & strsqlstring.MasterSeriesName2Code(ReportFilters(0), EnumVoucherType.DebitNote) & "  "
         End If
         strTotalentry = strTotalentry & " and dated >= " & GetSQLDateString(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & GetSQLDateString(CDate(ReportFilters(2)), 0, False) & " "
+        If ReportFilters.Item(5) <> "All" Then strTotalentry = strTotalentry & "  and vchcode in (select vchcode from tran1 where t1=?) "
         strTotalentry = strTotalentry & "  group by vchcode) as v  "
         Dim rsTotalentry As New ADODB.Recordset
-        rsTotalentry = db.RunSqlQueryReturn(strTotalentry, 1)
+        If ReportFilters.Item(5) <> "All" Then
+            rsTotalentry = AccountingVoucherUDT.RunParamQuery(strTotalentry, New Object() {CStr(ReportFilters.Item(5)), CStr(ReportFilters.Item(5))})
+        Else
+            rsTotalentry = db.RunSqlQueryReturn(strTotalentry, 1)
+        End If
         If rsTotalentry.RecordCount > 0 Then
             Totalentry = rsTotalentry.Fields("entryno").Value
         End If
