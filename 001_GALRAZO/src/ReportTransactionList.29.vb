@@ -540,6 +540,9 @@ Partial Public Class ReportTransactionList
             ItemArray(5) = ""
             ItemArray(6) = ""
             ItemArray(7) = ""
+            For i As Integer = 8 To UBound(ItemArray)
+                ItemArray(i) = ""
+            Next
 
 
             tmpholdmsg = ""
@@ -801,6 +804,9 @@ Partial Public Class ReportTransactionList
         ' voucher's narrations would be lost without this block. If the loop ended early through
         ' reportAbort, this block is never reached.
         If ReportFilters(7) = "Y" And tmplastVchcode >= 0 Then
+            For i As Integer = 8 To UBound(ItemArray)
+                ItemArray(i) = ""
+            Next
             Dim SqlSearch1 = "select narration1 from tran1 "
             SqlSearch1 = SqlSearch1 & " where  vchcode=" & tmplastVchcode
             Dim opcnt1 As Long = 0
