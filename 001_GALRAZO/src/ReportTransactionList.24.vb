@@ -178,7 +178,7 @@ Partial Public Class ReportTransactionList
                 End If
 
                 If ReportFilters.Item(5) = "Y" Then
-                    TmpString(TmpMaxColCnt) = ItemDetailRecordset.Fields("mcname").Value
+                    If Not IsDBNull(ItemDetailRecordset.Fields("mcname").Value) Then TmpString(TmpMaxColCnt) = ItemDetailRecordset.Fields("mcname").Value
                     TmpMaxColCnt = TmpMaxColCnt + 1
                 End If
             Else
