@@ -873,3 +873,106 @@ Public Class PartJTestsH8
         Return String.Join("|", C.Take(C.Length - 20)) & "|" & If(Ops.All(Function(O) O = ""), "..", String.Join("|", Ops)) & "|" & C.Last()
     End Function
 End Class
+
+''' <summary>
+''' More of part J's lists, each over vouchers a test saves in a month of its own on JListsCompany,
+''' through the program's calls; by SQL only what no code of this project writes: a voucher's
+''' optional fields (VchOtherInfo, the voucher screen's), a voucher cancelled (Tran1.Cancelled,
+''' the cancel step's), the voucher type of a series (series config, Master1.V1).
+''' </summary>
+Public Class PartJTestsH6
+    Implements IClassFixture(Of JListsCompany), IDisposable
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly Runner As New ReportRunner
+
+    Public Sub New(ByVal Fixture As JListsCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedAccount = "" : AppGlobals.TempSelectedMC = ""
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    ''' <summary>The rows of list Proc over series Series and the month of Month, names by Name; Filters as index, value pairs over all "N".</summary>
+    Private Function Run(ByVal Proc As String, ByVal Series As String, ByVal Month As Date, ByVal ParamArray Filters() As Object) As String()
+        Dim F As New List(Of Object) From {0, Series, 1, Month, 2, Month.AddMonths(1).AddDays(-1), 3, "Name", 4, "Name"}
+        F.AddRange(Filters)
+        Return Rows(Runner.Run("ReportTransactionList", Proc, F.ToArray()))
+    End Function
+
+    ''' <summary>Each debit note's narration shows once, under its own row.</summary>
+    <Fact>
+    Public Sub DebitNoteListShowsEachNarrationOnceUnderItsVoucher()
+        Dim Shyam As Long = Co.Code("Shyam and Sons"), Purchase As Long = Co.Code("Purchase")
+        VoucherFixture.SaveAcc(Co, DR_NOTE, "DR/A", #8/5/2024#, {New Object() {Shyam, -100.0}, New Object() {Purchase, 100.0}}, Nothing)
+        VoucherFixture.SaveAcc(Co, DR_NOTE, "DR/B", #8/6/2024#, {New Object() {Shyam, -200.0}, New Object() {Purchase, 200.0}}, Nothing)
+        Assert.Equal({"05-08-2024|DR/A|Shyam and Sons|100.00|", "||Voucher DR/A||", "06-08-2024|DR/B|Shyam and Sons|200.00|", "||Voucher DR/B||"},
+                     Run("loadDebitNoteList", "--All Series--", #8/1/2024#, 5, "All", 7, "Y"))
+    End Sub
+
+    ''' <summary>
+    ''' With the optional fields shown, a voucher with a third field of "Chq 101" shows it on its
+    ''' rows; the next voucher, which has none, and the journal's narration rows show that column
+    ''' blank.
+    ''' </summary>
+    <Theory>
+    <InlineData("loadRecList", RECEIPT, 9, "5=All;8=Y", 8, "Chq 101,Chq 101,,")>
+    <InlineData("loadPayList", PAYMENT, 10, "5=All;8=Y", 8, "Chq 101,Chq 101,,")>
+    <InlineData("loadContralList", CONTRA, 11, "6=Y", 8, "Chq 101,Chq 101,,")>
+    <InlineData("loadDebitNoteList", DR_NOTE, 12, "5=All;8=Y", 7, "Chq 101,")>
+    <InlineData("loadJournalList", JOURNAL, 7, "5=All;7=Y;8=Y", 8, "Chq 101,Chq 101,,,,")>
+    Public Sub AccountListShowsOptionalFieldsOnlyOnTheirVoucher(ByVal Proc As String, ByVal VchType As Integer, ByVal Month As Integer, ByVal Spec As String, ByVal Op3 As Integer, ByVal Expected As String)
+        Dim Bank As Long = Co.Code("Bank"), Cash As Long = Co.Code("Cash")
+        Dim First As Long = VoucherFixture.SaveAcc(Co, VchType, "OF/A", New Date(2024, Month, 5), {New Object() {Bank, -100.0}, New Object() {Cash, 100.0}}, Nothing)
+        VoucherFixture.SaveAcc(Co, VchType, "OF/B", New Date(2024, Month, 6), {New Object() {Cash, -200.0}, New Object() {Bank, 200.0}}, Nothing)
+        DatabaseHandles.Connection2.Execute("INSERT INTO VchOtherInfo (Vchcode, Op3) VALUES (" & First & ", 'Chq 101')")
+        Dim Filters As New List(Of Object)
+        For Each Part As String In Spec.Split(";"c)
+            Filters.Add(CInt(Part.Split("="c)(0))) : Filters.Add(Part.Split("="c)(1))
+        Next
+        Dim Shown() As String = Run(Proc, "--All Series--", New Date(2024, Month, 1), Filters.ToArray())
+        Dim Thirds() As String = Shown.Select(Function(R) R.Split("|"c)(Op3)).ToArray()
+        Assert.Equal(Expected, String.Join(",", Thirds))
+    End Sub
+
+    ''' <summary>
+    ''' With the material centre column on, a purchase and a purchase return whose line has no
+    ''' material centre (as in a company that keeps none) show that cell blank.
+    ''' </summary>
+    <Theory>
+    <InlineData("LoadPurchaseList", PURCHASE, "P/N")>
+    <InlineData("loadPurchaseReturn", PURCHASE_RETURN, "PR/N")>
+    Public Sub PurchaseListsShowALineWithoutMaterialCentre(ByVal Proc As String, ByVal VchType As Integer, ByVal VchNo As String)
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, VchType, VchNo, #11/5/2024#, Co.Code("Shyam and Sons"), Co.Code("GST Purchase"), {New Object() {Co.Code("Shirt"), 2.0, 450.0}}, Nothing)
+        H.MatCent = 0 : H.GridInfo(0).MatCentCode = 0 : H.GridInfo(0).udtVchItemMCBinRef(0).MCCode = 0
+        Call New InventryVoucherUDT().SaveInvVoucher(H, VchType, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        Assert.Equal({"05-11-2024|" & VchNo & "|Shyam and Sons||Shirt|2.00|Pcs"}, Run(Proc, "--All Series--", #11/1/2024#, 5, "Y"))
+    End Sub
+
+    ''' <summary>
+    ''' The job work list of series JW Main leaves out a cancelled job work voucher of the
+    ''' program's default series.
+    ''' </summary>
+    <Fact>
+    Public Sub JobWorkListOfASeriesLeavesOutCancelledVouchersOfOtherSeries()
+        Dim Series As New MasterConfig.udtMasterGeneral
+        Series.Name = "JW Main" : Series.PrintName = Series.Name : Series.MasterType = MasterConfig.eMasterType.Voucher_Type
+        Assert.Equal("Saved", Co.Config.SetGeneralMaster(Series, "Admin"))
+        Dim JW As Long = Co.Config.AfterSaveMasterCode
+        DatabaseHandles.Connection2.Execute("UPDATE Master1 SET V1 = " & JOB_WORK_TRANSFER & " WHERE Code = " & JW)
+        Dim Shyam As Long = Co.Code("Shyam and Sons"), Shirt As Long = Co.Code("Shirt"), Trouser As Long = Co.Code("Trouser")
+        ' JW/A moves Trouser 1 out for Shirt 2; JW/C, of the default series, is kept without lines
+        ' (as a cancelled voucher is) and cancelled.
+        For Each T As Object() In {New Object() {"JW/A", JW, New Object() {New Object() {Shirt, 2.0, 500.0}}, New Object() {New Object() {Trouser, 1.0, 850.0}}}, New Object() {"JW/C", 0L, New Object() {}, Nothing}}
+            Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, JOB_WORK_TRANSFER, T(0), #10/7/2024#, Shyam, 0, T(2), Nothing, 0, T(3))
+            H.SeriesCode = T(1)
+            Co.Code(T(0)) = New InventryVoucherUDT().SaveInvVoucher(H, JOB_WORK_TRANSFER, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        Next
+        DatabaseHandles.Connection2.Execute("UPDATE Tran1 SET Cancelled = -1 WHERE VchCode = " & Co.Code("JW/C"))
+        Assert.Equal({"07-10-2024|JW/A|Main Store|Main Store|Shirt|2.00|", "||||||"}, Run("loadJobWrkTranList", "JW Main", #10/1/2024#, 9, "Y"))
+    End Sub
+End Class
