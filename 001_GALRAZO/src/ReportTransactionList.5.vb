@@ -90,7 +90,7 @@ Partial Public Class ReportTransactionList
         Dim TenthAddnFld As Boolean
 
         If ReportFilters(0) <> "--All Series--" Then
-            pubSeriesConfig = vchcfg.LoadVoucherSeriesConfig(mastsrv.MasterSeriesName2Code(ReportFilters(0), 4), "OptionalWindow", 0)
+            pubSeriesConfig = vchcfg.LoadVoucherSeriesConfig(mastsrv.MasterSeriesName2Code(ReportFilters(0), 12), "OptionalWindow", 0)
             ' OptFld = N turns on the first N flags, and each flag maps to udtMasterOptionalFld
             ' index N-1; ThirdAddnFld through TenthAddnFld cover indexes 12 to 19. Any value
             ' outside 1 to 20 leaves every flag False, so no named optional column is added.
