@@ -73,7 +73,7 @@ Partial Public Class ReportTransactionList
             ' Batch, mfg and Expiry, which then add the captions of udtMasterOptionalFld(0) to
             ' (2). Any value outside 1 to 20 leaves every flag off and adds no caption columns.
             If ReportFilters.Item(0) <> "--All Series--" Then
-                SeriesConfig = VoucherSettings.LoadVoucherSeriesConfig(MasterLookup.MasterSeriesName2Code(CStr(ReportFilters.Item(0)), 4), "OptionalWindow", 0)
+                SeriesConfig = VoucherSettings.LoadVoucherSeriesConfig(MasterLookup.MasterSeriesName2Code(CStr(ReportFilters.Item(0)), 9), "OptionalWindow", 0)
                 If SeriesConfig.OptFld = 1 Then
                     Batch = True
                 ElseIf SeriesConfig.OptFld = 2 Then
