@@ -69,7 +69,7 @@ Partial Public Class ReportTransactionList
         Dim StrOP19 As Boolean = False
         Dim StrOP20 As Boolean = False
         If ReportFilters.Item(0) <> "--All Series--" Then
-            tmpVchSeriesConfig = VchSeries.LoadVoucherSeriesConfig(Master1.MasterSeriesName2Code(ReportFilters.Item(0), 4), "OptionalWindow", 0)
+            tmpVchSeriesConfig = VchSeries.LoadVoucherSeriesConfig(Master1.MasterSeriesName2Code(ReportFilters.Item(0), BillPrefixes.ProductionVoucher), "OptionalWindow", 0)
             If tmpVchSeriesConfig.OptFld = 1 Then
                 StrOP1 = True
             ElseIf tmpVchSeriesConfig.OptFld = 2 Then
