@@ -70,7 +70,7 @@ Partial Public Class ReportTransactionList
 
         If ReportFilters.Item(0) <> "--All Series--" Then
 
-            rsVSC = objVSC.LoadVoucherSeriesConfig(objMasterConfig.MasterSeriesName2Code(ReportFilters.Item(0), 4), "OptionalWindow", 0)
+            rsVSC = objVSC.LoadVoucherSeriesConfig(objMasterConfig.MasterSeriesName2Code(ReportFilters.Item(0), 30), "OptionalWindow", 0)
             ' OptFld = N turns on flags 1 to N, so 3 shows the first three optional fields. Any
             ' value outside 1 to 20 leaves every flag False.
             If rsVSC.OptFld = 1 Then
