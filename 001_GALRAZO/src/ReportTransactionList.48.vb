@@ -89,7 +89,7 @@ Partial Public Class ReportTransactionList
         ' only when one series is chosen. For All Series, generic Op1..Op20 headers are used
         ' instead.
         If ReportFilters(0) <> "--All Series--" Then
-            VchSeriesConfig = ObjVoucherSeries.LoadVoucherSeriesConfig(ObjMasterFunctions.MasterSeriesName2Code(ReportFilters(0), 4), "OptionalWindow", 0)
+            VchSeriesConfig = ObjVoucherSeries.LoadVoucherSeriesConfig(ObjMasterFunctions.MasterSeriesName2Code(ReportFilters(0), 42), "OptionalWindow", 0)
             ' OptFld = N turns on the first N optional fields. For example, OptFld = 3 shows
             ' fields 1 to 3. Any value outside 1..20 leaves every flag False, so no optional
             ' columns are added.
@@ -517,8 +517,6 @@ Partial Public Class ReportTransactionList
                 SQLQuery = SQLQuery + " and seriescode in (" & SeriesGroupCodes & ") "
             End If
         Else
-            ' Here the series name is resolved with type 42, while the optional-field
-            ' configuration above was looked up with type 4.
             SQLQuery = SQLQuery + " and seriescode = " & ObjMasterFunctions.MasterSeriesName2Code(ReportFilters(0), 42) & "  "
         End If
         ' Series code 1489 is always excluded, whatever series filter is chosen.
