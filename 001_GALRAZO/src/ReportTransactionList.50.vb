@@ -43,7 +43,7 @@ Partial Public Class ReportTransactionList
             Dim op19 As Boolean
             Dim op20 As Boolean
             If ReportFilters(0) <> "--All Series--" Then
-                udtMasterOptionsalFld = LoadVoucherSeriesConfig(MasterSeriesName2Code(ReportFilters(0), 4), "OptionalWindow", 0)
+                udtMasterOptionsalFld = LoadVoucherSeriesConfig(MasterSeriesName2Code(ReportFilters(0), 40), "OptionalWindow", 0)
                 If udtMasterOptionsalFld.OptFld = 1 Then
                     op1 = True
                 ElseIf udtMasterOptionsalFld.OptFld = 2 Then
