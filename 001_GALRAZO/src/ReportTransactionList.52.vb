@@ -59,7 +59,7 @@ Partial Public Class ReportTransactionList
             If ReportFilters.Item(0) <> "--All Series--" Then
                 ' VchSeriesCfg is set only for a single series, and its captions are read later
                 ' only under the same test.
-                VchSeriesCfg = gVoucherConfig.LoadVoucherSeriesConfig(gMasterService.MasterSeriesName2Code(ReportFilters.Item(0), 4), "OptionalWindow", 0)
+                VchSeriesCfg = gVoucherConfig.LoadVoucherSeriesConfig(gMasterService.MasterSeriesName2Code(ReportFilters.Item(0), 41), "OptionalWindow", 0)
                 ' OptFld n turns on caption slots 0 to n-1; for example, OptFld 3 shows captions
                 ' 0, 1 and 2. Values outside 1 to 20, and the all-series case, leave every flag
                 ' False.
