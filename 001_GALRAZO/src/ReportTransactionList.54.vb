@@ -33,7 +33,7 @@ Partial Public Class ReportTransactionList
         Dim RF29 As Boolean = False, RF30 As Boolean = False
 
         If ReportFilters(0) <> "--All Series--" Then
-            VchConfig = LoadVoucherSeriesConfig(MasterSeriesName2Code(CStr(ReportFilters(0)), 4), "OptionalWindow", 0)
+            VchConfig = LoadVoucherSeriesConfig(MasterSeriesName2Code(CStr(ReportFilters(0)), 26), "OptionalWindow", 0)
             If VchConfig.OptFld = 1 Then
                 RF4 = True
             ElseIf VchConfig.OptFld = 2 Then
