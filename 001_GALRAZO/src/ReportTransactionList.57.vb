@@ -46,7 +46,7 @@ Partial Public Class ReportTransactionList
         If ReportFilters.Item(0) <> "--All Series--" Then
 
             ' The series name is turned into a code before the series setup is loaded.
-            VoucherSeriesSetup = SeriesConfigLoader.LoadVoucherSeriesConfig(MasterLookup.MasterSeriesName2Code(ReportFilters.Item(0), 4), "OptionalWindow", 0)
+            VoucherSeriesSetup = SeriesConfigLoader.LoadVoucherSeriesConfig(MasterLookup.MasterSeriesName2Code(ReportFilters.Item(0), 19), "OptionalWindow", 0)
 
             ' OptFld = N turns on the first N optional fields. Field k maps to
             ' udtMasterOptionalFld(k - 1). A value outside 1 to 20 turns none on.
