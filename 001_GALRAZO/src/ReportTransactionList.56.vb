@@ -48,7 +48,7 @@ Partial Public Class ReportTransactionList
             ' udtmasterOptionalDesc is loaded only when a single series is chosen. Under --All
             ' Series-- it keeps whatever it held before, and the generic Op1 to Op20 captions are
             ' used instead.
-            udtmasterOptionalDesc = VoucherCnfg.LoadVoucherSeriesConfig(masterSrv.MasterSeriesName2Code(ReportFilters.Item(0), MasterType.VoucherSeries), "OptionalWindow", 0)
+            udtmasterOptionalDesc = VoucherCnfg.LoadVoucherSeriesConfig(masterSrv.MasterSeriesName2Code(ReportFilters.Item(0), If(ReportFilters.Item(5) = "Sale Quotation", SALE_QUOTATION, If(ReportFilters.Item(5) = "Purchase Quotation", PURCHASE_QUOTATION, GetVoucherTypeCode(ReportFilters.Item(5))))), "OptionalWindow", 0)
             If udtmasterOptionalDesc.OptFld = 1 Then
                 Dis1 = True
             ElseIf udtmasterOptionalDesc.OptFld = 2 Then
