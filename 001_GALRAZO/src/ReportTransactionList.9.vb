@@ -239,9 +239,7 @@ Partial Public Class ReportTransactionList
             ' Runs after every column exists, so it works on the final column set.
             Call ResizeListViewColumn("SalesList", MastList)
 
-            ' The array is reused for every row, and each row rewrites only the slots it sets.
-            ' Slots 0 to 9 are cleared per result row, and any higher slot a row does not set
-            ' keeps its earlier value.
+            ' The array is reused for every row, and every slot is cleared per result row.
             ReDim ArrFieldValues(90)
 
             Dim VchCount As Long = 0
@@ -373,8 +371,7 @@ Partial Public Class ReportTransactionList
                 ' The value is the row position as a percentage of the result, so the 3rd of 12
                 ' rows shows 25.
                 PrgressBar.Value = (EntryCounter / rs.RecordCount) * 100 : EntryCounter = EntryCounter + 1
-                ' Only the first ten slots are cleared here. Later slots are overwritten by
-                ' position as the row is built.
+                ' Every slot is cleared here, so a row shows only the values it writes.
                 ArrFieldValues(0) = ""
                 ArrFieldValues(1) = ""
                 ArrFieldValues(2) = ""
@@ -386,6 +383,9 @@ Partial Public Class ReportTransactionList
                 ArrFieldValues(7) = ""
                 ArrFieldValues(8) = ""
                 ArrFieldValues(9) = ""
+                For ClearIndex As Integer = 10 To UBound(ArrFieldValues)
+                    ArrFieldValues(ClearIndex) = ""
+                Next
 
                 ' When cancel is NULL, Cancledflg keeps the value from the previous row rather
                 ' than resetting to 0.
