@@ -444,10 +444,8 @@ Partial Public Class ReportTransactionList
         MastList.MultiSelect = True
         FormatReportListLayout("ProductionList", MastList)
 
-        ' Holds one row of cell texts, with 201 slots. Only slots 0 to 10 are cleared at the start
-        ' of each row, so any higher slot keeps what the previous row left unless this row writes
-        ' it. The ListViewItem receives every slot, and slots beyond the defined columns are not
-        ' displayed.
+        ' Holds one row of cell texts, with 201 slots, all cleared at the start of each row. The
+        ' ListViewItem receives every slot, and slots beyond the defined columns are not displayed.
         Dim ListArr(200) As String
         ' Gtot is the voucher count from the count query. Gtot1 rises only when a new consumed
         ' voucher starts, so a voucher with only generated lines does not move it. Both are
@@ -574,6 +572,9 @@ Partial Public Class ReportTransactionList
             ListArr(8) = ""
             ListArr(9) = ""
             ListArr(10) = ""
+            For ClearIndex As Integer = 11 To UBound(ListArr)
+                ListArr(ClearIndex) = ""
+            Next
 
             indx = 0
 
