@@ -836,7 +836,7 @@ Partial Public Class ReportTransactionList
                 If ReportFilters.Item(5) = "Y" Then
                     Dim sqlBatchDet As String
                     sqlBatchDet = "select serialno,vchtype,mainqty,v3 from itemserialnumer where itemcode=" & rsList.Fields("mastercode1").Value & " and vchtype=" & 6 & " and vchcode=" & rsList.Fields("vchcode").Value & ""
-                    SqlQuery = SqlQuery & " and dated >= " & mydateformat(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & mydateformat(CDate(ReportFilters.Item(2)), 0, False) & " "
+                    sqlBatchDet = sqlBatchDet & " and dated >= " & mydateformat(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & mydateformat(CDate(ReportFilters.Item(2)), 0, False) & " "
 
                     Dim rsBatch As New ADODB.Recordset
                     rsBatch = ExecuteQueryObject.RunSqlQueryReturn(sqlBatchDet, 1)
