@@ -544,6 +544,9 @@ Partial Public Class ReportTransactionList
             PrgressBar.Value = (ReportRowNo / rsTmpMast.RecordCount) * 100 : ReportRowNo = ReportRowNo + 1
             f(0) = "" : f(1) = "" : f(2) = "" : f(3) = "" : f(4) = "" : f(5) = "" : f(6) = ""
             f(7) = "" : f(8) = "" : f(9) = "" : f(10) = "" : f(11) = "" : f(12) = "" : f(13) = "" : f(14) = "" : f(15) = "" : f(16) = "" : f(17) = "" : f(18) = "" : f(19) = ""
+            For ClearIndex As Integer = 20 To UBound(f)
+                f(ClearIndex) = ""
+            Next
 
             ' Cancelled rows skip the column layout above. They use fixed slots 0 to 3, get no Tag
             ' and add nothing to the quantity total.
