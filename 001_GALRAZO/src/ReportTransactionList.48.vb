@@ -549,8 +549,8 @@ Partial Public Class ReportTransactionList
             PrgressBar.Value = CInt(CNT / rsHeader.RecordCount * 100)
             CNT = CNT + 1
 
-            ' Only slots 0..14 are blanked per card, and AddRow restarts at 0 so each card's cells
-            ' start at the Date column.
+            ' Every slot is blanked per card, and AddRow restarts at 0 so each card's cells start at
+            ' the Date column.
             Col_List(0) = ""
             Col_List(1) = ""
             Col_List(2) = ""
@@ -566,6 +566,9 @@ Partial Public Class ReportTransactionList
             Col_List(12) = ""
             Col_List(13) = ""
             Col_List(14) = ""
+            For ClearIndex As Integer = 15 To UBound(Col_List)
+                Col_List(ClearIndex) = ""
+            Next
             AddRow = 0
 
             ' Cards that are not cancelled get full detail. Cancelled cards go to the else branch,
