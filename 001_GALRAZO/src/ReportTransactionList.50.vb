@@ -508,6 +508,9 @@ Partial Public Class ReportTransactionList
                         MastStr(14) = ""
                         MastStr(15) = ""
                         MastStr(16) = ""
+                        For ClearIndex As Integer = 17 To UBound(MastStr)
+                            MastStr(ClearIndex) = ""
+                        Next
                         Val8 = 0
                         If Val1 <> rsTemp4.Fields("vchcode").Value Then
                             EntryNo1 = EntryNo1 + 1
