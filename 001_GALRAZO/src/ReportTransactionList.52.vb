@@ -542,6 +542,9 @@ Partial Public Class ReportTransactionList
                         tempstr(14) = ""
                         tempstr(15) = ""
                         tempstr(16) = ""
+                        For ClearIndex As Integer = 17 To UBound(tempstr)
+                            tempstr(ClearIndex) = ""
+                        Next
                         gtcnt = 0
 
                         ' This query covers a single vchcode, so only the first row of each
