@@ -532,6 +532,9 @@ Partial Public Class ReportTransactionList
             ReportCol(18) = ""
             ReportCol(19) = ""
             ReportCol(20) = ""
+            For ClearIndex As Integer = 21 To UBound(ReportCol)
+                ReportCol(ClearIndex) = ""
+            Next
 
             colmncnt = 0.0
             If RecSet.Fields("cancel").Value = 0 Then
