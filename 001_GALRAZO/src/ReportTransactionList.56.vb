@@ -478,6 +478,9 @@ Partial Public Class ReportTransactionList
             ReportFields(7) = ""
             ReportFields(8) = ""
             ReportFields(9) = ""
+            For ClearIndex As Integer = 10 To UBound(ReportFields)
+                ReportFields(ClearIndex) = ""
+            Next
 
             If IsDBNull(rstInvoice1.Fields("cancel").Value) = False Then
                 vchtype = CDbl(rstInvoice1.Fields("cancel").Value)
@@ -569,8 +572,8 @@ Partial Public Class ReportTransactionList
                 End If
                 If ReportFilters.Item(14) = "Y" Then
                     ' Extra fields come from the voucher's vchotherinfo row, so every line of a
-                    ' voucher shows the same twenty values. When no row exists, these slots are
-                    ' not written.
+                    ' voucher shows the same twenty values. When no row exists, these slots stay
+                    ' blank.
                     Dim sql2 As String = "select * from vchotherinfo where vchcode=" & rstInvoice1.Fields("vchcode").Value & ""
                     Dim rstInvoice2 As New ADODB.Recordset
                     rstInvoice2 = ExecQuery.RunSqlQueryReturn(sql2, 1)
