@@ -528,8 +528,7 @@ Partial Public Class ReportTransactionList
             PrgressBar.Value = (ReportRowCount / masterrsv.RecordCount) * 100
 
             ReportRowCount = ReportRowCount + 1
-            ' Only the first eight slots are blanked here. Higher slots keep values from the
-            ' previous row unless this row writes them again.
+            ' Every slot is blanked here, so a row shows only the values it writes.
             lvarray(0) = ""
             lvarray(1) = ""
             lvarray(2) = ""
@@ -538,6 +537,9 @@ Partial Public Class ReportTransactionList
             lvarray(5) = ""
             lvarray(6) = ""
             lvarray(7) = ""
+            For ClearIndex As Integer = 8 To UBound(lvarray)
+                lvarray(ClearIndex) = ""
+            Next
             ts = 0
             ' A change of vchcode marks the first line of a new voucher. Only that line gets date,
             ' voucher number, GST nature and mobile. Later lines of the same voucher leave those
