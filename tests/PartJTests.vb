@@ -976,3 +976,71 @@ Public Class PartJTestsH6
         Assert.Equal({"07-10-2024|JW/A|Main Store|Main Store|Shirt|2.00|", "||||||"}, Run("loadJobWrkTranList", "JW Main", #10/1/2024#, 9, "Y"))
     End Sub
 End Class
+
+''' <summary>
+''' The sales list (LoadSalesList) with optional fields on, on JListsCompany's company: sales of
+''' their own month saved through the program, their optional fields in VchOtherInfo and a
+''' series' optional-field settings in Master1 and MasterOptional (both written by screens
+''' outside this project).
+''' </summary>
+Public Class PartJTestsSalesList
+    Implements IClassFixture(Of JListsCompany), IDisposable
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly Runner As New ReportRunner
+
+    Public Sub New(ByVal Fixture As JListsCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedAccount = "" : AppGlobals.TempSelectedMC = ""
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    ''' <summary>Saves sale VchNo of Ram Traders from Main Store in series Series through the program, with one line {item, qty, price}; gives it optional fields Prefix1 to Prefix20 unless Prefix is "".</summary>
+    Private Sub SaveSale(ByVal VchNo As String, ByVal Dated As Date, ByVal Line As Object(), ByVal Prefix As String, Optional ByVal Series As Long = 0)
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, SALE, VchNo, Dated, Co.Code("Ram Traders"), Co.Code("GST Sale"), {Line}, Nothing)
+        H.SeriesCode = Series
+        Dim Code As Long = New InventryVoucherUDT().SaveInvVoucher(H, SALE, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        If Prefix = "" Then Return
+        DatabaseHandles.Connection2.Execute("INSERT INTO VchOtherInfo (Vchcode, " & String.Join(", ", Enumerable.Range(1, 20).Select(Function(i) "Op" & i)) & ") VALUES (" & Code & ", " &
+                                            String.Join(", ", Enumerable.Range(1, 20).Select(Function(i) "'" & Prefix & i & "'")) & ")")
+    End Sub
+
+    ''' <summary>
+    ''' The sales list of series Counter, a sales series whose settings keep two optional fields,
+    ''' Vehicle No and Driver, heads its optional columns with them and shows November's sale S/C
+    ''' of that series (Shirt 1 at 500) with its fields C1 and C2.
+    ''' </summary>
+    <Fact>
+    Public Sub SalesListOfASeriesHeadsItsOptionalColumnsWithTheSeriesCaptions()
+        Dim Series As New MasterConfig.udtMasterGeneral
+        Series.Name = "Counter" : Series.PrintName = Series.Name : Series.MasterType = MasterConfig.eMasterType.Voucher_Type
+        Assert.Equal("Saved", Co.Config.SetGeneralMaster(Series, "Admin"))
+        Dim Code As Long = Co.Config.AfterSaveMasterCode
+        DatabaseHandles.Connection2.Execute("UPDATE Master1 SET V1 = " & SALE & ", V14 = 2 WHERE Code = " & Code)
+        DatabaseHandles.Connection2.Execute("INSERT INTO MasterOptional (MasterCode, SrNo, Caption, Type) VALUES (" & Code & ", 1, 'Vehicle No', 1)")
+        DatabaseHandles.Connection2.Execute("INSERT INTO MasterOptional (MasterCode, SrNo, Caption, Type) VALUES (" & Code & ", 2, 'Driver', 1)")
+        SaveSale("S/C", #11/5/2024#, New Object() {Co.Code("Shirt"), 1.0, 500.0}, "C", Code)
+        Dim L As Windows.Forms.ListView = Runner.Run("ReportTransactionList", "LoadSalesList", 0, "Counter", 1, #11/1/2024#, 2, #11/30/2024#, 3, "Name", 4, "Name", 13, "Y")
+        Assert.Equal("Date|Vch No|Party Name|Item Name|Qty|Unit|Vehicle No|Driver", Columns(L))
+        Assert.Equal({"05-11-2024|S/C|Ram Traders|Shirt|1.00|Pcs|C1|C2"}, Rows(L))
+    End Sub
+
+    ''' <summary>
+    ''' With the optional fields of all series on, December's sales S/D (Shirt 1 at 500, with
+    ''' optional fields D1 to D20) and S/E (Trouser 2 at 900, with none) each show their own:
+    ''' S/E's are blank.
+    ''' </summary>
+    <Fact>
+    Public Sub SalesListShowsEachSalesOwnOptionalFields()
+        SaveSale("S/D", #12/5/2024#, New Object() {Co.Code("Shirt"), 1.0, 500.0}, "D")
+        SaveSale("S/E", #12/6/2024#, New Object() {Co.Code("Trouser"), 2.0, 900.0}, "")
+        Dim L As Windows.Forms.ListView = Runner.Run("ReportTransactionList", "LoadSalesList", 0, "--All Series--", 1, #12/1/2024#, 2, #12/31/2024#, 3, "Name", 4, "Name", 13, "Y")
+        Assert.Equal({"05-12-2024|S/D|Ram Traders|Shirt|1.00|Pcs|" & String.Join("|", Enumerable.Range(1, 20).Select(Function(i) "D" & i)),
+                      "06-12-2024|S/E|Ram Traders|Trouser|2.00|Pcs" & New String("|"c, 20)}, Rows(L))
+    End Sub
+End Class
