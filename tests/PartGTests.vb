@@ -753,7 +753,7 @@ End Class
 ''' a purchase quotation PQ/2 and a sale quotation SQ/2 of 12-Jun, each of 3 pieces at 650 with one
 ''' parameter line (Fit Slim), saved through InventryVoucherUDT.
 ''' </summary>
-Public Class PartGTestsH2
+Public Class PartGTestsQuotations
     Implements IClassFixture(Of GReportsCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany

@@ -798,7 +798,7 @@ Public Class HTwoUnitsCompany
 End Class
 
 ''' <summary>Purchase analyses on HTwoUnitsCompany.</summary>
-Public Class PartHTestsH1
+Public Class PartHTestsPurchaseAnalyses
     Implements IClassFixture(Of HTwoUnitsCompany), IDisposable
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly R As New ReportRunner()

@@ -271,11 +271,33 @@ Public Class PartJTests
     End Sub
 End Class
 
+''' <summary>Part J's filters written as text, for ReportRunner.</summary>
+Friend Module PartJFilters
+    ''' <summary>
+    ''' The filters of Spec ("index=value;..."; "S" stands for all series, the dates From and To and
+    ''' the name columns 3 and 4, "O" for the open lists' dates and name columns 2 and 3) as
+    ''' ReportRunner's index, value pairs, in Spec's order.
+    ''' </summary>
+    Friend Function SpecFilters(ByVal Spec As String, Optional ByVal From As Date = Nothing, Optional ByVal [To] As Date = Nothing) As List(Of Object)
+        Dim Filters As New List(Of Object)
+        For Each Part As String In Spec.Split(";"c)
+            If Part = "S" Then
+                Filters.AddRange(New Object() {0, "--All Series--", 1, From, 2, [To], 3, "Name", 4, "Name"})
+            ElseIf Part = "O" Then
+                Filters.AddRange(New Object() {0, From, 1, [To], 2, "Name", 3, "Name"})
+            ElseIf Part <> "" Then
+                Filters.Add(CInt(Part.Split("="c)(0))) : Filters.Add(Part.Split("="c)(1))
+            End If
+        Next
+        Return Filters
+    End Function
+End Module
+
 ''' <summary>
 ''' Part J's lists on lines the fixture's vouchers don't have: each case saves its own vouchers
 ''' (from August 2024, a month for each test) through InventryVoucherUDT in JListsCompany's company.
 ''' </summary>
-Public Class PartJTestsH4
+Public Class PartJTestsReturnsQuotationsOrdersAndGatePasses
     Implements IClassFixture(Of JListsCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
@@ -290,44 +312,10 @@ Public Class PartJTestsH4
         Threading.Thread.CurrentThread.CurrentCulture = Culture
     End Sub
 
-    ''' <summary>
-    ''' Runs list Proc as PartJTests.Run does (filters "index=value;..." over all "N", "S" for all
-    ''' series from From to To with the name columns, "O" for the open lists' dates and name
-    ''' columns), and returns the filled list.
-    ''' </summary>
+    ''' <summary>Runs list Proc with the filters of Spec over From to To (SpecFilters), no masters picked; returns the filled list.</summary>
     Private Function Run(ByVal Proc As String, ByVal Spec As String, ByVal From As Date, ByVal [To] As Date) As Windows.Forms.ListView
-        Dim Reports As Type = GetType(AppGlobals).Assembly.GetType("GALRAZO.ReportTransactionList", True)
-        Dim M As Reflection.MethodInfo = Reports.GetMethod(Proc)
-        Dim RF As New ArrayList(Enumerable.Repeat(Of Object)("N", 30).ToArray())
-        For Each Part As String In Spec.Split(";"c)
-            If Part = "S" Then
-                RF(0) = "--All Series--" : RF(1) = From : RF(2) = [To] : RF(3) = "Name" : RF(4) = "Name"
-            ElseIf Part = "O" Then
-                RF(0) = From : RF(1) = [To] : RF(2) = "Name" : RF(3) = "Name"
-            ElseIf Part <> "" Then
-                RF(CInt(Part.Split("="c)(0))) = Part.Split("="c)(1)
-            End If
-        Next
-        Dim List As New Windows.Forms.ListView
-        Dim Ps() As Reflection.ParameterInfo = M.GetParameters()
-        Dim Args(Ps.Length - 1) As Object
-        For i As Integer = 0 To Ps.Length - 1
-            Select Case Ps(i).Name
-                Case "MastList" : Args(i) = List
-                Case "PrgressBar" : Args(i) = New Windows.Forms.ProgressBar
-                Case "ReportFilters" : Args(i) = RF
-                Case "Throw_Total_Footer" : Args(i) = New String(49) {}
-                Case "SelectedMaster" : Args(i) = New String() {}
-                Case "RefreshReport" : Args(i) = New Windows.Forms.CheckBox
-                Case "ReportReload" : Args(i) = False
-                Case "ReportID" : Args(i) = ""
-                Case Else : Args(i) = New Windows.Forms.Label
-            End Select
-        Next
         AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedAccount = "" : AppGlobals.TempSelectedMC = ""
-        AppGlobals.reportAbort = False
-        M.Invoke(Activator.CreateInstance(Reports), Args)
-        Return List
+        Return New ReportRunner().Run("ReportTransactionList", Proc, SpecFilters(Spec, From, [To]).Concat({"ReportID", ""}).ToArray())
     End Function
 
     ''' <summary>Saves an inventory voucher of Main Store, Trouser 3 at 850, in series Series, after Change (when given) has altered it; returns its code.</summary>
@@ -400,7 +388,7 @@ End Class
 ''' The material receipt lists (loadMatRetList, loadMatRetListOpen) on JListsCompany's vouchers,
 ''' with the columns a line or voucher may leave empty.
 ''' </summary>
-Public Class PartJTestsH5
+Public Class PartJTestsMaterialReceipts
     Implements IClassFixture(Of JListsCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
@@ -415,29 +403,9 @@ Public Class PartJTestsH5
         Threading.Thread.CurrentThread.CurrentCulture = Culture
     End Sub
 
-    ''' <summary>
-    ''' Runs list Proc over From to To as a report window does, with the filters of Spec
-    ''' ("index=value;..." over all "N"; "S" for all series, the dates and the name columns 3 and
-    ''' 4, "O" for the open list's dates and name columns 2 and 3). Returns the filled list.
-    ''' </summary>
+    ''' <summary>Runs list Proc with the filters of Spec over From to To (SpecFilters); returns the filled list.</summary>
     Private Function Run(ByVal Proc As String, ByVal Spec As String, ByVal From As Date, ByVal [To] As Date) As Windows.Forms.ListView
-        Dim Reports As Type = GetType(AppGlobals).Assembly.GetType("GALRAZO.ReportTransactionList", True)
-        Dim RF As New ArrayList(Enumerable.Repeat(Of Object)("N", 30).ToArray())
-        For Each Part As String In Spec.Split(";"c)
-            If Part = "S" Then
-                RF(0) = "--All Series--" : RF(1) = From : RF(2) = [To] : RF(3) = "Name" : RF(4) = "Name"
-            ElseIf Part = "O" Then
-                RF(0) = From : RF(1) = [To] : RF(2) = "Name" : RF(3) = "Name"
-            ElseIf Part <> "" Then
-                RF(CInt(Part.Split("="c)(0))) = Part.Split("="c)(1)
-            End If
-        Next
-        Dim List As New Windows.Forms.ListView
-        Dim L As New Windows.Forms.Label
-        AppGlobals.reportAbort = False
-        Reports.GetMethod(Proc).Invoke(Activator.CreateInstance(Reports), New Object() {L, New Windows.Forms.ProgressBar, List, RF, New String(49) {}, L, L, L, L, L, L, L, L,
-                                                                                          New String() {}, New Windows.Forms.CheckBox, False})
-        Return List
+        Return New ReportRunner().Run("ReportTransactionList", Proc, SpecFilters(Spec, From, [To]).ToArray())
     End Function
 
     ''' <summary>
@@ -504,12 +472,12 @@ End Class
 ''' Part J's lists with more of their filters on, on JListsCompany's vouchers: the marker
 ''' column of unapproved vouchers, the narrations and optional fields of credit notes.
 ''' </summary>
-Public Class PartJTestsH7
+Public Class PartJTestsCreditNotesAndStockTransfers
     Implements IClassFixture(Of JListsCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
-    Private Footer() As String
+    Private ReadOnly Runner As New ReportRunner
 
     ''' <summary>
     ''' Adds to the company, once: a second credit note, CR/2 of 24-Jun-2024 (Sales debited 100,
@@ -529,43 +497,14 @@ Public Class PartJTestsH7
         Threading.Thread.CurrentThread.CurrentCulture = Culture
     End Sub
 
-    ''' <summary>
-    ''' Runs list Proc as PartJTests' Run does: filters of Spec ("index=value;..." over all "N",
-    ''' series "--All Series--" and the dates From and To in 1 and 2, name columns 3 and 4), the
-    ''' stop flag cleared. Returns the filled list.
-    ''' </summary>
+    ''' <summary>Runs list Proc for all series over From to To with the filters of Spec (SpecFilters), no masters picked; returns the filled list.</summary>
     Private Function Run(ByVal Proc As String, ByVal Spec As String, ByVal From As Date, ByVal [To] As Date) As Windows.Forms.ListView
-        Dim Reports As Type = GetType(ReportTransactionList)
-        Dim M As Reflection.MethodInfo = Reports.GetMethod(Proc)
-        Dim RF As New ArrayList(Enumerable.Repeat(Of Object)("N", 30).ToArray())
-        RF(0) = "--All Series--" : RF(1) = From : RF(2) = [To] : RF(3) = "Name" : RF(4) = "Name"
-        For Each Part As String In Spec.Split(";"c)
-            If Part <> "" Then RF(CInt(Part.Split("="c)(0))) = Part.Split("="c)(1)
-        Next
-        Dim List As New Windows.Forms.ListView
-        Dim Ps() As Reflection.ParameterInfo = M.GetParameters()
-        Dim Args(Ps.Length - 1) As Object
-        For i As Integer = 0 To Ps.Length - 1
-            Select Case Ps(i).Name
-                Case "MastList" : Args(i) = List
-                Case "PrgressBar" : Args(i) = New Windows.Forms.ProgressBar
-                Case "ReportFilters" : Args(i) = RF
-                Case "Throw_Total_Footer" : Args(i) = New String(49) {}
-                Case "SelectedMaster" : Args(i) = New String() {}
-                Case "RefreshReport" : Args(i) = New Windows.Forms.CheckBox
-                Case "ReportReload" : Args(i) = False
-                Case Else : Args(i) = New Windows.Forms.Label
-            End Select
-        Next
         AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedAccount = "" : AppGlobals.TempSelectedMC = ""
-        AppGlobals.reportAbort = False
-        M.Invoke(Activator.CreateInstance(Reports), Args)
-        Footer = Args(Array.FindIndex(Ps, Function(P) P.Name = "Throw_Total_Footer"))
-        Return List
+        Return Runner.Run("ReportTransactionList", Proc, SpecFilters("S;" & Spec, From, [To]).ToArray())
     End Function
 
     Private Function Totals() As String
-        Return String.Join(";", Footer.Select(Function(T, i) If(T = "", "", i & "=" & T)).Where(Function(T) T <> ""))
+        Return String.Join(";", Runner.Footer.Select(Function(T, i) If(T = "", "", i & "=" & T)).Where(Function(T) T <> ""))
     End Function
 
     ''' <summary>
@@ -608,7 +547,7 @@ End Class
 ''' the program, with the optional fields a voucher keeps in VchOtherInfo (written by the optional
 ''' window, outside this project).
 ''' </summary>
-Public Class PartJTestsH3
+Public Class PartJTestsSalesAndInternalChallans
     Implements IClassFixture(Of JListsCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
@@ -729,7 +668,7 @@ End Class
 ''' the detail lines of an item, the optional fields. Each test adds its own vouchers to
 ''' JListsCompany, in August or September 2024, when the fixture has none.
 ''' </summary>
-Public Class PartJTestsH8
+Public Class PartJTestsPackingListsIndentsReceiptsAndStockCounts
     Implements IClassFixture(Of JListsCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
@@ -745,37 +684,13 @@ Public Class PartJTestsH8
     End Sub
 
     ''' <summary>
-    ''' Runs list Proc over the month of 2024 Month (August unless given) as PartJTests' Run does,
-    ''' series Series, ReportID ReportID, the filters of Spec ("index=value;..." over all "N").
+    ''' Runs list Proc over the month of 2024 Month (August unless given), series Series, names by
+    ''' Name, ReportID ReportID, then the filters of Spec (SpecFilters), no masters picked.
     ''' </summary>
     Private Function Run(ByVal Proc As String, ByVal Series As String, ByVal Spec As String, Optional ByVal Month As Integer = 8, Optional ByVal ReportID As String = "") As Windows.Forms.ListView
-        Dim Reports As Type = GetType(AppGlobals).Assembly.GetType("GALRAZO.ReportTransactionList", True)
-        Dim M As Reflection.MethodInfo = Reports.GetMethod(Proc)
-        Dim RF As New ArrayList(Enumerable.Repeat(Of Object)("N", 30).ToArray())
-        RF(0) = Series : RF(1) = New Date(2024, Month, 1) : RF(2) = New Date(2024, Month, 1).AddMonths(1).AddDays(-1) : RF(3) = "Name" : RF(4) = "Name"
-        For Each Part As String In Spec.Split(";"c)
-            If Part <> "" Then RF(CInt(Part.Split("="c)(0))) = Part.Split("="c)(1)
-        Next
-        Dim List As New Windows.Forms.ListView
-        Dim Ps() As Reflection.ParameterInfo = M.GetParameters()
-        Dim Args(Ps.Length - 1) As Object
-        For i As Integer = 0 To Ps.Length - 1
-            Select Case Ps(i).Name
-                Case "MastList" : Args(i) = List
-                Case "PrgressBar" : Args(i) = New Windows.Forms.ProgressBar
-                Case "ReportFilters" : Args(i) = RF
-                Case "Throw_Total_Footer" : Args(i) = New String(49) {}
-                Case "SelectedMaster" : Args(i) = New String() {}
-                Case "RefreshReport" : Args(i) = New Windows.Forms.CheckBox
-                Case "ReportReload" : Args(i) = False
-                Case "ReportID" : Args(i) = ReportID
-                Case Else : Args(i) = New Windows.Forms.Label
-            End Select
-        Next
+        Dim From As New Date(2024, Month, 1)
         AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedAccount = "" : AppGlobals.TempSelectedMC = ""
-        AppGlobals.reportAbort = False
-        M.Invoke(Activator.CreateInstance(Reports), Args)
-        Return List
+        Return New ReportRunner().Run("ReportTransactionList", Proc, New Object() {0, Series, 1, From, 2, From.AddMonths(1).AddDays(-1), 3, "Name", 4, "Name", "ReportID", ReportID}.Concat(SpecFilters(Spec)).ToArray())
     End Function
 
     ''' <summary>
@@ -829,6 +744,7 @@ Public Class PartJTestsH8
                      String.Join(" / ", Enumerable.Range(0, List.Items.Count).Select(Function(i) Row(List, i))))
     End Sub
 
+    ''' <summary>
     ''' In September two vouchers of a kind, the first with optional fields (the last, Op20, "Truck
     ''' 7"; VchOtherInfo, which the voucher screen outside this project writes), the next without:
     ''' receipts R/8 and R/9 (Cash 100 from Ram Traders), stock counts PS/2 and PS/3 (Shirt 1),
@@ -880,7 +796,7 @@ End Class
 ''' optional fields (VchOtherInfo, the voucher screen's), a voucher cancelled (Tran1.Cancelled,
 ''' the cancel step's), the voucher type of a series (series config, Master1.V1).
 ''' </summary>
-Public Class PartJTestsH6
+Public Class PartJTestsAccountPurchaseAndJobWorkLists
     Implements IClassFixture(Of JListsCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
