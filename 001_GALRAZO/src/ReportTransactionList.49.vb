@@ -177,33 +177,33 @@ Partial Public Class ReportTransactionList
                         ' the caller must blank it before a new run or the previous totals carry
                         ' over.
                         If Len(Trim(Throw_Total_Footer(SubLoop))) = 0 Then Throw_Total_Footer(SubLoop) = 0
-                        Throw_Total_Footer(SubLoop) = RoundData(CDbl(Throw_Total_Footer(SubLoop)) + CDbl(rs1.Fields.Item("v10").Value), 2)
+                        If IsDBNull(rs1.Fields.Item("v10").Value) = False Then Throw_Total_Footer(SubLoop) = RoundData(CDbl(Throw_Total_Footer(SubLoop)) + CDbl(rs1.Fields.Item("v10").Value), 2)
                         SubLoop = SubLoop + 1
                         If IsDBNull(rs1.Fields.Item("MUnit").Value) = False Then RowValues(SubLoop) = rs1.Fields.Item("MUnit").Value
                         SubLoop = SubLoop + 1
                         If IsDBNull(rs1.Fields.Item("v17").Value) = False Then RowValues(SubLoop) = ValueInDecimal(rs1.Fields.Item("v17").Value, gobjInventorySettings.AltQtyDecimal)
                         If Len(Trim(Throw_Total_Footer(SubLoop))) = 0 Then Throw_Total_Footer(SubLoop) = 0
-                        Throw_Total_Footer(SubLoop) = RoundData(CDbl(Throw_Total_Footer(SubLoop)) + CDbl(rs1.Fields.Item("v17").Value), 2)
+                        If IsDBNull(rs1.Fields.Item("v17").Value) = False Then Throw_Total_Footer(SubLoop) = RoundData(CDbl(Throw_Total_Footer(SubLoop)) + CDbl(rs1.Fields.Item("v17").Value), 2)
                         SubLoop = SubLoop + 1
                         If IsDBNull(rs1.Fields.Item("AUnit").Value) = False Then RowValues(SubLoop) = rs1.Fields.Item("AUnit").Value
                         SubLoop = SubLoop + 1
                         If IsDBNull(rs1.Fields.Item("v22").Value) = False Then RowValues(SubLoop) = ValueInDecimal(rs1.Fields.Item("v22").Value, gobjInventorySettings.SubUnitDecimal)
                         If Len(Trim(Throw_Total_Footer(SubLoop))) = 0 Then Throw_Total_Footer(SubLoop) = 0
-                        Throw_Total_Footer(SubLoop) = RoundData(CDbl(Throw_Total_Footer(SubLoop)) + CDbl(rs1.Fields.Item("v22").Value), 2)
+                        If IsDBNull(rs1.Fields.Item("v22").Value) = False Then Throw_Total_Footer(SubLoop) = RoundData(CDbl(Throw_Total_Footer(SubLoop)) + CDbl(rs1.Fields.Item("v22").Value), 2)
                         SubLoop = SubLoop + 1
                         If IsDBNull(rs1.Fields.Item("SUnit").Value) = False Then RowValues(SubLoop) = rs1.Fields.Item("SUnit").Value
                         SubLoop = SubLoop + 1
                     ElseIf ReportFilters(2) = "Both" Then
                         If IsDBNull(rs1.Fields.Item("v10").Value) = False Then RowValues(SubLoop) = ValueInDecimal(rs1.Fields.Item("v10").Value, gobjInventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(SubLoop))) = 0 Then Throw_Total_Footer(SubLoop) = 0
-                        Throw_Total_Footer(SubLoop) = RoundData(CDbl(Throw_Total_Footer(SubLoop)) + CDbl(rs1.Fields.Item("v10").Value), 2)
+                        If IsDBNull(rs1.Fields.Item("v10").Value) = False Then Throw_Total_Footer(SubLoop) = RoundData(CDbl(Throw_Total_Footer(SubLoop)) + CDbl(rs1.Fields.Item("v10").Value), 2)
                         SubLoop = SubLoop + 1
                         If IsDBNull(rs1.Fields.Item("MUnit").Value) = False Then RowValues(SubLoop) = rs1.Fields.Item("MUnit").Value
                         SubLoop = SubLoop + 1
                         If gobjInventorySettings.AltUnit = True Then
                             If IsDBNull(rs1.Fields.Item("v17").Value) = False Then RowValues(SubLoop) = ValueInDecimal(rs1.Fields.Item("v17").Value, gobjInventorySettings.AltQtyDecimal)
                             If Len(Trim(Throw_Total_Footer(SubLoop))) = 0 Then Throw_Total_Footer(SubLoop) = 0
-                            Throw_Total_Footer(SubLoop) = RoundData(CDbl(Throw_Total_Footer(SubLoop)) + CDbl(rs1.Fields.Item("v17").Value), 2)
+                            If IsDBNull(rs1.Fields.Item("v17").Value) = False Then Throw_Total_Footer(SubLoop) = RoundData(CDbl(Throw_Total_Footer(SubLoop)) + CDbl(rs1.Fields.Item("v17").Value), 2)
                             SubLoop = SubLoop + 1
                             If IsDBNull(rs1.Fields.Item("AUnit").Value) = False Then RowValues(SubLoop) = rs1.Fields.Item("AUnit").Value
                             SubLoop = SubLoop + 1
@@ -211,7 +211,7 @@ Partial Public Class ReportTransactionList
                         If gobjInventorySettings.SubUnit = True Then
                             If IsDBNull(rs1.Fields.Item("v22").Value) = False Then RowValues(SubLoop) = ValueInDecimal(rs1.Fields.Item("v22").Value, gobjInventorySettings.SubUnitDecimal)
                             If Len(Trim(Throw_Total_Footer(SubLoop))) = 0 Then Throw_Total_Footer(SubLoop) = 0
-                            Throw_Total_Footer(SubLoop) = RoundData(CDbl(Throw_Total_Footer(SubLoop)) + CDbl(rs1.Fields.Item("v22").Value), 2)
+                            If IsDBNull(rs1.Fields.Item("v22").Value) = False Then Throw_Total_Footer(SubLoop) = RoundData(CDbl(Throw_Total_Footer(SubLoop)) + CDbl(rs1.Fields.Item("v22").Value), 2)
                             SubLoop = SubLoop + 1
                             If IsDBNull(rs1.Fields.Item("SUnit").Value) = False Then RowValues(SubLoop) = rs1.Fields.Item("SUnit").Value
                             SubLoop = SubLoop + 1
@@ -219,21 +219,21 @@ Partial Public Class ReportTransactionList
                     ElseIf ReportFilters(2) = "Main" Then
                         If IsDBNull(rs1.Fields.Item("v10").Value) = False Then RowValues(SubLoop) = ValueInDecimal(rs1.Fields.Item("v10").Value, gobjInventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(SubLoop))) = 0 Then Throw_Total_Footer(SubLoop) = 0
-                        Throw_Total_Footer(SubLoop) = RoundData(CDbl(Throw_Total_Footer(SubLoop)) + CDbl(rs1.Fields.Item("v10").Value), 2)
+                        If IsDBNull(rs1.Fields.Item("v10").Value) = False Then Throw_Total_Footer(SubLoop) = RoundData(CDbl(Throw_Total_Footer(SubLoop)) + CDbl(rs1.Fields.Item("v10").Value), 2)
                         SubLoop = SubLoop + 1
                         If IsDBNull(rs1.Fields.Item("MUnit").Value) = False Then RowValues(SubLoop) = rs1.Fields.Item("MUnit").Value
                         SubLoop = SubLoop + 1
                     ElseIf ReportFilters(2) = "Alternate" Then
                         If IsDBNull(rs1.Fields.Item("v17").Value) = False Then RowValues(SubLoop) = ValueInDecimal(rs1.Fields.Item("v17").Value, gobjInventorySettings.AltQtyDecimal)
                         If Len(Trim(Throw_Total_Footer(SubLoop))) = 0 Then Throw_Total_Footer(SubLoop) = 0
-                        Throw_Total_Footer(SubLoop) = RoundData(CDbl(Throw_Total_Footer(SubLoop)) + CDbl(rs1.Fields.Item("v17").Value), 2)
+                        If IsDBNull(rs1.Fields.Item("v17").Value) = False Then Throw_Total_Footer(SubLoop) = RoundData(CDbl(Throw_Total_Footer(SubLoop)) + CDbl(rs1.Fields.Item("v17").Value), 2)
                         SubLoop = SubLoop + 1
                         If IsDBNull(rs1.Fields.Item("AUnit").Value) = False Then RowValues(SubLoop) = rs1.Fields.Item("AUnit").Value
                         SubLoop = SubLoop + 1
                     ElseIf ReportFilters(2) = "Sub" Then
                         If IsDBNull(rs1.Fields.Item("v22").Value) = False Then RowValues(SubLoop) = ValueInDecimal(rs1.Fields.Item("v22").Value, gobjInventorySettings.SubUnitDecimal)
                         If Len(Trim(Throw_Total_Footer(SubLoop))) = 0 Then Throw_Total_Footer(SubLoop) = 0
-                        Throw_Total_Footer(SubLoop) = RoundData(CDbl(Throw_Total_Footer(SubLoop)) + CDbl(rs1.Fields.Item("v22").Value), 2)
+                        If IsDBNull(rs1.Fields.Item("v22").Value) = False Then Throw_Total_Footer(SubLoop) = RoundData(CDbl(Throw_Total_Footer(SubLoop)) + CDbl(rs1.Fields.Item("v22").Value), 2)
                         SubLoop = SubLoop + 1
                         If IsDBNull(rs1.Fields.Item("SUnit").Value) = False Then RowValues(SubLoop) = rs1.Fields.Item("SUnit").Value
                         SubLoop = SubLoop + 1
