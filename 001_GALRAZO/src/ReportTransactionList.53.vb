@@ -89,6 +89,7 @@ Partial Public Class ReportTransactionList
         Str = Str & " and dated >= " & DateFunctions.FromDateFormat4SQL(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & DateFunctions.FromDateFormat4SQL(CDate(ReportFilters.Item(2)), 0, False) & " "
         Str = Str & "  group by vchcode ) as v  "
 
+        If rs IsNot Nothing AndAlso rs.State = ObjectStateEnum.adStateOpen Then rs.Close()
         rs = New Recordset
         rs = QueryExecutor.RunSqlQueryReturn(Str, 1)
         If rs.RecordCount > 0 Then
@@ -113,6 +114,7 @@ Partial Public Class ReportTransactionList
         End If
         Str = Str & " and dated >= " & DateFunctions.FromDateFormat4SQL(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & DateFunctions.FromDateFormat4SQL(CDate(ReportFilters.Item(2)), 0, False) & " "
         Str = Str & "  order by dated,vchno,vchcode "
+        If rs IsNot Nothing AndAlso rs.State = ObjectStateEnum.adStateOpen Then rs.Close()
         rs = New Recordset
         rs = QueryExecutor.RunSqlQueryReturn(Str, 1)
 
@@ -127,7 +129,10 @@ Partial Public Class ReportTransactionList
 
         tmpcnt = 1
         While rs.EOF = False
-            If GlobalVars.reportAbort = True Then Exit Sub
+            If GlobalVars.reportAbort = True Then
+                rs.Close()
+                Exit Sub
+            End If
             ' tmpcnt starts at 1, so for example the 3rd of 12 rows shows 25. With no rows the
             ' loop never runs, so the division is never reached.
             PrgressBar.Value = CInt(CDbl(tmpcnt) / CDbl(rs.RecordCount) * 100)
@@ -165,13 +170,13 @@ Partial Public Class ReportTransactionList
             If rs.Fields("srno").Value < 1000 Then StrArr(3) = "Generated MC" Else StrArr(3) = "Consumed MC"
 
             D3 = 4
-            StrArr(D3) = rs.Fields("partyName").Value 'item name
+            If Not IsDBNull(rs.Fields("partyName").Value) Then StrArr(D3) = rs.Fields("partyName").Value 'item name
 
             j = D3 'marks index pos
             D3 = D3 + 1
             D1 = rs.Fields("vchcode").Value
 
-            StrArr(D3) = rs.Fields("MC").Value
+            If Not IsDBNull(rs.Fields("MC").Value) Then StrArr(D3) = rs.Fields("MC").Value
             D3 = D3 + 1
 
 
@@ -203,6 +208,7 @@ Partial Public Class ReportTransactionList
 
             rs.MoveNext()
         End While
+        rs.Close()
 
         ' These are the same flags as the early exit, so the caller sees the load as finished.
         GlobalVars.tmpentercnt = True
