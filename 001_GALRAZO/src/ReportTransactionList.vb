@@ -56,6 +56,7 @@ Partial Public Class ReportTransactionList
                     ' series codes.
                     tmpTagSeriesGrptuple = Rs1.Fields("p1").Value
                 End If
+                Rs1.Close()
             End If
 
             FltrStr = "  select * from( select mastercode1, dated , vchno , v1  as qty, vchcode ,SeriesCode, vchtype, srno "
@@ -121,7 +122,7 @@ Partial Public Class ReportTransactionList
             PROGESS_COUNT = 1
 
             While RS.EOF <> True
-                If gblReportTransaction.reportAbort = True Then Exit Sub
+                If gblReportTransaction.reportAbort = True Then RS.Close() : Exit Sub
                 ' Row 3 of 8 gives 37.5, which is stored as 38 in the integer Value. The last row
                 ' gives 100.
                 PrgressBar.Value = (PROGESS_COUNT / RS.RecordCount) * 100
@@ -152,6 +153,7 @@ Partial Public Class ReportTransactionList
                 MastList.Items.Add(Linelst)
                 RS.MoveNext()
             End While
+            RS.Close()
             gblReportTransaction.tmpentercnt = True
             ' The flag is set on normal completion too, so a later refresh starts a new load
             ' rather than aborting.
@@ -268,7 +270,7 @@ Partial Public Class ReportTransactionList
                     p = p + 1
                     Str(p) = Trim(rs.Fields("vchno").Value)
                     p = p + 1
-                    Str(p) = rs.Fields("mc").Value
+                    If IsDBNull(rs.Fields("mc").Value) = False Then Str(p) = rs.Fields("mc").Value
                     p = p + 1
                 Else
                     Str(p) = ""
@@ -280,7 +282,7 @@ Partial Public Class ReportTransactionList
                 End If
                 oldmastervch = rs.Fields("vchcode").Value
 
-                Str(p) = rs.Fields("itmname").Value
+                If IsDBNull(rs.Fields("itmname").Value) = False Then Str(p) = rs.Fields("itmname").Value
                 p = p + 1
                 ' Lines with srno 1000 or above are consumed items and are shown in the consumed
                 ' columns with their quantity sign flipped. Lines below 1000 are generated items.
@@ -288,10 +290,10 @@ Partial Public Class ReportTransactionList
                 If rs.Fields("srno").Value >= 1000 Then
                     Str(p) = myProperFormat(rs.Fields("qty").Value * (-1), 2)
                     p = p + 1
-                    Str(p) = rs.Fields("unit").Value
+                    If IsDBNull(rs.Fields("unit").Value) = False Then Str(p) = rs.Fields("unit").Value
                     p = p + 1
                     If ReportFilters.Item(4) = "Y" Then
-                        Str(p) = myProperFormat((rs.Fields("amt").Value / (rs.Fields("qty").Value * (-1))), 2)
+                        If rs.Fields("qty").Value <> 0 Then Str(p) = myProperFormat((rs.Fields("amt").Value / (rs.Fields("qty").Value * (-1))), 2)
                         p = p + 1
                         Str(p) = myProperFormat(rs.Fields("amt").Value, 2)
                     End If
@@ -306,10 +308,10 @@ Partial Public Class ReportTransactionList
                     End If
                     Str(p) = myProperFormat(rs.Fields("qty").Value, 2)
                     p = p + 1
-                    Str(p) = rs.Fields("unit").Value
+                    If IsDBNull(rs.Fields("unit").Value) = False Then Str(p) = rs.Fields("unit").Value
                     p = p + 1
                     If ReportFilters.Item(4) = "Y" Then
-                        Str(p) = myProperFormat((rs.Fields("amt").Value / rs.Fields("qty").Value), 2)
+                        If rs.Fields("qty").Value <> 0 Then Str(p) = myProperFormat((rs.Fields("amt").Value / rs.Fields("qty").Value), 2)
                         p = p + 1
                         Str(p) = myProperFormat(rs.Fields("amt").Value, 2)
                     End If
