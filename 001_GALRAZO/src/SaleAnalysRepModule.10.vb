@@ -165,7 +165,7 @@ Partial Public Class SaleAnalysRepModule
         Dim fmon As Integer = GetMonthNo(ReportFilters.Item(9))
         Dim tmon As Integer = GetMonthNo(ReportFilters.Item(10))
         If ReportFilters.Item(3) = "ONE" Then Lbl_Header4.Text = "Item Name : " & ReportFilters.Item(5) Else If ReportFilters.Item(3) = "GROUP" Then Lbl_Header4.Text = "Item Group : " & ReportFilters.Item(4) Else If ReportFilters.Item(3) = "ALL" Then Lbl_Header4.Text = "Item : All Items " Else If ReportFilters.Item(3) = "SELECTED" Then Lbl_Header4.Text = "Item : Selected " Else If ReportFilters.Item(3) = "CATEGORY" Then Lbl_Header4.Text = "Category Name : " & ReportFilters.Item(5)
-        If ReportFilters.Item(0) = "ONE" Then Lbl_Header2.Text = "Account Name : " & ReportFilters.Item(2) Else If ReportFilters.Item(0) = "GROUP" Then Lbl_Header2.Text = "Account Group : " & ReportFilters.Item(1) Else If ReportFilters.Item(0) = "ALL" Then Lbl_Header2.Text = "Account : All Accounts " Else If ReportFilters.Item(0) = "SELECTED" Then Lbl_Header2.Text = "Item : Selected " Else If ReportFilters.Item(0) = "CATEGORY" Then Lbl_Header2.Text = "Account Category : " & ReportFilters.Item(2)
+        If ReportFilters.Item(0) = "ONE" Then Lbl_Header2.Text = "Account Name : " & ReportFilters.Item(2) Else If ReportFilters.Item(0) = "GROUP" Then Lbl_Header2.Text = "Account Group : " & ReportFilters.Item(1) Else If ReportFilters.Item(0) = "ALL" Then Lbl_Header2.Text = "Account : All Accounts " Else If ReportFilters.Item(0) = "SELECTED" Then Lbl_Header2.Text = "Account : Selected " Else If ReportFilters.Item(0) = "CATEGORY" Then Lbl_Header2.Text = "Account Category : " & ReportFilters.Item(2)
         If ReportFilters.Item(6) = "ONE" Then Lbl_Header3.Text = "MC Name : " & ReportFilters.Item(8) Else If ReportFilters.Item(6) = "GROUP" Then Lbl_Header3.Text = "MC Group : " & ReportFilters.Item(7) Else If ReportFilters.Item(6) = "ALL" Then Lbl_Header3.Text = "MC : All MCs " Else If ReportFilters.Item(6) = "SELECTED" Then Lbl_Header3.Text = "MC : Selected "
         Lbl_Header5.Text = "From : " & ReportFilters.Item(9) & " To : " & ReportFilters.Item(10)
 
@@ -186,15 +186,15 @@ Partial Public Class SaleAnalysRepModule
 
         End If
 
-        SelectQuery = SelectQuery & "  mastercode2,v80,(select name from master1 as m where m.code=tran2.v80) as iname,"
+        SelectQuery = SelectQuery & "  mastercode2,v80,(select name from master1 as m where m.code=tran2.v80) as iname"
         If ReportFilters.Item(12) = "Main" Then
-            SelectQuery = SelectQuery & "  (select name from master1 as m where m.code=tran2.v4) as munit"
+            SelectQuery = SelectQuery & "  ,(select name from master1 as m where m.code=tran2.v4) as munit"
         End If
         If ReportFilters.Item(12) = "Alternate" Then
-            SelectQuery = SelectQuery & "  (select name from master1 as m where m.code=tran2.v7) as aunit"
+            SelectQuery = SelectQuery & "  ,(select name from master1 as m where m.code=tran2.v7) as aunit"
         End If
         If ReportFilters.Item(12) = "Sub" Then
-            SelectQuery = SelectQuery & "  (select name from master1 as m where m.code=tran2.v10) as sunit"
+            SelectQuery = SelectQuery & "  ,(select name from master1 as m where m.code=tran2.v10) as sunit"
         End If
         ' Only vouchers of type 9 and 3 with trantype 1 are taken, the same pair the detail query
         ' splits into sale and return.
@@ -272,6 +272,8 @@ Partial Public Class SaleAnalysRepModule
             ' The flag is checked once per main row, so a build that is under way can be stopped
             ' between parties.
             If GlobalVars.reportAbort = True Then
+                MastList.EndUpdate()
+                PrgressBar.Visible = False
                 Exit Sub
             End If
 
@@ -621,6 +623,7 @@ Partial Public Class SaleAnalysRepModule
             While rssaledetail.EOF <> True
 
                 ' A NULL sum means the party had no voucher of that type in that month.
+                qty = 0 : libalqty = 0 : totalamount = 0 : amount = 0
                 If IsDBNull(rssaledetail.Fields("saleqty").Value) = False Then qty = rssaledetail.Fields("saleqty").Value
                 If IsDBNull(rssaledetail.Fields("saleReturnqty").Value) = False Then libalqty = rssaledetail.Fields("saleReturnqty").Value
                 SubTotQtyValue = qty + libalqty
