@@ -146,6 +146,8 @@ Partial Public Class SaleAnalysRepModule
             ' Checked for every group and again for every month row, so a cancel stops the load
             ' part-way.
             If AppSession.reportAbort = True Then
+                MastList.EndUpdate()
+                PrgressBar.Visible = False
                 Exit Sub
             End If
             ' Percentage of groups reached. For example, the 1st of 4 groups gives 25.
@@ -203,6 +205,8 @@ Partial Public Class SaleAnalysRepModule
 
                     While adorst.EOF = False
                         If AppSession.reportAbort = True Then
+                            MastList.EndUpdate()
+                            PrgressBar.Visible = False
                             Exit Sub
                         End If
                         If groupcode = 999999999999999999 Or groupcode <> adoMasters.Fields("code").Value Then
