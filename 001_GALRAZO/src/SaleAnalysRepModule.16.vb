@@ -449,7 +449,7 @@ Partial Public Class SaleAnalysRepModule
                         ColumnIndex += 1
 
                         If nettsaleqty <> 0 Then
-                            avgprice = nettsaleamt / nettsaleqty
+                            avgprice = (saleamt - srtnamt) / nettsaleqty
                             If avgprice < 0 Then
                                 avgprice = avgprice * -1
                             End If
@@ -666,7 +666,7 @@ Partial Public Class SaleAnalysRepModule
                             ColumnIndex += 1
 
                             If nettsaleqty <> 0 Then
-                                avgprice = nettsaleamt / nettsaleqty
+                                avgprice = (saleamt - srtnamt) / nettsaleqty
                                 If avgprice < 0 Then
                                     avgprice = avgprice * -1
                                 End If
