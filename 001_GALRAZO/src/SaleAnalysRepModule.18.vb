@@ -97,7 +97,7 @@ Partial Public Class SaleAnalysRepModule
         Dim Unit1price As Double
         Dim Unit2Price As Double
         Dim Unit3Price As Double
-        Dim ItmArr(10) As String
+        Dim ItmArr(11) As String
 
         Dim ColArray As Integer = 0
 
@@ -250,6 +250,9 @@ Partial Public Class SaleAnalysRepModule
             ' reportAbort is a shared flag, so setting it elsewhere stops filling before the next
             ' row.
             If GlobalVar.reportAbort = True Then
+                MastList.EndUpdate()
+                tmprs.Close()
+                PrgressBar.Visible = False
                 Exit Sub
             End If
 
@@ -268,6 +271,7 @@ Partial Public Class SaleAnalysRepModule
             ItmArr(8) = ""
             ItmArr(9) = ""
             ItmArr(10) = ""
+            ItmArr(11) = ""
             ' ItmArr and the column index are reused for every row, so both are reset before each
             ' row is built.
             ColArray = 0
@@ -430,6 +434,7 @@ Partial Public Class SaleAnalysRepModule
 
         Loop
         MastList.EndUpdate()
+        tmprs.Close()
         ' Leaves the same flag state as the early-exit path at the top.
         GlobalVar.tmpentercnt = True
         GlobalVar.reportAbort = True
