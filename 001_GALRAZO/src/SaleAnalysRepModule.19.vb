@@ -183,9 +183,9 @@ Partial Public Class SaleAnalysRepModule
                 ' not: Price is 3, Sub Qty 4, Sub Unit 5, Sub Price 6, Amount 7.
                 k1 = 3
                 If ReportFilters(11) = "Y" Then
-                    ' Rate = Amt / flipped qty. The result is held as Long, so it is a whole
-                    ' number. For example, 1500 / 12 shows 125.00.
-                    Dim tmpval As Long = Amt / (rsetsub.Fields("qty").Value * -1)
+                    ' Rate = Amt / flipped qty, kept with its decimals. A null or zero quantity
+                    ' gives 0. For example, 1500 / 12 shows 125.00.
+                    Dim tmpval As Double = RateFromQty_PartyItemWise(Amt, rsetsub.Fields("qty").Value)
                     row(k1) = gf.FormatNumber(tmpval, 2)
                     If Len(Trim(Throw_Total_Footer(k1))) = 0 Then Throw_Total_Footer(k1) = 0
                     ' The Price footer is the sum of the row rates, not total amount divided by
@@ -208,7 +208,7 @@ Partial Public Class SaleAnalysRepModule
                     k1 = k1 + 1
                 End If
                 If ReportFilters(11) = "Y" And ReportFilters(12) = "Y" Then
-                    Dim tmpval As Long = Amt / (rsetsub.Fields("altqty").Value * -1)
+                    Dim tmpval As Double = RateFromQty_PartyItemWise(Amt, rsetsub.Fields("altqty").Value)
                     row(k1) = gf.FormatNumber(tmpval, 2)
                     If Len(Trim(Throw_Total_Footer(k1))) = 0 Then Throw_Total_Footer(k1) = 0
                     Throw_Total_Footer(k1) = gf.FormatNumber(Throw_Total_Footer(k1) + tmpval, 2)
@@ -227,7 +227,7 @@ Partial Public Class SaleAnalysRepModule
                     k1 = k1 + 1
                 End If
                 If ReportFilters(13) = "Y" And ReportFilters(11) = "Y" Then
-                    Dim tmpval As Long = Amt / (rsetsub.Fields("subqty").Value * -1)
+                    Dim tmpval As Double = RateFromQty_PartyItemWise(Amt, rsetsub.Fields("subqty").Value)
                     row(k1) = gf.FormatNumber(tmpval, 2)
                     If Len(Trim(Throw_Total_Footer(k1))) = 0 Then Throw_Total_Footer(k1) = 0
                     Throw_Total_Footer(k1) = gf.FormatNumber(Throw_Total_Footer(k1) + tmpval, 2)
@@ -345,6 +345,8 @@ Partial Public Class SaleAnalysRepModule
                     tmpsql = tmpsql & " and mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & GetItem_GroupCode(ReportFilters(4)) & "-1))  "
                 ElseIf ReportFilters(3) = "SELECTED" Then
                     tmpsql = tmpsql & " and mastercode1 in (" & PubVar.TempSelectedItem & ")  "
+                ElseIf ReportFilters(3) = "CATEGORY" Then
+                    tmpsql = tmpsql & " and mastercode1 in (select mastercode from mastercategory where  catecode = " & MasterSrv.MasterName2Code(ReportFilters(5), 121, 0) & "" & ")  "
                 End If
                 If ReportFilters(6) = "ONE" Then
                     tmpsql = tmpsql & "  and mastercode2 in (select code from master1 where  mastertype=11  and (name='" & Replace(CStr(ReportFilters(8)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(8)), "'", "''") & "') )  "
@@ -365,8 +367,11 @@ Partial Public Class SaleAnalysRepModule
                     ElseIf ReportFilters(15) = "Item Cost Amount" Then
                         Amt = rset5.Fields("amt1").Value
                     End If
-                    ' Here row is not cleared between items of the same party. Each field below
-                    ' overwrites only its own slot.
+                    ' Here row is cleared for each item of the party, so a field this item leaves
+                    ' null shows blank. Each field below overwrites only its own slot.
+                    row(0) = "" : row(1) = "" : row(2) = "" : row(3) = ""
+                    row(4) = "" : row(5) = "" : row(6) = "" : row(7) = ""
+                    row(8) = "" : row(9) = "" : row(10) = ""
                     If IsDBNull(rset5.Fields("itemname").Value) = False Then
                         row(0) = rset5.Fields("itemname").Value
                     End If
@@ -382,7 +387,7 @@ Partial Public Class SaleAnalysRepModule
                     ' the column adds.
                     k1 = 3
                     If ReportFilters(11) = "Y" Then
-                        Dim tmpval As Long = Amt / (rset5.Fields("qty").Value * -1)
+                        Dim tmpval As Double = RateFromQty_PartyItemWise(Amt, rset5.Fields("qty").Value)
                         row(k1) = gf.FormatNumber(tmpval, 2)
                         If Len(Trim(Throw_Total_Footer(k1))) = 0 Then Throw_Total_Footer(k1) = 0
                         Throw_Total_Footer(k1) = gf.FormatNumber(Throw_Total_Footer(k1) + tmpval, 2)
@@ -401,7 +406,7 @@ Partial Public Class SaleAnalysRepModule
                         k1 = k1 + 1
                     End If
                     If ReportFilters(11) = "Y" And ReportFilters(12) = "Y" Then
-                        Dim tmpval As Long = Amt / (rset5.Fields("altqty").Value * -1)
+                        Dim tmpval As Double = RateFromQty_PartyItemWise(Amt, rset5.Fields("altqty").Value)
                         row(k1) = gf.FormatNumber(tmpval, 2)
                         If Len(Trim(Throw_Total_Footer(k1))) = 0 Then Throw_Total_Footer(k1) = 0
                         Throw_Total_Footer(k1) = gf.FormatNumber(Throw_Total_Footer(k1) + tmpval, 2)
@@ -420,7 +425,7 @@ Partial Public Class SaleAnalysRepModule
                         k1 = k1 + 1
                     End If
                     If ReportFilters(13) = "Y" And ReportFilters(11) = "Y" Then
-                        Dim tmpval As Long = Amt / (rset5.Fields("subqty").Value * -1)
+                        Dim tmpval As Double = RateFromQty_PartyItemWise(Amt, rset5.Fields("subqty").Value)
                         row(k1) = gf.FormatNumber(tmpval, 2)
                         If Len(Trim(Throw_Total_Footer(k1))) = 0 Then Throw_Total_Footer(k1) = 0
                         Throw_Total_Footer(k1) = gf.FormatNumber(Throw_Total_Footer(k1) + tmpval, 2)
@@ -458,4 +463,9 @@ Partial Public Class SaleAnalysRepModule
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
+
+    Private Function RateFromQty_PartyItemWise(ByVal Amt As Double, ByVal qty As Object) As Double
+        If IsDBNull(qty) OrElse CDbl(qty) = 0 Then Return 0
+        Return Amt / (CDbl(qty) * -1)
+    End Function
 End Class
