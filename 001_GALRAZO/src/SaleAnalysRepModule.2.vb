@@ -190,7 +190,7 @@ Partial Public Class SaleAnalysRepModule
         End If
 
         If ReportFilters(3) = "ONE" Then
-            Qrystr = Qrystr + " and  vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and  (name='" & Replace(CStr(ReportFilters(5)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(5)), "'", "''") & "')) and vchtype=9  )  "
+            Qrystr = Qrystr + " and  vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and  (name='" & Replace(CStr(ReportFilters(5)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(5)), "'", "''") & "')) )  "
         ElseIf ReportFilters(3) = "GROUP" Then
             Qrystr = Qrystr + " and  vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" + tmpAccGroup + " -1 ) )) "
         ElseIf ReportFilters(3) = "SELECTED" Then
@@ -210,7 +210,7 @@ Partial Public Class SaleAnalysRepModule
         End If
 
         Qrystr = Qrystr & " group by mastercode1,v4,vchtype" & _
-                     "  order by mastercode1 desc"
+                     "  order by mastercode1 desc, v4"
 
         Qrystr = Qrystr + "  "
 
@@ -224,6 +224,7 @@ Partial Public Class SaleAnalysRepModule
         cRecCont = 1
         While Mrs.EOF = False
             If reportAbort = True Then
+                Mrs.Close()
                 Exit Sub
             End If
             PrgressBar.Value = CInt(cRecCont / Mrs.RecordCount * 100)
@@ -251,6 +252,10 @@ Partial Public Class SaleAnalysRepModule
             Dim SaleRetTaxAmount As Double = 0.0
             tmttt = 0.0
             NetGSTAmount = 0.0
+            Dim CurItemCode As String = Mrs.Fields("mastercode1").Value.ToString()
+            Dim CurItemName As String = Mrs.Fields("itemname").Value.ToString()
+            Dim CurUnit As String = Mrs.Fields("unit").Value.ToString()
+            Do
             IGSTAMount = 0.0
             CGSTAMount = 0.0
             SGSTAMount = 0.0
@@ -297,6 +302,8 @@ Partial Public Class SaleAnalysRepModule
 
                 SaleRetTaxAmount = SaleRetTaxAmount + IGSTAMount + CGSTAMount + SGSTAMount
             End If
+            Mrs.MoveNext()
+            Loop While Mrs.EOF = False AndAlso Mrs.Fields("mastercode1").Value.ToString() = CurItemCode AndAlso Mrs.Fields("unit").Value.ToString() = CurUnit
 
             If ReportFilters(19) = "Net Sale" Then
                 NetSaleQty = SalesQty + SalesRetQty
@@ -318,10 +325,10 @@ Partial Public Class SaleAnalysRepModule
 
             '***** to check whole row , for Net,sales and sales rerurn zero checking
 
-            If NetSaleQty <> 0 Then
-                tmpArr(tmttt) = CStr(Mrs.Fields("itemname").Value)
+            If NetSaleQty <> 0 Or (ReportFilters(19) = "Sales And Sales Return" And SalesQty <> 0) Then
+                tmpArr(tmttt) = CurItemName
                 tmttt = tmttt + 1
-                tmpArr(tmttt) = CStr(Mrs.Fields("unit").Value)
+                tmpArr(tmttt) = CurUnit
                 tmttt = tmttt + 1
                 '' calculate netsale qty
 
@@ -678,7 +685,7 @@ Partial Public Class SaleAnalysRepModule
                 End If
 
                 lvt1 = New ListViewItem(tmpArr)
-                lvt1.Tag = "DateVchItemTrans;" & MasterServiceObj.MasterCode2Name(CLng(Mrs.Fields("mastercode1").Value)) & ";" & "All" & ";" & ";" & ";" & "All" & ";" & ";" & ";"
+                lvt1.Tag = "DateVchItemTrans;" & MasterServiceObj.MasterCode2Name(CLng(CurItemCode)) & ";" & "All" & ";" & ";" & ";" & "All" & ";" & ";" & ";"
                 lvt1.Tag = lvt1.Tag & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(12) & ";" & ReportFilters(11) & ";" & ReportFilters(13) & ";" & ReportFilters(14) & ";" & ReportFilters(15) & ";" & ReportFilters(16) & ";" & ReportFilters(17) & ";" & ReportFilters(20) & ";" & ReportFilters(19) & ";"
                 For tmpi As Integer = 3 To ReportFilters.Count - 2
                     lvt1.Tag = lvt1.Tag & ReportFilters(tmpi) & ";"
@@ -686,8 +693,8 @@ Partial Public Class SaleAnalysRepModule
 
                 MastList.Items.Add(lvt1)
             End If
-            Mrs.MoveNext()
         End While
+        Mrs.Close()
 
         tmpentercnt = True
         reportAbort = True
