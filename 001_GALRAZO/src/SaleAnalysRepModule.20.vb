@@ -365,7 +365,7 @@ Partial Public Class SaleAnalysRepModule
                         Throw_Total_Footer(c) = FormatDecimal(CDbl(Throw_Total_Footer(c)) + (SaleAmt - SrtnAmt), 2)
                         c = c + 1
                         If NettQty <> 0 Then
-                            vals(c) = FormatDecimal(NettAmt / NettQty, 2)
+                            vals(c) = FormatDecimal((SaleAmt - SrtnAmt) / NettQty, 2)
                             c = c + 1
                         Else
                             vals(c) = FormatDecimal(0, 2)
@@ -522,7 +522,7 @@ Partial Public Class SaleAnalysRepModule
                             Throw_Total_Footer(c) = FormatDecimal(CDbl(Throw_Total_Footer(c)) + (SaleAmt - SrtnAmt), 2)
                             c = c + 1
                             If NettQty <> 0 Then
-                                vals(c) = FormatDecimal(NettAmt / NettQty, 2)
+                                vals(c) = FormatDecimal((SaleAmt - SrtnAmt) / NettQty, 2)
                                 c = c + 1
                             Else
                                 vals(c) = FormatDecimal(0, 2)
