@@ -461,7 +461,7 @@ Partial Public Class SaleAnalysRepModule
                     If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
                     Throw_Total_Footer(ColCount) = FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + AltSaleQty, 2)
                     ColCount = ColCount + 1
-                    ItemsArr(ColCount) = rsItems.Fields("altunit").Value
+                    ItemsArr(ColCount) = If(IsDBNull(rsItems.Fields("altunit").Value), "", CStr(rsItems.Fields("altunit").Value))
                     ColCount = ColCount + 1
                 End If
                 If ReportFilters(14) = "Y" Then
@@ -642,17 +642,17 @@ Partial Public Class SaleAnalysRepModule
                     ItemsArr(ColCount) = rsItems.Fields("unit").Value
                     ColCount = ColCount + 1
                     If ReportFilters(13) = "Y" Then
-                        ItemsArr(ColCount) = rsItems.Fields("altqty").Value
+                        ItemsArr(ColCount) = FormatDecimal(AltSaleQty, 2)
                         If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                        Throw_Total_Footer(ColCount) = FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(rsItems.Fields("altqty").Value), 2)
+                        Throw_Total_Footer(ColCount) = FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + AltSaleQty, 2)
                         ColCount = ColCount + 1
                         ItemsArr(ColCount) = rsItems.Fields("altunit").Value
                         ColCount = ColCount + 1
                     End If
                     If ReportFilters(14) = "Y" Then
-                        ItemsArr(ColCount) = rsItems.Fields("subqty").Value
+                        ItemsArr(ColCount) = FormatDecimal(SubSaleQty, 2)
                         If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                        Throw_Total_Footer(ColCount) = FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(rsItems.Fields("subqty").Value), 2)
+                        Throw_Total_Footer(ColCount) = FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + SubSaleQty, 2)
                         ColCount = ColCount + 1
                         ItemsArr(ColCount) = rsItems.Fields("subunit").Value
                         ColCount = ColCount + 1
