@@ -55,9 +55,9 @@ Partial Public Class SaleAnalysRepModule
         Dim RsTemp1, RsTemp3 As ADODB.Recordset
         Dim Sql_Filters As String
         Dim J As Integer
-        ' These are Long, so each division below is rounded to a whole number before formatting.
-        ' For example, an amount of 250 over a quantity of 3 shows 83.
-        Dim Price, AltPrice, SubPrice As Long
+        ' These are Double, so each division below keeps its fraction before formatting.
+        ' For example, an amount of 250 over a quantity of 3 shows 83.33.
+        Dim Price, AltPrice, SubPrice As Double
         DSRN_refresh(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
         J = 0
@@ -164,7 +164,11 @@ Partial Public Class SaleAnalysRepModule
                     End If
                 End If
                 If (ReportFilters.Item(5) = "Y" And ReportFilters.Item(6) = "Y") Then
-                    AltPrice = RsTemp1.Fields("amt").Value / RsTemp1.Fields("altqty").Value
+                    If IsDBNull(RsTemp1.Fields("altqty").Value) OrElse RsTemp1.Fields("altqty").Value = 0 Then
+                        AltPrice = 0
+                    Else
+                        AltPrice = RsTemp1.Fields("amt").Value / RsTemp1.Fields("altqty").Value
+                    End If
                     Totalfr_Temp(J) = AmtFormat(AltPrice, 2)
                     If Len(Trim(Throw_Total_Footer(J))) = 0 Then Throw_Total_Footer(J) = 0
                     Throw_Total_Footer(J) = AmtFormat(CDbl(Throw_Total_Footer(J)) + AltPrice, 2)
@@ -186,7 +190,11 @@ Partial Public Class SaleAnalysRepModule
                 End If
 
                 If ReportFilters.Item(5) = "Y" And ReportFilters.Item(7) = "Y" Then
-                    SubPrice = RsTemp1.Fields("amt").Value / RsTemp1.Fields("subqty").Value
+                    If IsDBNull(RsTemp1.Fields("subqty").Value) OrElse RsTemp1.Fields("subqty").Value = 0 Then
+                        SubPrice = 0
+                    Else
+                        SubPrice = RsTemp1.Fields("amt").Value / RsTemp1.Fields("subqty").Value
+                    End If
                     Totalfr_Temp(J) = AmtFormat(SubPrice, 2)
                     If Len(Trim(Throw_Total_Footer(J))) = 0 Then Throw_Total_Footer(J) = 0
                     Throw_Total_Footer(J) = AmtFormat(CDbl(Throw_Total_Footer(J)) + SubPrice, 2)
@@ -290,11 +298,15 @@ Partial Public Class SaleAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(J))) = 0 Then Throw_Total_Footer(J) = 0
                         Throw_Total_Footer(J) = AmtFormat(CDbl(Throw_Total_Footer(J)) + CDbl(RsTemp3.Fields("altqty").Value * -1), 2)
                         J = J + 1
-                        Totalfr_Temp(J) = RsTemp3.Fields("altunit").Value
+                        Totalfr_Temp(J) = If(IsDBNull(RsTemp3.Fields("altunit").Value), "", RsTemp3.Fields("altunit").Value)
                         J = J + 1
                     End If
                     If (ReportFilters.Item(5) = "Y" And ReportFilters.Item(6) = "Y") Then
-                        AltPrice = RsTemp3.Fields("amt").Value / RsTemp3.Fields("altqty").Value
+                        If IsDBNull(RsTemp3.Fields("altqty").Value) OrElse RsTemp3.Fields("altqty").Value = 0 Then
+                            AltPrice = 0
+                        Else
+                            AltPrice = RsTemp3.Fields("amt").Value / RsTemp3.Fields("altqty").Value
+                        End If
                         Totalfr_Temp(J) = AmtFormat(AltPrice, 2)
                         If Len(Trim(Throw_Total_Footer(J))) = 0 Then Throw_Total_Footer(J) = 0
                         Throw_Total_Footer(J) = AmtFormat(CDbl(Throw_Total_Footer(J)) + AltPrice, 2)
@@ -305,12 +317,16 @@ Partial Public Class SaleAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(J))) = 0 Then Throw_Total_Footer(J) = 0
                         Throw_Total_Footer(J) = AmtFormat(CDbl(Throw_Total_Footer(J)) + CDbl(RsTemp3.Fields("subqty").Value * -1), 2)
                         J = J + 1
-                        Totalfr_Temp(J) = RsTemp3.Fields("subunit").Value
+                        Totalfr_Temp(J) = If(IsDBNull(RsTemp3.Fields("subunit").Value), "", RsTemp3.Fields("subunit").Value)
                         J = J + 1
                     End If
 
                     If ReportFilters.Item(5) = "Y" And ReportFilters.Item(7) = "Y" Then
-                        SubPrice = RsTemp3.Fields("amt").Value / RsTemp3.Fields("subqty").Value
+                        If IsDBNull(RsTemp3.Fields("subqty").Value) OrElse RsTemp3.Fields("subqty").Value = 0 Then
+                            SubPrice = 0
+                        Else
+                            SubPrice = RsTemp3.Fields("amt").Value / RsTemp3.Fields("subqty").Value
+                        End If
                         Totalfr_Temp(J) = AmtFormat(SubPrice, 2)
                         If Len(Trim(Throw_Total_Footer(J))) = 0 Then Throw_Total_Footer(J) = 0
                         Throw_Total_Footer(J) = AmtFormat(CDbl(Throw_Total_Footer(J)) + SubPrice, 2)
@@ -332,9 +348,11 @@ Partial Public Class SaleAnalysRepModule
 
                     RsTemp3.MoveNext()
                 Loop
+                RsTemp3.Close()
 
                 RsTemp1.MoveNext()
             Loop
+            RsTemp1.Close()
 
         End If
 
