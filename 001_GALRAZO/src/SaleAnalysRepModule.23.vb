@@ -17,7 +17,7 @@ Partial Public Class SaleAnalysRepModule
         Dim i As Integer
         Dim ItemCode As Long
         Dim ColNumber As Integer
-        Dim TmpAmt, TmpAltAmt, TmpSubAmt As Long
+        Dim TmpAmt, TmpAltAmt, TmpSubAmt As Double
         Dim PartyName As Object
 
         ' A second call while RefreshReport is checked and a run has already started acts as a
@@ -105,7 +105,7 @@ Partial Public Class SaleAnalysRepModule
             While rs.EOF = False
                 ' The stop branch sets reportAbort, and this check picks it up on the next outer
                 ' row. Rows already added stay in the list, and the progress bar is left as it is.
-                If reportAbort = True Then Exit Sub
+                If reportAbort = True Then rs.Close() : Exit Sub
                 ' Progress is the current row number over the row count, e.g. the 3rd of 12 rows
                 ' gives 25. RecordCnt starts at 1, so the last row gives 100.
                 PrgressBar.Value = RecordCnt / rs.RecordCount * 100
@@ -184,7 +184,12 @@ Partial Public Class SaleAnalysRepModule
                     If ReportFilters(5) = "Y" Then
                         ' Amount and quantity are both taken with their stored sign, so the signs
                         ' cancel, e.g. -500 / -10 gives 50.
-                        TmpAmt = rs1.Fields("amt").Value / rs1.Fields("qty").Value
+                        ' A zero quantity gives a price of 0 instead of dividing.
+                        If rs1.Fields("qty").Value <> 0 Then
+                            TmpAmt = rs1.Fields("amt").Value / rs1.Fields("qty").Value
+                        Else
+                            TmpAmt = 0
+                        End If
                         RoWData(ColNumber) = roundOff(TmpAmt, 2)
                         If Len(Trim(Throw_Total_Footer(ColNumber))) = 0 Then Throw_Total_Footer(ColNumber) = 0
                         ' Price footers add up the per-row prices. They are not total amount
@@ -197,7 +202,7 @@ Partial Public Class SaleAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(ColNumber))) = 0 Then Throw_Total_Footer(ColNumber) = 0
                         Throw_Total_Footer(ColNumber) = roundOff(Throw_Total_Footer(ColNumber) + (-1 * rs1.Fields("altqty").Value), 2)
                         ColNumber = ColNumber + 1
-                        RoWData(ColNumber) = rs1.Fields("altunit").Value
+                        If IsDBNull(rs1.Fields("altunit").Value) = False Then RoWData(ColNumber) = rs1.Fields("altunit").Value
                         ColNumber = ColNumber + 1
                     End If
                     If ReportFilters(5) = "Y" And ReportFilters(6) = "Y" Then
@@ -217,7 +222,7 @@ Partial Public Class SaleAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(ColNumber))) = 0 Then Throw_Total_Footer(ColNumber) = 0
                         Throw_Total_Footer(ColNumber) = roundOff(Throw_Total_Footer(ColNumber) + (-1 * rs1.Fields("subqty").Value), 2)
                         ColNumber = ColNumber + 1
-                        RoWData(ColNumber) = rs1.Fields("subunit").Value
+                        If IsDBNull(rs1.Fields("subunit").Value) = False Then RoWData(ColNumber) = rs1.Fields("subunit").Value
                         ColNumber = ColNumber + 1
                     End If
                     If ReportFilters(5) = "Y" And ReportFilters(7) = "Y" Then
@@ -245,8 +250,10 @@ Partial Public Class SaleAnalysRepModule
                     MastList.Items.Add(MastListitem)
                     rs1.MoveNext()
                 End While
+                rs1.Close()
                 rs.MoveNext()
             End While
+            rs.Close()
         ElseIf ReportFilters(8) = "Summarized" Then
             qrystr = " select  sum(v145) as qty ,sum(v146) as altqty , sum(v147) as subqty , mastercode1 , sum(v19) as amt , sum(v6) as altprice , sum(v9) as subprice"
             qrystr = qrystr & ",(select name from master1 where code=tran2.mastercode1) as itemname "
@@ -294,7 +301,11 @@ Partial Public Class SaleAnalysRepModule
                 RoWData(2) = rs.Fields("mainunit").Value
                 ColNumber = 3
                 If ReportFilters(5) = "Y" Then
-                    TmpAmt = rs.Fields("amt").Value / rs.Fields("qty").Value
+                    If rs.Fields("qty").Value <> 0 Then
+                        TmpAmt = rs.Fields("amt").Value / rs.Fields("qty").Value
+                    Else
+                        TmpAmt = 0
+                    End If
                     RoWData(ColNumber) = roundOff(TmpAmt, 2)
                     If Len(Trim(Throw_Total_Footer(ColNumber))) = 0 Then Throw_Total_Footer(ColNumber) = 0
                     Throw_Total_Footer(ColNumber) = roundOff(Throw_Total_Footer(ColNumber) + TmpAmt, 2)
