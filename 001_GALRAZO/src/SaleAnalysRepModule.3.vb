@@ -197,6 +197,8 @@ Partial Public Class SaleAnalysRepModule
             If Rs.RecordCount <> 0 Then
                 Do While Not Rs.EOF
                     If CompInfo.reportAbort = True Then
+                        MastList.EndUpdate()
+                        PrgressBar.Visible = False
                         Exit Sub
                         '*** EXIT THE SUB IF EXIT BUTTON IS PRESSED  START ***
                     End If
