@@ -141,7 +141,7 @@ Partial Public Class SaleAnalysRepModule
 
         If Rs.RecordCount > 0 Then
             Do While Not Rs.EOF
-                If GlobalVars.reportAbort = True Then Exit Sub
+                If GlobalVars.reportAbort = True Then MastList.EndUpdate() : PrgressBar.Visible = False : Exit Sub
                 PrgressBar.Value = (reportSrNo / Rs.RecordCount) * 100 : reportSrNo = reportSrNo + 1
                 Q1Qty = 0 : Q1Amt = 0 : Q2Qty = 0 : Q2Amt = 0 : Q3Qty = 0 : Q3Amt = 0 : Q4Qty = 0 : Q4Amt = 0
                 QTotalQty = 0 : QTotalAmt = 0 : indx = 0 : CSaleRtnQty = 0 : CSaleQty = 0 : CSaleRtnAmt = 0 : CSaleAmt = 0
