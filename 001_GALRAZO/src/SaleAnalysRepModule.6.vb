@@ -168,6 +168,8 @@ Partial Public Class SaleAnalysRepModule
             ' exit path and never to False, so it must be cleared before a load starts or the load
             ' stops at its first group.
             If GlobalVars.reportAbort Then
+                MastList.EndUpdate()
+                PrgressBar.Visible = False
                 Exit Sub
             End If
             ' The progress value reaches 100 on the last group. For example, the 3rd of 12 groups
@@ -293,7 +295,7 @@ Partial Public Class SaleAnalysRepModule
                                 ITtlVal = ITtlVal + TmpRs1.Fields("amt").Value
                             End If
                         Case M2(6)
-                            ITtlQty7 = ITtlQty7 + MaxDWNumFormat(TmpRs1.Fields("qty").Value * -1, 2)
+                            ITtlQty7 = ITtlQty7 + MaxDWNumFormat(TmpRs1.Fields("qty").Value * -1, QtySetup.QtyDecimal)
                             ITtlQty = ITtlQty + TmpRs1.Fields("qty").Value
                             If ReportFilters(5) = "Y" Then
                                 ITtlVal7 = ITtlVal7 + MaxDWNumFormat(TmpRs1.Fields("amt").Value * -1, CurrencySetup.CurrencyDecimalPlace)
@@ -702,7 +704,7 @@ Partial Public Class SaleAnalysRepModule
                     If Len(Trim(Throw_Total_Footer(TmpCnt))) = 0 Then
                         Throw_Total_Footer(TmpCnt) = 0
                     End If
-                    Throw_Total_Footer(TmpCnt) = MaxDWNumFormat(Throw_Total_Footer(TmpCnt) + (ITtlVal * -1), QtySetup.QtyDecimal)
+                    Throw_Total_Footer(TmpCnt) = MaxDWNumFormat(Throw_Total_Footer(TmpCnt) + (ITtlVal * -1), CurrencySetup.CurrencyDecimalPlace)
                     TmpCnt = TmpCnt + 1
                 End If
 
