@@ -136,7 +136,7 @@ Partial Public Class SaleAnalysRepModule
             ' reportAbort is set True at the end of every run, including the early return above.
             ' The caller therefore has to clear it before calling, or the build stops at the first
             ' group.
-            If GlobalVars.reportAbort Then Exit Sub
+            If GlobalVars.reportAbort Then Exit Do
             ' Progress is the share of top-level groups reached. Example: the 3rd of 12 groups
             ' gives 25. RecordCount is at least 1 inside this loop, so the division is defined.
             PrgressBar.Value = (rsCnt / RS1.RecordCount) * 100
