@@ -90,7 +90,7 @@ Partial Public Class SaleAnalysRepModule
         End If
 
         If ReportFilters(18) = "Y" Then
-            If ReportFilters(19) = "Nett Sale" And ReportFilters(9) = "Sales And Sales Return" Then
+            If ReportFilters(19) = "Nett Sale" Or ReportFilters(19) = "Sales And Sales Return" Then
                 MastList.Columns.Add("No. of Vch.(Sale)", 100, HorizontalAlignment.Left)
                 MastList.Columns.Add("No. of Vch.(Return)", 100, HorizontalAlignment.Left)
             Else
@@ -150,7 +150,7 @@ Partial Public Class SaleAnalysRepModule
             End If
         Else
             If GlobalVars.Comp_CompanyDateType = Mints_DateType Then
-                Lbl_Header5.Text = "Vch No. From : " + FormatCompanyDate(ReportFilters(10)) + " To : " + FormatCompanyDate(ReportFilters(12))
+                Lbl_Header5.Text = "Vch No. From : " + Format(ReportFilters(10), "") + " To : " + Format(ReportFilters(12), "")
             Else
                 ' An empty format string returns the voucher bound in its general string form.
                 Lbl_Header5.Text = "Vch No. From : " + Format(ReportFilters(10), "") + " To : " + Format(ReportFilters(12), "")
@@ -182,6 +182,7 @@ Partial Public Class SaleAnalysRepModule
             ' zero here.
             PrgressBar.Value = (TotalCnt / RstPartyWise.RecordCount) * 100
             TotalCnt = TotalCnt + 1
+            Dim GroupCnt As Double = TotalCnt
             ' Totals are reset once per account group from RstPartyWise, not per account, so every
             ' account under the group adds into the same row.
             SaleQty = 0
@@ -396,6 +397,7 @@ Partial Public Class SaleAnalysRepModule
                     PartyRst.MoveNext()
                 End While
             End If
+            TotalCnt = GroupCnt
             Line(0) = ""
             Line(1) = ""
             Line(2) = ""
@@ -419,7 +421,7 @@ Partial Public Class SaleAnalysRepModule
                     i = i + 1
                 End If
             End If
-            TotalColumn = i
+            TotalColumn = 1 + If(CStr(ReportFilters(16)) = "Y", 1, 0) + If(CStr(ReportFilters(15)) = "Y", 1, 0)
 
             If ReportFilters(17) = "Y" Then
                 If ReportFilters(19) = "Nett Sale" Then
