@@ -681,9 +681,9 @@ Partial Public Class SaleAnalysRepModule
         End If
 
         If ReportFilters(3) = "ONE" Then
-            ' Only this account branch limits the tran1 lookup to vchtype 9. The GROUP, SELECTED
+            ' Only this account branch limits the tran1 lookup to vchtypes 9 and 3. The GROUP, SELECTED
             ' and CATEGORY branches match any tran1 row, and ALL adds no account filter.
-            strsql = strsql & " and  vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and  (name='" & Replace(ReportFilters(5), "'", "''") & "' or alias='" & Replace(ReportFilters(5), "'", "''") & "')) and vchtype=9  )  "
+            strsql = strsql & " and  vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and  (name='" & Replace(ReportFilters(5), "'", "''") & "' or alias='" & Replace(ReportFilters(5), "'", "''") & "')) and vchtype in(9,3)  )  "
         ElseIf ReportFilters(3) = "GROUP" Then
             ' This relies on TempItemAccountGroup ending with a separator, as at the item group
             ' filter.
@@ -723,6 +723,7 @@ Partial Public Class SaleAnalysRepModule
             ' Stopping here keeps the rows already added and skips the closing steps at the end,
             ' so the progress bar stays visible.
             If globFuncjh.reportAbort = True Then
+                ReportRec.Close()
                 Exit Sub
             End If
             ' This needs a recordset whose RecordCount is known. ADO reports -1 when it cannot
@@ -761,13 +762,13 @@ Partial Public Class SaleAnalysRepModule
                 If Not IsDBNull(ReportRec.Fields("vchcount").Value) Then salevchcount = ReportRec.Fields("vchcount").Value
                 If Not IsDBNull(ReportRec.Fields("qty").Value) Then salevchqty = ReportRec.Fields("qty").Value
                 If Not IsDBNull(ReportRec.Fields("amt").Value) Then salevchamt = ReportRec.Fields("amt").Value
-                salevchgstamt = ReportRec.Fields("igst").Value + ReportRec.Fields("cgst").Value + ReportRec.Fields("sgst").Value
+                salevchgstamt = If(IsDBNull(ReportRec.Fields("igst").Value), 0, CDbl(ReportRec.Fields("igst").Value)) + If(IsDBNull(ReportRec.Fields("cgst").Value), 0, CDbl(ReportRec.Fields("cgst").Value)) + If(IsDBNull(ReportRec.Fields("sgst").Value), 0, CDbl(ReportRec.Fields("sgst").Value))
             End If
             If ReportRec.Fields("vchtype").Value = 3 Then
                 If Not IsDBNull(ReportRec.Fields("vchcount").Value) Then salereturnvchcount = ReportRec.Fields("vchcount").Value
                 If Not IsDBNull(ReportRec.Fields("qty").Value) Then salereturnvchqty = ReportRec.Fields("qty").Value
                 If Not IsDBNull(ReportRec.Fields("amt").Value) Then salereturnvchamt = ReportRec.Fields("amt").Value
-                salereturnvchgstamt = ReportRec.Fields("igst").Value + ReportRec.Fields("cgst").Value + ReportRec.Fields("sgst").Value
+                salereturnvchgstamt = If(IsDBNull(ReportRec.Fields("igst").Value), 0, CDbl(ReportRec.Fields("igst").Value)) + If(IsDBNull(ReportRec.Fields("cgst").Value), 0, CDbl(ReportRec.Fields("cgst").Value)) + If(IsDBNull(ReportRec.Fields("sgst").Value), 0, CDbl(ReportRec.Fields("sgst").Value))
             End If
             ' Quantities are added and amounts subtracted. Since one of each pair is zero here, a
             ' return row with amt 200 gives a net amount of -200.
@@ -795,11 +796,11 @@ Partial Public Class SaleAnalysRepModule
                 Cnt3 = Cnt3 + 1
 
                 If ReportFilters(19) = "Nett Sale" Then
-                    SelectedStr(Cnt3) = FormatDecimal(salenettvchqty * -1, 2)
+                    SelectedStr(Cnt3) = FormatDecimal(salenettvchqty, 2)
                     ' The footer totals are kept as formatted strings and added to again on each
                     ' row. A blank slot counts as zero.
                     If Len(Trim(Throw_Total_Footer(Cnt3))) = 0 Then Throw_Total_Footer(Cnt3) = CStr(0)
-                    Throw_Total_Footer(Cnt3) = FormatDecimal(Throw_Total_Footer(Cnt3) + (salenettvchqty * -1), 2)
+                    Throw_Total_Footer(Cnt3) = FormatDecimal(Throw_Total_Footer(Cnt3) + salenettvchqty, 2)
                     Cnt3 = Cnt3 + 1
                 ElseIf ReportFilters(19) = "Sales And Sales Return" Then
                     SelectedStr(Cnt3) = FormatDecimal(salevchqty, 2)
@@ -812,9 +813,9 @@ Partial Public Class SaleAnalysRepModule
                     Throw_Total_Footer(Cnt3) = FormatDecimal(Throw_Total_Footer(Cnt3) + (salereturnvchqty * -1), 2)
                     Cnt3 = Cnt3 + 1
 
-                    SelectedStr(Cnt3) = FormatDecimal(salenettvchqty * -1, 2)
+                    SelectedStr(Cnt3) = FormatDecimal(salenettvchqty, 2)
                     If Len(Trim(Throw_Total_Footer(Cnt3))) = 0 Then Throw_Total_Footer(Cnt3) = CStr(0)
-                    Throw_Total_Footer(Cnt3) = FormatDecimal(Throw_Total_Footer(Cnt3) + (salenettvchqty * -1), 2)
+                    Throw_Total_Footer(Cnt3) = FormatDecimal(Throw_Total_Footer(Cnt3) + salenettvchqty, 2)
                     Cnt3 = Cnt3 + 1
 
                 ElseIf ReportFilters(19) = "Sales Only" Then
@@ -843,9 +844,9 @@ Partial Public Class SaleAnalysRepModule
                             ' 125.00. The footer for this column adds up the per-row averages
                             ' rather than weighting them: rows of 125 and 75 give a footer of
                             ' 200.00.
-                            SelectedStr(Cnt3) = FormatDecimal(salenettvchamt / (salenettvchqty * -1), 2)
+                            SelectedStr(Cnt3) = FormatDecimal(salenettvchamt / (salenettvchqty), 2)
                             If Len(Trim(Throw_Total_Footer(Cnt3))) = 0 Then Throw_Total_Footer(Cnt3) = CStr(0)
-                            Throw_Total_Footer(Cnt3) = FormatDecimal(Throw_Total_Footer(Cnt3) + (salenettvchamt / (salenettvchqty * -1)), 2)
+                            Throw_Total_Footer(Cnt3) = FormatDecimal(Throw_Total_Footer(Cnt3) + (salenettvchamt / (salenettvchqty)), 2)
                             Cnt3 = Cnt3 + 1
                         Else
                             SelectedStr(Cnt3) = FormatDecimal(0, 2)
@@ -872,8 +873,8 @@ Partial Public Class SaleAnalysRepModule
 
 
                         If salenettvchqty <> 0 Then
-                            ' In this mode the divisor is the quantity without the sign flip used
-                            ' in the Nett Sale branch.
+                            ' In this mode the divisor is the nett quantity as it stands, the same
+                            ' as in the Nett Sale branch.
                             SelectedStr(Cnt3) = FormatDecimal(salenettvchamt / (salenettvchqty), 2)
                             If Len(Trim(Throw_Total_Footer(Cnt3))) = 0 Then Throw_Total_Footer(Cnt3) = CStr(0)
                             Throw_Total_Footer(Cnt3) = FormatDecimal(Throw_Total_Footer(Cnt3) + (salenettvchamt / (salenettvchqty)), 2)
@@ -1041,6 +1042,7 @@ Partial Public Class SaleAnalysRepModule
             ReportRec.MoveNext()
 
         Loop
+        ReportRec.Close()
 
         ' reportAbort is left True when the run ends. A later run's loop will exit at its first
         ' record unless the flag is reset before then.
