@@ -188,7 +188,7 @@ Partial Public Class SalePurchaseModule
                         tmpQuery &= "   and dated >= " & PivotDate(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & PivotDate(CDate(ReportFilters(1)), 0, False) & "  group by v80"
                     Else
                         tmpQuery = "  select  "
-                        tmpQuery = tmpQuery & "   (select max( dated) from tran2 where trantype=1 and vchtype=9 "
+                        tmpQuery = tmpQuery & "   (select max( dated) from tran2 where trantype=1 and vchtype=9 and v80=" & gDataset8!v80.Value & " "
 
                         If ReportFilters(2) = "ONE" Then
                             tmpQuery &= "  and v80 in  (select code from master1 where mastertype=2 and  (name='" & SafePartyName & "' or alias='" & SafePartyName & "'))  "
@@ -201,7 +201,7 @@ Partial Public Class SalePurchaseModule
                         tmpQuery &= "  ) as date1"
 
 
-                        tmpQuery = tmpQuery & "  ,(select  sum(v145) from tran2 where vchtype=9"
+                        tmpQuery = tmpQuery & "  ,(select  sum(v145) from tran2 where vchtype=9 and v80=" & gDataset8!v80.Value & ""
 
                         If ReportFilters(2) = "ONE" Then
                             tmpQuery &= "  and v80 in  (select code from master1 where mastertype=2 and  (name='" & SafePartyName & "' or alias='" & SafePartyName & "'))  "
@@ -213,7 +213,7 @@ Partial Public Class SalePurchaseModule
 
                         tmpQuery &= "   and dated >= " & PivotDate(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & PivotDate(CDate(ReportFilters(1)), 0, False) & "  ) as saleqty"
 
-                        tmpQuery = tmpQuery & "  ,(select  sum(v151) from tran2 where  vchtype=9"
+                        tmpQuery = tmpQuery & "  ,(select  sum(v151) from tran2 where  vchtype=9 and v80=" & gDataset8!v80.Value & ""
 
                         If ReportFilters(2) = "ONE" Then
                             tmpQuery &= "  and v80 in  (select code from master1 where mastertype=2 and  (name='" & SafePartyName & "' or alias='" & SafePartyName & "'))  "
