@@ -84,6 +84,7 @@ Partial Public Class SalePurchaseModule
             While rs.EOF = False
                 ' Rows added so far stay in the list, and the progress bar stays visible.
                 If GlobalVars.reportAbort = True Then
+                    rs.Close()
                     Exit Sub
                 End If
                 ' sno starts at 1, so the bar is already partly filled on the first row. For
@@ -165,6 +166,7 @@ Partial Public Class SalePurchaseModule
                 MastList.Items.Add(li)
                 rs.MoveNext()
             End While
+            rs.Close()
         End If
 
         ' Here the bills come from BillSettlement with no date filter. Only the quantity, amount
@@ -201,6 +203,7 @@ Partial Public Class SalePurchaseModule
             sno = 1
             While rs.EOF = False
                 If GlobalVars.reportAbort = True Then
+                    rs.Close()
                     Exit Sub
                 End If
                 PrgressBar.Value = (sno / rs.RecordCount) * 100
@@ -268,6 +271,7 @@ Partial Public Class SalePurchaseModule
                 MastList.Items.Add(li)
                 rs.MoveNext()
             End While
+            rs.Close()
         End If
 
         ' The method never sets reportAbort back to False. The caller must clear it before a load,
