@@ -73,7 +73,7 @@ Partial Public Class SalePurchaseModule
             MastList.Columns.Add("Nett Sale Amt", 100, HorizontalAlignment.Right)
         End If
 
-        If ReportFilters(18) = "Y" Then
+        If ReportFilters(18) = "Y" And ReportFilters(19) = "Sales And Sales Return" Then
             MastList.Columns.Add("No. of vch(sale)", 100, HorizontalAlignment.Right)
             MastList.Columns.Add("No. of vch(sale Return)", 100, HorizontalAlignment.Right)
         End If
@@ -127,7 +127,7 @@ Partial Public Class SalePurchaseModule
             End If
         Else
             If AppState.Comp_CompanyDateType = ENGLISH Then
-                Lbl_Header5.Text = "Vch No. From : " & FormatEnglishDate(CDate(ReportFilters(10))) & " To : " & FormatEnglishDate(CDate(ReportFilters(12)))
+                Lbl_Header5.Text = "Vch No. From : " & Format(ReportFilters(10), "") & " To : " & Format(ReportFilters(12), "")
             Else
                 Lbl_Header5.Text = "Vch No. From : " & Format(ReportFilters(10), "") & " To : " & Format(ReportFilters(12), "")
             End If
@@ -198,7 +198,7 @@ Partial Public Class SalePurchaseModule
             ' False, and both exits set it True. It must therefore be False on entry, or the loop
             ' stops before the first group and the list stays empty.
             If AppState.reportAbort = True Then
-                Exit Sub
+                Exit Do
             End If
             ' Progress is a share of RecordCount. With 4 groups the bar shows 25, 50, 75 and 100.
             ' The loop is not entered on an empty result, so RecordCount is never zero here.
@@ -352,11 +352,12 @@ Partial Public Class SalePurchaseModule
                     ElseIf ReportFilters(6) = "SELECTED" Then
                         tmpQuery = tmpQuery & " and tran2.mastercode2 in (" & AppState.TempSelectedMC & ")"
                     End If
-                    ' Grouping by v80 and v4 gives one row per party per unit.
+                    ' Grouping by v80 and v4 gives one row per party per unit. Each carries the party's
+                    ' sums, so only the first is read.
                     tmpQuery = tmpQuery & " group by v80,v4 "
                     Dim rsTmp1 As New ADODB.Recordset
                     rsTmp1 = cmd.RunSqlQueryReturn(tmpQuery, 1)
-                    Do While rsTmp1.EOF = False
+                    If rsTmp1.EOF = False Then
                         ' Only slots 0 to 15 are cleared. A row fills at most 10 columns from slot
                         ' 0 upward, so every slot it shows is overwritten for each group.
                         Total_Col(0) = ""
@@ -424,7 +425,7 @@ Partial Public Class SalePurchaseModule
                         NetSaleQty_tot = NetSaleQty_tot + NetSaleQty
                         NetSaleVch_tot = NetSaleVch_tot + NetSaleVch
                         rsTmp1.MoveNext()
-                    Loop
+                    End If
                     rsTmp.MoveNext()
 
                 Loop
