@@ -210,7 +210,7 @@ Partial Public Class SalePurchaseModule
             ' columns and vchtype 3 feeds the return columns.
             sql1 = "     select v80, (select name from master1 as m where m.code=tran2.v4) as unit,"
 
-            sql1 = sql1 & " (select sum(v151) from tran2 as t where t.v80=tran2.v80 and vchtype=9"
+            sql1 = sql1 & " (select sum(v151) from tran2 as t where t.v80=tran2.v80 and t.v4=tran2.v4 and vchtype=9"
             If ReportFilters(7) = "Date-Wise" Then
                 sql1 = sql1 & " and dated >= " & funcDateValue(CDate(ReportFilters(10)), 0, False) & "  and dated <= " & funcDateValue(CDate(ReportFilters(11)), 0, False) & " "
             Else
@@ -220,7 +220,7 @@ Partial Public Class SalePurchaseModule
             End If
             sql1 = sql1 & " and  " & ItemStr & " ) as saleamt,  "
 
-            sql1 = sql1 & " (select sum(v145) from tran2 as t where t.v80=tran2.v80 and vchtype=9 "
+            sql1 = sql1 & " (select sum(v145) from tran2 as t where t.v80=tran2.v80 and t.v4=tran2.v4 and vchtype=9 "
             If ReportFilters(7) = "Date-Wise" Then
                 sql1 = sql1 & " and dated >= " & funcDateValue(CDate(ReportFilters(10)), 0, False) & "  and dated <= " & funcDateValue(CDate(ReportFilters(11)), 0, False) & " "
             Else
@@ -228,7 +228,7 @@ Partial Public Class SalePurchaseModule
             End If
             sql1 = sql1 & " and  " & ItemStr & " ) AS saleqty ,"
 
-            sql1 = sql1 & " (select sum(v151) from tran2 as t where t.v80=tran2.v80 and vchtype=3"
+            sql1 = sql1 & " (select sum(v151) from tran2 as t where t.v80=tran2.v80 and t.v4=tran2.v4 and vchtype=3"
             If ReportFilters(7) = "Date-Wise" Then
                 sql1 = sql1 & " and dated >= " & funcDateValue(CDate(ReportFilters(10)), 0, False) & "  and dated <= " & funcDateValue(CDate(ReportFilters(11)), 0, False) & " "
             Else
@@ -236,7 +236,7 @@ Partial Public Class SalePurchaseModule
             End If
             sql1 = sql1 & " and  " & ItemStr & " ) as salereturnamt,  "
 
-            sql1 = sql1 & " (select sum(v145) from tran2 as t where t.v80=tran2.v80 and vchtype=3"
+            sql1 = sql1 & " (select sum(v145) from tran2 as t where t.v80=tran2.v80 and t.v4=tran2.v4 and vchtype=3"
             If ReportFilters(7) = "Date-Wise" Then
                 sql1 = sql1 & " and dated >= " & funcDateValue(CDate(ReportFilters(10)), 0, False) & "  and dated <= " & funcDateValue(CDate(ReportFilters(11)), 0, False) & " "
             Else
