@@ -204,8 +204,10 @@ Partial Public Class SalePurchaseModule
         ' stored in the Integer Value.
         Common_Procedures.ProgressCounter = 1
         Do While dt_groups1.EOF = False
-            ' On cancel this leaves at once, which also skips EndUpdate at the end.
+            ' On cancel this leaves at once, ending the list update first.
             If Common_Procedures.CurrentSession.reportAbort = True Then
+                MastList.EndUpdate()
+                PrgressBar.Visible = False
                 Exit Sub
             End If
 
@@ -219,7 +221,14 @@ Partial Public Class SalePurchaseModule
             dts = Database_Module.QueryExecutor.RunSqlQueryReturn(groups1Code, 1)
             ' A group with no such items adds no row.
             If dts.RecordCount > 0 Then
+                ' The month figures are gathered across all items of the group and start from zero.
+                finalCode = 0 : Groupname = "" : MainUnit = "" : AltUnit = "" : SubUnit = ""
+                AprQty = 0 : AprAmt = 0 : MayQty = 0 : MayAmt = 0 : JunQty = 0 : JunAmt = 0 : JulQty = 0 : JulAmt = 0
+                AugQty = 0 : AugAmt = 0 : SepQty = 0 : SepAmt = 0 : OctQty = 0 : OctAmt = 0 : NovQty = 0 : NovAmt = 0
+                DecQty = 0 : DecAmt = 0 : JanQty = 0 : JanAmt = 0 : FebQty = 0 : FebAmt = 0 : MarQty = 0 : MarAmt = 0
+                Dim itemNo As Integer = 0
                 Do While dts.EOF = False
+                    itemNo = itemNo + 1
                     Dim SelectCommand As String
                     ' This returns one row per item, unit, mastercode2 and month within
                     ' Filter_String. The select is wrapped in a derived table so it can be ordered
@@ -273,16 +282,23 @@ Partial Public Class SalePurchaseModule
 
                     SelectCommand = SelectCommand & " ) as mm order by iname"
 
+                    ' Months already added for this item; several rows can carry the same month.
+                    Dim doneMonths As String = ";"
+                    ' finalCode keeps the group's sales flag and is moved to this item, so the item-change
+                    ' branch below does not flush figures that are still being gathered for the group.
+                    If finalCode <> 0 Then finalCode = dts.Fields("code").Value
                     Dim dtSold As New ADODB.Recordset
                     dtSold = Database_Module.QueryExecutor.RunSqlQueryReturn(SelectCommand, 1)
                     Do While dtSold.EOF = False
 
                         If Common_Procedures.CurrentSession.reportAbort = True Then
+                            MastList.EndUpdate()
+                            PrgressBar.Visible = False
                             Exit Sub
                         End If
 
-                        ' finalCode holds the code of the item whose figures are in the
-                        ' accumulators. When a row for a different item arrives, the held figures
+                        ' finalCode holds the code of the item last read, and the accumulators hold
+                        ' the group's figures so far. When a row for a different item arrives, the held figures
                         ' are written into AL and added to the footer totals. Every accumulator is
                         ' then zeroed before this row's figures are added. finalCode is 0 until
                         ' the first row has been read, so the very first row never takes this
@@ -601,8 +617,8 @@ Partial Public Class SalePurchaseModule
                         ' The inner query groups by voucher and item. It sums v145 into the
                         ' quantity figures and v151 into the amount figures, separately for
                         ' vchtype 9 (sale) and vchtype 3 (sale return). The outer query adds the
-                        ' per-voucher sums into one row per item. Rows are selected by item code
-                        ' and month number only.
+                        ' per-voucher sums into one row per item. Rows are selected by item code,
+                        ' month number and the report's date filter.
                         SelectCommand1 = "   select v80,sum(saleqty1) as saleqty,sum(saleReturnqty1) as saleReturnqty,sum(saleamt1) as saleamt,sum(saleReturnamt1) as saleReturnamt"
                         SelectCommand1 = SelectCommand1 & "   from (select v80,"
 
@@ -647,13 +663,13 @@ Partial Public Class SalePurchaseModule
                         Else
                             SelectCommand1 = SelectCommand1 & " month(dated)=" & dtSold.Fields("month").Value & ""
                         End If
-                        SelectCommand1 = SelectCommand1 & "  group by vchcode,v80) as v "
+                        SelectCommand1 = SelectCommand1 & " and " & Filter_String & "  group by vchcode,v80) as v "
                         SelectCommand1 = SelectCommand1 & "   group by v80"
 
                         Dim dtSold1 As New ADODB.Recordset
                         dtSold1 = Database_Module.QueryExecutor.RunSqlQueryReturn(SelectCommand1, 1)
 
-                        Do While dtSold1.EOF = False
+                        Do While dtSold1.EOF = False And InStr(doneMonths, ";" & dtSold.Fields(0).Value & ";") = 0
                             qty1 = 0
                             qty2 = 0
                             Amt1 = 0
@@ -763,6 +779,7 @@ Partial Public Class SalePurchaseModule
                         ' finalCode is set after the row's figures are accumulated, so the next
                         ' row is compared against this item.
                         finalCode = dtSold.Fields("v80").Value
+                        doneMonths = doneMonths & dtSold.Fields(0).Value & ";"
                         If IsDBNull(dtSold.Fields("v80").Value) = False Then itemIndex = dtSold.Fields("v80").Value
                         ' The row label is the account group's name, not the item's; iname only
                         ' orders the item rows.
@@ -781,11 +798,10 @@ Partial Public Class SalePurchaseModule
 
                         dtSold.MoveNext()
                     Loop
-                    ' This runs after each item's rows have been read. It writes the accumulated
+                    ' This runs after the group's last item has been read. It writes the accumulated
                     ' figures into AL and adds them to the footer totals. The accumulators keep
-                    ' their values here; they are zeroed only in the item-change branch inside the
-                    ' loop above.
-                    If finalCode <> 0 Then
+                    ' their values here; they are zeroed when the next group starts.
+                    If finalCode <> 0 And itemNo = dts.RecordCount Then
                         AL(0) = "" : AL(1) = "" : AL(2) = "" : AL(3) = "" : AL(4) = "" : AL(5) = ""
                         AL(6) = "" : AL(7) = "" : AL(8) = "" : AL(9) = "" : AL(10) = "" : AL(11) = ""
                         AL(12) = "" : AL(13) = "" : AL(14) = "" : AL(15) = "" : AL(16) = "" : AL(17) = ""
@@ -1053,16 +1069,18 @@ Partial Public Class SalePurchaseModule
                     dts.MoveNext()
                 Loop
 
-                ' This adds one list row per group that has items, holding the cells AL carries
+                ' This adds one list row per group that has sales in range, holding the cells AL carries
                 ' after the item loop.
-                Common_Procedures.FormatListRow(MastList, AL, 0, 1, 1, 1, dt_groups1.Fields("Code").Value)
+                If finalCode <> 0 Then
+                    Common_Procedures.FormatListRow(MastList, AL, 0, 1, 1, 1, dt_groups1.Fields("Code").Value)
 
-                Dim lvi1 As New ListViewItem(AL)
+                    Dim lvi1 As New ListViewItem(AL)
 
-                ' The tag holds the report key, from date, to date, unit choice, amount flag and
-                ' itemIndex (the last item code read), each followed by a semicolon.
-                lvi1.Tag = "SalesPartyGroupWiseStandardMonthly12" & ";" & ReportFilters.Item(0) & ";" & ReportFilters.Item(1) & ";" & ReportFilters.Item(6) & ";" & ReportFilters.Item(2) & ";" & itemIndex & ";"
-                MastList.Items.Add(lvi1)
+                    ' The tag holds the report key, from date, to date, unit choice, amount flag and
+                    ' itemIndex (the last item code read), each followed by a semicolon.
+                    lvi1.Tag = "SalesPartyGroupWiseStandardMonthly12" & ";" & ReportFilters.Item(0) & ";" & ReportFilters.Item(1) & ";" & ReportFilters.Item(6) & ";" & ReportFilters.Item(2) & ";" & itemIndex & ";"
+                    MastList.Items.Add(lvi1)
+                End If
 
             End If
 
