@@ -157,6 +157,7 @@ Partial Public Class SalePurchaseModule
 
         Dim v80MonthQty As Double = 0
         Dim v80MonthAmt As Double = 0
+        Dim doneMonths As String = ""
         'months wise sale qty,sale amt
 
         Dim sumSaleQtyApril As Double = 0
@@ -527,8 +528,13 @@ Partial Public Class SalePurchaseModule
                 saleAmt = 0
                 saleRtnAmt = 0
                 saleTotalAmt = 0
+                doneMonths = ""
             End If
 
+            ' The month totals are read once per account and month.
+            Dim monthKey As String = ";" & rs.Fields(0).Value & ";"
+            If InStr(doneMonths, monthKey) = 0 Then
+            doneMonths &= monthKey
             Dim str_2 As String
 
             ' Rows with vchtype 9 feed the sale sums and rows with vchtype 3 feed the return sums.
@@ -582,8 +588,8 @@ Partial Public Class SalePurchaseModule
             Dim rs1 As New ADODB.Recordset
             rs1 = RE.RunSqlQueryReturn(str_2, 1)
             Do While Not rs1.EOF
-                ' A null sum, such as a month with no returns, keeps the value already held. These
-                ' variables are zeroed only when a row is written.
+                ' A null sum, such as a month with no returns, counts as 0.
+                saleQty = 0 : saleRtnQty = 0 : saleAmt = 0 : saleRtnAmt = 0
                 If Not IsDBNull(rs1.Fields("saleqty").Value) Then
                     saleQty = rs1.Fields("saleqty").Value
                 End If
@@ -688,6 +694,7 @@ Partial Public Class SalePurchaseModule
 
                 rs1.MoveNext()
             Loop
+            End If
 
             ' LastCode is updated only after this record's sums are added. The change test above
             ' therefore compares against the account already being accumulated.
