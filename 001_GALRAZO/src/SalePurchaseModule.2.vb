@@ -400,10 +400,10 @@ Partial Public Class SalePurchaseModule
             sSql = sSql & " and t2.mastercode1 in (select mastercode from mastercategory where catecode = " & MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ")"
         End If
         If ReportFilters(3) = "ONE" Then
-            ' For a single account, the voucher header must also have vchtype 9. Return lines
-            ' (vchtype 3) therefore never pass this filter, while the GROUP, SELECTED and CATEGORY
+            ' For a single account, the voucher header must also have vchtype 9 or 3, so both sale
+            ' and return lines pass this filter, while the GROUP, SELECTED and CATEGORY
             ' account filters do not check vchtype.
-            sSql = sSql & " and  t2.vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and  (name='" & SqlQuote(ReportFilters(5)) & "' or alias='" & SqlQuote(ReportFilters(5)) & "')) and vchtype=9  )  "
+            sSql = sSql & " and  t2.vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and  (name='" & SqlQuote(ReportFilters(5)) & "' or alias='" & SqlQuote(ReportFilters(5)) & "')) and vchtype in (9,3)  )  "
         ElseIf ReportFilters(3) = "GROUP" Then
             ' The appended "-1" needs the code list to end with a comma or be empty. For example,
             ' "12,15," gives "in (12,15, -1 )". The group lookups at 335, 355 and the matching
@@ -477,7 +477,7 @@ Partial Public Class SalePurchaseModule
         '' sale return
         sSql = sSql & " LEFT JOIN "
         sSql = sSql & "( SELECT mastercode1, COUNT(vchcode) AS salereturnvchcount  FROM tran2 as t2 "
-        sSql = sSql & "    WHERE vchtype=3   "
+        sSql = sSql & "    WHERE vchtype=3   " & branchfilter & " "
         If ReportFilters(9) = "Date-Wise" Then
             sSql = sSql & " and t2.dated >= " & FormatDateTime(CDate(ReportFilters(11)), DateFormat.GeneralDate, False) & "  and t2.dated <= " & FormatDateTime(CDate(ReportFilters(13)), DateFormat.GeneralDate, False) & " "
         ElseIf ReportFilters(9) = "Load Sheet-Wise" Then
@@ -498,7 +498,7 @@ Partial Public Class SalePurchaseModule
             sSql = sSql & " and t2.mastercode1 in (select mastercode from mastercategory where catecode = " & MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ")"
         End If
         If ReportFilters(3) = "ONE" Then
-            sSql = sSql & " and  t2.vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and  (name='" & SqlQuote(ReportFilters(5)) & "' or alias='" & SqlQuote(ReportFilters(5)) & "')) and vchtype=9  )  "
+            sSql = sSql & " and  t2.vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and  (name='" & SqlQuote(ReportFilters(5)) & "' or alias='" & SqlQuote(ReportFilters(5)) & "')) and vchtype=3  )  "
         ElseIf ReportFilters(3) = "GROUP" Then
             sSql = sSql & " and  t2.vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & AccountGrpCode1 & " -1 ) )) "
         ElseIf ReportFilters(3) = "SELECTED" Then
@@ -532,6 +532,8 @@ Partial Public Class SalePurchaseModule
         Do While Not rsCount.EOF
             ' This is checked once per row. Stopping here keeps the rows already added.
             If GlobalVar.reportAbort = True Then
+                MastList.EndUpdate()
+                PrgressBar.Visible = False
                 Exit Sub
             End If
             PrgressBar.Value = (cntr / rsCount.RecordCount) * 100
@@ -699,7 +701,9 @@ Partial Public Class SalePurchaseModule
             vArray(result) = Hsncode
             result = result + 1
 
-            vArray(result) = rsCount.Fields("parentname").Value
+            If IsDBNull(rsCount.Fields("parentname").Value) = False Then
+                vArray(result) = rsCount.Fields("parentname").Value
+            End If
             result = result + 1
 
             If ReportFilters(15) = "Main" Then
@@ -748,6 +752,8 @@ Partial Public Class SalePurchaseModule
                         vArray(result) = ItmSalereturnchg
                         result = result + 1
                     End If
+                Else
+                    GoTo SkipLoop
                 End If
 
             ElseIf ReportFilters(19) = "Sales Only" Then
