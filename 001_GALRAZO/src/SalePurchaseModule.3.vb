@@ -232,6 +232,8 @@ Partial Public Class SalePurchaseModule
             ' must clear it before the next run. Otherwise the loop stops at the first row. Rows
             ' already added stay in the list.
             If GlobalVariables.reportAbort Then
+                MastList.EndUpdate()
+                PrgressBar.Visible = False
                 Exit Sub
             End If
             ' Report_Count starts at 1, so the last row gives 100. For example, the 5th of 20 rows
@@ -413,9 +415,9 @@ Partial Public Class SalePurchaseModule
                 End If
             End If
 
-            ' Double division does not throw. A qty of 0 gives Infinity, or NaN when the amount is
-            ' also 0. For example, an amount of 1000 over a qty of 8 gives a rate of 125.
-            sellrate = sellamt / qty
+            ' A qty of 0 leaves the rate at 0. For example, an amount of 1000 over a qty of 8
+            ' gives a rate of 125.
+            If qty <> 0 Then sellrate = sellamt / qty
 
 
             ' Tax is negated for both voucher types, except in "Sales Return Only".
