@@ -227,6 +227,8 @@ Partial Public Class SalePurchaseModule
             If RS.RecordCount > 0 Then
                 While (RS.EOF <> True)
                     If RptGlobals.reportAbort = True Then
+                        MastList.EndUpdate()
+                        PrgressBar.Visible = False
                         Exit Sub
                     End If
                     PrgressBar.Value = (icnt / RS.RecordCount) * 100
