@@ -237,7 +237,9 @@ Partial Public Class SalePurchaseModule
 
             ' Uses the signed amount and quantity, so the rate can come out negative. The Price
             ' column prints its absolute value.
-            PrdRate = PrdAmt / qty
+            If qty <> 0 Then
+                PrdRate = PrdAmt / qty
+            End If
 
             If ItemRs.Fields("vchtype").Value = 9 Then
                 If IsDBNull(ItemRs.Fields("gst").Value) = False Then
