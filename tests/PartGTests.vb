@@ -457,7 +457,7 @@ Public Class PartGTests
     <Fact>
     Public Sub GroupAndPartyWiseSaleSumTheBills()
         Dim List As Windows.Forms.ListView = Run("SalePurchaseModule", "loadSalesItemGroupWiseStandardDateRange", 0, "N", 1, "", 2, F, 3, T, 4, "Name", 5, "Y", 8, "Y", 9, "Net Sale", 10, "Y", 12, "Y", 13, "Y")
-        Assert.Equal("Garments||Pcs|6.00|4,400.00|528.00|4,928.00|733.33|6.00|1", Row(List, 0))
+        Assert.Equal("Garments||Pcs|6.00|4,400.00|528.00|4,928.00|733.33|1.00|1", Row(List, 0))
 
         List = Run("SalePurchaseModule", "loadSalesPartyGroupWiseStandardDateRange", 0, "N", 1, "", 2, F, 3, T, 4, "Y", 5, "Y", 7, "Net Sale", 8, "Y", 9, "Y")
         ' GST is the sale's 600 less the return's 72.

@@ -503,9 +503,9 @@ Partial Public Class SalePurchaseModule
                             cnt = cnt + 1
                         End If
                         If ReportFilters(12) = "Y" Then
-                            BnkRcp(cnt) = FormatDecimal(amt3 * mrp * (-1), 2)
+                            BnkRcp(cnt) = FormatDecimal(mrp, 2)
                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (amt3 * mrp * (-1)), 2)
+                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (mrp), 2)
                             cnt = cnt + 1
                         End If
                         If ReportFilters(10) = "Y" Then
@@ -572,9 +572,9 @@ Partial Public Class SalePurchaseModule
                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
                             Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (sgst4 * (-1)), 2)
                             cnt = cnt + 1
-                            BnkRcp(cnt) = FormatDecimal(amt4 * (-1), 2)
+                            BnkRcp(cnt) = FormatDecimal((amt4 + sgst4) * (-1), 2)
                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (amt4 * (-1)), 2)
+                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + ((amt4 + sgst4) * (-1)), 2)
                             cnt = cnt + 1
                         End If
 
@@ -585,9 +585,9 @@ Partial Public Class SalePurchaseModule
                         End If
 
                         If ReportFilters(12) = "Y" Then
-                            BnkRcp(cnt) = FormatDecimal(amt3 * mrp * (-1), objInventorySetting.QtyDecimal)
+                            BnkRcp(cnt) = FormatDecimal(mrp, objInventorySetting.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (amt3 * mrp * (-1)), objInventorySetting.QtyDecimal)
+                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (mrp), objInventorySetting.QtyDecimal)
                             cnt = cnt + 1
                         End If
                         If ReportFilters(10) = "Y" Then
@@ -600,13 +600,13 @@ Partial Public Class SalePurchaseModule
 
                         Call FillListVw(MastList, BnkRcp, 0, 1, 1, 1, 0)
                         Dim objItemX As New ListViewItem(BnkRcp)
-                        objItemX.Tag = objItemX.Tag & "Date-Wise" & ";;" & ReportFilters(2) & ";;" & ReportFilters(3) & ";" & "Name" & ";" & "Main" & ";" & ReportFilters(5) & ";" & ReportFilters(8) & ";" & ReportFilters(10) & ";" & ReportFilters(9) & ";" & ReportFilters(6) & ";"
+                        objItemX.Tag = "SalesItemWiseStandardDateVoucherWise;" & "GROUP;" & RsReg.Fields("pgroup").Value & ";" & "" & ";" & "All" & ";" & "" & ";" & "" & ";"
                         If ReportFilters(0) = "Y" Then
                             objItemX.Tag = objItemX.Tag & "ONE" & ";" & "" & ";" & ReportFilters(1) & ";"
                         Else
                             objItemX.Tag = objItemX.Tag & "ALL" & ";" & "" & ";" & "" & ";"
                         End If
-                        objItemX.Tag = objItemX.Tag & "Date-Wise" & ";;" & ReportFilters(2) & ";;" & ReportFilters(3) & ";" & "Name" & ";" & "Main" & ";" & ReportFilters(6) & ";" & ReportFilters(8) & ";" & ReportFilters(10) & ";" & ReportFilters(9) & ";" & "N" & ";"
+                        objItemX.Tag = objItemX.Tag & "Date-Wise" & ";;" & ReportFilters(2) & ";;" & ReportFilters(3) & ";" & "Name" & ";" & "Main" & ";" & ReportFilters(5) & ";" & ReportFilters(8) & ";" & ReportFilters(10) & ";" & ReportFilters(9) & ";" & ReportFilters(6) & ";"
                         MastList.Items.Add(objItemX)
                     End If
 
