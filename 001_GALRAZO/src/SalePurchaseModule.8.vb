@@ -421,7 +421,7 @@ Partial Public Class SalePurchaseModule
                     cnt = cnt + 1
                 End If
                 If (ReportFilters(8) = "Y") Then
-                    tmpArr(cnt) = tmpNetSaleVch
+                    tmpArr(cnt) = tmpSaleVch
                     cnt = cnt + 1
                 End If
                 AddSpclMastTotal(MastList, tmpArr, 0, 1, 1, 1, CLng(recsetss.Fields("code").Value))
