@@ -118,6 +118,7 @@ Partial Public Class SalePurchaseModule
         tmpcnt = 1
         Do While Not mRs.EOF
             If GlobalVar.reportAbort = True Then
+                mRs.Close()
                 Exit Sub
             End If
             ' Percent done from the 1-based position of the current account. For example, account
@@ -210,6 +211,8 @@ Partial Public Class SalePurchaseModule
             mRs1 = dbExe.RunSqlQueryReturn(strsql, 1)
             Do While Not mRs1.EOF
                 If GlobalVar.reportAbort = True Then
+                    mRs1.Close()
+                    mRs.Close()
                     Exit Sub
                 End If
                 StrArr(0) = ""
@@ -287,9 +290,9 @@ Partial Public Class SalePurchaseModule
                 End If
 
                 If ReportFilters(7) = "Sales Only" Then
-                    ' A row appears only when both quantity and amount are nonzero. sAmt stays 0
-                    ' when amounts are off, so this mode then adds no rows.
-                    If sqty <> 0 And sAmt <> 0 Then
+                    ' A row appears only when both quantity and amount are nonzero. When amounts
+                    ' are off, only the quantity is tested.
+                    If sqty <> 0 And (sAmt <> 0 Or ReportFilters(5) <> "Y") Then
                         StrArr(ctr) = pname
                         ctr = ctr + 1
                         StrArr(ctr) = convert2decimal(sqty * (-1), 2)
@@ -330,7 +333,8 @@ Partial Public Class SalePurchaseModule
                     End If
                 ElseIf ReportFilters(7) = "Sales Return Only" Then
                     ' A row appears only when both return quantity and return amount are nonzero.
-                    If sreturnqty <> 0 And sReturnAmt <> 0 Then
+                    ' When amounts are off, only the return quantity is tested.
+                    If sreturnqty <> 0 And (sReturnAmt <> 0 Or ReportFilters(5) <> "Y") Then
                         StrArr(ctr) = pname
                         ctr = ctr + 1
                         StrArr(ctr) = convert2decimal(sreturnqty, 2)
@@ -465,9 +469,11 @@ Partial Public Class SalePurchaseModule
                 End If
                 mRs1.MoveNext()
             Loop
+            mRs1.Close()
 
             mRs.MoveNext()
         Loop
+        mRs.Close()
 
         ' Finishing leaves the same flags and hidden progress bar as the stop branch at the top.
         ' The early exits inside the loops skip these lines.
