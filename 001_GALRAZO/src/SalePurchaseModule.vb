@@ -141,9 +141,9 @@ Partial Public Class SalePurchaseModule
             strsql = strsql & " And t2.trantype = 1 And t2.dated BETWEEN " & DateFunctions.GetDateString(CDate(ReportFilters(11)), 0, False) & "  And " & DateFunctions.GetDateString(CDate(ReportFilters(13)), 0, False) & " "
         ElseIf ReportFilters(9) = "Voucher-Wise" Then
             ' Voucher numbers are compared as text after ltrim, so "10" falls between "1" and "9".
-            ' Single quotes are doubled to keep the literal intact. Only Date-Wise adds the
+            ' Single quotes are doubled to keep the literal intact. Both modes add the
             ' trantype = 1 condition.
-            strsql = strsql & " And ltrim(t2.VchNo) between '" & Replace(ReportFilters(10), "'", "''") & "' and '" & Replace(ReportFilters(12), "'", "''") & "'"
+            strsql = strsql & " And t2.trantype = 1 And ltrim(t2.VchNo) between '" & Replace(ReportFilters(10), "'", "''") & "' and '" & Replace(ReportFilters(12), "'", "''") & "'"
         End If
 
         If ReportFilters(0) = "ONE" Then
@@ -291,7 +291,7 @@ Partial Public Class SalePurchaseModule
                     End If
                 End If
             ElseIf ReportFilters(15) = "Alternate" Then
-                tmpname = rsTemp.Fields("unitAlt").Value
+                tmpname = If(IsDBNull(rsTemp.Fields("unitAlt").Value), "", CStr(rsTemp.Fields("unitAlt").Value))
                 If Not IsDBNull(rsTemp.Fields("sAQty").Value) Or Not IsDBNull(rsTemp.Fields("sRAQty").Value) Then
                     If ReportFilters(19) = "Sales Return Only" Then
                         tmpSqty = rsTemp.Fields("sRAQty").Value
@@ -305,7 +305,7 @@ Partial Public Class SalePurchaseModule
                     End If
                 End If
             ElseIf ReportFilters(15) = "Sub" Then
-                tmpname = rsTemp.Fields("unitSub").Value
+                tmpname = If(IsDBNull(rsTemp.Fields("unitSub").Value), "", CStr(rsTemp.Fields("unitSub").Value))
                 If Not IsDBNull(rsTemp.Fields("sSQty").Value) Or Not IsDBNull(rsTemp.Fields("sRSQty").Value) Then
                     If ReportFilters(19) = "Sales Return Only" Then
                         tmpSqty = rsTemp.Fields("sRSQty").Value
@@ -365,9 +365,9 @@ Partial Public Class SalePurchaseModule
             If LBLCheck = True Then
                 curRowData(k) = rsTemp.Fields("ItemName").Value
                 k = k + 1
-                curRowData(k) = rsTemp.Fields("HSNCode").Value
+                curRowData(k) = If(IsDBNull(rsTemp.Fields("HSNCode").Value), "", CStr(rsTemp.Fields("HSNCode").Value))
                 k = k + 1
-                curRowData(k) = rsTemp.Fields("prgname").Value
+                curRowData(k) = If(IsDBNull(rsTemp.Fields("prgname").Value), "", CStr(rsTemp.Fields("prgname").Value))
                 k = k + 1
                 curRowData(k) = tmpname
                 k = k + 1
@@ -375,38 +375,39 @@ Partial Public Class SalePurchaseModule
                 If ReportFilters(19) = "Sales And Sales Return" Then
                     curRowData(k) = FormatDecimalString(tmpSqty, AppServices.QtySetup.QtyDecimal)
                     ' The running total is kept as a string and read back on every row, so it is
-                    ' rounded to CurrencyDecimalPlace at each step, quantity columns included.
+                    ' rounded at each step, to QtyDecimal for quantity columns and to
+                    ' CurrencyDecimalPlace for amount columns.
                     ' With 2 places, adding 0.333 three times gives 0.33, then 0.66, then 0.99,
                     ' not 1.00.
                     If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
-                    Throw_Total_Footer(k) = NumberFunctions.ConvDBLtoSTR(Throw_Total_Footer(k) + tmpSqty, AppServices.CurrencySetup.CurrencyDecimalPlace)
+                    Throw_Total_Footer(k) = NumberFunctions.ConvDBLtoSTR(Throw_Total_Footer(k) + tmpSqty, AppServices.QtySetup.QtyDecimal)
                     k = k + 1
                     curRowData(k) = FormatDecimalString(tmpRqty, AppServices.QtySetup.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
-                    Throw_Total_Footer(k) = NumberFunctions.ConvDBLtoSTR(Throw_Total_Footer(k) + tmpRqty, AppServices.CurrencySetup.CurrencyDecimalPlace)
+                    Throw_Total_Footer(k) = NumberFunctions.ConvDBLtoSTR(Throw_Total_Footer(k) + tmpRqty, AppServices.QtySetup.QtyDecimal)
                     k = k + 1
                     curRowData(k) = FormatDecimalString(tmpSqty - tmpRqty, AppServices.QtySetup.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
-                    Throw_Total_Footer(k) = NumberFunctions.ConvDBLtoSTR(Throw_Total_Footer(k) + (tmpSqty - tmpRqty), AppServices.CurrencySetup.CurrencyDecimalPlace)
+                    Throw_Total_Footer(k) = NumberFunctions.ConvDBLtoSTR(Throw_Total_Footer(k) + (tmpSqty - tmpRqty), AppServices.QtySetup.QtyDecimal)
                     k = k + 1
                 Else
                     curRowData(k) = FormatDecimalString(tmpSqty, AppServices.QtySetup.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
-                    Throw_Total_Footer(k) = NumberFunctions.ConvDBLtoSTR(Throw_Total_Footer(k) + tmpSqty, AppServices.CurrencySetup.CurrencyDecimalPlace)
+                    Throw_Total_Footer(k) = NumberFunctions.ConvDBLtoSTR(Throw_Total_Footer(k) + tmpSqty, AppServices.QtySetup.QtyDecimal)
                     k = k + 1
                 End If
 
                 If ReportFilters(16) = "Y" Then
                     If ReportFilters(19) = "Sales And Sales Return" Then
-                        curRowData(k) = FormatDecimalString(tmpRAmt, AppServices.QtySetup.QtyDecimal)
+                        curRowData(k) = FormatDecimalString(tmpRAmt, AppServices.CurrencySetup.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
                         Throw_Total_Footer(k) = NumberFunctions.ConvDBLtoSTR(Throw_Total_Footer(k) + tmpRAmt, AppServices.CurrencySetup.CurrencyDecimalPlace)
                         k = k + 1
-                        curRowData(k) = FormatDecimalString(tmpRetAmt, AppServices.QtySetup.QtyDecimal)
+                        curRowData(k) = FormatDecimalString(tmpRetAmt, AppServices.CurrencySetup.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
                         Throw_Total_Footer(k) = NumberFunctions.ConvDBLtoSTR(Throw_Total_Footer(k) + tmpRetAmt, AppServices.CurrencySetup.CurrencyDecimalPlace)
                         k = k + 1
-                        curRowData(k) = FormatDecimalString(tmpRAmt - tmpRetAmt, AppServices.QtySetup.QtyDecimal)
+                        curRowData(k) = FormatDecimalString(tmpRAmt - tmpRetAmt, AppServices.CurrencySetup.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
                         Throw_Total_Footer(k) = NumberFunctions.ConvDBLtoSTR(Throw_Total_Footer(k) + (tmpRAmt - tmpRetAmt), AppServices.CurrencySetup.CurrencyDecimalPlace)
                         k = k + 1
@@ -414,27 +415,27 @@ Partial Public Class SalePurchaseModule
                         ' the net figures, so 1500 over 12 gives 125. A zero amount or zero
                         ' quantity shows 0 instead of dividing. This column gets no footer total.
                         If tmpRAmt = 0 Or tmpSqty = 0 Then
-                            curRowData(k) = FormatDecimalString(0, AppServices.QtySetup.QtyDecimal)
+                            curRowData(k) = FormatDecimalString(0, AppServices.CurrencySetup.CurrencyDecimalPlace)
                         Else
-                            curRowData(k) = FormatDecimalString(tmpRAmt / tmpSqty, AppServices.QtySetup.QtyDecimal)
+                            curRowData(k) = FormatDecimalString(tmpRAmt / tmpSqty, AppServices.CurrencySetup.CurrencyDecimalPlace)
                         End If
                         k = k + 1
                     Else
-                        curRowData(k) = FormatDecimalString(tmpRAmt, AppServices.QtySetup.QtyDecimal)
+                        curRowData(k) = FormatDecimalString(tmpRAmt, AppServices.CurrencySetup.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
                         Throw_Total_Footer(k) = NumberFunctions.ConvDBLtoSTR(Throw_Total_Footer(k) + tmpRAmt, AppServices.CurrencySetup.CurrencyDecimalPlace)
                         k = k + 1
                         If tmpRAmt = 0 Or tmpSqty = 0 Then
-                            curRowData(k) = FormatDecimalString(0, AppServices.QtySetup.QtyDecimal)
+                            curRowData(k) = FormatDecimalString(0, AppServices.CurrencySetup.CurrencyDecimalPlace)
                         Else
-                            curRowData(k) = FormatDecimalString(tmpRAmt / tmpSqty, AppServices.QtySetup.QtyDecimal)
+                            curRowData(k) = FormatDecimalString(tmpRAmt / tmpSqty, AppServices.CurrencySetup.CurrencyDecimalPlace)
                         End If
                         k = k + 1
                     End If
                 End If
 
                 If ReportFilters(17) = "Y" Then
-                    curRowData(k) = FormatDecimalString(tmptaxAMt, AppServices.QtySetup.QtyDecimal)
+                    curRowData(k) = FormatDecimalString(tmptaxAMt, AppServices.CurrencySetup.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
                     Throw_Total_Footer(k) = NumberFunctions.ConvDBLtoSTR(Throw_Total_Footer(k) + tmptaxAMt, AppServices.CurrencySetup.CurrencyDecimalPlace)
                     k = k + 1
