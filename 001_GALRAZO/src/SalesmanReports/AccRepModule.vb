@@ -526,9 +526,22 @@ Imports GALRAZO
                         ' 300 and cr 100 give cl = -200, so the closing is 800, shown as Cr.
                         TmpQryCloseAmt = TmpQryCloseAmt + TmpQOpening
                     Else
-                        ' With no transactions in the month, the opening is master v12 for the
-                        ' first month and the previous closing for later months.
-                        TmpQOpening = If(TmpLoopMth = TmpFromMonth, TmpMasterOpening, TmpRunningBal)
+                        ' With no transactions in the month, the opening is master v12 plus the
+                        ' earlier transactions for the first month and the previous closing for later months.
+                        If TmpLoopMth = TmpFromMonth Then
+                            RsFORMAST1 = AccountingVoucherUDT.RunParamQuery("select sum(v8) as opn from tran2 where trantype = 0 and Mastercode1 = ? " & tmpmasterdtwise & " and dated < ? and (t3 not like 'PDC' or t3 is null)", New Object() {TmpOldClBal, CDate(TmpDtmApplyFromFilter)})
+                            TmpQOpening = 0
+                            If RsFORMAST1.EOF = False Then
+                                If IsDBNull(RsFORMAST1.Fields("opn").Value) = False Then
+                                    TmpQOpening = RsFORMAST1.Fields("opn").Value
+                                End If
+                            End If
+                            If Len(Trim(tmpmasterdtwise)) = 0 OrElse ReportState.Comp_BooksFrom_Roman = CDate(GetTodayDate()) Then
+                                TmpQOpening = TmpQOpening + TmpMasterOpening
+                            End If
+                        Else
+                            TmpQOpening = TmpRunningBal
+                        End If
 
                         If ReportFilters(0) <> "ONE" Then
                             TmpQryCloseAmt = TmpQOpening
