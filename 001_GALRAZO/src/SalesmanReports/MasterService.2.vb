@@ -34,6 +34,7 @@ Partial Public Class MasterService
                 regvalque = TableQTable.Fields("v56").Value
             End If
         End If
+        If TableQTable.State = 1 Then TableQTable.Close()
 
         Dim altqty As Double = 0
         Dim mainqty As Double = 0
@@ -198,9 +199,9 @@ GoTo 2001
 GoTo 10001
 Start1:
                 ' A row whose MainQty covers regvalqueaaqty sets the result to that row's unit
-                ' rate and leaves the loop with acf at 0. Any value collected so far is replaced.
+                ' rate and leaves the loop with acf at 0. This applies only before any value is collected.
                 ' Example: qty 5, total 0, a first row of 10 at 200 returns 20.
-                If (CDbl(TableOldAvgCost.Fields("MainQty").Value) - regvalqueaaqty) >= 0 Then
+                If regvalqueacf = 0 And (CDbl(TableOldAvgCost.Fields("MainQty").Value) - regvalqueaaqty) >= 0 Then
                     regvalqueaanew = CDbl(TableOldAvgCost.Fields("v3").Value) / CDbl(TableOldAvgCost.Fields("MainQty").Value)
 
                     regvalqueacf = 0
@@ -352,6 +353,7 @@ next1:
         End If
         ' The cost is rounded to two decimals by formatting it and converting back with CDbl. Zero
         ' takes the same route.
+        If TableOldAvgCost.State = 1 Then TableOldAvgCost.Close()
         If ItemBatchCosting <> 0 Then
             EOCB = CDbl(NumberToWords.FormatAmount(ItemBatchCosting, 2))
         Else
