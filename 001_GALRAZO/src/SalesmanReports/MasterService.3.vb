@@ -49,12 +49,12 @@ Partial Public Class MasterService
         rs_StkBalance.Open(MStr, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
         If rs_StkBalance.RecordCount > 0 Then
             calBalanceQty = 0
-            ' Only mainQty is tested for NULL before altQty and subQty are converted.
+            ' Each quantity is tested for NULL before it is converted.
             If IsDBNull(rs_StkBalance("mainQty").Value) = False Then
                 BinStkBalance.StkBalance = CDbl(rs_StkBalance("mainQty").Value)
                 BinStkBalance.MainStkBalance = CDbl(rs_StkBalance("mainQty").Value)
-                BinStkBalance.AltStkBalance = CDbl(rs_StkBalance("altQty").Value)
-                BinStkBalance.SubStkBalance = CDbl(rs_StkBalance("subQty").Value)
+                If IsDBNull(rs_StkBalance("altQty").Value) = False Then BinStkBalance.AltStkBalance = CDbl(rs_StkBalance("altQty").Value)
+                If IsDBNull(rs_StkBalance("subQty").Value) = False Then BinStkBalance.SubStkBalance = CDbl(rs_StkBalance("subQty").Value)
 
             End If
         End If
@@ -69,13 +69,12 @@ Partial Public Class MasterService
 
 
         If rs_StkBalance.RecordCount > 0 Then
-            ' One unit name is shown when all three names match, two when alt equals sub, and
-            ' three when main differs from both. When main equals sub but alt differs, no branch
-            ' matches and StkBalanceString stays unset.
+            ' One unit name is shown when all three names match, two when main differs from alt
+            ' and sub repeats one of them, and three when main differs from both.
             If rs_StkBalance.Fields("Mainqty").Value = rs_StkBalance.Fields("Altqty").Value And rs_StkBalance.Fields("Mainqty").Value = rs_StkBalance.Fields("SubQty").Value Then
                 BinStkBalance.StkBalanceString = "( Cur .Stock " & FormatNumber(BinStkBalance.MainStkBalance, 2) & " " & rs_StkBalance.Fields("Mainqty").Value & ")"
 
-            ElseIf rs_StkBalance.Fields("Mainqty").Value <> rs_StkBalance.Fields("Altqty").Value And rs_StkBalance.Fields("Altqty").Value = rs_StkBalance.Fields("SubQty").Value Then
+            ElseIf rs_StkBalance.Fields("Mainqty").Value <> rs_StkBalance.Fields("Altqty").Value And (rs_StkBalance.Fields("Altqty").Value = rs_StkBalance.Fields("SubQty").Value Or rs_StkBalance.Fields("Mainqty").Value = rs_StkBalance.Fields("SubQty").Value) Then
                 ' For example, "( Cur .Stock 12.50 Box 3.00 Pcs)".
                 BinStkBalance.StkBalanceString = "( Cur .Stock " & FormatNumber(BinStkBalance.MainStkBalance, 2) & " " & rs_StkBalance.Fields("Mainqty").Value & " " & FormatNumber(BinStkBalance.AltStkBalance, 2) & " " & rs_StkBalance.Fields("Altqty").Value & ")"
 
@@ -88,6 +87,7 @@ Partial Public Class MasterService
         rs_StkBalance.Close()
 ' Reached both on normal completion and from any error.
 BlankSet:
+        If rs_StkBalance IsNot Nothing AndAlso rs_StkBalance.State = 1 Then rs_StkBalance.Close()
         GetBinStk_Balance = BinStkBalance
     End Function
 
@@ -119,14 +119,15 @@ BlankSet:
             If IsDBNull(rs_TDSTCSConfig("ThreasHoldLimit").Value) = False Then
 
                 GetTDSTCSDetails.ThreasholdLimit = CDbl(rs_TDSTCSConfig("ThreasHoldLimit").Value)
-                GetTDSTCSDetails.TDSWithPANPer = CDbl(rs_TDSTCSConfig("TDSWithPAN").Value)
-                GetTDSTCSDetails.TDSWithoutPANPer = CDbl(rs_TDSTCSConfig("TDSWithoutPAN").Value)
-                GetTDSTCSDetails.SurChargePer = CDbl(rs_TDSTCSConfig("Surcharge").Value)
+                If IsDBNull(rs_TDSTCSConfig("TDSWithPAN").Value) = False Then GetTDSTCSDetails.TDSWithPANPer = CDbl(rs_TDSTCSConfig("TDSWithPAN").Value)
+                If IsDBNull(rs_TDSTCSConfig("TDSWithoutPAN").Value) = False Then GetTDSTCSDetails.TDSWithoutPANPer = CDbl(rs_TDSTCSConfig("TDSWithoutPAN").Value)
+                If IsDBNull(rs_TDSTCSConfig("Surcharge").Value) = False Then GetTDSTCSDetails.SurChargePer = CDbl(rs_TDSTCSConfig("Surcharge").Value)
             End If
         End If
         rs_TDSTCSConfig.Close()
         Exit Function
 ErrorCatch:
+        If rs_TDSTCSConfig IsNot Nothing AndAlso rs_TDSTCSConfig.State = 1 Then rs_TDSTCSConfig.Close()
     End Function
 
 
@@ -165,6 +166,7 @@ ErrorCatch:
             Dim SQL_GroupeCodes As String
             Dim rs_GroupeCodes1 As ADODB.Recordset
             Dim SQL_GroupeCodes1 As String
+            Dim NextGrpCodes As String = ""
 
             rs_GroupeCodes = New ADODB.Recordset
             rs_GroupeCodes.CursorLocation = CursorLocationEnum.adUseClient
@@ -175,10 +177,8 @@ ErrorCatch:
 
             If rs_GroupeCodes.RecordCount <> 0 Then
                 Do While Not rs_GroupeCodes.EOF
-                    ' SubGrpCode ends each pass as the last child read. The next pass therefore
-                    ' looks only under that one group, while its siblings contribute just one
-                    ' level of children.
-                    SubGrpCode = rs_GroupeCodes.Fields("Code").Value
+                    ' Every child read in this pass becomes a parent searched in the next pass.
+                    NextGrpCodes = NextGrpCodes & rs_GroupeCodes.Fields("Code").Value & ", "
 
                     rs_GroupeCodes1 = New ADODB.Recordset
                     rs_GroupeCodes1.CursorLocation = CursorLocationEnum.adUseClient
@@ -190,11 +190,14 @@ ErrorCatch:
                         Stringbuffer2 = Stringbuffer2 & rs_GroupeCodes1.Fields("Code").Value & ", "
                         rs_GroupeCodes1.MoveNext()
                     Loop
+                    rs_GroupeCodes1.Close()
 
                     Stringbuffer2 = Stringbuffer2 & rs_GroupeCodes.Fields("Code").Value & ", "
                     rs_GroupeCodes.MoveNext()
                 Loop
+                SubGrpCode = NextGrpCodes & -1
             End If
+            rs_GroupeCodes.Close()
             I = I + 1
 
 
@@ -213,8 +216,9 @@ ErrorCatch:
         If rs_values.State = 1 Then rs_values.Close()
         rs_values.Open(MySql, DatabaseHandles.Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         If rs_values.RecordCount > 0 Then
-            TotalBalance = rs_values.Fields("v").Value
+            If IsDBNull(rs_values.Fields("v").Value) = False Then TotalBalance = rs_values.Fields("v").Value
         End If
+        rs_values.Close()
 
         Dim sSQL As String
 
@@ -247,12 +251,14 @@ ErrorCatch:
                                 ' The message shows BalAmt negated, so a BalAmt of 250 is reported
                                 ' as -250.
                                 GetCashNegative = "Cash Balance is going to Negative " & NumberToWords.FormatAmount(BalAmt * -1, 2) & " as on " & Format(rs_Tran2.Fields("dated").Value, "dd-MM-yyyy")
+                                rsAmt.Close()
                                 Exit For
                             End If
 
                         End If
                     End If
                 End If
+                rsAmt.Close()
                 rs_Tran2.MoveNext()
             Next
         Else
@@ -264,6 +270,7 @@ ErrorCatch:
             End If
 
         End If
+        rs_Tran2.Close()
 
 
     End Function
@@ -287,6 +294,7 @@ ErrorCatch:
             rsGetOption.Open(SSQL, DatabaseHandles.Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             MasterString = ""
             If rsGetOption.RecordCount > 0 Then MasterParameterCode2Alias = rsGetOption(0).Value
+            rsGetOption.Close()
         Else
             MasterParameterCode2Alias = Master_Code
         End If
@@ -312,6 +320,7 @@ Err_Handler:
             rsGetOption.Open(SSQL, DatabaseHandles.Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             MasterString = ""
             If rsGetOption.RecordCount > 0 Then MasterOptFldCode2Name = rsGetOption(0).Value
+            rsGetOption.Close()
         Else
             MasterOptFldCode2Name = Master_Code
         End If
