@@ -110,10 +110,10 @@ Partial Public Class MasterService
         Dim Str As String = "Select top 1 dated  from tran1 where  SeriesCode = " & SelectVchSeriesCode & " order by dated desc"
         If RsTmp.State = 1 Then RsTmp.Close()
         RsTmp.Open(Str, CacheConnection, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
-        ' This replaces the value set above. With no voucher in the series, the result is today's
-        ' date as dd-MM-yyyy, whatever DDMMType and DDMMSeprator ask for. If the pair falls
-        ' outside types 0-1 and separators 0-2, the result is also today's date.
-        GetLastVchDateDDMM = Now.ToString("dd'-'MM'-'yyyy")
+        ' With no voucher in the series, the BooksFromDate value set above is kept in the
+        ' requested layout. If the pair falls outside types 0-1 and separators 0-2, the result
+        ' is today's date as dd-MM-yyyy.
+        If GetLastVchDateDDMM Is Nothing Then GetLastVchDateDDMM = Now.ToString("dd'-'MM'-'yyyy")
         If RsTmp.RecordCount > 0 Then
             If Not IsDBNull(RsTmp.Fields(0).Value) Then
                 ' Unlike GetLastVchDate, the found date is used as is, even when it falls before
