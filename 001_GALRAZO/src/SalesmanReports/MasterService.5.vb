@@ -77,6 +77,7 @@ Partial Public Class MasterService
             End If
 
         End If
+        TRS.Close()
         Return AccBalance
     End Function
     Public Function GetAllDiscountMarkupAccounts(MasterCode As Long) As udtDiscountMarkupAccounts
@@ -103,6 +104,7 @@ Partial Public Class MasterService
                 TR.MoveNext()
             Loop
         End If
+        TR.Close()
         Return MyArray
     End Function
 End Class
