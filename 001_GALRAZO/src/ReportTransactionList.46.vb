@@ -548,8 +548,8 @@ Partial Public Class ReportTransactionList
                 f(ClearIndex) = ""
             Next
 
-            ' Cancelled rows skip the column layout above. They use fixed slots 0 to 3, get no Tag
-            ' and add nothing to the quantity total.
+            ' Cancelled rows skip the column layout above. They use slots 0 to 3, shifted by one
+            ' when the marker column is shown, get no Tag and add nothing to the quantity total.
             If rsTmpMast.Fields("cancelled").Value = 0 Then
                 ColIndex = 0
                 If ReportFilters.Item(14) = "Y" Then 'Approval Awaited Checkbox
@@ -703,15 +703,18 @@ Partial Public Class ReportTransactionList
 
             Else
                 If ReportFilters.Item(11) = "Y" Then 'Show Cancelled Vouchers
-                    f(0) = CStr(SerialNo)
+                    ColIndex = 0
+                    If ReportFilters.Item(14) = "Y" Then ColIndex = 1 'Approval Awaited Checkbox
+                    f(ColIndex) = CStr(SerialNo)
 
                     If rsTmp.Comp_CompanyDateType = BSDATEBSMONTH Then
-                        f(1) = FormatDateBS(rsTmpMast.Fields("dated").Value)
+                        f(ColIndex + 1) = FormatDateBS(rsTmpMast.Fields("dated").Value)
                     Else
-                        f(1) = Format(rsTmpMast.Fields("dated").Value, "dd-MM-yyyy")
+                        f(ColIndex + 1) = Format(rsTmpMast.Fields("dated").Value, "dd-MM-yyyy")
                     End If
-                    f(2) = Trim(rsTmpMast.Fields("vchno").Value) : f(3) = "Cancelled" : f(4) = "" : f(5) = "" : f(6) = "" : f(7) = "" : f(8) = ""
+                    f(4) = "" : f(5) = "" : f(6) = "" : f(7) = "" : f(8) = ""
                     f(9) = "" : f(10) = "" : f(11) = "" : f(12) = "" : f(13) = "" : f(14) = "" : f(15) = "" : f(16) = "" : f(17) = "" : f(18) = "" : f(19) = ""
+                    f(ColIndex + 2) = Trim(rsTmpMast.Fields("vchno").Value) : f(ColIndex + 3) = "Cancelled"
                     lvwData = New ListViewItem(f)
                     lvwData.ForeColor = Drawing.Color.Chocolate
                     MastList.Items.Add(lvwData)
