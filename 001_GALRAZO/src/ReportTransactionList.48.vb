@@ -644,7 +644,7 @@ Partial Public Class ReportTransactionList
                     If Len(Trim(Throw_Total_Footer(AddRow))) = 0 Then
                         Throw_Total_Footer(AddRow) = 0
                     End If
-                    Throw_Total_Footer(AddRow) = ValueWithoutExponential(CDbl(Throw_Total_Footer(AddRow)) + CDbl(rsHeader.Fields("v17").Value), 2)
+                    Throw_Total_Footer(AddRow) = ValueWithoutExponential(CDbl(Throw_Total_Footer(AddRow)) + CDbl(If(IsDBNull(rsHeader.Fields("v17").Value), 0, rsHeader.Fields("v17").Value)), 2)
                     AddRow = AddRow + 1
                     If Not IsDBNull(rsHeader.Fields("AUnit").Value) Then
                         Col_List(AddRow) = rsHeader.Fields("AUnit").Value
@@ -656,7 +656,7 @@ Partial Public Class ReportTransactionList
                     If Len(Trim(Throw_Total_Footer(AddRow))) = 0 Then
                         Throw_Total_Footer(AddRow) = 0
                     End If
-                    Throw_Total_Footer(AddRow) = ValueWithoutExponential(CDbl(Throw_Total_Footer(AddRow)) + CDbl(rsHeader.Fields("v22").Value), 2)
+                    Throw_Total_Footer(AddRow) = ValueWithoutExponential(CDbl(Throw_Total_Footer(AddRow)) + CDbl(If(IsDBNull(rsHeader.Fields("v22").Value), 0, rsHeader.Fields("v22").Value)), 2)
                     AddRow = AddRow + 1
                     If Not IsDBNull(rsHeader.Fields("SUnit").Value) Then
                         Col_List(AddRow) = rsHeader.Fields("SUnit").Value
@@ -761,45 +761,45 @@ Partial Public Class ReportTransactionList
                     If rs1.RecordCount > 0 Then
                         ' op1..op20 are copied in order, one per column, right after the narration
                         ' column when it is shown.
-                        Col_List(AddRow) = rs1.Fields("op1").Value
+                        Col_List(AddRow) = Convert.ToString(rs1.Fields("op1").Value)
                         AddRow = AddRow + 1
-                        Col_List(AddRow) = rs1.Fields("op2").Value
+                        Col_List(AddRow) = Convert.ToString(rs1.Fields("op2").Value)
                         AddRow = AddRow + 1
-                        Col_List(AddRow) = rs1.Fields("op3").Value
+                        Col_List(AddRow) = Convert.ToString(rs1.Fields("op3").Value)
                         AddRow = AddRow + 1
-                        Col_List(AddRow) = rs1.Fields("op4").Value
+                        Col_List(AddRow) = Convert.ToString(rs1.Fields("op4").Value)
                         AddRow = AddRow + 1
-                        Col_List(AddRow) = rs1.Fields("op5").Value
+                        Col_List(AddRow) = Convert.ToString(rs1.Fields("op5").Value)
                         AddRow = AddRow + 1
-                        Col_List(AddRow) = rs1.Fields("op6").Value
+                        Col_List(AddRow) = Convert.ToString(rs1.Fields("op6").Value)
                         AddRow = AddRow + 1
-                        Col_List(AddRow) = rs1.Fields("op7").Value
+                        Col_List(AddRow) = Convert.ToString(rs1.Fields("op7").Value)
                         AddRow = AddRow + 1
-                        Col_List(AddRow) = rs1.Fields("op8").Value
+                        Col_List(AddRow) = Convert.ToString(rs1.Fields("op8").Value)
                         AddRow = AddRow + 1
-                        Col_List(AddRow) = rs1.Fields("op9").Value
+                        Col_List(AddRow) = Convert.ToString(rs1.Fields("op9").Value)
                         AddRow = AddRow + 1
-                        Col_List(AddRow) = rs1.Fields("op10").Value
+                        Col_List(AddRow) = Convert.ToString(rs1.Fields("op10").Value)
                         AddRow = AddRow + 1
-                        Col_List(AddRow) = rs1.Fields("op11").Value
+                        Col_List(AddRow) = Convert.ToString(rs1.Fields("op11").Value)
                         AddRow = AddRow + 1
-                        Col_List(AddRow) = rs1.Fields("op12").Value
+                        Col_List(AddRow) = Convert.ToString(rs1.Fields("op12").Value)
                         AddRow = AddRow + 1
-                        Col_List(AddRow) = rs1.Fields("op13").Value
+                        Col_List(AddRow) = Convert.ToString(rs1.Fields("op13").Value)
                         AddRow = AddRow + 1
-                        Col_List(AddRow) = rs1.Fields("op14").Value
+                        Col_List(AddRow) = Convert.ToString(rs1.Fields("op14").Value)
                         AddRow = AddRow + 1
-                        Col_List(AddRow) = rs1.Fields("op15").Value
+                        Col_List(AddRow) = Convert.ToString(rs1.Fields("op15").Value)
                         AddRow = AddRow + 1
-                        Col_List(AddRow) = rs1.Fields("op16").Value
+                        Col_List(AddRow) = Convert.ToString(rs1.Fields("op16").Value)
                         AddRow = AddRow + 1
-                        Col_List(AddRow) = rs1.Fields("op17").Value
+                        Col_List(AddRow) = Convert.ToString(rs1.Fields("op17").Value)
                         AddRow = AddRow + 1
-                        Col_List(AddRow) = rs1.Fields("op18").Value
+                        Col_List(AddRow) = Convert.ToString(rs1.Fields("op18").Value)
                         AddRow = AddRow + 1
-                        Col_List(AddRow) = rs1.Fields("op19").Value
+                        Col_List(AddRow) = Convert.ToString(rs1.Fields("op19").Value)
                         AddRow = AddRow + 1
-                        Col_List(AddRow) = rs1.Fields("op20").Value
+                        Col_List(AddRow) = Convert.ToString(rs1.Fields("op20").Value)
                         AddRow = AddRow + 1
                     End If
                 End If
