@@ -160,23 +160,25 @@ Partial Public Class ReportTransactionList
             ' and not a value.
             TmpSql = TmpSql & " (select " & ReportFilters(2) & " from master1 where code in (tran2.mastercode1)) as itemName ,(Select v1 from master1 as m  where m.code=tran2.mastercode1) as unit,"
             'GMC
-            TmpSql = TmpSql & " (select name from master1 where code in (" & rsTrans.Fields("gmc").Value & ")) as GMC,(select name from master1 where code in (" & rsTrans.Fields("cmc").Value & ")) as CMC,"
+            Dim GmcCode As String = If(IsDBNull(rsTrans.Fields("gmc").Value), "null", CStr(rsTrans.Fields("gmc").Value))
+            Dim CmcCode As String = If(IsDBNull(rsTrans.Fields("cmc").Value), "null", CStr(rsTrans.Fields("cmc").Value))
+            TmpSql = TmpSql & " (select name from master1 where code in (" & GmcCode & ")) as GMC,(select name from master1 where code in (" & CmcCode & ")) as CMC,"
             ' gqty sums v145 over this voucher's lines for the same item whose mastercode2 equals
             ' cmc and whose srno is below 1000. gamt below does the same with v151.
-            TmpSql = TmpSql & " (select sum(v145) from tran2 as t  where t.mastercode2=" & rsTrans.Fields("cmc").Value & " and t.srno<1000 and t.mastercode1=tran2.mastercode1 and t.vchcode=tran2.vchcode and t.trantype=1 and t.vchtype=" & 31 & ""
+            TmpSql = TmpSql & " (select sum(v145) from tran2 as t  where t.mastercode2=" & CmcCode & " and t.srno<1000 and t.mastercode1=tran2.mastercode1 and t.vchcode=tran2.vchcode and t.trantype=1 and t.vchtype=" & 31 & ""
             TmpSql = TmpSql & " and t.dated >= " & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & "   and t.dated <=  " & DateToSql(CDate(ReportFilters.Item(1)), 0, False) & " ) as gqty, "
 
-            TmpSql = TmpSql & " (select sum(v151) from tran2 as t  where t.mastercode2=" & rsTrans.Fields("cmc").Value & " and t.srno<1000 and t.mastercode1=tran2.mastercode1 and t.vchcode=tran2.vchcode and t.trantype=1 and t.vchtype=" & 31 & ""
+            TmpSql = TmpSql & " (select sum(v151) from tran2 as t  where t.mastercode2=" & CmcCode & " and t.srno<1000 and t.mastercode1=tran2.mastercode1 and t.vchcode=tran2.vchcode and t.trantype=1 and t.vchtype=" & 31 & ""
             TmpSql = TmpSql & " and t.dated >= " & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & "   and t.dated <=  " & DateToSql(CDate(ReportFilters.Item(1)), 0, False) & " ) as gamt "
             TmpSql = TmpSql + " from tran2 "
             TmpSql = TmpSql & " where trantype=1  and vchcode = " & rsTrans.Fields("vchcode").Value & " and vchtype=" & 31 & ""
             ' Only series code 1488 is listed here, while the voucher list above is not limited to
             ' it. Vouchers of any other series produce no item rows.
             TmpSql = TmpSql & " and seriescode = 1488 "
-            TmpSql = TmpSql & " and dated >= " & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & "  and dated <= " & DateToSql(CDate(ReportFilters.Item(1)), 0, False) & " "
+            TmpSql = TmpSql & " and dated >= " & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & "  and dated <= " & DateToSql(CDate(ReportFilters.Item(1)), 0, False) & " and srno < 1000 "
 
-            ' Grouping by mastercode1 gives one row per item per voucher, ordered by date and
-            ' voucher number.
+            ' Only item lines below srno 1000 become rows. Grouping by mastercode1 gives one row per
+            ' item per voucher, ordered by date and voucher number.
             TmpSql = TmpSql + "  group by vchcode ,SeriesCode ,dated ,vchcode , vchno,mastercode1 order by dated,vchno,vchcode "
             rsItemTemp = New ADODB.Recordset
             rsItemTemp = Master1.RunSqlQueryReturn(TmpSql, 1)
@@ -238,7 +240,9 @@ Partial Public Class ReportTransactionList
                 If Not IsDBNull(rsItemTemp.Fields("itemName").Value) Then Something(ColumnCount) = rsItemTemp.Fields("itemName").Value
                 ColumnCount = ColumnCount + 1
                 'Qty & Amt
-                If rsItemTemp.Fields("gqty").Value >= 0 Then
+                If IsDBNull(rsItemTemp.Fields("gqty").Value) Then
+                    ColumnCount = ColumnCount + 1
+                ElseIf rsItemTemp.Fields("gqty").Value >= 0 Then
                     ' Quantities are shown and totalled as absolute values. For example, a gqty of
                     ' -4 displays 4 and adds 4 to the Quantity total.
                     Something(ColumnCount) = RetStr(rsItemTemp.Fields("gqty").Value, DecimalConfig.QtyDecimal)
@@ -258,7 +262,9 @@ Partial Public Class ReportTransactionList
                 ' The amount cell is written only when the Amount column exists, which keeps Short
                 ' Narration aligned with its header.
                 If ReportFilters.Item(3) = "Y" Then
-                    If rsItemTemp.Fields("gamt").Value >= 0 Then
+                    If IsDBNull(rsItemTemp.Fields("gamt").Value) Then
+                        ColumnCount = ColumnCount + 1
+                    ElseIf rsItemTemp.Fields("gamt").Value >= 0 Then
                         ' The cell uses the currency decimal places, but the footer total is
                         ' always rounded to 2 places.
                         Something(ColumnCount) = F2(rsItemTemp.Fields("gamt").Value, CurrencyConfig.CurrencyDecimalPlace)
