@@ -485,12 +485,14 @@ Partial Public Class ReportTransactionList
             Que1 = " select SeriesCode ,dated ,vchcode , vchno , mastercode1,"
             Que1 = (Que1 & " (select " & ReportFilters.Item(3) & " from master1 where code in (tran2.mastercode1)) as itemName ,(Select v1 from master1 as m  where m.code=tran2.mastercode1) as unit,")
 
-            Que1 = (Que1 & " (select name from master1 where code in (" & rs2.Fields("gmc").Value & ")) as GMC,(select name from master1 where code in (" & rs2.Fields("cmc").Value & ")) as CMC,")
+            Dim GmcCode As String = If(IsDBNull(rs2.Fields("gmc").Value), "null", CStr(rs2.Fields("gmc").Value))
+            Dim CmcCode As String = If(IsDBNull(rs2.Fields("cmc").Value), "null", CStr(rs2.Fields("cmc").Value))
+            Que1 = (Que1 & " (select name from master1 where code in (" & GmcCode & ")) as GMC,(select name from master1 where code in (" & CmcCode & ")) as CMC,")
 
-            Que1 = (Que1 & " (select sum(v145) from tran2 as t  where t.mastercode2=" & rs2.Fields("cmc").Value & " and t.srno<1000 and t.mastercode1=tran2.mastercode1 and t.vchcode=tran2.vchcode and t.trantype in (1 ,1001)  and t.vchtype=" & 31 & "")
+            Que1 = (Que1 & " (select sum(v145) from tran2 as t  where t.mastercode2=" & CmcCode & " and t.srno<1000 and t.mastercode1=tran2.mastercode1 and t.vchcode=tran2.vchcode and t.trantype in (1 ,1001)  and t.vchtype=" & 31 & "")
             Que1 = (Que1 & " and t.dated >= " & PV(CDate(ReportFilters.Item(1)), 0, False) & "   and t.dated <=  " & PV(CDate(ReportFilters.Item(2)), 0, False) & " and t.srno = tran2.srno) as gqty, ")
 
-            Que1 = (Que1 & " (select sum(v151) from tran2 as t  where t.mastercode2=" & rs2.Fields("cmc").Value & " and t.srno<1000 and t.mastercode1=tran2.mastercode1 and t.vchcode=tran2.vchcode and t.trantype in (1 ,1001)  and t.vchtype=" & 31 & "")
+            Que1 = (Que1 & " (select sum(v151) from tran2 as t  where t.mastercode2=" & CmcCode & " and t.srno<1000 and t.mastercode1=tran2.mastercode1 and t.vchcode=tran2.vchcode and t.trantype in (1 ,1001)  and t.vchtype=" & 31 & "")
             Que1 = (Que1 & " and t.dated >= " & PV(CDate(ReportFilters.Item(1)), 0, False) & "   and t.dated <=  " & PV(CDate(ReportFilters.Item(2)), 0, False) & "  and t.srno = tran2.srno ) as gamt ")
             Que1 = (Que1 & " from tran2 ")
             Que1 = (Que1 & " where trantype in (1 ,1001)   and vchcode = " & rs2.Fields("vchcode").Value & " and vchtype=" & 31 & " ")
@@ -593,7 +595,9 @@ Partial Public Class ReportTransactionList
                 End If
                 tmpcnt = tmpcnt + 1
 
-                If rs1.Fields("gqty").Value >= 0 Then
+                If IsDBNull(rs1.Fields("gqty").Value) Then
+                    tmpcnt = tmpcnt + 1
+                ElseIf rs1.Fields("gqty").Value >= 0 Then
                     MyArray(tmpcnt) = FormatNUmber(rs1.Fields("gqty").Value, InventoryConfig.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(tmpcnt))) = 0 Then
                         Throw_Total_Footer(tmpcnt) = 0
@@ -610,7 +614,9 @@ Partial Public Class ReportTransactionList
                 End If
 
                 If ReportFilters.Item(4) = "Y" Then
-                    If rs1.Fields("gamt").Value >= 0 Then
+                    If IsDBNull(rs1.Fields("gamt").Value) Then
+                        tmpcnt = tmpcnt + 1
+                    ElseIf rs1.Fields("gamt").Value >= 0 Then
                         MyArray(tmpcnt) = FV(rs1.Fields("gamt").Value, CurrencyConfig.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(tmpcnt))) = 0 Then
                             Throw_Total_Footer(tmpcnt) = 0

@@ -553,19 +553,21 @@ Partial Public Class ReportTransactionList
             ' master1.
             qrystr = qrystr & " (select " & ReportFilters.Item(3) & " from master1 where code in (tran2.mastercode1)) as itemName ," & _
                 "(Select v1 from master1 as m  where m.code=tran2.mastercode1) as unit,"
-            ' The gmc and cmc codes from rs1 are spliced into "code in (...)", so each must hold a
-            ' value. The gmc name is shown under From and the cmc name under To.
-            qrystr = qrystr & " (select name from master1 where code in (" & rs1.Fields("gmc").Value & ")) as GMC," & _
-                        "(select name from master1 where code in (" & rs1.Fields("cmc").Value & ")) as CMC,"
+            ' The gmc and cmc codes from rs1 are spliced into "code in (...)", null where the voucher
+            ' has no line on that side. The gmc name is shown under From and the cmc name under To.
+            Dim GmcCode As String = If(IsDBNull(rs1.Fields("gmc").Value), "null", CStr(rs1.Fields("gmc").Value))
+            Dim CmcCode As String = If(IsDBNull(rs1.Fields("cmc").Value), "null", CStr(rs1.Fields("cmc").Value))
+            qrystr = qrystr & " (select name from master1 where code in (" & GmcCode & ")) as GMC," & _
+                        "(select name from master1 where code in (" & CmcCode & ")) as CMC,"
 
             ' gqty sums v145 and gamt sums v151. Both are limited to the same line (matching srno)
             ' posted against the cmc code, within the date range.
             qrystr = qrystr & " (select sum(v145) from tran2 as t " & _
-                        " where t.mastercode2=" & rs1.Fields("cmc").Value & " and t.srno<1000 and t.mastercode1=tran2.mastercode1" & _
+                        " where t.mastercode2=" & CmcCode & " and t.srno<1000 and t.mastercode1=tran2.mastercode1" & _
                         " and t.vchcode=tran2.vchcode and t.trantype=1 and t.vchtype=" & 31 & "" & _
                         " and t.dated >= " & getDateForDB(CDate(ReportFilters.Item(1)), 0, False) & "   and t.dated <=  " & getDateForDB(CDate(ReportFilters.Item(2)), 0, False) & " and t.srno = tran2.srno) as gqty, "
             qrystr = qrystr & " (select sum(v151) from tran2 as t " & _
-                        " where t.mastercode2=" & rs1.Fields("cmc").Value & " and t.srno<1000 and t.mastercode1=tran2.mastercode1" & _
+                        " where t.mastercode2=" & CmcCode & " and t.srno<1000 and t.mastercode1=tran2.mastercode1" & _
                         " and t.vchcode=tran2.vchcode and t.trantype=1 and t.vchtype=" & 31 & "" & _
                         " and t.dated >= " & getDateForDB(CDate(ReportFilters.Item(1)), 0, False) & "   and t.dated <=  " & getDateForDB(CDate(ReportFilters.Item(2)), 0, False) & "  and t.srno = tran2.srno ) as gamt "
 
@@ -688,7 +690,9 @@ Partial Public Class ReportTransactionList
 
                 ' Negative quantities are shown and totalled as their absolute value. For example,
                 ' gqty = -5 shows 5 and adds 5 to the footer.
-                If rd_serial.Fields("gqty").Value >= 0 Then
+                If IsDBNull(rd_serial.Fields("gqty").Value) Then
+                    j = j + 1
+                ElseIf rd_serial.Fields("gqty").Value >= 0 Then
                     lvItemArray(j) = FormatQty(CStr(rd_serial.Fields("gqty").Value), g_VoucherConfig.QtyDecimal)
                     ' A footer entry uses the same index j as its column. A blank entry counts as
                     ' 0 before the first addition.
@@ -707,7 +711,9 @@ Partial Public Class ReportTransactionList
                 ' The cell uses the company currency decimals, but the footer total is kept at 2
                 ' decimals.
                 If ReportFilters.Item(4) = "Y" Then
-                    If rd_serial.Fields("gamt").Value >= 0 Then
+                    If IsDBNull(rd_serial.Fields("gamt").Value) Then
+                        j = j + 1
+                    ElseIf rd_serial.Fields("gamt").Value >= 0 Then
                         lvItemArray(j) = FormatNumber_New(CDbl(rd_serial.Fields("gamt").Value), g_Company.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
                         Throw_Total_Footer(j) = FormatNumber_New(Throw_Total_Footer(j) + CDbl(rd_serial.Fields("gamt").Value), 2)
