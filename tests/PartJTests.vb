@@ -960,3 +960,49 @@ Public Class PartJTestsSalesList
                       "06-12-2024|S/E|Ram Traders|Trouser|2.00|Pcs" & New String("|"c, 20)}, Rows(L))
     End Sub
 End Class
+
+''' <summary>
+''' The indent lists on an in-house indent of January 2025 whose second line goes to another
+''' centre: Shirt 6 for Main Store and Trouser 2 for Shop, out of Trouser 3 (saved through
+''' InventryVoucherUDT on JListsCompany's company), as IN/5 and, in the program's fixed series of
+''' open indents, IN/O5.
+''' </summary>
+Public Class PartJTestsIndentLinesOfAnotherCentre
+    Implements IClassFixture(Of JListsCompany), IDisposable
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+
+    Public Sub New(ByVal Fixture As JListsCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedAccount = "" : AppGlobals.TempSelectedMC = ""
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    ''' <summary>
+    ''' Each list shows its indent under the voucher's centres with Shirt's 6 and the Shop line's
+    ''' item without a quantity, as the lists give one To centre a voucher; the total is 6.
+    ''' </summary>
+    <Theory>
+    <InlineData("loadIndentList", "IN/5")>
+    <InlineData("loadIndentList_Old", "IN/5")>
+    <InlineData("loadIndentListOpen", "IN/O5")>
+    Public Sub ListShowsTheIndentWithALineOfAnotherCentre(ByVal Proc As String, ByVal VchNo As String)
+        If Not Co.Code.ContainsKey("IN/5") Then
+            For Each No As String In {"IN/5", "IN/O5"}
+                Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, INDENT, No, #1/6/2025#, 0, 0, {New Object() {Co.Code("Shirt"), 6.0, 500.0}, New Object() {Co.Code("Trouser"), 2.0, 850.0}}, Nothing, 0, {New Object() {Co.Code("Trouser"), 3.0, 850.0}})
+                H.Rectype = 37 : H.SeriesCode = If(No = "IN/O5", 1488, 0)
+                H.GridInfo(1).MatCentCode = Co.Code("Shop") : H.GridInfo(1).udtVchItemMCBinRef(0).MCCode = Co.Code("Shop")
+                Co.Code(No) = New InventryVoucherUDT().SaveInvVoucher(H, INDENT, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+            Next
+        End If
+        Dim Runner As New ReportRunner
+        Dim Filters As Object() = If(Proc = "loadIndentListOpen", New Object() {0, #1/1/2025#, 1, #1/31/2025#, 2, "Name"}, New Object() {0, "--All Series--", 1, #1/1/2025#, 2, #1/31/2025#, 3, "Name", 4, "Name"})
+        Assert.Equal({"06-01-2025|" & VchNo & "|Main Store|Main Store|Shirt|6.00|", "||||Trouser||"}, Rows(Runner.Run("ReportTransactionList", Proc, Filters)))
+        Assert.Equal("6.00", Runner.Footer(5))
+    End Sub
+End Class
