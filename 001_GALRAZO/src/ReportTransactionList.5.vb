@@ -873,8 +873,8 @@ Partial Public Class ReportTransactionList
                     ' matching itemparameterdetails record.
                     Do While rsTmpPara.EOF = False
 
-                        ' Only slots 0 to 8 are cleared here, and slot 8 is not cleared again
-                        ' before the rows below are added.
+                        ' Slots 0 to 8 are cleared here; the later slots were cleared after the
+                        ' voucher line was added.
                         udtLedStrSel(0) = ""
                         udtLedStrSel(1) = ""
                         udtLedStrSel(2) = ""
