@@ -428,15 +428,15 @@ Partial Public Class ReportTransactionList
 
             MastList.Items.Add(lvi)
 
-            ' Serial details match serialno against the line's srno as text, while batch,
-            ' parameter and MRP details match itemsrno. All four limit their rows to vchtype 11,
+            ' Serial details match VchItemSN against the line's srno, while batch, parameter
+            ' and MRP details match itemsrno. All four limit their rows to vchtype 11,
             ' this vchcode and the report's date range.
             If ReportFilters(7) = "Y" Then
                 Dim SqlRs As String
 
                 SqlRs = "select serialno,vchtype,mainqty,v3"
                 SqlRs &= " from itemserialnumer where itemcode=" & rs.Fields("mastercode1").Value & ""
-                SqlRs &= " and serialno='" & rs.Fields("srno").Value & "' and vchtype=" & 11 & " and vchcode=" & rs.Fields("vchcode").Value & ""
+                SqlRs &= " and VchItemSN=" & rs.Fields("srno").Value & " and vchtype=" & 11 & " and vchcode=" & rs.Fields("vchcode").Value & ""
                 SqlRs &= " and dated>= " & FormatDateTime(CDate(ReportFilters(0)), 0, False) & " and dated<=" & FormatDateTime(CDate(ReportFilters(1)), 0, False) & ""
 
                 Dim Snrs As New ADODB.Recordset
