@@ -239,7 +239,8 @@ Partial Public Class ReportTransactionList
             ' Runs after every column exists, so it works on the final column set.
             Call ResizeListViewColumn("SalesList", MastList)
 
-            ' The array is reused for every row, and every slot is cleared per result row.
+            ' The array is reused for every row, and every slot is cleared per result row and
+            ' again after each item line is added.
             ReDim ArrFieldValues(90)
 
             Dim VchCount As Long = 0
@@ -453,7 +454,9 @@ Partial Public Class ReportTransactionList
                     ' voucher just printed.
                     VchColl = rs.Fields("vchcode").Value
 
-                    ArrFieldValues(ArrIndex) = (rs.Fields("itemName").Value)
+                    If Not IsDBNull(rs.Fields("itemName").Value) Then
+                        ArrFieldValues(ArrIndex) = (rs.Fields("itemName").Value)
+                    End If
                     ArrIndex = ArrIndex + 1
 
                     ArrFieldValues(ArrIndex) = FormatQty(CStr(rs.Fields("qty").Value), ItemSettings.QtyDecimal)
@@ -554,6 +557,9 @@ Partial Public Class ReportTransactionList
                     ' detail, narration and cancelled rows carry none.
                     MastList_Item.Tag = rs.Fields("Vchcode").Value & ";" & rs.Fields("SeriesCode").Value & ";" & 9 & ";" & VchArrCount & ";" & VchCount & ";"
                     MastList.Items.Add(MastList_Item)
+                    For OptSlot As Integer = 0 To UBound(ArrFieldValues)
+                        ArrFieldValues(OptSlot) = ""
+                    Next
 
 
                     ' The serial number section adds a green heading row once any serial rows
