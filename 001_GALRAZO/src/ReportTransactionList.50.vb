@@ -531,6 +531,9 @@ Partial Public Class ReportTransactionList
                             ElseIf rsTemp4.Fields("MatIssRecType").Value = 18 Then
                                 MastStr(Val8) = "Job Issue"
                                 Val8 = Val8 + 1
+                            Else
+                                MastStr(Val8) = ""
+                                Val8 = Val8 + 1
                             End If
                             MastStr(Val8) = rsTemp1.Fields("gmc").Value
                             Val8 = Val8 + 1
@@ -676,6 +679,9 @@ Partial Public Class ReportTransactionList
                             lvItem.ForeColor = Color.Maroon
                         End If
                         MastList.Items.Add(lvItem)
+                        For clrIdx As Integer = 0 To UBound(MastStr)
+                            MastStr(clrIdx) = ""
+                        Next
                         If ReportFilters(5) = "Y" Then
                             Dim SqlQuery5 As String
                             SqlQuery5 = "select serialno,vchtype,mainqty,v3 from itemserialnumer where itemcode=" & rsTemp4.Fields("mastercode1").Value & " and vchtype=" & 40 & " and vchcode=" & rsTemp4.Fields("vchcode").Value & " "
