@@ -198,6 +198,9 @@ Partial Public Class ReportTransactionList
                         ElseIf rs1.Fields("MatIssRecType").Value = 18 Then
                             tmpstring(tmpval) = "Job Issue"
                             tmpval = tmpval + 1
+                        Else
+                            tmpstring(tmpval) = ""
+                            tmpval = tmpval + 1
                         End If
                         ' The From column takes gmc, the name of the master in tran1.v2, and the
                         ' To column takes cmc, the name of the master in tran1.v1.
