@@ -929,7 +929,7 @@ Partial Public Class ReportTransactionList
                 Dim rsbatchserial As Recordset
 
                 strSql = "select serialno,vchtype,mainqty,v3 from itemserialnumer where itemcode=" & rstmpreceipt.Fields("mastercode1").Value & " " & _
-                 " and serialno=" & rstmpreceipt.Fields("srno").Value & " and vchtype=" & 4 & " and vchcode=" & rstmpreceipt.Fields("vchcode").Value & " "
+                 " and VchItemSN=" & rstmpreceipt.Fields("srno").Value & " and vchtype=" & 4 & " and vchcode=" & rstmpreceipt.Fields("vchcode").Value & " "
 
                 rsbatchserial = New Recordset
                 lmode = 1

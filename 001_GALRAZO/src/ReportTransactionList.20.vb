@@ -312,7 +312,7 @@ Partial Public Class ReportTransactionList
                 ' serial, batch, parameter, MRP.
                 If ReportFilters.Item(7) = "Y" Then
                     Dim rsBatchNo As ADODB.Recordset
-                    Dim qrytext1 As String = "select serialno,vchtype,mainqty,v3 from itemserialnumer where itemcode=" & rsEntry.Fields("mastercode1").Value & "  and serialno=" & rsEntry.Fields("srno").Value & " and vchtype=" & 4 & " and vchcode=" & rsEntry.Fields("vchcode").Value & " "
+                    Dim qrytext1 As String = "select serialno,vchtype,mainqty,v3 from itemserialnumer where itemcode=" & rsEntry.Fields("mastercode1").Value & "  and VchItemSN=" & rsEntry.Fields("srno").Value & " and vchtype=" & 4 & " and vchcode=" & rsEntry.Fields("vchcode").Value & " "
                     rsBatchNo = New ADODB.Recordset
                     rsBatchNo = QueryObj.RunSqlQueryReturn(qrytext1, 1)
                     If rsBatchNo.RecordCount > 0 Then
