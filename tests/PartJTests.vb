@@ -1006,3 +1006,76 @@ Public Class PartJTestsIndentLinesOfAnotherCentre
         Assert.Equal("6.00", Runner.Footer(5))
     End Sub
 End Class
+
+''' <summary>
+''' Part J's lists on a line's serial numbers and on a QC production line without a material
+''' centre, each case on vouchers of its own month of early 2025 saved through InventryVoucherUDT.
+''' </summary>
+Public Class PartJTestsSerialsAndQCProduction
+    Implements IClassFixture(Of JListsCompany), IDisposable
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+
+    Public Sub New(ByVal Fixture As JListsCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedAccount = "" : AppGlobals.TempSelectedMC = ""
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    ''' <summary>Saves an inventory voucher of Main Store on the 6th of 2025 Month, Trouser 3 at 850, in series Series, after Change (when given) has altered it; returns its code.</summary>
+    Private Function Save(ByVal VchType As Integer, ByVal VchNo As String, ByVal Month As Integer, ByVal Party As Long, ByVal Series As Long, Optional ByVal Change As Action(Of InventryVoucherUDT.TranSaleVchHeaderDetails) = Nothing) As Long
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, VchType, VchNo, New Date(2025, Month, 6), Party, 0, {New Object() {Co.Code("Trouser"), 3.0, 850.0}}, Nothing)
+        H.SeriesCode = Series
+        If Change IsNot Nothing Then Change(H)
+        Return New InventryVoucherUDT().SaveInvVoucher(H, VchType, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+    End Function
+
+    ''' <summary>
+    ''' With serial details on, a line whose Trouser 3 carry serial T-9 (ItemSerialNumer, which
+    ''' the serial window outside this project writes, keyed to the line by VchItemSN) shows the
+    ''' serial heading and T-9 with its quantity under Item Name, after Lead's cells.
+    ''' </summary>
+    <Theory>
+    <InlineData("loadMatIssueListOpen", MATERIAL_ISSUE, "DN/SO", 1291L, "O;7=Y", 1, "Ram Traders", "|| |")>
+    <InlineData("loadMatRetList", MATERIAL_RECEIPT, "MR/S", 0L, "S;8=Y", 2, "Shyam and Sons", "|||")>
+    <InlineData("loadMatRetListOpen", MATERIAL_RECEIPT, "MR/SO", 1374L, "O;7=Y", 3, "Shyam and Sons", "|||")>
+    Public Sub SerialRowsFollowTheirLine(ByVal Proc As String, ByVal VchType As Integer, ByVal VchNo As String, ByVal Series As Long, ByVal Spec As String, ByVal Month As Integer, ByVal Party As String, ByVal Lead As String)
+        Dim Code As Long = Save(VchType, VchNo, Month, Co.Code(Party), Series)
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO ItemSerialNumer (VchCode, VchType, VchNo, Dated, SerialNo, ItemCode, VchItemSN, GridSN, MainQty, V3) SELECT VchCode, VchType, ?, Dated, 'T-9', MasterCode1, SrNo, 1, 3, 2550 FROM Tran2 WHERE VchCode = ? AND TranType = 1",
+                                           New Object() {VchNo, Code})
+        Dim From As New Date(2025, Month, 1)
+        Dim L As Windows.Forms.ListView = New ReportRunner().Run("ReportTransactionList", Proc, SpecFilters(Spec, From, From.AddMonths(1).AddDays(-1)).ToArray())
+        Assert.Equal({New Date(2025, Month, 6).ToString("dd-MM-yyyy") & "|" & VchNo & "|" & Party & "|Trouser|3.00|Pcs", Lead & "***** serial no. wise details *****||", Lead & "T-9       3.00||"}, Rows(L))
+    End Sub
+
+    ''' <summary>
+    ''' Production PD/Q2 of series QC Two (whose settings ask for QC; SeriesConfig, which no
+    ''' screen of this project writes), made of Trouser 3 out of Shirt 1 in no material centre (a
+    ''' company that keeps none), shows in the production lists with the centre's cells blank.
+    ''' </summary>
+    <Theory>
+    <InlineData("LoadQCProductionList", "06-01-2025|QC Two|PD/Q2|Generated MC|Trouser||Pending / |||Consumed MC|Shirt||Pending")>
+    <InlineData("LoadProductionList", "06-01-2025|PD/Q2|Generated||Trouser|3.00|Pcs|| / ||||Shirt|||1.00|Pcs")>
+    <InlineData("LoadProductionList1", "06-01-2025|PD/Q2|Generated MC||Trouser|3.00|Pcs / 06-01-2025|PD/Q2|Consumed MC||Shirt|1.00|Pcs")>
+    Public Sub ProductionListsShowLinesWithoutMaterialCentre(ByVal Proc As String, ByVal Expected As String)
+        If Not Co.Code.ContainsKey("PD/Q2") Then
+            Dim Series As New MasterConfig.udtMasterGeneral
+            Series.Name = "QC Two" : Series.PrintName = Series.Name : Series.MasterType = MasterConfig.eMasterType.Voucher_Type
+            Assert.Equal("Saved", Co.Config.SetGeneralMaster(Series, "Admin"))
+            DatabaseHandles.Connection2.Execute("INSERT INTO SeriesConfig (Code, B87) VALUES (" & Co.Config.AfterSaveMasterCode & ", -1)")
+            Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, PRODUCTION, "PD/Q2", #1/6/2025#, 0, 0, {New Object() {Co.Code("Trouser"), 3.0, 850.0}}, Nothing, 0, {New Object() {Co.Code("Shirt"), 1.0, 500.0}})
+            H.SeriesCode = Co.Config.AfterSaveMasterCode : H.MatCent = 0
+            For Each G As InventryVoucherUDT.TranSaleVchBodyDetails() In {H.GridInfo, H.GridInfoConsumed}
+                G(0).MatCentCode = 0 : G(0).udtVchItemMCBinRef(0).MCCode = 0
+            Next
+            Co.Code("PD/Q2") = New InventryVoucherUDT().SaveInvVoucher(H, PRODUCTION, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        End If
+        Dim L As Windows.Forms.ListView = New ReportRunner().Run("ReportTransactionList", Proc, SpecFilters("S", #1/1/2025#, #1/31/2025#).ToArray())
+        Assert.Equal(Expected, String.Join(" / ", Rows(L)))
+    End Sub
+End Class
