@@ -638,7 +638,7 @@ Partial Public Class ReportTransactionList
                         LvItmIndx = LvItmIndx + 1
                         LvItmLst(LvItmIndx) = "Generated"
                         LvItmIndx = LvItmIndx + 1
-                        LvItmLst(LvItmIndx) = rs.Fields("MC").Value
+                        LvItmLst(LvItmIndx) = rs.Fields("MC").Value & ""
                         LvItmIndx = LvItmIndx + 1
                     Else
                         LvItmLst(LvItmIndx) = ""
@@ -763,7 +763,7 @@ Partial Public Class ReportTransactionList
                         LvItmIndx = LvItmIndx + 1
                         LvItmLst(LvItmIndx) = "Consumed"
                         LvItmIndx = LvItmIndx + 1
-                        LvItmLst(LvItmIndx) = rs.Fields("MC").Value
+                        LvItmLst(LvItmIndx) = rs.Fields("MC").Value & ""
                         LvItmIndx = LvItmIndx + 1
                     Else
                         LvItmLst(LvItmIndx) = ""

@@ -601,7 +601,7 @@ Partial Public Class ReportTransactionList
                         indx = 3
                         ' The consumed header shows the name of the tran2 mastercode2 record in
                         ' Location. The generated header shows partyName instead.
-                        ListArr(indx) = rsList.Fields("MC").Value
+                        ListArr(indx) = rsList.Fields("MC").Value & ""
                         indx = indx + 1
                         If ReportFilters.Item(7) = "Y" Then
                             If IsDBNull(rsList.Fields("gstno").Value) = False Then
