@@ -207,7 +207,7 @@ Partial Public Class SaleAnalysRepModule
         ReportRowCounter = 1
         If Rs1.RecordCount <> 0 Then
             Do While Not Rs1.EOF
-                If AppState.reportAbort = True Then Exit Sub
+                If AppState.reportAbort = True Then MastList.EndUpdate() : PrgressBar.Visible = False : Exit Sub
                 PrgressBar.Value = (ReportRowCounter / Rs1.RecordCount) * 100
                 ReportRowCounter = ReportRowCounter + 1
                 If LastParty = 999999999999999999 Or LastParty <> Rs1.Fields("partycode").Value Then
