@@ -469,7 +469,7 @@ Partial Public Class SaleAnalysRepModule
                     If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
                     Throw_Total_Footer(ColCount) = FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + SubSaleQty, 2)
                     ColCount = ColCount + 1
-                    ItemsArr(ColCount) = rsItems.Fields("subunit").Value
+                    ItemsArr(ColCount) = If(IsDBNull(rsItems.Fields("subunit").Value), "", CStr(rsItems.Fields("subunit").Value))
                     ColCount = ColCount + 1
                 End If
                 If ReportFilters(6) = "Net Sale" Then
@@ -646,7 +646,7 @@ Partial Public Class SaleAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
                         Throw_Total_Footer(ColCount) = FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + AltSaleQty, 2)
                         ColCount = ColCount + 1
-                        ItemsArr(ColCount) = rsItems.Fields("altunit").Value
+                        ItemsArr(ColCount) = If(IsDBNull(rsItems.Fields("altunit").Value), "", CStr(rsItems.Fields("altunit").Value))
                         ColCount = ColCount + 1
                     End If
                     If ReportFilters(14) = "Y" Then
@@ -654,7 +654,7 @@ Partial Public Class SaleAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
                         Throw_Total_Footer(ColCount) = FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + SubSaleQty, 2)
                         ColCount = ColCount + 1
-                        ItemsArr(ColCount) = rsItems.Fields("subunit").Value
+                        ItemsArr(ColCount) = If(IsDBNull(rsItems.Fields("subunit").Value), "", CStr(rsItems.Fields("subunit").Value))
                         ColCount = ColCount + 1
                     End If
 
