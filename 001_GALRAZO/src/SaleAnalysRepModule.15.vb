@@ -212,7 +212,7 @@ Partial Public Class SaleAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                         Throw_Total_Footer(rowcnt) = FormatDecimal(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rs0.Fields("altqty").Value * -1), 2)
                         rowcnt = rowcnt + 1
-                        ListArray(rowcnt) = rs0.Fields("altunit").Value
+                        ListArray(rowcnt) = If(IsDBNull(rs0.Fields("altunit").Value), "", CStr(rs0.Fields("altunit").Value))
                         rowcnt = rowcnt + 1
                     End If
                     Dim TmpAltVal As Long
@@ -233,7 +233,7 @@ Partial Public Class SaleAnalysRepModule
                         If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                         Throw_Total_Footer(rowcnt) = FormatDecimal(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rs0.Fields("subqty").Value * -1), 2)
                         rowcnt = rowcnt + 1
-                        ListArray(rowcnt) = rs0.Fields("subunit").Value
+                        ListArray(rowcnt) = If(IsDBNull(rs0.Fields("subunit").Value), "", CStr(rs0.Fields("subunit").Value))
                         rowcnt = rowcnt + 1
                     End If
                     Dim TmpSubVal As Long
@@ -397,7 +397,7 @@ Partial Public Class SaleAnalysRepModule
                             If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                             Throw_Total_Footer(rowcnt) = FormatDecimal(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rs1.Fields("altqty").Value * -1), 2)
                             rowcnt = rowcnt + 1
-                            ListArray(rowcnt) = rs1.Fields("altunit").Value
+                            ListArray(rowcnt) = If(IsDBNull(rs1.Fields("altunit").Value), "", CStr(rs1.Fields("altunit").Value))
                             rowcnt = rowcnt + 1
                         End If
                         Dim TmpAltVal As Long
@@ -417,7 +417,7 @@ Partial Public Class SaleAnalysRepModule
                             If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                             Throw_Total_Footer(rowcnt) = FormatDecimal(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rs1.Fields("subqty").Value * -1), 2)
                             rowcnt = rowcnt + 1
-                            ListArray(rowcnt) = rs1.Fields("subunit").Value
+                            ListArray(rowcnt) = If(IsDBNull(rs1.Fields("subunit").Value), "", CStr(rs1.Fields("subunit").Value))
                             rowcnt = rowcnt + 1
                         End If
                         Dim TmpSubVal As Long
@@ -527,7 +527,7 @@ Partial Public Class SaleAnalysRepModule
                     If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                     Throw_Total_Footer(rowcnt) = FormatDecimal(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rs0.Fields("altqty").Value * -1), 2)
                     rowcnt = rowcnt + 1
-                    ListArray(rowcnt) = rs0.Fields("altunit").Value
+                    ListArray(rowcnt) = If(IsDBNull(rs0.Fields("altunit").Value), "", CStr(rs0.Fields("altunit").Value))
                     rowcnt = rowcnt + 1
                 End If
                 If ReportFilters(11) = "Y" And ReportFilters(12) = "Y" Then
@@ -543,7 +543,7 @@ Partial Public Class SaleAnalysRepModule
                     If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                     Throw_Total_Footer(rowcnt) = FormatDecimal(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rs0.Fields("subqty").Value * -1), 2)
                     rowcnt = rowcnt + 1
-                    ListArray(rowcnt) = rs0.Fields("subunit").Value
+                    ListArray(rowcnt) = If(IsDBNull(rs0.Fields("subunit").Value), "", CStr(rs0.Fields("subunit").Value))
                     rowcnt = rowcnt + 1
                 End If
                 If ReportFilters(13) = "Y" And ReportFilters(11) = "Y" Then

@@ -172,7 +172,7 @@ Partial Public Class SaleAnalysRepModule
                 If Len(Trim(Throw_Total_Footer(mycnt))) = 0 Then Throw_Total_Footer(mycnt) = 0
                 Throw_Total_Footer(mycnt) = FormatDecimal(CDbl(Throw_Total_Footer(mycnt)) + MyTableS.Fields("altqty").Value * (-1), 2)
                 mycnt = mycnt + 1
-                MyArr(mycnt) = MyTableS.Fields("altunit").Value
+                MyArr(mycnt) = If(IsDBNull(MyTableS.Fields("altunit").Value), "", CStr(MyTableS.Fields("altunit").Value))
                 mycnt = mycnt + 1
             End If
             If ReportFilters(7) = "Y" And ReportFilters(8) = "Y" Then
@@ -187,7 +187,7 @@ Partial Public Class SaleAnalysRepModule
                 If Len(Trim(Throw_Total_Footer(mycnt))) = 0 Then Throw_Total_Footer(mycnt) = 0
                 Throw_Total_Footer(mycnt) = FormatDecimal(CDbl(Throw_Total_Footer(mycnt)) + MyTableS.Fields("subqty").Value * (-1), 2)
                 mycnt = mycnt + 1
-                MyArr(mycnt) = MyTableS.Fields("subunit").Value
+                MyArr(mycnt) = If(IsDBNull(MyTableS.Fields("subunit").Value), "", CStr(MyTableS.Fields("subunit").Value))
                 mycnt = mycnt + 1
             End If
             If ReportFilters(7) = "Y" And ReportFilters(9) = "Y" Then

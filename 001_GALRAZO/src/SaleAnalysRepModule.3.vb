@@ -277,10 +277,10 @@ Partial Public Class SaleAnalysRepModule
                                 ReportDocRow(DocumentRowIndex) = Rs.Fields("mainunit").Value
                                 DocumentRowIndex = DocumentRowIndex + 1
                             ElseIf ReportFilters(10) = "Alternate" Then
-                                ReportDocRow(DocumentRowIndex) = Rs.Fields("altunit").Value
+                                ReportDocRow(DocumentRowIndex) = If(IsDBNull(Rs.Fields("altunit").Value), "", CStr(Rs.Fields("altunit").Value))
                                 DocumentRowIndex = DocumentRowIndex + 1
                             ElseIf ReportFilters(10) = "Sub" Then
-                                ReportDocRow(DocumentRowIndex) = Rs.Fields("subunit").Value
+                                ReportDocRow(DocumentRowIndex) = If(IsDBNull(Rs.Fields("subunit").Value), "", CStr(Rs.Fields("subunit").Value))
                                 DocumentRowIndex = DocumentRowIndex + 1
                             End If
                         Else
