@@ -159,9 +159,9 @@ Partial Public Class SaleAnalysRepModule
 
             If ReportFilters(7) = "Y" Then
                 ' Example for vchtype 9 with stored qty -10 and amt 500: Qty is 10, so the cell
-                ' shows 50. Price is a Long, so the quotient is rounded to a whole number before
-                ' formatting.
-                Dim Price As Long = (Amount / Qty)
+                ' shows 50. Price is a Double, so the quotient keeps its fraction, e.g. 250 / 3
+                ' shows 83.33.
+                Dim Price As Double = (Amount / Qty)
                 MyArr(mycnt) = FormatDecimal(Price, 2)
                 mycnt = mycnt + 1
             End If
@@ -178,7 +178,7 @@ Partial Public Class SaleAnalysRepModule
             If ReportFilters(7) = "Y" And ReportFilters(8) = "Y" Then
                 ' This divides by the stored alternate quantity, not a negated one, so its sign
                 ' differs from the main price.
-                Dim Price As Long = (Amount / MyTableS.Fields("altqty").Value)
+                Dim Price As Double = (Amount / MyTableS.Fields("altqty").Value)
                 MyArr(mycnt) = FormatDecimal(Price * -1, 2)
                 mycnt = mycnt + 1
             End If
@@ -191,7 +191,7 @@ Partial Public Class SaleAnalysRepModule
                 mycnt = mycnt + 1
             End If
             If ReportFilters(7) = "Y" And ReportFilters(9) = "Y" Then
-                Dim Price As Long = (Amount / MyTableS.Fields("subqty").Value)
+                Dim Price As Double = (Amount / MyTableS.Fields("subqty").Value)
                 MyArr(mycnt) = FormatDecimal(Price * -1, 2)
                 mycnt = mycnt + 1
             End If
