@@ -841,3 +841,65 @@ Public Class PartHTestsPurchaseAnalyses
         End Try
     End Sub
 End Class
+
+''' <summary>HReportsCompany plus S/2 of 15-Jul-2024 to Ram Traders: 3 Shirt at 610.50 (1831.50), a month of sales without a return.</summary>
+Public Class HJulySaleCompany
+    Inherits HReportsCompany
+
+    Public Sub New()
+        VoucherFixture.SaveInv(Co, SALE, "S/2", #7/15/2024#, Co.Code("Ram Traders"), Co.Code("GST Sale"), {New Object() {Co.Code("Shirt"), 3.0, 610.5}}, Nothing)
+    End Sub
+End Class
+
+''' <summary>Sale analyses on HJulySaleCompany, June and July: Shirt 8 sold for 4831.50 and 1 returned for 600, Trouser 2 sold for 2000.</summary>
+Public Class PartHTestsSaleAnalyses
+    Implements IClassFixture(Of HJulySaleCompany), IDisposable
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly R As New ReportRunner()
+    Private ReadOnly F As Date = #6/1/2024#, T As Date = #7/31/2024#
+
+    Public Sub New(ByVal Fixture As HJulySaleCompany)
+        Dim C As New Globalization.CultureInfo("en-IN")
+        C.DateTimeFormat.ShortDatePattern = "dd-MMM-yyyy"
+        Threading.Thread.CurrentThread.CurrentCulture = C
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub NettSaleItemRowsCountSalesUpAndReturnsDown()
+        ' Shirt's sale row: 8 for 4831.50, 603.94 each, 12% GST 579.78; its return row -1 for -600.
+        Dim L As Windows.Forms.ListView = R.Run("SaleAnalysRepModule", "loadSale_Analysis_Item_Date_VchNo_Wise2", 0, "ALL", 3, "ALL", 6, "ALL", 9, "Date-Wise", 11, F, 13, T, 14, "Name", 15, "Main", 16, "Y", 17, "Y", 18, "Y", 19, "Nett Sale")
+        Assert.Contains("Shirt|Pcs|8.00|4,831.50|603.94|579.78|0.00|2.00|0.00", Rows(L))
+        Assert.Equal({"9.00", "6,231.50"}, {R.Footer(2), R.Footer(3)})
+    End Sub
+
+    <Fact>
+    Public Sub NetSaleGivesAnItemOneRowOfSalesLessReturns()
+        ' Shirt: 8 - 1 for 4831.50 - 600, 604.50 each; GST 579.78 on sales and 72 on the return.
+        Dim L As Windows.Forms.ListView = R.Run("SaleAnalysRepModule", "loadSale_Analysis_Item_Date_VchNo_Wise3", 0, "ALL", 3, "ALL", 6, "ALL", 9, "Date-Wise", 11, F, 13, T, 14, "Name", 15, "Main", 16, "Y", 17, "Y", 18, "Y", 19, "Net Sale")
+        Assert.Equal({"Trouser|Pcs|2.00|2,000.00|1,000.00|240.00|0.00|1.00|0.00", "Shirt|Pcs|7.00|4,231.50|604.50|579.78|72.00|2.00|1.00"}, Rows(L))
+        Assert.Equal({"9.00", "6,231.50"}, {R.Footer(2), R.Footer(3)})
+    End Sub
+
+    <Fact>
+    Public Sub PartyMonthlySalesWithoutUnitTakeEachMonthsOwnReturns()
+        ' No unit column (slot 12 none of Main, Alternate, Sub); June 7 - 1 for 5000 - 600, July 3 for 1831.50.
+        Dim L As Windows.Forms.ListView = R.Run("SaleAnalysRepModule", "loadSale_Analysis_PartyWise_Month", 0, "ALL", 3, "ALL", 6, "ALL", 9, "April", 10, "July", 11, "Name", 12, "N", 13, "Y")
+        Assert.Equal({"Ram Traders|0.00|0.00|0.00|0.00|6.00|4,400.00|3.00|1,831.50|9.00|6,231.50"}, Rows(L))
+    End Sub
+
+    <Fact>
+    Public Sub PricesKeepTheirFraction()
+        ' July: 3 Shirt for 1831.50, 610.50 each; no alternate quantity sold, so its price shows 0.
+        Dim Jul As Date = #7/1/2024#
+        Dim L As Windows.Forms.ListView = R.Run("SaleAnalysRepModule", "loadAllPartyAllItemSaleAnalysis", 0, "ALL", 3, Jul, 4, T, 5, "Y", 6, "N", 7, "N", 8, "Summarized")
+        Assert.Equal({"Shirt|3.00|Pcs|610.50|1,831.50"}, Rows(L))
+        L = R.Run("SaleAnalysRepModule", "loadAllItemAllPartySaleAnalysis", 0, "ALL", 3, Jul, 4, T, 5, "Y", 6, "N", 7, "N", 8, "Summarized")
+        Assert.Equal({"Shirt|3.00|Pcs|610.50|1,831.50"}, Rows(L))
+        L = R.Run("SaleAnalysRepModule", "loadOneParty_OneItem_Wise", 0, "Ram Traders", 1, "Shirt", 2, "ALL", 5, Jul, 6, T, 7, "Y", 8, "Y", 9, "N")
+        Assert.Equal({"S/2|15-07-2024|3.00|Pcs|610.50|0.00|Box|0.00|1,831.50"}, Rows(L))
+    End Sub
+End Class
