@@ -91,7 +91,7 @@ Partial Public Class MixReport
         mqrys = mqrys & "  and mastercode1 in (select code from master1 where mastertype=6 and (name='" & Replace(ReportFilters(0), "'", "''") & "' or alias='" & Replace(ReportFilters(0), "'", "''") & "')) "
 
         If ReportFilters(1) = "ONE" Then
-            mqrys = mqrys & " and  vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and  (name='" & Replace(ReportFilters(3), "'", "''") & "' or alias='" & Replace(ReportFilters(3), "'", "''") & "')) and vchtype=2  )  "
+            mqrys = mqrys & " and  vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and  (name='" & Replace(ReportFilters(3), "'", "''") & "' or alias='" & Replace(ReportFilters(3), "'", "''") & "')) and vchtype in(2,10)  )  "
         ElseIf ReportFilters(1) = "GROUP" Then    'group 
             mqrys = mqrys & " and  vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & mainGroups & " -1 ) )) "
         ElseIf ReportFilters(1) = "SELECTED" Then

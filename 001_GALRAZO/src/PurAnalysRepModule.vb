@@ -683,9 +683,9 @@ Partial Public Class PurAnalysRepModule
         End If
 
 
-        ' "ALL" adds no account condition. Only "ONE" also limits the tran1 vouchers to vchtype 2.
+        ' "ALL" adds no account condition. Only "ONE" also limits the tran1 vouchers to vchtypes 2 and 10.
         If ReportFilters(3) = "ONE" Then
-            SqlQuery = SqlQuery & " and  vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and  (name='" & Replace(ReportFilters(5) & "", "'", "''") & "' or alias='" & Replace(ReportFilters(5) & "", "'", "''") & "')) and vchtype=2  )  "
+            SqlQuery = SqlQuery & " and  vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and  (name='" & Replace(ReportFilters(5) & "", "'", "''") & "' or alias='" & Replace(ReportFilters(5) & "", "'", "''") & "')) and vchtype in(2,10)  )  "
 
         ElseIf ReportFilters(3) = "GROUP" Then
             SqlQuery = SqlQuery & " and  vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & AllAccountList & " -1 ) )) "
