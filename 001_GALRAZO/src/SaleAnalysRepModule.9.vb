@@ -234,16 +234,16 @@ Partial Public Class SaleAnalysRepModule
                     ' from the previous account. They only start again from zero because the
                     ' new-row branch clears them on the first voucher.
                     Dim Total_Sales_AC_Qty, Total_Sales_AC_Value As Double
-                    ProgressStep = 1
+                    Dim VchStep As Integer = 1
                     If rsrcs.RecordCount <> 0 Then
                         Do While Not rsrcs.EOF
                             If AppState.reportAbort = True Then Exit Sub
                             ' From here the bar tracks the voucher rows, counting from 1 for each
-                            ' account. Row 3 of 8 gives 3 / 8 * 100 = 37.5, which the Integer
+                            ' group. Row 3 of 8 gives 3 / 8 * 100 = 37.5, which the Integer
                             ' Value property receives as 38.
-                            PrgressBar.Value = (ProgressStep / (rsrcs.RecordCount) * 100)
-                            ProgressStep = ProgressStep + 1
-                            ' A new display row begins on the account's first voucher, while the
+                            PrgressBar.Value = (VchStep / (rsrcs.RecordCount) * 100)
+                            VchStep = VchStep + 1
+                            ' A new display row begins on the group's first voucher, while the
                             ' sentinel is still in Sitem_Code, or when the stored group code
                             ' differs from the current one.
                             If Sitem_Code = 999999999999999999 Or Sitem_Code <> ACGroupRecordSet("code").Value Then
@@ -329,7 +329,7 @@ Partial Public Class SaleAnalysRepModule
                             If rsrcs(1).Value = MonthNumber(0) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
                                     Jan_Sales_Qty = Jan_Sales_Qty + rsrcs("qty").Value
-                                    Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value * -1
+                                    Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value
                                     ' In quantity mode the amount takes the sign of the quantity.
                                     ' A voucher with qty -2 and amt 500 adds -500 to the month and
                                     ' to the yearly amount.
@@ -362,7 +362,7 @@ Partial Public Class SaleAnalysRepModule
                             ElseIf rsrcs(1).Value = MonthNumber(1) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
                                     Feb_Sales_Qty = Feb_Sales_Qty + rsrcs("qty").Value
-                                    Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value * -1
+                                    Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value
                                     If rsrcs("qty").Value < 0 Then
                                         Feb_Sales_Value = Feb_Sales_Value + rsrcs("amt").Value * -1
                                         Total_Sales_AC_Value = Total_Sales_AC_Value + rsrcs("amt").Value * -1
@@ -386,7 +386,7 @@ Partial Public Class SaleAnalysRepModule
                             ElseIf rsrcs(1).Value = MonthNumber(2) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
                                     Mar_Sales_Qty = Mar_Sales_Qty + rsrcs("qty").Value
-                                    Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value * -1
+                                    Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value
                                     If rsrcs("qty").Value < 0 Then
                                         Mar_Sales_Value = Mar_Sales_Value + rsrcs("amt").Value * -1
                                         Total_Sales_AC_Value = Total_Sales_AC_Value + rsrcs("amt").Value * -1
@@ -403,14 +403,14 @@ Partial Public Class SaleAnalysRepModule
                                 Else
                                     Mar_Sales_Value = Mar_Sales_Value + rsrcs("amt").Value
                                     Total_Sales_AC_Value = Total_Sales_AC_Value + rsrcs("amt").Value
-                                    MastArr(3) = NumberFormat.treatcurvalue(rsrcs("amt").Value, 2)
+                                    MastArr(3) = NumberFormat.treatcurvalue(Mar_Sales_Value, 2)
                                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                                     Throw_Total_Footer(3) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(3)) + CDbl(rsrcs("amt").Value), 2)
                                 End If
                             ElseIf rsrcs(1).Value = MonthNumber(3) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
                                     Apr_Sales_Qty = Apr_Sales_Qty + rsrcs("qty").Value
-                                    Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value * -1
+                                    Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value
                                     If rsrcs("qty").Value < 0 Then
                                         Apr_Sales_Value = Apr_Sales_Value + rsrcs("amt").Value * -1
                                         Total_Sales_AC_Value = Total_Sales_AC_Value + rsrcs("amt").Value * -1
@@ -427,14 +427,14 @@ Partial Public Class SaleAnalysRepModule
                                 Else
                                     Apr_Sales_Value = Apr_Sales_Value + rsrcs("amt").Value
                                     Total_Sales_AC_Value = Total_Sales_AC_Value + rsrcs("amt").Value
-                                    MastArr(4) = NumberFormat.treatcurvalue(rsrcs("amt").Value, 2)
+                                    MastArr(4) = NumberFormat.treatcurvalue(Apr_Sales_Value, 2)
                                     If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                     Throw_Total_Footer(4) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(4)) + CDbl(rsrcs("amt").Value), 2)
                                 End If
                             ElseIf rsrcs(1).Value = MonthNumber(4) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
                                     May_Sales_Qty = May_Sales_Qty + rsrcs("qty").Value
-                                    Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value * -1
+                                    Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value
                                     If rsrcs("qty").Value < 0 Then
                                         May_Sales_Value = May_Sales_Value + rsrcs("amt").Value * -1
                                         Total_Sales_AC_Value = Total_Sales_AC_Value + rsrcs("amt").Value * -1
@@ -458,7 +458,7 @@ Partial Public Class SaleAnalysRepModule
                             ElseIf rsrcs(1).Value = MonthNumber(5) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
                                     Jun_Sales_Qty = Jun_Sales_Qty + rsrcs("qty").Value
-                                    Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value * -1
+                                    Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value
                                     If rsrcs("qty").Value < 0 Then
                                         Jun_Sales_Value = Jun_Sales_Value + rsrcs("amt").Value * -1
                                         Total_Sales_AC_Value = Total_Sales_AC_Value + rsrcs("amt").Value * -1
@@ -482,7 +482,7 @@ Partial Public Class SaleAnalysRepModule
                             ElseIf rsrcs(1).Value = MonthNumber(6) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
                                     Jul_Sales_Qty = Jul_Sales_Qty + rsrcs("qty").Value
-                                    Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value * -1
+                                    Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value
                                     If rsrcs("qty").Value < 0 Then
                                         Jul_Sales_Value = Jul_Sales_Value + rsrcs("amt").Value * -1
                                         Total_Sales_AC_Value = Total_Sales_AC_Value + rsrcs("amt").Value * -1
@@ -506,7 +506,7 @@ Partial Public Class SaleAnalysRepModule
                             ElseIf rsrcs(1).Value = MonthNumber(7) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
                                     Aug_Sales_Qty = Aug_Sales_Qty + rsrcs("qty").Value
-                                    Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value * -1
+                                    Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value
                                     If rsrcs("qty").Value < 0 Then
                                         Aug_Sales_Value = Aug_Sales_Value + rsrcs("amt").Value * -1
                                         Total_Sales_AC_Value = Total_Sales_AC_Value + rsrcs("amt").Value * -1
@@ -530,7 +530,7 @@ Partial Public Class SaleAnalysRepModule
                             ElseIf rsrcs(1).Value = MonthNumber(8) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
                                     Sep_Sales_Qty = Sep_Sales_Qty + rsrcs("qty").Value
-                                    Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value * -1
+                                    Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value
                                     If rsrcs("qty").Value < 0 Then
                                         Sep_Sales_Value = Sep_Sales_Value + rsrcs("amt").Value * -1
                                         Total_Sales_AC_Value = Total_Sales_AC_Value + rsrcs("amt").Value * -1
@@ -554,7 +554,7 @@ Partial Public Class SaleAnalysRepModule
                             ElseIf rsrcs(1).Value = MonthNumber(9) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
                                     Oct_Sales_Qty = Oct_Sales_Qty + rsrcs("qty").Value
-                                    Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value * -1
+                                    Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value
                                     If rsrcs("qty").Value < 0 Then
                                         Oct_Sales_Value = Oct_Sales_Value + rsrcs("amt").Value * -1
                                         Total_Sales_AC_Value = Total_Sales_AC_Value + rsrcs("amt").Value * -1
@@ -578,7 +578,7 @@ Partial Public Class SaleAnalysRepModule
                             ElseIf rsrcs(1).Value = MonthNumber(10) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
                                     Nov_Sales_Qty = Nov_Sales_Qty + rsrcs("qty").Value
-                                    Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value * -1
+                                    Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value
                                     If rsrcs("qty").Value < 0 Then
                                         Nov_Sales_Value = Nov_Sales_Value + rsrcs("amt").Value * -1
                                         Total_Sales_AC_Value = Total_Sales_AC_Value + rsrcs("amt").Value * -1
@@ -602,7 +602,7 @@ Partial Public Class SaleAnalysRepModule
                             ElseIf rsrcs(1).Value = MonthNumber(11) Then
                                 If ReportFilters(3) = "Y" Then ' Qty wise
                                     Dec_Sales_Qty = Dec_Sales_Qty + rsrcs("qty").Value
-                                    Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value * -1
+                                    Total_Sales_AC_Qty = Total_Sales_AC_Qty + rsrcs("qty").Value
                                     If rsrcs("qty").Value < 0 Then
                                         Dec_Sales_Value = Dec_Sales_Value + rsrcs("amt").Value * -1
                                         Total_Sales_AC_Value = Total_Sales_AC_Value + rsrcs("amt").Value * -1
@@ -629,7 +629,7 @@ Partial Public Class SaleAnalysRepModule
                             If ReportFilters(3) = "Y" Then ' Qty wise
                                 MastArr(25) = NumberFormat.treatcurvalue(Total_Sales_AC_Qty, 2)
                                 If Len(Trim(Throw_Total_Footer(25))) = 0 Then Throw_Total_Footer(25) = 0
-                                Throw_Total_Footer(25) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(25)) + CDbl(rsrcs("qty").Value * -1), 2)
+                                Throw_Total_Footer(25) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(25)) + CDbl(rsrcs("qty").Value), 2)
                                 MastArr(26) = NumberFormat.treatcurvalue(Total_Sales_AC_Value, 2)
                                 If Len(Trim(Throw_Total_Footer(26))) = 0 Then Throw_Total_Footer(26) = 0
                                 Throw_Total_Footer(26) = NumberFormat.treatcurvalue(CDbl(Throw_Total_Footer(26)) + SignedAmt, 2)
