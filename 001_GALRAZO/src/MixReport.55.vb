@@ -195,7 +195,7 @@ Partial Public Class MixReport
                 sWhere &= ") as srtnamt"
             End If
 
-            sWhere &= ",(select sum(actualamt) from GSTSummary as g where g.partycode=t.v80 and mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & gMasterService.MasterName2Code(ReportFilters(1), 5, 0) & "))  "
+            sWhere &= ",(select sum(actualamt) from GSTSummary as g where g.partycode in (" & oRs.Fields("v1").Value & ") and mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & gMasterService.MasterName2Code(ReportFilters(1), 5, 0) & "))  "
             sWhere &= " and dated >= " & aqf(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & aqf(CDate(ReportFilters(5)), 0, False)
             If ReportFilters(2) = "Y" Then
                 sWhere &= " and mastercode2 in (" & gMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as nettsaleamt"
