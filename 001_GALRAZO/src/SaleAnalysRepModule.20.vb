@@ -138,7 +138,7 @@ Partial Public Class SaleAnalysRepModule
         Dim c As Integer
         reportCounter = 1
         Do While Not rs.EOF
-            If GlobalVar.reportAbort = True Then Exit Sub
+            If GlobalVar.reportAbort = True Then MastList.EndUpdate() : PrgressBar.Visible = False : Exit Sub
             PrgressBar.Value = (reportCounter / rs.RecordCount) * 100
             reportCounter += 1
             SaleVch = 0 : SrtnVch = 0 : SaleQty = 0 : SrtnQty = 0 : NettQty = 0 : SaleAmt = 0 : SrtnAmt = 0 : NettAmt = 0 : SaleGSTAmt = 0 : SrtnGSTAmt = 0
