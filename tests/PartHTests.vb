@@ -903,3 +903,52 @@ Public Class PartHTestsSaleAnalyses
         Assert.Equal({"S/2|15-07-2024|3.00|Pcs|610.50|0.00|Box|0.00|1,831.50"}, Rows(L))
     End Sub
 End Class
+
+''' <summary>Sale analyses by party group and by party and item, on HReportsCompany.</summary>
+Public Class PartHTestsSaleAnalysesByPartyAndItem
+    Implements IClassFixture(Of HReportsCompany), IDisposable
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly R As New ReportRunner()
+    Private ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
+
+    Public Sub New(ByVal Fixture As HReportsCompany)
+        Dim C As New Globalization.CultureInfo("en-IN")
+        C.DateTimeFormat.ShortDatePattern = "dd-MMM-yyyy"
+        Threading.Thread.CurrentThread.CurrentCulture = C
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub PartyGroupMonthlySalesTotalQuantityHasTheMonthsSign()
+        ' June: 7 sold less 1 returned, in June's columns and in the year's total alike.
+        Dim L As Windows.Forms.ListView = R.Run("SaleAnalysRepModule", "loadSalesPartyGroupWiseStandardMonthly1", 0, "N", 3, "Y", 4, "ALL")
+        Assert.EndsWith("|6.00|4,400.00", RowOf(L, "Local Debtors"))
+        Assert.Equal("6.00", R.Footer(25))
+    End Sub
+
+    <Fact>
+    Public Sub PartyWiseItemSalesWithEveryUnitColumn()
+        ' Price, alternate and sub units all shown: twelve columns, Trouser (2 at 1000) has no alternate or sub quantity.
+        Dim L As Windows.Forms.ListView = R.Run("SaleAnalysRepModule", "loadPartyWise_ItemWise", 0, "ALL", 3, "ALL", 6, "ALL", 9, F, 10, T, 11, "Y", 12, "Y", 13, "Y", 15, "Item Basic Amount")
+        Assert.Equal("|Trouser|2.00|Pcs|1,000.00|0.00||0.00|0.00||0.00|2,000.00", Row(L, 1))
+    End Sub
+
+    <Fact>
+    Public Sub PartyWiseItemSalesPriceAnItemWithNoAlternateQuantity()
+        ' No alternate or sub quantity sold: those prices are 0, not a division by zero.
+        Dim L As Windows.Forms.ListView = R.Run("SaleAnalysRepModule", "loadPartyWise_ItemWise_21062024", 0, "ALL", 3, "ALL", 6, "ALL", 9, F, 10, T, 11, "Y", 12, "Y", 13, "Y", 14, "Summarized", 15, "Item Basic Amount")
+        Assert.Equal("Trouser|2.00|Pcs|1,000.00|0.00|Box|0.00|0.00|Box|0.00|2,000.00", RowOf(L, "Trouser"))
+    End Sub
+
+    <Fact>
+    Public Sub SalesAndReturnsAveragePriceIsTheNetAmountOverTheNetQuantity()
+        ' Shirt: 5 sold for 3000, 1 returned for 600, so 4 for 2400 at 600.
+        Dim L As Windows.Forms.ListView = R.Run("SaleAnalysRepModule", "loadSalesOnePartyGroupItems", 0, "Garments", 1, "Ram Traders", 2, "N", 4, F, 5, T, 6, "Sales And Sales Return", 7, "Name", 8, "Y", 9, "Y", 10, "N", 11, "N", 13, "N", 14, "N")
+        Assert.Equal("Shirt|Pcs|5.00|1.00|4.00|3,000.00|600.00|2,400.00|600.00", RowOf(L, "Shirt"))
+        L = R.Run("SaleAnalysRepModule", "loadOneItem_GroupParties", 0, "Local Debtors", 1, "Shirt", 2, "N", 4, F, 5, T, 6, "Sales And Sales Return", 7, "Name", 8, "N", 9, "N", 10, "Y", 11, "N", 12, "N", 15, "Y")
+        Assert.Equal({"Ram Traders|5.00|1.00|4.00|3,000.00|600.00|2,400.00|600.00"}, Rows(L))
+    End Sub
+End Class
