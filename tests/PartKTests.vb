@@ -684,3 +684,20 @@ Public Class ParameterRepModuleTests
         Assert.Equal({Line("Cap", Co.Code("Shop"), "Grey|Free|CP-GF|5|399|349|0")}, PST(3, {3, "ONE", 5, "Shop", 20, "Opening Bal."}))
     End Sub
 End Class
+
+''' <summary>Sale analyses of an item group's parties, on PartKCompany.</summary>
+Public Class PartKTestsItemGroupPartySales
+    Implements IClassFixture(Of PartKCompany)
+    Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    <Fact>
+    Public Sub EachPartyOfTheItemGroupHasItsOwnNetAmount()
+        ' GSTSummary's amounts with tax: Gita Stores 1400 + 168; Ram Traders 5000 - 600 + 600 - 72.
+        Dim L As Windows.Forms.ListView = R.Run("MixReport", "loadSalesOneItemGroupGroupParties", 0, "Local Debtors", 1, "Garments", 2, "N", 4, #6/1/2024#, 5, #6/30/2024#, 6, "Net Sale", 7, "Name", 8, "N", 9, "N", 10, "Y", 15, "Y")
+        Assert.Equal({"Gita Stores|2.00|1,568.00|784.00", "Ram Traders|6.00|4,928.00|821.33"}, Rows(L))
+    End Sub
+End Class
