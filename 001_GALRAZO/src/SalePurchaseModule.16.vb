@@ -833,7 +833,7 @@ Partial Public Class SalePurchaseModule
                 If ReportFilters(3) = "ONE" Then
                     ' Party filters go through tran1. A voucher line qualifies when its voucher's
                     ' v1 is in the chosen party set.
-                    temp1 = temp1 & " and  vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and  (name='" & Replace(CStr(ReportFilters(5)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(5)), "'", "''") & "')) and vchtype=9  )  "
+                    temp1 = temp1 & " and  vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and  (name='" & Replace(CStr(ReportFilters(5)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(5)), "'", "''") & "')) and vchtype in (9,3)  )  "
                 ElseIf ReportFilters(3) = "GROUP" Then
                     temp1 = temp1 & " and  vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & xx & " -1 ) )) "
                 ElseIf ReportFilters(3) = "SELECTED" Then

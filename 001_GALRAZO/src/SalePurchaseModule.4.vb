@@ -444,10 +444,10 @@ Partial Public Class SalePurchaseModule
 
                 If ReportFilters(3) = "ONE" Then
 
-                    ' Only this branch limits the tran1 vouchers to vchtype 9. The group, selected
-                    ' and category branches match the account on any voucher type.
+                    ' Like the group, selected and category branches, this one takes the account's
+                    ' sales and returns alike.
                     strTRAN2 = strTRAN2 & " and  vchcode in (select vchcode  from tran1 where " & _
-                    "v1 in (select code from master1 where mastertype=2 and  (name='" & Replace(CStr(ReportFilters(5)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(5)), "'", "''") & "')) and vchtype=9  )  "
+                    "v1 in (select code from master1 where mastertype=2 and  (name='" & Replace(CStr(ReportFilters(5)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(5)), "'", "''") & "')) and vchtype in (9,3)  )  "
 
 
                 ElseIf ReportFilters(3) = "GROUP" Then

@@ -151,7 +151,7 @@ Partial Public Class SalePurchaseModule
         End If
 
         If ReportFilters(3) = "ONE" Then
-            SqlQry = SqlQry & " and  vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and  (name='" & Replace(CStr(ReportFilters(5)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(5)), "'", "''") & "')) and vchtype=9  )  "
+            SqlQry = SqlQry & " and  vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and  (name='" & Replace(CStr(ReportFilters(5)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(5)), "'", "''") & "')) and vchtype in (9,3)  )  "
         ElseIf ReportFilters(3) = "GROUP" Then
             SqlQry = SqlQry & " and  vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & AccountGroupCodes & " -1 ) )) "
         ElseIf ReportFilters(3) = "SELECTED" Then
