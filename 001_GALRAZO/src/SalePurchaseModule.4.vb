@@ -519,6 +519,8 @@ Partial Public Class SalePurchaseModule
                     ' is left True when a run ends, so the caller must clear it before another
                     ' run, or the loop exits on the first record.
                     If Common.reportAbort Then
+                        MastList.EndUpdate()
+                        PrgressBar.Visible = False
                         Exit Sub
 
                     End If

@@ -243,7 +243,8 @@ Partial Public Class SalePurchaseModule
             While RsReg.EOF = False
 
                 If ModuleERP.ErpState.reportAbort = True Then
-
+                    MastList.EndUpdate()
+                    PrgressBar.Visible = False
                     Exit Sub
                 End If
                 PrgressBar.Value = (ii / RsReg.RecordCount) * 100

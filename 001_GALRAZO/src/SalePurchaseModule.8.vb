@@ -217,6 +217,8 @@ Partial Public Class SalePurchaseModule
             ' This sub sets the shared abort flag at its end and on the early exit. The flag must
             ' therefore be cleared before the next run, or the loop stops before the first row.
             If (AppState.reportAbort = True) Then
+                MastList.EndUpdate()
+                PrgressBar.Visible = False
                 Exit Sub
             End If
 
