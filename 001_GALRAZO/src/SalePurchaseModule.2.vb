@@ -851,34 +851,34 @@ Partial Public Class SalePurchaseModule
                     Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + (Itmsalesqty * -1), ItemSettings.QtyDecimal)
                     result = result + 1
                     If ReportFilters(16) = "Y" Then
-                        vArray(result) = FormatDecimal(Itmsaleamt, ItemSettings.QtyDecimal)
+                        vArray(result) = FormatDecimal(Itmsaleamt, CurrencySettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(result))) = 0 Then
                             Throw_Total_Footer(result) = 0
                         End If
-                        Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + Itmsaleamt, ItemSettings.QtyDecimal)
+                        Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + Itmsaleamt, CurrencySettings.CurrencyDecimalPlace)
                         result = result + 1
 
-                        vArray(result) = FormatDecimal(itmsalereturnamt, ItemSettings.QtyDecimal)
+                        vArray(result) = FormatDecimal(itmsalereturnamt, CurrencySettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(result))) = 0 Then
                             Throw_Total_Footer(result) = 0
                         End If
-                        Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + itmsalereturnamt, ItemSettings.QtyDecimal)
+                        Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + itmsalereturnamt, CurrencySettings.CurrencyDecimalPlace)
                         result = result + 1
-                        vArray(result) = FormatDecimal(ItmNetamt, ItemSettings.QtyDecimal)
+                        vArray(result) = FormatDecimal(ItmNetamt, CurrencySettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(result))) = 0 Then
                             Throw_Total_Footer(result) = 0
                         End If
-                        Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + ItmNetamt, ItemSettings.QtyDecimal)
+                        Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + ItmNetamt, CurrencySettings.CurrencyDecimalPlace)
                         result = result + 1
                         vArray(result) = FormatDecimal((ItmAvgrate * -1), 2)
                         result = result + 1
                     End If
                     If ReportFilters(17) = "Y" Then
-                        vArray(result) = FormatDecimal((ItmNetgst * -1), ItemSettings.QtyDecimal)
+                        vArray(result) = FormatDecimal((ItmNetgst * -1), CurrencySettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(result))) = 0 Then
                             Throw_Total_Footer(result) = 0
                         End If
-                        Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + (ItmNetgst * -1), ItemSettings.QtyDecimal)
+                        Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + (ItmNetgst * -1), CurrencySettings.CurrencyDecimalPlace)
                         result = result + 1
                     End If
                     If ReportFilters(18) = "Y" Then

@@ -375,7 +375,7 @@ Partial Public Class SalePurchaseModule
                             cnt = cnt + 1
                         End If
                         If ReportFilters(5) = "Y" Then
-                            BnkRcp(cnt) = FormatDecimal(avg1, objInventorySetting.QtyDecimal)
+                            BnkRcp(cnt) = FormatDecimal(avg1, objCurrencySetting.CurrencyDecimalPlace)
                             cnt = cnt + 1
                         End If
                         If ReportFilters(12) = "Y" Then
@@ -586,9 +586,9 @@ Partial Public Class SalePurchaseModule
                         End If
 
                         If ReportFilters(12) = "Y" Then
-                            BnkRcp(cnt) = FormatDecimal(mrp, objInventorySetting.QtyDecimal)
+                            BnkRcp(cnt) = FormatDecimal(mrp, objCurrencySetting.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (mrp), objInventorySetting.QtyDecimal)
+                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (mrp), objCurrencySetting.CurrencyDecimalPlace)
                             cnt = cnt + 1
                         End If
                         If ReportFilters(10) = "Y" Then
