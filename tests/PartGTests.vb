@@ -804,3 +804,57 @@ Public Class PartGTestsQuotations
         Assert.Equal({"01-07-2024|PQ/3|Shyam and Sons|Trouser|Main Store|GST Purchase|3.00|Pcs|||||", "||||||||||28-06-2024|B-77|"}, Rows(List))
     End Sub
 End Class
+
+''' <summary>
+''' The sale analysis reports on GReportsCompany's June sales: S/1 to Ram Traders (5 Shirt at 600
+''' and 2 Trouser at 1,000, GST 12%, with 100 of packing charges) and SR/1 (1 Shirt back at 600).
+''' The items have no alternate unit.
+''' </summary>
+Public Class PartGTestsSaleAnalysis
+    Implements IClassFixture(Of GReportsCompany), IDisposable
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
+    Private ReadOnly Runner As New ReportRunner()
+
+    Public Sub New(ByVal Fixture As GReportsCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub ItemWiseSaleOfAVoucherRangeShowsOnlyItsItems()
+        ' S/1 to SR/1 without the packing charges line: 5 less 1 Shirt, 3,000 less 600.
+        Dim List As Windows.Forms.ListView = Runner.Run("SalePurchaseModule", "LoadSale_Analysis_Item_Date_VchNo_Wise", 0, "ALL", 3, "ALL", 6, "ALL", 9, "Voucher-Wise", 10, "S/1", 12, "SR/1", 14, "Name", 15, "Main", 16, "Y", 19, "Net Sale")
+        Assert.Equal({"Shirt|6205|Garments|Pcs|4.00|2,400.00|600.00", "Trouser|6205|Garments|Pcs|2.00|2,000.00|1,000.00"}, Rows(List))
+    End Sub
+
+    <Fact>
+    Public Sub ItemWiseSaleInAnAlternateUnitTheItemsLackShowsTheirAmounts()
+        Dim List As Windows.Forms.ListView = Runner.Run("SalePurchaseModule", "LoadSale_Analysis_Item_Date_VchNo_Wise", 0, "ALL", 3, "ALL", 6, "ALL", 9, "Date-Wise", 11, F, 13, T, 14, "Name", 15, "Alternate", 16, "Y", 19, "Sales Only")
+        Assert.Equal({"Shirt|6205|Garments||0.00|3,000.00|0.00", "Trouser|6205|Garments||0.00|2,000.00|0.00"}, Rows(List))
+        ' Without a quantity in that unit, the price of each bill is 0.
+        List = Runner.Run("SalePurchaseModule", "loadSalesItemWiseStandardDateVoucherWise1", 1, "ALL", 4, "ALL", 7, "Date-Wise", 10, F, 11, T, 13, "Alternate", 14, "Y", 17, "Net Sale", 18, Co.Code("Shirt"))
+        Assert.StartsWith("16-06-2024|Ram Traders|S/1|0.00||0|3,000.00|", Row(List, 0))
+    End Sub
+
+    <Fact>
+    Public Sub ItemWiseSaleOfOnePartyNetsItsReturn()
+        Runner.Run("SalePurchaseModule", "LoadSale_Analysis_Item_Date_VchNo_Wise_old", 0, "ALL", 3, "ONE", 5, "Ram Traders", 6, "ALL", 9, "Date-Wise", 11, F, 13, T, 14, "Name", 15, "Main", 16, "Y", 17, "Y", 19, "Net Sale")
+        ' 7 sold less 1 returned; 5,000 less 600; GST 600 less 72.
+        Assert.Equal({"6.00", "4,400.00", "528.00"}, {Runner.Footer(4), Runner.Footer(5), Runner.Footer(7)})
+    End Sub
+
+    <Fact>
+    Public Sub GroupWiseSaleWithReturnsTotalsTheAmountWithItsTax()
+        Dim List As Windows.Forms.ListView = Runner.Run("SalePurchaseModule", "loadSalesItemGroupWiseStandardDateRange", 0, "N", 1, "", 2, F, 3, T, 4, "Name", 5, "Y", 8, "Y", 9, "Sales And Sales Return", 13, "Y")
+        ' Net 4,400 and GST 528.
+        Assert.StartsWith("Garments||Pcs|7.00|1.00|6.00|5,000.00|600.00|4,400.00|528.00|4,928.00|", Row(List, 0))
+        Assert.Equal("4,928.00", Runner.Footer(10))
+    End Sub
+End Class
