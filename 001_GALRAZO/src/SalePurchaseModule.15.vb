@@ -538,7 +538,7 @@ Partial Public Class SalePurchaseModule
             Dim str_2 As String
 
             ' Rows with vchtype 9 feed the sale sums and rows with vchtype 3 feed the return sums.
-            ' v145 is summed as quantity and v151 as amount, per account and month number.
+            ' v145 is summed as quantity and v151 as amount, per account and month number of the period.
             str_2 = "   select v80,sum(saleqty1) as saleqty,sum(saleReturnqty1) as saleReturnqty,sum(saleamt1) as saleamt,sum(saleReturnamt1) as saleReturnamt"
             str_2 += "   from (select v80,"
             str_2 += "  (select sum(v145) from tran2 as t where t.vchcode=tran2.vchcode and vchtype=9  and v80=" & rs.Fields("v80").Value & " and "
@@ -583,7 +583,7 @@ Partial Public Class SalePurchaseModule
             ' Grouping by vchcode first gives one row per voucher. Each voucher's correlated sums
             ' are therefore counted once even when it has several lines in tran2, and the outer
             ' query then adds the vouchers up per account.
-            str_2 += "  group by vchcode,v80) as v "
+            str_2 += "  and " & BetWeenDate & "  group by vchcode,v80) as v "
             str_2 += "   group by v80"
             Dim rs1 As New ADODB.Recordset
             rs1 = RE.RunSqlQueryReturn(str_2, 1)
