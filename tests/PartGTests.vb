@@ -858,3 +858,82 @@ Public Class PartGTestsSaleAnalysis
         Assert.Equal("4,928.00", Runner.Footer(10))
     End Sub
 End Class
+
+''' <summary>
+''' GReportsCompany plus two sales saved through InventryVoucherUDT: S/2 to Shyam and Sons, the
+''' other party of Local Debtors, on 18-Jun (3 Shirt at 500 in Pcs and 1 Shirt at 4,000 in Box) and
+''' S/3 to Ram Traders on 5-Jul (2 Trouser at 900), a month without returns after June's SR/1.
+''' </summary>
+Public Class GSalesCompany
+    Inherits GReportsCompany
+
+    Public Sub New()
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, SALE, "S/2", #6/18/2024#, Co.Code("Shyam and Sons"), Co.Code("GST Sale"), {New Object() {Co.Code("Shirt"), 3.0, 500.0}, New Object() {Co.Code("Shirt"), 1.0, 4000.0}}, Nothing)
+        H.GridInfo(1).MainUnit = Co.Code("Box") : H.GridInfo(1).PerUnitSelection = Co.Code("Box")
+        Co.Code("S/2") = New InventryVoucherUDT().SaveInvVoucher(H, SALE, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        Co.Code("S/3") = VoucherFixture.SaveInv(Co, SALE, "S/3", #7/5/2024#, Co.Code("Ram Traders"), Co.Code("GST Sale"), {New Object() {Co.Code("Trouser"), 2.0, 900.0}}, Nothing)
+        DatabaseHandles.Connection2.Execute("UPDATE Tran2 SET V150 = V80 WHERE TranType = 1")
+    End Sub
+End Class
+
+''' <summary>The party-wise sale reports on GSalesCompany: two parties of one group, two units of one party, two months of one party.</summary>
+Public Class PartGTestsPartySales
+    Implements IClassFixture(Of GSalesCompany), IDisposable
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
+    Private ReadOnly Runner As New ReportRunner()
+
+    Public Sub New(ByVal Fixture As GSalesCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub SalesOnlyWithoutTheAmountColumnListsEachParty()
+        Dim List As Windows.Forms.ListView = Runner.Run("SalePurchaseModule", "loadSalesPartyGroupWiseStandardDateRange_69", 2, F, 3, T, 5, "N", 7, "Sales Only", 8, "N", 9, "N")
+        Assert.Equal({"Ram Traders|7.00", "Shyam and Sons|4.00"}, Rows(List))
+    End Sub
+
+    <Fact>
+    Public Sub PartyWiseLastVisitOfAGroupGivesEachPartyItsOwnSales()
+        Dim List As Windows.Forms.ListView = Runner.Run("SalePurchaseModule", "loadPartyWiseSalesDetails", 0, F, 1, T, 2, "GROUP", 3, "Local Debtors", 5, "Y", 6, "N", 7, "Party Master")
+        Assert.StartsWith("Ram Traders||7.00|5,000.00|1|", Row(List, 0))
+        Assert.StartsWith("Shyam and Sons||4.00|5,500.00|1|", Row(List, 1))
+        Assert.Equal({"11.00", "10,500.00"}, {Runner.Footer(2), Runner.Footer(3)})
+    End Sub
+
+    <Fact>
+    Public Sub APartySellingInTwoUnitsCountsEachSaleOnce()
+        ' S/2 is 3 Shirt in Pcs for 1,500 and 1 Shirt in Box for 4,000; Ram Traders nets 6 for 4,400.
+        Dim List As Windows.Forms.ListView = Runner.Run("SalePurchaseModule", "loadSale_Analysis_Party_Date_VchNo_Wise11", 1, "ALL", 4, "ALL", 7, "Date-Wise", 10, F, 11, T, 12, "Name", 13, "Y", 15, "Y", 16, "Y", 17, "Net Sale", 18, Co.Code("Local Debtors"))
+        Assert.Equal({"Ram Traders|Pcs|6.00|4,400.00|1", "Shyam and Sons|Pcs|3.00|1,500.00|1", "Shyam and Sons|Box|1.00|4,000.00|1"}, Rows(List))
+        Assert.Equal({"10.00", "9,900.00"}, {Runner.Footer(2), Runner.Footer(3)})
+        List = Runner.Run("SalePurchaseModule", "loadSale_Analysis_Party_Date_VchNo_Wise", 0, "ALL", 3, "ALL", 6, "ALL", 9, "Date-Wise", 11, F, 13, T, 14, "Name", 16, "Main", 17, "Y", 18, "N", 19, "Net Sale")
+        Assert.Equal({"Local Debtors|10.00|9,900.00"}, Rows(List))
+    End Sub
+
+    <Fact>
+    Public Sub MonthlySaleOfAGroupAddsEachPartyOnce()
+        ' June: Ram Traders 6 for 4,400 and Shyam and Sons 4 for 5,500 (in two units); July: Ram
+        ' Traders 2 for 1,800.
+        Dim List As Windows.Forms.ListView = Runner.Run("SalePurchaseModule", "loadSalesPartyGroupWiseStandardMonthly", 0, "April", 1, "March", 2, "Y", 6, "Main")
+        Dim Cells() As String = Assert.Single(Rows(List)).Split("|"c)
+        Assert.Equal({"Local Debtors", "10.00", "9,900.00", "2.00", "1,800.00", "12.00", "11,700.00"}, {Cells(0), Cells(6), Cells(7), Cells(8), Cells(9), Cells(26), Cells(27)})
+        Assert.Equal({"10.00", "9,900.00", "12.00", "11,700.00"}, {Runner.Footer(6), Runner.Footer(7), Runner.Footer(26), Runner.Footer(27)})
+    End Sub
+
+    <Fact>
+    Public Sub MonthlySaleOfAPartyKeepsEachMonthToItself()
+        ' July has no return, June's SR/1 stays in June.
+        Dim List As Windows.Forms.ListView = Runner.Run("SalePurchaseModule", "loadSalesPartyGroupWiseStandardMonthly12", 0, "April", 1, "March", 2, "Main", 3, "Y", 4, Co.Code("Ram Traders"))
+        Assert.Equal("6.00|4,400.00|2.00|1,800.00", String.Join("|", Row(List, 0).Split("|"c).Skip(6).Take(4)))
+        List = Runner.Run("SalePurchaseModule", "loadSalesPartyGroupWiseStandardMonthly12", 0, "April", 1, "March", 2, "Main", 3, "Y", 4, Co.Code("Shyam and Sons"))
+        Assert.Equal("4.00|5,500.00", String.Join("|", Row(List, 0).Split("|"c).Skip(6).Take(2)))
+    End Sub
+End Class
