@@ -919,6 +919,19 @@ Public Class PartGTestsPartySales
     End Sub
 
     <Fact>
+    Public Sub GroupSaleOfAVoucherRangeInANepaliDateCompanyShowsTheRange()
+        ' S/1 to S/9 in text order: S/1 and S/3 of Ram Traders (9 for 6,800) and S/2 (4 for 5,500).
+        AppGlobals.Comp_CompanyDateType = CompanyDateTypeAD
+        Try
+            Dim List As Windows.Forms.ListView = Runner.Run("SalePurchaseModule", "loadSale_Analysis_Party_Date_VchNo_Wise", 0, "ALL", 3, "ALL", 6, "ALL", 9, "Voucher-Wise", 10, "S/1", 12, "S/9", 14, "Name", 16, "Main", 17, "Y", 19, "Net Sale")
+            Assert.Equal("Vch No. From : S/1 To : S/9", Runner.Labels("Lbl_Header5").Text)
+            Assert.Equal({"Local Debtors|13.00|12,300.00"}, Rows(List))
+        Finally
+            AppGlobals.Comp_CompanyDateType = ""
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub MonthlySaleOfAGroupAddsEachPartyOnce()
         ' June: Ram Traders 6 for 4,400 and Shyam and Sons 4 for 5,500 (in two units); July: Ram
         ' Traders 2 for 1,800.
