@@ -704,3 +704,25 @@ Public Class PartE2CashBookTests
         Next
     End Sub
 End Class
+
+Public Class PartE2TestsMonthlySummary
+    Implements IClassFixture(Of E2ReportsCompany), IDisposable
+
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly Runner As New ReportRunner(LabelsOnly:=True, Kind:="")
+
+    Public Sub New(ByVal Fixture As E2ReportsCompany)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub AGroupsFirstMonthWithoutEntriesOpensWithTheEarlierEntries()
+        ' City Bank opens at 10,000 Dr and takes 20,500 Cr in June: July opens and closes at 10,500 Cr.
+        Dim List As Windows.Forms.ListView = Runner.Run("AccRepModule", "loadMonthlysummary", 0, "GROUP", 1, "Bank Accounts", 3, "July", 4, "July")
+        Assert.Equal("|July|10,500.00 Cr|0.00|0.00|10,500.00 Cr", Row(List, 1))
+    End Sub
+End Class
