@@ -422,3 +422,23 @@ Public Class PartFStoresTests
         Threading.Thread.CurrentThread.CurrentCulture = Culture
     End Sub
 End Class
+
+Public Class PartFTestsBatchCosting
+    Implements IClassFixture(Of PartFCompany)
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartFCompany)
+        Co = Fixture.Co
+    End Sub
+
+    <Fact>
+    Public Sub FifoCostOfABatchTakesTheRestOfTheFirstReceiptAndThenTheNext()
+        ' Stock valued first in, first out, as the company's settings screen sets it.
+        DatabaseHandles.Connection2.Execute("UPDATE Configuration2 SET V1 = 0 WHERE MasterCode = 6 AND MasterType = 6")
+        ' Batch B-1 of Shirt also opens with 10 at 400, before P/1's 20 at 450; S/1 sold 5 of it.
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO BatchDetails (Vchcode, Vchtype, Dated, BatchNo, MasterCode1, MasterCode2, ItemSrno, Srno, MainQty, MainPrice, V3) VALUES (0, 0, #01-Apr-2024#, 'B-1', ?, ?, 1, 1, 10, 400, 4000)", New Object() {Co.Code("Main Store"), Co.Code("Shirt")})
+        ' 10 in hand: the 5 left of the opening at 400 and 5 of P/1 at 450, 4,250 or 425 each.
+        Assert.Equal(425.0, New MasterService().ItemBatchCosting(Co.Code("Shirt"), Co.Code("Main Store"), #6/30/2024#, 10, "B-1"))
+    End Sub
+End Class
