@@ -766,6 +766,7 @@ Partial Public Class ReportTransactionList
                         ReportCol(6) = ""
                         ReportCol(7) = ""
                         ReportCol(8) = ""
+                        ReportCol(9) = ""
                         ReportCol(10) = ""
                         ReportCol(11) = ""
                         ReportCol(12) = ""
@@ -777,6 +778,9 @@ Partial Public Class ReportTransactionList
                         ReportCol(18) = ""
                         ReportCol(19) = ""
                         ReportCol(20) = ""
+                        For ClearIndex As Integer = 21 To UBound(ReportCol)
+                            ReportCol(ClearIndex) = ""
+                        Next
 
                         PParaVar = PcSaleItemParamRecSet.Fields("numberofparameter").Value
                         Dim PcSaleItemDetailTableStr As String = "Select para1,para2,para3,para4,para5, mainqty,(select name from master1 as ms where ms.code in(select v1 from master1 as m where m.code=" & RecSet.Fields("mastercode1").Value() & ")) as munit from itemparameterdetails where itemcode=" & RecSet.Fields("mastercode1").Value() & ""
