@@ -453,9 +453,11 @@ Partial Public Class ReportTransactionList
                                     n11.MoveNext()
                                 End While
                             End If
+                            n11.Close()
 
                             pm1.MoveNext()
                         End While
+                        pm1.Close()
                     End If
 
 
