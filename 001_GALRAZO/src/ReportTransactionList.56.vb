@@ -128,6 +128,7 @@ Partial Public Class ReportTransactionList
         ' the first live row is treated as the start of a voucher and gets its date, number and
         ' party. The string is converted to Double on assignment.
         trcd = "99999999999.99"
+        Dim narrcd As Double = trcd
 
         ' Column order here fixes the slot order of ReportFields and of Throw_Total_Footer. The
         ' slots run Date 0, Vch No 1, Party 2, then optional GST/TIN, optional Material Centre,
@@ -536,7 +537,7 @@ Partial Public Class ReportTransactionList
                 ' Updated on every live row, after the comparison above. Cancelled rows never
                 ' change it.
                 trcd = rstInvoice1.Fields("vchcode").Value
-                ReportFields(ctrPA) = rstInvoice1.Fields("itemName").Value
+                If IsDBNull(rstInvoice1.Fields("itemName").Value) = False Then ReportFields(ctrPA) = rstInvoice1.Fields("itemName").Value
                 ctrPA = ctrPA + 1
                 ' The query already negates v145, and here the sign is dropped again for both the
                 ' cell and the total. The Qty total therefore adds magnitudes: lines of -5 and 3
@@ -1157,10 +1158,11 @@ Partial Public Class ReportTransactionList
                     MastList.Items.Add(SerList)
                 End If
             End If
-            ' Narration is looked up for every row of the main query, live or cancelled, by
-            ' voucher code and type without a date filter. Both narration lines are printed only
-            ' when narration1 is non-empty, so narration2 alone is never shown.
-            If ReportFilters.Item(15) = "Y" Then
+            ' Narration is looked up once per voucher, at its first row of the main query, live or
+            ' cancelled, by voucher code and type without a date filter. Both narration lines are
+            ' printed only when narration1 is non-empty, so narration2 alone is never shown.
+            If ReportFilters.Item(15) = "Y" And narrcd <> rstInvoice1.Fields("vchcode").Value Then
+                narrcd = rstInvoice1.Fields("vchcode").Value
                 Dim SubSql As String
                 SubSql = "  select narration1,narration2 from tran1 where vchcode=" & rstInvoice1.Fields("vchcode").Value & "  "
                 If ReportFilters.Item(5) = "Sale Quotation" Then
@@ -1197,7 +1199,7 @@ Partial Public Class ReportTransactionList
                     ReportFields(7) = ""
                     ReportFields(8) = ""
                     ReportFields(9) = ""
-                    If rst1.Fields("narration1").Value <> "" Then
+                    If IsDBNull(rst1.Fields("narration1").Value) = False AndAlso rst1.Fields("narration1").Value <> "" Then
                         ReportFields(0) = ""
                         ReportFields(1) = ""
                         ReportFields(2) = ""
