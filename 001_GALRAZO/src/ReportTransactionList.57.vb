@@ -441,7 +441,7 @@ Partial Public Class ReportTransactionList
         Dim entercnt As Recordset = New Recordset
         ' The count query groups by vchcode so each voucher counts once, however many lines it
         ' has. Its result is the total in each row's tag.
-        Dim enterQuery As String = " select count(vchcode) as entryno from(select vchcode from tran2 where vchtype=" & VchTypeFil & " "
+        Dim enterQuery As String = " select count(vchcode) as entryno from(select vchcode from tran2 where vchtype=" & VchTypeFil & " " & branchFilter
         ' The same approval condition appears in the row query. Keep the two in step so the count
         ' matches the listed vouchers.
         If ReportFilters.Item(9) = "N" Then
@@ -455,9 +455,14 @@ Partial Public Class ReportTransactionList
             enterQuery = enterQuery & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(0), VchTypeFil) & "  "
         End If
         enterQuery = enterQuery + " and dated >= " & SqlDateValue(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & SqlDateValue(CDate(ReportFilters.Item(2)), 0, False) & " "
+        Dim GstNature As Object() = {}
+        If Not ReportFilters.Item(5) = "All" Then
+            enterQuery = enterQuery & "  and vchcode in (select vchcode from tran1 where t1=?) "
+            GstNature = {CStr(ReportFilters.Item(5))}
+        End If
         enterQuery = enterQuery & "  group by vchcode ) as v  "
 
-        entercnt = DbQuery.RunSqlQueryReturn(enterQuery, 1)
+        entercnt = AccountingVoucherUDT.RunParamQuery(enterQuery, GstNature)
 
         If entercnt.RecordCount > 0 Then
             Entrycount = entercnt.Fields("entryno").Value
@@ -521,7 +526,11 @@ Partial Public Class ReportTransactionList
         While (masterrsv.EOF <> True)
 
             ' Checked once per row, so a cancel takes effect between rows.
-            If SessionInfo.reportAbort Then Exit Sub
+            If SessionInfo.reportAbort Then
+                MastList.EndUpdate()
+                PrgressBar.Visible = False
+                Exit Sub
+            End If
 
             ' ReportRowCount is k while row k of N is processed, so the value runs from 100/N up
             ' to 100. For example, row 25 of 50 gives 50.
@@ -568,10 +577,13 @@ Partial Public Class ReportTransactionList
                         lvarray(6) = ""
                         lvarray(7) = ""
                         If Len(Trim(narirs.Fields("narration1").Value)) > 0 Then
-                            ' The narration goes at index 2, plus one for each of the GST Nature
-                            ' and Mobile No. columns that are shown. For example, with both shown
-                            ' it lands at index 4.
+                            ' The narration goes at index 2, plus one for each of the approval,
+                            ' GST Nature and Mobile No. columns that are shown. For example, with
+                            ' only GST Nature and Mobile No. shown it lands at index 4.
                             tmpnewstart = 2
+                            If ReportFilters.Item(9) = "Y" Then
+                                tmpnewstart = tmpnewstart + 1
+                            End If
                             If ReportFilters.Item(6) = "Y" Then
                                 tmpnewstart = tmpnewstart + 1
                             End If
@@ -611,6 +623,9 @@ Partial Public Class ReportTransactionList
                             ' This uses the same offset rule as narration1, so both narrations
                             ' fall in the same column.
                             tmpnewstart1 = 2
+                            If ReportFilters.Item(9) = "Y" Then
+                                tmpnewstart1 = tmpnewstart1 + 1
+                            End If
                             If ReportFilters.Item(6) = "Y" Then
                                 tmpnewstart1 = tmpnewstart1 + 1
                             End If
@@ -653,7 +668,7 @@ Partial Public Class ReportTransactionList
                     ts = ts + 1
                 End If
                 If ReportFilters.Item(4) = "Y" Then
-                    lvarray(ts) = masterrsv.Fields("mobileno").Value
+                    lvarray(ts) = IIf(IsDBNull(masterrsv.Fields("mobileno").Value), "", masterrsv.Fields("mobileno").Value)
                     ts = ts + 1
                 End If
 
@@ -801,6 +816,7 @@ Partial Public Class ReportTransactionList
             End If
 
             MastList.Items.Add(lvitem3)
+            Array.Clear(lvarray, 0, lvarray.Length)
 
             masterrsv.MoveNext()
         End While
@@ -824,9 +840,12 @@ Partial Public Class ReportTransactionList
                 lvarray(6) = ""
                 lvarray(7) = ""
                 If Len(Trim(narirs.Fields("narration1").Value)) > 0 Then
-                    ' This uses the same index rule as in the loop: 2, plus one each for the GST
-                    ' nature and mobile columns.
+                    ' This uses the same index rule as in the loop: 2, plus one each for the
+                    ' approval, GST nature and mobile columns.
                     tmpnewstart = 2
+                    If ReportFilters.Item(9) = "Y" Then
+                        tmpnewstart = tmpnewstart + 1
+                    End If
                     If ReportFilters.Item(6) = "Y" Then
                         tmpnewstart = tmpnewstart + 1
                     End If
@@ -859,6 +878,9 @@ Partial Public Class ReportTransactionList
                 lvarray(7) = ""
                 If Len(Trim(narirs.Fields("narration2").Value)) > 0 Then
                     tmpnewstart1 = 2
+                    If ReportFilters.Item(9) = "Y" Then
+                        tmpnewstart1 = tmpnewstart1 + 1
+                    End If
                     If ReportFilters.Item(6) = "Y" Then
                         tmpnewstart1 = tmpnewstart1 + 1
                     End If
