@@ -1079,3 +1079,69 @@ Public Class PartJTestsSerialsAndQCProduction
         Assert.Equal(Expected, String.Join(" / ", Rows(L)))
     End Sub
 End Class
+
+''' <summary>
+''' The payment list (PaymentAdvice), the list of vouchers of a chosen kind (LoadListOfVch) and the
+''' decompose list (LoadUnassemble) on JListsCompany's vouchers and vouchers saved in a month of
+''' their own through the program; optional fields in VchOtherInfo (the voucher screen's).
+''' </summary>
+Public Class PartJTestsPaymentsVoucherKindsAndDecompose
+    Implements IClassFixture(Of JListsCompany), IDisposable
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+
+    Public Sub New(ByVal Fixture As JListsCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedAccount = "" : AppGlobals.TempSelectedMC = ""
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    ''' <summary>The rows of list Proc for all series over From to To, names by Name; Filters as index, value pairs over all "N".</summary>
+    Private Function Run(ByVal Proc As String, ByVal From As Date, ByVal [To] As Date, ByVal ParamArray Filters() As Object) As String()
+        Return Rows(New ReportRunner().Run("ReportTransactionList", Proc, New Object() {0, "--All Series--", 1, From, 2, [To], 3, "Name", 4, "Name"}.Concat(Filters).ToArray()))
+    End Function
+
+    ''' <summary>
+    ''' With the approval column, narrations and optional fields shown, August's payments PY/A and
+    ''' PY/B (Shyam and Sons paid 100 and 200 from Cash) each have their narration under Account,
+    ''' and the narration of the last one, PY/B, whose optional fields are Chq 7 to Chq 9, shows
+    ''' none of them.
+    ''' </summary>
+    <Fact>
+    Public Sub PaymentListPutsNarrationsUnderAccountWithNothingElse()
+        Dim Shyam As Long = Co.Code("Shyam and Sons"), Cash As Long = Co.Code("Cash")
+        VoucherFixture.SaveAcc(Co, PAYMENT, "PY/A", #8/5/2024#, {New Object() {Shyam, -100.0}, New Object() {Cash, 100.0}}, Nothing)
+        Dim B As Long = VoucherFixture.SaveAcc(Co, PAYMENT, "PY/B", #8/6/2024#, {New Object() {Shyam, -200.0}, New Object() {Cash, 200.0}}, Nothing)
+        DatabaseHandles.Connection2.Execute("INSERT INTO VchOtherInfo (Vchcode, Op1, Op2, Op3) VALUES (" & B & ", 'Chq 7', 'Chq 8', 'Chq 9')")
+        Dim None As String = New String("|"c, 20), Ops As String = "|Chq 7|Chq 8|Chq 9" & New String("|"c, 17)
+        Assert.Equal({"|05-08-2024|PY/A|Shyam and Sons|100.00||" & None, "|||Cash||100.00|" & None, "|||Voucher PY/A|||" & None,
+                      "|06-08-2024|PY/B|Shyam and Sons|200.00||" & Ops, "|||Cash||200.00|" & Ops, "|||Voucher PY/B|||" & None},
+                     Run("PaymentAdvice", #8/1/2024#, #8/31/2024#, 5, "All", 7, "Y", 8, "Y", 9, "Y", "ReportID", "paymentreport"))
+    End Sub
+
+    ''' <summary>With narrations shown, the list of sales shows June's S/1 (Shirt 5, Trouser 2) with its narration once.</summary>
+    <Fact>
+    Public Sub ListOfSalesShowsANarrationOncePerVoucher()
+        Assert.Equal({"16-06-2024|S/1|Ram Traders|Shirt|5.00|Pcs", "|||Voucher S/1||", "|||||", "|||Trouser|2.00|Pcs"},
+                     Run("LoadListOfVch", #6/1/2024#, #6/30/2024#, 5, "Sales", 15, "Y"))
+    End Sub
+
+    ''' <summary>
+    ''' With prices shown, an unassembly UA/8 of August, kept in no material centre, generating
+    ''' Trouser 4 at 850 with no unit from Shirt 2 at 500, lists with the centre and that unit blank.
+    ''' </summary>
+    <Fact>
+    Public Sub DecomposeListShowsALineWithoutCentreOrUnit()
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, UNASSEMBLE, "UA/8", #8/7/2024#, 0, 0, {New Object() {Co.Code("Trouser"), 4.0, 850.0}}, Nothing, 0, {New Object() {Co.Code("Shirt"), 2.0, 500.0}})
+        H.MatCent = 0 : H.GridInfo(0).MatCentCode = 0 : H.GridInfo(0).udtVchItemMCBinRef(0).MCCode = 0 : H.GridInfo(0).MainUnit = 0
+        H.GridInfoConsumed(0).MatCentCode = 0 : H.GridInfoConsumed(0).udtVchItemMCBinRef(0).MCCode = 0
+        Call New InventryVoucherUDT().SaveInvVoucher(H, UNASSEMBLE, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        Assert.Equal({"07-08-2024|UA/8||Trouser|||||4.00||850.00|3,400.00", "|||Shirt|2.00|Pcs|500.00|1,000.00||||"},
+                     Run("LoadUnassemble", #8/1/2024#, #8/31/2024#, 4, "Y"))
+    End Sub
+End Class
