@@ -480,9 +480,9 @@ Partial Public Class ReportTransactionList
         Dim tmpIndentCount As Long = 0
         Dim aSql45 As String
 
-        ' This counts distinct vouchers through group by vchcode, using the same approval, series
-        ' and date conditions as the main query. It does not apply the GST nature filter, the cs
-        ' condition or the missing-data rows.
+        ' This counts distinct vouchers through group by vchcode, using the same approval, series,
+        ' date and GST nature conditions as the main query. It does not apply the cs condition or
+        ' the missing-data rows.
         aSql45 = " select count(vchcode) as entryno from(select vchcode from tran2 where vchtype=" & AccountType & " "
         ' Approval status 0 or 6 counts as approved. With "N", only those vouchers are listed;
         ' with "Y", the others are listed too and marked.
@@ -500,10 +500,15 @@ Partial Public Class ReportTransactionList
         ' Both ends of the date range are included.
         aSql45 = aSql45 & " and dated >= " & FormatDateForSQLQuery(CDate(ReportFilters(1)), 0, False) & _
                           "  and dated <= " & FormatDateForSQLQuery(CDate(ReportFilters(2)), 0, False) & " "
+        If ReportFilters(5) <> "All" Then aSql45 = aSql45 & "  and vchcode in (select vchcode from tran1 where t1=?) "
         aSql45 = aSql45 & "  group by vchcode ) as v  "
         Dim rsEntryCount As ADODB.Recordset
         rsEntryCount = New ADODB.Recordset
-        rsEntryCount = ExecQuery.RunSqlQueryReturn(aSql45, 1)
+        If ReportFilters(5) <> "All" Then
+            rsEntryCount = AccountingVoucherUDT.RunParamQuery(aSql45, New Object() {CStr(ReportFilters(5))})
+        Else
+            rsEntryCount = ExecQuery.RunSqlQueryReturn(aSql45, 1)
+        End If
         If rsEntryCount.RecordCount > 0 Then
             tmpentrycnt = rsEntryCount.Fields("entryno").Value
         End If

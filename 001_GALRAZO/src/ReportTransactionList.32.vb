@@ -416,6 +416,7 @@ Partial Public Class ReportTransactionList
         End If
         ' Both ends of the date range are inclusive.
         strsql = strsql & " and dated >= " & funGetDate(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & funGetDate(CDate(ReportFilters.Item(2)), 0, False) & " "
+        If ReportFilters.Item(5) <> "All" Then strsql = strsql & "  and vchcode in (select vchcode from tran1 where t1=?) "
         strsql = strsql & "  group by vchcode "
 
         strsql = strsql & " union all "
@@ -433,11 +434,16 @@ Partial Public Class ReportTransactionList
             strsql = strsql & " and seriescode = " & SelectMaster.MasterSeriesName2Code(ReportFilters.Item(0), 18) & "  "
         End If
         strsql = strsql & " and dated >= " & funGetDate(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & funGetDate(CDate(ReportFilters.Item(2)), 0, False) & " "
+        If ReportFilters.Item(5) <> "All" Then strsql = strsql & "  and vchcode in (select vchcode from tran1 where t1=?) "
         ' The derived table needs an alias, here v, for the outer count to be valid SQL.
         strsql = strsql & "  group by vchcode ) as v  "
 
         Dim rsmain As New ADODB.Recordset
-        rsmain = myExecuteQuery.RunSqlQueryReturn(strsql, 1)
+        If ReportFilters.Item(5) <> "All" Then
+            rsmain = AccountingVoucherUDT.RunParamQuery(strsql, New Object() {CStr(ReportFilters.Item(5)), CStr(ReportFilters.Item(5))})
+        Else
+            rsmain = myExecuteQuery.RunSqlQueryReturn(strsql, 1)
+        End If
         If rsmain.RecordCount > 0 Then
             ' entryno stays 0 when the count query returns no row.
             entryno = rsmain.Fields("entryno").Value
