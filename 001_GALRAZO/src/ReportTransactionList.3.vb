@@ -637,10 +637,13 @@ Partial Public Class ReportTransactionList
                             tmpItemArr(clr) = ""
                         Next
                         ' Blank narrations are skipped. The text goes at index 2 plus one each for
-                        ' the GST nature and mobile columns. For example, with both shown it lands
-                        ' at index 4.
+                        ' the approval, GST nature and mobile columns. For example, with only the
+                        ' GST nature and mobile shown it lands at index 4.
                         If Len(Trim(rs7.Fields("narration1").Value)) > 0 Then '--- ADD VALIDATION TO REMOVE BLANK NARRATION
                             locali = 2
+                            If ReportFilters(9) = "Y" Then
+                                locali = locali + 1
+                            End If
                             If ReportFilters(6) = "Y" Then
                                 locali = locali + 1
                             End If
@@ -672,6 +675,9 @@ Partial Public Class ReportTransactionList
                         Next
                         If Len(Trim(rs9.Fields("narration2").Value)) > 0 Then '--- ADD VALIDATION TO REMOVE BLANK NARRATION
                             localj = 2
+                            If ReportFilters(9) = "Y" Then
+                                localj = localj + 1
+                            End If
                             If ReportFilters(6) = "Y" Then
                                 localj = localj + 1
                             End If
@@ -905,6 +911,9 @@ Partial Public Class ReportTransactionList
                 Next
                 If Len(Trim(rs6.Fields("narration1").Value)) > 0 Then '--- ADD VALIDATION TO REMOVE BLANK NARRATION
                     localk = 2
+                    If ReportFilters(9) = "Y" Then
+                        localk = localk + 1
+                    End If
                     If ReportFilters(6) = "Y" Then
                         localk = localk + 1
                     End If
@@ -934,6 +943,9 @@ Partial Public Class ReportTransactionList
                 If Len(Trim(rs8.Fields("narration2").Value)) > 0 Then '--- ADD VALIDATION TO REMOVE BLANK NARRATION
 
                     localq = 2
+                    If ReportFilters(9) = "Y" Then
+                        localq = localq + 1
+                    End If
                     If ReportFilters(6) = "Y" Then
                         localq = localq + 1
                     End If
