@@ -51,6 +51,7 @@ Partial Public Class ReportTransactionList
             Dim ArrFieldValues() As String
             Dim MastList_Item As System.Windows.Forms.ListViewItem
             Dim VchColl As Double
+            Dim NarrVch As Double = -1
             Dim ArrIndex As Double
             Dim SelRecordTag As String
             Dim Cancledflg As Double
@@ -1063,9 +1064,10 @@ Partial Public Class ReportTransactionList
                         MastList.Items.Add(MastList_Item)
                     End If
                 End If
-                ' Narration rows follow every result row, including each item line and cancelled
-                ' rows. A voucher with three lines therefore shows its narration three times.
-                If (ReportFilters.Item(14) = "Y") Then
+                ' Narration rows follow a voucher's first result row, an item line or a cancelled
+                ' row, once per voucher.
+                If (ReportFilters.Item(14) = "Y") And NarrVch <> rs.Fields("vchcode").Value Then
+                    NarrVch = rs.Fields("vchcode").Value
                     Dim t7 As String
                     t7 = " " & " select narration1,narration2 from tran1 where vchcode=" & rs.Fields("vchcode").Value & " and vchtype=" & 9 & " "
                     Dim rs7 As ADODB.Recordset
