@@ -462,7 +462,7 @@ Public Class PartGTests
         List = Run("SalePurchaseModule", "loadSalesPartyGroupWiseStandardDateRange", 0, "N", 1, "", 2, F, 3, T, 4, "Y", 5, "Y", 7, "Net Sale", 8, "Y", 9, "Y")
         ' GST is the sale's 600 less the return's 72.
         Assert.Equal("Ram Traders|6.00|4,400.00|528.00|2", Row(List, 0))
-        Assert.Equal("Ram Traders|6.00|4,400.00|528.00|1", Row(Run("SalePurchaseModule", "loadSalesPartyGroupWiseStandardDateRange_69", 0, "N", 1, "", 2, F, 3, T, 4, "Y", 5, "Y", 7, "Net Sale", 8, "Y", 9, "Y"), 0))
+        Assert.Equal("Ram Traders|6.00|4,400.00|528.00|2", Row(Run("SalePurchaseModule", "loadSalesPartyGroupWiseStandardDateRange_69", 0, "N", 1, "", 2, F, 3, T, 4, "Y", 5, "Y", 7, "Net Sale", 8, "Y", 9, "Y"), 0))
         ' By party group: 7 sold less 1 returned.
         List = Run("SalePurchaseModule", "loadSale_Analysis_Party_Date_VchNo_Wise", 0, "ALL", 3, "ALL", 6, "ALL", 9, "Date-Wise", 11, F, 13, T, 14, "Name", 15, "Y", 16, "Main", 17, "Y", 18, "N", 19, "Net Sale")
         Assert.Equal("Party Group Wise Sales (Date Range)", Labels("LableHading").Text)

@@ -398,7 +398,7 @@ Partial Public Class SalePurchaseModule
                         ctr = ctr + 1
                     End If
                     If ReportFilters(8) = "Y" Then
-                        StrArr(ctr) = nVch
+                        StrArr(ctr) = sVch
                         ctr = ctr + 1
                     End If
                     mastlistvwItem = New ListViewItem(StrArr)
