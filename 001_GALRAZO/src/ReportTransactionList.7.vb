@@ -801,9 +801,9 @@ Partial Public Class ReportTransactionList
 
                 'Serial No Entry
                 If ReportFilters(8) = "Y" Then
-                    ' Serial rows are matched on item code, the line's srno (compared as text with
-                    ' serialno), voucher type, voucher code and the report's date range.
-                    Dim strItemSerial As String = "select serialno,vchtype,mainqty,v3 from itemserialnumer where itemcode=" & rstGetMatIssueList.Fields("mastercode1").Value & " and serialno='" & rstGetMatIssueList.Fields("srno").Value & "' and vchtype=" & VchType.MatrialIssue & " and vchcode=" & rstGetMatIssueList.Fields("vchcode").Value & ""
+                    ' Serial rows are matched on item code, the line's srno (VchItemSN), voucher
+                    ' type, voucher code and the report's date range.
+                    Dim strItemSerial As String = "select serialno,vchtype,mainqty,v3 from itemserialnumer where itemcode=" & rstGetMatIssueList.Fields("mastercode1").Value & " and VchItemSN=" & rstGetMatIssueList.Fields("srno").Value & " and vchtype=" & VchType.MatrialIssue & " and vchcode=" & rstGetMatIssueList.Fields("vchcode").Value & ""
                     strItemSerial += " and dated>= " & getDateForDB(CDate(ReportFilters(1)), 0, False) & " and dated<=" & getDateForDB(CDate(ReportFilters(2)), 0, False) & ""
                     strItemSerial = strItemSerial & ""
                     Dim rsItemSerial As New ADODB.Recordset
