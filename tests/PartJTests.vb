@@ -1042,6 +1042,7 @@ Public Class PartJTestsSerialsAndQCProduction
     ''' </summary>
     <Theory>
     <InlineData("loadMatIssueListOpen", MATERIAL_ISSUE, "DN/SO", 1291L, "O;7=Y", 1, "Ram Traders", "|| |")>
+    <InlineData("loadMatIssueList", MATERIAL_ISSUE, "DN/S", 0L, "S;8=Y", 4, "Ram Traders", "|| |")>
     <InlineData("loadMatRetList", MATERIAL_RECEIPT, "MR/S", 0L, "S;8=Y", 2, "Shyam and Sons", "|||")>
     <InlineData("loadMatRetListOpen", MATERIAL_RECEIPT, "MR/SO", 1374L, "O;7=Y", 3, "Shyam and Sons", "|||")>
     Public Sub SerialRowsFollowTheirLine(ByVal Proc As String, ByVal VchType As Integer, ByVal VchNo As String, ByVal Series As Long, ByVal Spec As String, ByVal Month As Integer, ByVal Party As String, ByVal Lead As String)
