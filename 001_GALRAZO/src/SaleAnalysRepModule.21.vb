@@ -538,9 +538,7 @@ Partial Public Class SaleAnalysRepModule
                         Throw_Total_Footer(ColCount) = FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(SaleAmt - SrtnAmt), 2)
                         ColCount = ColCount + 1
                         If NettSaleQty <> 0 Then
-                            ' In this mode the average price divides the nettsaleamt sum by
-                            ' NettSaleQty, not the SaleAmt minus SrtnAmt shown beside it.
-                            ItemsArr(ColCount) = FormatDecimal(NettSaleAmt / NettSaleQty, 2)
+                            ItemsArr(ColCount) = FormatDecimal((SaleAmt - SrtnAmt) / NettSaleQty, 2)
                             ColCount = ColCount + 1
                         Else
                             ItemsArr(ColCount) = FormatDecimal(0, 2)
@@ -717,7 +715,7 @@ Partial Public Class SaleAnalysRepModule
                             Throw_Total_Footer(ColCount) = FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(SaleAmt - SrtnAmt), 2)
                             ColCount = ColCount + 1
                             If NettSaleQty <> 0 Then
-                                ItemsArr(ColCount) = FormatDecimal(NettSaleAmt / NettSaleQty, 2)
+                                ItemsArr(ColCount) = FormatDecimal((SaleAmt - SrtnAmt) / NettSaleQty, 2)
                                 ColCount = ColCount + 1
                             Else
                                 ItemsArr(ColCount) = FormatDecimal(0, 2)
