@@ -195,13 +195,12 @@ Partial Public Class SaleAnalysRepModule
                     Throw_Total_Footer(1) = FormatDecimal(CDbl(Throw_Total_Footer(1)) + CDbl(rs0.Fields("qty").Value * -1), 2)
                     ListArray(2) = rs0.Fields("mainunit").Value
                     rowcnt = 3
-                    Dim TmpVal As Long
+                    Dim TmpVal As Double = 0
                     If ReportFilters(11) = "Y" Then
-                        ' TmpVal is a Long, so the average price is rounded to a whole number
-                        ' before formatting. For example, 1000 / 8 shows 125.00, while 1000 / 3 =
-                        ' 333.33 shows 333.00. The footer for this column adds up these per-row
-                        ' prices.
-                        TmpVal = DrCrVAlue / (rs0.Fields("qty").Value * -1)
+                        ' TmpVal is a Double, so the average price keeps its fraction. For example,
+                        ' 1000 / 8 shows 125.00 and 1000 / 3 shows 333.33; a zero quantity gives 0.
+                        ' The footer for this column adds up these per-row prices.
+                        If rs0.Fields("qty").Value <> 0 Then TmpVal = DrCrVAlue / (rs0.Fields("qty").Value * -1)
                         ListArray(rowcnt) = FormatDecimal(TmpVal, 2)
                         If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                         Throw_Total_Footer(rowcnt) = FormatDecimal(CDbl(Throw_Total_Footer(rowcnt)) + TmpVal, 2)
@@ -215,7 +214,7 @@ Partial Public Class SaleAnalysRepModule
                         ListArray(rowcnt) = If(IsDBNull(rs0.Fields("altunit").Value), "", CStr(rs0.Fields("altunit").Value))
                         rowcnt = rowcnt + 1
                     End If
-                    Dim TmpAltVal As Long
+                    Dim TmpAltVal As Double
                     If ReportFilters(12) = "Y" And ReportFilters(11) = "Y" Then
                         ' A zero alt quantity gives an alt price of 0 instead of a division.
                         If rs0.Fields("altqty").Value <> 0 Then
@@ -236,7 +235,7 @@ Partial Public Class SaleAnalysRepModule
                         ListArray(rowcnt) = If(IsDBNull(rs0.Fields("subunit").Value), "", CStr(rs0.Fields("subunit").Value))
                         rowcnt = rowcnt + 1
                     End If
-                    Dim TmpSubVal As Long
+                    Dim TmpSubVal As Double
                     If ReportFilters(11) = "Y" And ReportFilters(13) = "Y" Then
                         If rs0.Fields("subqty").Value <> 0 Then
                             TmpSubVal = DrCrVAlue / (rs0.Fields("subqty").Value * -1)
@@ -384,9 +383,9 @@ Partial Public Class SaleAnalysRepModule
                         Throw_Total_Footer(1) = FormatDecimal(CDbl(Throw_Total_Footer(1)) + CDbl(rs1.Fields("qty").Value * -1), 2)
                         ListArray(2) = rs1.Fields("mainunit").Value
                         rowcnt = 3
-                        Dim TmpVal As Long
+                        Dim TmpVal As Double = 0
                         If ReportFilters(11) = "Y" Then
-                            TmpVal = DrCrVAlue / (rs1.Fields("qty").Value * -1)
+                            If rs1.Fields("qty").Value <> 0 Then TmpVal = DrCrVAlue / (rs1.Fields("qty").Value * -1)
                             ListArray(rowcnt) = FormatDecimal(TmpVal, 2)
                             If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                             Throw_Total_Footer(rowcnt) = FormatDecimal(CDbl(Throw_Total_Footer(rowcnt)) + TmpVal, 2)
@@ -400,7 +399,7 @@ Partial Public Class SaleAnalysRepModule
                             ListArray(rowcnt) = If(IsDBNull(rs1.Fields("altunit").Value), "", CStr(rs1.Fields("altunit").Value))
                             rowcnt = rowcnt + 1
                         End If
-                        Dim TmpAltVal As Long
+                        Dim TmpAltVal As Double
                         If ReportFilters(12) = "Y" And ReportFilters(11) = "Y" Then
                             If rs1.Fields("altqty").Value <> 0 Then
                                 TmpAltVal = DrCrVAlue / (rs1.Fields("altqty").Value * -1)
@@ -420,7 +419,7 @@ Partial Public Class SaleAnalysRepModule
                             ListArray(rowcnt) = If(IsDBNull(rs1.Fields("subunit").Value), "", CStr(rs1.Fields("subunit").Value))
                             rowcnt = rowcnt + 1
                         End If
-                        Dim TmpSubVal As Long
+                        Dim TmpSubVal As Double
                         If ReportFilters(13) = "Y" And ReportFilters(11) = "Y" Then
                             If rs1.Fields("subqty").Value <> 0 Then
                                 TmpSubVal = DrCrVAlue / (rs1.Fields("subqty").Value * -1)
@@ -515,8 +514,9 @@ Partial Public Class SaleAnalysRepModule
                 ListArray(2) = rs0.Fields("mainunit").Value
                 rowcnt = 3
                 If ReportFilters(11) = "Y" Then
-                    ' The price gets the same whole-number rounding as in the ItemWise rows.
-                    Dim TmpVal As Long = DrCrVAlue / (rs0.Fields("qty").Value * -1)
+                    ' The price keeps its fraction, and a zero quantity gives 0, as in the ItemWise rows.
+                    Dim TmpVal As Double = 0
+                    If rs0.Fields("qty").Value <> 0 Then TmpVal = DrCrVAlue / (rs0.Fields("qty").Value * -1)
                     ListArray(rowcnt) = FormatDecimal(TmpVal, 2)
                     If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                     Throw_Total_Footer(rowcnt) = FormatDecimal(CDbl(Throw_Total_Footer(rowcnt)) + TmpVal, 2)
@@ -531,7 +531,7 @@ Partial Public Class SaleAnalysRepModule
                     rowcnt = rowcnt + 1
                 End If
                 If ReportFilters(11) = "Y" And ReportFilters(12) = "Y" Then
-                    Dim TmpVal As Long = 0
+                    Dim TmpVal As Double = 0
                     If rs0.Fields("altqty").Value <> 0 Then TmpVal = DrCrVAlue / (rs0.Fields("altqty").Value * -1)
                     ListArray(rowcnt) = FormatDecimal(TmpVal, 2)
                     If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
@@ -547,7 +547,7 @@ Partial Public Class SaleAnalysRepModule
                     rowcnt = rowcnt + 1
                 End If
                 If ReportFilters(13) = "Y" And ReportFilters(11) = "Y" Then
-                    Dim TmpVal As Long = 0
+                    Dim TmpVal As Double = 0
                     If rs0.Fields("subqty").Value <> 0 Then TmpVal = DrCrVAlue / (rs0.Fields("subqty").Value * -1)
                     ListArray(rowcnt) = FormatDecimal(TmpVal, 2)
                     If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
