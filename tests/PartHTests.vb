@@ -952,3 +952,34 @@ Public Class PartHTestsSaleAnalysesByPartyAndItem
         Assert.Equal({"Ram Traders|5.00|1.00|4.00|3,000.00|600.00|2,400.00|600.00"}, Rows(L))
     End Sub
 End Class
+
+''' <summary>Prices of the item-wise party-wise and the party group's group items sales on HJulySaleCompany.</summary>
+Public Class PartHTestsSaleAnalysesPrices
+    Implements IClassFixture(Of HJulySaleCompany), IDisposable
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly R As New ReportRunner()
+
+    Public Sub New(ByVal Fixture As HJulySaleCompany)
+        Dim C As New Globalization.CultureInfo("en-IN")
+        C.DateTimeFormat.ShortDatePattern = "dd-MMM-yyyy"
+        Threading.Thread.CurrentThread.CurrentCulture = C
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub ItemWisePartyPriceKeepsItsFraction()
+        ' July: Ram Traders 3 Shirt for 1831.50, 610.50 each.
+        Dim L As Windows.Forms.ListView = R.Run("SaleAnalysRepModule", "loadItemWise_PartyWise12", 0, "ONE", 2, "Shirt", 3, "ALL", 6, "ALL", 9, #7/1/2024#, 10, #7/31/2024#, 11, "Y", 12, "N", 13, "N", 14, "ItemWise", 15, "Item Basic Amount")
+        Assert.Equal({"Ram Traders|3.00|Pcs|610.50|1,831.50"}, Rows(L))
+    End Sub
+
+    <Fact>
+    Public Sub GroupItemsSalesAndReturnsAveragePriceIsTheNetAmountOverTheNetQuantity()
+        ' Shirt, June and July: 8 sold for 4831.50, 1 returned for 600, so 7 for 4231.50 at 604.50.
+        Dim L As Windows.Forms.ListView = R.Run("SaleAnalysRepModule", "loadSalesOnePartyGroupGroupItems", 0, "Garments", 1, "Local Debtors", 2, "N", 4, #6/1/2024#, 5, #7/31/2024#, 6, "Sales And Sales Return", 7, "Name", 8, "Y", 9, "Y", 10, "N", 11, "N", 13, "N", 14, "N")
+        Assert.Equal("Shirt|Pcs|8.00|1.00|7.00|4,831.50|600.00|4,231.50|604.50", RowOf(L, "Shirt"))
+    End Sub
+End Class
