@@ -63,8 +63,8 @@ Partial Public Class MasterService
             Else
                 AcccountBalType = 1
             End If
-            GstinNumber = rstate("t10").Value
-            ItpanNumber = rstate("t12").Value
+            GstinNumber = If(IsDBNull(rstate("t10").Value), "", CStr(rstate("t10").Value))
+            ItpanNumber = If(IsDBNull(rstate("t12").Value), "", CStr(rstate("t12").Value))
             ' IsPartyGst follows t12, not t10. It is True only when t12 is non-null and not blank
             ' after trimming, and it decides whether the totals below cover every account sharing
             ' that t12.
@@ -157,10 +157,10 @@ Partial Public Class MasterService
                     If AccountCurrentBalanceTillDate = True Then
                         ' Outside FY1 a cash party's currency balance starts at booksdate with no
                         ' multicurrency opening balance, so it covers movements only.
-                        qrystr = "  select sum(AccCurrBal) as AccCurrBalance  from  (Select sum(v3) as AccCurrBal from tran2 where [vchcode] in (select vchcode from tran1 where vchcode <> " & VchCode & " and v23=" & CurrencyCode & ")  and  [Mastercode1]  =  " & MasterCode & " and  [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and  [dated] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & ") as v"
+                        qrystr = "  select sum(AccCurrBal) as AccCurrBalance  from  (Select sum(v3) as AccCurrBal from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and [vchcode] in (select vchcode from tran1 where vchcode <> " & VchCode & " and v23=" & CurrencyCode & ")  and  [Mastercode1]  =  " & MasterCode & " and  [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and  [dated] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & ") as v"
                     End If
                     If AccountCurrentBalanceTillDate = False Then
-                        qrystr = " select sum(AccCurrBal) as AccCurrBalance  from  (Select sum(v3) as AccCurrBal from tran2 where [vchcode] in (select vchcode from tran1 where vchcode <> " & VchCode & " and v23=" & CurrencyCode & ")  and [Mastercode1]  =  " & MasterCode & " and  [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & ") as v"
+                        qrystr = " select sum(AccCurrBal) as AccCurrBalance  from  (Select sum(v3) as AccCurrBal from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and [vchcode] in (select vchcode from tran1 where vchcode <> " & VchCode & " and v23=" & CurrencyCode & ")  and [Mastercode1]  =  " & MasterCode & " and  [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & ") as v"
                     End If
                 End If
             Else
@@ -193,10 +193,10 @@ Partial Public Class MasterService
                         ' party's. The inner lookup only accepts the party if its mastertype is 2;
                         ' otherwise it yields NULL, nothing matches, and the total stays 0. The
                         ' t12 <> '' test keeps blank-coded accounts out.
-                        qrystr = "select sum(v8) as PValue from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=2 and  [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and [dated] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (select m1.code from master1 as m1 where m1.t12 = (select m2.t12 from master1 as m2 where m2.code=" & MasterCode & " and m2.mastertype=2) and t12 <>'')"
+                        qrystr = "select sum(v8) as PValue from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=2 and  [vchcode] <> " & VchCode & " and [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and [dated] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (select m1.code from master1 as m1 where m1.t12 = (select m2.t12 from master1 as m2 where m2.code=" & MasterCode & " and m2.mastertype=2) and t12 <>'')"
                     End If
                     If IsPartyGst = False Then
-                        qrystr = "select sum(v8) as PValue from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=2 and  [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and [dated] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (" & MasterCode & ")"
+                        qrystr = "select sum(v8) as PValue from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=2 and  [vchcode] <> " & VchCode & " and [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and [dated] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (" & MasterCode & ")"
                     End If
                 Else
                     If IsPartyGst = True Then
@@ -240,10 +240,10 @@ Partial Public Class MasterService
                     If IsPartyGst = True Then
                         ' The same t12 grouping and mastertype 2 rule as the purchase total
                         ' applies, here for sales.
-                        qrystr = "select sum(v8) as PValue from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=9 and  [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and [dated] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (select m1.code from master1 as m1 where m1.t12 = (select m2.t12 from master1 as m2 where m2.code=" & MasterCode & " and m2.mastertype=2) and t12 <>'')"
+                        qrystr = "select sum(v8) as PValue from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=9 and  [vchcode] <> " & VchCode & " and [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and [dated] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (select m1.code from master1 as m1 where m1.t12 = (select m2.t12 from master1 as m2 where m2.code=" & MasterCode & " and m2.mastertype=2) and t12 <>'')"
                     End If
                     If IsPartyGst = False Then
-                        qrystr = "select sum(v8) as PValue from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=9 and  [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and [dated] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (" & MasterCode & ")"
+                        qrystr = "select sum(v8) as PValue from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=9 and  [vchcode] <> " & VchCode & " and [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and [dated] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (" & MasterCode & ")"
                     End If
                 Else
                     If IsPartyGst = True Then
@@ -281,17 +281,17 @@ Partial Public Class MasterService
             If IsCashParty = True Then
                 If AccountCurrentBalanceTillDate = True Then
                     If IsPartyGst = True Then
-                        qrystr = "select sum(v8) as PValue from (select v8 from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=14 and [vchcode] <> " & VchCode & " and [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and [dated] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (select m1.code from master1 as m1 where m1.t12 = (select m2.t12 from master1 as m2 where m2.code=" & MasterCode & " and m2.mastertype=2) and t12 <>''))"
+                        qrystr = "select sum(v8) as PValue from (select v8 from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=14 and [vchcode] <> " & VchCode & " and [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and [dated] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (select m1.code from master1 as m1 where m1.t12 = (select m2.t12 from master1 as m2 where m2.code=" & MasterCode & " and m2.mastertype=2) and t12 <>'')) as pv"
                     End If
                     If IsPartyGst = False Then
-                        qrystr = "select sum(v8) as PValue from (select v8 from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=14 and [vchcode] <> " & VchCode & " and [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and [dated] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (" & MasterCode & "))"
+                        qrystr = "select sum(v8) as PValue from (select v8 from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=14 and [vchcode] <> " & VchCode & " and [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and [dated] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (" & MasterCode & ")) as pv"
                     End If
                 Else
                     If IsPartyGst = True Then
-                        qrystr = "select sum(v8) as PValue from (select v8 from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=14 and [vchcode] <> " & VchCode & " and [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (select m1.code from master1 as m1 where m1.t12 = (select m2.t12 from master1 as m2 where m2.code=" & MasterCode & " and m2.mastertype=2) and t12 <>''))"
+                        qrystr = "select sum(v8) as PValue from (select v8 from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=14 and [vchcode] <> " & VchCode & " and [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (select m1.code from master1 as m1 where m1.t12 = (select m2.t12 from master1 as m2 where m2.code=" & MasterCode & " and m2.mastertype=2) and t12 <>'')) as pv"
                     End If
                     If IsPartyGst = False Then
-                        qrystr = "select sum(v8) as PValue from (select v8 from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=14 and [vchcode] <> " & VchCode & " and [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (" & MasterCode & "))"
+                        qrystr = "select sum(v8) as PValue from (select v8 from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=14 and [vchcode] <> " & VchCode & " and [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (" & MasterCode & ")) as pv"
                     End If
                 End If
 
