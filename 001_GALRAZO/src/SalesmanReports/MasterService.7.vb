@@ -79,8 +79,7 @@ ERR1:
 	End Function
 	
 	''' <summary>
-	''' Returns "" for code 0, when no row matches, or on any error. This includes a Null hsncode,
-	''' whose assignment raises into the handler.
+	''' Returns "" for code 0, when no row matches or its hsncode is Null, or on any error.
 	''' </summary>
 	Public Function MasterParaCode2HSN(ByVal ParameterCode As Long) As String
 		On Error GoTo ERR1
@@ -96,7 +95,7 @@ ERR1:
 		If rstData.State = ADODB.ObjectStateEnum.adStateOpen Then rstData.Close()
 		rstData.Open(sSql, DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 		If rstData.RecordCount > 0 Then
-			MasterParaCode2HSN = rstData.Fields(0).Value
+			If Not IsDBNull(rstData.Fields(0).Value) Then MasterParaCode2HSN = rstData.Fields(0).Value
 		End If
 		rstData.Close()
 		rstData = Nothing
@@ -104,7 +103,7 @@ ERR1:
 	End Function
 	
 	''' <summary>
-	''' Returns 0 for code 0, when no row matches, or on any error. This includes a Null AltConFac.
+	''' Returns 0 for code 0, when no row matches or its AltConFac is Null, or on any error.
 	''' </summary>
 	Public Function MasterParaCode2DefValue(ByVal ParameterCode As Long) As Double
 		On Error GoTo ERR1
@@ -120,7 +119,7 @@ ERR1:
 		If rstData.State = ADODB.ObjectStateEnum.adStateOpen Then rstData.Close()
 		rstData.Open(sSql, DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 		If rstData.RecordCount > 0 Then
-			MasterParaCode2DefValue = rstData.Fields(0).Value
+			If Not IsDBNull(rstData.Fields(0).Value) Then MasterParaCode2DefValue = rstData.Fields(0).Value
 		End If
 		rstData.Close()
 		rstData = Nothing
@@ -249,6 +248,7 @@ ERR1:
 			If rstData.RecordCount > 0 Then
 				MultiItemAlias2Code = rstData.Fields(0).Value
 			End If
+			rstData.Close()
 		End If
 	End Function
 End Class
