@@ -96,7 +96,7 @@ Partial Public Class MasterService
             rsChk.Open(Qry, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
             If rsChk.RecordCount > 0 Then
                 While rsChk.EOF = False
-                    If Not IsDBNull(rsChk.Fields("MQty").Value) Then
+                    If Not IsDBNull(rsChk.Fields("MQty").Value) AndAlso rsChk.Fields("MQty").Value <> 0 Then
                         LastRate = rsChk.Fields("MAmt").Value / rsChk.Fields("MQty").Value
                     End If
                     rsChk.MoveNext()
@@ -347,6 +347,7 @@ ExitPuAmt1:
 
         End If
 DecPla:
+        If rsChk.State = 1 Then rsChk.Close()
         ' Both branches round to two decimals.
         If Not vAvgRate = 0 Then
             CostSheetCostingWoMCWise = NumberToWords.FormatAmount(vAvgRate, 2)
