@@ -8,9 +8,9 @@ Imports System.Globalization
 
 Partial  Public Class NewMasterService
     ''' <summary>
-    ''' Empties MasterSerialNumer on the cache connection and then copies back each row that the
-    ''' select for ItemC returns. The delete runs first, so the select reads the table as it is
-    ''' after the delete.
+    ''' Reads the MasterSerialNumer rows for ItemC into a client-side recordset, deletes those rows
+    ''' on the cache connection and then copies each of them back. The select runs first, so it
+    ''' reads the table as it is before the delete.
     ''' </summary>
     Private Sub RebuildSerialNumbers(Optional ByRef ItemC As Long = 0)
 
@@ -19,11 +19,10 @@ Partial  Public Class NewMasterService
         Dim rss As ADODB.Recordset
         Dim sSql As String
         Dim lnSrNo As Integer
-        ' The client cursor location is set only on rssr, which runs the delete and insert
-        ' statements. rss keeps its default location.
+        ' The client cursor location is set on rssr, which runs the delete and insert
+        ' statements, and on rss so that its rows are held before the delete.
         rssr.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         If rssr.State = 1 Then rssr.Close()
-        rssr.Open("Delete from  MasterSerialNumer  ", DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
          
         rss = New ADODB.Recordset
          
@@ -32,8 +31,10 @@ Partial  Public Class NewMasterService
 
         lnSrNo = 0
         If rssr.State = 1 Then rssr.Close()
+        rss.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         rss.Open(sSql, DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic,
                     ADODB.LockTypeEnum.adLockBatchOptimistic)
+        AccountingVoucherUDT.RunParamQuery("Delete from  MasterSerialNumer  where ItemCode = ?", New Object() {ItemC})
         Do While Not rss.EOF
             If rssr.State = 1 Then rssr.Close()
 
@@ -253,7 +254,7 @@ Partial  Public Class NewMasterService
 
                     ' The text is converted to a number for each comparison, so "4" matches 4. A
                     ' value outside 0 to 4 leaves TaxTypeName and TaxTypeNameCode unchanged.
-                    If IsDBNull(reader("taxtype").ToString) Then
+                    If IsDBNull(reader("taxtype")) Then
                         MasterItem.TaxTypeName = "Exempt"
                         MasterItem.TaxTypeNameCode = 0
 
