@@ -424,7 +424,7 @@ Partial Public Class PrintFuntions
         Account_Shipping_City = ""
 
         Dim TmpSql, HL1 As String, CODE As Long, TmpRs As ADODB.Recordset
-        TmpSql = "SELECT T19 FROM MASTER1 WHERE CODE IN (SELECT V1 FROM TRAN1 WHERE  VCHCODE=" & TMPVCHCODE & ") "
+        TmpSql = "SELECT NAME FROM MASTER1 WHERE CODE IN (SELECT V21 FROM MASTER1 WHERE CODE IN (SELECT mastercode1 FROM TRAN2 WHERE trantype=0 and srno=" & TMPSRNO & " and  VCHCODE=" & TMPVCHCODE & ")) "
         If CacheRecordset.State = 1 Then CacheRecordset.Close()
         CacheRecordset.Open(TmpSql, CacheConnection, 2, 3)
         HL1 = ""
