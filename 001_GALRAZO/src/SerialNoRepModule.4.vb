@@ -164,6 +164,7 @@ Partial Public Class SerialNoRepModule
         tmpentercnt = 1
         While Not rsTemp.EOF
             If GlobalVar.reportAbort Then
+                rsTemp.Close()
                 Exit Sub
             End If
             ' Progress is the position over the record count as a percent. Row 50 of 200 gives 25.
@@ -270,8 +271,10 @@ Partial Public Class SerialNoRepModule
                 End If
                 rsTemp1.MoveNext()
             End While
+            rsTemp1.Close()
             rsTemp.MoveNext()
         End While
+        rsTemp.Close()
         ' Footer totals are replaced by totals recomputed from the list contents.
         Throw_Total_Footer = BalanceColummTotal(MastList, Throw_Total_Footer)
         GlobalVar.tmpentercnt = True : GlobalVar.reportAbort = True : PrgressBar.Visible = False
