@@ -460,8 +460,10 @@ Partial Public Class SerialNoRepModule
             End If
         End If
         ' rpt is the set of serial-number rows whose serial also appears under another item. The
-        ' item filter is applied inside rpt, not to the outer its3 rows.
-        sql = sql & "  from( select  its1.serialno,its1.ItemCode,its1.mccode,its1.v4,its1.supplier,its1.BinCode,its1.mrp"
+        ' item filter is applied inside rpt, not to the outer its3 rows. DISTINCT folds the rows of
+        ' a serial that agree in every selected column into one, so each its3 row below is summed
+        ' once in its group, not once per voucher row and partner of the serial.
+        sql = sql & "  from( select distinct its1.serialno,its1.ItemCode,its1.mccode,its1.v4,its1.supplier,its1.BinCode,its1.mrp"
         sql = sql & " "
         sql = sql & " "
         If ReportFilters(9) = "Y" Then
@@ -477,8 +479,7 @@ Partial Public Class SerialNoRepModule
         ' under one item only drops out. That is what makes this a duplicate list. The test is in
         ' WHERE on its2, so a row with no partner is removed as well, and this LEFT JOIN returns
         ' the same rows an inner join would. An its1 row comes back once per partner row under
-        ' another item. Example: a serial held once each by items A, B and C gives two rows for
-        ' A's record, two for B's and two for C's.
+        ' another item, and the DISTINCT above folds these repeats into one.
         sql = sql & " left join ItemSerialNumer as its2 on its2.serialno = its1.serialno"
         sql = sql & " where its2.ItemCode <> its1.ItemCode"
 
@@ -506,13 +507,12 @@ Partial Public Class SerialNoRepModule
 
         sql = sql & " )   as rpt"
 
-        ' AND binds tighter than OR in SQL, so this join condition, which continues on the next
-        ' string, reads as: its3.serialno = rpt.serialno, OR (rpt.serialno is not null AND
-        ' its3.ItemCode = rpt.itemCode AND its3.dated on or before the as-on date). The item and
-        ' date tests limit only the second half of the OR. SMQty, SAQty, SSQty and SAmt are summed
-        ' over every its3 row this condition admits, so moving or adding parentheses here changes
+        ' This join condition, which continues on the next string, admits an its3 row only when
+        ' its3.serialno = rpt.serialno AND rpt.serialno is not null AND its3.ItemCode =
+        ' rpt.itemCode AND its3.dated is on or before the as-on date. SMQty, SAQty, SSQty and SAmt
+        ' are summed over every its3 row this condition admits, so changing it changes
         ' those per-serial totals.
-        sql = sql & " left join ItemSerialNumer as its3 on (its3.serialno = rpt.serialno)   or (rpt.serialno is not null) "
+        sql = sql & " left join ItemSerialNumer as its3 on (its3.serialno = rpt.serialno)   and (rpt.serialno is not null) "
 
         sql = sql & "and (its3.ItemCode = rpt.itemCode)  and  its3.dated <= " & funclib.funcDateValue(CDate(ReportFilters(3)), 0, False) & "  "
 
@@ -558,10 +558,13 @@ Partial Public Class SerialNoRepModule
         ' computed.
         MastList.BeginUpdate()
         Do While rsserialno.EOF = False
-            ' Checked once per row. Returning here skips everything after the loop, including the
-            ' footer totals and the final flag and progress-bar reset. Rows already added stay in
-            ' the list.
+            ' Checked once per row. Returning here skips the footer totals and the final flag
+            ' reset, after repainting is resumed, the progress bar hidden and the recordset
+            ' closed. Rows already added stay in the list.
             If GlobalVars.reportAbort = True Then
+                MastList.EndUpdate()
+                PrgressBar.Visible = False
+                rsserialno.Close()
                 Exit Sub
             End If
             ' GetSlNo starts at 1 and is incremented after use, so the bar reaches 100 on the last
@@ -838,7 +841,7 @@ Partial Public Class SerialNoRepModule
                     ' matching the column order. SupplierName comes from a scalar subquery on
                     ' master1, so it is null when the supplier code has no master1 row, and that
                     ' prints as blank.
-                    If ReportFilters(13) = "Y" Then
+                    If ReportFilters(13) = "Y" And bc.udtInvSerialNoDet.MaintainNameofSupplier = True Then
                         If IsDBNull(rsserialno("SupplierName").Value) = True Then
                             SQ(i) = ""
                             i = i + 1
@@ -1027,7 +1030,7 @@ Partial Public Class SerialNoRepModule
                             i = i + 1
                         End If
                     End If
-                    If ReportFilters(13) = "Y" Then
+                    If ReportFilters(13) = "Y" And bc.udtInvSerialNoDet.MaintainNameofSupplier = True Then
                         If IsDBNull(rsserialno("SupplierName").Value) = True Then
                             SQ(i) = ""
                             i = i + 1
@@ -1227,7 +1230,7 @@ Partial Public Class SerialNoRepModule
                             i = i + 1
                         End If
                     End If
-                    If ReportFilters(13) = "Y" Then
+                    If ReportFilters(13) = "Y" And bc.udtInvSerialNoDet.MaintainNameofSupplier = True Then
                         If IsDBNull(rsserialno("SupplierName").Value) = True Then
                             SQ(i) = ""
                             i = i + 1
@@ -1422,7 +1425,7 @@ Partial Public Class SerialNoRepModule
                             i = i + 1
                         End If
                     End If
-                    If ReportFilters(13) = "Y" Then
+                    If ReportFilters(13) = "Y" And bc.udtInvSerialNoDet.MaintainNameofSupplier = True Then
                         If IsDBNull(rsserialno("SupplierName").Value) = True Then
                             SQ(i) = ""
                             i = i + 1
@@ -1474,7 +1477,7 @@ Partial Public Class SerialNoRepModule
                 i = i + 1
             End If
 
-            If ReportFilters(8) = "Y" Then
+            If ReportFilters(8) = "Y" And bc.udtInvSerialNoDet.MaintainMRP = True Then
                 SQ(i) = Str2Dbl(rsserialno("mrp").Value, 2)
                 i = i + 1
             End If
@@ -1960,6 +1963,7 @@ Partial Public Class SerialNoRepModule
             MastList.Items.Add(LstRow)
             rsserialno.MoveNext()
         Loop
+        rsserialno.Close()
         ' Throw_Total_Footer is replaced by whatever GetListViewTotal returns, and the sums built
         ' in the loop are its input. An aborted load returns from inside the loop and never
         ' reaches this step.
