@@ -16,7 +16,7 @@ Partial Public Class SerialNoRepModule
 
         Dim RcSOSrNoRep As ADODB.Recordset
         Dim smQry As String
-        Dim chkdiffQty As Integer
+        Dim chkdiffQty As Double
 
         ' A refresh while a report is already loaded only stops the current run and hides the
         ' progress bar; it does not reload.
@@ -182,6 +182,7 @@ Partial Public Class SerialNoRepModule
             Do While RcSOSrNoRep.EOF <> True
                 ' Stops mid-list without adding the total row.
                 If bc.reportAbort = True Then
+                    RcSOSrNoRep.Close()
                     Exit Sub
                 End If
                 PrgressBar.Value = (i / RcSOSrNoRep.RecordCount) * 100
@@ -203,8 +204,7 @@ Partial Public Class SerialNoRepModule
                 colCnt = 0
                 qtyqty = 0
                 refqty = 0
-                ' chkdiffQty is an Integer, so the Double difference is rounded to even. For
-                ' example, 0.4 or 0.5 becomes 0 and the row is skipped, while 1.5 becomes 2.
+                ' chkdiffQty holds the unrounded difference, so any non-zero difference is listed.
                 chkdiffQty = 0
                 If Not (IsDBNull(RcSOSrNoRep.Fields("qty").Value)) Then
                     qtyqty = RcSOSrNoRep.Fields("qty").Value
@@ -250,7 +250,10 @@ Partial Public Class SerialNoRepModule
                     End If
 
                     ' Positive quantity goes to Qty. In and negative quantity to Qty. Out as its
-                    ' absolute value. Each branch advances colCnt past both columns.
+                    ' absolute value; zero leaves both empty. Each case advances colCnt past both columns.
+                    If qtyqty = 0 Then
+                        colCnt = colCnt + 2
+                    End If
                     If qtyqty > 0 Then
                         rowdata(colCnt) = funcFormat(qtyqty, 2)
                         ' An empty footer cell counts as 0 before adding, e.g. "" + 3 gives "3.00"
@@ -275,8 +278,7 @@ Partial Public Class SerialNoRepModule
                     Throw_Total_Footer(colCnt) = funcFormat(CDbl(Throw_Total_Footer(colCnt)) + refqty, 2)
                     colCnt = colCnt + 1
 
-                    ' The difference total sums the rounded Integer differences, not the raw
-                    ' quantities.
+                    ' The difference total sums the per-row differences.
                     rowdata(colCnt) = funcFormat(chkdiffQty, 2)
                     If Len(VB.Trim(Throw_Total_Footer(colCnt))) = 0 Then Throw_Total_Footer(colCnt) = 0
                     Throw_Total_Footer(colCnt) = funcFormat(CDbl(Throw_Total_Footer(colCnt)) + chkdiffQty, 2)
@@ -296,6 +298,7 @@ Partial Public Class SerialNoRepModule
                 RcSOSrNoRep.MoveNext()
             Loop
         End If
+        RcSOSrNoRep.Close()
         ' Appends the column totals gathered in Throw_Total_Footer to the list.
         Throw_Total_Footer = AddGridTotal(MastList, Throw_Total_Footer)
         ' The same end-state flags as the early-exit path, so the next refresh call stops instead
