@@ -116,13 +116,13 @@ Partial Public Class SerialNoRepModule
         Qry += ",(select sum(mainqty) from itemserialnumer as s4 where s4." & vchtypecon & " and s4.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and s4.itemcode=itemserialnumer.itemcode and s4.mccode=itemserialnumer.mccode and s4.supplier=itemserialnumer.supplier and s4.serialno=itemserialnumer.serialno "
         Qry += " and s4.dated <=" & FormatDateTime(CDate(ReportFilters(6)), 0, False) & ""
         Qry += ") as SMQty"
-        Qry += ",(select sum(v5) from itemserialnumer as s7 where s7." & vchtypecon & " and s7.itemcode=itemserialnumer.itemcode and s7.mccode=itemserialnumer.mccode and s7.supplier=itemserialnumer.supplier and s7.serialno=itemserialnumer.serialno "
+        Qry += ",(select sum(v5) from itemserialnumer as s7 where s7." & vchtypecon & " and s7.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and s7.itemcode=itemserialnumer.itemcode and s7.mccode=itemserialnumer.mccode and s7.supplier=itemserialnumer.supplier and s7.serialno=itemserialnumer.serialno "
         Qry += " and s7.dated <=" & FormatDateTime(CDate(ReportFilters(6)), 0, False) & ""
         Qry += " ) as SAmt"
-        Qry += ",(select sum(altqty) from itemserialnumer as s5 where s5." & vchtypecon & " and s5.itemcode=itemserialnumer.itemcode and s5.supplier=itemserialnumer.supplier and s5.mccode=itemserialnumer.mccode and s5.serialno=itemserialnumer.serialno "
+        Qry += ",(select sum(altqty) from itemserialnumer as s5 where s5." & vchtypecon & " and s5.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and s5.itemcode=itemserialnumer.itemcode and s5.supplier=itemserialnumer.supplier and s5.mccode=itemserialnumer.mccode and s5.serialno=itemserialnumer.serialno "
         Qry += " and s5.dated <=" & FormatDateTime(CDate(ReportFilters(6)), 0, False) & ""
         Qry += ") as SAQty"
-        Qry += ",(select sum(subqty) from itemserialnumer as s6 where s6." & vchtypecon & " and s6.itemcode=itemserialnumer.itemcode and s6.supplier=itemserialnumer.supplier and s6.mccode=itemserialnumer.mccode and s6.serialno=itemserialnumer.serialno "
+        Qry += ",(select sum(subqty) from itemserialnumer as s6 where s6." & vchtypecon & " and s6.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and s6.itemcode=itemserialnumer.itemcode and s6.supplier=itemserialnumer.supplier and s6.mccode=itemserialnumer.mccode and s6.serialno=itemserialnumer.serialno "
         Qry += " and s6.dated <=" & FormatDateTime(CDate(ReportFilters(6)), 0, False) & ""
         Qry += ") as SSQty"
         Qry += ",mrp,saleprice1, saleprice2, saleprice3"
@@ -162,7 +162,7 @@ Partial Public Class SerialNoRepModule
         While Not ReportRecordSet.EOF
             ' Cancelling is checked once per row and leaves the rows added so far in the list. As
             ' an example of the progress value, row 50 of 200 gives 25.
-            If GlobalVars.reportAbort = True Then Exit Sub Else PrgressBar.Value = (tmpInvCheck / ReportRecordSet.RecordCount) * 100 : tmpInvCheck += 1
+            If GlobalVars.reportAbort = True Then ReportRecordSet.Close() : Exit Sub Else PrgressBar.Value = (tmpInvCheck / ReportRecordSet.RecordCount) * 100 : tmpInvCheck += 1
             ' RowData is reused for every row, so cells from the previous row are cleared. Columns
             ' not filled for this row then stay blank.
             RowData(0) = "" : RowData(1) = "" : RowData(2) = ""
@@ -342,6 +342,7 @@ Partial Public Class SerialNoRepModule
             MastList.Items.Add(Lv)
 nextrec:    ReportRecordSet.MoveNext()
         End While
+        ReportRecordSet.Close()
         ' These are the same flags set on the early-return path, so every completed call leaves
         ' them in the same state.
         GlobalVars.tmpentercnt = True
