@@ -45,9 +45,9 @@ Module SqlFormatter
             Else
                 ' A date with no time of day gets the current clock time appended.
                 If DatabaseHandles.TextValue9 = "Acc_Model" Then
-                    result = " #" & Format(value & Format(Now, " HH:mm:ss tt"), "General Date") & "# "
+                    result = " #" & Format(value & Format(Now, " hh:mm:ss tt"), "General Date") & "# "
                 Else
-                    result = " '" & Format(value & Format(Now, " HH:mm:ss tt"), "General Date") & "' "
+                    result = " '" & Format(value & Format(Now, " hh:mm:ss tt"), "General Date") & "' "
                 End If
             End If
         End If
