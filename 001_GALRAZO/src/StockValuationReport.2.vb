@@ -68,7 +68,7 @@ Partial Module StockValuationReport
         If reportArgs(2) = "ONE" Then
             strsql += " and (O1.mastercode2=" & AppGlobals.MasterData.MasterName2Code(reportArgs(3), 11, 0) & ")"
         ElseIf reportArgs(2) = "GROUP" Then
-            GroupCodes = GroupCodeList(reportArgs(4))
+            GroupCodes = GroupCodeList(reportArgs(3))
             strsql += " and (O1.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & GroupCodes & "-1))) "
         ElseIf reportArgs(2) = "SELECTED" Then
             strsql += " and (O1.mastercode2 in (" & ReportOptions.TempSelectedMC & ")) "
@@ -116,6 +116,7 @@ Partial Module StockValuationReport
 
             ClsRs = New ADODB.Recordset
             ClsRs = AppGlobals.QueryExecutor.RunSqlQueryReturn(StrSqlQuery, 1)
+            Dim OpeningAdded As Boolean = False
 
             While Not ClsRs.EOF
                 RowValues(0) = ""
@@ -144,7 +145,7 @@ Partial Module StockValuationReport
                     OpenQtyTotal = OpenQtySeed + OpeningQty
                     OpenQtyFlag = 1
                 Else
-                    OpenQtyTemp = OpenQtyTotal + OpeningQty
+                    OpenQtyTemp = OpenQtyTotal + If(OpeningAdded, 0, OpeningQty)
                     OpenQtyTotal = OpenQtyTemp
                 End If
 
@@ -179,7 +180,7 @@ Partial Module StockValuationReport
                     OpenValueTotal = OpenValueSeed + StockValue
                     OpenValueFlag = 1
                 Else
-                    OpenValueTemp = OpenValueTotal + StockValue
+                    OpenValueTemp = OpenValueTotal + If(OpeningAdded, 0, StockValue)
                     OpenValueTotal = NumberToWords.FormatAmount(OpenValueTemp, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
                 If PurcAmtFlag = 0 Then
@@ -226,8 +227,8 @@ Partial Module StockValuationReport
                 Else
                     TranAmt = 0
                 End If
-                TotalQty = MainOpening + MainQty
-                ClosingValue = TranAmt + OpeningValueAmt
+                TotalQty = If(OpeningAdded, 0, MainOpening) + MainQty
+                ClosingValue = TranAmt + If(OpeningAdded, 0, OpeningValueAmt)
                 RatePerQty = ClosingValue / TotalQty
                 If RatePerQty < 0 Then
                     RatePerQty = NumberToWords.FormatAmount(RatePerQty * -1, AppGlobals.InventorySettings.ItemPriceDecimal)
@@ -242,7 +243,7 @@ Partial Module StockValuationReport
                 ElseIf reportArgs(2) = "ALL" Then
                     CodeFilterSql += " "
                 ElseIf reportArgs(2) = "GROUP" Then
-                    CodeFilterSql += " and code in (" & GroupCodeList(reportArgs(4)) & "- 1 ) "
+                    CodeFilterSql += " and parentgrp in (" & GroupCodeList(reportArgs(3)) & "- 1 ) "
                 ElseIf reportArgs(2) = "SELECTED" Then
                     CodeFilterSql += " and code in (" & ReportOptions.TempSelectedMC & ") "
                 End If
@@ -261,11 +262,12 @@ Partial Module StockValuationReport
                         Else
                             CumulativeCost += ItemCost
                         End If
-                        ClosingValue = CumulativeCost
+                        ClosingValue = If(OpeningAdded, 0, CumulativeCost)
                         LastItemCode = ClsRs1.Fields("code").Value
                         Clst.MoveNext()
                     End While
                 End If
+                Clst.Close()
                 RatePerQty = ClosingValue / TotalQty
                 If RatePerQty < 0 Then
                     RatePerQty = NumberToWords.FormatAmount(RatePerQty * -1, AppGlobals.InventorySettings.ItemPriceDecimal)
@@ -285,22 +287,25 @@ Partial Module StockValuationReport
                     ClosingValueTemp = ClosingValueTotal + ClosingValue
                     ClosingValueTotal = NumberToWords.FormatAmount(ClosingValueTemp, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
+                OpeningAdded = True
                 ClsRs.MoveNext()
             End While
+            ClsRs.Close()
             ClsRs1.MoveNext()
         End While
+        ClsRs1.Close()
 
         OpenValueOut = OpenValueTotal
-        OpenRateOut = OpenValueTotal / OpenQtyTotal
+        OpenRateOut = If(OpenQtyTotal <> 0, OpenValueTotal / OpenQtyTotal, 0)
         OpenQtyOut = OpenQtyTotal
         PurcAmtOut = PurcAmtTotal
-        PurcRateOut = PurcAmtTotal / PurcQtyTotal
+        PurcRateOut = If(PurcQtyTotal <> 0, PurcAmtTotal / PurcQtyTotal, 0)
         PurcQtyOut = PurcQtyTotal
         SaleCostOut = SaleCostTotal
-        SaleRateOut = SaleCostTotal / SaleQtyTotal
+        SaleRateOut = If(SaleQtyTotal <> 0, SaleCostTotal / SaleQtyTotal, 0)
         SaleQtyOut = SaleQtyTotal
         ClosingValueOut = ClosingValueTotal
-        ClosingRateOut = ClosingValueTotal / ClosingQtyTotal
+        ClosingRateOut = If(ClosingQtyTotal <> 0, ClosingValueTotal / ClosingQtyTotal, 0)
         ClosingQtyOut = ClosingQtyTotal
         ResultLine = OpenQtyOut & "," & OpenRateOut & "," & OpenValueOut & "," & PurcQtyOut & "," & PurcRateOut & "," & PurcAmtOut & "," & SaleQtyOut & "," & SaleRateOut & "," & SaleCostOut & "," & ClosingQtyOut & "," & ClosingRateOut & "," & ClosingValueOut & ","
         Return ResultLine
