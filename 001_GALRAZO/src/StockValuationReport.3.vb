@@ -88,7 +88,7 @@ Partial Module StockValuationReport
         If reportArgs(2) = "ONE" Then
             StrVouchAmount = StrVouchAmount & " and (mastercode2=" & AppGlobals.MasterData.MasterName2Code(reportArgs(3), 11, 0) & ")"
         ElseIf reportArgs(2) = "GROUP" Then
-            strMonth = CreateGroupByList(reportArgs(4))
+            strMonth = CreateGroupByList(reportArgs(3))
             StrVouchAmount = StrVouchAmount & " and (mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & strMonth & "-1))) "
         ElseIf reportArgs(2) = "SELECTED" Then
             StrVouchAmount = StrVouchAmount & " and (mastercode2 in (" & ReportOptions.TempSelectedMC & ")) "
@@ -119,7 +119,7 @@ Partial Module StockValuationReport
                 If reportArgs(2) = "ONE" Then
                     str1 = str1 & " and mastercode2=" & AppGlobals.MasterData.MasterName2Code(reportArgs(3), 11, 0) & ""
                 ElseIf reportArgs(2) = "GROUP" Then
-                    strMonth = CreateGroupByList(reportArgs(4))
+                    strMonth = CreateGroupByList(reportArgs(3))
                     str1 = str1 & " and mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & strMonth & "-1)) "
                 ElseIf reportArgs(2) = "SELECTED" Then
                     str1 = str1 & " and mastercode2 in (" & ReportOptions.TempSelectedMC & ") "
@@ -139,7 +139,7 @@ Partial Module StockValuationReport
                 If reportArgs(2) = "ONE" Then
                     str1 = str1 & " and mastercode2=" & AppGlobals.MasterData.MasterName2Code(reportArgs(3), 11, 0) & ""
                 ElseIf reportArgs(2) = "GROUP" Then
-                    strMonth = CreateGroupByList(reportArgs(4))
+                    strMonth = CreateGroupByList(reportArgs(3))
                     str1 = str1 & " and mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & strMonth & "-1)) "
                 ElseIf reportArgs(2) = "SELECTED" Then
                     str1 = str1 & " and mastercode2 in (" & ReportOptions.TempSelectedMC & ") "
@@ -158,7 +158,7 @@ Partial Module StockValuationReport
                 If reportArgs(2) = "ONE" Then
                     str1 = str1 & " and mccode=" & AppGlobals.MasterData.MasterName2Code(reportArgs(3), 11, 0) & ""
                 ElseIf reportArgs(2) = "GROUP" Then
-                    strMonth = CreateGroupByList(reportArgs(4))
+                    strMonth = CreateGroupByList(reportArgs(3))
                     str1 = str1 & " and mccode in (select code from master1 where mastertype=11 and parentgrp in (" & strMonth & "-1)) "
                 ElseIf reportArgs(2) = "SELECTED" Then
                     str1 = str1 & " and mccode in (" & ReportOptions.TempSelectedMC & ") "
@@ -224,7 +224,7 @@ Partial Module StockValuationReport
                 ElseIf reportArgs(2) = "ALL" Then
                     Str = Str & " "
                 ElseIf reportArgs(2) = "GROUP" Then
-                    Str = Str & " and code in (" & CreateGroupByList(reportArgs(4)) & "- 1 ) "
+                    Str = Str & " and code in (" & CreateGroupByList(reportArgs(3)) & "- 1 ) "
                 ElseIf reportArgs(2) = "SELECTED" Then
                     Str = Str & " and code in (" & ReportOptions.TempSelectedMC & ") "
                 End If
@@ -266,6 +266,7 @@ Partial Module StockValuationReport
 
                     AVCODE1.MoveNext()
                 End While
+                AVCODE1.Close()
 
 
                 ' The first row takes its quantity unrounded. Each later row adds to the running
@@ -291,8 +292,10 @@ Partial Module StockValuationReport
                 rs2.MoveNext()
             End While
 
+            rs2.Close()
             dt1.MoveNext()
         End While
+        dt1.Close()
 
         ' The rate is total value divided by total quantity. With no rows at all, both totals stay
         ' 0 and the rate is NaN.
