@@ -40,6 +40,13 @@ Partial Module StockValuationReport
             vchtypestring = "vchtype not in(12,13,26,27,30,31,32,39,36)"
         End If
 
+        Dim godownCond As String = ""
+        If filters(3) = "GROUP" Then
+            godownCond = " in (select code from master1 where mastertype=11 and parentgrp in (" & GetParent_2(filters(4)) & "-1)) "
+        ElseIf filters(3) = "SELECTED" Then
+            godownCond = " in (" & ReportControl.TempSelectedMC & ") "
+        End If
+
         Dim mainqty As Double
         Dim pint As Double
         Dim advtotal As Object
@@ -47,8 +54,8 @@ Partial Module StockValuationReport
         If itemCode <> 0 Then
             Dim pstrQuery As String
             pstrQuery = "select   code,"
-            ' The opening and movement columns read in the loop are built only when filters(3) is
-            ' ALL or ONE.
+            ' The opening and movement columns read in the loop are built when filters(3) is
+            ' ALL, ONE, GROUP or SELECTED.
             If filters(3) = "ALL" Then
                 pstrQuery = pstrQuery & " (select sum(Main.v1) from masteropnitem as Main where Main.mastercode1=master1.code ) as MainOpeningStock ,"
                 pstrQuery = pstrQuery & " (select sum(Alt.v2) from masteropnitem as Alt where Alt.mastercode1=master1.code ) as AltOpeningStock ,"
@@ -59,6 +66,11 @@ Partial Module StockValuationReport
                 pstrQuery = pstrQuery & " (select sum(Alt.v2) from masteropnitem as Alt where Alt.mastercode1=master1.code and Alt.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(filters(5), 11, 0) & ") as AltOpeningStock ,"
                 pstrQuery = pstrQuery & " (select sum(Sub.v3) from masteropnitem as Sub where Sub.mastercode1=master1.code and Sub.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(filters(5), 11, 0) & ") as SubOpeningStock ,"
                 pstrQuery = pstrQuery & " (select sum(opn.v4) from masteropnitem as opn where opn.mastercode1=master1.code and opn.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(filters(5), 11, 0) & ") as OpeningValue ,"
+            ElseIf filters(3) = "GROUP" Or filters(3) = "SELECTED" Then
+                pstrQuery = pstrQuery & " (select sum(Main.v1) from masteropnitem as Main where Main.mastercode1=master1.code and Main.mastercode2" & godownCond & ") as MainOpeningStock ,"
+                pstrQuery = pstrQuery & " (select sum(Alt.v2) from masteropnitem as Alt where Alt.mastercode1=master1.code and Alt.mastercode2" & godownCond & ") as AltOpeningStock ,"
+                pstrQuery = pstrQuery & " (select sum(Sub.v3) from masteropnitem as Sub where Sub.mastercode1=master1.code and Sub.mastercode2" & godownCond & ") as SubOpeningStock ,"
+                pstrQuery = pstrQuery & " (select sum(opn.v4) from masteropnitem as opn where opn.mastercode1=master1.code and opn.mastercode2" & godownCond & ") as OpeningValue ,"
             End If
             pstrQuery = pstrQuery & " v25 as MRP ,  "
             pstrQuery = pstrQuery & " (select m.name from master1 as m where m.code= master1.parentgrp) as ParentGrp,"
@@ -78,6 +90,15 @@ Partial Module StockValuationReport
                 pstrQuery = pstrQuery & " (select sum(sub.v147) from tran2 as sub where sub." & vchtypestring & " and sub.type<>4 and sub.rectype<>16 and sub.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and sub.mastercode1=master1.code and sub.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(filters(5), 11, 0) & " "
                 pstrQuery = pstrQuery & " and sub." & stDated & " and sub." & stDated1 & " group by sub.mastercode1) as subqty, "
                 pstrQuery = pstrQuery & " (select sum(Amt.v151) from tran2 as Amt where Amt." & vchtypestring & " and Amt.type<>4 and Amt.rectype<>16 and Amt.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and Amt.mastercode1=master1.code and Amt.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(filters(5), 11, 0) & " "
+                pstrQuery = pstrQuery & " and Amt." & stDated & " and Amt." & stDated1 & " group by Amt.mastercode1) as tAmt, "
+            ElseIf filters(3) = "GROUP" Or filters(3) = "SELECTED" Then
+                pstrQuery = pstrQuery & " (select sum(main.v145) from tran2 as main where main." & vchtypestring & " and main.type<>4 and main.rectype<>16 and main.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  main.mastercode1=master1.code and main.mastercode2" & godownCond
+                pstrQuery = pstrQuery & " and main." & stDated & " and main." & stDated1 & " group by main.mastercode1) as mainqty, "
+                pstrQuery = pstrQuery & " (select sum(alt.v146) from tran2 as alt where alt." & vchtypestring & " and alt.type<>4 and alt.rectype<>16 and alt.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and alt.mastercode1=master1.code and alt.mastercode2" & godownCond
+                pstrQuery = pstrQuery & " and alt." & stDated & " and alt." & stDated1 & " group by alt.mastercode1) as altqty, "
+                pstrQuery = pstrQuery & " (select sum(sub.v147) from tran2 as sub where sub." & vchtypestring & " and sub.type<>4 and sub.rectype<>16 and sub.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and sub.mastercode1=master1.code and sub.mastercode2" & godownCond
+                pstrQuery = pstrQuery & " and sub." & stDated & " and sub." & stDated1 & " group by sub.mastercode1) as subqty, "
+                pstrQuery = pstrQuery & " (select sum(Amt.v151) from tran2 as Amt where Amt." & vchtypestring & " and Amt.type<>4 and Amt.rectype<>16 and Amt.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and Amt.mastercode1=master1.code and Amt.mastercode2" & godownCond
                 pstrQuery = pstrQuery & " and Amt." & stDated & " and Amt." & stDated1 & " group by Amt.mastercode1) as tAmt, "
             End If
             pstrQuery = pstrQuery & " (select m.name from master1 as m where m.code= master1.v1) as mainUnit, "
@@ -132,7 +153,7 @@ Partial Module StockValuationReport
                 cdblStockValue = tAmt + pdblOPStockValue
                 ' Average rate is closing value over closing quantity. Example: opening 10 qty
                 ' worth 500 plus 5 qty worth 300 gives 800 / 15 = 53.33. A closing quantity of 0
-                ' yields NaN or Infinity, not an exception, and that value flows into the total.
+                ' yields NaN or Infinity, not an exception.
                 avgrate = cdblStockValue / cdblOPStock
                 ' Only a negative rate is made positive and rounded to ItemPriceDecimal; a
                 ' positive rate keeps full precision. The stock value itself is not sign-corrected
@@ -171,9 +192,11 @@ Partial Module StockValuationReport
                         End If
                         ' If no row matched or v145 was null, avgrate still holds the average rate
                         ' computed earlier, made positive if it was negative. The value then
-                        ' becomes quantity times that rate. Only a zero rate falls back to the
-                        ' opening value alone.
-                        If avgrate <> 0 Then
+                        ' becomes quantity times that rate; a closing quantity of 0 is worth 0. Only a
+                        ' zero rate falls back to the opening value alone.
+                        If cdblOPStock = 0 Then
+                            cdblStockValue = 0
+                        ElseIf avgrate <> 0 Then
                             cdblStockValue = cdblOPStock * avgrate
                         Else
                             cdblStockValue = pdblOPStockValue
@@ -275,6 +298,7 @@ Partial Module StockValuationReport
                                     openingstock = openingstock + CDbl(VRS.Fields("v4").Value)
                                 Else
                                     openingstock = openingstock + CDbl(VRS.Fields("v4").Value) / CDbl(VRS.Fields("v1").Value) * newOP
+                                    newOP = 0
                                 End If
                                 VRS.MoveNext()
                             End While
@@ -379,8 +403,8 @@ Partial Module StockValuationReport
 
             Dim pstrQuery As String
             pstrQuery = "select   code,"
-            ' The opening and movement columns read in the loop exist only for filters(3) ALL or
-            ' ONE.
+            ' The opening and movement columns read in the loop exist for filters(3) ALL, ONE,
+            ' GROUP or SELECTED.
             If filters(3) = "ALL" Then
                 pstrQuery = pstrQuery & " (select sum(Main.v1) from masteropnitem as Main where Main.mastercode1=master1.code ) as MainOpeningStock ,"
                 pstrQuery = pstrQuery & " (select sum(Alt.v2) from masteropnitem as Alt where Alt.mastercode1=master1.code ) as AltOpeningStock ,"
@@ -391,6 +415,11 @@ Partial Module StockValuationReport
                 pstrQuery = pstrQuery & " (select sum(Alt.v2) from masteropnitem as Alt where Alt.mastercode1=master1.code and Alt.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(filters(5), 11, 0) & ") as AltOpeningStock ,"
                 pstrQuery = pstrQuery & " (select sum(Sub.v3) from masteropnitem as Sub where Sub.mastercode1=master1.code and Sub.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(filters(5), 11, 0) & ") as SubOpeningStock ,"
                 pstrQuery = pstrQuery & " (select sum(opn.v4) from masteropnitem as opn where opn.mastercode1=master1.code and opn.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(filters(5), 11, 0) & ") as OpeningValue ,"
+            ElseIf filters(3) = "GROUP" Or filters(3) = "SELECTED" Then
+                pstrQuery = pstrQuery & " (select sum(Main.v1) from masteropnitem as Main where Main.mastercode1=master1.code and Main.mastercode2" & godownCond & ") as MainOpeningStock ,"
+                pstrQuery = pstrQuery & " (select sum(Alt.v2) from masteropnitem as Alt where Alt.mastercode1=master1.code and Alt.mastercode2" & godownCond & ") as AltOpeningStock ,"
+                pstrQuery = pstrQuery & " (select sum(Sub.v3) from masteropnitem as Sub where Sub.mastercode1=master1.code and Sub.mastercode2" & godownCond & ") as SubOpeningStock ,"
+                pstrQuery = pstrQuery & " (select sum(opn.v4) from masteropnitem as opn where opn.mastercode1=master1.code and opn.mastercode2" & godownCond & ") as OpeningValue ,"
             End If
             pstrQuery = pstrQuery & " v25 as MRP ,  "
             pstrQuery = pstrQuery & " (select m.name from master1 as m where m.code= master1.parentgrp) as ParentGrp,"
@@ -407,6 +436,15 @@ Partial Module StockValuationReport
                 pstrQuery = pstrQuery & " (select sum(sub.v147) from tran2 as sub where sub." & vchtypestring & " and sub.type<>4 and sub.rectype<>16 and sub.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and sub.mastercode1=master1.code and sub.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(filters(5), 11, 0) & " "
                 pstrQuery = pstrQuery & " and sub." & stDated & " and sub." & stDated1 & " group by sub.mastercode1) as subqty, "
                 pstrQuery = pstrQuery & " (select sum(Amt.v151) from tran2 as Amt where Amt." & vchtypestring & " and Amt.type<>4 and Amt.rectype<>16 and Amt.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and Amt.mastercode1=master1.code and Amt.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(filters(5), 11, 0) & " "
+                pstrQuery = pstrQuery & " and Amt." & stDated & " and Amt." & stDated1 & " group by Amt.mastercode1) as tAmt, "
+            ElseIf filters(3) = "GROUP" Or filters(3) = "SELECTED" Then
+                pstrQuery = pstrQuery & " (select sum(main.v145) from tran2 as main where main." & vchtypestring & " and main.type<>4 and main.rectype<>16 and main.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  main.mastercode1=master1.code and main.mastercode2" & godownCond
+                pstrQuery = pstrQuery & " and main." & stDated & " and main." & stDated1 & " group by main.mastercode1) as mainqty, "
+                pstrQuery = pstrQuery & " (select sum(alt.v146) from tran2 as alt where alt." & vchtypestring & " and alt.type<>4 and alt.rectype<>16 and alt.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and alt.mastercode1=master1.code and alt.mastercode2" & godownCond
+                pstrQuery = pstrQuery & " and alt." & stDated & " and alt." & stDated1 & " group by alt.mastercode1) as altqty, "
+                pstrQuery = pstrQuery & " (select sum(sub.v147) from tran2 as sub where sub." & vchtypestring & " and sub.type<>4 and sub.rectype<>16 and sub.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and sub.mastercode1=master1.code and sub.mastercode2" & godownCond
+                pstrQuery = pstrQuery & " and sub." & stDated & " and sub." & stDated1 & " group by sub.mastercode1) as subqty, "
+                pstrQuery = pstrQuery & " (select sum(Amt.v151) from tran2 as Amt where Amt." & vchtypestring & " and Amt.type<>4 and Amt.rectype<>16 and Amt.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and Amt.mastercode1=master1.code and Amt.mastercode2" & godownCond
                 pstrQuery = pstrQuery & " and Amt." & stDated & " and Amt." & stDated1 & " group by Amt.mastercode1) as tAmt, "
             End If
             pstrQuery = pstrQuery & " (select m.name from master1 as m where m.code= master1.v1) as mainUnit, "
@@ -499,9 +537,11 @@ Partial Module StockValuationReport
                             End While
                         End If
                         ' A non-zero rate is multiplied by the closing quantity. This includes the
-                        ' leftover average rate when no row matched. A zero rate falls back to the
-                        ' opening value.
-                        If avgrate <> 0 Then
+                        ' leftover average rate when no row matched. A zero closing quantity is worth
+                        ' 0; a zero rate falls back to the opening value.
+                        If cdblOPStock = 0 Then
+                            cdblStockValue = 0
+                        ElseIf avgrate <> 0 Then
                             cdblStockValue = cdblOPStock * avgrate
                         Else
                             cdblStockValue = pdblOPStockValue
@@ -592,6 +632,7 @@ Partial Module StockValuationReport
                                     openingstock = openingstock + CDbl(VRS.Fields("v4").Value)
                                 Else
                                     openingstock = openingstock + CDbl(VRS.Fields("v4").Value) / CDbl(VRS.Fields("v1").Value) * newOP
+                                    newOP = 0
                                 End If
                                 VRS.MoveNext()
                             End While
