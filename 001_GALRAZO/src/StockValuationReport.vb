@@ -1636,7 +1636,7 @@ Partial Module StockValuationReport
             sqlstring = sqlstring + " and (O1.mastercode2=" & AppGlobals.MasterData.MasterName2Code(ArrayCription(3), 11, 0) & ")"
         ElseIf ArrayCription(2) = "GROUP" Then
             Dim ss As String
-            ss = GetGroupCodeList(ArrayCription(4))
+            ss = GetGroupCodeList(ArrayCription(3))
             sqlstring = sqlstring + " and (O1.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" + ss & "-1))) "
         ElseIf ArrayCription(2) = "SELECTED" Then
             ' TempSelectedMC is inserted as is, so it must be a non-empty comma-separated code
@@ -1675,7 +1675,7 @@ Partial Module StockValuationReport
                     sqlstring1 = sqlstring1 & " and mastercode2=" & AppGlobals.MasterData.MasterName2Code(ArrayCription(3), 11, 0) & ""
                 ElseIf ArrayCription(2) = "GROUP" Then
                     Dim ss As String
-                    ss = GetGroupCodeList(ArrayCription(4))
+                    ss = GetGroupCodeList(ArrayCription(3))
                     sqlstring1 = sqlstring1 + " and mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" + ss & "-1)) "
                 ElseIf ArrayCription(2) = "SELECTED" Then
                     sqlstring1 = sqlstring1 + " and mastercode2 in (" & ReportOptions.TempSelectedMC & ") "
@@ -1697,7 +1697,7 @@ Partial Module StockValuationReport
                     sqlstring1 = sqlstring1 & " and mastercode2=" & AppGlobals.MasterData.MasterName2Code(ArrayCription(3), 11, 0) & ""
                 ElseIf ArrayCription(2) = "GROUP" Then
                     Dim ss As String
-                    ss = GetGroupCodeList(ArrayCription(4))
+                    ss = GetGroupCodeList(ArrayCription(3))
                     sqlstring1 = sqlstring1 + " and mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" + ss & "-1)) "
                 ElseIf ArrayCription(2) = "SELECTED" Then
                     sqlstring1 = sqlstring1 + " and mastercode2 in (" & ReportOptions.TempSelectedMC & ") "
@@ -1720,7 +1720,7 @@ Partial Module StockValuationReport
                     sqlstring1 = sqlstring1 & " and mccode=" & AppGlobals.MasterData.MasterName2Code(ArrayCription(3), 11, 0) & ""
                 ElseIf ArrayCription(2) = "GROUP" Then
                     Dim ss As String
-                    ss = GetGroupCodeList(ArrayCription(4))
+                    ss = GetGroupCodeList(ArrayCription(3))
                     sqlstring1 = sqlstring1 + " and mccode in (select code from master1 where mastertype=11 and parentgrp in (" + ss & "-1)) "
                 ElseIf ArrayCription(2) = "SELECTED" Then
                     sqlstring1 = sqlstring1 + " and mccode in (" & ReportOptions.TempSelectedMC & ") "
@@ -1781,7 +1781,7 @@ Partial Module StockValuationReport
                 ElseIf ArrayCription(2) = "ALL" Then
                     SqlstrBundle = SqlstrBundle & " "
                 ElseIf ArrayCription(2) = "GROUP" Then
-                    SqlstrBundle = SqlstrBundle & " and code in (" & GetGroupCodeList(ArrayCription(4)) & "- 1 ) "
+                    SqlstrBundle = SqlstrBundle & " and code in (" & GetGroupCodeList(ArrayCription(3)) & "- 1 ) "
                 ElseIf ArrayCription(2) = "SELECTED" Then
                     SqlstrBundle = SqlstrBundle & " and code in (" & ReportOptions.TempSelectedMC & ") "
                 End If
@@ -1821,6 +1821,7 @@ Partial Module StockValuationReport
                         TempBdlName2.MoveNext()
                     Loop
                 End If
+                TempBdlName2.Close()
                 TempPG1 = CC / TB
                 If TempPG1 < 0 Then
                     TempPG1 = NumberToWords.FormatAmount(TempPG1 * -1, AppGlobals.InventorySettings.ItemPriceDecimal)
@@ -1846,8 +1847,10 @@ Partial Module StockValuationReport
 
                 TempDataRecorditems.MoveNext()
             Loop
+            TempDataRecorditems.Close()
             TempDataRecorditems1.MoveNext()
         Loop
+        TempDataRecorditems1.Close()
         Tempcode = PTotalCredit '' STOCK IN VALUE
         ' With no items, both totals are 0 and the rate is 0/0, which gives NaN rather than an
         ' error.
