@@ -482,7 +482,11 @@ Public Class TDSTCSRepModule
         Rs = ExecQuery.RunSqlQueryReturn(strsql, 1)
         tmpcntr = 1
         While (Rs.EOF = False)
-            If co.reportAbort Then Exit Sub
+            If co.reportAbort Then
+                MastList.EndUpdate()
+                PrgressBar.Visible = False
+                Exit Sub
+            End If
             PrgressBar.Value = (tmpcntr / Rs.RecordCount) * 100
             tmpcntr = tmpcntr + 1
 
@@ -703,7 +707,7 @@ Public Class TDSTCSRepModule
             ' under the row. Each gets the same Tag as its parent row, so opening one opens the
             ' same vouchers.
             If ReportFilters(6) = "Y" Then
-                Dim strsql2 = "select mastercode1,(select t12 from master1 as m where m.code=tds.mastercode1 and m.mastertype=2) as panno from tds where tds.mastercode1 = " & Rs.Fields("mastercode1").Value & ""
+                Dim strsql2 = "select top 1 mastercode1,(select t12 from master1 as m where m.code=tds.mastercode1 and m.mastertype=2) as panno from tds where tds.mastercode1 = " & Rs.Fields("mastercode1").Value & ""
                 Dim Rs2 = New ADODB.Recordset
                 Rs2 = ExecQuery.RunSqlQueryReturn(strsql2, 1)
 
@@ -1212,14 +1216,14 @@ Public Class TDSTCSRepModule
         Else
             Lbl_Header4.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
         End If
-        ' There is one row per date, TCS rate, mastercode2 and mastercode1, with vchamt and tcsamt
-        ' summed inside each group. A party with receipts on three dates therefore gets three
-        ' rows. The tlclctd subquery sums otheramt over every tcs row of the party, with no date
+        ' There is one row per TCS rate, mastercode2 and mastercode1, with vchamt and tcsamt
+        ' summed inside each group. A party with receipts on three dates therefore gets one
+        ' row. The tlclctd subquery sums otheramt over every tcs row of the party, with no date
         ' or vchtype limit, so the same figure repeats on each of that party's rows.
-        Dim strsql = "select dateofcredit as pymtdate,sum(vchamt) as pytamt,tcsrate,sum(tcsamt) as tcsamt1,(select sum(otheramt) from tcs as t where t.mastercode2=tcs.mastercode2) as tlclctd,mastercode1,(select t12 from master1 as m where m.code=tcs.mastercode1 and m.mastertype=2) as panno,(select name from master1 as m where m.code=tcs.mastercode2) as pname"
+        Dim strsql = "select max(dateofcredit) as pymtdate,sum(vchamt) as pytamt,tcsrate,sum(tcsamt) as tcsamt1,(select sum(otheramt) from tcs as t where t.mastercode2=tcs.mastercode2) as tlclctd,mastercode1,(select t12 from master1 as m where m.code=tcs.mastercode1 and m.mastertype=2) as panno,(select name from master1 as m where m.code=tcs.mastercode2) as pname"
         ' Only tcs rows with vchtype 14 inside the date range, both ends inclusive, are read.
         strsql = strsql & " from tcs where vchtype=14 and dateofcredit >= " & formatDate(CDate(ReportFilters(0)), 0, False) & " and  dateofcredit <= " & formatDate(CDate(ReportFilters(1)), 0, False) & ""
-        strsql = strsql & "  group by dateofcredit,tcsrate,mastercode2,mastercode1"
+        strsql = strsql & "  group by tcsrate,mastercode2,mastercode1"
         Dim Rs = New ADODB.Recordset
         Rs = ExecQuery.RunSqlQueryReturn(strsql, 1)
         tmpcntr = 1
@@ -1248,7 +1252,11 @@ Public Class TDSTCSRepModule
 
             JJ = JJ + 1
             ' The PAN comes from mastercode1 as a type 2 master.
-            MProp(0) = Rs.Fields("panno").Value
+            If IsDBNull(Rs.Fields("panno").Value) Then
+                MProp(0) = ("")
+            Else
+                MProp(0) = Rs.Fields("panno").Value
+            End If
             ' A null party name shows "Without PAN" in the party column.
             If IsDBNull(Rs.Fields("pname").Value) Then
                 MProp(1) = "Without PAN"
@@ -1267,14 +1275,14 @@ Public Class TDSTCSRepModule
                 Throw_Total_Footer(3) = 0
             End If
             Throw_Total_Footer(3) = ReplaceNumeric(CDbl(Throw_Total_Footer(3)) + CDbl(Rs.Fields("pytamt").Value))
-            ' Eligible receipt is the period amount minus a fixed 5000000. There is no floor at
-            ' zero and no decimal-place argument. Example: 6200000 gives 1200000. 3000000 gives
-            ' -2000000, and that negative figure is also added to the footer total below.
-            MProp(4) = ReplaceNumeric(Rs.Fields("pytamt").Value - 5000000)
+            ' Eligible receipt is the period amount minus a fixed 5000000, never below zero, with
+            ' no decimal-place argument. Example: 6200000 gives 1200000. 3000000 gives 0, and
+            ' nothing is added to the footer total below.
+            MProp(4) = ReplaceNumeric(Math.Max(CDbl(Rs.Fields("pytamt").Value) - 5000000, 0))
             If Len(Trim(Throw_Total_Footer(4))) = 0 Then
                 Throw_Total_Footer(4) = 0
             End If
-            Throw_Total_Footer(4) = ReplaceNumeric(CDbl(Throw_Total_Footer(4)) + CDbl(Rs.Fields("pytamt").Value - 5000000))
+            Throw_Total_Footer(4) = ReplaceNumeric(CDbl(Throw_Total_Footer(4)) + Math.Max(CDbl(Rs.Fields("pytamt").Value) - 5000000, 0))
             MProp(5) = ReplaceNumeric(Rs.Fields("tcsrate").Value, AppConfig.CurrencyDecimalPlace)
             MProp(6) = ""
             MProp(7) = ReplaceNumeric(Rs.Fields("tlclctd").Value, AppConfig.CurrencyDecimalPlace)
@@ -1599,7 +1607,7 @@ Public Class TDSTCSRepModule
             MProp(7) = ("")
 
             ' An empty PAN shows "Without PAN".
-            If Rs.Fields("pan").Value = "" Then
+            If IsDBNull(Rs.Fields("pan").Value) OrElse Rs.Fields("pan").Value = "" Then
                 MProp(0) = "Without PAN"
             Else
                 MProp(0) = Rs.Fields("pan").Value
