@@ -101,7 +101,7 @@ Partial Public Class VATReportModule
             ' item's local rate differs from that rate. For example, taxrate 12, cgstper 6 and
             ' Localrate 12 is listed because 6 differs from 12. A null Localrate counts as 0, so
             ' such a row is listed whenever taxrate is not 0.
-            If Cgstper <> CitReader.Fields("taxrate").Value Or LocalRate <> Comparevatpercent Then
+            If Cgstper <> Comparevatpercent Or LocalRate <> Comparevatpercent Then
                 If GlobalVars.Comp_CompanyDateType = calenderformate And GlobalVars.DateSettingRomanout = False Then SubItem(rptcols) = M_Date(CDate(CitReader.Fields("dated").Value)) Else SubItem(rptcols) = Format(CDate(CitReader.Fields("dated").Value), "dd-MM-yyyy")
                 rptcols = rptcols + 1
 
@@ -112,7 +112,7 @@ Partial Public Class VATReportModule
                 SubItem(rptcols) = CitReader.Fields("item_name").Value
                 rptcols = rptcols + 1
 
-                SubItem(rptcols) = Val2(0, 2)
+                SubItem(rptcols) = Val2(LocalRate, 2)
                 rptcols = rptcols + 1
                 SubItem(rptcols) = Val2(Comparevatpercent, 2)
                 rptcols = rptcols + 1
