@@ -81,7 +81,7 @@ Partial Public Class VATReportModule
             Do Until Rs_Bil.EOF()
                 ' An abort exits straight away, so the rows added so far stay in the grid and the
                 ' progress bar is not hidden.
-                If AppVars.reportAbort = True Then Exit Sub
+                If AppVars.reportAbort = True Then Rs_Bil.Close() : Exit Sub
                 ' Percent done is the record position over the record count. For example, record 3
                 ' of 12 gives 25.
                 PrgressBar.Value = CInt((advcnt / Rs_Bil.RecordCount) * 100)
@@ -96,7 +96,9 @@ Partial Public Class VATReportModule
 
                 ' Local rows are listed only when the item's v3 rate differs from the voucher's
                 ' taxrate and localinterstate is 0.
-                If Rs_Bil.Fields("Itemtax_rate").Value <> Rs_Bil.Fields("taxrate").Value And Rs_Bil.Fields("localinterstate").Value = 0 Then
+                ItemTaxRate = 0
+                If Not IsDBNull(Rs_Bil.Fields("Itemtax_rate").Value) Then ItemTaxRate = Rs_Bil.Fields("Itemtax_rate").Value
+                If ItemTaxRate <> Rs_Bil.Fields("taxrate").Value And Rs_Bil.Fields("localinterstate").Value = 0 Then
                     If AppVars.Comp_CompanyDateType = ADBS And AppVars.DateSettingRomanout = False Then
                         tot_row(advc_total) = ConvertADToBS(CType(Rs_Bil.Fields("dated").Value, Date))
                     Else
@@ -110,7 +112,7 @@ Partial Public Class VATReportModule
                     advc_total = advc_total + 1
                     tot_row(advc_total) = CType(Rs_Bil.Fields("item_name").Value, String)
                     advc_total = advc_total + 1
-                    tot_row(advc_total) = AmountFormat(CType(Rs_Bil.Fields("Itemtax_rate").Value, Double), 2)
+                    tot_row(advc_total) = AmountFormat(ItemTaxRate, 2)
                     advc_total = advc_total + 1
                     tot_row(advc_total) = AmountFormat(CType(Rs_Bil.Fields("taxrate").Value, Double), 2)
                     advc_total = advc_total + 1
@@ -140,6 +142,7 @@ Partial Public Class VATReportModule
                 End If
                 Rs_Bil.MoveNext()
             Loop
+            Rs_Bil.Close()
 
         End If
 
@@ -156,7 +159,7 @@ Partial Public Class VATReportModule
             advcnt = 1
 
             Do Until Rs_Bil.EOF()
-                If AppVars.reportAbort = True Then Exit Sub
+                If AppVars.reportAbort = True Then Rs_Bil.Close() : Exit Sub
                 PrgressBar.Value = CInt((advcnt / Rs_Bil.RecordCount) * 100)
                 advcnt = advcnt + 1
                 tot_row(0) = "" : tot_row(1) = "" : tot_row(2) = "" : tot_row(3) = "" : tot_row(4) = ""
@@ -204,6 +207,7 @@ Partial Public Class VATReportModule
                 End If
                 Rs_Bil.MoveNext()
             Loop
+            Rs_Bil.Close()
         End If
         'Combined
         If ReportFilters.Item(2) = "Combined" Then
@@ -224,7 +228,7 @@ Partial Public Class VATReportModule
             Dim ItemTaxRate1 As Double
             Dim Cgstpert As Double
             Do Until Rs_Bil.EOF()
-                If AppVars.reportAbort = True Then Exit Sub
+                If AppVars.reportAbort = True Then Rs_Bil.Close() : Exit Sub
                 PrgressBar.Value = CInt((advcnt / Rs_Bil.RecordCount) * 100)
                 advcnt = advcnt + 1
                 tot_row(0) = "" : tot_row(1) = "" : tot_row(2) = "" : tot_row(3) = "" : tot_row(4) = ""
@@ -281,6 +285,7 @@ Partial Public Class VATReportModule
                 End If
                 Rs_Bil.MoveNext()
             Loop
+            Rs_Bil.Close()
         End If
 
         ' reportAbort is left True after a full load, just as it is on the early-exit path above.
