@@ -98,6 +98,7 @@ Partial Public Class VATReportModule
                 ' record. An abort keeps the rows already added and skips the clean-up at the end,
                 ' leaving the progress bar visible.
                 If pub.reportAbort = True Then
+                    RS.Close()
                     Exit Sub
                 End If
 
@@ -273,6 +274,7 @@ Partial Public Class VATReportModule
                 RS.MoveNext()
             Loop
         End If
+        RS.Close()
         ' A finished run also sets reportAbort to True, which is why the flag has to be cleared
         ' before the next load.
         pub.tmpentercnt = True
@@ -356,6 +358,7 @@ Partial Public Class VATReportModule
         If RS.RecordCount > 0 Then
             Do While RS.EOF = False
                 If pub.reportAbort = True Then
+                    RS.Close()
                     Exit Sub
                 End If
 
@@ -504,6 +507,7 @@ Partial Public Class VATReportModule
                 RS.MoveNext()
             Loop
         End If
+        RS.Close()
         pub.tmpentercnt = True
         pub.reportAbort = True
         PrgressBar.Visible = False
