@@ -209,14 +209,16 @@ Partial Public Class VATReportModule
                         iSalesRetVatAmt = rsBillwise_a("PurAmt1").value
                     End If
                     ' A region of 0 books the amount and the SGST as ordinary VAT. Any other region
-                    ' sends the taxable amount and the IGST to the import columns.
+                    ' sends the amount at a non-zero rate and the IGST to the import columns.
                     If rsBillwise_a("STPTRegion").value = 0 Then
                         If IsDBNull(rsBillwise_a("PurAmt2").value) = False Then
                             iSalesRetVatAmt2 = rsBillwise_a("PurAmt2").value
                         End If
                         iSalesRetVatAmt3 = Purchasetaxamt
                     Else
-                        iSalesRetTaxAble = iTaxableAmt
+                        If IsDBNull(rsBillwise_a("PurAmt2").value) = False Then
+                            iSalesRetTaxAble = rsBillwise_a("PurAmt2").value
+                        End If
                         iSalesRetAmt = iSaleTaxAmt
                     End If
                 End If
