@@ -153,7 +153,11 @@ Partial Public Class VATReportModule
 
             ' This is checked on every row, so a refresh request can stop a long fill part way
             ' through. The method sets this flag again when it finishes.
-            If GlobalVars.reportAbort Then Exit Sub
+            If GlobalVars.reportAbort Then
+                MastList.EndUpdate()
+                PrgressBar.Visible = False
+                Exit Sub
+            End If
 
             ' The progress value is the row number over RS.RecordCount times 100. For example, row
             ' 50 of 200 gives 25, and the count starts at 1 so the last row gives 100. This
@@ -260,7 +264,7 @@ Partial Public Class VATReportModule
             FieldValues(ColCount) = RS.Fields("PartyName").Value
 
             ColCount = ColCount + 1
-            FieldValues(ColCount) = RS.Fields("Party_pan").Value
+            If Not IsDBNull(RS.Fields("Party_pan").Value) Then FieldValues(ColCount) = RS.Fields("Party_pan").Value
             ColCount = ColCount + 1
 
             If ReportFilters(5) = "Y" Then
