@@ -429,8 +429,9 @@ Public Class PartHTests
         Assert.Equal(1, List.Items.Count)
         Assert.Equal("GST Sale|5,000.00|600.00|600.00|72.00|4,400.00|528.00", Row(List, 0))
 
+        ' P/1's 20 Shirt: 9000 and its CGST and SGST of 540 each.
         List = Run("VATReportModule", "LoadVATSummaries_Purchase", 0, F, 1, T, 2, "0", 3, "12")
-        Assert.Equal("15-06-2024|P/1|Shyam and Sons|10,080.00|540.00|Main Store", Row(List, 0))
+        Assert.Equal("15-06-2024|P/1|Shyam and Sons|10,080.00|1,080.00|Main Store", Row(List, 0))
         List = Run("VATReportModule", "LoadVATSummaries_Sales", 0, F, 1, T, 2, "0", 3, "12")
         Assert.Equal("4,928.00|264.00", Foot(3, 2))
 

@@ -131,8 +131,8 @@ Partial Public Class VATReportModule
         Query = " select vchcode , vchno,dated,seriescode,vchtype,"
         Query = Query & " (select name from Master1 as m where Code=gstsummary.PartyCode) as Account_name,"
         Query = Query & " (select name from master1 where code in(select v2 from tran1 where tran1.vchcode=gstsummary.VchCode)) as material_center,"
-        ' The tax column is the CGST sum only.
-        Query = Query & "    SUM(actualamt) as sale_amt,SUM(cgstamt) as taxamt"
+        ' The tax column is the sum of CGST, SGST and IGST.
+        Query = Query & "    SUM(actualamt) as sale_amt,SUM(cgstamt+sgstamt+igstamt) as taxamt"
         ' Filters 2 and 3 go through ToSqlNumericLiteral, so a rate like 12.5 reaches SQL with a
         ' dot whatever the UI culture. Non-numeric input throws before any query runs.
         Query = Query & "     from GSTSummary where  vchtype in (2,10)  and localinterstate=" & ToSqlNumericLiteral(ReportFilters.Item(2)) & " and taxrate =" & ToSqlNumericLiteral(ReportFilters.Item(3)) & ""
@@ -148,6 +148,7 @@ Partial Public Class VATReportModule
             ' This sub never sets reportAbort back to False, so it must be False on entry for any
             ' row to load. Exiting here leaves the progress bar visible.
             If gv.reportAbort = True Then
+                RS.Close()
                 Exit Sub
             End If
             ' Percent of rows read so far. With 4 rows the bar goes 25, 50, 75, 100. tmp starts at
@@ -177,7 +178,7 @@ Partial Public Class VATReportModule
             I = I + 1
             ITM(I) = Trim(RS.Fields("vchno").Value)
             I = I + 1
-            ITM(I) = RS.Fields("Account_name").Value
+            If IsDBNull(RS.Fields("Account_name").Value) = False Then ITM(I) = RS.Fields("Account_name").Value
             I = I + 1
             ' A null sum leaves the cell blank and the footer total unchanged.
             If IsDBNull(RS.Fields("sale_amt").Value) = False Then
@@ -195,7 +196,7 @@ Partial Public Class VATReportModule
                 Throw_Total_Footer(I) = FormatDecimal(CDbl(Throw_Total_Footer(I)) + CDbl(RS.Fields("taxamt").Value), 2)
             End If
             I = I + 1
-            ITM(I) = RS.Fields("material_center").Value
+            If IsDBNull(RS.Fields("material_center").Value) = False Then ITM(I) = RS.Fields("material_center").Value
             I = I + 1
             ACList = New ListViewItem(ITM)
             ' The tag has the form vchcode;seriescode;vchtype; with a trailing semicolon, for
@@ -205,6 +206,7 @@ Partial Public Class VATReportModule
             Call MastList.Items.Add(ACList)
             RS.MoveNext()
         Loop
+        RS.Close()
         ' Sets the same flags as the refresh branch, so after a completed load the state matches
         ' an aborted one.
         gv.tmpentercnt = True
