@@ -125,6 +125,7 @@ Partial Public Class VATReportModule
         qr = " select sum(v8) as cl from tran2 where trantype=0 and mastercode1=" & MasterSvc.MasterName2Code(ReportFilters(0), 2) & "  "
         qr = qr & "   and  dated >= " & TDate2DateField(ReportFilters(1), 0, False) & " and dated <=  " & TDate2DateField(ReportFilters(2), 0, False) & " "
 
+        rs_op.Close()
         rs_op = QueryRunner.RunSqlQueryReturn(qr, 1)
         If IsDBNull(rs_op.Fields("cl").Value) = False Then OPBal = OPBal + rs_op.Fields("cl").Value
         If OPBal < 0 Then
@@ -342,6 +343,8 @@ Partial Public Class VATReportModule
         End While
 
 0:
+        rs_tran.Close()
+        rs_op.Close()
 
 
         MastList.View = View.Details
