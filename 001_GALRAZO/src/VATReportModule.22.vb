@@ -77,6 +77,7 @@ Partial Public Class VATReportModule
                 ' reportAbort may be set while rows are loading. The rows already added stay in
                 ' the list.
                 If reportAbort = True Then
+                    EXrs.Close()
                     Exit Sub
                 End If
                 ' The percentage is taken from rows read so far: the 3rd of 12 rows shows 25.
@@ -131,7 +132,7 @@ Partial Public Class VATReportModule
                 If EXrs.Fields("vchtype").Value = 2 Then
                     ' Type 2 subtracts taxable and tax as they are: total 1180, taxable 1000, tax
                     ' 180 gives other 0.
-                    OtherAmt = EXrs.Fields("total_amt").Value - (TaxableAmt + TaxAmout)
+                    OtherAmt = IIf(IsDBNull(EXrs.Fields("total_amt").Value), 0, EXrs.Fields("total_amt").Value) - (TaxableAmt + TaxAmout)
                     STR(I) = CurrencyFormat(OtherAmt, objCompanySettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(I))) = 0 Then Throw_Total_Footer(I) = 0
                     Throw_Total_Footer(I) = CurrencyFormat(Throw_Total_Footer(I) + OtherAmt, 2)
@@ -139,7 +140,7 @@ Partial Public Class VATReportModule
                 Else
                     ' Other voucher types subtract the negated amounts, which adds them back:
                     ' total -1180, taxable 1000, tax 180 gives -1180 + 1180 = 0.
-                    OtherAmt = EXrs.Fields("total_amt").Value - (MinusTaxableAmt + MinusTaxAmt)
+                    OtherAmt = IIf(IsDBNull(EXrs.Fields("total_amt").Value), 0, EXrs.Fields("total_amt").Value) - (MinusTaxableAmt + MinusTaxAmt)
                     STR(I) = CurrencyFormat(OtherAmt, objCompanySettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(I))) = 0 Then Throw_Total_Footer(I) = 0
                     Throw_Total_Footer(I) = CurrencyFormat(Throw_Total_Footer(I) + OtherAmt, 2)
@@ -153,6 +154,7 @@ Partial Public Class VATReportModule
                 MastList.Items.Add(DebitCreditSeparatly)
                 EXrs.MoveNext()
             End While
+            EXrs.Close()
 
             ' After a full load both flags are left True, the same state the early exit at the top
             ' leaves.
