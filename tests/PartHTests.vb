@@ -438,7 +438,7 @@ Public Class PartHTests
         List = Run("VATReportModule", "LoadVATSummaries_PurchaseTypeWiseRegister", 0, F, 1, T, 2, "All")
         Assert.Equal("15-06-2024|P/1|Shyam and Sons|GST Purchase|19,240.00|19,040.00|17,000.00|1,020.00|1,220.00", Row(List, 0))
         List = Run("VATReportModule", "LoadVATSummaries_SaleTypeWiseRegister", 0, F, 1, T, 2, "ONE", 3, "GST Sale")
-        Assert.Equal("16-06-2024|S/1|Ram Traders|GST Sale|5,700.00|5,600.00|5,000.00|300.00|400.00", Row(List, 0))
+        Assert.Equal("16-06-2024|S/1|Ram Traders|GST Sale|5,700.00|5,600.00|5,000.00|600.00|100.00", Row(List, 0))
         Assert.Equal(0, Run("VATReportModule", "LoadVATSummaries_SaleTypeWiseRegister", 0, #7/1/2024#, 1, #7/31/2024#, 2, "All").Items.Count)
     End Sub
 

@@ -73,8 +73,8 @@ Partial Public Class VATReportModule
             ' The total comes from a per-voucher subquery on Tran1, so it is not multiplied by the
             ' GSTSummary rows being summed.
             SQLQuery = SQLQuery & " (select SUM(amount) from Tran1 where tran1.vchcode=GSTSummary.VchCode) as total_amt, "
-            ' The Tax column sums cgstamt only.
-            SQLQuery = SQLQuery & " SUM(actualamt) as sale_amt,SUM(taxamt) as taxable_amt,SUM(cgstamt) as taxamt"
+            ' The Tax column sums the central, state and integrated parts.
+            SQLQuery = SQLQuery & " SUM(actualamt) as sale_amt,SUM(taxamt) as taxable_amt,SUM(cgstamt+sgstamt+igstamt) as taxamt"
             SQLQuery = SQLQuery & " from GSTSummary where  vchtype in(9,3) "
 
             SQLQuery = SQLQuery & " and dated >= " & funGetDateQuoted(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & funGetDateQuoted(CDate(ReportFilters(1)), 0, False)
@@ -98,7 +98,7 @@ Partial Public Class VATReportModule
 
                 ' Leaves the sub at once, so the progress bar stays visible and the rows loaded so
                 ' far stay in the list.
-                If objGlobal.reportAbort = True Then Exit Sub
+                If objGlobal.reportAbort = True Then RSreport.Close() : Exit Sub
                 ' Percentage of rows read so far, for example the 3rd of 12 rows gives 25.
                 PrgressBar.Value = (RecordCnt / RSreport.RecordCount) * 100
                 RecordCnt = RecordCnt + 1
@@ -237,6 +237,7 @@ Partial Public Class VATReportModule
                 MastList.Items.Add(ItmX)
                 RSreport.MoveNext()
             End While
+            RSreport.Close()
 
             ' The same end state is set after a full load as on the refresh branch, so reportAbort
             ' is left True.
