@@ -85,6 +85,7 @@ Partial Public Class VATReportModule
             ' The abort flag is checked only in this loop; the purchase and sale loops run to the
             ' end once they start.
             If gbl.reportAbort = True Then
+                rsEntry.Close()
                 Exit Sub
             End If
             PrgressBar.Value = (cnt / rsEntry.RecordCount) * 100
@@ -107,6 +108,7 @@ Partial Public Class VATReportModule
             End If
             rsEntry.MoveNext()
         Loop
+        rsEntry.Close()
 
         'part1
         If Len(Trim(Throw_Total_Footer(6))) = 0 Then
@@ -256,6 +258,7 @@ Partial Public Class VATReportModule
             rsEntry2.MoveNext()
 
         Loop
+        rsEntry2.Close()
 
         ' The footer is not updated here because each detail row has already added its own amount.
         arr(0) = " Total "
@@ -293,20 +296,20 @@ Partial Public Class VATReportModule
         'part3
         ssql3 = "       select taxrate,Zero ,sum(Staxamt) as SaleAmt,sum(Srtaxamt) as SaleRAmt,sum(SVatamt) as SaleVat,Sum(SRVatamt) as SaleRvat "
         ssql3 = ssql3 & "   from ( "
-        ' Every nonzero rate is mapped to zero type 4, so all sale entries of one rate fall into a
-        ' single group whatever their zerotaxtype. Only rate 0 is split by zerotaxtype.
+        ' Every nonzero rate is mapped to zero type 4, so the outer query puts all sale entries of
+        ' one rate in a single row whatever their zerotaxtype. Only rate 0 is split by zerotaxtype.
         ssql3 = ssql3 & "   select taxrate  , iif(taxrate<>0 , 4,zerotaxtype) as zero "
-        ssql3 = ssql3 & "   ,(select sum(taxamt) from gstsummary as g1 where g1.taxrate=gstsummary.taxrate "
+        ssql3 = ssql3 & "   ,(select sum(taxamt) from gstsummary as g1 where g1.taxrate=gstsummary.taxrate and g1.ZeroTaxType= gstsummary.ZeroTaxType "
         ' Sale amounts come from VchType 9, and sale returns from VchType 3.
         ssql3 = ssql3 & "   and g1.VchType=9 and dated >= " & Cdate_voucher(CDate(ReportFilters.Item(0)), 0, False) & "  and dated <= " & Cdate_voucher(CDate(ReportFilters.Item(1)), 0, False) & ") as Staxamt"
-        ssql3 = ssql3 & "    ,(select sum(taxamt) from gstsummary as g1 where g1.taxrate=gstsummary.taxrate"
+        ssql3 = ssql3 & "    ,(select sum(taxamt) from gstsummary as g1 where g1.taxrate=gstsummary.taxrate and g1.ZeroTaxType= gstsummary.ZeroTaxType"
         ssql3 = ssql3 & "    and g1.VchType=3 and dated >= " & Cdate_voucher(CDate(ReportFilters.Item(0)), 0, False) & "  and dated <= " & Cdate_voucher(CDate(ReportFilters.Item(1)), 0, False) & ") as Srtaxamt"
-        ssql3 = ssql3 & "     ,(select sum(igstamt)+sum(Cgstamt)+sum(Sgstamt) from gstsummary as g1 where g1.taxrate=gstsummary.taxrate "
+        ssql3 = ssql3 & "     ,(select sum(igstamt)+sum(Cgstamt)+sum(Sgstamt) from gstsummary as g1 where g1.taxrate=gstsummary.taxrate and g1.ZeroTaxType= gstsummary.ZeroTaxType "
         ssql3 = ssql3 & "    and g1.VchType=9 and dated >= " & Cdate_voucher(CDate(ReportFilters.Item(0)), 0, False) & "  and dated <= " & Cdate_voucher(CDate(ReportFilters.Item(1)), 0, False) & ") as SVatamt"
-        ssql3 = ssql3 & "     ,(select sum(igstamt)+sum(Cgstamt)+sum(Sgstamt)  from gstsummary as g1 where g1.taxrate=gstsummary.taxrate "
+        ssql3 = ssql3 & "     ,(select sum(igstamt)+sum(Cgstamt)+sum(Sgstamt)  from gstsummary as g1 where g1.taxrate=gstsummary.taxrate and g1.ZeroTaxType= gstsummary.ZeroTaxType "
         ssql3 = ssql3 & "    and g1.VchType=3 and dated >= " & Cdate_voucher(CDate(ReportFilters.Item(0)), 0, False) & "  and dated <= " & Cdate_voucher(CDate(ReportFilters.Item(1)), 0, False) & ")  as SRVatamt"
         ssql3 = ssql3 & "     from gstsummary where vchtype in (9,3)"
-        ssql3 = ssql3 & "   group by taxrate, iif(taxrate<>0 , 4,zerotaxtype) "
+        ssql3 = ssql3 & "   group by taxrate, zerotaxtype "
         ssql3 = ssql3 & "   ) as v group by taxrate,Zero order by taxrate"
 
         rsEntry3 = New ADODB.Recordset
@@ -330,6 +333,7 @@ Partial Public Class VATReportModule
             STax_NetTaxAmt = 0
             STax_NetVatAmt = 0
 
+            TaxRate = 0
             If Not IsDBNull(rsEntry3.Fields("taxrate").Value) Then
                 TaxRate = rsEntry3.Fields("taxrate").Value
             End If
@@ -342,7 +346,7 @@ Partial Public Class VATReportModule
                 STax_VatAmt = rsEntry3.Fields("SaleVat").Value
             End If
 
-            If Not IsDBNull(rsEntry3.Fields("SaleRvat").Value) Then
+            If Not IsDBNull(rsEntry3.Fields("SaleRAmt").Value) Then
                 STax_rTaxAmt = rsEntry3.Fields("SaleRAmt").Value
             End If
             If Not IsDBNull(rsEntry3.Fields("SaleRvat").Value) Then
@@ -400,6 +404,7 @@ Partial Public Class VATReportModule
             rsEntry3.MoveNext()
 
         Loop
+        rsEntry3.Close()
 
         arr(0) = " Total "
         arr(1) = gRoundNew(STax_Tot_TaxAmt * -1, 2)
