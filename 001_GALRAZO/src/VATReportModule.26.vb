@@ -87,7 +87,10 @@ Partial Public Class VATReportModule
 
         Do While Not rsRegn.EOF
             ' On abort, the rows listed so far stay in the list.
-            If AppGlobals.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then
+                rsRegn.Close()
+                Exit Sub
+            End If
             ' The value is the percentage of rows read, e.g. row 50 of 200 gives 25.
             PrgressBar.Value = (RowIndex / rsRegn.RecordCount) * 100
             RowIndex += 1
@@ -165,6 +168,7 @@ Partial Public Class VATReportModule
             MastList.Items.Add(ldata)
             rsRegn.MoveNext()
         Loop
+        rsRegn.Close()
         ' A finished load leaves the same flags and hidden progress bar as the cancel path.
         AppGlobals.TmpEnterCnt = True
         AppGlobals.reportAbort = True
