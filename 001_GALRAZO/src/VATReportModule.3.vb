@@ -183,7 +183,7 @@ Partial Public Class VATReportModule
         Do While VATRegisterMast.EOF = False
             ' An abort here returns before any row is added, so the list keeps only its column
             ' headers and the progress bar stays visible.
-            If GlobalData.reportAbort = True Then Exit Sub
+            If GlobalData.reportAbort = True Then VATRegisterMast.Close() : Exit Sub
             ' VCounter starts at 1, so with 50 records the first row sets the bar to 2 and the
             ' last to 100.
             PrgressBar.Value = (VCounter / VATRegisterMast.RecordCount) * 100
@@ -360,6 +360,7 @@ Partial Public Class VATReportModule
 
             VATRegisterMast.MoveNext()
         Loop
+        VATRegisterMast.Close()
 
         ' A TDescription of "-1" adds no rows at all. Otherwise it is split on ";" and each token
         ' "1" to "12" adds one list row, in the order the tokens come, not in slot order. A token
