@@ -172,6 +172,7 @@ Partial Public Class VATReportModule
                 ' Checked once per row; leaving here returns with only the rows added so far, and
                 ' the closing steps at the end of the method do not run.
                 If cl.reportAbort = True Then
+                    Rs.Close()
                     Exit Sub
                 End If
                 ' tmprecordcnt starts at 1, so the bar already moves on the first row. With 4
@@ -201,7 +202,7 @@ Partial Public Class VATReportModule
                     End If
                     mline(1) = Trim(Rs.Fields("vchno").Value)
                     mline(2) = VchFunctions.Vchtype2ShortName(Rs.Fields("vchtype").Value)
-                    mline(3) = Rs.Fields("pname").Value
+                    mline(3) = Convert.ToString(Rs.Fields("pname").Value)
 
                 Else
                     mline(0) = ""
@@ -251,6 +252,7 @@ Partial Public Class VATReportModule
                 Rs.MoveNext()
 
             End While
+            Rs.Close()
 
 
             ' Re-applies the details view after the rows are added, then FormatGridColumns applies
