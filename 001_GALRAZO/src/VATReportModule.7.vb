@@ -51,7 +51,7 @@ Partial Public Class VATReportModule
             sSql = "select Partycode,(select T12 from Master1 where code = GSTSummary.PartyCode) as pan"
 
             sSql += " ,(select sum(TaxAmt*-1)  from GSTSummary as g1 "
-            sSql += " where g1.PartyCode = GSTSummary.PartyCode and g1.VchType in (3,9) )  as saleamt"
+            sSql += " where g1.PartyCode = GSTSummary.PartyCode and g1.VchType in (3,9) and g1.dated >= " & Format_Date(CDate(ReportFilters(0)), 0, False) & " and g1.dated <= " & Format_Date(CDate(ReportFilters(1)), 0, False) & " )  as saleamt"
             sSql += " from GSTSummary where VchType in (3,9)   and dated >= " & Format_Date(CDate(ReportFilters(0)), 0, False) & "   and dated <=  " & Format_Date(CDate(ReportFilters(1)), 0, False) & "     group by PartyCode"
 
             Dim Rs1 As ADODB.Recordset = New ADODB.Recordset
