@@ -483,7 +483,7 @@ Public Class PartHTests
 
         List = Run("VATReportModule", "LoadAnnaxure13_OnEnter2", 0, Co.Code("Ram Traders") & "," & Co.Code("Shyam and Sons"), 1, F, 2, T, 3, "Both")
         Assert.Equal("|Ram Traders|1,500.00|0.00|0.00|0.00|0.00|0.00|0.00|4,400.00|4,400.00|2,378.00 Dr", Row(List, 0))
-        Assert.Equal("|Shyam and Sons|700.00|0.00|0.00|0.00|16,200.00|16,200.00|0.00|0.00|0.00|13,794.00 Cr", Row(List, 1))
+        Assert.Equal("|Shyam and Sons|700.00|0.00|0.00|16,200.00|0.00|16,200.00|0.00|0.00|0.00|13,794.00 Cr", Row(List, 1))
         List = Run("VATReportModule", "LoadAnnaxure13_OnEnter1", 0, "Ram Traders", 1, F, 2, T, 3, "Debitor Annaxure")
         Assert.Equal(" Opening Bal : 1,500.00 Dr", Labels("Lbl_Header3").Text)
         Assert.Equal({"16-06-2024||S/1|Sales|5,700.00|5,000.00|600.00", "17-06-2024||SR/1|Sales|-672.00|-600.00|-72.00"}, {Row(List, 0), Row(List, 1)})

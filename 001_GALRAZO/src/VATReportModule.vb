@@ -755,7 +755,7 @@ Partial Public Class VATReportModule
             totalGST = servicesalevalue + goodssalevalue
 
             runn = 0
-            recordfields(runn) = rs.Fields("pan").Value : runn = runn + 1
+            recordfields(runn) = If(IsDBNull(rs.Fields("pan").Value), "", rs.Fields("pan").Value.ToString()) : runn = runn + 1
             recordfields(runn) = Masters.MasterCode2Name(rs.Fields("Partycode").Value) : runn = runn + 1
             ' Footer cells hold formatted strings. A blank cell is seeded with 0, and each row
             ' re-parses the cell with CDbl and adds its own value.
@@ -763,17 +763,17 @@ Partial Public Class VATReportModule
             Throw_Total_Footer(runn) = FormatAmount(CDbl(Throw_Total_Footer(runn)) + CDbl(Opn), 2) : runn = runn + 1
 
             If ispurchase = True Then
-                recordfields(runn) = FormatAmount(PurchIGSTCapital, 2) : If Len(Trim(Throw_Total_Footer(runn))) = 0 Then Throw_Total_Footer(runn) = 0
-                Throw_Total_Footer(runn) = FormatAmount(CDbl(Throw_Total_Footer(runn)) + CDbl(PurchIGSTCapital), 2) : runn = runn + 1
+                recordfields(runn) = FormatAmount(PurchIGST, 2) : If Len(Trim(Throw_Total_Footer(runn))) = 0 Then Throw_Total_Footer(runn) = 0
+                Throw_Total_Footer(runn) = FormatAmount(CDbl(Throw_Total_Footer(runn)) + CDbl(PurchIGST), 2) : runn = runn + 1
                 ' This hard-coded index 4 matches runn at this point: pan, account, opening and
                 ' the first purchase column come before it. If earlier columns change, this index
                 ' must change too.
-                recordfields(runn) = FormatAmount(PurchIGST, 2) : If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                Throw_Total_Footer(4) = FormatAmount(CDbl(Throw_Total_Footer(4)) + CDbl(PurchIGST), 2) : runn = runn + 1
-                recordfields(runn) = FormatAmount(PurchUTGSTCapital, 2) : If Len(Trim(Throw_Total_Footer(runn))) = 0 Then Throw_Total_Footer(runn) = 0
-                Throw_Total_Footer(runn) = FormatAmount(CDbl(Throw_Total_Footer(runn)) + CDbl(PurchUTGSTCapital), 2) : runn = runn + 1
+                recordfields(runn) = FormatAmount(PurchIGSTCapital, 2) : If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
+                Throw_Total_Footer(4) = FormatAmount(CDbl(Throw_Total_Footer(4)) + CDbl(PurchIGSTCapital), 2) : runn = runn + 1
                 recordfields(runn) = FormatAmount(PurchUTGST, 2) : If Len(Trim(Throw_Total_Footer(runn))) = 0 Then Throw_Total_Footer(runn) = 0
                 Throw_Total_Footer(runn) = FormatAmount(CDbl(Throw_Total_Footer(runn)) + CDbl(PurchUTGST), 2) : runn = runn + 1
+                recordfields(runn) = FormatAmount(PurchUTGSTCapital, 2) : If Len(Trim(Throw_Total_Footer(runn))) = 0 Then Throw_Total_Footer(runn) = 0
+                Throw_Total_Footer(runn) = FormatAmount(CDbl(Throw_Total_Footer(runn)) + CDbl(PurchUTGSTCapital), 2) : runn = runn + 1
                 totalTaxablevalue = PurchIGSTCapital + PurchIGST + PurchUTGSTCapital + PurchUTGST
                 recordfields(runn) = FormatAmount(totalTaxablevalue, 2) : If Len(Trim(Throw_Total_Footer(runn))) = 0 Then Throw_Total_Footer(runn) = 0
                 Throw_Total_Footer(runn) = FormatAmount(CDbl(Throw_Total_Footer(runn)) + CDbl(totalTaxablevalue), 2) : runn = runn + 1
