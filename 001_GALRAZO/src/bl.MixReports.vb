@@ -466,7 +466,7 @@ Partial Public Class MixReport
                                         mm(intJ) = ""
                                         intJ = intJ + 1
                                     End If
-                                    If ReportFilters.Item(12) = "Y" Then
+                                    If ReportFilters.Item(15) = "Y" Then
                                         mm(intJ) = ""
                                         intJ = intJ + 1
                                     End If
@@ -698,7 +698,7 @@ Partial Public Class MixReport
                                             mm(intJ) = ""
                                             intJ = intJ + 1
                                         End If
-                                        If ReportFilters.Item(12) = "Y" Then
+                                        If ReportFilters.Item(15) = "Y" Then
                                             mm(intJ) = ""
                                             intJ = intJ + 1
                                         End If
