@@ -109,6 +109,26 @@ Namespace ADODB
                 JetSql.Detach(Native, attached)
             End Try
         End Function
+
+        ' ADO's transaction on the connection: SQLite's own BEGIN, COMMIT and ROLLBACK.
+        Public Function BeginTrans() As Integer
+            Using cmd As New SqliteCommand("BEGIN", Native)
+                cmd.ExecuteNonQuery()
+            End Using
+            Return 1
+        End Function
+
+        Public Sub CommitTrans()
+            Using cmd As New SqliteCommand("COMMIT", Native)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Sub
+
+        Public Sub RollbackTrans()
+            Using cmd As New SqliteCommand("ROLLBACK", Native)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Sub
     End Class
 
     Public Class Parameter

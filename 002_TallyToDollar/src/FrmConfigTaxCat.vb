@@ -15,10 +15,12 @@ Public Class FrmConfigTaxCat
         Dim rs As New ADODB.Recordset
         If rs.State = 1 Then rs.Close()
         rs.CursorLocation = CursorLocationEnum.adUseClient
+        Err.Clear()
         rs.Open("Select Name From Master1  Where MasterType=25 Order By Name", DollarConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
+        If Err.Number <> 0 Then MsgBox(Err.Description) : CmdSave.Enabled = False : Exit Sub
         ' With no tax categories the load stops here, so handlers, GST defaults and saved pairs
         ' are all skipped. This also keeps Items(0) below from running on an empty list.
-        If rs.RecordCount = 0 Then Exit Sub
+        If rs.RecordCount = 0 Then rs.Close() : Exit Sub
         txtTax1.ListBox1.Items.Clear()
         txtTax2.ListBox1.Items.Clear()
         txtTax3.ListBox1.Items.Clear()
@@ -42,6 +44,7 @@ Public Class FrmConfigTaxCat
             txtTax10.ListBox1.Items.Add(rs.Fields("Name").Value)
             rs.MoveNext()
         Loop
+        rs.Close()
         ' Each row starts on the first category by name, which is later replaced by a GST default
         ' or a saved pair.
         txtTax1.TextBox1.Text = txtTax1.ListBox1.Items(0).ToString
@@ -92,7 +95,9 @@ Public Class FrmConfigTaxCat
             Dim TaxControl As KPListDefault = Me.Controls("txtTax" & cnt)
             If rs2.State = 1 Then rs2.Close()
             rs2.CursorLocation = CursorLocationEnum.adUseClient
+            Err.Clear()
             rs2.Open("Select * From  DollarTBConfig  Where  RecType=1 and SrNo=" & cnt & " and CompCode='Admin' and  CompName ='Admin'", MyAtConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
+            If Err.Number <> 0 Then MsgBox(Err.Description) : CmdSave.Enabled = False : Exit Sub
             If rs2.RecordCount > 0 Then
                 ' C1 holds the source rate text and C2 the category name, one record per SrNo from
                 ' 1 to 10.
@@ -101,6 +106,7 @@ Public Class FrmConfigTaxCat
                 TaxControl.TextBox1.Text = rs2.Fields("C2").Value
             End If
         Next
+        If rs2.State = 1 Then rs2.Close()
     End Sub
 
     Private Sub txtKeyDown(sender As Object, e As KeyEventArgs)
@@ -149,6 +155,8 @@ Public Class FrmConfigTaxCat
             Exit Sub
         ElseIf e.KeyValue = 144 Then
             Exit Sub
+        ElseIf e.KeyValue = 35 Or e.Control Or e.KeyValue = 46 Or e.KeyValue = 8 Then
+            Exit Sub
         Else
             ' If the caret is at the start of a filled box, a typed key clears the old value
             ' first, so typing replaces it rather than prepending. The keys listed above leave the
@@ -166,7 +174,8 @@ Public Class FrmConfigTaxCat
     Private Sub CmdSave_Click(ByVal sender As Object, ByVal e As EventArgs) Handles CmdSave.Click
         On Error Resume Next
         ' A save replaces the whole set. All ten rows are reinserted, blank ones as empty strings.
-        ' If an insert fails after the delete, fewer rows remain.
+        ' If a statement fails, the whole set is rolled back, the error shown and the form kept open.
+        MyAtConn.BeginTrans()
         MyAtConn.Execute("Delete From  DollarTBConfig  Where  RecType=1 and CompCode='Admin' and  CompName ='Admin'")
         For cnt = 1 To 10
             Dim Texbox As TextBox = Me.Controls("txtRate" & cnt)
@@ -176,6 +185,8 @@ Public Class FrmConfigTaxCat
             MyAtConn.Execute("Insert Into   DollarTBConfig (RecType,CompCode,CompName,SrNo,C1,C2) " & _
                      "Values (1,'Admin','Admin'," & cnt & ",'" & Replace(Texbox.Text, "'", "''") & "','" & Replace(TaxControl.TextControl, "'", "''") & "')")
         Next
+        If Err.Number <> 0 Then MyAtConn.RollbackTrans() : MsgBox(Err.Description) : Exit Sub
+        MyAtConn.CommitTrans()
         Me.Dispose()
     End Sub
 
