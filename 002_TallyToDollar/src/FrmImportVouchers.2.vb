@@ -74,6 +74,8 @@ Partial Public Class FrmImportVouchers
         ' Modifier, lock and navigation keys leave the text alone, so they never trigger the clear
         ' below.
         If e.KeyValue = 16 Then Exit Sub 'Shift 
+        If e.Control Then Exit Sub 'Ctrl
+        If e.KeyValue = 35 Then Exit Sub 'End
         If e.KeyValue = 18 Then Exit Sub
         If e.KeyValue = 19 Then Exit Sub 'Pause Break
         If e.KeyValue = 20 Then Exit Sub 'CapsLock
@@ -166,6 +168,7 @@ Partial Public Class FrmImportVouchers
             ' If no row matches, these reads fail silently and both names stay empty.
             SeriesNAme = SeriesRs.Fields("SeriesName").Value
             SeriesParent = SeriesRs.Fields("SeriesParent").Value
+            If SeriesRs.State = ADODB.ObjectStateEnum.adStateOpen Then SeriesRs.Close()
             SeriesRCount = VchName2Type(SeriesParent)
             ' A series whose parent VchName2Type maps to 0 is reset to a 'Blank' placeholder and
             ' queued for configuration.
@@ -445,6 +448,7 @@ ImportFinished:
         AtRs = New Recordset
         AtRs.Open("Select V3 From Master1  Where Code=" & SeriesCode, DollarConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
         GetNumbType = AtRs.Fields("V3").Value
+        AtRs.Close()
     End Function
 
     Private Function GetVchType2Name(ByVal P_VchType) As Object
