@@ -52,9 +52,11 @@ Partial Public Class FrmImportVouchers
                 VchCodeDollar = rsJ.Fields("VchCode").Value
                 If RadioButton1.Checked Then
                     SaveTextFile("Progress", vbNewLine & Now & vbTab & "Voucher Already Exist " & VchType & vbTab & "VchNo " & AccountingVoucher.VchNo & vbTab & "Date " & AccountingVoucher.VchDate)
+                    rsJ.Close()
                     Exit Sub
                 End If
             End If
+            rsJ.Close()
 
             Dim rsv As New Recordset
 
@@ -64,6 +66,7 @@ Partial Public Class FrmImportVouchers
             ' The series name passed in is replaced only when exactly one series master exists for
             ' this VchType. With zero or several, the caller's name is kept.
             If rsv.RecordCount = 1 Then SeriesName = rsv.Fields("Name").Value
+            rsv.Close()
 
             ' When a match exists and RadioButton1 is not checked, the existing VchCode is carried
             ' into the header and every line instead of 0.
