@@ -11,6 +11,7 @@ Partial Public Class FrmImportVouchers
         ' callers get 0 rather than an exception. RefNo is matched after trimming leading spaces.
         rst.Open("Select RefCode From VchItemRef Where Ltrim(RefNo)='" & Replace(P_refNo & "", "'", "''") & "' and ItemCode=" & P_ItemCode & " and RecType=" & P_RecType & " and AdjRecType=" & P_AdjRecType, DollarConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic, ADODB.CommandTypeEnum.adCmdUnspecified)
         getOrderChallanRefCode = CLng(rst.Fields("RefCode").Value.ToString)
+        rst.Close()
     End Function
 
 
@@ -21,6 +22,7 @@ Partial Public Class FrmImportVouchers
         ' With no matching RefNo for this master, or on any error, this returns 0.
         rst.Open("Select RefCode From MasterOpening Where    Ltrim(RefNo)='" & Replace(P_refNo & "", "'", "''") & "' and MasterCode=" & P_MasterCode & "", DollarConn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic, ADODB.CommandTypeEnum.adCmdUnspecified)
         getRefCode = CLng(rst.Fields("RefCode").Value.ToString)
+        rst.Close()
     End Function
 
 
@@ -33,6 +35,7 @@ Partial Public Class FrmImportVouchers
         ' Returns False when the master is not found or B1 does not convert to a Boolean, because
         ' the error is skipped.
         IsBillByBillEnable = CBool(rst.Fields("B1").Value.ToString)
+        rst.Close()
     End Function
 
 
@@ -90,7 +93,7 @@ Partial Public Class FrmImportVouchers
 
         If CompInfo.NepaliCompany Then
             ' The # delimiters mark a date literal in the query.
-            Rst = C_EQ.RunNepaliSqlQueryReturn("SELECT * FROM Nepalidate where RomanDate = #" & RomanDate & "#  ", 1)
+            Rst = C_EQ.RunNepaliSqlQueryReturn("SELECT * FROM Nepalidate where RomanDate = #" & Format(RomanDate, "dd-MMM-yyyy") & "#  ", 1)
 
             If Rst.RecordCount > 0 Then
                 nepalidate = Rst.Fields("NepaliDate").Value
