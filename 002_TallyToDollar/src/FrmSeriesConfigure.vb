@@ -27,8 +27,6 @@ Public Class FrmSeriesConfigure
                 .ListBox1.Items.Add("Delivery Challan")
                 .ListBox1.Items.Add("Credit Note")
                 .ListBox1.Items.Add("Journal")
-                .ListBox1.Items.Add("Debit Note")
-                .ListBox1.Items.Add("Credit Note")
                 .ListBox1.Items.Add("Receipt")
                 .ListBox1.Items.Add("Payment")
                 .ListBox1.Items.Add("Contra")
