@@ -1186,7 +1186,7 @@ LabError:
             End If
             ' Typing never leaves the first item selected; a match there moves to the second. The
             ' first item is what an empty Enter falls back to.
-            If ListBox1.SelectedIndex = 0 Then ListBox1.SelectedIndex = 1
+            If ListBox1.SelectedIndex = 0 And ListBox1.Items.Count > 1 Then ListBox1.SelectedIndex = 1
         Else
             ' Backspace is searched on the text before the deletion is applied. KeyUp searches
             ' again on the shortened text when LoadListOnly is set.
