@@ -111,6 +111,7 @@ Module Publicvariables
         ' "0" means no master of this type has this name. Callers should treat it as not found.
         If rs.RecordCount = 0 Then
             DollarMasterName2Code = "0"
+            rs.Close()
             Exit Function
         End If
         DollarMasterName2Code = rs.Fields("Code").Value
