@@ -7,9 +7,9 @@ Public Class RecalculateBalance
     ''' </summary>
     Public Function GetNepaliDate(ByVal dated As DateTime) As String
         Dim date1 As String = ""
-        ' The # marks make the value a date literal. Its text comes from the current culture's
-        ' date format, so a match depends on the database reading that format the same way.
-        Dim sql As String = "select NepaliDate from Nepalidate where Romandate = #" & dated & "#"
+        ' The # marks make the value a date literal; the month is spelled out so that day and
+        ' month cannot be swapped.
+        Dim sql As String = "select NepaliDate from Nepalidate where Romandate = #" & Format(dated, "dd-MMM-yyyy") & "#"
 
         Dim rs As ADODB.Recordset = AppContext.QueryExecutor2.RunNepaliSqlQueryReturn(sql)
         If rs.RecordCount > 0 Then
