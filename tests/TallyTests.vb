@@ -471,3 +471,41 @@ Public Class TallyTests
         Assert.Equal({"12-04-2024|S/11|Patel Agencies||500.00|0.00|0.00|0.00|500.00|||", "14-04-2024|S/13|Patel Agencies||100.00|0.00|0.00|0.00|100.00|||"}, {Row(L, 0), Row(L, 2)})
     End Sub
 End Class
+
+''' <summary>
+''' The tax category screen (TaxCat) on the working company: a key that types nothing leaves a rate
+''' alone.
+''' </summary>
+Public Class TaxCategoryScreenTests
+    Implements IDisposable
+
+    Private ReadOnly Fx As New CompanyFixture
+
+    Public Sub New()
+        Fx.MakeWorking()
+        Fx.Config.DeActivateAddOn()
+        CompanyFixture.SetDataDir(Fx.DataDir)
+        Assert.True(StartModule.OpenDollarCompany(Fx.CompanyCode))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Fx.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub EndCtrlDeleteAndBackspaceAtTheStartOfARateKeepIt()
+        Using F As New FrmConfigTaxCat
+            F.Show()
+            Dim Rate As TextBox = F.Controls("txtRate4")
+            Dim OnKeyDown = GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            For Each K As Keys In {Keys.End, Keys.ControlKey Or Keys.Control, Keys.C Or Keys.Control, Keys.Delete, Keys.Back}
+                Rate.SelectionStart = 0
+                OnKeyDown.Invoke(Rate, {New KeyEventArgs(K)})
+                Assert.Equal("12", Rate.Text)
+            Next
+            ' A digit typed there replaces the rate.
+            OnKeyDown.Invoke(Rate, {New KeyEventArgs(Keys.D7)})
+            Assert.Equal("", Rate.Text)
+        End Using
+    End Sub
+End Class
