@@ -55,9 +55,9 @@ Module MasterStuctures
                 End If
             Else
                 If KP_Model = "Acc_Model" Then
-                    KP_DateQry = " #" & Format(KPDate & Format(Now, " HH:mm:ss tt"), "General Date") & "# "
+                    KP_DateQry = " #" & Format(KPDate & Format(Now, " hh:mm:ss tt"), "General Date") & "# "
                 Else
-                    KP_DateQry = " '" & Format(KPDate & Format(Now, " HH:mm:ss tt"), "General Date") & "' "
+                    KP_DateQry = " '" & Format(KPDate & Format(Now, " hh:mm:ss tt"), "General Date") & "' "
                 End If
             End If
         End If
