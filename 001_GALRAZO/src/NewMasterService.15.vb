@@ -73,7 +73,7 @@ Partial Public Class NewMasterService
                     RetItem.SpcDefMC = reader("B3").ToString()
 
                     ' Codes 0 to 4 map to names; any other code leaves TaxTypeName unchanged.
-                    If IsDBNull(reader("taxtype").ToString) Then
+                    If IsDBNull(reader("taxtype")) Then
                         RetItem.TaxTypeName = "Exempt"
                     Else
                         If reader("taxtype").ToString = 0 Then
