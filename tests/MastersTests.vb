@@ -441,4 +441,17 @@ Public Class NewMasterServiceTests
         Assert.True(Acc.TDSTCSApplicable)
         Assert.Equal(2, Acc.TDS194Q)
     End Sub
+
+    <Fact>
+    Public Sub AnItemWithoutATaxCategoryLoadsItsUnitsForAVoucher()
+        ' No tax category: the category's tax type reads Null, and the item is exempt.
+        Co = MastersFixture.NewCompanyWithMasters()
+        Dim Itm As MasterConfig.udtMasterItem = MastersFixture.GarmentItem(Co, "Scarf", 0, 150.0)
+        Itm.TaxCategory = 0
+        Assert.Equal("Saved", Co.Config.SetItemMaster(Itm, "Admin"))
+        Dim Loaded As NewMasterService.udtMasterItem = New NewMasterService().LoadItemInfo_Vch(Co.Config.AfterSaveMasterCode)
+        Assert.Equal("Exempt", Loaded.TaxTypeName)
+        Assert.Equal(Co.Code("Pcs"), Loaded.MainUnit)
+        Assert.Equal(10.0, Loaded.AltConFact)
+    End Sub
 End Class

@@ -4,7 +4,7 @@ Imports GALRAZO
 ''' VoucherFixture's company plus what a printed voucher reads that the fixture leaves out: the
 ''' company's record (CompanyInfo; nothing in the program writes it) in Rs., the currency Rs.
 ''' (Rupees, fraction Paise; code 1391), a city Delhi, a party Gupta Stores in Delhi with a website and a
-''' shipping address, and, saved without a currency after these: a sale S/2 to it (Shirt 3 x 333.50
+''' shipping address in Delhi, and, saved without a currency after these: a sale S/2 to it (Shirt 3 x 333.50
 ''' and Trouser 1 x 1000), a purchase P/2 from it (Shirt 2 x 450), both at 6% CGST and 6% SGST,
 ''' and its receipt R/2 of 1500.75 in cash.
 ''' </summary>
@@ -24,7 +24,7 @@ Public Class PartO1Company
         Save(City.Name, Co.Config.SetGeneralMaster(City, "Admin"))
         Dim Acc As New MasterConfig.udtMasterAcc
         Acc.Name = "Gupta Stores" : Acc.PrintName = Acc.Name : Acc.UnderGrp = Co.Code("Local Debtors") : Acc.Add1 = "5 Mall Road"
-        Acc.City = Co.Code("Delhi") : Acc.Website = "guptastores.in" : Acc.AddAlt1 = "Plot 7 Industrial Area"
+        Acc.City = Co.Code("Delhi") : Acc.CityAlt = Co.Code("Delhi") : Acc.Website = "guptastores.in" : Acc.AddAlt1 = "Plot 7 Industrial Area"
         Save(Acc.Name, Co.Config.SetAccountMaster(Acc, "Admin"))
         Dim Gupta As Long = Co.Code("Gupta Stores")
         Co.Code("S/2") = VoucherFixture.SaveInv(Co, SALE, "S/2", VoucherFixture.JunDate.AddDays(9), Gupta, Co.Code("GST Sale"),
@@ -109,6 +109,7 @@ Public Class PartO1Tests
         Assert.Equal("Delhi", P.Account_City(S2, 1))
         Assert.Equal("guptastores.in", P.Party_Website(S2, 1))
         Assert.Equal("Plot 7 Industrial Area", P.Party_Shipping_Add_Line1(S2, 1))
+        Assert.Equal("Delhi", P.Account_Shipping_City(S2, 1))
         ' By master code, as a master's print calls them.
         Assert.Equal("Ram Traders", P.Party_Name_Master(Co.Code("Ram Traders")))
         Assert.Equal("07AAACR1234A1Z5", P.Party_GSTIN_Master(Co.Code("Ram Traders")))
