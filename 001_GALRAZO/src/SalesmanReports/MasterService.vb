@@ -187,10 +187,10 @@ Partial Public Class MasterService
             ReduceQty = 0
             If rsChk.RecordCount > 0 Then
                 While rsChk.EOF = False
-                    ' vSrno starts at 0, so the first row with a non-negative quantity sets the
+                    ' vSrno starts at 0, so the first row with a positive quantity sets the
                     ' rate from its own value over quantity and leaves the loop. Opening stock of
                     ' 10 units worth 150 gives 15.
-                    If rsChk.Fields("v1").Value - vSrno >= 0 Then
+                    If rsChk.Fields("v1").Value - vSrno >= 0 AndAlso rsChk.Fields("v1").Value <> 0 Then
                         vBasicItemAmt = rsChk.Fields("v4").Value / rsChk.Fields("v1").Value
                         ReduceQtyTmp = 0
                         GoTo ExitPuAmt1
