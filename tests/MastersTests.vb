@@ -383,8 +383,9 @@ Public Class MastersTests
 End Class
 
 ''' <summary>
-''' NewMasterService's item costing, group walk and account loading, each on a company of its own
-''' (MastersFixture, VoucherFixture), so the shared companies keep their masters and vouchers.
+''' NewMasterService's item costing, group walk and account loading, and MasterService's cost
+''' sheet rate, each on a company of its own (MastersFixture, VoucherFixture), so the shared
+''' companies keep their masters and vouchers.
 ''' </summary>
 Public Class NewMasterServiceTests
     Implements IDisposable
@@ -453,5 +454,23 @@ Public Class NewMasterServiceTests
         Assert.Equal("Exempt", Loaded.TaxTypeName)
         Assert.Equal(Co.Code("Pcs"), Loaded.MainUnit)
         Assert.Equal(10.0, Loaded.AltConFact)
+    End Sub
+
+    <Fact>
+    Public Sub AZeroOpeningInAStoreLeavesTheCostSheetRateToTheOtherSources()
+        ' Scarf lists Main Store with no opening stock; its purchase rate is 45, and P/9 buys 10 at 50.
+        Co = VoucherFixture.NewCompanyWithVoucherMasters()
+        Dim Itm As MasterConfig.udtMasterItem = MastersFixture.GarmentItem(Co, "Scarf", 0, 90.0)
+        Itm.MainPurPrice = 45
+        ReDim Itm.OpnItm(0)
+        Itm.OpnItm(0).MC = Co.Code("Main Store")
+        Assert.Equal("Saved", Co.Config.SetItemMaster(Itm, "Admin"))
+        Dim Scarf As Long = Co.Config.AfterSaveMasterCode
+        Dim MS As New MasterService
+        ' Last purchase rate (method 1) with no purchase yet: the item's purchase rate.
+        Assert.Equal(45.0, MS.CostSheetCostingWoMCWise(Scarf, #6/30/2024#, 1))
+        ' Receipts in turn (method 0): the first receipt with stock in it, P/9's 50.
+        VoucherFixture.SaveInv(Co, PURCHASE, "P/9", VoucherFixture.JunDate, Co.Code("Shyam and Sons"), Co.Code("GST Purchase"), {New Object() {Scarf, 10.0, 50.0}}, Nothing)
+        Assert.Equal(50.0, MS.CostSheetCostingWoMCWise(Scarf, #6/30/2024#, 0))
     End Sub
 End Class
