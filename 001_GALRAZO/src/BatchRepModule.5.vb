@@ -136,7 +136,7 @@ Partial Public Class BatchRepModule
                     D(8) = ""
                     D(9) = ""
                     Cnt1 = 0
-                    Dim MORE As Integer
+                    Dim MORE As Double
                     If Not IsDBNull(MRD3.Fields("refqty").Value) Then
                         If MRD3.Fields("qty").Value < 0 Then
                             MORE = CDbl(ar((MRD3.Fields("qty").Value) * (-1), CompanyInfo.QtyDecimal)) - CDbl(ar(MRD3.Fields("refqty").Value, CompanyInfo.QtyDecimal))
@@ -145,9 +145,6 @@ Partial Public Class BatchRepModule
                         End If
 
                     Else
-                        ' MORE is an Integer, so the rounded quantity is converted again to a
-                        ' whole number on assignment. For example, 2.5 becomes 2 under banker's
-                        ' rounding.
                         MORE = ar(MRD3.Fields("qty").Value, CompanyInfo.QtyDecimal)
                     End If
                     ' Lines whose quantity comes to zero are skipped.
