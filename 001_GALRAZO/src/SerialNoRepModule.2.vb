@@ -281,6 +281,7 @@ Partial Public Class SerialNoRepModule
                 SNIRS.MoveNext()
             Loop
         End If
+        SNIRS.Close()
 
 
         ' The outer select re-exposes IMQty1, IAQty1 and ISQty1 as IMQty, IAQty and ISQty, and the
@@ -718,7 +719,7 @@ Partial Public Class SerialNoRepModule
         ' BeginUpdate suspends redrawing while rows are added, and EndUpdate below repaints once.
         MastList.BeginUpdate()
         Do While Not RS.EOF
-            If GlobalVars.reportAbort Then Exit Sub
+            If GlobalVars.reportAbort Then MastList.EndUpdate() : PrgressBar.Visible = False : RS.Close() : Exit Sub
             ' RowCounter starts at 1 and is incremented after use. For example, with 50 rows the
             ' bar reads 2 on the first row and 100 on the last. An empty result never enters the
             ' loop.
@@ -1131,6 +1132,7 @@ Partial Public Class SerialNoRepModule
 
 
         Loop
+        RS.Close()
         MastList.EndUpdate()
 
 

@@ -414,6 +414,7 @@ Partial Public Class SerialNoRepModule
                     End If
                 End If
             End If
+            rs.Close()
         End If
         ' The closing quantities and amounts start from the opening figures and accumulate signed
         ' row values in the loop. Example: an opening main of 5 followed by rows of +3 and -2
@@ -513,7 +514,7 @@ Partial Public Class SerialNoRepModule
                 ' sets it to True on both of its exits and never resets it, so the caller has to
                 ' clear it before each new load; while the loop runs, setting it to True elsewhere
                 ' stops the load after the current row.
-                If AppState.reportAbort = True Then Exit Sub
+                If AppState.reportAbort = True Then rs.Close() : Exit Sub
                 ' RowCounter is counted from 1 before the increment, so the bar runs from 1/N to
                 ' 100 percent. Example: with 50 rows, row 25 sets 50. RecordCount is known to be
                 ' above zero inside this block, so the division cannot be by zero.
@@ -1225,6 +1226,7 @@ Partial Public Class SerialNoRepModule
             End If
 
         End If
+        rs.Close()
 
         ' The caller's array is replaced with the result, since it is passed ByRef.
         Throw_Total_Footer = SetFooterValue4View1(MastList, Throw_Total_Footer)
