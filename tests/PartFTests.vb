@@ -442,3 +442,60 @@ Public Class PartFTestsBatchCosting
         Assert.Equal(425.0, New MasterService().ItemBatchCosting(Co.Code("Shirt"), Co.Code("Main Store"), #6/30/2024#, 10, "B-1"))
     End Sub
 End Class
+
+''' <summary>
+''' Serial-number reports on PartFCompany plus, as the voucher screen keeps them, serial T-1 also
+''' under Shirt on P/1 (MRP 999, first sale price 1,200) and Trouser's T-1 taken in again on MR/1
+''' (18th); item Jacket kept by serial, bought 2.5 on P/2 (20th) with serials J-1 and J-2 and moved
+''' 1 to Shop on ST/2 (21st) with J-1; item Cap kept by batch, bought 2.5 on P/3 (20th) with no batch.
+''' </summary>
+Public Class PartFTestsSerialReports
+    Implements IClassFixture(Of PartFCompany)
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly Runner As New ReportRunner()
+
+    Public Sub New(ByVal Fixture As PartFCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedMC = ""
+        If Co.Code.ContainsKey("Jacket") Then Return
+        For Each Name As String In {"Jacket", "Cap"}
+            Dim Itm As MasterConfig.udtMasterItem = MastersFixture.GarmentItem(Co, Name, 0, 1500.0)
+            Itm.SerialNoWise = (Name = "Jacket") : Itm.BatchWise = (Name = "Cap")
+            Assert.Equal("Saved", Co.Config.SetItemMaster(Itm, "Admin"))
+            Co.Code(Name) = Co.Config.AfterSaveMasterCode
+        Next
+        Co.Code("P/2") = VoucherFixture.SaveInv(Co, PURCHASE, "P/2", #6/20/2024#, Co.Code("Shyam and Sons"), Co.Code("GST Purchase"), {New Object() {Co.Code("Jacket"), 2.5, 1500.0}}, Nothing)
+        Co.Code("ST/2") = VoucherFixture.SaveInv(Co, STOCK_TRANSFER, "ST/2", #6/21/2024#, 0, 0, {New Object() {Co.Code("Jacket"), 1.0, 1500.0}}, Nothing, Co.Code("Shop"))
+        Co.Code("P/3") = VoucherFixture.SaveInv(Co, PURCHASE, "P/3", #6/20/2024#, Co.Code("Shyam and Sons"), Co.Code("GST Purchase"), {New Object() {Co.Code("Cap"), 2.5, 1500.0}}, Nothing)
+        For Each S As Object() In {New Object() {"P/1", PURCHASE, #6/15/2024#, "Shirt", "Main Store", "T-1", 999, 1200}, New Object() {"MR/1", MATERIAL_RECEIPT, #6/18/2024#, "Trouser", "Main Store", "T-1", 0, 0},
+                                   New Object() {"P/2", PURCHASE, #6/20/2024#, "Jacket", "Main Store", "J-1", 0, 0}, New Object() {"P/2", PURCHASE, #6/20/2024#, "Jacket", "Main Store", "J-2", 0, 0},
+                                   New Object() {"ST/2", STOCK_TRANSFER, #6/21/2024#, "Jacket", "Shop", "J-1", 0, 0}}
+            AccountingVoucherUDT.RunParamQuery("INSERT INTO ItemSerialNumer (VchCode, VchType, VchNo, Dated, SerialNo, ItemCode, MCCode, VchItemSN, GridSN, MainQty, MRP, SalePrice1, PostApprovalStatus) VALUES (?, ?, ?, ?, ?, ?, ?, 1, 1, 1, ?, ?, 1)",
+                New Object() {Co.Code(S(0)), S(1), S(0), S(2), S(5), Co.Code(S(3)), Co.Code(S(4)), S(6), S(7)})
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub DuplicateSerialsSumEachSerialOnceUpToTheDate()
+        ' Shown per serial: the bought quantity up to the date (sales left out), each row once. On
+        ' the 17th Trouser's T-1 has only P/1; supplier and MRP are asked for but not kept by the
+        ' company, so they take no column and the first sale price stays under its own.
+        Dim L = Runner.Run("SerialNoRepModule", "loadItemSerialNoDuplicate", 0, "ALL", 3, #6/17/2024#, 5, "Y", 8, "Y", 9, "Y", 13, "Y")
+        Assert.Equal("Item Name|Main Qty|Serial No|Main Qty|||", Columns(L))
+        Assert.Equal({"Shirt|1.00|T-1|1.00|1,200.00|0.00|0.00", "Trouser|1.00|T-1|1.00|0.00|0.00|0.00"}, Rows(L))
+        ' By the 30th MR/1 adds the second.
+        Assert.Equal({"Shirt|1.00|T-1|1.00", "Trouser|1.00|T-1|2.00"}, Rows(Runner.Run("SerialNoRepModule", "loadItemSerialNoDuplicate", 0, "ALL", 3, #6/30/2024#, 5, "Y")))
+    End Sub
+
+    <Fact>
+    Public Sub OnAccountEntriesListEveryUnmatchedQuantity()
+        ' P/2: 2.5 bought, 2 serials, 0.5 over. ST/2 moves 1 out and 1 in (0 in all) with 1 serial.
+        Dim L = Runner.Run("SerialNoRepModule", "loadOnAccSrNoEntry", 0, #6/20/2024#, 1, #6/30/2024#, 2, "ALL", 5, "N")
+        Assert.Equal({"20-06-2024||P/2|Shyam and Sons|Jacket|2.50||2.00|0.50", "21-06-2024||ST/2|Shop|Jacket|||1.00|-1.00"}, Rows(L))
+        Assert.Equal("|||||2.50||3.00|-0.50", String.Join("|", Runner.Footer.Take(L.Columns.Count)))
+        ' Cap's 2.5 has no batch at all.
+        Assert.Equal({"20-06-2024||P/3|Shyam and Sons|Cap|2.50||2.50"}, Rows(Runner.Run("BatchRepModule", "loadOnAccBatchEntry", 0, #6/20/2024#, 1, #6/30/2024#, 2, "ALL", 5, "N")))
+    End Sub
+End Class
