@@ -246,7 +246,9 @@ Partial Module StockValuationReport
                                 VRS.MoveNext()
                             End While
                         End If
-                        If avgrate <> 0 Then
+                        If cdblOPStock = 0 Then
+                            cdblStockValue = 0
+                        ElseIf avgrate <> 0 Then
                             cdblStockValue = cdblOPStock * avgrate
                         Else
                             cdblStockValue = pdblOPStockValue
@@ -586,7 +588,9 @@ Partial Module StockValuationReport
                                 VRS.MoveNext()
                             End While
                         End If
-                        If avgrate <> 0 Then
+                        If cdblOPStock = 0 Then
+                            cdblStockValue = 0
+                        ElseIf avgrate <> 0 Then
                             cdblStockValue = cdblOPStock * avgrate
                         Else
                             cdblStockValue = pdblOPStockValue
