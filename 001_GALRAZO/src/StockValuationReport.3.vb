@@ -297,10 +297,9 @@ Partial Module StockValuationReport
         End While
         dt1.Close()
 
-        ' The rate is total value divided by total quantity. With no rows at all, both totals stay
-        ' 0 and the rate is NaN.
+        ' The rate is total value divided by total quantity, 0 with no quantity.
         SS = dbl4
-        MRP = dbl4 / dbl2
+        MRP = If(dbl2 <> 0, dbl4 / dbl2, 0)
         MSTOCK = dbl2
         Return (MSTOCK & "," & MRP & "," & SS)
 

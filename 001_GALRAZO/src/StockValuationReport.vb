@@ -1852,9 +1852,8 @@ Partial Module StockValuationReport
         Loop
         TempDataRecorditems1.Close()
         Tempcode = PTotalCredit '' STOCK IN VALUE
-        ' With no items, both totals are 0 and the rate is 0/0, which gives NaN rather than an
-        ' error.
-        TempMasterName = PTotalCredit / BTotDebit '' RATE
+        ' With no quantity, the rate is 0.
+        TempMasterName = If(BTotDebit <> 0, PTotalCredit / BTotDebit, 0) '' RATE
         TempGrpName = BTotDebit '' STOCK IN Qty
         ' Returned as "quantity,rate,value". Each number is converted using the current culture,
         ' so a comma decimal separator adds extra commas to the text.
