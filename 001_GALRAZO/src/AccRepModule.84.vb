@@ -218,7 +218,7 @@ Partial Public Class AccRepModule
 					
 					ItemQurey = ItemQurey & " and (O1.mastercode2=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(3)), 11, 0) & ")"
 				ElseIf ReportFilters.Item(2) = "GROUP" Then 
-					mc = GroupNameMCList(CStr(ReportFilters.Item(4)))
+					mc = GroupNameMCList(CStr(ReportFilters.Item(3)))
 					ItemQurey = ItemQurey & " and (O1.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & mc & "-1))) "
 				ElseIf ReportFilters.Item(2) = "SELECTED" Then 
 					ItemQurey = ItemQurey & " and (O1.mastercode2 in (" & ReportOptions.TempSelectedMC & ")) "
@@ -241,7 +241,7 @@ Partial Public Class AccRepModule
             If ReportFilters.Item(2) = "ONE" Then
               QSt1 = QSt1 & " and T1.mastercode2=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(3)), 11, 0) & ""
             ElseIf ReportFilters.Item(2) = "GROUP" Then
-              parent = GroupNameMCList(CStr(ReportFilters.Item(4)))
+              parent = GroupNameMCList(CStr(ReportFilters.Item(3)))
               QSt1 = QSt1 & " and T1.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & parent & "-1)) "
             ElseIf ReportFilters.Item(2) = "SELECTED" Then
               QSt1 = QSt1 & " and T1.mastercode2 in (" & ReportOptions.TempSelectedMC & ") "
@@ -258,7 +258,7 @@ Partial Public Class AccRepModule
             If ReportFilters.Item(2) = "ONE" Then
               QSt1 = QSt1 & " and T1.mastercode2=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(3)), 11, 0) & ""
             ElseIf ReportFilters.Item(2) = "GROUP" Then
-              parent = GroupNameMCList(CStr(ReportFilters.Item(4)))
+              parent = GroupNameMCList(CStr(ReportFilters.Item(3)))
               QSt1 = QSt1 & " and T1.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & parent & "-1)) "
             ElseIf ReportFilters.Item(2) = "SELECTED" Then
               QSt1 = QSt1 & " and T1.mastercode2 in (" & ReportOptions.TempSelectedMC & ") "
@@ -274,7 +274,7 @@ Partial Public Class AccRepModule
             If ReportFilters.Item(2) = "ONE" Then
               QSt1 = QSt1 & " and T1.mccode=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(3)), 11, 0) & ""
             ElseIf ReportFilters.Item(2) = "GROUP" Then
-              parent = GroupNameMCList(CStr(ReportFilters.Item(4)))
+              parent = GroupNameMCList(CStr(ReportFilters.Item(3)))
               QSt1 = QSt1 & " and T1.mccode in (select code from master1 where mastertype=11 and parentgrp in (" & parent & "-1)) "
             ElseIf ReportFilters.Item(2) = "SELECTED" Then
               QSt1 = QSt1 & " and T1.mccode in (" & ReportOptions.TempSelectedMC & ") "
@@ -331,7 +331,7 @@ Partial Public Class AccRepModule
 								ElseIf ReportFilters.Item(2) = "ALL" Then 
 									ItemQurey = ItemQurey & " "
 								ElseIf ReportFilters.Item(2) = "GROUP" Then 
-									ItemQurey = ItemQurey & " and code in (" & GroupNameMCList(CStr(ReportFilters.Item(4))) & "- 1 ) "
+									ItemQurey = ItemQurey & " and code in (" & GroupNameMCList(CStr(ReportFilters.Item(3))) & "- 1 ) "
 								ElseIf ReportFilters.Item(2) = "SELECTED" Then 
 									ItemQurey = ItemQurey & " and code in (" & ReportOptions.TempSelectedMC & ") "
 								End If
@@ -444,7 +444,7 @@ Partial Public Class AccRepModule
 			If ReportFilters.Item(2) = "ONE" Then
 				MCItemsWiseQry = MCItemsWiseQry & " and (O1.mastercode2=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(3)), 11, 0) & ")"
 			ElseIf ReportFilters.Item(2) = "GROUP" Then 
-				parent = GroupNameMCList(CStr(ReportFilters.Item(4)))
+				parent = GroupNameMCList(CStr(ReportFilters.Item(3)))
 				MCItemsWiseQry = MCItemsWiseQry & " and (O1.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & parent & "-1))) "
 			ElseIf ReportFilters.Item(2) = "SELECTED" Then 
 				MCItemsWiseQry = MCItemsWiseQry & " and (O1.mastercode2 in (" & ReportOptions.TempSelectedMC & ")) "
@@ -465,7 +465,7 @@ Partial Public Class AccRepModule
 					If ReportFilters.Item(2) = "ONE" Then
 						QSt2 = QSt2 & " and T1.mastercode2=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(3)), 11, 0) & ""
 					ElseIf ReportFilters.Item(2) = "GROUP" Then
-						parent = GroupNameMCList(CStr(ReportFilters.Item(4)))
+						parent = GroupNameMCList(CStr(ReportFilters.Item(3)))
 						QSt2 = QSt2 & " and T1.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & parent & "-1)) "
 					ElseIf ReportFilters.Item(2) = "SELECTED" Then
 						QSt2 = QSt2 & " and T1.mastercode2 in (" & ReportOptions.TempSelectedMC & ") "
@@ -482,7 +482,7 @@ Partial Public Class AccRepModule
 					If ReportFilters.Item(2) = "ONE" Then
 						QSt2 = QSt2 & " and T1.mastercode2=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(3)), 11, 0) & ""
 					ElseIf ReportFilters.Item(2) = "GROUP" Then
-						parent = GroupNameMCList(CStr(ReportFilters.Item(4)))
+						parent = GroupNameMCList(CStr(ReportFilters.Item(3)))
 						QSt2 = QSt2 & " and T1.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & parent & "-1)) "
 					ElseIf ReportFilters.Item(2) = "SELECTED" Then
 						QSt2 = QSt2 & " and T1.mastercode2 in (" & ReportOptions.TempSelectedMC & ") "
@@ -498,7 +498,7 @@ Partial Public Class AccRepModule
 					If ReportFilters.Item(2) = "ONE" Then
 						QSt2 = QSt2 & " and T1.mccode=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(3)), 11, 0) & ""
 					ElseIf ReportFilters.Item(2) = "GROUP" Then
-						parent = GroupNameMCList(CStr(ReportFilters.Item(4)))
+						parent = GroupNameMCList(CStr(ReportFilters.Item(3)))
 						QSt2 = QSt2 & " and T1.mccode in (select code from master1 where mastertype=11 and parentgrp in (" & parent & "-1)) "
 					ElseIf ReportFilters.Item(2) = "SELECTED" Then
 						QSt2 = QSt2 & " and T1.mccode in (" & ReportOptions.TempSelectedMC & ") "
@@ -553,7 +553,7 @@ Partial Public Class AccRepModule
 							ElseIf ReportFilters.Item(2) = "ALL" Then 
 								MCQry = MCQry & " "
 							ElseIf ReportFilters.Item(2) = "GROUP" Then 
-								MCQry = MCQry & " and code in (" & GroupNameMCList(CStr(ReportFilters.Item(4))) & "- 1 ) "
+								MCQry = MCQry & " and code in (" & GroupNameMCList(CStr(ReportFilters.Item(3))) & "- 1 ) "
 							ElseIf ReportFilters.Item(2) = "SELECTED" Then 
 								MCQry = MCQry & " and code in (" & ReportOptions.TempSelectedMC & ") "
 							End If
