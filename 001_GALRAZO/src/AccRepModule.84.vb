@@ -331,7 +331,7 @@ Partial Public Class AccRepModule
 								ElseIf ReportFilters.Item(2) = "ALL" Then 
 									ItemQurey = ItemQurey & " "
 								ElseIf ReportFilters.Item(2) = "GROUP" Then 
-									ItemQurey = ItemQurey & " and code in (" & GroupNameMCList(CStr(ReportFilters.Item(3))) & "- 1 ) "
+									ItemQurey = ItemQurey & " and parentgrp in (" & GroupNameMCList(CStr(ReportFilters.Item(3))) & "- 1 ) "
 								ElseIf ReportFilters.Item(2) = "SELECTED" Then 
 									ItemQurey = ItemQurey & " and code in (" & ReportOptions.TempSelectedMC & ") "
 								End If
@@ -553,7 +553,7 @@ Partial Public Class AccRepModule
 							ElseIf ReportFilters.Item(2) = "ALL" Then 
 								MCQry = MCQry & " "
 							ElseIf ReportFilters.Item(2) = "GROUP" Then 
-								MCQry = MCQry & " and code in (" & GroupNameMCList(CStr(ReportFilters.Item(3))) & "- 1 ) "
+								MCQry = MCQry & " and parentgrp in (" & GroupNameMCList(CStr(ReportFilters.Item(3))) & "- 1 ) "
 							ElseIf ReportFilters.Item(2) = "SELECTED" Then 
 								MCQry = MCQry & " and code in (" & ReportOptions.TempSelectedMC & ") "
 							End If

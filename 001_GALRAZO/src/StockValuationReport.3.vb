@@ -224,7 +224,7 @@ Partial Module StockValuationReport
                 ElseIf reportArgs(2) = "ALL" Then
                     Str = Str & " "
                 ElseIf reportArgs(2) = "GROUP" Then
-                    Str = Str & " and code in (" & CreateGroupByList(reportArgs(3)) & "- 1 ) "
+                    Str = Str & " and parentgrp in (" & CreateGroupByList(reportArgs(3)) & "- 1 ) "
                 ElseIf reportArgs(2) = "SELECTED" Then
                     Str = Str & " and code in (" & ReportOptions.TempSelectedMC & ") "
                 End If

@@ -319,7 +319,7 @@ Partial Module StockValuationReport
                         ElseIf filters(3) = "ALL" Then
                             tranStr = tranStr & " "
                         ElseIf filters(3) = "GROUP" Then
-                            tranStr = tranStr & " and code in (" & GetParent_2(filters(4)) & "- 1 ) "
+                            tranStr = tranStr & " and parentgrp in (" & GetParent_2(filters(4)) & "- 1 ) "
                         ElseIf filters(3) = "SELECTED" Then
                             tranStr = tranStr & " and code in (" & ReportControl.TempSelectedMC & ") "
                         End If
@@ -653,7 +653,7 @@ Partial Module StockValuationReport
                         ElseIf filters(3) = "ALL" Then
                             tranStr = tranStr & " "
                         ElseIf filters(3) = "GROUP" Then
-                            tranStr = tranStr & " and code in (" & GetParent_2(filters(4)) & "- 1 ) "
+                            tranStr = tranStr & " and parentgrp in (" & GetParent_2(filters(4)) & "- 1 ) "
                         ElseIf filters(3) = "SELECTED" Then
                             tranStr = tranStr & " and code in (" & ReportControl.TempSelectedMC & ") "
                         End If

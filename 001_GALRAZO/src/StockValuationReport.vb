@@ -1781,7 +1781,7 @@ Partial Module StockValuationReport
                 ElseIf ArrayCription(2) = "ALL" Then
                     SqlstrBundle = SqlstrBundle & " "
                 ElseIf ArrayCription(2) = "GROUP" Then
-                    SqlstrBundle = SqlstrBundle & " and code in (" & GetGroupCodeList(ArrayCription(3)) & "- 1 ) "
+                    SqlstrBundle = SqlstrBundle & " and parentgrp in (" & GetGroupCodeList(ArrayCription(3)) & "- 1 ) "
                 ElseIf ArrayCription(2) = "SELECTED" Then
                     SqlstrBundle = SqlstrBundle & " and code in (" & ReportOptions.TempSelectedMC & ") "
                 End If
