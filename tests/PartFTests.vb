@@ -499,3 +499,70 @@ Public Class PartFTestsSerialReports
         Assert.Equal({"20-06-2024||P/3|Shyam and Sons|Cap|2.50||2.50"}, Rows(Runner.Run("BatchRepModule", "loadOnAccBatchEntry", 0, #6/20/2024#, 1, #6/30/2024#, 2, "ALL", 5, "N")))
     End Sub
 End Class
+
+''' <summary>
+''' Closing stock values of the opening stock and monthly summary reports, on the working company
+''' (CompanyFixture.MakeWorking) with, saved through MasterConfig, unit Pcs, item group Hardware,
+''' store group Outlets and in it store Shop, parties Ram Traders and Shyam and Sons, and items Nut
+''' (opening 10 in Main Store and 4 in Shop, at 50) and Bolt (5 in Main Store at 10); through
+''' InventryVoucherUDT, regenerated as the program regenerates a saved voucher, in June 2024: into
+''' Main Store P/1 (5th) 10 Nut at 60 and P/2 (10th) 5 Nut at 70, out S/1 (20th) 12 Nut at 80 and
+''' S/2 (21st) 5 Bolt at 12, and out of Shop S/3 (22nd) 1 Nut at 80.
+''' </summary>
+Public Class PartFStockValuationTests
+    Private ReadOnly Runner As New ReportRunner()
+
+    <Fact>
+    Public Sub ClosingValuesFollowTheStoreGroupAndTheCostingMethod()
+        Dim Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        Using Fx As New CompanyFixture
+            Dim Co As New MastersFixture.MastersCompany With {.Config = Fx.Config, .Code = Fx.MakeWorking()}
+            AppGlobals.LoadCompanySettings()
+            Dim C As MasterConfig = Co.Config
+            Dim Save = Sub(Name As String, Ack As String)
+                           Assert.Equal("Saved", Ack) : Co.Code(Name) = C.AfterSaveMasterCode
+                       End Sub
+            Save("Pcs", C.SetUnitMaster(New MasterConfig.udtMasterUnit With {.Name = "Pcs", .PrintName = "Pcs"}, "Admin"))
+            Save("Hardware", C.SetItemGrpMaster(New MasterConfig.udtMasterItemGrp With {.Name = "Hardware", .PrimaryGrp = True}, "Admin"))
+            Save("Outlets", C.SetMCGrpMaster(New MasterConfig.udtMasterMCGrp With {.Name = "Outlets", .PrimaryGrp = True}, "Admin"))
+            Save("Shop", C.SetMCMaster(New MasterConfig.udtMasterMC With {.Name = "Shop", .PrintName = "Shop", .Group = Co.Code("Outlets"), .ReflectBSheet = True}, "Admin"))
+            Save("Ram Traders", C.SetAccountMaster(New MasterConfig.udtMasterAcc With {.Name = "Ram Traders", .PrintName = "Ram Traders", .UnderGrp = 116}, "Admin"))
+            Save("Shyam and Sons", C.SetAccountMaster(New MasterConfig.udtMasterAcc With {.Name = "Shyam and Sons", .PrintName = "Shyam and Sons", .UnderGrp = 117}, "Admin"))
+            Dim Nut As New MasterConfig.udtMasterItem With {.Name = "Nut", .PrintName = "Nut", .UnderGrp = Co.Code("Hardware"), .MainUnit = Co.Code("Pcs"), .TaxCategory = Co.Code("GST 12%"),
+                                                           .MaintainStk = True, .MainOpnStkValue = 14, .MainOpnBal = 700}
+            Nut.OpnItm = {New MasterConfig.udtMasterOpnItem With {.MC = Co.Code("Main Store"), .MainQty = 10, .Amt = 500}, New MasterConfig.udtMasterOpnItem With {.MC = Co.Code("Shop"), .MainQty = 4, .Amt = 200}}
+            Save("Nut", C.SetItemMaster(Nut, "Admin"))
+            Dim Bolt As New MasterConfig.udtMasterItem With {.Name = "Bolt", .PrintName = "Bolt", .UnderGrp = Co.Code("Hardware"), .MainUnit = Co.Code("Pcs"), .TaxCategory = Co.Code("GST 12%"),
+                                                            .MaintainStk = True, .MainOpnStkValue = 5, .MainOpnBal = 50}
+            Bolt.OpnItm = {New MasterConfig.udtMasterOpnItem With {.MC = Co.Code("Main Store"), .MainQty = 5, .Amt = 50}}
+            Save("Bolt", C.SetItemMaster(Bolt, "Admin"))
+            For Each V As Object() In {New Object() {PURCHASE, "P/1", #6/5/2024#, "Shyam and Sons", 10.0, 60.0, "Nut"}, New Object() {PURCHASE, "P/2", #6/10/2024#, "Shyam and Sons", 5.0, 70.0, "Nut"},
+                                       New Object() {SALE, "S/1", #6/20/2024#, "Ram Traders", 12.0, 80.0, "Nut"}, New Object() {SALE, "S/2", #6/21/2024#, "Ram Traders", 5.0, 12.0, "Bolt"},
+                                       New Object() {SALE, "S/3", #6/22/2024#, "Ram Traders", 1.0, 80.0, "Nut", "Shop"}}
+                Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, V(0), V(1), V(2), Co.Code(V(3)), If(V(0) = SALE, Co.Code("Local Sale"), Co.Code("Local Purchase")), {New Object() {Co.Code(V(6)), V(4), V(5)}}, Nothing)
+                H.SeriesCode = 4000 + V(0)
+                If V.Length > 7 Then H.MatCent = Co.Code(V(7)) : H.GridInfo(0).MatCentCode = H.MatCent : H.GridInfo(0).udtVchItemMCBinRef(0).MCCode = H.MatCent
+                Call New ExternalVoucherUDT().AfterSaveRegenerate(New InventryVoucherUDT().SaveInvVoucher(H, V(0), Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True), V(0), H)
+            Next
+            ' Store group Outlets is Shop alone: Nut's 4 less S/3's 1, at 50.
+            Assert.Equal({"Hardware|3.00|Units|50.00|150.00", "->   Nut|3.00|Pcs|50.00|150.00"},
+                         Rows(Runner.Run("AccRepModule", "loadOpeningStockHierarchical", 0, "ALL", 2, "GROUP", 3, "Outlets", 4, #6/30/2024#, 5, "name", 6, "Y", 7, "Y", 8, "N")))
+            ' The monthly summary's closing values (its Amount lines), Bolt's then Nut's, costed as
+            ' the company's settings screen sets it.
+            Dim Closing = Function(Method As Integer, Store As Object()) As String
+                              DatabaseHandles.Connection2.Execute("UPDATE Configuration2 SET V1 = " & Method & " WHERE MasterCode = 6 AND MasterType = 6")
+                              AppGlobals.LoadCompanySettings()
+                              Dim L = Runner.Run("InvRepModule", "loadMonthlySummaryHorizontal", New Object() {0, "ALL", 6, "June", 7, "June", 8, "Name", 9, "Main", 10, "Y"}.Concat(Store).ToArray())
+                              Return String.Join("|", L.Items.Cast(Of Windows.Forms.ListViewItem).Where(Function(I) I.SubItems(1).Text = "Amount").Select(Function(I) I.SubItems(L.Columns.Count - 1).Text))
+                          End Function
+            ' First in, first out: Nut's 16 left are P/2's 5 at 70, P/1's 10 at 60 and 1 of the
+            ' opening at 50; in Outlets, 3 of Shop's opening at 50. Bolt has none left.
+            Assert.Equal("0.00|1,000.00", Closing(0, {3, "ALL"}))
+            Assert.Equal("150.00", Closing(0, {3, "GROUP", 4, "Outlets"}))
+            ' At the last purchase rate: Nut 16 at 70; Bolt, with none left and no purchase, 0.
+            Assert.Equal("0.00|1,120.00", Closing(1, {3, "ALL"}))
+        End Using
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+End Class
