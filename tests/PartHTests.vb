@@ -477,7 +477,7 @@ Public Class PartHTests
         List = Run("VATReportModule", "LoadVATReports_VATAnnaxure13", 0, F, 1, T, 2, "Debitor Annaxure")
         Assert.Equal("Debitor Annaxure", Labels("LableHading").Text)
         List = Run("VATReportModule", "LoadVATReports_VATAnnaxure13creditor", 0, F, 1, T, 2, "0")
-        Assert.Equal("|Party Purchase and Balances Under 1,00,000.00|700.00|0.00|0.00|0.00|16,200.00|16,200.00|13,794.00", Row(List, 0))
+        Assert.Equal("|Party Purchase and Balances Under 1,00,000.00|700.00|0.00|0.00|16,200.00|0.00|16,200.00|13,794.00", Row(List, 0))
         List = Run("VATReportModule", "LoadVATReports_VATAnnaxure13combined", 0, F, 1, T, 2, "0")
         Assert.StartsWith("|Party Sales/Purchase and Balances Under 1,00,000.00|2,200.00|", Row(List, 0))
 

@@ -149,17 +149,17 @@ Partial Public Class VATReportModule
                     ' and 0 means goods. Any other taxcattype is not counted in any bucket.
                     If rs1.Fields("Captype").Value <> 0 Then
                         If rs1.Fields("taxcattype").Value = 1 Then 'Service Capital Goods Purchase Values From Customers
-                            PurchasesFromCompoValue = PurchasesFromCompoValue + RowPuchAmt
+                            serpurch = serpurch + RowPuchAmt
 
                         ElseIf rs1.Fields("taxcattype").Value = 0 Then 'Goods Capital Goods Purchase Values From Customers
-                            PurchasesFromOthersVatAddTax = PurchasesFromOthersVatAddTax + RowPuchAmt
+                            PurchasesFromUnregVatAddTax = PurchasesFromUnregVatAddTax + RowPuchAmt
                         End If
                     Else
                         If rs1.Fields("taxcattype").Value = 1 Then 'Service Goods Purchase Values From Customers
-                            serpurch = serpurch + RowPuchAmt
+                            PurchasesFromCompoValue = PurchasesFromCompoValue + RowPuchAmt
 
                         ElseIf rs1.Fields("taxcattype").Value = 0 Then 'GOODS Goods Purchase Values From Customers
-                            PurchasesFromUnregVatAddTax = PurchasesFromUnregVatAddTax + RowPuchAmt
+                            PurchasesFromOthersVatAddTax = PurchasesFromOthersVatAddTax + RowPuchAmt
                         End If
 
                     End If

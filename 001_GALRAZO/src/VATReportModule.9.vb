@@ -162,9 +162,9 @@ Partial Public Class VATReportModule
                         End If
                     End If
                     If Rs1("vchtype").Value = 2 Or Rs1("vchtype").Value = 10 Then
-                        ' A nonzero Captype goes to the Others columns and zero goes to the
+                        ' A zero Captype goes to the Others columns and a nonzero one to the
                         ' Capital columns.
-                        If Rs1("Captype").Value <> 0 Then
+                        If Rs1("Captype").Value = 0 Then
                             If Rs1("taxcattype").Value = 1 Then
                                 serpurchot = serpurchot + puchamt10lt
                             ElseIf Rs1("taxcattype").Value = 0 Then
