@@ -223,7 +223,7 @@ Partial Public Class VATReportModule
             End If
 
             If WrtDirectly = True Then
-                SubItem(0) = rs.Fields("pan").Value
+                If IsDBNull(rs.Fields("pan").Value) = False Then SubItem(0) = rs.Fields("pan").Value
                 SubItem(1) = MasterFunc.MasterCode2Name(rs.Fields("Partycode").Value)
                 SubItem(2) = FormatAmount(PurchasesOpeningValue, 2)
                 ' A blank footer cell is seeded with 0 first. The footer holds formatted strings,

@@ -234,7 +234,7 @@ Partial Public Class VATReportModule
                 ' chosen range.
                 If saletot > 100000 Or puchamt > 100000 Or opnbal > 100000 Or clsbal > 100000 Then glamt10l = True
                 If glamt10l = True Then
-                    rowarray(0) = Rs("pan").Value
+                    If IsDBNull(Rs("pan").Value) = False Then rowarray(0) = Rs("pan").Value
                     rowarray(1) = MasterNames.MasterCode2Name(Rs("Partycode").Value)
                     rowarray(2) = FormatAmount(opnbal, 2)
                     ' A blank footer cell is seeded with 0 so CDbl can parse it. Each total is
