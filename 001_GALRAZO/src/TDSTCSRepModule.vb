@@ -718,7 +718,7 @@ Public Class TDSTCSRepModule
                     MProp2(1) = ("")
                     MProp2(2) = ("")
 
-                    If Len(Rs2.Fields("panno").Value) = 0 Then
+                    If IsDBNull(Rs2.Fields("panno").Value) OrElse Len(Rs2.Fields("panno").Value) = 0 Then
                         MProp2(2) = ("")
                     Else
                         MProp2(2) = "PAN : " & Rs2.Fields("panno").Value
