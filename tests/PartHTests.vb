@@ -984,3 +984,57 @@ Public Class PartHTestsSaleAnalysesPrices
         Assert.Equal("Shirt|Pcs|8.00|1.00|7.00|4,831.50|600.00|4,231.50|604.50", RowOf(L, "Shirt"))
     End Sub
 End Class
+
+''' <summary>
+''' HReportsCompany plus July 2024 receipts with TCS at 0.1%: Ram Traders R/11 3-Jul 30,00,000,
+''' R/12 10-Jul 25,00,000, R/13 20-Jul 10,00,000; Shyam and Sons R/14 5-Jul 10,00,000, R/15
+''' 15-Jul 20,00,000.
+''' </summary>
+Public Class HTcsReceiptsCompany
+    Inherits HReportsCompany
+
+    Public Sub New()
+        For Each R As Object() In {New Object() {"R/11", #7/3/2024#, "Ram Traders", 3000000.0}, New Object() {"R/12", #7/10/2024#, "Ram Traders", 2500000.0},
+                                   New Object() {"R/13", #7/20/2024#, "Ram Traders", 1000000.0}, New Object() {"R/14", #7/5/2024#, "Shyam and Sons", 1000000.0},
+                                   New Object() {"R/15", #7/15/2024#, "Shyam and Sons", 2000000.0}}
+            Dim Party As Long = Co.Code(R(2))
+            Dim Tcs As New AccountingVoucherUDT.udtAccTCS
+            Tcs.Method = 1 : Tcs.RefNo = R(0) : Tcs.MasterCode1 = Party : Tcs.MasterCode2 = Party : Tcs.EntryDate = R(1) : Tcs.DateOfCredit = R(1)
+            Tcs.VchAmt = R(3) : Tcs.TCSRate = 0.1 : Tcs.TCSAmt = R(3) / 1000 : Tcs.OtherAmt = R(3) + R(3) / 1000
+            VoucherFixture.SaveAcc(Co, RECEIPT, R(0), R(1), {New Object() {Co.Code("Cash"), -CDbl(R(3))}, New Object() {Party, CDbl(R(3))}}, Nothing, 0, Nothing, {Tcs})
+        Next
+    End Sub
+End Class
+
+''' <summary>The TCS threshold and the annexure's purchase columns on HTcsReceiptsCompany.</summary>
+Public Class PartHTestsTcsThreshold
+    Implements IClassFixture(Of HTcsReceiptsCompany), IDisposable
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly R As New ReportRunner()
+
+    Public Sub New(ByVal Fixture As HTcsReceiptsCompany)
+        Dim C As New Globalization.CultureInfo("en-IN")
+        C.DateTimeFormat.ShortDatePattern = "dd-MMM-yyyy"
+        Threading.Thread.CurrentThread.CurrentCulture = C
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub EligibleReceiptIsEachPartysPeriodTotalAboveTheThreshold()
+        ' July: Ram Traders 65,00,000 on three dates, 15,00,000 above the 50,00,000 threshold;
+        ' Shyam and Sons 30,00,000 on two, below it. TCS collected: all of the party's rows, June's 4040 too.
+        Dim L As Windows.Forms.ListView = R.Run("TDSTCSRepModule", "loadRecieptsEligibleForTCS", 0, #7/1/2024#, 1, #7/31/2024#)
+        Assert.Equal({"|Ram Traders|65,00,000.00|65,00,000.00|15,00,000.00|0.10||65,10,540.00", "|Shyam and Sons|30,00,000.00|30,00,000.00|0.00|0.10||30,03,000.00"}, Rows(L).OrderBy(Function(S) S).ToArray())
+        Assert.Equal({"95,00,000.00", "15,00,000.00"}, {R.Footer(2), R.Footer(4)})
+    End Sub
+
+    <Fact>
+    Public Sub CombinedAnnexurePutsPlainPurchasesUnderOthers()
+        ' June: Shyam and Sons' goods purchases (16,200), of no capital purchase type, under Goods Purchase Others.
+        Dim L As Windows.Forms.ListView = R.Run("VATReportModule", "LoadVATReports_VATAnnaxure13combined", 0, #6/1/2024#, 1, #6/30/2024#, 2, "0")
+        Assert.StartsWith("|Party Sales/Purchase and Balances Under 1,00,000.00|2,200.00|0.00|0.00|16,200.00|0.00|16,200.00|", Row(L, 0))
+    End Sub
+End Class
