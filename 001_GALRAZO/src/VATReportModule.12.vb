@@ -258,9 +258,7 @@ Partial Public Class VATReportModule
                     advc_total = advc_total + 1
                     tot_row(advc_total) = CType(Rs_Bil.Fields("item_name").Value, String)
                     advc_total = advc_total + 1
-                    ' In the combined view the Item Tax Rate column always shows 0.00, whichever
-                    ' rate caused the row to be listed.
-                    tot_row(advc_total) = AmountFormat(CType(0, Double), 2)
+                    tot_row(advc_total) = AmountFormat(locttaxrt, 2)
                     advc_total = advc_total + 1
                     tot_row(advc_total) = AmountFormat(CType(ItemTaxRate1, Double), 2)
                     advc_total = advc_total + 1
