@@ -104,7 +104,9 @@ Partial Public Class VATReportModule
             FieldCnt = 0
             ' A row is listed only when both conditions hold: the rates differ and the row is
             ' local.
-            If ADORec.Fields("Itemtax_rate").Value <> ADORec.Fields("taxrate").Value And ADORec.Fields("localinterstate").Value = 0 Then
+            Dim ItemTaxRate As Double = 0
+            If Not IsDBNull(ADORec.Fields("Itemtax_rate").Value) Then ItemTaxRate = ADORec.Fields("Itemtax_rate").Value
+            If ItemTaxRate <> ADORec.Fields("taxrate").Value And ADORec.Fields("localinterstate").Value = 0 Then
 
                 If GlobalVars.Comp_CompanyDateType = MiladiDate And GlobalVars.DateSettingRomanout = False Then
                     SFields(FieldCnt) = DateToString(CDate(ADORec.Fields("dated").Value))
@@ -121,7 +123,7 @@ Partial Public Class VATReportModule
                 FieldCnt = FieldCnt + 1
 
 
-                SFields(FieldCnt) = GetAmountDecimalString(ADORec.Fields("Itemtax_rate").Value, 2)
+                SFields(FieldCnt) = GetAmountDecimalString(ItemTaxRate, 2)
                 FieldCnt = FieldCnt + 1
                 SFields(FieldCnt) = GetAmountDecimalString(ADORec.Fields("taxrate").Value, 2)
                 FieldCnt = FieldCnt + 1
@@ -268,7 +270,7 @@ Partial Public Class VATReportModule
                 FieldCnt = FieldCnt + 1
 
 
-                SFields(FieldCnt) = GetAmountDecimalString(ADORec.Fields("Itemtax_rate").Value, 2)
+                SFields(FieldCnt) = GetAmountDecimalString(If(IsDBNull(ADORec.Fields("Itemtax_rate").Value), 0, ADORec.Fields("Itemtax_rate").Value), 2)
                 FieldCnt = FieldCnt + 1
                 SFields(FieldCnt) = GetAmountDecimalString(ADORec.Fields("taxrate").Value, 2)
                 FieldCnt = FieldCnt + 1

@@ -183,7 +183,7 @@ Partial Public Class VATReportModule
                     advc_total = advc_total + 1
                     tot_row(advc_total) = CType(Rs_Bil.Fields("item_name").Value, String)
                     advc_total = advc_total + 1
-                    tot_row(advc_total) = AmountFormat(CType(Rs_Bil.Fields("Itemtax_rate").Value, Double), 2)
+                    tot_row(advc_total) = AmountFormat(If(IsDBNull(Rs_Bil.Fields("Itemtax_rate").Value), 0, Rs_Bil.Fields("Itemtax_rate").Value), 2)
                     advc_total = advc_total + 1
                     tot_row(advc_total) = AmountFormat(CType(Rs_Bil.Fields("taxrate").Value, Double), 2)
                     advc_total = advc_total + 1
