@@ -1038,3 +1038,84 @@ Public Class PartHTestsTcsThreshold
         Assert.StartsWith("|Party Sales/Purchase and Balances Under 1,00,000.00|2,200.00|0.00|0.00|16,200.00|0.00|16,200.00|", Row(L, 0))
     End Sub
 End Class
+
+''' <summary>
+''' HWorkingCompany plus items Chalk (Zero Rated) and Slate (no tax category), and in August 2024:
+''' S/5 5-Aug (2 Pen at 75000, 1,50,000 to Asha Buyers), P/5 6-Aug Central (10 Chalk at 20), PR/3
+''' 7-Aug Central (the 10 Chalk back), P/6 8-Aug (5 Slate at 10) and S/6 9-Aug (1 Slate at 20), the
+''' Slate lines taxed by hand at 6% + 6%.
+''' </summary>
+Public Class HAugustCompany
+    Inherits HWorkingCompany
+
+    Public Sub New()
+        For Each I As String() In {New String() {"Chalk", "Zero Rated"}, New String() {"Slate", ""}}
+            Dim Itm As New MasterConfig.udtMasterItem
+            Itm.Name = I(0) : Itm.PrintName = I(0) : Itm.UnderGrp = Co.Code("Stationery") : Itm.MainUnit = Co.Code("Pcs") : Itm.MaintainStk = True
+            If I(1) <> "" Then Itm.TaxCategory = Co.Code(I(1))
+            Assert.Equal("Saved", Config.SetItemMaster(Itm, "Admin"))
+            Co.Code(I(0)) = Config.AfterSaveMasterCode
+        Next
+        Dim Chalk As Long = Co.Code("Chalk"), Slate As Long = Co.Code("Slate")
+        For Each V As Object() In {New Object() {SALE, "S/5", #8/5/2024#, New Object() {New Object() {Co.Code("Pen"), 2.0, 75000.0}}, "Local"},
+                                   New Object() {PURCHASE, "P/5", #8/6/2024#, New Object() {New Object() {Chalk, 10.0, 20.0}}, "Central"},
+                                   New Object() {PURCHASE_RETURN, "PR/3", #8/7/2024#, New Object() {New Object() {Chalk, 10.0, 20.0}}, "Central"},
+                                   New Object() {PURCHASE, "P/6", #8/8/2024#, New Object() {New Object() {Slate, 5.0, 10.0}}, "Local"},
+                                   New Object() {SALE, "S/6", #8/9/2024#, New Object() {New Object() {Slate, 1.0, 20.0}}, "Local"}}
+            Dim Selling As Boolean = V(0) = SALE
+            Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, V(0), V(1), V(2), Co.Code(If(Selling, "Asha Buyers", "Gita Mills")), Co.Code(V(4) & If(Selling, " Sale", " Purchase")), V(3), Nothing)
+            With H.GridInfo(0)
+                If .ItemCode = Slate Then .CGSTPer = 6 : .SGSTPer = 6 : .CGSTAmt = .Amount * 0.06 : .SGSTAmt = .CGSTAmt : .NetAmt = .AmtBeforeTax + .CGSTAmt + .SGSTAmt
+            End With
+            H.Rectype = Const_Management.GetVchRectypeID(V(0), "Fixed Mode", "").newRectypeID
+            Call New InventryVoucherUDT().SaveInvVoucher(H, V(0), Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        Next
+    End Sub
+End Class
+
+''' <summary>Tax reports on HAugustCompany.</summary>
+Public Class PartHAugustTests
+    Implements IClassFixture(Of HAugustCompany), IDisposable
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly R As New ReportRunner()
+    Private ReadOnly AugF As Date = #8/1/2024#, AugT As Date = #8/31/2024#
+
+    Public Sub New(ByVal Fixture As HAugustCompany)
+        Dim C As New Globalization.CultureInfo("en-IN")
+        C.DateTimeFormat.ShortDatePattern = "dd-MMM-yyyy"
+        Threading.Thread.CurrentThread.CurrentCulture = C
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub AnnexureThirteenWeighsAPartyByThePeriodsSales()
+        ' July: Asha Buyers sold 1,400 (S/3 750, S/4 800, SR/1 150 back), opening 1,344 (S/1 336, S/2
+        ' 1,008) and closing 2,856, all under the limit; S/5's 1,50,000 falls in August.
+        Dim L As Windows.Forms.ListView = R.Run("VATReportModule", "LoadVATReports_VATAnnaxure13Debitor", 0, #7/1/2024#, 1, #7/31/2024#, 2, "0")
+        Assert.Equal({"|Party Sales and Balances Under 1,00,000.00|1,344.00|0.00|1,400.00|1,400.00|2,856.00"}, Rows(L))
+    End Sub
+
+    <Fact>
+    Public Sub InvalidTaxRateListsShowTheItemsOwnRate()
+        ' June, combined: each item's local rate (its category's CGST) against the voucher's rate.
+        Dim L As Windows.Forms.ListView = R.Run("VATReportModule", "LoadVATReports_InvalidTaxRateSalecombined", 0, #6/1/2024#, 1, #6/30/2024#)
+        Assert.Equal({"05-06-2024|Sales|S/2|Ink|2.50|5.00|840.00|20.00", "05-06-2024|Sales|S/2|Pen|6.00|12.00|168.00|9.00"}, Rows(L))
+        L = R.Run("VATReportModule", "LoadVATReports_InvalidTaxRatePurchase", 0, #6/1/2024#, 1, #6/30/2024#, 2, "Combined")
+        Assert.Equal({"10-06-2024|Purchase|P/2|Pen|6.00|12.00|560.00|30.00"}, Rows(L))
+        ' August, local: Slate has no tax category, so its rate reads 0 against the 12 on P/6 and S/6.
+        L = R.Run("VATReportModule", "LoadVATReports_InvalidTaxRatePurchase", 0, AugF, 1, AugT, 2, "Local")
+        Assert.Equal({"08-08-2024|Purchase|P/6|Slate|0.00|12.00|56.00|3.00"}, Rows(L))
+        L = R.Run("VATReportModule", "LoadVATReports_InvalidTaxRateSaleLocal", 0, AugF, 1, AugT)
+        Assert.Equal({"05-08-2024|Sales|S/5|Pen|6.00|12.00|1,68,000.00|9,000.00", "09-08-2024|Sales|S/6|Slate|0.00|12.00|22.40|1.20"}, Rows(L))
+    End Sub
+
+    <Fact>
+    Public Sub PurchaseReturnBookCountsAZeroRatedImportOnce()
+        ' PR/3: 200 of Chalk at 0% back to an inter-state supplier, non-VAT only.
+        Dim L As Windows.Forms.ListView = R.Run("VATReportModule", "LoadVATRegister_PurchaseReturnBillWise", 0, AugF, 1, AugT, 4, "N")
+        Assert.Equal({"07-08-2024|PR/3|Gita Mills||200.00|200.00|0.00|0.00|0.00|0.00|0.00|0.00"}, Rows(L))
+    End Sub
+End Class
