@@ -433,7 +433,7 @@ Public Class PartHTests
         List = Run("VATReportModule", "LoadVATSummaries_Purchase", 0, F, 1, T, 2, "0", 3, "12")
         Assert.Equal("15-06-2024|P/1|Shyam and Sons|10,080.00|1,080.00|Main Store", Row(List, 0))
         List = Run("VATReportModule", "LoadVATSummaries_Sales", 0, F, 1, T, 2, "0", 3, "12")
-        Assert.Equal("4,928.00|264.00", Foot(3, 2))
+        Assert.Equal("4,928.00|528.00", Foot(3, 2))
 
         List = Run("VATReportModule", "LoadVATSummaries_PurchaseTypeWiseRegister", 0, F, 1, T, 2, "All")
         Assert.Equal("15-06-2024|P/1|Shyam and Sons|GST Purchase|19,240.00|19,040.00|17,000.00|1,020.00|1,220.00", Row(List, 0))

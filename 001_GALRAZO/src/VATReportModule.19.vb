@@ -260,7 +260,7 @@ Partial Public Class VATReportModule
         tmpsql = tmpsql + " (select name from Master1 as m where Code=gstsummary.PartyCode) as Account_name,"
         ' This scalar subquery has to yield at most one name per voucher for the query to run.
         tmpsql = tmpsql + " (select name from master1 where code in(select v2 from tran1 where tran1.vchcode=gstsummary.VchCode)) as material_center,"
-        tmpsql = tmpsql + "    SUM(actualamt) as sale_amt,SUM(cgstamt) as taxamt"
+        tmpsql = tmpsql + "    SUM(actualamt) as sale_amt,SUM(cgstamt+sgstamt+igstamt) as taxamt"
 
         ' ReportFilters(2) and (3) are pasted into the SQL as text. They must be numeric
         ' localinterstate and taxrate values like those stored in the Tag of the summary rows.
