@@ -435,8 +435,9 @@ Public Class PartHTests
         List = Run("VATReportModule", "LoadVATSummaries_Sales", 0, F, 1, T, 2, "0", 3, "12")
         Assert.Equal("4,928.00|528.00", Foot(3, 2))
 
+        ' Tax is CGST + SGST, and Other Amount the voucher's packing charge.
         List = Run("VATReportModule", "LoadVATSummaries_PurchaseTypeWiseRegister", 0, F, 1, T, 2, "All")
-        Assert.Equal("15-06-2024|P/1|Shyam and Sons|GST Purchase|19,240.00|19,040.00|17,000.00|1,020.00|1,220.00", Row(List, 0))
+        Assert.Equal("15-06-2024|P/1|Shyam and Sons|GST Purchase|19,240.00|19,040.00|17,000.00|2,040.00|200.00", Row(List, 0))
         List = Run("VATReportModule", "LoadVATSummaries_SaleTypeWiseRegister", 0, F, 1, T, 2, "ONE", 3, "GST Sale")
         Assert.Equal("16-06-2024|S/1|Ram Traders|GST Sale|5,700.00|5,600.00|5,000.00|600.00|100.00", Row(List, 0))
         Assert.Equal(0, Run("VATReportModule", "LoadVATSummaries_SaleTypeWiseRegister", 0, #7/1/2024#, 1, #7/31/2024#, 2, "All").Items.Count)

@@ -58,7 +58,7 @@ Partial Public Class VATReportModule
             TmpSql = TmpSql & " (select SUM(amount) from Tran1 where tran1.vchcode=GSTSummary.VchCode) as total_amt, "
             ' The loop reads these aliases by name, so renaming one means changing the matching
             ' Fields call. Purchase Amount is read from sale_amt.
-            TmpSql = TmpSql & " SUM(actualamt) as sale_amt,SUM(taxamt) as taxable_amt,SUM(cgstamt) as taxamt"
+            TmpSql = TmpSql & " SUM(actualamt) as sale_amt,SUM(taxamt) as taxable_amt,SUM(cgstamt+sgstamt+igstamt) as taxamt"
             TmpSql = TmpSql & " from GSTSummary where  vchtype in(2,10) "
             TmpSql = TmpSql & " and dated >= " & FormatDateForDatabase(CDate(ReportFilters.Item(0)), 0, False) & "  and dated <= " & FormatDateForDatabase(CDate(ReportFilters.Item(1)), 0, False) & ""
 
