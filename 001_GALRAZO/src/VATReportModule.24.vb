@@ -207,7 +207,7 @@ Partial Public Class VATReportModule
                 ' + 180) = 0.
                 If RSreport.Fields("vchtype").Value = 9 Then
 
-                    Calculated_Amt = RSreport.Fields("total_amt").Value - (amt3 + amt1)
+                    Calculated_Amt = IIf(IsDBNull(RSreport.Fields("total_amt").Value), 0, RSreport.Fields("total_amt").Value) - (amt3 + amt1)
                     strHeadArr(i) = funFormat(Calculated_Amt, objAppSettings.CurrencyDecimalPlace)
 
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then
@@ -219,7 +219,7 @@ Partial Public Class VATReportModule
                     ' For the other type, the raw taxable and tax are used and the result is
                     ' negated, so total 1180 with taxable 1000 and tax 180 gives -(1180 - 1180) =
                     ' 0.
-                    Calculated_Amt = RSreport.Fields("total_amt").Value - (amt4 + amt2)
+                    Calculated_Amt = IIf(IsDBNull(RSreport.Fields("total_amt").Value), 0, RSreport.Fields("total_amt").Value) - (amt4 + amt2)
                     strHeadArr(i) = funFormat(Calculated_Amt * -1, objAppSettings.CurrencyDecimalPlace)
 
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then
