@@ -149,7 +149,11 @@ Partial Public Class VATReportModule
 
                 ' The loop stops on the first record if reportAbort is already True on entry. This
                 ' method never sets it to False, so the caller must clear it before a load.
-                If GlobalVars.reportAbort = True Then Exit Sub
+                If GlobalVars.reportAbort = True Then
+                    MastList.EndUpdate()
+                    PrgressBar.Visible = False
+                    Exit Sub
+                End If
                 ' reccount starts at 1, so the bar reads 25 after the first of four records and
                 ' 100 at the last.
                 PrgressBar.Value = (reccount / subRecordSet.RecordCount) * 100
