@@ -1120,3 +1120,54 @@ Public Class PartHAugustTests
         Assert.Equal({"07-08-2024|PR/3|Gita Mills||200.00|200.00|0.00|0.00|0.00|0.00|0.00|0.00"}, Rows(L))
     End Sub
 End Class
+
+''' <summary>
+''' HWorkingCompany plus tax category Exempt (zero tax type 0), items Salt (Zero Rated, zero tax type
+''' 1) and Rice (Exempt), and S/5 of 5-Aug-2024 to Asha Buyers: 10 Salt at 20, 5 Rice at 60 and 1
+''' Pen at 150 (GST 12%).
+''' </summary>
+Public Class HZeroRateSaleCompany
+    Inherits HWorkingCompany
+
+    Public Sub New()
+        Dim Tax As New MasterConfig.udtMasterTaxCategory
+        Tax.Name = "Exempt" : Tax.ZeroTaxType = 0
+        Assert.Equal("Saved", Config.SetTaxCategoryMaster(Tax, "Admin"))
+        Co.Code("Exempt") = Config.AfterSaveMasterCode
+        For Each I As String() In {New String() {"Salt", "Zero Rated"}, New String() {"Rice", "Exempt"}}
+            Dim Itm As New MasterConfig.udtMasterItem
+            Itm.Name = I(0) : Itm.PrintName = I(0) : Itm.UnderGrp = Co.Code("Stationery") : Itm.MainUnit = Co.Code("Pcs") : Itm.TaxCategory = Co.Code(I(1)) : Itm.MaintainStk = True
+            Assert.Equal("Saved", Config.SetItemMaster(Itm, "Admin"))
+            Co.Code(I(0)) = Config.AfterSaveMasterCode
+        Next
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, SALE, "S/5", #8/5/2024#, Co.Code("Asha Buyers"), Co.Code("Local Sale"),
+            {New Object() {Co.Code("Salt"), 10.0, 20.0}, New Object() {Co.Code("Rice"), 5.0, 60.0}, New Object() {Co.Code("Pen"), 1.0, 150.0}}, Nothing)
+        H.Rectype = Const_Management.GetVchRectypeID(SALE, "Fixed Mode", "").newRectypeID
+        Call New InventryVoucherUDT().SaveInvVoucher(H, SALE, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+    End Sub
+End Class
+
+''' <summary>The VAT summary on HZeroRateSaleCompany, in August 2024.</summary>
+Public Class PartHTestsVATSummaryZeroRates
+    Implements IClassFixture(Of HZeroRateSaleCompany), IDisposable
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly R As New ReportRunner()
+
+    Public Sub New(ByVal Fixture As HZeroRateSaleCompany)
+        Dim C As New Globalization.CultureInfo("en-IN")
+        C.DateTimeFormat.ShortDatePattern = "dd-MMM-yyyy"
+        Threading.Thread.CurrentThread.CurrentCulture = C
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub EachZeroRateSaleRowTakesItsOwnZeroTaxType()
+        ' Rice's 300 is exempt and Salt's 200 nil rated; the sale total is 300 + 200 + Pen's 150.
+        Dim L As Windows.Forms.ListView = R.Run("VATReportModule", "LoadVATSummaries_VATSummary", 0, #8/1/2024#, 1, #8/31/2024#)
+        Assert.Equal({"Exempt|300.00|0.00|0.00|0.00|300.00|0.00", "Nill Rate|200.00|0.00|0.00|0.00|200.00|0.00"}, {RowOf(L, "Exempt"), RowOf(L, "Nill Rate")})
+        Assert.Equal(" Total |650.00|18.00|0.00|0.00|650.00|18.00", Row(L, L.Items.Count - 1))
+    End Sub
+End Class
