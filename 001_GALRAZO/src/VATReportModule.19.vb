@@ -306,7 +306,7 @@ Partial Public Class VATReportModule
 
             MasterArr(ColCnt) = Trim(rs.Fields("vchno").Value)
             ColCnt = ColCnt + 1
-            MasterArr(ColCnt) = rs!Account_name
+            If IsDBNull(rs!Account_name.Value) = False Then MasterArr(ColCnt) = rs!Account_name.Value
             ColCnt = ColCnt + 1
 
             If IsDBNull(rs!sale_amt) = False Then
@@ -326,7 +326,7 @@ Partial Public Class VATReportModule
             ColCnt = ColCnt + 1
 
 
-            MasterArr(ColCnt) = rs!material_center
+            If IsDBNull(rs!material_center.Value) = False Then MasterArr(ColCnt) = rs!material_center.Value
             ColCnt = ColCnt + 1
 
             Dim ListItems As New ListViewItem(MasterArr)
