@@ -1123,8 +1123,9 @@ End Class
 
 ''' <summary>
 ''' HWorkingCompany plus tax category Exempt (zero tax type 0), items Salt (Zero Rated, zero tax type
-''' 1) and Rice (Exempt), and S/5 of 5-Aug-2024 to Asha Buyers: 10 Salt at 20, 5 Rice at 60 and 1
-''' Pen at 150 (GST 12%).
+''' 1) and Rice (Exempt), S/5 of 5-Aug-2024 to Asha Buyers: 10 Salt at 20, 5 Rice at 60 and 1 Pen
+''' at 150 (GST 12%); and, their header naming no material centre, P/5 of 2-Sep-2024 from Gita Mills
+''' (2 Pen at 100) and S/6 of 5-Sep-2024 to Asha Buyers (1 Pen at 150).
 ''' </summary>
 Public Class HZeroRateSaleCompany
     Inherits HWorkingCompany
@@ -1144,10 +1145,15 @@ Public Class HZeroRateSaleCompany
             {New Object() {Co.Code("Salt"), 10.0, 20.0}, New Object() {Co.Code("Rice"), 5.0, 60.0}, New Object() {Co.Code("Pen"), 1.0, 150.0}}, Nothing)
         H.Rectype = Const_Management.GetVchRectypeID(SALE, "Fixed Mode", "").newRectypeID
         Call New InventryVoucherUDT().SaveInvVoucher(H, SALE, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        For Each V As Object() In {New Object() {PURCHASE, "P/5", #9/2/2024#, "Gita Mills", "Local Purchase", 2.0, 100.0}, New Object() {SALE, "S/6", #9/5/2024#, "Asha Buyers", "Local Sale", 1.0, 150.0}}
+            H = VoucherFixture.NewInvVoucher(Co, V(0), V(1), V(2), Co.Code(V(3)), Co.Code(V(4)), {New Object() {Co.Code("Pen"), V(5), V(6)}}, Nothing)
+            H.MatCent = 0 : H.Rectype = Const_Management.GetVchRectypeID(V(0), "Fixed Mode", "").newRectypeID
+            Call New InventryVoucherUDT().SaveInvVoucher(H, V(0), Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        Next
     End Sub
 End Class
 
-''' <summary>The VAT summary on HZeroRateSaleCompany, in August 2024.</summary>
+''' <summary>The VAT summary and its drill-downs on HZeroRateSaleCompany, in August and September 2024.</summary>
 Public Class PartHTestsVATSummaryZeroRates
     Implements IClassFixture(Of HZeroRateSaleCompany), IDisposable
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
@@ -1169,5 +1175,12 @@ Public Class PartHTestsVATSummaryZeroRates
         Dim L As Windows.Forms.ListView = R.Run("VATReportModule", "LoadVATSummaries_VATSummary", 0, #8/1/2024#, 1, #8/31/2024#)
         Assert.Equal({"Exempt|300.00|0.00|0.00|0.00|300.00|0.00", "Nill Rate|200.00|0.00|0.00|0.00|200.00|0.00"}, {RowOf(L, "Exempt"), RowOf(L, "Nill Rate")})
         Assert.Equal(" Total |650.00|18.00|0.00|0.00|650.00|18.00", Row(L, L.Items.Count - 1))
+    End Sub
+
+    <Fact>
+    Public Sub RateDrillDownsListAVoucherWithoutAStoreWithItsWholeTax()
+        ' P/5: 200 and CGST and SGST of 12 each; S/6: 150 and 9 each.
+        Assert.Equal({"02-09-2024|P/5|Gita Mills|224.00|24.00|"}, Rows(R.Run("VATReportModule", "LoadVATSummaries_Purchase", 0, #9/1/2024#, 1, #9/30/2024#, 2, "0", 3, "12")))
+        Assert.Equal({"05-09-2024|S/6|Asha Buyers|168.00|18.00|"}, Rows(R.Run("VATReportModule", "LoadVATSummaries_Sales", 0, #9/1/2024#, 1, #9/30/2024#, 2, "0", 3, "12")))
     End Sub
 End Class
