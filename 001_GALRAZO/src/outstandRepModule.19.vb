@@ -354,6 +354,7 @@ Partial Public Class OutStandRepModule
             If AppState.reportAbort = True Then
                 ' Stopping here leaves the rows already added in the list and skips the layout,
                 ' resize and progress-bar steps at the end.
+                SpRs_AccEntry.Close()
                 Exit Sub
             End If
             ' For example, on the 3rd of 12 records the bar shows 25. RowCnt starts at 1, so the
@@ -401,6 +402,7 @@ Partial Public Class OutStandRepModule
             End If
             SpRs_AccEntry.MoveNext()
         Loop
+        SpRs_AccEntry.Close()
 
         MastList.View = View.Details
         MastList.GridLines = True
