@@ -607,7 +607,7 @@ Partial Public Class MixReport
                                     dayansajmt = dayansajmt + 1
                                 End If
 
-                                If ReportFilters(12) = "Y" Then
+                                If ReportFilters(15) = "Y" Then
                                     TmpInsert(dayansajmt) = ""
                                     dayansajmt = dayansajmt + 1
                                 End If
@@ -835,7 +835,7 @@ Partial Public Class MixReport
                                     TmpInsert(dayansajmt) = ""
                                     dayansajmt = dayansajmt + 1
                                 End If
-                                If ReportFilters(12) = "Y" Then
+                                If ReportFilters(15) = "Y" Then
                                     TmpInsert(dayansajmt) = ""
                                     dayansajmt = dayansajmt + 1
                                 End If
