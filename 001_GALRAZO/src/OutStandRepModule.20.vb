@@ -282,6 +282,7 @@ Partial Public Class OutStandRepModule
             ' the caller must reset it before each load or the loop leaves on the first row
             ' with the list empty.
             If GlobalVar.reportAbort = True Then
+                rs.Close()
                 Exit Sub
             End If
 
@@ -345,6 +346,7 @@ Partial Public Class OutStandRepModule
             End If
             rs.MoveNext()
         End While
+        rs.Close()
 
         MastList.View = Windows.Forms.View.Details
         MastList.GridLines = True
