@@ -402,3 +402,41 @@ Public Class PartLTests
         End Try
     End Sub
 End Class
+
+''' <summary>
+''' Bills Receivable and Bills Payable for one account with the adjustment rows and narration
+''' shown, ledger balance off, on part K's company.
+''' </summary>
+Public Class PartLBillAdjustmentTests
+    Implements IClassFixture(Of PartKCompany), IDisposable
+
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly Fx As PartKCompany
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Fx = Fixture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub AdjustmentRowsSitUnderTheirHeadsBesideTheNarration()
+        ' S/1's 5700, of which R/1 (21-06-2024, 5 days on) settled 4000; P/1's 19240, of which
+        ' PY/9 (25-06-2024, 10 days on) pays 1000. Each adjustment goes under Adj By to Adj. Amt,
+        ' after the Narration column, for open bills and in the settled-bills mode alike.
+        Dim Shyam As Long = Fx.Co.Code("Shyam and Sons")
+        VoucherFixture.SaveAcc(Fx.Co, PAYMENT, "PY/9", #6/25/2024#, {New Object() {Shyam, -1000.0}, New Object() {Fx.Co.Code("Cash"), 1000.0}}, {VoucherFixture.NewBill(Shyam, "Adj. Ref.", "P/1", 1, -1000.0)})
+        Dim R As New ReportRunner()
+        For Each Settled As String In {"N", "Y"}
+            Dim L = R.Run("MixReport", "LoadBillReceivables2", 0, "ONE", 1, "Local Debtors", 2, "Ram Traders", 3, "ALL", 6, "All", 7, #4/1/2024#, 8, #6/30/2024#, 9, #6/30/2024#, 10, "Name", 11, "0", 14, "Y", 15, "Y", 21, Settled)
+            Assert.Equal("Ref. No.|Type|Dated|Reference Amt.|Pending Amt|Due Date|Days|Narration|Adj By|Dated|Clr. Days|Adj. Amt", Columns(L))
+            Assert.Equal("|||||||||21-06-2024|5| 4,000.00", Row(L, 1))
+            Assert.Equal("|||5,700.00|1,700.00|||||||4,000.00", String.Join("|", R.Footer.Take(L.Columns.Count)))
+            L = R.Run("MixReport", "LoadBillsPayable2", 0, "ONE", 1, "Sundry Creditors", 2, "Shyam and Sons", 3, "ALL", 6, "All", 7, #4/1/2024#, 8, #6/30/2024#, 9, #6/30/2024#, 10, "Name", 11, "0", 14, "Y", 15, "Y", 21, Settled)
+            Assert.Equal("|||||||||25-06-2024|10| 1,000.00", Row(L, 1))
+        Next
+    End Sub
+End Class
