@@ -62,7 +62,7 @@ Partial Public Class VATReportModule
         ' One row per party with voucher types 2 or 10 in the period. puchamt is that party's
         ' summed TaxAmt over those voucher types.
         Dim sqlqry As String = "select Partycode,(select T12 from Master1 where code = GSTSummary.PartyCode) as pan,(select sum(TaxAmt) from GSTSummary as g1 "
-        sqlqry = sqlqry & " where g1.PartyCode = GSTSummary.PartyCode and g1.VchType in (2,10) )  as puchamt"
+        sqlqry = sqlqry & " where g1.PartyCode = GSTSummary.PartyCode and g1.VchType in (2,10) and g1.dated >= " & SqlDate(CDate(ReportFilters(0)), 0, False) & " and g1.dated <= " & SqlDate(CDate(ReportFilters(1)), 0, False) & " )  as puchamt"
         sqlqry = sqlqry & " from GSTSummary where VchType in (2,10)   and dated >= " & SqlDate(CDate(ReportFilters(0)), 0, False) & "   and dated <=  " & SqlDate(CDate(ReportFilters(1)), 0, False) & "     group by PartyCode"
 
         Dim rs As New ADODB.Recordset

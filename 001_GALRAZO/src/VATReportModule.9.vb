@@ -74,12 +74,12 @@ Partial Public Class VATReportModule
 
 
             ' Returns one row per party that has voucher types 2, 9, 10 or 3 in the date range.
-            ' The puchamt (2, 10) and saleamt (3, 9, sign flipped) subqueries have no date filter,
-            ' so they total every date for that party.
+            ' The puchamt (2, 10) and saleamt (3, 9, sign flipped) subqueries total that party's
+            ' vouchers in the same range.
             Dim sqlstr As String = "select Partycode,(select T12 from Master1 where code = GSTSummary.PartyCode) as pan,(select sum(TaxAmt)  from GSTSummary as g1 "
-            sqlstr = sqlstr & " where g1.PartyCode = GSTSummary.PartyCode and g1.VchType in (2,10) )  as puchamt"
+            sqlstr = sqlstr & " where g1.PartyCode = GSTSummary.PartyCode and g1.VchType in (2,10) and g1.dated >= " & GetSqlDate8(CDate(ReportFilters(0)), 0, False) & " and g1.dated <= " & GetSqlDate8(CDate(ReportFilters(1)), 0, False) & " )  as puchamt"
             sqlstr = sqlstr & " ,(select sum(TaxAmt*-1)  from GSTSummary as g1 "
-            sqlstr = sqlstr & " where g1.PartyCode = GSTSummary.PartyCode and g1.VchType in (3,9) )  as saleamt"
+            sqlstr = sqlstr & " where g1.PartyCode = GSTSummary.PartyCode and g1.VchType in (3,9) and g1.dated >= " & GetSqlDate8(CDate(ReportFilters(0)), 0, False) & " and g1.dated <= " & GetSqlDate8(CDate(ReportFilters(1)), 0, False) & " )  as saleamt"
             sqlstr = sqlstr & " from GSTSummary where VchType in (2,9,10,3)  " & _
                                                 " and dated >= " & GetSqlDate8(CDate(ReportFilters(0)), 0, False) & _
                                                  "   and dated <=  " & GetSqlDate8(CDate(ReportFilters(1)), 0, False) & _
