@@ -182,7 +182,8 @@ Partial Public Class VATReportModule
                 ''PRINT ON ENTER
 
                 If OnEntercnt = True Then
-                    ReportData(0) = Rs1.Fields("pan").Value : ReportData(1) = MasterData.MasterCode2Name(Rs1.Fields("Partycode").Value)
+                    If IsDBNull(Rs1.Fields("pan").Value) = False Then ReportData(0) = Rs1.Fields("pan").Value
+                    ReportData(1) = MasterData.MasterCode2Name(Rs1.Fields("Partycode").Value)
                     ReportData(2) = Format_C((totalOBelowSale), 2)
                     ' Blank footer slots are seeded with 0 so the addition below has a number to
                     ' work with.
