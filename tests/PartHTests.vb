@@ -1097,6 +1097,9 @@ Public Class PartHAugustTests
         ' 1,008) and closing 2,856, all under the limit; S/5's 1,50,000 falls in August.
         Dim L As Windows.Forms.ListView = R.Run("VATReportModule", "LoadVATReports_VATAnnaxure13Debitor", 0, #7/1/2024#, 1, #7/31/2024#, 2, "0")
         Assert.Equal({"|Party Sales and Balances Under 1,00,000.00|1,344.00|0.00|1,400.00|1,400.00|2,856.00"}, Rows(L))
+        L = R.Run("VATReportModule", "LoadVATReports_VATAnnaxure13combined", 0, #7/1/2024#, 1, #7/31/2024#, 2, "0")
+        ' The combined annexure weighs her the same way: one summary row, July's sales 1,400.00 again.
+        Assert.Equal({"|Party Sales/Purchase and Balances Under 1,00,000.00|4,074.00|0.00|0.00|2,700.00|0.00|2,700.00|0.00|1,400.00|1,400.00|8,491.00"}, Rows(L))
     End Sub
 
     <Fact>
