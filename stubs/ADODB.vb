@@ -111,23 +111,16 @@ Namespace ADODB
         End Function
 
         ' ADO's transaction on the connection: SQLite's own BEGIN, COMMIT and ROLLBACK.
-        Public Function BeginTrans() As Integer
-            Using cmd As New SqliteCommand("BEGIN", Native)
-                cmd.ExecuteNonQuery()
-            End Using
-            Return 1
-        End Function
+        Public Sub BeginTrans()
+            Execute("BEGIN")
+        End Sub
 
         Public Sub CommitTrans()
-            Using cmd As New SqliteCommand("COMMIT", Native)
-                cmd.ExecuteNonQuery()
-            End Using
+            Execute("COMMIT")
         End Sub
 
         Public Sub RollbackTrans()
-            Using cmd As New SqliteCommand("ROLLBACK", Native)
-                cmd.ExecuteNonQuery()
-            End Using
+            Execute("ROLLBACK")
         End Sub
     End Class
 
