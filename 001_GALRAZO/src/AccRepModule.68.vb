@@ -290,12 +290,12 @@ Partial Public Class AccRepModule
 
                     Do While Not DbRs.EOF
 
-                        ' A period ends at the next posting date after this one, up to To. The
+                        ' A period ends at the next posting date after this one, before To. The
                         ' start day is counted and the end day is not. When there is no later
                         ' posting, the end is To + 1, so the last period runs through To
                         ' inclusive. For example, with postings on the 1st and the 10th and To on
                         ' the 31st, the periods are 9 and 22 days, together the whole 31.
-                        SqlStr = "select top 1 dated from tran2 where mastercode1=" & Masters.MasterName2Code(ReportFilters(2), 2, 0) & " and dated > " & Masters.getLongDate(DbRs.Fields("dated").Value) & " and dated <= " & FormatDate(CDate(ReportFilters(4)), 0, False) & "  group by dated order by dated "
+                        SqlStr = "select top 1 dated from tran2 where mastercode1=" & Masters.MasterName2Code(ReportFilters(2), 2, 0) & " and dated > " & Masters.getLongDate(DbRs.Fields("dated").Value) & " and dated < " & FormatDate(CDate(ReportFilters(4)), 0, False) & "  group by dated order by dated "
 
                         DbExecLib1 = New ADODB.Recordset
                         DbExecLib1 = QueryExecutor2.RunSqlQueryReturn(SqlStr, 1)
@@ -713,14 +713,14 @@ Partial Public Class AccRepModule
                                         Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Round(diff * -1), AppSettings.ItemPriceDecimal)
                                         DiffInt += Math.Round(diff)
                                     ElseIf ReportFilters(9) = "Always Lower" Then
-                                        ListRow(3) = FormatAmount2(Math.Ceiling(diff * -1), AppSettings.ItemPriceDecimal)
+                                        ListRow(3) = FormatAmount2(Math.Ceiling(diff) * -1, AppSettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                        Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Ceiling(diff * -1), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Ceiling(diff) * -1), AppSettings.ItemPriceDecimal)
                                         DiffInt += Math.Ceiling(diff)
                                     ElseIf ReportFilters(9) = "Always Upper" Then
-                                        ListRow(3) = FormatAmount2(Math.Floor(diff * -1), AppSettings.ItemPriceDecimal)
+                                        ListRow(3) = FormatAmount2(Math.Floor(diff) * -1, AppSettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                        Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Floor(diff * -1), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Floor(diff) * -1), AppSettings.ItemPriceDecimal)
                                         DiffInt += Math.Floor(diff)
                                     End If
 
@@ -1000,8 +1000,8 @@ Partial Public Class AccRepModule
                         Do While Not DbRs3.EOF
 
                             ' The period end rule is the same as in the single account report: the
-                            ' next posting date up to To, or To + 1 when there is none.
-                            SqlStr = "select top 1 dated from tran2 where mastercode1=" & DbRs.Fields("code").Value & " and dated > " & Masters.getLongDate(DbRs3.Fields("dated").Value) & " and dated <= " & FormatDate(CDate(ReportFilters(4)), 0, False) & " group by dated order by dated "
+                            ' next posting date before To, or To + 1 when there is none.
+                            SqlStr = "select top 1 dated from tran2 where mastercode1=" & DbRs.Fields("code").Value & " and dated > " & Masters.getLongDate(DbRs3.Fields("dated").Value) & " and dated < " & FormatDate(CDate(ReportFilters(4)), 0, False) & " group by dated order by dated "
 
                             DbRs2 = New ADODB.Recordset
                             DbRs2 = QueryExecutor2.RunSqlQueryReturn(SqlStr, 1)
@@ -1136,14 +1136,14 @@ Partial Public Class AccRepModule
                                     Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + Math.Round(diff1 * -1), AppSettings.ItemPriceDecimal)
                                     diff = diff + Math.Round(diff1)
                                 ElseIf ReportFilters(9) = "Always Lower" Then
-                                    ListRow(1) = FormatAmount2(Math.Ceiling(diff1 * -1), AppSettings.ItemPriceDecimal)
+                                    ListRow(1) = FormatAmount2(Math.Ceiling(diff1) * -1, AppSettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + Math.Ceiling(diff1 * -1), AppSettings.ItemPriceDecimal)
+                                    Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (Math.Ceiling(diff1) * -1), AppSettings.ItemPriceDecimal)
                                     diff = diff + Math.Ceiling(diff1)
                                 ElseIf ReportFilters(9) = "Always Upper" Then
-                                    ListRow(1) = FormatAmount2(Math.Floor(diff1 * -1), AppSettings.ItemPriceDecimal)
+                                    ListRow(1) = FormatAmount2(Math.Floor(diff1) * -1, AppSettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + Math.Floor(diff1 * -1), AppSettings.ItemPriceDecimal)
+                                    Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (Math.Floor(diff1) * -1), AppSettings.ItemPriceDecimal)
                                     diff = diff + Math.Floor(diff1)
                                 End If
 
@@ -1200,14 +1200,14 @@ Partial Public Class AccRepModule
                                         Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + Math.Round(diff1 * -1), AppSettings.ItemPriceDecimal)
                                         diff = diff + Math.Round(diff1)
                                     ElseIf ReportFilters(9) = "Always Lower" Then
-                                        ListRow(1) = FormatAmount2(Math.Ceiling(diff1 * -1), AppSettings.ItemPriceDecimal)
+                                        ListRow(1) = FormatAmount2(Math.Ceiling(diff1) * -1, AppSettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                        Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + Math.Ceiling(diff1 * -1), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (Math.Ceiling(diff1) * -1), AppSettings.ItemPriceDecimal)
                                         diff = diff + Math.Ceiling(diff1)
                                     ElseIf ReportFilters(9) = "Always Upper" Then
-                                        ListRow(1) = FormatAmount2(Math.Floor(diff1 * -1), AppSettings.ItemPriceDecimal)
+                                        ListRow(1) = FormatAmount2(Math.Floor(diff1) * -1, AppSettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                        Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + Math.Floor(diff1 * -1), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (Math.Floor(diff1) * -1), AppSettings.ItemPriceDecimal)
                                         diff = diff + Math.Floor(diff1)
                                     End If
 
