@@ -59,30 +59,30 @@ Partial Public Class AccRepModule
             If ReportFilters(7) <> 0 Then Lbl_Header5.Text = "Grace Days : " & ReportFilters(7)
             SumInterest = 0
             ' Half-open range: entries dated on or after From and strictly before To. Entries on
-            ' the To date itself get no row of their own; the last period runs to To + 1 or to the
-            ' next entry, as found below.
+            ' the To date itself get no row of their own; the last period runs to To + 1, as found
+            ' below.
             sqlstr = "select dated from tran2 where mastercode1=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 2, 0) & "  " & " and dated >= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(3)), 0, False) & " and  dated < " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(4)), 0, False) & " "
             sqlstr = sqlstr + " group by dated order by dated "
             sqlstr = sqlstr + ""
             rsMast = New ADODB.Recordset
             rsMast = AppGlobals.QueryExecutor.RunSqlQueryReturn(sqlstr, 1)
-            ' With no entries in the range, one row covers the whole period using only the opening
-            ' balance v12.
+            ' With no entries in the range, one row covers the whole period using the balance at
+            ' the From date.
             If rsMast.RecordCount > 0 Then
                 While Not rsMast.EOF
                     ' This finds the end of the period that starts at the current entry date. The
-                    ' lookup has no upper date limit, so if the next entry falls after the To
-                    ' date, the gap runs to that later date instead of To + 1.
-                    daysql = "select top 1 dated from tran2 where mastercode1=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 2, 0) & " and dated > " & AppGlobals.MasterData.getLongDate(rsMast.Fields("dated").Value)
+                    ' lookup stops before the To date, so an entry on or after To does not end the
+                    ' period; the last period then runs to To + 1.
+                    daysql = "select top 1 dated from tran2 where mastercode1=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 2, 0) & " and dated > " & AppGlobals.MasterData.getLongDate(rsMast.Fields("dated").Value) & " and dated < " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(4)), 0, False)
                     daysql = daysql + " group by dated order by dated "
                     rsDateDet = New ADODB.Recordset
                     rsDateDet = AppGlobals.QueryExecutor.RunSqlQueryReturn(daysql, 1)
                     If rsDateDet.RecordCount > 0 Then
-                        TranDate = Format(rsDateDet.Fields("dated").Value, "dd-MM-yyyy")
+                        TranDate = rsDateDet.Fields("dated").Value
                     Else
                         ' With no later entry, the final period runs through the To date. Using To
                         ' + 1 makes DateDiff count the To day as well.
-                        TranDate = Format(CDate(ReportFilters(4)).AddDays(1), "dd-MM-yyyy")
+                        TranDate = CDate(ReportFilters(4)).AddDays(1)
                     End If
                     sqlstr = " select sum(bal) as partybal from (select v12 as bal from master1 where code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 2, 0) & "   "
                     ' UNION ALL keeps the opening-balance row and the transaction-sum row even
@@ -111,7 +111,7 @@ Partial Public Class AccRepModule
                         ColumnList(2) = ""
                         ColumnList(3) = ""
                         ColumnList(4) = ""
-                        thisDate = Format(rsMast.Fields("dated").Value, "dd-MM-yyyy")
+                        thisDate = rsMast.Fields("dated").Value
                         ' Days is the gap from this entry date to the next one, less the grace
                         ' days. Example: an entry on 01-04 and the next on 11-04 give 10; with 3
                         ' grace days that becomes 7. Nothing clamps Days at zero, so grace days
@@ -419,9 +419,10 @@ Partial Public Class AccRepModule
                 ' Debit; zero or above shows as Credit.
                 If SumInterest < 0 Then Lbl_Footer3.Text = "Nett. Interest : " + NumberToWords.FormatAmount((SumInterest * (-1)), 2) + " (Debit)" Else Lbl_Footer3.Text = "Nett. Interest : " + NumberToWords.FormatAmount(SumInterest, 2) + " (Credit)"
             Else
-                ' Only the opening balance v12 is read. Entries dated before From are not added on
-                ' this path, unlike the per-date path above.
-                sqlstr = " select v12 as partybal  from master1 where code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 2, 0) & " "
+                ' The opening balance v12 is added to all entries dated before From, as in the
+                ' per-date path above.
+                sqlstr = " select sum(bal) as partybal from (select v12 as bal from master1 where code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 2, 0) & "   "
+                sqlstr = sqlstr & " union all select sum(v3) as bal from tran2 where mastercode1=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 2, 0) & " and  dated < " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(3)), 0, False) & " )  as v "
                 rsBal = New ADODB.Recordset
                 rsBal = AppGlobals.QueryExecutor.RunSqlQueryReturn(sqlstr, 1)
                 ProgressCounter = 1
@@ -486,14 +487,14 @@ Partial Public Class AccRepModule
                                 Throw_Total_Footer(3) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(3)) + Math.Round(partyBal * (-1)), 2)
                                 SumInterest = SumInterest + Math.Round(partyBal)
                             ElseIf ReportFilters(9) = "Always Lower" Then
-                                ColumnList(3) = NumberToWords.FormatAmount(Math.Ceiling(partyBal * (-1)), AppGlobals.InventorySettings.ItemPriceDecimal)
+                                ColumnList(3) = NumberToWords.FormatAmount(Math.Ceiling(partyBal) * (-1), AppGlobals.InventorySettings.ItemPriceDecimal)
                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                Throw_Total_Footer(3) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(3)) + Math.Ceiling(partyBal * (-1)), 2)
+                                Throw_Total_Footer(3) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(3)) + Math.Ceiling(partyBal) * (-1), 2)
                                 SumInterest = SumInterest + Math.Ceiling(partyBal)
                             ElseIf ReportFilters(9) = "Always Upper" Then
-                                ColumnList(3) = NumberToWords.FormatAmount(Math.Floor(partyBal * (-1)), AppGlobals.InventorySettings.ItemPriceDecimal)
+                                ColumnList(3) = NumberToWords.FormatAmount(Math.Floor(partyBal) * (-1), AppGlobals.InventorySettings.ItemPriceDecimal)
                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                Throw_Total_Footer(3) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(3)) + Math.Floor(partyBal * (-1)), 2)
+                                Throw_Total_Footer(3) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(3)) + Math.Floor(partyBal) * (-1), 2)
                                 SumInterest = SumInterest + Math.Floor(partyBal)
                             End If
                         End If
@@ -647,15 +648,15 @@ Partial Public Class AccRepModule
                     While Not rsDateChk.EOF
                         '''''GOES INTO TRAN2'S BALANCES....THIS IS THE CHECK OF WHETHER TRAN2 HAS ENTRIES OR NOT....
                         Dim rsDetails As ADODB.Recordset
-                        daysql = "select top 1 dated from tran2 where mastercode1=" & rsMast.Fields("code").Value & " and dated > " & AppGlobals.MasterData.getLongDate(rsDateChk.Fields("dated").Value) & " group by dated order by dated "
+                        daysql = "select top 1 dated from tran2 where mastercode1=" & rsMast.Fields("code").Value & " and dated > " & AppGlobals.MasterData.getLongDate(rsDateChk.Fields("dated").Value) & " and dated < " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(4)), 0, False) & " group by dated order by dated "
                         rsDetails = New ADODB.Recordset
                         rsDetails = AppGlobals.QueryExecutor.RunSqlQueryReturn(daysql, 1)
                         ' With no later entry for this account, the period ends at To + 1, so the
                         ' To day is counted.
                         If rsDetails.RecordCount > 0 Then
-                            TranDate = Format(rsDetails.Fields("dated").Value, "dd-MM-yyyy")
+                            TranDate = rsDetails.Fields("dated").Value
                         Else
-                            TranDate = Format(CDate(ReportFilters(4)).AddDays(1), "dd-MM-yyyy")
+                            TranDate = CDate(ReportFilters(4)).AddDays(1)
                         End If
                         sqlstr = " select sum(bal) as partybal from (select v12 as bal from master1 where code=" & rsMast.Fields("code").Value & "   "
                         ' The balance includes all of this account's entries up to this date,
@@ -668,9 +669,9 @@ Partial Public Class AccRepModule
                             Days = 0
                             ' The period for this entry date starts on the date itself and ends at
                             ' TranDate, found just above.
-                            thisDate = Format(rsDateChk.Fields("dated").Value, "dd-MM-yyyy")
-                            ' thisDate and TranDate are dd-MM-yyyy strings here, and DateDiff
-                            ' reads them back as dates.
+                            thisDate = rsDateChk.Fields("dated").Value
+                            ' thisDate and TranDate hold date values here, so DateDiff reads
+                            ' them without parsing text.
                             Days = DateDiff("d", thisDate, TranDate)
                             Days = Days - ReportFilters(7)
                             NewInt = 0
@@ -695,13 +696,14 @@ Partial Public Class AccRepModule
                     End While
                 Else
                     ''''CASE WITH NO TRAN...
-                    sqlstr = " select v12 as partybal  from master1 where code=" & rsMast.Fields("code").Value & " "
+                    sqlstr = " select sum(bal) as partybal from (select v12 as bal from master1 where code=" & rsMast.Fields("code").Value & "   "
+                    sqlstr = sqlstr + " union all select sum(v3) as bal from tran2 where mastercode1=" & rsMast.Fields("code").Value & " and  dated < " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(3)), 0, False) & " ) as v  "
                     rsBal = New ADODB.Recordset
                     rsBal = AppGlobals.QueryExecutor.RunSqlQueryReturn(sqlstr, 1)
                     While Not rsBal.EOF
 
-                        ' With no entries in the range, the account earns interest on its opening
-                        ' balance alone for the whole inclusive period, as in the single-account
+                        ' With no entries in the range, the account earns interest on its balance
+                        ' at From for the whole inclusive period, as in the single-account
                         ' path.
                         Days = (DateDiff("d", ReportFilters(3), ReportFilters(4)) + 1)
                         Days = Days - ReportFilters(7)
