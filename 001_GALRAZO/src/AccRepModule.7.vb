@@ -84,6 +84,7 @@ Partial Public Class AccRepModule
             " (select sum(v8) from tran2 as m where m.dated<tran2.dated and trantype=0 and mastercode1=  " & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " ) as tranOpn  "
         DailySummaryStr = DailySummaryStr & ", (select v12 from master1 where code=  " & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 2, 0) & "  )" & " as masterOpn" & _
                       " from tran2 where trantype=0 and mastercode1=  " & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 2, 0) & "  and dated >= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(2)), 0, False) & _
+                      " " & Replace(filtrWhere, "t1.", "tran2.") & " " & FilterStr & _
                       " group by dated , v8 "
         DailySummaryStr = DailySummaryStr & " ) as v   group by dated,masterOpn    order by dated"
 
@@ -109,6 +110,7 @@ Partial Public Class AccRepModule
         ProgressCounter = 1
         Do While Not Rs1.EOF
             If StockValuationReport.ReportOptions.reportAbort = True Then
+                Rs1.Close()
                 Exit Sub
             End If
 
@@ -169,6 +171,7 @@ Partial Public Class AccRepModule
                 If Not IsDBNull(BalRs.Fields("bal").Value) Then masterbal = masterbal + BalRs.Fields("bal").Value
                 BalRs.MoveNext()
             Loop
+            BalRs.Close()
             masterOLd = masterbal
 
             ROW(0) = ""
@@ -210,6 +213,7 @@ Partial Public Class AccRepModule
 
             Rs1.MoveNext()
         Loop
+        Rs1.Close()
         MastList.View = View.Details
 
         ' The returned array replaces the footer totals once the column-total row has been placed.
