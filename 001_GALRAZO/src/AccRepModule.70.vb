@@ -358,6 +358,9 @@ Partial Public Class AccRepModule
             Do While Not cnewrec.EOF
 
                 If ReportOptions.reportAbort = True Then
+                    MastList.EndUpdate()
+                    PrgressBar.Visible = False
+                    cnewrec.Close()
                     Exit Sub
 
                 End If
@@ -535,6 +538,7 @@ Partial Public Class AccRepModule
                         If RS_NewTrail.RecordCount > 0 Then
                             Do While Not RS_NewTrail.EOF
                                 ClosStockAmt = 0
+                                ListArr(0) = ""
                                 If Not IsDBNull(RS_NewTrail.Fields("TrailTotal").Value) Then
                                     ClosStockAmt = ClosStockAmt + RS_NewTrail.Fields("TrailTotal").Value
                                 End If
@@ -554,9 +558,11 @@ Partial Public Class AccRepModule
 
                                 End If
 
-                                LI = New ListViewItem(ListArr)
-                                LI.ForeColor = Color.Red
-                                MastList.Items.Add(LI)
+                                If ListArr(0) <> "" Then
+                                    LI = New ListViewItem(ListArr)
+                                    LI.ForeColor = Color.Red
+                                    MastList.Items.Add(LI)
+                                End If
 
 
                                 RS_NewTrail.MoveNext()
