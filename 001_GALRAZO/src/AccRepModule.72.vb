@@ -123,6 +123,10 @@ Partial Public Class AccRepModule
             MastList.BeginUpdate()
             Do While Not RecPost.EOF
                 If ReportState.reportAbort = True Then
+                    MastList.EndUpdate()
+                    ReportState.tmpentercnt = True
+                    PrgressBar.Visible = False
+                    Application.DoEvents()
                     Exit Sub
                 End If
                 PrgressBar.Value = (ProgressCounter / RecPost.RecordCount) * 100
@@ -273,7 +277,7 @@ Partial Public Class AccRepModule
                         sql = sql & "  AND master2.v17 = " & RecPost.Fields("code").Value & "    GROUP BY m.code, m.v12   UNION ALL  "
                         sql = sql & "  SELECT      SUM(v8)  AS opening,   mo.v24 AS pcode1,  0 AS bal1          FROM tran2 AS mo  WHERE   trantype = 0   AND mo.v24 <> " & RecPost.Fields("code").Value &
                             "   AND mo.mastercode1 = " & RecPost.Fields("code").Value &
-                            "   AND dated <= '01-Apr-2025'  AND (t3 NOT LIKE 'PDC' OR t3 IS NULL)  AND mastercode1 IN   ( SELECT code  FROM master1 WHERE mastertype =2      AND parentgrp NOT IN (122,123,124,126,125,127,115,108,-1)    )   "
+                            "   AND dated <= '" & Format(CDate(ReportFilters(4)), "dd-MMM-yyyy") & "'  AND (t3 NOT LIKE 'PDC' OR t3 IS NULL)  AND mastercode1 IN   ( SELECT code  FROM master1 WHERE mastertype =2      AND parentgrp NOT IN (122,123,124,126,125,127,115,108,-1)    )   "
                         sql = sql & " GROUP BY v24    ) AS vv1   GROUP BY pcode1) AS vv LEFT JOIN master1 AS mm1 ON mm1.code = vv.pcode1  "
                         sql = sql & "  ORDER BY mm1.name"
                         RecPost2 = QueryExecutor2.RunSqlQueryReturn(sql, 1)
@@ -285,11 +289,15 @@ Partial Public Class AccRepModule
                                     strarr(0) = RecPost2.Fields("pname").Value & " : " & FormatAmount2(CDbl(RecPost2.Fields("TrailTotal").Value) * -1, CompanyInfo2.CurrencyDecimalPlace)
                                 ElseIf RecPost2.Fields("TrailTotal").Value > 0 Then
                                     strarr(0) = RecPost2.Fields("pname").Value & " : " & FormatAmount2(RecPost2.Fields("TrailTotal").Value, CompanyInfo2.CurrencyDecimalPlace)
+                                Else
+                                    strarr(0) = ""
                                 End If
-                                lv1 = New ListViewItem(strarr)
-                                lv1.ForeColor = Color.Red
+                                If strarr(0) <> "" Then
+                                    lv1 = New ListViewItem(strarr)
+                                    lv1.ForeColor = Color.Red
 
-                                MastList.Items.Add(lv1)
+                                    MastList.Items.Add(lv1)
+                                End If
                                 RecPost2.MoveNext()
                             End While
                         End If
