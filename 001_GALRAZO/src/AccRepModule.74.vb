@@ -146,7 +146,11 @@ Partial Public Class AccRepModule
 
             Do While Not Rs.EOF
 
-                If ReportOptions.reportAbort Then Exit Sub
+                If ReportOptions.reportAbort Then
+                    MastList.EndUpdate()
+                    PrgressBar.Visible = False
+                    Exit Sub
+                End If
                 ' ProgressCounter starts at 1, so the bar reaches 100 on the last row. With 40
                 ' groups the first row shows CInt(1 / 40 * 100) = CInt(2.5) = 2, because CInt
                 ' rounds halves to the even number.
