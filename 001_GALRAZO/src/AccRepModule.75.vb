@@ -195,15 +195,15 @@ Partial Public Class AccRepModule
         Else
             If StockValuationReport.ReportOptions.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
                 If ReportFilters.Item(7) = "Opening Balance" Then
-                    ' In this date format, both bounds use <=, so the opening balance includes
-                    ' postings on the month's first date.
-                    mastrange = " and dated <= " & SqlFormatter.FormatDateLiteral(CType(GetMonthFirstDate(ReportFilters.Item(1)), Date), 0, False) & " "
+                    ' In this date format, the opening upper bound uses <, so the opening balance
+                    ' excludes postings on the month's first date.
+                    mastrange = " and dated < " & SqlFormatter.FormatDateLiteral(CType(GetMonthFirstDate(ReportFilters.Item(1)), Date), 0, False) & " "
                 Else
                     mastrange = " and dated <= " & SqlFormatter.FormatDateLiteral(CType(GetMonthLastDate(ReportFilters.Item(1)), Date), 0, False) & " "
                 End If
 
                 If ReportFilters.Item(7) = "Opening Balance" Then
-                    masterchildrange = " and dated >= " & SqlFormatter.FormatDateLiteral(CType(StockValuationReport.ReportOptions.Comp_BooksFrom_Roman, Date), 0, False) & "  and dated <= " & SqlFormatter.FormatDateLiteral(CType(GetMonthFirstDate(ReportFilters.Item(1)), Date), 0, False) & " "
+                    masterchildrange = " and dated >= " & SqlFormatter.FormatDateLiteral(CType(StockValuationReport.ReportOptions.Comp_BooksFrom_Roman, Date), 0, False) & "  and dated < " & SqlFormatter.FormatDateLiteral(CType(GetMonthFirstDate(ReportFilters.Item(1)), Date), 0, False) & " "
                 Else
                     masterchildrange = " and dated >= " & SqlFormatter.FormatDateLiteral(CType(StockValuationReport.ReportOptions.Comp_BooksFrom_Roman, Date), 0, False) & "  and dated <= " & SqlFormatter.FormatDateLiteral(CType(GetMonthLastDate(ReportFilters.Item(1)), Date), 0, False) & " "
                 End If
@@ -239,6 +239,8 @@ Partial Public Class AccRepModule
         While mastrecset.EOF = False
             ' Abort is checked once per group, so rows already added stay in the list.
             If StockValuationReport.ReportOptions.reportAbort = True Then
+                MastList.EndUpdate()
+                PrgressBar.Visible = False
                 Exit Sub
             End If
             ' The counter starts at 1 and advances after use, so the first group reports
@@ -271,10 +273,13 @@ Partial Public Class AccRepModule
                 secondrecset = AppGlobals.QueryExecutor.RunSqlQueryReturn(selectcommand, 1)
 
                 While secondrecset.EOF = False
-                    ' Flags are reset only per group, so once one account sets a flag, the rest of
-                    ' that group's accounts take the same query kind. Tests run in a fixed
-                    ' priority: stock (115) first, then 108, then 122–127, with the plain
-                    ' cumulative query as the fallback.
+                    MasterChild = False
+                    MasterPrevChild = False
+                    Removal_Child = False
+                    stocount = False
+                    ' Flags are reset per account, so each account of the group takes its own
+                    ' query kind. Tests run in a fixed priority: stock (115) first, then 108,
+                    ' then 122–127, with the plain cumulative query as the fallback.
                     If MasterChild = False And MasterPrevChild = False And Removal_Child = False And stocount = False Then
                         SplitMasterChild = Split(ChildGrp115, ",")
                         ' The loop stops at UBound - 1 on purpose. The code list ends with a
