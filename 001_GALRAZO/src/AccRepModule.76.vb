@@ -111,7 +111,11 @@ Partial Public Class AccRepModule
             Dim cntindex As Integer
             MastList.BeginUpdate()
             While Not Recordset1.EOF
-                If ReportState.reportAbort Then Return
+                If ReportState.reportAbort Then
+                    MastList.EndUpdate()
+                    Recordset1.Close()
+                    Return
+                End If
                 ' ProgressCounter starts at 1, so with 20 rows the first row shows 5 and the
                 ' last shows 100.
                 PrgressBar.Value = ProgressCounter / Recordset1.RecordCount * 100
@@ -196,6 +200,7 @@ Partial Public Class AccRepModule
                 End If
                 Recordset1.MoveNext()
             End While
+            Recordset1.Close()
             ' Runs only after a full pass. An aborted run returns before the totals are
             ' realigned.
             Throw_Total_Footer = AutoalignSubTotals(MastList, Throw_Total_Footer)
