@@ -126,11 +126,10 @@ Partial Public Class AccRepModule
         dDate = ReportOptions.Comp_BooksFrom
         If ReportFilters.Item(0) = "Date-Wise" Then
             ' from_date is everything before the start date and bounds the opening of level-1
-            ' ledgers. between_date is strictly after the books-from date and before the start
-            ' date, so the books-from day itself is not counted. to_date is the reporting range,
-            ' with both ends included.
+            ' ledgers. between_date runs from the books-from date, included, to before the start
+            ' date. to_date is the reporting range, with both ends included.
             from_date = " and dated < " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(2)), 0, False) & " "
-            between_date = " and dated > " & " " & SqlFormatter.FormatDateLiteral(ReportOptions.Comp_BooksFrom_Roman, 0, False) & " and dated < " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(2)), 0, False) & " "
+            between_date = " and dated >= " & " " & SqlFormatter.FormatDateLiteral(ReportOptions.Comp_BooksFrom_Roman, 0, False) & " and dated < " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(2)), 0, False) & " "
             to_date = " and dated >= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(2)), 0, False) & "  and dated <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(4)), 0, False) & "  "
         Else
             If ReportOptions.Comp_CompanyDateType = DateFormatTag Then
@@ -138,7 +137,7 @@ Partial Public Class AccRepModule
                 ' to_date share this boundary, so no day falls in both the opening and the
                 ' movement.
                 from_date = " and dated < " & SqlFormatter.FormatDateLiteral(DateAdd(DateInterval.Day, 1, ToMonthStartDate(ReportFilters.Item(1))), 0, False) & " "
-                between_date = " and dated > " & " " & SqlFormatter.FormatDateLiteral(ReportOptions.Comp_BooksFrom_Roman, 0, False) & " and dated < " & SqlFormatter.FormatDateLiteral(DateAdd(DateInterval.Day, 1, ToMonthStartDate(ReportFilters.Item(1))), 0, False) & " "
+                between_date = " and dated >= " & " " & SqlFormatter.FormatDateLiteral(ReportOptions.Comp_BooksFrom_Roman, 0, False) & " and dated < " & SqlFormatter.FormatDateLiteral(DateAdd(DateInterval.Day, 1, ToMonthStartDate(ReportFilters.Item(1))), 0, False) & " "
                 to_date = " and dated >= " & SqlFormatter.FormatDateLiteral(DateAdd(DateInterval.Day, 1, ToMonthStartDate(ReportFilters.Item(1))), 0, False) & "  and dated <= " & SqlFormatter.FormatDateLiteral(ToMonthEndDate(ReportFilters.Item(3)), 0, False) & "  "
             Else
 
@@ -149,7 +148,7 @@ Partial Public Class AccRepModule
             For i As Integer = 0 To 11
                 If ReportFilters.Item(1) = MonthName(Month(DateAdd(DateInterval.Month, i, dDate)), False) Then
                     from_date = " and dated < " & SqlFormatter.FormatDateLiteral(DateAdd(DateInterval.Month, i, dDate), 0, False) & " "
-                    between_date = " and dated > " & " " & SqlFormatter.FormatDateLiteral(ReportOptions.Comp_BooksFrom_Roman, 0, False) & " and dated < " & SqlFormatter.FormatDateLiteral(DateAdd(DateInterval.Month, i, dDate), 0, False) & " "
+                    between_date = " and dated >= " & " " & SqlFormatter.FormatDateLiteral(ReportOptions.Comp_BooksFrom_Roman, 0, False) & " and dated < " & SqlFormatter.FormatDateLiteral(DateAdd(DateInterval.Month, i, dDate), 0, False) & " "
                     to_date = " and dated >= " & SqlFormatter.FormatDateLiteral(DateAdd(DateInterval.Month, i, dDate), 0, False) & "  "
                     Exit For
                 End If
@@ -167,7 +166,11 @@ Partial Public Class AccRepModule
         End If
         'MAIN 1
         While RSt.EOF <> True
-            If ReportOptions.reportAbort = True Then Exit Sub
+            If ReportOptions.reportAbort = True Then
+                MastList.EndUpdate()
+                PrgressBar.Visible = False
+                Exit Sub
+            End If
             ' RecordCount is the number of groups. The counter starts at 1, so with 4 groups the
             ' bar shows 25, 50, 75 and 100.
             PrgressBar.Value = (ProgressCounter / RSt.RecordCount) * 100
@@ -252,8 +255,8 @@ Partial Public Class AccRepModule
 
                     If GrpLevel2 = True Then
                         sqlTable = sqlTable & " select v12"
-                        ' Level-2 and level-3 ledgers take their opening only from rows after the
-                        ' books-from date, added to v12.
+                        ' Level-2 and level-3 ledgers take their opening only from rows dated
+                        ' from the books-from date on, added to v12.
                         sqlTable = sqlTable & ",(select sum(v8) from tran2  where  tran2.mastercode1=master1.code " & between_date & "   and trantype = 0 "
                         sqlTable = sqlTable & " " & vchfilter & "  group by  mastercode1 ) as bal "
                         sqlTable = sqlTable & " , (select sum(v8) from tran2  where v8<0 and tran2.mastercode1=master1.code " & to_date & " and trantype = 0 "
