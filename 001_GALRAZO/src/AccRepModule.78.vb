@@ -89,7 +89,7 @@ Partial Public Class AccRepModule
                 sql19 &= "         UNION ALL"
                 sql19 &= " SELECT"
                 sql19 &= "     m.Code,"
-                sql19 &= "     m.Name,m." & ReportFilters(3) & "  as iname, "
+                sql19 &= "     m." & ReportFilters(3) & ",m.Name  as iname, "
                 sql19 &= "     m.ParentGrp,(select name from master1 where code = m.ParentGrp) as parentName,"
                 sql19 &= "     m.MasterType,"
                 sql19 &= "     CAST(h.FullPath + ' > ' + m.Name AS VARCHAR(MAX)),"
@@ -117,6 +117,7 @@ Partial Public Class AccRepModule
             Do While Rs19.EOF = False
                 If ReportState.reportAbort = True Then
                     MastList.EndUpdate()
+                    Rs19.Close()
                     Exit Sub
                 End If
                 PrgressBar.Value = (CInt((ProgressCounter / Rs19.RecordCount) * 100))
@@ -257,11 +258,13 @@ Partial Public Class AccRepModule
                         Loop
 
                     End If
+                    Rs19_SUB.Close()
                 End If
 
 NotProcessMaster:
                 Rs19.MoveNext()
             Loop
+            Rs19.Close()
             Throw_Total_Footer = ChkFooter_Values(MastList, Throw_Total_Footer)
             MastList.EndUpdate()
 
