@@ -89,7 +89,7 @@ Partial Public Class AccRepModule
         End If
         Dim ReturnBal() As String : ReDim ReturnBal(10) : CurrentDrBal = 0 : CurrentCrBal = 0 : OpeningBal = 0 : ClsoeBal = 0 : i = 0 : MastList.BeginUpdate()
         Do While Not MasterDet.EOF
-            If reportAbort = True Then Exit Sub
+            If reportAbort = True Then MastList.EndUpdate() : PrgressBar.Visible = False : MasterDet.Close() : Exit Sub
             PrgressBar.Value = (tmpcnt / MasterDet.RecordCount) * 100
             tmpcnt = tmpcnt + 1
 
@@ -163,6 +163,7 @@ Partial Public Class AccRepModule
             MastList.Items.Add(listViewItem)
 Nxt:        MasterDet.MoveNext()
         Loop
+        MasterDet.Close()
         MastList.EndUpdate()
         ' The footer is replaced by totals computed from the list, not from the running sums
         ' above.
