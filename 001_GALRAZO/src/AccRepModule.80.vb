@@ -885,7 +885,7 @@ Partial Public Class AccRepModule
                                         Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(Throw_Total_Footer(2) + SundryTotal * -1, 2)
                                     End If
                                 ElseIf ReportFilters(6) = "Y" And ReportFilters(7) = "Y" Then
-                                    If Record_Sundry_List.Fields("code").Value = 116 And Record_Sundry_List.Fields("code").Value = 117 Then
+                                    If Record_Sundry_List.Fields("code").Value = 116 Or Record_Sundry_List.Fields("code").Value = 117 Then
                                         CRHide_str_head(2) = NumberFormatter.FormatAmount2(SundryTotal * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                                         Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(Throw_Total_Footer(2) + SundryTotal * -1, 2)
@@ -906,7 +906,7 @@ Partial Public Class AccRepModule
                                         Throw_Total_Footer(4) = NumberFormatter.FormatAmount2(Throw_Total_Footer(4) + SundryTotal, 2)
                                     End If
                                 ElseIf ReportFilters(6) = "Y" And ReportFilters(7) = "Y" Then
-                                    If Record_Sundry_List.Fields("code").Value = 116 And Record_Sundry_List.Fields("code").Value = 117 Then
+                                    If Record_Sundry_List.Fields("code").Value = 116 Or Record_Sundry_List.Fields("code").Value = 117 Then
                                         CRHide_str_head(4) = NumberFormatter.FormatAmount2(SundryTotal, AppContext.CompanyInfo2.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                         Throw_Total_Footer(4) = NumberFormatter.FormatAmount2(Throw_Total_Footer(4) + SundryTotal, 2)
@@ -936,7 +936,7 @@ Partial Public Class AccRepModule
                                         Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(Throw_Total_Footer(1) + SundryTotal * -1, 2)
                                     End If
                                 ElseIf ReportFilters(6) = "Y" And ReportFilters(7) = "Y" Then
-                                    If Record_Sundry_List.Fields("code").Value = 116 And Record_Sundry_List.Fields("code").Value = 117 Then
+                                    If Record_Sundry_List.Fields("code").Value = 116 Or Record_Sundry_List.Fields("code").Value = 117 Then
                                         CRHide_str_head(1) = NumberFormatter.FormatAmount2(SundryTotal * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
                                         Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(Throw_Total_Footer(1) + SundryTotal * -1, 2)
@@ -956,7 +956,7 @@ Partial Public Class AccRepModule
                                         Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(Throw_Total_Footer(2) + SundryTotal, 2)
                                     End If
                                 ElseIf ReportFilters(6) = "Y" And ReportFilters(7) = "Y" Then
-                                    If Record_Sundry_List.Fields("code").Value = 116 And Record_Sundry_List.Fields("code").Value = 117 Then
+                                    If Record_Sundry_List.Fields("code").Value = 116 Or Record_Sundry_List.Fields("code").Value = 117 Then
                                         CRHide_str_head(2) = NumberFormatter.FormatAmount2(SundryTotal, AppContext.CompanyInfo2.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                                         Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(Throw_Total_Footer(2) + SundryTotal, 2)
@@ -988,7 +988,7 @@ Partial Public Class AccRepModule
                                             Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(Throw_Total_Footer(2) + SundryTotal * -1, 2)
                                         End If
                                     ElseIf ReportFilters(6) = "Y" And ReportFilters(7) = "Y" Then
-                                        If Record_Sundry_List.Fields("code").Value = 116 And Record_Sundry_List.Fields("code").Value = 117 Then
+                                        If Record_Sundry_List.Fields("code").Value = 116 Or Record_Sundry_List.Fields("code").Value = 117 Then
                                             CRHide_str_head(2) = NumberFormatter.FormatAmount2(SundryTotal * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                                             Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(Throw_Total_Footer(2) + SundryTotal * -1, 2)
@@ -1009,7 +1009,7 @@ Partial Public Class AccRepModule
                                             Throw_Total_Footer(4) = NumberFormatter.FormatAmount2(Throw_Total_Footer(4) + SundryTotal, 2)
                                         End If
                                     ElseIf ReportFilters(6) = "Y" And ReportFilters(7) = "Y" Then
-                                        If Record_Sundry_List.Fields("code").Value = 116 And Record_Sundry_List.Fields("code").Value = 117 Then
+                                        If Record_Sundry_List.Fields("code").Value = 116 Or Record_Sundry_List.Fields("code").Value = 117 Then
                                             CRHide_str_head(4) = NumberFormatter.FormatAmount2(SundryTotal, AppContext.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                             Throw_Total_Footer(4) = NumberFormatter.FormatAmount2(Throw_Total_Footer(4) + SundryTotal, 2)
@@ -1036,7 +1036,7 @@ Partial Public Class AccRepModule
                                             Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(Throw_Total_Footer(1) + SundryTotal * -1, 2)
                                         End If
                                     ElseIf ReportFilters(6) = "Y" And ReportFilters(7) = "Y" Then
-                                        If Record_Sundry_List.Fields("code").Value = 116 And Record_Sundry_List.Fields("code").Value = 117 Then
+                                        If Record_Sundry_List.Fields("code").Value = 116 Or Record_Sundry_List.Fields("code").Value = 117 Then
                                             CRHide_str_head(1) = NumberFormatter.FormatAmount2(SundryTotal * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
                                             Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(Throw_Total_Footer(1) + SundryTotal * -1, 2)
@@ -1056,7 +1056,7 @@ Partial Public Class AccRepModule
                                             Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(Throw_Total_Footer(2) + SundryTotal, 2)
                                         End If
                                     ElseIf ReportFilters(6) = "Y" And ReportFilters(7) = "Y" Then
-                                        If Record_Sundry_List.Fields("code").Value = 116 And Record_Sundry_List.Fields("code").Value = 117 Then
+                                        If Record_Sundry_List.Fields("code").Value = 116 Or Record_Sundry_List.Fields("code").Value = 117 Then
                                             CRHide_str_head(2) = NumberFormatter.FormatAmount2(SundryTotal, AppContext.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                                             Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(Throw_Total_Footer(2) + SundryTotal, 2)
