@@ -128,7 +128,7 @@ Partial Public Class AccRepModule
             MastList.BeginUpdate()
 
             While Not Master_RecordSet.EOF
-                If ReportHelper.ReportState.reportAbort Then Exit Sub
+                If ReportHelper.ReportState.reportAbort Then MastList.EndUpdate() : Exit Sub
                 PrgressBar.Value = (ReportHelper.ProgressCounter / Master_RecordSet.RecordCount) * 100
                 ReportHelper.ProgressCounter = ReportHelper.ProgressCounter + 1
                 Master_Details(0) = ""
@@ -273,7 +273,7 @@ Partial Public Class AccRepModule
                     Else
                         Master_Details(List_Index) = ReportHelper.AccountRepLoadCrDr(Closing, Label11) ' closing
                         If Len(Trim(Throw_Total_Footer(List_Index))) = 0 Then Throw_Total_Footer(List_Index) = 0
-                        Throw_Total_Footer(List_Index) = NumberFormatter.FormatAmount2(Throw_Total_Footer(List_Index) + Closing, 2) ' total
+                        Throw_Total_Footer(List_Index) = NumberFormatter.FormatAmount2(Throw_Total_Footer(List_Index) + Closing, AppContext.CompanyInfo2.CurrencyDecimalPlace) ' total
                         List_Index = List_Index + 1
                     End If
                 End If
