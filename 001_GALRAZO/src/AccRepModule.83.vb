@@ -565,7 +565,7 @@ Partial Public Class AccRepModule
                 While mcls2srec.EOF = False
 
                     If IsDBNull(mcls2srec.Fields("bal").Value) = False Then
-                        MastGrandTot1s = NumberToWords.FormatAmount(mcls2srec.Fields("bal").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+                        MastGrandTot1s = mcls2srec.Fields("bal").Value
                     Else
                         MastGrandTot1s = 0
                     End If
@@ -1791,7 +1791,7 @@ Partial Public Class AccRepModule
                         itemArray(6) = ""
 
                         If IsDBNull(mcls3rec25.Fields("bal").Value) = False Then
-                            MastGrandTot351 = NumberToWords.FormatAmount(mcls3rec25.Fields("bal").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+                            MastGrandTot351 = mcls3rec25.Fields("bal").Value
                         Else
                             MastGrandTot351 = 0
                         End If
