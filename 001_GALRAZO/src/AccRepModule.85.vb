@@ -4,8 +4,8 @@ Partial Public Class AccRepModule
     ''' ReportFilters(0). This is the master opening quantity plus all qualifying movements dated
     ''' before that day, valued from per-store costing. ReportFilters is read by position: 0 start
     ''' date, 1 item scope (ONE, ALL, SELECTED, GROUP, CATEGORY), 2 item group name, 3 item or
-    ''' category name, 4 store scope (ONE, ALL, GROUP, SELECTED), 5 store group name, 6 store name
-    ''' (also read as a date for header 5), 7 "N" to drop zero-quantity rows, 8 parent group column,
+    ''' category name, 4 store scope (ONE, ALL, GROUP, SELECTED), 5 store group name, 6 store name,
+    ''' 7 "N" to drop zero-quantity rows, 8 parent group column,
     ''' 9 SQL expression for the item name, 10 to 12 main, alt and sub unit columns, 13 price and
     ''' amount columns, 14 MRP column, 15 anything but "N" to add bundle rows. Throw_Total_Footer
     ''' accumulates column totals by the same index as the row cells.
@@ -131,9 +131,9 @@ Partial Public Class AccRepModule
             ' Header 5 keeps the date only for store scopes other than the four handled below,
             ' which overwrite it.
             If ReportState.Comp_CompanyDateType = DateFormatTag Then
-                Lbl_Header5.Text = "Report Date As On : " & GetEnglishDate(CDate(ReportFilters.Item(6)))
+                Lbl_Header5.Text = "Report Date As On : " & GetEnglishDate(CDate(ReportFilters.Item(0)))
             Else
-                Lbl_Header5.Text = "Report Date As On : " & Format(CDate(ReportFilters.Item(6)), "dd-MM-yyyy")
+                Lbl_Header5.Text = "Report Date As On : " & Format(CDate(ReportFilters.Item(0)), "dd-MM-yyyy")
             End If
 
             If ReportFilters.Item(1) = "ONE" Then
@@ -314,7 +314,7 @@ Partial Public Class AccRepModule
                         SubOP_Stock = 0
                     End If
                     If Not IsDBNull(rs.Fields("OpeningValue").Value) Then
-                        tAmount = CDbl(FormatValue(rs.Fields("OpeningValue").Value, AppSettings.QtyDecimal))
+                        tAmount = CDbl(FormatValue(rs.Fields("OpeningValue").Value, CompanyInfo2.CurrencyDecimalPlace))
                     Else
                         tAmount = 0
                     End If
@@ -364,7 +364,7 @@ Partial Public Class AccRepModule
                     ElseIf ReportFilters.Item(4) = "ALL" Then
                         subgrupsql = subgrupsql & " "
                     ElseIf ReportFilters.Item(4) = "GROUP" Then
-                        subgrupsql = subgrupsql & " and code in (" & MaterialCenter(ReportFilters.Item(5)) & "- 1 ) "
+                        subgrupsql = subgrupsql & " and parentgrp in (" & MaterialCenter(ReportFilters.Item(5)) & "-1) "
                     ElseIf ReportFilters.Item(4) = "SELECTED" Then
                         subgrupsql = subgrupsql & " and code in (" & ReportState.TempSelectedMC & ") "
                     End If
