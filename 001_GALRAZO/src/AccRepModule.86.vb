@@ -70,6 +70,7 @@ Partial Public Class AccRepModule
             ' This method leaves reportAbort True on both of its exits, so it must be reset before
             ' each run or the loop stops at the first record.
             If ReportOptions.reportAbort = True Then
+                rstMast.Close()
                 Exit Sub
             Else
                 ' With 4 records, the third record sets the bar to 3 / 4 * 100 = 75.
@@ -132,6 +133,7 @@ Partial Public Class AccRepModule
                         End If
                         TrnDt.MoveNext()
                     End While
+                    TrnDt.Close()
                 ElseIf rstMast.Fields("mastertype").Value = 2 Then
                     openingBalance = 0
                     If Days > 0 Then
@@ -177,6 +179,7 @@ Partial Public Class AccRepModule
             End If
             rstMast.MoveNext()
         End While
+        rstMast.Close()
         ' Reached only when the loop finishes. An abort inside the loop returns without these
         ' resets and leaves the progress bar visible.
         ReportOptions.tmpentercnt = True
