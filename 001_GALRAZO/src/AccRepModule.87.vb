@@ -184,6 +184,7 @@ Partial Public Class AccRepModule
                     Rrecd.MoveNext()
                 End While
             End If
+            Rrecd.Close()
 
 
             ' The two report kinds differ in three ways. "BalanceSheet" hides zero rows only when
@@ -221,6 +222,8 @@ Partial Public Class AccRepModule
                                 ' and the closing-balance footer and the final flag reset at the
                                 ' end of the method are not reached.
                                 If ReportHelper.ReportOptions.reportAbort = True Then
+                                    MastList.EndUpdate()
+                                    Rrecd.Close()
                                     Exit Sub
                                 Else
                                     ' The percent is counter / row count * 100. The counter starts
@@ -265,12 +268,14 @@ Partial Public Class AccRepModule
                                                 Else
                                                     xTrailBal = 0
                                                 End If
+                                                Arecd.Close()
 
                                                 xTrailTotal += xTrailBal
                                                 Yrecd.MoveNext()
                                             End While
 
                                         End If
+                                        Yrecd.Close()
 
                                         MastItem.SetValue("", 0)
                                         MastItem.SetValue("", 1)
@@ -518,6 +523,7 @@ Partial Public Class AccRepModule
                                     Else
                                         xTrailBal = 0
                                     End If
+                                    Arecd.Close()
                                     xTrailTotal = xTrailBal
 
                                     MastItem.SetValue("", 0)
@@ -575,6 +581,8 @@ Partial Public Class AccRepModule
                                     MastList.BeginUpdate()
                                     While Not Rrecd.EOF
                                         If ReportHelper.ReportOptions.reportAbort = True Then
+                                            MastList.EndUpdate()
+                                            Rrecd.Close()
                                             Exit Sub
                                         Else
                                             PrgressBar.Value = (ReportHelper.ProgressCounter / Rrecd.RecordCount) * 100
@@ -729,6 +737,8 @@ Partial Public Class AccRepModule
                             MastList.BeginUpdate()
                             While Not Rrecd.EOF
                                 If ReportHelper.ReportOptions.reportAbort = True Then
+                                    MastList.EndUpdate()
+                                    Rrecd.Close()
                                     Exit Sub
                                 Else
                                     PrgressBar.Value = (ReportHelper.ProgressCounter / Rrecd.RecordCount) * 100
@@ -938,6 +948,7 @@ Partial Public Class AccRepModule
                                         Else
                                             xTrailBal = 0
                                         End If
+                                        Arecd.Close()
                                         xTrailTotal = xTrailBal
 
                                         MastItem.SetValue("", 0)
@@ -995,6 +1006,8 @@ Partial Public Class AccRepModule
                                     MastList.BeginUpdate()
                                     While Not Rrecd.EOF
                                         If ReportHelper.ReportOptions.reportAbort = True Then
+                                            MastList.EndUpdate()
+                                            Rrecd.Close()
                                             Exit Sub
                                         Else
                                             PrgressBar.Value = (ReportHelper.ProgressCounter / Rrecd.RecordCount) * 100
@@ -1118,6 +1131,7 @@ Partial Public Class AccRepModule
                     End If
                 End If
             End If
+            If Rrecd.State = ADODB.ObjectStateEnum.adStateOpen Then Rrecd.Close()
             ' The footer sums include whatever Throw_Total_Footer held after assignheading, plus
             ' every row added in this call.
             Dim OpFsB As Double
