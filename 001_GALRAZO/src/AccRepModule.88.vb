@@ -418,7 +418,7 @@ Partial Public Class AccRepModule
                             While Not rsMast.EOF
                                 If tempcode = 13 Then
                                     TotalVal = 0
-                                    TotalVal = TotalVal + (rsMast.Fields("v12").Value)
+                                    If Not IsDBNull(rsMast.Fields("v12").Value) Then TotalVal = TotalVal + (rsMast.Fields("v12").Value)
                                     If Not IsDBNull(rsMast.Fields("TrailTotal").Value) Then TotalVal = TotalVal + (rsMast.Fields("TrailTotal").Value)
                                     TempRow(0) = "" : TempRow(1) = "" : TempRow(2) = "" : TempRow(3) = ""
                                     TempRow(0) = rsMast.Fields("Name").Value
