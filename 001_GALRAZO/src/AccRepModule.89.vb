@@ -120,7 +120,7 @@ Partial Public Class AccRepModule
                         Totalsbalance = 0 : masteropnbal = 0 : subtosub = ""
                         ' Leaves rows already added in the list. Flag resets and hiding the bar
                         ' happen in the abort branch, not here.
-                        If ReportOptions.reportAbort Then Exit Sub
+                        If ReportOptions.reportAbort Then rs2.Close() : rs.Close() : Exit Sub
                         ' For example, row 3 of 8 gives 37.5, which becomes 38 when stored in the
                         ' Integer Value. The last row gives 100.
                         PrgressBar.Value = (ProgressCounter / rs2.RecordCount) * 100 : ProgressCounter += 1
@@ -138,7 +138,7 @@ Partial Public Class AccRepModule
                             If ReportOptions.Comp_CompanyDateType = DateFormatTag Then
                                 Zalretro(0) = Datetoproduction(rs2.Fields("dated").Value)
                             Else
-                                Zalretro(0) = Format(rs2.Fields("dated").Value, "")
+                                Zalretro(0) = Format(rs2.Fields("dated").Value, "dd-MM-yyyy")
                             End If
                             ' Voucher type 0 is labelled Opn, the same as the opening row.
                             If rs2.Fields("vchtype").Value = 0 Then
@@ -167,10 +167,11 @@ Partial Public Class AccRepModule
 
 
                 End If
-
+                rs2.Close()
                 rs.MoveNext()
 
             End While
+            rs.Close()
             ' After a full load, the same flags are set as in the abort branch.
             ReportOptions.tmpentercnt = True
             ReportOptions.reportAbort = True
