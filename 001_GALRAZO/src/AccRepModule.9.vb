@@ -118,7 +118,7 @@ ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Win
             SQL = SQL & " ) as cr"
             SQL = SQL & " from master1 where mastertype=2 "
             If ReportFilters(0) = "ONE" Then
-                SQL = SQL & " and (name='" & Replace(CStr(ReportFilters(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(2)), "'", "''") & "' )"
+                SQL = SQL & " and (name='" & Replace(CStr(ReportFilters(1)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(1)), "'", "''") & "' )"
 
             ElseIf ReportFilters(0) = "GROUP" Then
                 Dim GroupSelctionCode As String = StockValuationReport.MasterCode2Name_COMMA(CStr(ReportFilters(1)), False)
@@ -130,7 +130,7 @@ ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Win
                 SQL = SQL & " and code in (" & StockValuationReport.ReportOptions.TempSelectedAccount & ")"
 
             ElseIf ReportFilters(0) = "CATEGORY" Then
-                SQL = SQL & " and code in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters(2)), 101, 0) & ")"
+                SQL = SQL & " and code in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters(1)), 101, 0) & ")"
 
             End If
 
@@ -164,6 +164,7 @@ ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Win
             Do While Rs.EOF = False
 
                 If StockValuationReport.ReportOptions.reportAbort = True Then
+                    Rs.Close()
                     Exit Sub
                 End If
                 PrgressBar.Value = (ProgressCounter / Rs.RecordCount) * 100
@@ -237,6 +238,7 @@ ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Win
                     End If
                     rs2.MoveNext()
                 Loop
+                rs2.Close()
                 Cramt = bal_opening
                 If IsDBNull(Rs.Fields("amt").Value) = False Then
                     Amount = Rs.Fields("amt").Value
@@ -258,9 +260,9 @@ ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Win
 
                 ' Closing = opening + net movement for the period. CLBAL is used only to decide
                 ' whether the row is shown. For example, opening 1000, dr -500 and cr 200 give a
-                ' closing of 700 and a CLBAL of 400.
+                ' closing of 700 and a CLBAL of 700.
                 DramtTotal = Amount + bal_opening
-                CLBAL = Amount + bal_opening + dr + Cramt
+                CLBAL = Amount + bal_opening
 
                 If CLBAL <> 0 Then
                     SelectedMasterlist(PrimaryGroup) = Rs.Fields("grpName").Value
@@ -358,11 +360,11 @@ ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Win
                 End If
                 Rs.MoveNext()
             Loop
+            Rs.Close()
 
-            ' CLBAL still holds the last group read. Dr/Cr suffixes are therefore added only when
-            ' that last group's CLBAL was nonzero. The opening total sits at index 2 with the
-            ' parent column and 1 without, and the closing total at 5 or 4.
-            If CLBAL <> 0 Then
+            ' Dr/Cr suffixes are added only when at least one row was shown. The opening total
+            ' sits at index 2 with the parent column and 1 without, and the closing total at 5 or 4.
+            If MastList.Items.Count > 0 Then
                 If ReportFilters(5) = "Y" Then
                     ' Negative totals get the sign removed and " Cr" appended, positive ones get "
                     ' Dr", and zero becomes blank.
@@ -376,8 +378,10 @@ ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Win
 
                     If Throw_Total_Footer(5) < 0 Then
                         Throw_Total_Footer(5) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(5)) * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) & " Cr"
-                    Else
+                    ElseIf Throw_Total_Footer(5) > 0 Then
                         Throw_Total_Footer(5) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(5)), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) & " Dr"
+                    Else
+                        Throw_Total_Footer(5) = ""
                     End If
                 Else
                     If Throw_Total_Footer(1) < 0 Then
