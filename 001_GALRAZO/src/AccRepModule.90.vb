@@ -135,7 +135,7 @@ Partial Public Class AccRepModule
                     FaRs = AppContext.g_dbRoutines.RunSqlQueryReturn(tmpQuery, 1)
                     While FaRs.EOF = False
                         If Not IsDBNull(FaRs.Fields("Dramt").Value) Then
-                            Curyr_Dep_Amt = FaRs.Fields("Dramt").Value
+                            Curyr_Dep_Amt = Curyr_Dep_Amt + FaRs.Fields("Dramt").Value
                         End If
                         FaRs.MoveNext()
                     End While
