@@ -45,11 +45,11 @@ Partial Public Class AccRepModule
             RS = New ADODB.Recordset
             RS = QueryExecutor.RunSqlQueryReturn(SQLqueryString, 1)
             ProgressCounter = 1
-            ' In VB.NET all three names before "As Integer" are Integer. Each half-year addition
-            ' is therefore rounded to a whole number as it is accumulated, and so is
+            ' In VB.NET all three names before "As Double" are Double. Each half-year addition
+            ' therefore keeps its fractional part as it is accumulated, and so does
             ' TotalItemFVal.
-            Dim listSRNO As Integer = 1, DateDiffValue As Integer = 0, ReducingAmount, fa1, fa2 As Integer, fa3, fa4 As Double
-            Dim FaClosingBalance As Double = 0, FaOpeningBalance As Double, VReportStartDate As Date, TotalItemFVal As Integer = 0
+            Dim listSRNO As Integer = 1, DateDiffValue As Integer = 0, ReducingAmount, fa1, fa2 As Double, fa3, fa4 As Double
+            Dim FaClosingBalance As Double = 0, FaOpeningBalance As Double, VReportStartDate As Date, TotalItemFVal As Double = 0
 
             VReportStartDate = Format(CDate(GetStartDate_old("")), "dd-MM-yyyy")
             While Not RS.EOF
@@ -59,7 +59,7 @@ Partial Public Class AccRepModule
                 PrgressBar.Value = (ProgressCounter / RS.RecordCount) * 100
                 ProgressCounter = ProgressCounter + 1
 
-                fa1 = 0 : fa2 = 0 : FaOpeningBalance = 0 : TotalItemFVal = 0
+                fa1 = 0 : fa2 = 0 : FaOpeningBalance = 0 : TotalItemFVal = 0 : ReducingAmount = 0
                 ' Slot 10 is not cleared here because it is always assigned further down.
                 ListContent(0) = "" : ListContent(1) = "" : ListContent(2) = "" : ListContent(3) = "" : ListContent(4) = "" : ListContent(5) = "" : ListContent(6) = "" : ListContent(7) = "" : ListContent(8) = "" : ListContent(9) = ""
                 'v8 is opening balance
@@ -79,12 +79,13 @@ Partial Public Class AccRepModule
                     DateDiffValue = DateDiff(DateInterval.Day, VReportStartDate, CDate(RS_2.Fields.Item("dated").Value))
                     TotalItemFVal = TotalItemFVal + RS_2.Fields.Item("totalVal").Value 'FIXED ASSETS USED TO FIND THE DEPRECIATION CHARGED
 
-                    ' The sign is dropped, so entries of -5000 and 5000 both add 5000 to the
-                    ' half-year total.
-                    If RS_2.Fields.Item("opb").Value > 0 Then '>0 is addition vice versa
-                        FaOpeningBalance = RS_2.Fields.Item("opb").Value
-                    Else
+                    ' A debit, stored as -5000, adds 5000 to the half-year total, while a credit of
+                    ' 5000 adds 5000 to the sold/removed amount.
+                    If RS_2.Fields.Item("opb").Value < 0 Then '<0 is addition, >0 is sold/removed
                         FaOpeningBalance = RS_2.Fields.Item("opb").Value * -1
+                    Else
+                        FaOpeningBalance = 0
+                        ReducingAmount = ReducingAmount + RS_2.Fields.Item("opb").Value
                     End If
                     'up to 180 days added in 1st half and >180 added in 2nd half
                     If (DateDiffValue) <= 180 Then
@@ -97,7 +98,7 @@ Partial Public Class AccRepModule
                     RS_2.MoveNext()
                 End While
 
-                fa4 = 0 : fa3 = 0 : ReducingAmount = 0
+                fa4 = 0 : fa3 = 0
                 DateDiffValue = DateDiff(DateInterval.Day, VReportStartDate, CDate(ReportFilters(2)))
 
                 ListContent(0) = listSRNO
@@ -120,11 +121,11 @@ Partial Public Class AccRepModule
                 If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                 Throw_Total_Footer(4) = FormatAmount(Throw_Total_Footer(4) + fa2, 2)
 
-                ListContent(5) = FormatAmount(0, 2) 'ReducingAmount is zero 
+                ListContent(5) = FormatAmount(ReducingAmount, 2)
                 If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
                 Throw_Total_Footer(5) = FormatAmount(Throw_Total_Footer(5) + ReducingAmount, 2)
 
-                fa3 = (RS.Fields.Item("opb").Value * -1) + fa1 + fa2
+                fa3 = (RS.Fields.Item("opb").Value * -1) + fa1 + fa2 - ReducingAmount
 
                 ListContent(6) = FormatAmount(fa3, 2)
                 If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
@@ -134,29 +135,29 @@ Partial Public Class AccRepModule
                 ' Any other rounding choice leaves fa4 at 0 and the amount column blank, so the
                 ' written-down value equals the balance.
                 If ReportFilters(4) = "Not Reqd" Then
-                    ' Opening balance plus first-half additions take the v26 rate, and second-half
-                    ' additions take v27. With opb 100000, fa1 20000, fa2 10000, v26 15 and v27
+                    ' Opening balance plus first-half additions, less sales, take the v26 rate, and
+                    ' second-half additions take v27. With opb 100000, fa1 20000, fa2 10000, v26 15 and v27
                     ' 7.5, the result is 18000 + 750 = 18750.
-                    fa4 = (((RS.Fields.Item("opb").Value * -1) + fa1) * (RS.Fields.Item("v26").Value / 100)) + (((fa2) * RS.Fields.Item("v27").Value) / 100)
+                    fa4 = (((RS.Fields.Item("opb").Value * -1) + fa1 - ReducingAmount) * (RS.Fields.Item("v26").Value / 100)) + (((fa2) * RS.Fields.Item("v27").Value) / 100)
                     ListContent(8) = FormatAmount(fa4, InventorySettings.ItemPriceDecimal)
                     If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
                     Throw_Total_Footer(8) = FormatAmount(Throw_Total_Footer(8) + fa4, 2)
                 ElseIf ReportFilters(4) = "Automatic" Then
 
-                    fa4 = (((RS.Fields.Item("opb").Value * -1) + fa1) * (RS.Fields.Item("v26").Value / 100)) + (((fa2) * RS.Fields.Item("v27").Value) / 100)
+                    fa4 = (((RS.Fields.Item("opb").Value * -1) + fa1 - ReducingAmount) * (RS.Fields.Item("v26").Value / 100)) + (((fa2) * RS.Fields.Item("v27").Value) / 100)
                     ' Math.Round without a mode rounds halves to even, so 2.5 becomes 2 and 3.5
                     ' becomes 4. The footer adds the same rounded value as the row shows.
                     ListContent(8) = FormatAmount(Math.Round(fa4), InventorySettings.ItemPriceDecimal)
                     If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
                     Throw_Total_Footer(8) = FormatAmount(Throw_Total_Footer(8) + Math.Round(fa4), 2)
                 ElseIf ReportFilters(4) = "Always Upper" Then
-                    fa4 = (((RS.Fields.Item("opb").Value * -1) + fa1) * (RS.Fields.Item("v26").Value / 100)) + (((fa2) * RS.Fields.Item("v27").Value) / 100)
+                    fa4 = (((RS.Fields.Item("opb").Value * -1) + fa1 - ReducingAmount) * (RS.Fields.Item("v26").Value / 100)) + (((fa2) * RS.Fields.Item("v27").Value) / 100)
                     ' For example, 18750.4 becomes 18751 here and 18750 under "Always Lower".
                     ListContent(8) = FormatAmount(Math.Ceiling(fa4), InventorySettings.ItemPriceDecimal)
                     If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
                     Throw_Total_Footer(8) = FormatAmount(Throw_Total_Footer(8) + Math.Ceiling(fa4), 2)
                 ElseIf ReportFilters(4) = "Always Lower" Then
-                    fa4 = (((RS.Fields.Item("opb").Value * -1) + fa1) * (RS.Fields.Item("v26").Value / 100)) + (((fa2) * RS.Fields.Item("v27").Value) / 100)
+                    fa4 = (((RS.Fields.Item("opb").Value * -1) + fa1 - ReducingAmount) * (RS.Fields.Item("v26").Value / 100)) + (((fa2) * RS.Fields.Item("v27").Value) / 100)
                     ListContent(8) = FormatAmount(Math.Floor(fa4), InventorySettings.ItemPriceDecimal)
                     If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
                     Throw_Total_Footer(8) = FormatAmount(Throw_Total_Footer(8) + Math.Floor(fa4), 2)
