@@ -140,6 +140,7 @@ Partial Public Class AccRepModule
         While rsMastCol.EOF = False
             ' An abort leaves the rows added so far and skips the flag reset at the end.
             If ReportOptions.reportAbort = True Then
+                rsMastCol.Close()
                 Exit Sub
             End If
 
@@ -177,23 +178,23 @@ Partial Public Class AccRepModule
                         ' string. The footer index follows the column index, which shifts by one
                         ' when the parent group column is shown.
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                        ' Totals are rounded to 2 places, while the cells use
+                        ' Totals are rounded to the same places as the cells,
                         ' CurrencyDecimalPlace.
-                        Throw_Total_Footer(2) = FormatAmount(CDbl(Throw_Total_Footer(2)) + CDbl(crbal * -1), 2)
+                        Throw_Total_Footer(2) = FormatAmount(CDbl(Throw_Total_Footer(2)) + CDbl(crbal * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                     ElseIf crbal > 0 Then
                         LedgerItem(3) = FormatAmount(crbal, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                        Throw_Total_Footer(3) = FormatAmount(CDbl(Throw_Total_Footer(3)) + CDbl(crbal), 2)
+                        Throw_Total_Footer(3) = FormatAmount(CDbl(Throw_Total_Footer(3)) + CDbl(crbal), DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
                 Else
                     If crbal < 0 Then
                         LedgerItem(1) = FormatAmount(crbal * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                        Throw_Total_Footer(1) = FormatAmount(CDbl(Throw_Total_Footer(1)) + CDbl(crbal * -1), 2)
+                        Throw_Total_Footer(1) = FormatAmount(CDbl(Throw_Total_Footer(1)) + CDbl(crbal * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                     ElseIf crbal > 0 Then
                         LedgerItem(2) = FormatAmount(crbal, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                        Throw_Total_Footer(2) = FormatAmount(CDbl(Throw_Total_Footer(2)) + CDbl(crbal), 2)
+                        Throw_Total_Footer(2) = FormatAmount(CDbl(Throw_Total_Footer(2)) + CDbl(crbal), DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
                 End If
                 Dim itmX2 As New ListViewItem(LedgerItem)
@@ -208,21 +209,21 @@ Partial Public Class AccRepModule
                         If crbal < 0 Then
                             LedgerItem(2) = FormatAmount(crbal * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                            Throw_Total_Footer(2) = FormatAmount(CDbl(Throw_Total_Footer(2)) + CDbl(crbal * -1), 2)
+                            Throw_Total_Footer(2) = FormatAmount(CDbl(Throw_Total_Footer(2)) + CDbl(crbal * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                         ElseIf crbal > 0 Then
                             LedgerItem(3) = FormatAmount(crbal, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                            Throw_Total_Footer(3) = FormatAmount(CDbl(Throw_Total_Footer(3)) + CDbl(crbal), 2)
+                            Throw_Total_Footer(3) = FormatAmount(CDbl(Throw_Total_Footer(3)) + CDbl(crbal), DefaultInfoSettings.CurrencyDecimalPlace)
                         End If
                     Else
                         If crbal < 0 Then
                             LedgerItem(1) = FormatAmount(crbal * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                            Throw_Total_Footer(1) = FormatAmount(CDbl(Throw_Total_Footer(1)) + CDbl(crbal * -1), 2)
+                            Throw_Total_Footer(1) = FormatAmount(CDbl(Throw_Total_Footer(1)) + CDbl(crbal * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                         ElseIf crbal > 0 Then
                             LedgerItem(2) = FormatAmount(crbal, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                            Throw_Total_Footer(2) = FormatAmount(CDbl(Throw_Total_Footer(2)) + CDbl(crbal), 2)
+                            Throw_Total_Footer(2) = FormatAmount(CDbl(Throw_Total_Footer(2)) + CDbl(crbal), DefaultInfoSettings.CurrencyDecimalPlace)
                         End If
                     End If
                     Dim itmX2 As New ListViewItem(LedgerItem)
@@ -232,6 +233,7 @@ Partial Public Class AccRepModule
             End If
             rsMastCol.MoveNext()
         End While
+        rsMastCol.Close()
         ReportOptions.tmpentercnt = True
         ReportOptions.reportAbort = True
         PrgressBar.Visible = False
