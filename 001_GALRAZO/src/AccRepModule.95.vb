@@ -93,7 +93,10 @@ Partial Public Class AccRepModule
             While Not MasterRs.EOF
                 ' An abort stops between groups. The rows added so far stay, and the final flag
                 ' reset and progress-bar hiding below are skipped.
-                If ReportState.ReportAbort = True Then Exit Sub
+                If ReportState.ReportAbort = True Then
+                    MasterRs.Close()
+                    Exit Sub
+                End If
                 ' This gives the percentage of groups done, so the 3rd of 12 groups shows 25.
                 PrgressBar.Value = (ProgressCounter / MasterRs.RecordCount) * 100
                 ProgressCounter = ProgressCounter + 1
@@ -145,13 +148,8 @@ Partial Public Class AccRepModule
                     ' 1 April with "July" give cntr 3 and the cutoff dated < 1 July.
                     For cntr = 0 To 11
                         If ReportFilters(1) = MonthName(Month(DateAdd(DateInterval.Month, cntr, FDate))) Then
-                            ' For Acc_Model the date goes in as a #...# literal; for any other
-                            ' model it goes in as a quoted string.
-                            If ActiveModel = "Acc_Model" Then
-                                BalDated = " dated < #" & DateAdd(DateInterval.Month, cntr, FDate) & "# "
-                            Else
-                                BalDated = " dated < '" & DateAdd(DateInterval.Month, cntr, FDate) & "' "
-                            End If
+                            ' The date goes in through FormatDate, as in the as-on-date query.
+                            BalDated = " dated < " & FormatDate(DateAdd(DateInterval.Month, cntr, FDate), 0, False) & " "
                             Exit For
                         End If
                     Next
@@ -192,6 +190,7 @@ Partial Public Class AccRepModule
                     Balance = Balance + DatRs.Fields("v12").Value + BalAmt
                     DatRs.MoveNext()
                 End While
+                DatRs.Close()
 
                 ' When ReportFilters(4) is "Y", every group is listed. A zero balance fills
                 ' neither amount column and leaves the footer totals unchanged.
@@ -265,6 +264,7 @@ Partial Public Class AccRepModule
 
                 MasterRs.MoveNext()
             End While
+            MasterRs.Close()
 
 
 
@@ -277,7 +277,10 @@ Partial Public Class AccRepModule
 
             ProgressCounter = 1
             While Not MasterRs.EOF
-                If ReportState.ReportAbort = True Then Exit Sub
+                If ReportState.ReportAbort = True Then
+                    MasterRs.Close()
+                    Exit Sub
+                End If
                 PrgressBar.Value = (ProgressCounter / MasterRs.RecordCount) * 100
 
                 ProgressCounter = ProgressCounter + 1
@@ -323,11 +326,7 @@ Partial Public Class AccRepModule
                     FDate = ReportState.Comp_BooksFrom
                     For cntr = 0 To 11
                         If ReportFilters(1) = MonthName(Month(DateAdd(DateInterval.Month, cntr, FDate))) Then
-                            If ActiveModel = "Acc_Model" Then
-                                BalDated = " dated < #" & DateAdd(DateInterval.Month, cntr, FDate) & "# "
-                            Else
-                                BalDated = " dated < '" & DateAdd(DateInterval.Month, cntr, FDate) & "' "
-                            End If
+                            BalDated = " dated < " & FormatDate(DateAdd(DateInterval.Month, cntr, FDate), 0, False) & " "
                             Exit For
                         End If
                     Next
@@ -367,6 +366,7 @@ Partial Public Class AccRepModule
 
                     DatRs.MoveNext()
                 End While
+                DatRs.Close()
 
                 If ReportFilters(4) = "Y" Then
 
@@ -436,6 +436,7 @@ Partial Public Class AccRepModule
                 MasterRs.MoveNext()
 
             End While
+            MasterRs.Close()
         End If
         ' These are the same flags and progress-bar state as the early exit, so both ways out
         ' leave the form alike.
