@@ -94,7 +94,7 @@ Partial Public Class AccRepModule
         ProgressCounter = 1
 
         Do While Not rsGrp.EOF
-            If StockValuationReport.ReportOptions.reportAbort Then Exit Sub
+            If StockValuationReport.ReportOptions.reportAbort Then rsGrp.Close() : Exit Sub
             PrgressBar.Value = CInt((ProgressCounter / rsGrp.RecordCount) * 100)
             ProgressCounter = ProgressCounter + 1
 
@@ -143,6 +143,7 @@ Partial Public Class AccRepModule
                 groupBal = groupBal + (TempVarGrp1)
                 RsAccount.MoveNext()
             Loop
+            RsAccount.Close()
 
             GrpCode = StockValuationReport.cnsting(CStr(rsGrp.Fields("name").Value), False)
             Dim rsGrand1 As New Recordset
@@ -198,8 +199,10 @@ Partial Public Class AccRepModule
                     groupBal = groupBal + (TempVarGrand11)
                     RsAccount1.MoveNext()
                 Loop
+                RsAccount1.Close()
                 rsGrand1.MoveNext()
             Loop
+            rsGrand1.Close()
 
 
             If ReportFilters(5) = "Y" Then
@@ -340,6 +343,7 @@ Partial Public Class AccRepModule
 
                 rsSub.MoveNext()
             Loop
+            rsSub.Close()
 
 
             ''Subgroups of the group
@@ -409,6 +413,7 @@ Partial Public Class AccRepModule
                     subGroupBal = subGroupBal + (TempVarGrand1)
                     rsAcc.MoveNext()
                 Loop
+                rsAcc.Close()
 
                 If ReportFilters(5) = "Y" Then
                     side2(0) = " .  " & RsSubGrp.Fields("name").Value
@@ -435,7 +440,7 @@ Partial Public Class AccRepModule
                                 End If
                             End If
                         ElseIf subGroupBal > 0 Then
-                            side2(3) = NumberToWords.FormatAmount(CDbl(subGroupBal), 2)
+                            side2(3) = NumberToWords.FormatAmount(CDbl(subGroupBal), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             If ReportFilters(6) = "Y" And ReportFilters(7) = "N" Then
                                 If RsSubGrp.Fields("code").Value = 116 Then
                                     side2(4) = NumberToWords.FormatAmount(CDbl(subGroupBal), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
@@ -535,7 +540,7 @@ Partial Public Class AccRepModule
                                     End If
                                 End If
                             ElseIf subGroupBal > 0 Then
-                                side2(3) = NumberToWords.FormatAmount(CDbl(subGroupBal), 2)
+                                side2(3) = NumberToWords.FormatAmount(CDbl(subGroupBal), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If ReportFilters(6) = "Y" And ReportFilters(7) = "N" Then
                                     If RsSubGrp.Fields("code").Value = 116 Then
                                         side2(4) = NumberToWords.FormatAmount(CDbl(subGroupBal), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
@@ -799,15 +804,18 @@ Partial Public Class AccRepModule
 
                         rsAcc1.MoveNext()
                     Loop
+                    rsAcc1.Close()
 
                 End If
 
                 RsSubGrp.MoveNext()
             Loop
+            RsSubGrp.Close()
 
 
             rsGrp.MoveNext()
         Loop
+        rsGrp.Close()
         StockValuationReport.ReportOptions.tmpentercnt = True
         StockValuationReport.ReportOptions.reportAbort = True
         PrgressBar.Visible = False
