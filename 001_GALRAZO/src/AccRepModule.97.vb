@@ -77,6 +77,7 @@ Partial Public Class AccRepModule
             ' A set abort flag stops the listing between subgroups, and rows already added stay in
             ' the list.
             If ReportState.reportAbort = True Then
+                rec1.Close()
                 Exit Sub
             End If
             ' Percent done, e.g. the 3rd of 12 subgroups gives 25.
@@ -108,6 +109,7 @@ Partial Public Class AccRepModule
 
                 rec2.MoveNext()
             Loop
+            rec2.Close()
 
             ' With "Y" a zero total still gets a row, with both amount columns blank and the
             ' footers unchanged.
@@ -152,6 +154,7 @@ Partial Public Class AccRepModule
             End If
             rec1.MoveNext()
         Loop
+        rec1.Close()
         Dim rec3 As New ADODB.Recordset
         Dim tmpquery2 As String
         Dim accopandbal As Object
@@ -215,6 +218,7 @@ Partial Public Class AccRepModule
             rec3.MoveNext()
 
         Loop
+        rec3.Close()
         ' Setting both flags at the end marks the load as finished. DoEvents lets the hidden
         ' progress bar repaint.
         ReportState.tmpentercnt = True : ReportState.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
