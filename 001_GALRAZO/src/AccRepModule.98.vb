@@ -95,9 +95,9 @@ Partial Public Class AccRepModule
                             ' and quotes in the other branch. Only rows dated strictly before the
                             ' cutoff count, so the cutoff day itself is left out of the opening
                             ' balance.
-                            AddonCondition = " dated < #" & DateAdd(DateInterval.Month, I, CDate(DisplayDate)) & "# "
+                            AddonCondition = " dated < #" & Format(DateAdd(DateInterval.Month, I, CDate(DisplayDate)), "yyyy-MM-dd") & "# "
                         Else
-                            AddonCondition = " dated < '" & DateAdd(DateInterval.Month, I, CDate(DisplayDate)) & "' "
+                            AddonCondition = " dated < '" & Format(DateAdd(DateInterval.Month, I, CDate(DisplayDate)), "yyyyMMdd") & "' "
                         End If
 
                         Exit For
