@@ -115,7 +115,7 @@ Partial Public Class AccRepModule
             ProgressCounter = 1
             MastList.BeginUpdate()
             Do While Not RecordSet.EOF()
-                If ReportOptions.reportAbort = True Then Exit Sub
+                If ReportOptions.reportAbort = True Then Exit Do
                 ' Progress is a percentage of rows read. For example, row 50 of 200 gives 25.
                 PrgressBar.Value = CInt((ProgressCounter / RecordSet.RecordCount) * 100)
                 ProgressCounter = ProgressCounter + 1
@@ -250,6 +250,7 @@ Partial Public Class AccRepModule
 
                 RecordSet.MoveNext()
             Loop
+            RecordSet.Close()
 
             Item(0) = ""
             Item(1) = ""
