@@ -227,7 +227,7 @@ Partial Public Class AccRepModule
             Str1 = Str1 & " "
             ' Unlike the full-voucher layout, this layout applies the PDC exclusion without
             ' consulting ReportFilters(13).
-            Str1 = Str1 & " and t3 <>'PDC' "
+            Str1 = Str1 & " and ( t3 <>'PDC' or t3 is null ) "
 
             Str1 = Str1 & " " & Str3
 
@@ -296,7 +296,7 @@ Partial Public Class AccRepModule
                                 MasterName2 = LedRec1.Fields("acc").Value
                             End If
                             VchSrno = LedRec1.Fields("srno").Value
-                            TotalRowno = LedRec1.Fields("v22").Value
+                            If Not IsDBNull(LedRec1.Fields("v22").Value) Then TotalRowno = LedRec1.Fields("v22").Value
                             LedRec1.MoveNext()
                         Loop
                     End If
@@ -304,6 +304,8 @@ Partial Public Class AccRepModule
                     ' Fires on a change of voucher and reads VchCode before it is overwritten
                     ' below, so the details written here belong to the previous voucher.
                     If VchCode <> LedRec.Fields("vchcode").Value And VchCode <> -9999 Then
+                        VchNarration = ""
+                        VchNarration2 = ""
 
 
                         If ReportFilters(7) = "Y" Then
@@ -409,7 +411,7 @@ Partial Public Class AccRepModule
                                         ' quantity. Example: quantity 4 and amount 100 give 25. A
                                         ' quantity that rounds to zero leaves the price at 0
                                         ' rather than dividing.
-                                        ItemPrice = RecItem2.Fields("v151").Value / TotalQty2
+                                        If Not IsDBNull(RecItem2.Fields("v151").Value) Then ItemPrice = RecItem2.Fields("v151").Value / TotalQty2
                                     End If
 
                                     ItemName2 = ItemName2 & " @ " & CStr(NumberToWords.FormatAmount(ItemPrice, AppGlobals.InventorySettings.ItemPriceDecimal))
@@ -700,6 +702,8 @@ Partial Public Class AccRepModule
             ' Details for the last voucher, which no later row triggers. If the ledger was empty,
             ' VchCode is still -9999 and these queries run with that code.
             If ReportFilters(7) = "Y" Then
+                VchNarration = ""
+                VchNarration2 = ""
                 Str2 = "select narration1,narration2 from tran1 where  vchcode = " & VchCode & " "
                 RecItem1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(Str2, 1)
                 Do While Not RecItem1.EOF
@@ -1162,7 +1166,7 @@ Partial Public Class AccRepModule
                                     End If
 
 
-                                    lastrowSno(3) = "**** Total Qty = " & NumberToWords.FormatAmount(TotalQty2, 2) & " Unit : Amt. = " & NumberToWords.FormatAmount(RecItem2.Fields("amount").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) & " **** "
+                                    lastrowSno(3) = "**** Total Qty = " & StockValuationReport.GetNumText(TotalQty2, AppGlobals.InventorySettings.QtyDecimal) & " Unit : Amt. = " & NumberToWords.FormatAmount(RecItem2.Fields("amount").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) & " **** "
                                     LsRec = New ListViewItem(lastrowSno)
                                     LsRec.ForeColor = Color.Chocolate
                                     MastList.Items.Add(LsRec)
