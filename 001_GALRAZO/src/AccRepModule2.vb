@@ -173,9 +173,9 @@ Partial Public Class AccRepModule
         ' ReportFilters(5) is put straight into the SQL as a master1 column name, so it has to
         ' hold a column name, not a value.
         If ReportFilters(6) = "Single Account (Auto)" Then
-            ' For pname, when this line is negative (Dr.) the name is master1.name of dracr;
-            ' otherwise it is the ReportFilters(5) column of cracr.
-            Str = "select * ,iif(Vchamt<0 ,(select name from master1 where code=v.dracr),(select " & _
+            ' For pname, when this line is negative (Dr.) the name is the ReportFilters(5) column
+            ' of dracr; otherwise it is the ReportFilters(5) column of cracr.
+            Str = "select * ,iif(Vchamt<0 ,(select " & ReportFilters(5) & " from master1 where code=v.dracr),(select " & _
              ReportFilters(5) & " from master1 where code=v.cracr)) as pname from ( "
 
             Str = Str & " select seriescode,vchcode,vchno,dated,vchtype,srno,mastercode1,trantype,t22 as tt22,v22 as vv22,t1 as tt1,"
@@ -256,6 +256,8 @@ Partial Public Class AccRepModule
                     If PrevVchcode <> doQuery3.Fields("vchcode").Value And PrevVchcode <> -9999 Then
                         If ReportFilters(7) = "Y" Then
                             'Narrations
+                            PrevNar1 = ""
+                            PrevNar2 = ""
                             Str = "select narration1,narration2 from tran1 where  vchcode = " & PrevVchcode & " "
 
                             doQuery5 = QueryExecutor.RunSqlQueryReturn(Str, 1)
@@ -348,7 +350,7 @@ Partial Public Class AccRepModule
                                     End If
 
                                     PrevVch = PrevVch & " : " & AmtDisplay(TotQty, InventorySettings.QtyDecimal)
-                                    If TotQty <> 0 Then
+                                    If TotQty <> 0 AndAlso Not IsDBNull(doQuery5.Fields("v151").Value) Then
                                         VchAmt = CDbl(doQuery5.Fields("v151").Value) / TotQty
                                     End If
                                     PrevVch = PrevVch & " @ " & FormatAmount(VchAmt, 2)
@@ -634,6 +636,8 @@ Partial Public Class AccRepModule
             ' together with them.
             If ReportFilters(7) = "Y" Then
                 'Narrations
+                PrevNar1 = ""
+                PrevNar2 = ""
                 Str = "select narration1,narration2 from tran1 where  vchcode = " & PrevVchcode & " "
 
                 doQuery5 = QueryExecutor.RunSqlQueryReturn(Str, 1)
@@ -719,7 +723,7 @@ Partial Public Class AccRepModule
                         End If
 
                         PrevVch = PrevVch & " : " & AmtDisplay(TotQty, InventorySettings.QtyDecimal)
-                        If TotQty <> 0 Then
+                        If TotQty <> 0 AndAlso Not IsDBNull(doQuery5.Fields("v151").Value) Then
                             VchAmt = CDbl(doQuery5.Fields("v151").Value) / TotQty
                         End If
                         PrevVch = PrevVch & " @ " & FormatAmount(VchAmt, 2)
@@ -893,10 +897,9 @@ Partial Public Class AccRepModule
                 Str = Str & "  and  ( t3 not like  'PDC'  or t3 is null )   "
             End If
             Str = Str & " " & Str2
-            ' This layout orders only by date and voucher number. Rows of two vouchers with the
-            ' same date and number can therefore interleave, and each switch between them is
-            ' treated as a new voucher.
-            Str = Str & " order by dated,vchno "
+            ' This layout orders by date, voucher number and vchcode, so rows of two vouchers
+            ' with the same date and number stay apart and each voucher's rows are adjacent.
+            Str = Str & " order by dated,vchno,vchcode "
             doQuery3 = QueryExecutor.RunSqlQueryReturn(Str, 1)
             Dim PrevVchcode As Long = -9999
             Dim PrevVch As String = ""
@@ -919,6 +922,8 @@ Partial Public Class AccRepModule
                     If PrevVchcode <> doQuery3.Fields("vchcode").Value And PrevVchcode <> -9999 Then
                         If ReportFilters(7) = "Y" Then
                             'Narrations
+                            PrevNar1 = ""
+                            PrevNar2 = ""
                             Str = "select narration1,narration2 from tran1 where  vchcode = " & PrevVchcode & " "
 
                             doQuery5 = QueryExecutor.RunSqlQueryReturn(Str, 1)
@@ -1004,7 +1009,7 @@ Partial Public Class AccRepModule
                                     End If
 
                                     PrevVch = PrevVch & " : " & AmtDisplay(TotQty, InventorySettings.QtyDecimal)
-                                    If TotQty <> 0 Then
+                                    If TotQty <> 0 AndAlso Not IsDBNull(doQuery5.Fields("v151").Value) Then
                                         VchAmt = CDbl(doQuery5.Fields("v151").Value) / TotQty
                                     End If
                                     PrevVch = PrevVch & " @ " & FormatAmount(VchAmt, 2)
@@ -1297,6 +1302,8 @@ Partial Public Class AccRepModule
             ' other layout. These blocks must be kept in step with the copies inside the loop.
             If ReportFilters(7) = "Y" Then
                 'Narrations
+                PrevNar1 = ""
+                PrevNar2 = ""
                 Str = "select narration1,narration2 from tran1 where  vchcode = " & PrevVchcode & " "
 
                 doQuery5 = QueryExecutor.RunSqlQueryReturn(Str, 1)
@@ -1382,7 +1389,7 @@ Partial Public Class AccRepModule
                         End If
 
                         PrevVch = PrevVch & " : " & AmtDisplay(TotQty, InventorySettings.QtyDecimal)
-                        If TotQty <> 0 Then
+                        If TotQty <> 0 AndAlso Not IsDBNull(doQuery5.Fields("v151").Value) Then
                             VchAmt = CDbl(doQuery5.Fields("v151").Value) / TotQty
                         End If
                         PrevVch = PrevVch & " @ " & FormatAmount(VchAmt, 2)
