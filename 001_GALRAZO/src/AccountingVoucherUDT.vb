@@ -630,7 +630,7 @@ Public Class AccountingVoucherUDT
         KeyPropList.Add(New SqlFormatter.StringPair("V21", AppGlobals.ParseDoubleSafe(Tran_HeadDetails.PDCType, 0)))
         KeyPropList.Add(New SqlFormatter.StringPair("V22", AppGlobals.ParseDoubleSafe(0, 0)))
         KeyPropList.Add(New SqlFormatter.StringPair("V23", AppGlobals.ParseLongSafe(Tran_HeadDetails.CurrencyCode)))
-        KeyPropList.Add(New SqlFormatter.StringPair("V24", AppGlobals.ParseLongSafe(Tran_HeadDetails.CurrencyRate)))
+        KeyPropList.Add(New SqlFormatter.StringPair("V24", AppGlobals.ParseDoubleSafe(Tran_HeadDetails.CurrencyRate, 0)))
         KeyPropList.Add(New SqlFormatter.StringPair("V25", AppGlobals.ParseLongSafe(Tran_HeadDetails.DrCrReasonType))) 'Dr Cr reason Type
         'V16 V24 utilised for calculation purpose 
         KeyPropList.Add(New SqlFormatter.StringPair("T1", SqlFormatter.QuoteSqlString(Tran_HeadDetails.T1)))
@@ -765,6 +765,7 @@ Public Class AccountingVoucherUDT
                 TranMaxCode = Rst.Fields(0).Value + 1
             End If
         End If
+        Rst.Close()
     End Function
 
 
@@ -883,6 +884,7 @@ Public Class AccountingVoucherUDT
                 TranMaxCode_CA = Rst.Fields(Cnt).Value + 1
             End If
         End If
+        Rst.Close()
     End Function
 
 
@@ -906,6 +908,7 @@ Public Class AccountingVoucherUDT
             End If
             rs.MoveNext()
         End While
+        rs.Close()
     End Function
 
     Public Structure udtAccGSTSummary
