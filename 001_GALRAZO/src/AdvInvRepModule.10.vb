@@ -150,7 +150,7 @@ Partial Public Class AdvInvRepModule
                 End If
 
                 If ReportFilters(7) = "Y" Then
-                    tempArr(CInt(x)) = Pendinglist.Fields("mclocation").Value
+                    If Not IsDBNull(Pendinglist.Fields("mclocation").Value) Then tempArr(CInt(x)) = Pendinglist.Fields("mclocation").Value
                     x = x + 1
                 End If
 
