@@ -244,7 +244,7 @@ Partial Public Class AdvInvRepModule
             ' 25, and the last row gives 100, so RecordCount must be the real row count.
             PrgressBar.Value = (ReportProgressCount / tmpArrayRecords.RecordCount) * 100
             ReportProgressCount = ReportProgressCount + 1
-            tmpItemDetail(0) = "" : tmpItemDetail(1) = "" : tmpItemDetail(2) = "" : tmpItemDetail(3) = "" : tmpItemDetail(4) = "" : tmpItemDetail(5) = "" : tmpItemDetail(6) = "" : tmpItemDetail(7) = "" : tmpItemDetail(8) = "" : tmpItemDetail(9) = "" : tmpItemDetail(10) = "" : tmpItemDetail(11) = "" : tmpItemDetail(12) = "" : tmpItemDetail(13) = "" : tmpItemDetail(14) = "" : tmpItemDetail(15) = "" : tmpItemDetail(16) = "" : tmpItemDetail(17) = "" : tmpItemDetail(18) = "" : tmpItemDetail(19) = "" : tmpItemDetail(20) = ""
+            For tmpIdx As Integer = 0 To UBound(tmpItemDetail) : tmpItemDetail(tmpIdx) = "" : Next
             tmpPara1 = "" : tmpPara2 = "" : tmpPara3 = "" : tmpPara4 = "" : tmpPara5 = "" : tmpPara6 = "" : tmpPara7 = "" : tmpPara8 = "" : tmpPara9 = "" : tmpPara10 = "" : tmpPara11 = "" : tmpPara12 = ""
             tmpadjqty = 0
             tmpCount2 = 0
@@ -358,7 +358,7 @@ Partial Public Class AdvInvRepModule
             If ReportFilters(8) = "Y" Then
                 ' Price is derived as clamt / challnqty, for example 500 / 20 = 25. It is neither
                 ' rounded nor totalled.
-                tmpItemDetail(tmpCount2) = (tmpArrayRecords.Fields("clamt").Value / tmpArrayRecords.Fields("challnqty").Value)
+                If IsDBNull(tmpArrayRecords.Fields("clamt").Value) = False AndAlso IsDBNull(tmpArrayRecords.Fields("challnqty").Value) = False AndAlso CDbl(tmpArrayRecords.Fields("challnqty").Value) <> 0 Then tmpItemDetail(tmpCount2) = (tmpArrayRecords.Fields("clamt").Value / tmpArrayRecords.Fields("challnqty").Value)
                 tmpCount2 = tmpCount2 + 1
                 If IsDBNull(tmpArrayRecords.Fields("clamt").Value) = False Then
                     tmpItemDetail(tmpCount2) = FormatRound(tmpArrayRecords.Fields("clamt").Value, 2)
