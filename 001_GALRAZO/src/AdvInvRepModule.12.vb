@@ -159,7 +159,8 @@ Partial Public Class AdvInvRepModule
 			End If
 
 			If ReportFilters(7) = "Y" Then
-				Rowstr(i) = rs.Fields("mclocation").Value : i = i + 1
+				If Not IsDBNull(rs.Fields("mclocation").Value) Then Rowstr(i) = rs.Fields("mclocation").Value
+				i = i + 1
 			End If
 
 			If Not IsDBNull(rs.Fields("adjdate").Value) Then
@@ -182,6 +183,7 @@ Partial Public Class AdvInvRepModule
 			lvitem.Tag = rs.Fields("Vchcode").Value & ";" & rs.Fields("vchtype").Value & ";" & rs.Fields("SeriesCode").Value & ";"
 			MastList.Items.Add(lvitem)
 			Sql2 = "select *,(select seriescode from Tran1 as t where t.vchcode=VchItemRef_GatePass.vchcode) as seriescode from VchItemRef_GatePass where  refcode = " & rs.Fields("Refcode").Value & " and Method = 2"
+			If rsCopy IsNot Nothing AndAlso rsCopy.State = ObjectStateEnum.adStateOpen Then rsCopy.Close()
 			rsCopy = ObjGlobal.ObjExecuteQuery.RunSqlQueryReturn(Sql2, 1)
 
 			Do While Not rsCopy.EOF()
@@ -241,7 +243,7 @@ Partial Public Class AdvInvRepModule
 				End If
 				If Len(rsCopy.Fields("Vchtype").Value) > 0 Then
 					If Not IsDBNull(rsCopy.Fields("Vchtype").Value) Then
-						If Not IsDBNull(rs.Fields("Vchtype").Value) Then
+						If Not IsDBNull(rsCopy.Fields("Vchtype").Value) Then
 							Rowstr(i) = ObjGlobal.ObjMaster.Vchtype2ShortName(CLng(rsCopy.Fields("Vchtype").Value))
 						End If
 					Else
@@ -261,6 +263,8 @@ Nextrec:
 			rs.MoveNext()
 		Loop
 LastLine:
+		If rsCopy IsNot Nothing AndAlso rsCopy.State = ObjectStateEnum.adStateOpen Then rsCopy.Close()
+		If rs IsNot Nothing AndAlso rs.State = ObjectStateEnum.adStateOpen Then rs.Close()
 		Throw_Total_Footer = GetListviewColumnTotal(MastList, Throw_Total_Footer)
 		GlobalVars.tmpentercnt = True
 		GlobalVars.reportAbort = True
