@@ -634,7 +634,7 @@ Public Class PartIInventoryTests
     Public Sub IndentAndProductionOrderStatementsShowClearedQuantities()
         Dim List As Windows.Forms.ListView = Run("loadIndentwiseStatementReport", 0, "ALL", 3, "ALL", 6, "--All Series--", 7, F, 8, T, 9, "Name", 10, "Main", 11, "Y", 12, "Y", 14, "Y", 15, "Y", 16, "Y")
         Assert.Equal("|07-06-2024|IN/1|Main Store|Shirt|Pcs|10.00|0.00|4,500.00|3.00|7.00|0.00||||||", Row(List, 0))
-        Assert.EndsWith("|18-06-2024|MR/1/|IN/1|3.00|1,350.00||", Row(List, 1))
+        Assert.Equal("||||||||||||18-06-2024|MR/1/|IN/1|3.00|1,350.00|", Row(List, 1))
         ' An item with no indent.
         Assert.Equal(0, Run("loadIndentwiseStatementReport", 0, "ALL", 3, "ONE", 5, "Trouser", 6, "--All Series--", 7, F, 8, T, 9, "Name", 10, "Main", 11, "Y", 12, "Y", 14, "Y", 15, "Y", 16, "Y").Items.Count)
 

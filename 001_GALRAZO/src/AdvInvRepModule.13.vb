@@ -336,7 +336,7 @@ Partial Public Class AdvInvRepModule
         ElseIf ReportFilters.Item(3) = "SELECTED" Then
             tstr = tstr & " and itemcode in ( " & ReportVars.TempSelectedItem & ") "
         ElseIf ReportFilters.Item(3) = "CATEGORY" Then
-            tstr = tstr & " and itemcode in(select mastercode from mastercategory where catecode in (" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 121, 0) & "))"
+            tstr = tstr & " and itemcode in(select mastercode from mastercategory where catecode in (" & MasterSrv.MasterName2Code(ReportFilters.Item(5), 121, 0) & "))"
         End If
         ' This literal must match the all-series entry exactly. Any other text is looked up as a
         ' series name.
@@ -674,6 +674,7 @@ Partial Public Class AdvInvRepModule
                         ' Only slots 0 to 17 are cleared here. Every later slot up to the row's
                         ' last column is written explicitly below.
                         Rcnt = 0
+                        If ReportFilters.Item(15) = "Y" Then Rcnt = Rcnt + 1
                         tAdjRefno = ""
                         If IsDBNull(tRs1.Fields("adjvchno").Value) = False Then adjvchno = Trim(tRs1.Fields("adjvchno").Value)
                         If IsDBNull(tRs1.Fields("adjvchtype").Value) = False Then adjvchtype = MasterSrv.Vchtype2ShortName(tRs1.Fields("adjvchtype").Value)
@@ -682,7 +683,7 @@ Partial Public Class AdvInvRepModule
                         ' and the footer totals add the negated values.
                         If IsDBNull(tRs1.Fields("recqty").Value) = False Then t_AjdQty = tRs1.Fields("recqty").Value * (-1)
                         If IsDBNull(tRs1.Fields("recamt").Value) = False Then t_AjdAmt = tRs1.Fields("recamt").Value * (-1)
-                        t_AdjRemarks = tRs1.Fields("Narration").Value
+                        If IsDBNull(tRs1.Fields("Narration").Value) = False Then t_AdjRemarks = tRs1.Fields("Narration").Value Else t_AdjRemarks = ""
                         If IsDBNull(tRs1.Fields("VRefno").Value) = False Then tAdjRefno = tRs1.Fields("VRefno").Value
                         tmparr(Rcnt) = ""
                         Rcnt = Rcnt + 1
