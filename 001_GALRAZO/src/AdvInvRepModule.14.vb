@@ -50,10 +50,10 @@ Partial Public Class AdvInvRepModule
             udtItGrp = itemGrpConfig.LoadItemGrpMaster(ItemGrpCode)
             ' A group whose ParameterConfigType is 0 falls back to the -1 configuration.
             If udtItGrp.ParameterConfigType = 0 Then ItemGrpCode = -1
-            ' This tests the MC scope in ReportFilters(0), not the item scope. Whenever the MC
-            ' filter is ALL, SELECTED or CATEGORY, the -1 configuration is used whatever item or
-            ' group was chosen.
-            If ReportFilters(0) = "ALL" Or ReportFilters(0) = "SELECTED" Or ReportFilters(0) = "CATEGORY" Then
+            ' This tests the item scope in ReportFilters(3). Whenever the item filter is ALL,
+            ' SELECTED or CATEGORY, the -1 configuration is used, as no single item group
+            ' applies.
+            If ReportFilters(3) = "ALL" Or ReportFilters(3) = "SELECTED" Or ReportFilters(3) = "CATEGORY" Then
                 ItemGrpCode = -1
             End If
             ' udtPcfg is not local. The row loop and the adjustment rows read SrNo from it to
@@ -522,7 +522,7 @@ Partial Public Class AdvInvRepModule
                         If IsDBNull(rsItem.Fields("para3").Value) = False Then para3 = rsItem.Fields("para3").Value
                         If IsDBNull(rsItem.Fields("para4").Value) = False Then Para4 = rsItem.Fields("para4").Value
                         If IsDBNull(rsItem.Fields("para5").Value) = False Then Para5 = rsItem.Fields("para5").Value
-                        If IsDBNull(rsItem.Fields("para6").Value) = False Then para6 = rsItem.Fields("para5").Value
+                        If IsDBNull(rsItem.Fields("para6").Value) = False Then para6 = rsItem.Fields("para6").Value
                     ElseIf udtPcfg.SrNo = 7 Then
                         If IsDBNull(rsItem.Fields("para1").Value) = False Then tempStr(rowcnt) = ms.MasterParameterCode2Name(rsItem.Fields("para1").Value)
                         rowcnt = rowcnt + 1
@@ -999,6 +999,7 @@ Partial Public Class AdvInvRepModule
                         tempStr(15) = "" : tempStr(16) = "" : tempStr(17) = ""
 
                         Dim j As Integer = 0  'cnt
+                        tempVchNo = "" : tmpadjSeriesname = "" : tempqty1 = 0.0 : tempqty2 = 0.0 : tmp_Narration = ""
 
                         If IsDBNull(rsItem2.Fields("adjvchno").Value) = False Then tempVchNo = Trim(rsItem2.Fields("adjvchno").Value)
                         If IsDBNull(rsItem2.Fields("adjvchtype").Value) = False Then tmpadjSeriesname = ms.Vchtype2ShortName(rsItem2.Fields("adjvchtype").Value)
@@ -1132,9 +1133,11 @@ Partial Public Class AdvInvRepModule
 
                         rsItem2.MoveNext()
                     End While
+                    rsItem2.Close()
                 End If
                 rsItem.MoveNext()
             End While
+            rsItem.Close()
         End If
         ' This runs on both paths. reportAbort is True after every call, and the progress bar is
         ' hidden whether the load finished, was aborted or only requested an abort.
