@@ -120,7 +120,7 @@ Partial Public Class AdvInvRepModule
                 TmpArr(SNO) = Trim(CStr(recm1.Fields("vchno").Value))
                 SNO += 1
 
-                TmpArr(SNO) = recm1.Fields("PartyName").Value
+                TmpArr(SNO) = If(IsDBNull(recm1.Fields("PartyName").Value), "", CStr(recm1.Fields("PartyName").Value))
                 SNO += 1
 
                 ' Any status other than 0 or 1 is shown as SemiPacked, not only 2.
@@ -146,6 +146,7 @@ Partial Public Class AdvInvRepModule
                 recm1.MoveNext()
 
             End While
+            recm1.Close()
         End If
 
         MastList.EndUpdate()
