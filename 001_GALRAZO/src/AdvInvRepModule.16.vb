@@ -72,7 +72,7 @@ Partial Public Class AdvInvRepModule
                     MastList.Columns.Add("Packed Item Alt Qty.", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Packed Item Alt Unit", 100, HorizontalAlignment.Left)
                 End If
-                If ReportFilters.Item(8) = "sub" Then
+                If ReportFilters.Item(8) = "Sub" Then
                     MastList.Columns.Add("Packed Item sub Qty.", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Packed Item Sub Unit", 100, HorizontalAlignment.Left)
                 End If
@@ -184,8 +184,8 @@ Partial Public Class AdvInvRepModule
                 PrgressBar.Value = CInt((TotRecords / Txn_Rst.RecordCount) * 100)
                 TotRecords = TotRecords + 1
 
-                ' Only slots 0 to 15 are cleared here. Cells that are skipped on purpose, such
-                ' as a null MC, rely on this clearing to appear blank.
+                ' Slots 0 to 15 are cleared here and the rest just after. Cells that are skipped
+                ' on purpose, such as a null MC, rely on this clearing to appear blank.
                 vchArr(0) = ""
                 vchArr(1) = ""
                 vchArr(2) = ""
@@ -202,6 +202,9 @@ Partial Public Class AdvInvRepModule
                 vchArr(13) = ""
                 vchArr(14) = ""
                 vchArr(15) = ""
+                For ClearIdx As Integer = 16 To vchArr.Length - 1
+                    vchArr(ClearIdx) = ""
+                Next
                 Counter = 0
                 ' OldVchCode starts at 0, so the first row always shows date, number and
                 ' party. Only lines of one voucher that arrive next to each other are merged.
@@ -348,9 +351,8 @@ Partial Public Class AdvInvRepModule
 
 
                     Txn_Rs2 = gRunSQLQuery.RunSqlQueryReturn(strFetchingRecordItem, 1)
-                    ' TotRecords is reset for each packing line's items. The outer progress
-                    ' value then restarts from this count on the next outer row.
-                    TotRecords = 1
+                    ' TotRecords is left as is, so the outer progress value carries on across
+                    ' packing lines.
                     Do While Txn_Rs2.EOF = False
 
                         If gAppVars.reportAbort = True Then Exit Do
@@ -459,7 +461,7 @@ Partial Public Class AdvInvRepModule
                             vchArr(Counter) = If(IsDBNull(Txn_Rs2.Fields("Alt_unit").Value), "", Txn_Rs2.Fields("Alt_unit").Value)
                             Counter = Counter + 1
                         End If
-                        If ReportFilters.Item(8) = "sub" Then
+                        If ReportFilters.Item(8) = "Sub" Then
                             vchArr(Counter) = (FormatNumber(Txn_Rs2.Fields("sub_qty").Value, gCompanyInfo.ItemPriceDecimal))
                             If Len(Trim(Throw_Total_Footer(Counter))) = 0 Then
                                 Throw_Total_Footer(Counter) = 0
@@ -475,10 +477,12 @@ Partial Public Class AdvInvRepModule
                             Counter = Counter + 1
                         End If
                         If gCompanyInfo.udtInvParameterDet.MaintainSupplierDetails = True Then
-                            ' A null supplier leaves the slot unwritten but still advances the
+                            ' A null supplier leaves the cell blank but still advances the
                             ' column, keeping MRP, lot and barcode aligned.
                             If Not IsDBNull(Txn_Rs2.Fields("supplier_name").Value) Then
                                 vchArr(Counter) = (Txn_Rs2.Fields("supplier_name").Value)
+                            Else
+                                vchArr(Counter) = ""
                             End If
                             Counter = Counter + 1
                         End If
@@ -514,10 +518,12 @@ Partial Public Class AdvInvRepModule
                         MastList.Items.Add(itm)
                         Txn_Rs2.MoveNext()
                     Loop
+                    Txn_Rs2.Close()
                 End If
 
                 Txn_Rst.MoveNext()
             Loop
+            Txn_Rst.Close()
         End If
 
         ' Ends the batch started by BeginUpdate, so the rows added in the loop are painted
