@@ -84,8 +84,8 @@ Partial Public Class AdvInvRepModule
 
         Dim SqlStr As String
 
-        ' Filter 6 = "Y" reads tran2, giving one row per item line, ordered by srno. Otherwise the
-        ' report reads tran1, giving one row per voucher, ordered by date.
+        ' Filter 6 = "Y" reads tran2, giving one row per item line, ordered by date, voucher and
+        ' srno. Otherwise the report reads tran1, giving one row per voucher, ordered by date.
         If ReportFilters(6) = "Y" Then
             SqlStr = " select SeriesCode,dated,vchtype,vchcode,vchno,srno"
             ' ReportFilters(3) and ReportFilters(4) are spliced in as column names, not values, so
@@ -144,18 +144,18 @@ Partial Public Class AdvInvRepModule
             End If
             ' Both ends of the date range are inclusive.
             SqlStr = SqlStr & " and dated >= " & FormatDateSave(ReportFilters(1), 0, False) & "  and dated <= " & FormatDateSave(ReportFilters(2), 0, False) & " "
-            SqlStr = SqlStr & " order by srno"
+            SqlStr = SqlStr & " order by dated,vchcode,srno"
 
         Else
 
             SqlStr = " select SeriesCode,dated,vchtype,vchcode,vchno"
             SqlStr = SqlStr & ",(select " & ReportFilters(3) & " from master1 where code =tran1.v1) as pname"
 
-            SqlStr = SqlStr & ",(select " & ReportFilters(3) & " from master1 where code =tran1.v2) as mcname"
+            SqlStr = SqlStr & ",(select name from master1 where code =tran1.v2) as mcname"
 
             SqlStr = SqlStr & ",(select b87 from SeriesConfig where code=tran1.SeriesCode) as qcEnable"
-            SqlStr = SqlStr & ",(select qctype from tran1 as t where ExternalVchCode=tran1.vchcode and qctype=1  ) as shortvch"
-            SqlStr = SqlStr & ",(select qctype from tran1 as t where ExternalVchCode=tran1.vchcode and qctype=2 ) as rejectedvch"
+            SqlStr = SqlStr & ",(select top 1 qctype from tran1 as t where ExternalVchCode=tran1.vchcode and qctype=1  ) as shortvch"
+            SqlStr = SqlStr & ",(select top 1 qctype from tran1 as t where ExternalVchCode=tran1.vchcode and qctype=2 ) as rejectedvch"
             SqlStr = SqlStr & ",(select top 1 vchcode from VchQCItems where vchcode=tran1.vchcode) as penDone"
             SqlStr = SqlStr & " from tran1 where "
 
@@ -343,7 +343,7 @@ Partial Public Class AdvInvRepModule
                 End If
 
                 If ReportFilters(5) = "Y" Then
-                    TmpHeading(Tmplng1) = RSec1.Fields("mcname").Value
+                    If IsDBNull(RSec1.Fields("mcname").Value) = False Then TmpHeading(Tmplng1) = RSec1.Fields("mcname").Value
                     Tmplng1 = Tmplng1 + 1
                 End If
             Else
