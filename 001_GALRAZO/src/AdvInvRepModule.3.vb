@@ -116,9 +116,9 @@ Partial Public Class AdvInvRepModule
       ' Both date bounds are inclusive and go through the same conversion as the stored dated
       ' values.
       StrQuery = StrQuery & " and dated >= " & FromDate2OleDate(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & FromDate2OleDate(CDate(ReportFilters.Item(2)), 0, False) & " "
-      ' Rows come back ordered by srno only. The blanking of repeated voucher columns works only
-      ' where rows of one voucher come out adjacent.
-      StrQuery = StrQuery & " order by srno"
+      ' Rows come back ordered by date, voucher and srno. The blanking of repeated voucher columns
+      ' works only where rows of one voucher come out adjacent.
+      StrQuery = StrQuery & " order by dated,vchcode,srno"
       MastTab = New Recordset
       MastTab = QueryExecutor.RunSqlQueryReturn(StrQuery, 1)
       Call ReportHeading(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
@@ -297,11 +297,9 @@ Partial Public Class AdvInvRepModule
                End If
                LoopCount = LoopCount + 1
             End If
-            ' PrevVchCode is only updated when the status column is on, so with filter 6 not "Y"
-            ' it keeps its starting value and every row repeats the date, number, type, party and
-            ' centre.
-            PrevVchCode = MastTab.Fields.Item("vchcode").Value
          End If
+         ' PrevVchCode is updated for every row, whether or not the status column is on.
+         PrevVchCode = MastTab.Fields.Item("vchcode").Value
          ListItm = New ListViewItem(MastArr)
          ' The tag holds "vchcode;seriescode;vchtype;qcEnable;". The vchtype number is the same
          ' one used in the WHERE clause for that kind.
@@ -319,6 +317,7 @@ Partial Public Class AdvInvRepModule
          MastList.Items.Add(ListItm)
          MastTab.MoveNext()
       Loop
+      MastTab.Close()
       ' This is the same end state as the early exit at the top, so the next call with
       ' RefreshReport checked stops instead of reloading.
       tmpentercnt = True
