@@ -95,7 +95,7 @@ Partial Public Class AccRepModule
         Sqlstatement = " select sum(bal) as opnBal from ("
         Sqlstatement = Sqlstatement + " select v12 as bal from master1 where code=" + CStr(AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 2, 0)) + ""
         Sqlstatement = Sqlstatement + " union all select sum(v3) as bal from tran2 as t2 "
-        Sqlstatement = Sqlstatement + " where t2.mastercode1 = " + CStr(AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 2, 0)) + " and  t2.dated < " + SqlFormatter.FormatDateLiteral(CDate(ReportFilters(1)), 0, False) + "  and dated > " + SqlFormatter.FormatDateLiteral(CDate(ReportFilters(1)), 0, False) + " and t2.vchcode in (select vchcode from tran1 where  (Approvalstatus = 0 or v40 <> 0) )) as v "
+        Sqlstatement = Sqlstatement + " where t2.mastercode1 = " + CStr(AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 2, 0)) + " and  t2.dated < " + SqlFormatter.FormatDateLiteral(CDate(ReportFilters(1)), 0, False) + " and t2.vchcode in (select vchcode from tran1 where  (Approvalstatus = 0 or v40 <> 0) )) as v "
 
         opeNINgBalRS = New Recordset
         opeNINgBalRS = AppGlobals.QueryExecutor.RunSqlQueryReturn(Sqlstatement, 1)
@@ -107,14 +107,14 @@ Partial Public Class AccRepModule
                 TotalCramt = 0
 
                 '-------------START. LOGIC TO CHECK IF AN ENTRY EXISTS BETWEEN SELECTED DATES. IF ENTRY FOUND CALCULATE INTEREST AMOUNT AND DAYS UPTO THE NEXT BOOKMARK DATE--------------'
-                MonthSql = "select top 1 dated from tran2 where mastercode1=" + CStr(AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 2, 0)) + " and dated >= " + SqlFormatter.FormatDateLiteral(CDate(ReportFilters(1)), 0, False) + " and vchcode in (select vchcode from tran1 where  (Approvalstatus = 0 or v40 <> 0) ) group by dated order by dated"
+                MonthSql = "select top 1 dated from tran2 where mastercode1=" + CStr(AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 2, 0)) + " and dated >= " + SqlFormatter.FormatDateLiteral(CDate(ReportFilters(1)), 0, False) + " and dated <= " + SqlFormatter.FormatDateLiteral(CDate(ReportFilters(2)), 0, False) + " and vchcode in (select vchcode from tran1 where  (Approvalstatus = 0 or v40 <> 0) ) group by dated order by dated"
                 MonthRS = New Recordset
                 MonthRS = AppGlobals.QueryExecutor.RunSqlQueryReturn(MonthSql, 1)
 
                 If MonthRS.RecordCount > 0 Then
                     TmpValue = MonthRS.Fields("dated").Value
                 Else
-                    ' With no later entry, the day after the To date is used, so the balance earns
+                    ' With no entry up to the To date, the day after it is used, so the balance earns
                     ' interest through the To date. For example, with To = 31-03 the end is 01-04.
                     TmpValue = CDate(ReportFilters(2)).AddDays(1)
                 End If
