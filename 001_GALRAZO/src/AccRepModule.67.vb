@@ -121,10 +121,11 @@ Partial Public Class AccRepModule
 
             While rsDated.EOF = False
 
-                ' The next date is looked up over all of this account's transactions, with no
-                ' upper limit at the To date. It ends the span that earns interest at this date's
+                ' The next date is looked up over this account's transactions up to the To
+                ' date. It ends the span that earns interest at this date's
                 ' balance.
                 ssql = "select top 1 dated from tran2 where mastercode1=" & AppContext.MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and dated > " & AppContext.MasterData.getLongDate(rsDated.Fields("dated").Value)
+                ssql = ssql & " and dated <= " & DateFormatter.FormatDateLiteral(CDate(ReportFilters(2)), 0, False)
                 ssql = ssql & " group by dated order by dated "
 
                 rsPTYBAL = New Recordset
@@ -140,20 +141,20 @@ Partial Public Class AccRepModule
                         toDatedB = Format(rsPTYBAL.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                 Else
-                    ' Only when no later transaction exists does the span end one day after the To
-                    ' date, so the To date itself is counted. A last date three days before the To
+                    ' Only when no later transaction exists up to the To date does the span end one
+                    ' day after it, so the To date itself is counted. A last date three days before the To
                     ' date gives 4 days.
                     toDatedB = Format(CDate(ReportFilters(2)).AddDays(1), "dd-MM-yyyy")
                 End If
 
 
                 ' The balance for a date is v12 from master1 plus the sum of v3 over transactions
-                ' strictly before that date, so the date's own transactions are not in it. When no
-                ' earlier transaction exists, SUM over no rows gives NULL, the outer SUM skips it,
+                ' up to and including that date, so the date's own transactions are in it. When no
+                ' such transaction exists, SUM over no rows gives NULL, the outer SUM skips it,
                 ' and the balance is v12 alone.
                 pty_Bal = " select sum(bal) as partybal from (select v12 as bal from master1 where code=" & AppContext.MasterData.MasterName2Code(ReportFilters(0), 2, 0) & "   "
                 pty_Bal = pty_Bal & " union all select sum(v3) as bal from tran2 where mastercode1=" & AppContext.MasterData.MasterName2Code(ReportFilters(0), 2, 0)
-                pty_Bal = pty_Bal & " and  dated < " & AppContext.MasterData.getLongDate(rsDated.Fields("dated").Value) & " ) as v  "
+                pty_Bal = pty_Bal & " and  dated <= " & AppContext.MasterData.getLongDate(rsDated.Fields("dated").Value) & " ) as v  "
 
                 rsPTYBAL = New Recordset
                 rsPTYBAL = AppContext.QueryExecutor.RunSqlQueryReturn(pty_Bal, 1)
@@ -510,7 +511,7 @@ Partial Public Class AccRepModule
 
                                     ElseIf ReportFilters(9) = "Automatic" Then
 
-                                        Listarray(3) = NumberFormatter.FormatAmount(Math.Round(interestAmt), 2)
+                                        Listarray(3) = NumberFormatter.FormatAmount(Math.Round(interestAmt), AppContext.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
 
                                         Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Round(interestAmt)), 2)
