@@ -113,15 +113,15 @@ Partial Public Class AccRepModule
 
                     OpBal = 0
                     Dim LastdateSql As String
-                    ' This is the first transaction date on or after the From date; the opening
-                    ' row's day count ends there.
-                    LastdateSql = "select top 1 dated from tran2 where mastercode1=" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and dated >= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(1)), 0, False) & " and vchcode in (select vchcode from tran1 where  (Approvalstatus = 0 or v40 <> 0) ) group by dated order by dated"
+                    ' This is the first transaction date from the From date to the To date; the
+                    ' opening row's day count ends there.
+                    LastdateSql = "select top 1 dated from tran2 where mastercode1=" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and dated >= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(1)), 0, False) & " and dated <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(2)), 0, False) & " and vchcode in (select vchcode from tran1 where  (Approvalstatus = 0 or v40 <> 0) ) group by dated order by dated"
                     LastdateRs = New ADODB.Recordset
                     LastdateRs = AppGlobals.QueryExecutor.RunSqlQueryReturn(LastdateSql, 1)
                     If LastdateRs.RecordCount > 0 Then
                         LastdateStr = Format(LastdateRs.Fields("dated").Value, "dd-MM-yyyy")
                     Else
-                        ' With no later transaction, the count runs to the day after To, so the To
+                        ' With no transaction up to To, the count runs to the day after To, so the To
                         ' day itself is included.
                         LastdateStr = Format(CDate(ReportFilters.Item(2)).AddDays(1), "dd-MM-yyyy")
                     End If
