@@ -133,8 +133,8 @@ Partial Public Class AccRepModule
 
                 If rsPTYBAL.RecordCount > 0 Then
                     ' toDatedB and dateedB are kept as text and converted back at the DateDiff
-                    ' call, so each format produced here must parse back with CDate to the same
-                    ' date.
+                    ' call: the dd-MM-yyyy text with that exact pattern, whatever the date
+                    ' setting, the company calendar's text with CDate.
                     If ReportHelper.ReportOptions.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
                         toDatedB = ReportHelper.ap(CDate(rsPTYBAL.Fields("dated").Value))
                     Else
@@ -191,7 +191,11 @@ Partial Public Class AccRepModule
 
                     ' DateDiff counts day boundaries, so the start date counts and the end date
                     ' does not. A date followed by the next transaction a week later gives 7.
-                    days = DateDiff("d", dateedB, CDate(toDatedB))
+                    If ReportHelper.ReportOptions.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
+                        days = DateDiff("d", dateedB, CDate(toDatedB))
+                    Else
+                        days = DateDiff("d", Date.ParseExact(dateedB, "dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture), Date.ParseExact(toDatedB, "dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture))
+                    End If
 
                     ' Interest is balance × days × rate / 100 / ReportFilters(5). A balance of
                     ' 10000, 7 days, rate 12 and ReportFilters(5) = 365 give 10000 × 7 × 0.12 /
