@@ -726,3 +726,47 @@ Public Class PartE2TestsMonthlySummary
         Assert.Equal("|July|10,500.00 Cr|0.00|0.00|10,500.00 Cr", Row(List, 1))
     End Sub
 End Class
+
+Public Class PartE2TestsInterestLedgers
+    Implements IClassFixture(Of E2ReportsCompany), IDisposable
+
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly Runner As New ReportRunner(LabelsOnly:=True, Kind:="")
+
+    Public Sub New(ByVal Fixture As E2ReportsCompany)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    ''' <summary>Ram Traders' interest ledger Proc at 12% a year on 365 days, all rows, unrounded.</summary>
+    Private Function Ledger(ByVal Proc As String, ByVal FromDate As Date, ByVal ToDate As Date) As Windows.Forms.ListView
+        Return Runner.Run("AccRepModule", Proc, 0, "Ram Traders", 1, FromDate, 2, ToDate, 3, 12, 4, "Annually", 5, 365, 6, "All", 7, 0, 9, "Not Reqd", 10, "N", 11, "N")
+    End Function
+
+    <Fact>
+    Public Sub OpeningRowTakesTheEntriesBeforeTheFromDateAndEndsByTheToDate()
+        For Each P As String In {"loadInterestLedger", "loadInterestLedger_OLD"}
+            ' From 20 June the opening is 1500 + 5700 - 672 = 6528 Dr, standing from 1 April to
+            ' the receipt of the 21st: 81 days, 173.84.
+            Assert.Equal("01-04-2024|6,528.00 Dr|81|173.84|", Row(Ledger(P, #6/20/2024#, #6/30/2024#), 0))
+            ' To 10 June, with no entry in the period, the opening 1500 stands from 1 April to
+            ' the day after the To date, 71 days (35.01), not to the sale of 16 June.
+            Assert.Equal({"01-04-2024|1,500.00 Dr|71|35.01|"}, Rows(Ledger(P, #6/1/2024#, #6/10/2024#)))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub DatewiseLedgerChargesEachDatesClosingBalanceUpToTheToDate()
+        For Each C As String In {"en-IN", "en-US"}
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo(C)
+            ' The sale of 16 June makes 7200 Dr for a day (2.37); the return of the 17th leaves
+            ' 6528 Dr to the day after the To date, two days (4.29), not to the receipt of the 21st.
+            Dim List As Windows.Forms.ListView = Ledger("loadInterestLedger2", #6/1/2024#, #6/18/2024#)
+            Assert.Equal({"16-06-2024|7,200.00 Dr|1||2.37", "17-06-2024|6,528.00 Dr|2||4.29"}, Rows(List))
+            Assert.Equal("6.66", Runner.Footer(4))
+        Next
+    End Sub
+End Class
