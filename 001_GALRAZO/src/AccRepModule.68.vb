@@ -301,13 +301,11 @@ Partial Public Class AccRepModule
                         DbExecLib1 = QueryExecutor2.RunSqlQueryReturn(SqlStr, 1)
 
                         If DbExecLib1.RecordCount > 0 Then
-                            ' Both ends of the period are formatted as dd-MM-yyyy and then read
-                            ' back through CDate and DateDiff, which parse with the current
-                            ' culture. That culture must read the day first. Otherwise 05-03 is
-                            ' taken as the 3rd of May, and dates with a day above 12 do not parse.
-                            SysDate = Format(CDate(DbExecLib1.Fields("dated").Value), "dd-MM-yyyy")
+                            ' Both ends of the period are kept as date values, so DateDiff reads
+                            ' them without parsing text under the current culture.
+                            SysDate = CDate(DbExecLib1.Fields("dated").Value)
                         Else
-                            SysDate = Format(CDate(ReportFilters(4)).AddDays(1), "dd-MM-yyyy")
+                            SysDate = CDate(ReportFilters(4)).AddDays(1)
                         End If
 
                         SqlStr = " select sum(bal) as partybal from (select v12 as bal from master1 where code=" & Masters.MasterName2Code(ReportFilters(2), 2, 0) & "   "
@@ -345,9 +343,9 @@ Partial Public Class AccRepModule
                             DiffDays = 0
                             diff = 0
 
-                            Dim s1 As String
+                            Dim s1 As Date
 
-                            s1 = Format(CDate(DbRs.Fields("dated").Value), "dd-MM-yyyy")
+                            s1 = CDate(DbRs.Fields("dated").Value)
 
 
                             DiffDays = DateDiff("d", s1, CDate(SysDate))
@@ -884,7 +882,7 @@ Partial Public Class AccRepModule
                 Dim SysDate As Object
                 Dim Days1 As Integer
                 Dim diff, diff1 As Double
-                Dim s1 As String
+                Dim s1 As Date
                 Dim dbrs2debit As Object
 
 
@@ -1007,9 +1005,9 @@ Partial Public Class AccRepModule
                             DbRs2 = QueryExecutor2.RunSqlQueryReturn(SqlStr, 1)
 
                             If DbRs2.RecordCount > 0 Then
-                                SysDate = Format(CDate(DbRs2.Fields("dated").Value), "dd-MM-yyyy")
+                                SysDate = CDate(DbRs2.Fields("dated").Value)
                             Else
-                                SysDate = Format(CDate(ReportFilters(4)).AddDays(1), "dd-MM-yyyy")
+                                SysDate = CDate(ReportFilters(4)).AddDays(1)
                             End If
 
                             SqlStr = " select sum(bal) as partybal from (select v12 as bal from master1 where code=" & DbRs.Fields("code").Value & "   "
@@ -1023,7 +1021,7 @@ Partial Public Class AccRepModule
                                 Days1 = 0
                                 Dim mulresult As Object
 
-                                s1 = Format(DbRs3.Fields("dated").Value, "dd-MM-yyyy")
+                                s1 = CDate(DbRs3.Fields("dated").Value)
                                 ' The start day is counted and the end day is not, and grace days
                                 ' come off every period. A period shorter than the grace days
                                 ' therefore adds interest of the opposite sign.
