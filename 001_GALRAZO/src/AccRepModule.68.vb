@@ -638,10 +638,11 @@ Partial Public Class AccRepModule
                 Else
 
                     ' There is no posting from From up to the day before To, so one row covers the
-                    ' whole range. The balance here is master1.v12 alone, and its date is the From
-                    ' date.
-                    SqlStr = " select v12 as partybal "
+                    ' whole range. The balance here is master1.v12 plus every posting before From,
+                    ' and its date is the From date.
+                    SqlStr = " select sum(bal) as partybal from (select v12 as bal "
                     SqlStr = SqlStr & " from master1 where code=" & Masters.MasterName2Code(ReportFilters(2), 2, 0) & " "
+                    SqlStr = SqlStr & " union all select sum(v3) as bal from tran2 where mastercode1=" & Masters.MasterName2Code(ReportFilters(2), 2, 0) & " and  dated < " & FormatDate(CDate(ReportFilters(3)), 0, False) & " )  as v "
 
                     DbExecLib2 = New ADODB.Recordset
                     DbExecLib2 = QueryExecutor2.RunSqlQueryReturn(SqlStr, 1)
@@ -1051,8 +1052,9 @@ Partial Public Class AccRepModule
                     Else
 
                         ' An account with no posting in range is charged over From to To inclusive
-                        ' on master1.v12 alone.
-                        SqlStr = " select v12 as partybal  from master1 where code=" & DbRs.Fields("code").Value & " "
+                        ' on master1.v12 plus every posting before From.
+                        SqlStr = " select sum(bal) as partybal from (select v12 as bal  from master1 where code=" & DbRs.Fields("code").Value & " "
+                        SqlStr = SqlStr & " union all select sum(v3) as bal from tran2 where mastercode1=" & DbRs.Fields("code").Value & " and  dated < " & FormatDate(CDate(ReportFilters(3)), 0, False) & " ) as v  "
 
                         Dim DbRs4 As New ADODB.Recordset
                         DbRs4 = QueryExecutor2.RunSqlQueryReturn(SqlStr, 1)
