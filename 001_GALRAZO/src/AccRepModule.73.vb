@@ -425,7 +425,7 @@ Partial Public Class AccRepModule
 
         While Not MastFetchRst.EOF
             ' reportAbort is checked on every row, so a user abort stops the loop between rows.
-            If reportAbort Then Exit Sub
+            If reportAbort Then MastList.EndUpdate() : Exit Sub
             ' Progress is the share of rows read so far. For example, row 10 of 40 gives 25. The
             ' counter starts at 1, so the last row gives 100.
             PrgressBar.Value = CInt(ProgressCounter / MastFetchRst.RecordCount * 100)
@@ -753,7 +753,7 @@ Partial Public Class AccRepModule
             End If
             MastFetchRst.MoveNext()
         End While
-        ' EndUpdate is called only when the loop runs to the end.
+        ' EndUpdate is called here when the loop runs to the end, and at the abort check above.
         MastList.EndUpdate()
 
         ' A completed load leaves the same flags set as the abort path. The progress bar is hidden
