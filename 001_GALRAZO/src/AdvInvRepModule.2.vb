@@ -98,8 +98,8 @@ Partial Public Class AdvInvRepModule
 
             ' qctype 1 marks a shortage voucher and qctype 2 a rejection voucher. Both are linked
             ' back through ExternalVchCode.
-            SqlStr = SqlStr & ",(select qctype from tran1 as t where ExternalVchCode=tran2.vchcode and qctype=1  ) as shortvch"
-            SqlStr = SqlStr & ",(select qctype from tran1 as t where ExternalVchCode=tran2.vchcode and qctype=2 ) as rejectedvch"
+            SqlStr = SqlStr & ",(select top 1 qctype from tran1 as t where ExternalVchCode=tran2.vchcode and qctype=1  ) as shortvch"
+            SqlStr = SqlStr & ",(select top 1 qctype from tran1 as t where ExternalVchCode=tran2.vchcode and qctype=2 ) as rejectedvch"
             SqlStr = SqlStr & ",(select b87 from SeriesConfig where code=tran2.SeriesCode) as qcEnable"
             ' The result is non-null when at least one VchQCItems row exists for the voucher.
             ' Status shows this as "Done".
