@@ -192,7 +192,7 @@ Partial Public Class AdvInvRepModule
                End If
             End If
             If ReportFilters.Item(5) = "Y" Then
-               MastArr(LoopCount) = MastTab.Fields.Item("mcname").Value
+               If Not IsDBNull(MastTab.Fields.Item("mcname").Value) Then MastArr(LoopCount) = MastTab.Fields.Item("mcname").Value
                LoopCount = LoopCount + 1
             End If
          Else
