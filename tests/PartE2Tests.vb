@@ -770,3 +770,58 @@ Public Class PartE2TestsInterestLedgers
         Next
     End Sub
 End Class
+
+''' <summary>
+''' The interest summaries (loadInterestSummary and loadInterestSummary_OLD) on E2ReportsCompany, 12%
+''' a year on a 365-day year. Ram Traders' balance: 1500 Dr, 7200 from the sale of 16 June, 6528
+''' from the 17th, 2528 from the receipt of the 21st, 2378 from the 23rd on.
+''' </summary>
+Public Class PartE2InterestSummaryTests
+    Implements IClassFixture(Of E2ReportsCompany), IDisposable
+
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly Runner As New ReportRunner(LabelsOnly:=True, Kind:="")
+
+    Public Sub New(ByVal Fixture As E2ReportsCompany)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    ''' <summary>Runs Proc for one account or a group (Scope) from From to To, all columns, a row for every period.</summary>
+    Private Function Run(ByVal Proc As String, ByVal Scope As String, ByVal Name As String, ByVal From As Date, ByVal ToDate As Date, ByVal Rounding As String) As String()
+        Return Rows(Runner.Run("AccRepModule", Proc, 0, Scope, If(Scope = "ONE", 2, 1), Name, 3, From, 4, ToDate, 5, 12, 6, "All", 7, 0, 9, Rounding, 10, "Y", 11, 365))
+    End Function
+
+    <Fact>
+    Public Sub InterestSummariesChargeTheLastPeriodThroughTheToDayAndNoFurther()
+        ' To on the receipt of the 21st: 6528 from the 17th for 5 days is 10.73.
+        Assert.Equal("17-06-2024|6,528.00 Dr|5|10.73|", Run("loadInterestSummary", "ONE", "Ram Traders", #6/1/2024#, #6/21/2024#, "Not Reqd")(2))
+        Assert.Equal("17-06-2024|6,528.00 Dr|5|10.73|", Run("loadInterestSummary_OLD", "ONE", "Ram Traders", #6/1/2024#, #6/21/2024#, "Not Reqd")(1))
+        ' With the opening 37.48 and the 2.37 of the 16th.
+        Assert.Contains("Ram Traders|50.58|", Run("loadInterestSummary", "GROUP", "Local Debtors", #6/1/2024#, #6/21/2024#, "Not Reqd"))
+        ' To on the 19th: 3 days, not up to the receipt after it.
+        Assert.Equal("17-06-2024|6,528.00 Dr|3|6.44|", Run("loadInterestSummary_OLD", "ONE", "Ram Traders", #6/1/2024#, #6/19/2024#, "Not Reqd")(1))
+    End Sub
+
+    <Fact>
+    Public Sub InterestSummariesChargeAMonthWithoutEntriesOnTheBalanceBroughtIn()
+        ' July: 2378 Dr for 31 days is 24.24, rounded toward nothing to 24 as the nett interest.
+        Dim Rows() As String = Run("loadInterestSummary", "ONE", "Ram Traders", #7/1/2024#, #7/31/2024#, "Always Lower")
+        Assert.Equal("01-07-2024|2,378.00 Dr|31|24.00|", Rows(1))
+        Assert.Equal("Nett. Interest : 83.00 (Debit)", Runner.Labels("Lbl_Footer3").Text)
+        Assert.Equal("01-07-2024|2,378.00 Dr|31|24.00|", Run("loadInterestSummary_OLD", "ONE", "Ram Traders", #7/1/2024#, #7/31/2024#, "Always Lower")(0))
+        ' The group adds the opening stretch's 59.42 unrounded: 83.42 Dr, shown as 83.
+        Assert.Contains("Ram Traders|83.00|", Run("loadInterestSummary", "GROUP", "Local Debtors", #7/1/2024#, #7/31/2024#, "Always Lower"))
+    End Sub
+
+    <Fact>
+    Public Sub InterestSummariesReadTheirDatesUnderAMonthFirstSetting()
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Assert.Equal("17-06-2024|6,528.00 Dr|4|8.58|", Run("loadInterestSummary", "ONE", "Ram Traders", #6/1/2024#, #6/30/2024#, "Not Reqd")(2))
+        Assert.Equal("Nett. Interest : 56.35 (Debit)", Runner.Labels("Lbl_Footer3").Text)
+        Assert.Equal("17-06-2024|6,528.00 Dr|4|8.58|", Run("loadInterestSummary_OLD", "ONE", "Ram Traders", #6/1/2024#, #6/30/2024#, "Not Reqd")(1))
+    End Sub
+End Class
