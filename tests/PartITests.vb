@@ -973,3 +973,59 @@ Public Class PartIOnAccountTests
         Assert.Equal({"Ram Traders||", "X/2||100.00"}, Rows(List))
     End Sub
 End Class
+
+''' <summary>
+''' PartIFixture's company and two purchases of Gopal Suppliers in series Purchase Bills (quality
+''' check on), two item lines each, saved through the voucher class with no material centre on
+''' the voucher: P/8 (20-Jun, 1 Shirt and 2 Trousers) and P/9 (22-Jun, 3 Shirts and 4 Trousers).
+''' </summary>
+Public Class IQualityCheckCompany
+    Implements IDisposable
+    Public ReadOnly Co As MastersFixture.MastersCompany = PartIFixture.NewCompany()
+
+    Public Sub New()
+        For Each P As Object() In {New Object() {"P/8", #6/20/2024#, 1.0, 2.0}, New Object() {"P/9", #6/22/2024#, 3.0, 4.0}}
+            Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, PURCHASE, P(0), P(1), Co.Code("Gopal Suppliers"), Co.Code("GST Purchase"),
+                                                                                                 {New Object() {Co.Code("Shirt"), P(2), 450.0}, New Object() {Co.Code("Trouser"), P(3), 500.0}}, Nothing)
+            H.SeriesCode = Co.Code("Purchase Bills") : H.MatCent = 0
+            Co.Code(P(0)) = New InventryVoucherUDT().SaveInvVoucher(H, PURCHASE, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Co.Config.DeActivateAddOn()
+    End Sub
+End Class
+
+''' <summary>The quality check reports (AdvInvRepModule.2, .3) on IQualityCheckCompany, 15 to 30 June 2024.</summary>
+Public Class PartIQualityCheckTests
+    Inherits PartIReportTests
+    Implements IClassFixture(Of IQualityCheckCompany)
+
+    Public Sub New(ByVal Fixture As IQualityCheckCompany)
+    End Sub
+
+    Protected Overrides ReadOnly Property Cls As String
+        Get
+            Return "AdvInvRepModule"
+        End Get
+    End Property
+
+    <Fact>
+    Public Sub QualityCheckReportsKeepTheLinesOfEachVoucherTogether()
+        ' Item-wise status: each voucher's second line follows its first, its voucher cells blank.
+        Dim List As Windows.Forms.ListView = Run("LoadQualityCheckStatus", 0, "--All Series--", 1, #6/20/2024#, 2, T, 3, "Name", 4, "Name", 5, "Y", 6, "Y", 7, "Y", 8, "Purchase")
+        Assert.Equal({"20-06-2024|Purchase Bills|P/8|Gopal Suppliers|Main Store|Shirt|1.00|Pcs|Pending||", "|||| |Trouser|2.00|Pcs|||",
+                      "22-06-2024|Purchase Bills|P/9|Gopal Suppliers|Main Store|Shirt|3.00|Pcs|Pending||", "|||| |Trouser|4.00|Pcs|||"}, Rows(List))
+        ' The statement without the status column blanks them too.
+        List = Run("LoadQualityCheckStatement", 0, "--All Series--", 1, #6/20/2024#, 2, T, 3, "Name", 4, "Name", 5, "Y", 6, "N", 7, "Purchase")
+        Assert.Equal({"20-06-2024|P/8||Gopal Suppliers|Main Store|Shirt|Pcs||||", "|||| |Trouser|Pcs||||",
+                      "22-06-2024|P/9||Gopal Suppliers|Main Store|Shirt|Pcs||||", "|||| |Trouser|Pcs||||"}, Rows(List))
+    End Sub
+
+    <Fact>
+    Public Sub QualityCheckStatusListsAVoucherWithoutAMaterialCentre()
+        Dim List As Windows.Forms.ListView = Run("LoadQualityCheckStatus", 0, "--All Series--", 1, #6/20/2024#, 2, T, 3, "Name", 4, "Name", 5, "Y", 6, "N", 7, "Y", 8, "Purchase")
+        Assert.Equal({"20-06-2024|Purchase Bills|P/8|Gopal Suppliers||Pending||", "22-06-2024|Purchase Bills|P/9|Gopal Suppliers||Pending||"}, Rows(List))
+    End Sub
+End Class
