@@ -221,7 +221,7 @@ Partial Public Class AdvInvRepModule
                     vchArr(Counter) = (Trim(Txn_Rst.Fields("vchno").Value))
                     Counter = Counter + 1
 
-                    vchArr(Counter) = (Txn_Rst.Fields("Party_name").Value)
+                    vchArr(Counter) = If(IsDBNull(Txn_Rst.Fields("Party_name").Value), "", Txn_Rst.Fields("Party_name").Value)
                     Counter = Counter + 1
 
                     If ReportFilters.Item(7) = "Y" Then
