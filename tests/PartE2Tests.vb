@@ -825,3 +825,66 @@ Public Class PartE2InterestSummaryTests
         Assert.Equal("17-06-2024|6,528.00 Dr|4|8.58|", Run("loadInterestSummary_OLD", "ONE", "Ram Traders", #6/1/2024#, #6/30/2024#, "Not Reqd")(1))
     End Sub
 End Class
+
+''' <summary>
+''' E2ReportsCompany plus: group Sales Accounts under its fixed code 122 with account Service
+''' Income, which journal J/9 bills 500 in cash on the books-from day, 1-Apr-2024; and primary
+''' group Current Assets holding Stock-in-hand (fixed code 115) with account Closing Stock, and
+''' Deposits with Security Deposit (opening 2000 Dr), paid 1000 more from City Bank by journal
+''' J/10 on 20-Jun-2024.
+''' </summary>
+Public Class E2BooksDayCompany
+    Inherits E2ReportsCompany
+
+    Public Sub New()
+        For Each G As Object() In {New Object() {122L, "Sales Accounts", ""}, New Object() {0L, "Current Assets", ""},
+                                   New Object() {115L, "Stock-in-hand", "Current Assets"}, New Object() {0L, "Deposits", "Current Assets"}}
+            Dim Grp As New MasterConfig.udtMasterAccGrp
+            Grp.MasterCode = G(0) : Grp.Name = G(1)
+            If G(2) = "" Then Grp.PrimaryGrp = True Else Grp.UnderGrp = Co.Code(G(2))
+            Save(Grp.Name, Co.Config.SetAccountGrpMaster(Grp, "Admin"))
+        Next
+        For Each A As Object() In {New Object() {"Service Income", 122L, 0.0}, New Object() {"Closing Stock", 115L, 0.0}, New Object() {"Security Deposit", Co.Code("Deposits"), 2000.0}}
+            Dim Acc As New MasterConfig.udtMasterAcc
+            Acc.Name = A(0) : Acc.PrintName = A(0) : Acc.UnderGrp = A(1) : Acc.OpnBal = A(2) : Acc.OpnBalDRCR = 1
+            Save(Acc.Name, Co.Config.SetAccountMaster(Acc, "Admin"))
+        Next
+        VoucherFixture.SaveAcc(Co, JOURNAL, "J/9", #4/1/2024#, {New Object() {Co.Code("Cash"), -500.0}, New Object() {Co.Code("Service Income"), 500.0}}, Nothing)
+        VoucherFixture.SaveAcc(Co, JOURNAL, "J/10", #6/20/2024#, {New Object() {Co.Code("Security Deposit"), -1000.0}, New Object() {Co.Code("City Bank"), 1000.0}}, Nothing)
+    End Sub
+
+    Private Sub Save(ByVal Name As String, ByVal Ack As String)
+        Assert.Equal("Saved", Ack)
+        Co.Code(Name) = Co.Config.AfterSaveMasterCode
+    End Sub
+End Class
+
+Public Class PartE2BooksDayTests
+    Implements IClassFixture(Of E2BooksDayCompany), IDisposable
+
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly Runner As New ReportRunner(LabelsOnly:=True, Kind:="")
+
+    Public Sub New(ByVal Fixture As E2BooksDayCompany)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub GroupedDetailedTrialOpensWithTheBooksFromDaysEntries()
+        ' J/9's 500 of 1-Apr is all of Service Income's opening in June.
+        Dim List As Windows.Forms.ListView = Runner.Run("AccRepModule", "LoadDetailed_Grp_trial_old", 0, "Date-Wise", 2, #6/1/2024#, 4, #6/30/2024#, 5, "Only Primary Group", 6, "N")
+        Assert.Equal("Sales Accounts|500.00 Cr|--|--|500.00 Cr", RowOf(List, "Sales Accounts"))
+    End Sub
+
+    <Fact>
+    Public Sub GroupedTrialTakesEachAccountOfAPrimaryGroupByItsOwnKind()
+        ' Closing Stock, a stock account, comes first by name; Security Deposit still takes its
+        ' 2000 opening and J/10's 1000.
+        Dim List As Windows.Forms.ListView = Runner.Run("AccRepModule", "LoadBal_Grp_trial_old", 0, "As On Date", 2, #6/30/2024#, 3, "Only Primary Group", 4, "N", 7, "Closing Balance")
+        Assert.Equal("Current Assets|3,000.00|", RowOf(List, "Current Assets"))
+    End Sub
+End Class

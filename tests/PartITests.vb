@@ -1029,3 +1029,30 @@ Public Class PartIQualityCheckTests
         Assert.Equal({"20-06-2024|Purchase Bills|P/8|Gopal Suppliers||Pending||", "22-06-2024|Purchase Bills|P/9|Gopal Suppliers||Pending||"}, Rows(List))
     End Sub
 End Class
+
+''' <summary>The packing statement in sub units, on PartICompany's packing list PL/1.</summary>
+Public Class PartIPackingSubUnitTests
+    Inherits PartIReportTests
+    Implements IClassFixture(Of PartICompany)
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartICompany)
+        Co = Fixture.Co
+    End Sub
+
+    Protected Overrides ReadOnly Property Cls As String
+        Get
+            Return "AdvInvRepModule"
+        End Get
+    End Property
+
+    <Fact>
+    Public Sub PackingStatementInSubUnitsShowsThePackedItemsSubQuantity()
+        ' The packing screen also counts PL/1's 2 packed Shirts as 1 Box, their sub unit.
+        DatabaseHandles.Connection2.Execute("UPDATE Tran2 SET V8 = 1, V10 = " & Co.Code("Box") & " WHERE VchCode = 900 AND TranType = 8")
+        Dim List As Windows.Forms.ListView = Run("loadVoucherWisePackingStatement", 0, "ALL", 3, F, 4, T, 5, "Y", 6, "N", 7, "N", 8, "Sub")
+        Assert.EndsWith("|Packed Item Name|Packed Item sub Qty.|Packed Item Sub Unit|Packed Item Amount", Columns(List))
+        Assert.Equal("||||||||||Shirt(Parameters : )|1.00|Box|3,000.00", Row(List, 1))
+        Assert.Equal("1.00||3,000.00", Footer(11, 13))
+    End Sub
+End Class
