@@ -46,22 +46,22 @@ Partial Public Class AccRepModule
         Dim booksFrom As Date = ReportState.Comp_BooksFrom
         Dim Debit_Credit As String = ""
         If ReportFilters(1) = "Date-Wise" Then
-            ' Pdate covers everything before the From date. Pdate1 covers only entries after
-            ' Comp_BooksFrom_Roman (strictly later) and before the From date. Pdate2 is the
+            ' Pdate covers everything before the From date. Pdate1 covers only entries from
+            ' Comp_BooksFrom_Roman (that day included) to before the From date. Pdate2 is the
             ' report period, inclusive at both ends. Which balance window a master uses
             ' depends on its class below.
-            Pdate = " and dated < " & FormatDate(CDate(ReportFilters(3)), 0, False) & " " : Pdate1 = " and dated >  " & FormatDate(ReportState.Comp_BooksFrom_Roman, 0, False) & " and dated < " & FormatDate(CDate(ReportFilters(3)), 0, False) & " " : Pdate2 = " and dated >= " & FormatDate(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FormatDate(CDate(ReportFilters(5)), 0, False) & "  " : fromDate = CDate(ReportFilters(3)) : ToDate = CDate(ReportFilters(5))
+            Pdate = " and dated < " & FormatDate(CDate(ReportFilters(3)), 0, False) & " " : Pdate1 = " and dated >= " & FormatDate(ReportState.Comp_BooksFrom_Roman, 0, False) & " and dated < " & FormatDate(CDate(ReportFilters(3)), 0, False) & " " : Pdate2 = " and dated >= " & FormatDate(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FormatDate(CDate(ReportFilters(5)), 0, False) & "  " : fromDate = CDate(ReportFilters(3)) : ToDate = CDate(ReportFilters(5))
         Else
             If ReportState.Comp_CompanyDateType = DateFormatTag Then
                 ' The query bounds start one day after MonthFromDate, while fromDate keeps the
                 ' unshifted MonthFromDate value.
-                Pdate = " and dated < " & FormatDate(DateAdd(DateInterval.Day, 1, MonthFromDate(ReportFilters(2))), 0, False) & " " : Pdate1 = " and dated >  " & FormatDate(ReportState.Comp_BooksFrom_Roman, 0, False) & " and dated < " & FormatDate(DateAdd(DateInterval.Day, 1, MonthFromDate(ReportFilters(2))), 0, False) & " " : Pdate2 = " and dated >= " & FormatDate(DateAdd(DateInterval.Day, 1, MonthFromDate(ReportFilters(2))), 0, False) & "  and dated <= " & FormatDate(MonthToDate(ReportFilters(4)), 0, False) & "  " : fromDate = CDate(MonthFromDate(ReportFilters(2))) : ToDate = MonthToDate(ReportFilters(4))
+                Pdate = " and dated < " & FormatDate(DateAdd(DateInterval.Day, 1, MonthFromDate(ReportFilters(2))), 0, False) & " " : Pdate1 = " and dated >= " & FormatDate(ReportState.Comp_BooksFrom_Roman, 0, False) & " and dated < " & FormatDate(DateAdd(DateInterval.Day, 1, MonthFromDate(ReportFilters(2))), 0, False) & " " : Pdate2 = " and dated >= " & FormatDate(DateAdd(DateInterval.Day, 1, MonthFromDate(ReportFilters(2))), 0, False) & "  and dated <= " & FormatDate(MonthToDate(ReportFilters(4)), 0, False) & "  " : fromDate = CDate(MonthFromDate(ReportFilters(2))) : ToDate = MonthToDate(ReportFilters(4))
             Else
                 ' The From month name is looked up among the 12 months that start at
                 ' booksFrom. With books from 1 April and "June", i = 2, so fromDate is 1 June.
                 ' If no name matches, Pdate, Pdate1 and Pdate2 stay empty and fromDate keeps
                 ' its default value.
-                For i As Integer = 0 To 11 : If ReportFilters(2) = MonthName(Month(DateAdd(DateInterval.Month, i, booksFrom)), False) Then Pdate = " and dated < " & FormatDate(DateAdd(DateInterval.Month, i, booksFrom), 0, False) & " " : Pdate1 = " and dated >  " & FormatDate(ReportState.Comp_BooksFrom_Roman, 0, False) & " and dated < " & FormatDate(DateAdd(DateInterval.Month, i, booksFrom), 0, False) & " " : Pdate2 = " and dated >= " & FormatDate(DateAdd(DateInterval.Month, i, booksFrom), 0, False) & "  " : fromDate = DateAdd(DateInterval.Month, i, booksFrom) : Exit For
+                For i As Integer = 0 To 11 : If ReportFilters(2) = MonthName(Month(DateAdd(DateInterval.Month, i, booksFrom)), False) Then Pdate = " and dated < " & FormatDate(DateAdd(DateInterval.Month, i, booksFrom), 0, False) & " " : Pdate1 = " and dated >= " & FormatDate(ReportState.Comp_BooksFrom_Roman, 0, False) & " and dated < " & FormatDate(DateAdd(DateInterval.Month, i, booksFrom), 0, False) & " " : Pdate2 = " and dated >= " & FormatDate(DateAdd(DateInterval.Month, i, booksFrom), 0, False) & "  " : fromDate = DateAdd(DateInterval.Month, i, booksFrom) : Exit For
                 Next
                 ' This must run after the loop above because it appends to Pdate2. If the From
                 ' month matched nothing, Pdate2 gets only this upper bound. ToDate is the day
@@ -181,7 +181,7 @@ Partial Public Class AccRepModule
                         Openwhere1 = Openwhere1 & " from master1 where mastertype=2 and code in (" & objrs.Fields("code").Value & ")"
                     End If
                     ' Masters in the Openwhere groups take their balance only from entries
-                    ' after Comp_BooksFrom_Roman and before the From date (Pdate1).
+                    ' from Comp_BooksFrom_Roman on and before the From date (Pdate1).
                     If drOp = True Then
                         Openwhere1 = Openwhere1 & " select v12"
                         Openwhere1 = Openwhere1 & ",(select sum(v8) from tran2  where  tran2.mastercode1=master1.code " & Pdate1 & "  and  trantype = 0 "

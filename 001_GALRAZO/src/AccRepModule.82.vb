@@ -270,10 +270,10 @@ Partial Public Class AccRepModule
         Next
 
 
-        ' Dateds covers everything before the From date. Datedop lies strictly between books-from
-        ' and the From date. Dated is the From-to-To period, with both ends included.
+        ' Dateds covers everything before the From date. Datedop runs from books-from, included,
+        ' to before the From date. Dated is the From-to-To period, with both ends included.
         Dateds = " and dated < " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(2)), 0, False) & " "
-        Datedop = " and dated >  " & SqlFormatter.FormatDateLiteral(ReportState.Comp_BooksFrom_Roman, 0, False) & " and dated < " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(2)), 0, False) & " "
+        Datedop = " and dated >=  " & SqlFormatter.FormatDateLiteral(ReportState.Comp_BooksFrom_Roman, 0, False) & " and dated < " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(2)), 0, False) & " "
 
         Dated = " and dated >=  " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(2)), 0, False) & " and dated <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(3)), 0, False) & " "
 
@@ -344,8 +344,8 @@ Partial Public Class AccRepModule
             End If
             If ExpDet = True Then
                 sqlstr = sqlstr & " select v12"
-                ' For this branch the opening balance starts after the books-from date rather than
-                ' at the very beginning. Both ends of the Datedop range are exclusive.
+                ' For this branch the opening balance starts at the books-from date rather than
+                ' at the very beginning.
                 sqlstr = sqlstr & ",(select sum(v8) from tran2  where  tran2.mastercode1=master1.code " & Datedop & "  and trantype = 0 "
                 sqlstr = sqlstr & " " & Add10 & "  group by  mastercode1 ) as bal "
                 sqlstr = sqlstr & " , (select sum(v8) from tran2  where v8 < 0 and tran2.mastercode1=master1.code " & Dated & "  and trantype = 0 "
