@@ -139,11 +139,11 @@ Partial Public Class AccRepModule
 						Datarow(3) = FormatAmount(CDbl(tmpArrValues(1)), 2)
 						Datarow(4) = FormatAmount(CDbl(tmpArrValues(2)), 2)
 					End If
+					ListItm = New System.Windows.Forms.ListViewItem(Datarow)
+					ListItm.ForeColor = Color.Blue
+					ListItm.Tag = "GroupOpnstk;" & ReportFilters(4) & ";" & RsMaster.Fields("name").Value & ";" & ReportFilters(8) & ";" & ReportFilters(2) & ";" & ReportFilters(4) & ";" & ReportFilters(5) & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";"
+					MastList.Items.Add(ListItm)
 				End If
-				ListItm = New System.Windows.Forms.ListViewItem(Datarow)
-				ListItm.ForeColor = Color.Blue
-				ListItm.Tag = "GroupOpnstk;" & ReportFilters(4) & ";" & RsMaster.Fields("name").Value & ";" & ReportFilters(8) & ";" & ReportFilters(2) & ";" & ReportFilters(4) & ";" & ReportFilters(5) & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";"
-				MastList.Items.Add(ListItm)
 			Else
 				Datarow(0) = RsMaster.Fields("name").Value
 				Datarow(1) = FormatAmount(CDbl(tmpArrValues(0)), 2)
