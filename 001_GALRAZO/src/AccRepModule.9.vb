@@ -35,6 +35,7 @@ ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Win
         Dim str23 As String
         Dim str24 As String
         Dim str25 As String
+        Dim AccFilter As String = ""
 
         ' A call made while a load is running (refresh ticked and ReportReload already set) only
         ' raises reportAbort. The row loop checks that flag and exits, so this call stops the
@@ -118,21 +119,22 @@ ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Win
             SQL = SQL & " ) as cr"
             SQL = SQL & " from master1 where mastertype=2 "
             If ReportFilters(0) = "ONE" Then
-                SQL = SQL & " and (name='" & Replace(CStr(ReportFilters(1)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(1)), "'", "''") & "' )"
+                AccFilter = " and (name='" & Replace(CStr(ReportFilters(1)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(1)), "'", "''") & "' )"
 
             ElseIf ReportFilters(0) = "GROUP" Then
                 Dim GroupSelctionCode As String = StockValuationReport.MasterCode2Name_COMMA(CStr(ReportFilters(1)), False)
                 ' The closing "-1" keeps the IN list valid when the code list comes back empty,
                 ' because it becomes "in (-1)".
-                SQL = SQL & " and parentgrp in " & "(" & GroupSelctionCode & "-1)"
+                AccFilter = " and parentgrp in " & "(" & GroupSelctionCode & "-1)"
 
             ElseIf ReportFilters(0) = "SELECTED" Then
-                SQL = SQL & " and code in (" & StockValuationReport.ReportOptions.TempSelectedAccount & ")"
+                AccFilter = " and code in (" & StockValuationReport.ReportOptions.TempSelectedAccount & ")"
 
             ElseIf ReportFilters(0) = "CATEGORY" Then
-                SQL = SQL & " and code in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters(1)), 101, 0) & ")"
+                AccFilter = " and code in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters(1)), 101, 0) & ")"
 
             End If
+            SQL = SQL & AccFilter
 
             SQL = SQL & " group by code,name,ParentGrp ,v12"
             SQL = SQL & " ) as v group by parentgrp,grpName,grpOfGrp order by grpName"
@@ -187,7 +189,7 @@ ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Win
                 SQL = SQL & " " & transCondition & "  group by  t1.mastercode1) as bal "
 
                 ' parentgrp is concatenated unquoted, so it must be numeric.
-                SQL = SQL & " ,code from master1  where mastertype=2  and code in ( select code from master1 where parentgrp = " & Rs.Fields("parentgrp").Value & ") "
+                SQL = SQL & " ,code from master1  where mastertype=2  and code in ( select code from master1 where parentgrp = " & Rs.Fields("parentgrp").Value & ") " & AccFilter
                 SQL = SQL & " and parentgrp not in (" & CLSQL & ") "
 
                 SQL = SQL & " union all select v12 as opening "
@@ -197,7 +199,7 @@ ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Win
                 SQL = SQL & "and t1.dated > " & SqlFormatter.FormatDateLiteral(DateAdd(DateInterval.Day, -1, StockValuationReport.ReportOptions.Comp_BooksFrom_Roman), 0, False) & " and t1.dated < " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(2)), 0, False) & " "
                 SQL = SQL & " " & transCondition & "  group by  t1.mastercode1) as bal "
 
-                SQL = SQL & " ,code from master1  where mastertype=2  and code in ( select code from master1 where parentgrp = " & Rs.Fields("parentgrp").Value & ") "
+                SQL = SQL & " ,code from master1  where mastertype=2  and code in ( select code from master1 where parentgrp = " & Rs.Fields("parentgrp").Value & ") " & AccFilter
                 SQL = SQL & " and parentgrp  in (" & transCondition1 & ") "
 
                 SQL = SQL & " union all select v12 as opening "
@@ -205,7 +207,7 @@ ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Win
                 SQL = SQL & "and t1.dated > " & SqlFormatter.FormatDateLiteral(DateAdd(DateInterval.Day, -1, StockValuationReport.ReportOptions.Comp_BooksFrom_Roman), 0, False) & " and t1.dated < " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(2)), 0, False) & " "
                 SQL = SQL & " " & transCondition & "  group by  t1.mastercode1) as bal "
 
-                SQL = SQL & " ,code from master1  where mastertype=2  and code in ( select code from master1 where parentgrp = " & Rs.Fields("parentgrp").Value & ") "
+                SQL = SQL & " ,code from master1  where mastertype=2  and code in ( select code from master1 where parentgrp = " & Rs.Fields("parentgrp").Value & ") " & AccFilter
                 SQL = SQL & " and parentgrp  in (" & str4 & "-1) "
 
                 SQL = SQL & " union all select  "
@@ -221,7 +223,7 @@ ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Win
                 SQL = SQL & "  dated < " & SqlFormatter.FormatDateLiteral(CDate(StockValuationReport.ReportOptions.Comp_BooksFrom_Roman), 0, False) & "   "
                 SQL = SQL & " and mastercode=master1.code  order by dated desc) as bal "
 
-                SQL = SQL & " ,code from master1  where mastertype=2  and code in ( select code from master1 where parentgrp = " & Rs.Fields("parentgrp").Value & ") "
+                SQL = SQL & " ,code from master1  where mastertype=2  and code in ( select code from master1 where parentgrp = " & Rs.Fields("parentgrp").Value & ") " & AccFilter
                 SQL = SQL & " and parentgrp  in (" & str3 & "-1) "
                 SQL = SQL & " ) as v  "
                 rs2 = AppGlobals.QueryExecutor.RunSqlQueryReturn(SQL, 1)
