@@ -72,7 +72,7 @@ Partial Public Class AccRepModule
                 ' nonzero.
                 If openingbalance <> 0 Then
 
-                    Zalretro(0) = ReportOptions.Comp_BooksFrom
+                    Zalretro(0) = Format(ReportOptions.Comp_BooksFrom, "dd-MM-yyyy")
                     Zalretro(1) = "Opn"
                     Zalretro(2) = ""
                     ' The two columns use opposite sign rules. A negative Tran. Amt is Dr., but a
