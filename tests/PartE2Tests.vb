@@ -888,3 +888,51 @@ Public Class PartE2BooksDayTests
         Assert.Equal("Current Assets|3,000.00|", RowOf(List, "Current Assets"))
     End Sub
 End Class
+
+''' <summary>
+''' E2ReportsCompany plus account Depreciation under its fixed code 1090, charged on Machinery by
+''' journals of 30-Sep-2024 (5000) and 31-Mar-2025 (4000).
+''' </summary>
+Public Class E2DepreciationCompany
+    Inherits E2ReportsCompany
+
+    Public Sub New()
+        Dim Acc As New MasterConfig.udtMasterAcc
+        Acc.MasterCode = 1090 : Acc.Name = "Depreciation" : Acc.PrintName = Acc.Name : Acc.UnderGrp = Co.Code("General Ledgers")
+        Assert.Equal("Saved", Co.Config.SetAccountMaster(Acc, "Admin"))
+        SaveAcc(Co, JOURNAL, "J/D1", #9/30/2024#, {New Object() {1090L, -5000.0}, New Object() {Co.Code("Machinery"), 5000.0}}, Nothing)
+        SaveAcc(Co, JOURNAL, "J/D2", #3/31/2025#, {New Object() {1090L, -4000.0}, New Object() {Co.Code("Machinery"), 4000.0}}, Nothing)
+    End Sub
+End Class
+
+Public Class PartE2TestsDepreciationCompany
+    Implements IClassFixture(Of E2DepreciationCompany), IDisposable
+
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly Runner As New ReportRunner(LabelsOnly:=True, Kind:="")
+
+    Public Sub New(ByVal Fixture As E2DepreciationCompany)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub DepreciationChargedSumsEveryDateOfTheYear()
+        ' 5000 + 4000 charged; the journals touch neither the additions nor the sales.
+        Dim List As Windows.Forms.ListView = Runner.Run("AccRepModule", "loadDepreciationReport", 0, "Depreciation")
+        Assert.Equal("1|Machinery|15.00 %|1,00,000.00|20,000.00|0.00|0.00|1,20,000.00|18,000.00|9,000.00|1,02,000.00", Row(List, 0))
+        Assert.Equal("9,000.00", Runner.Footer(9))
+    End Sub
+
+    <Fact>
+    Public Sub OpeningStockBeforeAnyStockAndInOneStore()
+        ' 15 June, before the purchase, nothing is in stock: with zero rows left out nothing is listed.
+        Assert.Equal(0, Runner.Run("AccRepModule", "loadOpeningStockHierarchical", 0, "ALL", 2, "ALL", 4, #6/15/2024#, 5, "name", 6, "N", 7, "Y", 8, "N").Items.Count)
+        ' One store, named where a date is read in the other scopes.
+        Runner.Run("AccRepModule", "loadOpeningStockAlphabeticalBalancesOnly", 0, #6/30/2024#, 1, "ALL", 4, "ONE", 6, "Main Store", 7, "Y", 8, "N", 9, "name", 10, "Y", 13, "Y")
+        Assert.Equal("Material Center : Main Store", Runner.Labels("Lbl_Header5").Text)
+    End Sub
+End Class
