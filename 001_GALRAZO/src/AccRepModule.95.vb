@@ -207,9 +207,8 @@ Partial Public Class AccRepModule
                             Throw_Total_Footer(1) = 0
                         End If
 
-                        ' Rows use CurrencyDecimalPlace, but the running total is always formatted
-                        ' to 2 places.
-                        Throw_Total_Footer(1) = FormatAmount2(CDbl(Throw_Total_Footer(1)) + CDbl(Balance * -1), 2)
+                        ' The running total is formatted to CurrencyDecimalPlace, as the rows are.
+                        Throw_Total_Footer(1) = FormatAmount2(CDbl(Throw_Total_Footer(1)) + CDbl(Balance * -1), CompanyInfo2.CurrencyDecimalPlace)
 
 
                     ElseIf Balance > 0 Then
@@ -217,7 +216,7 @@ Partial Public Class AccRepModule
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                             Throw_Total_Footer(2) = 0
                         End If
-                        Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + CDbl(Balance), 2)
+                        Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + CDbl(Balance), CompanyInfo2.CurrencyDecimalPlace)
                     End If
                     item = New ListViewItem(strings)
                     ' The tag reads "GrpOpenGrpBal;<group name>;" followed by every report filter
@@ -241,7 +240,7 @@ Partial Public Class AccRepModule
                                 Throw_Total_Footer(1) = 0
                             End If
 
-                            Throw_Total_Footer(1) = FormatAmount2(CDbl(Throw_Total_Footer(1)) + CDbl(Balance * -1), 2)
+                            Throw_Total_Footer(1) = FormatAmount2(CDbl(Throw_Total_Footer(1)) + CDbl(Balance * -1), CompanyInfo2.CurrencyDecimalPlace)
 
 
                         ElseIf Balance > 0 Then
@@ -249,7 +248,7 @@ Partial Public Class AccRepModule
                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                                 Throw_Total_Footer(2) = 0
                             End If
-                            Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + CDbl(Balance), 2)
+                            Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + CDbl(Balance), CompanyInfo2.CurrencyDecimalPlace)
                         End If
                         item = New ListViewItem(strings)
                         item.Tag = "GrpOpenGrpBal;" & MasterRs.Fields("name").Value & ";"
@@ -379,7 +378,7 @@ Partial Public Class AccRepModule
                             Throw_Total_Footer(1) = 0
                         End If
 
-                        Throw_Total_Footer(1) = FormatAmount2(CDbl(Throw_Total_Footer(1)) + CDbl(Balance * -1), 2)
+                        Throw_Total_Footer(1) = FormatAmount2(CDbl(Throw_Total_Footer(1)) + CDbl(Balance * -1), CompanyInfo2.CurrencyDecimalPlace)
 
 
                     ElseIf Balance > 0 Then
@@ -387,7 +386,7 @@ Partial Public Class AccRepModule
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                             Throw_Total_Footer(2) = 0
                         End If
-                        Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + CDbl(Balance), 2)
+                        Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + CDbl(Balance), CompanyInfo2.CurrencyDecimalPlace)
                     End If
 
                     item = New ListViewItem(strings)
@@ -410,7 +409,7 @@ Partial Public Class AccRepModule
                                 Throw_Total_Footer(1) = 0
                             End If
 
-                            Throw_Total_Footer(1) = FormatAmount2(CDbl(Throw_Total_Footer(1)) + CDbl(Balance * -1), 2)
+                            Throw_Total_Footer(1) = FormatAmount2(CDbl(Throw_Total_Footer(1)) + CDbl(Balance * -1), CompanyInfo2.CurrencyDecimalPlace)
 
 
                         ElseIf Balance > 0 Then
@@ -418,7 +417,7 @@ Partial Public Class AccRepModule
                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                                 Throw_Total_Footer(2) = 0
                             End If
-                            Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + CDbl(Balance), 2)
+                            Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + CDbl(Balance), CompanyInfo2.CurrencyDecimalPlace)
                         End If
 
                         item = New ListViewItem(strings)
