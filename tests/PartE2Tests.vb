@@ -936,3 +936,81 @@ Public Class PartE2TestsDepreciationCompany
         Assert.Equal("Material Center : Main Store", Runner.Labels("Lbl_Header5").Text)
     End Sub
 End Class
+
+''' <summary>
+''' E2ReportsCompany of its own, plus journal J/8 adding 2000.25 of Machinery paid from City Bank
+''' on 20-Aug-2024 and journal J/9 selling 5000.50 of it into City Bank on 10-Nov-2024.
+''' </summary>
+Public Class PartE2AssetSaleTests
+    Implements IClassFixture(Of E2ReportsCompany), IDisposable
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly Runner As New ReportRunner(LabelsOnly:=True, Kind:="")
+
+    Public Sub New(ByVal Fixture As E2ReportsCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        If Not Co.Code.ContainsKey("J/8") Then
+            Co.Code("J/8") = VoucherFixture.SaveAcc(Co, JOURNAL, "J/8", #8/20/2024#, {New Object() {Co.Code("Machinery"), -2000.25}, New Object() {Co.Code("City Bank"), 2000.25}}, Nothing)
+            Co.Code("J/9") = VoucherFixture.SaveAcc(Co, JOURNAL, "J/9", #11/10/2024#, {New Object() {Co.Code("City Bank"), -5000.5}, New Object() {Co.Code("Machinery"), 5000.5}}, Nothing)
+        End If
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub DepreciationChartTakesTheSaleOffTheAssetAndKeepsThePaise()
+        ' The 2000.25 of 20 August (day 141) is a first-half addition, also under a month-first
+        ' setting; the 5000.50 sold comes off the balance (116999.75) and the 15% charge (17549.96).
+        ' Charged is the vouchers' total: 20000 + 2000.25 + 5000.50.
+        For Each Name As String In {"en-IN", "en-US"}
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo(Name)
+            Dim List As Windows.Forms.ListView = Runner.Run("AccRepModule", "loadDepreciationReport_16052024", 1, #4/1/2024#, 2, #3/31/2025#, 3, "Depreciation", 4, "Not Reqd")
+            Assert.Equal("1|Machinery|1,00,000.00|22,000.25|0.00|5,000.50|1,16,999.75|15.00 %|17,549.96|27,000.75|99,449.79", Row(List, 0))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub OpeningGroupedTrialOfAMonthTakesTheEntriesBeforeIt()
+        ' July opens with the balances of 30 June: Sundry Debtors 11,216.00 Cr.
+        Dim List As Windows.Forms.ListView = Runner.Run("AccRepModule", "LoadOpening_Grp_Trial", 0, "Month", 1, "July", 3, "Only Primary Group", 4, "N")
+        Assert.Equal("Sundry Debtors||11,216.00", RowOf(List, "Sundry Debtors"))
+        List = Runner.Run("AccRepModule", "LoadOpening_Grp_Trial", 0, "Month", 1, "July", 3, "All Groups", 4, "N")
+        Assert.Equal("Local Debtors||11,216.00", RowOf(List, "Local Debtors"))
+    End Sub
+
+    <Fact>
+    Public Sub OpeningTrialFootersKeepTheCurrencysThreePlaces()
+        ' In three places, Deposit A of primary group Deposits and Deposit B of its sub-group
+        ' Term Deposits open at 0.125 Dr each: the debit footers take 0.250, and the grouped one
+        ' adds Bank Accounts' 10,000, Fixed Assets' 1,00,000 and Local Debtors' 800.
+        DatabaseHandles.CompanyConnection.Execute("UPDATE CompanyInfo SET CurrFormat = '##,##,##0.000'")
+        AppGlobals.LoadCompanySettings()
+        Try
+            Dim Grp As New MasterConfig.udtMasterAccGrp
+            Grp.Name = "Deposits" : Grp.PrimaryGrp = True
+            Assert.Equal("Saved", Co.Config.SetAccountGrpMaster(Grp, "Admin"))
+            Co.Code("Deposits") = Co.Config.AfterSaveMasterCode
+            Grp = New MasterConfig.udtMasterAccGrp
+            Grp.Name = "Term Deposits" : Grp.UnderGrp = Co.Code("Deposits")
+            Assert.Equal("Saved", Co.Config.SetAccountGrpMaster(Grp, "Admin"))
+            For Each A As Object() In {New Object() {"Deposit A", Co.Code("Deposits")}, New Object() {"Deposit B", Co.Config.AfterSaveMasterCode}}
+                Dim Acc As New MasterConfig.udtMasterAcc
+                Acc.Name = A(0) : Acc.PrintName = A(0) : Acc.UnderGrp = A(1) : Acc.OpnBal = 0.125 : Acc.OpnBalDRCR = 1
+                Assert.Equal("Saved", Co.Config.SetAccountMaster(Acc, "Admin"))
+            Next
+            Dim List As Windows.Forms.ListView = Runner.Run("AccRepModule", "LoadOpening_Alpha_Trial", 0, "GROUP", 1, "Deposits", 3, #4/1/2024#, 4, "name", 5, "N", 6, "N")
+            Assert.Equal({"Deposit A|0.125|", "Deposit B|0.125|"}, Rows(List))
+            Assert.Equal("0.250", Runner.Footer(1))
+            List = Runner.Run("AccRepModule", "LoadOpening_Grp_Trial", 0, "as on Date", 2, #4/1/2024#, 3, "All Groups", 4, "N")
+            Assert.Equal("Term Deposits|0.125|", RowOf(List, "Term Deposits"))
+            Assert.Equal("1,10,800.250", Runner.Footer(1))
+        Finally
+            DatabaseHandles.CompanyConnection.Execute("UPDATE CompanyInfo SET CurrFormat = '##,##,##0.00'")
+            AppGlobals.LoadCompanySettings()
+        End Try
+    End Sub
+End Class
