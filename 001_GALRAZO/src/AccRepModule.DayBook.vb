@@ -153,6 +153,7 @@ Partial Public Class AccRepModule
                 If StockValuationReport.ReportOptions.reportAbort Then
                     MastList.EndUpdate()
                     PrgressBar.Visible = False
+                    TmpTran2.Close()
                     Exit Sub
                 End If
                 ' The counter starts at 1, so the last row gives exactly 100. Row 50 of 200 sets
