@@ -55,9 +55,9 @@ Partial Public Class AdvInvRepModule
         ParamConfigDetails = ItemGroupSrv.LoadItemGrpMaster(parentMgrpCode)
         ' A group with ParameterConfigType 0 has no setup of its own, so the general one is used.
         If ParamConfigDetails.ParameterConfigType = 0 Then parentMgrpCode = -1
-        ' This test reads filter 0, the cost-centre mode. ALL, SELECTED or CATEGORY there forces
-        ' the general setup, whatever the item filter picked.
-        If (ReportFilters.Item(0) = "ALL" Or ReportFilters.Item(0) = "SELECTED" Or ReportFilters.Item(0) = "CATEGORY") Then parentMgrpCode = -1
+        ' This test reads filter 3, the item mode. ALL, SELECTED or CATEGORY there forces the
+        ' general setup, as no single item group applies.
+        If (ReportFilters.Item(3) = "ALL" Or ReportFilters.Item(3) = "SELECTED" Or ReportFilters.Item(3) = "CATEGORY") Then parentMgrpCode = -1
         ParaConfig = ParameterSrv.LoadConfigParameter(parentMgrpCode)
 
         ' SrNo is the number of parameters in use, and parameters 1 to SrNo become applicable.
@@ -675,7 +675,7 @@ Partial Public Class AdvInvRepModule
                         ' last column is written explicitly below.
                         Rcnt = 0
                         If ReportFilters.Item(15) = "Y" Then Rcnt = Rcnt + 1
-                        tAdjRefno = ""
+                        tAdjRefno = "" : adjvchno = "" : adjvchtype = "" : t_AjdQty = 0 : t_AjdAmt = 0
                         If IsDBNull(tRs1.Fields("adjvchno").Value) = False Then adjvchno = Trim(tRs1.Fields("adjvchno").Value)
                         If IsDBNull(tRs1.Fields("adjvchtype").Value) = False Then adjvchtype = MasterSrv.Vchtype2ShortName(tRs1.Fields("adjvchtype").Value)
                         adjvchnoStr = adjvchno & "/" & adjvchtype
@@ -812,10 +812,12 @@ Partial Public Class AdvInvRepModule
                         MastList.Items.Add(Rvalue)
                         tRs1.MoveNext()
                     Loop
+                    tRs1.Close()
                 End If
                 tRs.MoveNext()
             End If
         Loop
+        tRs.Close()
         ' reportAbort is left True and is never set False in this method. A caller must clear it
         ' before the next run or the loop stops at its first row.
         ReportVars.tmpentercnt = True
