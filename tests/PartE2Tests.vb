@@ -1014,3 +1014,27 @@ Public Class PartE2AssetSaleTests
         End Try
     End Sub
 End Class
+
+Public Class PartE2TestsMonthStartBalance
+    Implements IClassFixture(Of E2ReportsCompany), IDisposable
+
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly Runner As New ReportRunner(LabelsOnly:=True, Kind:="")
+
+    Public Sub New(ByVal Fixture As E2ReportsCompany)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub AGroupsBalancesAtAMonthStartTakeTheEarlierMonthsOnADayFirstMachine()
+        ' The start of July (cutoff 01-07-2024, read day first) takes every June entry: the balances
+        ' as on 30 June that LoadGroup_Opening_Hierar_Bal gives, not the openings alone (Ram 1500 Dr).
+        Dim List As Windows.Forms.ListView = Runner.Run("AccRepModule", "LoadGroup_Opening_Grp_Bal", 0, "Local Debtors", 1, "Month-Start", 2, "July", 4, "All Groups", 5, "Y")
+        Assert.Equal("Ram Traders|Acc|2,378.00|", RowOf(List, "Ram Traders"))
+        Assert.Equal("2,578.00|13,794.00", String.Join("|", Runner.Footer.Skip(2).Take(2)))
+    End Sub
+End Class

@@ -1056,3 +1056,44 @@ Public Class PartIPackingSubUnitTests
         Assert.Equal("1.00||3,000.00", Footer(11, 13))
     End Sub
 End Class
+
+''' <summary>
+''' The gate pass reports on PartIFixture's company with, as the gate pass screens outside this
+''' project keep them, GP/2 of 9-Jun referenced with no location (centre 0) and an opening gate
+''' pass line OP/1 of 3-Jun (voucher type 0) for Hari Stores, 2 Shirts worth 900, with no location.
+''' </summary>
+Public Class PartIGatePassNoLocationTests
+    Inherits PartIReportTests
+    Implements IClassFixture(Of PartICompany)
+
+    Public Sub New(ByVal Fixture As PartICompany)
+        Dim Co As MastersFixture.MastersCompany = Fixture.Co
+        If Val("" & MastersFixture.ReadValue("SELECT COUNT(*) FROM VchItemRef_GatePass WHERE RefCode = 4")) = 0 Then
+            DatabaseHandles.Connection2.Execute("INSERT INTO VchGatePassRef (Vchcode, RefCode, RefNo, VchNo, VchType, Method, PartyCode, MCCode, Dated, ItemDesc) VALUES (" & Co.Code("GP/2@09") & ", 3, 'GP/2', 'GP/2', 28, 1, " & Co.Code("Gopal Suppliers") & ", 0, #09-Jun-2024#, 'Trouser 2 Pcs')")
+            DatabaseHandles.Connection2.Execute("INSERT INTO VchItemRef_GatePass (RefCode, RecType, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, Dated, RefNo, MainQty, Amount, MCCode) VALUES (4, 14, 1, 0, 'OP/1', 0, " & Co.Code("Hari Stores") & ", " & Co.Code("Shirt") & ", #03-Jun-2024#, 'OP/1', 2, 900, 0)")
+        End If
+    End Sub
+
+    Protected Overrides ReadOnly Property Cls As String
+        Get
+            Return "AdvInvRepModule"
+        End Get
+    End Property
+
+    <Fact>
+    Public Sub GatePassesWithNoLocationAreListedWithTheLocationBlank()
+        Dim List As Windows.Forms.ListView = Run("loadPendingGatePassInlist1", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y", 8, "Y", 9, "All")
+        Assert.Equal(3, List.Items.Count)
+        Assert.Equal("09-06-2024|GP/2|Gopal Suppliers|Trouser 2 Pcs|2.00|Pcs|1,000.00||||", Row(List, 1))
+        List = Run("loadPendingGatePassOutlist", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y", 8, "Y")
+        Assert.Equal("03-06-2024|OP/1|Opng|Hari Stores|Shirt|2.00||2.00|Shirt|900.00|||||", Row(List, 0))
+    End Sub
+
+    <Fact>
+    Public Sub GatePassStatementLeavesThePriceOfALineNoChallanClearedBlank()
+        ' OP/1 has no challan quantity to divide its amount by; the amounts add up to 900 + 1500.
+        Dim List As Windows.Forms.ListView = Run("loadGatePassStatement", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y", 8, "Y", 9, "Y", 10, "Y")
+        Assert.Equal("03-06-2024|OP/1|Hari Stores|Shirt|||0.00|2.00|Pcs||900.00||||", Row(List, 0))
+        Assert.Equal("2,400.00", R.Footer(10))
+    End Sub
+End Class
