@@ -1097,3 +1097,31 @@ Public Class PartIGatePassNoLocationTests
         Assert.Equal("2,400.00", R.Footer(10))
     End Sub
 End Class
+
+''' <summary>
+''' The indent and production order statements on PartIFixture's company, where item group
+''' Garments (its own parameter configuration) takes one parameter, Size, in its ParameterConfig
+''' row, which the configuration screen outside this project writes.
+''' </summary>
+Public Class PartIIndentParameterTests
+    Inherits PartIReportTests
+    Implements IClassFixture(Of PartICompany)
+
+    Public Sub New(ByVal Fixture As PartICompany)
+        DatabaseHandles.Connection2.Execute("UPDATE ParameterConfig SET NumberOfParameter = 1, P1 = 'Size' WHERE ItemGrpCode = " & Fixture.Co.Code("Garments"))
+    End Sub
+
+    Protected Overrides ReadOnly Property Cls As String
+        Get
+            Return "AdvInvRepModule"
+        End Get
+    End Property
+
+    <Fact>
+    Public Sub OneItemsStatementsTakeItsGroupsParametersWhateverTheCentreFilter()
+        Dim List As Windows.Forms.ListView = Run("loadIndentwiseStatementReport", 0, "ALL", 3, "ONE", 5, "Shirt", 6, "--All Series--", 7, F, 8, T, 9, "Name", 10, "Main", 12, "Y", 14, "Y")
+        Assert.StartsWith("Date|Vch. No.|Location|Item|P1(Size)|", Columns(List))
+        List = Run("loadIndentwiseStatementReportPrdOrd", 0, "ALL", 3, "ONE", 5, "Shirt", 7, F, 8, T, 9, "Name", 10, "Main", 12, "Y", 13, "Y")
+        Assert.Equal("Date|Vch. No.|Item Detail|Source MC|Target MC|P1(Size)", String.Join("|", Columns(List).Split("|"c).Take(6)))
+    End Sub
+End Class
