@@ -195,6 +195,7 @@ Partial Public Class AdvInvRepModule
                     ' here. The caller must clear it before a run, or the first row ends the
                     ' report.
                     If CurrentSession.reportAbort = True Then
+                        CloseJobWorkRs(RSDispatch)
                         GoTo ExitThisReport
                     End If
 
@@ -360,9 +361,9 @@ Partial Public Class AdvInvRepModule
                     SQLStr1 = SQLStr1 & "   (select para5 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as parameter5,"
                     SQLStr2 = SQLStr2 & "   (select name from master1 as m where m.code=TrackFinishGoods.v4) as mainunit,v3,v8,"
                     ' Scalar subquery. It must find at most one issue row per refcode and rectype,
-                    ' or the statement fails. Only vchtype 11 issues match, so a return against a
-                    ' 39 issue gets a null d_qty, which counts as 0 below.
-                    SQLStr2 = SQLStr2 & "   (select v3 from TrackFinishGoods as t where t.vchtype=11 and t.method=1 and t.refcode= TrackFinishGoods.refcode and t.rectype=TrackFinishGoods.rectype  ) as d_qty"
+                    ' or the statement fails. Issues of vchtype 11 and 39 both match, as in the
+                    ' outer query.
+                    SQLStr2 = SQLStr2 & "   (select v3 from TrackFinishGoods as t where t.vchtype in (11,39) and t.method=1 and t.refcode= TrackFinishGoods.refcode and t.rectype=TrackFinishGoods.rectype  ) as d_qty"
                     ' Returns are tied to their issue by refcode and by the same job ID. refcode
                     ' is written unquoted, so it has to be numeric.
                     SQLStr2 = SQLStr2 & "  from TrackFinishGoods where method=2 and refcode= " & RSDispatch.Fields("refcode").Value & " and jobid='" & Replace(ReportFilters(7) & "", "'", "''") & "' "
@@ -389,6 +390,7 @@ Partial Public Class AdvInvRepModule
 
 
                         If CurrentSession.reportAbort = True Then
+                            CloseJobWorkRs(RSDispatch)
                             GoTo ExitThisReport
                         End If
 
@@ -583,11 +585,13 @@ Partial Public Class AdvInvRepModule
                     End While
 
                     ''''INNER LOOP 1 end
+                    CloseJobWorkRs(RsTemp)
 
                     RSDispatch.MoveNext()
 
 
                 End While
+                CloseJobWorkRs(RSDispatch)
 
                 Rsmain.MoveNext()
 
@@ -787,6 +791,7 @@ Partial Public Class AdvInvRepModule
 
 
                     If CurrentSession.reportAbort = True Then
+                        CloseJobWorkRs(RSDispatch)
                         GoTo ExitThisReport
                     End If
 
@@ -902,10 +907,12 @@ Partial Public Class AdvInvRepModule
                 End While
 
                 ''''INNER LOOP 1 end
+                CloseJobWorkRs(RsTemp)
 
                 RSDispatch.MoveNext()
 
             End While
+            CloseJobWorkRs(RSDispatch)
 
         End If
 
@@ -919,7 +926,15 @@ ExitThisReport:
         CurrentSession.reportAbort = True  ''set report force abort
         PrgressBar.Visible = False
         Application.DoEvents()
+        CloseJobWorkRs(RsTemp)
+        CloseJobWorkRs(Rsmain)
 
+    End Sub
+
+    Private Sub CloseJobWorkRs(ByVal rs As ADODB.Recordset)
+        If rs IsNot Nothing AndAlso rs.State = ADODB.ObjectStateEnum.adStateOpen Then
+            rs.Close()
+        End If
     End Sub
 
 End Class
