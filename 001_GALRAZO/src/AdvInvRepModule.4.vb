@@ -767,8 +767,8 @@ Partial Public Class AdvInvRepModule
                 SQLStr2 = SQLStr2 & "  (select name from master1 as m where m.code=TrackFinishGoods.Partycode) as Partyname,"
                 SQLStr2 = SQLStr2 & "   (select name from master1 as m where m.code=TrackFinishGoods.v4) as mainunit,v1,v8,"
                 ' d_qty is the original issue quantity (v1 in this mode). It must be unique per
-                ' refcode and rectype, and only vchtype 11 issues are matched.
-                SQLStr2 = SQLStr2 & "   (select v1 from TrackFinishGoods as t where t.vchtype=11 and t.method=1 and t.refcode= TrackFinishGoods.refcode and t.rectype=TrackFinishGoods.rectype  ) as d_qty"
+                ' refcode and rectype; issues of vchtype 11 and 39 are matched, as in the outer query.
+                SQLStr2 = SQLStr2 & "   (select v1 from TrackFinishGoods as t where t.vchtype in (11,39) and t.method=1 and t.refcode= TrackFinishGoods.refcode and t.rectype=TrackFinishGoods.rectype  ) as d_qty"
                 SQLStr2 = SQLStr2 & "  from TrackFinishGoods where method=2 and refcode= " & RSDispatch.Fields("refcode").Value & " and jobid='" & Replace(ReportFilters(7) & "", "'", "''") & "' "
 
                 SQLStr1 = SQLStr1 & "  and t.vchcode in  (select vchcode from tran1 where vchtype in(11)  "
