@@ -1125,3 +1125,46 @@ Public Class PartIIndentParameterTests
         Assert.Equal("Date|Vch. No.|Item Detail|Source MC|Target MC|P1(Size)", String.Join("|", Columns(List).Split("|"c).Take(6)))
     End Sub
 End Class
+
+''' <summary>
+''' PartICompany with a second job, JW-2, sent on a job work transfer (vchtype 39): JT/9 of
+''' 20-Jun-2024 sends Ram Traders 10 Shirts, MR/9 of 22-Jun brings 3 back. Their tracking rows,
+''' which the job work screens outside this project write, share refcode 2 and rectype 1.
+''' </summary>
+Public Class PartIJobTransferCompany
+    Inherits PartICompany
+
+    Public Sub New()
+        Dim Ram As Long = Co.Code("Ram Traders"), Shirt As Long = Co.Code("Shirt")
+        Dim JT As Long = VoucherFixture.SaveInv(Co, JOB_WORK_TRANSFER, "JT/9", #6/20/2024#, Ram, 0, {New Object() {Shirt, 10.0, 100.0}}, Nothing)
+        Dim MR As Long = VoucherFixture.SaveInv(Co, MATERIAL_RECEIPT, "MR/9", #6/22/2024#, Ram, 0, {New Object() {Shirt, 3.0, 100.0}}, Nothing)
+        For Each R As String In {"1, " & JT & ", 'JW-2', 1, #30-Jun-2024#, #20-Jun-2024#, 1, 39, " & Ram & ", " & Shirt & ", 10, 10, " & Co.Code("Pcs") & ", 2, 'JW-2'",
+                                 "1, " & MR & ", 'JW-2', 2, #30-Jun-2024#, #22-Jun-2024#, 1, 4, " & Ram & ", " & Shirt & ", -3, -3, " & Co.Code("Pcs") & ", 2, 'JW-2'"}
+            DatabaseHandles.Connection2.Execute("INSERT INTO TrackFinishGoods (Srno, vchcode, JobId, Method, DueDated, Dated, RecType, vchtype, PartyCode, ItemCode, v1, v3, v4, RefCode, TrackID) VALUES (" & R & ")")
+        Next
+    End Sub
+End Class
+
+''' <summary>The job work statement (FG) of job JW-2 on PartIJobTransferCompany.</summary>
+Public Class PartIJobTransferTests
+    Inherits PartIReportTests
+    Implements IClassFixture(Of PartIJobTransferCompany)
+
+    Public Sub New(ByVal Fixture As PartIJobTransferCompany)
+    End Sub
+
+    Protected Overrides ReadOnly Property Cls As String
+        Get
+            Return "AdvInvRepModule"
+        End Get
+    End Property
+
+    <Fact>
+    Public Sub ReturnAgainstAJobWorkTransferLeavesItsIssuedQuantityPending()
+        ' 10 sent on JT/9, 3 back on MR/9: 7 pending, with and without parameter columns.
+        For Each Params As String In {"Y", "N"}
+            Dim List As Windows.Forms.ListView = Run("Loadjob_work_statementfg2", 0, "Ram Traders", 1, "Shirt", 2, "01-06-2024", 3, "30-06-2024", 4, "N", 5, "N", 6, "Y", 7, "JW-2", 8, Params, 9, "Both", 10, "Both")
+            Assert.Equal({"20-06-2024|JT/9 ; |Ram Traders|Shirt|10.00|0.00|0.00|JW-2", "22-06-2024|MR/9 ; |Ram Traders|Shirt|0.00|3.00|7.00|JW-2"}, Rows(List))
+        Next
+    End Sub
+End Class
