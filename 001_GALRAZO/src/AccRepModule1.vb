@@ -796,7 +796,7 @@ Partial Public Class AccRepModule
                         End If
                         ItemName2 = ItemName2 & " : " & StockValuationReport.GetNumText(TotalQty2, AppGlobals.InventorySettings.QtyDecimal)
                         If TotalQty2 <> 0 Then
-                            ItemPrice = RecItem1.Fields("v151").Value / TotalQty2
+                            If Not IsDBNull(RecItem1.Fields("v151").Value) Then ItemPrice = RecItem1.Fields("v151").Value / TotalQty2
                         End If
 
                         ItemName2 = ItemName2 & " @ " & CStr(NumberToWords.FormatAmount(ItemPrice, 2))
@@ -982,7 +982,7 @@ Partial Public Class AccRepModule
                 Str1 = Str1 & " "
                 ' Here the PDC exclusion follows ReportFilters(13).
                 If ReportFilters(13) = "N" Then
-                    Str1 = Str1 & " and t3 <>'PDC' "
+                    Str1 = Str1 & " and ( t3 <>'PDC' or t3 is null ) "
                 End If
 
                 Str1 = Str1 & " " & Str3
@@ -1014,6 +1014,8 @@ Partial Public Class AccRepModule
                         ' holds the previous voucher here.
                         If VchCode <> LedRec.Fields("vchcode").Value And VchCode <> -9999 Then
                             If ReportFilters(7) = "Y" Then
+                                VchNarration = ""
+                                VchNarration2 = ""
                                 Str2 = "select narration1,narration2 from tran1 where  vchcode = " & VchCode & " "
                                 RestRecs = AppGlobals.QueryExecutor.RunSqlQueryReturn(Str2, 1)
                                 Do While Not RestRecs.EOF
@@ -1102,7 +1104,7 @@ Partial Public Class AccRepModule
                                         End If
                                         ItemName2 = ItemName2 & " : " & StockValuationReport.GetNumText(TotalQty2, AppGlobals.InventorySettings.QtyDecimal)
                                         If TotalQty2 <> 0 Then
-                                            ItemPrice = RecItem2.Fields("v151").Value / TotalQty2
+                                            If Not IsDBNull(RecItem2.Fields("v151").Value) Then ItemPrice = RecItem2.Fields("v151").Value / TotalQty2
                                         End If
 
                                         ItemName2 = ItemName2 & " @ " & CStr(NumberToWords.FormatAmount(ItemPrice, 2))
@@ -1430,6 +1432,8 @@ Partial Public Class AccRepModule
                 End If
                 ' Details for the last voucher of the full layout, which no later row triggers.
                 If ReportFilters(7) = "Y" Then
+                    VchNarration = ""
+                    VchNarration2 = ""
                     Str2 = "select narration1,narration2 from tran1 where  vchcode = " & VchCode & " "
                     RecItem1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(Str2, 1)
                     Do While Not RecItem1.EOF
@@ -1521,7 +1525,7 @@ Partial Public Class AccRepModule
                             End If
                             ItemName2 = ItemName2 & " : " & StockValuationReport.GetNumText(TotalQty2, AppGlobals.InventorySettings.QtyDecimal)
                             If TotalQty2 <> 0 Then
-                                ItemPrice = RecItem2.Fields("v151").Value / TotalQty2
+                                If Not IsDBNull(RecItem2.Fields("v151").Value) Then ItemPrice = RecItem2.Fields("v151").Value / TotalQty2
                             End If
 
                             ItemName2 = ItemName2 & " @ " & CStr(NumberToWords.FormatAmount(ItemPrice, 2))
