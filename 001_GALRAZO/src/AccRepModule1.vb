@@ -192,11 +192,11 @@ Partial Public Class AccRepModule
 
         If ReportFilters(6) = "Single Account (Auto)" Then
 
-            ' Party column. For a negative (debit) line it is the name of the first other account
-            ' in the voucher with a positive amount. Otherwise it is the ReportFilters(5) column
-            ' of the first other account with a negative amount. Both look only at accounting
-            ' lines (trantype 0), in srno order.
-            Str1 = Str1 & "  select * ,iif(Vchamt<0 ,(select name from master1 where code=v.dracr),(select " & ReportFilters(5) & _
+            ' Party column. For a negative (debit) line it is the ReportFilters(5) column of the
+            ' first other account in the voucher with a positive amount. Otherwise it is the
+            ' ReportFilters(5) column of the first other account with a negative amount. Both look
+            ' only at accounting lines (trantype 0), in srno order.
+            Str1 = Str1 & "  select * ,iif(Vchamt<0 ,(select " & ReportFilters(5) & " from master1 where code=v.dracr),(select " & ReportFilters(5) & _
                        "  from master1 where code=v.cracr)) as partyname "
 
             Str1 = Str1 & "      from ( select seriescode,vchcode,vchno,dated,vchtype,srno,mastercode1,trantype,"
@@ -231,10 +231,10 @@ Partial Public Class AccRepModule
 
             Str1 = Str1 & " " & Str3
 
-            ' Ordered by date, then voucher number, which keeps the lines of one voucher together
-            ' as long as date and number identify it. The deferred detail block depends on that
-            ' grouping.
-            Str1 = Str1 & " group by seriescode,vchcode,vchno,dated,vchtype,srno ,mastercode1,trantype) as v  order by dated,vchno  "
+            ' Ordered by date, voucher number and vchcode, which keeps the lines of one voucher
+            ' together even when two series number a voucher alike on one date. The deferred
+            ' detail block depends on that grouping.
+            Str1 = Str1 & " group by seriescode,vchcode,vchno,dated,vchtype,srno ,mastercode1,trantype) as v  order by dated,vchno,vchcode  "
 
             LedRec = AppGlobals.QueryExecutor.RunSqlQueryReturn(Str1, 1)
 
@@ -987,8 +987,9 @@ Partial Public Class AccRepModule
 
                 Str1 = Str1 & " " & Str3
 
-                ' srno keeps a voucher's lines in entry order after date and number.
-                Str1 = Str1 & " order by dated,vchno,srno "
+                ' vchcode keeps a voucher's lines together after date and number, and srno in
+                ' entry order.
+                Str1 = Str1 & " order by dated,vchno,vchcode,srno "
                 LedRec = AppGlobals.QueryExecutor.RunSqlQueryReturn(Str1, 1)
 
 
