@@ -1038,3 +1038,78 @@ Public Class PartE2TestsMonthStartBalance
         Assert.Equal("2,578.00|13,794.00", String.Join("|", Runner.Footer.Skip(2).Take(2)))
     End Sub
 End Class
+
+''' <summary>
+''' A company of its own for the account ledgers' voucher details: VoucherFixture's masters, the
+''' company record inserted as E2ReportsCompany does, series Main and Branch, and on 10-Jun-2024
+''' receipt R/1 in each series, numbered alike: 100 from Ram Traders (alias RT) into Cash in Main
+''' and 200 from Shyam and Sons into Cash in Branch; on 12-Jun payment PY/1 of 50 for Packing from
+''' Cash.
+''' </summary>
+Public Class LedgerDetailsCompany
+    Implements IDisposable
+    Public ReadOnly Co As MastersFixture.MastersCompany = VoucherFixture.NewCompanyWithVoucherMasters()
+
+    Public Sub New()
+        DatabaseHandles.CompanyConnection.Execute("INSERT INTO CompanyInfo (Name, Country, State, FYBegin, BooksFrom, CurrSymbol, CurrFormat, DateType) VALUES ('Asha Traders', 'India', 'Delhi', #01-Apr-2024#, #01-Apr-2024#, 'Rs.', '##,##,##0.00', '')")
+        AppGlobals.LoadCompanySettings()
+        For Each Name As String In {"Main", "Branch"}
+            Dim Series As New MasterConfig.udtMasterGeneral
+            Series.Name = Name : Series.AliasName = Name : Series.PrintName = Name : Series.MasterType = MasterConfig.eMasterType.Voucher_Type
+            Assert.Equal("Saved", Co.Config.SetGeneralMaster(Series, "Admin"))
+            Co.Code(Name) = Co.Config.AfterSaveMasterCode
+        Next
+        Save("Main", RECEIPT, "R/1", #6/10/2024#, Co.Code("Ram Traders"), 100.0)
+        Save("Branch", RECEIPT, "R/1", #6/10/2024#, Co.Code("Shyam and Sons"), 200.0)
+        Save("Main", PAYMENT, "PY/1", #6/12/2024#, Co.Code("Packing"), -50.0)
+    End Sub
+
+    ''' <summary>A voucher in Series of two lines, as the voucher window saves one: Cash, and Other for Amount (credit positive).</summary>
+    Private Sub Save(ByVal Series As String, ByVal VchType As Integer, ByVal VchNo As String, ByVal Dated As Date, ByVal Other As Long, ByVal Amount As Double)
+        Dim V As New AccountingVoucherUDT.udtAccountingVch
+        V.SeriesCode = Co.Code(Series) : V.VchType = VchType : V.VchNo = VchNo : V.VchDate = Dated : V.PDCDate = Dated
+        V.Narr1 = "Voucher " & VchNo : V.GstNature = "Not Applicable" : V.CurrencyRate = 1 : V.VchAmt = Math.Abs(Amount) : V.PartyCode = Other
+        ReDim V.UdtTranBodyDetails(1)
+        For I As Integer = 0 To 1
+            With V.UdtTranBodyDetails(I)
+                .SrNo = I + 1 : .VchType = VchType : .VchDate = Dated : .VchNo = VchNo
+                .Mastercode1 = If(I = 0, Co.Code("Cash"), Other) : .Amount = If(I = 0, -Amount, Amount)
+                If .Amount < 0 Then .DebitAmt = -.Amount Else .CreditAmt = .Amount
+            End With
+        Next
+        Call New AccountingVoucherUDT().SetAccvchDetails(V, VchType, "Admin", #4/1/2024#, Date.MinValue)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Co.Config.DeActivateAddOn()
+    End Sub
+End Class
+
+Public Class PartE2LedgerDetailsTests
+    Implements IClassFixture(Of LedgerDetailsCompany), IDisposable
+
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly Runner As New ReportRunner(LabelsOnly:=True, Kind:="")
+
+    Public Sub New(ByVal Fixture As LedgerDetailsCompany)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub LedgersNameTheContraByTheChosenColumnAndKeepEachVoucherTogether()
+        For Each P As String In {"OnePartyAccountLedger", "OnePartyAccountLedger2"}
+            ' R/1's debit line names Ram Traders by the column asked for, its alias.
+            Dim List As Windows.Forms.ListView = Runner.Run("AccRepModule", P, 0, "Cash", 2, "Cash", 3, #6/1/2024#, 4, #6/30/2024#, 5, "alias", 6, "Single Account (Auto)")
+            Assert.StartsWith("10-06-2024||R/1|RT|100.00| |100.00 Dr", Row(List, 0))
+            ' The two R/1 of 10-Jun each give their own lines and move the balance once: 100 + 200 - 50.
+            List = Runner.Run("AccRepModule", P, 0, "Cash", 2, "Cash", 3, #6/1/2024#, 4, #6/30/2024#, 5, "alias", 6, "Full Voucher Details")
+            Assert.Equal({" : 100.00 Dr.", "RT : 100.00 Cr.", " : 200.00 Dr.", " : 200.00 Cr.", " : 50.00 Cr.", " : 50.00 Dr."}, Rows(List).Select(Function(R) R.Split("|"c)(3)).ToArray())
+            Assert.Equal("300.00|50.00", Runner.Footer(4) & "|" & Runner.Footer(5))
+            Assert.Equal("Closing Amt. : 250.00 Dr.", Runner.Labels("Lbl_Footer4").Text)
+        Next
+    End Sub
+End Class

@@ -1068,3 +1068,24 @@ Public Class WorkingCompanyReportTests
         Assert.Equal("References are Adjusted in Vchtype : Gate Pass Out  Vchno: GPO/1  Dated : 16-06-2024 .Can't Allow to Modify. ", Refused.Message)
     End Sub
 End Class
+
+Public Class VoucherCurrencyRateTests
+    Implements IDisposable
+
+    Private ReadOnly Co As MastersFixture.MastersCompany = VoucherFixture.NewCompanyWithVoucherMasters()
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Co.Config.DeActivateAddOn()
+    End Sub
+
+    <Fact>
+    Public Sub AVoucherInAForeignCurrencyKeepsTheFractionOfItsRate()
+        Dim V As New AccountingVoucherUDT.udtAccountingVch
+        V.VchType = PAYMENT : V.VchNo = "PY/5" : V.VchDate = VoucherFixture.JunDate : V.PDCDate = V.VchDate : V.CurrencyRate = 83.25 : V.VchAmt = 100
+        V.UdtTranBodyDetails = {New AccountingVoucherUDT.udtPaymentGrid With {.SrNo = 1, .Mastercode1 = Co.Code("Shyam and Sons"), .DebitAmt = 100},
+                                New AccountingVoucherUDT.udtPaymentGrid With {.SrNo = 2, .Mastercode1 = Co.Code("Bank"), .CreditAmt = 100}}
+        Dim Code As Long = New AccountingVoucherUDT().SetAccvchDetails(V, PAYMENT, "Admin", #4/1/2024#, Date.MinValue)
+        ' tran1.V24, where the multi-currency ledger reads the rate its amounts are converted at.
+        Assert.Equal(83.25, CDbl(MastersFixture.ReadValue("SELECT V24 FROM Tran1 WHERE VchCode = " & Code)))
+    End Sub
+End Class
