@@ -738,7 +738,7 @@ Partial Public Class AccRepModule
         MastList.BeginUpdate()
         If Rst2.RecordCount > 0 Then
             Do While Rst2.EOF = False
-                If ReportHelper.ReportOptions.reportAbort = True Then Exit Sub
+                If ReportHelper.ReportOptions.reportAbort = True Then Exit Do
                 PrgressBar.Value = CInt(ReportHelper.ProgressCounter / Rst2.RecordCount * 100)
                 ReportHelper.ProgressCounter = ReportHelper.ProgressCounter + 1
 
