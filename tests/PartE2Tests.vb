@@ -1064,20 +1064,9 @@ Public Class LedgerDetailsCompany
         Save("Main", PAYMENT, "PY/1", #6/12/2024#, Co.Code("Packing"), -50.0)
     End Sub
 
-    ''' <summary>A voucher in Series of two lines, as the voucher window saves one: Cash, and Other for Amount (credit positive).</summary>
+    ''' <summary>A voucher in Series of two lines: Cash, and Other for Amount (credit positive).</summary>
     Private Sub Save(ByVal Series As String, ByVal VchType As Integer, ByVal VchNo As String, ByVal Dated As Date, ByVal Other As Long, ByVal Amount As Double)
-        Dim V As New AccountingVoucherUDT.udtAccountingVch
-        V.SeriesCode = Co.Code(Series) : V.VchType = VchType : V.VchNo = VchNo : V.VchDate = Dated : V.PDCDate = Dated
-        V.Narr1 = "Voucher " & VchNo : V.GstNature = "Not Applicable" : V.CurrencyRate = 1 : V.VchAmt = Math.Abs(Amount) : V.PartyCode = Other
-        ReDim V.UdtTranBodyDetails(1)
-        For I As Integer = 0 To 1
-            With V.UdtTranBodyDetails(I)
-                .SrNo = I + 1 : .VchType = VchType : .VchDate = Dated : .VchNo = VchNo
-                .Mastercode1 = If(I = 0, Co.Code("Cash"), Other) : .Amount = If(I = 0, -Amount, Amount)
-                If .Amount < 0 Then .DebitAmt = -.Amount Else .CreditAmt = .Amount
-            End With
-        Next
-        Call New AccountingVoucherUDT().SetAccvchDetails(V, VchType, "Admin", #4/1/2024#, Date.MinValue)
+        SaveAcc(Co, VchType, VchNo, Dated, {New Object() {Co.Code("Cash"), -Amount}, New Object() {Other, Amount}}, Nothing, SeriesCode:=Co.Code(Series))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

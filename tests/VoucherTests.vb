@@ -85,9 +85,9 @@ Public Module VoucherFixture
     ''' Saves an accounting voucher. Each line is {account, amount}: negative debits, positive
     ''' credits; a third item is the day the bank cleared the line. Returns its code.
     ''' </summary>
-    Public Function SaveAcc(ByVal Co As MastersFixture.MastersCompany, ByVal VchType As Integer, ByVal VchNo As String, ByVal Dated As Date, ByVal Lines As Object(), ByVal Bills As AccountingVoucherUDT.udtMasterOpn(), Optional ByVal VchCode As Long = 0, Optional ByVal TDS As AccountingVoucherUDT.udtAccTDS() = Nothing, Optional ByVal TCS As AccountingVoucherUDT.udtAccTCS() = Nothing) As Long
+    Public Function SaveAcc(ByVal Co As MastersFixture.MastersCompany, ByVal VchType As Integer, ByVal VchNo As String, ByVal Dated As Date, ByVal Lines As Object(), ByVal Bills As AccountingVoucherUDT.udtMasterOpn(), Optional ByVal VchCode As Long = 0, Optional ByVal TDS As AccountingVoucherUDT.udtAccTDS() = Nothing, Optional ByVal TCS As AccountingVoucherUDT.udtAccTCS() = Nothing, Optional ByVal SeriesCode As Long = 0) As Long
         Dim V As New AccountingVoucherUDT.udtAccountingVch
-        V.Vchcode = VchCode : V.VchType = VchType : V.VchNo = VchNo : V.VchDate = Dated : V.PDCDate = Dated
+        V.SeriesCode = SeriesCode : V.Vchcode = VchCode : V.VchType = VchType : V.VchNo = VchNo : V.VchDate = Dated : V.PDCDate = Dated
         V.Narr1 = "Voucher " & VchNo : V.GstNature = "Not Applicable" : V.CurrencyRate = 1
         ReDim V.UdtTranBodyDetails(Lines.Length - 1)
         For I As Integer = 0 To Lines.Length - 1
