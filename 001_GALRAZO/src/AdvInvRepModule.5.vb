@@ -290,9 +290,9 @@ Partial Public Class AdvInvRepModule
                 ' subtraction at 730.
                 Sqlstring += "  (select sum(t.v3) from TrackFinishGoods as t where t.vchtype=4 and t.method=2 and "
                 Sqlstring += "  t.refcode= TrackFinishGoods.refcode ) as clear_qty,"
-                ' pending_qty sums v1 over method 1 and 2 rows, while totalqty sums v3; both feed
+                ' pending_qty sums v3 over method 1 and 2 rows, the same unit as totalqty; both feed
                 ' the subtraction at 730.
-                Sqlstring += "  (select sum(t.v1) from TrackFinishGoods as t where  t.method in (1,2) and "
+                Sqlstring += "  (select sum(t.v3) from TrackFinishGoods as t where  t.method in (1,2) and "
                 Sqlstring += "  t.refcode= TrackFinishGoods.refcode ) as pending_qty"
                 ' Only method 1 rows of vchtype 11 or 39 become report lines. Method 2 and vchtype
                 ' 4 rows enter only through the sums above.
@@ -781,7 +781,9 @@ Partial Public Class AdvInvRepModule
                             End If
 
                             If ReportFilters(9) = "Y" Then
-                                Fields(j) = myRecordset.Fields("mainunit").Value
+                                If Not IsDBNull(myRecordset.Fields("mainunit").Value) Then
+                                    Fields(j) = myRecordset.Fields("mainunit").Value
+                                End If
                                 j = j + 1
                             End If
 
@@ -837,6 +839,7 @@ Partial Public Class AdvInvRepModule
 
                     myRecordset.MoveNext()
                 Loop
+                myRecordset.Close()
                 RS.MoveNext()
             Loop
         Else
@@ -937,7 +940,7 @@ Partial Public Class AdvInvRepModule
             Sqlstring += " and t.refcode= TrackFinishGoods.refcode and t.vchtype in(11,39)) as totalqty,"
             Sqlstring += "  (select sum(t.v3) from TrackFinishGoods as t where t.vchtype=4 and t.method=2 and "
             Sqlstring += "  t.refcode= TrackFinishGoods.refcode ) as clear_qty,"
-            ' pending_qty here sums v3, whereas the query at 260 sums v1 under the same name.
+            ' pending_qty here sums v3, as the query at 260 does under the same name.
             Sqlstring += "  (select sum(t.v3) from TrackFinishGoods as t where  t.method in (1,2) and "
             Sqlstring += "  t.refcode= TrackFinishGoods.refcode ) as pending_qty,"
             Sqlstring += " (select sum(t.v1) from TrackFinishGoods as t where  t.method=1"
@@ -1176,6 +1179,8 @@ Partial Public Class AdvInvRepModule
 ' Every path ends here, an abort included. reportAbort is left True, so whoever starts the next
 ' run must reset it, or both row loops stop at their first record.
 ReportDone:
+        If Not myRecordset Is Nothing AndAlso myRecordset.State = ADODB.ObjectStateEnum.adStateOpen Then myRecordset.Close()
+        If Not RS Is Nothing AndAlso RS.State = ADODB.ObjectStateEnum.adStateOpen Then RS.Close()
         SessionInfo.tmpentercnt = True
         SessionInfo.reportAbort = True
         PrgressBar.Visible = False
