@@ -98,7 +98,7 @@ Partial Public Class AdvInvRepModule
             If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then
                 Throw_Total_Footer(ColCnt) = 0
             End If
-            Throw_Total_Footer(ColCnt) = Rounding(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(Tmprow(ColCnt)), 2)
+            If Len(Trim(Tmprow(ColCnt))) > 0 Then Throw_Total_Footer(ColCnt) = Rounding(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(Tmprow(ColCnt)), 2)
 
             ColCnt += 1 '6
             ' Sales rows leave Adj. Qty blank, so each row adds to only one of the two footer
@@ -159,7 +159,7 @@ Partial Public Class AdvInvRepModule
             ColCnt += 1 '6
             If Not IsDBNull(oRs.Fields("qty").Value) Then Tmprow(ColCnt) = ValueFormattedForReports(oRs.Fields("qty").Value, VouchersCalc.QtyDecimal)
             If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = 0
-            Throw_Total_Footer(ColCnt) = Rounding(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(Tmprow(ColCnt)), 2)
+            If Len(Trim(Tmprow(ColCnt))) > 0 Then Throw_Total_Footer(ColCnt) = Rounding(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(Tmprow(ColCnt)), 2)
 
             ColCnt += 1 '7
             If Not IsDBNull(oRs.Fields("unit").Value) Then Tmprow(ColCnt) = oRs.Fields("unit").Value
