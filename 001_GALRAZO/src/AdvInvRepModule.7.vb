@@ -147,12 +147,12 @@ Partial Public Class AdvInvRepModule
                         If ReportFilters.Item(7) = "Y" Then
                             If IsDBNull(m_rs.Fields("grossqty").Value) = False Then ReportRow(mIndex) = ConvDBNull2Val(m_rs.Fields("grossqty").Value, 2)
                             If Len(Trim(Throw_Total_Footer(mIndex))) = 0 Then Throw_Total_Footer(mIndex) = 0
-                            Throw_Total_Footer(mIndex) = ConvDBNull2Val(CDbl(Throw_Total_Footer(mIndex)) + CDbl(ReportRow(mIndex)), 2)
+                            If Len(Trim(ReportRow(mIndex))) > 0 Then Throw_Total_Footer(mIndex) = ConvDBNull2Val(CDbl(Throw_Total_Footer(mIndex)) + CDbl(ReportRow(mIndex)), 2)
                             mIndex = mIndex + 1
 
                             If IsDBNull(m_rs.Fields("tareqty").Value) = False Then ReportRow(mIndex) = ConvDBNull2Val(m_rs.Fields("tareqty").Value, 2)
                             If Len(Trim(Throw_Total_Footer(mIndex))) = 0 Then Throw_Total_Footer(mIndex) = 0
-                            Throw_Total_Footer(mIndex) = ConvDBNull2Val(CDbl(Throw_Total_Footer(mIndex)) + CDbl(ReportRow(mIndex)), 2)
+                            If Len(Trim(ReportRow(mIndex))) > 0 Then Throw_Total_Footer(mIndex) = ConvDBNull2Val(CDbl(Throw_Total_Footer(mIndex)) + CDbl(ReportRow(mIndex)), 2)
                             mIndex = mIndex + 1
                         End If
 
@@ -204,6 +204,7 @@ Partial Public Class AdvInvRepModule
                     m_rs.MoveNext()
                 End While
             End If
+            m_rs.Close()
         End If
 
         SysInfo.tmpentercnt = True
