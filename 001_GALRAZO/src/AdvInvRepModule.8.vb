@@ -90,11 +90,11 @@ Partial Public Class AdvInvRepModule
 
             ROWARRAY(pos) = "Gate Pass" : pos = pos + 1
 
-            ROWARRAY(pos) = rsRunno.Fields("party_name").Value : pos = pos + 1
+            ROWARRAY(pos) = IIf(IsDBNull(rsRunno.Fields("party_name").Value), "", rsRunno.Fields("party_name").Value) : pos = pos + 1
             ROWARRAY(pos) = MasterFun.MasterCode2Name(rsRunno.Fields("itemcode").Value)
             pos = pos + 1
             ROWARRAY(pos) = MyDecimalString(rsRunno.Fields("qty").Value, Curr_Company.QtyDecimal) : pos = pos + 1
-            ROWARRAY(pos) = rsRunno.Fields("unit").Value : pos = pos + 1
+            ROWARRAY(pos) = IIf(IsDBNull(rsRunno.Fields("unit").Value), "", rsRunno.Fields("unit").Value) : pos = pos + 1
 
             If ReportFilters(2) = "Y" Then ROWARRAY(pos) = DecimalPoint(rsRunno.Fields("amt").Value, Curr_Settings.CurrencyDecimalPlace) : pos = pos + 1  '10-01-2015 amount
 
@@ -117,7 +117,7 @@ Partial Public Class AdvInvRepModule
         sql += " , (select  Name from master1 as m where m.code=VchItemRef_GatePass.Partycode) as party_name"
         sql += " , (select sum(v145) from tran2 as t where t.vchcode=VchItemRef_GatePass.vchcode and trantype =1 ) as qty"
         sql += " , (select sum(v11) from tran2 as t where t.vchcode=VchItemRef_GatePass.vchcode and trantype =1) as amt"
-        sql += " , (select name from master1 where code in(select v4 from tran2 as t where t.vchcode=VchItemRef_GatePass.vchcode and trantype = 1)) as unit"
+        sql += " , (select Top 1 name from master1 where code in(select v4 from tran2 as t where t.vchcode=VchItemRef_GatePass.vchcode and trantype = 1)) as unit"
         sql += " , (select seriescode from tran1 as t where t.vchcode=VchItemRef_GatePass.vchcode) as seriescode "
         sql += "  from VchItemRef_GatePass where  method=2 and not vchtype= " & CStr(28) & " and partycode = " & CStr(CLng(ReportFilters(3))) & " and refcode= " & CStr(CLng(ReportFilters(4))) & " "
         sql += "  and dated >= " & FormatDate(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & FormatDate(CDate(ReportFilters(1)), 0, False) & "  "
@@ -152,10 +152,10 @@ Partial Public Class AdvInvRepModule
 
             ROWARRAY(pos) = "New Ref." : pos = pos + 1
 
-            ROWARRAY(pos) = rsRunno1.Fields("party_name").Value : pos = pos + 1
+            ROWARRAY(pos) = IIf(IsDBNull(rsRunno1.Fields("party_name").Value), "", rsRunno1.Fields("party_name").Value) : pos = pos + 1
             ROWARRAY(pos) = MasterFun.MasterCode2Name(rsRunno1.Fields("itemcode").Value) : pos = pos + 1
             ROWARRAY(pos) = MyDecimalString(rsRunno1.Fields("qty").Value, Curr_Company.QtyDecimal) : pos = pos + 1
-            ROWARRAY(pos) = rsRunno1.Fields("unit").Value : pos = pos + 1
+            ROWARRAY(pos) = IIf(IsDBNull(rsRunno1.Fields("unit").Value), "", rsRunno1.Fields("unit").Value) : pos = pos + 1
 
             If ReportFilters(2) = "Y" Then ROWARRAY(pos) = DecimalPoint(rsRunno1.Fields("amt").Value, Curr_Settings.CurrencyDecimalPlace) : pos = pos + 1  '10-01-2015 amount
 
