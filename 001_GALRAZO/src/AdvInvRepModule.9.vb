@@ -249,6 +249,7 @@ Partial Public Class AdvInvRepModule
                         MastStr(UpperIndex) = ConvertFromMySqlNumeric(rs1.Fields("Amount").Value, QtySettings.QtyDecimal)
                         UpperIndex = UpperIndex + 1
                     End If
+                    rs1.Close()
                     UpdateLastRowIndex(MastList, MastStr, rsBill.Fields("Vchcode").Value, 1, 1, 1, 0)
                     lstitem = New ListViewItem(MastStr)
                     ' Adjusted rows get a Tag beginning PendingGatePassInlist_OnEnter, followed by
@@ -266,6 +267,7 @@ Partial Public Class AdvInvRepModule
                 rsBill.MoveNext()
 
             Loop
+            rsBill.Close()
         End If
         ' This runs on both branches, and its result replaces the running footer array.
         Throw_Total_Footer = GetColumnTotal(MastList, Throw_Total_Footer)
