@@ -571,9 +571,14 @@ Partial Public Class AdvInvRepModule
                         mrsAttribute.MoveNext()
                     Loop
                 End If
+                mrsAttribute.Close()
 nevg:
                 mrsToReport.MoveNext()
             Loop
+        End If
+        mrsToReport.Close()
+        If mrsAdj.State = ADODB.ObjectStateEnum.adStateOpen Then
+            mrsAdj.Close()
         End If
 
 ReportEnd:
