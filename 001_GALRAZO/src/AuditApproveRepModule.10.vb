@@ -392,9 +392,9 @@ Partial Public Class AuditApproveRepModule
                     occurence_string = occurence_string & " seriescode = " & MasterSeriesName2Code(ReportFilters(1), VchType.Job_Worker_Challan_New) & "" & "  "
                 End If
             End If
-            ' Grouping is on the untrimmed vchno while the selected value is trimmed, so counts
-            ' are per exact stored text but are compared against the trimmed number.
-            occurence_string = occurence_string & " group by vchno"
+            ' Grouping is on the trimmed vchno, the same value that is selected, so counts are per
+            ' trimmed number and are compared against the trimmed number.
+            occurence_string = occurence_string & " group by trim(vchno)"
             Dim dtaocc As New ADODB.Recordset
             dtaocc = bq.RunSqlQueryReturn(occurence_string, 1)
 
@@ -418,9 +418,9 @@ Partial Public Class AuditApproveRepModule
 
                                 ' Series mode: date, series, number, party, amount, reason. The
                                 ' order must match the columns added above.
-                                ListItm(1) = dtaDTTran.Fields("series").Value
+                                ListItm(1) = dtaDTTran.Fields("series").Value & ""
                                 ListItm(2) = dtaDTTran.Fields("vch").Value
-                                ListItm(3) = dtaDTTran.Fields("party").Value
+                                ListItm(3) = dtaDTTran.Fields("party").Value & ""
                                 ' Amount is formatted to the CurrencyDecimalPlace number of
                                 ' decimals.
                                 ListItm(4) = FormatIndianNumberString(dtaDTTran.Fields("amount").Value, CurrencyDecimalPlace)
@@ -440,7 +440,7 @@ Partial Public Class AuditApproveRepModule
                                 ' Same row without the series column, so every index is one lower
                                 ' than in the all-series branch.
                                 ListItm(1) = dtaDTTran.Fields("vch").Value
-                                ListItm(2) = dtaDTTran.Fields("party").Value
+                                ListItm(2) = dtaDTTran.Fields("party").Value & ""
                                 ListItm(3) = FormatIndianNumberString(dtaDTTran.Fields("amount").Value, CurrencyDecimalPlace)
                                 ListItm(4) = "Used on : " & dtaDTTran.Fields("dated").Value
                                 lvItem = New ListViewItem(ListItm)
