@@ -277,6 +277,7 @@ Partial Public Class AuditApproveRepModule
                 rscn.MoveNext()
 
             End While
+            rscn.Close()
 
         End If
 
