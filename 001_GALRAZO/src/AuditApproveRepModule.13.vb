@@ -229,7 +229,7 @@ Partial Public Class AuditApproveRepModule
                 values(1) = ""
                 values(2) = ""
                 values(3) = ""
-                If tempvchno > rssearch.Fields.Item("vchno").Value Then
+                If IsDBNull(rssearch.Fields.Item("vchno").Value) = False AndAlso tempvchno > rssearch.Fields.Item("vchno").Value Then
                     If ReportFilters.Item(1) = "--All Series--" Then
                         ' NULL here means the voucher's series code has no master1 name. The cell
                         ' stays blank.
@@ -270,6 +270,7 @@ Partial Public Class AuditApproveRepModule
                 MastList.Items.Add(litm)
                 rssearch.MoveNext()
             Loop
+            rssearch.Close()
         End If
         ' Runs after both the full build and the refresh path. The abort flags and the hidden
         ' progress bar are reset either way.
