@@ -164,7 +164,7 @@ Partial Public Class AuditApproveRepModule
                 masterStr(1) = mastrs("groupname").Value
             End If
 
-            ' A g1 of 0 matches no branch and leaves Status blank.
+            ' A g1 of 0 is shown as "Not Required".
             If mastrs("g1").Value = 1 Then
                 masterStr(2) = "Unverified"
             ElseIf mastrs("g1").Value = 2 Then
@@ -177,6 +177,8 @@ Partial Public Class AuditApproveRepModule
                 masterStr(2) = "Rejected Approval"
             ElseIf mastrs("g1").Value = 6 Then
                 masterStr(2) = "Approved"
+            ElseIf mastrs("g1").Value = 0 Then
+                masterStr(2) = "Not Required"
             End If
 
             If IsDBNull(mastrs("username").Value) = False Then
