@@ -196,6 +196,7 @@ TmpFolder:
 ' Both a finished load and an abort end here, so the flags are left True and the progress bar is
 ' hidden either way.
 AbortProcedure:
+        If rsmast IsNot Nothing AndAlso rsmast.State = ADODB.ObjectStateEnum.adStateOpen Then rsmast.Close()
         AppState.tmpentercnt = True
         AppState.reportAbort = True
         PrgressBar.Visible = False
