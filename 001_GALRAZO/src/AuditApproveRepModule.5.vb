@@ -142,6 +142,7 @@ Partial Public Class AuditApproveRepModule
             ' Checked once per row. Jumping to the label skips the F4 footer hint but still hides
             ' the progress bar.
             If redimp.reportAbort = True Then
+                UsrRs.Close()
                 GoTo finishloaddis
             End If
             PrgressBar.Value = (tmpentercnt / UsrRs.RecordCount) * 100
@@ -197,6 +198,7 @@ Partial Public Class AuditApproveRepModule
             MastList.Items.Add(tmpLI)
             UsrRs.MoveNext()
         Loop
+        UsrRs.Close()
         Lbl_Footer3.Text = " Press F4 To Change Voucher Approval Status"
         Lbl_Footer3.ForeColor = Drawing.Color.Red
         End If
