@@ -387,7 +387,7 @@ Partial Public Class AuditApproveRepModule
                     End If
                 End If
                 If gUserRights.MasterDetails.CurrencyCoversion = True Then
-                    If Len(rptdb1.Fields("mastertype").Value) <> 0 And rptdb1.Fields("mastertype").Value = 7 Then
+                    If Len(rptdb1.Fields("mastertype").Value) <> 0 And rptdb1.Fields("mastertype").Value = 7 And Not (gAccountConfig.MultiCurrency = True And gUserRights.MasterDetails.Currency = True) Then
                         grouptype(0) = RetrieveMasterTypeString(rptdb1.Fields("mastertype").Value)
                         grouptype(1) = rptdb1.Fields("cnmt").Value
                         If Len(Trim(Throw_Total_Footer(1))) = 0 Then
@@ -398,6 +398,7 @@ Partial Public Class AuditApproveRepModule
                         item1.Tag = rptdb1.Fields("mastertype").Value & ";"
                         MastList.Items.Add(item1)
                     End If
+                End If
                     ' The manufacturing and process masters below are listed only for
                     ' ProfessionalEdition or a higher edition value. Each one also needs its own
                     ' feature switch and its own right.
@@ -613,12 +614,12 @@ Partial Public Class AuditApproveRepModule
                             End If
                         End If
                     End If
-                End If
                 ' MoveNext must stay the last step of the loop body. Every block above reads the
                 ' current row, and moving earlier would pair a row's type with the next row's
                 ' count.
                 rptdb1.MoveNext()
             Loop
+            rptdb1.Close()
         End If
 
         ' This runs after both branches. It raises the abort flag and hides the progress bar, so a
