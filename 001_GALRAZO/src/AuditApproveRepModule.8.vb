@@ -96,6 +96,7 @@ Partial Public Class AuditApproveRepModule
 				listr = New System.Windows.Forms.ListViewItem((listarr))
 				MastList.Items.Add(listr) : short_RS.MoveNext()
 			Loop 
+			short_RS.Close()
 		End If
 		
 		' This runs after either branch. It leaves reportAbort True and the progress bar hidden,
@@ -247,6 +248,7 @@ Partial Public Class AuditApproveRepModule
 				listr = New System.Windows.Forms.ListViewItem((listarr))
 				MastList.Items.Add(listr) : short_RS.MoveNext()
 			Loop 
+			short_RS.Close()
 		End If
 		
 		AppGlobals.tmpentercnt = True
