@@ -248,7 +248,7 @@ Partial Public Class AuditApproveRepModule
                 ' Cell order here must match the column order set at the top, or dates and names
                 ' land under the wrong headings.
                 If ReportFilters.Item(1) = "--All Series--" Then
-                    laagirlMaster(0) = rs.Fields("series").Value
+                    laagirlMaster(0) = Convert.ToString(rs.Fields("series").Value)
                     ' Dates use the same company date setting as the From/To header, so the header
                     ' and the rows read alike.
                     If AppState.Comp_CompanyDateType = AltDateType Then
@@ -256,20 +256,21 @@ Partial Public Class AuditApproveRepModule
                     Else
                         laagirlMaster(1) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
                     End If
-                    laagirlMaster(2) = rs.Fields("party").Value
+                    laagirlMaster(2) = Convert.ToString(rs.Fields("party").Value)
                 Else
                     If AppState.Comp_CompanyDateType = AltDateType Then
                         laagirlMaster(0) = FormatAltDate(CDate(rs.Fields("dated").Value))
                     Else
                         laagirlMaster(0) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
                     End If
-                    laagirlMaster(1) = rs.Fields("party").Value
+                    laagirlMaster(1) = Convert.ToString(rs.Fields("party").Value)
                 End If
 
                 lvitm = New ListViewItem(laagirlMaster)
                 MastList.Items.Add(lvitm)
                 rs.MoveNext()
             End While
+            rs.Close()
         End If
         ' This runs after both a finished load and a stop. The report is flagged as ended and the
         ' progress bar is hidden. DoEvents lets the form repaint before control returns.
