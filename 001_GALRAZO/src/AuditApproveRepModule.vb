@@ -733,7 +733,7 @@ Partial Public Class AuditApproveRepModule
                     ShowRecord(p) = RunningRs.Fields("series").Value
                     p = p + 1
                 End If
-                If IsDBNull(Trim(RunningRs.Fields("vchno").Value)) Then
+                If IsDBNull(RunningRs.Fields("vchno").Value) Then
                     ShowRecord(p) = ""
                     p = p + 1
                 Else
@@ -782,7 +782,6 @@ Partial Public Class AuditApproveRepModule
 
                     Dim RunningRs1 As New ADODB.Recordset
                     RunningRs1 = MyCompany.RunSqlQueryReturn(strsql, 1)
-                    ShowRecordCnt = 1
 
                     ' A detail row leaves the first eight columns blank so account, debit and
                     ' credit sit under their own headers. It gets no Tag, unlike the voucher row
