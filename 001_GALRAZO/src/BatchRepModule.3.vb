@@ -63,6 +63,8 @@ Partial Public Class BatchRepModule
                 Lbl_Header2.Text = "Item Name : " & ReportFilters(4)
             ElseIf ReportFilters(2) = "CATEGORY" Then
                 Lbl_Header2.Text = "Category Name : " & ReportFilters(4)
+            ElseIf ReportFilters(2) = "GROUP" Then
+                Lbl_Header2.Text = "Group Name : " & ReportFilters(3)
             Else
                 Lbl_Header2.Text = "All Items"
             End If
@@ -293,6 +295,7 @@ Partial Public Class BatchRepModule
 
                 MyRs.MoveNext()
             End While
+            MyRs.Close()
         End If
         Throw_Temp_Variable.tmpentercnt = True
         Throw_Temp_Variable.reportAbort = True
