@@ -262,6 +262,7 @@ Partial Public Class BatchRepModule
                     tutamt = batc1_amt + batc2_amt + batc3_amt + batc4_amt + batc5_amt + batcgt5_amt
                     rsTran.MoveNext()
                 End While
+                rsTran.Close()
 
                 Dim i As Integer = 0
                 If rs.Fields("qty").Value <> 0 Then
@@ -522,6 +523,7 @@ Partial Public Class BatchRepModule
                 End If
                 rs.MoveNext()
             End While
+            rs.Close()
         End If
         ReportState.tmpentercnt = True
         ReportState.reportAbort = True
