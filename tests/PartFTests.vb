@@ -279,9 +279,9 @@ Public Class PartFTests
         Assert.Empty(Rows(L))
         L = Run("BatchRepModule", "loadBatchExp", 2, "ALL", 5, "Name", 6, #5/1/2025#)
         Assert.Equal({"Shirt|Pcs|B-1|01-05-2024|30-04-2025||15-06-2024|20.00|0.00|20.00"}, Rows(L))
-        ' One row per voucher of the batch, each with the supplier's balance of it.
+        ' One row for the batch, with the supplier's balance of it: 20 in by P/1 less 5 out by S/1.
         L = Run("BatchRepModule", "loadSupplierBatchNoStk", 0, T, 1, "ALL", 4, "ALL", 9, "Y")
-        Assert.Equal({"Shyam and Sons|Shirt|Main Store|B-1|15.00", "|||B-1|15.00"}, Rows(L))
+        Assert.Equal({"Shyam and Sons|Shirt|Main Store|B-1|15.00"}, Rows(L))
     End Sub
 
     <Fact>

@@ -2,8 +2,8 @@ Imports ADODB
 
 Partial Public Class BatchRepModule
     ''' <summary>
-    ''' Fills MastList as of ReportFilters(0), with one row per item, batch, supplier, location, bin
-    ''' and voucher group. Quantity and amount totals are added into Throw_Total_Footer by column
+    ''' Fills MastList as of ReportFilters(0), with one row per item, batch, supplier, location
+    ''' and bin group. Quantity and amount totals are added into Throw_Total_Footer by column
     ''' index. ReportFilters positions: 0 date, 1-3 account mode, group and name, 4-6 item mode,
     ''' group and name, 7-8 MC flag and name, 9-16 column flags, 17 bin flag.
     ''' </summary>
@@ -76,6 +76,8 @@ Partial Public Class BatchRepModule
             ' batch, quantities, MRP, sale prices, narration, amount, manufacturer. Adding,
             ' removing or moving a column here needs the matching change in the loop and in the
             ' subquery that feeds it. The footer indexes shift along with it.
+            ' Without bins in the company the bin flag is off for the sums and the rows too.
+            If gCompanySettings.EnableBin = False Then ReportFilters(17) = "N"
             With MastList
                 .Columns.Add("Supplier Name", 150, HorizontalAlignment.Left)
                 .Columns.Add("Item Name", 330, HorizontalAlignment.Left)
@@ -174,13 +176,13 @@ Partial Public Class BatchRepModule
 
             Call InitArray("SupplierBatchNoStk", MastList)
 
-            SQLQuery = "Select BatchNo,MasterCode1,ManufactureName,SupplierName,BinCode,vchcode,vchtype,"
+            SQLQuery = "Select BatchNo,MasterCode1,ManufactureName,isnull(SupplierName,-1) as SupplierName,BinCode,"
 
 
             ' With no ORDER BY, TOP 1 returns whichever matching row the server reads first. n1
             ' takes a narration from a row with a positive mainprice for the same item,
             ' mastercode1 and batch. It does not look at supplier or bin.
-            SQLQuery += " (select top 1 seriescode from tran1 as t where t.vchcode=b2.vchcode) as seriescode1,(select name from master1 where code=b2.MasterCode1) as MCName, MasterCode2,(select top 1 narration  from batchdetails where mastercode2=b2.MasterCode2 and mastercode1 = b2.MasterCode1 and batchno =b2.batchno  and mainprice>0) as n1,  "
+            SQLQuery += " (select name from master1 where code=b2.MasterCode1) as MCName, MasterCode2,(select top 1 narration  from batchdetails where mastercode2=b2.MasterCode2 and mastercode1 = b2.MasterCode1 and batchno =b2.batchno  and mainprice>0) as n1,  "
             SQLQuery += " (select name from master1 where code=b2.MasterCode2) as Iname,    "
 
             SQLQuery += "(select name from master1 where code=b2.ManufactureName) as MName,"
@@ -206,101 +208,101 @@ Partial Public Class BatchRepModule
                     ' is in the list by itself. The same exclusion, entry filter and date cutoff
                     ' appear in every subquery and in the outer WHERE. Change them together, or
                     ' the quantities stop matching the rows listed.
-                    SQLQuery += ",(select sum(mainqty) from BatchDetails as s4 where s4." & pEntryNatureFilter & " and s4.mastercode2=b2.mastercode2 and s4.SupplierName=b2.SupplierName and s4.mastercode1=" & gFramework.MasterName2Code(ReportFilters(5), 11, 0) & " and s4.BinCode=b2.BinCode and s4.batchno=b2.batchno " & _
+                    SQLQuery += ",(select sum(mainqty) from BatchDetails as s4 where s4." & pEntryNatureFilter & " and s4.mastercode2=b2.mastercode2 and (s4.SupplierName=b2.SupplierName or s4.SupplierName is null and b2.SupplierName is null) and s4.mastercode1=" & gFramework.MasterName2Code(ReportFilters(8), 11, 0) & " and s4.BinCode=b2.BinCode and s4.batchno=b2.batchno " & _
                                 "and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
                     SQLQuery += " and s4.dated <=" & ConvDateForSql(CDate(ReportFilters(0)), 0, False)
                     SQLQuery += ") as m1"
                 End If
                 ' amt sums v1 over the same rows and cutoff as m1 in this branch.
                 If ReportFilters(9) = "Y" And ReportFilters(14) = "Y" Then
-                    SQLQuery += ",(select sum(v1) from BatchDetails as s7 where s7." & pEntryNatureFilter & " and s7.mastercode2=b2.mastercode2  and s7.SupplierName=b2.SupplierName and s7.mastercode1=" & gFramework.MasterName2Code(ReportFilters(5), 11, 0) & " and s7.BinCode=b2.BinCode and s7.batchno=b2.batchno " & _
+                    SQLQuery += ",(select sum(v1) from BatchDetails as s7 where s7." & pEntryNatureFilter & " and s7.mastercode2=b2.mastercode2  and (s7.SupplierName=b2.SupplierName or s7.SupplierName is null and b2.SupplierName is null) and s7.mastercode1=" & gFramework.MasterName2Code(ReportFilters(8), 11, 0) & " and s7.BinCode=b2.BinCode and s7.batchno=b2.batchno " & _
                                 "and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
                     SQLQuery += " and s7.dated <=" & ConvDateForSql(CDate(ReportFilters(0)), 0, False)
                     SQLQuery += ") as amt"
                 End If
                 If ReportFilters(10) = "Y" Then
-                    SQLQuery += ",(select sum(altqty) from BatchDetails as s5 where s5." & pEntryNatureFilter & " and s5.mastercode2=b2.mastercode2 and s5.SupplierName=b2.SupplierName  and s5.mastercode1=" & gFramework.MasterName2Code(ReportFilters(5), 11, 0) & " and s5.BinCode=b2.BinCode and s5.batchno=b2.batchno " & _
+                    SQLQuery += ",(select sum(altqty) from BatchDetails as s5 where s5." & pEntryNatureFilter & " and s5.mastercode2=b2.mastercode2 and (s5.SupplierName=b2.SupplierName or s5.SupplierName is null and b2.SupplierName is null)  and s5.mastercode1=" & gFramework.MasterName2Code(ReportFilters(8), 11, 0) & " and s5.BinCode=b2.BinCode and s5.batchno=b2.batchno " & _
                                 "and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     SQLQuery += " and s5.dated <=" & ConvDateForSql(CDate(ReportFilters(0)), 0, False)
                     SQLQuery += ") as a1"
                 End If
                 If ReportFilters(11) = "Y" Then
-                    SQLQuery += ",(select sum(subqty) from BatchDetails as s6 where s6." & pEntryNatureFilter & " and s6.mastercode2=b2.mastercode2 and s6.SupplierName=b2.SupplierName  and s6.mastercode1=" & gFramework.MasterName2Code(ReportFilters(5), 11, 0) & " and s6.BinCode=b2.BinCode and s6.batchno=b2.batchno " & _
+                    SQLQuery += ",(select sum(subqty) from BatchDetails as s6 where s6." & pEntryNatureFilter & " and s6.mastercode2=b2.mastercode2 and (s6.SupplierName=b2.SupplierName or s6.SupplierName is null and b2.SupplierName is null)  and s6.mastercode1=" & gFramework.MasterName2Code(ReportFilters(8), 11, 0) & " and s6.BinCode=b2.BinCode and s6.batchno=b2.batchno " & _
                                 "and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     SQLQuery += " and s6.dated <=" & ConvDateForSql(CDate(ReportFilters(0)), 0, False)
                     SQLQuery += ") as sq1"
                 End If
             ElseIf ReportFilters(7) = "N" And ReportFilters(17) = "Y" Then
                 If ReportFilters(9) = "Y" Then
-                    SQLQuery += ",(select sum(mainqty) from BatchDetails as s4 where s4." & pEntryNatureFilter & " and s4.mastercode2=b2.mastercode2 and s4.SupplierName=b2.SupplierName and s4.BinCode=b2.BinCode and s4.batchno=b2.batchno " & _
+                    SQLQuery += ",(select sum(mainqty) from BatchDetails as s4 where s4." & pEntryNatureFilter & " and s4.mastercode2=b2.mastercode2 and (s4.SupplierName=b2.SupplierName or s4.SupplierName is null and b2.SupplierName is null) and s4.BinCode=b2.BinCode and s4.batchno=b2.batchno " & _
                      " and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     SQLQuery += " and s4.dated <=" & ConvDateForSql(CDate(ReportFilters(0)), 0, False)
                     SQLQuery += " ) as m1"
                 End If
                 If ReportFilters(9) = "Y" And ReportFilters(14) = "Y" Then
-                    SQLQuery += ",(select sum(v1) from BatchDetails as s7 where s7." & pEntryNatureFilter & " and s7.mastercode2=b2.mastercode2  and s7.SupplierName=b2.SupplierName and s7.BinCode=b2.BinCode and s7.batchno=b2.batchno " & _
+                    SQLQuery += ",(select sum(v1) from BatchDetails as s7 where s7." & pEntryNatureFilter & " and s7.mastercode2=b2.mastercode2  and (s7.SupplierName=b2.SupplierName or s7.SupplierName is null and b2.SupplierName is null) and s7.BinCode=b2.BinCode and s7.batchno=b2.batchno " & _
                                     " and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     SQLQuery += " and s7.dated <=" & ConvDateForSql(CDate(ReportFilters(0)), 0, False)
                     SQLQuery += " ) as amt"
                 End If
                 If ReportFilters(10) = "Y" Then
-                    SQLQuery += ",(select sum(altqty) from BatchDetails as s5 where s5." & pEntryNatureFilter & " and s5.mastercode2=b2.mastercode2 and s5.SupplierName=b2.SupplierName and s5.BinCode=b2.BinCode and s5.batchno=b2.batchno " & _
+                    SQLQuery += ",(select sum(altqty) from BatchDetails as s5 where s5." & pEntryNatureFilter & " and s5.mastercode2=b2.mastercode2 and (s5.SupplierName=b2.SupplierName or s5.SupplierName is null and b2.SupplierName is null) and s5.BinCode=b2.BinCode and s5.batchno=b2.batchno " & _
                           " and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     SQLQuery += " and s5.dated <=" & ConvDateForSql(CDate(ReportFilters(0)), 0, False)
                     SQLQuery += ") as a1"
                 End If
                 If ReportFilters(11) = "Y" Then
-                    SQLQuery += ",(select sum(subqty) from BatchDetails as s6 where s6." & pEntryNatureFilter & " and s6.mastercode2=b2.mastercode2 and s6.SupplierName=b2.SupplierName and s6.BinCode=b2.BinCode and s6.batchno=b2.batchno " & _
+                    SQLQuery += ",(select sum(subqty) from BatchDetails as s6 where s6." & pEntryNatureFilter & " and s6.mastercode2=b2.mastercode2 and (s6.SupplierName=b2.SupplierName or s6.SupplierName is null and b2.SupplierName is null) and s6.BinCode=b2.BinCode and s6.batchno=b2.batchno " & _
                                 " and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     SQLQuery += " and s6.dated <=" & ConvDateForSql(CDate(ReportFilters(0)), 0, False)
                     SQLQuery += ") as sq1"
                 End If
             ElseIf ReportFilters(7) = "Y" And ReportFilters(17) = "N" Then
                 If ReportFilters(9) = "Y" Then
-                    SQLQuery += ",(select sum(mainqty) from BatchDetails as s4 where s4." & pEntryNatureFilter & " and s4.mastercode2=b2.mastercode2 and s4.SupplierName=b2.SupplierName and s4.mastercode1=" & gFramework.MasterName2Code(ReportFilters(5), 11, 0) & " and s4.batchno=b2.batchno " & _
+                    SQLQuery += ",(select sum(mainqty) from BatchDetails as s4 where s4." & pEntryNatureFilter & " and s4.mastercode2=b2.mastercode2 and (s4.SupplierName=b2.SupplierName or s4.SupplierName is null and b2.SupplierName is null) and s4.mastercode1=" & gFramework.MasterName2Code(ReportFilters(8), 11, 0) & " and s4.batchno=b2.batchno " & _
             " and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     SQLQuery += " and s4.dated <=" & ConvDateForSql(CDate(ReportFilters(0)), 0, False)
                     SQLQuery += ") as m1"
                 End If
                 If ReportFilters(9) = "Y" And ReportFilters(14) = "Y" Then
-                    SQLQuery += ",(select sum(v1) from BatchDetails as s7 where s7." & pEntryNatureFilter & " and s7.mastercode2=b2.mastercode2  and s7.SupplierName=b2.SupplierName and s7.mastercode1=" & gFramework.MasterName2Code(ReportFilters(5), 11, 0) & " and s7.batchno=b2.batchno " & _
+                    SQLQuery += ",(select sum(v1) from BatchDetails as s7 where s7." & pEntryNatureFilter & " and s7.mastercode2=b2.mastercode2  and (s7.SupplierName=b2.SupplierName or s7.SupplierName is null and b2.SupplierName is null) and s7.mastercode1=" & gFramework.MasterName2Code(ReportFilters(8), 11, 0) & " and s7.batchno=b2.batchno " & _
                           " and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     SQLQuery += " and s7.dated <=" & ConvDateForSql(CDate(ReportFilters(0)), 0, False)
                     SQLQuery += ") as amt"
                 End If
                 If ReportFilters(10) = "Y" Then
-                    SQLQuery += ",(select sum(altqty) from BatchDetails as s5 where s5." & pEntryNatureFilter & " and s5.mastercode2=b2.mastercode2 and s5.SupplierName=b2.SupplierName  and s5.mastercode1=" & gFramework.MasterName2Code(ReportFilters(5), 11, 0) & " and s5.batchno=b2.batchno " & _
+                    SQLQuery += ",(select sum(altqty) from BatchDetails as s5 where s5." & pEntryNatureFilter & " and s5.mastercode2=b2.mastercode2 and (s5.SupplierName=b2.SupplierName or s5.SupplierName is null and b2.SupplierName is null)  and s5.mastercode1=" & gFramework.MasterName2Code(ReportFilters(8), 11, 0) & " and s5.batchno=b2.batchno " & _
                                 " and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     SQLQuery += " and s5.dated <=" & ConvDateForSql(CDate(ReportFilters(0)), 0, False)
                     SQLQuery += " ) as a1"
                 End If
                 If ReportFilters(11) = "Y" Then
-                    SQLQuery += ",(select sum(subqty) from BatchDetails as s6 where s6." & pEntryNatureFilter & " and s6.mastercode2=b2.mastercode2 and s6.SupplierName=b2.SupplierName  and s6.mastercode1=" & gFramework.MasterName2Code(ReportFilters(5), 11, 0) & " and s6.batchno=b2.batchno " & _
+                    SQLQuery += ",(select sum(subqty) from BatchDetails as s6 where s6." & pEntryNatureFilter & " and s6.mastercode2=b2.mastercode2 and (s6.SupplierName=b2.SupplierName or s6.SupplierName is null and b2.SupplierName is null)  and s6.mastercode1=" & gFramework.MasterName2Code(ReportFilters(8), 11, 0) & " and s6.batchno=b2.batchno " & _
                         " and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     SQLQuery += " and s6.dated <=" & ConvDateForSql(CDate(ReportFilters(0)), 0, False)
                     SQLQuery += ") as sq1"
                 End If
             Else
                 If ReportFilters(9) = "Y" Then
-                    SQLQuery += ",(select sum(mainqty) from BatchDetails as s4 where s4." & pEntryNatureFilter & " and s4.mastercode2=b2.mastercode2 and s4.mastercode1=b2.mastercode1 and s4.SupplierName=b2.SupplierName and s4.batchno=b2.batchno " & _
+                    SQLQuery += ",(select sum(mainqty) from BatchDetails as s4 where s4." & pEntryNatureFilter & " and s4.mastercode2=b2.mastercode2 and s4.mastercode1=b2.mastercode1 and (s4.SupplierName=b2.SupplierName or s4.SupplierName is null and b2.SupplierName is null) and s4.batchno=b2.batchno " & _
                     " and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     SQLQuery += "and s4.dated <=" & ConvDateForSql(CDate(ReportFilters(0)), 0, False)
                     SQLQuery += ") as m1"
                 End If
                 If ReportFilters(9) = "Y" And ReportFilters(14) = "Y" Then
-                    SQLQuery += ",(select sum(v1) from BatchDetails as s7 where s7." & pEntryNatureFilter & " and s7.mastercode2=b2.mastercode2 and s7.mastercode1=b2.mastercode1 and s7.SupplierName=b2.SupplierName and s7.batchno=b2.batchno " & _
+                    SQLQuery += ",(select sum(v1) from BatchDetails as s7 where s7." & pEntryNatureFilter & " and s7.mastercode2=b2.mastercode2 and s7.mastercode1=b2.mastercode1 and (s7.SupplierName=b2.SupplierName or s7.SupplierName is null and b2.SupplierName is null) and s7.batchno=b2.batchno " & _
                                 " and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     SQLQuery += " and s7.dated <=" & ConvDateForSql(CDate(ReportFilters(0)), 0, False)
                     SQLQuery += " ) as amt"
                 End If
                 If ReportFilters(10) = "Y" Then
-                    SQLQuery += ",(select sum(altqty) from BatchDetails as s5 where s5." & pEntryNatureFilter & " and s5.mastercode2=b2.mastercode2 and s5.mastercode1=b2.mastercode1 and s5.SupplierName=b2.SupplierName and s5.batchno=b2.batchno " & _
+                    SQLQuery += ",(select sum(altqty) from BatchDetails as s5 where s5." & pEntryNatureFilter & " and s5.mastercode2=b2.mastercode2 and s5.mastercode1=b2.mastercode1 and (s5.SupplierName=b2.SupplierName or s5.SupplierName is null and b2.SupplierName is null) and s5.batchno=b2.batchno " & _
                       " and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     SQLQuery += " and s5.dated <=" & ConvDateForSql(CDate(ReportFilters(0)), 0, False)
                     SQLQuery += ") as a1"
                 End If
                 If ReportFilters(11) = "Y" Then
-                    SQLQuery += ",(select sum(subqty) from BatchDetails as s6 where s6." & pEntryNatureFilter & " and s6.mastercode2=b2.mastercode2 and s6.mastercode1=b2.mastercode1 and s6.SupplierName=b2.SupplierName and s6.batchno=b2.batchno " & _
+                    SQLQuery += ",(select sum(subqty) from BatchDetails as s6 where s6." & pEntryNatureFilter & " and s6.mastercode2=b2.mastercode2 and s6.mastercode1=b2.mastercode1 and (s6.SupplierName=b2.SupplierName or s6.SupplierName is null and b2.SupplierName is null) and s6.batchno=b2.batchno " & _
                             " and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     SQLQuery += " and s6.dated <=" & ConvDateForSql(CDate(ReportFilters(0)), 0, False)
                     SQLQuery += ") as sq1"
@@ -388,12 +390,11 @@ Partial Public Class BatchRepModule
             End If
 
 
-            ' vchcode and vchtype are in the GROUP BY, so a batch that appears in three vouchers
-            ' gives three rows. The correlated sums are not limited to the row's voucher: each of
-            ' those rows carries the batch balance as of the report date. There is no ORDER BY,
-            ' and the blanking of repeated names in the loop compares each row only with the one
-            ' before it.
-            SQLQuery += " group by Mastercode2,batchno,MasterCode1,BinCode,ManufactureName,SupplierName,BinCode,vchcode,vchtype"
+            ' vchcode and vchtype are not in the GROUP BY, so a batch that appears in three
+            ' vouchers gives one row carrying the batch balance as of the report date. There is no
+            ' ORDER BY, and the blanking of repeated names in the loop compares each row only with
+            ' the one before it.
+            SQLQuery += " group by Mastercode2,batchno,MasterCode1,BinCode,ManufactureName,SupplierName,BinCode"
             AccMastrec = New Recordset
             ' The progress bar divides by RecordCount. ADO reports -1 when the cursor type cannot
             ' count, which would make the progress value negative.
@@ -431,8 +432,8 @@ Partial Public Class BatchRepModule
                 ' Cell 0 holds the supplier, so the row's other cells start at index 1.
                 i = 1
 
-                ' A NULL supplier is routed to the "Undefined Supplier" branch.
-                If Not IsDBNull(AccMastrec!SupplierName.Value) Then
+                ' A NULL supplier, read as -1, is routed to the "Undefined Supplier" branch.
+                If AccMastrec!SupplierName.Value <> -1 Then
                     If (paccountcode <> AccMastrec!SupplierName.Value) Then
                         ' Both halves test for a supplier change and differ only in whether the
                         ' item matches the previous row. The whole condition is therefore true
@@ -1016,7 +1017,7 @@ Partial Public Class BatchRepModule
 
                 ' MRP and sale prices are shown but not totalled, so their footer slots are never
                 ' changed here.
-                If ReportFilters(12) = "Y" Then
+                If ReportFilters(12) = "Y" And gCompanySettings.udtInvBatchDet.MaintainMRP = True Then
                     RepCol(i) = Val2Str(AccMastrec!MRP.Value, 2)
 
                     i = i + 1
@@ -1114,6 +1115,7 @@ Partial Public Class BatchRepModule
                 MastList.Items.Add(item)
                 AccMastrec.MoveNext()
             End While
+            AccMastrec.Close()
         End If
 
         ' Both paths end here, so the rebuild and the skipped refresh leave the same state.
