@@ -459,6 +459,9 @@ Partial Public Class BatchRepModule
 ' always hidden.
 Came_Outside:
 
+        If Rsr IsNot Nothing AndAlso Rsr.State = ObjectStateEnum.adStateOpen Then
+            Rsr.Close()
+        End If
         userbuttonpress.tmpentercnt = True : userbuttonpress.reportAbort = True  'reset CtrEscape press status temp
         PrgressBar.Visible = False : Application.DoEvents()
 
