@@ -172,12 +172,16 @@ Partial Public Class ChallanRepModule
             Do While RS.EOF = False
                 ' When the stop branch has set this flag, the rows added so far stay in the list
                 ' and the footer total is skipped.
-                If reportAbort = True Then GoTo ReportEnd
+                If reportAbort = True Then
+                    RS.Close()
+                    GoTo ReportEnd
+                End If
                 PrgressBar.Value = (bytProgCount / RS.RecordCount) * 100
                 bytProgCount = bytProgCount + 1
                 rcnt = 0
 
                 rcnt = 0
+                Array.Clear(record, 0, record.Length)
                 ' Groups with zero pending are not shown, but they still advance the progress bar.
                 If RS.Fields("Pending1").Value <> 0 Then
                     ' The item name is shown only on the first of consecutive rows for the same
@@ -295,6 +299,7 @@ Partial Public Class ChallanRepModule
                 RS.MoveNext()
 
             Loop
+            RS.Close()
             ' Reached only when the loop ends normally. An abort jumps past it.
             Throw_Total_Footer = addTotalFooter(MastList, Throw_Total_Footer)
         End If
