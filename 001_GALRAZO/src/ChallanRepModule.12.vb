@@ -171,7 +171,7 @@ Partial Public Class ChallanRepModule
         DeliveryRentIn = DeliveryRentIn & " ,(SELECT Name FROM Master1 WHERE Code IN (SELECT v8 FROM Master1 WHERE MasterType = 6 AND Code = VR.ItemCode)) AS Sub_Unit_name "
         DeliveryRentIn = DeliveryRentIn & " ,VR.Para1, VR.Para2, VR.Para3, VR.Para4, VR.Para5, VR.Para6, VR.Para7, VR.Para8, VR.Para9, VR.Para10, VR.Para11, VR.Para12 "
         ' Price is amount per main quantity, for example 500 / 20 = 25.
-        DeliveryRentIn = DeliveryRentIn & " ,VR.Amount / IIF(VR.MainQty Is NULL, 0, VR.MainQty) AS Price , VR.Amount AS Amountt "
+        DeliveryRentIn = DeliveryRentIn & " ,IIF(VR.MainQty Is NULL Or VR.MainQty = 0, 0, VR.Amount / VR.MainQty) AS Price , VR.Amount AS Amountt "
         ' The joins are nested in parentheses because Access SQL, which this query also uses for
         ' IIF, needs that form for more than one join.
         DeliveryRentIn = DeliveryRentIn & " FROM((((((VchItemRef AS VR "
