@@ -189,51 +189,51 @@ Partial Public Class ChallanRepModule
                     End If
                     If ReportFilters(10) = "Y" Then
                         If limitParam1 = True Then
-                            If Not IsDBNull(rsReport("Paraa1").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("Paraa1").Value)
+                            If Not IsDBNull(rsReport("Paraa1").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("Paraa1").Value) Else ary(num) = ""
                             num += 1
                         End If
                         If limitParam2 = True Then
-                            If Not IsDBNull(rsReport("Paraa2").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("Paraa2").Value)
+                            If Not IsDBNull(rsReport("Paraa2").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("Paraa2").Value) Else ary(num) = ""
                             num += 1
                         End If
                         If limitParam3 = True Then
-                            If Not IsDBNull(rsReport("paraa3").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa3").Value)
+                            If Not IsDBNull(rsReport("paraa3").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa3").Value) Else ary(num) = ""
                             num += 1
                         End If
                         If limitParam4 = True Then
-                            If Not IsDBNull(rsReport("paraa4").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa4").Value)
+                            If Not IsDBNull(rsReport("paraa4").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa4").Value) Else ary(num) = ""
                             num += 1
                         End If
                         If limitParam5 = True Then
-                            If Not IsDBNull(rsReport("paraa5").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa5").Value)
+                            If Not IsDBNull(rsReport("paraa5").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa5").Value) Else ary(num) = ""
                             num += 1
                         End If
                         If limitParam6 = True Then
-                            If Not IsDBNull(rsReport("paraa6").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa6").Value)
+                            If Not IsDBNull(rsReport("paraa6").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa6").Value) Else ary(num) = ""
                             num += 1
                         End If
                         If limitParam7 = True Then
-                            If Not IsDBNull(rsReport("paraa7").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa7").Value)
+                            If Not IsDBNull(rsReport("paraa7").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa7").Value) Else ary(num) = ""
                             num += 1
                         End If
                         If limitParam8 = True Then
-                            If Not IsDBNull(rsReport("paraa8").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa8").Value)
+                            If Not IsDBNull(rsReport("paraa8").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa8").Value) Else ary(num) = ""
                             num += 1
                         End If
                         If limitParam9 = True Then
-                            If Not IsDBNull(rsReport("paraa9").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa9").Value)
+                            If Not IsDBNull(rsReport("paraa9").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa9").Value) Else ary(num) = ""
                             num += 1
                         End If
                         If limitParam10 = True Then
-                            If Not IsDBNull(rsReport("paraa10").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa10").Value)
+                            If Not IsDBNull(rsReport("paraa10").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa10").Value) Else ary(num) = ""
                             num += 1
                         End If
                         If limitParam11 = True Then
-                            If Not IsDBNull(rsReport("paraa11").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa11").Value)
+                            If Not IsDBNull(rsReport("paraa11").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa11").Value) Else ary(num) = ""
                             num += 1
                         End If
                         If limitParam12 = True Then
-                            If Not IsDBNull(rsReport("paraa12").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa12").Value)
+                            If Not IsDBNull(rsReport("paraa12").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa12").Value) Else ary(num) = ""
                             num += 1
                         End If
                     End If
@@ -241,10 +241,10 @@ Partial Public Class ChallanRepModule
                     ' An empty footer slot is seeded with 0 so that CDbl can add to it. The slot
                     ' index equals the column index of the pending cell.
                     If Len(Trim(Throw_Total_Footer(num))) = 0 Then Throw_Total_Footer(num) = 0
-                    Throw_Total_Footer(num) = fcurrency(CDbl(Throw_Total_Footer(num)) + CDbl(rsReport("Pending1").Value), objCompany.CurrencyDecimalPlace)
+                    Throw_Total_Footer(num) = fcurrency(CDbl(Throw_Total_Footer(num)) + CDbl(rsReport("Pending1").Value), BPrtInfoOptions.QtyDecimal)
                     num += 1
                     If ReportFilters(7) = "Y" Then
-                        ary(num) = rsReport("uname").Value
+                        If Not IsDBNull(rsReport("uname").Value) Then ary(num) = rsReport("uname").Value Else ary(num) = ""
                         num += 1
                     End If
                     If ReportFilters(7) = "Y" Then
@@ -278,6 +278,7 @@ Partial Public Class ChallanRepModule
                 rsReport.MoveNext()
 
             Loop
+            rsReport.Close()
         End If
         ' This runs after both branches, so an aborted load still gets its footer totals written
         ' for the rows already added.
