@@ -200,6 +200,7 @@ Partial Public Class ChallanRepModule
                 Else
                     Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
                 End If
+                If rsTrn1 IsNot Nothing AndAlso rsTrn1.State <> ADODB.ObjectStateEnum.adStateClosed Then rsTrn1.Close()
                 rsTrn1 = New ADODB.Recordset
                 rsTrn1 = RsSqlQueryReturn.RunSqlQueryReturn(TmpStr1, 1)
                 ProgressCounter = 1
@@ -405,9 +406,11 @@ Partial Public Class ChallanRepModule
                             Ctr = Ctr + 1
                         End If
 
+                        If Not IsDBNull(rsTrn1.Fields("opqty").Value) Then
                         TmpStr(Ctr) = Format2Decimal(rsTrn1.Fields("opqty").Value, 2)
                         If Len(Trim(Throw_Total_Footer(Ctr))) = 0 Then Throw_Total_Footer(Ctr) = 0
                         Throw_Total_Footer(Ctr) = Format2Decimal((CDbl(Throw_Total_Footer(Ctr)) + CDbl(rsTrn1.Fields("opqty").Value)), 2)
+                        End If
                         Ctr = Ctr + 1
                         If Not (IsDBNull(rsTrn1.Fields("qty1").Value)) Then
                             If rsTrn1.Fields("qty1").Value > 0 Then
@@ -648,9 +651,11 @@ Partial Public Class ChallanRepModule
                             Ctr = Ctr + 1
                         End If
 
+                        If Not IsDBNull(rsTrn1.Fields("opqty").Value) Then
                         TmpStr(Ctr) = GetQtyDecimalFormat(rsTrn1.Fields("opqty").Value, udtCompany.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(Ctr))) = 0 Then Throw_Total_Footer(Ctr) = 0
                         Throw_Total_Footer(Ctr) = Format2Decimal((CDbl(Throw_Total_Footer(Ctr)) + CDbl(rsTrn1.Fields("opqty").Value)), 2)
+                        End If
                         Ctr = Ctr + 1
                         If Not (IsDBNull(rsTrn1.Fields("qty1").Value)) Then
                             If rsTrn1.Fields("qty1").Value > 0 Then
@@ -829,8 +834,8 @@ Partial Public Class ChallanRepModule
                         TmpStr(Ctr) = GetQtyDecimalFormat(rsTrn1.Fields("opqty").Value, udtCompany.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(Ctr))) = 0 Then Throw_Total_Footer(Ctr) = 0
                         Throw_Total_Footer(Ctr) = Format2Decimal((CDbl(Throw_Total_Footer(Ctr)) + CDbl(rsTrn1.Fields("opqty").Value)), 2)
-                        Ctr = Ctr + 1
                     End If
+                    Ctr = Ctr + 1
                     If Not IsDBNull(rsTrn1.Fields("qty1").Value) Then
                         If rsTrn1.Fields("qty1").Value > 0 Then
                             TmpStr(Ctr) = GetQtyDecimalFormat(rsTrn1.Fields("qty1").Value, udtCompany.QtyDecimal)
@@ -847,7 +852,7 @@ Partial Public Class ChallanRepModule
                         TmpStr(Ctr) = ""
                         Ctr = Ctr + 1
                     End If
-                    If Not IsDBNull(rsTrn1.Fields("clqty").Value) Then
+                    If Not IsDBNull(rsTrn1.Fields("clqty").Value) AndAlso rsTrn1.Fields("clqty").Value >= 0 Then
                         If rsTrn1.Fields("clqty").Value >= 0 Then
                             TmpStr(Ctr) = GetQtyDecimalFormat(rsTrn1.Fields("clqty").Value, udtCompany.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(Ctr))) = 0 Then Throw_Total_Footer(Ctr) = 0
@@ -861,10 +866,12 @@ Partial Public Class ChallanRepModule
                             Ctr = Ctr + 1
                         End If
                     Else
-                        If Not (IsDBNull(rsTrn1.Fields("clqty").Value * -1)) Then
+                        If Not (IsDBNull(rsTrn1.Fields("clqty").Value)) Then
                             TmpStr(Ctr) = GetQtyDecimalFormat(rsTrn1.Fields("clqty").Value * -1, udtCompany.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(Ctr))) = 0 Then Throw_Total_Footer(Ctr) = 0
                             Throw_Total_Footer(Ctr) = Format2Decimal((CDbl(Throw_Total_Footer(Ctr)) + CDbl(rsTrn1.Fields("clqty").Value * -1)), 2)
+                            Ctr = Ctr + 1
+                        Else
                             Ctr = Ctr + 1
                         End If
                         If Not (IsDBNull(rsTrn1.Fields("unit").Value)) Then
@@ -872,7 +879,7 @@ Partial Public Class ChallanRepModule
                             Ctr = Ctr + 1
                         End If
                         If ReportFilters(8) = "Y" Then
-                            TmpStr(Ctr) = Format2Decimal(rsTrn1.Fields("clamt").Value / (rsTrn1.Fields("clqty").Value * -1), 2)
+                            If Not IsDBNull(rsTrn1.Fields("clqty").Value) Then TmpStr(Ctr) = Format2Decimal(rsTrn1.Fields("clamt").Value / (rsTrn1.Fields("clqty").Value * -1), 2)
                             Ctr = Ctr + 1
                         End If
                     End If
@@ -905,9 +912,11 @@ Partial Public Class ChallanRepModule
                             Ctr = Ctr + 1
                         End If
                     End If
+                    If Not IsDBNull(rsTrn1.Fields("opqty").Value) Then
                     TmpStr(Ctr) = GetQtyDecimalFormat(rsTrn1.Fields("opqty").Value, udtCompany.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(Ctr))) = 0 Then Throw_Total_Footer(Ctr) = 0
                     Throw_Total_Footer(Ctr) = Format2Decimal((CDbl(Throw_Total_Footer(Ctr)) + CDbl(rsTrn1.Fields("opqty").Value)), 2)
+                    End If
                     Ctr = Ctr + 1
                     If Not (IsDBNull(rsTrn1.Fields("qty1").Value)) Then
                         If rsTrn1.Fields("qty1").Value > 0 Then
@@ -966,6 +975,8 @@ Partial Public Class ChallanRepModule
         Throw_Total_Footer = funcNewLVColumnWidth(MastList, Throw_Total_Footer)
 
 outofloop:
+        If rsTrn1 IsNot Nothing AndAlso rsTrn1.State <> ADODB.ObjectStateEnum.adStateClosed Then rsTrn1.Close()
+        If rsTrn IsNot Nothing AndAlso rsTrn.State <> ADODB.ObjectStateEnum.adStateClosed Then rsTrn.Close()
         MastList.EndUpdate()
         GlobalVars.tmpentercnt = True
         GlobalVars.reportAbort = True
