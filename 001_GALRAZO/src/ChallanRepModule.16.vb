@@ -114,25 +114,25 @@ Partial Public Class ChallanRepModule
                     ArrPrint(0) = Format(rs1.Fields("dated").Value, "dd-MM-yyyy")
                 End If
                 ArrPrint(1) = Trim(rs1.Fields("vchno").Value)
-                ArrPrint(2) = rs1.Fields("pname").Value
+                ArrPrint(2) = Convert.ToString(rs1.Fields("pname").Value)
                 M = 3
                 If ReportFilters(7) = "Y" Then
-                    ArrPrint(M) = rs1.Fields("GstNo").Value
+                    ArrPrint(M) = Convert.ToString(rs1.Fields("GstNo").Value)
                     M = M + 1
                 End If
                 If ReportFilters(8) = "Y" Then
-                    ArrPrint(M) = rs1.Fields("MobileNo").Value
+                    ArrPrint(M) = Convert.ToString(rs1.Fields("MobileNo").Value)
                     M = M + 1
                 End If
-                ArrPrint(M) = rs1.Fields("Iname").Value
+                ArrPrint(M) = Convert.ToString(rs1.Fields("Iname").Value)
                 M = M + 1
-                ArrPrint(M) = rs1.Fields("mcname").Value   'material Centre
+                ArrPrint(M) = Convert.ToString(rs1.Fields("mcname").Value)   'material Centre
                 M = M + 1
                 ArrPrint(M) = rs1.Fields("v145").Value
                 If Len(Trim(Throw_Total_Footer(M))) = 0 Then Throw_Total_Footer(M) = 0
                 Throw_Total_Footer(M) = GetDecimalFromString(CDbl(Throw_Total_Footer(M)) + CDbl(rs1.Fields("v145").Value), CompanySetting.CurrencyDecimalPlace)
                 M = M + 1
-                ArrPrint(M) = rs1.Fields("unit").Value
+                ArrPrint(M) = Convert.ToString(rs1.Fields("unit").Value)
                 M = M + 1
                 ArrPrint(M) = GetDecimalFromString(rs1.Fields("v151").Value / rs1.Fields("v145").Value, CompanySetting.CurrencyDecimalPlace)
                 M = M + 1
@@ -146,6 +146,7 @@ Partial Public Class ChallanRepModule
                 MastList.Items.Add(TmpMItem)
                 rs1.MoveNext()
             Loop
+            rs1.Close()
         End If
         MastList.EndUpdate()
         BuisnessLayer.tmpentercnt = True
