@@ -319,6 +319,7 @@ Partial Public Class ChallanRepModule
 
             While (Not rsChallan.EOF)
                 If GlobalVar.reportAbort = True Then
+                    rsChallan.Close()
                     GoTo ReportExit
                 End If
 
@@ -557,7 +558,9 @@ Partial Public Class ChallanRepModule
                 srno = srno + 1
                 If ReportFilters(8) = "Y" Then
 
-                    Lvw(srno) = rsChallan.Fields("clamt").Value / rsChallan.Fields("challnqty").Value
+                    If Not IsDBNull(rsChallan.Fields("clamt").Value) AndAlso Not IsDBNull(rsChallan.Fields("challnqty").Value) AndAlso CDbl(rsChallan.Fields("challnqty").Value) <> 0 Then
+                        Lvw(srno) = rsChallan.Fields("clamt").Value / rsChallan.Fields("challnqty").Value
+                    End If
                     srno = srno + 1
 
                     If (Not IsDBNull(rsChallan.Fields("clamt").Value)) Then
@@ -597,6 +600,8 @@ Partial Public Class ChallanRepModule
                     rssale = QueryExec.RunSqlQueryReturn(strgcode, 1)
                     While (Not rssale.EOF)
                         If GlobalVar.reportAbort = True Then
+                            rssale.Close()
+                            rsChallan.Close()
                             GoTo ReportExit
                         End If
                         Lvw(0) = ""
@@ -763,6 +768,7 @@ Partial Public Class ChallanRepModule
                         rssale.MoveNext()
 
                     End While
+                    rssale.Close()
 
                 End If
 
@@ -770,6 +776,7 @@ Partial Public Class ChallanRepModule
 
                 rsChallan.MoveNext()
             End While
+            rsChallan.Close()
 
             Throw_Total_Footer = SetLvwFtrText(MastList, Throw_Total_Footer)
 
