@@ -103,11 +103,11 @@ Partial Public Class ChallanRepModule
                         StrSQL = StrSQL & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 and ip.dated>=" & FormatDateTime(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & FormatDateTime(CDate(ReportFilters(5)), 0, False) & ") as opqty,"
                         StrSQL = StrSQL & " (select sum(Mainqty) from vchitemref as ip where ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=2 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 and ip.dated>=" & FormatDateTime(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & FormatDateTime(CDate(ReportFilters(5)), 0, False) & ") as qty1,"
                         StrSQL = StrSQL & " (select sum(Mainqty) from vchitemref as ip where  ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode  and ip.refcode=vchitemref.refcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 and ip.dated>=" & FormatDateTime(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & FormatDateTime(CDate(ReportFilters(5)), 0, False) & ") as clqty,"
-                        StrSQL = StrSQL & " (select dated from vchitemref as ip where ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=2) as adjdate,"
-                        StrSQL = StrSQL & " (select vchno from vchitemref as ip where ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=2) as adjvchno,"
-                        StrSQL = StrSQL & " (select vchcode from vchitemref as ip where ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=2) as adjvchcode,"
-                        StrSQL = StrSQL & " (select seriescode from tran1 as t where t.vchcode in(select vchcode from vchitemref as ip where ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=2)) as adjseries,"
-                        StrSQL = StrSQL & " (select vchtype from vchitemref as ip where ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=2) as adjvchtype,"
+                        StrSQL = StrSQL & " (select top 1 dated from vchitemref as ip where ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=2) as adjdate,"
+                        StrSQL = StrSQL & " (select top 1 vchno from vchitemref as ip where ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=2) as adjvchno,"
+                        StrSQL = StrSQL & " (select top 1 vchcode from vchitemref as ip where ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=2) as adjvchcode,"
+                        StrSQL = StrSQL & " (select top 1 seriescode from tran1 as t where t.vchcode in(select vchcode from vchitemref as ip where ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=2)) as adjseries,"
+                        StrSQL = StrSQL & " (select top 1 vchtype from vchitemref as ip where ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=2) as adjvchtype,"
 
                         StrSQL = StrSQL & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
                         StrSQL = StrSQL & ",(select sum(amount) from vchitemref as ip where ip.vchtype=0  and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 and ip.dated>=" & FormatDateTime(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & FormatDateTime(CDate(ReportFilters(5)), 0, False) & ") as opamt "
@@ -1290,12 +1290,8 @@ Partial Public Class ChallanRepModule
                             ColCnt = ColCnt + 1
 
                             If ReportFilters(7) = "Y" Then
-                                If IsDBNull(RecSet.Fields("mcname").Value) Then
-                                    data2(ColCnt) = ""
-                                    ColCnt = ColCnt + 1
-                                Else
-                                    If Colmccode <> RecSet.Fields("mccode").Value Or Colitemcode <> RecSet.Fields("itemcode").Value Then
-                                        data2(ColCnt) = RecSet.Fields("mcname").Value
+                                    If IsDBNull(RecSet.Fields("mcname").Value) OrElse Colmccode <> RecSet.Fields("mccode").Value Or Colitemcode <> RecSet.Fields("itemcode").Value Or RefCode <> RecSet.Fields("refcode").Value Then
+                                        data2(ColCnt) = "" & RecSet.Fields("mcname").Value
                                         ColCnt = ColCnt + 1
 
                                         data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("opqty").Value, gConfig.QtyDecimal)
@@ -1375,7 +1371,6 @@ Partial Public Class ChallanRepModule
                                             ColCnt = ColCnt + 1
                                         End If
                                     End If
-                                End If
                             Else
                                 data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("opqty").Value, gConfig.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
@@ -1488,12 +1483,8 @@ Partial Public Class ChallanRepModule
                             ColCnt = ColCnt + 1
 
                             If ReportFilters(7) = "Y" Then
-                                If IsDBNull(RecSet.Fields("mcname").Value) Then
-                                    data2(ColCnt) = ""
-                                    ColCnt = ColCnt + 1
-                                Else
-                                    If Colmccode <> RecSet.Fields("mccode").Value Or Colitemcode <> RecSet.Fields("itemcode").Value Then
-                                        data2(ColCnt) = RecSet.Fields("mcname").Value
+                                    If IsDBNull(RecSet.Fields("mcname").Value) OrElse Colmccode <> RecSet.Fields("mccode").Value Or Colitemcode <> RecSet.Fields("itemcode").Value Or RefCode <> RecSet.Fields("refcode").Value Then
+                                        data2(ColCnt) = "" & RecSet.Fields("mcname").Value
                                         ColCnt = ColCnt + 1
 
                                         data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("opqty").Value, gConfig.QtyDecimal)
@@ -1573,7 +1564,6 @@ Partial Public Class ChallanRepModule
                                             ColCnt = ColCnt + 1
                                         End If
                                     End If
-                                End If
                             Else
                                 data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("opqty").Value, gConfig.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
