@@ -88,11 +88,11 @@ Partial Public Class ChallanRepModule
                     str = str & " and ip.dated>=" & DateSaver(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & DateSaver(CDate(ReportFilters(5)), 0, False) & " ) as qty1,"
                     str = str & " (select sum(Mainqty) from vchitemref as ip where  ip.rectype in( " & 10 & ") and ip.itemcode=vchitemref.itemcode  and ip.refcode=vchitemref.refcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5"
                     str = str & " and ip.dated>=" & DateSaver(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & DateSaver(CDate(ReportFilters(5)), 0, False) & " ) as clqty,"
-                    str = str & " (select dated from vchitemref as ip where ip.rectype in( " & 10 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=2) as adjdate,"
-                    str = str & " (select vchno from vchitemref as ip where ip.rectype in( " & 10 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=2) as adjvchno,"
-                    str = str & " (select vchcode from vchitemref as ip where ip.rectype in( " & 10 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=2) as adjvchcode,"
-                    str = str & " (select seriescode from tran1 as t where t.vchcode in(select vchcode from vchitemref as ip where ip.rectype in( " & 10 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=2)) as adjseries,"
-                    str = str & " (select vchtype from vchitemref as ip where ip.rectype in( " & 10 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=2) as adjvchtype,"
+                    str = str & " (select top 1 dated from vchitemref as ip where ip.rectype in( " & 10 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=2) as adjdate,"
+                    str = str & " (select top 1 vchno from vchitemref as ip where ip.rectype in( " & 10 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=2) as adjvchno,"
+                    str = str & " (select top 1 vchcode from vchitemref as ip where ip.rectype in( " & 10 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=2) as adjvchcode,"
+                    str = str & " (select top 1 seriescode from tran1 as t where t.vchcode in(select vchcode from vchitemref as ip where ip.rectype in( " & 10 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=2)) as adjseries,"
+                    str = str & " (select top 1 vchtype from vchitemref as ip where ip.rectype in( " & 10 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=2) as adjvchtype,"
                     str = str & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
                     str = str & ",(select sum(amount) from vchitemref as ip where ip.vchtype=0 and  ip.rectype in( " & 10 & ") and ip.itemcode=vchitemref.itemcode  "
                     str = str & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
@@ -931,7 +931,7 @@ Partial Public Class ChallanRepModule
                             If IsDBNull(TRecord.Fields("mcname").Value) Then
                                 Items(i) = "" : i = i + 1
                             Else
-                                If rstMcCode <> TRecord.Fields("mccode").Value Or rstItemCode <> TRecord.Fields("itemcode").Value Then
+                                If rstMcCode <> TRecord.Fields("mccode").Value Or rstItemCode <> TRecord.Fields("itemcode").Value Or rstRefCode <> TRecord.Fields("refcode").Value Then
                                     Items(i) = TRecord.Fields("mcname").Value : i = i + 1
                                     Items(i) = FormatNumberDown(TRecord.Fields("opqty").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                     Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("opqty").Value), 2) : i = i + 1
@@ -1059,7 +1059,7 @@ Partial Public Class ChallanRepModule
                             If IsDBNull(TRecord.Fields("mcname").Value) Then
                                 Items(i) = "" : i = i + 1
                             Else
-                                If rstMcCode <> TRecord.Fields("mccode").Value Or rstItemCode <> TRecord.Fields("itemcode").Value Then
+                                If rstMcCode <> TRecord.Fields("mccode").Value Or rstItemCode <> TRecord.Fields("itemcode").Value Or rstRefCode <> TRecord.Fields("refcode").Value Then
                                     Items(i) = TRecord.Fields("mcname").Value : i = i + 1
                                     Items(i) = FormatNumberDown(TRecord.Fields("opqty").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                     Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("opqty").Value), 2) : i = i + 1
