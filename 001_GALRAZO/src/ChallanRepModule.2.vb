@@ -334,7 +334,7 @@ Partial Public Class ChallanRepModule
                                 rowdata(Idx) = DrData.Fields("unit").Value
                                 Idx = Idx + 1
                                 If ReportFilters(8) = "Y" Then
-                                    rowdata(Idx) = GlobalModule.Round(DrData.Fields("clamt").Value / (DrData.Fields("clqty").Value), 2)
+                                    If DrData.Fields("clqty").Value <> 0 Then rowdata(Idx) = GlobalModule.Round(DrData.Fields("clamt").Value / (DrData.Fields("clqty").Value), 2)
                                     Idx = Idx + 1
                                 End If
                             Else
@@ -467,7 +467,7 @@ Partial Public Class ChallanRepModule
 
                                 Idx = Idx + 1
                                 If ReportFilters(8) = "Y" Then
-                                    rowdata(Idx) = GlobalModule.Round(DrData.Fields("clamt").Value / (DrData.Fields("clqty").Value), 2)
+                                    If DrData.Fields("clqty").Value <> 0 Then rowdata(Idx) = GlobalModule.Round(DrData.Fields("clamt").Value / (DrData.Fields("clqty").Value), 2)
                                     Idx = Idx + 1
                                 End If
                             Else
@@ -657,7 +657,7 @@ Partial Public Class ChallanRepModule
                             rowdata(Idx) = DrData.Fields("unit").Value
                             Idx = Idx + 1
                             If ReportFilters(8) = "Y" Then
-                                rowdata(Idx) = GlobalModule.Round(DrData.Fields("clamt").Value / (DrData.Fields("clqty").Value), 2)
+                                If DrData.Fields("clqty").Value <> 0 Then rowdata(Idx) = GlobalModule.Round(DrData.Fields("clamt").Value / (DrData.Fields("clqty").Value), 2)
                                 Idx = Idx + 1
                             End If
                         Else
@@ -743,7 +743,7 @@ Partial Public Class ChallanRepModule
                             rowdata(Idx) = DrData.Fields("unit").Value
                             Idx = Idx + 1
                             If ReportFilters(8) = "Y" Then
-                                rowdata(Idx) = GlobalModule.Round(DrData.Fields("clamt").Value / (DrData.Fields("clqty").Value), 2)
+                                If DrData.Fields("clqty").Value <> 0 Then rowdata(Idx) = GlobalModule.Round(DrData.Fields("clamt").Value / (DrData.Fields("clqty").Value), 2)
                                 Idx = Idx + 1
                             End If
                         Else
