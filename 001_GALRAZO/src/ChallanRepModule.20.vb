@@ -171,7 +171,7 @@ Partial Public Class ChallanRepModule
             ' The running pending balance in the loop depends on row order. The closing ORDER BY
             ' sorts by date, then refno, then method, so on the same date the order rows (method
             ' 1) come before the adjustment rows (method 2).
-            Str = Str & " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
+            Str = Str & " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype"
             Str = Str & " union all "
 
             ' Both parts must produce the same columns in the same order for UNION ALL. The field
@@ -381,7 +381,7 @@ Partial Public Class ChallanRepModule
                             Throw_Total_Footer(RowIndex) = NumFormat.Unit((CDbl(Throw_Total_Footer(RowIndex)) + CDbl(n_RecordSet.Fields("amt").Value)), 2)
                             RowIndex = RowIndex + 1
                         End If
-                        RowData(RowIndex) = n_RecordSet.Fields("aunit").Value
+                        If Not IsDBNull(n_RecordSet.Fields("aunit").Value) Then RowData(RowIndex) = n_RecordSet.Fields("aunit").Value
                         RowIndex = RowIndex + 1
                         RowData(RowIndex) = NumFormat.Unit(CDbl(n_RecordSet.Fields("aqty1").Value), 2)
                         If Len(Trim(Throw_Total_Footer(RowIndex))) = 0 Then : Throw_Total_Footer(RowIndex) = 0 : End If
@@ -399,7 +399,7 @@ Partial Public Class ChallanRepModule
                             Throw_Total_Footer(RowIndex) = NumFormat.Unit((CDbl(Throw_Total_Footer(RowIndex)) + CDbl(n_RecordSet.Fields("amt").Value)), 2)
                             RowIndex = RowIndex + 1
                         End If
-                        RowData(RowIndex) = n_RecordSet.Fields("sunit").Value
+                        If Not IsDBNull(n_RecordSet.Fields("sunit").Value) Then RowData(RowIndex) = n_RecordSet.Fields("sunit").Value
                         RowIndex = RowIndex + 1
                         RowData(RowIndex) = NumFormat.Unit(CDbl(n_RecordSet.Fields("sqty1").Value), 2)
                         If Len(Trim(Throw_Total_Footer(RowIndex))) = 0 Then : Throw_Total_Footer(RowIndex) = 0 : End If
@@ -525,19 +525,19 @@ Partial Public Class ChallanRepModule
                             ' Both the price and the amount of an adjustment row are derived from
                             ' the ordered totals (tlamt, tlmqty1). They come from the same value
                             ' on every adjustment row of the reference.
-                            RowData(RowIndex) = NumFormat.Unit((n_RecordSet.Fields("tlamt").Value / n_RecordSet.Fields("tlmqty1").Value), 2)
+                            RowData(RowIndex) = NumFormat.Unit(OrderRate(n_RecordSet.Fields("tlamt").Value, n_RecordSet.Fields("tlmqty1").Value), 2)
                             RowIndex = RowIndex + 1
 
                             ' The adjustment amount is valued at the average ordered rate, not at
                             ' this voucher's own amt. For example, tlamt 5000 over tlmqty1 100
                             ' gives 50, and 30 adjusted gives 1500. The extra -1 restores the
                             ' positive quantity after the in-place flip above.
-                            RowData(RowIndex) = NumFormat.Unit((((n_RecordSet.Fields("tlamt").Value / n_RecordSet.Fields("tlmqty1").Value) * (n_RecordSet.Fields("mqty1").Value * -1))), 2)
+                            RowData(RowIndex) = NumFormat.Unit(((OrderRate(n_RecordSet.Fields("tlamt").Value, n_RecordSet.Fields("tlmqty1").Value) * (n_RecordSet.Fields("mqty1").Value * -1))), 2)
                             If Len(Trim(Throw_Total_Footer(RowIndex))) = 0 Then : Throw_Total_Footer(RowIndex) = 0 : End If
-                            Throw_Total_Footer(RowIndex) = NumFormat.Unit((CDbl(Throw_Total_Footer(RowIndex)) + CDbl(((n_RecordSet.Fields("tlamt").Value / n_RecordSet.Fields("tlmqty1").Value) * (n_RecordSet.Fields("mqty1").Value * -1)))), 2)
+                            Throw_Total_Footer(RowIndex) = NumFormat.Unit((CDbl(Throw_Total_Footer(RowIndex)) + CDbl((OrderRate(n_RecordSet.Fields("tlamt").Value, n_RecordSet.Fields("tlmqty1").Value) * (n_RecordSet.Fields("mqty1").Value * -1)))), 2)
                             RowIndex = RowIndex + 1
                         End If
-                        RowData(RowIndex) = n_RecordSet.Fields("aunit").Value
+                        If Not IsDBNull(n_RecordSet.Fields("aunit").Value) Then RowData(RowIndex) = n_RecordSet.Fields("aunit").Value
                         RowIndex = RowIndex + 1
                         RowData(RowIndex) = ""
                         RowIndex = RowIndex + 1
@@ -579,16 +579,16 @@ Partial Public Class ChallanRepModule
                             RowIndex = RowIndex + 1
                         End If
                         If ReportFilters.Item(7) = "Y" Then
-                            RowData(RowIndex) = NumFormat.Unit((n_RecordSet.Fields("tlamt").Value / n_RecordSet.Fields("tlaqty1").Value), 2)
+                            RowData(RowIndex) = NumFormat.Unit(OrderRate(n_RecordSet.Fields("tlamt").Value, n_RecordSet.Fields("tlaqty1").Value), 2)
                             RowIndex = RowIndex + 1
 
-                            RowData(RowIndex) = NumFormat.Unit((((n_RecordSet.Fields("tlamt").Value / n_RecordSet.Fields("tlaqty1").Value) * (n_RecordSet.Fields("aqty1").Value * -1))), 2)
+                            RowData(RowIndex) = NumFormat.Unit(((OrderRate(n_RecordSet.Fields("tlamt").Value, n_RecordSet.Fields("tlaqty1").Value) * (n_RecordSet.Fields("aqty1").Value * -1))), 2)
                             If Len(Trim(Throw_Total_Footer(RowIndex))) = 0 Then : Throw_Total_Footer(RowIndex) = 0 : End If
-                            Throw_Total_Footer(RowIndex) = NumFormat.Unit((CDbl(Throw_Total_Footer(RowIndex)) + CDbl(((n_RecordSet.Fields("tlamt").Value / n_RecordSet.Fields("tlaqty1").Value) * (n_RecordSet.Fields("aqty1").Value * -1)))), 2)
+                            Throw_Total_Footer(RowIndex) = NumFormat.Unit((CDbl(Throw_Total_Footer(RowIndex)) + CDbl((OrderRate(n_RecordSet.Fields("tlamt").Value, n_RecordSet.Fields("tlaqty1").Value) * (n_RecordSet.Fields("aqty1").Value * -1)))), 2)
                             RowIndex = RowIndex + 1
                         End If
 
-                        RowData(RowIndex) = n_RecordSet.Fields("sunit").Value
+                        If Not IsDBNull(n_RecordSet.Fields("sunit").Value) Then RowData(RowIndex) = n_RecordSet.Fields("sunit").Value
                         RowIndex = RowIndex + 1
                         RowData(RowIndex) = ""
                         RowIndex = RowIndex + 1
@@ -628,12 +628,12 @@ Partial Public Class ChallanRepModule
                             RowIndex = RowIndex + 1
                         End If
                         If ReportFilters.Item(7) = "Y" Then
-                            RowData(RowIndex) = NumFormat.Unit((n_RecordSet.Fields("tlamt").Value / n_RecordSet.Fields("tlsqty1").Value), 2)
+                            RowData(RowIndex) = NumFormat.Unit(OrderRate(n_RecordSet.Fields("tlamt").Value, n_RecordSet.Fields("tlsqty1").Value), 2)
                             RowIndex = RowIndex + 1
 
-                            RowData(RowIndex) = NumFormat.Unit((((n_RecordSet.Fields("tlamt").Value / n_RecordSet.Fields("tlsqty1").Value) * (n_RecordSet.Fields("sqty1").Value * -1))), 2)
+                            RowData(RowIndex) = NumFormat.Unit(((OrderRate(n_RecordSet.Fields("tlamt").Value, n_RecordSet.Fields("tlsqty1").Value) * (n_RecordSet.Fields("sqty1").Value * -1))), 2)
                             If Len(Trim(Throw_Total_Footer(RowIndex))) = 0 Then : Throw_Total_Footer(RowIndex) = 0 : End If
-                            Throw_Total_Footer(RowIndex) = NumFormat.Unit((CDbl(Throw_Total_Footer(RowIndex)) + CDbl(((n_RecordSet.Fields("tlamt").Value / n_RecordSet.Fields("tlsqty1").Value) * (n_RecordSet.Fields("sqty1").Value * -1)))), 2)
+                            Throw_Total_Footer(RowIndex) = NumFormat.Unit((CDbl(Throw_Total_Footer(RowIndex)) + CDbl((OrderRate(n_RecordSet.Fields("tlamt").Value, n_RecordSet.Fields("tlsqty1").Value) * (n_RecordSet.Fields("sqty1").Value * -1)))), 2)
                             RowIndex = RowIndex + 1
                         End If
 
@@ -681,14 +681,14 @@ Partial Public Class ChallanRepModule
                             RowIndex = RowIndex + 1
                         End If
                         If ReportFilters.Item(7) = "Y" Then
-                            RowData(RowIndex) = NumFormat.Unit((n_RecordSet.Fields("tlamt").Value / n_RecordSet.Fields("tlqty1").Value), 2)
+                            RowData(RowIndex) = NumFormat.Unit(OrderRate(n_RecordSet.Fields("tlamt").Value, n_RecordSet.Fields("tlqty1").Value), 2)
                             RowIndex = RowIndex + 1
 
                             ' The value here is the average ordered rate times the adjusted
                             ' quantity, as in the ALL layout.
-                            RowData(RowIndex) = NumFormat.Unit((((n_RecordSet.Fields("tlamt").Value / n_RecordSet.Fields("tlqty1").Value) * (n_RecordSet.Fields("qty1").Value * -1))), 2)
+                            RowData(RowIndex) = NumFormat.Unit(((OrderRate(n_RecordSet.Fields("tlamt").Value, n_RecordSet.Fields("tlqty1").Value) * (n_RecordSet.Fields("qty1").Value * -1))), 2)
                             If Len(Trim(Throw_Total_Footer(RowIndex))) = 0 Then : Throw_Total_Footer(RowIndex) = 0 : End If
-                            Throw_Total_Footer(RowIndex) = NumFormat.Unit((CDbl(Throw_Total_Footer(RowIndex)) + CDbl(((n_RecordSet.Fields("tlamt").Value / n_RecordSet.Fields("tlqty1").Value) * (n_RecordSet.Fields("qty1").Value * -1)))), 2)
+                            Throw_Total_Footer(RowIndex) = NumFormat.Unit((CDbl(Throw_Total_Footer(RowIndex)) + CDbl((OrderRate(n_RecordSet.Fields("tlamt").Value, n_RecordSet.Fields("tlqty1").Value) * (n_RecordSet.Fields("qty1").Value * -1)))), 2)
                             RowIndex = RowIndex + 1
                         End If
 
@@ -700,6 +700,7 @@ Partial Public Class ChallanRepModule
                 n_RecordSet.MoveNext()
 
             End While
+            n_RecordSet.Close()
 
         End If
 
@@ -718,6 +719,11 @@ Partial Public Class ChallanRepModule
         Application.DoEvents()
 
     End Sub
+
+    Private Function OrderRate(ByVal TotalAmt As Object, ByVal TotalQty As Object) As Object
+        If IsDBNull(TotalQty) Then Return 0
+        Return TotalAmt / TotalQty
+    End Function
 
 #End Region
 
