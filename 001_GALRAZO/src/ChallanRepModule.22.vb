@@ -262,6 +262,7 @@ Partial Public Class ChallanRepModule
             tlsqty2 = 0
             tlsqty = 0
             psqty1 = 0
+            If Mainrs IsNot Nothing AndAlso Mainrs.State = ADODB.ObjectStateEnum.adStateOpen Then Mainrs.Close()
             Mainrs = New ADODB.Recordset
             Mainrs = ExecuteQueryObj.RunSqlQueryReturn(sqlstring, 1)
             ' The progress counter restarts at 1 each pass.
@@ -861,6 +862,8 @@ Partial Public Class ChallanRepModule
 ' Reached after a full run, after an abort and after the refresh cancel. The list is set to
 ' details view in every case, and the abort flag is left raised.
 FinishReport:
+        If Mainrs IsNot Nothing AndAlso Mainrs.State = ADODB.ObjectStateEnum.adStateOpen Then Mainrs.Close()
+        If MainPrmdt IsNot Nothing AndAlso MainPrmdt.State = ADODB.ObjectStateEnum.adStateOpen Then MainPrmdt.Close()
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
