@@ -215,8 +215,9 @@ Partial Public Class ChallanRepModule
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(13)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(14)), "dd-MM-yyyy")
             End If
-            ' 41 slots, index 0 to 40, hold the cells of one row, so m must stay below 41.
-            ReDim MastString1(40)
+            ' 52 slots, index 0 to 51, hold the cells of one row, enough for every column the
+            ' filters can add, so m must stay below 52.
+            ReDim MastString1(51)
             Dim Date1 As String = ""
             Dim vchtype As String = ""
             Dim vchno As String = ""
@@ -380,15 +381,15 @@ Partial Public Class ChallanRepModule
                 Gridstring = Gridstring & " and mastercode2 in (" & GlobalVars.TempSelectedAccount & ")"
             End If
             If ReportFilters.Item(4) = "CATEGORY" Then
-                Gridstring = Gridstring & " and mastercode2 in(select mastercode from mastercategory where catecode in (" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 101, 0) & "))"
+                Gridstring = Gridstring & " and mastercode2 in(select mastercode from mastercategory where catecode in (" & MasterSrv.MasterName2Code(ReportFilters.Item(5), 101, 0) & "))"
             End If
             If ReportFilters.Item(10) = "ALL" Then
                 Gridstring = Gridstring & ""
             End If
-            If ReportFilters.Item(11) = "GROUP" Then
+            If ReportFilters.Item(10) = "GROUP" Then
                 Gridstring = Gridstring & " and processid in (select code from master1 as m where m.parentgrp in (" & MasterSrv.MasterName2Code(ReportFilters.Item(11), 207, 0) & "))"
             End If
-            If ReportFilters.Item(12) = "ONE" Then
+            If ReportFilters.Item(10) = "ONE" Then
                 Gridstring = Gridstring & " and processid=" & MasterSrv.MasterName2Code(ReportFilters.Item(12), 206, 0) & ""
             End If
             ' The text '--All Series--' applies only voucher type, MatIssRecType and dates on
@@ -426,7 +427,7 @@ Partial Public Class ChallanRepModule
                     tmp_PCommon = tmp_PCommon + 1
                     ' NULL fields leave their cell unassigned, so the cells are reset for each
                     ' record to keep one record's values out of the next.
-                    For i As Integer = 0 To 39
+                    For i As Integer = 0 To UBound(MastString1)
                         MastString1(i) = ""
                     Next
                     m = 0
@@ -721,6 +722,12 @@ Partial Public Class ChallanRepModule
                             m = m + 1
                             MastString1(m) = ""
                             m = m + 1
+                            If ReportFilters.Item(16) = "All" Then
+                                MastString1(m) = ""
+                                m = m + 1
+                                MastString1(m) = ""
+                                m = m + 1
+                            End If
 
                             If ReportFilters.Item(17) = "Y" Then
                                 MastString1(m) = ""
@@ -776,7 +783,7 @@ Partial Public Class ChallanRepModule
                         End If
                         ' The first string becomes the item text and the rest become subitems,
                         ' with their values taken now. MastString1 can therefore be refilled for
-                        ' the next row without changing this one. All 41 slots become subitems,
+                        ' the next row without changing this one. All 52 slots become subitems,
                         ' and those beyond the last column are not displayed.
                         Dim Stmd As New ListViewItem(MastString1)
                         ' Red marks a line with nothing left pending, whether fully cleared or
