@@ -283,7 +283,7 @@ Public Class PartGTests
         ' The adjustment details of reference 71: the challan out and the one that brought 1 back.
         List = Run("ChallanRepModule", "loadIntChallanParaStatementdet", 0, "Shop", 1, "Shirt", 2, "Main Store", 3, "", 4, "71", 6, F, 7, T, 8, "J71", 9, "Y", 14, "Y", 15, "Y", 18, "", 19, "", 20, "", 21, "", 22, "")
         Assert.Equal("Internal Challan Statements - Adjustment Details", Labels("LableHading").Text)
-        Assert.Equal("19-06-2024|IC/1 ; ||Shop|Shirt|Pcs|2.00|0.00|||450.00|900.00||", Row(List, 0))
+        Assert.Equal("19-06-2024|IC/1 ; ||Shop|Shirt|Pcs|2.00||0.00||450.00|900.00||", Row(List, 0))
         Assert.Equal("24-06-2024|ICI/1 ; ||Shop|Shirt|Pcs||1.00|0.00|1.00|-450.00|-450.00||", Row(List, 1))
     End Sub
 

@@ -128,7 +128,7 @@ Partial Public Class ChallanRepModule
                 Pr_Slno = Pr_Slno + 1
                 MastItem(Pr_Slno) = Trim(rs.Fields("vchno").Value) & " ; " & MasterServ.Vchtype2ShortName(rs.Fields("vchtype").Value)
                 Pr_Slno = Pr_Slno + 1
-                If ReportFilters(14) = "Y" Then
+                If ReportFilters(15) = "Y" Then
                     If Not IsDBNull(rs.Fields("trackingid").Value) Then
                         MastItem(Pr_Slno) = rs.Fields("trackingid").Value
                     End If
@@ -154,11 +154,11 @@ Partial Public Class ChallanRepModule
                 If Len(Trim(Throw_Total_Footer(Pr_Slno))) = 0 Then Throw_Total_Footer(Pr_Slno) = 0
                 Throw_Total_Footer(Pr_Slno) = Global_Manipulations.GetStringFromDouble(CDbl(Throw_Total_Footer(Pr_Slno)) + CDbl(rs.Fields("V3").Value), 2)
                 Pr_Slno = Pr_Slno + 1
+                MastItem(Pr_Slno) = ""
+                Pr_Slno = Pr_Slno + 1
                 MastItem(Pr_Slno) = Global_Manipulations.GetStringFromDouble(rs.Fields("V17").Value, 2) 'Wastage Qty
                 If Len(Trim(Throw_Total_Footer(Pr_Slno))) = 0 Then Throw_Total_Footer(Pr_Slno) = 0
                 Throw_Total_Footer(Pr_Slno) = Global_Manipulations.GetStringFromDouble(CDbl(Throw_Total_Footer(Pr_Slno)) + CDbl(rs.Fields("V17").Value), 2)
-                Pr_Slno = Pr_Slno + 1
-                MastItem(Pr_Slno) = ""
                 Pr_Slno = Pr_Slno + 1
                 MastItem(Pr_Slno) = ""
                 Pr_Slno = Pr_Slno + 1
@@ -218,9 +218,9 @@ Partial Public Class ChallanRepModule
                     Pr_Slno = Pr_Slno + 1
                     MastItem(Pr_Slno) = Trim(rsChallanDet.Fields("vchno").Value) & " ; " & MasterServ.Vchtype2ShortName(rsChallanDet.Fields("vchtype").Value)
                     Pr_Slno = Pr_Slno + 1
-                    If ReportFilters(14) = "Y" Then
-                        If Not IsDBNull(rs.Fields("trackingid").Value) Then
-                            MastItem(Pr_Slno) = rs.Fields("trackingid").Value
+                    If ReportFilters(15) = "Y" Then
+                        If Not IsDBNull(rsChallanDet.Fields("trackingid").Value) Then
+                            MastItem(Pr_Slno) = rsChallanDet.Fields("trackingid").Value
                         End If
                         Pr_Slno = Pr_Slno + 1
                     End If
