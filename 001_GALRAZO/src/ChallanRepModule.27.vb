@@ -323,11 +323,11 @@ Partial Public Class ChallanRepModule
             If ReportFilters.Item(4) = "SELECTED" Then sStr = sStr & " and mastercode2 in (" & _
               GlobalVars.TempSelectedAccount & ")"
             If ReportFilters.Item(4) = "CATEGORY" Then sStr = sStr & " and mastercode2 in(select mastercode from mastercategory where catecode in (" _
-                      & MasterSrv.MasterName2Code(ReportFilters.Item(2), 101, 0) & "))"
+                      & MasterSrv.MasterName2Code(ReportFilters.Item(5), 101, 0) & "))"
             If ReportFilters.Item(10) = "ALL" Then sStr = sStr & ""
-            If ReportFilters.Item(11) = "GROUP" Then sStr = sStr & " and processid in (select code from master1 as m where m.parentgrp in (" & _
+            If ReportFilters.Item(10) = "GROUP" Then sStr = sStr & " and processid in (select code from master1 as m where m.parentgrp in (" & _
                 MasterSrv.MasterName2Code(ReportFilters.Item(11), 207, 0) & "))"
-            If ReportFilters.Item(12) = "ONE" Then sStr = sStr & " and processid=" & _
+            If ReportFilters.Item(10) = "ONE" Then sStr = sStr & " and processid=" & _
                 MasterSrv.MasterName2Code(ReportFilters.Item(12), 206, 0) & ""
 
             ' "--All Series--" leaves out the series condition. Any other value is turned into a
@@ -371,7 +371,7 @@ Partial Public Class ChallanRepModule
 
                 ' listdata is reused for every record and every adjustment row, so the record row
                 ' clears it first. Cells that a record does not fill then stay blank.
-                For cnt = 0 To 39
+                For cnt = 0 To 40
                     listdata(cnt) = ""
                 Next
                 i = 0
@@ -391,7 +391,7 @@ Partial Public Class ChallanRepModule
                         PendingQty = FormatNumber(CDbl(recSet.Fields("MPenQty").Value), 2)
                     End If
                 ElseIf ReportFilters.Item(16) = "Alternate" Then
-                    If IsDBNull(recSet.Fields("MPenQty").Value) = False Then
+                    If IsDBNull(recSet.Fields("AltPenQty").Value) = False Then
                         PendingQty = FormatNumber(CDbl(recSet.Fields("AltPenQty").Value), 2)
                     End If
 
@@ -426,7 +426,9 @@ Partial Public Class ChallanRepModule
                             listdata(i) = recSet.Fields("jobid").Value
                         End If
                         i = i + 1
-                        listdata(i) = recSet.Fields("duedated").Value
+                        If IsDBNull(recSet.Fields("duedated").Value) = False Then
+                            listdata(i) = recSet.Fields("duedated").Value
+                        End If
                         i = i + 1
                     End If
                     If ReportFilters.Item(22) = "Y" Then
@@ -536,7 +538,7 @@ Partial Public Class ChallanRepModule
                             Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + CDbl(recSet.Fields("AltAdjQty").Value * -1), 2)
                         End If
                         i = i + 1
-                        PendingQty = FormatNumber(CDbl(recSet.Fields("altPenQty").Value), 2)
+                        If IsDBNull(recSet.Fields("altPenQty").Value) = False Then PendingQty = FormatNumber(CDbl(recSet.Fields("altPenQty").Value), 2)
                         listdata(i) = FormatDecimal(PendingQty, 2)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                         Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + PendingQty, 2)
@@ -838,7 +840,7 @@ Partial Public Class ChallanRepModule
                                 i = i + 1
                             End If
 
-                            If ReportFilters.Item(10) = "Y" Then
+                            If ReportFilters.Item(17) = "Y" Then
                                 Dim AdjAmt As Double = 0
                                 ' Like the issue amount, the adjustment amount is made
                                 ' non-positive whatever its stored sign, so 300 and -300 both
