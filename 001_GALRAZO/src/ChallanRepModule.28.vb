@@ -131,11 +131,11 @@ Partial Public Class ChallanRepModule
             End If
             Call SetFontSize(MastList)
 
-            If ReportFilters(0) = "ALL" Then Lbl_Header2.Text = "All Accounts"
-            If ReportFilters(0) = "SELECTED" Then Lbl_Header2.Text = "Selected Accounts"
-            If ReportFilters(0) = "GROUP" Then Lbl_Header2.Text = "Group Name : " & ReportFilters(1)
-            If ReportFilters(0) = "ONE" Then Lbl_Header2.Text = "Account Name : " & ReportFilters(2)
-            If ReportFilters(0) = "CATEGORY" Then Lbl_Header2.Text = "Category Name : " & ReportFilters(2)
+            If ReportFilters(1) = "ALL" Then Lbl_Header2.Text = "All Accounts"
+            If ReportFilters(1) = "SELECTED" Then Lbl_Header2.Text = "Selected Accounts"
+            If ReportFilters(1) = "GROUP" Then Lbl_Header2.Text = "Group Name : " & ReportFilters(2)
+            If ReportFilters(1) = "ONE" Then Lbl_Header2.Text = "Account Name : " & ReportFilters(3)
+            If ReportFilters(1) = "CATEGORY" Then Lbl_Header2.Text = "Category Name : " & ReportFilters(2)
             If ReportFilters(7) = "ALL" Then Lbl_Header3.Text = "All Items"
             If ReportFilters(7) = "SELECTED" Then Lbl_Header3.Text = "Selected Items"
             If ReportFilters(7) = "GROUP" Then Lbl_Header3.Text = "Group Name : " & ReportFilters(8)
@@ -254,7 +254,7 @@ Partial Public Class ChallanRepModule
                 strSQLQuery = strSQLQuery & " and mastercode2 in (" & gCompInfo.TempSelectedAccount & ")"
             End If
             If ReportFilters(4) = "CATEGORY" Then
-                strSQLQuery = strSQLQuery & " and mastercode2 in(select mastercode from mastercategory where catecode in (" & mCore.MasterName2Code(ReportFilters(2), 101) & "))"
+                strSQLQuery = strSQLQuery & " and mastercode2 in(select mastercode from mastercategory where catecode in (" & mCore.MasterName2Code(ReportFilters(5), 101) & "))"
             End If
 
             If ReportFilters(10) = "ALL" Then
@@ -324,7 +324,7 @@ Partial Public Class ChallanRepModule
                             FieldData(Counter) = rsMater.Fields("jobid").Value
                         End If
                         Counter = Counter + 1
-                        FieldData(Counter) = rsMater.Fields("duedated").Value
+                        If IsDBNull(rsMater.Fields("duedated").Value) = False Then FieldData(Counter) = rsMater.Fields("duedated").Value
                         Counter = Counter + 1
                     End If
                     If ReportFilters(20) = "Y" Then
@@ -530,6 +530,7 @@ Partial Public Class ChallanRepModule
                 End If
                 rsMater.MoveNext()
             Loop
+            rsMater.Close()
         End If
 
 
