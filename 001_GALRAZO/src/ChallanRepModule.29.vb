@@ -347,11 +347,11 @@ Partial Public Class ChallanRepModule
                 SqlStr = SqlStr & " and mastercode2 in (" & AppState.TempSelectedAccount & ")"
             End If
             If ReportFilters.Item(4) = "CATEGORY" Then
-                SqlStr = SqlStr & " and mastercode2 in(select mastercode from mastercategory where catecode in (" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 101, 0) & "))"
+                SqlStr = SqlStr & " and mastercode2 in(select mastercode from mastercategory where catecode in (" & MasterSrv.MasterName2Code(ReportFilters.Item(5), 101, 0) & "))"
             End If
             If ReportFilters.Item(10) = "ALL" Then SqlStr = SqlStr & ""
-            If ReportFilters.Item(11) = "GROUP" Then SqlStr = SqlStr & " and processid in (select code from master1 as m where m.parentgrp in (" & MasterSrv.MasterName2Code(ReportFilters.Item(11), 207, 0) & "))"
-            If ReportFilters.Item(12) = "ONE" Then SqlStr = SqlStr & " and processid=" & MasterSrv.MasterName2Code(ReportFilters.Item(12), 206, 0) & ""
+            If ReportFilters.Item(10) = "GROUP" Then SqlStr = SqlStr & " and processid in (select code from master1 as m where m.parentgrp in (" & MasterSrv.MasterName2Code(ReportFilters.Item(11), 207, 0) & "))"
+            If ReportFilters.Item(10) = "ONE" Then SqlStr = SqlStr & " and processid=" & MasterSrv.MasterName2Code(ReportFilters.Item(12), 206, 0) & ""
 
             ' Item(0) is compared with the all-series label here. Any other value is looked up as
             ' a series name for voucher type 41.
@@ -423,7 +423,7 @@ Partial Public Class ChallanRepModule
                     If ReportFilters.Item(19) = "Y" Then        'Show Job ID
                         If Not IsDBNull(RecordSet.Fields("jobid").Value) Then LineValue(RECIndex) = RecordSet.Fields("jobid").Value
                         RECIndex = RECIndex + 1
-                        LineValue(RECIndex) = RecordSet.Fields("duedated").Value
+                        If Not IsDBNull(RecordSet.Fields("duedated").Value) Then LineValue(RECIndex) = RecordSet.Fields("duedated").Value
                         RECIndex = RECIndex + 1
                     End If
 
@@ -664,6 +664,7 @@ Partial Public Class ChallanRepModule
 
                 RecordSet.MoveNext()
             Loop
+            RecordSet.Close()
         End If
 
         ' These lines run on both paths, whether the report was built or stopped. Either way the
