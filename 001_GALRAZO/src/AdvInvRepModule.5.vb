@@ -1090,10 +1090,10 @@ Partial Public Class AdvInvRepModule
                         ' Any value other than "Alternate" shows the v4 unit with the M-prefixed
                         ' v1 sums. "Alternate" shows the v5 unit with the plain v3 sums.
                         If ReportFilters(14) <> "Alternate" Then
-                            Fields(tmpValue) = myRecordset.Fields("mainunit").Value
+                            Fields(tmpValue) = myRecordset.Fields("mainunit").Value & ""
 
                         Else
-                            Fields(tmpValue) = myRecordset.Fields("altunit").Value
+                            Fields(tmpValue) = myRecordset.Fields("altunit").Value & ""
 
                         End If
                         tmpValue = tmpValue + 1
