@@ -308,7 +308,7 @@ Partial Public Class AdvInvRepModule
                     End If
 
                     If ReportFilters(5) = "Y" Then
-                        Throw_Vch_Rcds(fillindex) = RSDispatch.Fields("mainunit").Value
+                        Throw_Vch_Rcds(fillindex) = RSDispatch.Fields("mainunit").Value & ""
                         fillindex = fillindex + 1
                     End If
 
@@ -493,7 +493,7 @@ Partial Public Class AdvInvRepModule
                         End If
 
                         If ReportFilters(5) = "Y" Then
-                            Throw_Vch_Rcds(fillindex) = RsTemp.Fields("mainunit").Value
+                            Throw_Vch_Rcds(fillindex) = RsTemp.Fields("mainunit").Value & ""
                             fillindex = fillindex + 1
                         End If
 
@@ -725,7 +725,7 @@ Partial Public Class AdvInvRepModule
                 fillindex = fillindex + 1
 
                 If ReportFilters(5) = "Y" Then
-                    Throw_Vch_Rcds(fillindex) = RSDispatch.Fields("mainunit").Value
+                    Throw_Vch_Rcds(fillindex) = RSDispatch.Fields("mainunit").Value & ""
                     fillindex = fillindex + 1
                 End If
 
@@ -824,7 +824,7 @@ Partial Public Class AdvInvRepModule
                     fillindex = fillindex + 1
 
                     If ReportFilters(5) = "Y" Then
-                        Throw_Vch_Rcds(fillindex) = RsTemp.Fields("mainunit").Value
+                        Throw_Vch_Rcds(fillindex) = RsTemp.Fields("mainunit").Value & ""
                         fillindex = fillindex + 1
                     End If
 
