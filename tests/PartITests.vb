@@ -1168,3 +1168,45 @@ Public Class PartIJobTransferTests
         Next
     End Sub
 End Class
+
+''' <summary>
+''' PartICompany with job JW-3 of an item with no main unit (v4 0 on its tracking rows, which the
+''' job work screens outside this project write): DN/1's second line sends Ram Traders 12 Shirts
+''' (v1; 1 in v3) on 19-Jun-2024, MR/1 brings 6 back (v1 -6; v3 -0.5) on 20-Jun, refcode 3.
+''' </summary>
+Public Class PartIJobNoUnitCompany
+    Inherits PartICompany
+
+    Public Sub New()
+        For Each R As String In {"2, " & Co.Code("DN/1") & ", 'JW-3', 1, #19-Jun-2024#, 11, 12, 1", "2, " & Co.Code("MR/1") & ", 'JW-3', 2, #20-Jun-2024#, 4, -6, -0.5"}
+            DatabaseHandles.Connection2.Execute("INSERT INTO TrackFinishGoods (Srno, vchcode, JobId, Method, Dated, vchtype, v1, v3, DueDated, RecType, PartyCode, ItemCode, v4, RefCode, TrackID) VALUES (" & R & ", #25-Jun-2024#, 1, " & Co.Code("Ram Traders") & ", " & Co.Code("Shirt") & ", 0, 3, 'JW-3')")
+        Next
+    End Sub
+End Class
+
+''' <summary>The job work statement (FG) and its drill-down of job JW-3 on PartIJobNoUnitCompany.</summary>
+Public Class PartIJobNoUnitTests
+    Inherits PartIReportTests
+    Implements IClassFixture(Of PartIJobNoUnitCompany)
+
+    Public Sub New(ByVal Fixture As PartIJobNoUnitCompany)
+    End Sub
+
+    Protected Overrides ReadOnly Property Cls As String
+        Get
+            Return "AdvInvRepModule"
+        End Get
+    End Property
+
+    <Fact>
+    Public Sub JobOfAnItemWithNoUnitListsWithABlankUnitAndItsPendingInTheQuantitysUnit()
+        ' Parameter layout, all in v3: 1 sent, 1 - 0.5 = 0.5 pending, 1 - 0.5 = 0.5 cleared.
+        Dim List As Windows.Forms.ListView = Run("Loadjob_work_statementfg", 0, "ALL", 3, "ALL", 6, F, 7, T, 9, "Y", 10, "Y", 11, "Y", 12, "N", 13, "Both")
+        Assert.Equal("19-06-2024|JW-3||Ram Traders|Shirt||1.00|0.50|0.50|JW-3", RowOf(List, "19-06-2024"))
+        ' Fixed layout, main unit, in v1: 12 sent, 6 back, 12 - 6 = 6 pending.
+        List = Run("Loadjob_work_statementfg", 0, "ALL", 3, "ALL", 6, F, 7, T, 9, "Y", 10, "Y", 11, "N", 12, "N", 13, "Both", 14, "Main")
+        Assert.Equal("19-06-2024|JW-3||Ram Traders|Shirt||12.00|6.00|6.00|JW-3", RowOf(List, "19-06-2024"))
+        List = Run("Loadjob_work_statementfg2", 0, "Ram Traders", 1, "Shirt", 2, "01-06-2024", 3, "30-06-2024", 4, "N", 5, "Y", 6, "Y", 7, "JW-3", 8, "N", 9, "Both", 10, "Both")
+        Assert.Equal({"19-06-2024|DN/1 ; |Ram Traders|Shirt||12.00|0.00|0.00|JW-3", "20-06-2024|MR/1 ; |Ram Traders|Shirt||0.00|6.00|6.00|JW-3"}, Rows(List))
+    End Sub
+End Class
