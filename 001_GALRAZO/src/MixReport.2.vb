@@ -188,7 +188,7 @@ Partial Public Class MixReport
                     Field(5) = rs.Fields("series").Value
                 End If
 
-                If (IsDBNull(Trim(rs.Fields("vchno").Value))) Then
+                If (IsDBNull(rs.Fields("vchno").Value)) Then
                     Field(6) = ""
                 Else
                     Field(6) = Trim(rs.Fields("vchno").Value)
