@@ -220,7 +220,6 @@ Partial Public Class MixReport
                     itmsqL = " select v4, v145 as qty, v151 as iamt, (select name from master1 as m where m.code=tran2.v4 ) as unit, (select name from master1 as m where m.code=tran2.mastercode1) as iname from tran2 where trantype=1 and vchcode= " & rs.Fields("vchcode").Value & " "
                     rsRepStk = New ADODB.Recordset
                     rsRepStk = _ExeNew.RunSqlQueryReturn(itmsqL, 1)
-                    counter = 1
 
                     Do While Not (rsRepStk.EOF)
                         If (ii > 1) Then
