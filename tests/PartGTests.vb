@@ -950,3 +950,38 @@ Public Class PartGTestsPartySales
         Assert.Equal("4.00|5,500.00", String.Join("|", Row(List, 0).Split("|"c).Skip(6).Take(2)))
     End Sub
 End Class
+
+''' <summary>
+''' The sale challan statement on part G's company with a second sale challan, SC/2 to Ram Traders
+''' on 13-Jun (2 Trouser at 1000, reference 32, nothing adjusted), of the same item and material
+''' centre as SC/1 just before it.
+''' </summary>
+Public Class PartGTestsSaleChallans
+    Implements IClassFixture(Of GReportsCompany)
+
+    Private ReadOnly Fixture As GReportsCompany
+
+    Public Sub New(ByVal Fixture As GReportsCompany)
+        Me.Fixture = Fixture
+    End Sub
+
+    <Fact>
+    Public Sub EachChallanShowsItsQuantitiesWithOrWithoutAMaterialCentre()
+        Dim Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        Try
+            Fixture.Challan(MATERIAL_ISSUE, "SC/2", #6/13/2024#, Fixture.Co.Code("Ram Traders"), 8, {New Object() {Fixture.Co.Code("Trouser"), 2.0, 1000.0}})
+            Fixture.Ref(32, 8, 1, "SC/2", Fixture.Co.Code("Trouser"), 2, 2000)
+            Dim R As New ReportRunner()
+            Dim Filters() As Object = {0, "ALL", 3, "--All Series--", 4, #6/1/2024#, 5, #6/30/2024#, 6, "Name", 7, "Y", 8, "Y", 9, "N", 10, "N"}
+            Assert.Equal("13-06-2024|R32|Ram Traders|Trouser|Main Store|2.00||2.00|Pcs|1,000.00|2,000.00", Row(R.Run("ChallanRepModule", "loadSaleChallan1", Filters), 1))
+            ' Challan 3 + 2 = 5, pending 1 + 2 = 3, amount 1,000 + 2,000 = 3,000.
+            Assert.Equal({"5.00", "2.00", "3.00", "3,000.00"}, {R.Footer(5), R.Footer(6), R.Footer(7), R.Footer(10)})
+            ' The same challan without a material centre.
+            DatabaseHandles.Connection2.Execute("UPDATE VchItemRef SET MCCode = 0 WHERE RefCode = 32")
+            Assert.Equal("13-06-2024|R32|Ram Traders|Trouser||2.00||2.00|Pcs|1,000.00|2,000.00", Row(R.Run("ChallanRepModule", "loadSaleChallan1", Filters), 1))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Culture
+        End Try
+    End Sub
+End Class
