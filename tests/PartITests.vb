@@ -1210,3 +1210,60 @@ Public Class PartIJobNoUnitTests
         Assert.Equal({"19-06-2024|DN/1 ; |Ram Traders|Shirt||12.00|0.00|0.00|JW-3", "20-06-2024|MR/1 ; |Ram Traders|Shirt||0.00|6.00|6.00|JW-3"}, Rows(List))
     End Sub
 End Class
+
+''' <summary>
+''' The audit reports on the fixture company with a blank-numbered indent of 15-Jun without a
+''' party, a country and a currency master, and an audit trail entry of a voucher without number.
+''' </summary>
+Public Class PartIAuditGapTests
+    Inherits PartIReportTests
+    Implements IClassFixture(Of PartICompany)
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartICompany)
+        Co = Fixture.Co
+        AppGlobals.CurrentEdition = 4
+    End Sub
+
+    Protected Overrides ReadOnly Property Cls As String
+        Get
+            Return "AuditApproveRepModule"
+        End Get
+    End Property
+
+    <Fact>
+    Public Sub ABlankVoucherWithoutAPartyIsListed()
+        VoucherFixture.SaveInv(Co, INDENT, "", #6/15/2024#, 0, 0, {New Object() {Co.Code("Shirt"), 1.0, 450.0}}, Nothing)
+        Assert.Equal({"|15-06-2024|"}, Rows(Run("LoadBlankVoucherNos", 0, "Indent", 1, "--All Series--", 2, F, 3, T)))
+    End Sub
+
+    <Fact>
+    Public Sub AnAuditTrailEntryWithoutAVoucherNumberIsListed()
+        DatabaseHandles.Connection2.Execute("INSERT INTO CheckList (Type, TranMastType, Vchcode, Vchno, Method, VchDate, EntryDate, EntryDate1, UserName, ComputerName, VchAmount) VALUES (2, 9, 999, NULL, 4, #15-Jun-2024#, '15-06-2024 09:00', #15-Jun-2024#, 'Admin', 'DESK-1', 100)")
+        Dim List As Windows.Forms.ListView = Run("loadAuditTrailRepAcc", 0, "ALL", 1, "Admin", 2, "Deleted Entries", 3, F, 4, T, 5, "N", 6, "ALL")
+        Assert.Equal({"DESK-1|Admin|15-06-2024 09:00|Delete||||15-06-2024||100.00"}, Rows(List))
+    End Sub
+
+    <Fact>
+    Public Sub StatisticsCountEachMasterTypeOnceWhateverTheCurrencyRights()
+        For Each M As Object() In {New Object() {"India", MasterConfig.eMasterType.Country}, New Object() {"USD", MasterConfig.eMasterType.Currency}}
+            Dim G As New MasterConfig.udtMasterGeneral
+            G.Name = M(0) : G.PrintName = G.Name : G.MasterType = M(1)
+            Assert.Equal("Saved", Co.Config.SetGeneralMaster(G, "Admin"))
+        Next
+        Dim Rights As GALRAZO.UserControl.udtMaster = AppGlobals.UserRights.MasterDetails
+        Try
+            AppGlobals.UserRights.MasterDetails.Account = True : AppGlobals.UserRights.MasterDetails.Country = True
+            AppGlobals.UserRights.MasterDetails.CurrencyCoversion = False
+            Assert.Equal("Country|1", RowOf(Run("loadMasterStatistic"), "Country"))
+            ' With multi-currency and both currency rights: 12 accounts + 1 currency + 1 country.
+            AppGlobals.UserRights.MasterDetails.Currency = True : AppGlobals.UserRights.MasterDetails.CurrencyCoversion = True
+            AppGlobals.AccountSettings.MultiCurrency = True
+            Assert.Equal({"Account|12", "Currency|1", "Country|1"}, Rows(Run("loadMasterStatistic")))
+            Assert.Equal("14.00", R.Footer(1))
+        Finally
+            AppGlobals.UserRights.MasterDetails = Rights
+            AppGlobals.AccountSettings.MultiCurrency = False
+        End Try
+    End Sub
+End Class
