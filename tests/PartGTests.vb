@@ -985,3 +985,42 @@ Public Class PartGTestsSaleChallans
         End Try
     End Sub
 End Class
+
+''' <summary>
+''' Challan statements on a GReportsCompany of their own, with the references that a case adds:
+''' DN/2's 2 Trouser fully taken by S/1, and a second reference of PCR/2 (1 Trouser at 800).
+''' </summary>
+Public Class PartGTestsChallanLines
+    Implements IClassFixture(Of GReportsCompany), IDisposable
+
+    Private ReadOnly Fixture As GReportsCompany
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly Runner As New ReportRunner()
+
+    Public Sub New(ByVal Fixture As GReportsCompany)
+        Me.Fixture = Fixture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub DeliveryNoteLineFullyAdjustedShowsNoPrice()
+        ' Trouser: 2 ordered, 2 adjusted, 2 - 2 = 0 pending; the price (2,000 over 0) stays blank.
+        Fixture.Ref(12, 6, 2, "S/1", Fixture.Co.Code("Trouser"), -2, -2000)
+        Dim List As Windows.Forms.ListView = Runner.Run("ChallanRepModule", "loadDeliveryNoteStatement", 0, "ALL", 3, "--All Series--", 4, #6/1/2024#, 5, #6/30/2024#, 6, "Name", 7, "Y", 8, "Y", 9, "N")
+        Assert.Equal("|||Trouser|Main Store|2.00|2.00|0.00|Pcs||2000", Row(List, 1))
+    End Sub
+
+    <Fact>
+    Public Sub PurchaseReturnChallanShowsEachReferenceOfOneItem()
+        ' References 62 (2 Trouser at 1,600, 1 returned) and 63 (1 at 800) of Shyam and Sons:
+        ' ordered 2 + 1 = 3, pending 1 + 1 = 2, amount 800 + 800 = 1,600.
+        Fixture.Ref(63, 10, 1, "PCR/2", Fixture.Co.Code("Trouser"), 1, 800)
+        Dim List As Windows.Forms.ListView = Runner.Run("ChallanRepModule", "loadPurcReturnChallanold2", 0, "ALL", 3, "--All Series--", 4, #6/1/2024#, 5, #6/30/2024#, 6, "Name", 7, "Y", 8, "Y", 9, "N", 10, "N")
+        Assert.Equal("18-06-2024|R63|Shyam and Sons|Trouser|Main Store|1.00||1.00|Pcs|800.00|800.00", Row(List, 1))
+        Assert.Equal({"3.00", "2.00", "1,600.00"}, {Runner.Footer(5), Runner.Footer(7), Runner.Footer(10)})
+    End Sub
+End Class
