@@ -566,3 +566,18 @@ Public Class PartFStockValuationTests
         Threading.Thread.CurrentThread.CurrentCulture = Culture
     End Sub
 End Class
+
+''' <summary>Supplier batch stock with the location filter on (ReportFilters 7 and 8), on PartFCompany.</summary>
+Public Class PartFTestsSupplierBatchByLocation
+    Implements IClassFixture(Of PartFCompany)
+
+    Public Sub New(ByVal Fixture As PartFCompany)
+    End Sub
+
+    <Fact>
+    Public Sub TheLocationFilterSumsTheBatchInThatLocation()
+        ' B-1 in Main Store: 20 in by P/1 less 5 out by S/1 = 15.
+        Dim L = New ReportRunner().Run("BatchRepModule", "loadSupplierBatchNoStk", 0, #6/30/2024#, 1, "ALL", 4, "ALL", 7, "Y", 8, "Main Store", 9, "Y", "MasterType", "SupplierBatchNoStk", "Reptype", 0)
+        Assert.Equal({"Shyam and Sons|Shirt|Main Store|B-1|15.00"}, Rows(L))
+    End Sub
+End Class
