@@ -194,8 +194,9 @@ Partial Public Class ChallanRepModule
             End If
 
 
-            ' Slots run from 0 to 40, and every ListViewItem is built from the whole array.
-            Dim listdata(40) As String
+            ' Slots run from 0 to 45, one for each column the filters can add, and every
+            ' ListViewItem is built from the whole array.
+            Dim listdata(45) As String
             MastList.View = View.Details
             MastList.GridLines = True
             MastList.FullRowSelect = True
@@ -371,7 +372,7 @@ Partial Public Class ChallanRepModule
 
                 ' listdata is reused for every record and every adjustment row, so the record row
                 ' clears it first. Cells that a record does not fill then stay blank.
-                For cnt = 0 To 40
+                For cnt = 0 To UBound(listdata)
                     listdata(cnt) = ""
                 Next
                 i = 0
