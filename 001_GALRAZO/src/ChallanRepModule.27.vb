@@ -169,11 +169,11 @@ Partial Public Class ChallanRepModule
 
             'Frutification of Data - Generating report query
 
-            If ReportFilters(0) = "ALL" Then Lbl_Header2.Text = "All Accounts"
-            If ReportFilters(0) = "SELECTED" Then Lbl_Header2.Text = "Selected Accounts"
-            If ReportFilters(0) = "GROUP" Then Lbl_Header2.Text = "Group Name : " & ReportFilters(1)
-            If ReportFilters(0) = "ONE" Then Lbl_Header2.Text = "Account Name : " & ReportFilters(2)
-            If ReportFilters(0) = "CATEGORY" Then Lbl_Header2.Text = "Category Name : " & ReportFilters(2)
+            If ReportFilters(1) = "ALL" Then Lbl_Header2.Text = "All Accounts"
+            If ReportFilters(1) = "SELECTED" Then Lbl_Header2.Text = "Selected Accounts"
+            If ReportFilters(1) = "GROUP" Then Lbl_Header2.Text = "Group Name : " & ReportFilters(2)
+            If ReportFilters(1) = "ONE" Then Lbl_Header2.Text = "Account Name : " & ReportFilters(3)
+            If ReportFilters(1) = "CATEGORY" Then Lbl_Header2.Text = "Category Name : " & ReportFilters(2)
 
             If ReportFilters(3) = "ALL" Then Lbl_Header3.Text = "All Items"
             If ReportFilters(3) = "SELECTED" Then Lbl_Header3.Text = "Selected Items"

@@ -181,20 +181,20 @@ Partial Public Class ChallanRepModule
 
             Call FrmSel_Enlager(MastList)
 
-            If ReportFilters.Item(0) = "ALL" Then
+            If ReportFilters.Item(1) = "ALL" Then
                 Lbl_Header2.Text = "All Accounts"
             End If
-            If ReportFilters.Item(0) = "SELECTED" Then
+            If ReportFilters.Item(1) = "SELECTED" Then
                 Lbl_Header2.Text = "Selected Accounts"
             End If
-            If ReportFilters.Item(0) = "GROUP" Then
-                Lbl_Header2.Text = "Group Name : " & ReportFilters.Item(1)
+            If ReportFilters.Item(1) = "GROUP" Then
+                Lbl_Header2.Text = "Group Name : " & ReportFilters.Item(2)
             End If
-            If ReportFilters.Item(0) = "ONE" Then
-                Lbl_Header2.Text = "Account Name : " & ReportFilters.Item(2)
+            If ReportFilters.Item(1) = "ONE" Then
+                Lbl_Header2.Text = "Account Name : " & ReportFilters.Item(3)
             End If
 
-            If ReportFilters.Item(0) = "CATEGORY" Then
+            If ReportFilters.Item(1) = "CATEGORY" Then
                 Lbl_Header2.Text = "Category Name : " & ReportFilters.Item(2)
             End If
 
