@@ -1024,3 +1024,76 @@ Public Class PartGTestsChallanLines
         Assert.Equal({"3.00", "2.00", "1,600.00"}, {Runner.Footer(5), Runner.Footer(7), Runner.Footer(10)})
     End Sub
 End Class
+
+''' <summary>
+''' The internal challan reports of GReportsCompany (IC/1, 19-Jun, 2 Shirt at 450 from Main Store
+''' to Shop, job J71, 1 back by ICI/1 on 24-Jun) with every column they can add, on a company of
+''' their own, as the cases change its job lines.
+''' </summary>
+Public Class PartGTestsInternalChallans
+    Implements IClassFixture(Of GReportsCompany), IDisposable
+
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
+    Private ReadOnly Runner As New ReportRunner()
+    ' All quantities, price, adjustments, job and tracking columns and the twenty other-info columns.
+    Private ReadOnly Every() As Object = {0, "--All Series--", 1, "ALL", 3, "ALL", 4, "ALL", 7, "ALL", 10, "ALL", 13, F, 14, T, 15, "Name", 16, "All", 17, "Y", 18, "Y", 19, "N", 20, "N", 21, "Y", 22, "Y", 23, "Y", 24, "ALL"}
+    ' The registers' filters, with the job columns.
+    Private ReadOnly Registers() As Object = {0, "--All Series--", 1, "ALL", 4, "ALL", 7, "ALL", 10, "ALL", 13, F, 14, T, 15, "Name", 16, "All", 17, "Y", 18, "Y", 19, "Y", 20, "N", 21, "N", 22, "ALL"}
+
+    Public Sub New(ByVal Fixture As GReportsCompany)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub StatementsWithEveryColumnFillEachRow()
+        ' IC/1's other information (kept by the voucher screen), Op20 "Rack 7".
+        DatabaseHandles.Connection2.Execute("INSERT INTO VchOtherInfo (Vchcode, Op20) SELECT VchCode, 'Rack 7' FROM Tran1 WHERE VchNo = 'IC/1'")
+        Try
+            ' 48 columns: the issue of 2, 1 cleared by ICI/1, 1 pending; no alternate quantity; the
+            ' amount 900 less the 450 brought back, so 450 over 1 pending; 9 adjustment and 20 Op cells.
+            Dim List As Windows.Forms.ListView = Runner.Run("ChallanRepModule", "JobIternalChallanParaStatement", Every)
+            Assert.Equal("19-06-2024|IC/1|J71|||Shop|Shirt||||Pcs|2.00|1.00|1.00|0.00|0.00|0.00|450.00|450.00" & New String("|"c, 29) & "Rack 7", Row(List, 0))
+            Assert.Equal("All Accounts", Runner.Labels("Lbl_Header2").Text)
+            ' 44 columns, the same challan with its due date.
+            List = Runner.Run("ChallanRepModule", "loadInternalChallanStatement", Every)
+            Assert.StartsWith("19-06-2024|IC/1|J71|19-06-2024||Main Store|Shop|Shirt|Pcs|2.00|1.00|1.00|", Row(List, 0))
+            Assert.EndsWith("||Rack 7", Row(List, 0))
+            Assert.Equal("All Accounts", Runner.Labels("Lbl_Header2").Text)
+        Finally
+            DatabaseHandles.Connection2.Execute("DELETE FROM VchOtherInfo")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ReportsOfAJobLineWithoutDueDateShowItBlank()
+        DatabaseHandles.Connection2.Execute("UPDATE VchJobDetails SET DueDated = NULL")
+        Try
+            Assert.StartsWith("19-06-2024|IC/1|J71|||Main Store|Shop|Shirt|Pcs|2.00|", Row(Runner.Run("ChallanRepModule", "loadInternalChallanStatement", Every), 0))
+            Assert.Equal("19-06-2024|IC/1|J71||Main Store|Shop|Shirt|||Pcs|2.00|0.00|0.00|900.00", Row(Runner.Run("ChallanRepModule", "loadInternalChallanStatementReg", Registers), 0))
+            Assert.Equal("24-06-2024|ICI/1|J71||Main Store|Shop|Shirt|||Pcs|1.00|0.00|0.00|-450.00", Row(Runner.Run("ChallanRepModule", "loadInternalChallanStatementOutReg", Registers), 0))
+        Finally
+            DatabaseHandles.Connection2.Execute("UPDATE VchJobDetails SET DueDated = Dated")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AProcessFilterLeavesOutTheChallansOfNoProcess()
+        Dim Stitching() As Object = {10, "ONE", 12, "Stitching"}
+        Assert.Equal(0, Runner.Run("ChallanRepModule", "JobIternalChallanParaStatement", Every.Concat(Stitching).ToArray()).Items.Count)
+        Assert.Equal(0, Runner.Run("ChallanRepModule", "loadInternalChallanStatement", Every.Concat(Stitching).ToArray()).Items.Count)
+        Assert.Equal(0, Runner.Run("ChallanRepModule", "loadInternalChallanStatementOutReg", Registers.Concat(Stitching).ToArray()).Items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub AdjustmentDetailsShowTrackingOnlyWithItsOwnFilter()
+        ' Filter 14 carries the statement's Job Id flag, 15 its Tracking flag (the row's Tag). The
+        ' challan of 2 at 900 (450 each), no wastage, its pending left to the adjustment rows.
+        Dim List As Windows.Forms.ListView = Runner.Run("ChallanRepModule", "loadIntChallanParaStatementdet", 0, "Shop", 1, "Shirt", 2, "Main Store", 3, "", 4, "71", 6, F, 7, T, 8, "J71", 9, "Y", 14, "Y", 15, "N", 18, "", 19, "", 20, "", 21, "", 22, "")
+        Assert.Equal("19-06-2024|IC/1 ; |Shop|Shirt|Pcs|2.00||0.00||450.00|900.00||", Row(List, 0))
+    End Sub
+End Class
