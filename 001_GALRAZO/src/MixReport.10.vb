@@ -58,6 +58,8 @@ Partial Public Class MixReport
                 Lbl_Header2.Text = "Item Name : " & ReportFilters(4)
             ElseIf ReportFilters(2) = "CATEGORY" Then
                 Lbl_Header2.Text = "Category Name : " & ReportFilters(4)
+            ElseIf ReportFilters(2) = "GROUP" Then
+                Lbl_Header2.Text = "Group Name : " & ReportFilters(3)
             Else
                 Lbl_Header2.Text = "All Items"
             End If
