@@ -209,11 +209,11 @@ Partial Public Class BatchRepModule
                         End If
 
                         If MRD3.Fields("qty").Value < 0 Then
-                            ' The cell shows the quantity as positive, but the footer adds the
-                            ' signed value, so the Qty. Out total builds up as a negative figure.
+                            ' The cell shows the quantity as positive, and the footer adds the
+                            ' same positive value, so the Qty. Out total matches its cells.
                             D(Cnt1) = ar((MRD3.Fields("qty").Value) * (-1), CompanyInfo.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(Cnt1))) = 0 Then Throw_Total_Footer(Cnt1) = 0
-                            Throw_Total_Footer(Cnt1) = CommaCut(CDbl(Throw_Total_Footer(Cnt1)) + CDbl(MRD3.Fields("qty").Value), 2)
+                            Throw_Total_Footer(Cnt1) = CommaCut(CDbl(Throw_Total_Footer(Cnt1)) + CDbl(MRD3.Fields("qty").Value) * (-1), 2)
                             Cnt1 = Cnt1 + 1
                         Else
                             D(Cnt1) = ""
