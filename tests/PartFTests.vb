@@ -581,3 +581,34 @@ Public Class PartFTestsSupplierBatchByLocation
         Assert.Equal({"Shyam and Sons|Shirt|Main Store|B-1|15.00"}, Rows(L))
     End Sub
 End Class
+
+''' <summary>
+''' On-account batch entries on PartFCompany plus item Cap, kept by batch, bought 2.5 on P/3
+''' (20th) and sold 1.5 on S/7 (22nd), neither line with a batch.
+''' </summary>
+Public Class PartFOnAccountBatchTests
+    Implements IClassFixture(Of PartFCompany)
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly Runner As New ReportRunner()
+
+    Public Sub New(ByVal Fixture As PartFCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedMC = ""
+    End Sub
+
+    <Fact>
+    Public Sub QtyOutTotalAddsTheQuantitiesItsCellsShow()
+        Dim Itm As MasterConfig.udtMasterItem = MastersFixture.GarmentItem(Co, "Cap", 0, 1500.0)
+        Itm.BatchWise = True
+        Assert.Equal("Saved", Co.Config.SetItemMaster(Itm, "Admin"))
+        Dim Cap As Long = Co.Config.AfterSaveMasterCode
+        VoucherFixture.SaveInv(Co, PURCHASE, "P/3", #6/20/2024#, Co.Code("Shyam and Sons"), Co.Code("GST Purchase"), {New Object() {Cap, 2.5, 1500.0}}, Nothing)
+        VoucherFixture.SaveInv(Co, SALE, "S/7", #6/22/2024#, Co.Code("Ram Traders"), Co.Code("GST Sale"), {New Object() {Cap, 1.5, 1600.0}}, Nothing)
+        Dim L = Runner.Run("BatchRepModule", "loadOnAccBatchEntry", 0, #6/20/2024#, 1, #6/30/2024#, 2, "ALL", 5, "N")
+        Assert.Equal({"20-06-2024||P/3|Shyam and Sons|Cap|2.50||2.50", "22-06-2024||S/7|Ram Traders|Cap||1.50|-1.50"}, Rows(L))
+        ' In 2.5; out 1.5, totalled as its cell shows it; difference 2.5 - 1.5 = 1.
+        Assert.Equal("|||||2.50|1.50|1.00", String.Join("|", Runner.Footer.Take(L.Columns.Count)))
+    End Sub
+End Class

@@ -1267,3 +1267,37 @@ Public Class PartIAuditGapTests
         End Try
     End Sub
 End Class
+
+''' <summary>
+''' PartICompany with gate pass GP/7 (8-Jun, 5 Trousers) taken with no party and material receipt
+''' MR/7 (10-Jun, 2 Trousers) clearing 2 of it, saved through the voucher class; their references
+''' (RefCode 7, party code 0), which the gate pass screen outside this project keeps.
+''' </summary>
+Public Class PartIGatePassNoPartyTests
+    Inherits PartIReportTests
+    Implements IClassFixture(Of PartICompany)
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartICompany)
+        Co = Fixture.Co
+    End Sub
+
+    Protected Overrides ReadOnly Property Cls As String
+        Get
+            Return "AdvInvRepModule"
+        End Get
+    End Property
+
+    <Fact>
+    Public Sub GatePassOfNoPartyOpensWithThePartyBlank()
+        Dim Trouser As Long = Co.Code("Trouser")
+        Dim GP As Long = VoucherFixture.SaveInv(Co, GATE_PASS_IN, "GP/7", #6/8/2024#, 0, 0, {New Object() {Trouser, 5.0, 500.0}}, Nothing)
+        Dim MR As Long = VoucherFixture.SaveInv(Co, MATERIAL_RECEIPT, "MR/7", #6/10/2024#, 0, 0, {New Object() {Trouser, 2.0, 500.0}}, Nothing)
+        For Each R As String In {"1, " & GP & ", 'GP/7', 28, #08-Jun-2024#, 5, 2500", "2, " & MR & ", 'MR/7', 4, #10-Jun-2024#, -2, -1000"}
+            DatabaseHandles.Connection2.Execute("INSERT INTO VchItemRef_GatePass (RefCode, RecType, Method, VchCode, VchNo, VchType, Dated, MainQty, Amount, PartyCode, ItemCode, RefNo, MCCode) VALUES (7, 13, " & R & ", 0, " & Trouser & ", 'GP/7', 0)")
+        Next
+        Dim List As Windows.Forms.ListView = Run("loadPendingGatePassInlist_OnEnter", 0, F, 1, T, 2, "Y", 3, 0, 4, 7)
+        Assert.Equal({"08-06-2024|GP/7||Gate Pass||Trouser|5.00|Pcs|2,500.00", "10-06-2024|MR/7||New Ref.||Trouser|2.00|Pcs|1,000.00"}, Rows(List))
+    End Sub
+End Class
