@@ -115,7 +115,7 @@ Partial Public Class ChallanRepModule
         ' The unit name comes from the Master1 row whose code is the item's v1 value.
         SqlQry = SqlQry & " (SELECT Name FROM Master1 WHERE Code IN (SELECT v1 FROM Master1 WHERE MasterType = 6 AND Code = VR.ItemCode)) AS Unit_name, "
         SqlQry = SqlQry & "   VR.Para1, VR.Para2, VR.Para3, VR.Para4, VR.Para5, VR.Para6, VR.Para7, VR.Para8, VR.Para9, VR.Para10, VR.Para11, VR.Para12, "
-        SqlQry = SqlQry & " VR.Amount / IIF(VR.MainQty IS NULL, 0, VR.MainQty) AS Price ,"
+        SqlQry = SqlQry & " IIF(VR.MainQty IS NULL Or VR.MainQty = 0, 0, VR.Amount / VR.MainQty) AS Price ,"
         SqlQry = SqlQry & " VR.Amount AS Amountt"
         SqlQry = SqlQry & " FROM(((( VchItemRef AS VR"
         SqlQry = SqlQry & " LEFT JOIN Master1 AS m1 ON VR.PartyCode = m1.Code)"
