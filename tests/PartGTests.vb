@@ -1097,3 +1097,36 @@ Public Class PartGTestsInternalChallans
         Assert.Equal("19-06-2024|IC/1 ; |Shop|Shirt|Pcs|2.00||0.00||450.00|900.00||", Row(List, 0))
     End Sub
 End Class
+
+''' <summary>
+''' The NRGP receipt register on part G's company with NGR/2, an NRGP receipt (type 5) from Shyam
+''' and Sons on 23-Jun of 2 Trouser at 800, saved without a material centre as a company keeping
+''' none saves it.
+''' </summary>
+Public Class PartGTestsNrgpReceipt
+    Implements IClassFixture(Of GReportsCompany), IDisposable
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+
+    Public Sub New(ByVal Fixture As GReportsCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub NrgpReceiptRegisterShowsALineWithoutAMaterialCentre()
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, MATERIAL_RECEIPT, "NGR/2", #6/23/2024#, Co.Code("Shyam and Sons"), 0, {New Object() {Co.Code("Trouser"), 2.0, 800.0}}, Nothing)
+        H.MatIssRecType = 5 : H.MatCent = 0 : H.GridInfo(0).MatCentCode = 0 : H.GridInfo(0).udtVchItemMCBinRef(0).MCCode = 0
+        Call New InventryVoucherUDT().SaveInvVoucher(H, MATERIAL_RECEIPT, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        Dim Runner As New ReportRunner()
+        Dim List As Windows.Forms.ListView = Runner.Run("ChallanRepModule", "loadNonReturnableMaterialRcv", 0, "ALL", 3, "--All Series--", 4, #6/1/2024#, 5, #6/30/2024#, 6, "Name")
+        ' 2 at 800 is 1,600; with NGR/1's 1 at 800, 3 and 2,400 in all.
+        Assert.Equal("23-06-2024|NGR/2|Shyam and Sons|Trouser||2|Pcs|800.00|1,600.00", Row(List, 1))
+        Assert.Equal({"3.00", "2,400.00"}, {Runner.Footer(5), Runner.Footer(8)})
+    End Sub
+End Class
