@@ -1301,3 +1301,30 @@ Public Class PartIGatePassNoPartyTests
         Assert.Equal({"08-06-2024|GP/7||Gate Pass||Trouser|5.00|Pcs|2,500.00", "10-06-2024|MR/7||New Ref.||Trouser|2.00|Pcs|1,000.00"}, Rows(List))
     End Sub
 End Class
+
+''' <summary>
+''' The duplicate voucher number report on PartICompany with contra 1001 (27-Jun, 30 from Bank to
+''' Cash) numbered again on 28-Jun (20 from Bank to Cash); neither has a series.
+''' </summary>
+Public Class PartIDuplicateContraTests
+    Inherits PartIReportTests
+    Implements IClassFixture(Of PartICompany)
+
+    Public Sub New(ByVal Fixture As PartICompany)
+        Dim Co As MastersFixture.MastersCompany = Fixture.Co
+        AppGlobals.CurrentEdition = 4
+        VoucherFixture.SaveAcc(Co, CONTRA, "1001", #6/28/2024#, {New Object() {Co.Code("Cash"), -20.0}, New Object() {Co.Code("Bank"), 20.0}}, Nothing)
+    End Sub
+
+    Protected Overrides ReadOnly Property Cls As String
+        Get
+            Return "AuditApproveRepModule"
+        End Get
+    End Property
+
+    <Fact>
+    Public Sub AVoucherWithoutASeriesIsListedWithABlankSeries()
+        Dim List As Windows.Forms.ListView = Run("LoadDuplicateVoucherNos", 0, "Contra", 1, "--All Series--", 2, F, 3, T)
+        Assert.Equal({"27-06-2024||1001|Cash|30.00|Used on : 27-06-2024", "28-06-2024||1001|Cash|20.00|Used on : 28-06-2024"}, Rows(List))
+    End Sub
+End Class
