@@ -1130,3 +1130,28 @@ Public Class PartGTestsNrgpReceipt
         Assert.Equal({"3.00", "2,400.00"}, {Runner.Footer(5), Runner.Footer(8)})
     End Sub
 End Class
+
+''' <summary>
+''' The RGP statement on GReportsCompany with RGP/1, a challan to Ram Traders on 16-Jun of 2 Shirt
+''' (1,000), of which S/1 took 3, one more than was sent.
+''' </summary>
+Public Class PartGTestsRgpOverTaken
+    Implements IClassFixture(Of GReportsCompany)
+
+    Private ReadOnly Runner As New ReportRunner()
+
+    Public Sub New(ByVal Fixture As GReportsCompany)
+        Dim Co As MastersFixture.MastersCompany = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        Fixture.Challan(MATERIAL_ISSUE, "RGP/1", #6/16/2024#, Co.Code("Ram Traders"), 12, {New Object() {Co.Code("Shirt"), 2.0, 500.0}})
+        Fixture.Ref(121, 6, 1, "RGP/1", Co.Code("Shirt"), 2, 1000) : Fixture.Ref(121, 6, 2, "S/1", Co.Code("Shirt"), -3, -1000)
+    End Sub
+
+    <Fact>
+    Public Sub ALineTakenPastItsQuantityKeepsItsColumns()
+        ' 2 - 3 leaves -1, shown as 1 pending at 1,000 / 1; pending 1 + 2 + 1 and amount 2,400 + 2,000 + 1,000.
+        Dim List As Windows.Forms.ListView = Runner.Run("ChallanRepModule", "LoadRGPstatement", 0, "ALL", 3, "--All Series--", 4, #6/1/2024#, 5, #6/30/2024#, 6, "Name", 7, "Y", 8, "Y", 9, "N")
+        Assert.Equal("16-06-2024|RGP/1|Ram Traders|Shirt|Main Store|2.00|3.00|1.00|Pcs|1,000.00|1,000.00", Row(List, 2))
+        Assert.Equal({"4.00", "", "5,400.00"}, {Runner.Footer(7), Runner.Footer(8), Runner.Footer(10)})
+    End Sub
+End Class
