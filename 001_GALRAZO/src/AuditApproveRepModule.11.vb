@@ -185,7 +185,7 @@ Partial Public Class AuditApproveRepModule
                         MasterNames(3) = ""
                         ColCount = 0
                         If ReportFilters(1) = "--All Series--" Then
-                            MasterNames(ColCount) = Rs2.Fields("series").Value
+                            MasterNames(ColCount) = Rs2.Fields("series").Value & ""
                             ColCount = ColCount + 1
                         End If
                         MasterNames(ColCount) = MissingVchno
