@@ -189,7 +189,7 @@ Partial Public Class ChallanRepModule
                     ' correlated subqueries, which can take in lines outside the group, such as
                     ' other vouchers on the same reference. ReportFilters(6) is pasted in as a
                     ' column name, so it must name a column of master1.
-                    Dim Tsql1 As String = "select * from(select dated,refcode,refno,duedate,itemcode,bincode,mccode,partycode,vchno,vchcode,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series" & ",(select " & ReportFilters.Item(6) & " from master1 as m where m.code=vchitemref.partycode) as pname" &
+                    Dim Tsql1 As String = "select * from(select dated,refcode,refno,duedate,itemcode,bincode,mccode,partycode,vchno,vchcode,para1,para2,para3,para4,para5,para6,para7,para8,para9,para10,para11,para12,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series" & ",(select " & ReportFilters.Item(6) & " from master1 as m where m.code=vchitemref.partycode) as pname" &
                     ",(select t10 from master1 where code=vchitemref.partycode and mastertype=2) as GstNo,(select t18 from master1 where code=vchitemref.partycode and mastertype=2) as MobileNo,(select " & ReportFilters.Item(6) & " from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6)as Iname,(select name from master1 as m where m.code=vchitemref.mccode" &
                     " and m.mastertype=11)as mcname,(select matissrectype from tran1 as t where t.vchcode=vchitemref.vchcode) as matisstype,(select type from tran1 as t where t.vchcode=vchitemref.vchcode) as temtype,"
                     ' opqty is the sum of Mainqty over rec-type 23, voucher-type 4 lines with
@@ -504,7 +504,7 @@ Partial Public Class ChallanRepModule
                                 ReportArray(tmpcol) = MasterFun.MasterParameterCode2Name(MainTablemrn.Fields("para12").Value)
                                 tmpcol = tmpcol + 1
                             End If
-                            ReportArray(tmpcol) = CurrencyFormat(CDbl(MainTablemrn.Fields("opqty").Value), 2)
+                            ReportArray(tmpcol) = ToStringMinimal(CStr(MainTablemrn.Fields("opqty").Value), CurrFyCode.QtyDecimal)
                             ' A blank total cell is seeded with 0 first because CDbl of an empty
                             ' string throws.
                             If Len(Trim(Throw_Total_Footer(tmpcol))) = 0 Then
@@ -512,7 +512,7 @@ Partial Public Class ChallanRepModule
                             End If
                             ' Totals are kept as formatted strings and read back with CDbl on each
                             ' row, so every total cell must always hold a number or be blank.
-                            Throw_Total_Footer(tmpcol) = CurrencyFormat(CDbl(Throw_Total_Footer(tmpcol)) + CDbl(MainTablemrn.Fields("opqty").Value), 2)
+                            Throw_Total_Footer(tmpcol) = CurrencyFormat(CDbl(Throw_Total_Footer(tmpcol)) + CDbl(MainTablemrn.Fields("opqty").Value), CurrFyCode.QtyDecimal)
                             tmpcol = tmpcol + 1
                             ' qty1 is shown and totalled as a magnitude. A value of -40 is
                             ' displayed as 40 and adds 40, so rows of -40 and 15 give a footer of
@@ -1031,6 +1031,9 @@ Partial Public Class ChallanRepModule
                             End If
                             Throw_Total_Footer(tmpcol) = CurrencyFormat(CDbl(Throw_Total_Footer(tmpcol)) + CDbl(MainTablemrn.Fields("opqty").Value), CurrFyCode.QtyDecimal)
                             tmpcol = tmpcol + 1
+                        Else
+                            ReportArray(tmpcol) = ""
+                            tmpcol = tmpcol + 1
                         End If
                         ' The Adj. Qty. is shown and totalled as a magnitude. A value of -25 shows
                         ' 25 and adds 25 to the footer.
@@ -1061,6 +1064,15 @@ Partial Public Class ChallanRepModule
                                     Throw_Total_Footer(tmpcol) = 0
                                 End If
                                 Throw_Total_Footer(tmpcol) = CurrencyFormat(CDbl(Throw_Total_Footer(tmpcol)) + CDbl(MainTablemrn.Fields("clqty").Value), CurrFyCode.QtyDecimal)
+                                tmpcol = tmpcol + 1
+                                ReportArray(tmpcol) = CStr(MainTablemrn.Fields("unit").Value)
+                                tmpcol = tmpcol + 1
+                            Else
+                                ReportArray(tmpcol) = ToStringMinimal(CStr(MainTablemrn.Fields("clqty").Value * -1), CurrFyCode.QtyDecimal)
+                                If Len(Trim(Throw_Total_Footer(tmpcol))) = 0 Then
+                                    Throw_Total_Footer(tmpcol) = 0
+                                End If
+                                Throw_Total_Footer(tmpcol) = CurrencyFormat(CDbl(Throw_Total_Footer(tmpcol)) + CDbl(MainTablemrn.Fields("clqty").Value * -1), CurrFyCode.QtyDecimal)
                                 tmpcol = tmpcol + 1
                                 ReportArray(tmpcol) = CStr(MainTablemrn.Fields("unit").Value)
                                 tmpcol = tmpcol + 1
