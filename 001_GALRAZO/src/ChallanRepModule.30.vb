@@ -73,10 +73,10 @@ Partial Public Class ChallanRepModule
         reportIndex = 1
         Dim rsfTemp As New ADODB.Recordset
         Dim OP_Bal As Double = 0
-        ' The opening balance is the v3 of the single latest row dated before the from date, not a
-        ' sum of earlier rows. It stays 0 when no such row exists.
-        rsfTemp = mobjExecuteQuery.RunSqlQueryReturn(" Select top 1 v3 from VchJobDetails where  mastercode2 In (Select code from master1 where code = " & mobjMasterService.MasterName2Code(ReportFilters(0), 2, 0) & " )   And  mastercode1 In (Select code from master1 where code = " & mobjMasterService.MasterName2Code(ReportFilters(1), eMasterType.Item, 0) & " ) And Dated  < " & GetSQLDate(CDate(ReportFilters(2)), 0, False) & " order by  dated desc ", 1)
-        If rsfTemp.RecordCount > 0 Then OP_Bal = CDbl(rsfTemp.Fields("v3").Value)
+        ' The opening balance is the net v3 of all issue and adjustment rows dated before the from
+        ' date. It stays 0 when no such row exists.
+        rsfTemp = mobjExecuteQuery.RunSqlQueryReturn(" Select sum(v3) as v3 from VchJobDetails where  mastercode2 In (Select code from master1 where code = " & mobjMasterService.MasterName2Code(ReportFilters(0), 2, 0) & " )   And  mastercode1 In (Select code from master1 where code = " & mobjMasterService.MasterName2Code(ReportFilters(1), eMasterType.Item, 0) & " ) And Method In (1,2) And Dated  < " & GetSQLDate(CDate(ReportFilters(2)), 0, False) & " ", 1)
+        If rsfTemp.RecordCount > 0 AndAlso IsDBNull(rsfTemp.Fields("v3").Value) = False Then OP_Bal = CDbl(rsfTemp.Fields("v3").Value)
 
         Lbl_Header2.Text = "Account Name : " & ReportFilters(0)
 
@@ -127,7 +127,7 @@ Partial Public Class ChallanRepModule
             If IsDBNull(OP_Bal) = False Then
                 FieldArr(mInd) = GetQtyString(CStr(OP_Bal), gProgramSetting.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(mInd))) = 0 Then Throw_Total_Footer(mInd) = 0
-                Throw_Total_Footer(mInd) = AccountDisplay(CDbl(Throw_Total_Footer(mInd)) + OP_Bal, gCurrencyInfo.CurrencyDecimalPlace)
+                Throw_Total_Footer(mInd) = AccountDisplay(OP_Bal, gCurrencyInfo.CurrencyDecimalPlace)
             End If
             mInd = mInd + 1
             Call addItemInListView(MastList, FieldArr, 0, 1, 1, 1, 0)
@@ -159,6 +159,8 @@ Partial Public Class ChallanRepModule
 ' Reached after a normal finish, a mid-loop abort, or the refresh skip. The state flags are left
 ' set and the progress bar is hidden.
 EndReport:
+        If rsTmp IsNot Nothing AndAlso rsTmp.State <> ADODB.ObjectStateEnum.adStateClosed Then rsTmp.Close()
+        If rsfTemp IsNot Nothing AndAlso rsfTemp.State <> ADODB.ObjectStateEnum.adStateClosed Then rsfTemp.Close()
         MastList.EndUpdate()
         gReportState.tmpentercnt = True
         gReportState.reportAbort = True
