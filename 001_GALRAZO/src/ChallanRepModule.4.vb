@@ -213,6 +213,7 @@ Partial Public Class ChallanRepModule
 
             rsLoadChallanRep.MoveNext()
         End While
+        rsLoadChallanRep.Close()
 
 funcExit:
         MastList.EndUpdate()
