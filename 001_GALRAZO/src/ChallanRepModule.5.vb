@@ -113,6 +113,7 @@ Partial Public Class ChallanRepModule
 
             RecsMast.MoveNext()
         Loop
+        RecsMast.Close()
         End If
 
         GlobalVars.reportAbort = True : GlobalVars.tmpentercnt = True : PrgressBar.Visible = False : Application.DoEvents()
