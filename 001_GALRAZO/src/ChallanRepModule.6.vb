@@ -229,6 +229,7 @@ Partial Public Class ChallanRepModule
 
                 rsPoint.MoveNext()
             Loop
+            rsPoint.Close()
 
         End If
         MastList.EndUpdate()
