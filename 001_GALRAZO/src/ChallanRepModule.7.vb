@@ -133,13 +133,13 @@ Partial Public Class ChallanRepModule
                 End If
 
                 RowValues(1) = Trim(rs.Fields("vchno").Value)
-                RowValues(2) = rs.Fields("pname").Value
+                RowValues(2) = If(IsDBNull(rs.Fields("pname").Value), "", rs.Fields("pname").Value)
                 cntntry = 3
-                RowValues(cntntry) = rs.Fields("Iname").Value
+                RowValues(cntntry) = If(IsDBNull(rs.Fields("Iname").Value), "", rs.Fields("Iname").Value)
                 cntntry += 1
-                RowValues(cntntry) = rs.Fields("mcname").Value
+                RowValues(cntntry) = If(IsDBNull(rs.Fields("mcname").Value), "", rs.Fields("mcname").Value)
                 cntntry += 1
-                RowValues(cntntry) = rs.Fields("unit").Value
+                RowValues(cntntry) = If(IsDBNull(rs.Fields("unit").Value), "", rs.Fields("unit").Value)
                 cntntry += 1
 
                 If IsDBNull(rs.Fields("qty").Value) = False Then
@@ -213,6 +213,7 @@ Partial Public Class ChallanRepModule
 
                 rs.MoveNext()
             Loop
+            rs.Close()
         End If
         AppGlobals.reportAbort = True
         AppGlobals.tmpentercnt = True
