@@ -33,6 +33,7 @@ Partial Public Class ChallanRepModule
 
 
         If ReportFilters(9) = "Summary" Then
+            ReportReload = False
             loadInternalChallanSummary(LableHading, PrgressBar, MastList, ReportFilters, Throw_Total_Footer, Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, SelectedMaster, RefreshReport, ReportReload)
         ElseIf ReportFilters(9) = "Voucher" Then
             loadInternalChallanDetailed(LableHading, PrgressBar, MastList, ReportFilters, Throw_Total_Footer, Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, SelectedMaster, RefreshReport, ReportReload)
@@ -301,7 +302,7 @@ Partial Public Class ChallanRepModule
 
                 ' Source and target are compared independently. A target name is blanked whenever
                 ' it matches the previous row's, even if the source changed.
-                If SourceMC <> rsCompany.Fields("sourcemc").Value Then
+                If SourceMC <> IIf(IsDBNull(rsCompany.Fields("sourcemc").Value), "", rsCompany.Fields("sourcemc").Value) Then
                     If Not IsDBNull(rsCompany.Fields("sourcemc").Value) Then aryitem(count) = rsCompany.Fields("sourcemc").Value
                     count = count + 1
                 Else
@@ -309,7 +310,7 @@ Partial Public Class ChallanRepModule
                     count = count + 1
                 End If
 
-                SourceMC = rsCompany.Fields("sourcemc").Value
+                SourceMC = IIf(IsDBNull(rsCompany.Fields("sourcemc").Value), "", rsCompany.Fields("sourcemc").Value)
 
                 If TargetMC <> rsCompany.Fields("Targetmc").Value Then
                     If Not IsDBNull(rsCompany.Fields("Targetmc").Value) Then aryitem(count) = rsCompany.Fields("Targetmc").Value
