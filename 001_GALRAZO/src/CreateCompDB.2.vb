@@ -71,6 +71,9 @@ Partial Public Class CreateCompDB
             objAdoxCatalogCompany.ActiveConnection.Close()
             objAdoxCatalogCompany = Nothing
 
+            If Database.Connection2 IsNot Nothing AndAlso Database.Connection2.State = ADODB.ObjectStateEnum.adStateOpen Then
+                Database.Connection2.Close()
+            End If
             Database.Connection2 = New ADODB.Connection
             ' ADODB only accepts a new ConnectionString on a closed connection.
             If Database.CompanyConnection.State = ADODB.ObjectStateEnum.adStateOpen Then
