@@ -1166,7 +1166,7 @@ Partial Public Class CreateCompDB
         strSqlQuery = "CREATE TABLE DailySumVchDetail ([VchCode] Float DEFAULT 0,[ItemCode] Float DEFAULT 0,[MCCode] Float DEFAULT 0,[Dated] datetime,[FormId] Varchar(100) DEFAULT '')"
         ExecuteOnConnection(strSqlQuery, 1)
 
-        If Model = "Acc_Model" Then
+        If Model = Nothing Or Model = "Acc_Model" Then
             ' On this branch AddInfo1 is MEMO with no default, so an omitted value is NULL. The
             ' other branch declares NVARCHAR(MAX) DEFAULT '', so an omitted value is ''.
             AppContext.QueryExecutor2.RunSqlQueryExecute("CREATE TABLE Master3 ([code] float,[Name] varchar(50),[MasterType] float,[GrpName] varchar(50),[AddInfo] varchar(255),[AddInfo1] MEMO,[D1] float,[D2] float,[D3] Float,[Type] float,[L1] varchar(250),[L2] varchar(250),[L3] varchar(250),[MU] varchar(50),[AU] varchar(50),[SU] varchar(50))", 1, 0, "", False, False)
