@@ -811,19 +811,19 @@ Partial Public Class CreateCompDB
         strQuery = " INSERT INTO ColumnConfig  ([Type],[Width],[TagName],[SrNo]) VALUES ('SerialNo_Out',100,'GrdTag_S_Out_MRP',5)"
         Call ExecuteOnConnection(strQuery, 1)
 
-        strQuery = " INSERT INTO ColumnConfig  ([Type],[Width],[TagName],[SrNo]) VALUES ('SerialNo_Out',100,'GrdTag_S_In_ListPrice',6)"
+        strQuery = " INSERT INTO ColumnConfig  ([Type],[Width],[TagName],[SrNo]) VALUES ('SerialNo_Out',100,'GrdTag_S_Out_ListPrice',6)"
         Call ExecuteOnConnection(strQuery, 1)
 
-        strQuery = " INSERT INTO ColumnConfig  ([Type],[Width],[TagName],[SrNo]) VALUES ('SerialNo_Out',100,'GrdTag_S_In_Discount',7)"
+        strQuery = " INSERT INTO ColumnConfig  ([Type],[Width],[TagName],[SrNo]) VALUES ('SerialNo_Out',100,'GrdTag_S_Out_Discount',7)"
         Call ExecuteOnConnection(strQuery, 1)
 
-        strQuery = " INSERT INTO ColumnConfig  ([Type],[Width],[TagName],[SrNo]) VALUES ('SerialNo_Out',100,'GrdTag_S_In_Markup',8)"
+        strQuery = " INSERT INTO ColumnConfig  ([Type],[Width],[TagName],[SrNo]) VALUES ('SerialNo_Out',100,'GrdTag_S_Out_Markup',8)"
         Call ExecuteOnConnection(strQuery, 1)
 
-        strQuery = " INSERT INTO ColumnConfig  ([Type],[Width],[TagName],[SrNo]) VALUES ('SerialNo_Out',100,'GrdTag_S_In_Price',9)"
+        strQuery = " INSERT INTO ColumnConfig  ([Type],[Width],[TagName],[SrNo]) VALUES ('SerialNo_Out',100,'GrdTag_S_Out_Price',9)"
         Call ExecuteOnConnection(strQuery, 1)
 
-        strQuery = " INSERT INTO ColumnConfig  ([Type],[Width],[TagName],[SrNo]) VALUES ('SerialNo_Out',100,'GrdTag_S_In_Amount',10)"
+        strQuery = " INSERT INTO ColumnConfig  ([Type],[Width],[TagName],[SrNo]) VALUES ('SerialNo_Out',100,'GrdTag_S_Out_Amount',10)"
         Call ExecuteOnConnection(strQuery, 1)
 
         strQuery = " INSERT INTO ColumnConfig  ([Type],[Width],[TagName],[SrNo]) VALUES ('SerialNo_Out',200,'GrdTag_S_Out_Supplier',11)"
