@@ -161,7 +161,7 @@ Partial Public Class CreateCompDB
         ChkStr = " INSERT INTO AccItemMultiConfig ([SrNo],[FieldName],[TagName],[List],[Type]) VALUES ( 115,'Optional_Field_10','GrdTag_Acc_OptFld10',1,2 )" : ExecuteOnConnection(ChkStr, 1)
         ChkStr = " INSERT INTO AccItemMultiConfig ([SrNo],[FieldName],[TagName],[List],[Type]) VALUES ( 116,'Optional_Field_11','GrdTag_Acc_OptFld11',1,2 )" : ExecuteOnConnection(ChkStr, 1)
         ChkStr = " INSERT INTO AccItemMultiConfig ([SrNo],[FieldName],[TagName],[List],[Type]) VALUES ( 117,'Optional_Field_12','GrdTag_Acc_OptFld12',1,2 )" : ExecuteOnConnection(ChkStr, 1)
-        ChkStr = " INSERT INTO AccItemMultiConfig ([SrNo],[FieldName],[TagName],[List],[Type]) VALUES ( 118,'Optional_Field_3','GrdTag_Acc_OptFld13',1,2 )" : ExecuteOnConnection(ChkStr, 1)
+        ChkStr = " INSERT INTO AccItemMultiConfig ([SrNo],[FieldName],[TagName],[List],[Type]) VALUES ( 118,'Optional_Field_13','GrdTag_Acc_OptFld13',1,2 )" : ExecuteOnConnection(ChkStr, 1)
         ChkStr = " INSERT INTO AccItemMultiConfig ([SrNo],[FieldName],[TagName],[List],[Type]) VALUES ( 119,'Optional_Field_14','GrdTag_Acc_OptFld14',1,2 )" : ExecuteOnConnection(ChkStr, 1)
         ChkStr = " INSERT INTO AccItemMultiConfig ([SrNo],[FieldName],[TagName],[List],[Type]) VALUES ( 120,'Optional_Field_15','GrdTag_Acc_OptFld15',1,2 )" : ExecuteOnConnection(ChkStr, 1)
         ChkStr = " INSERT INTO AccItemMultiConfig ([SrNo],[FieldName],[TagName],[List],[Type]) VALUES ( 121,'Optional_Field_16','GrdTag_Acc_OptFld16',1,2 )" : ExecuteOnConnection(ChkStr, 1)
