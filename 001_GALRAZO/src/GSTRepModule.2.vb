@@ -243,12 +243,12 @@ Partial Public Class GSTRepModule
 
 
 
-                ' For CDRN every value is negated, taxrate included, giving these notes the
-                ' reversed sign used for book credit notes. A note of 1000 taxable is stored as
+                ' For CDRN every amount is negated while taxrate keeps its sign, giving these notes
+                ' the reversed sign used for book credit notes. A note of 1000 taxable is stored as
                 ' -1000.
                 If taxtype = "CDRN" Then
                     If Not IsDBNull(rsRep.Fields("BillAmt").Value) Then Amount1 = CDbl(rsRep.Fields("BillAmt").Value * -1)
-                    If Not IsDBNull(rsRep.Fields("taxrate").Value) Then taxrate1 = CDbl(rsRep.Fields("taxrate").Value * -1)
+                    If Not IsDBNull(rsRep.Fields("taxrate").Value) Then taxrate1 = CDbl(rsRep.Fields("taxrate").Value)
                     If Not IsDBNull(rsRep.Fields("taxaamt").Value) Then Taxable1 = CDbl(rsRep.Fields("taxaamt").Value * -1)
                     If Not IsDBNull(rsRep.Fields("iamt").Value) Then IGST1 = CDbl(rsRep.Fields("iamt").Value * -1)
                     If Not IsDBNull(rsRep.Fields("camt").Value) Then CGST1 = CDbl(rsRep.Fields("camt").Value * -1)
