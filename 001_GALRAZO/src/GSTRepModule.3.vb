@@ -306,6 +306,7 @@ Partial Public Class GSTRepModule
             Chargesamt = 0
             SGSTAmount = 0
             CessAmount = 0
+            pos = 0
 
 
             If Not IsDBNull(rs.Fields("pos").Value) Then
