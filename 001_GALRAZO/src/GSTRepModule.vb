@@ -795,6 +795,7 @@ Partial Public Class GSTRepModule
                 ' If more than one flag is set, the later line wins, giving the priority NonGst,
                 ' NillRated, Exempt, Export, b2bB2C. Each listed combination above sets one flag,
                 ' so this order only matters if those tables change.
+                AutoValue = ""
                 If b2c = True Then AutoValue = "b2bB2C"
                 If exp = True Then AutoValue = "Export"
                 If exem = True Then AutoValue = "Exempt"
@@ -996,6 +997,7 @@ Partial Public Class GSTRepModule
                     Loop
                 End If
 
+                billamt = 0
                 If Not IsDBNull(Rs.Fields("billamt").Value) Then billamt = Rs.Fields("billamt").Value
 
                 If dealertype = 22 Or dealertype = 23 Or dealertype = 24 Or dealertype = 26 Or dealertype = 1 Or dealertype = 2 Or dealertype = 3 Then
