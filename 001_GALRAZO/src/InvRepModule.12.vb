@@ -88,6 +88,7 @@ Partial Public Class InvRepModule
         If rs.RecordCount > 0 Then
             val = rs.Fields("v10").Value
         End If
+        rs.Close()
         Dim QtyCond As String
 
         Dim StkValueMethod As Integer = 0
@@ -409,6 +410,7 @@ Partial Public Class InvRepModule
                     rs3.MoveNext()
 
                 Loop
+                rs3.Close()
                 Dim litem As ListViewItem
                 litem = New ListViewItem(nullarr)
                 ' Slot 0 holds the location name. kcnt advances only for enabled columns, so
@@ -467,13 +469,12 @@ Partial Public Class InvRepModule
                         End If
                         If ReportFilters(12) = "Y" Then
 
-                            ' In this branch the amount cell shows the value without its sign,
-                            ' while the footer adds the signed total. A location at -150 shows 150
-                            ' but lowers the footer by 150.
+                            ' The amount cell shows the signed total, the same value the footer
+                            ' adds.
                             If Tot_amount > 0 Then
                                 nullarr(kcnt) = (FormatNum(Tot_amount, 2))
                             Else
-                                nullarr(kcnt) = (FormatNum(Tot_amount * (-1), 2))
+                                nullarr(kcnt) = (FormatNum(Tot_amount, 2))
                             End If
                             If Len(Trim(Throw_Total_Footer(kcnt))) = 0 Then
                                 Throw_Total_Footer(kcnt) = 0
@@ -617,6 +618,7 @@ Partial Public Class InvRepModule
                 rs1.MoveNext()
             End While
         End If
+        rs1.Close()
         ' The method ends in the same state as the early exit, whether the loop finished, was
         ' aborted or found no locations.
         SessionInfo.tmpentercnt = True
