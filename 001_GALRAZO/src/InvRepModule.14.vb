@@ -284,7 +284,7 @@ Partial Public Class InvRepModule
                             ' MasterName2Code when a centre name is resolved.
                             tempsql1 = "Select Code from master1 where mastertype=11 "
                             If ReportFilters.Item(3) = "ONE" Then tempsql1 = tempsql1 & " and code = " & AppGlobals.MasterSvc.MasterName2Code(CStr(ReportFilters.Item(5)), 11, 0) & " "
-                            If ReportFilters.Item(3) = "GROUP" Then tempsql1 = tempsql1 & " and parentgrp in (" & pFindGroups(ReportFilters.Item(4)) & "-1) )"
+                            If ReportFilters.Item(3) = "GROUP" Then tempsql1 = tempsql1 & " and parentgrp in (" & pFindGroups(ReportFilters.Item(4)) & "-1) "
                             If ReportFilters.Item(3) = "SELECTED" Then tempsql1 = tempsql1 & " and code in ( " & SessionVars.TempSelectedMC & ") "
                             Rs1 = AppGlobals.QueryExec.RunSqlQueryReturn(tempsql1, 1)
                             If Rs1.RecordCount > 0 Then
@@ -461,12 +461,14 @@ Partial Public Class InvRepModule
                         End If
                         If ReportFilters.Item(13) = "Y" Then
                             Report(multiunit) = f8(total, 2)
+                            If Len(Trim(Throw_Total_Footer(multiunit))) = 0 Then Throw_Total_Footer(multiunit) = CStr(0)
+                            Throw_Total_Footer(multiunit) = f8(CDbl(Throw_Total_Footer(multiunit)) + total, 2)
                             multiunit = multiunit + 1
 
                         End If
 
                         Itm = New ListViewItem(Report)
-                        Itm.Tag = "StockLedgerItemWise;" & RcGetReportdata.Fields.Item("iname2").Value & ";" & "ALL" & ";;;" & SessionVars.Comp_BooksFrom_Roman.Date & ";" & ReportFilters.Item(6) & ";" & "Name" & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N"
+                        Itm.Tag = "StockLedgerItemWise;" & RcGetReportdata.Fields.Item("iname").Value & ";" & "ALL" & ";;;" & SessionVars.Comp_BooksFrom_Roman.Date & ";" & ReportFilters.Item(6) & ";" & "Name" & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N"
                         MastList.Items.Add(Itm)
                     End If
 
