@@ -117,12 +117,12 @@ Partial Public Class InvRepModule
         If chkAltUnit = True Then
             MastList.Columns.Add("Qty. (Alt)", 120, HorizontalAlignment.Right)
             MastList.Columns.Add("Unit (Alt)", 120, HorizontalAlignment.Left)
-            If ReportFilters(4) = "Y" Then MastList.Columns.Add("Price (Main)", 100, HorizontalAlignment.Right)
+            If ReportFilters(4) = "Y" Then MastList.Columns.Add("Price (Alt)", 100, HorizontalAlignment.Right)
         End If
         If chkSubUnit = True Then
             MastList.Columns.Add("Qty. (Sub)", 120, HorizontalAlignment.Right)
             MastList.Columns.Add("Unit (Sub)", 120, HorizontalAlignment.Left)
-            If ReportFilters(4) = "Y" Then MastList.Columns.Add("Price (Main)", 100, HorizontalAlignment.Right)
+            If ReportFilters(4) = "Y" Then MastList.Columns.Add("Price (Sub)", 100, HorizontalAlignment.Right)
         End If
         If ReportFilters(4) = "Y" Then MastList.Columns.Add("Amount", 150, HorizontalAlignment.Right)
         't1.v158
@@ -1134,7 +1134,6 @@ Partial Public Class InvRepModule
                 tmpQueryA1 = "select Narration1,Narration2 from tran1 where vchcode=" & rs.Fields("vchcode").Value & " " & CmpCondition
                 Dim rs0 As Recordset = New Recordset
                 rs0 = ExecQuery.RunSqlQueryReturn(tmpQueryA1, 1)
-                tmpPrgBarCnt = 1
                 If rs0.RecordCount > 0 Then
                     Do While rs0.EOF = False
                         If RptSettings.reportAbort = True Then
@@ -1185,7 +1184,6 @@ Partial Public Class InvRepModule
                 AddQuery = "select grno,transport,Vechile,station,dated,vchno,vchcode from VchTransport where vchcode=" & rs.Fields("vchcode").Value & " and TransactionType=1 "
                 Dim rs1 As Recordset = New Recordset
                 rs1 = ExecQuery.RunSqlQueryReturn(AddQuery, 1)
-                tmpPrgBarCnt = 1
 
                 '***** Transport Details *****
                 If rs1.RecordCount > 0 Then
@@ -1271,7 +1269,6 @@ Partial Public Class InvRepModule
                 tmpQueryVatA = tmpQueryVatA & " and dated>= " & getDateString(CDate(ReportFilters(0)), 0, False) & " and dated<=" & getDateString(CDate(ReportFilters(1)), 0, False)
                 Dim rs0 As Recordset = New Recordset
                 rs0 = ExecQuery.RunSqlQueryReturn(tmpQueryVatA, 1)
-                tmpPrgBarCnt = 1
                 If rs0.RecordCount > 0 Then
 
                     tmpFieldcnt = 4 + tmpFieldEndPosition
@@ -1362,7 +1359,6 @@ Partial Public Class InvRepModule
                 tmpQueryVatA = tmpQueryVatA & "   and dated>= " & getDateString(CDate(ReportFilters(0)), 0, False) & " and dated<=" & getDateString(CDate(ReportFilters(1)), 0, False)
                 Dim rs0 As Recordset = New Recordset
                 rs0 = ExecQuery.RunSqlQueryReturn(tmpQueryVatA, 1)
-                tmpPrgBarCnt = 1
                 If rs0.RecordCount > 0 Then
 
                     tmpFieldcnt = 4 + tmpFieldEndPosition
@@ -1438,12 +1434,12 @@ Partial Public Class InvRepModule
                 Dim tmpVQA As String
                 Dim tmpItemGroup As MasterConfig.udtMasterItemGrp
                 'v.199 start
-                tmpItemGroup = MasterCfg.LoadItemGrpMaster(MasterSrv.MasterCode2ParGrpCode(MasterSrv.MasterName2Code(rs.Fields("mastercode1").Value, 6, 0)))
+                tmpItemGroup = MasterCfg.LoadItemGrpMaster(MasterSrv.MasterCode2ParGrpCode(rs.Fields("mastercode1").Value))
                 If tmpItemGroup.ParameterConfigType = 0 Then
                     tmpVQA = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                 Else
                     tmpVQA = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(" & _
-                    "select parentgrp from master1 as m where m.code=" & MasterSrv.MasterName2Code(rs.Fields("mastercode1").Value, 6, 0) & ")"
+                    "select parentgrp from master1 as m where m.code=" & rs.Fields("mastercode1").Value & ")"
                 End If
                 'v.199 ended
 
@@ -1615,7 +1611,6 @@ Partial Public Class InvRepModule
 
                 Dim rs0 As Recordset = New Recordset
                 rs0 = ExecQuery.RunSqlQueryReturn(tmpQueryVatA, 1)
-                tmpPrgBarCnt = 1
                 If rs0.RecordCount > 0 Then
 
                     tmpFieldcnt = 4 + tmpFieldEndPosition
