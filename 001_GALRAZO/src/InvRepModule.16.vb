@@ -257,6 +257,7 @@ Partial Public Class InvRepModule
                 ssql = ssql & " from tran2 where trantype=1 and mastercode1 = " & n
                 ssql = ssql & x & "    and dated <  " & QueryDateString(CDate(ReportFilters(4)), 0, False)
                 ssql = ssql & "   and v65<>0 and vchcode in (select vchcode from tran1 where ( ApprovalStatus = 0 or v40 <> 0))"
+                ssql = ssql & SecondFilterNew
             Else
 
                 ssql = " select sum(T_Main_1) as T_Main,sum(T_Alt_1) as T_Alt,sum(T_Sub_1) as T_Sub,sum(T_Total_1) as T_Total"
@@ -336,7 +337,7 @@ Partial Public Class InvRepModule
             If CostMethod = 3 Then
                 If ReportFilters(1) = "ONE" Then
 
-                    TotalAmt = ItemClosingStock(objMasterService.MasterName2Code(ReportFilters(0), 6, 0), ReportFilters(4), objMasterService.MasterName2Code(ReportFilters(3), 11, 0), -999)
+                    TotalAmt = ItemClosingStock(objMasterService.MasterName2Code(ReportFilters(0), 6, 0), DateAdd(DateInterval.Day, -1, CDate(ReportFilters(4))), objMasterService.MasterName2Code(ReportFilters(3), 11, 0), -999)
                 Else
                     rsMC = objExecuteQuery.RunSqlQueryReturn("Select code from master1 where mastertype = 11 " & secondfiltervch, 1)
                     If rsMC.RecordCount > 0 Then
@@ -430,6 +431,7 @@ Partial Public Class InvRepModule
                 ssql = ssql & " and dated <= " & QueryDateString(CDate(ReportFilters(5)), 0, False)
                 ssql = ssql & SecondFilterNew
                 ssql = ssql & x & " and  v65 <> 0 "
+                ssql = ssql & " and vchcode in (select vchcode from tran1 where ( ApprovalStatus = 0 or v40 <> 0)) "
 
 
                 ssql = ssql & " union all "
@@ -786,7 +788,7 @@ Partial Public Class InvRepModule
                             Throw_Total_Footer(a) = RoundToString(Throw_Total_Footer(a) + (-1 * TotalMainPType) + (-1 * TotalMFPType), objInvSettings.QtyDecimal)
                         End If
                         If ReportFilters(11) = "N" Then
-                            v(a) = RoundToString(FormatNumberStr(-1 * TotalMRType, 2), objInvSettings.QtyDecimal)
+                            v(a) = RoundToString(CStr(-1 * TotalMRType), objInvSettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(a))) = 0 Then
                                 Throw_Total_Footer(a) = 0
                             End If
@@ -902,8 +904,8 @@ Partial Public Class InvRepModule
                             a = a + 1
                         End If
                     End If
-                    ' The alt balance is written with 2 decimal places.
-                    v(a) = FormatNumberStr(TBal2, 2) : a = a + 1
+                    ' The alt balance is written with the alt-unit decimal places.
+                    v(a) = RoundToString(CStr(TBal2), objInvSettings.AltQtyDecimal) : a = a + 1
                 End If
 
                 If ReportFilters(9) = "Y" Then
