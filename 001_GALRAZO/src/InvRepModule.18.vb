@@ -20,7 +20,7 @@ Partial Public Class InvRepModule
                                  ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Dim counter As Long
         ' vchtype=Mru is not excluded because mru has branch transfer
-        Dim rs As ADODB.Recordset
+        Dim rs As ADODB.Recordset = Nothing
 
         Dim strname As String
         Dim Unit As Object
@@ -112,7 +112,7 @@ Partial Public Class InvRepModule
             ElseIf ReportFilters(3) = "SELECTED" Then
                 Lbl_Header2.Text = "Selected Bin"
             End If
-            Lbl_Header2.Text = "Item Name : " & ReportFilters(2)
+            Lbl_Header3.Text = "Item Name : " & ReportFilters(2)
             Lbl_Header4.Text = "Report as on  : " & ReportFilters(1)
             'Date
             If gComp.Comp_CompanyDateType = CompantDateType_English Then
@@ -378,6 +378,7 @@ Partial Public Class InvRepModule
 
 ' Reached both after a normal finish and after an abort. Both flags are left True either way.
 ReportEnd:
+        If rs IsNot Nothing AndAlso rs.State = ADODB.ObjectStateEnum.adStateOpen Then rs.Close()
         ' Since this step is completed, 
         ' Puts the Value of Global Variables tmpentercnt & reportAbort to True [Stopped] 
         gComp.tmpentercnt = True
