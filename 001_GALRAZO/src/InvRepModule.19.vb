@@ -105,6 +105,7 @@ Partial Public Class InvRepModule
                 tmp_item(7) = ""
                 tmp_item(8) = ""
                 If GlobalVar.reportAbort Then
+                    rs.Close()
                     GoTo ReportEnd
                 End If
                 PrgressBar.Value = (reccnt / rs.RecordCount) * 100
@@ -164,6 +165,7 @@ Partial Public Class InvRepModule
                 End If
                 rs.MoveNext()
             End While
+            rs.Close()
             Throw_Total_Footer = WritefooterTotal(MastList, Throw_Total_Footer)
         End If
 ReportEnd:
