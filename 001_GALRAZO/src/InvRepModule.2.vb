@@ -1187,7 +1187,6 @@ Partial Public Class InvRepModule
                 SERIALstring = "select serialno,vchtype,mainqty,v3 from itemserialnumer where itemcode=" & rs.Fields("mastercode1").Value & " and vchcode=" & rs.Fields("vchcode").Value & ""
                 Dim rsserial As New ADODB.Recordset
                 rsserial = gExecuteQuery.RunSqlQueryReturn(SERIALstring, 1)
-                ReportProgressCount = 1
                 If rsserial.RecordCount > 0 Then
                     ' Voucher cells are blanked so the detail rows read as part of the row above.
                     itmMast(0) = ""
@@ -1289,11 +1288,10 @@ Partial Public Class InvRepModule
                 Dim BATCHstring As String
                 ' Batches are matched on the item line's srno as well, so each voucher line lists
                 ' only its own batches within the report dates.
-                BATCHstring = "select batchno,vchtype,mainqty,v3 from batchdetails where mastercode2=" & rs.Fields("mastercode1").Value & " and vchtype=" & 9 & " and vchcode=" & rs.Fields("vchcode").Value & "" & "  and itemsrno =  " & rs.Fields("srno").Value & ""
+                BATCHstring = "select batchno,vchtype,mainqty,v3 from batchdetails where mastercode2=" & rs.Fields("mastercode1").Value & " and vchtype=" & tmpVchType & " and vchcode=" & rs.Fields("vchcode").Value & "" & "  and itemsrno =  " & rs.Fields("srno").Value & ""
                 BATCHstring = BATCHstring & "  and dated >= " & ConvertDateStringFormat(CDate(ReportFilters(6)), 0, False) & "  " & " and dated <= " & ConvertDateStringFormat(CDate(ReportFilters(7)), 0, False) & "  "
                 Dim rsBATCH As New ADODB.Recordset
                 rsBATCH = gExecuteQuery.RunSqlQueryReturn(BATCHstring, 1)
-                ReportProgressCount = 1
                 If rsBATCH.RecordCount > 0 Then
                     itmMast(0) = ""
                     itmMast(1) = ""
@@ -1392,10 +1390,10 @@ Partial Public Class InvRepModule
             ' parent group.
             If ReportFilters(13) = "Y" Then
                 Dim tmpDimStr As String
-                If gc_ParaConfig_Master.LoadItemGrpMaster(gMasterService.MasterCode2ParGrpCode(gMasterService.MasterName2Code(rs.Fields("mastercode1").Value, 6, 0))).ParameterConfigType = 0 Then
+                If gc_ParaConfig_Master.LoadItemGrpMaster(gMasterService.MasterCode2ParGrpCode(rs.Fields("mastercode1").Value)).ParameterConfigType = 0 Then
                     tmpDimStr = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(-1)"
                 Else
-                    tmpDimStr = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & gMasterService.MasterName2Code(rs.Fields("mastercode1").Value, 6, 0) & ")"
+                    tmpDimStr = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rs.Fields("mastercode1").Value & ")"
                 End If
                 Dim tmpparano As Object
                 Dim rsDimStr As New ADODB.Recordset
@@ -1576,7 +1574,6 @@ Partial Public Class InvRepModule
                 MRPstring = MRPstring & "  and dated >= " & ConvertDateStringFormat(CDate(ReportFilters(6)), 0, False) & "  " & " and dated <= " & ConvertDateStringFormat(CDate(ReportFilters(7)), 0, False) & "  "
                 Dim rsmrp As New ADODB.Recordset
                 rsmrp = gExecuteQuery.RunSqlQueryReturn(MRPstring, 1)
-                ReportProgressCount = 1
                 If rsmrp.RecordCount > 0 Then
                     itmMast(0) = ""
                     itmMast(1) = ""
