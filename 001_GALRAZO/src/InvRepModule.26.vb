@@ -782,9 +782,9 @@ Partial Public Class InvRepModule
             If ReportFilters.Item(10) = "Y" Then
                 ' Price is amt / qty for the row. The footer adds the row prices together rather
                 ' than averaging them: rows priced 10 and 20 give a Price total of 30.
-                g(ColNum) = FormatIndianNumber((ParaRec.Fields("amt").Value / ParaRec.Fields("qty").Value), CompanySettings.CurrencyDecimalPlace)
+                If ParaRec.Fields("qty").Value <> 0 Then g(ColNum) = FormatIndianNumber((ParaRec.Fields("amt").Value / ParaRec.Fields("qty").Value), CompanySettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(ColNum))) = 0 Then Throw_Total_Footer(ColNum) = 0
-                Throw_Total_Footer(ColNum) = FormatIndianNumber(CDbl(Throw_Total_Footer(ColNum)) + CDbl(ParaRec.Fields("amt").Value / ParaRec.Fields("qty").Value), CompanySettings.CurrencyDecimalPlace)
+                If ParaRec.Fields("qty").Value <> 0 Then Throw_Total_Footer(ColNum) = FormatIndianNumber(CDbl(Throw_Total_Footer(ColNum)) + CDbl(ParaRec.Fields("amt").Value / ParaRec.Fields("qty").Value), CompanySettings.CurrencyDecimalPlace)
                 ColNum = ColNum + 1
 
                 g(ColNum) = FormatIndianNumber(ParaRec.Fields("amt").Value, CompanySettings.CurrencyDecimalPlace)
@@ -957,7 +957,6 @@ Partial Public Class InvRepModule
                 MyBatchRecSet = ExecQuery.RunSqlQueryReturn(BatchSqlStr, 1)
 
 
-                PrgCnt = 1
                 If MyBatchRecSet.RecordCount > 0 Then
                     g(0) = ""
                     g(1) = ""
@@ -1055,7 +1054,6 @@ Partial Public Class InvRepModule
                 MyBatchRecSet = ExecQuery.RunSqlQueryReturn(BatchSqlStr, 1)
 
 
-                PrgCnt = 1
                 If MyBatchRecSet.RecordCount > 0 Then
                     g(0) = ""
                     g(1) = ""
@@ -1138,10 +1136,10 @@ Partial Public Class InvRepModule
                 ' ParameterConfigType 0 on the item's parent group selects the configuration
                 ' stored under itemgrpcode -1. Any other value selects the group's own
                 ' configuration.
-                If ObjMasterConfig.LoadItemGrpMaster(BtnStatus.MasterCode2ParGrpCode(BtnStatus.MasterName2Code(ParaRec.Fields("mastercode1").Value, 6, 0))).ParameterConfigType = 0 Then
+                If ObjMasterConfig.LoadItemGrpMaster(BtnStatus.MasterCode2ParGrpCode(ParaRec.Fields("mastercode1").Value)).ParameterConfigType = 0 Then
                     SqlStr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                 Else
-                    SqlStr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & BtnStatus.MasterName2Code(ParaRec.Fields("mastercode1").Value, 6, 0) & ")"
+                    SqlStr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & ParaRec.Fields("mastercode1").Value & ")"
                 End If
 
                 ObjRecordSet = New ADODB.Recordset
@@ -1184,6 +1182,9 @@ Partial Public Class InvRepModule
                 g(14) = ""
                 g(15) = ""
                 g(16) = ""
+                For i = 17 To UBound(g)
+                    g(i) = ""
+                Next
                 g(2) = "***** Parameter wise details *****"
                 ListItm1 = New ListViewItem(g)
                 ListItm1.ForeColor = Color.Green
@@ -1320,7 +1321,6 @@ Partial Public Class InvRepModule
                 MyBatchRecSet = ExecQuery.RunSqlQueryReturn(BatchSqlStr, 1)
 
 
-                PrgCnt = 1
                 If MyBatchRecSet.RecordCount > 0 Then
                     g(0) = ""
                     g(1) = ""
@@ -1415,7 +1415,6 @@ Partial Public Class InvRepModule
                 & "  "
                 MyBillRecptRecSet = New ADODB.Recordset
                 MyBillRecptRecSet = ExecQuery.RunSqlQueryReturn(BillSqlStr, 1)
-                PrgCnt = 1
                 Do While Not MyBillRecptRecSet.EOF
                     If GlobalVars.reportAbort = True Then GoTo AfterReportShow
                     ColNum = 0
@@ -1449,7 +1448,8 @@ Partial Public Class InvRepModule
                         ColNum = ColNum + 1
                     End If
 
-                    ' Twenty cells are skipped here. That is the number of optional-field columns
+                    ' Twenty cells are blanked here, then ColNum steps back for each optional field
+                    ' without a column. Twenty is the number of optional-field columns
                     ' added when "--All Series--" is chosen.
                     If ReportFilters.Item(16) = "Y" Then
                         g(ColNum) = ""
@@ -1492,6 +1492,9 @@ Partial Public Class InvRepModule
                         ColNum = ColNum + 1
                         g(ColNum) = ""
                         ColNum = ColNum + 1
+                        For Each OptOn As Boolean In New Boolean() {Chkopt1, Chkopt2, Chkopt3, Chkopt4, Chkopt5, Chkopt6, Chkopt7, Chkopt8, Chkopt9, Chkopt10, Chkopt11, Chkopt12, Chkopt13, Chkopt14, Chkopt15, Chkopt16, Chkopt17, Chkopt18, Chkopt19, Chkopt20}
+                            If Not OptOn Then ColNum = ColNum - 1
+                        Next
                     End If
 
                     g(ColNum) = MyBillRecptRecSet.Fields("PurcBillDate").Value
