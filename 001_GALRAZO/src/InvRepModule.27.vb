@@ -552,11 +552,11 @@ Partial Public Class InvRepModule
                 arr(itmcnt) = rsDet.Fields("unit").Value
                 itmcnt = itmcnt + 1
                 If ReportFilters(10) = "Y" Then
-                    arr(itmcnt) = Dis_Amount(rsDet.Fields("amt").Value / (rsDet.Fields("qty").Value * -1), 2)
+                    If rsDet.Fields("qty").Value <> 0 Then arr(itmcnt) = Dis_Amount(rsDet.Fields("amt").Value / (rsDet.Fields("qty").Value * -1), 2)
                     If Len(Trim(Throw_Total_Footer(itmcnt))) = 0 Then
                         Throw_Total_Footer(itmcnt) = 0
                     End If
-                    Throw_Total_Footer(itmcnt) = Dis_Amount(CDbl(Throw_Total_Footer(itmcnt)) + CDbl(rsDet.Fields("amt").Value / (rsDet.Fields("qty").Value * -1)), 2)
+                    If rsDet.Fields("qty").Value <> 0 Then Throw_Total_Footer(itmcnt) = Dis_Amount(CDbl(Throw_Total_Footer(itmcnt)) + CDbl(rsDet.Fields("amt").Value / (rsDet.Fields("qty").Value * -1)), 2)
                     itmcnt = itmcnt + 1
                     arr(itmcnt) = Dis_Amount(rsDet.Fields("amt").Value, CompCurrencyFormat.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(itmcnt))) = 0 Then
@@ -708,7 +708,6 @@ Partial Public Class InvRepModule
 
                     Dim rsser As New ADODB.Recordset
                     rsser = objExecuteQuery.RunSqlQueryReturn(sstr, 1)
-                    ProgressCounter = 1
 
                     If rsser.RecordCount > 0 Then
                         arr(0) = ""
@@ -791,7 +790,6 @@ Partial Public Class InvRepModule
                     str = str & "  and dated >= " & EntryDateString(CDate(ReportFilters(6)), 0, False) & "  and dated <= " & EntryDateString(CDate(ReportFilters(7)), 0, False) & "  "
                     Dim rsbatch As New ADODB.Recordset
                     rsbatch = objExecuteQuery.RunSqlQueryReturn(str, 1)
-                    ProgressCounter = 1
 
                     If rsbatch.RecordCount > 0 Then
                         arr(0) = ""
@@ -871,10 +869,10 @@ Partial Public Class InvRepModule
                     Dim mNarrationStr As String
                     Dim mNoOfPara As Object
 
-                    If objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(rsDet.Fields("mastercode1").Value, 6, 0))).ParameterConfigType = 0 Then
+                    If objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(rsDet.Fields("mastercode1").Value)).ParameterConfigType = 0 Then
                         mNarrationStr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
-                        mNarrationStr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & objMasterService.MasterName2Code(rsDet.Fields("mastercode1").Value, 6, 0) & ")"
+                        mNarrationStr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rsDet.Fields("mastercode1").Value & ")"
                     End If
                     Dim rsPara As New ADODB.Recordset
                     rsPara = objExecuteQuery.RunSqlQueryReturn(mNarrationStr, 1)
@@ -988,7 +986,6 @@ Partial Public Class InvRepModule
 
                     Dim rsmrp As New ADODB.Recordset
                     rsmrp = objExecuteQuery.RunSqlQueryReturn(str, 1)
-                    ProgressCounter = 1
                     If rsmrp.RecordCount > 0 Then
                         arr(0) = ""
                         arr(1) = ""
