@@ -289,7 +289,7 @@ Partial Public Class InvRepModule
                                 ' OptFld in the loaded config is a count. Fields 1 to OptFld are
                                 ' switched on, always starting from the first. A value outside 1
                                 ' to 20 leaves every flag False, so no optional columns appear.
-                                CLS = VoucherSeriesConfig.LoadVoucherSeriesConfig(ClsMaster.MasterSeriesName2Code(ReportFilters.Item(5), 9), "OptionalWindow", 0)
+                                CLS = VoucherSeriesConfig.LoadVoucherSeriesConfig(ClsMaster.MasterSeriesName2Code(ReportFilters.Item(0), 9), "OptionalWindow", 0)
                                 If CLS.OptFld = 1 Then
                                     Optionalfld1 = True
                                 ElseIf CLS.OptFld = 2 Then
@@ -1675,7 +1675,7 @@ Partial Public Class InvRepModule
                         strOp20 = "Op20"
                     Else
 
-                        CLS = VoucherSeriesConfig.LoadVoucherSeriesConfig(ClsMaster.MasterSeriesName2Code(ReportFilters.Item(5), 9), "OptionalWindow", 0)
+                        CLS = VoucherSeriesConfig.LoadVoucherSeriesConfig(ClsMaster.MasterSeriesName2Code(ReportFilters.Item(0), 9), "OptionalWindow", 0)
                         If CLS.OptFld = 1 Then
                             Optionalfld1 = True
                         ElseIf CLS.OptFld = 2 Then
@@ -2246,7 +2246,7 @@ Partial Public Class InvRepModule
                             totamount = rs.Fields("amt").Value / rs.Fields("opqty").Value
                             If totamount < 0 Then totamount = totamount * -1
                             If rs.Fields("vchcode").Value = rs.Fields("vchcode").Value Then
-                                Quantity = rs.Fields("qty").Value
+                                Quantity = 0
                                 Quantity = Quantity + rs.Fields("qty").Value
                                 dsp(l) = GetLineTotalformonlist(Quantity, ClsMine.QtyDecimal)
                                 If Len(Trim((Throw_Total_Footer(l)))) = 0 Then Throw_Total_Footer(l) = 0
