@@ -223,7 +223,9 @@ Partial Public Class InvRepModule
                         End If
                         ' Totals are rounded to 2 places on every addition. For example, 10.5 plus
                         ' 2.25 gives 12.75.
-                        Throw_Total_Footer(I) = RoundS(CDbl(Throw_Total_Footer(I)) + CDbl(tStr(I)), 2)
+                        If Len(tStr(I)) > 0 Then
+                            Throw_Total_Footer(I) = RoundS(CDbl(Throw_Total_Footer(I)) + CDbl(tStr(I)), 2)
+                        End If
                         I = I + 1
 
                         If IsDBNull(Rs1.Fields("tare").Value) = False Then
@@ -232,7 +234,9 @@ Partial Public Class InvRepModule
                         If Len(Trim(Throw_Total_Footer(I))) = 0 Then
                             Throw_Total_Footer(I) = 0
                         End If
-                        Throw_Total_Footer(I) = RoundS(CDbl(Throw_Total_Footer(I)) + CDbl(tStr(I)), 2)
+                        If Len(tStr(I)) > 0 Then
+                            Throw_Total_Footer(I) = RoundS(CDbl(Throw_Total_Footer(I)) + CDbl(tStr(I)), 2)
+                        End If
                         I = I + 1
                     End If
 
@@ -242,7 +246,9 @@ Partial Public Class InvRepModule
                     If Len(Trim(Throw_Total_Footer(I))) = 0 Then
                         Throw_Total_Footer(I) = 0
                     End If
-                    Throw_Total_Footer(I) = RoundS(CDbl(Throw_Total_Footer(I)) + CDbl(tStr(I)), 2)
+                    If Len(tStr(I)) > 0 Then
+                        Throw_Total_Footer(I) = RoundS(CDbl(Throw_Total_Footer(I)) + CDbl(tStr(I)), 2)
+                    End If
                     I = I + 1
 
                     If IsDBNull(Rs1.Fields("unit").Value) = False Then
