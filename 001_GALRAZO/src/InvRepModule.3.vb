@@ -230,9 +230,12 @@ Partial Public Class InvRepModule
                 AltPrice = 0
                 SubPrice = 0
                 Value = 0
+                MainQty = 0
+                ALTQty = 0
+                SubQty = 0
                 isNagativeStock = False
 
-                If IsDBNull(StockRecordset.Fields("Balamt_1").Value) = False Then
+                If IsDBNull(StockRecordset.Fields("Balqty_1").Value) = False Then
                     MainQty = StockRecordset.Fields("Balqty_1").Value
                 End If
                 If IsDBNull(StockRecordset.Fields("Balqtyalt_1").Value) = False Then
@@ -304,7 +307,11 @@ Partial Public Class InvRepModule
                         Row(I) = g_RoundDecimal(AltPrice, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         I = I + 1
                     End If
-                    Row(I) = StockRecordset.Fields("Unitalt").Value
+                    If IsDBNull(StockRecordset.Fields("Unitalt").Value) = False Then
+                        Row(I) = StockRecordset.Fields("Unitalt").Value
+                    Else
+                        Row(I) = ""
+                    End If
                     I = I + 1
                     If g_RoundDecimal(ALTQty, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) < 0 Then isNagativeStock = True
                 End If
@@ -317,7 +324,11 @@ Partial Public Class InvRepModule
                         Row(I) = g_RoundDecimal(SubPrice, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         I = I + 1
                     End If
-                    Row(I) = StockRecordset.Fields("Unitsub").Value
+                    If IsDBNull(StockRecordset.Fields("Unitsub").Value) = False Then
+                        Row(I) = StockRecordset.Fields("Unitsub").Value
+                    Else
+                        Row(I) = ""
+                    End If
                     I = I + 1
                     If g_RoundDecimal(SubQty, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) < 0 Then isNagativeStock = True
                 End If
