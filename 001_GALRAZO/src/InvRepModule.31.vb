@@ -501,9 +501,9 @@ Partial Public Class InvRepModule
             MastList.FullRowSelect = True
             ' Called once all columns for this run have been added.
             LoadListViewSetting("InvRegStdStockJournalRegister", MastList)
-            ' List_Arry(20) has 21 cells, indices 0 to 20. Every ListViewItem is built from the
+            ' List_Arry(28) has 29 cells, indices 0 to 28. Every ListViewItem is built from the
             ' whole array, and only as many cells as there are columns are visible.
-            Dim List_Arry(20) As String
+            Dim List_Arry(28) As String
             Dim itmx As ListViewItem
             Dim tmpmcode As String = ""
             ' Header 4 and 5 are assigned after this call, so the series and date texts set below
@@ -917,7 +917,6 @@ Partial Public Class InvRepModule
                     ' A new recordset is read for every main row, so this runs once per voucher
                     ' line while serial rows are on.
                     rsList2 = objExecuteQuery.RunSqlQueryReturn(tmpadd2, 1)
-                    tmpslcnt = 1
                     Dim x1 As Double
                     ' The green heading row is added only when at least one serial exists.
                     ' Otherwise nothing is added for this item.
@@ -1025,7 +1024,6 @@ Partial Public Class InvRepModule
                     tmpadd2 = tmpadd2 & "  and dated >= " & FormatDateConvert(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & FormatDateConvert(CDate(ReportFilters(2)), 0, False) & "  "
                     Dim rsList2 As New Recordset
                     rsList2 = objExecuteQuery.RunSqlQueryReturn(tmpadd2, 1)
-                    tmpslcnt = 1
                     Dim x1 As Double
                     ' As with serials, the batch heading appears only when batch records exist.
                     If rsList2.RecordCount > 0 Then
@@ -1125,7 +1123,7 @@ Partial Public Class InvRepModule
                     Dim udtGrp As MasterConfig.udtMasterItemGrp
                     ' The parameter layout comes from the item's group configuration, loaded
                     ' through the item's parent group.
-                    udtGrp = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(rsList.Fields("mastercode1").Value, 6, 0)))
+                    udtGrp = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(rsList.Fields("mastercode1").Value))
                     Dim tmprs As Recordset
                     Dim tmpSql As String
                     ' A ParameterConfigType of 0 reads the configuration stored under itemgrpcode
@@ -1134,7 +1132,7 @@ Partial Public Class InvRepModule
                         tmpSql = "select numberofparameter,p1,p2,p3,p4,p5,P6,P7,P8,P9,P10,P11,P12  from parameterconfig where itemgrpcode in(-1)"
                     Else
                         tmpSql = "select numberofparameter,p1,p2,p3,p4,p5,P6,P7,P8,P9,P10,P11,P12" _
-                            & " from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & objMasterService.MasterName2Code(rsList.Fields("mastercode1").Value, 6, 0) & ")"
+                            & " from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rsList.Fields("mastercode1").Value & ")"
                     End If
                     ' tmprs is replaced by the recordset returned from the query.
                     tmprs = New Recordset
@@ -1253,7 +1251,7 @@ Partial Public Class InvRepModule
                     List_Arry(16) = ""
                     ' For N parameters, captions fill cells 2 to N+1, "Qty" goes to N+2 and "Unit"
                     ' to N+3. For example, with 3 parameters: captions 2 to 4, Qty 5, Unit 6. At
-                    ' the maximum of 12, Unit sits at 15, inside List_Arry's 0 to 20.
+                    ' the maximum of 12, Unit sits at 15, inside List_Arry's 0 to 28.
                     If numpara = 1 Then
                         List_Arry(2) = p1
                         List_Arry(3) = "Qty"
@@ -1569,7 +1567,6 @@ Partial Public Class InvRepModule
                     tmpadd2 = tmpadd2 & "  and dated >= " & FormatDateConvert(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & FormatDateConvert(CDate(ReportFilters(2)), 0, False) & "  "
                     Dim rsList2 As New Recordset
                     rsList2 = objExecuteQuery.RunSqlQueryReturn(tmpadd2, 1)
-                    tmpslcnt = 1
                     Dim x1 As Double
                     ' The MRP heading appears only when MRP records exist.
                     If rsList2.RecordCount > 0 Then
