@@ -76,6 +76,17 @@ Partial Public Class InvRepModule
 
         SqlQry = SqlQry & "  group by vchcode,seriescode"
 
+        FillColumnChoicePositionsHead(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+
+
+        Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
+
+        If objInvRep.Comp_CompanyDateType = M_Date & "" Then
+            Lbl_Header5.Text = "From : " & ASDate(ReportFilters(1)) & " To : " & ASDate(ReportFilters(2))
+        Else
+            Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
+        End If
+
         rsTran2 = New ADODB.Recordset
         rsTran2 = objExecuteQuery.RunSqlQueryReturn(SqlQry, 1)
         RptProgressCount = 1
@@ -179,17 +190,6 @@ Partial Public Class InvRepModule
             rsTran1 = objExecuteQuery.RunSqlQueryReturn(strSqlQueryString, 1)
 
             Dim LastVchCode As String : LastVchCode = ""
-
-            FillColumnChoicePositionsHead(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
-
-
-            Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
-
-            If objInvRep.Comp_CompanyDateType = M_Date & "" Then
-                Lbl_Header5.Text = "From : " & ASDate(ReportFilters(1)) & " To : " & ASDate(ReportFilters(2))
-            Else
-                Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
-            End If
 
 
 
@@ -426,22 +426,22 @@ Partial Public Class InvRepModule
 
                                 arrStr(ArgPos) = rsTran1.Fields("CMC").Value
                                 ArgPos = ArgPos + 1
-                                arrStr(ArgPos) = Round(rsTran1.Fields("cqty").Value, 2)
+                                arrStr(ArgPos) = ArabicDigit2HindiString(rsTran1.Fields("cqty").Value, objInvSetup.QtyDecimal)
                                 ArgPos = ArgPos + 1
                                 If ReportFilters(5) = "Y" Then
                                     arrStr(ArgPos) = Round(rsTran1.Fields("camt").Value / rsTran1.Fields("cqty").Value, 2)
                                     ArgPos = ArgPos + 1
 
-                                    arrStr(ArgPos) = Round(rsTran1.Fields("camt").Value, 2)
+                                    arrStr(ArgPos) = Round(rsTran1.Fields("camt").Value, objAccSetup.CurrencyDecimalPlace)
                                     ArgPos = ArgPos + 1
                                 End If
                             End If
                         End If
-                    End If
 
-                    ListItem = New ListViewItem(arrStr)
-                    ListItem.Tag = rsTran1.Fields("Vchcode").Value & ";" & rsTran1.Fields("SeriesCode").Value & ";"
-                    MastList.Items.Add(ListItem)
+                        ListItem = New ListViewItem(arrStr)
+                        ListItem.Tag = rsTran1.Fields("Vchcode").Value & ";" & rsTran1.Fields("SeriesCode").Value & ";"
+                        MastList.Items.Add(ListItem)
+                    End If
                 End If
 
                 dblVchCode = rsTran1.Fields("vchcode").Value
@@ -453,7 +453,6 @@ Partial Public Class InvRepModule
 
                     rsTmpRecordset = New ADODB.Recordset
                     rsTmpRecordset = objExecuteQuery.RunSqlQueryReturn(SqlQry, 1)
-                    RptProgressCount = 1
                     If rsTmpRecordset.RecordCount > 0 Then
                         arrStr(0) = ""
                         arrStr(1) = ""
@@ -494,7 +493,7 @@ Partial Public Class InvRepModule
 
                             arrStr(0) = ""
                             arrStr(1) = ""
-                            If ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value, objInvSetup.QtyDecimal) >= 0 Then
+                            If rsTmpRecordset.Fields("mainqty").Value >= 0 Then
 
                                 If ReportFilters(5) = "Y" Then
                                     arrStr(2) = rsTmpRecordset.Fields("serialno").Value & " " & Space(5) & " " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value, objInvSetup.QtyDecimal) & " " & Space(5) & " " & Round(rsTmpRecordset.Fields("v3").Value, 2)
@@ -554,7 +553,6 @@ Partial Public Class InvRepModule
 
                     rsTmpRecordset = New ADODB.Recordset
                     rsTmpRecordset = objExecuteQuery.RunSqlQueryReturn(SqlQry, 1)
-                    RptProgressCount = 1
                     If rsTmpRecordset.RecordCount > 0 Then
                         arrStr(0) = ""
                         arrStr(1) = ""
@@ -595,7 +593,7 @@ Partial Public Class InvRepModule
 
                             arrStr(0) = ""
                             arrStr(1) = ""
-                            If ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value, objInvSetup.QtyDecimal) >= 0 Then
+                            If rsTmpRecordset.Fields("mainqty").Value >= 0 Then
 
                                 If ReportFilters(5) = "Y" Then
                                     arrStr(2) = rsTmpRecordset.Fields("batchno").Value & " " & Space(5) & " " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value, objInvSetup.QtyDecimal) & " " & Space(5) & " " & Round(rsTmpRecordset.Fields("v3").Value, 2)
@@ -655,11 +653,11 @@ Partial Public Class InvRepModule
                     Dim NO_OF_PARA As Object
                     SqlQry = ""
                     Dim masteritemgrp As MasterConfig.udtMasterItemGrp
-                    masteritemgrp = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(rsTran1.Fields("mastercode1").Value, 6, 0)))
+                    masteritemgrp = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(rsTran1.Fields("mastercode1").Value))
                     If masteritemgrp.ParameterConfigType = 0 Then
                         strSql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
-                        strSql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & objMasterService.MasterName2Code(rsTran1.Fields("mastercode1").Value, 6, 0) & ")"
+                        strSql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rsTran1.Fields("mastercode1").Value & ")"
                     End If
                     rsmast = New ADODB.Recordset
                     rsmast = objExecuteQuery.RunSqlQueryReturn(strSql, 1)
@@ -803,7 +801,6 @@ Partial Public Class InvRepModule
 
                     rsTmpRecordset = New ADODB.Recordset
                     rsTmpRecordset = objExecuteQuery.RunSqlQueryReturn(SqlQry, 1)
-                    RptProgressCount = 1
                     If rsTmpRecordset.RecordCount > 0 Then
                         arrStr(0) = ""
                         arrStr(1) = ""
