@@ -114,7 +114,7 @@ Partial Public Class InvRepModule
                 Contitem1 = True : Contitem2 = True : Contitem3 = True : Contitem4 = True : Contitem5 = True : Contitem6 = True : Contitem7 = True : Contitem8 = True : Contitem9 = True : Contitem10 = True : Contitem11 = True : Contitem12 = True : Contitem13 = True : Contitem14 = True : Contitem15 = True : Contitem16 = True : Contitem17 = True : Contitem18 = True : Contitem19 = True : Contitem20 = True
                 Contcap1 = "Op1" : Contcap2 = "Op2" : Contcap3 = "Op3" : Contcap4 = "Op4" : Contcap5 = "Op5" : Contcap6 = "Op6" : Contcap7 = "Op7" : Contcap8 = "Op8" : Contcap9 = "Op9" : Contcap10 = "Op10" : Contcap11 = "Op11" : Contcap12 = "Op12" : Contcap13 = "Op13" : Contcap14 = "Op14" : Contcap15 = "Op15" : Contcap16 = "Op16" : Contcap17 = "Op17" : Contcap18 = "Op18" : Contcap19 = "Op19" : Contcap20 = "Op20"
             Else
-                udtMasterConfig = objSeriesConfig.LoadVoucherSeriesConfig(objMasterService.MasterSeriesName2Code(ReportFilters(5), 9), "OptionalWindow", 0)
+                udtMasterConfig = objSeriesConfig.LoadVoucherSeriesConfig(objMasterService.MasterSeriesName2Code(ReportFilters(0), 36), "OptionalWindow", 0)
                 ' OptFld = N turns on fields 1 to N. A value of 0, a negative value or one above
                 ' 20 matches no branch, so no optional column is added.
                 If (udtMasterConfig.OptFld = 1) Then
@@ -323,6 +323,7 @@ Partial Public Class InvRepModule
                         If rsTran.Fields("type1").Value = 5 Then PrintArr(3) = "Serial No"
                         If rsTran.Fields("type1").Value = 6 Then PrintArr(3) = "MRP"
                     End If
+                    cnt = 4
                 Else
                     PrintArr(cnt) = "" : cnt += 1 : PrintArr(cnt) = "" : cnt += 1 : PrintArr(cnt) = "" : cnt += 1 : PrintArr(cnt) = "" : cnt += 1
                 End If
@@ -335,6 +336,7 @@ Partial Public Class InvRepModule
                 ' Slot 6 is the Unit column in this branch, because the item columns are always
                 ' present when ReportFilters(3) = "Y".
                 If IsDBNull(rsTran.Fields("munit").Value) = False Then PrintArr(6) = rsTran.Fields("munit").Value
+                cnt += 1
 
                 ' Narrations are shown once per voucher, on its first line only.
                 If (ReportFilters(5) = "Y") Then
@@ -459,14 +461,14 @@ Partial Public Class InvRepModule
                 ' line they belong to.
                 If (ReportFilters(8) = "Y" And rsTran.Fields("type1").Value = 1) Then
                     ' Only ParameterConfigType is used from this group configuration.
-                    Dim udtMasterParConfig As MasterConfig.udtMasterItemGrp = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(rsTran.Fields("mastercode1").Value, 6, 0)))
+                    Dim udtMasterParConfig As MasterConfig.udtMasterItemGrp = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(rsTran.Fields("mastercode1").Value))
                     Dim SQL5 As String
                     ' ParameterConfigType 0 takes the parameterconfig row keyed -1. Any other
                     ' value takes the row for the item's parent group.
                     If udtMasterParConfig.ParameterConfigType = 0 Then
                         SQL5 = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(-1)"
                     Else
-                        SQL5 = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & objMasterService.MasterName2Code(rsTran.Fields("mastercode1").Value, 6, 0) & ")"
+                        SQL5 = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rsTran.Fields("mastercode1").Value & ")"
                     End If
                     Dim rsSupport1 As New ADODB.Recordset : Dim numberofparameter As Integer = 0
                     Dim cap1 As String : Dim cap2 As String : Dim cap3 As String : Dim cap4 As String : Dim cap5 As String
@@ -493,6 +495,7 @@ Partial Public Class InvRepModule
                         If IsDBNull(rsSupport1.Fields("p12").Value) = False Then cap12 = rsSupport1.Fields("p12").Value
                         rsSupport1.MoveNext()
                     End While
+                    If rsSupport1.State = ADODB.ObjectStateEnum.adStateOpen Then rsSupport1.Close()
                     For i = 0 To MastList.Columns.Count - 1 : PrintArr(i) = "" : Next
                     ' A green marker row with "Parameters" in the Location column. PrintArr is
                     ' cleared again after it, so the caption row starts empty.
@@ -703,6 +706,7 @@ Partial Public Class InvRepModule
                             rsTrans.MoveNext()
                         Loop
                     End If
+                    If rsTrans.State = ADODB.ObjectStateEnum.adStateOpen Then rsTrans.Close()
                 End If
 
                 rsTran.MoveNext()
@@ -774,6 +778,7 @@ Partial Public Class InvRepModule
 ' be reset before the next load, or the loop stops on its first row.
 ExitReport:
         MastList.EndUpdate()
+        If rsTran IsNot Nothing AndAlso rsTran.State = ADODB.ObjectStateEnum.adStateOpen Then rsTran.Close()
         tmpentercnt = True : reportAbort = True : PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
