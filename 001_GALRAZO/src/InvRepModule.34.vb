@@ -307,6 +307,8 @@ Partial Public Class InvRepModule
                 SQLQuery = SQLQuery + " group by month(dated) ,mastercode1 "
                 SQLQuery = SQLQuery + " ) as v order by itemname,a"
 
+            Else
+                SQLQuery = SQLQuery + " order by itemname,a"
             End If
         ElseIf ReportFilters(9) = "Main" Then
 
@@ -428,7 +430,7 @@ Partial Public Class InvRepModule
                 SQLQuery = SQLQuery + "  and mastercode2 in (" + GlobalVar.TempSelectedMC + ") "
             End If
 
-            SQLQuery = SQLQuery + " group by  month(dated) ,mastercode1 ,v4 "
+            SQLQuery = SQLQuery + " group by  month(dated) ,mastercode1 ,v7 "
             SQLQuery = SQLQuery + " ) as v"
 
 
@@ -511,7 +513,7 @@ Partial Public Class InvRepModule
                 SQLQuery = SQLQuery + "  and mastercode2 in (" + GlobalVar.TempSelectedMC + ") "
             End If
 
-            SQLQuery = SQLQuery + " group by  month(dated) ,mastercode1 ,v4 "
+            SQLQuery = SQLQuery + " group by  month(dated) ,mastercode1 ,v10 "
             SQLQuery = SQLQuery + " ) as v  "
 
             If ReportFilters(10) = "Y" Then
@@ -573,7 +575,10 @@ Partial Public Class InvRepModule
 
 
                 'for cancel the report during running
-                If GlobalVar.reportAbort = True Then GoTo ExitReport
+                If GlobalVar.reportAbort = True Then
+                    MastList.EndUpdate()
+                    GoTo ExitReport
+                End If
 
                 PrgressBar.Value = (rowentertitle / dsList.RecordCount) * 100
                 rowentertitle = rowentertitle + 1
@@ -838,8 +843,8 @@ Partial Public Class InvRepModule
 
                         If Not IsDBNull(dsList("openingstock").Value) Then
                             resultArray(3) = CurrencyDP(dsList("openingstock").Value, udtDefault.QtyDecimal)
-                            If Len(Trim(Throw_Total_Footer(looper))) = 0 Then Throw_Total_Footer(looper) = 0
-                            Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(3)), udtDefault.QtyDecimal)
+                            If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
+                            Throw_Total_Footer(3) = CurrencyDP(CDbl(Throw_Total_Footer(3)) + CDbl(resultArray(3)), udtDefault.QtyDecimal)
 
                             op_stk = op_stk + dsList("openingstock").Value
                         Else
@@ -928,8 +933,8 @@ Partial Public Class InvRepModule
 
                         If Not IsDBNull(dsList("openingstock").Value) Then
                             resultArray(3) = CurrencyDP(dsList("openingstock").Value, udtDefault.QtyDecimal)
-                            If Len(Trim(Throw_Total_Footer(looper))) = 0 Then Throw_Total_Footer(looper) = 0
-                            Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(3)), udtDefault.QtyDecimal)
+                            If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
+                            Throw_Total_Footer(3) = CurrencyDP(CDbl(Throw_Total_Footer(3)) + CDbl(resultArray(3)), udtDefault.QtyDecimal)
 
 
                             op_stk = op_stk + dsList("openingstock").Value
