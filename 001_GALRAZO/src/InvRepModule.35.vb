@@ -278,9 +278,9 @@ Partial Public Class InvRepModule
 
             If Moved = True Then
                 MasterDetails(0) = Rssqlstring.Fields("name").Value
-                ' The unit is copied as returned, so an item without a matching unit master gets a
-                ' NULL here.
-                MasterDetails(1) = Rssqlstring.Fields("unit").Value
+                ' The unit is copied only when present, so an item without a matching unit master
+                ' keeps a blank unit here.
+                If IsDBNull(Rssqlstring.Fields("unit").Value) = False Then MasterDetails(1) = Rssqlstring.Fields("unit").Value
 
                 If SaleOpnQty <> 0 Then MasterDetails(2) = funcStockQtyFormat(SaleOpnQty, CompanySetup.QtyDecimal)
                 ' A blank footer slot is treated as 0 before adding. Footers accumulate only over
