@@ -286,6 +286,7 @@ Partial Public Class InvRepModule
 
             Loop
         End If
+        rsCheckNegativeStock.Close()
 
     Code:
 
