@@ -55,7 +55,7 @@ Partial Public Class InvRepModule
         ElseIf ReportFilters(5) = "ALL" Then
             Lbl_Header5.Text = "All MCs"
         ElseIf ReportFilters(5) = "SELECTED" Then
-            Lbl_Header5.Text = "MC Selected : " + RptVar.TempSelectedItem
+            Lbl_Header5.Text = "MC Selected : " + RptVar.TempSelectedMC
         End If
         If ReportFilters(2) = "ONE" Then
             Lbl_Header4.Text = "Item Name : " & ReportFilters(4)
@@ -167,7 +167,7 @@ Partial Public Class InvRepModule
                     ' An empty footer cell is seeded with 0 so the running sum can add to it.
                     If Trim(Throw_Total_Footer(1)).Length = 0 Then Throw_Total_Footer(1) = 0
                     Throw_Total_Footer(1) = FormatDecimal(Throw_Total_Footer(1) + qty1, 2)
-                    ItemDetails(2) = rst.Fields("unit").Value
+                    If IsDBNull(rst.Fields("unit").Value) = False Then ItemDetails(2) = rst.Fields("unit").Value
                     If ReportFilters(13) = "Y" Then
                         ' Price is the average opening rate. For example, an amount of 500 and a
                         ' quantity of 20 give 25.00. A zero quantity shows 0.00 instead of
