@@ -95,7 +95,7 @@ Partial Public Class InvRepModule
             ' disamt is summed from DiscountMarkup over the whole voucher, not per item, so every
             ' item row of the same voucher carries the same discount amount, and the discount
             ' footer adds it once per row.
-            Dim tmp3qry As String = "select vchno,vchcode,dated,seriescode,vchtype,v22,v23,v24,v25,v26,sum(v145) as qty,sum(v151) as amt,sum(v2) as price, (select sum(discountamount1) from DiscountMarkup where DiscountMarkup.vchcode = m1.vchcode) as disamt ,mastercode1,v80 as partycode, "
+            Dim tmp3qry As String = "select vchno,vchcode,dated,seriescode,vchtype,v22,v23,v24,v25,v26,sum(v145) as qty,sum(v151) as amt,iif(sum(v145)=0, sum(v2), sum(v2*v145)/sum(v145)) as price, (select sum(discountamount1) from DiscountMarkup where DiscountMarkup.vchcode = m1.vchcode) as disamt ,mastercode1,v80 as partycode, "
             tmp3qry = tmp3qry & " (select name from master1 as m where m.code=m1.mastercode1 and m.mastertype=6) as iname,"
             tmp3qry = tmp3qry & " (select name from master1 as mt where mt.code in (select v1 from tran1 where vchcode=m1.vchcode) ) as pname"
             ' In the excluded-voucher subquery, AND binds tighter than OR. A voucher is dropped
@@ -133,8 +133,8 @@ Partial Public Class InvRepModule
                 tmp3qry = tmp3qry & " and m1.mastercode1 in (select mastercode from mastercategory where  catecode = " & MyMasterService.MasterName2Code(CStr(ReportFilters.Item(4)), 121, 0) & ")"
             End If
             ' Grouping by voucher, series, date, type, the five discount fields, party and item
-            ' means one row per distinct item and discount scheme within a voucher. Qty, amount
-            ' and price are summed across that group.
+            ' means one row per distinct item and discount scheme within a voucher. Qty and amount
+            ' are summed across that group, and price is the qty-weighted average.
             tmp3qry = tmp3qry & " group by vchno,vchcode,seriescode,dated,vchtype,v22,v23,v24,v25,v26,v80,mastercode1"
             Dim RES As ADODB.Recordset = New ADODB.Recordset
             RES = MyGeneralQueries.RunSqlQueryReturn(tmp3qry, 1)
@@ -209,26 +209,26 @@ Partial Public Class InvRepModule
                         ' percentage. For example, a discount of 50 with price 100 and qty 5 gives
                         ' 50 / 500 * 100 = 10%. When qty is negative the product is negated, so
                         ' the percentage keeps the discount's sign.
-                        TempStr(cntr) = Get_Rounded_Value_With_Refondment_check(((IDiscAmt / ((RES!price.Value * RES!qty.Value) * -1)) * 100), AccSettings.CurrencyDecimalPlace) & "%"
+                        TempStr(cntr) = Get_Rounded_Value_With_Refondment_check(DiscountPercent(IDiscAmt, (RES!price.Value * RES!qty.Value) * -1), AccSettings.CurrencyDecimalPlace) & "%"
                         If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then
                             Throw_Total_Footer(cntr) = 0
                         End If
 
-                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + CDbl((IDiscAmt / ((RES!price.Value * RES!qty.Value) * -1)) * 100), AccSettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + DiscountPercent(IDiscAmt, (RES!price.Value * RES!qty.Value) * -1), AccSettings.CurrencyDecimalPlace)
                         cntr = cntr + 1
                     Else
-                        TempStr(cntr) = Get_Rounded_Value_With_Refondment_check(((IDiscAmt / (RES!price.Value * RES!qty.Value)) * 100), AccSettings.CurrencyDecimalPlace) & "%"
+                        TempStr(cntr) = Get_Rounded_Value_With_Refondment_check(DiscountPercent(IDiscAmt, RES!price.Value * RES!qty.Value), AccSettings.CurrencyDecimalPlace) & "%"
                         If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then
                             Throw_Total_Footer(cntr) = 0
                         End If
 
-                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + CDbl((IDiscAmt / (RES!price.Value * RES!qty.Value)) * 100), AccSettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + DiscountPercent(IDiscAmt, RES!price.Value * RES!qty.Value), AccSettings.CurrencyDecimalPlace)
                         cntr = cntr + 1
                     End If
 
                     If RES!qty.Value < 0 Then
-                        ' The gross amount is sum(v2) times sum(v145) for the grouped row, made
-                        ' positive when qty is negative.
+                        ' The gross amount is price times qty for the grouped row, which is
+                        ' sum(v2*v145), made positive when qty is negative.
                         TempStr(cntr) = Get_Rounded_Value_With_Refondment_check((RES!price.Value * RES!qty.Value) * -1, AccSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then
                             Throw_Total_Footer(cntr) = 0
@@ -283,18 +283,18 @@ Partial Public Class InvRepModule
                     cntr = cntr + 1
 
                     If RES!qty.Value < 0 Then
-                        TempStr(cntr) = Get_Rounded_Value_With_Refondment_check(((IDiscAmt / ((RES!price.Value * RES!qty.Value) * -1)) * 100), AccSettings.CurrencyDecimalPlace) & "%"
+                        TempStr(cntr) = Get_Rounded_Value_With_Refondment_check(DiscountPercent(IDiscAmt, (RES!price.Value * RES!qty.Value) * -1), AccSettings.CurrencyDecimalPlace) & "%"
                         If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then
                             Throw_Total_Footer(cntr) = 0
                         End If
-                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + CDbl((IDiscAmt / ((RES!price.Value * RES!qty.Value) * -1)) * 100), AccSettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + DiscountPercent(IDiscAmt, (RES!price.Value * RES!qty.Value) * -1), AccSettings.CurrencyDecimalPlace)
                         cntr = cntr + 1
                     Else
-                        TempStr(cntr) = Get_Rounded_Value_With_Refondment_check(((IDiscAmt / (RES!price.Value * RES!qty.Value)) * 100), AccSettings.CurrencyDecimalPlace) & "%"
+                        TempStr(cntr) = Get_Rounded_Value_With_Refondment_check(DiscountPercent(IDiscAmt, RES!price.Value * RES!qty.Value), AccSettings.CurrencyDecimalPlace) & "%"
                         If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then
                             Throw_Total_Footer(cntr) = 0
                         End If
-                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + CDbl((IDiscAmt / (RES!price.Value * RES!qty.Value)) * 100), AccSettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + DiscountPercent(IDiscAmt, RES!price.Value * RES!qty.Value), AccSettings.CurrencyDecimalPlace)
                         cntr = cntr + 1
                     End If
 
@@ -336,6 +336,7 @@ Partial Public Class InvRepModule
                 IvcodePrior = RES!vchcode.Value
                 RES.MoveNext()
             Loop
+            RES.Close()
             ' The footer array is replaced with whatever Add_Grid_Footer_EditMode returns. An
             ' empty result still gets a footer built from the initial slot values.
             Throw_Total_Footer = Add_Grid_Footer_EditMode(MastList, Throw_Total_Footer)
@@ -348,5 +349,10 @@ Partial Public Class InvRepModule
         ReportGlobals.reportAbort = True
         PrgressBar.Visible = False : Application.DoEvents()
     End Sub
+
+    Private Function DiscountPercent(ByVal DiscAmt As Double, ByVal GrossAmt As Double) As Double
+        If GrossAmt = 0 Then Return 0
+        Return (DiscAmt / GrossAmt) * 100
+    End Function
 
 End Class
