@@ -105,7 +105,7 @@ Partial Public Class InvRepModule
                     Throw_Total_Footer(7) = RoundValue(CDbl(Throw_Total_Footer(7)) + CDbl(adors.Fields("v1").Value * -1), 2)
                     Tags(8) = adors.Fields("unit").Value
                 End If
-                Dim rs1 As Double = adors.Fields("v11").Value / adors.Fields("v1").Value
+                Dim rs1 As Double = If(adors.Fields("v1").Value = 0, 0.0#, adors.Fields("v11").Value / adors.Fields("v1").Value)
                 If ReportFilters(5) = "Y" Then
                     If rs1 < 0.0# Then
                         Tags(9) = RoundValue(rs1 * -1, InvSettings.ItemPriceDecimal)
@@ -125,6 +125,7 @@ Partial Public Class InvRepModule
                 MastList.Items.Add(Ins)
                 adors.MoveNext()
             Loop
+            adors.Close()
         End If
         AppVars.reportAbort = True
         PrgressBar.Visible = False
