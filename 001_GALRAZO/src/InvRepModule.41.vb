@@ -70,6 +70,7 @@ Partial Public Class InvRepModule
                 Next inti
 
             End If
+            Mastertable.Close()
             BindReportHeading(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
             MastList.Columns.Add("Item Detail", 100, HorizontalAlignment.Left)
@@ -244,6 +245,7 @@ Partial Public Class InvRepModule
 
                 Do While rsData.EOF = False
                     If GlobalVars.reportAbort = True Then
+                        rsData.Close()
                         GoTo AbortReportNow
 
                     End If
@@ -279,7 +281,7 @@ Partial Public Class InvRepModule
                     If (tmpmastcode1 = 999999999999999999 Or tmpmastcode1 <> rsData.Fields.Item("mastercode1").Value) Then
                         tmpmastcode1 = rsData.Fields.Item("mastercode1").Value
 
-                        If IsDBNull(rsData.Fields.Item("mastercode1").Value) = False Then
+                        If IsDBNull(rsData.Fields.Item("Iname").Value) = False Then
                             no(0) = rsData.Fields.Item("Iname").Value
                         Else
                             no(0) = ""
@@ -455,9 +457,9 @@ Partial Public Class InvRepModule
                         End If
 
                         If mainQTY < 0 Then
-                            no(CountCol) = DisplayDigitType(mainQTY * -1, InvConfig.QtyDecimal)
+                            no(CountCol) = DisplayDigitType(mainQTY * -1, If(ReportFilters(6) = "Alternate", InvConfig.AltQtyDecimal, If(ReportFilters(6) = "Sub", InvConfig.SubUnitDecimal, InvConfig.QtyDecimal)))
                         Else
-                            no(CountCol) = DisplayDigitType(mainQTY, InvConfig.QtyDecimal)
+                            no(CountCol) = DisplayDigitType(mainQTY, If(ReportFilters(6) = "Alternate", InvConfig.AltQtyDecimal, If(ReportFilters(6) = "Sub", InvConfig.SubUnitDecimal, InvConfig.QtyDecimal)))
                         End If
 
 
@@ -498,6 +500,7 @@ Partial Public Class InvRepModule
                     no(i) = ""
                 Next
             End If
+            rsData.Close()
         End If
 
 AbortReportNow:
