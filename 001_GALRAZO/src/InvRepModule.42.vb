@@ -872,7 +872,7 @@ Partial Public Class InvRepModule
                     sSql = sSql & " and  dated >= " & funDateConvert(CDate(ReportFilters(6)), 0, False)
                     sSql = sSql & "  and dated <= " & funDateConvert(CDate(ReportFilters(7)), 0, False)
                     sSql = sSql & " and mccode in (select code from master1 where mastertype=11 and parentgrp in (" & sRetStr & "-1 ))) as SaleQty1"
-                    sSql = sSql & " , (select sum(GrdTag_GrdAmount * -1 ) from tran2 as t where t." & sJobCon & " and t.type<>4 and t.v145<0 and t.griditemcode=masterbundle.griditemcode"
+                    sSql = sSql & " , (select sum(GrdTag_GrdAmount * -1 ) from masterbundle as t where t." & sJobCon & " and t.v145<0 and t.griditemcode=masterbundle.griditemcode"
                     sSql = sSql & " and  dated >= " & funDateConvert(CDate(ReportFilters(6)), 0, False)
                     sSql = sSql & "  and dated <= " & funDateConvert(CDate(ReportFilters(7)), 0, False)
                     sSql = sSql & " and mccode in (select code from master1 where mastertype=11 and parentgrp in (" & sRetStr & "-1 ))) as SaleAmt1 "
@@ -1018,7 +1018,7 @@ Partial Public Class InvRepModule
                 SaleQty = 0
             End If
 
-            arr(0) = rsMonthcls.Fields("hsncode").Value
+            arr(0) = rsMonthcls.Fields("hsncode").Value & ""
 
             ' Only quantities decide here. A line whose opening, in and out quantities are all 0
             ' is dropped even if an amount is nonzero; its closing quantity would be 0 as well.
@@ -1155,7 +1155,7 @@ Partial Public Class InvRepModule
                 ' In ALL and MOVED ONLY modes every grouped row is listed, even one whose figures
                 ' are all zero. The cells follow the same order and footer rules as the branch
                 ' above.
-                arr(0) = rsMonthcls.Fields("hsncode").Value
+                arr(0) = rsMonthcls.Fields("hsncode").Value & ""
 
                 arr(counter_arr) = GetDoubleRoundDB(CStr(OpQty), InvSettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(counter_arr))) = 0 Then Throw_Total_Footer(counter_arr) = CStr(0)
