@@ -7,8 +7,8 @@ Partial Public Class InvRepModule
     ''' <summary>
     ''' Fills MastList with the stock ledger of the item named in ReportFilters(0), up to the date
     ''' in ReportFilters(1). It adds each row's quantities and amounts into the running totals in
-    ''' Throw_Total_Footer. When RefreshReport is checked and a report is already loaded, the call
-    ''' cancels instead of building.
+    ''' Throw_Total_Footer, and keeps the latest balance for the balance columns. When RefreshReport
+    ''' is checked and a report is already loaded, the call cancels instead of building.
     ''' </summary>
     Sub Testing_report2(ByRef LableHading As Label, _
                   ByRef PrgressBar As ProgressBar, _
@@ -180,22 +180,13 @@ Partial Public Class InvRepModule
 
                     Mastercode = Mastercode + 1
                     TmpValus(Mastercode) = fGetDisplayFormat(tmpval1.Fields("BalQty").Value, 2)
-                    If Len(Trim(Throw_Total_Footer(Mastercode))) = 0 Then
-                        Throw_Total_Footer(Mastercode) = 0
-                    End If
-                    Throw_Total_Footer(Mastercode) = fGetDisplayFormat(CDbl(Throw_Total_Footer(Mastercode)) + tmpval1.Fields("BalQty").Value, 2)
+                    Throw_Total_Footer(Mastercode) = fGetDisplayFormat(tmpval1.Fields("BalQty").Value, 2)
                     Mastercode = Mastercode + 1
                     TmpValus(Mastercode) = fGetDisplayFormat(tmpval1.Fields("BalQtyAlt").Value, 2)
-                    If Len(Trim(Throw_Total_Footer(Mastercode))) = 0 Then
-                        Throw_Total_Footer(Mastercode) = 0
-                    End If
-                    Throw_Total_Footer(Mastercode) = fGetDisplayFormat(CDbl(Throw_Total_Footer(Mastercode)) + tmpval1.Fields("BalQtyAlt").Value, 2)
+                    Throw_Total_Footer(Mastercode) = fGetDisplayFormat(tmpval1.Fields("BalQtyAlt").Value, 2)
                     Mastercode = Mastercode + 1
                     TmpValus(Mastercode) = fGetDisplayFormat(tmpval1.Fields("BalQtySub").Value, 2)
-                    If Len(Trim(Throw_Total_Footer(Mastercode))) = 0 Then
-                        Throw_Total_Footer(Mastercode) = 0
-                    End If
-                    Throw_Total_Footer(Mastercode) = fGetDisplayFormat(CDbl(Throw_Total_Footer(Mastercode)) + tmpval1.Fields("BalQtySub").Value, 2)
+                    Throw_Total_Footer(Mastercode) = fGetDisplayFormat(tmpval1.Fields("BalQtySub").Value, 2)
 
 
                     Mastercode = Mastercode + 1
@@ -220,10 +211,7 @@ Partial Public Class InvRepModule
 
                     Mastercode = Mastercode + 1
                     TmpValus(Mastercode) = fGetDisplayFormat(tmpval1.Fields("BalAmt").Value, 2)
-                    If Len(Trim(Throw_Total_Footer(Mastercode))) = 0 Then
-                        Throw_Total_Footer(Mastercode) = 0
-                    End If
-                    Throw_Total_Footer(Mastercode) = fGetDisplayFormat(CDbl(Throw_Total_Footer(Mastercode)) + tmpval1.Fields("BalAmt").Value, 2)
+                    Throw_Total_Footer(Mastercode) = fGetDisplayFormat(tmpval1.Fields("BalAmt").Value, 2)
                     Mastercode = Mastercode + 1
 
 
@@ -238,6 +226,7 @@ Partial Public Class InvRepModule
                     tmpval1.MoveNext()
                 End While
             End If
+            If tmpval1.State = ADODB.ObjectStateEnum.adStateOpen Then tmpval1.Close()
             ' These lines run after every build, whether it completed or was aborted, and leave
             ' the same state as the cancel path. DoEvents lets the hidden progress bar repaint
             ' before returning.
