@@ -1157,7 +1157,7 @@ Partial Public Class InvRepModule
                 LstWork = New ListViewItem(Tempstr)
 
                 ' A row is coloured red when its main-unit closing quantity is negative.
-                If DtSet.Fields("BalQty_2").Value < 0 Then
+                If ShowMainUnit = True AndAlso DtSet.Fields("BalQty_2").Value < 0 Then
                     LstWork.ForeColor = Color.Red
                 End If
 
