@@ -42,9 +42,7 @@ Partial Public Class InvRepModule
             Else
                 MastList.Columns.Add("Item Name", 330, HorizontalAlignment.Left)
             End If
-            If ReportFilters(8) = "Y" Then
-                MastList.Columns.Add("Location", 200, HorizontalAlignment.Left)
-            End If
+            MastList.Columns.Add("Location", 200, HorizontalAlignment.Left)
             If ReportFilters(8) = "Y" Then
                 MastList.Columns.Add("Unit", 70, HorizontalAlignment.Right)
                 MastList.Columns.Add("Total Item Qty.", 150, HorizontalAlignment.Right)
@@ -117,7 +115,7 @@ Partial Public Class InvRepModule
             sql = "select * from (select mastercode1,mastercode"
             sql &= ",(select name from master1 as m3 where m3.code=masterbinitem.mastercode) as BinName"
             sql &= ",(select name from master1 as m2 where m2.code=masterbinitem.mastercode1) as MCName"
-            ' ReportFilters(8) controls more than the main-unit and location columns. It also
+            ' ReportFilters(8) controls more than the main-unit columns. It also
             ' decides whether the sums below are per (mastercode1, mastercode) pair or per
             ' mastercode alone.
             If ReportFilters(8) = "Y" Then
@@ -263,8 +261,9 @@ Partial Public Class InvRepModule
                     If A2 <> RS1.Fields("mastercode").Value Then
                         ReportFilters2(0) = CStr(RS1.Fields("BinName").Value)
                         If Not IsDBNull(RS1.Fields("MCName").Value) Then
-                            ReportFilters2(j) = CStr(RS1.Fields("MCName").Value) : j = j + 1
+                            ReportFilters2(j) = CStr(RS1.Fields("MCName").Value)
                         End If
+                        j = j + 1
                         If ReportFilters(8) = "Y" Then
                             ReportFilters2(j) = CStr(RS1.Fields("Munit").Value) : j = j + 1
                             ' A null Mqty means the sum found no entries. It shows 0 and adds
@@ -375,7 +374,7 @@ Partial Public Class InvRepModule
                         ReportFilters2(0) = ""
                         ' A further row of the same mastercode leaves the name cell blank and
                         ' starts with MCName in slot 1.
-                        ReportFilters2(j) = CStr(RS1.Fields("MCName").Value) : j = j + 1
+                        ReportFilters2(j) = If(IsDBNull(RS1.Fields("MCName").Value), "", CStr(RS1.Fields("MCName").Value)) : j = j + 1
                         If ReportFilters(8) = "Y" Then
                             ReportFilters2(j) = CStr(RS1.Fields("Munit").Value) : j = j + 1
                             If IsDBNull(RS1.Fields("Mqty").Value) Then
@@ -514,7 +513,6 @@ Partial Public Class InvRepModule
                         Dim RS2 As ADODB.Recordset
                         RS2 = New ADODB.Recordset
                         RS2 = QueryRunner.RunSqlQueryReturn(sql, 1)
-                        ReportRowCounter = 1
                         While (RS2.EOF = False)
                             ReportFilters2(0) = ""
                             ReportFilters2(1) = ""
@@ -635,6 +633,7 @@ Partial Public Class InvRepModule
                             End If
                             RS2.MoveNext()
                         End While
+                        RS2.Close()
                     End If
                 Else
                     ' Apart from this non-zero test, the cells below repeat the layout of the
@@ -645,8 +644,9 @@ Partial Public Class InvRepModule
                             If A2 <> RS1.Fields("mastercode").Value Then
                                 ReportFilters2(0) = CStr(RS1.Fields("BinName").Value)
                                 If Not IsDBNull(RS1.Fields("MCName").Value) Then
-                                    ReportFilters2(j) = CStr(RS1.Fields("MCName").Value) : j = j + 1
+                                    ReportFilters2(j) = CStr(RS1.Fields("MCName").Value)
                                 End If
+                                j = j + 1
                                 If ReportFilters(8) = "Y" Then
                                     ReportFilters2(j) = CStr(RS1.Fields("Munit").Value) : j = j + 1
                                     If IsDBNull(RS1.Fields("Mqty").Value) Then
@@ -743,7 +743,7 @@ Partial Public Class InvRepModule
                                 ' This is the same continuation layout as above: a blank name
                                 ' cell, then MCName in slot 1.
                                 ReportFilters2(0) = ""
-                                ReportFilters2(j) = CStr(RS1.Fields("MCName").Value) : j = j + 1
+                                ReportFilters2(j) = If(IsDBNull(RS1.Fields("MCName").Value), "", CStr(RS1.Fields("MCName").Value)) : j = j + 1
                                 If ReportFilters(8) = "Y" Then
                                     ReportFilters2(j) = CStr(RS1.Fields("Munit").Value) : j = j + 1
                                     If IsDBNull(RS1.Fields("Mqty").Value) Then
@@ -876,7 +876,6 @@ Partial Public Class InvRepModule
                                 Dim RS2 As ADODB.Recordset
                                 RS2 = New ADODB.Recordset
                                 RS2 = QueryRunner.RunSqlQueryReturn(sql, 1)
-                                ReportRowCounter = 1
                                 While (RS2.EOF = False)
                                     ReportFilters2(0) = ""
                                     ReportFilters2(1) = ""
@@ -979,12 +978,14 @@ Partial Public Class InvRepModule
                                     End If
                                     RS2.MoveNext()
                                 End While
+                                RS2.Close()
                             End If
                         End If
                     End If
                 End If
                 RS1.MoveNext()
             End While
+            RS1.Close()
         End If
         ' This cleanup runs after a stop request and after a finished load, so reportAbort is left
         ' True in both cases. The caller must set it back to False before the next load, or the
