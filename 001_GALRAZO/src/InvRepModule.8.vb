@@ -175,11 +175,12 @@ Partial Public Class InvRepModule
                         ' The average price is amount over quantity, so 1500 over 60 gives 25.
                         Itms4Qry(J) = RoundAmount(OpnAmount / OpnBal, AccSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(J))) = 0 Then Throw_Total_Footer(J) = 0
-                        Throw_Total_Footer(J) = RoundAmount(Throw_Total_Footer(J) + ((OpnAmount / OpnBal)), AccSettings.CurrencyDecimalPlace)
                         J = J + 1
                         Itms4Qry(J) = RoundAmount(OpnAmount, AccSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(J))) = 0 Then Throw_Total_Footer(J) = 0
                         Throw_Total_Footer(J) = RoundAmount(Throw_Total_Footer(J) + OpnAmount, AccSettings.CurrencyDecimalPlace)
+                        ' The footer's price is the total amount over the total quantity.
+                        Throw_Total_Footer(J - 1) = RoundAmount(Throw_Total_Footer(J) / Throw_Total_Footer(J - 2), AccSettings.CurrencyDecimalPlace)
                         J = J + 1
                     End If
 
