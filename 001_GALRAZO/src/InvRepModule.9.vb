@@ -416,7 +416,11 @@ Labelnext:
                 ' The item and unit cells are rewritten for every record of the same item. They
                 ' hold the same values each time.
                 SetList(0) = RsItem.Fields("itemname2").Value
-                SetList(1) = RsItem.Fields("Unit").Value
+                If IsDBNull(RsItem.Fields("Unit").Value) Then
+                    SetList(1) = ""
+                Else
+                    SetList(1) = RsItem.Fields("Unit").Value
+                End If
 
                 ' Only quantity columns are compared, because the stride skips the amount columns.
                 ' The first column whose header matches the location name gets the value, and the
@@ -531,6 +535,66 @@ Labelnext:
 
             End If
             lstitm = New ListViewItem(SetList)
+            If StkSettings.SerialNoWiseDetails = True Then
+                If ReportFilters(6) = "Main" Then
+                    lstitm.Tag = "StockLedgerItemWise" & ";" & tmpitem & ";" & "ALL" & ";" & "" & ";" & "" & ";" & R14("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "Y" & _
+                                ";" & "N" & ";" & "N" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
+                ElseIf ReportFilters(6) = "Alternate" Then
+                    lstitm.Tag = "StockLedgerItemWise" & ";" & tmpitem & ";" & "ALL" & ";" & "" & ";" & "" & ";" & R14("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "N" & _
+                                ";" & "Y" & ";" & "N" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
+                ElseIf ReportFilters(6) = "Sub" Then
+                    lstitm.Tag = "StockLedgerItemWise" & ";" & tmpitem & ";" & "ALL" & ";" & "" & ";" & "" & ";" & R14("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "N" & _
+                                ";" & "N" & ";" & "Y" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
+                End If
+            End If
+            If StkSettings.ParameterDetails = True Then
+                If ReportFilters(6) = "Main" Then
+                    lstitm.Tag = "StockLedgerItemWise" & ";" & tmpitem & ";" & "ALL" & ";" & "" & ";" & "" & ";" & R14("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "Y" & _
+                                ";" & "N" & ";" & "N" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
+                ElseIf ReportFilters(6) = "Alternate" Then
+                    lstitm.Tag = "StockLedgerItemWise" & ";" & tmpitem & ";" & "ALL" & ";" & "" & ";" & "" & ";" & R14("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "N" & _
+                                ";" & "Y" & ";" & "N" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
+                ElseIf ReportFilters(6) = "Sub" Then
+                    lstitm.Tag = "StockLedgerItemWise" & ";" & tmpitem & ";" & "ALL" & ";" & "" & ";" & "" & ";" & R14("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "N" & _
+                                ";" & "N" & ";" & "Y" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
+                End If
+            End If
+            If StkSettings.EnableBatch = True Then
+                If ReportFilters(6) = "Main" Then
+                    lstitm.Tag = "StockLedgerItemWise" & ";" & tmpitem & ";" & "ALL" & ";" & "" & ";" & "" & ";" & R14("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "Y" & _
+                                ";" & "N" & ";" & "N" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
+                ElseIf ReportFilters(6) = "Alternate" Then
+                    lstitm.Tag = "StockLedgerItemWise" & ";" & tmpitem & ";" & "ALL" & ";" & "" & ";" & "" & ";" & R14("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "N" & _
+                                ";" & "Y" & ";" & "N" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
+                ElseIf ReportFilters(6) = "Sub" Then
+                    lstitm.Tag = "StockLedgerItemWise" & ";" & tmpitem & ";" & "ALL" & ";" & "" & ";" & "" & ";" & R14("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "N" & _
+                                ";" & "N" & ";" & "Y" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
+                End If
+            End If
+            If StkSettings.MRPWiseDetails = True Then
+                If ReportFilters(6) = "Main" Then
+                    lstitm.Tag = "StockLedgerItemWise" & ";" & tmpitem & ";" & "ALL" & ";" & "" & ";" & "" & ";" & R14("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "Y" & _
+                                ";" & "N" & ";" & "N" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "Y" & ";" & "N" & ";"
+                ElseIf ReportFilters(6) = "Alternate" Then
+                    lstitm.Tag = "StockLedgerItemWise" & ";" & tmpitem & ";" & "ALL" & ";" & "" & ";" & "" & ";" & R14("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "N" & _
+                                ";" & "Y" & ";" & "N" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "Y" & ";" & "N" & ";"
+                ElseIf ReportFilters(6) = "Sub" Then
+                    lstitm.Tag = "StockLedgerItemWise" & ";" & tmpitem & ";" & "ALL" & ";" & "" & ";" & "" & ";" & R14("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "N" & _
+                                ";" & "N" & ";" & "Y" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "Y" & ";" & "N" & ";"
+                End If
+            End If
+            If StkSettings.SerialNoWiseDetails = False And StkSettings.ParameterDetails = False And StkSettings.EnableBatch = False And StkSettings.MRPWiseDetails = False Then
+                If ReportFilters(6) = "Main" Then
+                    lstitm.Tag = "StockLedgerItemWise" & ";" & tmpitem & ";" & "ALL" & ";" & "" & ";" & "" & ";" & R14("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "Y" & _
+                                ";" & "N" & ";" & "N" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
+                ElseIf ReportFilters(6) = "Alternate" Then
+                    lstitm.Tag = "StockLedgerItemWise" & ";" & tmpitem & ";" & "ALL" & ";" & "" & ";" & "" & ";" & R14("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "N" & _
+                                ";" & "Y" & ";" & "N" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
+                ElseIf ReportFilters(6) = "Sub" Then
+                    lstitm.Tag = "StockLedgerItemWise" & ";" & tmpitem & ";" & "ALL" & ";" & "" & ";" & "" & ";" & R14("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "N" & _
+                                ";" & "N" & ";" & "Y" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
+                End If
+            End If
             MastList.Items.Add(lstitm)
         End If
 
