@@ -184,13 +184,13 @@ Partial Public Class InventryVchRegenrate
                 ItemTax = ItemPrice * Qty
 
                 strTran2Update = "UPDATE tran2 set v11 = " & ItemTax & " , v19 = " & ItemTax & ", v106 = " & ItemTax & " , V129 = " & UTGSTPer & ", V130 = 0, V131 = 0  , V12 = " & UTGSTPer & ", V13 = 0, V14 = 0, V46 = " & UTGSTPer & " , V47 = 0, V48 = 0 , v15 = " & nBasicNetItem & " , v16 = " & 0 & " , v17 = " & 0 & " , " &
-                    "v49 = " & nBasicNetItem & " , v50 = " & 0 & " , v51 = " & 0 & " , v61 = " & nBasicNetItem & " , v138 = " & nBasicNetItem & " , v105 = " & nBasicNetItem & " where TranType = 1 and vchcode = " & Vchcode & " and SrNo = " & rsTran1.Fields("SrNo").Value
+                    "v49 = " & nBasicNetItem & " , v50 = " & 0 & " , v51 = " & 0 & " , v61 = " & nBasicNetItem & " , v138 = " & nBasicNetItem & " , v139 = " & 0 & " , v140 = " & 0 & " , v105 = " & nBasicNetItem & " where TranType = 1 and vchcode = " & Vchcode & " and SrNo = " & rsTran1.Fields("SrNo").Value
                 QueryExecutor.RunSqlQueryExecute(strTran2Update, 1, 0, "", False, False)
 
                 ' For these voucher types v19 is rewritten as the negative gross amount. All other
                 ' types keep the positive value set just above.
                 If rsTran1.Fields("VchType").Value = ECVochTypes.Sales Or rsTran1.Fields("VchType").Value = ECVochTypes.DeliveryNote Or rsTran1.Fields("VchType").Value = ECVochTypes.ServiceSale Or rsTran1.Fields("VchType").Value = ECVochTypes.SalesChallan Or rsTran1.Fields("VchType").Value = ECVochTypes.ExciseSaleQty Or rsTran1.Fields("VchType").Value = ECVochTypes.SalesReturnService Or rsTran1.Fields("VchType").Value = ECVochTypes.JobWorkChallan Or rsTran1.Fields("VchType").Value = ECVochTypes.SalesReturn Then
-                    strTran2Update = "UPDATE tran2 set  v19 = " & ItemTax * -1 & " where vchcode = " & Vchcode & " and SrNo = " & rsTran1.Fields("SrNo").Value
+                    strTran2Update = "UPDATE tran2 set  v19 = " & ItemTax * -1 & " where TranType = 1 and vchcode = " & Vchcode & " and SrNo = " & rsTran1.Fields("SrNo").Value
                     QueryExecutor.RunSqlQueryExecute(strTran2Update, 1, 0, "", False, False)
                 End If
 
@@ -322,7 +322,7 @@ Partial Public Class InventryVchRegenrate
                 ' to the divisor. For example, price 118, qty 1, CGST 9 and SGST 9 give 118 / 118
                 ' * 100 = 100, then * 9 / 100 = 9.00. The result goes to v16, v50 and v139.
                 RegenItemTaxableAmount = FormatAmount(Gstqty * GstItemPrice / (vReGenCGSTAmt + vReGenUTGSTAmt + RegenUTGSTper + Regentaxper + 100) * 100 * vReGenCGSTAmt / 100, 2)
-                vRegenSGSTAmt = FormatAmount(Gstqty * GstItemPrice / (vReGenCGSTAmt + vReGenUTGSTAmt + RegenUTGSTper + Regentaxper + 100) * 100 * vReGenCGSTAmt / 100, 2)
+                vRegenSGSTAmt = FormatAmount(Gstqty * GstItemPrice / (vReGenCGSTAmt + vReGenUTGSTAmt + RegenUTGSTper + Regentaxper + 100) * 100 * vReGenUTGSTAmt / 100, 2)
 
                 ' Gross line amount, price times quantity, stored in v11, v19 and v106.
                 vRegenItemTaxableAmount = GstItemPrice * Gstqty
