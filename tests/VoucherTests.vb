@@ -618,10 +618,14 @@ Public Class VoucherTests
         Dim State As New MasterConfig.udtMasterGeneral
         State.Name = "Punjab" : State.PrintName = State.Name : State.MasterType = MasterConfig.eMasterType.State
         Assert.Equal("Saved", Co.Config.SetGeneralMaster(State, "Admin"))
-        ' Issued for job work (mode 3) to a party in another state, saved without tax on its lines.
-        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, MATERIAL_ISSUE, "JW/1", #10/15/2024#, Co.Code("Ram Traders"), 0,
+        Dim Punjab As Long = Co.Config.AfterSaveMasterCode
+        Dim ST As New MasterConfig.udtMasterSalePurchaseType
+        ST.Name = "GST Central Sale" : ST.AccInfo = 1 : ST.GoodsAcc = Co.Code("Sales") : ST.TaxType = ECTaxType.GSTTax : ST.Region = STPTTypesRegion_InterState : ST.TypeTrans = STPTTypeTrans_Others : ST.IGST = 12
+        Assert.Equal("Saved", Co.Config.SetSaleTypeMaster(ST, "Admin"))
+        ' Issued for job work (mode 3) under an inter-state type to a party in another state, saved without tax on its lines.
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, MATERIAL_ISSUE, "JW/1", #10/15/2024#, Co.Code("Ram Traders"), Co.Config.AfterSaveMasterCode,
                                                                                             {New Object() {Co.Code("Shirt"), 10.0, 590.0}, New Object() {Co.Code("Trouser"), 2.0, 1000.0}}, Nothing)
-        H.MatIssRecType = 3 : H.udtBillingDetail.StateName = Co.Config.AfterSaveMasterCode
+        H.MatIssRecType = 3 : H.udtBillingDetail.StateName = Punjab
         For I As Integer = 0 To 1
             H.GridInfo(I).CGSTPer = 0 : H.GridInfo(I).SGSTPer = 0 : H.GridInfo(I).CGSTAmt = 0 : H.GridInfo(I).SGSTAmt = 0 : H.GridInfo(I).NetAmt = H.GridInfo(I).Amount
         Next
@@ -630,16 +634,16 @@ Public Class VoucherTests
 
         Call New ExternalVoucherUDT().AfterSaveRegenerate(Code, MATERIAL_ISSUE, H)
 
-        ' 9% CGST and SGST on the summary's taxable 5900 and 2000; no IGST.
-        Dim Rs As ADODB.Recordset = AppGlobals.BalanceRecalculator.RunSqlQueryReturn("SELECT CGSTPer, SGSTPer, CGSTAmt, SGSTAmt, IGSTAmt, PartyState, ZeroTaxType FROM GSTSummaryOtherVch WHERE VchCode = " & Code & " ORDER BY SrNo", 1)
-        Assert.Equal(9.0, CDbl(Rs.Fields("CGSTPer").Value))
-        Assert.Equal(531.0, CDbl(Rs.Fields("CGSTAmt").Value))
-        Assert.Equal(531.0, CDbl(Rs.Fields("SGSTAmt").Value))
-        Assert.Equal(0.0, CDbl(Rs.Fields("IGSTAmt").Value))
+        ' 18% IGST on the summary's taxable 5900 and 2000; no CGST or SGST.
+        Dim Rs As ADODB.Recordset = AppGlobals.BalanceRecalculator.RunSqlQueryReturn("SELECT IGSTPer, CGSTAmt, SGSTAmt, IGSTAmt, PartyState, ZeroTaxType FROM GSTSummaryOtherVch WHERE VchCode = " & Code & " ORDER BY SrNo", 1)
+        Assert.Equal(18.0, CDbl(Rs.Fields("IGSTPer").Value))
+        Assert.Equal(1062.0, CDbl(Rs.Fields("IGSTAmt").Value))
+        Assert.Equal(0.0, CDbl(Rs.Fields("CGSTAmt").Value))
+        Assert.Equal(0.0, CDbl(Rs.Fields("SGSTAmt").Value))
         Assert.Equal(CDbl(H.udtBillingDetail.StateName), CDbl(Rs.Fields("PartyState").Value))
         Assert.Equal(4.0, CDbl(Rs.Fields("ZeroTaxType").Value))
         Rs.MoveNext()
-        Assert.Equal(180.0, CDbl(Rs.Fields("CGSTAmt").Value))
+        Assert.Equal(360.0, CDbl(Rs.Fields("IGSTAmt").Value))
     End Sub
 
     <Fact>

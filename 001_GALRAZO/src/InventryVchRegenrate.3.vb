@@ -14,9 +14,9 @@ Partial Public Class InventryVchRegenrate
         ' form and the other branch uses UPDATE ... FROM ... INNER JOIN, so a change to one pair
         ' of statements must be mirrored in the other.
         If Database.ActiveModel = "Acc_Model" Then
-            ' When the party state equals the code looked up for CompStateName, the full rate v129
+            ' When the party state differs from the code looked up for CompStateName, the full rate v129
             ' is booked as IGST. Otherwise it is split into CGST (v130) and SGST (v131).
-            If PartyState = AppContext.Masters.MasterName2Code(CompStateName, 56, lCode) Then
+            If PartyState <> AppContext.Masters.MasterName2Code(CompStateName, 56, lCode) Then
 
                 ' Only tran2 rows with trantype = 1 that share srno and vchcode are matched. For
                 ' example, TaxAmt 1000 at v129 = 18 gives IGSTAmt 180.
@@ -41,7 +41,7 @@ Partial Public Class InventryVchRegenrate
 
             End If
         Else
-            If PartyState = AppContext.Masters.MasterName2Code(CompStateName, 56, lCode) Then
+            If PartyState <> AppContext.Masters.MasterName2Code(CompStateName, 56, lCode) Then
 
                 strSQLqry = "UPDATE g SET LocalInterstate = 1 ,ZeroTaxType = 4 , PartyState = " & PartyState & " , taxrate = t.v129, IGSTPer = t.v129, IGSTAmt = (TaxAmt * t.v129)/100 ,CGSTAmt =0,SGSTAmt=0, TaxationType = 2  FROM GSTSummaryOtherVch g INNER JOIN tran2 t ON g.srno = t.srno and g.vchcode = t.vchcode where t.trantype = 1 and t.vchcode = " & Vchcode & " "
                 intNoOfColumns = 1
