@@ -38,7 +38,7 @@ Partial Public Class InventryVchRegenrate
             StrCommonUPDT = "UPDATE tran2 SET V151 = CASE "
             ' Batched MRP update for SQL_Model. Each "(SrNo, multiplier)" tuple added in the loop
             ' joins on ItemSrno, and the statement sets v5 = multiplier * MainQty * v4 for every
-            ' tuple, including the fallback ones. Acc_Model instead updates each line directly.
+            ' tuple. Lines whose v3 total is zero are updated directly by MainQty, as Acc_Model does.
             StrMRPupdtsql = "UPDATE D SET D.v5 = M.Multiplier * (D.MainQty * D.v4) FROM ItemMRPWiseDetails D" & _
                                     " JOIN ( VALUES "
             rsCostNetAmt = New ADODB.Recordset
@@ -227,11 +227,11 @@ Partial Public Class InventryVchRegenrate
                         ",(select DiscountAmount8 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as DisAmt8,(select DiscountAmount9 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as DisAmt9" & _
                         ",(select DiscountAmount10 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as DisAmt10" & _
                         " ,(select MarkupAmount1 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt1" & _
-                        ",(select MarkupAmount1 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt2,(select MarkupAmount1 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt3" & _
-                        ",(select MarkupAmount1 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt4,(select MarkupAmount1 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt5" & _
-                        ",(select MarkupAmount1 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt6,(select MarkupAmount1 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt7" & _
-                        ",(select MarkupAmount1 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt8,(select MarkupAmount1 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt9" & _
-                        ",(select MarkupAmount1 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt10  , v144 as NotionalAmt  ,(SELECT iif(sum(v11)<>0,sum(v11),1)  from tran2 as t2  where  TranType = 1 and vchcode = " & Vchcode & ") as n2,SrNo from tran2 where TranType = 1 and vchcode = " & Vchcode & " ) as v", 1, 0, "", False, False)
+                        ",(select MarkupAmount2 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt2,(select MarkupAmount3 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt3" & _
+                        ",(select MarkupAmount4 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt4,(select MarkupAmount5 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt5" & _
+                        ",(select MarkupAmount6 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt6,(select MarkupAmount7 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt7" & _
+                        ",(select MarkupAmount8 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt8,(select MarkupAmount9 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt9" & _
+                        ",(select MarkupAmount10 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt10  , v144 as NotionalAmt  ,(SELECT iif(sum(v11)<>0,sum(v11),1)  from tran2 as t2  where  TranType = 1 and vchcode = " & Vchcode & ") as n2,SrNo from tran2 where TranType = 1 and vchcode = " & Vchcode & " ) as v", 1, 0, "", False, False)
                     Else
                         rsCostNetAmt = AppGlobals.QueryExecutor.RunSqlQueryExecute("select  Round(netamt - (netamt * " & (tmpCostingBinNetDisValue - OtherAdditionalExp) & ")/n2,2) as itemCosting,* from ( SELECT v11 as NetAmt,v82 as ItemDisStrature,v83 as ItemMarkStrature ,v43 as NetPriceAllUnit,(select DiscountAmount1 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as DisAmt1" & _
                       ",(select DiscountAmount2 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as DisAmt2 ,(select DiscountAmount3 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as DisAmt3 " & _
@@ -240,11 +240,11 @@ Partial Public Class InventryVchRegenrate
                       ",(select DiscountAmount8 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as DisAmt8,(select DiscountAmount9 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as DisAmt9" & _
                       ",(select DiscountAmount10 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as DisAmt10" & _
                       " ,(select MarkupAmount1 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt1" & _
-                      ",(select MarkupAmount1 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt2,(select MarkupAmount1 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt3" & _
-                      ",(select MarkupAmount1 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt4,(select MarkupAmount1 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt5" & _
-                      ",(select MarkupAmount1 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt6,(select MarkupAmount1 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt7" & _
-                      ",(select MarkupAmount1 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt8,(select MarkupAmount1 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt9" & _
-                      ",(select MarkupAmount1 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt10  , v144 as NotionalAmt  ,(SELECT case when sum(v11) <> 0 then sum(v11) else 1 end from tran2 as t2  where  TranType = 1 and vchcode = " & Vchcode & ") as n2,SrNo from tran2 where TranType = 1 and vchcode = " & Vchcode & " ) as v", 1, 0, "", False, False)
+                      ",(select MarkupAmount2 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt2,(select MarkupAmount3 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt3" & _
+                      ",(select MarkupAmount4 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt4,(select MarkupAmount5 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt5" & _
+                      ",(select MarkupAmount6 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt6,(select MarkupAmount7 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt7" & _
+                      ",(select MarkupAmount8 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt8,(select MarkupAmount9 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt9" & _
+                      ",(select MarkupAmount10 from DiscountMarkup where ItemSrno = tran2.srno and vchcode = " & Vchcode & "  ) as Markamt10  , v144 as NotionalAmt  ,(SELECT case when sum(v11) <> 0 then sum(v11) else 1 end from tran2 as t2  where  TranType = 1 and vchcode = " & Vchcode & ") as n2,SrNo from tran2 where TranType = 1 and vchcode = " & Vchcode & " ) as v", 1, 0, "", False, False)
                     End If
                 End If
             Else
@@ -281,8 +281,8 @@ Partial Public Class InventryVchRegenrate
                 End If
             End If
             LogStep("CIC 11 completed")
-            ItmSrCostingDisType = VchSer.ItmDiscount
-            ItmSrCostingMarkType = VchSer.ItmMarkup
+            ItmSrCostingDisType = VchSer.ItmDiscount AndAlso RecordsetHasField(rsCostNetAmt, "DisAmt1")
+            ItmSrCostingMarkType = VchSer.ItmMarkup AndAlso RecordsetHasField(rsCostNetAmt, "Markamt1")
 
             ' ItemStartCosting is not reset per line. When itemCosting is NULL, the previous
             ' line's cost carries into this one and into its detail rows.
@@ -299,6 +299,7 @@ Partial Public Class InventryVchRegenrate
                 ' to the cost. Srno values outside 1 to 10 are ignored. A missing DiscountMarkup
                 ' row makes DisAmtN NULL, and CDbl then throws.
                 If ItmSrCostingDisType = True Then
+                    If rsItmDisMark.State = 1 Then rsItmDisMark.Close()
                     rsItmDisMark = AppGlobals.QueryExecutor.RunSqlQueryExecute("select  Srno  FROM  DisStructure where  MasterCode = " & rsCostNetAmt.Fields("ItemDisStrature").Value & " and AffectCostGoods = 0  order by SrNo", 1, 0, "", False, False)
                     Do While Not rsItmDisMark.EOF
                         If rsItmDisMark.Fields("Srno").Value = 1 Then
@@ -348,6 +349,7 @@ Partial Public Class InventryVchRegenrate
                 ' Markup slots with AffectCostGoods = 0 are subtracted from the cost, mirroring
                 ' the discount pass. The same NULL rule applies.
                 If ItmSrCostingMarkType = True Then
+                    If rsItmDisMark.State = 1 Then rsItmDisMark.Close()
                     rsItmDisMark = AppGlobals.QueryExecutor.RunSqlQueryExecute("select  Srno  FROM  DisStructure where  MasterCode = " & rsCostNetAmt.Fields("ItemMarkStrature").Value & "  and AffectCostGoods = 0 order by SrNo", 1, 0, "", False, False)
                     Do While Not rsItmDisMark.EOF
                         If rsItmDisMark.Fields("Srno").Value = 1 Then
@@ -408,9 +410,8 @@ Partial Public Class InventryVchRegenrate
                 If DatabaseHandles.ActiveModel = "Acc_Model" Then
                     AppGlobals.QueryExecutor.RunSqlQueryExecute(tmpUpdateAccCostFld, 1, 0, "", False, False)
                 ElseIf DatabaseHandles.ActiveModel = "SQL_Model" Then
-                    ' The CASE has no ELSE. In SQL, a TranType 1 row of this voucher that gets no
-                    ' WHEN here is set to NULL by the final update. Every row that should keep a
-                    ' cost must therefore pass through this loop.
+                    ' A TranType 1 row of this voucher that gets no WHEN here keeps its V151
+                    ' through the ELSE of the final update.
                     StrCommonUPDT = StrCommonUPDT & _
                                         "WHEN SrNo = " & rsCostNetAmt.Fields("SrNo").Value & " THEN " & AppGlobals.ParseDoubleSafe(CStr(ItemStartCosting), 0) & " "
                 End If
@@ -548,7 +549,7 @@ Partial Public Class InventryVchRegenrate
                 TotalNetAmtMRP = 0
                 ItemMRPstartCostingvalDiff = 1
                 LogStep("CIC 22 completed")
-                ItemMRPstartCosting = 0
+                ItemMRPstartCosting = 1
 
 
                 ' This step checks the setting directly rather than BL_Ismrpwisedetails. It runs
@@ -579,10 +580,9 @@ Partial Public Class InventryVchRegenrate
                                     ' and total -20, v5 becomes 5 * MainQty * v4.
                                     tmpUpdateAccCostFld = "update ItemMRPWiseDetails set v5  = " & AppGlobals.ParseDoubleSafe(CStr(ItemStartCosting / TotalNetAmtMRP), 0) & " * (MainQty * v4) *-1  where ItemSrno = " & rsCostNetAmt.Fields("SrNo").Value & " and  vchcode = " & Vchcode & ""
                                 Else
-                                    ' A zero v3 total reuses TotBaseCurrencyAmtParam from the
-                                    ' parameter step, which is 1 unless that step found a MainQty
-                                    ' sum for this line.
-                                    tmpUpdateAccCostFld = "update ItemMRPWiseDetails set v5  = " & AppGlobals.ParseDoubleSafe(CStr(ItemStartCosting / TotBaseCurrencyAmtParam), 0) & " * (MainQty )  where ItemSrno = " & rsCostNetAmt.Fields("SrNo").Value & " and  vchcode = " & Vchcode & ""
+                                    ' A zero v3 total divides by this line's MRP MainQty sum,
+                                    ' which is 1 when no sum is found.
+                                    tmpUpdateAccCostFld = "update ItemMRPWiseDetails set v5  = " & AppGlobals.ParseDoubleSafe(CStr(ItemStartCosting / ItemMRPstartCosting), 0) & " * (MainQty )  where ItemSrno = " & rsCostNetAmt.Fields("SrNo").Value & " and  vchcode = " & Vchcode & ""
                                 End If
                                 AppGlobals.QueryExecutor.RunSqlQueryExecute(tmpUpdateAccCostFld, 1, 0, "", False, False)
                             End If
@@ -609,10 +609,8 @@ Partial Public Class InventryVchRegenrate
                                     ' carries 5.
                                     StrMRPupdtsql = StrMRPupdtsql & "(" & rsCostNetAmt.Fields("SrNo").Value & " , " & AppGlobals.ParseDoubleSafe(CStr(ItemStartCosting / TotalNetAmtMRP), 0) * -1 & " ) "
                                 Else
-                                    If StrMRPupdtsql <> "UPDATE D SET D.v5 = M.Multiplier * (D.MainQty * D.v4) FROM ItemMRPWiseDetails D JOIN ( VALUES " Then
-                                        StrMRPupdtsql = StrMRPupdtsql & " , "
-                                    End If
-                                    StrMRPupdtsql = StrMRPupdtsql & "(" & rsCostNetAmt.Fields("SrNo").Value & " , " & AppGlobals.ParseDoubleSafe(CStr(ItemStartCosting / TotBaseCurrencyAmtParam), 0) & " ) "
+                                    tmpUpdateAccCostFld = "update ItemMRPWiseDetails set v5  = " & AppGlobals.ParseDoubleSafe(CStr(ItemStartCosting / ItemMRPstartCosting), 0) & " * (MainQty )  where ItemSrno = " & rsCostNetAmt.Fields("SrNo").Value & " and  vchcode = " & Vchcode & ""
+                                    AppGlobals.QueryExecutor.RunSqlQueryExecute(tmpUpdateAccCostFld, 1, 0, "", False, False)
                                 End If
 
                             End If
@@ -621,6 +619,8 @@ Partial Public Class InventryVchRegenrate
                 End If
                 rsCostNetAmt.MoveNext()
             Loop
+            If rsItmDisMark.State = 1 Then rsItmDisMark.Close()
+            If rstSql.State = 1 Then rstSql.Close()
 
             If DatabaseHandles.ActiveModel = "Acc_Model" Then
 
@@ -628,7 +628,7 @@ Partial Public Class InventryVchRegenrate
                 ' The update runs only when at least one WHEN was added, because an empty CASE is
                 ' not valid SQL.
                 If StrCommonUPDT <> "UPDATE tran2 SET V151 = CASE " Then
-                    StrCommonUPDT = StrCommonUPDT & "END WHERE TranType = 1 AND vchcode =  " & Vchcode & " "
+                    StrCommonUPDT = StrCommonUPDT & "ELSE V151 END WHERE TranType = 1 AND vchcode =  " & Vchcode & " "
                     AppGlobals.QueryExecutor.RunSqlQueryExecute_ole(StrCommonUPDT, 1, 0, "", False, False)
                 End If
                 If StrMRPupdtsql <> "UPDATE D SET D.v5 = M.Multiplier * (D.MainQty * D.v4) FROM ItemMRPWiseDetails D JOIN ( VALUES " Then
@@ -647,4 +647,12 @@ Partial Public Class InventryVchRegenrate
             If Not myProgress Is Nothing Then myProgress.Report(90)
         End Try
     End Sub
+
+    Private Function RecordsetHasField(ByVal rs As Recordset, ByVal fieldName As String) As Boolean
+        Dim fld As ADODB.Field
+        For Each fld In rs.Fields
+            If String.Compare(fld.Name, fieldName, True) = 0 Then Return True
+        Next
+        Return False
+    End Function
 End Class
