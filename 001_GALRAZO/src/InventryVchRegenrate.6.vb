@@ -87,6 +87,7 @@ Partial Public Class InventryVchRegenrate
             If IsDBNull(RsTemp.Fields("mxRef").Value) = False Then OsrefCode = RsTemp.Fields("mxRef").Value + 1
             RsTemp.MoveNext()
         End While
+        RsTemp.Close()
 
         Return OsrefCode
     End Function
