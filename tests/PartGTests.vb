@@ -350,8 +350,8 @@ Public Class PartGTests
         Dim List As Windows.Forms.ListView = Run("JobWorkRepModule", "loadJobWorkOutStatement", 0, "ALL", 3, "ALL", 6, F, 7, T, 8, "Name", 10, "Y", 11, "Y", 12, "N", 13, "N", 14, "N", 15, "N", 16, "ALL", 19, "N")
         Assert.Equal("Job Work Out Statements", Labels("LableHading").Text)
         Assert.Equal("19-06-2024|JW/2|Shyam and Sons|Shirt|Pcs|5.00|3.00|2.00|450.00|900.00||||||", Row(List, 0))
-        Assert.StartsWith("|||||||||||25-06-2024|", Row(List, 1))
-        Assert.EndsWith("JR/2|3.00|-450.00|-1,350.00", Row(List, 1))
+        Assert.StartsWith("||||||||||25-06-2024|", Row(List, 1))
+        Assert.EndsWith("JR/2|3.00|-450.00|-1,350.00|", Row(List, 1))
 
         List = Run("JobWorkRepModule", "loadJobWorkInStatement", 0, "ALL", 3, "ALL", 6, F, 7, T, 8, "Name", 10, "Y", 11, "Y", 12, "N", 13, "N", 14, "N", 15, "ALL")
         Assert.Equal("20-06-2024|JWI/1|J82|Ram Traders|Trouser|Pcs|4.00|2.00|0.00|2.00|800.00|1,600.00||||||", Row(List, 0))

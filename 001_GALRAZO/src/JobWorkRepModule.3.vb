@@ -322,7 +322,7 @@ Partial Public Class JobWorkRepModule
 
                 ' ListArray is reused for every row, so it is blanked first. A DBNull field then
                 ' leaves an empty cell rather than the previous row's value.
-                For ij = 0 To 39
+                For ij = 0 To 40
                     ListArray(ij) = ""
                 Next
 
@@ -370,7 +370,9 @@ Partial Public Class JobWorkRepModule
                             ListArray(ListCount) = rs2.Fields("jobid").Value
                         End If
                         ListCount = ListCount + 1
-                        ListArray(ListCount) = rs2.Fields("duedated").Value
+                        If Not IsDBNull(rs2.Fields("duedated").Value) Then
+                            ListArray(ListCount) = rs2.Fields("duedated").Value
+                        End If
                         ListCount = ListCount + 1
                     End If
 
@@ -484,8 +486,10 @@ Partial Public Class JobWorkRepModule
                         ListArray(ListCount) = ""
                         ListCount = ListCount + 1
 
-                        ListArray(ListCount) = ""
-                        ListCount = ListCount + 1
+                        If gcompinfo.udtInvManufFeatureDet.EnableStandardWastage And gcompinfo.EnableManufactureFeatures Then
+                            ListArray(ListCount) = ""
+                            ListCount = ListCount + 1
+                        End If
 
                         If ReportFilters(10) = "Y" Then
                             ListArray(ListCount) = ""
@@ -682,8 +686,10 @@ Partial Public Class JobWorkRepModule
                             End If
 
 
-                            ListArray(ListCount) = ""
-                            ListCount = ListCount + 1
+                            If gcompinfo.EnableProcessManagement Then
+                                ListArray(ListCount) = ""
+                                ListCount = ListCount + 1
+                            End If
 
                             ' Uses the same date-type switch as the issue rows.
                             If MainModule.gAppState.Comp_CompanyDateType = MainModule.COMPANY_DATE_TYPE_AD Then
@@ -764,6 +770,8 @@ Partial Public Class JobWorkRepModule
 
                             If Not IsDBNull(rs1.Fields("remarks").Value) Then
                                 ListArray(ListCount) = rs1.Fields("remarks").Value
+                            Else
+                                ListArray(ListCount) = ""
                             End If
                             ListCount = ListCount + 1
 
@@ -1213,6 +1221,9 @@ Partial Public Class JobWorkRepModule
                                     ListArray(ListCount) = ""
                                     ListCount = ListCount + 1
                                 End If
+                                For ij = ListCount To 40
+                                    ListArray(ij) = ""
+                                Next
 
                             End If
 
