@@ -605,6 +605,14 @@ Partial Public Class JobWorkRepModule
                         newitem = New System.Windows.Forms.ListViewItem(ArrItem)
                         newitem.Tag = "PendingfinishgoodsoutItemwise" & ";ONE;" & ";" & RcdReader.Fields("Iname").Value & ";" & ReportFilters(3) & ";" & ReportFilters(4) & ";" & ReportFilters(5) & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(8) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";"
                         MastList.Items.Add(newitem)
+                    Else
+                        If ReportFilters(9) = "All" Then
+                            Call AddPendingFGOutItemQty(MastList.Items(MastList.Items.Count - 1), Throw_Total_Footer, 1, RcdReader.Fields("mclqty").Value)
+                            Call AddPendingFGOutItemQty(MastList.Items(MastList.Items.Count - 1), Throw_Total_Footer, 3, RcdReader.Fields("aclqty").Value)
+                            Call AddPendingFGOutItemQty(MastList.Items(MastList.Items.Count - 1), Throw_Total_Footer, 5, RcdReader.Fields("sclqty").Value)
+                        ElseIf Not IsDBNull(RcdReader.Fields("pqty1").Value) Then
+                            Call AddPendingFGOutItemQty(MastList.Items(MastList.Items.Count - 1), Throw_Total_Footer, 1, RcdReader.Fields("clqty").Value)
+                        End If
                     End If
                     lkey = RcdReader.Fields("itemcode").Value
                 Else
@@ -882,7 +890,7 @@ Partial Public Class JobWorkRepModule
                             End If
                         End If
                         If ReportFilters(9) = "All" Then
-                            If (RcdReader.Fields("mpqty1").Value = 0 Or RcdReader.Fields("mpqty1").Value = RcdReader.Fields("mqty1").Value) Or (RcdReader.Fields("apqty1").Value = 0 Or RcdReader.Fields("apqty1").Value = RcdReader.Fields("aqty1").Value) Or (RcdReader.Fields("spqty1").Value = 0 Or RcdReader.Fields("spqty1").Value = RcdReader.Fields("sqty1").Value) Then
+                            If (PendingFGOutQtyOrZero(RcdReader.Fields("mpqty1").Value) = 0 Or PendingFGOutQtyOrZero(RcdReader.Fields("mpqty1").Value) = PendingFGOutQtyOrZero(RcdReader.Fields("mqty1").Value)) Or (PendingFGOutQtyOrZero(RcdReader.Fields("apqty1").Value) = 0 Or PendingFGOutQtyOrZero(RcdReader.Fields("apqty1").Value) = PendingFGOutQtyOrZero(RcdReader.Fields("aqty1").Value)) Or (PendingFGOutQtyOrZero(RcdReader.Fields("spqty1").Value) = 0 Or PendingFGOutQtyOrZero(RcdReader.Fields("spqty1").Value) = PendingFGOutQtyOrZero(RcdReader.Fields("sqty1").Value)) Then
                                 newitem.Tag = RcdReader.Fields("vchcode").Value & ";" & RcdReader.Fields("series").Value & ";" & RcdReader.Fields("vchtype").Value & ";"
                             Else
                                 newitem.Tag = "PendingfinishgoodsoutItemwiseParadet" & ";" & RcdReader.Fields("pname").Value & ";" & RcdReader.Fields("jobid").Value & ";" & RcdReader.Fields("Iname").Value & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(8) & ";" & ReportFilters(9) & ";" & RcdReader.Fields("rectype").Value & ";" & RcdReader.Fields("par1").Value & ";" & RcdReader.Fields("par2").Value & ";" & RcdReader.Fields("par3").Value & ";" & RcdReader.Fields("par4").Value & ";" & RcdReader.Fields("par5").Value & ";"
@@ -1131,7 +1139,7 @@ Partial Public Class JobWorkRepModule
                             End If
                         End If
                         If ReportFilters(9) = "All" Then
-                            If (RcdReader.Fields("mpqty1").Value = 0 Or RcdReader.Fields("mpqty1").Value = RcdReader.Fields("mqty1").Value) Or (RcdReader.Fields("apqty1").Value = 0 Or RcdReader.Fields("apqty1").Value = RcdReader.Fields("aqty1").Value) Or (RcdReader.Fields("spqty1").Value = 0 Or RcdReader.Fields("spqty1").Value = RcdReader.Fields("sqty1").Value) Then
+                            If (PendingFGOutQtyOrZero(RcdReader.Fields("mpqty1").Value) = 0 Or PendingFGOutQtyOrZero(RcdReader.Fields("mpqty1").Value) = PendingFGOutQtyOrZero(RcdReader.Fields("mqty1").Value)) Or (PendingFGOutQtyOrZero(RcdReader.Fields("apqty1").Value) = 0 Or PendingFGOutQtyOrZero(RcdReader.Fields("apqty1").Value) = PendingFGOutQtyOrZero(RcdReader.Fields("aqty1").Value)) Or (PendingFGOutQtyOrZero(RcdReader.Fields("spqty1").Value) = 0 Or PendingFGOutQtyOrZero(RcdReader.Fields("spqty1").Value) = PendingFGOutQtyOrZero(RcdReader.Fields("sqty1").Value)) Then
                                 newitem.Tag = RcdReader.Fields("vchcode").Value & ";" & RcdReader.Fields("series").Value & ";" & RcdReader.Fields("vchtype").Value & ";"
                             Else
                                 newitem.Tag = "PendingfinishgoodsoutItemwiseParadet" & ";" & RcdReader.Fields("pname").Value & ";" & RcdReader.Fields("jobid").Value & ";" & RcdReader.Fields("Iname").Value & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(8) & ";" & ReportFilters(9) & ";" & RcdReader.Fields("rectype").Value & ";" & RcdReader.Fields("par1").Value & ";" & RcdReader.Fields("par2").Value & ";" & RcdReader.Fields("par3").Value & ";" & RcdReader.Fields("par4").Value & ";" & RcdReader.Fields("par5").Value & ";"
@@ -1149,11 +1157,25 @@ Partial Public Class JobWorkRepModule
                 End If
                 RcdReader.MoveNext()
             End While
+            RcdReader.Close()
         End If
         objGlobal.tmpentercnt = True
         objGlobal.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
+    End Sub
+
+    Private Function PendingFGOutQtyOrZero(ByVal Value As Object) As Double
+        If IsDBNull(Value) Then Return 0
+        Return CDbl(Value)
+    End Function
+
+    Private Sub AddPendingFGOutItemQty(ByVal Row As System.Windows.Forms.ListViewItem, ByVal Throw_Total_Footer() As String, ByVal Col As Integer, ByVal Qty As Object)
+        If IsDBNull(Qty) Then Exit Sub
+        If Len(Trim(Row.SubItems(Col).Text)) = 0 Then Row.SubItems(Col).Text = "0"
+        Row.SubItems(Col).Text = GetDecimalString(CDbl(Row.SubItems(Col).Text) + CDbl(Qty), 2)
+        If Len(Trim(Throw_Total_Footer(Col))) = 0 Then Throw_Total_Footer(Col) = 0
+        Throw_Total_Footer(Col) = GetDecimalString(Throw_Total_Footer(Col) + CDbl(Qty), 2)
     End Sub
 
 End Class
