@@ -528,11 +528,13 @@ Partial Public Class JobWorkRepModule
                                 Else
                                     tmpArray(tmpMCnt) = Format(tmpRs.Fields("dated").Value, "dd-MM-yyyy")
                                 End If
+                            Else
+                                tmpArray(tmpMCnt) = ""
                             End If
                             tmpMCnt = tmpMCnt + 1
                             ' Adj. By joins the voucher type's short name and the trimmed voucher
                             ' number with " ; ", and stays blank when vchno is NULL.
-                            If IsDBNull(tmpRs.Fields("vchno").Value) = False Then tmpArray(tmpMCnt) = objMasterService.Vchtype2ShortName(tmpRs.Fields("vchtype").Value) & " ; " & Trim(tmpRs.Fields("vchno").Value)
+                            If IsDBNull(tmpRs.Fields("vchno").Value) = False Then tmpArray(tmpMCnt) = objMasterService.Vchtype2ShortName(tmpRs.Fields("vchtype").Value) & " ; " & Trim(tmpRs.Fields("vchno").Value) Else tmpArray(tmpMCnt) = ""
                             tmpMCnt = tmpMCnt + 1
                             Dim tmpadjQty As Double = 0
                             If IsDBNull(tmpRs.Fields("qty").Value) = False Then tmpadjQty = CalDecimalValue(tmpRs.Fields("qty").Value * -1, 2)
@@ -564,7 +566,7 @@ Partial Public Class JobWorkRepModule
                                 tmpMCnt = tmpMCnt + 1
                             End If
 
-                            If IsDBNull(tmpRs.Fields("remarks").Value) = False Then tmpArray(tmpMCnt) = tmpRs.Fields("remarks").Value
+                            If IsDBNull(tmpRs.Fields("remarks").Value) = False Then tmpArray(tmpMCnt) = tmpRs.Fields("remarks").Value Else tmpArray(tmpMCnt) = ""
                             tmpMCnt = tmpMCnt + 1
 
                             Call FillListView(MastList, tmpArray, 0, 1, 1, 1, RsMastGitems.Fields("masterCode2").Value)
