@@ -612,3 +612,19 @@ Public Class PartFOnAccountBatchTests
         Assert.Equal("|||||2.50|1.50|1.00", String.Join("|", Runner.Footer.Take(L.Columns.Count)))
     End Sub
 End Class
+
+''' <summary>Item wise bin wise stock (InvRepModule.loadItemWiseBinWise) on PartFCompany.</summary>
+Public Class PartFItemWiseBinWiseTests
+    Implements IClassFixture(Of PartFCompany)
+
+    Public Sub New(ByVal Fixture As PartFCompany)
+    End Sub
+
+    <Fact>
+    Public Sub WithoutTheMainQuantityTheLocationStaysUnderItsHeader()
+        ' The vouchers' lines by location, Shirt's alternate unit Box; no alternate quantity was entered.
+        Dim L = New ReportRunner().Run("InvRepModule", "loadItemWiseBinWise", 0, #6/30/2024#, 1, "ALL", 4, "ALL", 9, "Y", "MasterType", "ItemWiseBinWise", "Reptype", 0)
+        Assert.Equal("Item Name|Location|Unit|Alt. Qty", Columns(L))
+        Assert.Equal({"Shirt|Main Store|Box|0.00", "|Shop|Box|0.00", "Trouser|Main Store|Box|0.00", "|Shop|Box|0.00"}, Rows(L))
+    End Sub
+End Class
