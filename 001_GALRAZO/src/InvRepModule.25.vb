@@ -168,7 +168,7 @@ Partial Public Class InvRepModule
                 End If
                 LoopCounter = LoopCounter + 1 : Column_data(LoopCounter) = Trim(RSTemp.Fields("vchno").Value) : LoopCounter = LoopCounter + 1
                 If ReportFilters(7) = "Y" Then
-                    Column_data(LoopCounter) = RSTemp.Fields("location").Value : LoopCounter = LoopCounter + 1
+                    Column_data(LoopCounter) = Convert.ToString(RSTemp.Fields("location").Value) : LoopCounter = LoopCounter + 1
                 End If
                 Column_data(LoopCounter) = RSTemp.Fields("party_name").Value : LoopCounter = LoopCounter + 1
                 If ReportFilters(9) = "Y" Then
