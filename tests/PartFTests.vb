@@ -628,3 +628,30 @@ Public Class PartFItemWiseBinWiseTests
         Assert.Equal({"Shirt|Main Store|Box|0.00", "|Shop|Box|0.00", "Trouser|Main Store|Box|0.00", "|Shop|Box|0.00"}, Rows(L))
     End Sub
 End Class
+
+''' <summary>Inventory reports with an item column other than the name, or a unit other than the main, on PartFCompany.</summary>
+Public Class PartFOtherColumnsTests
+    Implements IClassFixture(Of PartFCompany)
+
+    Private ReadOnly Runner As New ReportRunner()
+
+    Public Sub New(ByVal Fixture As PartFCompany)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedMC = ""
+    End Sub
+
+    <Fact>
+    Public Sub EachRowOpensItsItemAndTheAmountsAreTotalled()
+        ' The location-wise detail in the alternate unit: Shirt's Main Store closing value is 11,905.42, as in the main unit.
+        Dim L = Runner.Run("InvRepModule", "loadStockStatusDetaileslocationwise", 0, "ALL", 3, "ALL", 6, #6/1/2024#, 7, #6/30/2024#, 8, "Name", 9, "ALL", 11, "Y", 14, "0", 16, "Alternate", "NewMasterType", "StockStatusDetailed")
+        Assert.Equal(4, L.Items.Count)
+        Assert.EndsWith("|11,905.42", Row(L, 0))
+        ' The last item of the columnar status opens its own ledger too.
+        L = Runner.Run("InvRepModule", "loadStockStatusColumnar", 0, "ALL", 3, #6/30/2024#, 5, "Name", 6, "Main")
+        Assert.StartsWith("StockLedgerItemWise;Trouser;ALL;", CStr(L.Items(1).Tag))
+        ' Supplier-wise by alias (none set): the item rows open Shirt and Trouser; amounts 13,728.45 + 10,000.00.
+        L = Runner.Run("InvRepModule", "loadClosingStockSupplierwise", 0, "ALL", 3, "ALL", 6, #6/30/2024#, 7, "Y", 9, "Alias", 10, "Y", 13, "Y")
+        Assert.Equal({"StockLedgerItemWise;Shirt;", "StockLedgerItemWise;Trouser;"}, L.Items.Cast(Of Windows.Forms.ListViewItem).Where(Function(I) CStr(I.Tag).StartsWith("Stock")).Select(Function(I) CStr(I.Tag).Substring(0, CStr(I.Tag).IndexOf(";ALL;") + 1)).ToArray())
+        Assert.Equal("23,728.45", Runner.Footer(6))
+    End Sub
+End Class
