@@ -655,7 +655,7 @@ Partial Public Class InvRepModule
                             resultArray(1) = "Amount"
                         End If
 
-                        If dsList("unit").Value = "0" Then
+                        If IsDBNull(dsList("unit").Value) OrElse dsList("unit").Value = "0" Then
                             resultArray(2) = ""
                         Else
                             resultArray(2) = dsList("unit").Value
@@ -752,7 +752,7 @@ Partial Public Class InvRepModule
                             End If
                         End If
 
-                        If dsList("unit").Value = "0" Then
+                        If IsDBNull(dsList("unit").Value) OrElse dsList("unit").Value = "0" Then
                             resultArray(2) = ""
                         Else
                             resultArray(2) = dsList("unit").Value
@@ -835,7 +835,7 @@ Partial Public Class InvRepModule
                             resultArray(1) = "Amount"
                         End If
 
-                        If dsList("unit").Value = "0" Then
+                        If IsDBNull(dsList("unit").Value) OrElse dsList("unit").Value = "0" Then
                             resultArray(2) = ""
                         Else
                             resultArray(2) = dsList("unit").Value
@@ -925,7 +925,7 @@ Partial Public Class InvRepModule
                             End If
 
                         End If
-                        If dsList("unit").Value = "0" Then
+                        If IsDBNull(dsList("unit").Value) OrElse dsList("unit").Value = "0" Then
                             resultArray(2) = ""
                         Else
                             resultArray(2) = dsList("unit").Value
