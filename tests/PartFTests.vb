@@ -655,3 +655,50 @@ Public Class PartFOtherColumnsTests
         Assert.Equal("23,728.45", Runner.Footer(6))
     End Sub
 End Class
+
+''' <summary>
+''' Reports on PartFCompany plus, saved through the item master, item Belt with no unit (opening 3
+''' in Main Store at 100), and through InventryVoucherUDT a physical stock taking PS/1 (20th: Shirt
+''' 2, Trouser 1) and a job work transfer JW/1 with Ram Traders (21st: Shirt 1 generated, Shirt 2
+''' and Trouser 1 consumed).
+''' </summary>
+Public Class PartFTestsItemWithoutUnitAndStockVouchers
+    Implements IClassFixture(Of PartFCompany)
+
+    Private ReadOnly Runner As New ReportRunner()
+    Private Shared ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
+
+    Public Sub New(ByVal Fixture As PartFCompany)
+        Dim Co As MastersFixture.MastersCompany = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedMC = ""
+        If Co.Code.ContainsKey("Belt") Then Return
+        Dim Itm As MasterConfig.udtMasterItem = MastersFixture.GarmentItem(Co, "Belt", 3, 100.0)
+        Itm.MainUnit = 0 : Itm.AltUnit = 0 : Itm.MainOpnBal = 300
+        Itm.OpnItm = {New MasterConfig.udtMasterOpnItem With {.MC = Co.Code("Main Store"), .MainQty = 3, .Amt = 300}}
+        Assert.Equal("Saved", Co.Config.SetItemMaster(Itm, "Admin"))
+        Co.Code("Belt") = Co.Config.AfterSaveMasterCode
+        VoucherFixture.SaveInv(Co, PSTK_VERIFICATION, "PS/1", #6/20/2024#, 0, 0, {New Object() {Co.Code("Shirt"), 2.0, 450.0}, New Object() {Co.Code("Trouser"), 1.0, 800.0}}, Nothing)
+        VoucherFixture.SaveInv(Co, JOB_WORK_TRANSFER, "JW/1", #6/21/2024#, Co.Code("Ram Traders"), 0, {New Object() {Co.Code("Shirt"), 1.0, 450.0}}, Nothing, 0,
+                               {New Object() {Co.Code("Shirt"), 2.0, 450.0}, New Object() {Co.Code("Trouser"), 1.0, 800.0}})
+    End Sub
+
+    <Fact>
+    Public Sub AnItemWithoutAUnitIsListedWithABlankUnit()
+        Assert.Equal("Belt||3.00|||||||||||||||3.00", Row(Runner.Run("InvRepModule", "loadTransactionSummary", 0, "ALL", 4, "Name", 5, F, 6, T, 7, "ALL"), 0))
+        Assert.Equal({"Belt|3.00|"}, Rows(Runner.Run("InvRepModule", "loadUnmovedItems", 0, F, 1, T, 2, "ALL", 5, "ALL", 8, "Name")))
+        ' All units: each item's Main, Alternate and Sub lines together; these lines have no alternate or sub unit.
+        Dim L = Runner.Run("InvRepModule", "loadMonthlySummaryHorizontal", 0, "ALL", 3, "ALL", 6, "June", 7, "June", 8, "Name", 9, "All")
+        Assert.Equal({"Shirt|Main|Pcs|10.00|29.00|11.00|28.00", "|Alternate||0.00|0.00|0.00|0.00", "|Sub||0.00|0.00|0.00|0.00"}, Rows(L).Take(3).ToArray())
+        Assert.Equal("Trouser|Main|Pcs|5.50|15.00|8.00|12.50", Row(L, 3))
+    End Sub
+
+    <Fact>
+    Public Sub StockVoucherRegistersKeepEachCellUnderItsColumn()
+        Assert.Equal({"20-06-2024|PS/1|Main Store|Item|Shirt|2.00|Pcs", "||||Trouser|1.00|Pcs"},
+                     Rows(Runner.Run("InvRepModule", "LoadPSTRegister", 0, "--All Series--", 1, F, 2, T, 3, "Y", 4, "Name")))
+        ' One row for each item of the voucher, Shirt's generated and consumed quantities on one.
+        Assert.Equal({"21-06-2024|JW/1|Shirt|Pcs|Main Store|Ram Traders|1.00|Ram Traders|2.00", "||Trouser|Pcs|Main Store|||Ram Traders|1.00"},
+                     Rows(Runner.Run("InvRepModule", "loadInvRegStdJobWorkTransferRegister", 0, "--All Series--", 1, F, 2, T, 3, "Name", 4, "Y")))
+    End Sub
+End Class
