@@ -702,6 +702,8 @@ Partial Public Class JobWorkRepModule
 
                             If Not IsDBNull(rs1.Fields("vchno").Value) Then
                                 ListArray(ListCount) = gMasterService.Vchtype2ShortName(CLng(rs1.Fields("vchtype").Value)) & " ; " & Trim((rs1.Fields("vchno").Value))
+                            Else
+                                ListArray(ListCount) = ""
                             End If
                             ListCount = ListCount + 1
 
