@@ -841,12 +841,14 @@ Partial Public Class JobWorkRepModule
                                 Else
                                     x(tmpsr) = Format(RsPidt.Fields("dated").Value, "dd-MM-yyyy")
                                 End If
+                            Else
+                                x(tmpsr) = ""
                             End If
                             tmpsr = tmpsr + 1
 
                             ' Adj. By shows the voucher type's short name followed by " ; " and
                             ' the voucher number.
-                            If Not IsDBNull(RsPidt.Fields("vchno").Value) Then x(tmpsr) = RsMaster1.Vchtype2ShortName(RsPidt.Fields("vchtype").Value) & " ; " & Trim(RsPidt.Fields("vchno").Value)
+                            If Not IsDBNull(RsPidt.Fields("vchno").Value) Then x(tmpsr) = RsMaster1.Vchtype2ShortName(RsPidt.Fields("vchtype").Value) & " ; " & Trim(RsPidt.Fields("vchno").Value) Else x(tmpsr) = ""
                             tmpsr = tmpsr + 1
 
                             Dim Jworder As Double
@@ -899,7 +901,7 @@ Partial Public Class JobWorkRepModule
                                 tmpsr = tmpsr + 1
                             End If
 
-                            If Not IsDBNull(RsPidt.Fields("remarks").Value) Then x(tmpsr) = RsPidt.Fields("remarks").Value
+                            If Not IsDBNull(RsPidt.Fields("remarks").Value) Then x(tmpsr) = RsPidt.Fields("remarks").Value Else x(tmpsr) = ""
                             tmpsr = tmpsr + 1
 
                             If ReportFilters.Item(19) = "Y" Then
