@@ -1348,6 +1348,9 @@ Partial Public Class JobWorkRepModule
                                     x(tmpsr) = ""
                                     tmpsr = tmpsr + 1
                                 End If
+                                For tmpi As Integer = tmpsr To 40
+                                    x(tmpi) = ""
+                                Next
                             End If
 
                             itm = New ListViewItem(x)
