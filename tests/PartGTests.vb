@@ -647,6 +647,22 @@ Public Class PartGTestsJobWork
         End Try
     End Sub
 
+    <Fact>
+    Public Sub PendingFGOutItemWiseTotalsEveryJobOfAnItem()
+        ' JW/2 sends out Shirts under two jobs, FG-1 (2) and FG-2 (3): the item's row shows both.
+        For Each R As Object() In {New Object() {"FG-1", 2}, New Object() {"FG-2", 3}}
+            AccountingVoucherUDT.RunParamQuery("INSERT INTO TrackFinishGoods (Srno, VchCode, JobId, Method, RecType, Dated, DueDated, VchType, PartyCode, ItemCode, V1) SELECT 1, VchCode, ?, 1, 11, Dated, Dated, VchType, ?, ?, ? FROM Tran1 WHERE VchNo = 'JW/2'",
+                New Object() {R(0), Co.Code("Shyam and Sons"), Co.Code("Shirt"), R(1)})
+        Next
+        Try
+            Dim List As Windows.Forms.ListView = Runner.Run("JobWorkRepModule", "loadPendingfinishgoodsoutItemwise", 0, "ALL", 3, "ALL", 6, F, 7, T, 8, "Name", 9, "Main", 10, "Dated", 11, "Y")
+            Assert.Equal({"Shirt|5.00|Pcs"}, Rows(List))
+            Assert.Equal("5.00", Runner.Footer(1))
+        Finally
+            Untrack()
+        End Try
+    End Sub
+
     Private Sub Tracking()
         For Each R As Object() In {New Object() {"MRN/2", 1, 201, 6, "T-6"}, New Object() {"PCR/1", 1, 202, 3, "T-3"}, New Object() {"JW/2", 2, 201, -2, ""}, New Object() {"RRI/1", 2, 202, -1, ""}}
             AccountingVoucherUDT.RunParamQuery("INSERT INTO TrackFinishGoods (Srno, VchCode, JobId, Method, Dated, DueDated, VchType, SeriesCode, PartyCode, ItemCode, V1, V4, RefCode, TrackID) " &
@@ -658,7 +674,7 @@ Public Class PartGTestsJobWork
     End Sub
 
     Private Sub Untrack()
-        DatabaseHandles.Connection2.Execute("DELETE FROM TrackFinishGoods WHERE JobId = 'FG-1'")
+        DatabaseHandles.Connection2.Execute("DELETE FROM TrackFinishGoods WHERE JobId IN ('FG-1', 'FG-2')")
         DatabaseHandles.Connection2.Execute("DELETE FROM FGParameterDetails WHERE TrackingID IN ('T-6', 'T-3')")
     End Sub
 End Class
