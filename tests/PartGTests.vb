@@ -663,6 +663,17 @@ Public Class PartGTestsJobWork
         End Try
     End Sub
 
+    <Fact>
+    Public Sub JobWorkOutStatementListsAnIssueWithNoDueDate()
+        DatabaseHandles.Connection2.Execute("UPDATE VchJobDetails SET DueDated = NULL WHERE VchNo = 'JW/2'")
+        Try
+            Dim List As Windows.Forms.ListView = Runner.Run("JobWorkRepModule", "loadJobWorkOutStatement", 0, "ALL", 3, "ALL", 6, F, 7, T, 8, "Name", 10, "Y", 11, "Y", 12, "N", 13, "N", 14, "Y", 15, "N", 16, "ALL", 19, "N")
+            Assert.Equal("19-06-2024|JW/2|J81||Shyam and Sons|Shirt|Pcs|5.00|3.00|2.00|450.00|900.00||||||", Row(List, 0))
+        Finally
+            DatabaseHandles.Connection2.Execute("UPDATE VchJobDetails SET DueDated = Dated WHERE VchNo = 'JW/2'")
+        End Try
+    End Sub
+
     Private Sub Tracking()
         For Each R As Object() In {New Object() {"MRN/2", 1, 201, 6, "T-6"}, New Object() {"PCR/1", 1, 202, 3, "T-3"}, New Object() {"JW/2", 2, 201, -2, ""}, New Object() {"RRI/1", 2, 202, -1, ""}}
             AccountingVoucherUDT.RunParamQuery("INSERT INTO TrackFinishGoods (Srno, VchCode, JobId, Method, Dated, DueDated, VchType, SeriesCode, PartyCode, ItemCode, V1, V4, RefCode, TrackID) " &
