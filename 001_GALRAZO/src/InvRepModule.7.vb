@@ -195,21 +195,21 @@ Partial Public Class InvRepModule
                     mQry = mQry & " and dated <=" & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & ""
                     mQry = mQry & "  ) as Amt1"
                 Else
-                    ' Under MC without the location split correlates the sums on bin and item
-                    ' only. The location limit comes only from the outer where clause.
-                    mQry = mQry & ",(select sum(v1) from masterbinitem as m4 where m4." & vchtypeall & " and m4.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m4.mastercode2=masterbinitem.mastercode2 and m4.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                    ' Under MC without the location split correlates the sums on location, bin and
+                    ' item, so each row carries only the chosen location's quantities.
+                    mQry = mQry & ",(select sum(v1) from masterbinitem as m4 where m4." & vchtypeall & " and m4.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m4.mastercode2=masterbinitem.mastercode2 and m4.mastercode1=masterbinitem.mastercode1 and m4.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     mQry = mQry & " and dated <=" & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & ""
                     mQry = mQry & "   ) as Mqty1"
-                    mQry = mQry & ",(select sum(v2) from masterbinitem as m5 where m5." & vchtypeall & " and m5.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m5.mastercode2=masterbinitem.mastercode2 and m5.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
+                    mQry = mQry & ",(select sum(v2) from masterbinitem as m5 where m5." & vchtypeall & " and m5.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m5.mastercode2=masterbinitem.mastercode2 and m5.mastercode1=masterbinitem.mastercode1 and m5.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
                     mQry = mQry & " and dated <=" & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & ""
                     mQry = mQry & "   ) as Aqty1"
-                    mQry = mQry & ",(select sum(v3) from masterbinitem as m6 where m6." & vchtypeall & " and m6.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m6.mastercode2=masterbinitem.mastercode2 and m6.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                    mQry = mQry & ",(select sum(v3) from masterbinitem as m6 where m6." & vchtypeall & " and m6.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m6.mastercode2=masterbinitem.mastercode2 and m6.mastercode1=masterbinitem.mastercode1 and m6.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     mQry = mQry & " and dated <=" & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & ""
                     mQry = mQry & "   ) as Sqty1"
                     mQry = mQry & ",(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as Munit"
                     mQry = mQry & ",(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as Aunit"
                     mQry = mQry & ",(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as Sunit"
-                    mQry = mQry & ",(select sum(v6) from masterbinitem as m7 where m7." & vchtypeall & " and m7.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m7.mastercode2=masterbinitem.mastercode2 and m7.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                    mQry = mQry & ",(select sum(v6) from masterbinitem as m7 where m7." & vchtypeall & " and m7.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m7.mastercode2=masterbinitem.mastercode2 and m7.mastercode1=masterbinitem.mastercode1 and m7.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     mQry = mQry & " and dated <=" & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & ""
                     mQry = mQry & "   ) as Amt1"
                 End If
@@ -233,22 +233,22 @@ Partial Public Class InvRepModule
                     mQry = mQry & " and dated <=" & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & ""
                     mQry = mQry & "  ) as Amt1"
                 Else
-                    ' With a single bin and no location split, the sums correlate on bin and item
-                    ' only. Only the outer where clause limits rows to the
-                    ' chosen bin.
-                    mQry = mQry & ",(select sum(v1) from masterbinitem as m4 where m4." & vchtypeall & " and m4.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m4.mastercode2=masterbinitem.mastercode2 and m4.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
+                    ' With a single bin and no location split, the sums correlate on location, bin
+                    ' and item, so each location row of the bin carries only that location's
+                    ' quantities.
+                    mQry = mQry & ",(select sum(v1) from masterbinitem as m4 where m4." & vchtypeall & " and m4.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m4.mastercode2=masterbinitem.mastercode2 and m4.mastercode1=masterbinitem.mastercode1 and m4.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
                     mQry = mQry & " and dated <=" & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & ""
                     mQry = mQry & "   ) as Mqty1"
-                    mQry = mQry & ",(select sum(v2) from masterbinitem as m5 where m5." & vchtypeall & " and m5.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m5.mastercode2=masterbinitem.mastercode2 and m5.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                    mQry = mQry & ",(select sum(v2) from masterbinitem as m5 where m5." & vchtypeall & " and m5.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m5.mastercode2=masterbinitem.mastercode2 and m5.mastercode1=masterbinitem.mastercode1 and m5.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     mQry = mQry & " and dated <=" & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & ""
                     mQry = mQry & "  ) as Aqty1"
-                    mQry = mQry & ",(select sum(v3) from masterbinitem as m6 where m6." & vchtypeall & " and m6.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m6.mastercode2=masterbinitem.mastercode2 and m6.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                    mQry = mQry & ",(select sum(v3) from masterbinitem as m6 where m6." & vchtypeall & " and m6.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m6.mastercode2=masterbinitem.mastercode2 and m6.mastercode1=masterbinitem.mastercode1 and m6.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     mQry = mQry & " and dated <=" & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & ""
                     mQry = mQry & "  ) as Sqty1"
                     mQry = mQry & ",(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as Munit"
                     mQry = mQry & ",(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as Aunit"
                     mQry = mQry & ",(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as Sunit"
-                    mQry = mQry & ",(select sum(v6) from masterbinitem as m7 where m7." & vchtypeall & " and m7.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m7.mastercode2=masterbinitem.mastercode2 and m7.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
+                    mQry = mQry & ",(select sum(v6) from masterbinitem as m7 where m7." & vchtypeall & " and m7.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m7.mastercode2=masterbinitem.mastercode2 and m7.mastercode1=masterbinitem.mastercode1 and m7.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
                     mQry = mQry & " and dated <=" & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & ""
                     mQry = mQry & "   ) as Amt1"
                 End If
@@ -500,7 +500,7 @@ Partial Public Class InvRepModule
                                         mRow = mRow + 1
                                     End If
                                     If ReportFilters.Item(10) = "Y" Then
-                                        TmpArr(mRow) = rsItem.Fields("IAunit").Value
+                                        TmpArr(mRow) = If(IsDBNull(rsItem.Fields("IAunit").Value), "", rsItem.Fields("IAunit").Value)
                                         mRow = mRow + 1
                                         TmpArr(mRow) = Qty2Str(rsItem.Fields("IAqty").Value, InvSettings.AltQtyDecimal)
                                         mRow = mRow + 1
@@ -510,7 +510,7 @@ Partial Public Class InvRepModule
                                         mRow = mRow + 1
                                     End If
                                     If ReportFilters.Item(11) = "Y" Then
-                                        TmpArr(mRow) = rsItem.Fields("ISunit").Value
+                                        TmpArr(mRow) = If(IsDBNull(rsItem.Fields("ISunit").Value), "", rsItem.Fields("ISunit").Value)
                                         mRow = mRow + 1
                                         TmpArr(mRow) = Qty2Str(rsItem.Fields("ISqty").Value, InvSettings.SubUnitDecimal)
                                         mRow = mRow + 1
@@ -572,7 +572,7 @@ Partial Public Class InvRepModule
                         mRow = mRow + 1
                     End If
                     If ReportFilters.Item(10) = "Y" Then
-                        TmpArr(mRow) = rsCust.Fields("Aunit").Value
+                        TmpArr(mRow) = If(IsDBNull(rsCust.Fields("Aunit").Value), "", rsCust.Fields("Aunit").Value)
                         mRow = mRow + 1
                         TmpArr(mRow) = Qty2Str(rsCust.Fields("Aqty").Value, InvSettings.AltQtyDecimal)
                         If Len(Trim(Throw_Total_Footer(mRow))) = 0 Then
@@ -586,9 +586,9 @@ Partial Public Class InvRepModule
                         mRow = mRow + 1
                     End If
                     If ReportFilters.Item(11) = "Y" Then
-                        TmpArr(mRow) = rsCust.Fields("Sunit").Value
+                        TmpArr(mRow) = If(IsDBNull(rsCust.Fields("Sunit").Value), "", rsCust.Fields("Sunit").Value)
                         mRow = mRow + 1
-                        TmpArr(mRow) = Qty2Str(rsCust.Fields("Sqty").Value, InvSettings.AltQtyDecimal)
+                        TmpArr(mRow) = Qty2Str(rsCust.Fields("Sqty").Value, InvSettings.SubUnitDecimal)
                         If Len(Trim(Throw_Total_Footer(mRow))) = 0 Then
                             Throw_Total_Footer(mRow) = 0
                         End If
@@ -622,7 +622,7 @@ Partial Public Class InvRepModule
 
                         mItemQry = mItemQry & ",sum(v1) as IMqty,sum(v2) as IAqty,sum(v3) as ISqty,"
                         mItemQry = mItemQry & "sum(v6) as IVqty"
-                        mItemQry = mItemQry & " from masterbinitem where " & vchtypeall & " and mastercode in(select code from master1 as m where m.mastertype=6) and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
+                        mItemQry = mItemQry & " from masterbinitem where " & vchtypeall & " and mastercode in(select code from master1 as m where m.mastertype=6) and vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
                         mItemQry = mItemQry & " and dated <=" & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & ""
                         mItemQry = mItemQry & " and mastercode1=" & rsCust.Fields("mastercode1").Value & " and mastercode2=" & rsCust.Fields("mastercode2").Value & " "
                         If ReportFilters.Item(1) = "ALL" Then
@@ -641,7 +641,6 @@ Partial Public Class InvRepModule
                         mItemQry = mItemQry & " ) as v order by Iname"
                         Dim rsItem As New ADODB.Recordset
                         rsItem = QueryExec.RunSqlQueryReturn(mItemQry, 1)
-                        llgStkReportItemI = 1
                         While rsItem.EOF = False
                             TmpArr(0) = ""
                             TmpArr(1) = ""
@@ -678,7 +677,7 @@ Partial Public Class InvRepModule
                                 mRow = mRow + 1
                             End If
                             If ReportFilters.Item(10) = "Y" Then
-                                TmpArr(mRow) = rsItem.Fields("IAunit").Value
+                                TmpArr(mRow) = If(IsDBNull(rsItem.Fields("IAunit").Value), "", rsItem.Fields("IAunit").Value)
                                 mRow = mRow + 1
                                 TmpArr(mRow) = Qty2Str(rsItem.Fields("IAqty").Value, InvSettings.AltQtyDecimal)
                                 mRow = mRow + 1
@@ -688,7 +687,7 @@ Partial Public Class InvRepModule
                                 mRow = mRow + 1
                             End If
                             If ReportFilters.Item(11) = "Y" Then
-                                TmpArr(mRow) = rsItem.Fields("ISunit").Value
+                                TmpArr(mRow) = If(IsDBNull(rsItem.Fields("ISunit").Value), "", rsItem.Fields("ISunit").Value)
                                 mRow = mRow + 1
                                 TmpArr(mRow) = Qty2Str(rsItem.Fields("ISqty").Value, InvSettings.SubUnitDecimal)
                                 mRow = mRow + 1
