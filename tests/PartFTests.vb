@@ -702,3 +702,47 @@ Public Class PartFTestsItemWithoutUnitAndStockVouchers
                      Rows(Runner.Run("InvRepModule", "loadInvRegStdJobWorkTransferRegister", 0, "--All Series--", 1, F, 2, T, 3, "Name", 4, "Y")))
     End Sub
 End Class
+
+''' <summary>
+''' Bin and group stock on PartFCompany plus bin Rack A holding Shirt of P/1, 6 in Main Store and
+''' 4 in Shop (at 450), put in as the bin screens outside this project keep them.
+''' </summary>
+Public Class PartFBinAndGroupStockTests
+    Implements IClassFixture(Of PartFCompany)
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly Runner As New ReportRunner()
+
+    Public Sub New(ByVal Fixture As PartFCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedMC = ""
+    End Sub
+
+    <Fact>
+    Public Sub EachLocationRowOfABinCarriesItsOwnStock()
+        DatabaseHandles.Connection2.Execute("INSERT INTO Master1 (Code, Name, PrintName, MasterType, ParentGrp) VALUES (99001, 'Rack A', 'Rack A', 130, 0)")
+        For Each B As Object() In {New Object() {"Main Store", 6}, New Object() {"Shop", 4}}
+            AccountingVoucherUDT.RunParamQuery("INSERT INTO MasterBinItem (VchCode, VchType, VchNo, Dated, MasterCode, MasterCode1, MasterCode2, V1, V2, V3, V6) VALUES (?, 2, 'P/1', #15-Jun-2024#, ?, ?, 99001, ?, 0, 0, ?)",
+                New Object() {Co.Code("P/1"), Co.Code("Shirt"), Co.Code(B(0)), B(1), B(1) * 450})
+        Next
+        ' Location column off: a row for each location of the bin, 6 and 4, 10 in all.
+        Dim L = Runner.Run("InvRepModule", "loadBinWiseItemWise", 0, #6/30/2024#, 1, "ALL", 4, "ALL", 9, "Y")
+        Assert.Equal({"Rack A|Pcs|6.00", "Rack A|Pcs|4.00"}, Rows(L))
+        Assert.Equal("10.00", Runner.Footer(2))
+    End Sub
+
+    <Fact>
+    Public Sub GroupStockFooterPriceIsTheTotalAmountOverTheTotalQuantity()
+        ' Garments 40.50 for 23,705.42; General none. 23,705.42 / 40.50 = 585.32.
+        Dim L = Runner.Run("InvRepModule", "loadStock_Status_Grouped", 0, "ALL", 2, "ALL", 5, #6/30/2024#, 6, "Name", 7, "Y", "Reptype", 0)
+        Assert.Equal({"Garments|40.50|585.32|23,705.42", "General|0.00|0.00|0.00"}, Rows(L))
+        Assert.Equal("|40.50|585.32|23,705.42", String.Join("|", Runner.Footer.Take(L.Columns.Count)))
+    End Sub
+
+    <Fact>
+    Public Sub PurchaseRegisterListsTheBatchesOfAPurchase()
+        Dim L = Runner.Run("InvRepModule", "loadInventoryALLRegisters", 0, "ALL", 3, "ALL", 5, "--All Series--", 6, #6/1/2024#, 7, #6/30/2024#, 8, "Name", 12, "Y", "MasterType", "InvRegStdPurchaseRegister")
+        Assert.Equal("|||B-1       20.00| ||", Row(L, 2))
+    End Sub
+End Class
