@@ -1366,11 +1366,11 @@ Partial Public Class InvRepModule
 
                 Dim parametertype As Object
                 Dim CmdItmParameter As String
-                If Core.MasterCfg.LoadItemGrpMaster(Core.MasterSvc.MasterCode2ParGrpCode(Core.MasterSvc.MasterName2Code(Rs.Fields.Item("mastercode1").Value, MasterType.Item, 0))).ParameterConfigType = MasterConfig.EnumGrpCategory.DefaultConfig Then
+                If Core.MasterCfg.LoadItemGrpMaster(Core.MasterSvc.MasterCode2ParGrpCode(Rs.Fields.Item("mastercode1").Value)).ParameterConfigType = MasterConfig.EnumGrpCategory.DefaultConfig Then
                     CmdItmParameter = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12  from parameterconfig where itemgrpcode in(-1)"
                 Else
                     CmdItmParameter = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12" &
-                " from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & Core.MasterSvc.MasterName2Code(Rs.Fields.Item("mastercode1").Value, MasterType.Item, 0) & ")"
+                " from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & Rs.Fields.Item("mastercode1").Value & ")"
                 End If
                 Dim RsItmParameter As New ADODB.Recordset
                 RsItmParameter = Core.QueryRunner.RunSqlQueryReturn(CmdItmParameter, 1)

@@ -1497,10 +1497,10 @@ Partial Public Class InvRepModule
                 Dim qry3 As String = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(-1)"
                 ' A group whose ParameterConfigType is 0 uses the parameterconfig rows with
                 ' itemgrpcode -1. Any other value uses the rows for the item's parent group.
-                If MasterItemGrp.LoadItemGrpMaster(MasterServiceObj.MasterCode2ParGrpCode(MasterServiceObj.MasterName2Code(RS1.Fields("mastercode1").Value, ListOfMasterType.Item, 0))).ParameterConfigType = 0 Then
+                If MasterItemGrp.LoadItemGrpMaster(MasterServiceObj.MasterCode2ParGrpCode(RS1.Fields("mastercode1").Value)).ParameterConfigType = 0 Then
                     qry3 = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(-1)"
                 Else
-                    qry3 = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterServiceObj.MasterName2Code(RS1.Fields("mastercode1").Value, ListOfMasterType.Item, 0) & ")"
+                    qry3 = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & RS1.Fields("mastercode1").Value & ")"
                 End If
                 RS3 = New Recordset
                 RS3 = QryExecuteObj.RunSqlQueryReturn(qry3, 1)

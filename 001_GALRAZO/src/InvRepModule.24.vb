@@ -984,7 +984,7 @@ Partial Public Class InvRepModule
                     ' If the item's group has ParameterConfigType 0, the shared configuration
                     ' stored under itemgrpcode -1 is used. Otherwise the configuration of the
                     ' item's parent group is used.
-                    strSQLQuery = If(mcf.LoadItemGrpMaster(ClsMainDb.MasterCode2ParGrpCode(ClsMainDb.MasterName2Code(rsReport.Fields("mastercode1").Value, 6, 0))).ParameterConfigType = 0, "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(-1)", "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & ClsMainDb.MasterName2Code(rsReport.Fields("mastercode1").Value, 6, 0) & ")")
+                    strSQLQuery = If(mcf.LoadItemGrpMaster(ClsMainDb.MasterCode2ParGrpCode(rsReport.Fields("mastercode1").Value)).ParameterConfigType = 0, "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(-1)", "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rsReport.Fields("mastercode1").Value & ")")
                     Dim rstmp As ADODB.Recordset, n As Object
 
                     rstmp = New ADODB.Recordset

@@ -1239,7 +1239,7 @@ Partial Public Class InvRepModule
                 ' row per parameter detail line. The name row and the detail rows place their
                 ' cells by numberofParameter, not by CountColumn.
                 If ReportFilters(7) = "Y" Then
-                    Dim udtMasterItemGrp As MasterConfig.udtMasterItemGrp = MasterConfigSvc.LoadItemGrpMaster(MasterSvc.MasterCode2ParGrpCode(MasterSvc.MasterName2Code(qitem.Fields("mastercode1").Value, 6, 0)))
+                    Dim udtMasterItemGrp As MasterConfig.udtMasterItemGrp = MasterConfigSvc.LoadItemGrpMaster(MasterSvc.MasterCode2ParGrpCode(qitem.Fields("mastercode1").Value))
                     Dim strSQL1 As String
                     ' With ParameterConfigType 0, the parameter names come from the
                     ' parameterconfig row stored under itemgrpcode -1. Otherwise they come from
@@ -1247,7 +1247,7 @@ Partial Public Class InvRepModule
                     If udtMasterItemGrp.ParameterConfigType = 0 Then
                         strSQL1 = "select numberofparameter,p1,p2,p3,p4,p5,P6,P7,P8,P9,P10,P11,P12 from parameterconfig where itemgrpcode in(-1)"
                     Else
-                        strSQL1 = "select numberofparameter,p1,p2,p3,p4,p5,P6,P7,P8,P9,P10,P11,P12 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterSvc.MasterName2Code(qitem.Fields("mastercode1").Value, 6, 0) & ")"
+                        strSQL1 = "select numberofparameter,p1,p2,p3,p4,p5,P6,P7,P8,P9,P10,P11,P12 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & qitem.Fields("mastercode1").Value & ")"
                     End If
 
                     Dim q1 As ADODB.Recordset = New ADODB.Recordset
