@@ -412,14 +412,14 @@ Partial Public Class MixReport
 
 
                 If ReportFilters(10) = "Y" Then
-                    Dim udtMasterItemGrp As MasterConfig.udtMasterItemGrp = gMasterConfig.LoadItemGrpMaster(gMasterService.MasterCode2ParGrpCode(gMasterService.MasterName2Code(RsList.Fields("mastercode1").Value, 6, 0)))
+                    Dim udtMasterItemGrp As MasterConfig.udtMasterItemGrp = gMasterConfig.LoadItemGrpMaster(gMasterService.MasterCode2ParGrpCode(RsList.Fields("mastercode1").Value))
                     Dim strParameterConfig As String
                     ' ParameterConfigType 0 reads the configuration stored under itemgrpcode -1.
                     ' Any other value reads the configuration of the item's parent group.
                     If udtMasterItemGrp.ParameterConfigType = 0 Then
                         strParameterConfig = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
-                        strParameterConfig = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & gMasterService.MasterName2Code(RsList.Fields("mastercode1").Value, 6, 0) & ")"
+                        strParameterConfig = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & RsList.Fields("mastercode1").Value & ")"
                     End If
                     Dim NoofparameterRS As New ADODB.Recordset
                     NoofparameterRS = cnnVOUCHER.RunSqlQueryReturn(strParameterConfig, 1)

@@ -505,11 +505,11 @@ Partial Public Class MixReport
                     Dim jkmv As ADODB.Recordset
                     Dim jl As Object
                     Dim ckpin As MasterConfig.udtMasterItemGrp
-                    ckpin = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(RsTmp1.Fields.Item("mastercode1").Value, 6, 0)))
+                    ckpin = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(RsTmp1.Fields.Item("mastercode1").Value))
                     If ckpin.ParameterConfigType = 0 Then
                         Qry = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
-                        Qry = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & objMasterService.MasterName2Code(RsTmp1.Fields.Item("mastercode1").Value, 6, 0) & ")"
+                        Qry = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & RsTmp1.Fields.Item("mastercode1").Value & ")"
                     End If
                     parano1 = New Recordset
                     parano1 = objExecuteQuery.RunSqlQueryReturn(Qry, 1)
