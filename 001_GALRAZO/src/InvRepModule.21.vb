@@ -238,7 +238,6 @@ Partial Public Class InvRepModule
 
             Dim RS As New Recordset
             RS = gExecuteQuery.RunSqlQueryReturn(sql, 1)
-            ProgressCounter = 1
 
             While RS.EOF = False
                 Dlyvchcode1(0) = ""
@@ -296,7 +295,6 @@ Partial Public Class InvRepModule
 
                 Dim RS1 As New Recordset
                 RS1 = gExecuteQuery.RunSqlQueryReturn(Mysql, 1)
-                ProgressCounter = 1
                 While RS1.EOF = False
                     balval = udtVouchers.ItemCostingValue(udtVouchers.MasterName2Code(ReportFilters(0), 6, 0), CLng(RS.Fields("mastercode2").Value), CDate(ReportFilters(2)))
                     RS1.MoveNext()
@@ -486,7 +484,6 @@ Partial Public Class InvRepModule
                     Dim str As String = "select serialno,vchtype,mrp,saleprice1 from itemserialnumer where itemcode=" & udtVouchers.MasterName2Code(ReportFilters(0), 6, 0) & " and vchtype=" & RS.Fields("vchtype").Value & " and vchcode=" & RS.Fields("vchcode").Value & " and PostApprovalStatus <> 0 "
                     str = str & "  and dated>= " & FormatSqlDate(CDate(ReportFilters(1)), 0, False) & " and dated<=" & FormatSqlDate(CDate(ReportFilters(2)), 0, False) & ""
                     rssr = gExecuteQuery.RunSqlQueryReturn(str, 1)
-                    ProgressCounter = 1
 
                     While rssr.EOF = False
                         If rssr.Fields("vchtype").Value <> 0 Then

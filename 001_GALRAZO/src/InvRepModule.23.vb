@@ -1195,7 +1195,6 @@ Partial Public Class InvRepModule
                 RS2 = New Recordset
                 RS2 = QryExecuteObj.RunSqlQueryReturn(qry2, 1)
 
-                RecordCounter = 1
 
                 ' The green heading row is added only when the serial query returns at least one
                 ' row. The detail rows follow in chocolate, directly under the item line.
@@ -1350,7 +1349,6 @@ Partial Public Class InvRepModule
                 RS2 = New Recordset
                 RS2 = QryExecuteObj.RunSqlQueryReturn(qry2, 1)
 
-                RecordCounter = 1
 
                 If RS2.RecordCount > 0 Then
 
@@ -1744,7 +1742,6 @@ Partial Public Class InvRepModule
                 RS2 = New Recordset
                 RS2 = QryExecuteObj.RunSqlQueryReturn(qry2, 1)
 
-                RecordCounter = 1
 
                 If RS2.RecordCount > 0 Then
 

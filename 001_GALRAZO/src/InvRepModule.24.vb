@@ -804,7 +804,6 @@ Partial Public Class InvRepModule
                     strSQLQuery = "select serialno,vchtype,mainqty,v3 from itemserialnumer where itemcode=" & rsReport.Fields("mastercode1").Value & " and vchtype=" & 3 & " and vchcode=" & rsReport.Fields("vchcode").Value & " "
                     rsChild = New ADODB.Recordset
                     rsChild = RsCommon.RunSqlQueryReturn(strSQLQuery, 1)
-                    recCnt = 1
 
                     ' The heading row is added only when at least one serial exists, so items
                     ' without serials get no empty heading.
@@ -899,7 +898,6 @@ Partial Public Class InvRepModule
                     strSQLQuery = "select batchno,vchtype,mainqty,v3 from batchdetails where mastercode2=" & rsReport.Fields("mastercode1").Value & " and vchtype=" & 3 & " and vchcode=" & rsReport.Fields("vchcode").Value & " and itemsrno =  " & rsReport.Fields("srno").Value & "  and dated >= " & FInstr.FormatDate(CDate(ReportFilters(6)), 0, False) & "  and dated <= " & FInstr.FormatDate(CDate(ReportFilters(7)), 0, False) & "  "
                     rsChild = New ADODB.Recordset
                     rsChild = RsCommon.RunSqlQueryReturn(strSQLQuery, 1)
-                    recCnt = 1
 
                     ' As with serials, the heading appears only when at least one batch row
                     ' exists.
@@ -1153,7 +1151,6 @@ Partial Public Class InvRepModule
 
                     rsChild = New ADODB.Recordset
                     rsChild = RsCommon.RunSqlQueryReturn(strSQLQuery, 1)
-                    recCnt = 1
 
                     ' The heading appears only when at least one MRP row exists.
                     If rsChild.RecordCount > 0 Then

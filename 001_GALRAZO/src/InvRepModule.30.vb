@@ -1040,7 +1040,6 @@ Partial Public Class InvRepModule
                     Dim q1 As ADODB.Recordset = New ADODB.Recordset
 
                     q1 = QueryExecutor.RunSqlQueryReturn(strSQL1, 1)
-                    ProgressCounter = 1
                     If q1.RecordCount > 0 Then
                         t(0) = ""
                         t(1) = ""
@@ -1147,7 +1146,6 @@ Partial Public Class InvRepModule
                     Dim q1 As ADODB.Recordset = New ADODB.Recordset
 
                     q1 = QueryExecutor.RunSqlQueryReturn(strSQL1, 1)
-                    ProgressCounter = 1
                     If q1.RecordCount > 0 Then
                         t(0) = ""
                         t(1) = ""
@@ -1638,7 +1636,6 @@ Partial Public Class InvRepModule
                     Dim q1 As ADODB.Recordset = New ADODB.Recordset
 
                     q1 = QueryExecutor.RunSqlQueryReturn(strSQL1, 1)
-                    ProgressCounter = 1
                     If q1.RecordCount > 0 Then
                         t(0) = ""
                         t(1) = ""
