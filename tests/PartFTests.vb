@@ -746,3 +746,31 @@ Public Class PartFBinAndGroupStockTests
         Assert.Equal("|||B-1       20.00| ||", Row(L, 2))
     End Sub
 End Class
+
+''' <summary>The stock journal register of all series with location, price and the 20 optional fields on, on PartFCompany.</summary>
+Public Class PartFStockJournalOptionalFieldsTests
+    Implements IClassFixture(Of PartFCompany)
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartFCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    <Fact>
+    Public Sub EveryColumnOnListsTheJournal()
+        ' SJ/1's other information (kept by the voucher screen), Op20 "Rack 7".
+        DatabaseHandles.Connection2.Execute("INSERT INTO VchOtherInfo (Vchcode, Op20) VALUES (" & Co.Code("SJ/1") & ", 'Rack 7')")
+        Try
+            ' 4 fixed + location + 2 quantities + price and amount + 20 optional fields = 29 columns.
+            Dim L = New ReportRunner().Run("InvRepModule", "loadInvRegStdStockJournalRegister", 0, "--All Series--", 1, #6/1/2024#, 2, #6/30/2024#, 3, "Name", 4, "Y", 5, "Y", 10, "Y", "MasterType", "InvRegStdStockJournalRegister", "Reptype", 0)
+            Assert.Equal(29, L.Columns.Count)
+            Assert.StartsWith("19-06-2024|SJ/1|Shirt|Pcs|Main Store|1.00||1,600.00|1,600.00|", Row(L, 0))
+            ' The optional fields show on the consumed line: Trouser 2 at 800 = 1,600.
+            Assert.Equal("||Trouser|Pcs|Main Store||2.00|800.00|1,600.00" & New String("|"c, 20) & "Rack 7", Row(L, 1))
+        Finally
+            DatabaseHandles.Connection2.Execute("DELETE FROM VchOtherInfo")
+        End Try
+    End Sub
+End Class
