@@ -96,4 +96,16 @@ Public Class CompanyTests
         Assert.Equal("2071-09-17", rs.Fields("NepaliDate").Value)
         rs.Close()
     End Sub
+
+    <Fact>
+    Public Sub AccDatabaseWithNoModelSetMakesMaster3()
+        Try
+            CompanyFixture.SetDataDir(CompanyFile.NewFolder())
+            Microsoft.Win32.Registry.CurrentUser.CreateSubKey("DollarERP").DeleteValue("StringModel", False)
+            Assert.True(New CreateCompDB().ACCDatabase("2024"))
+            Assert.Equal(0, Count(DatabaseHandles.Connection2, "Master3"))
+        Finally
+            Company.Activate()
+        End Try
+    End Sub
 End Class
