@@ -597,6 +597,20 @@ Public Class PartHTests
         Assert.Equal("21-06-2024|R/1|Ram Traders|4,040.00", Row(List, 0))
         Assert.Equal(0, Run("TDSTCSRepModule", "loadRecieptsEligibleForTCS3", 0, F, 1, T, 2, "Shyam and Sons").Items.Count)
     End Sub
+
+    <Fact>
+    Public Sub ASuppliersCreditNoteKeepsItsTaxRateInTheReconciliation()
+        ' The supplier's credit note CN/1 (type C): 800 taxable at 12%, its amounts turned negative as the books' notes are.
+        DatabaseHandles.Connection2.Execute("INSERT INTO GST2ASummary (RecType, GSTIN, Dated, VchNo, Type, TotalAmt) VALUES (1, '07AAACR1234A1Z5', #20-Jun-2024#, 'CN/1', 'C', 0)")
+        DatabaseHandles.Connection2.Execute("INSERT INTO GST2ASummary (RecType, GSTIN, Dated, VchNo, TotalAmt, TaxableAmt, TaxRate, CGST, SGST) VALUES (2, '07AAACR1234A1Z5', #20-Jun-2024#, 'CN/1', 896, 800, 12, 48, 48)")
+        Try
+            Run("GSTRepModule", "loadReconcileGSTR2APartyWiseDetail", 0, "N", 2, F, 3, T, 6, "V", 9, "V")
+            Dim rs As ADODB.Recordset = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn("SELECT T3, V2, V3, V4 FROM ReportLoadData WHERE T2 = 'CN/1'", 1)
+            Assert.Equal("CDRN -896 12 -800", rs!T3.Value & " " & rs!V2.Value & " " & rs!V3.Value & " " & rs!V4.Value)
+        Finally
+            DatabaseHandles.Connection2.Execute("DELETE FROM GST2ASummary WHERE VchNo = 'CN/1'")
+        End Try
+    End Sub
 End Class
 
 ''' <summary>
