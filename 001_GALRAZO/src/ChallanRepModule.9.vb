@@ -147,7 +147,7 @@ Partial Public Class ChallanRepModule
         ' Rows of one voucher stay adjacent, and the header blanking below relies on that.
         ' Blanking compares VchCode with the previous row, so two separate runs of the same
         ' voucher would each show a header.
-        SqlQry = SqlQry & " order by VchNo,ItemSrNo "
+        SqlQry = SqlQry & " order by VR.Dated, VR.VchNo, VR.VchCode, VR.ItemSrNo "
 
         MRec = QueryExec.RunSqlQueryReturn(SqlQry, 1)
 
@@ -195,7 +195,7 @@ Partial Public Class ChallanRepModule
             items = items + 1
 
             If ReportFilters.Item(7) = "Y" Then
-                ItemArray(items) = MRec.Fields("Mc_name").Value
+                If Not IsDBNull(MRec.Fields("Mc_name").Value) Then ItemArray(items) = MRec.Fields("Mc_name").Value
                 items = items + 1
             End If
 
@@ -277,20 +277,20 @@ Partial Public Class ChallanRepModule
             End If
             ItemArray(items) = fgShowQty(MRec.Fields("qty").Value, con.QtyDecimal)
             ' Footer totals are indexed by column position. An empty slot starts from 0, and every
-            ' running total is rounded to the currency decimal places, including quantity totals.
+            ' quantity total is rounded to the quantity decimal places, the amount total to the currency ones.
             If Len(Trim(Throw_Total_Footer(items))) = 0 Then Throw_Total_Footer(items) = 0
-            Throw_Total_Footer(items) = funcGetCurrency(CDbl(Throw_Total_Footer(items)) + CDbl(MRec.Fields("qty").Value), CompanyInfo.CurrencyDecimalPlace)
+            Throw_Total_Footer(items) = funcGetCurrency(CDbl(Throw_Total_Footer(items)) + CDbl(MRec.Fields("qty").Value), con.QtyDecimal)
             items = items + 1
 
             ' The adjustment is negated for display and for its total, so the -4 above shows as 4.
             ItemArray(items) = fgShowQty(MRec.Fields("Adj_qty").Value * -1, con.QtyDecimal)
             If Len(Trim(Throw_Total_Footer(items))) = 0 Then Throw_Total_Footer(items) = 0
-            Throw_Total_Footer(items) = funcGetCurrency(CDbl(Throw_Total_Footer(items)) + CDbl(MRec.Fields("Adj_qty").Value) * -1, CompanyInfo.CurrencyDecimalPlace)
+            Throw_Total_Footer(items) = funcGetCurrency(CDbl(Throw_Total_Footer(items)) + CDbl(MRec.Fields("Adj_qty").Value) * -1, con.QtyDecimal)
             items = items + 1
 
             ItemArray(items) = fgShowQty(MRec.Fields("Pending").Value, con.QtyDecimal)
             If Len(Trim(Throw_Total_Footer(items))) = 0 Then Throw_Total_Footer(items) = 0
-            Throw_Total_Footer(items) = funcGetCurrency(CDbl(Throw_Total_Footer(items)) + CDbl(MRec.Fields("Pending").Value), CompanyInfo.CurrencyDecimalPlace)
+            Throw_Total_Footer(items) = funcGetCurrency(CDbl(Throw_Total_Footer(items)) + CDbl(MRec.Fields("Pending").Value), con.QtyDecimal)
             items = items + 1
 
             ItemArray(items) = MRec.Fields("unit_name").Value
@@ -318,6 +318,7 @@ Partial Public Class ChallanRepModule
         ' FooterCol receives the accumulated totals and its result replaces the footer array.
         Throw_Total_Footer = FooterCol(MastList, Throw_Total_Footer)
 10:     MastList.EndUpdate()
+        If Not MRec Is Nothing AndAlso MRec.State = ObjectStateEnum.adStateOpen Then MRec.Close()
         RptState.tmpentercnt = True
         RptState.reportAbort = True
         PrgressBar.Visible = False
