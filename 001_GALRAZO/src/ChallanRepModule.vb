@@ -312,7 +312,7 @@ Partial Public Class ChallanRepModule
 
                 SourceMC = IIf(IsDBNull(rsCompany.Fields("sourcemc").Value), "", rsCompany.Fields("sourcemc").Value)
 
-                If TargetMC <> rsCompany.Fields("Targetmc").Value Then
+                If TargetMC <> IIf(IsDBNull(rsCompany.Fields("Targetmc").Value), "", rsCompany.Fields("Targetmc").Value) Then
                     If Not IsDBNull(rsCompany.Fields("Targetmc").Value) Then aryitem(count) = rsCompany.Fields("Targetmc").Value
                     count = count + 1
                 Else
@@ -320,7 +320,7 @@ Partial Public Class ChallanRepModule
                     count = count + 1
                 End If
 
-                TargetMC = rsCompany.Fields("Targetmc").Value
+                TargetMC = IIf(IsDBNull(rsCompany.Fields("Targetmc").Value), "", rsCompany.Fields("Targetmc").Value)
 
                 If Not IsDBNull(rsCompany.Fields("iname").Value) Then aryitem(count) = rsCompany.Fields("iname").Value
                 count = count + 1
