@@ -208,7 +208,7 @@ Partial Public Class ChallanRepModule
 
         ' Ordering by voucher number and item serial keeps a voucher's items together. The
         ' LastCode check relies on this to print date, number and party once per voucher.
-        DeliveryRentIn = DeliveryRentIn & " order by VchNo, ItemSrNo "
+        DeliveryRentIn = DeliveryRentIn & " order by VR.Dated, VR.VchNo, VR.VchCode, VR.ItemSrNo "
 
         vch_list = exe.RunSqlQueryReturn(DeliveryRentIn, 1)
 
@@ -259,7 +259,7 @@ Partial Public Class ChallanRepModule
             I1 = I1 + 1
 
             If ReportFilters.Item(7) = "Y" Then
-                Values(I1) = vch_list.Fields("Mc_name").Value
+                If Not IsDBNull(vch_list.Fields("Mc_name").Value) Then Values(I1) = vch_list.Fields("Mc_name").Value
                 I1 = I1 + 1
             End If
             If ReportFilters.Item(9) = "Y" Then
@@ -314,19 +314,19 @@ Partial Public Class ChallanRepModule
             End If
             Values(I1) = FormatQty(vch_list.Fields("qty").Value, InvConfig.QtyDecimal)
             ' An empty footer slot is seeded with 0 before the add. Each running total is stored
-            ' back as a string rounded to the currency decimal places.
+            ' back as a string, a quantity rounded to the quantity decimal places, the amount to the currency ones.
             If VB.Len(VB.Trim(Throw_Total_Footer(I1))) = 0 Then Throw_Total_Footer(I1) = 0
-            Throw_Total_Footer(I1) = FormatAmount(CDbl(Throw_Total_Footer(I1)) + CDbl(vch_list.Fields("qty").Value), DefaultInfoSettings.CurrencyDecimalPlace)
+            Throw_Total_Footer(I1) = FormatAmount(CDbl(Throw_Total_Footer(I1)) + CDbl(vch_list.Fields("qty").Value), InvConfig.QtyDecimal)
             I1 = I1 + 1
             ' The adjustment is shown and totalled with its sign flipped. A raw AdjQty of -4
             ' appears as 4.
             Values(I1) = FormatQty(vch_list.Fields("Adj_qty").Value * -1, InvConfig.QtyDecimal)
             If VB.Len(VB.Trim(Throw_Total_Footer(I1))) = 0 Then Throw_Total_Footer(I1) = 0
-            Throw_Total_Footer(I1) = FormatAmount(CDbl(Throw_Total_Footer(I1)) + CDbl(vch_list.Fields("Adj_qty").Value) * -1#, DefaultInfoSettings.CurrencyDecimalPlace)
+            Throw_Total_Footer(I1) = FormatAmount(CDbl(Throw_Total_Footer(I1)) + CDbl(vch_list.Fields("Adj_qty").Value) * -1#, InvConfig.QtyDecimal)
             I1 = I1 + 1
             Values(I1) = FormatQty(vch_list.Fields("Pending").Value, InvConfig.QtyDecimal)
             If VB.Len(VB.Trim(Throw_Total_Footer(I1))) = 0 Then Throw_Total_Footer(I1) = 0
-            Throw_Total_Footer(I1) = FormatAmount(CDbl(Throw_Total_Footer(I1)) + CDbl(vch_list.Fields("Pending").Value), DefaultInfoSettings.CurrencyDecimalPlace)
+            Throw_Total_Footer(I1) = FormatAmount(CDbl(Throw_Total_Footer(I1)) + CDbl(vch_list.Fields("Pending").Value), InvConfig.QtyDecimal)
             I1 = I1 + 1
             Values(I1) = vch_list.Fields("unit_name").Value
             I1 = I1 + 1
