@@ -243,7 +243,7 @@ Partial Public Class ChallanRepModule
 			End If
 			If ReportFilters.Item(6) = "Y" Then
 				
-				PRTLine(RowCnt) = RS.Fields("Mc_name").Value
+				If Not IsDBNull(RS.Fields("Mc_name").Value) Then PRTLine(RowCnt) = RS.Fields("Mc_name").Value
 				RowCnt = RowCnt + 1
 				
 			End If

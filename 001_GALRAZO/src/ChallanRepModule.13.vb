@@ -329,7 +329,7 @@ Partial Public Class ChallanRepModule
 
             If ReportFilters(6) = "Y" Then
 
-                Tmpstr(Cnt) = RsTmp.Fields("Mc_name").Value
+                If Not IsDBNull(RsTmp.Fields("Mc_name").Value) Then Tmpstr(Cnt) = RsTmp.Fields("Mc_name").Value
                 Cnt = Cnt + 1
             End If
 
