@@ -1182,3 +1182,62 @@ Public Class PartGTestsRgpOverTaken
         Assert.Equal({"4.00", "", "5,400.00"}, {Runner.Footer(7), Runner.Footer(8), Runner.Footer(10)})
     End Sub
 End Class
+
+''' <summary>
+''' Challan reports on GReportsCompany: a company with six item parameters, the job worker's
+''' ledger from a date after his issue and return, and lines kept without a material centre.
+''' </summary>
+Public Class PartGTestsChallanMends
+    Implements IClassFixture(Of GReportsCompany)
+
+    Private ReadOnly Fixture As GReportsCompany
+    Private ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
+    Private ReadOnly Runner As New ReportRunner()
+
+    Public Sub New(ByVal Fixture As GReportsCompany)
+        Me.Fixture = Fixture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    <Fact>
+    Public Sub MaterialReceiptStatementTakesSixParameters()
+        Dim Inv As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Try
+            AppGlobals.InventorySettings.udtInvParameterDet.NumberofParameter = 6
+            Dim List As Windows.Forms.ListView = Runner.Run("ChallanRepModule", "loadMaterialReceiptNoteStatement", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y", 8, "Y", 9, "Y")
+            Assert.Equal("11-06-2024|MRN/2|Shyam and Sons|Shirt|Main Store|||||||6.00|5.00|1.00|Pcs|2,700.00|2,700.00", Row(List, 0))
+        Finally
+            AppGlobals.InventorySettings = Inv
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PartyItemJobLedgerOpensWithWhatIsStillOut()
+        ' JW/2 issued 5 Shirt on 19-Jun and JR/2 brought 3 back on 25-Jun: 2 are out on 26-Jun,
+        ' and over June the Balance total is that closing 2, not 5 + 2.
+        Runner.Run("ChallanRepModule", "loadPartyItemJobLeg", 0, "Shyam and Sons", 1, "Shirt", 2, #6/26/2024#, 3, T, 4, "Y")
+        Assert.Equal("Opening Balance : 2.00", Runner.Labels("Lbl_Header5").Text)
+        Runner.Run("ChallanRepModule", "loadPartyItemJobLeg", 0, "Shyam and Sons", 1, "Shirt", 2, F, 3, T, 4, "Y")
+        Assert.Equal("2.00", Runner.Footer(7))
+    End Sub
+
+    <Fact>
+    Public Sub ChallanReportsShowALineWithoutAMaterialCentre()
+        ' RO/2 rents 3 Shirt at 100 out to Ram Traders, RI/2 rents 4 Trouser at 50 in from Shyam and
+        ' Sons and NG/2 issues 2 Shirt at 450 to Ram Traders, none from a material centre.
+        Dim Co As MastersFixture.MastersCompany = Fixture.Co
+        For Each V As Object() In {New Object() {MATERIAL_ISSUE, "RO/2", "Ram Traders", 64, "Shirt", 3.0, 100.0}, New Object() {MATERIAL_RECEIPT, "RI/2", "Shyam and Sons", 66, "Trouser", 4.0, 50.0}, New Object() {MATERIAL_ISSUE, "NG/2", "Ram Traders", 5, "Shirt", 2.0, 450.0}}
+            Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, V(0), V(1), #6/23/2024#, Co.Code(V(2)), 0, {New Object() {Co.Code(V(4)), V(5), V(6)}}, Nothing)
+            H.MatIssRecType = V(3) : H.MatCent = 0 : H.GridInfo(0).MatCentCode = 0 : H.GridInfo(0).udtVchItemMCBinRef(0).MCCode = 0
+            Call New InventryVoucherUDT().SaveInvVoucher(H, V(0), Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        Next
+        Fixture.Ref(131, 64, 1, "RO/2", Co.Code("Shirt"), 3, 300) : Fixture.Ref(132, 66, 1, "RI/2", Co.Code("Trouser"), 4, 200)
+        DatabaseHandles.Connection2.Execute("UPDATE VchItemRef SET MCCode = 0 WHERE RefCode IN (131, 132)")
+        Dim Filters() As Object = {0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y", 8, "Y", 9, "N"}
+        Assert.Equal("23-06-2024|RO/2|Ram Traders|Shirt||3.00|0.00|3.00|Pcs|100.00|300.00", Row(Runner.Run("ChallanRepModule", "loadDeliveryRentOut", Filters), 1))
+        Assert.Equal("23-06-2024|RI/2|Shyam and Sons|Trouser||4.00|0.00|4.00|Pcs|50.00|200.00", Row(Runner.Run("ChallanRepModule", "loadDeliveryRentIn", Filters), 1))
+        Assert.Equal({"Ram Traders||3.00", "|Main Store|1.00"}, Rows(Runner.Run("ChallanRepModule", "loadDeliveryRentOutParty", 0, "ALL", 3, F, 4, T, 5, "Name", 6, "Y", 7, "N")))
+        Assert.Equal({"Shyam and Sons||4.00", "|Main Store|3.00"}, Rows(Runner.Run("ChallanRepModule", "loadDeliveryRentInParty", 0, "ALL", 3, F, 4, T, 5, "Name", 6, "Y", 7, "N", 9, "All")))
+        Assert.Equal("23-06-2024|NG/2|Ram Traders|Shirt||Pcs|2.00|900.00|||2.00|", Row(Runner.Run("ChallanRepModule", "loadNRGPSummary_onEnter", 1, "Shirt", 2, "Ram Traders", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y"), 1))
+    End Sub
+End Class
