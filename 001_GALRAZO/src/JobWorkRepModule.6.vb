@@ -213,7 +213,7 @@ Partial Public Class JobWorkRepModule
         End If
 
 
-        Dim x(40) As String
+        Dim x(46) As String
 
         Dim OStrAdjs As String
 
@@ -364,9 +364,9 @@ Partial Public Class JobWorkRepModule
                 ' records it shows 33, 67, then 100.
                 PrgressBar.Value = (tmpctr1 / RsAdjp.RecordCount) * 100
                 tmpctr1 = tmpctr1 + 1
-                ' Cells 0 to 39 are cleared for each delivery row, so cells a row does not set
+                ' Every cell is cleared for each delivery row, so cells a row does not set
                 ' stay blank rather than carrying over the previous row's values.
-                For tmpi As Integer = 0 To 39
+                For tmpi As Integer = 0 To UBound(x)
                     x(tmpi) = ""
                 Next
                 tmpsr = 0
@@ -1348,7 +1348,7 @@ Partial Public Class JobWorkRepModule
                                     x(tmpsr) = ""
                                     tmpsr = tmpsr + 1
                                 End If
-                                For tmpi As Integer = tmpsr To 40
+                                For tmpi As Integer = tmpsr To UBound(x)
                                     x(tmpi) = ""
                                 Next
                             End If
