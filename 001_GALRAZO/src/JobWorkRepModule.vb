@@ -317,6 +317,8 @@ Partial Public Class JobWorkRepModule
                             tmpdsplvarq = tmpdsplvarq + 1
                             If IsDBNull(AdjRs("vchno").Value) = False Then
                                 array(tmpdsplvarq) = SageMaster.Vchtype2ShortName(AdjRs("vchtype").Value) & " ; " & Trim(AdjRs("vchno").Value)
+                            Else
+                                array(tmpdsplvarq) = ""
                             End If
                             tmpdsplvarq = tmpdsplvarq + 1
 
@@ -358,6 +360,8 @@ Partial Public Class JobWorkRepModule
 
                             If IsDBNull(AdjRs("remarks").Value) = False Then
                                 array(tmpdsplvarq) = AdjRs("remarks").Value
+                            Else
+                                array(tmpdsplvarq) = ""
                             End If
                             tmpdsplvarq = tmpdsplvarq + 1
                             PutFromLv(MastList, array, 0, 1, 1, 1, MasterJW("masterCode2").Value)
