@@ -235,6 +235,7 @@ Partial Public Class MixReport
             tmprepcnt = 1
             Dim Paracnt As Object = 0
             While rsListing.EOF() = False
+                Application.DoEvents()
                 ' Checked before each row. Rows already added stay in the list when the loop
                 ' exits.
                 If EntryPoint.reportAbort Then
@@ -672,12 +673,15 @@ Partial Public Class MixReport
                                     rs1.MoveNext()
                                 End While
                             End If
+                            rs1.Close()
                             ParaCntsrs.MoveNext()
                         End While
+                        ParaCntsrs.Close()
                     End If
                 End If
                 rsListing.MoveNext()
             End While
+            rsListing.Close()
         End If
 
         ' Runs after both branches and leaves reportAbort True when the method ends.
