@@ -96,6 +96,7 @@ Partial Public Class MasterListModule
                 MData.MoveNext()
 
             Loop
+            MData.Close()
         End If
 
         ' This runs after either branch, so the footer is rebuilt and the flags are set even when
@@ -194,6 +195,7 @@ Partial Public Class MasterListModule
                 MData.MoveNext()
 
             Loop
+            MData.Close()
         End If
 
         ' Reached from both branches, so the footer and flags are refreshed even when the load was
@@ -283,6 +285,7 @@ Partial Public Class MasterListModule
                 MData.MoveNext()
 
             Loop
+            MData.Close()
         End If
 
         MastList.EndUpdate()
@@ -386,6 +389,7 @@ Partial Public Class MasterListModule
                 MData.MoveNext()
 
             Loop
+            MData.Close()
         End If
 
         ' Reached from both branches.
@@ -471,6 +475,7 @@ Partial Public Class MasterListModule
                 MData.MoveNext()
 
             Loop
+            MData.Close()
         End If
 
         ' Reached from both branches.
@@ -551,6 +556,7 @@ Partial Public Class MasterListModule
                 MData.MoveNext()
 
             Loop
+            MData.Close()
         End If
 
         ' Reached from both branches.
@@ -636,6 +642,7 @@ Partial Public Class MasterListModule
                 MData.MoveNext()
 
             Loop
+            MData.Close()
         End If
 
         ' Reached from both branches, so the footer and flags are refreshed even when the load was
