@@ -250,8 +250,8 @@ End Sub
 
         RSet = New ADODB.Recordset
 
-        ' Rows are ordered by name. parentgrp is shown as stored, without looking up a name.
-        tmpQuery = "  select   code,Mastertype,name,v1,parentgrp  from master1 where mastertype=101 " & Code_dbThermalnk_SQL(101, "") & " order by name "
+        ' Rows are ordered by name. The subquery turns the parent code into that group's name.
+        tmpQuery = "  select   code,Mastertype,name,v1,parentgrp,(select m1.name from master1 as m1 where m1.code=master1.parentgrp) as pgname  from master1 where mastertype=101 " & Code_dbThermalnk_SQL(101, "") & " order by name "
         RSet = QueryExecutor.RunSqlQueryReturn(tmpQuery, 1)
         'Fetch Records
 
@@ -268,7 +268,9 @@ End Sub
             Fld_value(2) = ""
 
             Fld_value(0) = RSet.Fields("name").Value
-            Fld_value(1) = RSet.Fields("parentgrp").Value
+            If Not IsDBNull(RSet.Fields("pgname").Value) Then
+                Fld_value(1) = RSet.Fields("pgname").Value
+            End If
             ' 0 shows Category1 and 1 shows Category2. Any other value shows Both. Each label
             ' starts with a space.
             If RSet.Fields("v1").Value = 0 Then
