@@ -386,7 +386,7 @@ Partial Public Class MasterListModule
                 prevdate = Format(rsEntryList.Fields("date").Value, "dd-MM-yyyy")
                 Call TotalListView(MastList, MasterList, 0, 1, 1, 1, 0)
                 listApp = New ListViewItem(MasterList)
-                listApp.Tag = rsEntryList.Fields("code").Value & ";" & rsEntryList.Fields("Mastertype").Value & ";"
+                listApp.Tag = rsEntryList.Fields("mastercode").Value & ";" & 7 & ";"
                 MastList.Items.Add(listApp)
                 rsEntryList.MoveNext()
             Loop
