@@ -349,9 +349,9 @@ Partial Public Class MasterListModule
                             ' The Transfer To/From column is derived from the mode type. "Input
                             ' Goods" becomes "Raw Material", "Output Goods" becomes "Next
                             ' Process", and any other value leaves it blank.
-                            If Rs1.Fields("model_type").Value = "Input Goods" Then
+                            If IsDBNull(Rs1.Fields("model_type").Value) = False AndAlso Rs1.Fields("model_type").Value = "Input Goods" Then
                                 listviewarray(FldConst) = "Raw Material"
-                            ElseIf Rs1.Fields("model_type").Value = "Output Goods" Then
+                            ElseIf IsDBNull(Rs1.Fields("model_type").Value) = False AndAlso Rs1.Fields("model_type").Value = "Output Goods" Then
                                 listviewarray(FldConst) = "Next Process"
                             Else
                                 listviewarray(FldConst) = ""
