@@ -413,7 +413,7 @@ Partial Public Class MasterListModule
                 lvarray(0) = rsEmp.Fields("code").Value
                 lvarray(1) = rsEmp.Fields("name").Value
                 lvarray(2) = rsEmp.Fields("alias").Value
-                lvarray(3) = rsEmp.Fields("mcname").Value
+                lvarray(3) = Convert.ToString(rsEmp.Fields("mcname").Value)
                 ' Max Qty shows v2 only when b1 equals -1, which is VB's True. Any other b1 value
                 ' shows 0.
                 If rsEmp.Fields("b1").Value = -1 Then
