@@ -74,7 +74,7 @@ Partial Public Class MasterListModule
             If ReportFilters(4) = "Y" Then
                 ' This sits in the WHERE clause, so it filters the joined currency rows before
                 ' they are summed, not the summed balance.
-                Thro_sql = Thro_sql & " and (mc.OpBalRs <>0 or mc.OpBalRs is not null) "
+                Thro_sql = Thro_sql & " and mc.OpBalRs <> 0 "
             End If
             ' The sum runs over all MultiCurrency rows of one account. ParentGrp1 is allowed
             ' without being grouped because it depends only on the grouped m1.ParentGrp.
@@ -148,6 +148,7 @@ Partial Public Class MasterListModule
                 MastList.Items.Add(item)
                 RSet1.MoveNext()
             End While
+            RSet1.Close()
         End If
         ' This tail runs on both the load path and the skip path.
         MastList.EndUpdate()
@@ -343,8 +344,8 @@ Partial Public Class MasterListModule
                 Throw_TempNarration(1) = ""
                 Throw_TempNarration(2) = ""
                 Throw_TempNarration(3) = ""
-                Throw_TempNarration(0) = RSet1.Fields("name").Value
-                Throw_TempNarration(1) = RSet1.Fields("alias").Value
+                If Not IsDBNull(RSet1.Fields("name").Value) Then Throw_TempNarration(0) = RSet1.Fields("name").Value
+                If Not IsDBNull(RSet1.Fields("alias").Value) Then Throw_TempNarration(1) = RSet1.Fields("alias").Value
                 ' A zero b1 shows "N" with the parent group name. Any other value shows "Y" with
                 ' Under Group left blank.
                 If RSet1.Fields("b1").Value = 0 Then
