@@ -379,10 +379,11 @@ Partial Public Class MasterService
                 Do While Not RstCostPri.EOF
                     ' Rows with ItemSrno of 1000 or more are skipped entirely.
                     If RstCostPri.Fields("ItemSrno").Value < 1000 Then
-                        ' As soon as one row alone holds at least FinalQty, that row's unit rate
-                        ' is the result. FifoBal is reset, so anything accumulated so far is
-                        ' dropped.
-                        If CDbl(RstCostPri.Fields("MainQty").Value) - FinalQty >= 0 Then
+                        ' If, before any row has been consumed, one row alone holds at least
+                        ' FinalQty, that row's unit rate is the result. FifoBal stays 0 to mark
+                        ' the result as a unit rate. With qty 0 nothing is added up: the row after
+                        ' a used-up one gives its rate.
+                        If (FifoBal = 0 Or qty = 0) And CDbl(RstCostPri.Fields("MainQty").Value) - FinalQty >= 0 Then
                             ConsumeValue = CDbl(RstCostPri.Fields("v5").Value) / CDbl(RstCostPri.Fields("MainQty").Value)
                             FifoBal = 0
                             Exit Do
