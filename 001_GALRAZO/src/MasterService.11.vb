@@ -405,6 +405,8 @@ Partial Public Class MasterService
         Else
             ItemParamCosting_Alt = CDbl(NumberToWords.FormatAmount(0, 2))
         End If
+        If RsTemp.State = 1 Then RsTemp.Close()
+        If RsVal.State = 1 Then RsVal.Close()
 
     End Function
 End Class
