@@ -37,6 +37,7 @@ Partial Public Class MasterService
                 End If
             End If
         End With
+        If RsPR.State = 1 Then RsPR.Close()
 
 
         Dim Total As Double = 0
@@ -377,10 +378,9 @@ Partial Public Class MasterService
                         ' Rows with ItemSrno of 1000 or more are skipped and add neither quantity
                         ' nor value.
                         If .Fields("ItemSrno").Value < 1000 Then
-                            ' A row that covers qty1 on its own ends the scan with that row's unit
-                            ' rate as Total. On a later row this replaces whatever had been added
-                            ' up, so the result is that single rate.
-                            If CDbl(.Fields("SubQty").Value) - qty1 >= 0 Then
+                            ' A row that covers qty1 on its own, before anything has been added
+                            ' up, ends the scan with that row's unit rate as Total.
+                            If IsOpn = 0 And CDbl(.Fields("SubQty").Value) - qty1 >= 0 Then
                                 Total = CDbl(.Fields("v5").Value) / CDbl(.Fields("SubQty").Value)
                                 IsOpn = 0
                                 Exit Do
@@ -653,6 +653,7 @@ Partial Public Class MasterService
         Else
             ItemParamCosting_Sub = CDbl(NumberToWords.FormatAmount(0, 2))
         End If
+        If Rst.State = 1 Then Rst.Close()
 
         Return ItemParamCosting_Sub
     End Function
