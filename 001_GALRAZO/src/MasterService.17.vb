@@ -237,6 +237,7 @@ Partial Public Class MasterService
                     strQuery = strQuery & " and ItemCode=" & ItemMasterCode & "  and MCCode=" & MCMasterCode & " and BinCode=" & BinMasterCode & " " & ParaIn0 & " "
                     strQuery = strQuery & " and Dated <=  " & SqlFormatter.FormatDateLiteral(RepDate, 0, False) & ""
                     strQuery = strQuery & " group by refcode)"
+                    If RsTemp1.State = ADODB.ObjectStateEnum.adStateOpen Then RsTemp1.Close()
                     RsTemp1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(strQuery, 1)
                     If RsTemp1.RecordCount > 0 Then
                         If Not IsDBNull(RsTemp1.Fields("mqty1").Value) Then
@@ -293,6 +294,9 @@ Partial Public Class MasterService
             End If
             rsTemp.Close()
         Catch ex As Exception
+        Finally
+            If rsTemp IsNot Nothing AndAlso rsTemp.State = ADODB.ObjectStateEnum.adStateOpen Then rsTemp.Close()
+            If RsTemp1 IsNot Nothing AndAlso RsTemp1.State = ADODB.ObjectStateEnum.adStateOpen Then RsTemp1.Close()
         End Try
 
         ' Reached after an exception as well, carrying any partially filled values.
