@@ -99,6 +99,7 @@ Partial Public Class MasterService
                 End If
             End If
         End If
+        If rs.State = 1 Then rs.Close()
         Return strRefresh
     End Function
 End Class
