@@ -96,7 +96,7 @@ Partial Public Class MasterService
             rsTemp.Open(SqlStr4, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
             If rsTemp.RecordCount > 0 Then
                 Do While Not rsTemp.EOF
-                    If Not IsDBNull(rsTemp.Fields("MQty").Value) Then MCQty = CDbl(rsTemp.Fields("MAmt").Value) / CDbl(rsTemp.Fields("MQty").Value)
+                    If Not IsDBNull(rsTemp.Fields("MQty").Value) AndAlso CDbl(rsTemp.Fields("MQty").Value) <> 0 Then MCQty = CDbl(rsTemp.Fields("MAmt").Value) / CDbl(rsTemp.Fields("MQty").Value)
                     rsTemp.MoveNext()
                 Loop
             End If
@@ -110,7 +110,7 @@ Partial Public Class MasterService
             rsTemp.Open(SqlStr4, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
             If rsTemp.RecordCount > 0 Then
                 Do While Not rsTemp.EOF
-                    If Not IsDBNull(rsTemp.Fields("v145").Value) Then MCQty = CDbl(rsTemp.Fields("v151").Value) / CDbl(rsTemp.Fields("v145").Value)
+                    If Not IsDBNull(rsTemp.Fields("v145").Value) AndAlso CDbl(rsTemp.Fields("v145").Value) <> 0 Then MCQty = CDbl(rsTemp.Fields("v151").Value) / CDbl(rsTemp.Fields("v145").Value)
                     rsTemp.MoveNext()
                 Loop
             End If
@@ -319,6 +319,7 @@ Partial Public Class MasterService
         Else
             CostSheetCostingMCWise = CDbl(NumberToWords.FormatAmount(0, 2))
         End If
+        If rsTemp.State = ObjectStateEnum.adStateOpen Then rsTemp.Close()
 
     End Function
 
