@@ -93,6 +93,7 @@ Partial Public Class MasterService
             End If
 
         End If
+        tmpRs.Close()
 
 
     End Function
@@ -121,6 +122,7 @@ Partial Public Class MasterService
             GetCheckValidDate_ForModify = tmpRs.Fields(0).Value
 
         End If
+        tmpRs.Close()
 
 
     End Function
@@ -183,6 +185,7 @@ Partial Public Class MasterService
 
 
         End If
+        tmpRs.Close()
 
 
     End Function
