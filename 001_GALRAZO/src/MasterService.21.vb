@@ -30,7 +30,7 @@ Partial Public Class MasterService
             .VchNo = tmpVchNo
             ' Financial-year label from CurrentFinY, e.g. a 2018 date gives "18-19". Used below
             ' when VchYr is 2.
-            DatabaseHandles.TextValue8 = Mid(CStr(Year(CurrentFinY)), 3, 2) & "-" & CStr((CDbl(Mid(CStr(Year(CurrentFinY)), 3, 2)) + 1))
+            DatabaseHandles.TextValue8 = Mid(CStr(Year(CurrentFinY)), 3, 2) & "-" & CStr((Val(Mid(CStr(Year(CurrentFinY)), 3, 2)) + 1))
             ' Last day of the year that starts at BooksFromDate, e.g. 01-04-2018 gives 31-03-2019.
             tmpFinEndDate = DateAdd("d", -1, DateAdd("yyyy", 1, BooksFromDate))
 
@@ -206,6 +206,8 @@ Partial Public Class MasterService
 
         End With
         Catch ex As Exception
+        Finally
+            If rstTmp IsNot Nothing AndAlso rstTmp.State = ADODB.ObjectStateEnum.adStateOpen Then rstTmp.Close()
         End Try
     End Function
 
