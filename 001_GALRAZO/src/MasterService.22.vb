@@ -61,7 +61,7 @@ Partial Public Class MasterService
                 ' count and max make this an aggregate, it returns exactly one row even when no
                 ' voucher matches. The other branches use V6 alone.
                 strSQLSetting = "   SELECT  CASE WHEN count([autovchno])= 0 THEN (select top 1 V6 from SeriesVchNoConf where SeriesCode = " & Master_Code & " and  Year1= " & VchType & ")  else  max(autovchno) +(select top 1 V6 from SeriesVchNoConf where SeriesCode = " & Master_Code & " and  Year1= " & VchType & ")"
-                strSQLSetting = strSQLSetting & "   as StartingNo "
+                strSQLSetting = strSQLSetting & "   END as StartingNo "
                 strSQLSetting = strSQLSetting & ",(select top 1 t1 from SeriesVchNoConf where SeriesCode = " & Master_Code & " and  Year1= " & VchType & ") as Separtor"
                 strSQLSetting = strSQLSetting & ",(select top 1 t2 from SeriesVchNoConf where SeriesCode = " & Master_Code & " and  Year1= " & VchType & ") as Preffix"
                 strSQLSetting = strSQLSetting & ",(select top 1 t3 from SeriesVchNoConf where SeriesCode = " & Master_Code & " and  Year1= " & VchType & " ) as Suffix"
@@ -133,6 +133,8 @@ Partial Public Class MasterService
         ' still open.
         If rs.State = 1 Then rs.Close()
         rs.Open(strSQLSetting, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
+        ' With no row there is no number to build, and VchNo stays empty.
+        If rs.RecordCount = 0 Then GoTo SkipSetting
         If rs.Fields("VchYr").Value = 0 Then
             ' The number is the configured start plus the voucher's position minus one: StartingNo
             ' 100 with tmpAutoVchNo 5 gives 104. All three VchYr values use the same formula.
@@ -202,8 +204,10 @@ Partial Public Class MasterService
         DatabaseHandles.Connection2.Execute("  UPDATE [VchItemRef] SET VchNo = '" & sqlVchNo & "'  WHERE Vchcode =  " & VchCode)
         DatabaseHandles.Connection2.Execute("  UPDATE [VchMatIssRecRef] SET VchNo = '" & sqlVchNo & "'  WHERE Vchcode =  " & VchCode)
         DatabaseHandles.Connection2.Execute("  UPDATE [VchTransport] SET VchNo = '" & sqlVchNo & "'  WHERE Vchcode =  " & VchCode)
-' Reached directly when V1 is positive, so nothing above is written.
+' Reached directly when V1 is positive or the settings query finds no row, so nothing above
+' is written.
 SkipSetting:
+        If rs.State = 1 Then rs.Close()
 
         Return ResVch
     End Function
