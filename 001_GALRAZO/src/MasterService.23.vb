@@ -112,6 +112,7 @@ Partial Public Class MasterService
 
 Line1:
 
+        If DTTempUpdate.State = 1 Then DTTempUpdate.Close()
         Return MasterName
 
     End Function
@@ -140,6 +141,7 @@ Line1:
             NoRecord = True
         End If
 
+        If DTTempUpdate.State = 1 Then DTTempUpdate.Close()
 
         Return NoRecord
 
@@ -170,6 +172,7 @@ Line1:
                 NoRecord = True
             End If
         End If
+        If DTTempUpdate.State = 1 Then DTTempUpdate.Close()
         Return NoRecord
 
     End Function
@@ -199,6 +202,7 @@ Line1:
             End If
         End If
 
+        If DTTempUpdate.State = 1 Then DTTempUpdate.Close()
         Return NoRecord
 
     End Function
@@ -228,6 +232,7 @@ Line1:
             End If
         End If
 
+        If DTTempUpdate.State = 1 Then DTTempUpdate.Close()
         Return NoRecord
 
     End Function
@@ -268,6 +273,7 @@ Line1:
 
         End If
 
+        If DTTempUpdate.State = 1 Then DTTempUpdate.Close()
         Return LastTransDate
     End Function
 
@@ -316,6 +322,7 @@ Line1:
 
         End If
 
+        If DTTempUpdate.State = 1 Then DTTempUpdate.Close()
         Return LastTransDate
     End Function
 
@@ -346,6 +353,7 @@ Line1:
                 GetGSTRefCode_Amount = DTTempUpdate.Fields("refAmount").Value
             End If
         End If
+        If DTTempUpdate.State = 1 Then DTTempUpdate.Close()
     End Function
 #Region "GetAdjustment_Refcode"
     ''' <summary>
@@ -366,6 +374,7 @@ Line1:
             ' result is 0 when no row matches.
             GetAdjustment_RefCode = DTTempUpdate.Fields("RefCode").Value
         End If
+        If DTTempUpdate.State = 1 Then DTTempUpdate.Close()
 
     End Function
 #End Region
