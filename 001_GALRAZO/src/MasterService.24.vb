@@ -256,7 +256,7 @@ Partial Public Class MasterService
         End If
         ' The text layout depends on which unit names match. If all three match, only the main
         ' unit is shown. If alt equals sub but differs from main, main and alt are shown. If main
-        ' differs from both, all three are shown. If main equals sub while alt differs, no branch
+        ' differs from sub, all three are shown. If main equals sub while alt differs, no branch
         ' matches and the text is left unset.
         If MainUnitName = AltUnitName And MainUnitName = _SubUnitName Then
             If Not BothMC Then
@@ -283,7 +283,7 @@ Partial Public Class MasterService
                 "( " & McName2 & " : " & FormatNumber(MSt.MainStkBalance2, QtyDec) & " " & MainUnitName & " " & FormatNumber(MSt.AltStkBalance2, AltQtyDec) & " " & AltUnitName & ")"
             End If
 
-        ElseIf MainUnitName <> AltUnitName And MainUnitName <> _SubUnitName Then
+        ElseIf MainUnitName <> _SubUnitName Then
             If Not BothMC Then
                 MSt.StkBalanceString = "( " & MCName & " : " & FormatNumber(MSt.MainStkBalance, QtyDec) & " " & MainUnitName & " " & FormatNumber(MSt.AltStkBalance, AltQtyDec) & " " & AltUnitName & " " & FormatNumber(MSt.SubStkBalance, SubUnitDec) & " " & _SubUnitName & ")"
             End If
