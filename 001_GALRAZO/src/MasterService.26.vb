@@ -90,6 +90,7 @@ ErrPart:
                 GetStkBalance = rs.Fields("opnstockTotal").Value
             End If
         End If
+        If rs.State = 1 Then rs.Close()
 
     End Function
 
@@ -141,6 +142,7 @@ ErrPart:
         If rs.RecordCount > 0 Then
             If rs.Fields("B38").Value <> 0 Then getBillByBillAccountGrp = True
         End If
+        If rs.State = 1 Then rs.Close()
     End Function
 
     Function getFixedAssetccountGrp(tempAccGrpCode As Long) As Boolean
@@ -179,6 +181,7 @@ ErrPart:
             End If
             Cnt = Cnt + 1
         Loop
+        If rs.State = 1 Then rs.Close()
 
     End Function
 
@@ -216,6 +219,7 @@ ErrPart:
             End If
             Cnt = Cnt + 1
         Loop
+        If rs.State = 1 Then rs.Close()
     End Function
     ''' <summary>
     ''' Takes an account code, not a group code. Only its direct default group is compared, with no
@@ -271,6 +275,7 @@ ErrPart:
             End If
             Cnt = Cnt + 1
         Loop
+        If rs.State = 1 Then rs.Close()
     End Function
 
     ''' <summary>
@@ -320,6 +325,7 @@ ErrPart:
                         tempGrp = tempGrp & ", " & rsveh.Fields("Code").Value
                         rsveh.MoveNext()
                     Loop
+                    rsveh.Close()
                     If Not tempGrp = "" Then
                         ' tempGrp is not reset per child, so earlier grandchildren and -1 repeat
                         ' in the result. Example: input 10 with children 20 (child 30) and 21
