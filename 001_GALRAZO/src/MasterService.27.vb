@@ -29,10 +29,16 @@ Partial Public Class MasterService
                 GetBinStock = CDbl(rsTmp.Fields("BinStk").Value)
             End If
         End If
+        rsTmp.Close()
 
         Exit Function
 err_Renamed:
         MsgBox(Err.Description)
+        If Not rsTmp Is Nothing Then
+            If (rsTmp.State = ADODB.ObjectStateEnum.adStateOpen) Then
+                rsTmp.Close()
+            End If
+        End If
     End Function
     Function GetBinStock_ItemMaster(ByVal MasterCode As Long, ByVal ItemCode As Long) As Double
         On Error GoTo err_Renamed
@@ -247,6 +253,7 @@ err_Renamed:
             ' only the figure after the comma.
             CurrencyName = rsTmp.Fields("Name").Value
         End If
+        rsTmp.Close()
 
         ' The currency part is appended only when Config v2 is set. A balance of exactly 0 is
         ' shown as Cr.
@@ -303,6 +310,7 @@ err_Renamed:
             Loop
         End If
 
+        rstStock.Close()
         GetChildGroupCodes = strRetValue & "-1"
     End Function
 
@@ -348,6 +356,7 @@ err_Renamed:
                 GetVchItemMcCurrStk = rstStock.Fields("m").Value
             End If
         End If
+        rstStock.Close()
         Exit Function
     End Function
 
@@ -370,6 +379,7 @@ err_Renamed:
                 GetVchEmptyBin = rstStock.Fields("tmpTotal").Value
             End If
         End If
+        rstStock.Close()
         Exit Function
     End Function
 
@@ -437,6 +447,7 @@ err_Renamed:
                 GetVchBinMcCurrStk.BinSubQty = rstStock.Fields("subQty").Value
             End If
         End If
+        rstStock.Close()
         Exit Function
     End Function
 
