@@ -36,6 +36,8 @@ Partial Public Class MasterService
             MasterBarcodePriority2ItemName.SearchBarcode = MasterName
         ElseIf Priority1 = 4 Then
             MasterBarcodePriority2ItemName.ItemName = Me.MasterNameAlias2Name(MasterName, MasterType)
+            MasterBarcodePriority2ItemName.BarcodePriority = 4
+            MasterBarcodePriority2ItemName.SearchBarcode = MasterName
         ElseIf Priority1 = 5 Then
             MasterBarcodePriority2ItemName.ItemName = MasterBatch2ItemName(MasterName)
             MasterBarcodePriority2ItemName.BarcodePriority = 5
@@ -85,6 +87,7 @@ Partial Public Class MasterService
                     MasterBarcodePriority2ItemName.SearchBarcode = MasterName
                 End If
             End If
+            If MasterBarcode IsNot Nothing Then MasterBarcode.Close()
 
         ElseIf Priority1 = 9 Then
             '' Added to fetch the GS1 Master Barcode Check
@@ -104,6 +107,7 @@ Partial Public Class MasterService
                     MasterBarcode.MoveNext()
                 Loop
             End If
+            MasterBarcode.Close()
             '' ENDs adding Fetch gs1master barcode
         ElseIf Priority1 = 10 Then
             MasterBarcodePriority2ItemName.ItemName = MasterMRPBCN2ItemName(MasterName)
@@ -132,6 +136,8 @@ Partial Public Class MasterService
             MasterBarcodePriority2ItemName.SearchBarcode = MasterName
         ElseIf Priority2 = 4 Then
             MasterBarcodePriority2ItemName.ItemName = Me.MasterNameAlias2Name(MasterName, MasterType)
+            MasterBarcodePriority2ItemName.BarcodePriority = 4
+            MasterBarcodePriority2ItemName.SearchBarcode = MasterName
         ElseIf Priority2 = 5 Then
             MasterBarcodePriority2ItemName.ItemName = MasterBatch2ItemName(MasterName)
             MasterBarcodePriority2ItemName.BarcodePriority = 5
@@ -168,6 +174,7 @@ Partial Public Class MasterService
                     MasterBarcodePriority2ItemName.SearchBarcode = MasterName
                 End If
             End If
+            If MasterBarcode IsNot Nothing Then MasterBarcode.Close()
         ElseIf Priority2 = 9 Then
             '' Added to fetch the GS1 Master Barcode Check
             Dim MasterBarcode As ADODB.Recordset
@@ -183,6 +190,7 @@ Partial Public Class MasterService
                     MasterBarcode.MoveNext()
                 Loop
             End If
+            MasterBarcode.Close()
             '' ENDs adding Fetch gs1master barcode
         ElseIf Priority2 = 10 Then
             MasterBarcodePriority2ItemName.ItemName = MasterMRPBCN2ItemName(MasterName)
@@ -209,6 +217,8 @@ Partial Public Class MasterService
             MasterBarcodePriority2ItemName.SearchBarcode = MasterName
         ElseIf Priority3 = 4 Then
             MasterBarcodePriority2ItemName.ItemName = Me.MasterNameAlias2Name(MasterName, MasterType)
+            MasterBarcodePriority2ItemName.BarcodePriority = 4
+            MasterBarcodePriority2ItemName.SearchBarcode = MasterName
         ElseIf Priority3 = 5 Then
             MasterBarcodePriority2ItemName.ItemName = MasterBatch2ItemName(MasterName)
             MasterBarcodePriority2ItemName.BarcodePriority = 5
@@ -246,6 +256,7 @@ Partial Public Class MasterService
                     MasterBarcodePriority2ItemName.SearchBarcode = MasterName
                 End If
             End If
+            If MasterBarcode IsNot Nothing Then MasterBarcode.Close()
         ElseIf Priority3 = 9 Then
             '' Added to fetch the GS1 Master Barcode Check
             Dim MasterBarcode As ADODB.Recordset
@@ -261,6 +272,7 @@ Partial Public Class MasterService
                     MasterBarcode.MoveNext()
                 Loop
             End If
+            MasterBarcode.Close()
             '' ENDs adding Fetch gs1master barcode
         ElseIf Priority3 = 10 Then
             MasterBarcodePriority2ItemName.ItemName = MasterMRPBCN2ItemName(MasterName)
@@ -287,6 +299,8 @@ Partial Public Class MasterService
             MasterBarcodePriority2ItemName.SearchBarcode = MasterName
         ElseIf Priority4 = 4 Then
             MasterBarcodePriority2ItemName.ItemName = Me.MasterNameAlias2Name(MasterName, MasterType)
+            MasterBarcodePriority2ItemName.BarcodePriority = 4
+            MasterBarcodePriority2ItemName.SearchBarcode = MasterName
         ElseIf Priority4 = 5 Then
             MasterBarcodePriority2ItemName.ItemName = MasterBatch2ItemName(MasterName)
             MasterBarcodePriority2ItemName.BarcodePriority = 5
@@ -323,6 +337,7 @@ Partial Public Class MasterService
                     MasterBarcodePriority2ItemName.SearchBarcode = MasterName
                 End If
             End If
+            If MasterBarcode IsNot Nothing Then MasterBarcode.Close()
         ElseIf Priority4 = 9 Then
             '' Added to fetch the GS1 Master Barcode Check
             Dim MasterBarcode As ADODB.Recordset
@@ -338,6 +353,7 @@ Partial Public Class MasterService
                     MasterBarcode.MoveNext()
                 Loop
             End If
+            MasterBarcode.Close()
             '' ENDs adding Fetch gs1master barcode
         ElseIf Priority4 = 10 Then
             MasterBarcodePriority2ItemName.ItemName = MasterMRPBCN2ItemName(MasterName)
@@ -366,6 +382,8 @@ Partial Public Class MasterService
             MasterBarcodePriority2ItemName.SearchBarcode = MasterName
         ElseIf Priority5 = 4 Then
             MasterBarcodePriority2ItemName.ItemName = Me.MasterNameAlias2Name(MasterName, MasterType)
+            MasterBarcodePriority2ItemName.BarcodePriority = 4
+            MasterBarcodePriority2ItemName.SearchBarcode = MasterName
         ElseIf Priority5 = 5 Then
             MasterBarcodePriority2ItemName.ItemName = MasterBatch2ItemName(MasterName)
             MasterBarcodePriority2ItemName.BarcodePriority = 5
@@ -402,6 +420,7 @@ Partial Public Class MasterService
                     MasterBarcodePriority2ItemName.SearchBarcode = MasterName
                 End If
             End If
+            If MasterBarcode IsNot Nothing Then MasterBarcode.Close()
         ElseIf Priority5 = 9 Then
             '' Added to fetch the GS1 Master Barcode Check
             Dim MasterBarcode As ADODB.Recordset
@@ -417,6 +436,7 @@ Partial Public Class MasterService
                     MasterBarcode.MoveNext()
                 Loop
             End If
+            MasterBarcode.Close()
             '' ENDs adding Fetch gs1master barcode
         ElseIf Priority5 = 10 Then
             MasterBarcodePriority2ItemName.ItemName = MasterMRPBCN2ItemName(MasterName)
@@ -453,6 +473,7 @@ CheckBlocked:
         ' only. With Vchtype 9 it matches ",3,9,12," but not ",19,". An entry at the start or end
         ' of the list matches only if the stored text also has a leading and trailing comma.
         CHKStr = "select mastercode,blockmaster from masterhelp where mastercode=" & MC & " and  blockvchtype like '%," & Vchtype & ",%' "
+        rs.Close()
         rs = QueryExecutor.RunSqlQueryReturn(CHKStr, 1)
         If rs.RecordCount > 0 Then
             ' Only the first matching masterhelp row is checked, and only a stored -1, the Boolean
