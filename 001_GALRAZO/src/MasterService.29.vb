@@ -74,6 +74,9 @@ Partial Public Class MasterService
 
         End If
 
+        If RS.State = 1 Then
+            RS.Close()
+        End If
         Return D
     End Function
     Public Function MasterSRNo2ItemName(ByVal MasterName As String) As String
