@@ -78,6 +78,7 @@ Partial Public Class MasterService
                 rsGenerator.MoveNext()
             End While
         End If
+        If rsGenerator.State = 1 Then rsGenerator.Close()
 
     End Function
 
