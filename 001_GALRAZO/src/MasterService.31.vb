@@ -496,9 +496,9 @@ Partial Public Class MasterService
         Dim SqlQuery As String
         VchMinusAmt = 0
         ' This voucher's own TranType 0 amounts are taken off the balance, and the sale and
-        ' receipt queries below exclude it as well. The match here is on vchcode alone, plus
-        ' MasterCode2 when McCode is given.
-        SqlQuery = "Select sum(v8) from tran2 where trantype = 0 and vchcode = " & vchmodify & Tcsbl
+        ' receipt queries below exclude it as well. The match here is on vchcode and this account,
+        ' plus MasterCode2 when McCode is given.
+        SqlQuery = "Select sum(v8) from tran2 where trantype = 0 and vchcode = " & vchmodify & " and Mastercode1 = " & Mastercode1 & Tcsbl
         DRtb = AppGlobals.QueryExecutor.RunSqlQueryReturn(SqlQuery, 1)
         If DRtb.RecordCount > 0 Then
             If Not IsDBNull(DRtb.Fields(0).Value) Then
