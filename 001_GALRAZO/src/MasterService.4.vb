@@ -31,6 +31,8 @@ Partial Public Class MasterService
                 istyp = CInt(rs1.Fields("v56").Value)
             End If
         End If
+        If rs1.State = ConnectionState.Open Then rs1.Close()
+        rs1 = Nothing
         da5 = 0
         Dim q1 As Double = 0
         Dim dasel As String = ""
@@ -141,10 +143,11 @@ Partial Public Class MasterService
             da11 = qty + da4 * (-1)
             If rs2.RecordCount > 0 Then
                 Do Until rs2.EOF
-                    ' This test runs first on every row. Any row whose v1 covers da7 replaces da6
+                    ' Until a row has been taken in part, any row whose v1 covers da7 replaces da6
                     ' with that row's unit rate, resets da9 to 0 and stops the loop. For example,
-                    ' v1 = 10 and v6 = 120 with da7 = 8 give 12.
-                    If CDbl(rs2.Fields("v1").Value) - da7 >= 0 Then
+                    ' v1 = 10 and v6 = 120 with da7 = 8 give 12. With qty 0 nothing is added up:
+                    ' the row after a used-up one gives its rate.
+                    If (da9 = 0 Or qty = 0) And CDbl(rs2.Fields("v1").Value) - da7 >= 0 Then
                         da6 = CDbl(rs2.Fields("v6").Value) / CDbl(rs2.Fields("v1").Value)
                         da9 = 0
                         Exit Do
@@ -259,6 +262,9 @@ Partial Public Class MasterService
                 End If
             End If
         End If
+
+        If rs2.State = ConnectionState.Open Then rs2.Close()
+        rs2 = Nothing
 
         ' The value is rounded to two decimals through a formatted string and converted back to
         ' Double, so every path returns the same precision.
