@@ -24,6 +24,7 @@ Partial Public Class MasterService
         ' on to decide whether a blocker exists.
         rsRefDel = New ADODB.Recordset : rsRefDel.CursorLocation = CursorLocationEnum.adUseClient
         rsref = New ADODB.Recordset : rsref.CursorLocation = CursorLocationEnum.adUseClient
+        Try
 
         ' The two recordsets are reused for every query, so an open one is closed before it is
         ' reopened.
@@ -199,6 +200,10 @@ Partial Public Class MasterService
                 If pblnDelete = True Then Exit Function
             End If
         End If
+        Finally
+            If rsref.State = 1 Then rsref.Close()
+            If rsRefDel.State = 1 Then rsRefDel.Close()
+        End Try
     End Function
 #End Region
 End Class
