@@ -32,6 +32,7 @@ Partial Public Class MasterService
             ' The item's own method in v56 replaces the global one only when b23 holds -1.
             If rs.Fields("b23").Value = -1 Then IsFifo = rs.Fields("v56").Value
         End If
+        If rs.State = 1 Then rs.Close()
         S = 0 : Cq = 0 : mv = 0 : Cv1 = 0 : m = 0 : ms = 0 : mq = 0
 
         ' Single quotes are doubled because the serial number is placed inside quoted SQL
@@ -272,6 +273,7 @@ Partial Public Class MasterService
                 If RtnVal < 0 Then RtnVal = RtnVal * -1
             End If
         End If
+        If rsTmp3.State = 1 Then rsTmp3.Close()
         If RtnVal <> 0 Then
             ItemSerialNoCosting = NumberToWords.FormatAmount(RtnVal, 2)
         Else
