@@ -305,7 +305,7 @@ Partial Public Class MasterService
                     Else
                         If rsFcl.Fields("vchtype").Value = 9 Or rsFcl.Fields("vchtype").Value = 3 Then
                             OpnLastRate = OpnLastRate
-                            OpnLastRate = OpnLastRate / OpnValue2 * OpnStock1
+                            If OpnValue2 <> 0 Then OpnLastRate = OpnLastRate / OpnValue2 * OpnStock1
                         Else
                             ' The receipt is larger than the resulting stock, so the stock before
                             ' it was negative. The average comes from this receipt alone, rounded
@@ -349,6 +349,8 @@ Partial Public Class MasterService
         Else
             tmpreturn = CDbl(NumberToWords.FormatAmount(0.0#, 2))
         End If
+        If rsFcl.State = 1 Then rsFcl.Close()
+        If rstStock.State = 1 Then rstStock.Close()
         Return tmpreturn
     End Function
 End Class
