@@ -391,5 +391,7 @@ Partial Public Class MasterService
         Else
             ItemParamCostingValue = CDbl(NumberToWords.FormatAmount(0, 2))
         End If
+        If rs.State = 1 Then rs.Close()
+        If rsApp.State = 1 Then rsApp.Close()
     End Function
 End Class
