@@ -401,6 +401,8 @@ skip:
         Else
             ItemParamCostingValueWithoutMC = FormatAmount(0, 2)
         End If
+        If TRs.State = 1 Then TRs.Close()
+        If Rs5.State = 1 Then Rs5.Close()
     End Function
 
 End Class
