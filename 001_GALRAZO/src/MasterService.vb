@@ -92,9 +92,9 @@ Partial Public Class MasterService
         ' location is allowed.
         If AppGlobals.UserRights.GeneralDetails.TagMultiBranch > 0 And AppGlobals.UserRights.GeneralDetails.EnableTagMultiBranch = True And AppGlobals.InventorySettings.EnableMultiBranch = True Then
             Rs = New ADODB.Recordset
-            SQLQuery = "select code from master1 where Code=" & AppGlobals.UserRights.GeneralDetails.TagMultiBranch & " and t13 like '%" & MCCode & "%' and Mastertype=24 "
+            SQLQuery = "select code, t13 from master1 where Code=" & AppGlobals.UserRights.GeneralDetails.TagMultiBranch & " and t13 like '%" & MCCode & "%' and Mastertype=24 "
             Rs = AppGlobals.QueryExecutor.RunSqlQueryReturn(SQLQuery, 1)
-            If Rs.RecordCount > 0 Then
+            If Rs.RecordCount > 0 AndAlso IsListedCode(Rs.Fields("t13").Value, MCCode) Then
                 BranchLocationAllowed = True
             Else
                 BranchLocationAllowed = False
@@ -103,6 +103,14 @@ Partial Public Class MasterService
         Else
             BranchLocationAllowed = True
         End If
+    End Function
+
+    Private Function IsListedCode(ByVal codeList As Object, ByVal code As Integer) As Boolean
+        If IsDBNull(codeList) Then Return False
+        For Each item As String In CStr(codeList).Split(","c)
+            If Trim(item) = CStr(code) Then Return True
+        Next
+        Return False
     End Function
 
     ''' <summary>
@@ -166,6 +174,7 @@ Partial Public Class MasterService
         If RS.RecordCount > 0 Then
             getAdjustmentRefGrp = RS.Fields("refgrp").Value
         End If
+        RS.Close()
     End Function
 
 #End Region
