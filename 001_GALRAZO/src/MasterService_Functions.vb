@@ -22,7 +22,7 @@ Partial Public Class MasterService
         ' RepDate. With no row, m_BalwithDate stays False and every transaction counts.
         Rs.Open("SELECT * FROM OtherConfig where type = 1", DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
         If Rs.RecordCount > 0 Then
-            m_BalwithDate = CBool(Rs.Fields("b3").Value)
+            If Not IsDBNull(Rs.Fields("b3").Value) Then m_BalwithDate = CBool(Rs.Fields("b3").Value)
         End If
 
         Dim SqlStr As String
@@ -55,6 +55,7 @@ Partial Public Class MasterService
                 Rs.MoveNext()
             Loop
         End If
+        Rs.Close()
         GetAccountGrpBalance = m_Total
     End Function
 
@@ -75,6 +76,7 @@ Partial Public Class MasterService
                 GetGatePassPartyDoc = ""
             End If
         End If
+        Rs.Close()
     End Function
     Public Function GetLongNarration1(ByVal MasterVchType As Integer) As String
         GetLongNarration1 = ""
@@ -93,6 +95,7 @@ Partial Public Class MasterService
                 GetLongNarration1 = ""
             End If
         End If
+        Rs.Close()
     End Function
     Public Function GetLongNarration2(ByVal MasterVchType As Integer) As String
         GetLongNarration2 = ""
@@ -110,6 +113,7 @@ Partial Public Class MasterService
                 GetLongNarration2 = ""
             End If
         End If
+        Rs.Close()
     End Function
     Public Function GetGatePassItemDescription(ByVal MasterVchType As Integer) As String
         GetGatePassItemDescription = ""
@@ -128,6 +132,7 @@ Partial Public Class MasterService
                 GetGatePassItemDescription = ""
             End If
         End If
+        Rs.Close()
     End Function
 
     Public Function GetVchNo_Type(ByVal Master_Code As Long) As Integer
@@ -162,8 +167,9 @@ Partial Public Class MasterService
             If Rs.State = 1 Then Rs.Close()
             Rs.Open(SqlStr1, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
             If Rs.RecordCount > 0 Then
-                Vchtype2ShortName = Rs.Fields(0).Value
+                If Not IsDBNull(Rs.Fields(0).Value) Then Vchtype2ShortName = Rs.Fields(0).Value
             End If
+            Rs.Close()
         End If
     End Function
     Public Function Vchtype2LongName(ByVal Vchtype_Code As Long) As String
@@ -185,6 +191,7 @@ Partial Public Class MasterService
             If Rs.RecordCount > 0 Then
                 Vchtype2LongName = Rs.Fields(0).Value
             End If
+            Rs.Close()
         End If
     End Function
     Public Function MasterPrintFld2DefaultValue(ByVal MasterName As String) As String
@@ -204,6 +211,7 @@ Partial Public Class MasterService
         If Rs.RecordCount > 0 Then
             MasterPrintFld2DefaultValue = Rs.Fields(0).Value
         End If
+        Rs.Close()
     End Function
 
     Public Function GetAccOpnBal(ByVal MasterCode As Long) As Double
