@@ -23,6 +23,7 @@ Partial Public Class MasterService
         If rs.RecordCount > 0 Then
             mcode2ParGrpCode = rs.Fields(0).Value
         End If
+        rs.Close()
         Return mcode2ParGrpCode
     End Function
 
@@ -178,11 +179,14 @@ Partial Public Class MasterService
         If rs.State = 1 Then rs.Close()
         rs.Open(strsql, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic, -1)
         If rs.RecordCount > 0 Then
-            If IsDBNull(rs.Fields("RefMainQty").Value) = False Then
-                If rs.Fields("RefMainQty").Value > 0 Then
-                    result = True
+            Do While rs.EOF = False
+                If IsDBNull(rs.Fields("RefMainQty").Value) = False Then
+                    If rs.Fields("RefMainQty").Value > 0 Then
+                        result = True
+                    End If
                 End If
-            End If
+                rs.MoveNext()
+            Loop
         End If
         Return result
     End Function
