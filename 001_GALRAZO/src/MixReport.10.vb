@@ -223,6 +223,7 @@ Partial Public Class MixReport
                 RS.MoveNext()
 
             Loop
+            RS.Close()
         End If
 
         tmpentercnt = True
