@@ -162,6 +162,7 @@ Partial Public Class MixReport
                 rsMastList.MoveNext()
             End While
         End With
+        rsMastList.Close()
 ReportEnd:
         ' Both the normal finish and the early exit leave reportAbort True and hide the progress
         ' bar.
