@@ -151,7 +151,7 @@ Partial Public Class MixReport
                 ' 0 before parsing. Each row adds to the total and rounds it again to 2 decimals.
                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                 Throw_Total_Footer(3) = FormatDecimal(CDbl(Throw_Total_Footer(3)) + TotalQty, 2)
-                BodyStr(4) = rsreport("unit").Value
+                If Not IsDBNull(rsreport("unit").Value) Then BodyStr(4) = rsreport("unit").Value
 
                 ' Price is amount divided by the signed quantity. An amount of 500 with quantity
                 ' -4 gives -125.00. A zero quantity shows 0 so that nothing is divided by zero.
@@ -171,6 +171,7 @@ Partial Public Class MixReport
                 MastList.Items.Add(Listm)
                 rsreport.MoveNext()
             End While
+            rsreport.Close()
         End If
         ' This cleanup runs the same way after a finished, cancelled or aborted run.
         Rsmaster.tmpentercnt = True
