@@ -356,6 +356,7 @@ Partial Public Class MixReport
             Else
                 gstamt = 0
             End If
+            RsTemp.Close()
 
 
             ' Columns 0 and 1 are name and unit, so values start at index 2. ColCounter must
@@ -738,6 +739,7 @@ Partial Public Class MixReport
 
             RsMaster.MoveNext()
         End While
+        RsMaster.Close()
 
         ' Reached both after the last group and after an abort. This method never clears
         ' reportAbort, so it must be set False elsewhere before the next load. Otherwise the loop
