@@ -711,7 +711,7 @@ Partial Public Class MixReport
                                 End If
 
                                 If ReportFilters.Item(6) = "Y" Then
-                                    If IsDBNull(rssumry.Fields("saleqty").Value) = False Then
+                                    If IsDBNull(rssumry.Fields("saleamt").Value) = False Then
                                         ChildNames(index) = xrep.xformatnumber(rssumry.Fields("saleamt").Value, 2)
                                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
                                         Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("saleamt").Value, 2)
@@ -735,6 +735,9 @@ Partial Public Class MixReport
                                         ChildNames(index) = xrep.xformatnumber(rssumry.Fields("netamt").Value, 2)
                                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
                                         Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("netamt").Value, 2)
+                                        index = index + 1
+                                    Else
+                                        ChildNames(index) = xrep.xformatnumber(0, 2)
                                         index = index + 1
                                     End If
 
