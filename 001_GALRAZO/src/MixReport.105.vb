@@ -141,9 +141,9 @@ Partial Public Class MixReport
                 End If
             End If
             If ReportFilters(8) = "Y" Then
-                ItmArr(I) = FormatNum(rscrd.Fields("gstamt").Value, 2)
+                ItmArr(I) = FormatNum(IIf(IsDBNull(rscrd.Fields("gstamt").Value), 0, rscrd.Fields("gstamt").Value), 2)
                 If Len(Trim(Throw_Total_Footer(I))) = 0 Then : Throw_Total_Footer(I) = 0 : End If
-                Throw_Total_Footer(I) = FormatNum(CDbl(Throw_Total_Footer(I)) + CDbl(rscrd.Fields("gstamt").Value), 2)
+                Throw_Total_Footer(I) = FormatNum(CDbl(Throw_Total_Footer(I)) + CDbl(IIf(IsDBNull(rscrd.Fields("gstamt").Value), 0, rscrd.Fields("gstamt").Value)), 2)
             End If
 
             ListItm = New ListViewItem(ItmArr)
@@ -152,6 +152,7 @@ Partial Public Class MixReport
 
             rscrd.MoveNext()
         Loop
+        rscrd.Close()
         AppGlobals.tmpentercnt = True
         AppGlobals.reportAbort = True
         PrgressBar.Visible = False
