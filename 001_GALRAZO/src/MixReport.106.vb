@@ -199,6 +199,7 @@ Partial Public Class MixReport
                 MastList.Items.Add(LvItem)
                 Rsrep.MoveNext()
             End While
+            Rsrep.Close()
         End If
 
         ' Runs after both branches, whether the list was rebuilt or not.
