@@ -358,9 +358,10 @@ Partial Public Class MixReport
                         End If
 
                         If IsDBNull(rs.Fields("nqty").Value) = False Then
-                            ' A negative net quantity is flipped before display and before it is
-                            ' added to the total, so the column shows only the magnitude. For
-                            ' example, nqty -80 shows 80.00 and adds 80 to the footer.
+                            ' The net quantity is sign-flipped before display and before it is
+                            ' added to the total, so net sales show positive and a net return
+                            ' negative. For example, nqty -80 shows 80.00 and adds 80 to the
+                            ' footer.
                             If rs.Fields("nqty").Value < 0 Then
 
                                 Fields_Value(Field_Index) = Format_Num(rs.Fields("nqty").Value * -1, 2)
@@ -373,13 +374,13 @@ Partial Public Class MixReport
                                 Field_Index = Field_Index + 1
                             Else
 
-                                Fields_Value(Field_Index) = Format_Num(rs.Fields("nqty").Value, 2)
+                                Fields_Value(Field_Index) = Format_Num(rs.Fields("nqty").Value * -1, 2)
 
                                 If Len(Trim(Throw_Total_Footer(Field_Index))) = 0 Then
                                     Throw_Total_Footer(Field_Index) = 0
                                 End If
 
-                                Throw_Total_Footer(Field_Index) = Format_Num(CDbl(Throw_Total_Footer(Field_Index)) + CDbl(rs.Fields("nqty").Value), 2)
+                                Throw_Total_Footer(Field_Index) = Format_Num(CDbl(Throw_Total_Footer(Field_Index)) + CDbl(rs.Fields("nqty").Value * -1), 2)
                                 Field_Index = Field_Index + 1
 
                             End If
