@@ -186,6 +186,7 @@ Partial Public Class MixReport
                 RsTran2.MoveNext()
 
             End While
+            RsTran2.Close()
         End If
 
         ' Both branches end here, so the flags are raised and the bar hidden whether the load
