@@ -127,6 +127,7 @@ Partial Public Class MixReport
                 lvItem = New ListViewItem(ItmArr) : lvItem.Tag = RSSQL("vchcode").Value & ";" & RSSQL("seriescode").Value & ";" & RSSQL("vchtype").Value & ";" : MastList.Items.Add(lvItem)
                 RSSQL.MoveNext()
             Loop
+            RSSQL.Close()
         End If
         ' This runs on both paths. It leaves the abort flag set and hides the progress bar.
         Bk_RS.tmpentercnt = True : Bk_RS.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
