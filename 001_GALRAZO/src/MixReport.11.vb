@@ -76,9 +76,9 @@ Partial Public Class MixReport
 
             MastList.Columns.Add("Group Name", 100, HorizontalAlignment.Left)
 
-            ' The unit-prefixed layout is used only when all three units are on. Every other
-            ' combination gets the unprefixed opening, in, out and closing set.
-            If MainQty = True And SubQty = True And AltQty = True Then
+            ' The unit-prefixed layout is used whenever the main unit is joined by the alternate
+            ' or sub unit. A single unit gets the unprefixed opening, in, out and closing set.
+            If MainQty = True And (SubQty = True Or AltQty = True) Then
                 MastList.Columns.Add("Main Opn. Qty.", 90, HorizontalAlignment.Right)
                 If ReportFilters(7) = "Y" Then MastList.Columns.Add("Main Opn. Amt", 120, HorizontalAlignment.Right)
                 MastList.Columns.Add("Main Qty. In", 70, HorizontalAlignment.Right)
@@ -89,37 +89,37 @@ Partial Public Class MixReport
                 If ReportFilters(7) = "Y" Then MastList.Columns.Add("Main Cl. Amt.", 120, HorizontalAlignment.Right)
                 If AltQty = True Then
                     MastList.Columns.Add("Alt Opn. Qty.", 90, HorizontalAlignment.Right)
-                    If MainQty = True And SubQty = True And AltQty = True Then
+                    If MainQty = True And (SubQty = True Or AltQty = True) Then
                         If ReportFilters(7) = "Y" Then MastList.Columns.Add("Alt Opn. Amt", 120, HorizontalAlignment.Right)
                     End If
                     MastList.Columns.Add("Alt Qty. In", 70, HorizontalAlignment.Right)
-                    If MainQty = True And SubQty = True And AltQty = True Then
+                    If MainQty = True And (SubQty = True Or AltQty = True) Then
                         If ReportFilters(7) = "Y" Then MastList.Columns.Add("Alt Amt. In", 120, HorizontalAlignment.Right)
                     End If
                     MastList.Columns.Add("Alt Qty. Out", 90, HorizontalAlignment.Right)
-                    If MainQty = True And SubQty = True And AltQty = True Then
+                    If MainQty = True And (SubQty = True Or AltQty = True) Then
                         If ReportFilters(7) = "Y" Then MastList.Columns.Add("Alt Amt. Out", 120, HorizontalAlignment.Right)
                     End If
                     MastList.Columns.Add("Alt Cl. Qty.", 90, HorizontalAlignment.Right)
-                    If MainQty = True And SubQty = True And AltQty = True Then
+                    If MainQty = True And (SubQty = True Or AltQty = True) Then
                         If ReportFilters(7) = "Y" Then MastList.Columns.Add("Alt Cl. Amt.", 120, HorizontalAlignment.Right)
                     End If
                 End If
                 If SubQty = True Then
                     MastList.Columns.Add("Sub Opn. Qty.", 90, HorizontalAlignment.Right)
-                    If MainQty = True And SubQty = True And AltQty = True Then
+                    If MainQty = True And (SubQty = True Or AltQty = True) Then
                         If ReportFilters(7) = "Y" Then MastList.Columns.Add("Sub Opn. Amt", 120, HorizontalAlignment.Right)
                     End If
                     MastList.Columns.Add("Sub Qty. In", 70, HorizontalAlignment.Right)
-                    If MainQty = True And SubQty = True And AltQty = True Then
+                    If MainQty = True And (SubQty = True Or AltQty = True) Then
                         If ReportFilters(7) = "Y" Then MastList.Columns.Add("Sub Amt. In", 120, HorizontalAlignment.Right)
                     End If
                     MastList.Columns.Add("Sub Qty. Out", 90, HorizontalAlignment.Right)
-                    If MainQty = True And SubQty = True And AltQty = True Then
+                    If MainQty = True And (SubQty = True Or AltQty = True) Then
                         If ReportFilters(7) = "Y" Then MastList.Columns.Add("Sub Amt. Out", 120, HorizontalAlignment.Right)
                     End If
                     MastList.Columns.Add("Sub Cl. Qty.", 90, HorizontalAlignment.Right)
-                    If MainQty = True And SubQty = True And AltQty = True Then
+                    If MainQty = True And (SubQty = True Or AltQty = True) Then
                         If ReportFilters(7) = "Y" Then MastList.Columns.Add("Sub Cl. Amt.", 120, HorizontalAlignment.Right)
                     End If
                 End If
