@@ -290,6 +290,7 @@ Partial Public Class MixReport
 
                     transreadrec.MoveNext()
                 Loop
+                transreadrec.Close()
 
                 ' "Y" lists every item, including those with zero sales. Any other value keeps
                 ' only items with a nonzero total.
@@ -764,6 +765,7 @@ Partial Public Class MixReport
                 ' Advances for both branches, including items hidden for zero sales.
                 readv.MoveNext()
             Loop
+            readv.Close()
         End If
 
         ' Both branches reach this point, so reportAbort is left True after every call, whether
