@@ -156,6 +156,7 @@ Partial Public Class MixReport
                 MastList.Items.Add(mlistitem)
                 SreachData.MoveNext()
             End While
+            SreachData.Close()
 
         End If
         ' Both paths end here, marking the load finished and hiding the progress bar.
