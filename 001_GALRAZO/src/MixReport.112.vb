@@ -176,6 +176,7 @@ Partial Public Class MixReport
                 MastList.Items.Add(lvItem)
                 MyRsTmp1.MoveNext()
             End While
+            MyRsTmp1.Close()
         End If
         ' Runs on both branches, leaving the abort flag set and the progress bar hidden once
         ' loading ends or is stopped.
