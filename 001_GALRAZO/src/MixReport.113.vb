@@ -171,6 +171,7 @@ Partial Public Class MixReport
                 GeneralReader.MoveNext()
 
             Loop
+            GeneralReader.Close()
         End If
 
         ' Both the abort path and a finished load end here, leaving reportAbort set and the
