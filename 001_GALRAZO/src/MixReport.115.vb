@@ -410,7 +410,7 @@ Partial Public Class MixReport
 			If ReportFilters.Item(11) = "Reconciled Entries" Then
 				Commstr = Commstr & " and t2.v22 in(-1,1) "
 			ElseIf ReportFilters.Item(11) = "Un-Reconciled Entries" Then
-				Commstr = Commstr & " and t2.v22 not in(-1,1) "
+				Commstr = Commstr & " and (t2.v22 not in(-1,1) or t2.v22 is null) "
 			End If
 
 			' For a sub account, only lines of the V17 accounts whose v24 holds the sub account's
@@ -489,9 +489,6 @@ Partial Public Class MixReport
 					i.bki += 1
 
 					ItemStr = ""
-					' LedgerAmt holds the line's account code, not an amount; the bill reference
-					' query uses it as mastercode.
-					LedgerAmt = RsAccountLedger.Fields("Mastercode1").Value
 					CurrSrNo = RsAccountLedger.Fields("srno").Value
 					If Not IsDBNull(RsAccountLedger.Fields("pname").Value) Then
 						ItemStr = Trim(RsAccountLedger.Fields("pname").Value)
@@ -529,6 +526,8 @@ Partial Public Class MixReport
 						' Narration 1 and narration 2 each get their own blue row, and only when
 						' they hold non-blank text.
 						If ReportFilters.Item(5) = "Y" Then
+							cmp_vchcodenarr = ""
+							cmp_vchcodenarr2 = ""
 							Sql = "select narration1,narration2 from tran1 where  vchcode = " & cmp_vchcode & " "
 							RsTransExtra = g.br.RunSqlQueryReturn(Sql, 1)
 							Do While Not RsTransExtra.EOF
@@ -906,6 +905,9 @@ Partial Public Class MixReport
 					' Set after the previous voucher's details are written, so the next change
 					' test and all later detail tags refer to this voucher.
 					cmp_vchcode = RsAccountLedger.Fields("vchcode").Value
+					' LedgerAmt holds the line's account code, not an amount; the bill reference
+					' query uses it as mastercode.
+					LedgerAmt = RsAccountLedger.Fields("Mastercode1").Value
 					cmp_seriescode = RsAccountLedger.Fields("seriescode").Value
 					cmp_vchtype = RsAccountLedger.Fields("vchtype").Value
 
@@ -1119,6 +1121,8 @@ Partial Public Class MixReport
 				End If
 
 				If ReportFilters.Item(5) = "Y" Then
+					cmp_vchcodenarr = ""
+					cmp_vchcodenarr2 = ""
 					Sql = "select narration1,narration2 from tran1 where  vchcode = " & cmp_vchcode & " "
 					RsTransExtra = g.br.RunSqlQueryReturn(Sql, 1)
 					Do While Not RsTransExtra.EOF
@@ -1223,7 +1227,7 @@ Partial Public Class MixReport
 								If cmp_rate <> 0 Then cmp_rate1 = CDbl(RsTransExtra.Fields("v151").Value) / cmp_rate
 							End If
 
-							cmp_vchcodename = cmp_vchcodename & " @ " & h.g(cmp_rate1, 2)
+							cmp_vchcodename = cmp_vchcodename & " @ " & h.g(cmp_rate1, g.ay.CurrencyDecimalPlace)
 							If Not IsDBNull(RsTransExtra.Fields("v151").Value) Then
 								cmp_vchcodename = cmp_vchcodename & " = " & h.g(RsTransExtra.Fields("v151").Value, g.ay.CurrencyDecimalPlace)
 							End If
@@ -1510,6 +1514,12 @@ Partial Public Class MixReport
 
 			Commstr = Commstr & "   t3.mastercode1  " & Reconstr & " And t2.trantype in (0,1000,2000) " & BranchStr
 
+			If ReportFilters.Item(11) = "Reconciled Entries" Then
+				Commstr = Commstr & " and t3.v22 in(-1,1) "
+			ElseIf ReportFilters.Item(11) = "Un-Reconciled Entries" Then
+				Commstr = Commstr & " and (t3.v22 not in(-1,1) or t3.v22 is null) "
+			End If
+
 			If Reconstr1.Trim <> "" Then
 				Commstr = Commstr & "and t3.v24 " & Reconstr1
 			End If
@@ -1545,26 +1555,10 @@ Partial Public Class MixReport
 					i.bki += 1
 					' The bill references below filter masteropening by this account code.
 					cmp_AccCode = RsAccountLedger.Fields("AccCode").Value
-					currseq = 0
-
-					If Not IsDBNull(RsAccountLedger.Fields("t3").Value) Then
-						If RsAccountLedger.Fields("t3").Value = "PDC" Then
-							currseq = 1
-						End If
-					End If
-
-					' Only PDC lines set CmpPdcdate, and it uses the value's default string form
-					' rather than i.as.
-					CmpPdcdate = ""
-					If (currseq = 1) Then
-						If Not IsDBNull(RsAccountLedger.Fields("pdcDate").Value) Then
-							CmpPdcdate = RsAccountLedger.Fields("pdcDate").Value
-						End If
-					End If
 
 					' Same scheme as the single-account layout: the previous voucher's details are
 					' written when vchcode changes, and once more after the loop. Here currseq and
-					' CmpPdcdate come from the row just read.
+					' CmpPdcdate still hold the closing voucher's last row.
 					If (cmp_vchcode <> RsAccountLedger.Fields("vchcode").Value) And (cmp_vchcode <> -9999) Then
 						If currseq = 1 Then
 							user_replyf(0) = ""
@@ -1587,6 +1581,8 @@ Partial Public Class MixReport
 						End If
 
 						If ReportFilters.Item(5) = "Y" Then
+							vchcodeprevnarr2 = ""
+							vchcodeprevnarr3 = ""
 							Commstr = "select narration1,narration2 from tran1 where  vchcode = " & cmp_vchcode & " "
 							TransExtraSubLeder = g.br.RunSqlQueryReturn(Commstr, 1)
 							Do While Not TransExtraSubLeder.EOF
@@ -1688,7 +1684,7 @@ Partial Public Class MixReport
 
 									vchcodeprevdated = vchcodeprevdated & " : " & h.g(cmp_rate, g.ay.CurrencyDecimalPlace)
 
-									If cmp_rate <> 0 Then cmp_rate1 = CDbl(TransExtraSubLeder.Fields("v151").Value) / cmp_rate
+									If cmp_rate <> 0 AndAlso Not IsDBNull(TransExtraSubLeder.Fields("v151").Value) Then cmp_rate1 = CDbl(TransExtraSubLeder.Fields("v151").Value) / cmp_rate
 
 									vchcodeprevdated = vchcodeprevdated & " @ " & h.g(cmp_rate1, g.ay.CurrencyDecimalPlace)
 
@@ -1952,6 +1948,23 @@ Partial Public Class MixReport
 					user_replyf(8 + VCHNOFOOTER) = ""
 					user_replyf(9 + VCHNOFOOTER) = ""
 
+					currseq = 0
+
+					If Not IsDBNull(RsAccountLedger.Fields("t3").Value) Then
+						If RsAccountLedger.Fields("t3").Value = "PDC" Then
+							currseq = 1
+						End If
+					End If
+
+					' Only PDC lines set CmpPdcdate, and it uses the value's default string form
+					' rather than i.as.
+					CmpPdcdate = ""
+					If (currseq = 1) Then
+						If Not IsDBNull(RsAccountLedger.Fields("pdcDate").Value) Then
+							CmpPdcdate = RsAccountLedger.Fields("pdcDate").Value
+						End If
+					End If
+
 					vchcodeprevdated = ""
 					' The first line of a voucher carries date, type, number and the account's
 					' debit, credit and balance movement for the whole voucher. Later lines (the
@@ -2137,6 +2150,8 @@ Partial Public Class MixReport
 				End If
 
 				If ReportFilters.Item(5) = "Y" Then
+					vchcodeprevnarr2 = ""
+					vchcodeprevnarr3 = ""
 					Commstr = "select narration1,narration2 from tran1 where  vchcode = " & cmp_vchcode & " "
 					TransExtraSubLeder = g.br.RunSqlQueryReturn(Commstr, 1)
 					Do While Not TransExtraSubLeder.EOF
@@ -2237,7 +2252,7 @@ Partial Public Class MixReport
 
 							vchcodeprevdated = vchcodeprevdated & " : " & h.g(cmp_rate, g.ay.CurrencyDecimalPlace)
 
-							If cmp_rate <> 0 Then cmp_rate1 = CDbl(TransExtraSubLeder.Fields("v151").Value) / cmp_rate
+							If cmp_rate <> 0 AndAlso Not IsDBNull(TransExtraSubLeder.Fields("v151").Value) Then cmp_rate1 = CDbl(TransExtraSubLeder.Fields("v151").Value) / cmp_rate
 
 							vchcodeprevdated = vchcodeprevdated & " @ " & h.g(cmp_rate1, g.ay.CurrencyDecimalPlace)
 
@@ -2313,7 +2328,7 @@ Partial Public Class MixReport
 						End If
 
 
-						user_replyf(3 + VCHNOFOOTER) = "**** Total Qty = " & h.g(cmp_rate, 2) & " Unit : Amt. = " & h.g(TransExtraSubLeder.Fields("amount").Value, 2) & " **** "
+						user_replyf(3 + VCHNOFOOTER) = "**** Total Qty = " & h.g(cmp_rate, g.ay.CurrencyDecimalPlace) & " Unit : Amt. = " & h.g(TransExtraSubLeder.Fields("amount").Value, g.ay.CurrencyDecimalPlace) & " **** "
 						i.av(MastList, user_replyf, 0, 1, 1, 1, 0)
 						Dim lvi As New ListViewItem(user_replyf)
 						lvi.ForeColor = Color.Chocolate
@@ -2348,11 +2363,11 @@ Partial Public Class MixReport
 						End If
 						If TransExtraSubLeder.Fields("dc").Value = 1 Then
 							If Not IsDBNull(TransExtraSubLeder.Fields("amount").Value) Then
-								vchcodeprevdated = vchcodeprevdated & h.g(TransExtraSubLeder.Fields("amount").Value, 2) & " Dr "
+								vchcodeprevdated = vchcodeprevdated & h.g(TransExtraSubLeder.Fields("amount").Value, g.ay.CurrencyDecimalPlace) & " Dr "
 							End If
 						Else
 							If Not IsDBNull(TransExtraSubLeder.Fields("amount").Value) Then
-								vchcodeprevdated = vchcodeprevdated & h.g(TransExtraSubLeder.Fields("amount").Value * -1, 2) & " Cr "
+								vchcodeprevdated = vchcodeprevdated & h.g(TransExtraSubLeder.Fields("amount").Value * -1, g.ay.CurrencyDecimalPlace) & " Cr "
 							End If
 						End If
 						If Not IsDBNull(TransExtraSubLeder.Fields("duedate").Value) Then
