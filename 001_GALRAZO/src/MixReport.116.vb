@@ -101,15 +101,16 @@ Partial Public Class MixReport
         ' In date is the earliest v6=2 entry outside voucher type 30 for this tracking ID and
         ' process group. Out date is the latest v6=1 entry. paramet limits both to the row's
         ' parameter values.
-        mysql = mysql & ",(select top 1 dated from vchitemref where t1=v.t1 and v4 in (select top 1 code from master1 where parentgrp=v.pgrp) and v6=2 and vchtype<>30 " & paramet & " order by dated asc) as indate1 "
-        mysql = mysql & ",(select top 1 dated from vchitemref where t1=v.t1 and v4 in (select top 1 code from master1 where parentgrp=v.pgrp) and v6=1 and vchtype<>30 " & paramet & " order by dated desc) as outdate1 "
+        mysql = mysql & ",(select top 1 dated from vchitemref where t1=v.t1 and v4 in (select code from master1 where parentgrp=v.pgrp) and v6=2 and vchtype<>30 " & paramet & " order by dated asc) as indate1 "
+        mysql = mysql & ",(select top 1 dated from vchitemref where t1=v.t1 and v4 in (select code from master1 where parentgrp=v.pgrp) and v6=1 and vchtype<>30 " & paramet & " order by dated desc) as outdate1 "
 
         mysql = mysql & " from (select t1" & pgrpfrom & ""
         mysql = mysql & ",(select parentgrp from master1 where code=vchitemref.v4)  as pgrp"
         mysql = mysql & ",(select  m1.name from master1  as m1 where m1.code in (select parentgrp from master1 where code=vchitemref.v4)) as pName"
         ' Val turns a non-numeric job card filter into 0.
-        mysql = mysql & " from vchitemref where vchtype=30 and method=1 and vchcode=" & Val(ReportFilters.Item(0)) & "   ) as v  order by pgrp,pName"
+        mysql = mysql & " from vchitemref where vchtype=30 and method=1 and vchcode=" & Val(ReportFilters.Item(0)) & "   ) as v  order by t1" & pgrpfrom & ",pgrp,pName"
 
+        If Rs.State = ObjectStateEnum.adStateOpen Then Rs.Close()
         Rs = dbC.RunSqlQueryReturn(mysql, 1)
         Dim prnt As System.Windows.Forms.ListViewItem
 
@@ -238,6 +239,7 @@ Partial Public Class MixReport
 ' Normal end, abort and stop request all pass through here. reportAbort is left True on every
 ' path.
 ResetSetting:
+        If Rs IsNot Nothing AndAlso Rs.State = ObjectStateEnum.adStateOpen Then Rs.Close()
         objGlobal.tmpentercnt = True
         objGlobal.reportAbort = True
         PrgressBar.Visible = False
