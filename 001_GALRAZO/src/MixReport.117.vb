@@ -133,41 +133,41 @@ Partial Public Class MixReport
             v3 = v3 & "'" & CDbl(MastRs.Fields("Qty").Value) & "',"
             If ReportFilters(2) = "All Parameter" Then
                 ' Codes are stored as names, so the second pass groups and sorts by name.
-                v3 = v3 & "'" & Replace(mMasterFunctions.MasterParameterCode2Name(CStr(MastRs.Fields("para1").Value)), "'", "''") & "',"
-                v3 = v3 & "'" & Replace(mMasterFunctions.MasterParameterCode2Name(CStr(MastRs.Fields("para2").Value)), "'", "''") & "',"
-                v3 = v3 & "'" & Replace(mMasterFunctions.MasterParameterCode2Name(CStr(MastRs.Fields("para3").Value)), "'", "''") & "',"
-                v3 = v3 & "'" & Replace(mMasterFunctions.MasterParameterCode2Name(CStr(MastRs.Fields("para4").Value)), "'", "''") & "',"
-                v3 = v3 & "'" & Replace(mMasterFunctions.MasterParameterCode2Name(CStr(MastRs.Fields("para5").Value)), "'", "''") & "',"
+                v3 = v3 & "'" & Replace(mMasterFunctions.MasterParameterCode2Name(MastRs.Fields("para1").Value & ""), "'", "''") & "',"
+                v3 = v3 & "'" & Replace(mMasterFunctions.MasterParameterCode2Name(MastRs.Fields("para2").Value & ""), "'", "''") & "',"
+                v3 = v3 & "'" & Replace(mMasterFunctions.MasterParameterCode2Name(MastRs.Fields("para3").Value & ""), "'", "''") & "',"
+                v3 = v3 & "'" & Replace(mMasterFunctions.MasterParameterCode2Name(MastRs.Fields("para4").Value & ""), "'", "''") & "',"
+                v3 = v3 & "'" & Replace(mMasterFunctions.MasterParameterCode2Name(MastRs.Fields("para5").Value & ""), "'", "''") & "',"
             ElseIf ReportFilters(2) = "Parameter 1" Then
-                v3 = v3 & "'" & Replace(mMasterFunctions.MasterParameterCode2Name(CStr(MastRs.Fields("para1").Value)), "'", "''") & "',"
+                v3 = v3 & "'" & Replace(mMasterFunctions.MasterParameterCode2Name(MastRs.Fields("para1").Value & ""), "'", "''") & "',"
                 v3 = v3 & "'" & "" & "',"
                 v3 = v3 & "'" & "" & "',"
                 v3 = v3 & "'" & "" & "',"
                 v3 = v3 & "'" & "" & "',"
             ElseIf ReportFilters(2) = "Parameter 2" Then
                 v3 = v3 & "'" & "" & "',"
-                v3 = v3 & "'" & Replace(mMasterFunctions.MasterParameterCode2Name(CStr(MastRs.Fields("para2").Value)), "'", "''") & "',"
+                v3 = v3 & "'" & Replace(mMasterFunctions.MasterParameterCode2Name(MastRs.Fields("para2").Value & ""), "'", "''") & "',"
                 v3 = v3 & "'" & "" & "',"
                 v3 = v3 & "'" & "" & "',"
                 v3 = v3 & "'" & "" & "',"
             ElseIf ReportFilters(2) = "Parameter 3" Then
                 v3 = v3 & "'" & "" & "',"
                 v3 = v3 & "'" & "" & "',"
-                v3 = v3 & "'" & Replace(mMasterFunctions.MasterParameterCode2Name(CStr(MastRs.Fields("para3").Value)), "'", "''") & "',"
+                v3 = v3 & "'" & Replace(mMasterFunctions.MasterParameterCode2Name(MastRs.Fields("para3").Value & ""), "'", "''") & "',"
                 v3 = v3 & "'" & "" & "',"
                 v3 = v3 & "'" & "" & "',"
             ElseIf ReportFilters(2) = "Parameter 4" Then
                 v3 = v3 & "'" & "" & "',"
                 v3 = v3 & "'" & "" & "',"
                 v3 = v3 & "'" & "" & "',"
-                v3 = v3 & "'" & Replace(mMasterFunctions.MasterParameterCode2Name(CStr(MastRs.Fields("para4").Value)), "'", "''") & "',"
+                v3 = v3 & "'" & Replace(mMasterFunctions.MasterParameterCode2Name(MastRs.Fields("para4").Value & ""), "'", "''") & "',"
                 v3 = v3 & "'" & "" & "',"
             ElseIf ReportFilters(2) = "Parameter 5" Then
                 v3 = v3 & "'" & "" & "',"
                 v3 = v3 & "'" & "" & "',"
                 v3 = v3 & "'" & "" & "',"
                 v3 = v3 & "'" & "" & "',"
-                v3 = v3 & "'" & Replace(mMasterFunctions.MasterParameterCode2Name(CStr(MastRs.Fields("para5").Value)), "'", "''") & "',"
+                v3 = v3 & "'" & Replace(mMasterFunctions.MasterParameterCode2Name(MastRs.Fields("para5").Value & ""), "'", "''") & "',"
             End If
             ' A null Aqty means no method-2 lines and is stored as 0, which later shows as
             ' Pending.
