@@ -52,6 +52,7 @@ Partial Public Class MixReport
             cntcol = cntcol + 3
             RdrLedger.MoveNext()
         Loop
+        RdrLedger.Close()
         cntcol = cntcol + 6
         ' The six fixed columns plus three per stage. For example, 4 stages gives 18 columns.
         ' ReDim with bound 18 gives slots 0 to 18, and the clearing loops rely on that spare slot
@@ -222,6 +223,7 @@ Partial Public Class MixReport
             ' The loop stops at once while reportAbort is True, so it must be False before a load
             ' starts.
             If udtGlobal.reportAbort = True Then
+                CustRdr.Close()
                 GoTo ReportEnd
             Else
                 ' The value is a percentage. bgCounter starts at 1, so the first of 200 records
@@ -302,6 +304,7 @@ Partial Public Class MixReport
             End If
         Loop
 
+        CustRdr.Close()
         ' The final key is never followed by a key change, so its row is added here.
         If cntRow = 1 Then
             MastList.Items.Add(newline)
