@@ -229,10 +229,10 @@ Partial Public Class MixReport
                 End If
             End If
             ' The raw signed points are added here, so a redemption lowers the balance. The
-            ' balance starts at 0, not at the opening. For example, with opening 100, earning 50
-            ' then redeeming 20 shows Balance 50 and 30, and Closing 130.
+            ' balance column adds the opening. For example, with opening 100, earning 50
+            ' then redeeming 20 shows Balance 150 and 130, and Closing 130.
             RunningPoint = RunningPoint + l_LineCrAmt
-            Ledgcols(l_Cramount) = ADDLED(RunningPoint, 2)
+            Ledgcols(l_Cramount) = ADDLED(lHOpBal + RunningPoint, 2)
             l_Cramount = l_Cramount + 1
             ' An expiry date is written only for earned rows. On redeemed rows that slot stays
             ' blank from the reset above.
