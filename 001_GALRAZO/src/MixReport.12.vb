@@ -126,7 +126,7 @@ Partial Public Class MixReport
             ' filters the location rows in master1 used for costing. Both must select the same
             ' locations.
             MasterName = "  and mastercode2 in (select code from master1 where parentgrp in (" & GetQryFilterString(ReportFilters.Item(3)) & "-1))"
-            OpnMasterName = " and parentgrp in ( " & GetQryFilterString(ReportFilters.Item(3)) & "-1)) "
+            OpnMasterName = " and parentgrp in ( " & GetQryFilterString(ReportFilters.Item(3)) & "-1) "
         ElseIf ReportFilters.Item(2) = "ONE" Then
             ' RefCode is reset before each lookup so both calls start from the same value.
             RefCode = 0
@@ -250,14 +250,8 @@ Partial Public Class MixReport
                 If Not IsDBNull(ItemRs.Fields("saleqty1").Value) Then Qty_Out = Qty_Out + (ItemRs.Fields("saleqty1").Value * -1)
                 If Not IsDBNull(ItemRs.Fields("inamt").Value) Then Amt_In = Amt_In + ItemRs.Fields("inamt").Value
                 If Not IsDBNull(ItemRs.Fields("inamt1").Value) Then Amt_In = Amt_In + ItemRs.Fields("inamt1").Value
-                ' Amt_In also takes the inward amount dated before the from-date, not only the
-                ' period's inward amount.
-                If Not IsDBNull(ItemRs.Fields("Opninamt").Value) Then Amt_In = Amt_In + ItemRs.Fields("Opninamt").Value
                 If Not IsDBNull(ItemRs.Fields("outamt").Value) Then Amt_Out = Amt_Out + ItemRs.Fields("outamt").Value
                 If Not IsDBNull(ItemRs.Fields("outamt1").Value) Then Amt_Out = Amt_Out + ItemRs.Fields("outamt1").Value
-                ' Opnoutamt is already negated in the query (v151*-1), but outamt and outamt1 are
-                ' added with their stored sign.
-                If Not IsDBNull(ItemRs.Fields("Opnoutamt").Value) Then Amt_Out = Amt_Out + ItemRs.Fields("Opnoutamt").Value
                 If Not IsDBNull(ItemRs.Fields("OpeningValue").Value) Then OpeningValue = ItemRs.Fields("OpeningValue").Value
                 ' The closing quantity is opening plus net movement. Example: opening 10 with
                 ' In_Qty 2 gives 12.
@@ -431,7 +425,7 @@ Partial Public Class MixReport
                     Throw_Total_Footer(X) = FormatA(CDbl(Throw_Total_Footer(X)) + CDbl(ItemRs.Fields("opnqty").Value + ItemRs.Fields("clqty").Value), 2)
                     X = X + 1
                     If ReportFilters.Item(7) = "Y" Then
-                        If Qty_Cl < 0 Then
+                        If ItemRs.Fields("opnqty").Value + ItemRs.Fields("clqty").Value < 0 Then
                             ArrItem(X) = FormatA(ItemRs.Fields("costingamt").Value * -1, CurrencySetting.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(X))) = 0 Then Throw_Total_Footer(X) = 0
                             ' The total adds the already formatted cell value, so the footer
@@ -506,7 +500,7 @@ Partial Public Class MixReport
                 Throw_Total_Footer(X) = FormatA(CDbl(Throw_Total_Footer(X)) + CDbl(ItemRs.Fields("opnqty").Value + ItemRs.Fields("clqty").Value), 2)
                 X = X + 1
                 If ReportFilters.Item(7) = "Y" Then
-                    If Qty_Cl < 0 Then
+                    If ItemRs.Fields("opnqty").Value + ItemRs.Fields("clqty").Value < 0 Then
                         ArrItem(X) = FormatA(ItemRs.Fields("costingamt").Value * -1, CurrencySetting.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(X))) = 0 Then Throw_Total_Footer(X) = 0
                         Throw_Total_Footer(X) = FormatA(CDbl(Throw_Total_Footer(X)) + CDbl(ArrItem(X)), CurrencySetting.CurrencyDecimalPlace)
