@@ -69,9 +69,9 @@ Partial Public Class MixReport
             MastRs.MoveNext()
         End While
         If BalanceAmt < 0 Then
-            Lbl_Header5.Text = "Opening Balance : " & FormatAmount((BalanceAmt * -1), 2)
+            Lbl_Header5.Text = "Opening Balance : " & FormatAmount(BalanceAmt, 2)
         Else
-            Lbl_Header5.Text = "Opening Balance : " & FormatAmount((BalanceAmt * -1), 2)
+            Lbl_Header5.Text = "Opening Balance : " & FormatAmount(BalanceAmt, 2)
         End If
         BalanceQty = BalanceAmt
 
@@ -367,12 +367,14 @@ Partial Public Class MixReport
 
             j = j + 1
 
-            If Not IsDBNull(MastRs.Fields("eranedval").Value) Then
-                xlistitems(j) = Trim(MastRs.Fields("eranedval").Value)
+            If ReportFilters.Item(3) = "Y" Then
+                If Not IsDBNull(MastRs.Fields("eranedval").Value) Then
+                    xlistitems(j) = Trim(MastRs.Fields("eranedval").Value)
+                End If
+
+
+                j = j + 1
             End If
-
-
-            j = j + 1
             If Not IsDBNull(MastRs.Fields("redeem").Value) Then
                 xlistitems(j) = Trim(MastRs.Fields("redeem").Value)
                 ' Addfootervalue
@@ -385,30 +387,32 @@ Partial Public Class MixReport
 
             j = j + 1
 
-            If Not IsDBNull(MastRs.Fields("redeemval").Value) Then
-                xlistitems(j) = Trim(MastRs.Fields("redeemval").Value)
+            If ReportFilters.Item(3) = "Y" Then
+                If Not IsDBNull(MastRs.Fields("redeemval").Value) Then
+                    xlistitems(j) = Trim(MastRs.Fields("redeemval").Value)
+                    ' Addfootervalue
+                    If Len(Trim(Throw_Total_Footer(j))) = 0 Then
+                        Throw_Total_Footer(j) = 0
+                    End If
+                    Throw_Total_Footer(j) = FormatAmount(CDbl(Throw_Total_Footer(j)) + CDbl(MastRs.Fields("redeemval").Value), 2)
+
+                End If
+
+
+                j = j + 1
+                'Pervalue
+                xlistitems(j) = FormatAmount(CDbl(MastRs.Fields("perpts").Value), 2)
+
+                j = j + 1
+                xlistitems(j) = FormatAmount(CDbl(MastRs.Fields("PointsVal").Value), 2)
                 ' Addfootervalue
                 If Len(Trim(Throw_Total_Footer(j))) = 0 Then
                     Throw_Total_Footer(j) = 0
                 End If
-                Throw_Total_Footer(j) = FormatAmount(CDbl(Throw_Total_Footer(j)) + CDbl(MastRs.Fields("redeemval").Value), 2)
-
+                ' The Point Value footer sums each line's own PointsVal.
+                Throw_Total_Footer(j) = FormatAmount(CDbl(Throw_Total_Footer(j)) + CDbl(MastRs.Fields("PointsVal").Value), 2)
+                j = j + 1
             End If
-
-
-            j = j + 1
-            'Pervalue
-            xlistitems(j) = FormatAmount(CDbl(MastRs.Fields("perpts").Value), 2)
-
-            j = j + 1
-            xlistitems(j) = FormatAmount(CDbl(MastRs.Fields("PointsVal").Value), 2)
-            ' Addfootervalue
-            If Len(Trim(Throw_Total_Footer(j))) = 0 Then
-                Throw_Total_Footer(j) = 0
-            End If
-            ' The Point Value footer sums each line's own PointsVal.
-            Throw_Total_Footer(j) = FormatAmount(CDbl(Throw_Total_Footer(j)) + CDbl(MastRs.Fields("PointsVal").Value), 2)
-            j = j + 1
 
             Dim lvitem As ListViewItem
             lvitem = New ListViewItem(xlistitems)
