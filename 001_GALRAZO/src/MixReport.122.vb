@@ -200,6 +200,7 @@ Partial Public Class MixReport
                 MastList.Items.Add(ListVw)
                 rbooksget1.MoveNext()
             Loop
+            rbooksget1.Close()
         End If
 
         ' These steps run on both the skip and load paths. reportAbort is left True, so the next
@@ -284,8 +285,8 @@ Partial Public Class MixReport
             strQuery1 = strQuery1 + "" + " and dated < = " & DateUtil.DBFormat(CDate(ReportFilters(0)), 0, False) & ""
             ' Rows are grouped by srno, so each voucher line is compared on its own and one
             ' voucher can appear more than once. A line with no parameter rows has a NULL
-            ' itempara_qty, and the <> test is never true for NULL, so such lines are not listed.
-            strQuery1 = strQuery1 & " group by vchcode,VchNo,Dated,VchType,seriescode,srno ) as v where item_qty<>itempara_qty order by Dated,vchno,vchcode"
+            ' itempara_qty, and is listed as well when it has a quantity.
+            strQuery1 = strQuery1 & " group by vchcode,VchNo,Dated,VchType,seriescode,srno ) as v where (item_qty<>itempara_qty or (itempara_qty is null and item_qty<>0)) order by Dated,vchno,vchcode"
             Dim rbooksget1 As New ADODB.Recordset
             rbooksget1 = AppData.Query.RunSqlQueryReturn(strQuery1, 1)
             cnt = 1
@@ -324,6 +325,7 @@ Partial Public Class MixReport
                 MastList.Items.Add(ListVw)
                 rbooksget1.MoveNext()
             Loop
+            rbooksget1.Close()
         End If
 
         udtGlobal.tmpentercnt = True
