@@ -104,7 +104,7 @@ Partial Public Class MixReport
             Dim one11 As String
             Dim part As String
             Dim temp4 As String
-            Dim total As Integer = 0
+            Dim total As Double = 0
             Dim tempopening As String
             Dim partTemp As String
             Dim Temp1, Temp2 As String
@@ -695,10 +695,10 @@ Partial Public Class MixReport
 
 
             ' The group break closes an account only when the next one starts, so the last account
-            ' is closed here. If its running balance is exactly 0, no closing lines are added.
+            ' is closed here.
             ' With no rows at all, nothing is added.
             If ReportFilters(0) <> "ONE" Then
-                If total <> 0 Then
+                If cnt = 2 Then
                     value(0) = ""
                     value(1) = ""
                     value(2) = ""
@@ -844,10 +844,10 @@ Partial Public Class MixReport
                 Dim temp1 As Object = 0
 
                 Dim tempOpen As Object = 0
-                TmpRecCount = 1
+                Dim RecBalCount As Integer = 1
                 While RST_RecBal.EOF = False
-                    PrgressBar.Value = (TmpRecCount / RST_RecBal.RecordCount) * 100
-                    TmpRecCount = TmpRecCount + 1
+                    PrgressBar.Value = (RecBalCount / RST_RecBal.RecordCount) * 100
+                    RecBalCount = RecBalCount + 1
 
                     temp1 = RST_RecBal.Fields("balance").Value
                     RST_RecBal.MoveNext()
@@ -965,7 +965,7 @@ Partial Public Class MixReport
                 If ReportFilters(8) = "Y" Then
                     value(7) = ""
                     ' narr is the t1 of the counter line found in the query.
-                    value(7) = RST.Fields("narr").Value
+                    value(7) = If(IsDBNull(RST.Fields("narr").Value), "", RST.Fields("narr").Value)
                 End If
 
                 Lbl_Footer4.Text = " Closing Amt. : " & GGGG
@@ -1191,7 +1191,7 @@ Partial Public Class MixReport
             End While
 
         ElseIf ReportFilters(6) = "Single Account (Auto)" Then
-            Dim SrNo As Integer = 0
+            Dim SrNo As Double = 0
             Dim sql_Head As String
             Dim temp2 As String
             Dim ac1 As String
@@ -1224,9 +1224,9 @@ Partial Public Class MixReport
             sql_Head = sql_Head & "and mastercode1 " & account & ""
 
             If ReportFilters(13) = "N" Then sql_Head = sql_Head & " and t3 <>'PDC' "
-            ' Only FirstParty orders the final result; the order within one account is left to the
-            ' database.
-            sql_Head = sql_Head & " order by mastercode1  DESC,dated,vchno,vchcode ) as v order by FirstParty"
+            ' FirstParty orders the final result; within one account rows follow date, voucher
+            ' number and vchcode.
+            sql_Head = sql_Head & " order by mastercode1  DESC,dated,vchno,vchcode ) as v order by FirstParty,dated,vchno,vchcode"
 
             Call Clear_Header_And_Footer(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             If AppGlobals.Comp_CompanyDateType = MIX_DATE_FORMAT Then
@@ -1631,8 +1631,8 @@ Partial Public Class MixReport
             End While
 
             ' Closes the last account, since the break only fires on a change of name. This is
-            ' skipped when that account's balance is exactly 0.
-            If SrNo <> 0 Then
+            ' skipped when there were no rows.
+            If cnt = 2 Then
                 value(0) = ""
                 value(1) = ""
                 value(2) = ""
