@@ -1045,8 +1045,9 @@ Partial Public Class MixReport
         ' This query builds the IGST ledger balance. The inner select yields one row per voucher
         ' and tax ledger in the range, where v3 is that voucher's sum of v8 and opbal is the
         ' ledger's master v12. The outer select has no GROUP BY, so it always returns one row, and
-        ' with no vouchers in the range its sums are NULL.
-        billbokstr = "select sum(v3) as v31,sum(amount) as amount1,sum(opbal) as opbal1,sum(opbal) as opbal1 from ( select t.seriescode as seriescode,t.vchcode as vchcode,t.vchno as vno ,t.dated as dated ,t.vchtype as vtype,(select amount from tran1 where vchcode=t.vchcode) as amount,sum(t.v8) as v3,"
+        ' with no vouchers in the range its sums are NULL. opbal1 is read once per ledger straight
+        ' from master1 v12, so it does not depend on the voucher rows.
+        billbokstr = "select sum(v3) as v31,sum(amount) as amount1,(select sum(v12) from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=0) as opbal1,(select sum(v12) from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=0) as opbal1 from ( select t.seriescode as seriescode,t.vchcode as vchcode,t.vchno as vno ,t.dated as dated ,t.vchtype as vtype,(select amount from tran1 where vchcode=t.vchcode) as amount,sum(t.v8) as v3,"
         ' For the "Acc_Model" database the query uses IIf, which Access SQL accepts. Any other
         ' DatabaseModel gets CASE WHEN.
         If DatabaseModel = "Acc_Model" Then
@@ -1097,13 +1098,13 @@ Partial Public Class MixReport
         strbal1 = strbal1 & " from tran2 where "
         strbal1 = strbal1 & " dated < " & FormatDate(ReportFilters(0), 0, False) & " "
         strbal1 = strbal1 & " and mastercode1 in(select code from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=0)"
-        ' The query returns one row per ledger, and the loop keeps the value from the last row it
+        ' The query returns one row per ledger, and the loop adds up the values of all rows it
         ' reads.
         strbal1 = strbal1 & " group by mastercode1"
         Dim rstbal1 As New ADODB.Recordset
         rstbal1 = Cn.RunSqlQueryReturn(strbal1, 1)
         Do While Not rstbal1.EOF
-            _R1OPBAL = rstbal1.Fields("balance").Value
+            _R1OPBAL = _R1OPBAL + rstbal1.Fields("balance").Value
             rstbal1.MoveNext()
         Loop
         Do While Not billbokrcrd.EOF
@@ -1117,7 +1118,8 @@ Partial Public Class MixReport
             End If
             ' The balance is the master opening, plus movements before the range, plus movements
             ' inside it. For example, 500 + 200 + (-300) gives 400. With no vouchers in the range,
-            ' the NULL sums fall back to 0 and the result is just the pre-range movement.
+            ' the NULL sum falls back to 0 and the result is the master opening plus the pre-range
+            ' movement.
             b1 = (thisopbal + _R1OPBAL + thisledamt)
             If IsDBNull(b1) = False Then
                 balpaidfi = olddrcrtotal(b1, LBL11)
@@ -1137,7 +1139,7 @@ Partial Public Class MixReport
         Dim billbokrcrd1 As New ADODB.Recordset
 
         ' This is the same ledger-balance query as the IGST block, with v25 = 1, for the CGST row.
-        billbokstr1 = "select sum(v3) as v31,sum(amount) as amount1,sum(opbal) as opbal1,sum(opbal) as opbal1 from ( select t.seriescode as seriescode,t.vchcode as vchcode,t.vchno as vno ,t.dated as dated ,t.vchtype as vtype,(select amount from tran1 where vchcode=t.vchcode) as amount,sum(t.v8) as v3,"
+        billbokstr1 = "select sum(v3) as v31,sum(amount) as amount1,(select sum(v12) from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=1) as opbal1,(select sum(v12) from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=1) as opbal1 from ( select t.seriescode as seriescode,t.vchcode as vchcode,t.vchno as vno ,t.dated as dated ,t.vchtype as vtype,(select amount from tran1 where vchcode=t.vchcode) as amount,sum(t.v8) as v3,"
         If DatabaseModel = "Acc_Model" Then
             billbokstr1 = billbokstr1 & "iif(sum(t.v8)<0 ,(select top 1 mastercode1 from tran2 where v8>0 and trantype = 0 and vchcode in (select vchcode from tran2 where mastercode1 = t.mastercode1 and vchcode=t.vchcode)),(select top 1 mastercode1 from tran2 where v8<0 and trantype = 0 and vchcode in (select vchcode from tran2 where mastercode1 = t.mastercode1 and vchcode=t.vchcode))) as Account"
         Else
@@ -1183,7 +1185,7 @@ Partial Public Class MixReport
         Dim rstbal11 As New ADODB.Recordset
         rstbal11 = Cn.RunSqlQueryReturn(strbal11, 1)
         Do While Not rstbal11.EOF
-            _R1OPBAL1 = rstbal11.Fields("balance").Value
+            _R1OPBAL1 = _R1OPBAL1 + rstbal11.Fields("balance").Value
             rstbal11.MoveNext()
         Loop
         Do While Not billbokrcrd1.EOF
@@ -1214,7 +1216,7 @@ Partial Public Class MixReport
         Dim billbokstr15 As String
         Dim billbokrcrd15 As New ADODB.Recordset
 
-        billbokstr15 = "select sum(v3) as v31,sum(amount) as amount1,sum(opbal) as opbal1,sum(opbal) as opbal1 from ( select t.seriescode as seriescode,t.vchcode as vchcode,t.vchno as vno ,t.dated as dated ,t.vchtype as vtype,(select amount from tran1 where vchcode=t.vchcode) as amount,sum(t.v8) as v3,"
+        billbokstr15 = "select sum(v3) as v31,sum(amount) as amount1,(select sum(v12) from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=2) as opbal1,(select sum(v12) from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=2) as opbal1 from ( select t.seriescode as seriescode,t.vchcode as vchcode,t.vchno as vno ,t.dated as dated ,t.vchtype as vtype,(select amount from tran1 where vchcode=t.vchcode) as amount,sum(t.v8) as v3,"
         If DatabaseModel = "Acc_Model" Then
             billbokstr15 = billbokstr15 & "iif(sum(t.v8)<0 ,(select top 1 mastercode1 from tran2 where v8>0 and trantype = 0 and vchcode in (select vchcode from tran2 where mastercode1 = t.mastercode1 and vchcode=t.vchcode)),(select top 1 mastercode1 from tran2 where v8<0 and trantype = 0 and vchcode in (select vchcode from tran2 where mastercode1 = t.mastercode1 and vchcode=t.vchcode))) as Account"
         Else
@@ -1260,7 +1262,7 @@ Partial Public Class MixReport
         Dim rstbal15 As New ADODB.Recordset
         rstbal15 = Cn.RunSqlQueryReturn(strbal15, 1)
         Do While Not rstbal15.EOF
-            _R1OPBAL15 = rstbal15.Fields("balance").Value
+            _R1OPBAL15 = _R1OPBAL15 + rstbal15.Fields("balance").Value
             rstbal15.MoveNext()
         Loop
 
@@ -1314,7 +1316,7 @@ Partial Public Class MixReport
         Dim billbokstr122 As String
         Dim billbokrcrd122 As New ADODB.Recordset
 
-        billbokstr122 = "select sum(v3) as v31,sum(amount) as amount1,sum(opbal) as opbal1,sum(opbal) as opbal1 from ( select t.seriescode as seriescode,t.vchcode as vchcode,t.vchno as vno ,t.dated as dated ,t.vchtype as vtype,(select amount from tran1 where vchcode=t.vchcode) as amount,sum(t.v8) as v3,"
+        billbokstr122 = "select sum(v3) as v31,sum(amount) as amount1,(select sum(v12) from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=3) as opbal1,(select sum(v12) from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=3) as opbal1 from ( select t.seriescode as seriescode,t.vchcode as vchcode,t.vchno as vno ,t.dated as dated ,t.vchtype as vtype,(select amount from tran1 where vchcode=t.vchcode) as amount,sum(t.v8) as v3,"
         If DatabaseModel = "Acc_Model" Then
             billbokstr122 = billbokstr122 & "iif(sum(t.v8)<0 ,(select top 1 mastercode1 from tran2 where v8>0 and trantype = 0 and vchcode in (select vchcode from tran2 where mastercode1 = t.mastercode1 and vchcode=t.vchcode)),(select top 1 mastercode1 from tran2 where v8<0 and trantype = 0 and vchcode in (select vchcode from tran2 where mastercode1 = t.mastercode1 and vchcode=t.vchcode))) as Account"
         Else
@@ -1360,7 +1362,7 @@ Partial Public Class MixReport
         Dim rstbal122 As New ADODB.Recordset
         rstbal122 = Cn.RunSqlQueryReturn(strbal122, 1)
         Do While Not rstbal122.EOF
-            _R1OPBAL122 = rstbal122.Fields("balance").Value
+            _R1OPBAL122 = _R1OPBAL122 + rstbal122.Fields("balance").Value
             rstbal122.MoveNext()
         Loop
 
@@ -1392,7 +1394,7 @@ Partial Public Class MixReport
         Dim billbokstr133 As String
         Dim billbokrcrd133 As New ADODB.Recordset
 
-        billbokstr133 = "select sum(v3) as v31,sum(amount) as amount1,sum(opbal) as opbal1,sum(opbal) as opbal1 from ( select t.seriescode as seriescode,t.vchcode as vchcode,t.vchno as vno ,t.dated as dated ,t.vchtype as vtype,(select amount from tran1 where vchcode=t.vchcode) as amount,sum(t.v8) as v3,"
+        billbokstr133 = "select sum(v3) as v31,sum(amount) as amount1,(select sum(v12) from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=4) as opbal1,(select sum(v12) from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=4) as opbal1 from ( select t.seriescode as seriescode,t.vchcode as vchcode,t.vchno as vno ,t.dated as dated ,t.vchtype as vtype,(select amount from tran1 where vchcode=t.vchcode) as amount,sum(t.v8) as v3,"
         If DatabaseModel = "Acc_Model" Then
             billbokstr133 = billbokstr133 & "iif(sum(t.v8)<0 ,(select top 1 mastercode1 from tran2 where v8>0 and trantype = 0 and vchcode in (select vchcode from tran2 where mastercode1 = t.mastercode1 and vchcode=t.vchcode)),(select top 1 mastercode1 from tran2 where v8<0 and trantype = 0 and vchcode in (select vchcode from tran2 where mastercode1 = t.mastercode1 and vchcode=t.vchcode))) as Account"
         Else
@@ -1438,7 +1440,7 @@ Partial Public Class MixReport
         Dim rstbal133 As New ADODB.Recordset
         rstbal133 = Cn.RunSqlQueryReturn(strbal133, 1)
         Do While Not rstbal133.EOF
-            _R1OPBAL133 = rstbal133.Fields("balance").Value
+            _R1OPBAL133 = _R1OPBAL133 + rstbal133.Fields("balance").Value
             rstbal133.MoveNext()
         Loop
 
@@ -1468,7 +1470,7 @@ Partial Public Class MixReport
         Dim billbokstr1331 As String
         Dim billbokrcrd1331 As New ADODB.Recordset
 
-        billbokstr1331 = "select sum(v3) as v31,sum(amount) as amount1,sum(opbal) as opbal1,sum(opbal) as opbal1 from ( select t.seriescode as seriescode,t.vchcode as vchcode,t.vchno as vno ,t.dated as dated ,t.vchtype as vtype,(select amount from tran1 where vchcode=t.vchcode) as amount,sum(t.v8) as v3,"
+        billbokstr1331 = "select sum(v3) as v31,sum(amount) as amount1,(select sum(v12) from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=5) as opbal1,(select sum(v12) from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=5) as opbal1 from ( select t.seriescode as seriescode,t.vchcode as vchcode,t.vchno as vno ,t.dated as dated ,t.vchtype as vtype,(select amount from tran1 where vchcode=t.vchcode) as amount,sum(t.v8) as v3,"
         If DatabaseModel = "Acc_Model" Then
             billbokstr1331 = billbokstr1331 & "iif(sum(t.v8)<0 ,(select top 1 mastercode1 from tran2 where v8>0 and trantype = 0 and vchcode in (select vchcode from tran2 where mastercode1 = t.mastercode1 and vchcode=t.vchcode)),(select top 1 mastercode1 from tran2 where v8<0 and trantype = 0 and vchcode in (select vchcode from tran2 where mastercode1 = t.mastercode1 and vchcode=t.vchcode))) as Account"
         Else
@@ -1514,7 +1516,7 @@ Partial Public Class MixReport
         Dim rstbal1331 As New ADODB.Recordset
         rstbal1331 = Cn.RunSqlQueryReturn(strbal1331, 1)
         Do While Not rstbal1331.EOF
-            _R1OPBAL1331 = rstbal1331.Fields("balance").Value
+            _R1OPBAL1331 = _R1OPBAL1331 + rstbal1331.Fields("balance").Value
             rstbal1331.MoveNext()
         Loop
 
