@@ -171,6 +171,8 @@ Partial Public Class MixReport
                 If (ReportFilters.Item(13) = "Y") Then
                     strSql = strSql & " union all"
                     strSql = strSql & " select mastercode1,(select name from master1 as m where m.code=masteropnitem.mastercode1) as Iname,mastercode2,0,(select name from master1 as ms where ms.code in (select v8 from master1 as t where t.code=masteropnitem.mastercode1)) as unit,0,0,0,0 from masteropnitem where mastercode2 in (" & MasterServices.MasterName2Code(ReportFilters.Item(7), 11, 0) & ") order by mastercode1"
+                Else
+                    strSql = strSql & " order by mastercode1"
                 End If
                 ' Sentinel meaning "no item seen yet". It fits in a Long, whose maximum is
                 ' about 9.22E18.
