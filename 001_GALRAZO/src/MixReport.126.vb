@@ -156,7 +156,7 @@ Partial Public Class MixReport
                         End If
                         Throw_Total_Footer(icode) = FormatDecimals(CDbl(Throw_Total_Footer(icode)) + CDbl(rsReport.Fields("IMqty").Value), 2)
                         icode = icode + 1
-                        DispNar(icode) = rsReport.Fields("IMunit").Value
+                        DispNar(icode) = If(IsDBNull(rsReport.Fields("IMunit").Value), "", rsReport.Fields("IMunit").Value)
                         icode = icode + 1
                     End If
 
@@ -174,7 +174,7 @@ Partial Public Class MixReport
                         End If
                         Throw_Total_Footer(icode) = FormatDecimals(CDbl(Throw_Total_Footer(icode)) + CDbl(rsReport.Fields("IAqty").Value), 2)
                         icode = icode + 1
-                        DispNar(icode) = rsReport.Fields("IAunit").Value
+                        DispNar(icode) = If(IsDBNull(rsReport.Fields("IAunit").Value), "", rsReport.Fields("IAunit").Value)
                         icode = icode + 1
                     End If
 
@@ -190,7 +190,7 @@ Partial Public Class MixReport
                         End If
                         Throw_Total_Footer(icode) = FormatDecimals(CDbl(Throw_Total_Footer(icode)) + CDbl(rsReport.Fields("ISqty").Value), 2)
                         icode = icode + 1
-                        DispNar(icode) = rsReport.Fields("ISunit").Value
+                        DispNar(icode) = If(IsDBNull(rsReport.Fields("ISunit").Value), "", rsReport.Fields("ISunit").Value)
                         icode = icode + 1
                     End If
 
@@ -211,9 +211,9 @@ Partial Public Class MixReport
 
                     ' These names are the same on every row, so the last row's values serve as the
                     ' column headers.
-                    masterunit = rsReport.Fields("IMunit").Value
-                    masteraltunit = rsReport.Fields("IAunit").Value
-                    mastersubunit = rsReport.Fields("ISunit").Value
+                    masterunit = If(IsDBNull(rsReport.Fields("IMunit").Value), "", rsReport.Fields("IMunit").Value)
+                    masteraltunit = If(IsDBNull(rsReport.Fields("IAunit").Value), "", rsReport.Fields("IAunit").Value)
+                    mastersubunit = If(IsDBNull(rsReport.Fields("ISunit").Value), "", rsReport.Fields("ISunit").Value)
 
                     Dim ListVItem As New ListViewItem(DispNar)
                     ListVItem.ForeColor = System.Drawing.Color.Chocolate
@@ -224,6 +224,7 @@ Partial Public Class MixReport
                 End If
                 rsReport.MoveNext()
             Loop
+            rsReport.Close()
             ' Columns are added after the rows, using the same flag tests in the same order as the
             ' cell filling above. Changing one without the other puts values under the wrong
             ' headers and totals.
