@@ -127,15 +127,15 @@ Partial Public Class MixReport
         End If
 
         If ReportFilters(3) = "ALL" Then
-            Lbl_Header2.Text = "All Items "
+            Lbl_Header3.Text = "All Items "
         ElseIf ReportFilters(3) = "GROUP" Then
-            Lbl_Header2.Text = "Item Group : " & ReportFilters(4)
+            Lbl_Header3.Text = "Item Group : " & ReportFilters(4)
         ElseIf ReportFilters(3) = "ONE" Then
-            Lbl_Header2.Text = "Item Name : " & ReportFilters(5)
+            Lbl_Header3.Text = "Item Name : " & ReportFilters(5)
         ElseIf ReportFilters(3) = "SELECTED" Then
-            Lbl_Header2.Text = "Selected Item"
+            Lbl_Header3.Text = "Selected Item"
         ElseIf ReportFilters(3) = "CATEGORY" Then
-            Lbl_Header2.Text = "Item Category : " & ReportFilters(5)
+            Lbl_Header3.Text = "Item Category : " & ReportFilters(5)
         End If
 
         If ReportFilters(6) = "Y" Then
@@ -213,6 +213,9 @@ Partial Public Class MixReport
         End If
 
         qty += " group by mastercode1,v150"
+        If ReportFilters(13) <> "Y" Then
+            qty += " order by v150"
+        End If
         ' Adds every party of the group in ReportFilters(1) with zero figures, so parties without
         ' sales still get a row. ORDER BY partyname sorts the whole union.
         If ReportFilters(13) = "Y" Then
@@ -241,7 +244,10 @@ Partial Public Class MixReport
                 PrgressBar.Value = (reportprogresscount / RSQty.RecordCount) * 100
                 reportprogresscount = reportprogresscount + 1
 
-                If HoldMaster1 <> 3333333333333333333 And HoldMaster1 = RSQty.Fields("v150").Value Then
+                Dim PartyCode As Long = 0
+                If Not IsDBNull(RSQty.Fields("v150").Value) Then PartyCode = RSQty.Fields("v150").Value
+
+                If HoldMaster1 <> 3333333333333333333 And HoldMaster1 = PartyCode Then
                     HoldMaster1 = -850
                 Else
                     ' A new party starts, so the finished item for the previous party is added and
@@ -254,18 +260,18 @@ Partial Public Class MixReport
                     End If
                 End If
 
-                If HoldMaster1 = 3333333333333333333 Or HoldMaster1 <> RSQty.Fields("v150").Value Then
+                If HoldMaster1 = 3333333333333333333 Or HoldMaster1 <> PartyCode Then
 
                     If ReportFilters(13) = "Y" Then 'Show Blank Parties
-                        If HoldMaster1 <> RSQty.Fields("v150").Value Then
+                        If HoldMaster1 <> PartyCode And Not IsDBNull(RSQty.Fields("v150").Value) Then
                             Row(0) = RSQty.Fields("partyname").Value
                         Else
                             Row(0) = ""
                         End If
-                        HoldMaster1 = RSQty.Fields("v150").Value
+                        HoldMaster1 = PartyCode
                     Else
 
-                        HoldMaster1 = RSQty.Fields("v150").Value
+                        HoldMaster1 = PartyCode
                         If Not IsDBNull(RSQty.Fields("v150").Value) Then
                             Row(0) = RSQty.Fields("partyname").Value
                         Else
@@ -325,7 +331,7 @@ Partial Public Class MixReport
                 ' scope, so it covers all the party's items whatever the item or MC filter. It is
                 ' always in the main unit.
                 partyqty = "select sum(v145) as mqty,sum(v146) as aqty,sum(v147) as sqty, sum(v19) as amount from tran2"
-                partyqty = partyqty + " where trantype=1 and v150=" & (RSQty.Fields("v150").Value) & " "
+                partyqty = partyqty + " where trantype=1 and v150=" & PartyCode & " "
                 partyqty += " and dated>=" & gridDateStr(CDate(ReportFilters(8)), 0, False) & " and dated<=" & gridDateStr(CDate(ReportFilters(9)), 0, False) & " "
 
 
@@ -369,7 +375,7 @@ Partial Public Class MixReport
                     Row(q + 1) = FormatFixed(Pamt, 2)
                 End If
 
-                If HoldMaster1 <> RSQty.Fields("v150").Value Then
+                If HoldMaster1 <> PartyCode Then
                     MastList.Items.Add(mLI)
                     For j = 0 To Columnnames.Length Step 1
                         Row(j) = ""
