@@ -141,19 +141,26 @@ Partial Public Class MixReport
         If ReportFilters(4) = "Y" Then
             cmd = cmd & " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(5), 11, 0) & ")"
         End If
+        If ReportFilters(2) = "GROUP" Then
+            cmd = cmd & " and v150 in (select code from master1 where parentgrp in (" & getGroupsMaster(ReportFilters(3)) & "-1))"
+        End If
         cmd = cmd & "  group by mastercode1,mastercode2,v150"
         If ReportFilters(13) = "Y" Then
             cmd = cmd & " union all"
-            cmd = cmd & " select mastercode1,(select name from master1 as m where m.code=masteropnitem.mastercode1) as Iname,mastercode2,0,(select name from master1 as ms where ms.code in (select v8 from master1 as t where t.code=masteropnitem.mastercode1)) as unit,0,0,0,0 from masteropnitem where mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(5), 11, 0) & ") order by mastercode1"
+            cmd = cmd & " select mastercode1,(select name from master1 as m where m.code=masteropnitem.mastercode1) as Iname,(select parentgrp from master1 where code=masteropnitem.mastercode1) as grp,mastercode2,0,(select name from master1 as m where m.code in(select parentgrp from master1 where code=masteropnitem.mastercode1)) as grpname,(select name from master1 as ms where ms.code in (select v8 from master1 as t where t.code=masteropnitem.mastercode1)) as unit,0,0,0,0 from masteropnitem"
+            If ReportFilters(4) = "Y" Then
+                cmd = cmd & " where mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(5), 11, 0) & ")"
+            End If
         End If
+        cmd = cmd & " order by mastercode1"
         Dim prevprdcode As Long
         ' Marks that no item row has been read yet.
         prevprdcode = 3333333333333333333
         Dim prevGroupCode As Long
         prevGroupCode = -1
-        Dim totalItemQty As Long
+        Dim totalItemQty As Double
         totalItemQty = 0
-        Dim totalItemAmt As Long
+        Dim totalItemAmt As Double
         totalItemAmt = 0
         Dim recSalItems As New ADODB.Recordset
         recSalItems = objExecuteQuery.RunSqlQueryReturn(cmd, 1)
@@ -170,6 +177,7 @@ Partial Public Class MixReport
                 If prevprdcode <> 3333333333333333333 And prevprdcode = recSalItems.Fields("mastercode1").Value Then
                     prevprdcode = -850
                 Else
+                    prevGroupCode = -1
                     ' A new item flushes the row built so far, except before the first row.
                     If prevprdcode <> 3333333333333333333 Then
                         MastList.Items.Add(itm)
@@ -214,11 +222,17 @@ Partial Public Class MixReport
 
                                         lstArr(i + 1) = mathFormat(recSalItems.Fields("amount").Value, 2)
                                         totalItemAmt = mathFormat(recSalItems.Fields("amount").Value, 2)
+                                    Else
+                                        totalItemQty = totalItemQty + recSalItems.Fields("mqty").Value
+                                        lstArr(i) = mathFormat(totalItemQty, 2)
+                                        totalItemAmt = totalItemAmt + recSalItems.Fields("amount").Value
+                                        lstArr(i + 1) = mathFormat(totalItemAmt, 2)
                                     End If
                                 Else
                                     lstArr(i) = mathFormat(recSalItems.Fields("mqty").Value + totalItemQty, 2)
                                     lstArr(i + 1) = mathFormat(recSalItems.Fields("amount").Value + totalItemAmt, 2)
                                 End If
+                                prevGroupCode = recSalItems.Fields("grp").Value
                             End If
                         Next
                     Else
@@ -232,7 +246,8 @@ Partial Public Class MixReport
                                         totalItemQty = mathFormat(recSalItems.Fields("mqty").Value, 2)
 
                                     Else
-                                        lstArr(i) = mathFormat(recSalItems.Fields("mqty").Value + totalItemQty, 2)
+                                        totalItemQty = totalItemQty + recSalItems.Fields("mqty").Value
+                                        lstArr(i) = mathFormat(totalItemQty, 2)
                                     End If
                                 Else
                                     lstArr(i) = mathFormat(recSalItems.Fields("mqty").Value, 2)
