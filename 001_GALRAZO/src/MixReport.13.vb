@@ -192,7 +192,7 @@ Partial Public Class MixReport
         ' Every tran2 subquery below is limited to vouchers whose tran1 header has v40 <> 0.
         Select_Col = " and vchcode in (select vchcode from tran1 where v40 <> 0) "
 
-        itemcode = Rs_SelectedMaterials.Fields("code").Value
+        If Rs_SelectedMaterials.EOF = False Then itemcode = Rs_SelectedMaterials.Fields("code").Value
 
         While Rs_SelectedMaterials.EOF = False
             ' The abort flag is checked once per group, so a stop request takes effect before the
@@ -547,7 +547,7 @@ Partial Public Class MixReport
                 k = k + 1
 
                 If ReportFilters(7) = "Y" Then
-                    If opnqty < 0 Then
+                    If (Rs_ReportLoadData.Fields("opnqty").Value + Rs_ReportLoadData.Fields("clqty").Value) < 0 Then
                         Report_Col(k) = Numberdecimal(Rs_ReportLoadData.Fields("costingamt").Value * -1, CurrencySettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
                         Throw_Total_Footer(k) = Numberdecimal(CDbl(Throw_Total_Footer(k)) + CDbl(Report_Col(k)), CurrencySettings.CurrencyDecimalPlace)
@@ -633,7 +633,7 @@ Partial Public Class MixReport
                     k = k + 1
 
                     If ReportFilters(7) = "Y" Then
-                        If opnqty < 0 Then
+                        If (Rs_ReportLoadData.Fields("opnqty").Value + Rs_ReportLoadData.Fields("clqty").Value) < 0 Then
                             Report_Col(k) = Numberdecimal(Rs_ReportLoadData.Fields("costingamt").Value * -1, CurrencySettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
                             Throw_Total_Footer(k) = Numberdecimal(CDbl(Throw_Total_Footer(k)) + CDbl(Report_Col(k)), CurrencySettings.CurrencyDecimalPlace)
