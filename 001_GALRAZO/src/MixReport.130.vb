@@ -156,29 +156,29 @@ Partial Public Class MixReport
                     ' reset above unchanged.
                     If ReportFilters(4) = "Y" Then
                         If Nrec1.Fields("vchtype").Value = 9 Then
-                            If IsDBNull(Nrec1.Fields("vcount").Value) = False Then MostSt = Nrec1.Fields("vcount").Value
-                            If IsDBNull(Nrec1.Fields("Sqty").Value) = False Then MostSaleQt = Nrec1.Fields("Sqty").Value
-                            If IsDBNull(Nrec1.Fields("taxable").Value) = False Then mostSaleTaxable = Nrec1.Fields("taxable").Value
-                            If IsDBNull(Nrec1.Fields("salegst1").Value) = False Then MostSaleGst = Nrec1.Fields("salegst1").Value
+                            If IsDBNull(Nrec1.Fields("vcount").Value) = False Then MostSt += Nrec1.Fields("vcount").Value
+                            If IsDBNull(Nrec1.Fields("Sqty").Value) = False Then MostSaleQt += Nrec1.Fields("Sqty").Value
+                            If IsDBNull(Nrec1.Fields("taxable").Value) = False Then mostSaleTaxable += Nrec1.Fields("taxable").Value
+                            If IsDBNull(Nrec1.Fields("salegst1").Value) = False Then MostSaleGst += Nrec1.Fields("salegst1").Value
                         End If
                         If Nrec1.Fields("vchtype").Value = 3 Then
-                            If IsDBNull(Nrec1.Fields("vcount").Value) = False Then MorecSt = Nrec1.Fields("vcount").Value
-                            If IsDBNull(Nrec1.Fields("Sqty").Value) = False Then MoSaleQt = Nrec1.Fields("Sqty").Value
-                            If IsDBNull(Nrec1.Fields("taxable").Value) = False Then moreSaleTaxable = Nrec1.Fields("taxable").Value
-                            If IsDBNull(Nrec1.Fields("salegst1").Value) = False Then moreSaleGst = Nrec1.Fields("salegst1").Value
+                            If IsDBNull(Nrec1.Fields("vcount").Value) = False Then MorecSt += Nrec1.Fields("vcount").Value
+                            If IsDBNull(Nrec1.Fields("Sqty").Value) = False Then MoSaleQt += Nrec1.Fields("Sqty").Value
+                            If IsDBNull(Nrec1.Fields("taxable").Value) = False Then moreSaleTaxable += Nrec1.Fields("taxable").Value
+                            If IsDBNull(Nrec1.Fields("salegst1").Value) = False Then moreSaleGst += Nrec1.Fields("salegst1").Value
                         End If
                     Else
                         If Nrec1.Fields("vchtype").Value = 9 Then
-                            If IsDBNull(Nrec1.Fields("vcount").Value) = False Then MostSt = Nrec1.Fields("vcount").Value
-                            If IsDBNull(Nrec1.Fields("Sqty").Value) = False Then MostSaleQt = Nrec1.Fields("Sqty").Value
-                            If IsDBNull(Nrec1.Fields("Aamt").Value) = False Then mostSaleTaxable = Nrec1.Fields("Aamt").Value
-                            If IsDBNull(Nrec1.Fields("salegst1").Value) = False Then MostSaleGst = Nrec1.Fields("salegst1").Value
+                            If IsDBNull(Nrec1.Fields("vcount").Value) = False Then MostSt += Nrec1.Fields("vcount").Value
+                            If IsDBNull(Nrec1.Fields("Sqty").Value) = False Then MostSaleQt += Nrec1.Fields("Sqty").Value
+                            If IsDBNull(Nrec1.Fields("Aamt").Value) = False Then mostSaleTaxable += Nrec1.Fields("Aamt").Value
+                            If IsDBNull(Nrec1.Fields("salegst1").Value) = False Then MostSaleGst += Nrec1.Fields("salegst1").Value
                         End If
                         If Nrec1.Fields("vchtype").Value = 3 Then
-                            If IsDBNull(Nrec1.Fields("vcount").Value) = False Then MorecSt = Nrec1.Fields("vcount").Value
-                            If IsDBNull(Nrec1.Fields("Sqty").Value) = False Then MoSaleQt = Nrec1.Fields("Sqty").Value
-                            If IsDBNull(Nrec1.Fields("Aamt").Value) = False Then moreSaleTaxable = Nrec1.Fields("Aamt").Value
-                            If IsDBNull(Nrec1.Fields("salegst1").Value) = False Then moreSaleGst = Nrec1.Fields("salegst1").Value
+                            If IsDBNull(Nrec1.Fields("vcount").Value) = False Then MorecSt += Nrec1.Fields("vcount").Value
+                            If IsDBNull(Nrec1.Fields("Sqty").Value) = False Then MoSaleQt += Nrec1.Fields("Sqty").Value
+                            If IsDBNull(Nrec1.Fields("Aamt").Value) = False Then moreSaleTaxable += Nrec1.Fields("Aamt").Value
+                            If IsDBNull(Nrec1.Fields("salegst1").Value) = False Then moreSaleGst += Nrec1.Fields("salegst1").Value
                         End If
                     End If
                     Nrec1.MoveNext()
