@@ -39,9 +39,9 @@ Partial Public Class MixReport
 
         Dim strSQLQuery1 As String
         ' Customer columns come from the customer filter. Only ALL and GROUP limit them to
-        ' customers that have vchtype 9 rows.
+        ' customers that have tran2 rows, of vchtype 9 or 3 for ALL and vchtype 9 for GROUP.
         If ReportFilters(3) = "ALL" Then
-            strSQLQuery1 = "select code,name from master1 as m where m.code in(select v150 from tran2 as t where t.trantype=1 and t.vchtype=9) and mastertype=2"
+            strSQLQuery1 = "select code,name from master1 as m where m.code in(select v150 from tran2 as t where t.trantype=1 and t.vchtype in(9,3)) and mastertype=2"
         ElseIf ReportFilters(3) = "GROUP" Then
             strSQLQuery1 = "select code,name from master1 as m where m.parentgrp=" & mastMain.MasterName2Code(ReportFilters(4), 1, 0) & " and mastertype=2 and m.code in(select v150 from tran2 as t where t.trantype=1 and t.vchtype=9)"
         ElseIf ReportFilters(3) = "ONE" Then
@@ -132,7 +132,7 @@ Partial Public Class MixReport
         Dim Lvi As ListViewItem = New ListViewItem
 
         Dim strSQLQuery As String
-        strSQLQuery = "select mastercode1,(select name from master1 as m where m.code=tran2.mastercode1) as Iname,mastercode2, sum(v145) as mqty,"
+        strSQLQuery = "select mastercode1,(select name from master1 as m where m.code=tran2.mastercode1) as Iname,max(mastercode2) as mc, sum(v145) as mqty,"
         strSQLQuery = strSQLQuery & "(select name from master1 as ms where ms.code in (select v4 from tran2 as t where t.mastercode1=tran2.mastercode1)) as unit,"
         strSQLQuery = strSQLQuery & "sum(v146) as aqty,sum(v147) as sqty, sum(v19) as amount,v150 from tran2 where trantype=1 " & " and dated>=" & FormatDateField(CDate(ReportFilters(8)), 0, False) & " and dated<=" & FormatDateField(CDate(ReportFilters(9)), 0, False) & " "
 
@@ -179,7 +179,10 @@ Partial Public Class MixReport
 
         ' The row loop starts a new list row whenever mastercode1 changes, so all rows of one item
         ' must be next to each other. With opening items, the order by sorts the whole union.
-        strSQLQuery = strSQLQuery & "  group by mastercode1,mastercode2,v150"
+        strSQLQuery = strSQLQuery & "  group by mastercode1,v150"
+        If ReportFilters(13) <> "Y" Then
+            strSQLQuery = strSQLQuery & " order by mastercode1"
+        End If
 
         If ReportFilters(13) = "Y" Then
             strSQLQuery = strSQLQuery & " union all"
@@ -268,9 +271,8 @@ Partial Public Class MixReport
                     End If
                 End If
 
-                ' The total is summed over every customer and MC for the item within the dates and
-                ' voucher types. Customer and MC filters are not applied, so it can differ from
-                ' the sum of the shown columns. It always uses main quantity.
+                ' The total is summed for the item within the dates, voucher types and the
+                ' customer and MC filters. It uses the chosen quantity.
                 Dim strSQLQuery4 As String
                 strSQLQuery4 = "select sum(v145) as mqty,sum(v146) as aqty,sum(v147) as sqty, sum(v19) as amount from tran2"
                 strSQLQuery4 = strSQLQuery4 & " where trantype=1 and mastercode1=" & rs.Fields("mastercode1").Value & " " & " and dated>=" & FormatDateField(CDate(ReportFilters(8)), 0, False) & " and dated<=" & FormatDateField(CDate(ReportFilters(9)), 0, False) & " "
@@ -283,6 +285,18 @@ Partial Public Class MixReport
                     strSQLQuery4 = strSQLQuery4 & " and vchtype=9"
                 ElseIf ReportFilters(14) = "Sales Return Only" Then
                     strSQLQuery4 = strSQLQuery4 & " and vchtype=3"
+                End If
+                If ReportFilters(3) = "GROUP" Then
+                    strSQLQuery4 = strSQLQuery4 & " and  v150 in (select code from master1 where Parentgrp in (" & AccountGroupGetAllChildCSV(CStr(ReportFilters(4)), False) & "-1))"
+                ElseIf ReportFilters(3) = "ONE" Then
+                    strSQLQuery4 = strSQLQuery4 & " and v150 = " & mastMain.MasterName2Code(ReportFilters(5), 2, 0)
+                ElseIf ReportFilters(3) = "SELECTED" Then
+                    strSQLQuery4 = strSQLQuery4 & " and v150 in ( " & AppGlobals.TempSelectedAccount & ") "
+                ElseIf ReportFilters(3) = "CATEGORY" Then
+                    strSQLQuery4 = strSQLQuery4 & " and v150 in (select mastercode from mastercategory where catecode=" & mastMain.MasterName2Code(ReportFilters(5), 101, 0) & ") "
+                End If
+                If ReportFilters(6) = "Y" Then
+                    strSQLQuery4 = strSQLQuery4 & " and mastercode2 in (" & mastMain.MasterName2Code(ReportFilters(7), 11, 0) & ")"
                 End If
 
                 If ReportFilters(13) = "Y" Then
@@ -297,7 +311,13 @@ Partial Public Class MixReport
                 ' totals become 0.
                 Do While rs4.EOF = False
                     If Not IsDBNull(rs4.Fields("mqty").Value) And Not IsDBNull(rs4.Fields("amount").Value) Then
-                        inqty = rs4.Fields("mqty").Value
+                        If ReportFilters(11) = "Alternate" Then
+                            inqty = rs4.Fields("aqty").Value
+                        ElseIf ReportFilters(11) = "Sub" Then
+                            inqty = rs4.Fields("sqty").Value
+                        Else
+                            inqty = rs4.Fields("mqty").Value
+                        End If
                         amount = rs4.Fields("amount").Value
                     Else
                         inqty = 0
