@@ -181,19 +181,19 @@ Partial Public Class MixReport
                     stk_qry += " and m7.dated < " & Save.DateFormat(CDate(ReportFilters(0)), 0, False) & ""
                     stk_qry += "   ) as Amt1"
                 Else
-                    stk_qry += ",(select sum(v1) from masterbinitem as m4 where m4." & query & " and m4.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m4.mastercode2=masterbinitem.mastercode2 and m4.mastercode=masterbinitem.mastercode "
+                    stk_qry += ",(select sum(v1) from masterbinitem as m4 where m4." & query & " and m4.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m4.mastercode2=masterbinitem.mastercode2 and m4.mastercode1=masterbinitem.mastercode1 and m4.mastercode=masterbinitem.mastercode "
                     stk_qry += " and m4.dated < " & Save.DateFormat(CDate(ReportFilters(0)), 0, False) & " "
                     stk_qry += "  ) as Mqty1"
-                    stk_qry += ",(select sum(v2) from masterbinitem as m5 where m5." & query & " and m5.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m5.mastercode2=masterbinitem.mastercode2 and m5.mastercode=masterbinitem.mastercode "
+                    stk_qry += ",(select sum(v2) from masterbinitem as m5 where m5." & query & " and m5.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m5.mastercode2=masterbinitem.mastercode2 and m5.mastercode1=masterbinitem.mastercode1 and m5.mastercode=masterbinitem.mastercode "
                     stk_qry += " and m5.dated < " & Save.DateFormat(CDate(ReportFilters(0)), 0, False) & ""
                     stk_qry += "  ) as Aqty1"
-                    stk_qry += ",(select sum(v3) from masterbinitem as m6 where m6." & query & " and m6.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m6.mastercode2=masterbinitem.mastercode2 and m6.mastercode=masterbinitem.mastercode "
+                    stk_qry += ",(select sum(v3) from masterbinitem as m6 where m6." & query & " and m6.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m6.mastercode2=masterbinitem.mastercode2 and m6.mastercode1=masterbinitem.mastercode1 and m6.mastercode=masterbinitem.mastercode "
                     stk_qry += " and m6.dated < " & Save.DateFormat(CDate(ReportFilters(0)), 0, False) & ""
                     stk_qry += " ) as Sqty1"
                     stk_qry += ",(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as Munit"
                     stk_qry += ",(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as Aunit"
                     stk_qry += ",(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as Sunit"
-                    stk_qry += ",(select sum(v6) from masterbinitem as m7 where m7." & query & " and m7.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m7.mastercode2=masterbinitem.mastercode2 and m7.mastercode=masterbinitem.mastercode "
+                    stk_qry += ",(select sum(v6) from masterbinitem as m7 where m7." & query & " and m7.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m7.mastercode2=masterbinitem.mastercode2 and m7.mastercode1=masterbinitem.mastercode1 and m7.mastercode=masterbinitem.mastercode "
                     stk_qry += " and m7.dated < " & Save.DateFormat(CDate(ReportFilters(0)), 0, False) & " "
                     stk_qry += " ) as Amt1"
                 End If
@@ -338,7 +338,7 @@ Partial Public Class MixReport
                     End If
 
                     If ReportFilters(10) = "Y" Then
-                        Lst(complen) = rsStk.Fields("Aunit").Value
+                        Lst(complen) = If(IsDBNull(rsStk.Fields("Aunit").Value), "", CStr(rsStk.Fields("Aunit").Value))
                         complen += 1
                         Lst(complen) = Rounded_Value(CDbl(rsStk.Fields("Aqty").Value), 2)
                         If Len(Trim(Throw_Total_Footer(complen))) = 0 Then Throw_Total_Footer(complen) = 0
@@ -353,7 +353,7 @@ Partial Public Class MixReport
                     End If
 
                     If ReportFilters(11) = "Y" Then
-                        Lst(complen) = rsStk.Fields("Sunit").Value
+                        Lst(complen) = If(IsDBNull(rsStk.Fields("Sunit").Value), "", CStr(rsStk.Fields("Sunit").Value))
                         complen += 1
                         Lst(complen) = Rounded_Value(CDbl(rsStk.Fields("Sqty").Value), 2)
                         If Len(Trim(Throw_Total_Footer(complen))) = 0 Then Throw_Total_Footer(complen) = 0
@@ -390,7 +390,7 @@ Partial Public Class MixReport
                         StkItem += ",(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as ISunit"
                         StkItem += ",sum(v1) as IMqty,sum(v2) as IAqty,sum(v3) as ISqty,"
                         StkItem += "sum(v6) as IVqty"
-                        StkItem += " from masterbinitem where " & query & " "
+                        StkItem += " from masterbinitem where " & query & " and vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) "
                         StkItem += " and dated < " & Save.DateFormat(CDate(ReportFilters(0)), 0, False) & " "
 
                         ' Location and bin come from the current bin row, so the item lines always
@@ -416,7 +416,6 @@ Partial Public Class MixReport
                         Dim rsstkItem As ADODB.Recordset
                         rsstkItem = New ADODB.Recordset
                         rsstkItem = objExecQuery.RunSqlQueryReturn(StkItem, 1)
-                        tmpentercnt = 1
                         While rsstkItem.EOF <> True
 
                             Lst(0) = ""
@@ -470,7 +469,7 @@ Partial Public Class MixReport
                                 End If
 
                                 If ReportFilters(10) = "Y" Then
-                                    Lst(complen) = rsstkItem.Fields("IAunit").Value
+                                    Lst(complen) = If(IsDBNull(rsstkItem.Fields("IAunit").Value), "", CStr(rsstkItem.Fields("IAunit").Value))
                                     complen += 1
                                     Lst(complen) = Rounded_Value(CDbl(rsstkItem.Fields("IAqty").Value), 2)
                                     complen += 1
@@ -481,7 +480,7 @@ Partial Public Class MixReport
                                 End If
 
                                 If ReportFilters(11) = "Y" Then
-                                    Lst(complen) = rsstkItem.Fields("ISunit").Value
+                                    Lst(complen) = If(IsDBNull(rsstkItem.Fields("ISunit").Value), "", CStr(rsstkItem.Fields("ISunit").Value))
                                     complen += 1
                                     Lst(complen) = Rounded_Value(CDbl(rsstkItem.Fields("ISqty").Value), 2)
                                     complen += 1
