@@ -217,9 +217,9 @@ Partial Public Class MixReport
             ' This is the costed value of this item, MC and bin as of the report date. The price
             ' columns below divide it by each quantity.
             IValue = MasterSvc.ItemBinCosting(CLng(rsmain.Fields("mastercode").Value), CLng(rsmain.Fields("mastercode1").Value), CDate(ReportFilters.Item(0)), 0, CLng(rsmain.Fields("mastercode2").Value), 0)
-            ' Items whose main quantity in the bin is zero are left out of the list entirely.
+            ' Items whose main quantity in the bin is zero or null are left out of the list entirely.
             ' IValue has already been computed for them.
-            If rsmain.Fields.Item("IMqty").Value <> 0 Then
+            If Not IsDBNull(rsmain.Fields.Item("IMqty").Value) AndAlso rsmain.Fields.Item("IMqty").Value <> 0 Then
                 ' PCS is the running column index. Each If block below must add values in the same
                 ' order and under the same flags as the columns added above, or values land under
                 ' the wrong headings.
@@ -238,7 +238,7 @@ Partial Public Class MixReport
                     PCS = PCS + 1
                 End If
                 If ReportFilters.Item(10) = "Y" Then
-                    ledgervalue(PCS) = rsmain.Fields.Item("IAunit").Value
+                    ledgervalue(PCS) = Convert.ToString(rsmain.Fields.Item("IAunit").Value)
                     PCS = PCS + 1
                     ledgervalue(PCS) = NumberFormat(CDbl(rsmain.Fields.Item("IAqty").Value), 2)
                     PCS = PCS + 1
@@ -271,6 +271,7 @@ Partial Public Class MixReport
             End If
             rsmain.MoveNext()
         End While
+        rsmain.Close()
 
         ' This is the same completion signal and progress-bar reset as the early exit, so callers
         ' see the same state either way.
