@@ -331,8 +331,6 @@ Partial Public Class MixReport
                                 Sql = Sql & " and code in (select mastercode from mastercategory where  catecode = " & MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ")"
 
                             End If
-                            Sql = Sql & " order by name"
-
                             Sql = Sql & " union all "
 
                             Sql = Sql & "select code,"
@@ -358,7 +356,7 @@ Partial Public Class MixReport
                             Sql = Sql & " and sub.dated <  " & SQ(CDate(ReportFilters(6)), 0, False) & " "
                             Sql = Sql & " group by sub.griditemcode) as subqty1, "
 
-                            Sql = Sql & " (select sum(Amt.GrdTag_GrdAmount) from masterbundle as Amt  where Amt." & temp_NotVchTypes & " and Amt.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  Amt.griditemcode=master1.code and Amt.mccode = " & rsmaster1.Fields("code").Value & " "
+                            Sql = Sql & " (select sum(Amt.GrdTag_GrdAmount) from masterbundle as Amt  where Amt." & temp_NotVchTypes & " and Amt.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and Amt.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  Amt.griditemcode=master1.code and Amt.mccode = " & rsmaster1.Fields("code").Value & " "
                             Sql = Sql & " and Amt.dated <  " & SQ(CDate(ReportFilters(6)), 0, False) & " "
                             Sql = Sql & "group by Amt.griditemcode) as tAmt1 "
 
@@ -452,6 +450,9 @@ Partial Public Class MixReport
                             Value_AltQty = AltOpeningStock + Value_AltQty
                             Value_SubQty = SubOpeningStock + Value_SubQty
                             Value_Amount = LedgerAmount + OpeningValue
+                            AvgIssueRate1 = 0.0
+                            AvgIssueRate2 = 0.0
+                            AvgIssueRate3 = 0.0
 
                             ' When SeparateStkValuationMethodForItems is set, none of the
                             ' valuation branches below run and the amount stays ledger amount plus
@@ -467,10 +468,10 @@ Partial Public Class MixReport
                                         tempSql = tempSql & " and mastercode2=" & rsmaster1.Fields("code").Value & " "
                                         tempSql = tempSql & " order by dated desc "
                                     Else
-                                        tempSql = "select top 1 v145,v146,v147,v151 from tran2 where " & temp_NotVchTypes & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and mastercode1=" & rsmaster3.Fields("code").Value & " and vchtype=2 "
+                                        tempSql = "select * from (select top 1 v145,v146,v147,v151 from tran2 where " & temp_NotVchTypes & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and mastercode1=" & rsmaster3.Fields("code").Value & " and vchtype=2 "
                                         tempSql = tempSql & " and dated <  " & SQ(CDate(ReportFilters(6)), 0, False) & " "
                                         tempSql = tempSql & " and mastercode2=" & rsmaster1.Fields("code").Value & " "
-                                        tempSql = tempSql & " order by dated desc "
+                                        tempSql = tempSql & " order by dated desc ) as a "
 
                                         tempSql = tempSql & " union all "
 
@@ -533,14 +534,14 @@ Partial Public Class MixReport
                                         tempSql = tempSql & " and mastercode2=" & rsmaster1.Fields("code").Value & " "
                                         tempSql = tempSql & " order by dated desc "
                                     Else
-                                        tempSql = "select top 1 v145,v146,v147,v151 from tran2 where " & temp_NotVchTypes & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and mastercode1=" & rsmaster3.Fields("code").Value & " and vchtype=9  "
+                                        tempSql = "select * from (select top 1 v145,v146,v147,v151 from tran2 where " & temp_NotVchTypes & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and mastercode1=" & rsmaster3.Fields("code").Value & " and vchtype=9  "
                                         tempSql = tempSql & " and dated <  " & SQ(CDate(ReportFilters(6)), 0, False) & "  "
                                         tempSql = tempSql & " and mastercode2=" & rsmaster1.Fields("code").Value & " "
-                                        tempSql = tempSql & " order by dated desc "
+                                        tempSql = tempSql & " order by dated desc ) as a "
 
                                         tempSql = tempSql & " union all "
 
-                                        tempSql = tempSql & "select mainqty,altqty,subaty,GrdTag_GrdAmount from masterbundle where " & temp_NotVchTypes & " and vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2))  and griditemcode=" & rsmaster3.Fields("code").Value & " and vchtype=9 "
+                                        tempSql = tempSql & "select mainqty,altqty,subqty,GrdTag_GrdAmount from masterbundle where " & temp_NotVchTypes & " and vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2))  and griditemcode=" & rsmaster3.Fields("code").Value & " and vchtype=9 "
                                         tempSql = tempSql & " and dated <  " & SQ(CDate(ReportFilters(6)), 0, False) & "  "
                                         tempSql = tempSql & " and mccode=" & rsmaster1.Fields("code").Value & " "
                                     End If
@@ -621,6 +622,7 @@ Partial Public Class MixReport
                                                 ' (600, leaving 20), then 400 / 40 * 20 = 200 is
                                                 ' added, giving 800.
                                                 tAmount = tAmount + ((rstemp.Fields("v4").Value / rstemp.Fields("v1").Value) * remainingQty)
+                                                remainingQty = 0
                                             End If
                                             rstemp.MoveNext()
                                         Loop
@@ -650,8 +652,6 @@ Partial Public Class MixReport
                                         tempSql = tempSql & "  select  v145,v151,vchcode,vchtype,dated,SrNo from tran2 where " & temp_NotVchTypes & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and mastercode1=" & rsmaster3.Fields("code").Value & "  "
                                         tempSql = tempSql & " and dated <  " & SQ(CDate(ReportFilters(6)), 0, False) & " "
                                         tempSql = tempSql & " and mastercode2=" & rsmaster1.Fields("code").Value & " "
-                                        tempSql = tempSql & "  order by dated,vchtype,vchcode  "
-
                                         tempSql = tempSql & " union all "
 
                                         tempSql = tempSql & "  select  mainqty,GrdTag_GrdAmount,vchcode,vchtype,dated,SrNo from masterbundle where " & temp_NotVchTypes & " and vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and griditemcode=" & rsmaster3.Fields("code").Value & "  "
@@ -675,7 +675,7 @@ Partial Public Class MixReport
                                                 ' 700 for 70 units.
                                                 If rstemp.Fields("vchtype").Value = 9 Or rstemp.Fields("vchtype").Value = 10 Or rstemp.Fields("vchtype").Value = 11 Or rstemp.Fields("vchtype").Value = 5 Then
                                                     toamt = tstockqty + rstemp.Fields("v1").Value
-                                                    tstockamount = tstockamount / tstockqty * toamt
+                                                    If tstockqty <> 0 Then tstockamount = tstockamount / tstockqty * toamt
                                                     tstockqty = tstockqty + rstemp.Fields("v1").Value
                                                     ' Value_Amount follows the running amount after
                                                     ' every row, so the figure after the last row in
@@ -702,7 +702,7 @@ Partial Public Class MixReport
                                                 ' amount here.
                                                 If rstemp.Fields("vchtype").Value = 9 Or rstemp.Fields("vchtype").Value = 10 Or rstemp.Fields("vchtype").Value = 11 Then
                                                     toamt = tstockqty + rstemp.Fields("v1").Value
-                                                    tstockamount = tstockamount / tstockqty * toamt
+                                                    If tstockqty <> 0 Then tstockamount = tstockamount / tstockqty * toamt
                                                     tstockqty = tstockqty + rstemp.Fields("v1").Value
                                                     Value_Amount = tstockamount
                                                 Else
