@@ -199,6 +199,7 @@ Partial Public Class MixReport
                     malt = 0
                     msub = 0
                     mAmount = 0
+                    LastIName = -1
 
                     '''Item Allowed for this MC or not..
                     Dim SqlStr3 As String
@@ -207,9 +208,9 @@ Partial Public Class MixReport
                     SqlStr3 = "select * from(select name as ItemName,code,mastertype,"
                     SqlStr3 = SqlStr3 & " O1.v1 as MainOpeningStock, O1.v2 as AltOpeningStock, O1.v3 as SubOpeningStock, O1.v4 as OpeningValue  "
                     SqlStr3 = SqlStr3 & " from master1 as M1 LEFT JOIN masteropnitem as O1 On M1.code=O1.mastercode1"
-                    ' The bracket opened here and the derived table opened above are both closed
-                    ' by the "))" appended after the item filter.
-                    SqlStr3 = SqlStr3 & " where (O1.mastercode2=" & rs_Mc.Fields("code").Value & ") or (M1.mastertype=6 and M1.b18=-1 "
+                    ' The derived table opened above is closed by the ")" appended after the item
+                    ' filter, which applies to both branches of the condition.
+                    SqlStr3 = SqlStr3 & " where ((O1.mastercode2=" & rs_Mc.Fields("code").Value & ") or (M1.mastertype=6 and M1.b18=-1)) "
 
                     If ReportFilters(0) = "ONE" Then
                         ' Single quotes are doubled so names that contain an apostrophe still
@@ -226,7 +227,7 @@ Partial Public Class MixReport
                         SqlStr3 = SqlStr3 & " and M1.code in (" & gMaster.MasterName2Code(ReportFilters(2), 121, 0) & ")"
                     End If
 
-                    SqlStr3 = SqlStr3 & ")) as M order by M.ItemName"
+                    SqlStr3 = SqlStr3 & ") as M order by M.ItemName"
 
                     Dim rsItem As Recordset = New Recordset
                     rsItem = RsMain2.RunSqlQueryReturn(SqlStr3, 1)
@@ -347,15 +348,15 @@ Partial Public Class MixReport
                             ' date, not the summed tAmt.
                             ClosingAmount = gMaster.ItemCostingValue(rsItem.Fields("code").Value, rs_Mc.Fields("code").Value, date_4)
 
-                            ' Rows for the same item code that follow one another carry a running
-                            ' sum of costing values, and a new code restarts it. LastIName starts
-                            ' at -1 so that the first row always restarts.
+                            ' Rows for the same item code that follow one another share one
+                            ' costing value, which is counted on the first of them only. LastIName
+                            ' is reset to -1 for each machine so that its first row always counts.
                             If LastIName <> rsItem.Fields("code").Value Then
                                 RunningAmount = ClosingAmount
+                                ClosingAmount1 = RunningAmount
                             Else
-                                RunningAmount = RunningAmount + ClosingAmount
+                                ClosingAmount1 = 0
                             End If
-                            ClosingAmount1 = RunningAmount
                             LastIName = rsItem.Fields("code").Value
 
                             ' Each item's figures go through rptA123 with 2 and back to Double
