@@ -62,6 +62,7 @@ Partial Public Class MixReport
                         rs.MoveNext()
                     Next
                 End If
+                rs.Close()
                 ClearReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
                 Dim rs_Para As ADODB.Recordset
                 Dim sSql_Para As String
@@ -482,6 +483,8 @@ Partial Public Class MixReport
                             ' The flag is checked before each record. When it is set, filling
                             ' stops and the rows already added stay in the list.
                             If gGlobal.reportAbort = True Then
+                                rs23111.Close()
+                                rs_Para.Close()
                                 GoTo CloseReport
                             End If
                             ' tmn starts at 1, so the last record sets the bar to 100. Example: 4
@@ -489,12 +492,10 @@ Partial Public Class MixReport
                             ' to be above 0.
                             PrgressBar.Value = (tmn / rs23111.RecordCount) * 100
                             tmn = tmn + 1
-                            ' gStkBalance is refreshed only under this condition. Otherwise the MC
-                            ' Stock cell shows whatever balance gStkBalance last held.
+                            ' gStkBalance is refreshed for every record while the MC columns are
+                            ' shown.
                             If ReportFilters(14) = "Y" Then
-                                If ReportFilters(4) = "Date-Wise" Then
-                                    gStkBalance = M2M.GetStk_Balance(rs23111.Fields("itemcode").Value, rs23111.Fields("mccode").Value, ReportFilters(8), 0, 0, 0, False, 0)
-                                End If
+                                gStkBalance = M2M.GetStk_Balance(rs23111.Fields("itemcode").Value, rs23111.Fields("mccode").Value, ReportFilters(8), 0, 0, 0, False, 0)
                             End If
                             ' Every record becomes its own list row. If this record has the same
                             ' item code as the previous one, Lastitem is set to -850. The test
@@ -738,8 +739,10 @@ Partial Public Class MixReport
                         Next iCnt
 
                     End If
+                    rs23111.Close()
                     rs_Para.MoveNext()
                 Loop
+                rs_Para.Close()
             Else
                 ' This path has no parameter columns and no parameterconfig loop, so headers and
                 ' rows are built exactly once.
@@ -760,6 +763,7 @@ Partial Public Class MixReport
                         rs.MoveNext()
                     Next
                 End If
+                rs.Close()
                 ClearReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
                 ' The column order must match the parameter path minus the parameter columns. The
                 ' row fill relies on the unit at index 2 and the work area at index 3.
@@ -1104,14 +1108,13 @@ Partial Public Class MixReport
                     Dim iCnt As Integer
                     While Not WorkOrderDetailReportRS111.EOF
                         If gGlobal.reportAbort = True Then
+                            WorkOrderDetailReportRS111.Close()
                             GoTo CloseReport
                         End If
                         PrgressBar.Value = (tmn / WorkOrderDetailReportRS111.RecordCount) * 100
                         tmn = tmn + 1
                         If ReportFilters(14) = "Y" Then
-                            If ReportFilters(4) = "Date-Wise" Then
-                                gStkBalance = M2M.GetStk_Balance(WorkOrderDetailReportRS111.Fields("itemcode").Value, WorkOrderDetailReportRS111.Fields("mccode").Value, ReportFilters(8), 0, 0, 0, False, 0)
-                            End If
+                            gStkBalance = M2M.GetStk_Balance(WorkOrderDetailReportRS111.Fields("itemcode").Value, WorkOrderDetailReportRS111.Fields("mccode").Value, ReportFilters(8), 0, 0, 0, False, 0)
                         End If
                         ' Same per-record row logic as the parameter path. Every record becomes
                         ' one list row.
@@ -1270,6 +1273,7 @@ Partial Public Class MixReport
                     Next iCnt
 
                 End If
+                WorkOrderDetailReportRS111.Close()
             End If
         End If
 ' Reached both at normal completion and on abort. It always leaves reportAbort and tmpentercnt
