@@ -289,31 +289,12 @@ Partial Public Class MixReport
         Str(3) = ""
         Str(4) = ""
         Str(0) = "GST Payable"
-        ' Only the magnitude is shown. In the example above, -1300 prints as 1300.00, so this row
-        ' does not tell a payable from a carried-forward credit.
-        If TAXTotAbleAmt < 0 Then
-            Str(1) = FormatAmount(TAXTotAbleAmt * -1, 2)
-        Else
-            Str(1) = FormatAmount(TAXTotAbleAmt, 2)
-        End If
-
-        If IGSTTotAmt < 0 Then
-            Str(2) = FormatAmount(IGSTTotAmt * -1, 2)
-        Else
-            Str(2) = FormatAmount(IGSTTotAmt, 2)
-        End If
-
-        If CGSTTotAmt < 0 Then
-            Str(3) = FormatAmount(CGSTTotAmt * -1, 2)
-        Else
-            Str(3) = FormatAmount(CGSTTotAmt, 2)
-        End If
-
-        If SGSTTotAmt < 0 Then
-            Str(4) = FormatAmount(SGSTTotAmt * -1, 2)
-        Else
-            Str(4) = FormatAmount(SGSTTotAmt, 2)
-        End If
+        ' The sign is reversed, so a payable prints as a positive amount and a carried-forward
+        ' credit prints as a negative one. In the example above, -1300 prints as 1300.00.
+        Str(1) = FormatAmount(TAXTotAbleAmt * -1, 2)
+        Str(2) = FormatAmount(IGSTTotAmt * -1, 2)
+        Str(3) = FormatAmount(CGSTTotAmt * -1, 2)
+        Str(4) = FormatAmount(SGSTTotAmt * -1, 2)
 
 
         liv = New ListViewItem(Str)
