@@ -325,6 +325,7 @@ Partial Public Class MixReport
                 MastList.Items.Add(ItmX)
                 rsResults.MoveNext()
             End While
+            rsResults.Close()
         End If
         ' This runs on both paths, so after a normal finish reportAbort is left True and the bar
         ' is hidden.
