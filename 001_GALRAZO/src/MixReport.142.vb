@@ -159,6 +159,7 @@ Partial Public Class MixReport
                 MastList.Items.Add(lvitem)
                 RSet.MoveNext()
             Loop
+            RSet.Close()
         End If
         ' This runs on both paths. It leaves the abort flag set and the progress bar hidden once
         ' loading ends or stops.
