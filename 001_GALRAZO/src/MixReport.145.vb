@@ -170,8 +170,8 @@ Partial Public Class MixReport
 			Condn5 = " and mccode in (select code from master1 where mastertype=11 and parentgrp in (" & GetAllChrGrp(ReportFilters(2)) & "-1))"
 			Condn6 = " and mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & GetAllChrGrp(ReportFilters(2)) & "-1))"
 		ElseIf ReportFilters(1) = "ONE" Then
-			Condn5 = " and mccode = " & Masters.MasterName2Code(ReportFilters(5), 11, 0) & " "
-			Condn6 = " and mastercode2 = " & Masters.MasterName2Code(ReportFilters(5), 11, 0) & " "
+			Condn5 = " and mccode = " & Masters.MasterName2Code(ReportFilters(3), 11, 0) & " "
+			Condn6 = " and mastercode2 = " & Masters.MasterName2Code(ReportFilters(3), 11, 0) & " "
 		ElseIf ReportFilters(1) = "SELECTED" Then
 			Condn5 = " and mccode in (" & GlobalVars.TempSelectedMC & ")"
 			Condn6 = " and mastercode2 in (" & GlobalVars.TempSelectedMC & ")"
@@ -240,7 +240,7 @@ Partial Public Class MixReport
 		SqlStr = SqlStr & ",(select v146 from tran2 where vchcode=masterbundle.vchcode and trantype=1 and mastercode1=masterbundle.itemcode and mastercode2=masterbundle.mccode and srno=masterbundle.VchItemSrno ) as Aqty"
 		SqlStr = SqlStr & ",(select v147 from tran2 where vchcode=masterbundle.vchcode and trantype=1 and mastercode1=masterbundle.itemcode and mastercode2=masterbundle.mccode and srno=masterbundle.VchItemSrno ) as Sqty"
 		SqlStr = SqlStr & ",(select v151 from tran2 where vchcode=masterbundle.vchcode and trantype=1 and mastercode1=masterbundle.itemcode and mastercode2=masterbundle.mccode and srno=masterbundle.VchItemSrno ) as Amt"
-		SqlStr = SqlStr & " from masterbundle where " & Condn & " " & Condn3 & " and itemcode = " & ItemCode & " " & Condn6 & " " & Condn4 & ""
+		SqlStr = SqlStr & " from masterbundle where " & Condn & " " & Condn3 & " and itemcode = " & ItemCode & " " & Condn5 & " " & Condn4 & ""
 		' This grouping leaves one row per voucher line, MC and bin.
 		SqlStr = SqlStr & "group by vchcode,vchtype,vchno,dated,VchItemSrno,itemcode,mccode,bincode ) as vv"
 		' Within one date, rows with larger Mqty come first, so inward rows appear before outward
@@ -266,7 +266,7 @@ Partial Public Class MixReport
 
 		RecCtr = 1
 		Do While Not RsMast.EOF
-
+			Application.DoEvents()
 			If GlobalVars.reportAbort Then GoTo ExitReport
 
 			' RecCtr starts at 1, so the last row shows 100. With 3 rows the values are 33, 67 and
