@@ -169,39 +169,39 @@ Partial Public Class MixReport
             ' Each unit keeps a running quantity balance, a flag that is 0 until the first row has
             ' seeded the balance, and a scratch sum. The unsuffixed set serves the single-unit
             ' modes, and the _main, _alt and _sub sets serve All mode.
-            Dim tempTotalqty As Integer = 0
+            Dim tempTotalqty As Double = 0
             Dim TempStockinqty As Integer = 0
-            Dim tempSubtotQty As Integer = 0
+            Dim tempSubtotQty As Double = 0
 
-            Dim tempTotalqty_main As Integer = 0
+            Dim tempTotalqty_main As Double = 0
             Dim TempStockinqty_main As Integer = 0
-            Dim tempSubtotQty_main As Integer = 0
+            Dim tempSubtotQty_main As Double = 0
 
-            Dim tempTotalqty_alt As Integer = 0
+            Dim tempTotalqty_alt As Double = 0
             Dim TempStockinqty_alt As Integer = 0
-            Dim tempSubtotQty_alt As Integer = 0
+            Dim tempSubtotQty_alt As Double = 0
 
-            Dim tempTotalqty_sub As Integer = 0
+            Dim tempTotalqty_sub As Double = 0
             Dim TempStockinqty_sub As Integer = 0
-            Dim tempSubtotQty_sub As Integer = 0
+            Dim tempSubtotQty_sub As Double = 0
 
             ' The running amount totals are never shown in a row. They feed only the closing
             ' amount in the footer summary.
-            Dim tempOpeningRateAmt As Integer = 0
+            Dim tempOpeningRateAmt As Double = 0
             Dim TempSTAmt As Integer = 0
-            Dim TempSTAmt_Sum As Integer = 0
+            Dim TempSTAmt_Sum As Double = 0
 
-            Dim tempOpeningRateAmt_main As Integer = 0
+            Dim tempOpeningRateAmt_main As Double = 0
             Dim TempSTAmt_main As Integer = 0
-            Dim TempSTAmt_Sum_main As Integer = 0
+            Dim TempSTAmt_Sum_main As Double = 0
 
-            Dim tempOpeningRateAmt_alt As Integer = 0
+            Dim tempOpeningRateAmt_alt As Double = 0
             Dim TempSTAmt_alt As Integer = 0
-            Dim TempSTAmt_Sum_alt As Integer = 0
+            Dim TempSTAmt_Sum_alt As Double = 0
 
-            Dim tempOpeningRateAmt_sub As Integer = 0
+            Dim tempOpeningRateAmt_sub As Double = 0
             Dim TempSTAmt_sub As Integer = 0
-            Dim TempSTAmt_Sum_sub As Integer = 0
+            Dim TempSTAmt_Sum_sub As Double = 0
 
             Dim SQLstring As String
             ' The base select reads one row per masterbundle voucher line. ReportFilters(9) is
@@ -443,12 +443,12 @@ Partial Public Class MixReport
 
                             SQLstring = SQLstring & " (select sum(v146) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (select code from master1 where mastertype=11 and parentgrp in (" & WOIRSPG(ReportFilters(2)) & "-1)) and mb.bincode = " & Master.MasterName2Code(ReportFilters(6), 130, 0) & " and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as aqty,"
 
-                            SQLstring = SQLstring & "(select name from master1 where code in (select v1 from master1 as m where m.code =masterbundle.itemcode))as aunit, "
+                            SQLstring = SQLstring & "(select name from master1 where code in (select v4 from master1 as m where m.code =masterbundle.itemcode))as aunit, "
 
                             SQLstring = SQLstring & "  (select v3 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & WOIRSPG(ReportFilters(2)) & "-1)) and mb.mastercode2 in(select mccode from masterbundle as m where m.bincode= " & Master.MasterName2Code(ReportFilters(6), 130, 0) & ")) as sopqty,"
                             SQLstring = SQLstring & " (select sum(v147) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (select code from master1 where mastertype=11 and parentgrp in (" & WOIRSPG(ReportFilters(2)) & "-1)) and mb.bincode = " & Master.MasterName2Code(ReportFilters(6), 130, 0) & "  and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as sqty,"
 
-                            SQLstring = SQLstring & "(select name from master1 where code in (select v1 from master1 as m where m.code =masterbundle.itemcode))as sunit "
+                            SQLstring = SQLstring & "(select name from master1 where code in (select v8 from master1 as m where m.code =masterbundle.itemcode))as sunit "
                         ElseIf ReportFilters(10) = "Main" Then
                             SQLstring = SQLstring & " (select v1 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & WOIRSPG(ReportFilters(2)) & "-1)) and mb.mastercode2 in(select mccode from masterbundle as m where m.bincode= " & Master.MasterName2Code(ReportFilters(6), 130, 0) & "))as opqty,"
                             SQLstring = SQLstring & " (select sum(v145) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (select code from master1 where mastertype=11 and parentgrp in (" & WOIRSPG(ReportFilters(2)) & "-1)) and mb.bincode = " & Master.MasterName2Code(ReportFilters(6), 130, 0) & " and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as qty,"
@@ -891,6 +891,7 @@ Partial Public Class MixReport
                 ' normal finish. It must therefore be cleared before the next load, or that load
                 ' stops at its first row.
                 If gh.reportAbort Then
+                    I_Records.Close()
                     GoTo ResetProgress
                 Else
                     ' This relies on I_Records.RecordCount giving the real row count. The
@@ -1414,6 +1415,7 @@ Partial Public Class MixReport
                 End If
                 I_Records.MoveNext()
             Loop
+            I_Records.Close()
             ' With no rows read, the summary shows zero openings and closings and empty unit
             ' names.
             If ReportFilters(10) = "All" Then
