@@ -76,7 +76,6 @@ Partial Public Class MixReport
             Rs = New Recordset
             Rs = Globals.Query.RunSqlQueryReturn(VQuery, 1)
             If Rs.RecordCount > 0 Then vamt = Rs.Fields("v10").Value
-            Dim vAmount As Double = 0
             Dim vItemCostValue As Integer = 0
             ' Selects the valuation branch further down: 0 walks inward layers, 1 and 2 use the
             ' latest voucher of type 2 or 9, 3 uses ItemCostingValue per location, and 5 uses v31
@@ -376,26 +375,27 @@ Partial Public Class MixReport
                             End If
                             [cStr] = [cStr] & " order by dated desc "
                         Else
-                            [cStr] = "select top 1 v145,v146,v147,v151 from tran2 where " & strpq & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  mastercode1=" & rs1.Fields("code").Value & " and vchtype=2  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
+                            [cStr] = "select * from (select top 1 v145,v146,v147,v151 from tran2 where " & strpq & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  mastercode1=" & rs1.Fields("code").Value & " and vchtype=2  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
                             [cStr] = [cStr] & " and dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & " "
                             If ReportFilters(3) = "ONE" Then
                                 [cStr] = [cStr] & " and mastercode2=" & Globals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & " "
                             ElseIf ReportFilters(3) = "ALL" Then
                                 [cStr] = [cStr] & " "
                             End If
-                            [cStr] = [cStr] & " order by dated desc "
+                            [cStr] = [cStr] & " order by dated desc ) as a "
 
                             ' The masterbundle half takes its column names from the first select.
                             ' Its quantity and amount are therefore read through v145 and v151
                             ' below.
                             [cStr] = [cStr] & " union all "
-                            [cStr] = [cStr] & "  select top 1 mainqty,altqty,subqty,GrdTag_GrdAmount from masterbundle where " & strpq & " and vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  griditemcode=" & rs1.Fields("code").Value & " and vchtype=2  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
+                            [cStr] = [cStr] & "  select * from (select top 1 mainqty,altqty,subqty,GrdTag_GrdAmount from masterbundle where " & strpq & " and vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  griditemcode=" & rs1.Fields("code").Value & " and vchtype=2  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
                             [cStr] = [cStr] & " and dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & " "
                             If ReportFilters(3) = "ONE" Then
                                 [cStr] = [cStr] & " and mccode=" & Globals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & " "
                             ElseIf ReportFilters(3) = "ALL" Then
                                 [cStr] = [cStr] & " "
                             End If
+                            [cStr] = [cStr] & " ) as b "
                         End If
                         Dim rsPurch As Recordset
                         rsPurch = New Recordset
@@ -458,7 +458,7 @@ Partial Public Class MixReport
                             End If
                             [cStr] = [cStr] & " order by dated desc "
                         Else
-                            [cStr] = "select top 1 v145,v146,v147,v151 from tran2 where " & strpq & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  mastercode1=" & rs1.Fields("code").Value & " and vchtype=9 and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))   "
+                            [cStr] = "select * from (select top 1 v145,v146,v147,v151 from tran2 where " & strpq & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  mastercode1=" & rs1.Fields("code").Value & " and vchtype=9 and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))   "
                             [cStr] = [cStr] & " and dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & "  "
 
                             If ReportFilters(3) = "ONE" Then
@@ -466,16 +466,17 @@ Partial Public Class MixReport
                             ElseIf ReportFilters(3) = "ALL" Then
                                 [cStr] = [cStr] & " "
                             End If
-                            [cStr] = [cStr] & " order by dated desc "
+                            [cStr] = [cStr] & " order by dated desc ) as a "
 
                             [cStr] = [cStr] & " union all "
-                            [cStr] = [cStr] & "  select top 1 mainqty,altqty,subqty,GrdTag_GrdAmount from masterbundle where " & strpq & " and vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  griditemcode=" & rs1.Fields("code").Value & " and vchtype=9  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
+                            [cStr] = [cStr] & "  select * from (select top 1 mainqty,altqty,subqty,GrdTag_GrdAmount from masterbundle where " & strpq & " and vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  griditemcode=" & rs1.Fields("code").Value & " and vchtype=9  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
                             [cStr] = [cStr] & " and dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & " "
                             If ReportFilters(3) = "ONE" Then
                                 [cStr] = [cStr] & " and mccode=" & Globals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & " "
                             ElseIf ReportFilters(3) = "ALL" Then
                                 [cStr] = [cStr] & " "
                             End If
+                            [cStr] = [cStr] & " ) as b "
                         End If
                         Dim rsPurch As Recordset
                         rsPurch = New Recordset
@@ -575,6 +576,8 @@ Partial Public Class MixReport
                                     ' rate. For example, 5 remaining from a layer of 8 worth 240
                                     ' adds 150.
                                     tStk = tStk + ((rsPurch.Fields("v4").Value / rsPurch.Fields("v1").Value) * compStk)
+                                    compStk = 0
+                                    Exit While
                                 End If
                                 rsPurch.MoveNext()
                             End While
@@ -686,10 +689,6 @@ Partial Public Class MixReport
                         End If
                     End If
                 End If
-                vAmount = 0
-                ' The Amount footer accumulates this value, while the row shows startAmt from the
-                ' branches above. The footer is therefore computed separately from the column.
-                vAmount = Globals.Masters.ItemCostingValueWithoutMC(rs1.Fields("code").Value, CDate(ReportFilters(0)))
                 ' With filter 5 set to "N", items whose closing quantity is zero are not listed
                 ' and add nothing to the footers.
                 If ReportFilters(5) = "N" Then
@@ -706,7 +705,7 @@ Partial Public Class MixReport
                         MasterValues(3) = rs1.Fields("mainUnit").Value
                         MasterValues(4) = FormatValue(startAmt, 2)
                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = "0"
-                        Throw_Total_Footer(4) = FormatValue(CDbl(Throw_Total_Footer(4)) + CDbl(vAmount), 2)
+                        Throw_Total_Footer(4) = FormatValue(CDbl(Throw_Total_Footer(4)) + CDbl(startAmt), 2)
                         oItm = New ListViewItem(MasterValues)
                         If ReportFilters(3) = "ALL" Then
                             ' The drill-down tag is positional and semicolon-separated. The "ALL"
@@ -727,7 +726,7 @@ Partial Public Class MixReport
                     MasterValues(3) = rs1.Fields("mainUnit").Value
                     MasterValues(4) = FormatValue(startAmt, 2)
                     If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = "0"
-                    Throw_Total_Footer(4) = FormatValue(CDbl(Throw_Total_Footer(4)) + CDbl(vAmount), 2)
+                    Throw_Total_Footer(4) = FormatValue(CDbl(Throw_Total_Footer(4)) + CDbl(startAmt), 2)
                     oItm = New ListViewItem(MasterValues)
                     If ReportFilters(3) = "ALL" Then
                         oItm.Tag = "StockLedgerItemWise;" & rs1.Fields("ItemName").Value & ";" & "ALL" & ";" & "" & ";" & "" & ";" & SessionInfo.Comp_BooksFrom_Roman & ";" & ReportFilters(0) & ";" & "Name" & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & ReportFilters(6) & ";" & "N" & ";" & ReportFilters(2) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";"
