@@ -674,6 +674,22 @@ Public Class PartGTestsJobWork
         End Try
     End Sub
 
+    <Fact>
+    Public Sub JobWorkOutParaStatementShowsEveryColumnTogether()
+        ' Job cards, tracking, parameters, prices, adjustments and the 20 optional fields: 43 cells a
+        ' row. JW/2's optional fields 1 and 20 (kept by a voucher screen outside this project).
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO VchOtherInfo (Vchcode, Op1, Op20) SELECT VchCode, ?, ? FROM Tran1 WHERE VchNo = 'JW/2'", New Object() {"A", "Red"})
+        Try
+            Dim List As Windows.Forms.ListView = Runner.Run("JobWorkRepModule", "JobWorkOutParaStatement", 0, "ALL", 3, "ALL", 5, "Shirt", 6, F, 7, T, 8, "Name", 10, "Y", 11, "Y", 12, "N", 14, "Y", 15, "Y", 16, "ALL", 19, "Y")
+            Assert.Equal(43, List.Columns.Count)
+            Assert.Equal("19-06-2024|JW/2|J81|||Shyam and Sons|Shirt||||Pcs|5.00|3.00|2.00|450.00|900.00" & New String("|"c, 8) & "A" & New String("|"c, 19) & "Red", Row(List, 0))
+            ' JR/2 took back 3 of the 5 at 450: its row fills the adjustment cells only.
+            Assert.Equal(New String("|"c, 16) & "25-06-2024| ; JR/2|3.00|0.00|-450.00|-1,350.00|" & New String("|"c, 20), Row(List, 1))
+        Finally
+            DatabaseHandles.Connection2.Execute("DELETE FROM VchOtherInfo WHERE Op20 = 'Red'")
+        End Try
+    End Sub
+
     Private Sub Tracking()
         For Each R As Object() In {New Object() {"MRN/2", 1, 201, 6, "T-6"}, New Object() {"PCR/1", 1, 202, 3, "T-3"}, New Object() {"JW/2", 2, 201, -2, ""}, New Object() {"RRI/1", 2, 202, -1, ""}}
             AccountingVoucherUDT.RunParamQuery("INSERT INTO TrackFinishGoods (Srno, VchCode, JobId, Method, Dated, DueDated, VchType, SeriesCode, PartyCode, ItemCode, V1, V4, RefCode, TrackID) " &
