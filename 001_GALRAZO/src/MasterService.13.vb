@@ -223,7 +223,7 @@ Partial Public Class MasterService
             Csql = Csql & " and vchtype in (9,2) and adjrectype not in (25,8)  and v145<0"
             Csql = Csql & " union all"
             Csql = Csql & " select v145 from tran2 where trantype=1 and   mastercode1=" & ItemCode & " and mastercode2=" & MCCode & " and dated <=  " & SqlFormatter.FormatDateLiteral(Dated, 0, False) & "  and seriescode not in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491) "
-            Csql = Csql & " and vchtype not in (12,13,26,27,30,31,32,39,9,2,36)  and v145<0"
+            Csql = Csql & " and vchtype not in (12,13,26,27,30,31,32,39,9,2,36,3)  and v145<0"
             Csql = Csql & " union all"
             Csql = Csql & " select v145 from tran2 where trantype=1 and   mastercode1=" & ItemCode & " and mastercode2=" & MCCode & " and dated <=  " & SqlFormatter.FormatDateLiteral(Dated, 0, False) & "  and seriescode not in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491) "
             Csql = Csql & " and vchtype in (3) "
@@ -317,7 +317,7 @@ Partial Public Class MasterService
                     ' Layers are spent oldest first until BalStk is covered. For example, with
                     ' BalStk 12 and layers 5@5 and 20@6, the whole first layer adds 25 and leaves
                     ' 7, then 7 * 6 = 42 adds to it, giving 67.
-                    If vchqty(rno) - Two1 < 0 Then
+                    If vchqty(rno) <> 0 AndAlso vchqty(rno) - Two1 < 0 Then
                         Two1 = vchqty(rno) - Two1
                         If Two1 < 0 Then Two1 = Two1 * -1
 
