@@ -353,15 +353,17 @@ Partial Public Class MasterService
             If rsTmp.RecordCount > 0 Then
                 i = rsTmp.Fields("BalAmt").Value
             End If
+            rsTmp.Close()
             ' The result is always rounded to two decimals, whatever the item's price decimal
             ' setting.
             ItemCosting = NumberToWords.FormatAmount(i, 2)
             Exit Function
         End If
+        If rsTmp.State = 1 Then rsTmp.Close()
         If i <> 0 Then
-            ItemCosting = NumberToWords.FormatAmount(i, 2)
+            ItemCosting = NumberToWords.FormatAmount(i, n)
         Else
-            ItemCosting = NumberToWords.FormatAmount(0, 2)
+            ItemCosting = NumberToWords.FormatAmount(0, n)
         End If
 
     End Function
