@@ -50,8 +50,8 @@ Partial Public Class MasterService
         T_Main = 0
         CostTotal = 0
         CostRate = 0
-        ' Types 9 and 2 are left out here and added back by the second query, which filters them
-        ' on adjrectype instead.
+        ' Types 9 and 2 are left out here and added back by the second query, which also filters
+        ' them on adjrectype.
         SubSqlTran = "and vchtype not in (12,13,26,27,30,31,32,39,9,2,0,36,42,43,44)"
 
         Dim rsmain As New Recordset
@@ -77,7 +77,7 @@ Partial Public Class MasterService
                 ' UNION ALL keeps every movement. A plain UNION would merge rows with equal
                 ' quantities and understate the stock.
                 SqlMainOpn = SqlMainOpn & " union all "
-                SqlMainOpn = SqlMainOpn & "select v145 from tran2 where trantype=1 and mastercode1=" & ItemCode & " and dated <= " & SqlFormatter.FormatDateLiteral(Dated, 0, False) & " and vchtype in (9,2) and adjrectype not in (25,8) "
+                SqlMainOpn = SqlMainOpn & "select v145 from tran2 where trantype=1 and mastercode1=" & ItemCode & " and dated <= " & SqlFormatter.FormatDateLiteral(Dated, 0, False) & " and vchtype in (9,2) and adjrectype not in (25,8) and vchcode not in (select vchcode from tran1 where seriescode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                 SqlMainOpn = SqlMainOpn & " ) as v "
                 If .State = ObjectStateEnum.adStateOpen Then .Close()
                 .Open(SqlMainOpn, DatabaseHandles.CacheConnection, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
@@ -341,6 +341,7 @@ Partial Public Class MasterService
                 .Open(SqlMainOpn, DatabaseHandles.CacheConnection, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
                 CostTotal = 0
                 If .RecordCount > 0 Then CostTotal = .Fields("BalAmt").Value
+                .Close()
                 IP_ItemRate = NumberToWords.FormatAmount(CostTotal, 2)
                 Return IP_ItemRate
 
@@ -352,6 +353,7 @@ Partial Public Class MasterService
                 IP_ItemRate = NumberToWords.FormatAmount(0, 2)
             End If
         End With
+        If rsConfig.State = ObjectStateEnum.adStateOpen Then rsConfig.Close()
         Return IP_ItemRate
     End Function
 
