@@ -220,7 +220,7 @@ Partial Public Class MasterService
             Strn = Strn & " and vchtype in (9,2) and adjrectype not in (25,8)  and v145<0"
             Strn = Strn & " union all"
             Strn = Strn & " select v145 from tran2 where trantype=1 and   mastercode1=" & ItemCode & " and vchcode<>" & vchcode & " and mastercode2=" & MCCode & " and dated <=  " & SqlFormatter.FormatDateLiteral(Dated, 0, False) & "  and seriescode not in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491) "
-            Strn = Strn & " and vchtype not in (12,13,26,27,30,31,32,39,9,2,36)  and v145<0"
+            Strn = Strn & " and vchtype not in (12,13,26,27,30,31,32,39,9,2,36,3)  and v145<0"
             Strn = Strn & " union all"
             Strn = Strn & " select v145 from tran2 where trantype=1 and   mastercode1=" & ItemCode & " and vchcode<>" & vchcode & " and mastercode2=" & MCCode & " and dated <=  " & SqlFormatter.FormatDateLiteral(Dated, 0, False) & "  and seriescode not in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491) "
             Strn = Strn & " and vchtype in (3) "
@@ -312,7 +312,7 @@ Partial Public Class MasterService
                 ' example, stored layers 15 at 6 and 10 at 7 with ItmStk 20 give 90 + 5 × 7 = 125,
                 ' so the unit cost is 6.25.
                 For h = 0 To UBound(AdjQty1)
-                    If (AdjQty1(h) - AdjItmQty) < 0 Then
+                    If AdjQty1(h) <> 0 AndAlso (AdjQty1(h) - AdjItmQty) < 0 Then
                         AdjItmQty = AdjQty1(h) - AdjItmQty
                         If AdjItmQty < 0 Then
                             AdjItmQty = AdjItmQty * -1

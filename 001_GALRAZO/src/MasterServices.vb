@@ -214,7 +214,7 @@ Partial Public Class MasterService
                 SqlMainOpn = SqlMainOpn & " and vchtype in (9,2) and adjrectype not in (25,8)  and v145<0"
                 SqlMainOpn = SqlMainOpn & " union all"
                 SqlMainOpn = SqlMainOpn & " select v145 from tran2 where trantype=1 and   mastercode1=" & ItemCode & "   and dated <=  " & SqlFormatter.FormatDateLiteral(Dated, 0, False) & "  and seriescode not in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491) "
-                SqlMainOpn = SqlMainOpn & " and vchtype not in (12,13,26,27,30,31,32,39,9,2,36)  and v145<0"
+                SqlMainOpn = SqlMainOpn & " and vchtype not in (12,13,26,27,30,31,32,39,9,2,36,3)  and v145<0"
                 SqlMainOpn = SqlMainOpn & " union all"
                 SqlMainOpn = SqlMainOpn & " select v145 from tran2 where trantype=1 and   mastercode1=" & ItemCode & "   and dated <=  " & SqlFormatter.FormatDateLiteral(Dated, 0, False) & "  and seriescode not in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491) "
                 SqlMainOpn = SqlMainOpn & " and vchtype in (3) "
@@ -304,7 +304,7 @@ Partial Public Class MasterService
                     Act_Rate = 0
 
                     For i = 0 To UBound(Qty)
-                        If Qty(i) - Pur_Qty < 0 Then
+                        If Qty(i) <> 0 AndAlso Qty(i) - Pur_Qty < 0 Then
                             Pur_Qty = Qty(i) - Pur_Qty
                             If Pur_Qty < 0 Then Pur_Qty = Pur_Qty * -1
                             Act_Qty = Act_Qty + Amt(i)
