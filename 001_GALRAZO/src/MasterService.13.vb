@@ -69,7 +69,7 @@ Partial Public Class MasterService
                         " and vchcode not in (select vchcode from tran1 where seriescode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
             Csql = Csql + " union all "
             Csql = Csql + "select v145 from tran2 where trantype=1 and mastercode1=" & ItemCode & " and dated <= " & SqlFormatter.FormatDateLiteral(Dated, 0, False) & " and mastercode2=" & MCCode &
-                        " and vchtype in (9,2) and adjrectype not in (25,8) "
+                        " and vchtype in (9,2) and adjrectype not in (25,8) and vchcode not in (select vchcode from tran1 where seriescode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
             Csql = Csql + " ) as v "
             If r.State = 1 Then r.Close()
             r.Open(Csql, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)

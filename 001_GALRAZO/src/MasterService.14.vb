@@ -83,8 +83,8 @@ Partial Public Class MasterService
             Strn = Strn & "select v145 from tran2 where trantype=1 and mastercode1=" & ItemCode & " and vchcode<>" & vchcode & " and dated <= " & SqlFormatter.FormatDateLiteral(Dated, 0, False) & " " & ExcludeVchType & " and mastercode2=" & MCCode & " and vchcode not in (select vchcode from tran1 where seriescode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
             Strn = Strn & " union all "
             ' Types 9 and 2 are excluded from the first branch and only come back here when
-            ' adjrectype is not 25 or 8. The series exclusion applies only to the first branch.
-            Strn = Strn & "select v145 from tran2 where trantype=1 and mastercode1=" & ItemCode & " and vchcode<>" & vchcode & " and dated <= " & SqlFormatter.FormatDateLiteral(Dated, 0, False) & " and mastercode2=" & MCCode & " and vchtype in (9,2) and adjrectype not in (25,8) "
+            ' adjrectype is not 25 or 8, leaving out the same series.
+            Strn = Strn & "select v145 from tran2 where trantype=1 and mastercode1=" & ItemCode & " and vchcode<>" & vchcode & " and dated <= " & SqlFormatter.FormatDateLiteral(Dated, 0, False) & " and mastercode2=" & MCCode & " and vchtype in (9,2) and adjrectype not in (25,8) and vchcode not in (select vchcode from tran1 where seriescode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
             Strn = Strn & " ) as v "
             With rsTmp
                 If .State = 1 Then .Close()

@@ -63,7 +63,7 @@ Partial Public Class MasterService
             SqlStr4 = SqlStr4 & "select sum(V145) as T_Main from ( "
             SqlStr4 = SqlStr4 & "select v145 from tran2 where trantype=1 and mastercode1=" & ItemCode & "  and dated <= " & SqlFormatter.FormatDateLiteral(Dated, 0, False) & " " & Vch & " and mastercode2=" & MCCode & " and vchcode not in (select vchcode from tran1 where seriescode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
             SqlStr4 = SqlStr4 & " union all "
-            SqlStr4 = SqlStr4 & "select v145 from tran2 where trantype=1 and mastercode1=" & ItemCode & " and dated <= " & SqlFormatter.FormatDateLiteral(Dated, 0, False) & " and mastercode2=" & MCCode & " and vchtype in (9,2) and adjrectype not in (25,8) "
+            SqlStr4 = SqlStr4 & "select v145 from tran2 where trantype=1 and mastercode1=" & ItemCode & " and dated <= " & SqlFormatter.FormatDateLiteral(Dated, 0, False) & " and mastercode2=" & MCCode & " and vchtype in (9,2) and adjrectype not in (25,8) and vchcode not in (select vchcode from tran1 where seriescode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
             SqlStr4 = SqlStr4 & " ) as v "
             If rsTemp.State = ObjectStateEnum.adStateOpen Then rsTemp.Close()
             rsTemp.Open(SqlStr4, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
@@ -242,7 +242,7 @@ Partial Public Class MasterService
             SqlStr4 = SqlStr4 & ",v145,v151 from tran2 where trantype=1 and mastercode1=" & ItemCode & "  and dated <= " & SqlFormatter.FormatDateLiteral(Dated, 0, False) & " " & Vch & " and mastercode2=" & MCCode & " and vchcode not in (select vchcode from tran1 where seriescode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
             SqlStr4 = SqlStr4 & " union all "
             SqlStr4 = SqlStr4 & " select dated,vchcode,vchno,vchtype,srno"
-            SqlStr4 = SqlStr4 & ",v145,v151 from tran2 where trantype=1 and mastercode1=" & ItemCode & " and dated <= " & SqlFormatter.FormatDateLiteral(Dated, 0, False) & " and mastercode2=" & MCCode & " and vchtype in (9,2) and adjrectype not in (25,8) "
+            SqlStr4 = SqlStr4 & ",v145,v151 from tran2 where trantype=1 and mastercode1=" & ItemCode & " and dated <= " & SqlFormatter.FormatDateLiteral(Dated, 0, False) & " and mastercode2=" & MCCode & " and vchtype in (9,2) and adjrectype not in (25,8) and vchcode not in (select vchcode from tran1 where seriescode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
             SqlStr4 = SqlStr4 & " ) as v group by dated,vchcode,vchno,vchtype,srno order by dated,vchtype,vchno"
             If rsTemp.State = ObjectStateEnum.adStateOpen Then rsTemp.Close()
             rsTemp.Open(SqlStr4, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)

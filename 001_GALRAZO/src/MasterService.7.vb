@@ -42,8 +42,8 @@ Partial Public Class MasterService
         OpnValue = 0
         OpnRate = 0
         ' Type 0 is left out because opening rows are counted separately. Types 9 and 2 are left
-        ' out here and added back by the second half of the union, which does not apply the series
-        ' exclusion. Rows of those two types therefore count even from the listed series.
+        ' out here and added back by the second half of the union, which leaves out the same
+        ' series.
         Filt1 = "and vchtype not in (12,13,26,27,30,31,32,39,9,2,0,36,42,43,44)"
 
         rstStock = New Recordset
@@ -72,7 +72,7 @@ Partial Public Class MasterService
                 strStatement = strStatement & " and batchno='" & BatchNo & "' "
             End If
             strStatement = strStatement & " union all "
-            strStatement = strStatement & "select MainQty from batchdetails where   mastercode2=" & ItemCode & " and dated <= " & SqlFormatter.FormatDateLiteral(Dated, 0, False) & " and mastercode1=" & MCCode & " and vchtype in (9,2) "
+            strStatement = strStatement & "select MainQty from batchdetails where   mastercode2=" & ItemCode & " and dated <= " & SqlFormatter.FormatDateLiteral(Dated, 0, False) & " and mastercode1=" & MCCode & " and vchtype in (9,2) and vchcode not in (select vchcode from tran1 where seriescode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
             If Len(Trim(BatchNo)) > 0 Then
                 strStatement = strStatement & " and batchno='" & BatchNo & "' "
             End If
@@ -267,7 +267,7 @@ Partial Public Class MasterService
             End If
             strStatement = strStatement & " union all "
             strStatement = strStatement & " select dated,vchcode,vchno,vchtype"
-            strStatement = strStatement & ",MainQty,V5 from batchdetails where   mastercode2=" & ItemCode & " and dated <= " & SqlFormatter.FormatDateLiteral(Dated, 0, False) & " and mastercode1=" & MCCode & " and vchtype in (9,2)  "
+            strStatement = strStatement & ",MainQty,V5 from batchdetails where   mastercode2=" & ItemCode & " and dated <= " & SqlFormatter.FormatDateLiteral(Dated, 0, False) & " and mastercode1=" & MCCode & " and vchtype in (9,2) and vchcode not in (select vchcode from tran1 where seriescode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
             If Len(Trim(BatchNo)) > 0 Then
                 strStatement = strStatement & " and batchno='" & BatchNo & "' "
             End If
