@@ -147,9 +147,10 @@ Partial Public Class MasterService
             Cq = qty + (mSum * -1)
             If rsTmp3.RecordCount > 0 Then
                 Do While Not rsTmp3.EOF
-                    ' The order of these tests matters. A row whose quantity covers m ends the
-                    ' walk at once, and its own rate replaces anything accumulated so far.
-                    If CDbl(rsTmp3.Fields("MainQty").Value) - m >= 0 Then
+                    ' The order of these tests matters. Until a layer has been partly consumed, a
+                    ' row whose quantity covers m ends the walk at once with its own rate. With qty
+                    ' 0 nothing is added up: the row after a used-up one gives its rate.
+                    If (V1 = 0 Or qty = 0) And CDbl(rsTmp3.Fields("MainQty").Value) - m >= 0 Then
                         mq = CDbl(rsTmp3.Fields("v1").Value) / CDbl(rsTmp3.Fields("MainQty").Value)
                         V1 = 0
                         Exit Do
