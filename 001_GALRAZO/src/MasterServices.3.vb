@@ -65,6 +65,7 @@ Partial Public Class MasterService
                 End If
             End If
         End If
+        rs.Close()
         Return mcode2SubLed
     End Function
 
@@ -83,6 +84,7 @@ Partial Public Class MasterService
         If rs.RecordCount > 0 Then
             mcode2AcCode = rs.Fields(0).Value
         End If
+        rs.Close()
         Return mcode2AcCode
     End Function
 
@@ -101,6 +103,7 @@ Partial Public Class MasterService
         If rs.RecordCount > 0 Then
             CostCategoryWorkerCode2AccountCode = rs.Fields(0).Value
         End If
+        rs.Close()
         Return CostCategoryWorkerCode2AccountCode
     End Function
 
@@ -139,6 +142,7 @@ Partial Public Class MasterService
                 End If
             End If
         End If
+        rs.Close()
         Return result
     End Function
 
@@ -165,6 +169,7 @@ Partial Public Class MasterService
                 End If
             End If
         End If
+        rs.Close()
         Return result
     End Function
 
@@ -188,6 +193,7 @@ Partial Public Class MasterService
                 rs.MoveNext()
             Loop
         End If
+        rs.Close()
         Return result
     End Function
 
