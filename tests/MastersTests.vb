@@ -469,6 +469,7 @@ Public Class NewMasterServiceTests
         Dim MS As New MasterService
         ' Last purchase rate (method 1) with no purchase yet: the item's purchase rate.
         Assert.Equal(45.0, MS.CostSheetCostingWoMCWise(Scarf, #6/30/2024#, 1))
+        Assert.Equal(45.0, MS.CostSheetCostingMCWise(Scarf, Co.Code("Main Store"), #6/30/2024#, 1))
         ' Receipts in turn (method 0): the first receipt with stock in it, P/9's 50.
         VoucherFixture.SaveInv(Co, PURCHASE, "P/9", VoucherFixture.JunDate, Co.Code("Shyam and Sons"), Co.Code("GST Purchase"), {New Object() {Scarf, 10.0, 50.0}}, Nothing)
         Assert.Equal(50.0, MS.CostSheetCostingWoMCWise(Scarf, #6/30/2024#, 0))
