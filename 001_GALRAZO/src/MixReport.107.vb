@@ -520,13 +520,13 @@ Partial Public Class MixReport
                                 Field_Index = Field_Index + 1
                             Else
 
-                                Fields_Value(Field_Index) = Format_Num(rs.Fields("nqty").Value, 2)
+                                Fields_Value(Field_Index) = Format_Num(rs.Fields("nqty").Value * -1, 2)
 
                                 If Len(Trim(Throw_Total_Footer(Field_Index))) = 0 Then
                                     Throw_Total_Footer(Field_Index) = 0
                                 End If
 
-                                Throw_Total_Footer(Field_Index) = Format_Num(CDbl(Throw_Total_Footer(Field_Index)) + CDbl(rs.Fields("nqty").Value), 2)
+                                Throw_Total_Footer(Field_Index) = Format_Num(CDbl(Throw_Total_Footer(Field_Index)) + CDbl(rs.Fields("nqty").Value * -1), 2)
                                 Field_Index = Field_Index + 1
 
                             End If
@@ -787,13 +787,13 @@ Partial Public Class MixReport
                                     Field_Index = Field_Index + 1
                                 Else
 
-                                    Fields_Value(Field_Index) = Format_Num(rs.Fields("nqty").Value, 2)
+                                    Fields_Value(Field_Index) = Format_Num(rs.Fields("nqty").Value * -1, 2)
 
                                     If Len(Trim(Throw_Total_Footer(Field_Index))) = 0 Then
                                         Throw_Total_Footer(Field_Index) = 0
                                     End If
 
-                                    Throw_Total_Footer(Field_Index) = Format_Num(CDbl(Throw_Total_Footer(Field_Index)) + CDbl(rs.Fields("nqty").Value), 2)
+                                    Throw_Total_Footer(Field_Index) = Format_Num(CDbl(Throw_Total_Footer(Field_Index)) + CDbl(rs.Fields("nqty").Value * -1), 2)
                                     Field_Index = Field_Index + 1
 
                                 End If
@@ -939,13 +939,13 @@ Partial Public Class MixReport
                                     Field_Index = Field_Index + 1
                                 Else
 
-                                    Fields_Value(Field_Index) = Format_Num(rs.Fields("nqty").Value, 2)
+                                    Fields_Value(Field_Index) = Format_Num(rs.Fields("nqty").Value * -1, 2)
 
                                     If Len(Trim(Throw_Total_Footer(Field_Index))) = 0 Then
                                         Throw_Total_Footer(Field_Index) = 0
                                     End If
 
-                                    Throw_Total_Footer(Field_Index) = Format_Num(CDbl(Throw_Total_Footer(Field_Index)) + CDbl(rs.Fields("nqty").Value), 2)
+                                    Throw_Total_Footer(Field_Index) = Format_Num(CDbl(Throw_Total_Footer(Field_Index)) + CDbl(rs.Fields("nqty").Value * -1), 2)
                                     Field_Index = Field_Index + 1
 
                                 End If
