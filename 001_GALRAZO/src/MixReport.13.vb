@@ -345,18 +345,11 @@ Partial Public Class MixReport
                 If Not IsDBNull(Rs_ReportLoadData.Fields("inamt1").Value) Then
                     amtin += Rs_ReportLoadData.Fields("inamt1").Value
                 End If
-                If Not IsDBNull(Rs_ReportLoadData.Fields("Opninamt").Value) Then
-                    amtin += Rs_ReportLoadData.Fields("Opninamt").Value
-                End If
                 If Not IsDBNull(Rs_ReportLoadData.Fields("outamt").Value) Then
                     amtout += Rs_ReportLoadData.Fields("outamt").Value
                 End If
                 If Not IsDBNull(Rs_ReportLoadData.Fields("outamt1").Value) Then
                     amtout += Rs_ReportLoadData.Fields("outamt1").Value
-                End If
-
-                If Not IsDBNull(Rs_ReportLoadData.Fields("Opnoutamt").Value) Then
-                    amtout += Rs_ReportLoadData.Fields("Opnoutamt").Value
                 End If
                 If Not IsDBNull(Rs_ReportLoadData.Fields("OpeningValue").Value) Then
                     Closingvalue = Rs_ReportLoadData.Fields("OpeningValue").Value
