@@ -262,13 +262,8 @@ Partial Public Class MixReport
             If IsDBNull(rsEntry.Fields("Subsaleqty1").Value) = False Then Subsaleqty = Subsaleqty + rsEntry.Fields("Subsaleqty1").Value * -1
             If IsDBNull(rsEntry.Fields("inamt").Value) = False Then inamt = inamt + rsEntry.Fields("inamt").Value
             If IsDBNull(rsEntry.Fields("inamt1").Value) = False Then inamt = inamt + rsEntry.Fields("inamt1").Value
-            ' Amounts dated before the from-date (Opninamt, Opnoutamt) are folded into the in and
-            ' out amounts. The Amt. In and Amt. Out columns therefore include pre-period values,
-            ' not just movement within the range.
-            If IsDBNull(rsEntry.Fields("Opninamt").Value) = False Then inamt = inamt + rsEntry.Fields("Opninamt").Value
             If IsDBNull(rsEntry.Fields("outamt").Value) = False Then outamt = outamt + rsEntry.Fields("outamt").Value
             If IsDBNull(rsEntry.Fields("outamt1").Value) = False Then outamt = outamt + rsEntry.Fields("outamt1").Value
-            If IsDBNull(rsEntry.Fields("Opnoutamt").Value) = False Then outamt = outamt + rsEntry.Fields("Opnoutamt").Value
             If IsDBNull(rsEntry.Fields("OpeningValue").Value) = False Then OpeningValue = rsEntry.Fields("OpeningValue").Value
             ' Closing is opening stock plus signed net movement for the range. For example,
             ' opening 10 with a MainTranStock of -3 gives 7.

@@ -193,14 +193,10 @@ Partial Public Class MixReport
 
             If Not IsDBNull(rsSSRpt.Fields("inamt").Value) Then InAmt = InAmt + rsSSRpt.Fields("inamt").Value
             If Not IsDBNull(rsSSRpt.Fields("inamt1").Value) Then InAmt = InAmt + rsSSRpt.Fields("inamt1").Value
-            ' The inward amount also includes inward amounts dated before the range start.
-            If Not IsDBNull(rsSSRpt.Fields("Opninamt").Value) Then InAmt = InAmt + rsSSRpt.Fields("Opninamt").Value
 
 
             If Not IsDBNull(rsSSRpt.Fields("outamt").Value) Then OutAmt = OutAmt + rsSSRpt.Fields("outamt").Value
             If Not IsDBNull(rsSSRpt.Fields("outamt1").Value) Then OutAmt = OutAmt + rsSSRpt.Fields("outamt1").Value
-            ' The outward amount likewise includes the pre-range outward amount.
-            If Not IsDBNull(rsSSRpt.Fields("Opnoutamt").Value) Then OutAmt = OutAmt + rsSSRpt.Fields("Opnoutamt").Value
             If Not IsDBNull(rsSSRpt.Fields("OpeningValue").Value) Then OpnCostingValue = rsSSRpt.Fields("OpeningValue").Value
             If Not IsDBNull(rsSSRpt.Fields("hsncode").Value) Then ItemHSNCode = rsSSRpt.Fields("hsncode").Value
 
