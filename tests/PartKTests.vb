@@ -701,3 +701,24 @@ Public Class PartKTestsItemGroupPartySales
         Assert.Equal({"Gita Stores|2.00|1,568.00|784.00", "Ram Traders|6.00|4,928.00|821.33"}, Rows(L))
     End Sub
 End Class
+
+''' <summary>The grouped stock detail from a from-date inside the month, on PartKCompany.</summary>
+Public Class PartKStockDetailPeriodTests
+    Implements IClassFixture(Of PartKCompany)
+    Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    <Fact>
+    Public Sub AmountsInAndOutCountOnlyThePeriod()
+        ' From 20-Jun: in P/2's 5 Trouser (3750), out S/2's 2 Shirt (1400); what came and went before stays out.
+        Dim L = R.Run("MixReport", "loadClosingStockGroupedDetail_Old", 0, "ALL", 2, "ALL", 5, #6/20/2024#, 6, #6/30/2024#, 7, "Y")
+        Assert.StartsWith("Garments|15.50|8,900.00|5.00|3,750.00|2.00|1,400.00|", Row(L, 0))
+        L = R.Run("MixReport", "loadClosingStockGroupedDetail1", 0, "ALL", 2, "ALL", 5, #6/20/2024#, 6, #6/30/2024#, 7, "Y", 8, Co.Code("Garments"))
+        Assert.Equal({"Shirt|10.00|4,500.00|0.00|0.00|2.00|1,400.00", "Trouser|5.50|4,400.00|5.00|3,750.00|0.00|0.00"}, Rows(L).Select(Function(X) String.Join("|", X.Split("|"c).Take(7))).ToArray())
+    End Sub
+End Class

@@ -440,3 +440,23 @@ Public Class PartLBillAdjustmentTests
         Next
     End Sub
 End Class
+
+''' <summary>Group-wise sale analysis of a day with only a sale return, on PartKCompany.</summary>
+Public Class PartLNettSalesTests
+    Implements IClassFixture(Of PartKCompany)
+    Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    <Fact>
+    Public Sub NetReturnLowersTheNettSalesQuantity()
+        ' 17-Jun: SR/1 takes 1 Shirt back from Ram Traders (Local Debtors) and nothing is sold.
+        Dim L = R.Run("MixReport", "loadPartyWiseGrpDateRangeSaleAnalysis", 0, "N", 2, #6/17/2024#, 3, #6/17/2024#, 4, "Y", 5, "Y", 6, "Y", 7, "Sales And Sales Return")
+        Assert.Equal({"Local Debtors|Unit|0.00|1.00|-1.00"}, Rows(L).Select(Function(X) String.Join("|", X.Split("|"c).Take(5))).ToArray())
+        Assert.Equal("-1.00", R.Footer(4))
+        L = R.Run("MixReport", "loadPartyWiseGrpDateRangeSaleAnalysis", 0, "N", 2, #6/17/2024#, 3, #6/17/2024#, 4, "Y", 5, "N", 6, "Y", 7, "Nett Sale")
+        Assert.Equal({"Local Debtors|Unit|-1.00"}, Rows(L).Select(Function(X) String.Join("|", X.Split("|"c).Take(3))).ToArray())
+    End Sub
+End Class
