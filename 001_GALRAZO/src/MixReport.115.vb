@@ -1553,8 +1553,6 @@ Partial Public Class MixReport
 
 					PrgressBar.Value = (i.bki / (RsAccountLedger.RecordCount)) * 100
 					i.bki += 1
-					' The bill references below filter masteropening by this account code.
-					cmp_AccCode = RsAccountLedger.Fields("AccCode").Value
 
 					' Same scheme as the single-account layout: the previous voucher's details are
 					' written when vchcode changes, and once more after the loop. Here currseq and
@@ -2116,6 +2114,8 @@ Partial Public Class MixReport
 					' Updated only after the row is built, so the test at the top of the next pass
 					' compares against this voucher.
 					cmp_vchcode = RsAccountLedger.Fields("vchcode").Value
+					' The bill references filter masteropening by this account code.
+					cmp_AccCode = RsAccountLedger.Fields("AccCode").Value
 					cmp_seriescode = RsAccountLedger.Fields("seriescode").Value
 					cmp_vchtype = RsAccountLedger.Fields("vchtype").Value
 
