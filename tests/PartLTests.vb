@@ -460,3 +460,68 @@ Public Class PartLNettSalesTests
         Assert.Equal({"Local Debtors|Unit|-1.00"}, Rows(L).Select(Function(X) String.Join("|", X.Split("|"c).Take(3))).ToArray())
     End Sub
 End Class
+
+''' <summary>
+''' The one-party ledger's reconcile filter, the point ledgers and item versus parameter, on part
+''' K's company.
+''' </summary>
+Public Class PartLLedgerAndPointTests
+    Implements IClassFixture(Of PartKCompany), IDisposable
+
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly Fx As PartKCompany
+    Private Shared ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Fx = Fixture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub LedgerWithFullDetailsListsOnlyTheChosenReconcileState()
+        ' Nothing of Ram Traders is reconciled: S/1, SR/1, R/1 and CR/1 are all un-reconciled.
+        Dim R As New ReportRunner()
+        Dim L = R.Run("MixReport", "LoadLedgerAccWiseOneParty", 0, "Ram Traders", 1, F, 2, T, 4, "Full Voucher Details", 11, "Un-Reconciled Entries")
+        Assert.Equal({"S/1", "SR/1", "R/1", "CR/1"}, Rows(L).Select(Function(Rw) Rw.Split("|"c)(2)).Where(Function(No) No <> "").ToArray())
+        Assert.Empty(Rows(R.Run("MixReport", "LoadLedgerAccWiseOneParty", 0, "Ram Traders", 1, F, 2, T, 4, "Full Voucher Details", 11, "Reconciled Entries")))
+        Assert.Equal("Closing Amt. : 1,500.00 Dr", R.Labels("Lbl_Footer4").Text)
+    End Sub
+
+    <Fact>
+    Public Sub PointLedgersRunOnFromTheOpeningPoints()
+        ' Ram Traders: 100 points earned in May; on S/1 (16-Jun) 50 earned and 20 redeemed, each
+        ' point worth 1. No screen of this project writes VchPoints.
+        Dim S1 As Long = Fx.Co.Code("S/1")
+        For Each P As Object() In {New Object() {0, #5/10/2024#, 1, 100.0}, New Object() {S1, #6/16/2024#, 1, 50.0}, New Object() {S1, #6/16/2024#, 2, -20.0}}
+            AccountingVoucherUDT.RunParamQuery("INSERT INTO VchPoints (VchCode, VchType, Dated, RefNo, Method, MasterCode1, Points, PerPts, PointsVal) VALUES (?, 9, ?, 'S/1', ?, ?, ?, 1, ?)",
+                                               New Object() {P(0), P(1), P(2), Fx.Co.Code("Ram Traders"), P(3), P(3)})
+        Next
+        Dim Loyalty As ConfigurationInfo.udtLoyalityPoints = AppGlobals.LoyaltyPointsSettings
+        Try
+            ' Points kept on the account masters.
+            AppGlobals.LoyaltyPointsSettings.MaintCustMast = 1
+            Dim R As New ReportRunner()
+            Dim L = R.Run("MixReport", "LoadPointLedger", 0, "Ram Traders", 1, F, 2, T, 3, "N")
+            Assert.Equal({"16-06-2024|S/1||||50.00||150.00", "16-06-2024|S/1|||||20.00|130.00"}, Rows(L))
+            Assert.Equal("Closing Point : 130.00", R.Labels("Lbl_Footer2").Text)
+        Finally
+            AppGlobals.LoyaltyPointsSettings = Loyalty
+        End Try
+        Dim R2 As New ReportRunner()
+        Assert.Equal({"16-06-2024|S/1||50.00|20.00|130.00"}, Rows(R2.Run("MixReport", "LoadPointLedger270224", 0, "Ram Traders", 1, F, 2, T, 3, "N")))
+        Assert.Equal("Opening Balance : 100.00", R2.Labels("Lbl_Header5").Text)
+        ' The voucher's drill-down without the value columns: its two lines, each with the voucher's totals.
+        Assert.Equal({"16-06-2024|S/1||50|-20", "16-06-2024|S/1||50|-20"}, Rows(R2.Run("MixReport", "LoadPointLedger2", 0, "Ram Traders", 1, F, 2, T, 3, "N", 4, CStr(S1))))
+    End Sub
+
+    <Fact>
+    Public Sub ItemVsParameterListsALineWithoutParameters()
+        ' Issue DN/8 (3-Jul) of 2 Kurta, whose line has no parameter rows.
+        VoucherFixture.SaveInv(Fx.Co, MATERIAL_ISSUE, "DN/8", #7/3/2024#, Fx.Co.Code("Gita Stores"), 0, {New Object() {Fx.Co.Code("Kurta"), 2.0, 400.0}}, Nothing)
+        Assert.Equal({"03-07-2024|DN/8||-2.00|"}, Rows(New ReportRunner().Run("MixReport", "LoadItemVsParameter2", 0, #7/31/2024#, 1, "Kurta", 2, "Main Store")))
+    End Sub
+End Class
