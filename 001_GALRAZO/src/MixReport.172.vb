@@ -369,12 +369,11 @@ Partial Public Class MixReport
             ' (trantype 1 and 2) are read per voucher for the detail rows.
             sSql = sSql & " where t2.mastercode1  " & vSubAcc & " And t2.trantype in (0,1000,2000) " & sql_Branch
 
-            ' A v22 of -1 or 1 counts as reconciled. A NULL v22 matches neither choice, because
-            ' NOT IN against NULL gives no match in SQL.
+            ' A v22 of -1 or 1 counts as reconciled; any other value or NULL is un-reconciled.
             If ReportFilters(11) = "Reconciled Entries" Then
                 sSql = sSql & " and t2.v22 in(-1,1) "
             ElseIf ReportFilters(11) = "Un-Reconciled Entries" Then
-                sSql = sSql & " and t2.v22 not in(-1,1) "
+                sSql = sSql & " and (t2.v22 not in(-1,1) or t2.v22 is null) "
             End If
             If ReportFilters(20) = "Y" Then
                 ' Quotes are doubled so the remark text stays a single literal. A % or _ typed
@@ -1434,6 +1433,12 @@ Partial Public Class MixReport
             ' The account filter is applied to t3, the account's own line, while the branch filter
             ' in sql_Branch still applies to t2.
             sSql = sSql & "   t3.mastercode1  " & vSubAcc & " And t2.trantype in (0,1000,2000) " & sql_Branch
+
+            If ReportFilters(11) = "Reconciled Entries" Then
+                sSql = sSql & " and t3.v22 in(-1,1) "
+            ElseIf ReportFilters(11) = "Un-Reconciled Entries" Then
+                sSql = sSql & " and (t3.v22 not in(-1,1) or t3.v22 is null) "
+            End If
 
             If vMaster.Trim <> "" Then
                 sSql = sSql & "and t3.v24 " & vMaster
