@@ -471,7 +471,6 @@ Partial Public Class MixReport
                     PrevmasterRComm = ""
                     cntpdc = 0
 
-                    vnVchAmt = rs_Ledger.Fields("Mastercode1").Value
                     ' This row's srno is kept for the tag and for oldsrno.
                     pdcCntPrint = rs_Ledger.Fields("srno").Value
 
@@ -870,6 +869,7 @@ Partial Public Class MixReport
                     ' has used them for the previous voucher. Moving these assignments earlier
                     ' would query and tag the details with the wrong voucher.
                     oldloopcode = rs_Ledger.Fields("vchcode").Value
+                    vnVchAmt = rs_Ledger.Fields("Mastercode1").Value
                     Oldseriescode = rs_Ledger.Fields("seriescode").Value
                     oldVchType = rs_Ledger.Fields("vchtype").Value
                     oldsrno = pdcCntPrint
@@ -1498,9 +1498,6 @@ Partial Public Class MixReport
                     ReportRowCount = ReportRowCount + 1
 
 
-                    ' vnVchAmt holds the code of the account's matched line (AccCode) for the
-                    ' bill-reference query.
-                    vnVchAmt = rs_Ledger.Fields("AccCode").Value
                     pdcCntPrint = 0
 
                     If IsDBNull(rs_Ledger.Fields("t3").Value) = False Then
@@ -2006,6 +2003,9 @@ Partial Public Class MixReport
                     ' The old* keys are updated only after the deferred details and the first-line
                     ' test have used them.
                     oldloopcode = rs_Ledger.Fields("vchcode").Value
+                    ' vnVchAmt holds the code of the account's matched line (AccCode) for the
+                    ' bill-reference query.
+                    vnVchAmt = rs_Ledger.Fields("AccCode").Value
                     Oldseriescode = rs_Ledger.Fields("seriescode").Value
                     oldVchType = rs_Ledger.Fields("vchtype").Value
                     InsertInList(MastList, tmpRvcollen, 0, 1, 1, 1, 0)
