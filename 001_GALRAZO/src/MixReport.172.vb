@@ -474,22 +474,8 @@ Partial Public Class MixReport
                     ' This row's srno is kept for the tag and for oldsrno.
                     pdcCntPrint = rs_Ledger.Fields("srno").Value
 
-                    PdcDate = ""
-
                     If IsDBNull(rs_Ledger.Fields("pname").Value) = False Then
                         PrevmasterRComm = Trim(rs_Ledger.Fields("pname").Value)
-                    End If
-                    ' pdcCnt is 1 only when t3 is exactly "PDC".
-                    pdcCnt = 0
-
-                    If IsDBNull(rs_Ledger.Fields("t3").Value) = False Then
-                        If rs_Ledger.Fields("t3").Value = "PDC" Then
-                            pdcCnt = 1
-                        End If
-                    End If
-
-                    If IsDBNull(rs_Ledger.Fields("pdcDate").Value) = False Then
-                        PdcDate = FormatAltCalendarDate(CDate(rs_Ledger.Fields("PdcDate").Value))
                     End If
 
                     ' Detail rows for a voucher are written only when the first row of the next
@@ -873,6 +859,20 @@ Partial Public Class MixReport
                     Oldseriescode = rs_Ledger.Fields("seriescode").Value
                     oldVchType = rs_Ledger.Fields("vchtype").Value
                     oldsrno = pdcCntPrint
+
+                    PdcDate = ""
+                    ' pdcCnt is 1 only when t3 is exactly "PDC".
+                    pdcCnt = 0
+
+                    If IsDBNull(rs_Ledger.Fields("t3").Value) = False Then
+                        If rs_Ledger.Fields("t3").Value = "PDC" Then
+                            pdcCnt = 1
+                        End If
+                    End If
+
+                    If IsDBNull(rs_Ledger.Fields("pdcDate").Value) = False Then
+                        PdcDate = FormatAltCalendarDate(CDate(rs_Ledger.Fields("PdcDate").Value))
+                    End If
 
 
                     tmpRvcollen(0) = "" : tmpRvcollen(0 + cntcol) = "" : tmpRvcollen(1 + cntcol) = "" : tmpRvcollen(2 + cntcol) = "" : tmpRvcollen(3 + cntcol) = "" : tmpRvcollen(4 + cntcol) = "" : tmpRvcollen(5 + cntcol) = "" : tmpRvcollen(6 + cntcol) = "" : tmpRvcollen(7 + cntcol) = "" : tmpRvcollen(8 + cntcol) = "" : tmpRvcollen(9 + cntcol) = ""
@@ -1498,21 +1498,6 @@ Partial Public Class MixReport
                     ReportRowCount = ReportRowCount + 1
 
 
-                    pdcCntPrint = 0
-
-                    If IsDBNull(rs_Ledger.Fields("t3").Value) = False Then
-                        If rs_Ledger.Fields("t3").Value = "PDC" Then
-                            pdcCntPrint = 1
-                        End If
-                    End If
-
-                    PdcDate = ""
-                    If pdcCntPrint = 1 Then
-                        If IsDBNull(rs_Ledger.Fields("pdcDate").Value) = False Then
-                            PdcDate = rs_Ledger.Fields("pdcDate").Value
-                        End If
-                    End If
-
                     Dim PartyNarr As String
 
                     ' This is the same deferred detail block as in the single-account layout. It
@@ -1852,6 +1837,21 @@ Partial Public Class MixReport
 
                     tmpRvcollen(0) = "" : tmpRvcollen(0 + cntcol) = "" : tmpRvcollen(1 + cntcol) = "" : tmpRvcollen(2 + cntcol) = "" : tmpRvcollen(3 + cntcol) = "" : tmpRvcollen(4 + cntcol) = "" : tmpRvcollen(5 + cntcol) = "" : tmpRvcollen(6 + cntcol) = "" : tmpRvcollen(7 + cntcol) = "" : tmpRvcollen(8 + cntcol) = "" : tmpRvcollen(9 + cntcol) = ""
                     PartyNarr = ""
+
+                    pdcCntPrint = 0
+
+                    If IsDBNull(rs_Ledger.Fields("t3").Value) = False Then
+                        If rs_Ledger.Fields("t3").Value = "PDC" Then
+                            pdcCntPrint = 1
+                        End If
+                    End If
+
+                    PdcDate = ""
+                    If pdcCntPrint = 1 Then
+                        If IsDBNull(rs_Ledger.Fields("pdcDate").Value) = False Then
+                            PdcDate = rs_Ledger.Fields("pdcDate").Value
+                        End If
+                    End If
 
                     ' The first line of a voucher, including the very first row against -9999,
                     ' carries the date, type, number, voucher totals and new balance. Later lines
