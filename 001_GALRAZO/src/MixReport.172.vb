@@ -509,6 +509,8 @@ Partial Public Class MixReport
                         ' row only when it is not blank.
                         If ReportFilters(5) = "Y" Then
 
+                            Lang_StrNarr1 = ""
+                            Lang_StrNarr2 = ""
                             sSql = "select narration1,narration2 from tran1 where  vchcode = " & oldloopcode & " "
                             rs_Ledger2 = BalanceRecalc.RunSqlQueryReturn(sSql, 1)
                             While rs_Ledger2.EOF = False
@@ -1098,6 +1100,8 @@ Partial Public Class MixReport
 
                 If ReportFilters(5) = "Y" Then
 
+                    Lang_StrNarr1 = ""
+                    Lang_StrNarr2 = ""
                     sSql = "select narration1,narration2 from tran1 where  vchcode = " & oldloopcode & " "
                     rs_Ledger2 = BalanceRecalc.RunSqlQueryReturn(sSql, 1)
                     While rs_Ledger2.EOF = False
@@ -1519,6 +1523,8 @@ Partial Public Class MixReport
 
                         If ReportFilters(5) = "Y" Then
 
+                            Lang_StrNarr1 = ""
+                            Lang_StrNarr2 = ""
                             sSql = "select narration1,narration2 from tran1 where  vchcode = " & oldloopcode & " "
                             rs_Ledger2 = BalanceRecalc.RunSqlQueryReturn(sSql, 1)
                             While rs_Ledger2.EOF = False
@@ -2037,6 +2043,8 @@ Partial Public Class MixReport
 
                 If ReportFilters(5) = "Y" Then
 
+                    Lang_StrNarr1 = ""
+                    Lang_StrNarr2 = ""
                     sSql = "select narration1,narration2 from tran1 where  vchcode = " & oldloopcode & " "
                     rs_Ledger2 = BalanceRecalc.RunSqlQueryReturn(sSql, 1)
                     While rs_Ledger2.EOF = False
