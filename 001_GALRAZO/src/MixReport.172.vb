@@ -1185,7 +1185,7 @@ Partial Public Class MixReport
                                 End If
                             End If
 
-                            Lang_StrPrint = Lang_StrPrint & " @ " & FR(ratePerunitQty, 2)
+                            Lang_StrPrint = Lang_StrPrint & " @ " & FR(ratePerunitQty, CurrencySettings.CurrencyDecimalPlace)
 
 
                             If IsDBNull(rs_Ledger2.Fields("v151").Value) = False Then
@@ -2207,7 +2207,7 @@ Partial Public Class MixReport
 
                         End If
 
-                        tmpRvcollen(3 + cntcol) = "**** Total Qty = " & FR(amtQty, 2) & " Unit : Amt. = " & FR(rs_Ledger2.Fields("amount").Value, 2) & " **** "
+                        tmpRvcollen(3 + cntcol) = "**** Total Qty = " & FR(amtQty, CurrencySettings.CurrencyDecimalPlace) & " Unit : Amt. = " & FR(rs_Ledger2.Fields("amount").Value, CurrencySettings.CurrencyDecimalPlace) & " **** "
                         InsertInList(MastList, tmpRvcollen, 0, 1, 1, 1, 0)
 
                         lvItem = New ListViewItem(tmpRvcollen)
@@ -2240,11 +2240,11 @@ Partial Public Class MixReport
                         End If
                         If rs_Ledger2.Fields("dc").Value = enDrCr.Dr Then
                             If IsDBNull(rs_Ledger2.Fields("amount").Value) = False Then
-                                Lang_StrPrint = Lang_StrPrint & FR(rs_Ledger2.Fields("amount").Value, 2) & " Dr. "
+                                Lang_StrPrint = Lang_StrPrint & FR(rs_Ledger2.Fields("amount").Value, CurrencySettings.CurrencyDecimalPlace) & " Dr. "
                             End If
                         Else
                             If IsDBNull(rs_Ledger2.Fields("amount").Value) = False Then
-                                Lang_StrPrint = Lang_StrPrint & FR(rs_Ledger2.Fields("amount").Value * -1, 2) & " Cr. "
+                                Lang_StrPrint = Lang_StrPrint & FR(rs_Ledger2.Fields("amount").Value * -1, CurrencySettings.CurrencyDecimalPlace) & " Cr. "
                             End If
                         End If
                         If IsDBNull(rs_Ledger2.Fields("duedate").Value) = False Then
