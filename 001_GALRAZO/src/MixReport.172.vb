@@ -1607,7 +1607,7 @@ Partial Public Class MixReport
                                     End If
 
                                     Lang_StrPrint = Lang_StrPrint & " : " & FR(amtQty, CurrencySettings.CurrencyDecimalPlace)
-                                    If amtQty <> 0 Then
+                                    If amtQty <> 0 AndAlso IsDBNull(rs_Ledger2.Fields("v151").Value) = False Then
                                         ratePerunitQty = rs_Ledger2.Fields("v151").Value / amtQty
                                     End If
 
@@ -2127,7 +2127,7 @@ Partial Public Class MixReport
                             End If
 
                             Lang_StrPrint = Lang_StrPrint & " : " & FR(amtQty, CurrencySettings.CurrencyDecimalPlace)
-                            If amtQty <> 0 Then
+                            If amtQty <> 0 AndAlso IsDBNull(rs_Ledger2.Fields("v151").Value) = False Then
                                 ratePerunitQty = rs_Ledger2.Fields("v151").Value / amtQty
                             End If
 
