@@ -525,3 +525,68 @@ Public Class PartLLedgerAndPointTests
         Assert.Equal({"03-07-2024|DN/8||-2.00|"}, Rows(New ReportRunner().Run("MixReport", "LoadItemVsParameter2", 0, #7/31/2024#, 1, "Kurta", 2, "Main Store")))
     End Sub
 End Class
+
+''' <summary>More MixReport reports of part L, each on its own PartKCompany.</summary>
+Public Class PartLLedgerAndColumnarTests
+    Implements IClassFixture(Of PartKCompany), IDisposable
+
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly Fx As PartKCompany
+    Private ReadOnly R As New ReportRunner()
+    Private Shared ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Fx = Fixture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub LedgerBalancesFollowTheDateAndCountEachOpeningOnce()
+        ' Sales: S/1 5000 Cr (16-06), SR/1 600 Dr (17-06), S/2 1400 Cr (22-06), CR/1 150 Dr (23-06).
+        Dim L = R.Run("MixReport", "loadLedgerAccWise2", 0, "ALL", 3, F, 4, T, 5, "Name", 6, "Single Account (Auto)", 12, "N", 13, "Y")
+        Assert.Contains("22-06-2024||S/2|Gita Stores| |1,400.00|5,800.00 Cr", Rows(L))
+        Assert.Contains("23-06-2024||CR/1|Ram Traders|150.00| |5,650.00 Cr", Rows(L))
+        ' Two IGST ledgers, 100 and 50 Dr at the start; 30 and 20 Cr before June, 10 and 5 Cr to
+        ' the first in June: 150 - 50 - 15 = 85 Dr.
+        Dim C As MasterConfig = Fx.Co.Config
+        For Each A As Object() In {New Object() {"IGST A", 100.0}, New Object() {"IGST B", 50.0}}
+            Dim Acc As New MasterConfig.udtMasterAcc
+            Acc.Name = A(0) : Acc.PrintName = A(0) : Acc.UnderGrp = 118 : Acc.TaxType = 0 : Acc.OpnBal = A(1) : Acc.OpnBalDRCR = 1
+            Assert.Equal("Saved", C.SetAccountMaster(Acc, "Admin")) : Fx.Co.Code(A(0)) = C.AfterSaveMasterCode
+        Next
+        For Each J As Object() In {New Object() {"JX/1", #5/10/2024#, "IGST A", 30.0}, New Object() {"JX/2", #5/11/2024#, "IGST B", 20.0}, New Object() {"JX/3", #6/10/2024#, "IGST A", 10.0}, New Object() {"JX/4", #6/11/2024#, "IGST A", 5.0}}
+            VoucherFixture.SaveAcc(Fx.Co, JOURNAL, J(0), J(1), {New Object() {Fx.Co.Code(J(2)), J(3)}, New Object() {Fx.Co.Code("Cash"), -J(3)}}, Nothing)
+        Next
+        Assert.EndsWith("|85.00 Dr", Rows(R.Run("MixReport", "loadGSTSummary_old1", 0, F, 1, T, 2, "Y", 3, "V")).Single(Function(Rw) Rw.StartsWith("IGST|")))
+    End Sub
+
+    <Fact>
+    Public Sub PartyColumnarGivesEachPartyOneRow()
+        ' Garments sold less returned: Ram Traders 7 - 1 for 5000 - 600, Gita Stores 2 for 1400.
+        Dim L = R.Run("MixReport", "loadSalesPartyWiseColumnarAutoConfigured", 0, "ALL", 3, "GROUP", 4, "Garments", 8, F, 9, T, 11, "Main", 12, "Y", 14, "Nett Sale")
+        Assert.Equal({"Ram Traders|-6.00|-4,400.00", "Gita Stores|-2.00|-1,400.00"}, Rows(L))
+        Assert.Equal("All Party ", R.Labels("Lbl_Header2").Text)
+        Assert.Equal("Item Group : Garments", R.Labels("Lbl_Header3").Text)
+    End Sub
+
+    <Fact>
+    Public Sub OpeningStockByMCValuesEachItemAtItsOwnRate()
+        ' Main Store: Shirt 22 at P/1's 450 and Trouser 15.5 at P/2's 750, 9900 + 11625. Shop bought
+        ' nothing: only its opening value, 0. With masterbundle rows too, and by the last rate.
+        Dim Saved = AppGlobals.InventorySettings
+        Try
+            For Each M As Integer In {1, 2}
+                Dim S = Saved : S.StkValueMethod = M : AppGlobals.InventorySettings = S
+                Dim L = R.Run("MixReport", "loadOpeningStockMCWise", 0, "ALL", 3, "ALL", 6, T, 9, "Y", 10, "Y", 11, "Y", 12, "Y", 13, "Y")
+                If M = 1 Then Assert.Equal("Main Store|37.50|0.00|0.00|21,525.00", Row(L, 0))
+                Assert.Equal("Shop|6.00|0.00|0.00|0.00", Row(L, 1))
+            Next
+        Finally
+            AppGlobals.InventorySettings = Saved
+        End Try
+    End Sub
+End Class
