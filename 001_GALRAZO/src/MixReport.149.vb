@@ -396,14 +396,14 @@ Partial Public Class MixReport
                             End If
                             ItemRatetempsql = ItemRatetempsql & " order by dated desc "
                         Else
-                            ItemRatetempsql = "select top 1 v145,v146,v147,v151 from tran2 where " & jobworkqtycondition & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  mastercode1=" & RS1.Fields("code").Value & " and vchtype=2 "
+                            ItemRatetempsql = "select * from (select top 1 v145,v146,v147,v151 from tran2 where " & jobworkqtycondition & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  mastercode1=" & RS1.Fields("code").Value & " and vchtype=2 "
                             ItemRatetempsql = ItemRatetempsql & " and dated < " & CompanyDate(CDate(ReportFilters.Item(0)), 0, False) & " "
                             If ReportFilters.Item(3) = "ONE" Then
                                 ItemRatetempsql = ItemRatetempsql & " and mastercode2=" & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & " "
                             ElseIf ReportFilters.Item(3) = "ALL" Then
                                 ItemRatetempsql = ItemRatetempsql & " "
                             End If
-                            ItemRatetempsql = ItemRatetempsql & " order by dated desc "
+                            ItemRatetempsql = ItemRatetempsql & " order by dated desc ) as a "
                             ' In this shape a second row can come from masterbundle. Each row read
                             ' overwrites the rate, so the last row decides. Column names follow
                             ' the first select, so bundle values are read as v145 and v151.
@@ -463,14 +463,14 @@ Partial Public Class MixReport
                             End If
                             ItemRatetempsql = ItemRatetempsql & " order by dated desc "
                         Else
-                            ItemRatetempsql = "select top 1 v145,v146,v147,v151 from tran2 where " & jobworkqtycondition & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  mastercode1=" & RS1.Fields("code").Value & " and vchtype=9 "
+                            ItemRatetempsql = "select * from (select top 1 v145,v146,v147,v151 from tran2 where " & jobworkqtycondition & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  mastercode1=" & RS1.Fields("code").Value & " and vchtype=9 "
                             ItemRatetempsql = ItemRatetempsql & " and dated < " & CompanyDate(CDate(ReportFilters.Item(0)), 0, False) & "  "
                             If ReportFilters.Item(3) = "ONE" Then
                                 ItemRatetempsql = ItemRatetempsql & " and mastercode2=" & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & " "
                             ElseIf ReportFilters.Item(3) = "ALL" Then
                                 ItemRatetempsql = ItemRatetempsql & " "
                             End If
-                            ItemRatetempsql = ItemRatetempsql & " order by dated desc "
+                            ItemRatetempsql = ItemRatetempsql & " order by dated desc ) as a "
                             ItemRatetempsql = ItemRatetempsql & " union all "
                             ItemRatetempsql = ItemRatetempsql & "  select top 1 mainqty,altqty,subqty,GrdTag_GrdAmount from masterbundle where " & jobworkqtycondition & " and vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  griditemcode=" & RS1.Fields("code").Value & " and vchtype=9 "
                             ItemRatetempsql = ItemRatetempsql & " and dated < " & CompanyDate(CDate(ReportFilters.Item(0)), 0, False) & " "
