@@ -105,15 +105,15 @@ Partial Public Class MixReport
             End If
 
             If ReportFilters(3) = "ALL" Then
-                Lbl_Header2.Text = "All Items "
+                Lbl_Header3.Text = "All Items "
             ElseIf ReportFilters(3) = "GROUP" Then
-                Lbl_Header2.Text = "Item Group : " & ReportFilters(4)
+                Lbl_Header3.Text = "Item Group : " & ReportFilters(4)
             ElseIf ReportFilters(3) = "ONE" Then
-                Lbl_Header2.Text = "Item Name : " & ReportFilters(5)
+                Lbl_Header3.Text = "Item Name : " & ReportFilters(5)
             ElseIf ReportFilters(3) = "SELECTED" Then
-                Lbl_Header2.Text = "Selected Item"
+                Lbl_Header3.Text = "Selected Item"
             ElseIf ReportFilters(3) = "CATEGORY" Then
-                Lbl_Header2.Text = "Item Category : " & ReportFilters(5)
+                Lbl_Header3.Text = "Item Category : " & ReportFilters(5)
             End If
 
             If ReportFilters(6) = "Y" Then
@@ -189,6 +189,9 @@ Partial Public Class MixReport
             End If
 
             tsql = tsql & " group by mastercode1,v150"
+            If ReportFilters(13) <> "Y" Then
+                tsql = tsql & " order by v150"
+            End If
 
             ' Appends every party in the selected party groups with zero figures, so parties
             ' without purchases still get a row. Their item code 0 matches no column.
@@ -219,7 +222,10 @@ Partial Public Class MixReport
                     ' A repeated party sets the marker to -850. That makes the block below run
                     ' again, so this item's cells go into the same pending row without flushing or
                     ' clearing it.
-                    If Not CurrentVchcode = 3333333333333333333 And CurrentVchcode = RsTempTable.Fields("v150").Value Then
+                    Dim PartyCode As Long = 0
+                    If Not IsDBNull(RsTempTable.Fields("v150").Value) Then PartyCode = RsTempTable.Fields("v150").Value
+
+                    If Not CurrentVchcode = 3333333333333333333 And CurrentVchcode = PartyCode Then
                         CurrentVchcode = -850
 
                     Else
@@ -232,17 +238,17 @@ Partial Public Class MixReport
                             Next
                         End If
                     End If
-                    If CurrentVchcode = 3333333333333333333 Or CurrentVchcode <> RsTempTable.Fields("v150").Value Then
+                    If CurrentVchcode = 3333333333333333333 Or CurrentVchcode <> PartyCode Then
                         If ReportFilters(13) = "Y" Then
 
-                            If CurrentVchcode <> RsTempTable.Fields("v150").Value Then
+                            If CurrentVchcode <> PartyCode And Not IsDBNull(RsTempTable.Fields("v150").Value) Then
                                 IT(0) = RsTempTable.Fields("partyname").Value
                             Else
                                 IT(0) = ""
                             End If
-                            CurrentVchcode = RsTempTable.Fields("v150").Value
+                            CurrentVchcode = PartyCode
                         Else
-                            CurrentVchcode = RsTempTable.Fields("v150").Value
+                            CurrentVchcode = PartyCode
 
                             ' A null party code gives a blank name cell.
                             If Not IsDBNull(RsTempTable.Fields("v150").Value) = True Then
@@ -301,7 +307,7 @@ Partial Public Class MixReport
                     ' filters. If either sum is null, both totals become zero.
                     Dim TotalQty, toatlamount As Double
                     tmpstr = "select sum(v145) as mqty,sum(v146) as aqty,sum(v147) as sqty, sum(v151) as amount from tran2"
-                    tmpstr = tmpstr & " where trantype=1 and vchcode not in(select vchcode from tran1 as t where t.adjrectype in(25,8) and t.vchtype in(2,9)) and v150=" & RsTempTable.Fields("v150").Value & " and dated>=" & DateToSql(CDate(ReportFilters(8)), 0, False) & " and dated<=" & DateToSql(CDate(ReportFilters(9)), 0, False) & " "
+                    tmpstr = tmpstr & " where trantype=1 and vchcode not in(select vchcode from tran1 as t where t.adjrectype in(25,8) and t.vchtype in(2,9)) and v150=" & PartyCode & " and dated>=" & DateToSql(CDate(ReportFilters(8)), 0, False) & " and dated<=" & DateToSql(CDate(ReportFilters(9)), 0, False) & " "
 
                     If ReportFilters(14) = "Nett Purchase" Then
                         tmpstr = tmpstr & " and vchtype in(2,10)"
@@ -337,7 +343,7 @@ Partial Public Class MixReport
                         IT(Index + 1) = FormatDecimal(toatlamount, 2)
 
                     End If
-                    If Not CurrentVchcode = RsTempTable.Fields("v150").Value Then
+                    If Not CurrentVchcode = PartyCode Then
                         MastList.Items.Add(ITM)
                         For J = 0 To HeadColumn.Length
                             IT(J) = ""
