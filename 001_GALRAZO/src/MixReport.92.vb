@@ -168,6 +168,8 @@ Partial Public Class MixReport
                 ' Adds a zero row for each opening item of the chosen MC so such items still get a
                 ' row; it always reads ReportFilters(7), whatever ReportFilters(6) holds.
                 Sql1 = Sql1 & " select mastercode1,(select name from master1 as m where m.code=masteropnitem.mastercode1) as Iname,mastercode2,0,(select name from master1 as ms where ms.code in (select v8 from master1 as t where t.code=masteropnitem.mastercode1)) as unit,0,0,0,0 from masteropnitem where mastercode2 in (" & MasterSvc.MasterName2Code((ReportFilters(7)), 11, 0) & ") order by mastercode1"
+            Else
+                Sql1 = Sql1 & " order by mastercode1"
             End If
 
             ' Sentinel meaning no row has been read yet.

@@ -166,6 +166,8 @@ Partial Public Class MixReport
             ' Items with opening entries get a row even without purchases. v150 is 0 here, which
             ' matches no supplier column. The order by applies to the whole union.
             strsql = strsql & " select mastercode1,(select name from master1 as m where m.code=masteropnitem.mastercode1) as Iname,mastercode2,0,(select name from master1 as ms where ms.code in (select v8 from master1 as t where t.code=masteropnitem.mastercode1)) as unit,0,0,0,0 from masteropnitem where mastercode2 in (" & mbApp.MasterName2Code(ReportFilters(7), 11) & ") order by mastercode1"
+        Else
+            strsql = strsql & " order by mastercode1"
         End If
         ' Marks that no item has been read yet.
         Dim curName As Long = 3333333333333333333

@@ -158,6 +158,8 @@ Partial Public Class MixReport
             If ReportFilters.Item(13) = "Y" Then
                 query = query & " union all"
                 query = query & " select mastercode1,(select name from master1 as m where m.code=masteropnitem.mastercode1) as Iname,mastercode2,0,(select name from master1 as ms where ms.code in (select v8 from master1 as t where t.code=masteropnitem.mastercode1)) as unit,0,0,0,0 from masteropnitem where mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters.Item(7), 11) & ") order by mastercode1"
+            Else
+                query = query & " order by mastercode1"
             End If
 
             ' Sentinel meaning no row has been read yet. It fits in a Long, and the first row

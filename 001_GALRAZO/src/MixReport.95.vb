@@ -180,6 +180,8 @@ Partial Public Class MixReport
             If ReportFilters(13) = "Y" Then
                 mastquery = mastquery & " union all"
                 mastquery = mastquery & " select mastercode1,(select name from master1 as m where m.code=masteropnitem.mastercode1) as Iname,mastercode2,0,(select name from master1 as ms where ms.code in (select v8 from master1 as t where t.code=masteropnitem.mastercode1)) as unit,0,0,0,0 from masteropnitem where mastercode2 in (" & (Services.Masters.MasterName2Code(ReportFilters(5), 11, 0)) & ") order by mastercode1"
+            Else
+                mastquery = mastquery & " order by mastercode1"
             End If
 
             ' 3333333333333333333 marks "no party seen yet". It fits in a Long, and the first
