@@ -248,7 +248,7 @@ Partial Public Class MixReport
                     PCS = PCS + 1
                 End If
                 If ReportFilters.Item(11) = "Y" Then
-                    ledgervalue(PCS) = rsmain.Fields.Item("ISunit").Value
+                    ledgervalue(PCS) = Convert.ToString(rsmain.Fields.Item("ISunit").Value)
                     PCS = PCS + 1
                     ledgervalue(PCS) = NumberFormat(CDbl(rsmain.Fields.Item("ISqty").Value), 2)
                     PCS = PCS + 1
