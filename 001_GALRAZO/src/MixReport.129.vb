@@ -109,7 +109,7 @@ Partial Public Class MixReport
         Dim itm As New ListViewItem
         Dim cmd As String
 
-        cmd = "select mastercode1,(select name from master1 as m where m.code=tran2.mastercode1) as Iname,(select parentgrp from master1 where code=tran2.mastercode1) as grp,mastercode2, sum(v145) as mqty,"
+        cmd = "select mastercode1,(select name from master1 as m where m.code=tran2.mastercode1) as Iname,(select parentgrp from master1 where code=tran2.mastercode1) as grp,max(mastercode2) as mc, sum(v145) as mqty,"
         cmd = cmd & "(select name from master1 as m where m.code in(select parentgrp from master1 where code=tran2.mastercode1)) as grpname,(select name from master1 as ms where ms.code in (select v4 from tran2 as t where t.mastercode1=tran2.mastercode1)) as unit,"
         cmd = cmd & "sum(v146) as aqty,sum(v147) as sqty, sum(v19) as amount,"
         If ReportFilters(2) = "ALL" Then
@@ -144,7 +144,7 @@ Partial Public Class MixReport
         If ReportFilters(2) = "GROUP" Then
             cmd = cmd & " and v150 in (select code from master1 where parentgrp in (" & getGroupsMaster(ReportFilters(3)) & "-1))"
         End If
-        cmd = cmd & "  group by mastercode1,mastercode2,v150"
+        cmd = cmd & "  group by mastercode1,v150"
         If ReportFilters(13) = "Y" Then
             cmd = cmd & " union all"
             cmd = cmd & " select mastercode1,(select name from master1 as m where m.code=masteropnitem.mastercode1) as Iname,(select parentgrp from master1 where code=masteropnitem.mastercode1) as grp,mastercode2,0,(select name from master1 as m where m.code in(select parentgrp from master1 where code=masteropnitem.mastercode1)) as grpname,(select name from master1 as ms where ms.code in (select v8 from master1 as t where t.code=masteropnitem.mastercode1)) as unit,0,0,0,0 from masteropnitem"
@@ -258,8 +258,8 @@ Partial Public Class MixReport
                     End If
                 End If
                 Dim cmd1 As String
-                ' The item total covers every customer under the same voucher/date and sale-type
-                ' filters. No customer or MC filter is applied here.
+                ' The item total covers the shown customers and MC under the same voucher/date and
+                ' sale-type filters.
                 cmd1 = "select sum(v145) as mqty,sum(v146) as aqty,sum(v147) as sqty, sum(v19) as amount from tran2"
                 cmd1 = cmd1 & " where trantype=1 and mastercode1=" & recSalItems.Fields("mastercode1").Value & " "
                 If ReportFilters(6) = "Voucher-Wise" Then
@@ -275,6 +275,12 @@ Partial Public Class MixReport
                     cmd1 = cmd1 & " and vchtype=9"
                 ElseIf ReportFilters(14) = "Sales Return Only" Then
                     cmd1 = cmd1 & " and vchtype=3"
+                End If
+                If ReportFilters(4) = "Y" Then
+                    cmd1 = cmd1 & " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(5), 11, 0) & ")"
+                End If
+                If ReportFilters(2) = "GROUP" Then
+                    cmd1 = cmd1 & " and v150 in (select code from master1 where parentgrp in (" & getGroupsMaster(ReportFilters(3)) & "-1))"
                 End If
                 If ReportFilters(13) = "Y" Then
                     cmd = cmd & " union all "
