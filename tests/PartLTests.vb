@@ -590,3 +590,64 @@ Public Class PartLLedgerAndColumnarTests
         End Try
     End Sub
 End Class
+
+''' <summary>
+''' The columnar sales analyses and the bin stock of one centre, on part K's company: Ram Traders
+''' bought 5 Shirt and 2 Trouser (S/1) and sent 1 Shirt back (SR/1), Gita Stores 2 Shirt (S/2),
+''' all from Main Store; both are Local Debtors.
+''' </summary>
+Public Class PartLColumnarSalesAndBinTests
+    Implements IClassFixture(Of PartKCompany), IDisposable
+
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly Fx As PartKCompany
+    Private ReadOnly R As New ReportRunner()
+    Private Shared ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Fx = Fixture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    Private Function Cells(ByVal L As Windows.Forms.ListView, ByVal ParamArray At() As Integer) As String()
+        Return Rows(L).Select(Function(S) String.Join("|", At.Select(Function(i) S.Split("|"c)(i)))).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub ColumnarSalesAddUpOnlyTheShownCustomersAndCentre()
+        ' By customer group: one column, Shirt 4 + 2, Trouser 2; none to Sundry Creditors.
+        Dim L = R.Run("MixReport", "loadSalesItemGroupWiseColumnarAutoConfigured", 0, "ALL", 2, "GROUP", 3, "Local Debtors", 6, "Date", 8, F, 10, T, 14, "Nett Sale")
+        Assert.Equal({"Garments|Pcs|-6.00|-6.00", "Garments|Pcs|-2.00|-2.00"}, Rows(L))
+        Assert.Empty(Rows(R.Run("MixReport", "loadSalesItemGroupWiseColumnarAutoConfigured", 0, "ALL", 2, "GROUP", 3, "Sundry Creditors", 6, "Date", 8, F, 10, T, 14, "Nett Sale")))
+        L = R.Run("MixReport", "loadSalesItemGroupWiseColumnarAutoConfigured", 0, "ALL", 2, "ALL", 6, "Date", 8, F, 10, T, 13, "Y", 14, "Nett Sale")
+        Assert.Equal({"-4.00|-2.00|-6.00", "-2.00||-2.00"}, Cells(L, 2, 3, 4))
+        ' One customer: the total is hers alone.
+        L = R.Run("MixReport", "loadSalesItemWiseColumnarAutoConfigured", 0, "ALL", 3, "ONE", 5, "Gita Stores", 8, F, 9, T, 11, "Main", 12, "Y", 14, "Nett Sale")
+        Assert.Equal({"Shirt|Pcs|-2.00|-1,400.00|-2.00|-1,400.00"}, Rows(L))
+        ' S/9: Ram Traders buys 3 more Shirt at 500 from Shop, so his Shirt comes from two centres.
+        Dim H = VoucherFixture.NewInvVoucher(Fx.Co, SALE, "S/9", #6/25/2024#, Fx.Co.Code("Ram Traders"), Fx.Co.Code("GST Sale"), {New Object() {Fx.Co.Code("Shirt"), 3.0, 500.0}}, Nothing)
+        H.MatCent = Fx.Co.Code("Shop") : H.GridInfo(0).MatCentCode = H.MatCent : H.GridInfo(0).udtVchItemMCBinRef(0).MCCode = H.MatCent
+        Assert.True(New InventryVoucherUDT().SaveInvVoucher(H, SALE, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True) > 0)
+        L = R.Run("MixReport", "loadSalesItemWiseColumnarAutoConfigured", 0, "ALL", 3, "ALL", 8, F, 9, T, 11, "Main", 12, "Y", 14, "Nett Sale")
+        Assert.Equal("Shirt|Pcs|-7.00|-3,900.00|-2.00|-1,400.00|-9.00|-5,300.00", Row(L, 0))
+        Assert.Equal({"-7.00|-2.00|-9.00", "-2.00||-2.00"}, Cells(R.Run("MixReport", "loadSalesItemGroupWiseColumnarAutoConfigured", 0, "ALL", 2, "ALL", 6, "Date", 8, F, 10, T, 14, "Nett Sale"), 2, 3, 4))
+        ' Main Store alone: S/9 is left out of the total too.
+        L = R.Run("MixReport", "loadSalesItemWiseColumnarAutoConfigured", 0, "ALL", 3, "ALL", 6, "Y", 7, "Main Store", 8, F, 9, T, 11, "Main", 12, "Y", 14, "Nett Sale")
+        Assert.Equal("Shirt|Pcs|-4.00|-2,400.00|-2.00|-1,400.00|-6.00|-3,800.00", Row(L, 0))
+        Assert.Equal({"-4.00|-2.00|-6.00", "-2.00||-2.00"}, Cells(R.Run("MixReport", "loadSalesItemGroupWiseColumnarAutoConfigured", 0, "ALL", 2, "ALL", 4, "Y", 5, "Main Store", 6, "Date", 8, F, 10, T, 14, "Nett Sale"), 2, 3, 4))
+    End Sub
+
+    <Fact>
+    Public Sub BinStockOfOneCentreCountsOnlyThatCentre()
+        ' The bin the voucher screens put each line in. Before 25-Jun Shop holds what ST/1 brought:
+        ' Shirt 4 (1800) and Trouser 2 (1600); Main Store holds 22 more in the same bin.
+        DatabaseHandles.Connection2.Execute("UPDATE MasterBinItem SET MasterCode2 = " & Fx.Co.Code("Rack A"))
+        Dim L = R.Run("MixReport", "loadBinWiseItemWiseOpen", 0, #6/25/2024#, 1, "ALL", 4, "Under MC", 5, "Shop", 8, "N", 9, "Y", 12, "Y")
+        Assert.Equal({"Rack A|Pcs|6.00|566.67|3,400.00"}, Rows(L))
+        Assert.Equal("||6.00||3,400.00", String.Join("|", R.Footer.Take(L.Columns.Count)))
+    End Sub
+End Class
