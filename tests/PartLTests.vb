@@ -651,3 +651,63 @@ Public Class PartLColumnarSalesAndBinTests
         Assert.Equal("||6.00||3,400.00", String.Join("|", R.Footer.Take(L.Columns.Count)))
     End Sub
 End Class
+
+''' <summary>
+''' Stock by centre for one item, the GST payable row, the group closing stock's footer and the
+''' bundle ledger of one centre, on part K's company.
+''' </summary>
+Public Class PartLStockByCentreTests
+    Implements IClassFixture(Of PartKCompany), IDisposable
+
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly Fx As PartKCompany
+    Private ReadOnly R As New ReportRunner()
+    Private Shared ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Fx = Fixture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedMC = ""
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub StockByCentreKeepsToTheItemAndFootsItsRows()
+        ' Main Store holds Shirt 22 (and Trouser 15.5): one item counts only its own stock.
+        Assert.StartsWith("Main Store|22.00|", Row(R.Run("MixReport", "loadClosingStockMCWise2", 0, "ONE", 2, "Shirt", 3, "ALL", 6, T, 7, "Name", 8, "Main", 9, "Y", 10, "Y", 11, "Y", 12, "Y", 13, "Y"), 0))
+        ' At the latest purchase rate in Main Store: Shirt 22 x 450, Trouser 15.5 x 750 (P/2); the footer adds the rows.
+        Dim Inv As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Try
+            AppGlobals.InventorySettings.StkValueMethod = 1
+            Dim L = R.Run("MixReport", "loadGroupClsstk", 0, T, 1, "Garments", 2, "ALL", 3, "ONE", 4, "Main Store", 5, "N", 6, "Y")
+            Assert.Equal({"Shirt|Item|22.00|Pcs|9,900.00", "Trouser|Item|15.50|Pcs|11,625.00"}, Rows(L))
+            Assert.Equal("||37.50||21,525.00", String.Join("|", R.Footer.Take(L.Columns.Count)))
+        Finally
+            AppGlobals.InventorySettings = Inv
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub GstPayableShowsACarriedCreditAsNegative()
+        ' June: input CGST and SGST 1245 each against output 348 each, so 897 of each is carried forward.
+        Assert.Contains("GST Payable|-14,950.00|0.00|-897.00|-897.00", Rows(R.Run("MixReport", "loadGSTTaxCal", 0, F, 1, T)))
+    End Sub
+
+    <Fact>
+    Public Sub BundleLedgerOfOneCentre()
+        ' P/1's Shirt line in Main Store as a bundle line, which the bundle screen outside this project writes.
+        DatabaseHandles.Connection2.Execute("INSERT INTO MasterBundle (VchCode, VchType, VchNo, VchItemSrno, GridSN, Dated, ItemCode, MCCode, BinCode, SrNo, GridItemCode, MainQty, MainUnit, MainPrice) VALUES (" &
+            Fx.Co.Code("P/1") & ", 2, 'P/1', 1, 1, '2024-06-15', " & Fx.Co.Code("Shirt") & ", " & Fx.Co.Code("Main Store") & ", 0, 1, " & Fx.Co.Code("Shirt") & ", 20, " & Fx.Co.Code("Pcs") & ", 450)")
+        Try
+            ' Main Store's opening 10 Shirt, then P/1's 20 at 450.
+            Dim L = R.Run("MixReport", "loadBundlingItemsStockLedgerbundle", 0, "Shirt", 1, "ONE", 3, "Main Store", 4, "ALL", 7, F, 8, T, 9, "name", 10, "Main", 11, "Y")
+            Assert.Equal({"15-06-2024||P/1|20.00|450.00|9,000.00||||30.00"}, Rows(L))
+            Assert.Equal("All Bin, Opn Bal : 10.00(Pcs)/-", R.Labels("Lbl_Header3").Text)
+        Finally
+            DatabaseHandles.Connection2.Execute("DELETE FROM MasterBundle WHERE VchNo = 'P/1'")
+        End Try
+    End Sub
+End Class
