@@ -174,7 +174,7 @@ Partial Public Class MasterService
             If rsTmp.RecordCount > 0 Then
                 ' The text lists only the units that differ. All three names equal gives main
                 ' only. Alternate equal to sub but not to main gives main and alternate. Main
-                ' differing from both gives all three. When main equals sub but alternate differs,
+                ' differing from sub gives all three. When main equals sub but alternate differs,
                 ' no branch matches and StkBalanceString stays unset.
                 If rsTmp.Fields("Mainqty").Value = rsTmp.Fields("Altqty").Value And rsTmp.Fields("Mainqty").Value = rsTmp.Fields("SubQty").Value Then
                     ' The text always uses 2 decimals, whatever the quantity settings say. For
@@ -185,7 +185,7 @@ Partial Public Class MasterService
                 ElseIf rsTmp.Fields("Mainqty").Value <> rsTmp.Fields("Altqty").Value And rsTmp.Fields("Altqty").Value = rsTmp.Fields("SubQty").Value Then
                     If BothMC = False Then GetStk_Balance.StkBalanceString = "( " & MCName & " : " & FormatNumber(GetStk_Balance.MainStkBalance, 2) & " " & rsTmp.Fields("Mainqty").Value & " " & FormatNumber(GetStk_Balance.AltStkBalance, 2) & " " & rsTmp.Fields("Altqty").Value & ")"
                     If BothMC = True Then GetStk_Balance.StkBalanceString = "( " & MCName & " : " & FormatNumber(GetStk_Balance.MainStkBalance, 2) & " " & rsTmp.Fields("Mainqty").Value & " " & FormatNumber(GetStk_Balance.AltStkBalance, 2) & " " & rsTmp.Fields("Altqty").Value & ")( " & MCName2 & " : " & FormatNumber(GetStk_Balance.MainStkBalance2, 2) & " " & rsTmp.Fields("Mainqty").Value & " " & FormatNumber(GetStk_Balance.AltStkBalance2, 2) & " " & rsTmp.Fields("Altqty").Value & ")"
-                ElseIf rsTmp.Fields("Mainqty").Value <> rsTmp.Fields("Altqty").Value And rsTmp.Fields("Mainqty").Value <> rsTmp.Fields("SubQty").Value Then
+                ElseIf rsTmp.Fields("Mainqty").Value <> rsTmp.Fields("SubQty").Value Then
                     If BothMC = False Then GetStk_Balance.StkBalanceString = "( " & MCName & " : " & FormatNumber(GetStk_Balance.MainStkBalance, 2) & " " & rsTmp.Fields("Mainqty").Value & " " & FormatNumber(GetStk_Balance.AltStkBalance, 2) & " " & rsTmp.Fields("Altqty").Value & " " & FormatNumber(GetStk_Balance.SubStkBalance, 2) & " " & rsTmp.Fields("SubQty").Value & ")"
                     If BothMC = True Then GetStk_Balance.StkBalanceString = "( " & MCName & " : " & FormatNumber(GetStk_Balance.MainStkBalance, 2) & " " & rsTmp.Fields("Mainqty").Value & " " & FormatNumber(GetStk_Balance.AltStkBalance, 2) & " " & rsTmp.Fields("Altqty").Value & " " & FormatNumber(GetStk_Balance.SubStkBalance, 2) & " " & rsTmp.Fields("SubQty").Value & ")( " & MCName2 & " : " & FormatNumber(GetStk_Balance.MainStkBalance2, 2) & " " & rsTmp.Fields("Mainqty").Value & " " & FormatNumber(GetStk_Balance.AltStkBalance2, 2) & " " & rsTmp.Fields("Altqty").Value & " " & FormatNumber(GetStk_Balance.SubStkBalance2, 2) & " " & rsTmp.Fields("SubQty").Value & ")"
                 End If

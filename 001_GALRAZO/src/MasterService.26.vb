@@ -49,13 +49,13 @@ Partial Public Class MasterService
         rs.Open("SELECT  (select name from master1 as m1 where m1.code = master1.v1) as Mainqty, (select name from master1 as m1 where m1.code = master1.v4) as Altqty, (select name from master1 as m1 where m1.code = master1.v8) as SubQty from master1 where code = " & ItemMasterCode, DatabaseHandles.CacheConnection, adOpenKeyset, adLockOptimistic)
         If rs.RecordCount > 0 Then
             ' If all three names match, only the main quantity is shown. If alt matches sub, main
-            ' and alt are shown. If main differs from both, all three are shown. Other
-            ' combinations leave StkBalanceString unset.
+            ' and alt are shown. If main differs from sub, all three are shown. Main equal to sub
+            ' with a different alt leaves StkBalanceString unset.
             If rs.Fields("Mainqty").Value = rs.Fields("Altqty").Value And rs.Fields("Mainqty").Value = rs.Fields("SubQty").Value Then
                 GetStk_BalanceBudle.StkBalanceString = "( Cur .Stock " & FormatNumber(GetStk_BalanceBudle.MainStkBalance, 2) & " " & rs.Fields("Mainqty").Value & ")"
             ElseIf rs.Fields("Mainqty").Value <> rs.Fields("Altqty").Value And rs.Fields("Altqty").Value = rs.Fields("SubQty").Value Then
                 GetStk_BalanceBudle.StkBalanceString = "( Cur .Stock " & FormatNumber(GetStk_BalanceBudle.MainStkBalance, 2) & " " & rs.Fields("Mainqty").Value & " " & FormatNumber(GetStk_BalanceBudle.AltStkBalance, 2) & " " & rs.Fields("Altqty").Value & ")"
-            ElseIf rs.Fields("Mainqty").Value <> rs.Fields("Altqty").Value And rs.Fields("Mainqty").Value <> rs.Fields("SubQty").Value Then
+            ElseIf rs.Fields("Mainqty").Value <> rs.Fields("SubQty").Value Then
                 GetStk_BalanceBudle.StkBalanceString = "( Cur .Stock " & FormatNumber(GetStk_BalanceBudle.MainStkBalance, 2) & " " & rs.Fields("Mainqty").Value & " " & FormatNumber(GetStk_BalanceBudle.AltStkBalance, 2) & " " & rs.Fields("Altqty").Value & " " & FormatNumber(GetStk_BalanceBudle.SubStkBalance, 2) & " " & rs.Fields("SubQty").Value & ")"
             End If
         End If

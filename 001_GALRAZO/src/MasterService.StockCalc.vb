@@ -74,14 +74,13 @@ Partial Public Class MasterService
         If Rs.State = 1 Then Rs.Close()
         Rs.Open("SELECT  (select name from master1 as m1 where m1.code = master1.v1) as Mainqty, (select name from master1 as m1 where m1.code = master1.v4) as Altqty, (select name from master1 as m1 where m1.code = master1.v8) as SubQty from master1 where code = " & ItemMasterCode, DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
         If Rs.RecordCount > 0 Then
-            ' Unit names come from master1 v1, v4 and v8. If the main unit equals the alternate
-            ' unit but not the sub unit, or only main and sub match, no branch applies and
-            ' StkBalanceString stays empty.
+            ' Unit names come from master1 v1, v4 and v8. If only main and sub match, no branch
+            ' applies and StkBalanceString stays empty.
             If Rs.Fields("Mainqty").Value = Rs.Fields("Altqty").Value And Rs.Fields("Mainqty").Value = Rs.Fields("SubQty").Value Then
                 GetBatchStk_Balance.StkBalanceString = "( Cur .Stock " & FormatNumber(GetBatchStk_Balance.MainStkBalance, 2) & " " & Rs.Fields("Mainqty").Value & ")"
             ElseIf Rs.Fields("Mainqty").Value <> Rs.Fields("Altqty").Value And Rs.Fields("Altqty").Value = Rs.Fields("SubQty").Value Then
                 GetBatchStk_Balance.StkBalanceString = "( Cur .Stock " & FormatNumber(GetBatchStk_Balance.MainStkBalance, 2) & " " & Rs.Fields("Mainqty").Value & " " & FormatNumber(GetBatchStk_Balance.AltStkBalance, 2) & " " & Rs.Fields("Altqty").Value & ")"
-            ElseIf Rs.Fields("Mainqty").Value <> Rs.Fields("Altqty").Value And Rs.Fields("Mainqty").Value <> Rs.Fields("SubQty").Value Then
+            ElseIf Rs.Fields("Mainqty").Value <> Rs.Fields("SubQty").Value Then
                 ' Example: 12.5 Kg, 3 Box and 36 Pcs give "( Cur .Stock 12.50 Kg 3.00 Box 36.00
                 ' Pcs)".
                 GetBatchStk_Balance.StkBalanceString = "( Cur .Stock " & FormatNumber(GetBatchStk_Balance.MainStkBalance, 2) & " " & Rs.Fields("Mainqty").Value & " " & FormatNumber(GetBatchStk_Balance.AltStkBalance, 2) & " " & Rs.Fields("Altqty").Value & " " & FormatNumber(GetBatchStk_Balance.SubStkBalance, 2) & " " & Rs.Fields("SubQty").Value & ")"
@@ -158,7 +157,7 @@ Partial Public Class MasterService
                 GetParameterStk_BalanceWoMCBin.StkBalanceString = "( Cur .Stock " & FormatNumber(GetParameterStk_BalanceWoMCBin.MainStkBalance, 2) & " " & Rs.Fields("Mainqty").Value & ")"
             ElseIf Rs.Fields("Mainqty").Value <> Rs.Fields("Altqty").Value And Rs.Fields("Altqty").Value = Rs.Fields("SubQty").Value Then
                 GetParameterStk_BalanceWoMCBin.StkBalanceString = "( Cur .Stock " & FormatNumber(GetParameterStk_BalanceWoMCBin.MainStkBalance, 2) & " " & Rs.Fields("Mainqty").Value & " " & FormatNumber(GetParameterStk_BalanceWoMCBin.AltStkBalance, 2) & " " & Rs.Fields("Altqty").Value & ")"
-            ElseIf Rs.Fields("Mainqty").Value <> Rs.Fields("Altqty").Value And Rs.Fields("Mainqty").Value <> Rs.Fields("SubQty").Value Then
+            ElseIf Rs.Fields("Mainqty").Value <> Rs.Fields("SubQty").Value Then
                 GetParameterStk_BalanceWoMCBin.StkBalanceString = "( Cur .Stock " & FormatNumber(GetParameterStk_BalanceWoMCBin.MainStkBalance, 2) & " " & Rs.Fields("Mainqty").Value & " " & FormatNumber(GetParameterStk_BalanceWoMCBin.AltStkBalance, 2) & " " & Rs.Fields("Altqty").Value & " " & FormatNumber(GetParameterStk_BalanceWoMCBin.SubStkBalance, 2) & " " & Rs.Fields("SubQty").Value & ")"
             End If
 

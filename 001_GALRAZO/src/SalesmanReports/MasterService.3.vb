@@ -78,7 +78,7 @@ Partial Public Class MasterService
                 ' For example, "( Cur .Stock 12.50 Box 3.00 Pcs)".
                 BinStkBalance.StkBalanceString = "( Cur .Stock " & FormatNumber(BinStkBalance.MainStkBalance, 2) & " " & rs_StkBalance.Fields("Mainqty").Value & " " & FormatNumber(BinStkBalance.AltStkBalance, 2) & " " & rs_StkBalance.Fields("Altqty").Value & ")"
 
-            ElseIf rs_StkBalance.Fields("Mainqty").Value <> rs_StkBalance.Fields("Altqty").Value And rs_StkBalance.Fields("Mainqty").Value <> rs_StkBalance.Fields("SubQty").Value Then
+            ElseIf rs_StkBalance.Fields("Mainqty").Value <> rs_StkBalance.Fields("SubQty").Value Then
                 BinStkBalance.StkBalanceString = "( Cur .Stock " & FormatNumber(BinStkBalance.MainStkBalance, 2) & " " & rs_StkBalance.Fields("Mainqty").Value & " " & FormatNumber(BinStkBalance.AltStkBalance, 2) & " " & rs_StkBalance.Fields("Altqty").Value & " " & FormatNumber(BinStkBalance.SubStkBalance, 2) & " " & rs_StkBalance.Fields("SubQty").Value & ")"
 
             End If
