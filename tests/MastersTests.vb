@@ -380,6 +380,20 @@ Public Class MastersTests
             Assert.Equal("6.00", Footer(4))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub AnItemWithASubUnitButNoAlternateUnitShowsItsStockText()
+        ' Scarf in Pcs with a sub unit Box and no alternate unit (so the alternate is Pcs): 8 Pcs
+        ' and 2 Box open in Main Store.
+        Dim Itm As MasterConfig.udtMasterItem = MastersFixture.GarmentItem(Co, "Scarf", 0, 150.0)
+        Itm.AltUnit = 0 : Itm.SubUnit = Co.Code("Box") : Itm.SubConFact = 4
+        ReDim Itm.OpnItm(0)
+        Itm.OpnItm(0).MC = Co.Code("Main Store") : Itm.OpnItm(0).MainQty = 8 : Itm.OpnItm(0).AltQty = 8 : Itm.OpnItm(0).SubQty = 2
+        Assert.Equal("Saved", Co.Config.SetItemMaster(Itm, "Admin"))
+        Dim Scarf As Long = Co.Config.AfterSaveMasterCode
+        Assert.Equal("( Main Store : 8.00 Pcs 8.00 Pcs 2.00 Box)", MS.GetStk_Balance(Scarf, Co.Code("Main Store"), #6/30/2024#).StkBalanceString)
+        Assert.Equal("( Main Store : 8.00 Pcs 8.00 Pcs 2.00 Box)", MS.GetStk_Balance_new(Scarf, Co.Code("Main Store"), #6/30/2024#).StkBalanceString)
+    End Sub
 End Class
 
 ''' <summary>
