@@ -380,7 +380,7 @@ Public Class VoucherTests
         Call New CreateCompDB().InsertDefaultMaster_Configuration2()
         DatabaseHandles.Connection2.Execute("UPDATE Configuration2 SET V1 = 3 WHERE MasterCode = 6 AND MasterType = 6")
         Dim Bought As Long = VoucherFixture.SaveInv(Co, PURCHASE, "P/5", VoucherFixture.JunDate, Co.Code("Shyam and Sons"), Co.Code("GST Purchase"), {New Object() {Shirt, 10.0, 500.0}}, Nothing)
-        VoucherFixture.SaveInv(Co, SALE, "S/5", VoucherFixture.JunDate.AddDays(1), Ram, Co.Code("GST Sale"), {New Object() {Shirt, 4.0, 600.0}}, Nothing)
+        Dim Sold As Long = VoucherFixture.SaveInv(Co, SALE, "S/5", VoucherFixture.JunDate.AddDays(1), Ram, Co.Code("GST Sale"), {New Object() {Shirt, 4.0, 600.0}}, Nothing)
 
         ' 10 came in at 500 and 4 went out at that average.
         Assert.Equal(5000.0, MS.ItemCostingValue(Shirt, Store, VoucherFixture.JunDate))
@@ -389,6 +389,8 @@ Public Class VoucherTests
         ' Ram Traders: 1500 Dr at the opening and the sale's 2400 + 12% on 16-Jun.
         Assert.StartsWith("(Cur Bal : Rs. -1,500.00 Dr.)", MS.AccountClBal2(Ram, VoucherFixture.JunDate))
         Assert.StartsWith("(Cur Bal : Rs. -4,188.00 Dr.)", MS.AccountClBal2(Ram, VoucherFixture.JunDate.AddDays(1)))
+        ' While S/5 is being modified, its own amount is left out of Ram Traders' balance.
+        Assert.StartsWith("(Cur Bal : Rs. -1,500.00 Dr.)", MS.AccountClBal2(Ram, VoucherFixture.JunDate.AddDays(1), , Sold))
 
         ' Saved again with 12 bought, the days after it follow.
         Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, PURCHASE, "P/5", VoucherFixture.JunDate, Co.Code("Shyam and Sons"), Co.Code("GST Purchase"), {New Object() {Shirt, 12.0, 500.0}}, Nothing)
