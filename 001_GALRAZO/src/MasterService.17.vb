@@ -265,7 +265,7 @@ Partial Public Class MasterService
             If rsTemp.RecordCount > 0 Then
                 ' Which units appear depends on which unit names match. All three the same shows
                 ' main only. Alt differing from main but equal to sub shows main and alt. Main
-                ' differing from both shows all three. When main equals sub but alt differs, no
+                ' differing from sub shows all three. When main equals sub but alt differs, no
                 ' branch matches and StkBalanceString is left unset.
                 If rsTemp.Fields("Mainqty").Value = rsTemp.Fields("Altqty").Value And _
                 rsTemp.Fields("Mainqty").Value = rsTemp.Fields("SubQty").Value Then
@@ -283,8 +283,7 @@ Partial Public Class MasterService
                     Else
                         udtParameterItem.StkBalanceString = "( Cur. Stock " & FormatNumber(udtParameterItem.MainStkBalance, 2) & " " & rsTemp.Fields("Mainqty").Value & " " & FormatNumber(udtParameterItem.AltStkBalance, 2) & " " & rsTemp.Fields("Altqty").Value & ")"
                     End If
-                ElseIf rsTemp.Fields("Mainqty").Value <> rsTemp.Fields("Altqty").Value And _
-                rsTemp.Fields("Mainqty").Value <> rsTemp.Fields("SubQty").Value Then
+                ElseIf rsTemp.Fields("Mainqty").Value <> rsTemp.Fields("SubQty").Value Then
                     If (VchType = 12 Or VchType = 13) And AppGlobals.InventorySettings.ShowEffectiveStkDurOrder = True Then
                         udtParameterItem.StkBalanceString = "( Cur. Stock " & FormatNumber(udtParameterItem.MainStkBalance, 2) & " " & rsTemp.Fields("Mainqty").Value & " " & FormatNumber(udtParameterItem.AltStkBalance, 2) & " " & rsTemp.Fields("Altqty").Value & " " & FormatNumber(udtParameterItem.SubStkBalance, 2) & " " & rsTemp.Fields("SubQty").Value & " ; Eff. Stk " & FormatNumber(udtParameterItem.MainEffStkBalance, 2) & " " & rsTemp.Fields("Mainqty").Value & " " & FormatNumber(udtParameterItem.AltEffStkBalance, 2) & " " & rsTemp.Fields("Altqty").Value & " " & FormatNumber(udtParameterItem.SubEffStkBalance, 2) & " " & rsTemp.Fields("SubQty").Value & ")"
                     Else
