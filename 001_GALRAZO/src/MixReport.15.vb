@@ -298,6 +298,8 @@ Partial Public Class MixReport
                         Do While dum.EOF = False
 
                             If udtSelectionFrm.reportAbort = True Then
+                                dum.Close()
+                                Rs.Close()
                                 GoTo ExitNow
                             End If
                             'writing data
@@ -345,7 +347,9 @@ Partial Public Class MixReport
                             TempArr(j) = gDataBaseMaster.Vchtype2ShortName(CLng(dum.Fields.Item("vchtype").Value))
                             j = j + 1
 
-                            TempArr(j) = dum.Fields.Item("unit").Value
+                            If IsDBNull(dum.Fields.Item("unit").Value) = False Then
+                                TempArr(j) = dum.Fields.Item("unit").Value
+                            End If
                             j = j + 1
 
                             If dum.Fields.Item("v6").Value = 1 Then
@@ -394,7 +398,10 @@ Partial Public Class MixReport
                             End If
 
                             'fill quantity
-                            If dum.Fields.Item("qty").Value > 0 Then
+                            If IsDBNull(dum.Fields.Item("qty").Value) = True Then
+                                TempArr(j) = ""
+                                j = j + 1
+                            ElseIf dum.Fields.Item("qty").Value > 0 Then
                                 TempArr(j) = fgNumDisplayFormat(dum.Fields.Item("qty").Value, 2)
 
                                 If Trim(Throw_Total_Footer(j)) = "" Then
@@ -449,8 +456,10 @@ Partial Public Class MixReport
 
                         Loop
                     End If
+                    dum.Close()
                     Rs.MoveNext()
                 Loop
+                Rs.Close()
             Else
                 '  // for without detail
                 MastList.Columns.Add("Date", 100, HorizontalAlignment.Left)
@@ -610,7 +619,7 @@ Partial Public Class MixReport
                 If ReportFilters(8) = "Main" Then
 
                     TmpStr = TmpStr & " ,(select sum(Mainqty) from vchitemref as v where v.itemcode in (" & gDataBaseMaster.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & _
-                     ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.refcode=" & _
+                     ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.vchcode=vchitemref.vchcode and v.refcode=" & _
                      ReportFilters(1) & " and v.method=1)as qty"
                     TmpStr = TmpStr & " ,0 as aqty"
                     TmpStr = TmpStr & " ,0 as pqty"
@@ -621,7 +630,7 @@ Partial Public Class MixReport
                 ElseIf ReportFilters(8) = "Alternate" Then
 
                     TmpStr = TmpStr & " ,(select sum(Altqty) from vchitemref as v where v.itemcode in (" & gDataBaseMaster.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & _
-                                  ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.refcode=" & _
+                                  ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.vchcode=vchitemref.vchcode and v.refcode=" & _
                                   ReportFilters(1) & " and v.method=1)as qty"
                     TmpStr = TmpStr & " ,0 as aqty"
                     TmpStr = TmpStr & " ,0 as pqty"
@@ -631,7 +640,7 @@ Partial Public Class MixReport
 
                 ElseIf ReportFilters(8) = "Sub" Then
                     TmpStr = TmpStr & " ,(select sum(Subqty) from vchitemref as v where v.itemcode in (" & gDataBaseMaster.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & _
-                                  ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.refcode=" & _
+                                  ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.vchcode=vchitemref.vchcode and v.refcode=" & _
                                   ReportFilters(1) & " and v.method=1)as qty"
                     TmpStr = TmpStr & " ,0 as aqty"
                     TmpStr = TmpStr & " ,0 as pqty"
@@ -785,7 +794,9 @@ Partial Public Class MixReport
                         TempArr(j) = gDataBaseMaster.Vchtype2ShortName(CLng(dumo.Fields.Item("vchtype").Value))
                         j = j + 1
 
-                        TempArr(j) = dumo.Fields.Item("unit").Value
+                        If IsDBNull(dumo.Fields.Item("unit").Value) = False Then
+                            TempArr(j) = dumo.Fields.Item("unit").Value
+                        End If
                         j = j + 1
 
                         If dumo.Fields.Item("v6").Value = 1 Then
@@ -863,6 +874,7 @@ Partial Public Class MixReport
 
                     Loop
                 End If
+                dumo.Close()
 
             End If
 
