@@ -231,10 +231,9 @@ Partial Public Class MixReport
             Application.DoEvents()
         Else
             ReportReload = True
-            ' From here any failing statement is skipped and the next one runs. The quantities are
-            ' re-declared with "= 0" on each pass, so a field that fails to convert leaves 0 for
-            ' that row rather than the previous row's value.
-            On Error Resume Next
+            ' From here a failing statement stops the load, a warning is shown and the reset at the
+            ' end of the method still runs. The quantities are re-declared with "= 0" on each pass.
+            On Error GoTo MRPLoadError
             LableHading.Text = "Material Required Summary"
 
             MastList.Items.Clear()
@@ -317,11 +316,17 @@ Partial Public Class MixReport
             End While
         End If
 
-        ' This reset runs on both paths, including after an aborted loop.
+        ' This reset runs on both paths, including after an aborted loop or a load error.
+MRPLoadDone:
         AppGlobals.tmpentercnt = True
         AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
+        Exit Sub
+
+MRPLoadError:
+        MessageBox.Show("Material Required Summary could not be loaded completely: " & Err.Description, "Material Required Summary", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        Resume MRPLoadDone
     End Sub
 
 End Class
