@@ -71,6 +71,7 @@ Partial Public Class MixReport
         Dim Qty As String = ""
         Dim pno As String = ""
 
+        If rsTmp Is Nothing OrElse rsTmp.State = ADODB.ObjectStateEnum.adStateClosed Then GoTo ext
         While Not rsTmp.EOF
             If reportAbort = True Then
                 Exit While
@@ -134,6 +135,7 @@ Partial Public Class MixReport
 ' Both the abort path and normal completion end here, so the flags are set and the bar is hidden
 ' either way.
 ext:
+        If rsTmp IsNot Nothing AndAlso rsTmp.State <> ADODB.ObjectStateEnum.adStateClosed Then rsTmp.Close()
         tmpentercnt = True
         reportAbort = True
         PrgressBar.Visible = False
