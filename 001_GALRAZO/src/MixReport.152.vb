@@ -339,7 +339,7 @@ Partial Public Class MixReport
                             End If
 
                             If Not IsDBNull(rsMast.Fields("AcessAmt1").Value) Then
-                                MastArr(IncrCount) = rsMast.Fields("AcessAmt1").Value * (-1)
+                                MastArr(IncrCount) = FormatAmount(rsMast.Fields("AcessAmt1").Value * (-1), 2)
                                 AmtNi = AmtNi + rsMast.Fields("AcessAmt1").Value
 
                                 If Len(Trim(Throw_Total_Footer(IncrCount))) = 0 Then Throw_Total_Footer(IncrCount) = 0
@@ -391,10 +391,15 @@ Partial Public Class MixReport
                                 End If
 
                                 If Not IsDBNull(rsMast.Fields("BillAmt").Value) Then
-                                    MastArr(IncrCount) = FormatAmount(rsMast.Fields("BillAmt").Value * (-1), 2)
-
-                                    If Len(Trim(Throw_Total_Footer(IncrCount))) = 0 Then Throw_Total_Footer(IncrCount) = 0
-                                    Throw_Total_Footer(IncrCount) = FormatAmount(Throw_Total_Footer(IncrCount) + CDbl(rsMast.Fields("BillAmt").Value * (-1)), 2)
+                                    If rsMast.Fields("vchtype").Value = 9 Then
+                                        MastArr(IncrCount) = FormatAmount(rsMast.Fields("BillAmt").Value, 2)
+                                        If Len(Trim(Throw_Total_Footer(IncrCount))) = 0 Then Throw_Total_Footer(IncrCount) = 0
+                                        Throw_Total_Footer(IncrCount) = FormatAmount(Throw_Total_Footer(IncrCount) + CDbl(rsMast.Fields("BillAmt").Value), 2)
+                                    ElseIf rsMast.Fields("vchtype").Value = 3 Then
+                                        MastArr(IncrCount) = FormatAmount(rsMast.Fields("BillAmt").Value * (-1), 2)
+                                        If Len(Trim(Throw_Total_Footer(IncrCount))) = 0 Then Throw_Total_Footer(IncrCount) = 0
+                                        Throw_Total_Footer(IncrCount) = FormatAmount(Throw_Total_Footer(IncrCount) + CDbl(rsMast.Fields("BillAmt").Value * (-1)), 2)
+                                    End If
 
                                     IncrCount = IncrCount + 1
                                 End If
@@ -520,6 +525,7 @@ Partial Public Class MixReport
 
             rsMast.MoveNext()
         End While
+        rsMast.Close()
 
         ' A normal finish leaves the same flags set as the early exit at the top.
         GlobalData.tmpentercnt = True
