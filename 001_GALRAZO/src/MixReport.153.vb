@@ -462,26 +462,26 @@ Partial Public Class MixReport
                     ' A row finds its columns by comparing the header text rebuilt from its per1.
                     ' Both queries must therefore render the rate identically. For example, CGST
                     ' rate 9 only fills the column titled "CGST Taxable amt @ 9 %".
-                    If MastList.Columns(tmpcount1).Text = "IGST Taxable amt @ " & rsListData.Fields("per1").Value & " %" Then
+                    If rsListData.Fields("rectype").Value = 1 AndAlso MastList.Columns(tmpcount1).Text = "IGST Taxable amt @ " & rsListData.Fields("per1").Value & " %" Then
                         ' Each rate owns two adjacent columns, taxable first and tax second,
                         ' matching the header pair order. The tax amount therefore goes one column
                         ' to the right.
                         TempArr(tmpcount1) = FormatAmount(rsListData.Fields("taxable").Value, 2)
                         TempArr(tmpcount1 + 1) = FormatAmount(rsListData.Fields("taxva").Value, 2)
                     End If
-                    If MastList.Columns(tmpcount1).Text = "CGST Taxable amt @ " & rsListData.Fields("per1").Value & " %" Then
+                    If rsListData.Fields("rectype").Value = 2 AndAlso MastList.Columns(tmpcount1).Text = "CGST Taxable amt @ " & rsListData.Fields("per1").Value & " %" Then
                         TempArr(tmpcount1) = FormatAmount(rsListData.Fields("taxable").Value, 2)
                         TempArr(tmpcount1 + 1) = FormatAmount(rsListData.Fields("taxva").Value, 2)
                     End If
                     ' The prefix check follows Comp_UTState, matching the header labels built
                     ' earlier.
                     If GlobalVars.Comp_UTState = True Then
-                        If MastList.Columns(tmpcount1).Text = "UTSGST Taxable amt @ " & rsListData.Fields("per1").Value & " %" Then
+                        If rsListData.Fields("rectype").Value = 3 AndAlso MastList.Columns(tmpcount1).Text = "UTSGST Taxable amt @ " & rsListData.Fields("per1").Value & " %" Then
                             TempArr(tmpcount1) = FormatAmount(rsListData.Fields("taxable").Value, 2)
                             TempArr(tmpcount1 + 1) = FormatAmount(rsListData.Fields("taxva").Value, 2)
                         End If
                     Else
-                        If MastList.Columns(tmpcount1).Text = "SGST Taxable amt @ " & rsListData.Fields("per1").Value & " %" Then
+                        If rsListData.Fields("rectype").Value = 3 AndAlso MastList.Columns(tmpcount1).Text = "SGST Taxable amt @ " & rsListData.Fields("per1").Value & " %" Then
                             TempArr(tmpcount1) = FormatAmount(rsListData.Fields("taxable").Value, 2)
                             TempArr(tmpcount1 + 1) = FormatAmount(rsListData.Fields("taxva").Value, 2)
                         End If
@@ -510,10 +510,12 @@ Partial Public Class MixReport
         End While
 
         ' The last item is never closed inside the loop, so its row is added here. When the query
-        ' returns no rows, this still adds one row with every cell empty.
-        MastListItemTarget = New ListViewItem(TempArr)
-        MastListItemTarget.Tag = "SaleRegItmWiseSalesGSTSumM;" & PrevCode & ";" & ReportFilters(3) & ";" & ReportFilters(4) & ";" & ReportFilters(5) & ";"
-        MastList.Items.Add(MastListItemTarget)
+        ' returns no rows, no row is added.
+        If CurrentCode <> 999999999999999999 Then
+            MastListItemTarget = New ListViewItem(TempArr)
+            MastListItemTarget.Tag = "SaleRegItmWiseSalesGSTSumM;" & PrevCode & ";" & ReportFilters(3) & ";" & ReportFilters(4) & ";" & ReportFilters(5) & ";"
+            MastList.Items.Add(MastListItemTarget)
+        End If
 
 
         ' The cells are cleared after the last row so TempArr starts empty.
