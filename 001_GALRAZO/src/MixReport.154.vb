@@ -71,6 +71,7 @@ Partial Public Class MixReport
                 OpnBal = rsTemp.Fields("v12").Value
                 rsTemp.MoveNext()
             Loop
+            rsTemp.Close()
             ' Earlier vouchers are summed per distinct rate, and each sum is converted at its
             ' rate. For example, 100 at 80 and 50 at 82 add 8000 + 4100 = 12100 to the master
             ' opening value.
@@ -89,6 +90,7 @@ Partial Public Class MixReport
                 OpnBal = OpnBal + (rsTemp2.Fields("opn").Value * rsTemp2.Fields("currRate").Value)
                 rsTemp2.MoveNext()
             Loop
+            rsTemp2.Close()
             Lbl_Header5.Text = "Opening Amt. : " & ASLLibMoneyFmt(OpnBal, Lable11)
 
             ' The footer is preset to the opening balance, so an empty range shows the closing
@@ -148,8 +150,8 @@ Partial Public Class MixReport
                     Substr(1) = MasterService.Vchtype2ShortName(rsTemp3.Fields("vchtype").Value)
 
                     Substr(2) = Trim(rsTemp3.Fields("vchno").Value)
-                    Substr(3) = rsTemp3.Fields("account").Value
-                    Substr(4) = rsTemp3.Fields("curr").Value
+                    Substr(3) = If(IsDBNull(rsTemp3.Fields("account").Value), "", CStr(rsTemp3.Fields("account").Value))
+                    Substr(4) = If(IsDBNull(rsTemp3.Fields("curr").Value), "", CStr(rsTemp3.Fields("curr").Value))
 
                     If rsTemp3.Fields("v3").Value < 0 Then
                         Substr(5) = ConvDecimal(rsTemp3.Fields("v3").Value * -1, 2)
@@ -172,6 +174,7 @@ Partial Public Class MixReport
                     Lbl_Footer4.Text = "Closing Amt." & ASLLibMoneyFmt(ClosingAmt, Lable11)
                 Loop
             End If
+            rsTemp3.Close()
         End If
 
         ' This runs on both paths and leaves the abort flag set.
