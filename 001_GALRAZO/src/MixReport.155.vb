@@ -290,7 +290,7 @@ Partial Public Class MixReport
                         Else
                             List(4) = FormatAmount(rs.Fields("deposit").Value, 2)
                             If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                            Throw_Total_Footer(4) = FormatAmount(CDbl(Throw_Total_Footer(4)) + CDbl(rs.Fields("deposit").Value), 2)
+                            If PrvVchCode = rs.Fields("vchcode").Value Then Throw_Total_Footer(4) = FormatAmount(CDbl(Throw_Total_Footer(4)) + CDbl(rs.Fields("deposit").Value), 2)
                         End If
 
                         If FormatAmount(rs.Fields("withdraw").Value, 2) = 0 Then
@@ -298,7 +298,7 @@ Partial Public Class MixReport
                         Else
                             List(5) = FormatAmount(rs.Fields("withdraw").Value, 2)
                             If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
-                            Throw_Total_Footer(5) = FormatAmount(CDbl(Throw_Total_Footer(5)) + CDbl(rs.Fields("withdraw").Value), 2)
+                            If PrvVchCode = rs.Fields("vchcode").Value Then Throw_Total_Footer(5) = FormatAmount(CDbl(Throw_Total_Footer(5)) + CDbl(rs.Fields("withdraw").Value), 2)
                         End If
 
                         If rs.Fields("clrvch").Value = -1 Then
@@ -315,7 +315,6 @@ Partial Public Class MixReport
                             Else
                                 List(6) = ""
                             End If
-                            List(7) = ""
                             colsp = 8
                             If ReportFilters(4) = "Y" Then
                                 List(colsp) = rs.Fields("t1").Value
