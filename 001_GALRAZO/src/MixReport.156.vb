@@ -96,7 +96,7 @@ Partial Public Class MixReport
                     End If
                     colarr(1) = "Opn"
                     colarr(2) = SrvrRs.Fields("vchno").Value
-                    colarr(3) = SrvrRs.Fields("pname").Value
+                    colarr(3) = If(IsDBNull(SrvrRs.Fields("pname").Value), "", SrvrRs.Fields("pname").Value)
                     If SrvrRs.Fields("type").Value = 0 Then
                         colarr(4) = FormatNumber(SrvrRs.Fields("v1").Value, 2)
 
@@ -132,7 +132,7 @@ Partial Public Class MixReport
                     colarr(7) = ""
                     i = 8
                     If ReportFilters(4) = "Y" Then
-                        colarr(i) = SrvrRs.Fields("narration").Value
+                        colarr(i) = If(IsDBNull(SrvrRs.Fields("narration").Value), "", SrvrRs.Fields("narration").Value)
                         i = i + 1
                     End If
                     If ReportFilters(5) = "Y" Then
@@ -277,7 +277,7 @@ Partial Public Class MixReport
 
                         k = 8
                         If ReportFilters(4) = "Y" Then
-                            colarr(k) = EntrRs.Fields("t1").Value
+                            colarr(k) = If(IsDBNull(EntrRs.Fields("t1").Value), "", EntrRs.Fields("t1").Value)
                             k = k + 1
                         End If
                         If ReportFilters(5) = "Y" Then
@@ -301,7 +301,7 @@ Partial Public Class MixReport
                                 colarr(k) = "N.A"
                             End If
                             k = k + 1
-                            colarr(k) = EntrRs.Fields("t2").Value
+                            colarr(k) = If(IsDBNull(EntrRs.Fields("t2").Value), "", EntrRs.Fields("t2").Value)
                         End If
 
                     Else
@@ -347,7 +347,7 @@ Partial Public Class MixReport
                         colarr(7) = ""
                         k = 8
                         If ReportFilters(4) = "Y" Then
-                            colarr(k) = EntrRs.Fields("t1").Value
+                            colarr(k) = If(IsDBNull(EntrRs.Fields("t1").Value), "", EntrRs.Fields("t1").Value)
                             k = k + 1
                         End If
                         If ReportFilters(5) = "Y" Then
@@ -371,7 +371,7 @@ Partial Public Class MixReport
                                 colarr(k) = "N.A"
                             End If
                             k = k + 1
-                            colarr(k) = EntrRs.Fields("t2").Value
+                            colarr(k) = If(IsDBNull(EntrRs.Fields("t2").Value), "", EntrRs.Fields("t2").Value)
                         End If
 
                     End If
