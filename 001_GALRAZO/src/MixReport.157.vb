@@ -218,10 +218,10 @@ Partial Public Class MixReport
                                 sql2 = sql2 & " union all"
                                 sql2 = sql2 & " select sum(mainqty) as v ,sum(GrdTag_GrdAmount) as amt,(select name from master1 where master1.code=" & isrs.Fields("code").Value & ")as Iname from masterbundle where griditemcode in(select code from master1 where code=" & isrs.Fields("code").Value & ""
                                 If ReportFilters(3) = "ALL" Then
+                                    sql2 = sql2 & " and dated<= " & CDateFld(CDate(ReportFilters(0)), 0, False) & ""
                                 Else
                                     sql2 = sql2 & " and  mccode in (select code from master1 where mastertype=11 and (name='" & filterName & "' or alias='" & filterName & "')) "
                                     sql2 = sql2 & " and dated<= " & CDateFld(CDate(ReportFilters(0)), 0, False) & ""
-                                    sql2 = sql2 & "  )) as m group by Iname"
                                 End If
                                 sql2 = sql2 & "))as v group by iname"
                             End If
@@ -232,16 +232,16 @@ Partial Public Class MixReport
                             Do While Not itemrs1.EOF
                                 arr(0) = itemrs1.Fields("Iname").Value
                                 arr(1) = "Item"
-                                arr(2) = round((itemrs1.Fields("qty").Value), 2)
+                                arr(2) = round(IIf(IsDBNull(itemrs1.Fields("qty").Value), 0, itemrs1.Fields("qty").Value), 2)
                                 ' The unit comes from the item's master row (its main unit, v1), not from the
                                 ' quantity query.
                                 arr(3) = isrs.Fields("unit").Value
-                                arr(4) = round((itemrs1.Fields("amount").Value), 2)
+                                arr(4) = round(IIf(IsDBNull(itemrs1.Fields("amount").Value), 0, itemrs1.Fields("amount").Value), 2)
                                 incvallistitem = New ListViewItem((arr))
                                 ' The item drill-down opens the item-wise stock ledger for all
                                 ' locations as of the report date, passing ReportFilters(7) and
                                 ' ReportFilters(2) at fixed positions.
-                                incvallistitem.Tag = "StockLedgerItemWise;" & isrs.Fields("Iname").Value & ";" & "ALL" & ";" & "" & ";" & "" & ";" & ReportFilters(0) & ";" & "Name" & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & ReportFilters(7) & ";" & ReportFilters(2) & ";" 'Item
+                                incvallistitem.Tag = "StockLedgerItemWise;" & itemrs1.Fields("Iname").Value & ";" & "ALL" & ";" & "" & ";" & "" & ";" & ReportFilters(0) & ";" & "Name" & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & ReportFilters(7) & ";" & ReportFilters(2) & ";" 'Item
                                 MastList.Items.Add(incvallistitem)
                                 itemrs1.MoveNext()
                             Loop
