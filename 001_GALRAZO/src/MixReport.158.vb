@@ -125,7 +125,7 @@ Partial Public Class MixReport
                     groupitemlist = Split(StkValuationMethod_Costing(csCommand.Fields("code").Value, 11, 0, lstDet(1)), ",")
                 End If
 
-                If lstDet(0) = "N" Then
+                If lstDet(6) = "N" Then
                     ' The comparison converts the string field to a number, so "0" and "0.00" both
                     ' count as zero and the sub-group row is skipped.
                     If groupitemlist(0) <> 0 Then
@@ -284,7 +284,6 @@ Partial Public Class MixReport
                 ' This shape also leaves out items with v45 = 4.
                 sql = sql & " where mastertype=6 and b18=-1 and v45<>4 "
                 sql = sql & " and parentgrp in (" & ms.MasterName2Code(lstDet(1), 5, 0) & ") "
-                sql = sql & " order by name"
                 sql = sql & " union all "
                 sql = sql & "select name as ItemName ,code,"
 
@@ -306,30 +305,30 @@ Partial Public Class MixReport
                     ' Bundle rows count only for vouchers that have a tran2 row with a rectype
                     ' other than 16 and trantype 1. They are matched on griditemcode instead of
                     ' mastercode1.
-                    sql = sql & "(select sum(main.mainqty) from masterbundle as main where main." & strfilterstring & " and  and main.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  main.griditemcode=master1.code "
+                    sql = sql & "(select sum(main.mainqty) from masterbundle as main where main." & strfilterstring & " and main.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  main.griditemcode=master1.code "
                     sql = sql & " and main.dated <   " & funcGetStartDate(CDate(lstDet(0)), 0, False) & "  "
                     sql = sql & " group by main.griditemcode)  as mainqty1, "
-                    sql = sql & "(select sum(alt.altqty) from masterbundle as alt where alt." & strfilterstring & " and  and alt.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  alt.griditemcode=master1.code "
+                    sql = sql & "(select sum(alt.altqty) from masterbundle as alt where alt." & strfilterstring & " and alt.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  alt.griditemcode=master1.code "
                     sql = sql & " and alt.dated <   " & funcGetStartDate(CDate(lstDet(0)), 0, False) & "  "
                     sql = sql & " group by alt.griditemcode)  as altqty1, "
-                    sql = sql & "(select sum(sub.subqty) from masterbundle as sub where sub." & strfilterstring & " and  and sub.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  sub.griditemcode=master1.code "
+                    sql = sql & "(select sum(sub.subqty) from masterbundle as sub where sub." & strfilterstring & " and sub.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  sub.griditemcode=master1.code "
                     sql = sql & " and sub.dated <   " & funcGetStartDate(CDate(lstDet(0)), 0, False) & " "
                     sql = sql & " group by sub.griditemcode)  as subqty1,"
-                    sql = sql & "(select sum(Amt.GrdTag_GrdAmount) from masterbundle as Amt  where Amt." & strfilterstring & " and  and Amt.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  Amt.griditemcode=master1.code and Amt.dated <   " & funcGetStartDate(CDate(lstDet(0)), 0, False) & "  group by Amt.griditemcode)  as tAmt1,"
+                    sql = sql & "(select sum(Amt.GrdTag_GrdAmount) from masterbundle as Amt  where Amt." & strfilterstring & " and Amt.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  Amt.griditemcode=master1.code and Amt.dated <   " & funcGetStartDate(CDate(lstDet(0)), 0, False) & "  group by Amt.griditemcode)  as tAmt1,"
 
                 ElseIf lstDet(3) = "ONE" Then
                     ' In the ONE scope, bundle rows are matched on mccode, where tran2 rows use
                     ' mastercode2.
-                    sql = sql & " (select sum(main.mainqty) from masterbundle as main where main." & strfilterstring & " and  and main.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  main.griditemcode=master1.code and main.mccode = " & ms.MasterName2Code(lstDet(5), 11, 0) & " "
+                    sql = sql & " (select sum(main.mainqty) from masterbundle as main where main." & strfilterstring & " and main.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  main.griditemcode=master1.code and main.mccode = " & ms.MasterName2Code(lstDet(5), 11, 0) & " "
                     sql = sql & " and main.dated < " & funcGetStartDate(CDate(lstDet(0)), 0, False) & " "
                     sql = sql & " group by main.griditemcode) as mainqty1, "
-                    sql = sql & " (select sum(alt.altqty) from masterbundle as alt where alt." & strfilterstring & " and  and alt.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  alt.griditemcode=master1.code and alt.mccode = " & ms.MasterName2Code(lstDet(5), 11, 0) & " "
+                    sql = sql & " (select sum(alt.altqty) from masterbundle as alt where alt." & strfilterstring & " and alt.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  alt.griditemcode=master1.code and alt.mccode = " & ms.MasterName2Code(lstDet(5), 11, 0) & " "
                     sql = sql & " and alt.dated < " & funcGetStartDate(CDate(lstDet(0)), 0, False) & " "
                     sql = sql & " group by alt.griditemcode) as altqty1, "
-                    sql = sql & " (select sum(sub.subqty) from masterbundle as sub where sub." & strfilterstring & " and  and sub.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  sub.griditemcode=master1.code and sub.mccode = " & ms.MasterName2Code(lstDet(5), 11, 0) & " "
+                    sql = sql & " (select sum(sub.subqty) from masterbundle as sub where sub." & strfilterstring & " and sub.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  sub.griditemcode=master1.code and sub.mccode = " & ms.MasterName2Code(lstDet(5), 11, 0) & " "
                     sql = sql & " and sub.dated < " & funcGetStartDate(CDate(lstDet(0)), 0, False) & " "
                     sql = sql & " group by sub.griditemcode) as subqty1, "
-                    sql = sql & " (select sum(Amt.GrdTag_GrdAmount) from masterbundle as Amt  where Amt." & strfilterstring & " and  and Amt.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  Amt.griditemcode=master1.code and Amt.mccode = " & ms.MasterName2Code(lstDet(5), 11, 0) & " "
+                    sql = sql & " (select sum(Amt.GrdTag_GrdAmount) from masterbundle as Amt  where Amt." & strfilterstring & " and Amt.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  Amt.griditemcode=master1.code and Amt.mccode = " & ms.MasterName2Code(lstDet(5), 11, 0) & " "
                     sql = sql & " and Amt.dated < " & funcGetStartDate(CDate(lstDet(0)), 0, False) & " "
                     sql = sql & "  group by Amt.griditemcode) as tAmt1, "
                 End If
@@ -340,6 +339,7 @@ Partial Public Class MixReport
                 sql = sql & " where mastertype=6 and b18=-1 and v45<>4 "
                 sql = sql & " and parentgrp in (" & ms.MasterName2Code(lstDet(1), 5, 0) & ") "
                 sql = sql & ")as v group by ItemName,code,MainOpeningStock,AltOpeningStock,SubOpeningStock,OpeningValue,mrp,parentgrp,mainunit,altunit,subunit"
+                sql = sql & " order by ItemName"
             End If
             Dim csCommand1 As New ADODB.Recordset
 
@@ -400,9 +400,9 @@ Partial Public Class MixReport
 
                 ' This is the average rate from the combined amount and quantity. It is made
                 ' positive because amount and quantity can carry opposite signs. With a zero
-                ' dblinvqty this Double division gives Infinity or NaN instead of throwing.
+                ' dblinvqty the division is skipped and the rate stays 0.
                 ' Example: 3500 over 70 gives 50, and -3500 over 70 also ends as 50.
-                dblrate = dblinvamount / dblinvqty
+                If dblinvqty <> 0 Then dblrate = dblinvamount / dblinvqty
                 If dblrate < 0 Then
                     dblrate = dblrate * -1
                 End If
@@ -449,7 +449,7 @@ Partial Public Class MixReport
                                 sqlstr = sqlstr & " "
                             End If
 
-                            sqlstr = sqlstr & " order by dated desc "
+                            sqlstr = "select * from (" & sqlstr & " order by dated desc ) as a "
 
                             ' With the bundle half added the result can hold two rows, and the
                             ' loop below keeps the rate of the last one read. The columns are
@@ -555,7 +555,7 @@ Partial Public Class MixReport
                                 sqlstr = sqlstr & " "
                             End If
 
-                            sqlstr = sqlstr & " order by dated desc "
+                            sqlstr = "select * from (" & sqlstr & " order by dated desc ) as a "
 
                             sqlstr = sqlstr & " union all "
 
@@ -670,6 +670,7 @@ Partial Public Class MixReport
                                     dblval = dblval + rssqlMaininv.Fields("v4").Value
                                 Else
                                     dblval = dblval + (rssqlMaininv.Fields("v4").Value / rssqlMaininv.Fields("v1").Value) * dblbal
+                                    dblbal = 0
                                 End If
                                 rssqlMaininv.MoveNext()
 
@@ -731,8 +732,6 @@ Partial Public Class MixReport
                                     sqlstr = sqlstr & "  select  v145,v151,vchcode,vchtype,dated from tran2 where type<>4 and mastercode2 = " & rssqlMaininv.Fields("code").Value & " and " & strfilterstring & " and mastercode1=" & csCommand1.Fields("code").Value & "  "
                                     sql = sql & " and dated < " & funcGetStartDate(CDate(lstDet(0)), 0, False) & " "
 
-                                    sqlstr = sqlstr & "  order by dated,vchtype,vchcode  "
-
                                     sqlstr = sqlstr & " union all "
 
                                     sqlstr = sqlstr & "  select mainqty,GrdTag_GrdAmount,vchcode,vchtype,dated from masterbundle where mccode = " & rssqlMaininv.Fields("code").Value & " and " & strfilterstring & " and vchcode in(select vchcode from tran2 as t " & _
@@ -740,6 +739,7 @@ Partial Public Class MixReport
                                                      "where t.adjrectype in(25,8) and t.vchtype in(9,2))" & _
                                                      " and griditemcode=" & csCommand1.Fields("code").Value & "  "
                                     sql = sql & " and dated < " & funcGetStartDate(CDate(lstDet(0)), 0, False) & " "
+                                    sqlstr = sqlstr & "  order by dated,vchtype,vchcode  "
 
                                 End If
 
