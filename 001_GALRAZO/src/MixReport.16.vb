@@ -345,6 +345,8 @@ Partial Public Class MixReport
                         ' no adjustments. alternateqty decides which drill-down Tag the row gets.
                         If IsDBNull(rst.Fields("aqty").Value) = False Then
                             alternateqty = rst.Fields("aqty").Value
+                        Else
+                            alternateqty = 0
                         End If
                         Reportitemcode = rst.Fields("itemcode").Value
                         If GlobalVars.Comp_CompanyDateType = DbDatePattern Then
@@ -671,6 +673,8 @@ Partial Public Class MixReport
                     ColCnt = 0
                     If IsDBNull(rst.Fields("aqty").Value) = False Then
                         alternateqty = rst.Fields("aqty").Value
+                    Else
+                        alternateqty = 0
                     End If
                     Reportitemcode = rst.Fields("itemcode").Value
                     If GlobalVars.Comp_CompanyDateType = DbDatePattern Then
