@@ -604,7 +604,7 @@ Partial Public Class MixReport
 
                     If ReportFilters(9) = "MOVED ONLY" Then
                         ' only Moved Items
-                        opMStk = 0 : opAStk = 0 : opSStk = 0 : opMAmt = 0
+                        opMStk = 0 : opAStk = 0 : opSStk = 0 : opMAmt = 0 : opStk1 = 0
                     End If
                     If ReportFilters(11) = "Y" Then
                         'Closing Stock Costing Value
@@ -615,7 +615,7 @@ Partial Public Class MixReport
                         ElseIf ReportFilters(3) = "ALL" Then
                             sMC = sMC & " "
                         ElseIf ReportFilters(3) = "GROUP" Then
-                            sMC = sMC & " and code in (" & tmpMC & "- 1 ) "
+                            sMC = sMC & " and parentgrp in (" & tmpMC & "-1) "
                         ElseIf ReportFilters(3) = "SELECTED" Then
                             sMC = sMC & " and code in (" & GlobalVars.TempSelectedMC & ") "
                         End If
