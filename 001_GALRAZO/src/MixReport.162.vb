@@ -378,8 +378,11 @@ Partial Public Class MixReport
         End If
 
 
-        ' The main unit name is the master whose code is the item's V1.
+        ' The unit names are the masters whose codes are the item's V1 (main), V4 (alternate) and
+        ' V8 (sub).
         FilterQRY = FilterQRY & " (select Top 1 M1.name from master1 as M1 where M1.code in (select Top 1 V1 from master1 where code=vchitemref.itemcode)) as MUnit"
+        FilterQRY = FilterQRY & ", (select Top 1 M1.name from master1 as M1 where M1.code in (select Top 1 V4 from master1 where code=vchitemref.itemcode)) as AUnit"
+        FilterQRY = FilterQRY & ", (select Top 1 M1.name from master1 as M1 where M1.code in (select Top 1 V8 from master1 where code=vchitemref.itemcode)) as SUnit"
         FilterQRY = FilterQRY & " from vchitemref where vchtype=30 and t3='' "
         ' Output keeps v6 = 1 and Input keeps v6 = 2; All adds no condition and keeps both.
         If ReportFilters(23) = "Output" Then
@@ -469,6 +472,7 @@ Partial Public Class MixReport
 
             ' With parameter columns off every row is added. With them on, AddData becomes True
             ' when MPendingQty is above zero.
+            AddData = False
             If ReportFilters(10) = "N" Then
                 AddData = True
             Else
@@ -633,12 +637,12 @@ Partial Public Class MixReport
                     mRow = mRow + 1
                     If ReportFilters(23) <> "All" Then
                         If rsMain.Fields("v6").Value = 1 Then
-                            If IsDBNull(rsMain.Fields("altqty").Value) = False Then
-                                Throwstring(mRow) = Format_Qty(rsMain.Fields("altqty").Value, G_CompanySetting.AltQtyDecimal)
+                            If IsDBNull(rsMain.Fields("AAltQty").Value) = False Then
+                                Throwstring(mRow) = Format_Qty(rsMain.Fields("AAltQty").Value, G_CompanySetting.AltQtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(mRow))) = 0 Then
                                     Throw_Total_Footer(mRow) = 0
                                 End If
-                                Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("altqty").Value), 2)
+                                Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("AAltQty").Value), 2)
                             End If
 
                             mRow = mRow + 1
@@ -648,23 +652,23 @@ Partial Public Class MixReport
 
                             Throwstring(mRow) = ""
                             mRow = mRow + 1
-                            If IsDBNull(rsMain.Fields("altqty").Value) = False Then
-                                Throwstring(mRow) = Format_Qty(rsMain.Fields("altqty").Value, G_CompanySetting.AltQtyDecimal)
+                            If IsDBNull(rsMain.Fields("AAltQty").Value) = False Then
+                                Throwstring(mRow) = Format_Qty(rsMain.Fields("AAltQty").Value, G_CompanySetting.AltQtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(mRow))) = 0 Then
                                     Throw_Total_Footer(mRow) = 0
                                 End If
-                                Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("altqty").Value), 2)
+                                Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("AAltQty").Value), 2)
                             End If
 
                             mRow = mRow + 1
                         End If
                     Else
-                        If IsDBNull(rsMain.Fields("altqty").Value) = False Then
-                            Throwstring(mRow) = Format_Qty(rsMain.Fields("altqty").Value, G_CompanySetting.AltQtyDecimal)
+                        If IsDBNull(rsMain.Fields("AAltQty").Value) = False Then
+                            Throwstring(mRow) = Format_Qty(rsMain.Fields("AAltQty").Value, G_CompanySetting.AltQtyDecimal)
                             If Len(Trim(Throw_Total_Footer(mRow))) = 0 Then
                                 Throw_Total_Footer(mRow) = 0
                             End If
-                            Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("altqty").Value), 2)
+                            Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("AAltQty").Value), 2)
                         End If
 
                         mRow = mRow + 1
@@ -696,12 +700,12 @@ Partial Public Class MixReport
 
                     If ReportFilters(23) <> "All" Then
                         If rsMain.Fields("v6").Value = 1 Then
-                            If IsDBNull(rsMain.Fields("subqty").Value) = False Then
-                                Throwstring(mRow) = Format_Qty(rsMain.Fields("subqty").Value, G_CompanySetting.SubUnitDecimal)
+                            If IsDBNull(rsMain.Fields("ASubQty").Value) = False Then
+                                Throwstring(mRow) = Format_Qty(rsMain.Fields("ASubQty").Value, G_CompanySetting.SubUnitDecimal)
                                 If Len(Trim(Throw_Total_Footer(mRow))) = 0 Then
                                     Throw_Total_Footer(mRow) = 0
                                 End If
-                                Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("subqty").Value), 2)
+                                Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("ASubQty").Value), 2)
                             End If
 
                             mRow = mRow + 1
@@ -711,24 +715,26 @@ Partial Public Class MixReport
 
                             Throwstring(mRow) = ""
                             mRow = mRow + 1
-                            If IsDBNull(rsMain.Fields("subqty").Value) = False Then
-                                Throwstring(mRow) = Format_Qty(rsMain.Fields("subqty").Value, G_CompanySetting.SubUnitDecimal)
+                            If IsDBNull(rsMain.Fields("ASubQty").Value) = False Then
+                                Throwstring(mRow) = Format_Qty(rsMain.Fields("ASubQty").Value, G_CompanySetting.SubUnitDecimal)
                                 If Len(Trim(Throw_Total_Footer(mRow))) = 0 Then
                                     Throw_Total_Footer(mRow) = 0
                                 End If
-                                Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("subqty").Value), 2)
+                                Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("ASubQty").Value), 2)
                             End If
 
                             mRow = mRow + 1
                         End If
                     Else
-                        If IsDBNull(rsMain.Fields("subqty").Value) = False Then
-                            Throwstring(mRow) = Format_Qty(rsMain.Fields("subqty").Value, G_CompanySetting.SubUnitDecimal)
+                        If IsDBNull(rsMain.Fields("ASubQty").Value) = False Then
+                            Throwstring(mRow) = Format_Qty(rsMain.Fields("ASubQty").Value, G_CompanySetting.SubUnitDecimal)
                             If Len(Trim(Throw_Total_Footer(mRow))) = 0 Then
                                 Throw_Total_Footer(mRow) = 0
                             End If
-                            Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("subqty").Value), 2)
+                            Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("ASubQty").Value), 2)
                         End If
+                        mRow = mRow + 1
+                        Throwstring(mRow) = ""
                         mRow = mRow + 1
                     End If
 
@@ -759,12 +765,12 @@ Partial Public Class MixReport
 
                     If ReportFilters(23) <> "All" Then
                         If rsMain.Fields("v6").Value = 1 Then
-                            If IsDBNull(rsMain.Fields("mainqty").Value) = False Then
-                                Throwstring(mRow) = Format_Qty(rsMain.Fields("mainqty").Value, G_CompanySetting.QtyDecimal)
+                            If IsDBNull(rsMain.Fields("Amainqty").Value) = False Then
+                                Throwstring(mRow) = Format_Qty(rsMain.Fields("Amainqty").Value, G_CompanySetting.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(mRow))) = 0 Then
                                     Throw_Total_Footer(mRow) = 0
                                 End If
-                                Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("mainqty").Value), 2)
+                                Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("Amainqty").Value), 2)
                             End If
 
                             mRow = mRow + 1
@@ -773,23 +779,23 @@ Partial Public Class MixReport
                         ElseIf rsMain.Fields("v6").Value = 2 Then
                             Throwstring(mRow) = ""
                             mRow = mRow + 1
-                            If IsDBNull(rsMain.Fields("mainqty").Value) = False Then
-                                Throwstring(mRow) = Format_Qty(rsMain.Fields("mainqty").Value, G_CompanySetting.QtyDecimal)
+                            If IsDBNull(rsMain.Fields("Amainqty").Value) = False Then
+                                Throwstring(mRow) = Format_Qty(rsMain.Fields("Amainqty").Value, G_CompanySetting.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(mRow))) = 0 Then
                                     Throw_Total_Footer(mRow) = 0
                                 End If
-                                Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("mainqty").Value), 2)
+                                Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("Amainqty").Value), 2)
                             End If
 
                             mRow = mRow + 1
                         End If
                     Else
-                        If IsDBNull(rsMain.Fields("mainqty").Value) = False Then
-                            Throwstring(mRow) = Format_Qty(rsMain.Fields("mainqty").Value, G_CompanySetting.QtyDecimal)
+                        If IsDBNull(rsMain.Fields("Amainqty").Value) = False Then
+                            Throwstring(mRow) = Format_Qty(rsMain.Fields("Amainqty").Value, G_CompanySetting.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(mRow))) = 0 Then
                                 Throw_Total_Footer(mRow) = 0
                             End If
-                            Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("mainqty").Value), 2)
+                            Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("Amainqty").Value), 2)
                         End If
 
                         mRow = mRow + 1
@@ -826,16 +832,16 @@ Partial Public Class MixReport
 
                         If ReportFilters(23) <> "All" Then
                             If rsMain.Fields("v6").Value = 1 Then
-                                If IsDBNull(rsMain.Fields("altqty").Value) = False Then
-                                    Throwstring(mRow) = Format_Qty(rsMain.Fields("altqty").Value, G_CompanySetting.AltQtyDecimal)
+                                If IsDBNull(rsMain.Fields("AAltQty").Value) = False Then
+                                    Throwstring(mRow) = Format_Qty(rsMain.Fields("AAltQty").Value, G_CompanySetting.AltQtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(mRow))) = 0 Then
                                         Throw_Total_Footer(mRow) = 0
                                     End If
-                                    Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("altqty").Value), 2)
+                                    Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("AAltQty").Value), 2)
                                 End If
 
-                                If IsDBNull(rsMain.Fields("altqty").Value) = False Then
-                                    AddQty1 = Format_Qty(rsMain.Fields("altqty").Value, G_CompanySetting.AltQtyDecimal)
+                                If IsDBNull(rsMain.Fields("AAltQty").Value) = False Then
+                                    AddQty1 = Format_Qty(rsMain.Fields("AAltQty").Value, G_CompanySetting.AltQtyDecimal)
                                 End If
                                 mRow = mRow + 1
                                 Throwstring(mRow) = ""
@@ -843,30 +849,30 @@ Partial Public Class MixReport
                             ElseIf rsMain.Fields("v6").Value = 2 Then
                                 Throwstring(mRow) = ""
                                 mRow = mRow + 1
-                                If IsDBNull(rsMain.Fields("altqty").Value) = False Then
-                                    Throwstring(mRow) = Format_Qty(rsMain.Fields("altqty").Value, G_CompanySetting.AltQtyDecimal)
+                                If IsDBNull(rsMain.Fields("AAltQty").Value) = False Then
+                                    Throwstring(mRow) = Format_Qty(rsMain.Fields("AAltQty").Value, G_CompanySetting.AltQtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(mRow))) = 0 Then
                                         Throw_Total_Footer(mRow) = 0
                                     End If
-                                    Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("altqty").Value), 2)
+                                    Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("AAltQty").Value), 2)
                                 End If
 
-                                If IsDBNull(rsMain.Fields("altqty").Value) = False Then
-                                    AddQty1 = Format_Qty(rsMain.Fields("altqty").Value, G_CompanySetting.AltQtyDecimal)
+                                If IsDBNull(rsMain.Fields("AAltQty").Value) = False Then
+                                    AddQty1 = Format_Qty(rsMain.Fields("AAltQty").Value, G_CompanySetting.AltQtyDecimal)
                                 End If
                                 mRow = mRow + 1
                             End If
                         Else
-                            If IsDBNull(rsMain.Fields("altqty").Value) = False Then
-                                Throwstring(mRow) = Format_Qty(rsMain.Fields("altqty").Value, G_CompanySetting.AltQtyDecimal)
+                            If IsDBNull(rsMain.Fields("AAltQty").Value) = False Then
+                                Throwstring(mRow) = Format_Qty(rsMain.Fields("AAltQty").Value, G_CompanySetting.AltQtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(mRow))) = 0 Then
                                     Throw_Total_Footer(mRow) = 0
                                 End If
-                                Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("altqty").Value), 2)
+                                Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("AAltQty").Value), 2)
                             End If
 
-                            If IsDBNull(rsMain.Fields("altqty").Value) = False Then
-                                AddQty1 = Format_Qty(rsMain.Fields("altqty").Value, G_CompanySetting.AltQtyDecimal)
+                            If IsDBNull(rsMain.Fields("AAltQty").Value) = False Then
+                                AddQty1 = Format_Qty(rsMain.Fields("AAltQty").Value, G_CompanySetting.AltQtyDecimal)
                             End If
 
                             mRow = mRow + 1
@@ -906,16 +912,16 @@ Partial Public Class MixReport
 
                         If ReportFilters(23) <> "All" Then
                             If rsMain.Fields("v6").Value = 1 Then
-                                If IsDBNull(rsMain.Fields("subqty").Value) = False Then
-                                    Throwstring(mRow) = Format_Qty(rsMain.Fields("subqty").Value, G_CompanySetting.SubUnitDecimal)
+                                If IsDBNull(rsMain.Fields("ASubQty").Value) = False Then
+                                    Throwstring(mRow) = Format_Qty(rsMain.Fields("ASubQty").Value, G_CompanySetting.SubUnitDecimal)
                                     If Len(Trim(Throw_Total_Footer(mRow))) = 0 Then
                                         Throw_Total_Footer(mRow) = 0
                                     End If
-                                    Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("subqty").Value), 2)
+                                    Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("ASubQty").Value), 2)
                                 End If
 
-                                If IsDBNull(rsMain.Fields("subqty").Value) = False Then
-                                    AddQty1 = Format_Qty(rsMain.Fields("subqty").Value, G_CompanySetting.SubUnitDecimal)
+                                If IsDBNull(rsMain.Fields("ASubQty").Value) = False Then
+                                    AddQty1 = Format_Qty(rsMain.Fields("ASubQty").Value, G_CompanySetting.SubUnitDecimal)
                                 End If
                                 mRow = mRow + 1
                                 Throwstring(mRow) = ""
@@ -923,30 +929,30 @@ Partial Public Class MixReport
                             ElseIf rsMain.Fields("v6").Value = 2 Then
                                 Throwstring(mRow) = ""
                                 mRow = mRow + 1
-                                If IsDBNull(rsMain.Fields("subqty").Value) = False Then
-                                    Throwstring(mRow) = Format_Qty(rsMain.Fields("subqty").Value, G_CompanySetting.SubUnitDecimal)
+                                If IsDBNull(rsMain.Fields("ASubQty").Value) = False Then
+                                    Throwstring(mRow) = Format_Qty(rsMain.Fields("ASubQty").Value, G_CompanySetting.SubUnitDecimal)
                                     If Len(Trim(Throw_Total_Footer(mRow))) = 0 Then
                                         Throw_Total_Footer(mRow) = 0
                                     End If
-                                    Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("subqty").Value), 2)
+                                    Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("ASubQty").Value), 2)
                                 End If
 
-                                If IsDBNull(rsMain.Fields("subqty").Value) = False Then
-                                    AddQty1 = Format_Qty(rsMain.Fields("subqty").Value, G_CompanySetting.SubUnitDecimal)
+                                If IsDBNull(rsMain.Fields("ASubQty").Value) = False Then
+                                    AddQty1 = Format_Qty(rsMain.Fields("ASubQty").Value, G_CompanySetting.SubUnitDecimal)
                                 End If
                                 mRow = mRow + 1
                             End If
                         Else
-                            If IsDBNull(rsMain.Fields("subqty").Value) = False Then
-                                Throwstring(mRow) = Format_Qty(rsMain.Fields("subqty").Value, G_CompanySetting.SubUnitDecimal)
+                            If IsDBNull(rsMain.Fields("ASubQty").Value) = False Then
+                                Throwstring(mRow) = Format_Qty(rsMain.Fields("ASubQty").Value, G_CompanySetting.SubUnitDecimal)
                                 If Len(Trim(Throw_Total_Footer(mRow))) = 0 Then
                                     Throw_Total_Footer(mRow) = 0
                                 End If
-                                Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("subqty").Value), 2)
+                                Throw_Total_Footer(mRow) = RoundOff(CDbl(Throw_Total_Footer(mRow)) + CDbl(rsMain.Fields("ASubQty").Value), 2)
                             End If
 
-                            If IsDBNull(rsMain.Fields("subqty").Value) = False Then
-                                AddQty1 = Format_Qty(rsMain.Fields("subqty").Value, G_CompanySetting.SubUnitDecimal)
+                            If IsDBNull(rsMain.Fields("ASubQty").Value) = False Then
+                                AddQty1 = Format_Qty(rsMain.Fields("ASubQty").Value, G_CompanySetting.SubUnitDecimal)
                             End If
                             mRow = mRow + 1
                             Throwstring(mRow) = ""
@@ -1105,6 +1111,14 @@ Partial Public Class MixReport
                         mRow = mRow + 1
                     End If
 
+                    AddQty1 = 0
+                    If IsDBNull(rsMain.Fields("Aaltqty").Value) = False Then
+                        AddQty1 = Format_Qty(rsMain.Fields("Aaltqty").Value, G_CompanySetting.AltQtyDecimal)
+                    End If
+                    AddQty2 = 0
+                    If IsDBNull(rsMain.Fields("AAdjQty").Value) = False Then
+                        AddQty2 = Format_Qty(rsMain.Fields("AAdjQty").Value, G_CompanySetting.AltQtyDecimal)
+                    End If
                     ' As in Main, AAdjQty is shown and totalled as returned; multiplying by 1
                     ' leaves the value unchanged.
                     If IsDBNull(rsMain.Fields("AAdjQty").Value) = False Then
@@ -1166,6 +1180,14 @@ Partial Public Class MixReport
                         Throwstring(mRow) = ""
                         mRow = mRow + 1
                     End If
+                    AddQty1 = 0
+                    If IsDBNull(rsMain.Fields("Asubqty").Value) = False Then
+                        AddQty1 = Format_Qty(rsMain.Fields("Asubqty").Value, G_CompanySetting.SubUnitDecimal)
+                    End If
+                    AddQty2 = 0
+                    If IsDBNull(rsMain.Fields("SAdjQty").Value) = False Then
+                        AddQty2 = Format_Qty(rsMain.Fields("SAdjQty").Value, G_CompanySetting.SubUnitDecimal)
+                    End If
                     ' Same as the alternate block: SAdjQty is shown and totalled as returned.
                     If IsDBNull(rsMain.Fields("SAdjQty").Value) = False Then
                         Throwstring(mRow) = Format_Qty(rsMain.Fields("SAdjQty").Value * 1, G_CompanySetting.SubUnitDecimal)
@@ -1206,6 +1228,7 @@ Partial Public Class MixReport
             End If
             rsMain.MoveNext()
         Loop
+        rsMain.Close()
         End If
 
         ' The normal end and the abort path leave the same state: tmpentercnt and reportAbort True
