@@ -116,7 +116,7 @@ Partial Public Class MixReport
 
         ' Grouping and the last-row look-ahead below both assume all rows of one vchcode come out
         ' next to each other in this order.
-        sql &= "  order by vchno , srno "
+        sql &= "  order by vchno , vchcode , srno "
 
         Dim rsEntry1 As New ADODB.Recordset
 
@@ -217,7 +217,7 @@ Partial Public Class MixReport
                 vchcodetmp = rsEntry1.Fields("vchcode").Value
 
                 ' A null or empty dec1 leaves Pcs at 0.
-                If IsDBNull(Trim(rsEntry1.Fields("dec1").Value)) = False Then
+                If IsDBNull(rsEntry1.Fields("dec1").Value) = False Then
                     If Len(rsEntry1.Fields("dec1").Value) > 0 Then
                         dec1 = Trim(rsEntry1.Fields("dec1").Value)
                     End If
