@@ -316,8 +316,8 @@ Partial Public Class MixReport
                 Cs = Cs & " and mastercode1 = " & g.as.MasterName2Code(ReportFilters.Item(5), 11) & ""
                 MCcond = " and McCode = " & g.as.MasterName2Code(ReportFilters.Item(5), 11) & ""
             ElseIf ReportFilters.Item(3) = "SELECTED" Then
-                Cs = Cs & " and  McCode in (" & i.bkj.TempSelectedMC & ")"
-                MCcond = "and  mastercode1 in (" & i.bkj.TempSelectedMC & ")"
+                Cs = Cs & " and  mastercode1 in (" & i.bkj.TempSelectedMC & ")"
+                MCcond = "and  McCode in (" & i.bkj.TempSelectedMC & ")"
             End If
             ' Vouchers come back ordered by vchno, then date, and rows are added in that order.
             Cs = Cs & " ) order by vchno,dated"
@@ -468,7 +468,7 @@ Partial Public Class MixReport
                             If Len(MCcond) = 0 Then
                                 RefNosrno = "select distinct para2 from itemparameterdetails where vchcode  = " & rsTran.Fields("vchcode").Value & " and itemcode = " & rs1.Fields("code").Value & " and Para1 = '" & QuoteSqlText(rs2.Fields("para1").Value) & "' "
                             Else
-                                RefNosrno = "select distinct para2 from itemparameterdetails where vchcode  = " & rsTran.Fields("vchcode").Value & " and itemcode = " & rs1.Fields("code").Value & " and Para1 = '" & QuoteSqlText(rs2.Fields("para1").Value) & "' "
+                                RefNosrno = "select distinct para2 from itemparameterdetails where vchcode  = " & rsTran.Fields("vchcode").Value & " and itemcode = " & rs1.Fields("code").Value & " and Para1 = '" & QuoteSqlText(rs2.Fields("para1").Value) & "' " & " " & Replace(MCcond, "McCode", "mastercode1") & " "
                             End If
                             rs4 = g.bq.RunSqlQueryReturn(RefNosrno, 1)
                             ' If several para2 values exist, only the first one returned is shown
