@@ -313,8 +313,8 @@ Partial Public Class MixReport
 
                 SubQueryThree = " and McCode = " & MasterSrv.MasterName2Code(ReportFilters(5), 11, 0) & ""
             ElseIf ReportFilters(3) = "SELECTED" Then
-                SubQueryOne = SubQueryOne & " and  McCode in (" & GlobalVar.TempSelectedMC & ")"
-                SubQueryThree = "and  mastercode1 in (" & GlobalVar.TempSelectedMC & ")"
+                SubQueryOne = SubQueryOne & " and  mastercode1 in (" & GlobalVar.TempSelectedMC & ")"
+                SubQueryThree = "and  McCode in (" & GlobalVar.TempSelectedMC & ")"
             End If
             ' Closes the IN subquery. Rows follow vchno, then date.
             SubQueryOne = SubQueryOne & " ) order by vchno,dated"
