@@ -392,6 +392,7 @@ Partial Public Class MixReport
         Dim RsParmDet22 As ADODB.Recordset
         Dim RsParmParas2 As ADODB.Recordset
         Dim RsParmParas2a As ADODB.Recordset
+        Dim Para3Val As String
         RsParmDet = New Recordset
         RsMaster1 = New Recordset
         RsParmDetrqty = New Recordset
@@ -470,23 +471,30 @@ Partial Public Class MixReport
                             Sq = "select name as para3 from predefineparameter where ItemGrpCode =" & GrpCode & " and parametersrno=3 order by alias"
 
                         Else
-                            Sq = "select distinct para3 as pname from itemparameterdetails order by para3 "
+                            Sq = "select distinct para3 from itemparameterdetails order by para3 "
                         End If
                         RsParmParas2 = RunSqlQueryReturn(Sq, 1)
                         Do While Not RsParmParas2.EOF
                             OpQty = 0
                             ' Sizes whose name resolves to empty are passed over in both passes,
-                            ' so they neither count toward the total nor get a cell.
+                            ' so they neither count toward the total nor get a quantity.
                             If Len(ms.MasterParameterCode2Name(RsParmParas2.Fields("para3").Value)) <> 0 Then
+                                ' A predefined size is listed by name and stored as its code; any
+                                ' other is listed as stored.
+                                If ItemParaConfig.Predefine1 = 1 Then
+                                    Para3Val = "@#@#@#" & ms.MasterParaName2Code(RsParmParas2.Fields("para3").Value, 3, , GrpCode)
+                                Else
+                                    Para3Val = RsParmParas2.Fields("para3").Value
+                                End If
                                 If Len(SqParmDet) = 0 Then
                                     ' The sum covers only the line whose itemsrno the inner Top 1
                                     ' picks among lines with this voucher, item, para3 and para1.
                                     ' It also counts only positive mainqty, so zero and negative
                                     ' quantities never add in.
-                                    itemStock = "select sum(mainqty) a1 from Vchitemref where itemsrno in  (select Top 1 itemsrno from Vchitemref where vchcode  = " & RsParmDet.Fields("vchcode").Value & " and itemcode = " & RsMaster1.Fields("code").Value & " and para3 = '" & "@#@#@#" & QuoteSqlText(ms.MasterParaName2Code(RsParmParas2.Fields("para3").Value, 3, , GrpCode)) & "' and Para1 = '" & QuoteSqlText(RsParmParas.Fields("para1").Value) & "' ) and vchcode  = " & RsParmDet.Fields("vchcode").Value & " and itemcode = " & RsMaster1.Fields("code").Value & " and para3 = '" & "@#@#@#" & QuoteSqlText(ms.MasterParaName2Code(RsParmParas2.Fields("para3").Value, 3, , GrpCode)) & "' and Para1 = '" & QuoteSqlText(RsParmParas.Fields("para1").Value) & "' and mainqty > 0  "
+                                    itemStock = "select sum(mainqty) a1 from Vchitemref where itemsrno in  (select Top 1 itemsrno from Vchitemref where vchcode  = " & RsParmDet.Fields("vchcode").Value & " and itemcode = " & RsMaster1.Fields("code").Value & " and para3 = '" & QuoteSqlText(Para3Val) & "' and Para1 = '" & QuoteSqlText(RsParmParas.Fields("para1").Value) & "' ) and vchcode  = " & RsParmDet.Fields("vchcode").Value & " and itemcode = " & RsMaster1.Fields("code").Value & " and para3 = '" & QuoteSqlText(Para3Val) & "' and Para1 = '" & QuoteSqlText(RsParmParas.Fields("para1").Value) & "' and mainqty > 0  "
 
                                 Else
-                                    itemStock = "select sum(mainqty) a1 from Vchitemref where itemsrno in  (select Top 1 itemsrno from Vchitemref where vchcode  = " & RsParmDet.Fields("vchcode").Value & " and itemcode = " & RsMaster1.Fields("code").Value & " and para3 = '" & QuoteSqlText(ms.MasterParaName2Code(RsParmParas2.Fields("para3").Value, 3, , GrpCode)) & "' and Para1 = '" & QuoteSqlText(RsParmParas.Fields("para1").Value) & "' ) and vchcode  = " & RsParmDet.Fields("vchcode").Value & " and itemcode = " & RsMaster1.Fields("code").Value & " and para3 = '" & QuoteSqlText(ms.MasterParaName2Code(RsParmParas2.Fields("para3").Value, 3, , GrpCode)) & "' and Para1 = '" & QuoteSqlText(RsParmParas.Fields("para1").Value) & "' and mainqty > 0   " & SqParmDet & "  "
+                                    itemStock = "select sum(mainqty) a1 from Vchitemref where itemsrno in  (select Top 1 itemsrno from Vchitemref where vchcode  = " & RsParmDet.Fields("vchcode").Value & " and itemcode = " & RsMaster1.Fields("code").Value & " and para3 = '" & QuoteSqlText(Para3Val) & "' and Para1 = '" & QuoteSqlText(RsParmParas.Fields("para1").Value) & "' ) and vchcode  = " & RsParmDet.Fields("vchcode").Value & " and itemcode = " & RsMaster1.Fields("code").Value & " and para3 = '" & QuoteSqlText(Para3Val) & "' and Para1 = '" & QuoteSqlText(RsParmParas.Fields("para1").Value) & "' and mainqty > 0   " & SqParmDet & "  "
                                 End If
 
                                 RsMaster11 = RunSqlQueryReturn(itemStock, 1)
@@ -546,7 +554,7 @@ Partial Public Class MixReport
                             If Len(SqParmDet) = 0 Then
                                 Sq = "select distinct para2 from Vchitemref where vchcode  = " & RsParmDet.Fields("vchcode").Value & " and itemcode = " & RsMaster1.Fields("code").Value & " and Para1 = '" & QuoteSqlText(RsParmParas.Fields("para1").Value) & "' "
                             Else
-                                Sq = "select distinct para2 from Vchitemref where vchcode  = " & RsParmDet.Fields("vchcode").Value & " and itemcode = " & RsMaster1.Fields("code").Value & " and Para1 = '" & QuoteSqlText(RsParmParas.Fields("para1").Value) & "' "
+                                Sq = "select distinct para2 from Vchitemref where vchcode  = " & RsParmDet.Fields("vchcode").Value & " and itemcode = " & RsMaster1.Fields("code").Value & " and Para1 = '" & QuoteSqlText(RsParmParas.Fields("para1").Value) & "' " & SqParmDet & " "
                             End If
                             RsParmParas2a = RunSqlQueryReturn(Sq, 1)
                             ' Only the first para2 returned is shown, even when several exist for
@@ -570,17 +578,22 @@ Partial Public Class MixReport
                                     Sq = "select name as para3 from predefineparameter where ItemGrpCode =" & GrpCode & " and parametersrno=3 order by alias"
 
                                 Else
-                                    Sq = "select distinct para3 as pname from itemparameterdetails order by para3 "
+                                    Sq = "select distinct para3 from itemparameterdetails order by para3 "
                                 End If
                                 RsParmParas2 = RunSqlQueryReturn(Sq, 1)
                                 Do While Not RsParmParas2.EOF
                                     OpQty = 0
                                     If Len(ms.MasterParameterCode2Name(RsParmParas2.Fields("para3").Value)) <> 0 Then
+                                        If ItemParaConfig.Predefine1 = 1 Then
+                                            Para3Val = "@#@#@#" & ms.MasterParaName2Code(RsParmParas2.Fields("para3").Value, 3, , GrpCode)
+                                        Else
+                                            Para3Val = RsParmParas2.Fields("para3").Value
+                                        End If
                                         If Len(SqParmDet) = 0 Then
-                                            itemStock = "select sum(mainqty) a1 from Vchitemref where itemsrno in  (select Top 1 itemsrno from Vchitemref where vchcode  = " & RsParmDet.Fields("vchcode").Value & " and itemcode = " & RsMaster1.Fields("code").Value & " and para3 = '" & "@#@#@#" & QuoteSqlText(ms.MasterParaName2Code(RsParmParas2.Fields("para3").Value, 3, , GrpCode)) & "' and Para1 = '" & QuoteSqlText(RsParmParas.Fields("para1").Value) & "' ) and vchcode  = " & RsParmDet.Fields("vchcode").Value & " and itemcode = " & RsMaster1.Fields("code").Value & " and para3 = '" & "@#@#@#" & QuoteSqlText(ms.MasterParaName2Code(RsParmParas2.Fields("para3").Value, 3, , GrpCode)) & "' and Para1 = '" & QuoteSqlText(RsParmParas.Fields("para1").Value) & "' and mainqty > 0  "
+                                            itemStock = "select sum(mainqty) a1 from Vchitemref where itemsrno in  (select Top 1 itemsrno from Vchitemref where vchcode  = " & RsParmDet.Fields("vchcode").Value & " and itemcode = " & RsMaster1.Fields("code").Value & " and para3 = '" & QuoteSqlText(Para3Val) & "' and Para1 = '" & QuoteSqlText(RsParmParas.Fields("para1").Value) & "' ) and vchcode  = " & RsParmDet.Fields("vchcode").Value & " and itemcode = " & RsMaster1.Fields("code").Value & " and para3 = '" & QuoteSqlText(Para3Val) & "' and Para1 = '" & QuoteSqlText(RsParmParas.Fields("para1").Value) & "' and mainqty > 0  "
 
                                         Else
-                                            itemStock = "select sum(mainqty) a1 from Vchitemref where itemsrno in  (select Top 1 itemsrno from Vchitemref where vchcode  = " & RsParmDet.Fields("vchcode").Value & " and itemcode = " & RsMaster1.Fields("code").Value & " and para3 = '" & QuoteSqlText(RsParmParas2.Fields("para3").Value) & "' and Para1 = '" & QuoteSqlText(RsParmParas.Fields("para1").Value) & "' ) and vchcode  = " & RsParmDet.Fields("vchcode").Value & " and itemcode = " & RsMaster1.Fields("code").Value & " and para3 = '" & QuoteSqlText(RsParmParas2.Fields("para3").Value) & "' and Para1 = '" & QuoteSqlText(RsParmParas.Fields("para1").Value) & "' and mainqty > 0   " & SqParmDet & "  "
+                                            itemStock = "select sum(mainqty) a1 from Vchitemref where itemsrno in  (select Top 1 itemsrno from Vchitemref where vchcode  = " & RsParmDet.Fields("vchcode").Value & " and itemcode = " & RsMaster1.Fields("code").Value & " and para3 = '" & QuoteSqlText(Para3Val) & "' and Para1 = '" & QuoteSqlText(RsParmParas.Fields("para1").Value) & "' ) and vchcode  = " & RsParmDet.Fields("vchcode").Value & " and itemcode = " & RsMaster1.Fields("code").Value & " and para3 = '" & QuoteSqlText(Para3Val) & "' and Para1 = '" & QuoteSqlText(RsParmParas.Fields("para1").Value) & "' and mainqty > 0   " & SqParmDet & "  "
                                         End If
                                         RsMaster11 = RunSqlQueryReturn(itemStock, 1)
                                         If Not IsDBNull(RsMaster11.Fields("a1").Value) Then OpQty = RsMaster11.Fields("a1").Value
@@ -589,8 +602,8 @@ Partial Public Class MixReport
                                         ' Size cells start right after the para1 and para2 cells,
                                         ' at index 6. This follows the header order: four fixed
                                         ' columns, Caption1, Caption2, then the para3 value
-                                        ' columns. A para3 value whose name is empty gets no cell,
-                                        ' and Cnt does not advance.
+                                        ' columns. A para3 value whose name is empty keeps its cell
+                                        ' blank, and Cnt still advances past it.
                                         Lst_Totals(Cnt) = OpQty
                                         ' Column totals live in the caller's Throw_Total_Footer as
                                         ' strings with two decimals. A blank entry starts at 0, so
@@ -602,6 +615,8 @@ Partial Public Class MixReport
 
                                         FcTagSum = FcTagSum + OpQty
 
+                                        Cnt = Cnt + 1
+                                    Else
                                         Cnt = Cnt + 1
                                     End If
                                     RsParmParas2.MoveNext()
