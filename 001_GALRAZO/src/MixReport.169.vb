@@ -442,6 +442,7 @@ Partial Public Class MixReport
             ContractPRQty = 0
             DataExistFlag = False
             Do While (RsJournalCut.EOF = False)
+                System.Windows.Forms.Application.DoEvents()
 
                 ' The loop exits on its first record unless the caller has set reportAbort to
                 ' False before calling, because this method sets it to True at the end of every
@@ -614,6 +615,13 @@ Partial Public Class MixReport
                                 End If
 
 
+                                If udtCurConfigParaCode.SrNo <> 3 Then
+                                    ' The other layouts head only the design no (column 4), and
+                                    ' layout 1 not even that; the total goes under "Total Qty.".
+                                    stritem(4) = If(udtCurConfigParaCode.SrNo = 1, "", stritem(5))
+                                    stritem(5) = ""
+                                    ColIndex = MastList.Columns.Count - 1
+                                End If
                                 ' For SrNo 3 the total lands at index 6 + N, which lines up with
                                 ' the "Total Qty." column added last.
                                 stritem(ColIndex) = ProcessTotal
