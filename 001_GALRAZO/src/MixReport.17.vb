@@ -216,10 +216,14 @@ Partial Public Class MixReport
                     query = query & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as aunit "
                 End If
                 If objCompanySetting.SubUnit = True Then
-                    query = query & " (select sum(mainqty) from vchitemref as ip where ip.vchtype=0 and ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & Qur & " and ip.v6=1)as mopqty,"
-                    query = query & " (select sum(mainqty) from vchitemref as ip where ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5 and ip.vchtype<>0   and ip.method=1" & Qur & " and ip.v6=1) as mqty1,"
-                    query = query & " 0 as recmqty1, 0 as mclqty,"
-                    query = query & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as munit, "
+                    If objCompanySetting.AltUnit = True Then
+                        query = query & ", "
+                    Else
+                        query = query & " (select sum(mainqty) from vchitemref as ip where ip.vchtype=0 and ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & Qur & " and ip.v6=1)as mopqty,"
+                        query = query & " (select sum(mainqty) from vchitemref as ip where ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5 and ip.vchtype<>0   and ip.method=1" & Qur & " and ip.v6=1) as mqty1,"
+                        query = query & " 0 as recmqty1, 0 as mclqty,"
+                        query = query & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as munit, "
+                    End If
                     query = query & "(select sum(subqty) from vchitemref as ip where ip.vchtype=0 and ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5 " & Qur & " and ip.v6=1)as sopqty,"
                     query = query & " (select sum(subqty) from vchitemref as ip where ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5 and ip.vchtype<>0   and ip.method=1" & Qur & " and ip.v6=1) as sqty1,"
                     query = query & " 0 as recsqty1, 0 as sclqty,"
@@ -260,7 +264,7 @@ Partial Public Class MixReport
             query = query & " and itemcode = " & objMasterService.MasterName2Code(ReportFilters(0), 6, 0) & ""
             ' The group list names every non-aggregated column selected. Each output row is then
             ' one voucher line (itemsrno) of one parameter combination.
-            query = query & " group by itemcode,para1,para2,para3,para4,para5,vchcode,vchno,refno,refcode,method,vchtype,duedate,v4,v5,t1,v6,dated,bincode,itemsrno,mccode) as v order by dated,vchno,refno,refcode,method,vchcode,itemsrno"
+            query = query & " group by itemcode,para1,para2,para3,para4,para5,vchcode,vchno,refno,refcode,method,vchtype,duedate,v4,v5,t1,v6,dated,bincode,itemsrno,mccode) as v"
             ' Each outer WHERE fixes a different pair of method and v6, so the four blocks are
             ' disjoint. UNION ALL therefore never returns the same voucher line twice, even though
             ' it keeps duplicates.
@@ -293,10 +297,14 @@ Partial Public Class MixReport
                     query = query & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as aunit "
                 End If
                 If objCompanySetting.SubUnit = True Then
-                    query = query & " (select sum(mainqty) from vchitemref as ip where ip.vchtype=0 and ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & Qur & " and ip.v6=2)as mopqty,"
-                    query = query & " (select sum(mainqty) from vchitemref as ip where ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5 and ip.vchtype<>0   and ip.method=1" & Qur & " and ip.v6=2) as mqty1,"
-                    query = query & " 0 as recmqty1, 0 as mclqty,"
-                    query = query & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as munit, "
+                    If objCompanySetting.AltUnit = True Then
+                        query = query & ", "
+                    Else
+                        query = query & " (select sum(mainqty) from vchitemref as ip where ip.vchtype=0 and ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & Qur & " and ip.v6=2)as mopqty,"
+                        query = query & " (select sum(mainqty) from vchitemref as ip where ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5 and ip.vchtype<>0   and ip.method=1" & Qur & " and ip.v6=2) as mqty1,"
+                        query = query & " 0 as recmqty1, 0 as mclqty,"
+                        query = query & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as munit, "
+                    End If
                     query = query & "(select sum(subqty) from vchitemref as ip where ip.vchtype=0 and ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5 " & Qur & " and ip.v6=2)as sopqty,"
                     query = query & " (select sum(subqty) from vchitemref as ip where ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5 and ip.vchtype<>0   and ip.method=1" & Qur & " and ip.v6=2) as sqty1,"
                     query = query & " 0 as recsqty1, 0 as sclqty,"
@@ -328,7 +336,7 @@ Partial Public Class MixReport
             query = query & "  from vchitemref where method=1 and rectype in (" & 41 & ")" & Qur1 & " and v6=2 and v4=" & V4Filter & " and v5=" & V5Filter & " and refcode in(select refcode from vchitemref as v where v.vchno='" & "" & Replace(CStr(ReportFilters(7)), "'", "''") & "" & "'" & " and v.rectype in (" & 41 & ") and v.v6=2 and v.v4=" & V4Filter & " and v.v5=" & V5Filter & " )"
 
             query = query & " and itemcode = " & objMasterService.MasterName2Code(ReportFilters(0), 6, 0) & ""
-            query = query & " group by itemcode,para1,para2,para3,para4,para5,vchcode,vchno,refno,refcode,method,vchtype,duedate,v4,v5,t1,v6,dated,bincode,itemsrno,mccode) as v order by dated,vchno,refno,refcode,method,vchcode,itemsrno"
+            query = query & " group by itemcode,para1,para2,para3,para4,para5,vchcode,vchno,refno,refcode,method,vchtype,duedate,v4,v5,t1,v6,dated,bincode,itemsrno,mccode) as v"
             query = query & " union all "
 
             query = query & " select * from(select dated,vchno,refno,refcode,method,itemsrno,v4,v5,t1,v6,duedate,itemcode,para1,para2,para3,para4,para5,bincode,mccode,vchcode,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select " & NameColumn & " from master1 as m where m.code=vchitemref.mccode) as pname,(select " & NameColumn & " from master1 as m where m.code=vchitemref.itemcode)as Iname,"
@@ -363,10 +371,14 @@ Partial Public Class MixReport
                     query = query & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as aunit "
                 End If
                 If objCompanySetting.SubUnit = True Then
-                    query = query & " 0 as mopqty,0 as mqty1,"
-                    query = query & " (select sum(mainqty) from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5 and ip.vchtype<>0   and ip.method=2 " & Qur & " and ip.v6=1)as recmqty1,"
-                    query = query & " (select sum(mainqty) from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & Qur & " and ip.v6=1) as mclqty,"
-                    query = query & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as munit, "
+                    If objCompanySetting.AltUnit = True Then
+                        query = query & ", "
+                    Else
+                        query = query & " 0 as mopqty,0 as mqty1,"
+                        query = query & " (select sum(mainqty) from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5 and ip.vchtype<>0   and ip.method=2 " & Qur & " and ip.v6=1)as recmqty1,"
+                        query = query & " (select sum(mainqty) from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & Qur & " and ip.v6=1) as mclqty,"
+                        query = query & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as munit, "
+                    End If
                     query = query & "0 as sopqty,0 as sqty1,"
                     query = query & " (select sum(subqty) from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5 and ip.vchtype<>0   and ip.method=2 " & Qur & " and ip.v6=1)as recsqty1,"
                     query = query & " (select sum(subqty) from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & Qur & " and ip.v6=1) as sclqty,"
@@ -399,7 +411,7 @@ Partial Public Class MixReport
 
             query = query & " and itemcode = " & objMasterService.MasterName2Code(ReportFilters(0), 6, 0) & ""
 
-            query = query & " group by itemcode,para1,para2,para3,para4,para5,vchcode,vchno,refno,refcode,method,vchtype,duedate,v4,v5,t1,v6,dated,bincode,itemsrno,mccode) as v order by dated,vchno,refno,refcode,method,vchcode,itemsrno"
+            query = query & " group by itemcode,para1,para2,para3,para4,para5,vchcode,vchno,refno,refcode,method,vchtype,duedate,v4,v5,t1,v6,dated,bincode,itemsrno,mccode) as v"
             query = query & " union all "
 
             query = query & " select * from(select dated,vchno,refno,refcode,method,itemsrno,v4,v5,t1,v6,duedate,itemcode,para1,para2,para3,para4,para5,bincode,mccode,vchcode,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select " & NameColumn & " from master1 as m where m.code=vchitemref.mccode) as pname,(select " & NameColumn & " from master1 as m where m.code=vchitemref.itemcode)as Iname,"
@@ -429,10 +441,14 @@ Partial Public Class MixReport
                     query = query & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as aunit "
                 End If
                 If objCompanySetting.SubUnit = True Then
-                    query = query & " 0 as mopqty,0 as mqty1,"
-                    query = query & " (select sum(mainqty) from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5 and ip.vchtype<>0   and ip.method=2 " & Qur & " and ip.v6=2)as recmqty1,"
-                    query = query & " (select sum(mainqty) from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & Qur & " and ip.v6=2) as mclqty,"
-                    query = query & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as munit, "
+                    If objCompanySetting.AltUnit = True Then
+                        query = query & ", "
+                    Else
+                        query = query & " 0 as mopqty,0 as mqty1,"
+                        query = query & " (select sum(mainqty) from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5 and ip.vchtype<>0   and ip.method=2 " & Qur & " and ip.v6=2)as recmqty1,"
+                        query = query & " (select sum(mainqty) from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & Qur & " and ip.v6=2) as mclqty,"
+                        query = query & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as munit, "
+                    End If
                     query = query & "0 as sopqty,0 as sqty1,"
                     query = query & " (select sum(subqty) from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5 and ip.vchtype<>0   and ip.method=2 " & Qur & " and ip.v6=2)as recsqty1,"
                     query = query & " (select sum(subqty) from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & Qur & " and ip.v6=2) as sclqty,"
@@ -543,13 +559,13 @@ Partial Public Class MixReport
                 End If
                 ApparelQty = 0
                 If ReportFilters(5) = "All" Or ReportFilters(5) = "Both" Then
-                    If IsDBNull(PVrs2.Fields("mclqty").Value) = False Then
+                    If IsDBNull(PVrs2.Fields("mclqty").Value) = True Then
                         ApparelQty = 0
                     Else
                         ApparelQty = PVrs2.Fields("mclqty").Value
                     End If
                 Else
-                    If IsDBNull(PVrs2.Fields("clqty").Value) = False Then
+                    If IsDBNull(PVrs2.Fields("clqty").Value) = True Then
                         ApparelQty = 0
                     Else
                         ApparelQty = PVrs2.Fields("clqty").Value
@@ -959,7 +975,7 @@ Partial Public Class MixReport
                         End If
                     End If
                 Else
-                    If IsDBNull((ApparelQty1)) = False Then
+                    If IsDBNull(PVrs2.Fields("qty1").Value) = False Then
                         Throw_Total(q) = PVrs2.Fields("unit").Value
                         q = q + 1
                         ' In the single-unit modes a zero quantity is shown as an empty cell and
