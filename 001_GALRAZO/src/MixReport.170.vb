@@ -232,13 +232,13 @@ Partial Public Class MixReport
                 Else
                     sub_FieldsList(1) = Format(MyRecordSet.Fields("Dated").Value, "dd-MM-yyyy")
                 End If
-                sub_FieldsList(2) = CStr(MyRecordSet.Fields("PurcBillNO").Value) ' Inv NO
+                If Not IsDBNull(MyRecordSet.Fields("PurcBillNO").Value) Then sub_FieldsList(2) = CStr(MyRecordSet.Fields("PurcBillNO").Value) ' Inv NO
                 If AppGlobals.Comp_CompanyDateType = ModGlobal.CalendarDateType Then
                     sub_FieldsList(3) = ModGlobal.CalendarDate(CDate(MyRecordSet.Fields("PurcBillDate").Value)) ' Inv DATE
                 Else
                     sub_FieldsList(3) = Format(MyRecordSet.Fields("PurcBillDate").Value, "dd-MM-yyyy")
                 End If
-                sub_FieldsList(4) = CStr(MyRecordSet.Fields("AGstNO").Value) ' GST NNO
+                If Not IsDBNull(MyRecordSet.Fields("AGstNO").Value) Then sub_FieldsList(4) = CStr(MyRecordSet.Fields("AGstNO").Value) ' GST NNO
                 sub_FieldsList(5) = ModServices.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V1").Value)
                 ' The ledger named by V3 must match one of these texts exactly to get a column.
                 ' Only one of columns 6 to 13 and 17 to 24 can receive GINAMT for a voucher. A
