@@ -142,6 +142,7 @@ Partial Public Class MixReport
             RSPL = QuerySvc.RunSqlQueryReturn(pb, 1)
             ReportRowNo = 1
             Do While Not RSPL.EOF
+                Application.DoEvents()
                 ' Checked once per row, so an abort stops after the current row, not in the middle
                 ' of one.
                 If GlobalVars.reportAbort = True Then
@@ -279,7 +280,7 @@ Partial Public Class MixReport
                     If CDbl(ST1(18)) > 0 Then
                         ST1(19) = FormatNumber(GPValue / SaleAmount * 100, 2)
                     Else
-                        ST1(19) = FormatNumber(GPValue / SaleAmount * -100, 2)
+                        ST1(19) = FormatNumber(GPValue / SaleAmount * 100, 2)
                     End If
                 Else
                     ST1(19) = " "
