@@ -431,10 +431,12 @@ Partial Public Class MixReport
 
                 Tpm.MoveNext()
             Loop
+            Tpm.Close()
 
             Rsmin.MoveNext()
 
         Loop
+        Rsmin.Close()
 
         ' Completion leaves the same flags and progress-bar state as the early exit at the top.
         GlobalVar.tmpentercnt = True
