@@ -209,7 +209,7 @@ Partial Public Class MixReport
             End If
 
             If AltVar = True Then
-                MyEntries(j) = rs.Fields("AltUnit").Value
+                MyEntries(j) = If(IsDBNull(rs.Fields("AltUnit").Value), "", rs.Fields("AltUnit").Value)
                 j += 1
                 tmpAltQty = rs.Fields("AltQty").Value
                 If rs.Fields("v6").Value = 1 Then
@@ -234,7 +234,7 @@ Partial Public Class MixReport
             End If
 
             If SubVar = True Then
-                MyEntries(j) = rs.Fields("SubUnit").Value
+                MyEntries(j) = If(IsDBNull(rs.Fields("SubUnit").Value), "", rs.Fields("SubUnit").Value)
                 j += 1
                 tmpSubQty = rs.Fields("SubQty").Value
                 If rs.Fields("v6").Value = 1 Then
@@ -308,21 +308,22 @@ Partial Public Class MixReport
                     If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = CStr(0)
                     Throw_Total_Footer(j) = Format(CDbl(Throw_Total_Footer(j)) + CDbl(rs1.Fields("mainqty").Value * -1), "0.00")
                     j += 1
-                    ' Pending is the generating quantity plus this row's own quantity, not a
-                    ' running balance over earlier consuming rows. E.g. generated 100 with
-                    ' consuming rows of -30 and -20 shows pending 70.00 and then 80.00.
-                    MyEntries(j) = Format(tmpMainQty + CDbl(rs1.Fields("mainqty").Value), "0.00")
+                    ' Pending is a running balance: the generating quantity plus this and the
+                    ' earlier consuming rows' quantities. E.g. generated 100 with
+                    ' consuming rows of -30 and -20 shows pending 70.00 and then 50.00.
+                    tmpMainQty = tmpMainQty + CDbl(rs1.Fields("mainqty").Value)
+                    MyEntries(j) = Format(tmpMainQty, "0.00")
                     If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = CStr(0)
                     ' The footer adds each consuming row's pending value, so with several
                     ' consuming rows the same generating quantity is counted once per row.
-                    Throw_Total_Footer(j) = Format(CDbl(Throw_Total_Footer(j)) + (tmpMainQty + CDbl(rs1.Fields("mainqty").Value)), "0.00")
+                    Throw_Total_Footer(j) = Format(CDbl(Throw_Total_Footer(j)) + tmpMainQty, "0.00")
                     j += 1
                 End If
 
                 If AltVar = True Then
                     ' The alternate unit name is read from the generating row; both queries build
                     ' it from the same item code, so the value is the same.
-                    MyEntries(j) = rs.Fields("AltUnit").Value
+                    MyEntries(j) = If(IsDBNull(rs.Fields("AltUnit").Value), "", rs.Fields("AltUnit").Value)
                     j += 1
                     MyEntries(j) = ""
                     j += 1
@@ -332,14 +333,15 @@ Partial Public Class MixReport
                     If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = CStr(0)
                     Throw_Total_Footer(j) = Format(CDbl(Throw_Total_Footer(j)) + CDbl(rs1.Fields("AltQty").Value * -1), "0.00")
                     j += 1
-                    MyEntries(j) = Format(tmpAltQty + CDbl(rs1.Fields("AltQty").Value), "0.00")
+                    tmpAltQty = tmpAltQty + CDbl(rs1.Fields("AltQty").Value)
+                    MyEntries(j) = Format(tmpAltQty, "0.00")
                     If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = CStr(0)
-                    Throw_Total_Footer(j) = Format(CDbl(Throw_Total_Footer(j)) + (tmpAltQty + CDbl(rs1.Fields("AltQty").Value)), "0.00")
+                    Throw_Total_Footer(j) = Format(CDbl(Throw_Total_Footer(j)) + tmpAltQty, "0.00")
                     j += 1
                 End If
 
                 If SubVar = True Then
-                    MyEntries(j) = rs.Fields("SubUnit").Value
+                    MyEntries(j) = If(IsDBNull(rs.Fields("SubUnit").Value), "", rs.Fields("SubUnit").Value)
                     j += 1
                     MyEntries(j) = ""
                     j += 1
@@ -349,9 +351,10 @@ Partial Public Class MixReport
                     If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = CStr(0)
                     Throw_Total_Footer(j) = Format(CDbl(Throw_Total_Footer(j)) + CDbl(rs1.Fields("SubQty").Value * -1), "0.00")
                     j += 1
-                    MyEntries(j) = Format(tmpSubQty + CDbl(rs1.Fields("SubQty").Value), "0.00")
+                    tmpSubQty = tmpSubQty + CDbl(rs1.Fields("SubQty").Value)
+                    MyEntries(j) = Format(tmpSubQty, "0.00")
                     If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = CStr(0)
-                    Throw_Total_Footer(j) = Format(CDbl(Throw_Total_Footer(j)) + (tmpSubQty + CDbl(rs1.Fields("SubQty").Value)), "0.00")
+                    Throw_Total_Footer(j) = Format(CDbl(Throw_Total_Footer(j)) + tmpSubQty, "0.00")
                     j += 1
                 End If
                 mylistitem = New ListViewItem(MyEntries)
@@ -362,8 +365,10 @@ Partial Public Class MixReport
 
                 rs1.MoveNext()
             Loop
+            rs1.Close()
             rs.MoveNext()
         Loop
+        rs.Close()
         ' The same flag state as the early exit is left once all rows are loaded.
         tmpentercnt = True
         reportAbort = True
