@@ -71,12 +71,13 @@ Partial Public Class MixReport
 
 
             LstMaxRow = New ListViewItem(TmpStr)
-            LstMaxRow.Tag = "TrackingNoJobCardJobWorkPedencyProcessDetails;" & Trim(TmpRs.Fields("vchcode").Value) & ";" & Trim(TmpRs.Fields("v4").Value) & ";" & Trim(TmpRs.Fields("t1").Value) & ";"
+            LstMaxRow.Tag = "TrackingNoJobCardJobWorkPedencyProcessDetails;" & Trim(TmpRs.Fields("vchcode").Value) & ";" & If(IsDBNull(TmpRs.Fields("v4").Value), "", Trim(CStr(TmpRs.Fields("v4").Value))) & ";" & Trim(TmpStr(1)) & ";"
             MastList.Items.Add(LstMaxRow)
 
             TmpRs.MoveNext()
 
         End While
+        TmpRs.Close()
 
 
 nextStage:
@@ -321,6 +322,7 @@ nextStage:
             TmpRs.MoveNext()
 
         End While
+        TmpRs.Close()
 
 
 nextStage:
