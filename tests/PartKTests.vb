@@ -301,7 +301,7 @@ Public Class PartKTests
         Assert.Equal("Account|Cash Out", Columns(L))
         Assert.Equal({"Shyam and Sons|400.00"}, Rows(L))
         L = Run("loadCashFlowLedger", 0, "Gita Stores", 1, F, 2, #7/1/2024#, 3, "INFLOW")
-        Assert.Equal({"23-06-2024|R/2||Gita Stores|1,000.00"}, Rows(L))
+        Assert.Equal({"23-06-2024||R/2|Gita Stores|1,000.00"}, Rows(L))
         Assert.Empty(Rows(Run("loadCashFlowLedger", 0, "Gita Stores", 1, #7/1/2024#, 2, #7/31/2024#, 3, "INFLOW")))
     End Sub
 

@@ -224,9 +224,9 @@ Partial Public Class MixReport
                     SubItem(i) = Format(Rs3.Fields("dated").Value, "dd-MM-yyyy")
                 End If
                 i = i + 1
-                SubItem(i) = Rs3.Fields("vchno").Value
-                i = i + 1
                 SubItem(i) = MasterClient.Vchtype2ShortName(CLng(Rs3.Fields("vchtype").Value))
+                i = i + 1
+                SubItem(i) = Rs3.Fields("vchno").Value
                 i = i + 1
                 SubItem(i) = Rs3.Fields("accname").Value
                 i = i + 1
