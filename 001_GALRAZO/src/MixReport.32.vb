@@ -95,11 +95,11 @@ Partial Public Class MixReport
                 End If
             Else
                 If AppGlobals.Comp_CompanyDateType = Gu_EnglishDate Then
-                    Lbl_Header5.Text = "Vch No. From : " & DisplayDate(CDate(ReportFilters(8))) _
-                                       & " To : " & DisplayDate(CDate(ReportFilters(10)))
+                    Lbl_Header5.Text = "Vch No. From : " & CStr(ReportFilters(8)) _
+                                       & " To : " & CStr(ReportFilters(10))
                 Else
-                    Lbl_Header5.Text = "Vch No. From : " & Format(CDate(ReportFilters(8)), "dd-MM-yyyy") _
-                                       & " To : " & Format(CDate(ReportFilters(10)), "dd-MM-yyyy")
+                    Lbl_Header5.Text = "Vch No. From : " & CStr(ReportFilters(8)) _
+                                       & " To : " & CStr(ReportFilters(10))
                 End If
             End If
 
