@@ -89,9 +89,9 @@ Partial Public Class MixReport
                 End If
             Else
                 If GlobalVars.Comp_CompanyDateType = Calender Then
-                    Lbl_Header5.Text = "Vch No. From : " & str_Date(ReportFilters.Item(8)) & " To : " & str_Date(ReportFilters.Item(10))
+                    Lbl_Header5.Text = "Vch No. From : " & ReportFilters.Item(8) & " To : " & ReportFilters.Item(10)
                 Else
-                    Lbl_Header5.Text = "Vch No. From : " & Format(CDate(ReportFilters.Item(8)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(10)), "dd-MM-yyyy")
+                    Lbl_Header5.Text = "Vch No. From : " & ReportFilters.Item(8) & " To : " & ReportFilters.Item(10)
                 End If
             End If
             ':end header
@@ -196,11 +196,11 @@ Partial Public Class MixReport
                 col = 2
 
                 If ReportFilters.Item(14) = "Y" Then
-                    Row(col) = rs.Fields("nname").Value
+                    Row(col) = rs.Fields("nname").Value & ""
                     col = col + 1
-                    Row(col) = rs.Fields("Alias_name").Value
+                    Row(col) = rs.Fields("Alias_name").Value & ""
                     col = col + 1
-                    Row(col) = rs.Fields("unit").Value
+                    Row(col) = rs.Fields("unit").Value & ""
                     col = col + 1
                     Row(col) = Format_Num(rs.Fields("qty").Value, 2)
                     ' A blank footer slot is seeded with 0 first, because adding a number to an
@@ -210,12 +210,12 @@ Partial Public Class MixReport
 
                     col = col + 1
                     ' Price is worked out per row as amount over quantity, e.g. 250 / 4 gives
-                    ' 62.50, so the quantity field chosen above must be non-zero for every row.
-                    Row(col) = Format_Num(rs.Fields("amt").Value / rs.Fields("qty").Value, 2)
+                    ' 62.50; a row whose chosen quantity is zero is left without a price.
+                    If CDbl(rs.Fields("qty").Value) <> 0 Then Row(col) = Format_Num(rs.Fields("amt").Value / rs.Fields("qty").Value, 2)
                     If Len(Trim(Throw_Total_Footer(col))) = 0 Then Throw_Total_Footer(col) = 0
                     ' The Price footer adds up the row prices rather than averaging them, so rows
                     ' priced 62.50 and 40.00 total 102.50.
-                    Throw_Total_Footer(col) = Format_Num(Throw_Total_Footer(col) + rs.Fields("amt").Value / rs.Fields("qty").Value, 2)
+                    If CDbl(rs.Fields("qty").Value) <> 0 Then Throw_Total_Footer(col) = Format_Num(Throw_Total_Footer(col) + rs.Fields("amt").Value / rs.Fields("qty").Value, 2)
                     col = col + 1
                 End If
                 Row(col) = Format_Num(rs.Fields("amt").Value, 2)
@@ -288,7 +288,7 @@ Partial Public Class MixReport
             sql = sql & " (select name from master1 where code in (tran1.v1)) as partyName,"
             ' Only the first item line (top 1) supplies the voucher's item name.
             sql = sql & " (select name from master1 where code in (Select top 1 mastercode1 from tran2 as t where t.trantype=1 and t.vchcode=tran1.vchcode)) as itemName ,"
-            sql = sql & " (select name from master1 where code in (Select mastercode2 from tran2 as t where t.trantype=1 and t.vchcode=tran1.vchcode)) as MC,"
+            sql = sql & " (select name from master1 where code in (Select top 1 mastercode2 from tran2 as t where t.trantype=1 and t.vchcode=tran1.vchcode)) as MC,"
             sql = sql & " (select name from master1 where code in (tran1.v2)) as IMC"
             sql = sql & " from tran1 "
             sql = sql & " where vchcode not in(select vchcode from tran1 as t where t.adjrectype in(25,8) and t.vchtype in(2,9)) and vchtype=" & vchtype & " "
@@ -337,7 +337,7 @@ Partial Public Class MixReport
                     Else
                         Row(0) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
                     End If
-                    If Not (IsDBNull(Trim(rs.Fields("vchno").Value))) Then
+                    If Not (IsDBNull(rs.Fields("vchno").Value)) Then
                         Row(1) = Trim(rs.Fields("vchno").Value)
                     Else
                         Row(1) = ""
