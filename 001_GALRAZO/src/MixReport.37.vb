@@ -337,6 +337,7 @@ Partial Public Class MixReport
 ' Every exit ends here: normal completion, a mid-loop abort and a refresh abort all leave
 ' tmpentercnt and reportAbort True and the progress bar hidden.
 statusChk: AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+        If rsList1 IsNot Nothing AndAlso (rsList1.State And ADODB.ObjectStateEnum.adStateOpen) <> 0 Then rsList1.Close()
     End Sub
 
 #End Region
