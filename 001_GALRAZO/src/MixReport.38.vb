@@ -452,6 +452,7 @@ Partial Public Class MixReport
                 End If
                 rsSale.MoveNext()
             End While
+            rsSale.Close()
         End If
         ' Runs on both paths. It marks the run finished and lets the form repaint before
         ' returning.
