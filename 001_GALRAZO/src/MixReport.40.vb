@@ -114,9 +114,9 @@ Partial Public Class MixReport
         End If
 
         If Comp_CompanyDateType = FinYearTypeCY Then
-            Lbl_Header2.Text = "Stock Date : " & _CYCommonDateFormat(CDate(ReportFilters.Item(2)))
+            Lbl_Header3.Text = "Stock Date : " & _CYCommonDateFormat(CDate(ReportFilters.Item(2)))
         Else
-            Lbl_Header2.Text = "Stock Date : " & Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy")
+            Lbl_Header3.Text = "Stock Date : " & Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy")
         End If
 
         If ReportFilters.Item(8) = "ONE" Then
@@ -632,6 +632,7 @@ Partial Public Class MixReport
 
 
         Loop
+        RecItem.Close()
         ' Same end state as the early exit above: the progress bar is hidden and the flags are
         ' set.
         tmpentercnt = True
