@@ -15,6 +15,8 @@ Partial Public Class MixReport
         ReportReload = True
         MastList.Items.Clear() : MastList.Columns.Clear() : MastList.Refresh()
 
+        ' Each view below checks and sets ReportReload itself, so it is cleared for it here.
+        ReportReload = False
         If ReportFilters(3) = "Item Wise" Then
             LoadItemsMissingInPST_ItemWise(LableHading, PrgressBar, MastList, ReportFilters, Throw_Total_Footer, Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, SelectedMaster, RefreshReport, ReportReload)
 
@@ -87,9 +89,9 @@ Partial Public Class MixReport
             End If
 
             If Comp_CompanyDateType = CompanyDateType_AD Then
-                Lbl_Header2.Text = "Stock Date : " & cnadate(CDate(ReportFilters(2)))
+                Lbl_Header3.Text = "Stock Date : " & cnadate(CDate(ReportFilters(2)))
             Else
-                Lbl_Header2.Text = "Stock Date : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
+                Lbl_Header3.Text = "Stock Date : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
             End If
 
             Dim Item_Rs As New Recordset : Dim Item_Str As String
@@ -240,6 +242,7 @@ Partial Public Class MixReport
                 End If
                 Item_Rs.MoveNext()
             End While
+            Item_Rs.Close()
         End If
 
         MastList.EndUpdate() : tmpentercnt = True : reportAbort = True
