@@ -311,6 +311,7 @@ Partial Public Class MixReport
 nexrec:
             MRS1.MoveNext()
         Loop
+        MRS1.Close()
         End If
         ' This runs after both branches. It leaves the abort flag set and hides the progress bar.
         GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
