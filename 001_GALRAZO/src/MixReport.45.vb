@@ -123,7 +123,7 @@ Partial Public Class MixReport
             ' Any party mode other than ONE, GROUP or ALL is rewritten to SELECTED in the caller's
             ' list, so the SQL branch further down matches it.
             ReportFilters(0) = "SELECTED"
-            Lbl_Header2.Text = "Party Selected : " & TempSelectedItem
+            Lbl_Header2.Text = "Party Selected : " & TempSelectedAccount
         End If
 
         If ReportFilters(3) = "ONE" Then
@@ -175,7 +175,7 @@ ElseIf ReportFilters(3) = "SELECTED" Then
         If ReportFilters(3) = "ONE" Then
             ' Quotes in the item name are doubled so the literal stays intact. Either the name or
             ' the alias may match.
-            SQ4 += " and itemcode in (select code from master1 where  mastertype=6  and (name='" & Replace(CStr(ReportFilters(4)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(4)), "'", "''") & "') ) "
+            SQ4 += " and itemcode in (select code from master1 where  mastertype=6  and (name='" & Replace(CStr(ReportFilters(5)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(5)), "'", "''") & "') ) "
         ElseIf ReportFilters(3) = "GROUP" Then
             SQ4 += " and itemcode in (select code from master1 where mastertype=6 and parentgrp in (" & MasterGroupName2Code(CStr(ReportFilters(4))) & "-1)) "
         ElseIf ReportFilters(3) = "ALL" Then
@@ -250,15 +250,15 @@ ElseIf ReportFilters(3) = "SELECTED" Then
             M = M + 1
             StArr(M) = RsTemp2.Fields("refno").Value
             M = M + 1
-            StArr(M) = RsTemp2.Fields("Partyname").Value
+            If IsDBNull(RsTemp2.Fields("Partyname").Value) = False Then StArr(M) = RsTemp2.Fields("Partyname").Value
             M = M + 1
             StArr(M) = RsTemp2.Fields("itemname").Value
             M = M + 1
             If ReportFilters(9) = "Y" Then
-                StArr(M) = RsTemp2.Fields("mcname").Value
+                If IsDBNull(RsTemp2.Fields("mcname").Value) = False Then StArr(M) = RsTemp2.Fields("mcname").Value
                 M = M + 1
             End If
-            StArr(M) = RsTemp2.Fields("binname").Value
+            If IsDBNull(RsTemp2.Fields("binname").Value) = False Then StArr(M) = RsTemp2.Fields("binname").Value
             M = M + 1
             'paramneter
             If ParaDetails.SrNo = 1 Then
@@ -297,7 +297,7 @@ ElseIf ReportFilters(3) = "SELECTED" Then
                 StArr(M) = MasterParameterCode2Name(RsTemp2.Fields("para5").Value)
                 M = M + 1
             End If
-            StArr(M) = RsTemp2.Fields("process").Value
+            If IsDBNull(RsTemp2.Fields("process").Value) = False Then StArr(M) = RsTemp2.Fields("process").Value
             M = M + 1
             StArr(M) = RsTemp2.Fields("bcn").Value
             M = M + 1
