@@ -130,10 +130,12 @@ Partial Public Class MixReport
                 LSet = LSet + 1
             End If
 
-            ' The BOM and process BOM values are always placed in F, even when those columns were
-            ' not added. Extra subitems then have no column to show in.
-            If IsDBNull(Rs2.Fields("Bom").Value) = False Then F(LSet) = Rs2.Fields("Bom").Value
-            LSet = LSet + 1
+            ' The BOM value takes a slot only when its column was added. The process BOM value is
+            ' always placed in F, even when that column was not added. An extra subitem then has no column to show in.
+            If EnableManufactureFeatures = True And MasterDetails.BOM = True Then
+                If IsDBNull(Rs2.Fields("Bom").Value) = False Then F(LSet) = Rs2.Fields("Bom").Value
+                LSet = LSet + 1
+            End If
             If IsDBNull(Rs2.Fields("process_Bom").Value) = False Then F(LSet) = Rs2.Fields("process_Bom").Value
             LSet = LSet + 1
             ' Detail rows below reuse this same Tag, so any line of a card refers back to the same
@@ -151,12 +153,13 @@ Partial Public Class MixReport
 
                     ' GoTo leaves both the detail loop and the outer loop in one step, which Exit
                     ' Do cannot do.
-                    If reportAbort = True Then GoTo EndReport
+                    If reportAbort = True Then RsPartyName.Close() : GoTo EndReport
                     F(0) = "" : F(1) = "" : F(2) = RsPartyName.Fields("Party_name").Value : F(3) = "" : F(4) = "" : F(5) = "" : F(6) = "" : F(7) = "" : F(8) = "" : F(9) = "" : F(10) = ""
                     lst = New ListViewItem(F) : lst.Tag = "OpenJobCard;" & Rs2.Fields("vchcode").Value & ";" : lst.ForeColor = Color.Blue
                     MastList.Items.Add(lst)
                     RsPartyName.MoveNext()
                 Loop
+                RsPartyName.Close()
 
             End If
 
@@ -170,7 +173,7 @@ Partial Public Class MixReport
                 Dim RsPara As New ADODB.Recordset
                 RsPara = Query.RunSqlQueryReturn(S7, 1)
                 Do While Not RsPara.EOF
-                    If reportAbort = True Then GoTo EndReport
+                    If reportAbort = True Then RsPara.Close() : GoTo EndReport
                     F(0) = "" : F(1) = "" : F(2) = ""
 
                     ' Any parameter count other than 1 to 4, including 0, falls through to the
@@ -200,6 +203,7 @@ Partial Public Class MixReport
                     MastList.Items.Add(lst)
                     RsPara.MoveNext()
                 Loop
+                RsPara.Close()
             End If
             Rs2.MoveNext()
 
@@ -208,6 +212,7 @@ Partial Public Class MixReport
 ' hidden either way.
 EndReport:
         tmpentercnt = True : reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+        Rs2.Close()
     End Sub
 
 End Class
