@@ -111,7 +111,7 @@ Partial Public Class MixReport
                     OptHead19 = "Op19"
                     OptHead20 = "Op20"
                 Else
-                    CurrVchSeriesConfig = ClsMain.ObjVchSerCon.LoadVoucherSeriesConfig(ClsMain.ObjMaster.MasterSeriesName2Code(CStr(ReportFilters(5)), 9), "OptionalWindow", 0)
+                    CurrVchSeriesConfig = ClsMain.ObjVchSerCon.LoadVoucherSeriesConfig(ClsMain.ObjMaster.MasterSeriesName2Code(CStr(ReportFilters(6)), 9), "OptionalWindow", 0)
                     ' OptFld = N turns on the first N optional fields, from 1 up to N. Any value
                     ' outside 1 to 20, including 0, leaves them all off, so no optional columns or
                     ' query fields are added.
@@ -562,13 +562,13 @@ Partial Public Class MixReport
                 rowVal(SRCount) = Trim(rsTmp.Fields("vchno").Value)
                 SRCount += 1
                 If ReportFilters(2) = "Y" Then
-                    ' The party and item names are assigned straight from the query. A voucher
+                    ' The party and item names come from the query and a null is shown blank. A voucher
                     ' with no matching master1 name gives a null here.
-                    rowVal(SRCount) = rsTmp.Fields("PartyName").Value
+                    rowVal(SRCount) = If(IsDBNull(rsTmp.Fields("PartyName").Value), "", CStr(rsTmp.Fields("PartyName").Value))
                     SRCount += 1
                 End If
                 If ReportFilters(3) = "Y" Then
-                    rowVal(SRCount) = rsTmp.Fields("ItemName").Value
+                    rowVal(SRCount) = If(IsDBNull(rsTmp.Fields("ItemName").Value), "", CStr(rsTmp.Fields("ItemName").Value))
                     SRCount += 1
                 End If
                 rowVal(SRCount) = utf_Amt(rsTmp.Fields("quantity").Value, ClsMain.CompSettings.QtyDecimal)
@@ -745,6 +745,7 @@ Partial Public Class MixReport
                     rsTmp.MoveNext()
                 End If
             End While
+            rsTmp.Close()
         End If
 
         ' These closing steps run after both the stop path and a completed load. They leave
