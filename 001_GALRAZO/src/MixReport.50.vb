@@ -32,6 +32,7 @@ Partial Public Class MixReport
                 inqry = " and ip.vchtype not in(12,13,26,27,30,31,32,39,5,36) and ip.type<>4 and ip.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(" & 25 & "," & 8 & ") and t.vchtype in(" & 9 & "," & 2 & ")) "
                 outqry = " and vchtype not in(12,13,26,27,30,31,32,39,5,36) and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(" & 25 & "," & 8 & ") and t.vchtype in(" & 9 & "," & 2 & ")) "
             End If
+            inqry += " and ip.dated >= " & gCFDate(CDate(ReportFilters(6)), 0, False) & " and ip.dated <= " & gCFDate(CDate(ReportFilters(7)), 0, False) & " "
             If ReportFilters(0) = "ALL" Or ReportFilters(0) = "GROUP" Or ReportFilters(0) = "SELECTED" Or ReportFilters(0) = "CATEGORY" Then
                 MastList.Columns.Add("Party Details", 330, HorizontalAlignment.Left)
                 If ReportFilters(9) = "Y" Then
@@ -551,14 +552,14 @@ Partial Public Class MixReport
                             End If
 
                             If IsDBNull(rsDetail.Fields("astqty1").Value) = False Then
-                                ItemDetail(colno) = gFormatNumber((rsDetail.Fields("astqty1").Value * (-1)), gCurrencyInfo.CurrencyDecimalPlace)
+                                ItemDetail(colno) = gFormatNumber((rsDetail.Fields("astqty1").Value * (-1)), gCompInfo.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                                Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("astqty1").Value * (-1)), gCurrencyInfo.CurrencyDecimalPlace)
+                                Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("astqty1").Value * (-1)), gCompInfo.QtyDecimal)
                                 colno = colno + 1
                                 If IsDBNull(rsDetail.Fields("asqty1").Value) = False Then
-                                    ItemDetail(colno) = gFormatNumber((rsDetail.Fields("asqty1").Value * (-1)), gCurrencyInfo.CurrencyDecimalPlace)
+                                    ItemDetail(colno) = gFormatNumber((rsDetail.Fields("asqty1").Value * (-1)), gCompInfo.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("asqty1").Value * (-1)), gCurrencyInfo.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("asqty1").Value * (-1)), gCompInfo.QtyDecimal)
                                     colno = colno + 1
                                 Else
                                     ItemDetail(colno) = ""
@@ -1299,6 +1300,7 @@ Partial Public Class MixReport
                 lastpartyc = rsDetail.Fields("v150").Value
                 rsDetail.MoveNext()
             Loop
+            rsDetail.Close()
         End If
 
         Throw_Total_Footer = btnPrintStatus(MastList, Throw_Total_Footer)
