@@ -205,7 +205,7 @@ Partial Public Class MixReport
                             End If
                             str(4) = VoucherHelper.Vchtype2ShortName(rsmast.Fields("tranmasttype").Value)
                             str(5) = RsTran.Fields("series").Value
-                            If IsDBNull(Trim(rsmast.Fields("vchno").Value)) Then
+                            If IsDBNull(rsmast.Fields("vchno").Value) Then
                                 str(6) = ""
                             Else
                                 str(6) = Trim(rsmast.Fields("vchno").Value)
@@ -271,7 +271,7 @@ Partial Public Class MixReport
                                 End If
                                 str(4) = VoucherHelper.Vchtype2ShortName(rsmast.Fields("tranmasttype").Value)
                                 str(5) = RsTran.Fields("series").Value
-                                If IsDBNull(Trim(rsmast.Fields("vchno").Value)) Then
+                                If IsDBNull(rsmast.Fields("vchno").Value) Then
                                     str(6) = ""
                                 Else
                                     str(6) = Trim(rsmast.Fields("vchno").Value)
@@ -370,7 +370,7 @@ Partial Public Class MixReport
                     End If
                     str(4) = VoucherHelper.Vchtype2ShortName(rsmast.Fields("tranmasttype").Value)
                     str(5) = ""
-                    If IsDBNull(Trim(rsmast.Fields("vchno").Value)) Then
+                    If IsDBNull(rsmast.Fields("vchno").Value) Then
                         str(6) = ""
                     Else
                         str(6) = Trim(rsmast.Fields("vchno").Value)
