@@ -133,6 +133,7 @@ Dim ICnt As Long
             Filtertrue = False
 
             While Rs2.EOF = False
+                Application.DoEvents()
                 If reportAbort = True Then
                     Exit While
                 End If
@@ -147,28 +148,30 @@ Dim ICnt As Long
                     Col(i) = ""
                 Next
                 ' Reset per row; only the "Mis Matched" branch accumulates into it.
-                Dim tmpAmount = 0.0
+                Dim tmpAmount As Decimal = 0
                 If ReportFilters(4) = "All" Then
                     Filtertrue = True
                 ElseIf ReportFilters(4) = "Settled" Then
                     Filtertrue = False
-                    If Rs2.Fields("CashAmount").Value > 0 And Filtertrue = False Then Filtertrue = True
-                    If Rs2.Fields("Card1Amount").Value > 0 And Filtertrue = False Then Filtertrue = True
-                    If Rs2.Fields("Card2Amount").Value > 0 And Filtertrue = False Then Filtertrue = True
-                    If Rs2.Fields("Card3Amount").Value > 0 And Filtertrue = False Then Filtertrue = True
-                    If Rs2.Fields("Card4Amount").Value > 0 And Filtertrue = False Then Filtertrue = True
-                    If Rs2.Fields("Card5Amount").Value > 0 And Filtertrue = False Then Filtertrue = True
-                    If Rs2.Fields("Card6Amount").Value > 0 And Filtertrue = False Then Filtertrue = True
-                    If Rs2.Fields("Card7Amount").Value > 0 And Filtertrue = False Then Filtertrue = True
-                    If Rs2.Fields("Card8Amount").Value > 0 And Filtertrue = False Then Filtertrue = True
-                    If Rs2.Fields("Card9Amount").Value > 0 And Filtertrue = False Then Filtertrue = True
-                    If Rs2.Fields("Card10Amount").Value > 0 And Filtertrue = False Then Filtertrue = True
+                    If SettlementFieldAmount(Rs2.Fields("CashAmount").Value) > 0 And Filtertrue = False Then Filtertrue = True
+                    If SettlementFieldAmount(Rs2.Fields("Card1Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
+                    If SettlementFieldAmount(Rs2.Fields("Card2Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
+                    If SettlementFieldAmount(Rs2.Fields("Card3Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
+                    If SettlementFieldAmount(Rs2.Fields("Card4Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
+                    If SettlementFieldAmount(Rs2.Fields("Card5Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
+                    If SettlementFieldAmount(Rs2.Fields("Card6Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
+                    If SettlementFieldAmount(Rs2.Fields("Card7Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
+                    If SettlementFieldAmount(Rs2.Fields("Card8Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
+                    If SettlementFieldAmount(Rs2.Fields("Card9Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
+                    If SettlementFieldAmount(Rs2.Fields("Card10Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
+                    If SettlementFieldAmount(Rs2.Fields("ChequeAmount").Value) > 0 And Filtertrue = False Then Filtertrue = True
+                    If SettlementFieldAmount(Rs2.Fields("PartyAmount").Value) > 0 And Filtertrue = False Then Filtertrue = True
                 ElseIf ReportFilters(4) = "Un Settled" Then
                     Filtertrue = False
-                    If Rs2.Fields("CashAmount").Value = 0 And Rs2.Fields("Card1Amount").Value = 0 And Rs2.Fields("Card2Amount").Value = 0 And Rs2.Fields("Card3Amount").Value = 0 And Rs2.Fields("Card4Amount").Value = 0 And Rs2.Fields("Card5Amount").Value = 0 And Rs2.Fields("Card6Amount").Value = 0 And Rs2.Fields("Card7Amount").Value = 0 And Rs2.Fields("Card8Amount").Value = 0 And Rs2.Fields("Card9Amount").Value = 0 And Rs2.Fields("Card10Amount").Value = 0 Then Filtertrue = True
+                    If SettlementFieldAmount(Rs2.Fields("CashAmount").Value) = 0 And SettlementFieldAmount(Rs2.Fields("Card1Amount").Value) = 0 And SettlementFieldAmount(Rs2.Fields("Card2Amount").Value) = 0 And SettlementFieldAmount(Rs2.Fields("Card3Amount").Value) = 0 And SettlementFieldAmount(Rs2.Fields("Card4Amount").Value) = 0 And SettlementFieldAmount(Rs2.Fields("Card5Amount").Value) = 0 And SettlementFieldAmount(Rs2.Fields("Card6Amount").Value) = 0 And SettlementFieldAmount(Rs2.Fields("Card7Amount").Value) = 0 And SettlementFieldAmount(Rs2.Fields("Card8Amount").Value) = 0 And SettlementFieldAmount(Rs2.Fields("Card9Amount").Value) = 0 And SettlementFieldAmount(Rs2.Fields("Card10Amount").Value) = 0 And SettlementFieldAmount(Rs2.Fields("ChequeAmount").Value) = 0 And SettlementFieldAmount(Rs2.Fields("PartyAmount").Value) = 0 Then Filtertrue = True
                 ElseIf ReportFilters(4) = "Mis Matched" Then
                     ' Holds the voucher's total from the amount field, not the PartyAmount column.
-                    Dim PartyAmount = 0.0
+                    Dim PartyAmount As Decimal = 0
                     Filtertrue = False
                     If IsDBNull(Rs2.Fields("amount").Value) = False Then PartyAmount = Rs2.Fields("amount").Value
                     ' Assigns rather than adds because cash is the first term and tmpAmount starts
@@ -186,7 +189,7 @@ Dim ICnt As Long
                     If IsDBNull(Rs2.Fields("Card10Amount").Value) = False Then tmpAmount = tmpAmount + Rs2.Fields("Card10Amount").Value
                     If IsDBNull(Rs2.Fields("ChequeAmount").Value) = False Then tmpAmount = tmpAmount + Rs2.Fields("ChequeAmount").Value
                     If IsDBNull(Rs2.Fields("PartyAmount").Value) = False Then tmpAmount = tmpAmount + Rs2.Fields("PartyAmount").Value
-                    ' Exact floating-point comparison, so parts that differ from the total only in
+                    ' Exact decimal comparison, so parts that differ from the total only in
                     ' later decimals still count as mismatched.
                     If PartyAmount <> tmpAmount Then Filtertrue = True
                 End If
@@ -222,6 +225,7 @@ Dim ICnt As Long
                 Rs2.MoveNext()
 
             End While
+            Rs2.Close()
         End If
         ' Reached after either branch, so the bar is hidden and both flags are set whether the
         ' load finished, stopped early or was only a break request.
@@ -231,5 +235,10 @@ Dim ICnt As Long
         Application.DoEvents()
 
     End Sub
+
+    Private Function SettlementFieldAmount(ByVal FieldValue As Object) As Double
+        If IsDBNull(FieldValue) Then Return 0
+        Return CDbl(FieldValue)
+    End Function
 
 End Class
