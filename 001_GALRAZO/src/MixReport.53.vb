@@ -278,6 +278,7 @@ Partial Public Class MixReport
 
                     End While
                 End If
+                Detailsalerecord.Close()
 
                 [Throw](0) = ""
                 [Throw](1) = ""
@@ -298,7 +299,7 @@ Partial Public Class MixReport
                     [Throw](j) = MastrBalrec.Fields("Itemname").Value
 
                     j = j + 1
-                    [Throw](j) = MastrBalrec.Fields("unit").Value
+                    If IsDBNull(MastrBalrec.Fields("unit").Value) = False Then [Throw](j) = MastrBalrec.Fields("unit").Value
 
                     j = j + 1
                     If ReportFilters(5) = "Nett Sale" Then
@@ -551,7 +552,7 @@ Partial Public Class MixReport
                         [Throw](j) = MastrBalrec.Fields("Itemname").Value
 
                         j = j + 1
-                        [Throw](j) = MastrBalrec.Fields("unit").Value
+                        If IsDBNull(MastrBalrec.Fields("unit").Value) = False Then [Throw](j) = MastrBalrec.Fields("unit").Value
 
                         j = j + 1
                         If ReportFilters(5) = "Nett Sale" Then
@@ -800,6 +801,22 @@ Partial Public Class MixReport
                 End If
                 MastrBalrec.MoveNext()
             End While
+            MastrBalrec.Close()
+
+            If ReportFilters(8) = "Y" Then
+                Dim avgCol As Integer = 4, qtyCol As Integer = 2
+                If ReportFilters(5) = "Sales And Sales Return" Then
+                    avgCol = 8
+                    qtyCol = 4
+                End If
+                If Len(Trim(Throw_Total_Footer(avgCol))) > 0 Then
+                    If CDbl(Throw_Total_Footer(qtyCol)) <> 0 Then
+                        Throw_Total_Footer(avgCol) = FormatValue(CDbl(Throw_Total_Footer(avgCol - 1)) / CDbl(Throw_Total_Footer(qtyCol)), 2)
+                    Else
+                        Throw_Total_Footer(avgCol) = FormatValue(0, 2)
+                    End If
+                End If
+            End If
         End If
         BusinessLogics.tmpentercnt = True
         BusinessLogics.reportAbort = True
