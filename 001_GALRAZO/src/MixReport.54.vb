@@ -145,9 +145,10 @@ Partial Public Class MixReport
                 End If
             End If
             If ReportFilters(7) = "Y" Then
-                Md_Row_Footer(Colcnt) = RoundDecimalToString(Rs_Set.Fields("Gst").Value, 2)
+                Dim tmpGst As Double = If(IsDBNull(Rs_Set.Fields("Gst").Value), 0, CDbl(Rs_Set.Fields("Gst").Value))
+                Md_Row_Footer(Colcnt) = RoundDecimalToString(tmpGst, 2)
                 If Len(Trim(Throw_Total_Footer(Colcnt))) = 0 Then Throw_Total_Footer(Colcnt) = 0
-                Throw_Total_Footer(Colcnt) = RoundDecimalToString(Throw_Total_Footer(Colcnt) + CDbl(Rs_Set.Fields("Gst").Value), 2)
+                Throw_Total_Footer(Colcnt) = RoundDecimalToString(Throw_Total_Footer(Colcnt) + tmpGst, 2)
             End If
             Odj_lvw = New ListViewItem(Md_Row_Footer)
             ' The Tag carries vchcode;seriescode;vchtype; with a trailing separator, for use when
