@@ -301,8 +301,10 @@ Partial Public Class MixReport
 
                     rs.MoveNext()
                 End While
+                rs.Close()
                 rsitmgrplist.MoveNext()
             End While
+            rsitmgrplist.Close()
             ' The ListViewItem is built from all 14 slots, so unused trailing slots are blanked to
             ' stay empty cells.
             MastItms(0) = "" : MastItms(1) = "" : MastItms(2) = ""
