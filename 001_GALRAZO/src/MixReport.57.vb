@@ -257,6 +257,7 @@ Partial Public Class MixReport
 
                     rstmp.MoveNext()
                 Loop
+                rstmp.Close()
 
 
                 Dim recorddetail(13) As String
@@ -584,6 +585,24 @@ Partial Public Class MixReport
 
                 rsrcdate.MoveNext()
             Loop
+            rsrcdate.Close()
+
+            If ReportFilters(8) = "Y" Then
+                Dim avgcol As Integer = 0
+                Dim qtycol As Integer = 2
+                If ReportFilters(5) = "Sales And Sales Return" Then
+                    avgcol = 8 : qtycol = 4
+                ElseIf ReportFilters(5) = "Nett Sale" Or ReportFilters(5) = "Sales Only" Or ReportFilters(5) = "Sales Return Only" Then
+                    avgcol = 4
+                End If
+                If avgcol > 0 AndAlso Len(Trim(Throw_Total_Footer(avgcol))) > 0 Then
+                    If CDbl(Throw_Total_Footer(qtycol)) = 0 Then
+                        Throw_Total_Footer(avgcol) = FormatDecimal(0, 2)
+                    Else
+                        Throw_Total_Footer(avgcol) = FormatDecimal(CDbl(Throw_Total_Footer(avgcol - 1)) / CDbl(Throw_Total_Footer(qtycol)), 2)
+                    End If
+                End If
+            End If
         End If
 
         tmpentercnt = True
