@@ -480,6 +480,7 @@ Partial Public Class MixReport
 
                     SalesQrytran.MoveNext()
                 Loop
+                SalesQrytran.Close()
 
                 ' Itm is reused across parties. Blanking it keeps cells beyond this layout's last
                 ' column from holding an earlier party's text.
@@ -877,6 +878,7 @@ Partial Public Class MixReport
                 End If
                 SalesQrymast.MoveNext()
             Loop
+            SalesQrymast.Close()
         End If
         ' Both branches end here, so reportAbort is left True after every run. The party loop
         ' tests it before doing anything else, so whatever starts the next run has to clear it, or
