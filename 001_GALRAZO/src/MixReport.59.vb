@@ -252,12 +252,13 @@ Partial Public Class MixReport
                         ' leave the total unchanged in that case.
                         If IsDBNull(rs2.Fields("salevch").Value) = False Then TotSaleBills = TotSaleBills + rs2.Fields("salevch").Value
                         If IsDBNull(rs2.Fields("srtnvch").Value) = False Then TotSrtnBills = TotSrtnBills + rs2.Fields("srtnvch").Value
-                        ' Quantities are added as absolute values per party, while amounts and GST
-                        ' keep their sign. Example: party A nett qty -5 and party B nett qty 3
-                        ' give a group total of 8.
+                        ' Sale and return quantities are added as absolute values per party, while
+                        ' nett quantity, amounts and GST keep their sign; the group's nett quantity
+                        ' is shown as a positive value. Example: party A nett qty -5 and party B
+                        ' nett qty 3 give a group total of 2.
                         If IsDBNull(rs2.Fields("saleqty").Value) = False Then If rs2.Fields("saleqty").Value < 0 Then TotSaleQty = TotSaleQty + (rs2.Fields("saleqty").Value * -1) Else TotSaleQty = TotSaleQty + rs2.Fields("saleqty").Value
                         If IsDBNull(rs2.Fields("srtnqty").Value) = False Then If rs2.Fields("srtnqty").Value < 0 Then TotSrtnQty = TotSrtnQty + (rs2.Fields("srtnqty").Value * -1) Else TotSrtnQty = TotSrtnQty + rs2.Fields("srtnqty").Value
-                        If IsDBNull(rs2.Fields("nettsaleqty").Value) = False Then If rs2.Fields("nettsaleqty").Value < 0 Then TotNettSaleQty = TotNettSaleQty + (rs2.Fields("nettsaleqty").Value * -1) Else TotNettSaleQty = TotNettSaleQty + rs2.Fields("nettsaleqty").Value
+                        If IsDBNull(rs2.Fields("nettsaleqty").Value) = False Then TotNettSaleQty = TotNettSaleQty + rs2.Fields("nettsaleqty").Value
                         If IsDBNull(rs2.Fields("saleamt").Value) = False Then TotSaleAmt = TotSaleAmt + rs2.Fields("saleamt").Value
                         If IsDBNull(rs2.Fields("srtnamt").Value) = False Then TotSrtnAmt = TotSrtnAmt + rs2.Fields("srtnamt").Value
                         If IsDBNull(rs2.Fields("nettsaleamt").Value) = False Then TotNettSaleAmt = TotNettSaleAmt + rs2.Fields("nettsaleamt").Value
@@ -266,9 +267,12 @@ Partial Public Class MixReport
 
                         rs2.MoveNext()
                     End While
+                    rs2.Close()
 
                     rs.MoveNext()
                 End While
+                rs.Close()
+                If TotNettSaleQty < 0 Then TotNettSaleQty = TotNettSaleQty * -1
 
 
                 ' The same array is reused for every group. Clearing it keeps slots past the last
