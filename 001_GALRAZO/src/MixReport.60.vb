@@ -605,6 +605,23 @@ Partial Public Class MixReport
                 End If
                 rsMasteName.MoveNext()
             Loop
+
+            If ReportFilters(14) = "Y" Then
+                Dim qtycol As Integer = 1, avgcol As Integer = 0
+                If ReportFilters(8) = "Y" Then qtycol = 2
+                If ReportFilters(5) = "Sales And Sales Return" Then
+                    qtycol = qtycol + 2 : avgcol = qtycol + 4
+                ElseIf ReportFilters(5) = "Nett Sale" Or ReportFilters(5) = "Sales Only" Or ReportFilters(5) = "Sales Return Only" Then
+                    avgcol = qtycol + 2
+                End If
+                If avgcol > 0 AndAlso Len(Trim(Throw_Total_Footer(avgcol))) > 0 Then
+                    If CDbl(Throw_Total_Footer(qtycol)) = 0 Then
+                        Throw_Total_Footer(avgcol) = FormatDecimal(0, 2)
+                    Else
+                        Throw_Total_Footer(avgcol) = FormatDecimal(CDbl(Throw_Total_Footer(avgcol - 1)) / CDbl(Throw_Total_Footer(qtycol)), 2)
+                    End If
+                End If
+            End If
         End If
         PubVar.tmpentercnt = True
         PubVar.reportAbort = True
