@@ -191,7 +191,7 @@ Partial Public Class MixReport
                 While Not mRs2.EOF
                     ' Aborting jumps to L1 before the current group's row is added or its footers
                     ' updated. The grid and footers then hold only the groups finished earlier.
-                    If AppState.reportAbort = True Then GoTo L1
+                    If AppState.reportAbort = True Then mRs2.Close() : GoTo L1
 
                     PrgressBar.Value = CInt(ProgressCounter / mRs2.RecordCount * 100)
                     ProgressCounter = ProgressCounter + 1
@@ -566,7 +566,7 @@ Partial Public Class MixReport
                     ArrayList(25) = RoundNumber(FinalTotalSum * (-1), 2)
                     If ReportFilters(5) = "Y" Then ArrayList(26) = RoundNumber(AmtSum * (-1), 2)
 
-                    ItemNewRw = New ListViewItem(ArrayList) : ItemNewRw.Tag = "itemSaleTrans;" & MasterSrv.MasterCode2Name(mRs22("code").Value) & ";ALL;" & ";" & ";" & ";" & "ONE;" & ReportFilters(1) & ";" & ";" & "" & ";" & "NAME" & ";" & "MAIN" & ";" & ReportFilters(5) & ";" & "" & ";" & ReportFilters(6) & ";"
+                    ItemNewRw = New ListViewItem(If(ReportFilters(5) = "Y", ArrayList, QtyOnlyRow(ArrayList))) : ItemNewRw.Tag = "itemSaleTrans;" & MasterSrv.MasterCode2Name(mRs22("code").Value) & ";ALL;" & ";" & ";" & ";" & "ONE;" & ReportFilters(1) & ";" & ";" & "" & ";" & "NAME" & ";" & "MAIN" & ";" & ReportFilters(5) & ";" & "" & ";" & ReportFilters(6) & ";"
                     For i1 As Integer = 3 To ReportFilters.Count - 1
                         ItemNewRw.Tag = ItemNewRw.Tag & ReportFilters(i1) & ";"
                     Next
@@ -707,9 +707,17 @@ Partial Public Class MixReport
 
             End If
 
+            mRs2.Close()
             mRs22.MoveNext()
         End While
+        If ReportFilters(5) <> "Y" Then
+            Dim QtyFooter As String() = QtyOnlyRow(Throw_Total_Footer)
+            For k As Integer = 1 To 26
+                Throw_Total_Footer(k) = If(k <= 13, QtyFooter(k), "")
+            Next
+        End If
 L1:
+        If mRs22 IsNot Nothing AndAlso mRs22.State <> ADODB.ObjectStateEnum.adStateClosed Then mRs22.Close()
 
         ' Application.DoEvents lets the form repaint after the progress bar is hidden, before
         ' control returns.
@@ -717,5 +725,14 @@ L1:
 
 
     End Sub
+
+    Private Function QtyOnlyRow(ByVal RowValues As String()) As String()
+        Dim QtyRow(13) As String
+        QtyRow(0) = RowValues(0)
+        For k As Integer = 1 To 13
+            QtyRow(k) = RowValues(2 * k - 1)
+        Next
+        Return QtyRow
+    End Function
 
 End Class
