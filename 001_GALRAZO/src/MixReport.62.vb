@@ -84,7 +84,7 @@ Partial Public Class MixReport
         If ReportFilters(0) = "N" Then
             Lbl_Header2.Text = "Group Name : " & ReportFilters(6) & " , All MC "
         Else
-            Lbl_Header2.Text = "All Groups , MC : " & ReportFilters(1)
+            Lbl_Header2.Text = "Group Name : " & ReportFilters(6) & " , MC : " & ReportFilters(1)
         End If
         Lbl_Header5.Text = "Selected"
 
@@ -155,6 +155,7 @@ Partial Public Class MixReport
                     ' Abort is checked once per transaction row. Rows already added stay in the
                     ' list, and the footer keeps its partial totals.
                     If AppGlobals.reportAbort = True Then
+                        RS1.Close()
                         GoTo ExitReport
                     End If
                     ' Progress is measured within the current item's records only, so the bar
@@ -405,6 +406,7 @@ Partial Public Class MixReport
 
                 MastList.Items.Add(Show_ItemGrp)
             End If
+            RS1.Close()
 
             rs.MoveNext()
         Loop
@@ -412,6 +414,9 @@ Partial Public Class MixReport
 ' This point is reached on normal completion, on abort and on a skipped refresh. In every case
 ' both flags are left True and the progress bar is hidden.
 ExitReport:
+        If rs IsNot Nothing AndAlso rs.State = ObjectStateEnum.adStateOpen Then
+            rs.Close()
+        End If
         AppGlobals.tmpentercnt = True
         AppGlobals.reportAbort = True
         PrgressBar.Visible = False
