@@ -20,7 +20,7 @@ Partial Public Class MixReport
         MastList.Columns.Add("Vchtype", 80, HorizontalAlignment.Right) : MastList.Columns.Add("Party Name", 100, HorizontalAlignment.Left)
         MastList.Columns.Add("Qty", 100, HorizontalAlignment.Right) : MastList.Columns.Add("Units", 80, HorizontalAlignment.Left)
         MastList.Columns.Add("Amount", 100, HorizontalAlignment.Right)
-        If ReportFilters.Item(9) = "Y" Then MastList.Columns.Add("Amount", 100, HorizontalAlignment.Right)
+        If ReportFilters.Item(9) = "Y" Then MastList.Columns.Add("GST", 100, HorizontalAlignment.Right)
         MastList.View = View.Details : MastList.GridLines = True : MastList.FullRowSelect = True
         Call FillTmp("SalesPartyGroupWiseStandardDateRange2", MastList)
         Dim tLine(150) As String : Dim lvitem As Windows.Forms.ListViewItem
@@ -179,6 +179,7 @@ Partial Public Class MixReport
             MastList.Items.Add(lvitem)
             d.MoveNext()
         Loop
+        d.Close()
 ExitReport:
         ' Both the early abort and normal completion end here. The progress bar is hidden and
         ' reportAbort is left set.
