@@ -118,9 +118,10 @@ Partial Public Class MixReport
         strsql = "select code from master1 where mastertype=2 and code in(select v150 from tran2 as t where t.trantype=1 and t.vchtype in (9,3)) and parentgrp in (" & gAcMast1.MasterName2Code(ReportFilters(4), 1, 0) & ")"
         PGRS = gdbdefault.RunSqlQueryReturn(strsql, 1)
 
-        ' tmpint is the progress counter. The inner loop resets and reuses it, so the bar tracks
-        ' the records of the current party.
+        ' tmpint is the progress counter of the inner loop, which resets it for each party, so the
+        ' bar tracks the records of the current party. partyCnt counts parties for the outer loop.
         tmpint = 1
+        Dim partyCnt As Integer = 1
         ' RecordCount is also the divisor of the progress value, so it must be known and positive
         ' before the loop runs.
         If PGRS.RecordCount > 0 Then
@@ -129,7 +130,7 @@ Partial Public Class MixReport
                 ' Leaving the outer loop falls through to ExitFor, so the abort cleanup still
                 ' runs.
                 If reportAbort = True Then Exit Do
-                PrgressBar.Value = tmpint / PGRS.RecordCount * 100 : tmpint = tmpint + 1
+                PrgressBar.Value = partyCnt / PGRS.RecordCount * 100 : partyCnt = partyCnt + 1
                 Dim PartySaleTransSQL As String
 
                 ' The month column has no alias in the Acc_Model branch. Reading it later as
@@ -171,7 +172,7 @@ Partial Public Class MixReport
                     Do While Not PartySaleTrans.EOF
                         ' Jumps straight to cleanup, so the partly filled row of the current party
                         ' is never added to the list.
-                        If reportAbort = True Then GoTo ExitFor
+                        If reportAbort = True Then PartySaleTrans.Close() : GoTo ExitFor
                         PrgressBar.Value = tmpint / PartySaleTrans.RecordCount * 100 : tmpint = tmpint + 1
                         ' The first record of a party clears the buffer and the per-party sums.
                         ' Later months of the same party accumulate into the same row.
@@ -508,6 +509,7 @@ Partial Public Class MixReport
                     ' whose query returns no rows adds nothing.
                     MastList.Items.Add(subitem)
                 End If
+                PartySaleTrans.Close()
                 PGRS.MoveNext()
             Loop
         End If
@@ -516,6 +518,7 @@ Partial Public Class MixReport
 ' True and hides the progress bar.
 ExitFor:
         tmpentercnt = True : reportAbort = True
+        If PGRS IsNot Nothing AndAlso PGRS.State = ADODB.ObjectStateEnum.adStateOpen Then PGRS.Close()
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub
