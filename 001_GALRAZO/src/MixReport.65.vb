@@ -187,6 +187,10 @@ Partial Public Class MixReport
                             Sales12 = Sales12 + rstTrans.Fields("amt").Value
                         End If
 
+                        MastID = rstMast.Fields("code").Value
+                        rstTrans.MoveNext()
+                    Loop
+
                         ' Each Throw_Total_Footer index matches the ListView column at the same
                         ' index, and index 0 is the account name. Totals are kept as formatted
                         ' text and read back with CDbl, so FormatAmount output must stay parseable
@@ -278,17 +282,13 @@ Partial Public Class MixReport
                         Lst = New ListViewItem(RowData)
                         ' The Tag is a semicolon-separated string whose fields are identified only
                         ' by position. Adding or removing a field shifts every field after it.
-                        Lst.Tag = "partySaleTrans" & ";" & ObjMasterService.MasterCode2Name(rstTrans.Fields("partycode").Value) & ";" & "ALL" & ";" & ";" & ";" & "ONE" & ";" & ";" & ReportFilters(1) & ";" & getMastName(4, False) & ";" & getMastName(3, False) & ";" & "Y" & ";" & "Y" & ";"
+                        Lst.Tag = "partySaleTrans" & ";" & ObjMasterService.MasterCode2Name(rstMast.Fields("code").Value) & ";" & "ALL" & ";" & ";" & ";" & "ONE" & ";" & ";" & ReportFilters(1) & ";" & getMastName(4, False) & ";" & getMastName(3, False) & ";" & "Y" & ";" & "Y" & ";"
 
-                        MastID = rstMast.Fields("code").Value
                         If MastID = 999999999999999999 Or MastID <> rstMast.Fields("code").Value Then
                             MastList.Items.Add(Lst)
                         End If
 
                         MastList.Items.Add(Lst)
-
-                        rstTrans.MoveNext()
-                    Loop
                 End If
                 rstMast.MoveNext()
             Loop
