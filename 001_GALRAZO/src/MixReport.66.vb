@@ -130,7 +130,7 @@ Partial Public Class MixReport
                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                 Throw_Total_Footer(3) = FormatDecimals(CDbl(Throw_Total_Footer(3)) + CDbl(rs_main.Fields.Item("v145").Value), 2)
 
-                ListItems(4) = rs_main.Fields.Item("unit").Value
+                ListItems(4) = If(IsDBNull(rs_main.Fields.Item("unit").Value), "", CStr(rs_main.Fields.Item("unit").Value))
 
                 ' j is the next column index, because Price and Amount are optional. GST lands in
                 ' column 7 with them and column 5 without. Footer totals use the same index, so
@@ -156,9 +156,10 @@ Partial Public Class MixReport
                     j = j + 1
                 End If
                 If ReportFilters.Item(7) = "Y" Then
-                    ListItems(j) = FormatDecimals(CDbl(rs_main.Fields.Item("Gst").Value), 2)
+                    Dim Gst As Double = If(IsDBNull(rs_main.Fields.Item("Gst").Value), 0, CDbl(rs_main.Fields.Item("Gst").Value))
+                    ListItems(j) = FormatDecimals(Gst, 2)
                     If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
-                    Throw_Total_Footer(j) = FormatDecimals(CDbl(Throw_Total_Footer(j)) + CDbl(rs_main.Fields.Item("Gst").Value), 2)
+                    Throw_Total_Footer(j) = FormatDecimals(CDbl(Throw_Total_Footer(j)) + Gst, 2)
                 End If
                 LvI = New ListViewItem(ListItems)
                 ' The tag is "vchcode;seriescode;vchtype;", with a trailing semicolon.
@@ -166,6 +167,7 @@ Partial Public Class MixReport
                 MastList.Items.Add(LvI)
                 rs_main.MoveNext()
             Loop
+            rs_main.Close()
         End If
         ' This runs after both branches. reportAbort is left True, so any fill loop still running
         ' stops at its next row.
