@@ -1745,9 +1745,11 @@ Partial Public Class MixReport
 
 
                                 If ReportFilters(18) = "Y" Then
-                                    MasterList(V3_H) = RoundToDecimalPlace(TotalPrice / AltQty, CompanyInfo.CurrencyDecimalPlace)
-                                    If Len(Trim(Throw_Total_Footer(V3_H))) = 0 Then Throw_Total_Footer(V3_H) = 0
-                                    Throw_Total_Footer(V3_H) = RoundToDecimalPlace(CDbl(Throw_Total_Footer(V3_H)) + (TotalPrice / AltQty), CompanyInfo.CurrencyDecimalPlace)
+                                    If AltQty <> 0 Then
+                                        MasterList(V3_H) = RoundToDecimalPlace(TotalPrice / AltQty, CompanyInfo.CurrencyDecimalPlace)
+                                        If Len(Trim(Throw_Total_Footer(V3_H))) = 0 Then Throw_Total_Footer(V3_H) = 0
+                                        Throw_Total_Footer(V3_H) = RoundToDecimalPlace(CDbl(Throw_Total_Footer(V3_H)) + (TotalPrice / AltQty), CompanyInfo.CurrencyDecimalPlace)
+                                    End If
                                     V3_H = V3_H + 1
                                     MasterList(V3_H) = RoundToDecimalPlace(TotalPrice, CompanyInfo.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(V3_H))) = 0 Then Throw_Total_Footer(V3_H) = 0
@@ -1798,9 +1800,11 @@ Partial Public Class MixReport
                                 End If
 
                                 If ReportFilters(18) = "Y" Then
-                                    MasterList(V3_H) = RoundToDecimalPlace(TotalPrice / SubQty, CompanyInfo.CurrencyDecimalPlace)
-                                    If Len(Trim(Throw_Total_Footer(V3_H))) = 0 Then Throw_Total_Footer(V3_H) = 0
-                                    Throw_Total_Footer(V3_H) = RoundToDecimalPlace(CDbl(Throw_Total_Footer(V3_H)) + (TotalPrice / SubQty), CompanyInfo.CurrencyDecimalPlace)
+                                    If SubQty <> 0 Then
+                                        MasterList(V3_H) = RoundToDecimalPlace(TotalPrice / SubQty, CompanyInfo.CurrencyDecimalPlace)
+                                        If Len(Trim(Throw_Total_Footer(V3_H))) = 0 Then Throw_Total_Footer(V3_H) = 0
+                                        Throw_Total_Footer(V3_H) = RoundToDecimalPlace(CDbl(Throw_Total_Footer(V3_H)) + (TotalPrice / SubQty), CompanyInfo.CurrencyDecimalPlace)
+                                    End If
                                     V3_H = V3_H + 1
                                     MasterList(V3_H) = RoundToDecimalPlace(TotalPrice, CompanyInfo.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(V3_H))) = 0 Then Throw_Total_Footer(V3_H) = 0
@@ -1825,6 +1829,9 @@ Partial Public Class MixReport
                             If ReportFilters(19) = "Y" Then
                                 V3_H = V3_H + 1
                                 V3_H = V3_H + 1
+                                If InventorySettings.udtInvSaleOrderDet.EnableSaleOrderOpenOrder = True Then
+                                    V3_H = V3_H + 1
+                                End If
                                 If ReportFilters(21) = "Both" Or ReportFilters(21) = "Open Order" Then
                                     V3_H = V3_H + 1
                                 End If
@@ -1910,6 +1917,15 @@ Partial Public Class MixReport
                                 V3_H = V3_H + 1
                             End If
 
+                            If ReportFilters(30) = "Y" Then
+                                TotalLederUseInStock = 0
+                                SqlStr = "select Top 1 BalQty  from TB_StockLedger where mastercode1 = " & RsTemp.Fields("itemcode").Value & " order by date desc"
+                                RsTemp4 = QueryRunner.RunSqlQueryReturn(SqlStr, 1)
+                                If RsTemp4.RecordCount > 0 Then TotalLederUseInStock = RsTemp4.Fields("BalQty").Value
+                                MasterList(V3_H) = RoundToDecimalPlace(TotalLederUseInStock, CompanyInfo.CurrencyDecimalPlace)
+                                V3_H = V3_H + 1
+                            End If
+
                             ' LastVch is updated only when a row is written. A voucher whose
                             ' first row is hidden by the pending filter reloads its optional
                             ' fields on its next row.
@@ -1954,7 +1970,7 @@ Partial Public Class MixReport
 
                                     Do While ADOVchAdjRef1.EOF = False
                                         If GlobalVars.reportAbort = True Then GoTo ReportEnd
-                                        ' Only cells 0 to 30 are cleared here. The cells
+                                        ' Cells 0 to 67 are cleared here. The cells
                                         ' before the adjustment columns get "" one by one
                                         ' below.
                                         MasterList(0) = ""
@@ -1988,6 +2004,9 @@ Partial Public Class MixReport
                                         MasterList(28) = ""
                                         MasterList(29) = ""
                                         MasterList(30) = ""
+                                        For ClearIdx As Integer = 31 To 67
+                                            MasterList(ClearIdx) = ""
+                                        Next
 
                                         ' Walks the same leading and unit columns as the order
                                         ' row, writing blanks, so the adjustment values land
@@ -2277,8 +2296,8 @@ Partial Public Class MixReport
                         End If
 
                     Else
-                        ' Same layout as the pending-only branch above, plus the Effective
-                        ' stock cell, applied to every order line.
+                        ' Same layout as the pending-only branch above, applied to every
+                        ' order line.
                         FirstEnter = False
                         If ReportFilters(24) = "N" Then
                             FirstEnter = True
@@ -2468,9 +2487,9 @@ Partial Public Class MixReport
                                 V3_H = V3_H + 1
                             End If
 
-                            MasterList(V3_H) = RoundToDecimalPlace(PAltQty1, 2)
+                            MasterList(V3_H) = RoundToDecimalPlace(PAltQty1, CompanyInfo.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(V3_H))) = 0 Then Throw_Total_Footer(V3_H) = 0
-                            Throw_Total_Footer(V3_H) = RoundToDecimalPlace(CDbl(Throw_Total_Footer(V3_H)) + (PAltQty1), 2)
+                            Throw_Total_Footer(V3_H) = RoundToDecimalPlace(CDbl(Throw_Total_Footer(V3_H)) + (PAltQty1), CompanyInfo.CurrencyDecimalPlace)
                             V3_H = V3_H + 1
 
                             If TmpCheckpoint8 < 0 Then
@@ -2660,9 +2679,11 @@ Partial Public Class MixReport
                             End If
 
                             If ReportFilters(18) = "Y" Then
-                                MasterList(V3_H) = RoundToDecimalPlace(TotalPrice / AltQty, CompanyInfo.CurrencyDecimalPlace)
-                                If Len(Trim(Throw_Total_Footer(V3_H))) = 0 Then Throw_Total_Footer(V3_H) = 0
-                                Throw_Total_Footer(V3_H) = RoundToDecimalPlace(CDbl(Throw_Total_Footer(V3_H)) + (TotalPrice / AltQty), CompanyInfo.CurrencyDecimalPlace)
+                                If AltQty <> 0 Then
+                                    MasterList(V3_H) = RoundToDecimalPlace(TotalPrice / AltQty, CompanyInfo.CurrencyDecimalPlace)
+                                    If Len(Trim(Throw_Total_Footer(V3_H))) = 0 Then Throw_Total_Footer(V3_H) = 0
+                                    Throw_Total_Footer(V3_H) = RoundToDecimalPlace(CDbl(Throw_Total_Footer(V3_H)) + (TotalPrice / AltQty), CompanyInfo.CurrencyDecimalPlace)
+                                End If
                                 V3_H = V3_H + 1
                                 MasterList(V3_H) = RoundToDecimalPlace(TotalPrice, CompanyInfo.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(V3_H))) = 0 Then Throw_Total_Footer(V3_H) = 0
@@ -2713,9 +2734,11 @@ Partial Public Class MixReport
                             End If
 
                             If ReportFilters(18) = "Y" Then
-                                MasterList(V3_H) = RoundToDecimalPlace(TotalPrice / SubQty, CompanyInfo.CurrencyDecimalPlace)
-                                If Len(Trim(Throw_Total_Footer(V3_H))) = 0 Then Throw_Total_Footer(V3_H) = 0
-                                Throw_Total_Footer(V3_H) = RoundToDecimalPlace(CDbl(Throw_Total_Footer(V3_H)) + (TotalPrice / SubQty), CompanyInfo.CurrencyDecimalPlace)
+                                If SubQty <> 0 Then
+                                    MasterList(V3_H) = RoundToDecimalPlace(TotalPrice / SubQty, CompanyInfo.CurrencyDecimalPlace)
+                                    If Len(Trim(Throw_Total_Footer(V3_H))) = 0 Then Throw_Total_Footer(V3_H) = 0
+                                    Throw_Total_Footer(V3_H) = RoundToDecimalPlace(CDbl(Throw_Total_Footer(V3_H)) + (TotalPrice / SubQty), CompanyInfo.CurrencyDecimalPlace)
+                                End If
                                 V3_H = V3_H + 1
                                 MasterList(V3_H) = RoundToDecimalPlace(TotalPrice, CompanyInfo.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(V3_H))) = 0 Then Throw_Total_Footer(V3_H) = 0
@@ -2738,6 +2761,9 @@ Partial Public Class MixReport
                         If ReportFilters(19) = "Y" Then
                             V3_H = V3_H + 1
                             V3_H = V3_H + 1
+                            If InventorySettings.udtInvSaleOrderDet.EnableSaleOrderOpenOrder = True Then
+                                V3_H = V3_H + 1
+                            End If
                             If ReportFilters(21) = "Both" Or ReportFilters(21) = "Open Order" Then
                                 V3_H = V3_H + 1
                             End If
@@ -2888,6 +2914,9 @@ Partial Public Class MixReport
                                     MasterList(28) = ""
                                     MasterList(29) = ""
                                     MasterList(30) = ""
+                                    For ClearIdx As Integer = 31 To 67
+                                        MasterList(ClearIdx) = ""
+                                    Next
 
                                     V3_H = 0
                                     If ReportFilters(27) = "Y" Then
