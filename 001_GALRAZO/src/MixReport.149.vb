@@ -419,7 +419,7 @@ Partial Public Class MixReport
                         Dim RSR2 As New ADODB.Recordset
                         RSR2 = objExecuteQuery.RunSqlQueryReturn(ItemRatetempsql, 1)
                         ' If no line is found, the average rate worked out above is kept, not
-                        ' zero. Opening value is used only when the rate is exactly zero.
+                        ' zero. Opening value is used when the rate is zero or not a finite number.
                         If RSR2.RecordCount > 0 Then
                             While Not RSR2.EOF
                                 If Not IsDBNull(RSR2.Fields("v145").Value) Then
@@ -429,7 +429,7 @@ Partial Public Class MixReport
                             End While
 
                         End If
-                        If AssteRate1 <> 0 Then
+                        If AssteRate1 <> 0 And Not Double.IsNaN(AssteRate1) And Not Double.IsInfinity(AssteRate1) Then
                             totalvalue = totalopnstk * AssteRate1
                         Else
                             totalvalue = opningvalue
@@ -494,7 +494,7 @@ Partial Public Class MixReport
                             End While
 
                         End If
-                        If AssteRate1 <> 0 Then
+                        If AssteRate1 <> 0 And Not Double.IsNaN(AssteRate1) And Not Double.IsInfinity(AssteRate1) Then
                             totalvalue = totalopnstk * AssteRate1
                         Else
                             totalvalue = opningvalue
@@ -568,6 +568,7 @@ Partial Public Class MixReport
                                     totalqty = totalqty + CDbl(RSR2.Fields("v4").Value)
                                 Else
                                     totalqty = totalqty + ((CDbl(RSR2.Fields("v4").Value) / CDbl(RSR2.Fields("v1").Value)) * totalqty1)
+                                    Exit While
                                 End If
                                 RSR2.MoveNext()
                             End While
