@@ -711,3 +711,22 @@ Public Class PartLStockByCentreTests
         End Try
     End Sub
 End Class
+
+''' <summary>
+''' The bank's entries of all kinds, on part K's company: each amount counts once in the footer.
+''' </summary>
+Public Class PartLBankEntriesFooterTests
+    Implements IClassFixture(Of PartKCompany)
+
+    Private ReadOnly R As New ReportRunner()
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+    End Sub
+
+    <Fact>
+    Public Sub BankEntriesFootEachAmountOnce()
+        ' Rows: PY/1 withdrawal 5000 (bank 5000); J/1 Purchase 300 out and Cash 200 in (bank 100); C/1 deposit 1000 (bank 1000).
+        R.Run("MixReport", "LoadBankAllEntries17sep", 0, "Bank", 1, #6/1/2024#, 2, #6/30/2024#, 3, "Name", 4, "Y", 5, "Y", 6, "All Entries")
+        Assert.Equal({"1,200.00", "5,300.00", "6,100.00"}, {R.Footer(4), R.Footer(5), R.Footer(7)})
+    End Sub
+End Class
