@@ -730,3 +730,33 @@ Public Class PartLBankEntriesFooterTests
         Assert.Equal({"1,200.00", "5,300.00", "6,100.00"}, {R.Footer(4), R.Footer(5), R.Footer(7)})
     End Sub
 End Class
+
+''' <summary>
+''' The group opening stock valued by the latest purchases, on part K's company with one more sale.
+''' </summary>
+Public Class PartLGroupOpeningStockValueTests
+    Implements IClassFixture(Of PartKCompany)
+
+    Private ReadOnly Fx As PartKCompany
+    Private ReadOnly R As New ReportRunner()
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Fx = Fixture
+    End Sub
+
+    <Fact>
+    Public Sub LatestPurchasesValueOnlyTheStockLeft()
+        ' S/9 sells 10 Trouser on 1-Jul, leaving 5.5 in Main Store: P/2's 5 at 750, then 0.5 of P/1's 10 at 800.
+        VoucherFixture.SaveInv(Fx.Co, SALE, "S/9", #7/1/2024#, Fx.Co.Code("Ram Traders"), Fx.Co.Code("GST Sale"), {New Object() {Fx.Co.Code("Trouser"), 10.0, 900.0}}, Nothing)
+        Dim Inv As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Try
+            AppGlobals.InventorySettings.StkValueMethod = 0
+            Dim L = R.Run("MixReport", "loadGroupOpnstk", 0, #7/2/2024#, 1, "Garments", 2, "N", 3, "ONE", 4, "Main Store", 5, "N", 6, "Y")
+            ' Shirt 22: P/1's 20 at 450 and 2 of the opening 10 worth 4500.
+            Assert.Equal({"Shirt|Item|22.00|Pcs|9,900.00", "Trouser|Item|5.50|Pcs|4,150.00"}, Rows(L))
+            Assert.Equal("14,050.00", R.Footer(4))
+        Finally
+            AppGlobals.InventorySettings = Inv
+        End Try
+    End Sub
+End Class
