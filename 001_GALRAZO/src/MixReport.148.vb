@@ -414,8 +414,8 @@ Partial Public Class MixReport
 
                         ' unitRate is not reset before the lookup. When no voucher is found, it
                         ' still holds the average rate from above, so the item is valued at that
-                        ' average. OpeningValue is used only when that rate is also zero.
-                        If unitRate <> 0 Then
+                        ' average. OpeningValue is used when that rate is zero or not finite.
+                        If unitRate <> 0 And Not Double.IsNaN(unitRate) And Not Double.IsInfinity(unitRate) Then
                             ' For example, 15 in stock at a found rate of 40 gives 600.
                             startAmt = startqty * unitRate
                         Else
@@ -495,7 +495,7 @@ Partial Public Class MixReport
 
                         ' As in the type 2 branch, a missing voucher leaves the average rate from
                         ' above in place.
-                        If unitRate <> 0 Then
+                        If unitRate <> 0 And Not Double.IsNaN(unitRate) And Not Double.IsInfinity(unitRate) Then
                             startAmt = startqty * unitRate
                         Else
                             startAmt = OpeningValue
