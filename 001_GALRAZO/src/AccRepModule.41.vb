@@ -99,7 +99,7 @@ Partial Public Class AccRepModule
 
                     t(1) = "Opn"
                     t(2) = RS1("vchno").Value
-                    t(3) = RS1("pname").Value
+                    t(3) = If(IsDBNull(RS1("pname").Value), "", RS1("pname").Value)
 
 
                     If RS1("type").Value = 0 Then 'deposit
@@ -135,7 +135,7 @@ Partial Public Class AccRepModule
                     cmpcnt = 8
 
                     If ReportFilters.Item(4) = "Y" Then            'Narration
-                        t(cmpcnt) = RS1("narration").Value
+                        t(cmpcnt) = If(IsDBNull(RS1("narration").Value), "", RS1("narration").Value)
                         cmpcnt = cmpcnt + 1
                     End If
 

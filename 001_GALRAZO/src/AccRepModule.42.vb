@@ -104,7 +104,7 @@ Partial Public Class AccRepModule
                 ' amount cells blank and adds nothing to the footer.
                 TotalHeader(1) = "Opn"
                 TotalHeader(2) = CSet1.Fields("vchno").Value
-                TotalHeader(3) = CSet1.Fields("pname").Value
+                TotalHeader(3) = If(IsDBNull(CSet1.Fields("pname").Value), "", CSet1.Fields("pname").Value)
                 If CSet1.Fields("type").Value = 0 Then
                     TotalHeader(4) = NumberToWords.FormatAmount(CSet1.Fields("v1").Value, 2)
                     ' A blank footer slot is seeded with 0 first because an empty string cannot be
@@ -140,7 +140,7 @@ Partial Public Class AccRepModule
                 ' index 8.
                 colcount = 8
                 If ReportFilters.Item(4) = "Y" Then
-                    TotalHeader(colcount) = CSet1.Fields("narration").Value
+                    TotalHeader(colcount) = If(IsDBNull(CSet1.Fields("narration").Value), "", CSet1.Fields("narration").Value)
                     colcount = colcount + 1
                 End If
                 If ReportFilters.Item(5) = "Y" Then

@@ -116,7 +116,7 @@ Partial Public Class AccRepModule
                         MlistRowT(2) = mrs.Fields("vchno").Value
                         ' pname comes from the subquery on mastercode2, the other account of the
                         ' opening entry.
-                        MlistRowT(3) = mrs.Fields("pname").Value
+                        MlistRowT(3) = If(IsDBNull(mrs.Fields("pname").Value), "", mrs.Fields("pname").Value)
                         ' Type 0 is a deposit and type 1 a withdrawal. Any other type leaves both
                         ' amount cells blank and adds nothing to either total.
                         If mrs.Fields("type").Value = 0 Then
@@ -152,7 +152,7 @@ Partial Public Class AccRepModule
                         ' 10; with it off, they go to 8 and 9.
                         InstTypeColum = 8
                         If ReportFilters(4) = "Y" Then
-                            MlistRowT(InstTypeColum) = mrs.Fields("narration").Value
+                            MlistRowT(InstTypeColum) = If(IsDBNull(mrs.Fields("narration").Value), "", mrs.Fields("narration").Value)
                             InstTypeColum = InstTypeColum + 1
                         End If
                         If ReportFilters(5) = "Y" Then
@@ -205,7 +205,7 @@ Partial Public Class AccRepModule
                         End If
                         MlistRowT(1) = "Opn"
                         MlistRowT(2) = mrs.Fields("vchno").Value
-                        MlistRowT(3) = mrs.Fields("pname").Value
+                        MlistRowT(3) = If(IsDBNull(mrs.Fields("pname").Value), "", mrs.Fields("pname").Value)
                         If mrs.Fields("type").Value = 0 Then
                             MlistRowT(4) = FormatAmount(mrs.Fields("v1").Value, 2)
                             If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
@@ -233,7 +233,7 @@ Partial Public Class AccRepModule
                         MlistRowT(7) = ""
                         InstTypeColum = 8
                         If ReportFilters(4) = "Y" Then
-                            MlistRowT(InstTypeColum) = mrs.Fields("narration").Value
+                            MlistRowT(InstTypeColum) = If(IsDBNull(mrs.Fields("narration").Value), "", mrs.Fields("narration").Value)
                             InstTypeColum = InstTypeColum + 1
                         End If
                         If ReportFilters(5) = "Y" Then

@@ -86,7 +86,7 @@ Partial Public Class MixReport
                         List(1) = "Opn"
                         List(2) = rsOPN.Fields("vchno").Value
 
-                        List(3) = rsOPN.Fields("pname").Value
+                        List(3) = If(IsDBNull(rsOPN.Fields("pname").Value), "", rsOPN.Fields("pname").Value)
 
                         If rsOPN.Fields("type").Value = 0 Then
                             List(4) = FormatAmount(rsOPN.Fields("v1").Value, 2)
@@ -118,7 +118,7 @@ Partial Public Class MixReport
                         Dim inspk As Integer
                         inspk = 8
                         If ReportFilters(4) = "Y" Then
-                            List(inspk) = rsOPN.Fields("narration").Value
+                            List(inspk) = If(IsDBNull(rsOPN.Fields("narration").Value), "", rsOPN.Fields("narration").Value)
                             inspk = inspk + 1
                         End If
 

@@ -86,7 +86,7 @@ Partial Public Class MixReport
                     End If
                     ItmArr(1) = "Opn"
                     ItmArr(2) = RsExpr.Fields("vchno").Value
-                    ItmArr(3) = RsExpr.Fields("pname").Value
+                    ItmArr(3) = If(IsDBNull(RsExpr.Fields("pname").Value), "", RsExpr.Fields("pname").Value)
 
                     If RsExpr.Fields("type").Value = 0 Then
                         ItmArr(4) = Rupiya(RsExpr.Fields("v1").Value, 2)  'Dr or Deposit
