@@ -760,3 +760,67 @@ Public Class PartLGroupOpeningStockValueTests
         End Try
     End Sub
 End Class
+
+''' <summary>
+''' A bank opening without a second account, the group closing stock of one centre, before a
+''' bundle and of an item without stock, and the stock status of moved items only, on part K's company.
+''' </summary>
+Public Class PartLOpeningsAndStockFiltersTests
+    Implements IClassFixture(Of PartKCompany), IDisposable
+
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly Fx As PartKCompany
+    Private ReadOnly R As New ReportRunner()
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Fx = Fixture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedMC = ""
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub BankEntriesListAnOpeningWithoutASecondAccount()
+        ' An opening deposit of 300 on 10-Jun that names no other account (the bank reconciliation screen keeps these).
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO BankRCOpn (SrNo, MasterCode1, V1, Type, Narration, Vchno, EntryDate, InstType, InstNo, Status) VALUES (9, ?, 300, 0, 'Cheque deposit', 'OB/9', ?, '3', '000125', 0)",
+            New Object() {Fx.Co.Code("Bank"), #6/10/2024#})
+        Try
+            Dim L = R.Run("MixReport", "LoadBankAllEntries2", 0, "Bank", 1, #6/1/2024#, 2, #6/30/2024#, 3, "Name", 4, "Y", 5, "Y")
+            Assert.Equal("10-06-2024|Opn|OB/9||300.00||||Cheque deposit|CHQ|000125", Row(L, 0))
+            ' With C/1's 1000.
+            Assert.Equal("1,300.00", R.Footer(4))
+        Finally
+            DatabaseHandles.Connection2.Execute("DELETE FROM BankRCOpn WHERE Vchno = 'OB/9'")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub GroupClosingStockKeepsToTheCentreAndTheDate()
+        ' On 17-Jun in Main Store: Shirt 10 + 20 (P/1) - 5 (S/1) + 1 (SR/1), Trouser 5.5 + 10 - 2 - 1 (PR/1).
+        Dim L = R.Run("MixReport", "loadGroupClsstk1", 0, #6/17/2024#, 1, "Garments", 2, "Y", 3, "ONE", 4, "Main Store", 7, "Y")
+        Assert.Equal({"Shirt|Item|26|Pcs", "Trouser|Item|12.5|Pcs"}, Rows(L).Skip(1).Select(Function(Rw) String.Join("|", Rw.Split("|"c).Take(4))).ToArray())
+        ' A bundle of 20 Shirt on 15-Jun (the bundle screen outside this project writes it) is not yet stock on 14-Jun.
+        DatabaseHandles.Connection2.Execute("INSERT INTO MasterBundle (VchCode, VchType, VchNo, VchItemSrno, GridSN, Dated, ItemCode, MCCode, BinCode, SrNo, GridItemCode, MainQty, MainUnit, MainPrice, GrdTag_GrdAmount) VALUES (" &
+            Fx.Co.Code("P/1") & ", 2, 'P/1', 1, 1, '2024-06-15', " & Fx.Co.Code("Shirt") & ", " & Fx.Co.Code("Main Store") & ", 0, 1, " & Fx.Co.Code("Shirt") & ", 20, " & Fx.Co.Code("Pcs") & ", 450, 9000)")
+        Try
+            Assert.StartsWith("Shirt|Item|10|Pcs|", Row(R.Run("MixReport", "loadGroupClsstk1", 0, #6/14/2024#, 1, "Garments", 2, "Y", 3, "ALL", 7, "Y"), 1))
+        Finally
+            DatabaseHandles.Connection2.Execute("DELETE FROM MasterBundle WHERE VchNo = 'P/1'")
+        End Try
+        ' Kurta has no stock by 17-Jun; its row opens Kurta's ledger.
+        L = R.Run("MixReport", "loadGroupClsstk1", 0, #6/17/2024#, 1, "Kurtas", 2, "N", 3, "ALL", 7, "Y")
+        Assert.Equal({"Kurta|Item|0|Pcs|0"}, Rows(L))
+        Assert.StartsWith("StockLedgerItemWise;Kurta;", CStr(L.Items(0).Tag))
+    End Sub
+
+    <Fact>
+    Public Sub StockStatusOfMovedItemsLeavesOutTheOpeningInEachUnit()
+        ' June in the main unit, openings left out: Shirt in 20 (P/1), out 5 + 2 - 1 (S/1, S/2, SR/1);
+        ' Trouser in 10 + 5 - 1 (P/1, P/2, PR/1), out 2 (S/1).
+        Dim L = R.Run("MixReport", "loadStockStatusDetailes2", 0, "ALL", 3, "ALL", 6, #6/1/2024#, 7, #6/30/2024#, 8, "Name", 9, "MOVED ONLY", 10, "N", 11, "N", 12, "N", 16, "Main")
+        Assert.Equal({"Shirt|Pcs|0.00|20.00|6.00|14.00", "Trouser|Pcs|0.00|14.00|2.00|12.00"}, Rows(L))
+    End Sub
+End Class
