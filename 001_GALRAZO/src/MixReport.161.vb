@@ -47,7 +47,7 @@ Partial Public Class MixReport
         Dim temArray As Object
         Dim colcremt As Integer
 
-        Dim OpeningAmount As Long, DueDays As Long, RefAmtPrv As Long
+        Dim OpeningAmount As Long, DueDays As Long, RefAmtPrv As Double
         Dim dated As DateTime
         Dim strgrpName As String
         Dim rststrgrp As ADODB.Recordset
@@ -313,17 +313,16 @@ Partial Public Class MixReport
 
 
                 ' This sums the positive 'Append Ref.' amounts that carry the same ref no. The sum
-                ' is matched on refno alone and added to this row's own amount to give the
+                ' is matched on refno and account and added to this row's own amount to give the
                 ' reference figure. With no matching row, SUM returns NULL and only the row's own
                 ' amount is used.
-                StrRecBillAdvnc = "select sum(amount) as refamt from masteropening where method='Append Ref.' and amount>0 and refno='" & Replace(rstBillsReceivableDetails.Fields("refno").Value & "", "'", "''") & "'"
+                StrRecBillAdvnc = "select sum(amount) as refamt from masteropening where method='Append Ref.' and amount>0 and refno='" & Replace(rstBillsReceivableDetails.Fields("refno").Value & "", "'", "''") & "' and mastercode=" & rstBillsReceivableDetails.Fields("mastercode").Value
                 rststrRecBillAdvnc = New ADODB.Recordset
                 rststrRecBillAdvnc = QueryExec.RunSqlQueryReturn(StrRecBillAdvnc, 1)
                 If rststrRecBillAdvnc.RecordCount > 0 Then
                     If Not IsDBNull(rststrRecBillAdvnc.Fields("refamt").Value) Then
-                        ' RefAmtPrv is a Long, so the sum is rounded to a whole number before it
-                        ' is shown. For example, 200.25 + (-1500.75) = -1300.5, which becomes
-                        ' -1300 under round-half-to-even and is shown as 1300.
+                        ' RefAmtPrv is a Double, so the sum keeps its fraction when it is shown.
+                        ' For example, 200.25 + (-1500.75) = -1300.5, which is shown as 1300.50.
                         RefAmtPrv = rststrRecBillAdvnc.Fields("refamt").Value + rstBillsReceivableDetails.Fields("amount").Value
                     Else
                         RefAmtPrv = 0 + rstBillsReceivableDetails.Fields("amount").Value
@@ -416,7 +415,7 @@ Partial Public Class MixReport
                             ' Payable amounts are stored negative and are multiplied by -1 for
                             ' display. For example, -2500 shows as 2500.
                             TmpInsert(dayansajmt) = MulCurrSymbol & " " & FormatAmt((RefAmtPrv * (-1)), 2)
-                            TotRefAmt = TotRefAmt + FormatAmt(rstBillsReceivableDetails.Fields("amount").Value * (-1), 2)
+                            TotRefAmt = TotRefAmt + FormatAmt(RefAmtPrv * (-1), 2)
                             dayansajmt = dayansajmt + 1
                             TmpInsert(dayansajmt) = MulCurrSymbol & " " & FormatAmt((rstBillsReceivableDetails.Fields("pending").Value * (-1)), 2)
                             TotPendingAmt = TotPendingAmt + FormatAmt((rstBillsReceivableDetails.Fields("pending").Value * (-1)), 2)
@@ -991,6 +990,7 @@ Partial Public Class MixReport
                 TotRefAmt = 0
                 TotPendingAmt = 0
 
+                ReDim TmpInsert(20)
                 TmpInsert(0) = "Receivable Amount : - "
                 itmX = New System.Windows.Forms.ListViewItem(TmpInsert)
                 itmX.ForeColor = Color.Blue
@@ -1340,7 +1340,7 @@ Partial Public Class MixReport
                         Else
                             TmpInsert(2) = Format(rstAdjTran2.Fields("dated").Value, "dd-MM-yyyy")
                         End If
-                        If tmpsalesman > 0 Then
+                        If tmpsalesman1 > 0 Then
                             TmpInsert(3) = MulCurrSymbol & " " & FormatAmt(tmpsalesman1 * (-1), 2)
                         Else
                             TmpInsert(3) = MulCurrSymbol & " " & FormatAmt(tmpsalesman1, 2)
@@ -1511,7 +1511,7 @@ Partial Public Class MixReport
                     TempStr = TempStr + " ,(select s3.name from master1 as s3 where s3.code = masteropening.saleman3) as sm3"
 
 
-                    TempStr = TempStr + " from masteropening where method in('new ref.','Advance') and amount>0 "
+                    TempStr = TempStr + " from masteropening where method in('new ref.','Advance') and amount<0 "
 
 
                     If AppConfig.udtAccountBillByBillConfigDet.EnableGrpRef Then
@@ -1556,8 +1556,8 @@ Partial Public Class MixReport
                         PrgressBarIntValue = PrgressBarIntValue + 1
 
                         ' This is the same appended-reference sum as in the single-account branch,
-                        ' also matched on ref no alone.
-                        StrRecBillAdvnc = "select sum(amount) as refamt from masteropening where method='append ref.' and amount>0 and refno='" & Replace(rstBillsReceivableDetails.Fields("refno").Value & "", "'", "''") & "'"
+                        ' also matched on ref no and account.
+                        StrRecBillAdvnc = "select sum(amount) as refamt from masteropening where method='append ref.' and amount>0 and refno='" & Replace(rstBillsReceivableDetails.Fields("refno").Value & "", "'", "''") & "' and mastercode=" & rstBillsReceivableDetails.Fields("mastercode").Value
                         rststrRecBillAdvnc = New ADODB.Recordset
                         rststrRecBillAdvnc = QueryExec.RunSqlQueryReturn(StrRecBillAdvnc, 1)
 
@@ -1642,7 +1642,7 @@ Partial Public Class MixReport
                                         dayansajmt = dayansajmt + 1
                                     End If
 
-                                    ' The column shows the rounded RefAmtPrv, and the same figure
+                                    ' The column shows RefAmtPrv, and the same figure
                                     ' goes into the total.
                                     CenterStr(dayansajmt) = MulCurrSymbol & " " & FormatAmt((RefAmtPrv * (-1)), 2)
                                     TotRefAmt = TotRefAmt + FormatAmt(RefAmtPrv * (-1), 2)
@@ -2202,6 +2202,7 @@ Partial Public Class MixReport
                         TotPendingAmt = 0
                         TotalOrgAmt = 0
 
+                        ReDim CenterStr(20)
                         CenterStr(0) = "Receivable Amount : - "
                         itmX = New System.Windows.Forms.ListViewItem(CenterStr)
                         itmX.ForeColor = Color.Blue
@@ -2534,7 +2535,7 @@ Partial Public Class MixReport
                                 Else
                                     CenterStr(3) = Format(rstAdjTran2.Fields("dated").Value, "dd-MM-yyyy")
                                 End If
-                                If tmpsalesman > 0 Then
+                                If tmpsalesman1 > 0 Then
                                     CenterStr(4) = MulCurrSymbol & " " & FormatAmt(tmpsalesman1 * (-1), 2)
                                 Else
                                     CenterStr(4) = MulCurrSymbol & " " & FormatAmt(tmpsalesman1, 2)
