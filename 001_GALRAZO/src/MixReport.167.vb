@@ -523,7 +523,7 @@ Partial Public Class MixReport
                                 Else
                                     instrs = "select distinct para2 from itemparameterdetails where vchcode  = " _
                                     & Qrs.Fields("vchcode").Value & " and itemcode = " & Item.Fields("code").Value _
-                                    & " and Para1 = '" & Replace(rtrs.Fields("para1").Value & "", "'", "''") & "' "
+                                    & " and Para1 = '" & Replace(rtrs.Fields("para1").Value & "", "'", "''") & "' " & Replace(SubQueryThree, "McCode", "mastercode1") & " "
                                 End If
 
                                 ParaRecordset = QuerySrv.RunSqlQueryReturn(instrs, 1)
