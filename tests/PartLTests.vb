@@ -824,3 +824,40 @@ Public Class PartLOpeningsAndStockFiltersTests
         Assert.Equal({"Shirt|Pcs|0.00|20.00|6.00|14.00", "Trouser|Pcs|0.00|14.00|2.00|12.00"}, Rows(L))
     End Sub
 End Class
+
+''' <summary>
+''' Bill-wise profitability and the payables of all accounts, on part K's company.
+''' </summary>
+Public Class PartLBillProfitAndPayablesTests
+    Implements IClassFixture(Of PartKCompany), IDisposable
+
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly R As New ReportRunner()
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub BillWiseProfitIsEachBillsSalesLessItsCost()
+        ' Shirt from Main Store: S/1 5 at 600 and S/2 2 at 700, each bill with its own sales.
+        Dim L = R.Run("MixReport", "loadProfitabilityBillWise2", 0, "ONE", 2, "Main Store", 3, "--All Series--", 4, "Name", 5, #6/1/2024#, 6, #6/30/2024#, 7, "Y")
+        Dim Shirt = Rows(L).Where(Function(S) S.Contains("|Shirt|")).Select(Function(S) S.Split("|"c)).ToArray()
+        Assert.Equal({"3,000.00", "1,400.00"}, Shirt.Select(Function(C) C(6)).ToArray())
+        For Each C In Shirt
+            Assert.Equal(CDbl(C(6)) - CDbl(C(7)), CDbl(C(8)))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub PayablesOfAllAccountsListTheBillsOwed()
+        ' Owed: P/1 19240 to Shyam and Sons, P/2 4200 to Hari Mills, SR/1 672 to Ram Traders; not the sales.
+        Dim L = R.Run("MixReport", "LoadBillsPayable2", 0, "ALL", 3, "ALL", 7, #4/1/2024#, 8, #6/30/2024#, 9, #6/30/2024#, 10, "Name", 11, 0, 14, "N", 15, "N", 17, "N", 18, "N", 21, "N")
+        Assert.Equal({"Hari Mills|P/2| 4,200.00", "Ram Traders|SR/1| 672.00", "Shyam and Sons|P/1| 19,240.00"},
+                     Rows(L).Where(Function(S) Not S.StartsWith("Total")).Select(Function(S) String.Join("|", S.Split("|"c)(0), S.Split("|"c)(1), S.Split("|"c)(4))).ToArray())
+    End Sub
+End Class
