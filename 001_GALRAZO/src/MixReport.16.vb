@@ -359,7 +359,9 @@ Partial Public Class MixReport
                         ColCnt = ColCnt + 1
                         ItemDetails(ColCnt) = as1.MasterCode2Name(rst.Fields("process").Value)
                         ColCnt = ColCnt + 1
-                        ItemDetails(ColCnt) = CStr(rst.Fields("unit").Value)
+                        If IsDBNull(rst.Fields("unit").Value) = False Then
+                            ItemDetails(ColCnt) = CStr(rst.Fields("unit").Value)
+                        End If
                         ColCnt = ColCnt + 1
 
                         ' Only v6 = 1 is labelled Output Goods. Every other value shows as Input
@@ -687,7 +689,9 @@ Partial Public Class MixReport
                     ColCnt = ColCnt + 1
                     ItemDetails(ColCnt) = as1.MasterCode2Name(rst.Fields("process").Value)
                     ColCnt = ColCnt + 1
-                    ItemDetails(ColCnt) = CStr(rst.Fields("unit").Value)
+                    If IsDBNull(rst.Fields("unit").Value) = False Then
+                        ItemDetails(ColCnt) = CStr(rst.Fields("unit").Value)
+                    End If
                     ColCnt = ColCnt + 1
                     If rst.Fields("v6").Value = 1 Then
                         ItemDetails(ColCnt) = "Output Goods"
