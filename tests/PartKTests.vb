@@ -722,3 +722,29 @@ Public Class PartKStockDetailPeriodTests
         Assert.Equal({"Shirt|10.00|4,500.00|0.00|0.00|2.00|1,400.00", "Trouser|5.50|4,400.00|5.00|3,750.00|0.00|0.00"}, Rows(L).Select(Function(X) String.Join("|", X.Split("|"c).Take(7))).ToArray())
     End Sub
 End Class
+
+''' <summary>
+''' The work order report with adjustment details, on part K's company: WO/1 asks for 6 Shirt
+''' (18-Jun), SJ/1 makes 2 of them (19-Jun).
+''' </summary>
+Public Class WorkOrderAdjustmentReportTests
+    Implements IClassFixture(Of PartKCompany)
+    Private ReadOnly R As New ReportRunner()
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    <Fact>
+    Public Sub AdjustmentsWithoutTheOrderInTheRange()
+        ' The parameter layout for no item group, which the configuration screen outside this project writes.
+        DatabaseHandles.Connection2.Execute("INSERT INTO ParameterConfig (ItemGrpCode, NumberOfParameter) VALUES (-1, 0)")
+        Try
+            ' From 19-Jun only SJ/1's 2 are in the range: no ordered quantity, 2 adjusted, -2 pending.
+            Dim L = R.Run("MixReport", "loadWorkOrderReportAdjdet", 0, "Shirt", 1, 5, 2, "Date-Wise", 4, #6/19/2024#, 6, #6/30/2024#, 7, "Name", 8, "Main", 9, "Date", 10, "Output Goods", 11, "Y", 12, "N", 13, "Stitching")
+            Assert.Equal({"19-06-2024|SJ/1||Pcs|Output Goods|||2.00|-2.00"}, Rows(L))
+        Finally
+            DatabaseHandles.Connection2.Execute("DELETE FROM ParameterConfig WHERE ItemGrpCode = -1")
+        End Try
+    End Sub
+End Class

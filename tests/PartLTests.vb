@@ -861,3 +861,61 @@ Public Class PartLBillProfitAndPayablesTests
                      Rows(L).Where(Function(S) Not S.StartsWith("Total")).Select(Function(S) String.Join("|", S.Split("|"c)(0), S.Split("|"c)(1), S.Split("|"c)(4))).ToArray())
     End Sub
 End Class
+
+''' <summary>
+''' The production variance in all three units, on part K's company: WO/1 asks for 6 Shirt and
+''' 2 Blue Kurta by Stitching, SJ/1 makes 2 Shirt and 1 Kurta.
+''' </summary>
+Public Class ProductionVarianceInAllUnitsTests
+    Implements IClassFixture(Of PartKCompany)
+    Private ReadOnly R As New ReportRunner()
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    <Fact>
+    Public Sub EveryUnitBlockKeepsItsColumns()
+        Dim L = R.Run("MixReport", "loadGWorkOrderStatement", 0, "ALL", 3, "ALL", 6, #6/1/2024#, 7, #6/30/2024#, 9, "All", 23, "All")
+        Assert.Equal("Item|Main Unit|Qty. as Per Bom Generated|Qty. as Per Bom Consumed|Issued Qty|Variance Qty|Alt Unit|Qty. as Per Bom Generated|Qty. as Per Bom Consumed|Issued Qty|Variance Qty|Sub Unit|Qty. as Per Bom Generated|Qty. as Per Bom Consumed|Issued Qty|Variance Qty|Variance %(per.)", Columns(L))
+        ' Kurta (its alternate and sub unit Pcs): 2 asked, 1 made, so issued -1 and 1 pending,
+        ' 1 / -1 = -100%; nothing in the other units.
+        Assert.Equal("Kurta|Pcs|2.00||-1.00|1.00|Pcs|0.00||0.00|0.00|Pcs|0.00||0.00|0.00|-100.00", RowOf(L, "Kurta"))
+    End Sub
+End Class
+
+''' <summary>
+''' The items generated on work orders by size (the third parameter), on part K's company: WO/1's
+''' 2 Blue Kurta by Stitching, given size M here.
+''' </summary>
+Public Class ItemGeneratedBySizeTests
+    Implements IClassFixture(Of PartKCompany)
+    Private ReadOnly R As New ReportRunner()
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    <Fact>
+    Public Sub EachSizeHasItsColumn()
+        ' Three parameters for all items (the configuration screen), and WO/1's Kurta line with its
+        ' size as the work order screen keeps it; neither is written by this project.
+        DatabaseHandles.Connection2.Execute("INSERT INTO ParameterConfig (ItemGrpCode, NumberOfParameter, P1, P2, P3) VALUES (-1, 3, 'Colour', 'Shade', 'Size')")
+        DatabaseHandles.Connection2.Execute("UPDATE VchItemRef SET Para3 = 'M' WHERE RefCode = 8")
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO ItemParameterDetails (VchCode, VchType, VchNo, VchDate, Dated, ItemCode, ItemSrNo, SrNo, Para1, Para2, Para3, MainQty, ProcessCode) VALUES (?, 30, 'WO/1', ?, ?, ?, 3, 1, 'Blue', '', 'M', 2, ?)",
+            New Object() {Co.Code("WO/1"), #6/18/2024#, #6/18/2024#, Co.Code("Kurta"), Co.Code("Stitching")})
+        Try
+            Dim L = R.Run("MixReport", "StockJobCardParm", 0, "ALL", 3, "ALL", 6, #6/1/2024#, 7, #6/30/2024#)
+            Assert.Equal("Date|W/O No|style|Process|Colour|Shade|Size()|Size(M)|Total Qty.", Columns(L))
+            ' The 2 Kurta under size M, none under the empty size.
+            Assert.Equal({"18-06-2024|WO/1|Kurta|Stitching|Blue|||2|2"}, Rows(L))
+            Assert.Equal("|||||||2.00|2.00", String.Join("|", R.Footer.Take(L.Columns.Count)))
+        Finally
+            DatabaseHandles.Connection2.Execute("DELETE FROM ParameterConfig WHERE ItemGrpCode = -1")
+            DatabaseHandles.Connection2.Execute("UPDATE VchItemRef SET Para3 = '' WHERE RefCode = 8")
+            DatabaseHandles.Connection2.Execute("DELETE FROM ItemParameterDetails WHERE VchNo = 'WO/1'")
+        End Try
+    End Sub
+End Class
