@@ -191,7 +191,7 @@ Partial Public Class MixReport2
                     Else : qstr &= ""
                     End If
 
-                    qstr &= cqstr & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,mccode,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
+                    qstr &= cqstr & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,mccode,vchtype,para1,para2,para3,para4,para5,partycode) as v"
 
                     qstr &= " union all "
                     qstr &= " select * from(select dated,refcode,refno,duedate,itemcode,mccode,partycode,vchno,vchcode,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select " & QuoteItemNameColumn(ReportFilters.Item(6)) & " from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6)as Iname,(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11)as mcname,"
@@ -408,7 +408,7 @@ Partial Public Class MixReport2
                         qstr &= " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterSvc.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
                     Else : qstr &= ""
                     End If
-                    qstr &= cqstr & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
+                    qstr &= cqstr & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,vchtype,para1,para2,para3,para4,para5,partycode) as v"
 
 
                     qstr &= " union all "

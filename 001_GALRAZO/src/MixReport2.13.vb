@@ -172,7 +172,7 @@ Partial Public Class MixReport2
                     StrSql = StrSql & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & objMasterServices.MasterSeriesName2Code(ReportFilters.Item(3), 11) & ")  "
                 End If
 
-                StrSql = StrSql & ParaStrSql & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,mccode,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
+                StrSql = StrSql & ParaStrSql & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,mccode,vchtype,para1,para2,para3,para4,para5,partycode) as v"
                 StrSql = StrSql & " union all "
                 StrSql = StrSql & " select * from(select dated,refcode,refno,duedate,itemcode,mccode,partycode,vchno,vchcode,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select " & ReportFilters.Item(6) & " from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6)as Iname,(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11)as mcname,"
                 StrSql = StrSql & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & objMasterServices.MasterName2Code(ReportFilters.Item(0), 2) & " and ip.mccode=" & objMasterServices.MasterName2Code(ReportFilters.Item(2), 11) & " and ip.itemcode=" & objMasterServices.MasterName2Code(ReportFilters.Item(7), 6) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
@@ -386,7 +386,7 @@ Partial Public Class MixReport2
                 Else
                     StrSql = StrSql & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & objMasterServices.MasterSeriesName2Code(ReportFilters.Item(3), 11) & ")  "
                 End If
-                StrSql = StrSql & ParaStrSql & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
+                StrSql = StrSql & ParaStrSql & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,vchtype,para1,para2,para3,para4,para5,partycode) as v"
                 StrSql = StrSql & " union all "
                 StrSql = StrSql & " select * from(select dated,refcode,refno,duedate,itemcode,partycode,vchno,vchcode,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select " & ReportFilters.Item(6) & " from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6)as Iname,"
                 StrSql = StrSql & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & objMasterServices.MasterName2Code(ReportFilters.Item(0), 2) & " and ip.itemcode=" & objMasterServices.MasterName2Code(ReportFilters.Item(7), 6) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "

@@ -247,7 +247,7 @@ Partial Public Class MixReport2
         ' Grouping collapses the item lines of one voucher into a single row per voucher, ref,
         ' bin, mccode and party. The ordering puts rows of the same item and ref together by date
         ' and voucher, which the header-blanking in the loop relies on.
-        lsql = lsql & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode) as v order by Iname,refcode,dated,vchcode"
+        lsql = lsql & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode) as v"
 
         ' UNION ALL keeps every row of both halves with no duplicate removal, so an issue and an
         ' adjustment with identical values both appear.

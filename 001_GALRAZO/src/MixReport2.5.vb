@@ -179,7 +179,7 @@ Partial Public Class MixReport2
                 Else
                     Tmp_QryCondition = Tmp_QryCondition
                 End If
-                Tmp_QryCondition = Tmp_QryCondition & Tmp_WhereCondition & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,mccode,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
+                Tmp_QryCondition = Tmp_QryCondition & Tmp_WhereCondition & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,mccode,vchtype,para1,para2,para3,para4,para5,partycode) as v"
                 Tmp_QryCondition = Tmp_QryCondition & " union all "
 
                 Tmp_QryCondition = Tmp_QryCondition & " select * from(select dated,refcode,refno,duedate,itemcode,mccode,partycode,vchno,vchcode,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select " & ReportFilters(6) & " from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6)as Iname,(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11)as mcname,"
@@ -389,7 +389,7 @@ Partial Public Class MixReport2
                 Else
                     Tmp_QryCondition = Tmp_QryCondition
                 End If
-                Tmp_QryCondition = Tmp_QryCondition & Tmp_WhereCondition & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
+                Tmp_QryCondition = Tmp_QryCondition & Tmp_WhereCondition & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,vchtype,para1,para2,para3,para4,para5,partycode) as v"
                 Tmp_QryCondition = Tmp_QryCondition & " union all "
 
                 Tmp_QryCondition = Tmp_QryCondition & " select * from(select dated,refcode,refno,duedate,itemcode,partycode,vchno,vchcode,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select " & ReportFilters(6) & " from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6)as Iname,"

@@ -279,7 +279,7 @@ Partial Public Class MixReport2
                     End If
                 End If
             End If
-            SQLItemStr &= " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode,para1,para2,para3,para4,para5) as v order by Iname,refcode,dated"
+            SQLItemStr &= " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode,para1,para2,para3,para4,para5) as v"
 
             SQLItemStr &= " union all "
             SQLItemStr &= " select * from(select " & _
@@ -464,7 +464,7 @@ Partial Public Class MixReport2
                     End If
                 End If
             End If
-            SQLItemStr &= " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode,para1,para2,para3,para4,para5) as v"
+            SQLItemStr &= " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode,para1,para2,para3,para4,para5) as v order by Iname,refcode,dated"
 
             rs = New ADODB.Recordset
             rs = ExecQuery.RunSqlQueryReturn(SQLItemStr, 1)

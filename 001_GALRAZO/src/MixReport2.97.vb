@@ -252,7 +252,7 @@ Partial Public Class MixReport2
             ' The group by lists every non-aggregate column from the outer select. Rows with the
             ' same voucher, reference, dates, bin, machine, party and para values collapse into
             ' one report row.
-            TmpStr = TmpStr & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode,para1,para2,para3,para4,para5) as v order by Iname,refcode,dated"
+            TmpStr = TmpStr & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode,para1,para2,para3,para4,para5) as v"
             ' Union all keeps rows from both halves even when they are identical.
             TmpStr = TmpStr & " union all "
             ' This second half must produce the same columns in the same order as the first half
@@ -388,7 +388,7 @@ Partial Public Class MixReport2
             End If
 
 
-            TmpStr = TmpStr & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode,para1,para2,para3,para4,para5) as v"
+            TmpStr = TmpStr & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode,para1,para2,para3,para4,para5) as v order by Iname,refcode,dated"
 
 
             Dim Rsmast As New ADODB.Recordset

@@ -139,7 +139,7 @@ Partial Public Class MixReport2
             Strsql = Strsql & "  and dated>=" & DateToSqlString(CDate(ReportFilters(6)), 0, False) & " and dated<=" & DateToSqlString(CDate(ReportFilters(7)), 0, False) & "  " & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters(0), 6) & ""
             ' Grouping by voucher and reference fields folds several item lines of one voucher
             ' into one report row.
-            Strsql = Strsql & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode) as v order by Iname,refcode,dated"
+            Strsql = Strsql & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode) as v"
             ' UNION ALL keeps every row from both halves, so a voucher that has method=1 and
             ' method=2 lines shows up once in each half.
             Strsql = Strsql & " union all "
@@ -191,7 +191,7 @@ Partial Public Class MixReport2
             Strsql = Strsql & "  from vchitemref where method=2 and rectype = " & 39 & " and itemcode=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & " and mccode=" & MasterSvc.MasterName2Code(ReportFilters(1), 11) & " and refcode=" & Val(ReportFilters(5)) & ""
             Strsql = Strsql & "  and dated>=" & DateToSqlString(CDate(ReportFilters(6)), 0, False) & " and dated<=" & DateToSqlString(CDate(ReportFilters(7)), 0, False) & "  " & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters(0), 6) & ""
 
-            Strsql = Strsql & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode) as v"
+            Strsql = Strsql & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode) as v order by Iname,refcode,dated"
 
             rsTemp = New ADODB.Recordset
             ' Both halves of the query come back as one recordset. RecordCount is used as the

@@ -275,7 +275,7 @@ Partial Public Class MixReport
             ' do not filter on itemsrno, so each row carries the total for its whole vchcode and
             ' refcode. Two lines of 30 and 20 under one voucher and reference give two rows, each
             ' showing 50.
-            TmpCmd1 = TmpCmd1 & " group by itemcode,vchcode,vchno,refno,refcode,method,vchtype,duedate,v4,v5,t1,v6,dated,bincode,itemsrno,mccode) as v order by dated,vchno,refno,refcode,method,vchcode,itemsrno"
+            TmpCmd1 = TmpCmd1 & " group by itemcode,vchcode,vchno,refno,refcode,method,vchtype,duedate,v4,v5,t1,v6,dated,bincode,itemsrno,mccode) as v"
             ' union all keeps every row of every part without removing duplicates. The parts do
             ' not overlap, since each has its own method and v6 pair.
             TmpCmd1 = TmpCmd1 & " union all "
@@ -361,7 +361,7 @@ Partial Public Class MixReport
             TmpCmd1 = TmpCmd1 & ",0 as recamt,0 as clamt"
             TmpCmd1 = TmpCmd1 & "  from vchitemref where method=1 and rectype in (" & 41 & ")" & Frdatestr1 & " and v6=2 and v4=" & FilterV4 & " and v5=" & FilterV5 & " and refcode in(select refcode from vchitemref as v where v.vchno=" & "'" & "" & Replace(CStr(ReportFilters(7)), "'", "''") & "'" & " and v.rectype in (" & 41 & ") and v.v6=2 and v.v4=" & FilterV4 & " and v.v5=" & FilterV5 & " )"
             TmpCmd1 = TmpCmd1 & " and itemcode = " & MasterServiceObject.MasterName2Code(ReportFilters(0), 6, 0) & ""
-            TmpCmd1 = TmpCmd1 & " group by itemcode,vchcode,vchno,refno,refcode,method,vchtype,duedate,v4,v5,t1,v6,dated,bincode,itemsrno,mccode) as v order by dated,vchno,refno,refcode,method,vchcode,itemsrno"
+            TmpCmd1 = TmpCmd1 & " group by itemcode,vchcode,vchno,refno,refcode,method,vchtype,duedate,v4,v5,t1,v6,dated,bincode,itemsrno,mccode) as v"
             TmpCmd1 = TmpCmd1 & " union all "
             ' Third part: receipt lines (method 2) with v6 1. The issue positions are zero here
             ' and the rec and cl positions are filled, the mirror of the issue parts.
@@ -453,7 +453,7 @@ Partial Public Class MixReport
             TmpCmd1 = TmpCmd1 & ",(select sum(amount)  from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & tmpdatestr1 & " and ip.v6=1) as clamt"
             TmpCmd1 = TmpCmd1 & "  from vchitemref where method=2 and rectype in (" & 41 & ")" & Frdatestr1 & " and v6=1 and v4=" & FilterV4 & " and v5=" & FilterV5 & " and refcode in(select refcode from vchitemref as v where v.vchno=" & "'" & "" & Replace(CStr(ReportFilters(7)), "'", "''") & "'" & " and v.rectype in (" & 41 & ") and v.v6=1 and v.v4=" & FilterV4 & " and v.v5=" & FilterV5 & " )"
             TmpCmd1 = TmpCmd1 & " and itemcode = " & MasterServiceObject.MasterName2Code(ReportFilters(0), 6, 0) & ""
-            TmpCmd1 = TmpCmd1 & " group by itemcode,vchcode,vchno,refno,refcode,method,vchtype,duedate,v4,v5,t1,v6,dated,bincode,itemsrno,mccode) as v order by dated,vchno,refno,refcode,method,vchcode,itemsrno"
+            TmpCmd1 = TmpCmd1 & " group by itemcode,vchcode,vchno,refno,refcode,method,vchtype,duedate,v4,v5,t1,v6,dated,bincode,itemsrno,mccode) as v"
             TmpCmd1 = TmpCmd1 & " union all "
             ' Fourth part: receipt lines with v6 2.
             TmpCmd1 = TmpCmd1 & " select * from(select dated,vchno,refno,refcode,method,itemsrno,v4,v5,t1,v6,duedate,itemcode,bincode,mccode,vchcode,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select " & NameField & " from master1 as m where m.code=vchitemref.mccode) as pname,(select " & NameField & " from master1 as m where m.code=vchitemref.itemcode)as Iname,"
