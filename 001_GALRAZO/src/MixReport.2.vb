@@ -152,6 +152,7 @@ Partial Public Class MixReport
             counter = 1
 
             Do While Not (rs.EOF)
+                System.Windows.Forms.Application.DoEvents()
                 ' Checked once per voucher, so an abort ends the report after the current
                 ' voucher's rows are added.
                 If AppGlobals.reportAbort Then
