@@ -375,10 +375,10 @@ Partial Public Class MixReport
             Throw_Total_Footer(AddTotalOfColumn) = TruncateDecimal(CDbl(Throw_Total_Footer(AddTotalOfColumn)) + CDbl(rsSSRpt.Fields("opnqty").Value + rsSSRpt.Fields("clqty").Value), 2)
             AddTotalOfColumn = AddTotalOfColumn + 1
             If ReportFilters(2) = "Y" Then
-                ' The sign of MainInQty decides whether the costing amount is flipped. The footer
-                ' adds the truncated text just shown, not the raw field, so the total always
-                ' equals the sum of the visible cells.
-                If MainInQty < 0 Then
+                ' The sign of this row's closing quantity decides whether the costing amount is
+                ' flipped. The footer adds the truncated text just shown, not the raw field, so
+                ' the total always equals the sum of the visible cells.
+                If rsSSRpt.Fields("opnqty").Value + rsSSRpt.Fields("clqty").Value < 0 Then
                     LIText(AddTotalOfColumn) = TruncateDecimal(rsSSRpt.Fields("costingamt").Value * -1, ClsMain.CompanySettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(AddTotalOfColumn))) = 0 Then
                         Throw_Total_Footer(AddTotalOfColumn) = 0
