@@ -748,3 +748,32 @@ Public Class WorkOrderAdjustmentReportTests
         End Try
     End Sub
 End Class
+
+''' <summary>The stock transfer pendency by parameter in both units, on PartKCompany, with the alternate and sub units on.</summary>
+Public Class PendingStockTransferBothUnitsTests
+    Implements IClassFixture(Of PartKCompany)
+    Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    <Fact>
+    Public Sub BothUnitsListTheTransferAndItsReturn()
+        Dim Inv As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Dim L As Windows.Forms.ListView
+        Try
+            AppGlobals.InventorySettings.AltUnit = True : AppGlobals.InventorySettings.SubUnit = True
+            L = R.Run("MixReport", "loadPendingOneStockTransferReportParadet", 0, "Kurta", 1, Co.Code("Stitching"), 2, #6/1/2024#, 3, #6/30/2024#, 4, "Name", 5, "Both", 6, "Date", 7, "ST/1", 8, 0, 9, "N")
+        Finally
+            AppGlobals.InventorySettings = Inv
+        End Try
+        ' ST/1 sent 3 Red Kurta, S/2 brought 1 back: 2 pending, in the main unit blocks; Kurta has no
+        ' alternate or sub quantity.
+        Assert.Equal({"19-06-2024|ST/1|ST/1||Red|Pcs|3.00||0.00|0.00|Pcs|0.00||0.00|0.00|Pcs|3.00||0.00|0.00|Pcs|0.00||0.00|0.00",
+                      "22-06-2024|S/2|S/2||Red|Pcs|0.00||1.00|2.00|Pcs|0.00||0.00|0.00|Pcs|0.00||1.00|2.00|Pcs|0.00||0.00|0.00"}, Rows(L))
+        Assert.Equal("||||||3.00||1.00|2.00", String.Join("|", R.Footer.Take(10)))
+    End Sub
+End Class
