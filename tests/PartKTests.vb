@@ -777,3 +777,27 @@ Public Class PendingStockTransferBothUnitsTests
         Assert.Equal("||||||3.00||1.00|2.00", String.Join("|", R.Footer.Take(10)))
     End Sub
 End Class
+
+''' <summary>The packing register, on PartKCompany, with a packing list of no party (PL/2, July), as the packing screen outside this project writes it.</summary>
+Public Class PackingRegisterWithoutPartyTests
+    Implements IClassFixture(Of PartKCompany)
+    Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    <Fact>
+    Public Sub AListWithoutAPartyShowsItsLineWithTheNameBlank()
+        ' PL/2 (3-Jul): 3 Shirt worth 2100, the packed goods line (TranType 8) carrying the amount.
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO Tran1 (VchCode, VchType, Dated, VchNo, V1, ExternalVchCode, V40) VALUES (9201, 35, ?, 'PL/2', 0, 0, -1)", New Object() {#7/3/2024#})
+        For Each Line As Object() In {New Object() {1, 3.0, 0.0}, New Object() {8, 0.0, 2100.0}}
+            AccountingVoucherUDT.RunParamQuery("INSERT INTO Tran2 (VchCode, VchType, Dated, VchNo, TranType, SrNo, MasterCode1, MasterCode2, V1, V4, V19) VALUES (9201, 35, ?, 'PL/2', ?, 1, ?, ?, ?, ?, ?)",
+                New Object() {#7/3/2024#, Line(0), Co.Code("Shirt"), Co.Code("Main Store"), Line(1), Co.Code("Pcs"), Line(2)})
+        Next
+        Dim L = R.Run("MixReport", "LoadPackingRegister", 0, #7/1/2024#, 1, #7/31/2024#, 2, "Y", 3, "Y", 4, "N", 5, "Y", 6, "--All Series--")
+        Assert.Equal({"03-07-2024|PL/2||Shirt|3.00|2,100.00|UnPacked"}, Rows(L))
+    End Sub
+End Class
