@@ -110,9 +110,9 @@ Partial Public Class MixReport
 
             Else
                 If Comp_CompanyDateType = FinYearDateType Then
-                    Lbl_Header5.Text = "Vch No. From : " & ConvToShowDateFromDBDateStringD(CDate(ReportFilters(8))) & " To : " & ConvToShowDateFromDBDateStringD(CDate(ReportFilters(10)))
+                    Lbl_Header5.Text = "Vch No. From : " & CStr(ReportFilters(8)) & " To : " & CStr(ReportFilters(10))
                 Else
-                    Lbl_Header5.Text = "Vch No. From : " & Format(CDate(ReportFilters(8)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(10)), "dd-MM-yyyy")
+                    Lbl_Header5.Text = "Vch No. From : " & CStr(ReportFilters(8)) & " To : " & CStr(ReportFilters(10))
                 End If
 
             End If

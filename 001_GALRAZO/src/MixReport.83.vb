@@ -117,9 +117,9 @@ Partial Public Class MixReport
                 End If
             Else
                 If AppGlobals.Comp_CompanyDateType = DateTypeShortDate Then
-                    Lbl_Header5.Text = "Vch No. From : " & ShortDateIndianFormat(CDate(ReportFilters(8))) & " To : " & ShortDateIndianFormat(CDate(ReportFilters(10)))
+                    Lbl_Header5.Text = "Vch No. From : " & CStr(ReportFilters(8)) & " To : " & CStr(ReportFilters(10))
                 Else
-                    Lbl_Header5.Text = "Vch No. From : " & Format(CDate(ReportFilters(8)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(10)), "dd-MM-yyyy")
+                    Lbl_Header5.Text = "Vch No. From : " & CStr(ReportFilters(8)) & " To : " & CStr(ReportFilters(10))
                 End If
             End If
 
