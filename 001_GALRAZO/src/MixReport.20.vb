@@ -360,13 +360,14 @@ Partial Public Class MixReport
 
                     SNo = SNo + 1
 
-                    ' Pending is the parent quantity plus this child's own quantity only, not a
-                    ' running balance. A parent of 100 with children -30 and -20 shows 70, then
-                    ' 80. The footer adds each of these values.
-                    arr(SNo) = FormatDecimal(mainitemqty + CDbl(Tpm.Fields("mainqty").Value), 2)
+                    ' Pending is a running balance: the parent quantity plus this and the earlier
+                    ' children's quantities. A parent of 100 with children -30 and -20 shows 70,
+                    ' then 50. The footer adds each of these values.
+                    mainitemqty = mainitemqty + CDbl(Tpm.Fields("mainqty").Value)
+                    arr(SNo) = FormatDecimal(mainitemqty, 2)
 
                     If Len(Trim(Throw_Total_Footer(SNo))) = 0 Then Throw_Total_Footer(SNo) = 0
-                    Throw_Total_Footer(SNo) = FormatDecimal(CDbl(Throw_Total_Footer(SNo)) + (mainitemqty + CDbl(Tpm.Fields("mainqty").Value)), 2)
+                    Throw_Total_Footer(SNo) = FormatDecimal(CDbl(Throw_Total_Footer(SNo)) + mainitemqty, 2)
 
                     SNo = SNo + 1
 
@@ -389,10 +390,11 @@ Partial Public Class MixReport
 
                     SNo = SNo + 1
 
-                    arr(SNo) = FormatDecimal(altitemqty + CDbl(Tpm.Fields("AltQty").Value), 2)
+                    altitemqty = altitemqty + CDbl(Tpm.Fields("AltQty").Value)
+                    arr(SNo) = FormatDecimal(altitemqty, 2)
 
                     If Len(Trim(Throw_Total_Footer(SNo))) = 0 Then Throw_Total_Footer(SNo) = 0
-                    Throw_Total_Footer(SNo) = FormatDecimal(CDbl(Throw_Total_Footer(SNo)) + (altitemqty + CDbl(Tpm.Fields("AltQty").Value)), 2)
+                    Throw_Total_Footer(SNo) = FormatDecimal(CDbl(Throw_Total_Footer(SNo)) + altitemqty, 2)
 
                     SNo = SNo + 1
                 End If
@@ -412,10 +414,11 @@ Partial Public Class MixReport
 
                     SNo = SNo + 1
 
-                    arr(SNo) = FormatDecimal(subitemqty + CDbl(Tpm.Fields("SubQty").Value), 2)
+                    subitemqty = subitemqty + CDbl(Tpm.Fields("SubQty").Value)
+                    arr(SNo) = FormatDecimal(subitemqty, 2)
 
                     If Len(Trim(Throw_Total_Footer(SNo))) = 0 Then Throw_Total_Footer(SNo) = 0
-                    Throw_Total_Footer(SNo) = FormatDecimal(CDbl(Throw_Total_Footer(SNo)) + (subitemqty + CDbl(Tpm.Fields("SubQty").Value)), 2)
+                    Throw_Total_Footer(SNo) = FormatDecimal(CDbl(Throw_Total_Footer(SNo)) + subitemqty, 2)
 
                     SNo = SNo + 1
                 End If
