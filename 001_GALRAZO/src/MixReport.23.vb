@@ -631,7 +631,7 @@ Partial Public Class MixReport
                         End If
                     End If
                 Else
-                    If IsDBNull(mqty) = False Then
+                    If IsDBNull(Rs.Fields("qty").Value) = False Then
                         RowData(sno) = Rs.Fields("unit").Value
                         sno = sno + 1
                         If Rs.Fields("v6").Value = 1 Then
@@ -1133,7 +1133,7 @@ Partial Public Class MixReport
                             End If
                         End If
                     Else
-                        If IsDBNull(mqty) = False Then
+                        If IsDBNull(ItemRs.Fields("qty").Value) = False Then
                             RowData(sno) = ItemRs.Fields("unit").Value
                             sno = sno + 1
 
@@ -1194,11 +1194,13 @@ Partial Public Class MixReport
                     ' Without this MoveNext the inner loop would never reach EOF.
                     ItemRs.MoveNext()
                 End While
+                ItemRs.Close()
                 ' The voucher recordset advances only after all of that voucher's adjustments are
                 ' listed.
                 Rs.MoveNext()
 
             End While
+            Rs.Close()
         End If
         ' These display settings are applied in both branches, including the one that skips
         ' rebuilding the list.
