@@ -640,7 +640,7 @@ Partial Public Class MixReport
                     End If
                 Else
                     ' Single-unit modes read the qty and unit aliases whichever unit was chosen.
-                    If Not IsDBNull(tot_mqty) Then
+                    If Not IsDBNull(rstItemSearch("qty").value) Then
                         strArr(itemrec) = rstItemSearch("unit").value
                         itemrec = itemrec + 1
                         If rstItemSearch("v6").value = 1 Then
@@ -1077,7 +1077,7 @@ Partial Public Class MixReport
                             End If
                         End If
                     Else
-                        If Not IsDBNull(tot_mqty) Then
+                        If Not IsDBNull(rstItemPreSearch("qty").value) Then
                             strArr(itemrec) = rstItemPreSearch("unit").value
                             itemrec = itemrec + 1
                             strArr(itemrec) = ""
