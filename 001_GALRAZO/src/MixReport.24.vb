@@ -1126,8 +1126,10 @@ Partial Public Class MixReport
                     MastList.Items.Add(dr)
                     rstItemPreSearch.MoveNext()
                 Loop
+                rstItemPreSearch.Close()
                 rstItemSearch.MoveNext()
             Loop
+            rstItemSearch.Close()
         End If
         ' This runs on both paths, so a stop request also leaves the list in details view with the
         ' progress bar hidden and the abort flag set.
