@@ -349,7 +349,11 @@ Partial Public Class MixReport
                         subqty = rs.Fields("sqty").Value
                     End If
                 Else
-                    qty = rs.Fields("qty").Value
+                    If IsDBNull(rs.Fields("qty").Value) = False Then
+                        qty = rs.Fields("qty").Value
+                    Else
+                        qty = 0
+                    End If
 
                 End If
 
@@ -728,7 +732,7 @@ Partial Public Class MixReport
                     End If
 
                 Else
-                    If IsDBNull(bqty) = False Then
+                    If IsDBNull(rs.Fields("qty").Value) = False Then
                         arr(i) = rs.Fields("unit").Value
                         i = i + 1
 
@@ -1149,7 +1153,7 @@ Partial Public Class MixReport
                         End If
 
                     Else
-                        If IsDBNull(bqty) = False Then
+                        If IsDBNull(rsm.Fields("qty").Value) = False Then
                             arr(i) = rsm.Fields("unit").Value
                             i = i + 1
 
@@ -1193,10 +1197,12 @@ Partial Public Class MixReport
 
                     rsm.MoveNext()
                 End While
+                rsm.Close()
                 ' The outer recordset moves on only after all issue rows of this document have
                 ' been added.
                 rs.MoveNext()
             End While
+            rs.Close()
         End If
 
 
