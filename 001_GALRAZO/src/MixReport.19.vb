@@ -754,7 +754,7 @@ Partial Public Class MixReport
 
                 Else
 
-                    If Not IsDBNull(Total_Aqty) Then
+                    If Not IsDBNull(rsSub.Fields("qty").Value) Then
                         cnt(s) = rsSub.Fields("unit").Value
                         s += 1
                         If rsSub.Fields("v6").Value = 1 Then
@@ -1263,7 +1263,7 @@ Partial Public Class MixReport
 
                     Else
 
-                        If Not IsDBNull(Total_Aqty) Then
+                        If Not IsDBNull(rsSub1.Fields("qty").Value) Then
                             cnt(s) = rsSub1.Fields("unit").Value
                             s += 1
                             cnt(s) = ""
@@ -1324,11 +1324,14 @@ Partial Public Class MixReport
                     rsSub1.MoveNext()
 
                 Loop
+                rsSub1.Close()
                 rsSub.MoveNext()
             Loop
+            rsSub.Close()
             ' The next configuration row appends another column set and runs the data rows again.
             rsCfg.MoveNext()
         Loop
+        rsCfg.Close()
 
 ReportEnd:
         ' Reached on normal completion, on an abort, and on a skipped reload. The list view
