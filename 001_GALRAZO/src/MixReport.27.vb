@@ -300,10 +300,10 @@ Partial Public Class MixReport
                     ' In the All and Both modes the three starting pending values come from mqty,
                     ' aqty and sqty. The other modes use only qty.
                     ItmStkConsumed = ReportRecordcount.Fields("mqty").Value
-                    ItmStkAdjustment = ReportRecordcount.Fields("aqty").Value
-                    ItmStkClosing = ReportRecordcount.Fields("sqty").Value
+                    If ReportFilters(5) = "All" Or Cmp_BillRef.AltUnit = True Then ItmStkAdjustment = ReportRecordcount.Fields("aqty").Value
+                    If ReportFilters(5) = "All" Or Cmp_BillRef.SubUnit = True Then ItmStkClosing = ReportRecordcount.Fields("sqty").Value
                 Else
-                    ItmStkConsumed = ReportRecordcount.Fields("qty").Value
+                    If IsDBNull(ReportRecordcount.Fields("qty").Value) = False Then ItmStkConsumed = ReportRecordcount.Fields("qty").Value Else ItmStkConsumed = 0
                 End If
                 If GlobalVars.Comp_CompanyDateType = FinancialDateType Then
                     Value(x) = Date2Financial(CDate(ReportRecordcount.Fields("dated").Value))
@@ -617,7 +617,7 @@ Partial Public Class MixReport
                     End If
 
                 Else
-                    If IsDBNull(ItmStkGenerated) = False Then
+                    If IsDBNull(ReportRecordcount.Fields("qty").Value) = False Then
                         Value(x) = ReportRecordcount.Fields("unit").Value
                         x = x + 1
                         If ReportRecordcount.Fields("v6").Value = 1 Then
@@ -989,7 +989,7 @@ Partial Public Class MixReport
 
                     Else
 
-                        If IsDBNull(ItmStkGenerated) = False Then
+                        If IsDBNull(ReportRecordcount1.Fields("qty").Value) = False Then
                             Value(x) = ReportRecordcount1.Fields("unit").Value
                             x = x + 1
 
@@ -1035,11 +1035,13 @@ Partial Public Class MixReport
 
 
                 End While
+                ReportRecordcount1.Close()
 
                 ' The parent loop advances only after all children of the current parent are
                 ' written.
                 ReportRecordcount.MoveNext()
             End While
+            ReportRecordcount.Close()
         End If
         ' These settings run after both the abort branch and the build branch, so the list is
         ' always left in detail view with grid lines and full-row selection.
