@@ -801,3 +801,49 @@ Public Class PackingRegisterWithoutPartyTests
         Assert.Equal({"03-07-2024|PL/2||Shirt|3.00|2,100.00|UnPacked"}, Rows(L))
     End Sub
 End Class
+
+''' <summary>Voucher-number ranges, a reference used up in steps and the units a company keeps, on PartKCompany.</summary>
+Public Class PartKRangesAndBalancesTests
+    Implements IClassFixture(Of PartKCompany)
+    Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    <Fact>
+    Public Sub VoucherNumberRangesListTheirVouchers()
+        ' From S/1 to SR/1: Ram Traders' S/1 and SR/1, as by date; from P/1 to PR/1: Shyam and Sons' P/1 and PR/1.
+        Dim L = R.Run("MixReport", "loadParty_Transaction_Date_VchNo_Wise", 0, "Ram Traders", 1, "ALL", 4, "ALL", 7, "Vch-No", 8, "S/1", 10, "SR/1", 13, "Y", 14, "Y")
+        Assert.Equal({"16-06-2024|S/1|Unit|7.00|714.29|5,000.00", "17-06-2024|SR/1|Unit|-1.00|600.00|-600.00"}, Rows(L))
+        Assert.Equal("Vch No. From : S/1 To : SR/1", R.Labels("Lbl_Header5").Text)
+        L = R.Run("MixReport", "loadDateVchPartyTransPurc", 0, "Shyam and Sons", 1, "ALL", 4, "ALL", 7, "Vch-No", 8, "P/1", 10, "PR/1", 13, "Main", 14, "Y")
+        Assert.Equal({"15-06-2024|P/1|Shirt||Pcs|20.00|450.00|9,000.00", "15-06-2024|P/1|Trouser||Pcs|10.00|800.00|8,000.00", "17-06-2024|PR/1|Trouser||Pcs|-1.00|-800.00|800.00"}, Rows(L))
+        Assert.Equal("Vch No. From : P/1 To : PR/1", R.Labels("Lbl_Header5").Text)
+    End Sub
+
+    <Fact>
+    Public Sub PendingRunsDownOverEachConsumingRow()
+        ' TR-1's 6 Shirt: 2 made by SJ/1 (4 pending), then 1 more by S/2, written as the job work
+        ' screen writes it: 3 pending.
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO VchItemRef (RefCode, RecType, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, MCCode, ItemSrNo, SrNo, Dated, DueDate, RefNo, MainQty, Amount, PostApprovalStatus, V4, V5, V6, T1, T3) VALUES (5, 41, 2, ?, 'S/2', ?, ?, ?, ?, 1, 2, ?, ?, 'S/2', -1, -500, 1, ?, 0, 1, 'TR-1', '')",
+            New Object() {Co.Code("S/2"), SALE, Co.Code("Ram Traders"), Co.Code("Shirt"), Co.Code("Main Store"), #6/22/2024#, #6/30/2024#, Co.Code("Stitching")})
+        Dim L = R.Run("MixReport", "loadTrackingnowiseStatementdet", 0, "TR-1", 1, Co.Code("Shirt"), 2, Co.Code("Stitching"), 3, 0, 4, #6/1/2024#, 5, #6/30/2024#, 7, "Main", 8, "N")
+        Assert.Equal({"18-06-2024|WO/1||WO/1|Pcs|6.00|||", "19-06-2024|SJ/1||SJ/1|Pcs|||2.00|4.00", "22-06-2024|S/2||S/2|Pcs|||1.00|3.00"}, Rows(L))
+    End Sub
+
+    <Fact>
+    Public Sub BothUnitsWithOnlyTheAlternateUnitKept()
+        ' ST/1's 4 Shirt sent for Stitching, 1 back by S/2: 3 pending, in Pcs and (no quantity kept) in Box.
+        Dim Inv As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Try
+            AppGlobals.InventorySettings.AltUnit = True : AppGlobals.InventorySettings.SubUnit = False
+            Dim L = R.Run("MixReport", "loadPendingStockTransferReportdet", 0, "Shirt", 1, Co.Code("Stitching"), 2, #6/1/2024#, 3, #6/30/2024#, 4, "Name", 5, "Both", 6, "Date", 7, "ST/1", 8, 0, 9, "N")
+            Assert.Equal({"19-06-2024|ST/1|ST/1||Pcs|4.00|||", "22-06-2024|S/2|S/2||Pcs|||1.00|3.00"}, Rows(L).Select(Function(X) String.Join("|", X.Split("|"c).Take(9))).ToArray())
+        Finally
+            AppGlobals.InventorySettings = Inv
+        End Try
+    End Sub
+End Class
