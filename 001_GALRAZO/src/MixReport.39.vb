@@ -611,6 +611,7 @@ Partial Public Class MixReport
 
                 rsRecordset.MoveNext()
             End While
+            rsRecordset.Close()
         End If
         GlobalVars.tmpentercnt = True
         GlobalVars.reportAbort = True
