@@ -189,7 +189,7 @@ Partial Public Class MixReport
                 ' ends by setting it True. The caller must clear it before each run, or the loop
                 ' stops at the first row.
                 If objGlobalVars.reportAbort = True Then Exit While
-                ' Percent of main rows handled. With no detail options on, row 25 of 50 gives 50,
+                ' Percent of main rows handled. Row 25 of 50 gives 50,
                 ' and the last row gives exactly 100 because wtoprg starts at 1. The loop body
                 ' runs only when rows exist, so RecordCount is not 0 here.
                 PrgressBar.Value = (wtoprg / RsTmp1.RecordCount) * 100
@@ -242,7 +242,7 @@ Partial Public Class MixReport
                     End If
 
                     If ReportFilters(5) = "Y" Then
-                        itArr(XFieldPos) = RsTmp1.Fields.Item("MC").Value
+                        If IsDBNull(RsTmp1.Fields.Item("MC").Value) = False Then itArr(XFieldPos) = RsTmp1.Fields.Item("MC").Value
                         XFieldPos = XFieldPos + 1
                     End If
 
@@ -317,8 +317,6 @@ Partial Public Class MixReport
                     Qry = Qry & "  and dated>= " & Date2ISO(CDate(ReportFilters.Item(1)), 0, False) & " and dated<=" & Date2ISO(CDate(ReportFilters.Item(2)), 0, False)
                     RsTmp = New ADODB.Recordset
                     RsTmp = objExecuteQuery.RunSqlQueryReturn(Qry, 1)
-
-                    wtoprg = 1
 
                     If RsTmp.RecordCount > 0 Then
 
@@ -411,8 +409,6 @@ Partial Public Class MixReport
                     Qry = Qry & "  and dated>= " & Date2ISO(CDate(ReportFilters.Item(1)), 0, False) & " and dated<=" & Date2ISO(CDate(ReportFilters.Item(2)), 0, False)
                     RsTmp = New ADODB.Recordset
                     RsTmp = objExecuteQuery.RunSqlQueryReturn(Qry, 1)
-
-                    wtoprg = 1
 
                     If RsTmp.RecordCount > 0 Then
 
@@ -650,8 +646,6 @@ Partial Public Class MixReport
                     Qry = Qry & " and dated>= " & Date2ISO(CDate(ReportFilters.Item(1)), 0, False) & " and dated<=" & Date2ISO(CDate(ReportFilters.Item(2)), 0, False)
                     RsTmp = New ADODB.Recordset
                     RsTmp = objExecuteQuery.RunSqlQueryReturn(Qry, 1)
-
-                    wtoprg = 1
 
                     If RsTmp.RecordCount > 0 Then
 
