@@ -26,6 +26,8 @@ Partial Public Class MixReport
         ' Columns are cleared too, because each grouping view sets up its own columns.
         MastList.Columns.Clear()
         MastList.Refresh()
+        ' Each grouping view checks and sets ReportReload itself, so it is cleared for it here.
+        ReportReload = False
         ' The grouping strings must match the choices exactly. Any other value leaves the list
         ' empty.
         If ReportFilters(3) = "Item Wise" Then
