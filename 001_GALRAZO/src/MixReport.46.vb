@@ -52,7 +52,7 @@ Partial Public Class MixReport
             ' Any filter value not matched above is overwritten in the caller's list as
             ' "SELECTED", so the query below takes the TempSelectedAccount branch for it.
             ReportFilters(0) = "SELECTED"
-            Lbl_Header2.Text = "Party Selected : " & TempSelectedItem
+            Lbl_Header2.Text = "Party Selected : " & TempSelectedAccount
         End If
         If Comp_CompanyDateType = LangFullDate Then
             Lbl_Header3.Text = "Report Date As On : " & FullDateFormat(CDate(ReportFilters(3)))
