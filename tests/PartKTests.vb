@@ -847,3 +847,44 @@ Public Class PartKRangesAndBalancesTests
         End Try
     End Sub
 End Class
+
+''' <summary>Reports of part K run with the filters and the refresh box a report window passes, on PartKCompany.</summary>
+Public Class PartKReportFilterTests
+    Implements IClassFixture(Of PartKCompany)
+    Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    <Fact>
+    Public Sub StockCountReportsLoadWithTheRefreshBoxTicked()
+        ' As PhysicalStockIsSetAgainstTheBooks, but the first load of the window with its refresh box ticked.
+        Dim Lb As New Windows.Forms.Label, L As New Windows.Forms.ListView
+        Dim RF As New ArrayList(Enumerable.Repeat(Of Object)("N", 40).ToArray())
+        RF(0) = #6/1/2024# : RF(1) = #6/30/2024# : RF(2) = #6/30/2024# : RF(3) = "Item Wise" : RF(4) = "Name" : RF(5) = "Y" : RF(6) = "Y" : RF(7) = "Main"
+        AppGlobals.reportAbort = False
+        Call New MixReport().LoadItemsMissingInPST(Lb, New Windows.Forms.ProgressBar, L, RF, New String(49) {}, Lb, Lb, Lb, Lb, Lb, Lb, Lb, Lb, New String() {}, New Windows.Forms.CheckBox With {.Checked = True}, False)
+        Assert.Equal({"Trouser|Garments|Main Store|17.50|Pcs"}, Rows(L))
+        RF(7) = "Y" : RF(8) = "ALL" : RF(11) = "Main"
+        AppGlobals.reportAbort = False
+        Call New MixReport().LoadPSTSummaryWithStock(Lb, New Windows.Forms.ProgressBar, L, RF, New String(49) {}, Lb, Lb, Lb, Lb, Lb, Lb, Lb, Lb, New String() {}, New Windows.Forms.CheckBox With {.Checked = True}, False)
+        Assert.Equal({"Shirt|Garments|Main Store|25.00|Pcs|22.00|3.00"}, Rows(L))
+    End Sub
+
+    <Fact>
+    Public Sub FreeQuantitiesCountOnlyThePeriod()
+        ' From 16-Jun Shyam and Sons' P/1 (15-Jun) stays out: MR/1's 3 Shirt and 3 Trouser in, PR/1's 1 Trouser out.
+        Dim L = R.Run("MixReport", "loadFreeQtyDetailsPartyWise", 0, "ALL", 3, "ALL", 6, #6/16/2024#, 7, #6/30/2024#, 8, "Name", 9, "Y", 10, "Main", 11, "Y")
+        Assert.Equal({"Gita Stores|Shirt|Pcs|||2.00|", "Hari Mills|Trouser|Pcs|5.00|||", "Ram Traders|Shirt|Pcs|1.00||7.00|", "|Trouser|Pcs|||3.00|",
+                      "Shyam and Sons|Shirt|Pcs|3.00|||", "|Trouser|Pcs|3.00||1.00|"}, Rows(L).Select(Function(X) String.Join("|", X.Split("|"c).Take(7))).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub OpenJobCardReferencesOfOneItem()
+        ' Item mode ONE with the item in slot 5 (slot 4 holds the group): OJC/1 holds 4 Trouser.
+        Dim L = R.Run("MixReport", "LoadOJCOpeningRef", 0, "ALL", 3, "ONE", 4, "Garments", 5, "Trouser", 6, #4/1/2024#, 7, #6/30/2024#, 8, "Main", 9, "N")
+        Assert.Equal({"01-04-2024|30-06-2024|OJC/1|9|OJC/1|Ram Traders|Trouser|Rack A|Stitching||L-1||4|Pcs|3200"}, Rows(L))
+        Assert.Empty(Rows(R.Run("MixReport", "LoadOJCOpeningRef", 0, "ALL", 3, "ONE", 4, "Garments", 5, "Shirt", 6, #4/1/2024#, 7, #6/30/2024#, 8, "Main", 9, "N")))
+    End Sub
+End Class
