@@ -298,7 +298,7 @@ Partial Public Class MixReport
 
 
                 If ReportFilters(9) = "Y" Then
-                    TmpArr(mCount) = oRs.Fields("gstin").Value
+                    TmpArr(mCount) = Convert.ToString(oRs.Fields("gstin").Value)
                     mCount += 1
                 End If
 
@@ -481,7 +481,7 @@ Partial Public Class MixReport
                     End If
 
                     If ReportFilters(9) = "Y" Then
-                        TmpArr(mCount) = oRs.Fields("gstin").Value
+                        TmpArr(mCount) = Convert.ToString(oRs.Fields("gstin").Value)
                         mCount += 1
                     End If
 
