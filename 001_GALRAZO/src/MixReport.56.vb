@@ -370,8 +370,8 @@ Partial Public Class MixReport
                         If nettsale <> 0 Then
                             MastItms(itmLen) = FormatValue(nettsaleamt / nettsale, 2)
                             If Len(Trim(Throw_Total_Footer(itmLen))) = 0 Then Throw_Total_Footer(itmLen) = 0
-                            ' The footer adds up each group's average. Groups averaging 125 and 80
-                            ' give 205, not an overall average price.
+                            ' The footer's average is set again after the loop, as total amount over
+                            ' total quantity.
                             Throw_Total_Footer(itmLen) = FormatValue(Throw_Total_Footer(itmLen) + (nettsaleamt / nettsale), 2)
                             itmLen = itmLen + 1
                         Else
@@ -722,6 +722,21 @@ Partial Public Class MixReport
             End If
             rsgrplist.MoveNext()
         End While
+        If ReportFilters(8) = "Y" Then
+            Dim avgcol As Integer = 0, qtycol As Integer = 2
+            If ReportFilters(5) = "Sales And Sales Return" Then
+                avgcol = 8 : qtycol = 4
+            ElseIf ReportFilters(5) = "Nett Sale" Or ReportFilters(5) = "Sales Only" Or ReportFilters(5) = "Sales Return Only" Then
+                avgcol = 4
+            End If
+            If avgcol > 0 AndAlso Len(Trim(Throw_Total_Footer(avgcol))) > 0 Then
+                If CDbl(Throw_Total_Footer(qtycol)) = 0 Then
+                    Throw_Total_Footer(avgcol) = FormatValue(0, 2)
+                Else
+                    Throw_Total_Footer(avgcol) = FormatValue(CDbl(Throw_Total_Footer(avgcol - 1)) / CDbl(Throw_Total_Footer(qtycol)), 2)
+                End If
+            End If
+        End If
         End If
         ' Every exit leaves reportAbort True. The check at the top of the group loop would stop on
         ' the first group unless it is cleared before the next load.

@@ -563,9 +563,9 @@ Partial Public Class MixReport
                             If sumNSQty <> 0 Then
                                 Itm(Itmcd) = FormatValue(sumNSAmt / sumNSQty, 2)
                                 If Len(Trim(Throw_Total_Footer(Itmcd))) = 0 Then Throw_Total_Footer(Itmcd) = 0#
-                                ' The footer adds up each party's average price. With 100/10 =
-                                ' 10.00 and 50/1 = 50.00 it shows 60.00, not the total amount over
-                                ' total quantity (150/11, about 13.64).
+                                ' The footer's average is set again after the loop, as the total
+                                ' amount over the total quantity (100/10 and 50/1 give 150/11, about
+                                ' 13.64).
                                 Throw_Total_Footer(Itmcd) = FormatValue(CDbl(Throw_Total_Footer(Itmcd)) + sumNSAmt / sumNSQty, 2)
                                 Itmcd = Itmcd + 1
                             Else
@@ -879,6 +879,23 @@ Partial Public Class MixReport
                 SalesQrymast.MoveNext()
             Loop
             SalesQrymast.Close()
+
+            If ReportFilters(14) = "Y" Then
+                Dim qtycol As Integer = 1, avgcol As Integer = 0
+                If ReportFilters(8) = "Y" Then qtycol = 2
+                If ReportFilters(5) = "Sales And Sales Return" Then
+                    qtycol = qtycol + 2 : avgcol = qtycol + 4
+                ElseIf ReportFilters(5) = "Nett Sale" Or ReportFilters(5) = "Sales Only" Or ReportFilters(5) = "Sales Return Only" Then
+                    avgcol = qtycol + 2
+                End If
+                If avgcol > 0 AndAlso Len(Trim(Throw_Total_Footer(avgcol))) > 0 Then
+                    If CDbl(Throw_Total_Footer(qtycol)) = 0 Then
+                        Throw_Total_Footer(avgcol) = FormatValue(0, 2)
+                    Else
+                        Throw_Total_Footer(avgcol) = FormatValue(CDbl(Throw_Total_Footer(avgcol - 1)) / CDbl(Throw_Total_Footer(qtycol)), 2)
+                    End If
+                End If
+            End If
         End If
         ' Both branches end here, so reportAbort is left True after every run. The party loop
         ' tests it before doing anything else, so whatever starts the next run has to clear it, or

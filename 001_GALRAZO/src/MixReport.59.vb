@@ -644,6 +644,22 @@ Partial Public Class MixReport
                 rs1.MoveNext()
 
             End While
+
+            If ReportFilters(12) = "Y" Then
+                Dim qtycol As Integer = 1, avgcol As Integer = 0
+                If ReportFilters(5) = "Sales And Sales Return" Then
+                    qtycol = qtycol + 2 : avgcol = qtycol + 4
+                ElseIf ReportFilters(5) = "Nett Sale" Or ReportFilters(5) = "Sales Only" Or ReportFilters(5) = "Sales Return Only" Then
+                    avgcol = qtycol + 2
+                End If
+                If avgcol > 0 AndAlso Len(Trim(Throw_Total_Footer(avgcol))) > 0 Then
+                    If CDbl(Throw_Total_Footer(qtycol)) = 0 Then
+                        Throw_Total_Footer(avgcol) = Val_Report_Format(0, 2)
+                    Else
+                        Throw_Total_Footer(avgcol) = Val_Report_Format(CDbl(Throw_Total_Footer(avgcol - 1)) / CDbl(Throw_Total_Footer(qtycol)), 2)
+                    End If
+                End If
+            End If
         End If
         ' Runs after both a finished build and an abort. reportAbort is left True on every exit.
         ' Because the group loop stops at once while it is True, it has to be cleared before this
