@@ -514,7 +514,7 @@ Partial Public Class MixReport
                     End If
 
                     If ReportFilters(8) = "Y" Then
-                        Itm(Itmcd) = SalesQrymast.Fields.Item("gstin").Value
+                        Itm(Itmcd) = Convert.ToString(SalesQrymast.Fields.Item("gstin").Value)
                         Itmcd = Itmcd + 1
                     End If
 
@@ -714,7 +714,7 @@ Partial Public Class MixReport
                         End If
 
                         If ReportFilters(8) = "Y" Then
-                            Itm(Itmcd) = SalesQrymast.Fields.Item("gstin").Value
+                            Itm(Itmcd) = Convert.ToString(SalesQrymast.Fields.Item("gstin").Value)
                             Itmcd = Itmcd + 1
                         End If
 

@@ -277,7 +277,7 @@ Partial Public Class MixReport
                         focusindex = focusindex + 1
                     End If
                     If ReportFilters(8) = "Y" Then
-                        ReportFooter(focusindex) = rsMasteName.Fields("gstin").Value
+                        ReportFooter(focusindex) = Convert.ToString(rsMasteName.Fields("gstin").Value)
                         focusindex = focusindex + 1
                     End If
                     If ReportFilters(5) = "Nett Sale" Then
@@ -448,7 +448,7 @@ Partial Public Class MixReport
                             focusindex = focusindex + 1
                         End If
                         If ReportFilters(8) = "Y" Then
-                            ReportFooter(focusindex) = rsMasteName.Fields("gstin").Value
+                            ReportFooter(focusindex) = Convert.ToString(rsMasteName.Fields("gstin").Value)
                             focusindex = focusindex + 1
                         End If
                         If ReportFilters(5) = "Nett Sale" Then
