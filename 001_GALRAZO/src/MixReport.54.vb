@@ -103,7 +103,7 @@ Partial Public Class MixReport
             ' below works.
             If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
             Throw_Total_Footer(3) = RoundDecimalToString(Throw_Total_Footer(3) + CDbl(Rs_Set.Fields("v145").Value * -1), 2)
-            Md_Row_Footer(4) = Rs_Set.Fields("unit").Value
+            If IsDBNull(Rs_Set.Fields("unit").Value) = False Then Md_Row_Footer(4) = Rs_Set.Fields("unit").Value
             ' The column index follows the columns added above: Price 5 and Amount 6 when prices
             ' are shown, then GST at 7, or at 5 when prices are not shown.
             Dim Colcnt As Integer = 5
