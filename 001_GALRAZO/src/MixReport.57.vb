@@ -266,7 +266,7 @@ Partial Public Class MixReport
 
                 If ReportFilters(7) = "Y" Then
 
-                    recorddetail(Reportcol) = rsrcdate.Fields("Itemname").Value : Reportcol = Reportcol + 1 : recorddetail(Reportcol) = rsrcdate.Fields("unit").Value : Reportcol = Reportcol + 1
+                    recorddetail(Reportcol) = rsrcdate.Fields("Itemname").Value : Reportcol = Reportcol + 1 : recorddetail(Reportcol) = Convert.ToString(rsrcdate.Fields("unit").Value) : Reportcol = Reportcol + 1
 
                     If ReportFilters(5) = "Nett Sale" Then
                         recorddetail(Reportcol) = FormatDecimal(nettsaleqty, 2)
@@ -426,7 +426,7 @@ Partial Public Class MixReport
                 Else
                     If saleqty <> 0 Or srtnqty <> 0 Then
 
-                        recorddetail(Reportcol) = rsrcdate.Fields("Itemname").Value : Reportcol = Reportcol + 1 : recorddetail(Reportcol) = rsrcdate.Fields("unit").Value : Reportcol = Reportcol + 1
+                        recorddetail(Reportcol) = rsrcdate.Fields("Itemname").Value : Reportcol = Reportcol + 1 : recorddetail(Reportcol) = Convert.ToString(rsrcdate.Fields("unit").Value) : Reportcol = Reportcol + 1
 
                         If ReportFilters(5) = "Nett Sale" Then
                             recorddetail(Reportcol) = FormatDecimal(nettsaleqty, 2)
