@@ -888,3 +888,70 @@ Public Class PartKReportFilterTests
         Assert.Empty(Rows(R.Run("MixReport", "LoadOJCOpeningRef", 0, "ALL", 3, "ONE", 4, "Garments", 5, "Shirt", 6, #4/1/2024#, 7, #6/30/2024#, 8, "Main", 9, "N")))
     End Sub
 End Class
+
+''' <summary>Sale and purchase analyses on PartKCompany's plain lines: bills with no settlement row yet, lines with no unit of their own (V7), totals of several items, months without amounts.</summary>
+Public Class PartKSaleAnalysisPlainLinesTests
+    Implements IClassFixture(Of PartKCompany)
+    Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
+    Private Shared ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    <Fact>
+    Public Sub UnsettledBillsAreListed()
+        Dim L = R.Run("MixReport", "LoadUpdateSettlement", 0, "Sales", 1, "--All Series--", 2, F, 3, T, 4, "Un Settled")
+        Assert.Equal({"16-06-2024|S/1|Ram Traders|5,700.00", "22-06-2024|S/2|Gita Stores|1,568.00"}, Rows(L).Select(Function(X) String.Join("|", X.Split("|"c).Take(4))).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub LinesWithNoUnitOfTheirOwnAreListed()
+        Dim L = R.Run("MixReport", "loadOnClickPurchaseAnalysis", 0, "Shyam and Sons", 1, "Trouser", 2, "N", 4, F, 5, T, 6, "Nett Purchase", 7, "Y", 10, "Y")
+        Assert.Equal({"15-06-2024|P/1||10.00||800.00|8,000.00|960.00", "17-06-2024|PR/1||-1.00||-800.00|800.00|-96.00"}, Rows(L))
+        L = R.Run("MixReport", "loadOnClickSalesAnalysis", 0, "Ram Traders", 1, "Shirt", 2, "N", 4, F, 5, T, 6, "Nett Sale", 7, "Y", 10, "Y", 11, "Item Basic Amount")
+        Assert.Equal({"16-06-2024|S/1||5.00||600.00|3,000.00|360.00", "17-06-2024|SR/1||-1.00||600.00|600.00|-72.00"}, Rows(L))
+    End Sub
+
+    <Fact>
+    Public Sub AveragePriceTotalIsTheAmountOverTheQuantity()
+        ' Ram Traders: 4 Shirt for 3600 and 2 Trouser for 2000, 5600 / 6.
+        R.Run("MixReport", "loadOneParty_AllItems", 0, "Ram Traders", 1, "N", 3, F, 4, T, 5, "Nett Sale", 6, "Name", 7, "Y", 8, "Y")
+        Assert.Equal("933.33", R.Footer(4))
+    End Sub
+
+    <Fact>
+    Public Sub MonthlyQuantitiesWithoutAmountsStayUnderTheirMonth()
+        Dim L = R.Run("MixReport", "loadSalesItemGroupWiseStandardMonthly2", 0, "N", 2, "GROUP", 3, "Garments", 5, "N")
+        Assert.Equal({"Shirt|||6.00||||||||||6.00", "Trouser|||2.00||||||||||2.00"}, Rows(L))
+        Assert.Equal("|||8.00||||||||||8.00", String.Join("|", R.Footer.Take(14)))
+    End Sub
+End Class
+
+''' <summary>A party of Local Debtors, Ravi, that buys a Shirt in May and one in June and sends 5 back in June, on PartKCompany.</summary>
+Public Class PartKPartyReturningMoreTests
+    Implements IClassFixture(Of PartKCompany)
+    Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    <Fact>
+    Public Sub ReturnsNetOffAgainstSalesOfTheGroupAndQuarter()
+        Dim Acc As New NewMasterService.udtMasterAcc With {.Name = "Ravi", .PrintName = "Ravi", .UnderGrp = Co.Code("Local Debtors")}
+        Assert.Equal("Saved", Co.Config.SetAccountMaster(Acc, "Admin"))
+        For Each V As Object() In {New Object() {SALE, "S/8", #5/10/2024#, 1.0}, New Object() {SALE, "S/9", #6/10/2024#, 1.0}, New Object() {SALE_RETURN, "SR/9", #6/12/2024#, 5.0}}
+            VoucherFixture.SaveInv(Co, V(0), V(1), V(2), Co.Config.AfterSaveMasterCode, Co.Code("GST Sale"), {New Object() {Co.Code("Shirt"), V(3), 500.0}}, Nothing)
+        Next
+        DatabaseHandles.Connection2.Execute("UPDATE Tran2 SET V150 = V80 WHERE TranType = 1")
+        ' June's Shirt: Gita Stores 2 and Ram Traders 4 sold, Ravi 4 back: 2 net.
+        Dim L = R.Run("MixReport", "loadSalesOneItemAllPartyGroups", 0, "Shirt", 1, "N", 3, #6/1/2024#, 4, #6/30/2024#, 5, "Nett Sale", 6, "Name", 7, "Y", 12, "Y")
+        Assert.StartsWith("Local Debtors|2.00|", Row(L, 0))
+        ' One row for Ravi in the first quarter: 1 sold in May, 4 back in June.
+        L = R.Run("MixReport", "loadSalesPartyGroupWiseStandardQuarterly2", 0, "N", 3, "Y", 4, "Local Debtors")
+        Assert.Equal({"Ram Traders|6.00|5,600.00|||||||6.00|5,600.00", "Gita Stores|2.00|1,400.00|||||||2.00|1,400.00", "Ravi|-3.00|3,500.00|||||||-3.00|3,500.00"}, Rows(L))
+    End Sub
+End Class
