@@ -106,6 +106,7 @@ Partial Public Class MixReport
 
         Dim tstr As String
         Dim CurrentTotalQty, CurrentTotalAmount As Double
+        Dim MonthQty(11), MonthAmt(11) As Double
 
         While Not Drop1.EOF
 
@@ -174,6 +175,7 @@ Partial Public Class MixReport
 
                         CurrentTotalQty = 0
                         CurrentTotalAmount = 0
+                        Array.Clear(MonthQty, 0, 12) : Array.Clear(MonthAmt, 0, 12)
                     End If
 
                     ' The name is written only on an item's first row.
@@ -187,75 +189,75 @@ Partial Public Class MixReport
                         ' The totals add the raw field values. Only the displayed cells are
                         ' rounded to 2 places, so a total can differ slightly from the sum of the
                         ' shown cells.
-                        MItem(1) = ToDecimal(BSDrop.Fields("qty").Value, 2) : CurrentTotalQty += BSDrop.Fields("qty").Value
+                        MonthQty(0) += BSDrop.Fields("qty").Value : MItem(1) = ToDecimal(MonthQty(0), 2) : CurrentTotalQty += BSDrop.Fields("qty").Value
                         If ReportFilters(5) = "Y" Then
-                            MItem(2) = ToDecimal(BSDrop.Fields("amt").Value, 2) : CurrentTotalAmount += BSDrop.Fields("amt").Value
+                            MonthAmt(0) += BSDrop.Fields("amt").Value : MItem(2) = ToDecimal(MonthAmt(0), 2) : CurrentTotalAmount += BSDrop.Fields("amt").Value
                         End If
 
                     ElseIf BSDrop.Fields(0).Value = MortyVal(1) Then
-                        MItem(3) = ToDecimal(BSDrop.Fields("qty").Value, 2) : CurrentTotalQty += BSDrop.Fields("qty").Value
+                        MonthQty(1) += BSDrop.Fields("qty").Value : MItem(3) = ToDecimal(MonthQty(1), 2) : CurrentTotalQty += BSDrop.Fields("qty").Value
                         If ReportFilters(5) = "Y" Then
-                            MItem(4) = ToDecimal(BSDrop.Fields("amt").Value, 2) : CurrentTotalAmount += BSDrop.Fields("amt").Value
+                            MonthAmt(1) += BSDrop.Fields("amt").Value : MItem(4) = ToDecimal(MonthAmt(1), 2) : CurrentTotalAmount += BSDrop.Fields("amt").Value
                         End If
 
                     ElseIf BSDrop.Fields(0).Value = MortyVal(2) Then
-                        MItem(5) = ToDecimal(BSDrop.Fields("qty").Value, 2) : CurrentTotalQty += BSDrop.Fields("qty").Value
+                        MonthQty(2) += BSDrop.Fields("qty").Value : MItem(5) = ToDecimal(MonthQty(2), 2) : CurrentTotalQty += BSDrop.Fields("qty").Value
                         If ReportFilters(5) = "Y" Then
-                            MItem(6) = ToDecimal(BSDrop.Fields("amt").Value, 2) : CurrentTotalAmount += BSDrop.Fields("amt").Value
+                            MonthAmt(2) += BSDrop.Fields("amt").Value : MItem(6) = ToDecimal(MonthAmt(2), 2) : CurrentTotalAmount += BSDrop.Fields("amt").Value
                         End If
 
                     ElseIf BSDrop.Fields(0).Value = MortyVal(3) Then
-                        MItem(7) = ToDecimal(BSDrop.Fields("qty").Value, 2) : CurrentTotalQty += BSDrop.Fields("qty").Value
+                        MonthQty(3) += BSDrop.Fields("qty").Value : MItem(7) = ToDecimal(MonthQty(3), 2) : CurrentTotalQty += BSDrop.Fields("qty").Value
                         If ReportFilters(5) = "Y" Then
-                            MItem(8) = ToDecimal(BSDrop.Fields("amt").Value, 2) : CurrentTotalAmount += BSDrop.Fields("amt").Value
+                            MonthAmt(3) += BSDrop.Fields("amt").Value : MItem(8) = ToDecimal(MonthAmt(3), 2) : CurrentTotalAmount += BSDrop.Fields("amt").Value
                         End If
 
                     ElseIf BSDrop.Fields(0).Value = MortyVal(4) Then
-                        MItem(9) = ToDecimal(BSDrop.Fields("qty").Value, 2) : CurrentTotalQty += BSDrop.Fields("qty").Value
+                        MonthQty(4) += BSDrop.Fields("qty").Value : MItem(9) = ToDecimal(MonthQty(4), 2) : CurrentTotalQty += BSDrop.Fields("qty").Value
                         If ReportFilters(5) = "Y" Then
-                            MItem(10) = ToDecimal(BSDrop.Fields("amt").Value, 2) : CurrentTotalAmount += BSDrop.Fields("amt").Value
+                            MonthAmt(4) += BSDrop.Fields("amt").Value : MItem(10) = ToDecimal(MonthAmt(4), 2) : CurrentTotalAmount += BSDrop.Fields("amt").Value
                         End If
 
                     ElseIf BSDrop.Fields(0).Value = MortyVal(5) Then
-                        MItem(11) = ToDecimal(BSDrop.Fields("qty").Value, 2) : CurrentTotalQty += BSDrop.Fields("qty").Value
+                        MonthQty(5) += BSDrop.Fields("qty").Value : MItem(11) = ToDecimal(MonthQty(5), 2) : CurrentTotalQty += BSDrop.Fields("qty").Value
                         If ReportFilters(5) = "Y" Then
-                            MItem(12) = ToDecimal(BSDrop.Fields("amt").Value, 2) : CurrentTotalAmount += BSDrop.Fields("amt").Value
+                            MonthAmt(5) += BSDrop.Fields("amt").Value : MItem(12) = ToDecimal(MonthAmt(5), 2) : CurrentTotalAmount += BSDrop.Fields("amt").Value
                         End If
 
                     ElseIf BSDrop.Fields(0).Value = MortyVal(6) Then
-                        MItem(13) = ToDecimal(BSDrop.Fields("qty").Value, 2) : CurrentTotalQty += BSDrop.Fields("qty").Value
+                        MonthQty(6) += BSDrop.Fields("qty").Value : MItem(13) = ToDecimal(MonthQty(6), 2) : CurrentTotalQty += BSDrop.Fields("qty").Value
                         If ReportFilters(5) = "Y" Then
-                            MItem(14) = ToDecimal(BSDrop.Fields("amt").Value, 2) : CurrentTotalAmount += BSDrop.Fields("amt").Value
+                            MonthAmt(6) += BSDrop.Fields("amt").Value : MItem(14) = ToDecimal(MonthAmt(6), 2) : CurrentTotalAmount += BSDrop.Fields("amt").Value
                         End If
 
                     ElseIf BSDrop.Fields(0).Value = MortyVal(7) Then
-                        MItem(15) = ToDecimal(BSDrop.Fields("qty").Value, 2) : CurrentTotalQty += BSDrop.Fields("qty").Value
+                        MonthQty(7) += BSDrop.Fields("qty").Value : MItem(15) = ToDecimal(MonthQty(7), 2) : CurrentTotalQty += BSDrop.Fields("qty").Value
                         If ReportFilters(5) = "Y" Then
-                            MItem(16) = ToDecimal(BSDrop.Fields("amt").Value, 2) : CurrentTotalAmount += BSDrop.Fields("amt").Value
+                            MonthAmt(7) += BSDrop.Fields("amt").Value : MItem(16) = ToDecimal(MonthAmt(7), 2) : CurrentTotalAmount += BSDrop.Fields("amt").Value
                         End If
 
                     ElseIf BSDrop.Fields(0).Value = MortyVal(8) Then
-                        MItem(17) = ToDecimal(BSDrop.Fields("qty").Value, 2) : CurrentTotalQty += BSDrop.Fields("qty").Value
+                        MonthQty(8) += BSDrop.Fields("qty").Value : MItem(17) = ToDecimal(MonthQty(8), 2) : CurrentTotalQty += BSDrop.Fields("qty").Value
                         If ReportFilters(5) = "Y" Then
-                            MItem(18) = ToDecimal(BSDrop.Fields("amt").Value, 2) : CurrentTotalAmount += BSDrop.Fields("amt").Value
+                            MonthAmt(8) += BSDrop.Fields("amt").Value : MItem(18) = ToDecimal(MonthAmt(8), 2) : CurrentTotalAmount += BSDrop.Fields("amt").Value
                         End If
 
                     ElseIf BSDrop.Fields(0).Value = MortyVal(9) Then
-                        MItem(19) = ToDecimal(BSDrop.Fields("qty").Value, 2) : CurrentTotalQty += BSDrop.Fields("qty").Value
+                        MonthQty(9) += BSDrop.Fields("qty").Value : MItem(19) = ToDecimal(MonthQty(9), 2) : CurrentTotalQty += BSDrop.Fields("qty").Value
                         If ReportFilters(5) = "Y" Then
-                            MItem(20) = ToDecimal(BSDrop.Fields("amt").Value, 2) : CurrentTotalAmount += BSDrop.Fields("amt").Value
+                            MonthAmt(9) += BSDrop.Fields("amt").Value : MItem(20) = ToDecimal(MonthAmt(9), 2) : CurrentTotalAmount += BSDrop.Fields("amt").Value
                         End If
 
                     ElseIf BSDrop.Fields(0).Value = MortyVal(10) Then
-                        MItem(21) = ToDecimal(BSDrop.Fields("qty").Value, 2) : CurrentTotalQty += BSDrop.Fields("qty").Value
+                        MonthQty(10) += BSDrop.Fields("qty").Value : MItem(21) = ToDecimal(MonthQty(10), 2) : CurrentTotalQty += BSDrop.Fields("qty").Value
                         If ReportFilters(5) = "Y" Then
-                            MItem(22) = ToDecimal(BSDrop.Fields("amt").Value, 2) : CurrentTotalAmount += BSDrop.Fields("amt").Value
+                            MonthAmt(10) += BSDrop.Fields("amt").Value : MItem(22) = ToDecimal(MonthAmt(10), 2) : CurrentTotalAmount += BSDrop.Fields("amt").Value
                         End If
 
                     ElseIf BSDrop.Fields(0).Value = MortyVal(11) Then
-                        MItem(23) = ToDecimal(BSDrop.Fields("qty").Value, 2) : CurrentTotalQty += BSDrop.Fields("qty").Value
+                        MonthQty(11) += BSDrop.Fields("qty").Value : MItem(23) = ToDecimal(MonthQty(11), 2) : CurrentTotalQty += BSDrop.Fields("qty").Value
                         If ReportFilters(5) = "Y" Then
-                            MItem(24) = ToDecimal(BSDrop.Fields("amt").Value, 2) : CurrentTotalAmount += BSDrop.Fields("amt").Value
+                            MonthAmt(11) += BSDrop.Fields("amt").Value : MItem(24) = ToDecimal(MonthAmt(11), 2) : CurrentTotalAmount += BSDrop.Fields("amt").Value
                         End If
 
                     End If
@@ -265,9 +267,13 @@ Partial Public Class MixReport
                     MItem(25) = ToDecimal(CurrentTotalQty, 2)
                     If ReportFilters(5) = "Y" Then MItem(26) = ToDecimal(CurrentTotalAmount, 2)
 
-                    ' MItem is not cleared between rows of one item. Each new row carries the
-                    ' months already filled plus the current one.
-                    MastItem = New ListViewItem(MItem)
+                    ' MItem is not cleared between rows of one item. The item built from its last
+                    ' month group holds every month and is added once, after the loop.
+                    If ReportFilters(5) = "Y" Then
+                        MastItem = New ListViewItem(MItem)
+                    Else
+                        MastItem = New ListViewItem(New String() {MItem(0), MItem(1), MItem(3), MItem(5), MItem(7), MItem(9), MItem(11), MItem(13), MItem(15), MItem(17), MItem(19), MItem(21), MItem(23), MItem(25)})
+                    End If
 
                     ' The Tag is a positional semicolon list that begins with "ItemPurchaseTrans".
                     ' Keep the field order when editing it.
@@ -279,10 +285,10 @@ Partial Public Class MixReport
                         MastList.Items.Add(MastItem)
                     End If
 
-                    MastList.Items.Add(MastItem)
                     BSDrop.MoveNext()
 
                 End While
+                MastList.Items.Add(MastItem)
             End If
             Drop1.MoveNext()
         End While
