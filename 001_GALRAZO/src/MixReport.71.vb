@@ -120,6 +120,7 @@ Partial Public Class MixReport
             If rs3.RecordCount <> 0 Then
                 Do While Not rs3.EOF
                     If CompanyInfo.reportAbort Then
+                        rs3.Close()
                         GoTo LoopEnabling
                     End If
                     ' The counter restarts for each item, so the bar runs 0 to 100 per item. For
@@ -233,6 +234,7 @@ Partial Public Class MixReport
                 ' rebuilt after every row, so the last one holds the full totals.
                 MastList.Items.Add(itm)
             End If
+            rs3.Close()
             rs.MoveNext()
         Loop
 ' Both a normal finish and an abort end here, raising the flags and hiding the progress bar.
@@ -241,5 +243,6 @@ LoopEnabling:
         CompanyInfo.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
+        If rs IsNot Nothing AndAlso rs.State = ADODB.ObjectStateEnum.adStateOpen Then rs.Close()
     End Sub
 End Class
