@@ -444,7 +444,6 @@ Partial Public Class MixReport
                     Dim rs As Recordset
                     rs = New Recordset()
                     rs = QueryExecutor.RunSqlQueryReturn(SqlString3, 1)
-                    reportReportIndex = 1
                     While Not rs.EOF
                         ' Used as the column cursor. It restarts at 0 for every salesman line and
                         ' moves one cell per column written.
@@ -494,16 +493,17 @@ Partial Public Class MixReport
                             TotalTaxValue = TotalTaxValue + 1
                         Else
                             Datarow(TotalTaxValue) = ""
-
+                            TotalTaxValue = TotalTaxValue + 1
                             Datarow(TotalTaxValue) = ""
-
+                            TotalTaxValue = TotalTaxValue + 1
                             Datarow(TotalTaxValue) = ""
-
+                            TotalTaxValue = TotalTaxValue + 1
                             Datarow(TotalTaxValue) = ""
-
+                            TotalTaxValue = TotalTaxValue + 1
                             Datarow(TotalTaxValue) = ""
-
+                            TotalTaxValue = TotalTaxValue + 1
                             Datarow(TotalTaxValue) = ""
+                            TotalTaxValue = TotalTaxValue + 1
                         End If
                         lastvchcode = rs2.Fields("vchcode").Value
                         ' A salesman code with no matching master gives a null name, which is
@@ -521,6 +521,7 @@ Partial Public Class MixReport
                         TotalTaxValue = TotalTaxValue + 1
                         ' The base amount column uses the voucher's v99 or v61 sum, chosen by the
                         ' commission level of this salesman's slot.
+                        taxablevalue = 0
                         If rs.Fields("sm").Value = 1 Then
                             If checkcommappvoucher Then
                                 If Not IsDBNull(rs2.Fields("taxableval2").Value) Then
