@@ -171,6 +171,7 @@ Partial Public Class MixReport
                 tmp.MoveNext()
 
             Loop
+            tmp.Close()
 
             If ReportFilters(0) <> "ONE" Then
                 If mastcnt = 2 Then
