@@ -308,6 +308,7 @@ Partial Public Class MixReport
                         liitm.Tag = rsRep.Fields("code").Value & ";"
                         MastList.Items.Add(liitm)
                     End If
+                    rsRep2.Close()
 
 
                     rsRep.MoveNext()
