@@ -117,7 +117,10 @@ Partial Public Class MixReport
         End If
 
 
-        whr_qry = " select vchcode ,vchno,dated ,(select name from master1 where code = Mastercode1) as iname,(select Alias from master1 where code = Mastercode1)ianame, sum(v151) as amt ,vchtype,seriescode "
+        whr_qry = " select vchcode ,vchno,dated , sum(v151) as amt ,vchtype,seriescode "
+        If ReportFilters(12) = "Y" Then
+            whr_qry &= " ,(select name from master1 where code = Mastercode1) as iname,(select Alias from master1 where code = Mastercode1)ianame "
+        End If
 
         ' ReportFilters(10) chooses which quantity column is summed.
         If ReportFilters(10) = "Main" Then
@@ -177,10 +180,13 @@ Partial Public Class MixReport
 
         End If
 
-        ' Mastercode1 is part of the grouping, so a voucher with several items gives one row per
-        ' item. Without item details, the same voucher number can then appear more than once, each
-        ' row with only part of the amount.
-        whr_qry = whr_qry & " group by  vchcode,vchno,dated,vchtype,seriescode,Mastercode1 "
+        ' With item details, Mastercode1 is part of the grouping, so a voucher with several items
+        ' gives one row per item. Without item details, each voucher gives one row with its full
+        ' amount.
+        whr_qry = whr_qry & " group by  vchcode,vchno,dated,vchtype,seriescode "
+        If ReportFilters(12) = "Y" Then
+            whr_qry = whr_qry & ",Mastercode1 "
+        End If
         whr_qry = whr_qry & " order by dated,vchno,vchcode "
 
         whr_qry = whr_qry & " "
@@ -410,27 +416,31 @@ Partial Public Class MixReport
             End If
 
             If ReportFilters(3) = "Y" Then
+                Dim amtCol As Integer = 4
+                If ReportFilters(2) <> "Main" Then
+                    amtCol = 3
+                End If
 
                 ' Type 3 amounts have their sign flipped in both the cell and the footer. A 500
                 ' row and a type 3 row of 200 give a footer of 300.
                 If tmpRset.Fields("vchtype").Value = 3 Then
 
-                    HD(4) = NumDecimals(tmpRset.Fields("amt").Value * -1, 2)
+                    HD(amtCol) = NumDecimals(tmpRset.Fields("amt").Value * -1, 2)
 
-                    If Len(Trim(Throw_Total_Footer(4))) = 0 Then
-                        Throw_Total_Footer(4) = 0
+                    If Len(Trim(Throw_Total_Footer(amtCol))) = 0 Then
+                        Throw_Total_Footer(amtCol) = 0
                     End If
-                    Throw_Total_Footer(4) = NumDecimals(Throw_Total_Footer(4) + tmpRset.Fields("amt").Value * -1, 2)
+                    Throw_Total_Footer(amtCol) = NumDecimals(Throw_Total_Footer(amtCol) + tmpRset.Fields("amt").Value * -1, 2)
 
 
                 Else
 
-                    HD(4) = NumDecimals(tmpRset.Fields("amt").Value, 2)
+                    HD(amtCol) = NumDecimals(tmpRset.Fields("amt").Value, 2)
 
-                    If Len(Trim(Throw_Total_Footer(4))) = 0 Then
-                        Throw_Total_Footer(4) = 0
+                    If Len(Trim(Throw_Total_Footer(amtCol))) = 0 Then
+                        Throw_Total_Footer(amtCol) = 0
                     End If
-                    Throw_Total_Footer(4) = NumDecimals(Throw_Total_Footer(4) + tmpRset.Fields("amt").Value, 2)
+                    Throw_Total_Footer(amtCol) = NumDecimals(Throw_Total_Footer(amtCol) + tmpRset.Fields("amt").Value, 2)
                 End If
 
             End If
