@@ -380,7 +380,7 @@ Partial Public Class MixReport
                 ' and have to be kept in step, including the cell and footer indices.
                 If ReportFilters(3) = "Y" Then
                     Item1(0) = rsPartyAcList.Fields("name").Value
-                    Item1(1) = rsPartyAcList.Fields("unit").Value
+                    Item1(1) = Convert.ToString(rsPartyAcList.Fields("unit").Value)
 
                     If ReportFilters(4) = "Y" Then
                         ' In amount mode, when either the quantity or the amount is negative, both
@@ -790,7 +790,7 @@ Partial Public Class MixReport
                     ' of its month cells are non-zero.
                     If Not netqtySale = 0 Or Not netamtSale = 0 Then
                         Item1(0) = rsPartyAcList.Fields("name").Value
-                        Item1(1) = rsPartyAcList.Fields("unit").Value
+                        Item1(1) = Convert.ToString(rsPartyAcList.Fields("unit").Value)
 
                         If ReportFilters(4) = "Y" Then
                             ' Same rule as in the branch above: if either value is negative, both
