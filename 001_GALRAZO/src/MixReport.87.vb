@@ -334,6 +334,7 @@ Partial Public Class MixReport
                 End If
                 GetRecordSet1.MoveNext()
             End While
+            GetRecordSet1.Close()
             ' ReportFilters(2) = "Y" adds a row for every group, even when all totals are zero.
             ' Otherwise only groups with a nonzero total quantity or amount are listed. Both
             ' branches fill the row in the same way, so a change to one must be copied to the
@@ -753,6 +754,7 @@ Partial Public Class MixReport
             End If
             GetRecordSet.MoveNext()
         Loop
+        GetRecordSet.Close()
         ' This is reached both after the last group and after an abort. The flags set here match
         ' the early-exit path, and DoEvents lets the form repaint with the bar hidden.
         tmpentercnt = True
