@@ -256,6 +256,7 @@ Partial Public Class MixReport
 
                     rsSale.MoveNext()
                 Loop
+                rsSale.Close()
 
 
                 ' With "Y" every group is listed, including those without sales, and its zeros
