@@ -110,7 +110,7 @@ Partial Public Class MixReport
         Dim ColmnIndex As Integer = 0
         Dim Item1 As ListViewItem
         Item1 = New ListViewItem
-        Dim strsql = "select mastercode1,(select name from master1 as m where m.code=tran2.mastercode1) as Iname,mastercode2, sum(v145) as mqty,"
+        Dim strsql = "select mastercode1,(select name from master1 as m where m.code=tran2.mastercode1) as Iname,max(mastercode2) as mc, sum(v145) as mqty,"
         strsql = strsql & "(select name from master1 as ms where ms.code in (select v4 from tran2 as t where t.mastercode1=tran2.mastercode1)) as unit,"
         ' Vouchers matched in tran1 by these adjrectype and vchtype values are left out here and
         ' again in the per-item totals query; keep both conditions the same.
@@ -159,7 +159,7 @@ Partial Public Class MixReport
         End If
 
         ' Rows are merged per item below, so all rows of one item must arrive together.
-        strsql = strsql & "  group by mastercode1,mastercode2,v150"
+        strsql = strsql & "  group by mastercode1,v150"
         If ReportFilters(13) = "Y" Then
             strsql = strsql & " union all"
 
@@ -274,7 +274,13 @@ Partial Public Class MixReport
                 While rs2.EOF <> True
                     ' A sum over no rows is null; both totals then show 0.
                     If Not IsDBNull(rs2.Fields("mqty").Value) And Not IsDBNull(rs2.Fields("amount").Value) Then
-                        tqty = rs2.Fields("mqty").Value
+                        If ReportFilters(11) = "Alternate" Then
+                            tqty = rs2.Fields("aqty").Value
+                        ElseIf ReportFilters(11) = "Sub" Then
+                            tqty = rs2.Fields("sqty").Value
+                        Else
+                            tqty = rs2.Fields("mqty").Value
+                        End If
                         tamount = rs2.Fields("amount").Value
                     Else
                         tqty = 0
@@ -282,6 +288,7 @@ Partial Public Class MixReport
                     End If
                     rs2.MoveNext()
                 End While
+                rs2.Close()
                 If ReportFilters(12) = "Y" Then
                     ColmnIndex = MastList.Columns.Count - 2
                 Else
