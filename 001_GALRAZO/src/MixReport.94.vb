@@ -214,7 +214,11 @@ Partial Public Class MixReport
                                 ItemTotalArr(0) = ""
                             End If
                         End If
-                        ItemTotalArr(1) = RsTmp_SUB.Fields("unit").Value
+                        If IsDBNull(RsTmp_SUB.Fields("unit").Value) Then
+                            ItemTotalArr(1) = ""
+                        Else
+                            ItemTotalArr(1) = RsTmp_SUB.Fields("unit").Value
+                        End If
                         If ReportFilters.Item(12) = "Y" Then
                             ' A column is matched to the row's supplier by caption text, and the
                             ' amount goes into the Amount column right after the name. Item(11)
