@@ -98,9 +98,9 @@ Partial Public Class MixReport
             ' queries must use the same pair.
             If ReportFilters.Item(6) = "Voucher-Wise" Then
                 If AppState.Comp_CompanyDateType = DateTypeBS Then
-                    Lbl_Header5.Text = "Date From : " & FromBStoAD(ReportFilters.Item(7)) & " To : " & FromBStoAD(ReportFilters.Item(9))
+                    Lbl_Header5.Text = "Voucher From : " & ReportFilters.Item(7) & " To : " & ReportFilters.Item(9)
                 Else
-                    Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters.Item(7)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(9)), "dd-MM-yyyy")
+                    Lbl_Header5.Text = "Voucher From : " & ReportFilters.Item(7) & " To : " & ReportFilters.Item(9)
                 End If
             Else
                 If AppState.Comp_CompanyDateType = DateTypeBS Then
@@ -114,7 +114,7 @@ Partial Public Class MixReport
             Dim lstitem As New ListViewItem
             Dim MainFilter As String
 
-            MainFilter = "select mastercode1,(select name from master1 as m where m.code=tran2.mastercode1) as Iname,(select parentgrp from master1 where code=tran2.mastercode1) as grp,mastercode2, sum(v145) as mqty,"
+            MainFilter = "select mastercode1,(select name from master1 as m where m.code=tran2.mastercode1) as Iname,(select parentgrp from master1 where code=tran2.mastercode1) as grp,max(mastercode2) as mc, sum(v145) as mqty,"
             MainFilter = MainFilter & "(select name from master1 as m where m.code in(select parentgrp from master1 where code=tran2.mastercode1)) as grpname,(select name from master1 as ms where ms.code in (select v4 from tran2 as t where t.mastercode1=tran2.mastercode1)) as unit,"
             MainFilter = MainFilter & "sum(v146) as aqty,sum(v147) as sqty, sum(v151) as amount,"
             If ReportFilters.Item(2) = "ALL" Then
@@ -151,19 +151,19 @@ Partial Public Class MixReport
             If ReportFilters.Item(4) = "Y" Then
                 MainFilter = MainFilter & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & ")"
             End If
-            ' Yields one row per item, cost centre and supplier combination. The loop starts a new
+            ' Yields one row per item and supplier combination. The loop starts a new
             ' list line whenever mastercode1 differs from the previous row.
-            MainFilter = MainFilter & "  group by mastercode1,mastercode2,v150"
+            MainFilter = MainFilter & "  group by mastercode1,v150"
             If ReportFilters.Item(13) = "Y" Then
                 MainFilter = MainFilter & " union all"
-                MainFilter = MainFilter & " select mastercode1,(select name from master1 as m where m.code=masteropnitem.mastercode1) as Iname,mastercode2,0,(select name from master1 as ms where ms.code in (select v8 from master1 as t where t.code=masteropnitem.mastercode1)) as unit,0,0,0,0 from masteropnitem where mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & ") order by mastercode1"
+                MainFilter = MainFilter & " select mastercode1,(select name from master1 as m where m.code=masteropnitem.mastercode1) as Iname,(select parentgrp from master1 where code=masteropnitem.mastercode1) as grp,mastercode2,0,(select name from master1 as m where m.code in(select parentgrp from master1 where code=masteropnitem.mastercode1)) as grpname,(select name from master1 as ms where ms.code in (select v8 from master1 as t where t.code=masteropnitem.mastercode1)) as unit,0,0,0,0 from masteropnitem where mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & ") order by mastercode1"
             End If
             ' This value means no item has been read yet. It fits in a Long, whose maximum is
             ' about 9.22E18.
             Dim TempName As Long = 3333333333333333333
             Dim TempLevel As Long = -1
-            Dim GroupQty As Long = 0
-            Dim GroupAmount As Long = 0
+            Dim GroupQty As Double = 0
+            Dim GroupAmount As Double = 0
             Dim WholeData As New ADODB.Recordset
             WholeData = SqlExecutor.RunSqlQueryReturn(MainFilter, 1)
             ProgressIndex = 1
@@ -181,6 +181,7 @@ Partial Public Class MixReport
                     If TempName <> 3333333333333333333 And TempName = WholeData.Fields("mastercode1").Value Then
                         TempName = -850
                     ElseIf TempName <> 3333333333333333333 Then
+                        TempLevel = -1
                         MastList.Items.Add(lstitem)
                         For GrCounter = 0 To ColName.Length
                             text(GrCounter) = ""
@@ -221,7 +222,13 @@ Partial Public Class MixReport
                                             GroupQty = FormatDecimal(WholeData.Fields("mqty").Value, 2)
                                             text(ColIndex + 1) = FormatDecimal(WholeData.Fields("amount").Value, 2)
                                             GroupAmount = FormatDecimal(WholeData.Fields("amount").Value, 2)
+                                        Else
+                                            GroupQty = GroupQty + WholeData.Fields("mqty").Value
+                                            text(ColIndex) = FormatDecimal(GroupQty, 2)
+                                            GroupAmount = GroupAmount + WholeData.Fields("amount").Value
+                                            text(ColIndex + 1) = FormatDecimal(GroupAmount, 2)
                                         End If
+                                        TempLevel = WholeData.Fields("grp").Value
                                     Else
 
                                         text(ColIndex) = FormatDecimal(WholeData.Fields("mqty").Value + GroupQty, 2)
@@ -238,7 +245,8 @@ Partial Public Class MixReport
                                             text(ColIndex) = FormatDecimal(WholeData.Fields("mqty").Value, 2)
                                             GroupQty = FormatDecimal(WholeData.Fields("mqty").Value, 2)
                                         Else
-                                            text(ColIndex) = FormatDecimal(WholeData.Fields("mqty").Value + GroupQty, 2)
+                                            GroupQty = GroupQty + WholeData.Fields("mqty").Value
+                                            text(ColIndex) = FormatDecimal(GroupQty, 2)
                                         End If
                                     Else
                                         text(ColIndex) = FormatDecimal(WholeData.Fields("mqty").Value, 2)
