@@ -129,8 +129,8 @@ Partial Public Class MixReport
                 sql = sql & " and v150 = " & MasterService.MasterName2Code(CStr(ReportFilters.Item(5)), 2, 0) & ""
             ElseIf CStr(ReportFilters.Item(3)) = "SELECTED" Then
                 sql = sql & " and v150 in ( " & FrmMDI.TempSelectedAccount & ") "
-            ElseIf CStr(ReportFilters.Item(0)) = "CATEGORY" Then
-                sql = sql & " and v150 in ( select mastercode from mastercategory where catecode=" & MasterService.MasterName2Code(CStr(ReportFilters.Item(2)), 101, 0) & ") "
+            ElseIf CStr(ReportFilters.Item(3)) = "CATEGORY" Then
+                sql = sql & " and v150 in ( select mastercode from mastercategory where catecode=" & MasterService.MasterName2Code(CStr(ReportFilters.Item(5)), 101, 0) & ") "
             End If
             'Vchtype Cri
             If CStr(ReportFilters.Item(14)) = "Nett Purchase" Then
@@ -159,6 +159,8 @@ Partial Public Class MixReport
                 ' items add zero quantities and v150 = 0. The ORDER BY sorts the whole union.
                 sql = sql & " select mastercode1,(select name from master1 as m where m.code=masteropnitem.mastercode1) as Iname,mastercode2,0,(select name from master1 as ms where ms.code in (select v8 from master1 as t where t.code=masteropnitem.mastercode1)) as unit,0,0,0,0 from masteropnitem where mastercode2 in (" & MasterService.MasterName2Code(CStr(ReportFilters.Item(7)), 11, 0) & ") order by mastercode1"
 
+            Else
+                sql = sql & " order by mastercode1"
             End If
 
             ' This start value means no record has been read yet; it fits in a Long, whose maximum
@@ -278,6 +280,7 @@ Partial Public Class MixReport
                         End If
                         TRs.MoveNext()
                     Loop
+                    TRs.Close()
                     ' The index of the Total Qty column is Count - 2 when a Total Amount column
                     ' follows it, otherwise it is the last column.
                     If CStr(ReportFilters.Item(12)) = "Y" Then
@@ -378,8 +381,8 @@ Partial Public Class MixReport
                 MainArr(0) = RetrieveDcId.Fields("DCID").Value
                 MainArr(1) = RetrieveDcId.Fields("UserName").Value
                 MainArr(2) = RetrieveDcId.Fields("LoginId").Value
-                MainArr(3) = RetrieveDcId.Fields("MobileNo").Value
-                MainArr(4) = RetrieveDcId.Fields("EmailId").Value
+                MainArr(3) = RetrieveDcId.Fields("MobileNo").Value.ToString
+                MainArr(4) = RetrieveDcId.Fields("EmailId").Value.ToString
                 MainArr(5) = RetrieveDcId.Fields("UserRole").Value
                 MainArr(6) = RetrieveDcId.Fields("UserStatus").Value
 
