@@ -212,13 +212,16 @@ Partial Public Class MixReport
                         columnvalue(3) = "Additives"
                     End If
 
-                    columnvalue(4) = RSDetail.Fields("product").Value
+                    If Not IsDBNull(RSDetail.Fields("product").Value) Then
+                        columnvalue(4) = RSDetail.Fields("product").Value
+                    End If
                     columnvalue(5) = roundmethod(RSDetail.Fields("qty").Value, 2) & " " & RSDetail.Fields("unit").Value
                     Lvi = New ListViewItem(columnvalue)
                     Lvi.Tag = RSData.Fields("code").Value & ";"
                     MastList.Items.Add(Lvi)
                     RSDetail.MoveNext()
                 End While
+                RSDetail.Close()
 
                 tmp_char = " select type ,(select name from master1 where code =BomMaster.masterCode )as product ,qty  "
                 tmp_char = tmp_char & " from BomMaster where BomCode =" & RSData.Fields("code").Value & " and type = 3"
@@ -238,7 +241,9 @@ Partial Public Class MixReport
                         columnvalue(3) = "Bill Sundry"
                     End If
 
-                    columnvalue(4) = RSTemp.Fields("product").Value
+                    If Not IsDBNull(RSTemp.Fields("product").Value) Then
+                        columnvalue(4) = RSTemp.Fields("product").Value
+                    End If
                     ' Bill sundry quantities are shown without a unit.
                     columnvalue(5) = roundmethod(RSTemp.Fields("qty").Value, 2)
                     Lvi = New ListViewItem(columnvalue)
@@ -246,6 +251,7 @@ Partial Public Class MixReport
                     MastList.Items.Add(Lvi)
                     RSTemp.MoveNext()
                 End While
+                RSTemp.Close()
                 RSData.MoveNext()
             End While
         End If
@@ -274,9 +280,7 @@ Partial Public Class MixReport
                             ByRef ReportReload As Boolean)
         Dim LoginInfo As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
         Dim cnt As Long
-        ' Every runtime error in this method is skipped one statement at a time, so a failure part
-        ' way leaves a partial list on screen instead of raising.
-        On Error Resume Next
+        ' Runtime errors in this method are raised to the caller.
 
         If RefreshReport.Checked And ReportReload = True Then
             ReportStatus.tmpentercnt = True
