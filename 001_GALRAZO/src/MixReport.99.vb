@@ -145,7 +145,7 @@ Partial Public Class MixReport
 
             'Closing Stock
             QStr_Stk = "select sum(amount) as amtnew from closingstockvaluenew as n where "
-            QStr_Stk = QStr_Stk & " n.dated = " & FormatSqlDate((DateVar), 0, False) & " group by dated order by dated desc"
+            QStr_Stk = QStr_Stk & NbCon & " group by dated order by dated desc"
             rs_Stk = New Recordset
             rs_Stk = QueryExec.RunSqlQueryReturn(QStr_Stk, 1)
             If rs_Stk.RecordCount > 0 Then
@@ -227,10 +227,9 @@ Partial Public Class MixReport
 
             'Sundry Debtors and Sales
             stchngsql = ""
-            ' The salestk subquery does not include NbCon, so Sales sums every type-9 voucher to
-            ' these debtor accounts whatever its date. Only trnstk and the opening balance follow
-            ' the report date.
-            stchngsql = "select sum(v8) as trnstk,(select sum(v8) from tran2 as t where t.trantype=0 and t.vchtype=9 and t.mastercode1 in(select code from master1 where parentgrp in (" & SubGroupLevelCode(116) & "-1))) as salestk,(select sum(v12) from master1 as m where m.parentgrp in(" & SubGroupLevelCode(116) & "-1)) as opnstk from tran2 where " & NbCon & " and trantype = 0 and mastercode1 in (select code from master1 where parentgrp in (" & SubGroupLevelCode(116) & "-1))"
+            ' The salestk subquery includes NbCon, so Sales sums the type-9 vouchers to these
+            ' debtor accounts up to the report date, as trnstk does.
+            stchngsql = "select sum(v8) as trnstk,(select sum(v8) from tran2 as t where " & NbCon & " and t.trantype=0 and t.vchtype=9 and t.mastercode1 in(select code from master1 where parentgrp in (" & SubGroupLevelCode(116) & "-1))) as salestk,(select sum(v12) from master1 as m where m.parentgrp in(" & SubGroupLevelCode(116) & "-1)) as opnstk from tran2 where " & NbCon & " and trantype = 0 and mastercode1 in (select code from master1 where parentgrp in (" & SubGroupLevelCode(116) & "-1))"
             rsstchng = New Recordset
             rsstchng = QueryExec.RunSqlQueryReturn(stchngsql, 1)
 
@@ -392,12 +391,11 @@ Partial Public Class MixReport
             End If
             rs = New Recordset
             rs = QueryExec.RunSqlQueryReturn(qstr, 1)
-            cAmt = 0
+            cAmt = ClossTrnsBal
             If rs.RecordCount > 0 Then
                 If Not IsDBNull(rs.Fields("cAmt").Value) Then
-                    ' Closing stock is added only when the summed query value is not null. If the
-                    ' groups have no rows, cAmt stays 0 and the closing stock is left out of gross
-                    ' profit too.
+                    ' Closing stock is always included. The summed query value is added only when
+                    ' it is not null.
                     cAmt = ClossTrnsBal + rs.Fields("cAmt").Value
                 End If
             End If
