@@ -49,13 +49,13 @@ Partial Public Class MixReport
             Dim ref As String
             Dim udtItemGrpMstr As MasterConfig.udtMasterItemGrp
 
-            ' The parameter group code comes from the filter. For ONE it is taken from
-            ' ReportFilters(2), looked up as master type 6 and mapped to its parameter group. For
-            ' GROUP it is ReportFilters(1), looked up as master type 5. Any other scope keeps -1.
-            If ReportFilters(0) = "ONE" Then
-                ParameterCode = objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters(2), 6, 0))
-            ElseIf ReportFilters(0) = "GROUP" Then
-                ParameterCode = objMasterService.MasterName2Code(ReportFilters(1), 5, 0)
+            ' The parameter group code comes from the item filter. For ONE it is taken from
+            ' ReportFilters(5), looked up as master type 6 and mapped to its parameter group. For
+            ' GROUP it is ReportFilters(4), looked up as master type 5. Any other scope keeps -1.
+            If ReportFilters(3) = "ONE" Then
+                ParameterCode = objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters(5), 6, 0))
+            ElseIf ReportFilters(3) = "GROUP" Then
+                ParameterCode = objMasterService.MasterName2Code(ReportFilters(4), 5, 0)
             End If
 
             udtItemGrpMstr = MasterItemGrp.LoadItemGrpMaster(ParameterCode)
@@ -66,7 +66,7 @@ Partial Public Class MixReport
 
             ' These scopes always use -1, which overrides whatever the group lookup above
             ' produced.
-            If ReportFilters(0) = "ALL" Or ReportFilters(0) = "SELECTED" Or ReportFilters(0) = "CATEGORY" Then ParameterCode = -1
+            If ReportFilters(3) = "ALL" Or ReportFilters(3) = "SELECTED" Or ReportFilters(3) = "CATEGORY" Then ParameterCode = -1
             ' udtMasterConfig.SrNo read from this config sets how many parameter columns P1 to P5
             ' appear. A value outside 1 to 5 adds no P columns, and the row fill below then adds
             ' no parameter values either.
@@ -633,6 +633,7 @@ Partial Public Class MixReport
 
 
             Loop
+            rs.Close()
         End If
 
         ' These display settings and ApplySetting run in both branches, including the abort path.
