@@ -625,6 +625,7 @@ Partial Public Class MixReport2
                 End If
                 RsPendingIndentReportPrdOrd.MoveNext()
             Loop
+            RsPendingIndentReportPrdOrd.Close()
         End If
         ' Both the cancel path and the completed path end here: the abort flag is left set and the
         ' progress bar hidden.
