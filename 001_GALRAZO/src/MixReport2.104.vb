@@ -155,7 +155,7 @@ Partial Public Class MixReport2
                     pqqty1 = rsFill.Fields("tmqty1").Value
                     maqty1 = rsFill.Fields("taqty1").Value
                     paqty1 = rsFill.Fields("tsqty1").Value
-                    rowrate = amt / pqqty1
+                    If pqqty1 <> 0 Then rowrate = amt / pqqty1
                 Else
                     p(j) = FormatDecimal(rsFill.Fields("tqty1").Value, 2.0)
                     If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
@@ -167,7 +167,7 @@ Partial Public Class MixReport2
                     j = j + 1
                     amt = rsFill.Fields("amt").Value
                     puresqty = rsFill.Fields("tqty1").Value
-                    rowrate = amt / puresqty
+                    If puresqty <> 0 Then rowrate = amt / puresqty
                 End If
                 If ReportFilters(9) = "Y" Then
                     If amt < 0 Then
@@ -296,8 +296,10 @@ Partial Public Class MixReport2
                     MastList.Items.Add(Lvi)
                     rsFillp.MoveNext()
                 End While
+                rsFillp.Close()
                 rsFill.MoveNext()
             End While
+            rsFill.Close()
         End If
 
         MastList.View = View.Details
