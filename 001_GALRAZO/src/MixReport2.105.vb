@@ -612,7 +612,6 @@ Partial Public Class MixReport2
                         End If
 
                         If anewordqty < 0 Then
-                            anewordqty = anewordqty * (-1)
                             itemArr(col) = FormatDecimal((anewordqty * (-1)), 2)
                             col = col + 1
                         Else
@@ -657,8 +656,7 @@ Partial Public Class MixReport2
                         End If
 
                         If snewordqty < 0 Then
-                            snewordqty = snewordqty * (-1)
-                            itemArr(col) = FormatDecimal((snewordqty), 2)
+                            itemArr(col) = FormatDecimal((snewordqty * (-1)), 2)
                             col = col + 1
                         Else
                             itemArr(col) = FormatDecimal((snewordqty), 2)
