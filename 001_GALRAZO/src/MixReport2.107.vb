@@ -248,9 +248,8 @@ Partial Public Class MixReport2
         Sqlstring = Sqlstring + "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
 
         If (ReportFilters.Item(6)) = "All" Then
-            ' In the adjustment half, each quantity column is the method 2 total times -1, keyed
-            ' only on rectype, refcode, method and the date range.
-            Sqlstring = Sqlstring + " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & " and ip.refcode=" & RefCodeSql & "  and ip.method=2 " & WhereString & ") as mqty1,"
+            ' In the adjustment half, each quantity column is the row's own quantity times -1.
+            Sqlstring = Sqlstring + " sum(Mainqty)*-1 as mqty1,"
             ' tlmqty1 repeats the ordered total from the first half so each adjustment row can
             ' seed the running pending. The p columns sum both methods for the refcode without a
             ' sign change.
@@ -262,7 +261,7 @@ Partial Public Class MixReport2
             WhereString & ") as pmqty1,"
             Sqlstring = Sqlstring + "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
 
-            Sqlstring = Sqlstring + " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & " and ip.refcode=" & RefCodeSql & "  and ip.method=2 " & WhereString & ") as aqty1,"
+            Sqlstring = Sqlstring + " sum(AltQty)*-1 as aqty1,"
 
             Sqlstring = Sqlstring + " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & VchTypeP & ")  and ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & MasC.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasC.MasterName2Code(ReportFilters.Item(11), 130, 0) & _
             "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1 " & _
@@ -272,7 +271,7 @@ Partial Public Class MixReport2
             WhereString & ") as paqty1,"
             Sqlstring = Sqlstring + "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
 
-            Sqlstring = Sqlstring + " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & " and ip.refcode=" & RefCodeSql & "  and ip.method=2 " & WhereString & ") as sqty1,"
+            Sqlstring = Sqlstring + " sum(SubQty)*-1 as sqty1,"
 
             Sqlstring = Sqlstring + " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & VchTypeP & ")  and ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & MasC.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasC.MasterName2Code(ReportFilters.Item(11), 130, 0) & _
             "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1 " & _
@@ -283,7 +282,7 @@ Partial Public Class MixReport2
             Sqlstring = Sqlstring + "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
 
         ElseIf (ReportFilters.Item(6)) = "Main" Then
-            Sqlstring = Sqlstring + " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & " and ip.refcode=" & RefCodeSql & "  and ip.method=2 " & WhereString & ") as qty1,"
+            Sqlstring = Sqlstring + " sum(Mainqty)*-1 as qty1,"
             Sqlstring = Sqlstring + " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & VchTypeP & ")  and ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & MasC.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasC.MasterName2Code(ReportFilters.Item(11), 130, 0) & _
             "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1 " & _
             WhereString & "  and ip.para1='" & ParaSql1 & "' and ip.para2='" & ParaSql2 & "' and ip.para3='" & ParaSql3 & "' and ip.para4='" & ParaSql4 & "' and ip.para5='" & ParaSql5 & "' ) as tlqty1,"
@@ -293,7 +292,7 @@ Partial Public Class MixReport2
             Sqlstring = Sqlstring + "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
         ElseIf (ReportFilters.Item(6)) = "Alternate" Then
-            Sqlstring = Sqlstring + " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & " and ip.refcode=" & RefCodeSql & "  and ip.method=2 " & WhereString & ") as qty1,"
+            Sqlstring = Sqlstring + " sum(AltQty)*-1 as qty1,"
             Sqlstring = Sqlstring + " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & VchTypeP & ")  and ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & MasC.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasC.MasterName2Code(ReportFilters.Item(11), 130, 0) & _
             "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1 " & _
             WhereString & "  and ip.para1='" & ParaSql1 & "' and ip.para2='" & ParaSql2 & "' and ip.para3='" & ParaSql3 & "' and ip.para4='" & ParaSql4 & "' and ip.para5='" & ParaSql5 & "' ) as tlqty1,"
@@ -302,7 +301,7 @@ Partial Public Class MixReport2
             WhereString & ") as pqty1,"
             Sqlstring = Sqlstring + "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
         ElseIf (ReportFilters.Item(6)) = "Sub" Then
-            Sqlstring = Sqlstring + " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & " and ip.refcode=" & RefCodeSql & "  and ip.method=2 " & WhereString & ") as qty1,"
+            Sqlstring = Sqlstring + " sum(SubQty)*-1 as qty1,"
             Sqlstring = Sqlstring + " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & VchTypeP & ")  and ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & MasC.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasC.MasterName2Code(ReportFilters.Item(11), 130, 0) & _
             "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1 " & _
             WhereString & "  and ip.para1='" & ParaSql1 & "' and ip.para2='" & ParaSql2 & "' and ip.para3='" & ParaSql3 & "' and ip.para4='" & ParaSql4 & "' and ip.para5='" & ParaSql5 & "' ) as tlqty1,"
@@ -662,7 +661,7 @@ Partial Public Class MixReport2
 
                     If Tqty2 < 0 Then
                         Tqty2 = Tqty2 * -1
-                        Throw_Array(Throwrow) = ReplaceNumericWithCurrency(Tqty2 * -1, 2)
+                        Throw_Array(Throwrow) = ReplaceNumericWithCurrency(Tqty2, 2)
                         Throwrow = Throwrow + 1
                     Else
                         Throw_Array(Throwrow) = ReplaceNumericWithCurrency(Tqty2, 2)
@@ -728,6 +727,7 @@ Partial Public Class MixReport2
                     ' pending. Example: tlamt 1000 over tlmqty1 100 with Tqty1 70 shows 700.00.
                     ' Tamt_Br2 is then forced to zero or below, so the same 700 is subtracted from
                     ' the Amount footer, which nets order amounts against pending amounts.
+                    If ReportFilters.Item(7) = "Y" Then
                     Throw_Array(Throwrow) = ReplaceNumericWithCurrency((Tamt_Br2 / (VAR_Rs.Fields("tlmqty1").Value)) * Tqty1, 2)  'Amount
                     If Tamt_Br2 > 0 Then
                         Tamt_Br2 = Tamt_Br2 * -1
@@ -737,6 +737,7 @@ Partial Public Class MixReport2
                     If Len(Trim(Throw_Total_Footer(Throwrow))) = 0 Then Throw_Total_Footer(Throwrow) = 0
                     Throw_Total_Footer(Throwrow) = ReplaceNumericWithCurrency(Throw_Total_Footer(Throwrow) + CDbl((Tamt_Br2 / VAR_Rs.Fields("tlmqty1").Value) * Tqty1), 2)
                     Throwrow = Throwrow + 1
+                    End If
 
                 Else
                     Throw_Array(Throwrow) = VAR_Rs.Fields("unit").Value
