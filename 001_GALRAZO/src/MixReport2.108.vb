@@ -200,6 +200,7 @@ Partial Public Class MixReport2
                 MastList.Items.Add(LvItem)
                 LRs.MoveNext()
             End While
+            LRs.Close()
         End If
 
         ' This runs on both branches, so every return leaves the status flags set and the progress
