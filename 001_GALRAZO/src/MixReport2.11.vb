@@ -169,9 +169,9 @@ Partial Public Class MixReport2
                     i = i + 1
                 End If
 
-                PARAMETER(i) = NewRs.Fields("unit").Value
+                PARAMETER(i) = If(IsDBNull(NewRs.Fields("unit").Value), "", NewRs.Fields("unit").Value)
                 i = i + 1
-                If ReportFilters(8) = "Y" Then
+                If ReportFilters(8) = "Y" AndAlso IsDBNull(NewRs.Fields("qty1").Value) = False Then
                     If NewRs.Fields("qty1").Value < 0 Then
                         PARAMETER(i) = FormatDecimal(NewRs.Fields("amt").Value / NewRs.Fields("opqty").Value, 2)
                         i = i + 1
@@ -195,6 +195,7 @@ Partial Public Class MixReport2
                 MastList.Items.Add(itt)
                 NewRs.MoveNext()
             End While
+            NewRs.Close()
         End If
 
         AppVars.tmpentercnt = True
