@@ -312,8 +312,10 @@ Partial Public Class MixReport2
                     MastList.Items.Add(lvit)
                     rsa.MoveNext()
                 End While
+                rsa.Close()
                 rs.MoveNext()
             End While
+            rs.Close()
         End If
         MastList.View = View.Details
         MastList.GridLines = True
