@@ -482,8 +482,10 @@ Partial Public Class MixReport2
                     MastList.Items.Add(ln)
                     Rs1.MoveNext()
                 End While
+                Rs1.Close()
                 Rs.MoveNext()
             End While
+            Rs.Close()
         End If
 
         'session
