@@ -264,6 +264,7 @@ Partial Public Class MixReport2
             Dim taqty As Double
             Dim tsqty As Double
             Dim orateAvg As Double
+            Dim LastRowAmt As Double
 
             Dim master1colindex As Integer
 
@@ -382,7 +383,7 @@ Partial Public Class MixReport2
                 End If
             End If
 
-            strQuery = strQuery & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,method,para1,para2,para3,para4,para5,partycode order by dated,vchcode,vchno,refcode"
+            strQuery = strQuery & m_tmpstr & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,method,partycode order by dated,vchcode,vchno,refcode"
 
             rs = New ADODB.Recordset
 
@@ -485,11 +486,11 @@ Partial Public Class MixReport2
                     ColIndex = ColIndex + 1
                     tmpstr(ColIndex) = ""
                     ColIndex = ColIndex + 1
-                    amount = rs.Fields("amt").Value
-                    toqty = rs.Fields("tmqty1").Value
-                    taqty = rs.Fields("taqty1").Value
-                    tsqty = rs.Fields("tsqty1").Value
-                    orateAvg = amount / toqty
+                    If IsDBNull(rs.Fields("amt").Value) = False Then amount = rs.Fields("amt").Value Else amount = 0
+                    If IsDBNull(rs.Fields("tmqty1").Value) = False Then toqty = rs.Fields("tmqty1").Value
+                    If IsDBNull(rs.Fields("taqty1").Value) = False Then taqty = rs.Fields("taqty1").Value
+                    If IsDBNull(rs.Fields("tsqty1").Value) = False Then tsqty = rs.Fields("tsqty1").Value
+                    If toqty <> 0 Then orateAvg = amount / toqty
                 Else
                     If IsDBNull(rs.Fields("tqty1").Value) = False Then
                         tmpstr(ColIndex) = FormatDecimal(rs.Fields("tqty1").Value, 2)
@@ -503,10 +504,11 @@ Partial Public Class MixReport2
                     ColIndex = ColIndex + 1
                     tmpstr(ColIndex) = ""
                     ColIndex = ColIndex + 1
-                    amount = rs.Fields("amt").Value
-                    PenQty = rs.Fields("tqty1").Value
-                    orateAvg = amount / PenQty
+                    If IsDBNull(rs.Fields("amt").Value) = False Then amount = rs.Fields("amt").Value Else amount = 0
+                    If IsDBNull(rs.Fields("tqty1").Value) = False Then PenQty = rs.Fields("tqty1").Value
+                    If PenQty <> 0 Then orateAvg = amount / PenQty
                 End If
+                LastRowAmt = Math.Abs(amount)
                 If ReportFilters(9) = "Y" Then
                     If amount < 0 Then
                         tmpstr(ColIndex) = FormatDecimal(amount * -1, 2)
@@ -650,14 +652,16 @@ Partial Public Class MixReport2
                             If Len(Trim(Throw_Total_Footer(ColIndex))) = 0 Then
                                 Throw_Total_Footer(ColIndex) = 0
                             End If
-                            Throw_Total_Footer(ColIndex) = FormatDecimal(Throw_Total_Footer(ColIndex) + (PenAmt * -1), 2)
+                            Throw_Total_Footer(ColIndex) = FormatDecimal(Throw_Total_Footer(ColIndex) + (PenAmt * -1) - LastRowAmt, 2)
+                            LastRowAmt = PenAmt * -1
                             ColIndex = ColIndex + 1
                         Else
                             tmpstr(ColIndex) = FormatDecimal(PenAmt, 2)
                             If Len(Trim(Throw_Total_Footer(ColIndex))) = 0 Then
                                 Throw_Total_Footer(ColIndex) = 0
                             End If
-                            Throw_Total_Footer(ColIndex) = FormatDecimal(Throw_Total_Footer(ColIndex) + (PenAmt), 2)
+                            Throw_Total_Footer(ColIndex) = FormatDecimal(Throw_Total_Footer(ColIndex) + (PenAmt) - LastRowAmt, 2)
+                            LastRowAmt = PenAmt
                             ColIndex = ColIndex + 1
                         End If
                     End If
@@ -669,8 +673,10 @@ Partial Public Class MixReport2
                     MastList.Items.Add(lvItem)
                     recset.MoveNext()
                 Loop
+                recset.Close()
                 rs.MoveNext()
             Loop
+            rs.Close()
         End If
 
         MastList.View = View.Details
