@@ -168,7 +168,7 @@ Partial Public Class MixReport2
                 End If
             End If
         End If
-        Sql = Sql & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,method,para1,para2,para3,para4,para5,partycode order by dated,vchcode,vchno,refcode"
+        Sql = Sql & sCode & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,method,para1,para2,para3,para4,para5,partycode order by dated,vchcode,vchno,refcode"
 
         Dim rsMain As New ADODB.Recordset
         rsMain = Globals.QueryExec.RunSqlQueryReturn(Sql, 1)
@@ -251,7 +251,7 @@ Partial Public Class MixReport2
                 tmQty = rsMain.Fields("tmqty1").Value
                 taQty = rsMain.Fields("taqty1").Value
                 tsQty = rsMain.Fields("tsqty1").Value
-                rate = amnt / tmQty
+                If tmQty <> 0 Then rate = amnt / tmQty
 
             Else
                 mylist(y) = Val2((rsMain.Fields("tqty1").Value), 2)
@@ -264,7 +264,7 @@ Partial Public Class MixReport2
                 y = y + 1
                 amnt = rsMain.Fields("amt").Value
                 Qnty = rsMain.Fields("tqty1").Value
-                rate = amnt / Qnty
+                If Qnty <> 0 Then rate = amnt / Qnty
             End If
             If ReportFilters(9) = "Y" Then
                 If amnt < 0 Then
