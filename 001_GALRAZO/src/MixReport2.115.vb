@@ -238,8 +238,8 @@ Partial Public Class MixReport2
             tmpquery = tmpquery & " and  dated between " & Save_Date(CDate(ReportFilters.Item(5)), 0, False) & " and " & Save_Date(CDate(ReportFilters.Item(6)), 0, False)
             ' An empty filter item skips that filter. Item 4 holds the MC name, resolved with code
             ' type 11.
-            If ReportFilters.Item(0) <> "" Then tmpquery = tmpquery & " and vr.PartyCode = " & Services.MasterService.MasterName2Code(ReportFilters.Item(0), 2, 0)
-            If ReportFilters.Item(1) <> "" Then tmpquery = tmpquery & " and vr.itemCode = " & Services.MasterService.MasterName2Code(ReportFilters.Item(1), 6, 0)
+            If ReportFilters.Item(0) <> "" AndAlso Array.IndexOf(New String() {"ALL", "GROUP", "ONE", "SELECTED", "CATEGORY"}, CStr(ReportFilters.Item(0))) < 0 Then tmpquery = tmpquery & " and vr.PartyCode = " & Services.MasterService.MasterName2Code(ReportFilters.Item(0), 2, 0)
+            If ReportFilters.Item(1) <> "" AndAlso CStr(ReportFilters.Item(0)) <> "GROUP" Then tmpquery = tmpquery & " and vr.itemCode = " & Services.MasterService.MasterName2Code(ReportFilters.Item(1), 6, 0)
             If ReportFilters.Item(4) <> "" Then tmpquery = tmpquery & " and vr.mccode = " & Services.MasterService.MasterName2Code(ReportFilters.Item(4), 11, 0)
 
             If ReportFilters.Item(0) = "ALL" Then
