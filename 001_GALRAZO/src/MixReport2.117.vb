@@ -274,10 +274,10 @@ Partial Public Class MixReport2
                         "   GROUP BY ItemCode, RefCode ) as A ON A.ItemCode = VR.ItemCode AND A.RefCode = VR.RefCode) "
             sqlStr = sqlStr & " WHERE VR.VchType = 4 AND VR.Method = 1 and vr.RecType in(66) "
             sqlStr = sqlStr & " and  dated between " & Date2StrQuery(CDate(ReportFilters(5)), 0, False) & " and " & Date2StrQuery(CDate(ReportFilters(6)), 0, False)
-            If ReportFilters.Item(0) <> "" Then
+            If ReportFilters.Item(0) <> "" AndAlso Array.IndexOf(New String() {"ALL", "GROUP", "ONE", "SELECTED", "CATEGORY"}, CStr(ReportFilters.Item(0))) < 0 Then
                 sqlStr = sqlStr & " and vr.PartyCode = " & objMasterService.MasterName2Code(ReportFilters.Item(0), 2, 0)
             End If
-            If ReportFilters.Item(1) <> "" Then
+            If ReportFilters.Item(1) <> "" AndAlso CStr(ReportFilters.Item(0)) <> "GROUP" Then
                 sqlStr = sqlStr & " and vr.itemCode = " & objMasterService.MasterName2Code(ReportFilters.Item(1), 6, 0)
             End If
             If ReportFilters.Item(4) <> "" Then
