@@ -41,8 +41,8 @@ Partial Public Class MixReport2
             Dim VchCode As Long = -1
             Dim RefCode As Long = -1
 
-            Lbl_Header2.Text = "Party Name : " & ReportFilters(0)
-            Lbl_Header4.Text = "Item Name : " & ReportFilters(1)
+            Lbl_Header2.Text = "Party Name : " & ReportFilters(1)
+            Lbl_Header4.Text = "Item Name : " & ReportFilters(0)
 
             ' Dates follow the company date type: BSDate for that type, dd-MM-yyyy otherwise.
             If Comp_CompanyDateType = BSdateType Then
@@ -65,6 +65,7 @@ Partial Public Class MixReport2
             tmpstr = tmpstr & " where VchType = 4 And vr.ItemCode =" & MasterSrv.MasterName2Code(ReportFilters(0), FieldType.ItemName, 0) & " And method = 1 And RecType = 66 " & _
                         " and PartyCode =" & MasterSrv.MasterName2Code(ReportFilters(1), FieldType.PartyName, 0) & _
                         " and dated between " & ConvertDateToSqlFormat(CDate(ReportFilters(5)), 0, False) & "  and " & ConvertDateToSqlFormat(CDate(ReportFilters(6)), 0, False)
+            If ReportFilters(4) <> "" Then tmpstr = tmpstr & " and vr.MCCode = " & MasterSrv.MasterName2Code(ReportFilters(4), FieldType.MachineName, 0)
 
             ' The second half mirrors the first for VchType 11: references are Method 2 with
             ' RecType 67, and adjustments are Method 1. The two halves keep this swapped
@@ -81,7 +82,9 @@ Partial Public Class MixReport2
             ' reference next to its own adjustments.
             tmpstr = tmpstr & " where VchType = 11 And vr.ItemCode =" & MasterSrv.MasterName2Code(ReportFilters(0), FieldType.ItemName, 0) & " And method = 2 And RecType = 67  " & _
                         " and PartyCode =" & MasterSrv.MasterName2Code(ReportFilters(1), FieldType.PartyName, 0) & _
-                        " and dated between " & ConvertDateToSqlFormat(CDate(ReportFilters(5)), 0, False) & "  and " & ConvertDateToSqlFormat(CDate(ReportFilters(6)), 0, False) & ") as v where MainQty <>0 order by RefCode ,Dated "
+                        " and dated between " & ConvertDateToSqlFormat(CDate(ReportFilters(5)), 0, False) & "  and " & ConvertDateToSqlFormat(CDate(ReportFilters(6)), 0, False)
+            If ReportFilters(4) <> "" Then tmpstr = tmpstr & " and vr.MCCode = " & MasterSrv.MasterName2Code(ReportFilters(4), FieldType.MachineName, 0)
+            tmpstr = tmpstr & ") as v where MainQty <>0 order by RefCode ,Dated "
 
             Dim RsAccount As New ADODB.Recordset
             RsAccount = ExecQuery.RunSqlQueryReturn(tmpstr, 1)
@@ -268,11 +271,12 @@ Partial Public Class MixReport2
             TStr = TStr & " WHERE VR.VchType = 4 AND VR.Method = 1 and vr.RecType in(66) "
             TStr = TStr & " and  dated between " & ConvertDateToSqlFormat(CDate(ReportFilters(5)), 0, False) & " and " & ConvertDateToSqlFormat(CDate(ReportFilters(6)), 0, False)
 
-            ' Party, item and machine filters are added only when their value is not empty.
-            If ReportFilters(0) <> "" Then
+            ' Party, item and machine filters are added only when their value is not empty and
+            ' is not used by the account mode.
+            If ReportFilters(0) <> "" And ReportFilters(0) <> "ALL" And ReportFilters(0) <> "GROUP" And ReportFilters(0) <> "ONE" And ReportFilters(0) <> "SELECTED" Then
                 TStr = TStr & " and vr.PartyCode = " & MasterSrv.MasterName2Code(ReportFilters(0), FieldType.PartyName, 0)
             End If
-            If ReportFilters(1) <> "" Then
+            If ReportFilters(1) <> "" And ReportFilters(0) <> "GROUP" Then
                 TStr = TStr & " and vr.itemCode = " & MasterSrv.MasterName2Code(ReportFilters(1), FieldType.ItemName, 0)
             End If
             If ReportFilters(4) <> "" Then
