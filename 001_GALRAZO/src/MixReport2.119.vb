@@ -201,6 +201,9 @@ Partial Public Class MixReport2
                                 Throw_Total_Footer(ReportArrayItem) = FormatAmount(CDbl(Throw_Total_Footer(ReportArrayItem)) + CDbl(MyRecordSet.Fields("MainQty").Value), rsCurrency.CurrencyDecimalPlace)
                                 ReportArrayItem = ReportArrayItem + 1
                             End If
+                        Else
+                            ReportArray(ReportArrayItem) = ""
+                            ReportArrayItem = ReportArrayItem + 1
                         End If
                         ReportArray(ReportArrayItem) = FltQty2STr(0, rsCompany.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(ReportArrayItem))) = 0 Then Throw_Total_Footer(ReportArrayItem) = 0
@@ -223,6 +226,9 @@ Partial Public Class MixReport2
                                 Throw_Total_Footer(ReportArrayItem) = FormatAmount(CDbl(Throw_Total_Footer(ReportArrayItem)) + CDbl(MyRecordSet.Fields("MainQty").Value), rsCurrency.CurrencyDecimalPlace)
                                 ReportArrayItem = ReportArrayItem + 1
                             End If
+                        Else
+                            ReportArray(ReportArrayItem) = ""
+                            ReportArrayItem = ReportArrayItem + 1
                         End If
                     End If
                     If ReportFilters(9) = "Y" Then
@@ -230,7 +236,10 @@ Partial Public Class MixReport2
                             ' The price is Amount divided by MainQty, shown without its sign. For
                             ' example, Amount -300 and MainQty -3 give 100. The footer adds up
                             ' these unit prices.
-                            If (MyRecordSet.Fields("Amount").Value / MyRecordSet.Fields("MainQty").Value) < 0 Then
+                            If IsDBNull(MyRecordSet.Fields("MainQty").Value) OrElse MyRecordSet.Fields("MainQty").Value = 0 Then
+                                ReportArray(ReportArrayItem) = ""
+                                ReportArrayItem = ReportArrayItem + 1
+                            ElseIf (MyRecordSet.Fields("Amount").Value / MyRecordSet.Fields("MainQty").Value) < 0 Then
                                 ReportArray(ReportArrayItem) = FormatAmount(CDbl((MyRecordSet.Fields("Amount").Value / MyRecordSet.Fields("MainQty").Value) * -1), rsCurrency.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(ReportArrayItem))) = 0 Then Throw_Total_Footer(ReportArrayItem) = 0
                                 Throw_Total_Footer(ReportArrayItem) = FormatAmount((CDbl(Throw_Total_Footer(ReportArrayItem)) + (CDbl(MyRecordSet.Fields("Amount").Value / MyRecordSet.Fields("MainQty").Value)) * -1), rsCurrency.CurrencyDecimalPlace)
@@ -280,6 +289,7 @@ Partial Public Class MixReport2
                 End If
                 MyRecordSet.MoveNext()
             Loop
+            MyRecordSet.Close()
         End If
         MastList.EndUpdate()
 
