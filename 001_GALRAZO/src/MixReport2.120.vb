@@ -69,7 +69,7 @@ Partial Public Class MixReport2
             SqlStr = SqlStr & "left Join Master1 AS p ON p.Code = vr.PartyCode ) "
             SqlStr = SqlStr & vbTab & "Left Join Master1 AS i ON i.Code = vr.ItemCode  ) Left Join VchItemRef AS a ON a.VchCode = vr.VchCode and a.ItemSrNo = vr.ItemSrNo And a.AdjRecType = 64 And a.Method = 2  And vr.Method = 1) "
             SqlStr = SqlStr & "Left Join VchItemRef AS c ON c.RefCode = a.RefCode And c.Method = 1 "
-            SqlStr = SqlStr & "Left Join VchItemRef AS ExistsRef ON ExistsRef.RefCode = vr.RefCode And ExistsRef.Method = 2 "
+            SqlStr = SqlStr & "Left Join (Select Distinct RefCode From VchItemRef Where Method = 2) AS ExistsRef ON ExistsRef.RefCode = vr.RefCode "
             ' Only AdjRecType 65 rows dated within the From/To filter (ReportFilters 6 and 7) are
             ' listed.
             SqlStr = SqlStr & "WHERE vr.AdjRecType = 65 and vr.Dated between  " & FromDateFilter(CDate(ReportFilters(6)), 0, False) & " and " & FromDateFilter(CDate(ReportFilters(7)), 0, False)
@@ -189,7 +189,7 @@ Partial Public Class MixReport2
 
                     ' Method 2 rows put MainQty under Billed and 0 under Pending, and Method 1
                     ' rows do the reverse, which keeps the Received, Billed, Pending order. A null
-                    ' MainQty adds no cell, so the values after it move one column to the left.
+                    ' MainQty leaves its cell blank.
                     If PrnRs.Fields("Method").Value = 2 Then
                         If IsDBNull(PrnRs.Fields("MainQty").Value) = False Then
                             If PrnRs.Fields("MainQty").Value < 0 Then
@@ -207,6 +207,9 @@ Partial Public Class MixReport2
                                 Throw_Total_Footer(ColCnt) = CurrencyFormat(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(PrnRs.Fields("MainQty").Value), Company.CurrencyDecimalPlace)
                                 ColCnt = ColCnt + 1
                             End If
+                        Else
+                            ItemColData(ColCnt) = ""
+                            ColCnt = ColCnt + 1
                         End If
                         ItemColData(ColCnt) = QuantityDisplay(0, ItemDetail.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then
@@ -239,11 +242,14 @@ Partial Public Class MixReport2
                                 Throw_Total_Footer(ColCnt) = CurrencyFormat(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(PrnRs.Fields("MainQty").Value), Company.CurrencyDecimalPlace)
                                 ColCnt = ColCnt + 1
                             End If
+                        Else
+                            ItemColData(ColCnt) = ""
+                            ColCnt = ColCnt + 1
                         End If
                     End If
 
                     If ReportFilters(9) = "Y" Then
-                        If IsDBNull(PrnRs.Fields("Amount").Value) = False Then
+                        If IsDBNull(PrnRs.Fields("Amount").Value) = False AndAlso IsDBNull(PrnRs.Fields("MainQty").Value) = False AndAlso PrnRs.Fields("MainQty").Value <> 0 Then
                             ' The unit price is Amount / MainQty, shown as a positive number; for
                             ' example, Amount -300 with MainQty -10 shows 30.00. The footer for
                             ' this column adds up unit prices, not amounts.
@@ -264,6 +270,9 @@ Partial Public Class MixReport2
                                 Throw_Total_Footer(ColCnt) = CurrencyFormat(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(PrnRs.Fields("Amount").Value / PrnRs.Fields("MainQty").Value), Company.CurrencyDecimalPlace)
                                 ColCnt = ColCnt + 1
                             End If
+                        Else
+                            ItemColData(ColCnt) = ""
+                            ColCnt = ColCnt + 1
                         End If
 
                         If IsDBNull(PrnRs.Fields("Amount").Value) = False Then
@@ -282,6 +291,9 @@ Partial Public Class MixReport2
                                 Throw_Total_Footer(ColCnt) = CurrencyFormat(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(PrnRs.Fields("Amount").Value), Company.CurrencyDecimalPlace)
                                 ColCnt = ColCnt + 1
                             End If
+                        Else
+                            ItemColData(ColCnt) = ""
+                            ColCnt = ColCnt + 1
                         End If
                     End If
 
@@ -294,7 +306,7 @@ Partial Public Class MixReport2
                         ItemColData(ColCnt) = Format(PrnRs.Fields("Dated").Value, "dd-MM-yyyy")
                         ColCnt = ColCnt + 1
 
-                        ItemColData(ColCnt) = PrnRs.Fields("DaysDiff").Value
+                        ItemColData(ColCnt) = PrnRs.Fields("DaysDiff").Value.ToString()
                         ColCnt = ColCnt + 1
                     End If
 
