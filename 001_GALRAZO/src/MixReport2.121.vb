@@ -205,6 +205,7 @@ Partial Public Class MixReport2
                 rsTmp.MoveNext()
 
             End While
+            rsTmp.Close()
         End If
 
         ' Runs on both paths, so the list view settings are applied even when the call only
