@@ -95,6 +95,7 @@ Partial Public Class MixReport2
                 ' The value is a percentage of rows read, for example row 3 of 12 gives 25.
                 PrgressBar.Value = (tmpcnt / rst.RecordCount) * 100
                 tmpcnt = tmpcnt + 1
+                Application.DoEvents()
 
                 ' Each row is reset so that columns skipped by a branch do not carry values from
                 ' the previous row.
@@ -146,7 +147,7 @@ Partial Public Class MixReport2
                 ' When MainQty is null, the unit and both quantity columns keep the blanks set
                 ' above.
                 If Not IsDBNull(rst.Fields("MainQty").Value) Then
-                    Colvalues(III) = rst.Fields("Unit_name").Value
+                    Colvalues(III) = If(IsDBNull(rst.Fields("Unit_name").Value), "", rst.Fields("Unit_name").Value)
                     III = III + 1
                     ' A positive quantity goes to Ref. Qty (index 6) and a negative one to Adj.
                     ' Qty (index 7) as its absolute value. The footer total uses the same index,
@@ -185,6 +186,7 @@ Partial Public Class MixReport2
 
                 rst.MoveNext()
             End While
+            rst.Close()
         End If
 
         ' Both paths reach this point, so the view settings are applied and the progress bar is
