@@ -161,7 +161,7 @@ Partial Public Class MixReport2
                 SQLQuerry = SQLQuerry + "0 as tlqty1,0 as pqty1,"
                 SQLQuerry = SQLQuerry + "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             End If
-            SQLQuerry = SQLQuerry & " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeval & "  and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & AccMaster.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & AccMaster.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeval & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as amt,0 as tlamt"
+            SQLQuerry = SQLQuerry & " (select sum(amount)*-1 from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeval & "  and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & AccMaster.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & AccMaster.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeval & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as amt,0 as tlamt"
             ' Item(5) = "Due" filters on duedate, and any other value filters on dated. The
             ' same choice is made for both halves. The date range only limits which rows are
             ' listed, because the ordered totals in the subqueries cover all dates.
@@ -274,7 +274,7 @@ Partial Public Class MixReport2
             ' The ref number is compared as quoted text with single quotes doubled. The `& ""`
             ' turns a Nothing filter value into a string before Replace.
             SQLQuerry = SQLQuerry & ParaCond & "  and refno = " & Chr(39) & Replace(ReportFilters.Item(1) & "", "'", "''") & Chr(39) & " and refcode =" & refcodeval & "  and rectype = " & rectypeval & ""
-            SQLQuerry = SQLQuerry + " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,para1,para2,para3,para4,para5 order by dated,refno,method"
+            SQLQuerry = SQLQuerry + " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,para1,para2,para3,para4,para5"
 
             ' UNION ALL needs both halves to yield the same columns in the same order. The
             ' zero placeholder columns in the first half exist so the order rows line up with
