@@ -142,7 +142,7 @@ Partial Public Class MixReport2
 
             strsql = strsql & "  from vchitemref where vchtype=13 and refcode=" & rs("refcode").Value & " and rectype in( 21) "
             strsql = strsql & " and dated>=" & FormatedDate(CDate(ReportFilters(2)), 0, False) & "  and dated<=" & FormatedDate(CDate(ReportFilters(3)), 0, False) & ""
-            strsql = strsql & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode order by dated,vchno,refcode"
+            strsql = strsql & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode"
 
             ' union all keeps rows that appear in both parts, so each is listed once per part.
             strsql = strsql & " union all "
