@@ -151,7 +151,7 @@ Partial Public Class MixReport2
             ' placed inside a SQL string literal.
             TSql = TSql & " and refno = '" & Replace(CStr(ReportFilters.Item(0)), "'", "''") & "' and refcode = " & RefCodeSql & "  and rectype = vchitemref.refcode"
 
-            TSql = TSql & " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
+            TSql = TSql & " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype"
 
             ' UNION ALL keeps duplicate rows. An ordered row and an adjustment row with equal
             ' values both appear.
@@ -505,18 +505,18 @@ Partial Public Class MixReport2
                                 ' The adjustment price comes from the reference totals, not from
                                 ' this row's own amount. Example: tlamt 500 over tlmqty1 100 gives
                                 ' 5.
-                                Throw_Fields(FC) = FormatValue(.Fields("tlamt").Value / .Fields("tlmqty1").Value, 2)
+                                Throw_Fields(FC) = FormatValue(If(IsDBNull(.Fields("tlmqty1").Value), 0, .Fields("tlamt").Value / .Fields("tlmqty1").Value), 2)
                                 FC = FC + 1
 
                                 ' The amount uses the original average price times the quantity as
                                 ' the query returned it. (mqty1 * -1) undoes the write-back above.
                                 ' Example: tlamt 500 and tlmqty1 100 give a price of 5, and an
                                 ' adjusted 30 gives an amount of 150.
-                                Throw_Fields(FC) = FormatValue((.Fields("tlamt").Value / .Fields("tlmqty1").Value) * (.Fields("mqty1").Value * -1), 2)
+                                Throw_Fields(FC) = FormatValue(If(IsDBNull(.Fields("tlmqty1").Value), 0, .Fields("tlamt").Value / .Fields("tlmqty1").Value) * (.Fields("mqty1").Value * -1), 2)
                                 If Len(Trim(Throw_Total_Footer(FC))) = 0 Then
                                     Throw_Total_Footer(FC) = 0
                                 End If
-                                Throw_Total_Footer(FC) = FormatValue(CDbl(Throw_Total_Footer(FC)) + CDbl((.Fields("tlamt").Value / .Fields("tlmqty1").Value) * (.Fields("mqty1").Value * -1)), 2)
+                                Throw_Total_Footer(FC) = FormatValue(CDbl(Throw_Total_Footer(FC)) + CDbl(If(IsDBNull(.Fields("tlmqty1").Value), 0, .Fields("tlamt").Value / .Fields("tlmqty1").Value) * (.Fields("mqty1").Value * -1)), 2)
                                 FC = FC + 1
 
                             End If
@@ -568,13 +568,13 @@ Partial Public Class MixReport2
                             End If
 
                             If ReportFilters.Item(6) = "Y" Then
-                                Throw_Fields(FC) = FormatValue(.Fields("tlamt").Value / .Fields("tlaqty1").Value, 2)
+                                Throw_Fields(FC) = FormatValue(If(IsDBNull(.Fields("tlaqty1").Value), 0, .Fields("tlamt").Value / .Fields("tlaqty1").Value), 2)
                                 FC = FC + 1
-                                Throw_Fields(FC) = FormatValue((.Fields("tlamt").Value / .Fields("tlaqty1").Value) * (.Fields("aqty1").Value * -1), 2)
+                                Throw_Fields(FC) = FormatValue(If(IsDBNull(.Fields("tlaqty1").Value), 0, .Fields("tlamt").Value / .Fields("tlaqty1").Value) * (.Fields("aqty1").Value * -1), 2)
                                 If Len(Trim(Throw_Total_Footer(FC))) = 0 Then
                                     Throw_Total_Footer(FC) = 0
                                 End If
-                                Throw_Total_Footer(FC) = FormatValue(CDbl(Throw_Total_Footer(FC)) + CDbl((.Fields("tlamt").Value / .Fields("tlaqty1").Value) * (.Fields("aqty1").Value * -1)), 2)
+                                Throw_Total_Footer(FC) = FormatValue(CDbl(Throw_Total_Footer(FC)) + CDbl(If(IsDBNull(.Fields("tlaqty1").Value), 0, .Fields("tlamt").Value / .Fields("tlaqty1").Value) * (.Fields("aqty1").Value * -1)), 2)
                                 FC = FC + 1
                             End If
 
@@ -626,13 +626,13 @@ Partial Public Class MixReport2
                             End If
 
                             If ReportFilters.Item(6) = "Y" Then
-                                Throw_Fields(FC) = FormatValue(.Fields("tlamt").Value / .Fields("tlsqty1").Value, 2)
+                                Throw_Fields(FC) = FormatValue(If(IsDBNull(.Fields("tlsqty1").Value), 0, .Fields("tlamt").Value / .Fields("tlsqty1").Value), 2)
                                 FC = FC + 1
-                                Throw_Fields(FC) = FormatValue((.Fields("tlamt").Value / .Fields("tlsqty1").Value) * (.Fields("sqty1").Value * -1), 2)
+                                Throw_Fields(FC) = FormatValue(If(IsDBNull(.Fields("tlsqty1").Value), 0, .Fields("tlamt").Value / .Fields("tlsqty1").Value) * (.Fields("sqty1").Value * -1), 2)
                                 If Len(Trim(Throw_Total_Footer(FC))) = 0 Then
                                     Throw_Total_Footer(FC) = 0
                                 End If
-                                Throw_Total_Footer(FC) = FormatValue(CDbl(Throw_Total_Footer(FC)) + CDbl((.Fields("tlamt").Value / .Fields("tlsqty1").Value) * (.Fields("sqty1").Value * -1)), 2)
+                                Throw_Total_Footer(FC) = FormatValue(CDbl(Throw_Total_Footer(FC)) + CDbl(If(IsDBNull(.Fields("tlsqty1").Value), 0, .Fields("tlamt").Value / .Fields("tlsqty1").Value) * (.Fields("sqty1").Value * -1)), 2)
                                 FC = FC + 1
 
                             End If
@@ -689,13 +689,13 @@ Partial Public Class MixReport2
 
                             If ReportFilters.Item(6) = "Y" Then
 
-                                Throw_Fields(FC) = FormatValue(.Fields("tlamt").Value / .Fields("tlqty1").Value, 2)
+                                Throw_Fields(FC) = FormatValue(If(IsDBNull(.Fields("tlqty1").Value), 0, .Fields("tlamt").Value / .Fields("tlqty1").Value), 2)
                                 FC = FC + 1
-                                Throw_Fields(FC) = FormatValue((.Fields("tlamt").Value / .Fields("tlqty1").Value) * (.Fields("qty1").Value * -1), 2)
+                                Throw_Fields(FC) = FormatValue(If(IsDBNull(.Fields("tlqty1").Value), 0, .Fields("tlamt").Value / .Fields("tlqty1").Value) * (.Fields("qty1").Value * -1), 2)
                                 If Len(Trim(Throw_Total_Footer(FC))) = 0 Then
                                     Throw_Total_Footer(FC) = 0
                                 End If
-                                Throw_Total_Footer(FC) = FormatValue(CDbl(Throw_Total_Footer(FC)) + CDbl((.Fields("tlamt").Value / .Fields("tlqty1").Value) * (.Fields("qty1").Value * -1)), 2)
+                                Throw_Total_Footer(FC) = FormatValue(CDbl(Throw_Total_Footer(FC)) + CDbl(If(IsDBNull(.Fields("tlqty1").Value), 0, .Fields("tlamt").Value / .Fields("tlqty1").Value) * (.Fields("qty1").Value * -1)), 2)
                                 FC = FC + 1
                             End If
 
