@@ -422,6 +422,7 @@ Partial Public Class MixReport2
                             If GlobalVars.reportAbort = True Then
                                 ' GoTo is used because Exit Do would leave only the detail loop,
                                 ' and the next configuration row would start another pass.
+                                Rs1.Close()
                                 GoTo ReportDone
                             End If
                             PrgressBar.Value = (i / Rs1.RecordCount) * 100
@@ -669,6 +670,7 @@ Partial Public Class MixReport2
                             MastList.Items.Add(Item)
                             Rs1.MoveNext()
                         Loop
+                        Rs1.Close()
                         ' Advanced only after the detail loop, because the rows above read
                         ' numberofparameter from the current configuration row.
                         RsTemp.MoveNext()
@@ -678,6 +680,7 @@ Partial Public Class MixReport2
         End If
 ' Reached from every path, including the refresh-skip branch and a stop request.
 ReportDone:
+        If RsTemp IsNot Nothing AndAlso RsTemp.State = ADODB.ObjectStateEnum.adStateOpen Then RsTemp.Close()
         GlobalVars.tmpentercnt = True
         ' reportAbort is left True on every exit, and both row loops stop at their first row when
         ' it is True. The caller has to set it back to False before the next run, or no rows are
