@@ -90,7 +90,7 @@ Partial Public Class MixReport2
             ElseIf ReportFilters(0) = "ALL" Then
                 strqry &= (" ")
             ElseIf ReportFilters(0) = "GROUP" Then
-                strqry &= (" and mastercode1 in (" & objMastService.MasterName2Code(ReportFilters(1), 5) & ")")
+                strqry &= (" and mastercode1 in (select code from master1 as m where m.parentgrp=" & objMastService.MasterName2Code(ReportFilters(1), 5) & ")")
             ElseIf ReportFilters(0) = "SELECTED" Then
                 ' SelectedMaster(1) is placed inside IN ( ) as it stands, so it must be a
                 ' non-empty comma-separated list of codes.
@@ -166,7 +166,9 @@ Partial Public Class MixReport2
                     str(1) = Trim(rc.Fields("vchno").Value)
                     str(2) = objMastService.Vchtype2ShortName(rc.Fields("vchtype").Value)
 
-                    str(3) = rc.Fields("AccountName").Value
+                    If IsDBNull(rc.Fields("AccountName").Value) = False Then
+                        str(3) = rc.Fields("AccountName").Value
+                    End If
 
                     cnt = 4
                     If IsDBNull(rc.Fields("Iname").Value) = False Then
@@ -275,6 +277,7 @@ Partial Public Class MixReport2
                 MastList.Items.Add(lvitem)
                 rc.MoveNext()
             Loop
+            rc.Close()
         Else
             '''''''''''''''''''' report with parmeter
             If ReportFilters(0) = "ONE" Then
@@ -445,7 +448,7 @@ Partial Public Class MixReport2
                     ElseIf ReportFilters(0) = "ALL" Then
                         strqry &= (" ")
                     ElseIf ReportFilters(0) = "GROUP" Then
-                        strqry &= (" and itemcode in (" & objMastService.MasterName2Code(ReportFilters(1), 5) & ")")
+                        strqry &= (" and itemcode in (select code from master1 as m where m.parentgrp=" & objMastService.MasterName2Code(ReportFilters(1), 5) & ")")
                     ElseIf ReportFilters(0) = "SELECTED" Then
                         strqry &= (" and itemcode in (" & SelectedMaster(1) & ")")
                     ElseIf ReportFilters(0) = "CATEGORY" Then
@@ -478,6 +481,8 @@ Partial Public Class MixReport2
                             ' GoTo is needed because this sits inside two loops. Exit Do would
                             ' only leave the inner one, and the outer loop would still add another
                             ' set of columns for the next configuration row.
+                            rcFindUseBook.Close()
+                            rc.Close()
                             GoTo ReportDone
                         End If
                         PrgressBar.Value = tmpentercnt / rcFindUseBook.RecordCount * 100
@@ -493,7 +498,9 @@ Partial Public Class MixReport2
                             End If
                             str(1) = Trim(rcFindUseBook.Fields("vchno").Value)
                             str(2) = objMastService.Vchtype2ShortName(rcFindUseBook.Fields("vchtype").Value)
-                            str(3) = rcFindUseBook.Fields("AccountName").Value
+                            If IsDBNull(rcFindUseBook.Fields("AccountName").Value) = False Then
+                                str(3) = rcFindUseBook.Fields("AccountName").Value
+                            End If
                             cnt = 4
                             If IsDBNull(rcFindUseBook.Fields("Iname").Value) = False Then
                                 str(cnt) = rcFindUseBook.Fields("Iname").Value
@@ -754,10 +761,12 @@ Partial Public Class MixReport2
                         MastList.Items.Add(lvitem)
                         rcFindUseBook.MoveNext()
                     Loop
+                    rcFindUseBook.Close()
                     ' Moves to the next configuration row. Each row triggers another full column
                     ' set and listing.
                     rc.MoveNext()
                 Loop
+                rc.Close()
             End If
         End If
         End If
