@@ -70,7 +70,7 @@ Partial Public Class MixReport2
                 QrySelect = QrySelect & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
                 QrySelect = QrySelect & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0  " &
                         " and ip.refcode=vchitemref.refcode and ip.method=1  and ip.partycode=" & MasterNo.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.mccode=" & MasterNo.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.itemcode=" & MasterNo.MasterName2Code(ReportFilters(7), 6, 0) & ") as amt "
-                QrySelect = QrySelect & "  from vchitemref where method=1 and rectype in( " & 25 & ") "
+                QrySelect = QrySelect & "  from vchitemref where method=1 and rectype in( " & 25 & ") and refcode = " & CLng(ReportFilters.Item(9)) & " "
                 ' Both ends of the date range are inclusive.
                 QrySelect = QrySelect & "  and dated>=" & SqlDateFormat(CDate(ReportFilters.Item(4)), 0, False) & " and dated<=" & SqlDateFormat(CDate(ReportFilters.Item(5)), 0, False) & ""
                 ' Single quotes are doubled so a name with an apostrophe stays one SQL literal.
@@ -82,7 +82,7 @@ Partial Public Class MixReport2
                     QrySelect = QrySelect & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterNo.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
                 End If
                 ' Grouping yields one row per item, reference and voucher.
-                QrySelect = QrySelect & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,mccode,vchtype,partycode) as v order by dated,vchno,refcode"
+                QrySelect = QrySelect & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,mccode,vchtype,partycode) as v "
                 QrySelect = QrySelect & " union all "
                 QrySelect = QrySelect & " select * from(select dated,refcode,refno,duedate,itemcode,mccode,partycode,vchno,vchcode,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select " & SqlColumnName(ReportFilters.Item(6)) &
                      " from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6)as Iname,(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11)as mcname," &
@@ -230,9 +230,11 @@ Partial Public Class MixReport2
                 If ReportFilters.Item(8) = "Y" Then
                     ' For a negative qty1 the rate is the challan amount over the challan
                     ' quantity, applied to the adjusted quantity. With amt 500, opqty 50 and qty1
-                    ' -20, the price is 10 and the amount is 200. Otherwise the price is amt /
-                    ' qty1 and the amount is amt itself.
-                    If (RS2.Fields("qty1").Value < 0) Then
+                    ' -20, the price is 10 and the amount is 200. A null qty1 leaves both cells
+                    ' blank. Otherwise the price is amt / qty1 and the amount is amt itself.
+                    If IsDBNull(RS2.Fields("qty1").Value) Then
+                        i = i + 2
+                    ElseIf (RS2.Fields("qty1").Value < 0) Then
                         lvwColHdrText(i) = RoundNum((RS2.Fields("amt").Value / RS2.Fields("opqty").Value), 2)
                         i = i + 1
                         lvwColHdrText(i) = RoundNum((RS2.Fields("amt").Value / RS2.Fields("opqty").Value) * (RS2.Fields("qty1").Value * (-1)), 2)
