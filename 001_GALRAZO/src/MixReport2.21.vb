@@ -47,7 +47,7 @@ Partial Public Class MixReport2
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(6)), "dd-MM-yyyy")
         End If
         If ReportFilters.Item(2) = "Y" Then
-            Lbl_Header3.Text = "MC Name : " & ReportFilters.Item(2)
+            Lbl_Header3.Text = "MC Name : " & ReportFilters.Item(3)
         Else
             Lbl_Header3.Text = "All MCs"
         End If
@@ -63,24 +63,24 @@ Partial Public Class MixReport2
         strt = "select dated,vchno,vchtype,refcode,refno,duedate,itemcode,mccode,partycode,(select " & ReportFilters.Item(7) & " from master1 as m where m.code=vchitemref.partycode and m.mastertype=2) as pname,vchcode,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,"
         If ReportFilters.Item(2) = "Y" Then
             If ReportFilters.Item(8) = "All" Then
-                strt = strt + " (select sum(Mainqty) from vchitemref as ip where ip.rectype in(6) and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 11, 0) & " and ip.vchtype<>11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2) as mqty1,"
-                strt = strt + " (select sum(AltQty) from vchitemref as ip where ip.rectype in(6) and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 11, 0) & " and ip.vchtype<>11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2) as aqty1,"
-                strt = strt + " (select sum(SubQty) from vchitemref as ip where ip.rectype in(6) and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 11, 0) & " and ip.vchtype<>11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2) as sqty1,"
-                strt = strt + " (select sum(Mainqty) from vchitemref as ip where ip.rectype in(6) and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 11, 0) & " and ip.vchtype=11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=1) as tmqty1,"
-                strt = strt + " (select sum(AltQty) from vchitemref as ip where ip.rectype in(6) and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 11, 0) & " and ip.vchtype=11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=1) as taqty1,"
-                strt = strt + " (select sum(SubQty) from vchitemref as ip where ip.rectype in(6) and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 11, 0) & " and ip.vchtype=11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=1) as tsqty1"
+                strt = strt + " (select sum(Mainqty) from vchitemref as ip where ip.rectype in(6) and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters.Item(3), 11, 0) & " and ip.vchtype<>11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2) as mqty1,"
+                strt = strt + " (select sum(AltQty) from vchitemref as ip where ip.rectype in(6) and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters.Item(3), 11, 0) & " and ip.vchtype<>11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2) as aqty1,"
+                strt = strt + " (select sum(SubQty) from vchitemref as ip where ip.rectype in(6) and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters.Item(3), 11, 0) & " and ip.vchtype<>11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2) as sqty1,"
+                strt = strt + " (select sum(Mainqty) from vchitemref as ip where ip.rectype in(6) and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters.Item(3), 11, 0) & " and ip.vchtype=11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=1) as tmqty1,"
+                strt = strt + " (select sum(AltQty) from vchitemref as ip where ip.rectype in(6) and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters.Item(3), 11, 0) & " and ip.vchtype=11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=1) as taqty1,"
+                strt = strt + " (select sum(SubQty) from vchitemref as ip where ip.rectype in(6) and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters.Item(3), 11, 0) & " and ip.vchtype=11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=1) as tsqty1"
             ElseIf ReportFilters.Item(8) = "Main" Then
-                strt = strt + " (select sum(Mainqty) from vchitemref as ip where ip.rectype in(6) and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 11, 0) & " and ip.vchtype<>11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2) as qty1,"
-                strt = strt + " (select sum(Mainqty) from vchitemref as ip where ip.rectype in(6) and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 11, 0) & " and ip.vchtype=11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=1) as tqty1"
+                strt = strt + " (select sum(Mainqty) from vchitemref as ip where ip.rectype in(6) and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters.Item(3), 11, 0) & " and ip.vchtype<>11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2) as qty1,"
+                strt = strt + " (select sum(Mainqty) from vchitemref as ip where ip.rectype in(6) and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters.Item(3), 11, 0) & " and ip.vchtype=11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=1) as tqty1"
             ElseIf ReportFilters.Item(8) = "Alternate" Then
-                strt = strt + " (select sum(AltQty) from vchitemref as ip where ip.rectype in(6) and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 11, 0) & " and ip.vchtype<>11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2) as qty1,"
-                strt = strt + " (select sum(AltQty) from vchitemref as ip where ip.rectype in(6) and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 11, 0) & " and ip.vchtype=11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=1) as tqty1"
+                strt = strt + " (select sum(AltQty) from vchitemref as ip where ip.rectype in(6) and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters.Item(3), 11, 0) & " and ip.vchtype<>11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2) as qty1,"
+                strt = strt + " (select sum(AltQty) from vchitemref as ip where ip.rectype in(6) and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters.Item(3), 11, 0) & " and ip.vchtype=11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=1) as tqty1"
             ElseIf ReportFilters.Item(8) = "Sub" Then
-                strt = strt + " (select sum(SubQty) from vchitemref as ip where ip.rectype in(6) and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 11, 0) & " and ip.vchtype<>11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2) as qty1,"
-                strt = strt + " (select sum(SubQty) from vchitemref as ip where ip.rectype in(6) and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 11, 0) & " and ip.vchtype=11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=1) as tqty1"
+                strt = strt + " (select sum(SubQty) from vchitemref as ip where ip.rectype in(6) and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters.Item(3), 11, 0) & " and ip.vchtype<>11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2) as qty1,"
+                strt = strt + " (select sum(SubQty) from vchitemref as ip where ip.rectype in(6) and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters.Item(3), 11, 0) & " and ip.vchtype=11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=1) as tqty1"
             End If
-            strt = strt + ",(select sum(amount) from vchitemref as ip where ip.rectype in(6) and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 11, 0) & " and ip.vchtype=11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=1) as amt"
-            strt = strt + "  from vchitemref where refcode=" & ReportFilters.Item(4) & " and rectype in(6) and  dated>=" & FromDate(CDate(ReportFilters.Item(5)), 0, False) & "  and dated<=" & FromDate(CDate(ReportFilters.Item(6)), 0, False) & " and itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & "" & " and mccode=" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 11, 0) & ""
+            strt = strt + ",(select sum(amount) from vchitemref as ip where ip.rectype in(6) and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters.Item(3), 11, 0) & " and ip.vchtype=11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=1) as amt"
+            strt = strt + "  from vchitemref where refcode=" & ReportFilters.Item(4) & " and rectype in(6) and  dated>=" & FromDate(CDate(ReportFilters.Item(5)), 0, False) & "  and dated<=" & FromDate(CDate(ReportFilters.Item(6)), 0, False) & " and itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & "" & " and mccode=" & MasterSrv.MasterName2Code(ReportFilters.Item(3), 11, 0) & ""
         Else
 
             If ReportFilters.Item(8) = "All" Then
@@ -94,7 +94,7 @@ Partial Public Class MixReport2
                 strt = strt + " (select sum(Mainqty) from vchitemref as ip where ip.rectype in(6) and ip.vchcode=vchitemref.vchcode  and ip.mccode=vchitemref.mccode and ip.vchtype<>11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2) as qty1,"
                 strt = strt + " (select sum(Mainqty) from vchitemref as ip where ip.rectype in(6) and ip.mccode=vchitemref.mccode and ip.vchtype=11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=1) as tqty1"
             ElseIf ReportFilters.Item(8) = "Alternate" Then
-                strt = strt + " (select sum(AltQty) from vchitemref as ip where ip.rectype in(6) and ip.mccode=vchitemref.mccode and ip.vchtype<>11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2) as qty1,"
+                strt = strt + " (select sum(AltQty) from vchitemref as ip where ip.rectype in(6) and ip.vchcode=vchitemref.vchcode  and ip.mccode=vchitemref.mccode and ip.vchtype<>11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2) as qty1,"
                 strt = strt + " (select sum(AltQty) from vchitemref as ip where ip.rectype in(6) and ip.mccode=vchitemref.mccode and ip.vchtype=11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=1) as tqty1"
             ElseIf ReportFilters.Item(8) = "Sub" Then
                 strt = strt + " (select sum(SubQty) from vchitemref as ip where ip.rectype in(6) and ip.vchcode=vchitemref.vchcode  and ip.mccode=vchitemref.mccode and ip.vchtype<>11   and ip.refcode=" & ReportFilters.Item(4) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2) as qty1,"
@@ -145,20 +145,27 @@ Partial Public Class MixReport2
             SelectedColumnsdata(ColumnCounter) = Trim(rsGetDeliveryNotes.Fields("vchno").Value) + "/" & MasterSrv.Vchtype2ShortName(rsGetDeliveryNotes.Fields("vchtype").Value)
             ColumnCounter += 1
             If ReportFilters.Item(8) = "All" Then
-                SelectedColumnsdata(ColumnCounter) = RoundValue(rsGetDeliveryNotes.Fields("mqty1").Value * (-1), 2)
-                If Len(Trim(Throw_Total_Footer(ColumnCounter))) = 0 Then Throw_Total_Footer(ColumnCounter) = 0
-                Throw_Total_Footer(ColumnCounter) = RoundValue(Throw_Total_Footer(ColumnCounter) + CDbl(rsGetDeliveryNotes.Fields("mqty1").Value * (-1)), 2)
-
+                If IsDBNull(rsGetDeliveryNotes.Fields("mqty1").Value) = False Then
+                    SelectedColumnsdata(ColumnCounter) = RoundValue(rsGetDeliveryNotes.Fields("mqty1").Value * (-1), 2)
+                    If Len(Trim(Throw_Total_Footer(ColumnCounter))) = 0 Then Throw_Total_Footer(ColumnCounter) = 0
+                    Throw_Total_Footer(ColumnCounter) = RoundValue(Throw_Total_Footer(ColumnCounter) + CDbl(rsGetDeliveryNotes.Fields("mqty1").Value * (-1)), 2)
+                End If
                 ColumnCounter += 1
-                SelectedColumnsdata(ColumnCounter) = RoundValue(rsGetDeliveryNotes.Fields("aqty1").Value * (-1), 2)
-                If Len(Trim(Throw_Total_Footer(ColumnCounter))) = 0 Then Throw_Total_Footer(ColumnCounter) = 0
-                Throw_Total_Footer(ColumnCounter) = RoundValue(Throw_Total_Footer(ColumnCounter) + CDbl(rsGetDeliveryNotes.Fields("aqty1").Value * (-1)), 2)
+                If IsDBNull(rsGetDeliveryNotes.Fields("aqty1").Value) = False Then
+                    SelectedColumnsdata(ColumnCounter) = RoundValue(rsGetDeliveryNotes.Fields("aqty1").Value * (-1), 2)
+                    If Len(Trim(Throw_Total_Footer(ColumnCounter))) = 0 Then Throw_Total_Footer(ColumnCounter) = 0
+                    Throw_Total_Footer(ColumnCounter) = RoundValue(Throw_Total_Footer(ColumnCounter) + CDbl(rsGetDeliveryNotes.Fields("aqty1").Value * (-1)), 2)
+                End If
                 ColumnCounter += 1
-                SelectedColumnsdata(ColumnCounter) = RoundValue(rsGetDeliveryNotes.Fields("sqty1").Value * (-1), 2)
-                If Len(Trim(Throw_Total_Footer(ColumnCounter))) = 0 Then Throw_Total_Footer(ColumnCounter) = 0
-                Throw_Total_Footer(ColumnCounter) = RoundValue(Throw_Total_Footer(ColumnCounter) + CDbl(rsGetDeliveryNotes.Fields("sqty1").Value * (-1)), 2)
+                If IsDBNull(rsGetDeliveryNotes.Fields("sqty1").Value) = False Then
+                    SelectedColumnsdata(ColumnCounter) = RoundValue(rsGetDeliveryNotes.Fields("sqty1").Value * (-1), 2)
+                    If Len(Trim(Throw_Total_Footer(ColumnCounter))) = 0 Then Throw_Total_Footer(ColumnCounter) = 0
+                    Throw_Total_Footer(ColumnCounter) = RoundValue(Throw_Total_Footer(ColumnCounter) + CDbl(rsGetDeliveryNotes.Fields("sqty1").Value * (-1)), 2)
+                End If
                 ColumnCounter += 1
-                RamountOut = (rsGetDeliveryNotes.Fields("amt").Value / rsGetDeliveryNotes.Fields("tmqty1").Value) * rsGetDeliveryNotes.Fields("mqty1").Value
+                If IsDBNull(rsGetDeliveryNotes.Fields("mqty1").Value) = False Then
+                    RamountOut = (rsGetDeliveryNotes.Fields("amt").Value / rsGetDeliveryNotes.Fields("tmqty1").Value) * rsGetDeliveryNotes.Fields("mqty1").Value
+                End If
             Else
                 If IsDBNull(rsGetDeliveryNotes.Fields("qty1").Value) = False Then
                     SelectedColumnsdata(ColumnCounter) = RoundValue(rsGetDeliveryNotes.Fields("qty1").Value * (-1), 2)
@@ -192,6 +199,7 @@ Partial Public Class MixReport2
         End While
 
 foundTotals:
+        If rsGetDeliveryNotes IsNot Nothing AndAlso rsGetDeliveryNotes.State = ADODB.ObjectStateEnum.adStateOpen Then rsGetDeliveryNotes.Close()
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
