@@ -5,8 +5,8 @@ Partial Public Class MixReport2
     ''' <summary>
     ''' Fills MastList with one row per adjustment voucher for the party, item and reference chosen
     ''' in ReportFilters, and keeps running column totals in Throw_Total_Footer. Filter slots used:
-    ''' 0 party, 1 item, 2 MC, 4 ref code, 5 and 6 date range, 7 name column, 8 unit, 9 amount
-    ''' switch.
+    ''' 0 party, 1 item, 2 "Y" for the MC named in 3, 4 ref code, 5 and 6 date range, 7 name
+    ''' column, 8 unit, 9 amount switch.
     ''' </summary>
     Sub loadMaterialReceiptNoteStatementdet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Const AD As String = CompanyDateTypeAD
@@ -59,7 +59,7 @@ Partial Public Class MixReport2
                 Lbl_Header5.Text = "From : " + Format(CDate(ReportFilters(5)), "dd-MM-yyyy") + " To : " + Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
             End If
             If ReportFilters.Item(2) = "Y" Then
-                Lbl_Header3.Text = "MC Name : " & ReportFilters.Item(2)
+                Lbl_Header3.Text = "MC Name : " & ReportFilters.Item(3)
             Else
                 Lbl_Header3.Text = "All MCs"
             End If
@@ -78,37 +78,37 @@ Partial Public Class MixReport2
                 If ReportFilters.Item(8) = "All" Then
                     ' The per-voucher adjustment sums (method 2, vchtype other than 4) are
                     ' correlated on vchitemref.vchcode. The "t" totals further down are not.
-                    sSql &= " (select sum(Mainqty) from vchitemref as ip where ip.rectype in(23) and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & EngGlobal.MasterName2Code(ReportFilters.Item(2), eMasterType.MC) & " and ip.vchtype<>4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=2) as mqty1,"
-                    sSql &= " (select sum(AltQty) from vchitemref as ip where ip.rectype in(23) and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & EngGlobal.MasterName2Code(ReportFilters.Item(2), eMasterType.MC) & " and ip.vchtype<>4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=2) as aqty1,"
-                    sSql &= " (select sum(SubQty) from vchitemref as ip where ip.rectype in(23) and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & EngGlobal.MasterName2Code(ReportFilters.Item(2), eMasterType.MC) & " and ip.vchtype<>4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=2) as sqty1,"
+                    sSql &= " (select sum(Mainqty) from vchitemref as ip where ip.rectype in(23) and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & EngGlobal.MasterName2Code(ReportFilters.Item(3), eMasterType.MC) & " and ip.vchtype<>4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=2) as mqty1,"
+                    sSql &= " (select sum(AltQty) from vchitemref as ip where ip.rectype in(23) and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & EngGlobal.MasterName2Code(ReportFilters.Item(3), eMasterType.MC) & " and ip.vchtype<>4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=2) as aqty1,"
+                    sSql &= " (select sum(SubQty) from vchitemref as ip where ip.rectype in(23) and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & EngGlobal.MasterName2Code(ReportFilters.Item(3), eMasterType.MC) & " and ip.vchtype<>4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=2) as sqty1,"
 
                     ' These totals have no vchcode correlation, so every row carries the same
                     ' whole-reference figure. The per-row amount share is divided by it.
-                    sSql &= " (select sum(Mainqty) from vchitemref as ip where ip.rectype in(23) and ip.mccode=" & EngGlobal.MasterName2Code(ReportFilters.Item(2), eMasterType.MC) & " and ip.vchtype=4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=1) as tmqty1,"
-                    sSql &= " (select sum(AltQty) from vchitemref as ip where ip.rectype in(23) and ip.mccode=" & EngGlobal.MasterName2Code(ReportFilters.Item(2), eMasterType.MC) & " and ip.vchtype=4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=1) as taqty1,"
-                    sSql &= " (select sum(SubQty) from vchitemref as ip where ip.rectype in(23) and ip.mccode=" & EngGlobal.MasterName2Code(ReportFilters.Item(2), eMasterType.MC) & " and ip.vchtype=4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=1) as tsqty1"
+                    sSql &= " (select sum(Mainqty) from vchitemref as ip where ip.rectype in(23) and ip.mccode=" & EngGlobal.MasterName2Code(ReportFilters.Item(3), eMasterType.MC) & " and ip.vchtype=4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=1) as tmqty1,"
+                    sSql &= " (select sum(AltQty) from vchitemref as ip where ip.rectype in(23) and ip.mccode=" & EngGlobal.MasterName2Code(ReportFilters.Item(3), eMasterType.MC) & " and ip.vchtype=4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=1) as taqty1,"
+                    sSql &= " (select sum(SubQty) from vchitemref as ip where ip.rectype in(23) and ip.mccode=" & EngGlobal.MasterName2Code(ReportFilters.Item(3), eMasterType.MC) & " and ip.vchtype=4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=1) as tsqty1"
 
 
                 ElseIf ReportFilters.Item(8) = "Main" Then
-                    sSql &= " (select sum(Mainqty) from vchitemref as ip where ip.rectype in(23) and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & EngGlobal.MasterName2Code(ReportFilters.Item(2), eMasterType.MC) & " and ip.vchtype<>4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=2) as qty1,"
-                    sSql &= " (select sum(Mainqty) from vchitemref as ip where ip.rectype in(23) and ip.mccode=" & EngGlobal.MasterName2Code(ReportFilters.Item(2), eMasterType.MC) & " and ip.vchtype=4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=1) as tqty1"
+                    sSql &= " (select sum(Mainqty) from vchitemref as ip where ip.rectype in(23) and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & EngGlobal.MasterName2Code(ReportFilters.Item(3), eMasterType.MC) & " and ip.vchtype<>4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=2) as qty1,"
+                    sSql &= " (select sum(Mainqty) from vchitemref as ip where ip.rectype in(23) and ip.mccode=" & EngGlobal.MasterName2Code(ReportFilters.Item(3), eMasterType.MC) & " and ip.vchtype=4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=1) as tqty1"
 
                 ElseIf ReportFilters.Item(8) = "Alternate" Then
-                    sSql &= " (select sum(AltQty) from vchitemref as ip where ip.rectype in(23) and ip.mccode=" & EngGlobal.MasterName2Code(ReportFilters.Item(2), eMasterType.MC) & " and ip.vchtype<>4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=2) as qty1,"
-                    sSql &= " (select sum(AltQty) from vchitemref as ip where ip.rectype in(23) and ip.mccode=" & EngGlobal.MasterName2Code(ReportFilters.Item(2), eMasterType.MC) & " and ip.vchtype=4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=1) as tqty1"
+                    sSql &= " (select sum(AltQty) from vchitemref as ip where ip.rectype in(23) and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & EngGlobal.MasterName2Code(ReportFilters.Item(3), eMasterType.MC) & " and ip.vchtype<>4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=2) as qty1,"
+                    sSql &= " (select sum(AltQty) from vchitemref as ip where ip.rectype in(23) and ip.mccode=" & EngGlobal.MasterName2Code(ReportFilters.Item(3), eMasterType.MC) & " and ip.vchtype=4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=1) as tqty1"
 
                 ElseIf ReportFilters.Item(8) = "Sub" Then
-                    sSql &= " (select sum(SubQty) from vchitemref as ip where ip.rectype in(23) and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & EngGlobal.MasterName2Code(ReportFilters.Item(2), eMasterType.MC) & " and ip.vchtype<>4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=2) as qty1,"
-                    sSql &= " (select sum(SubQty) from vchitemref as ip where ip.rectype in(23) and ip.mccode=" & EngGlobal.MasterName2Code(ReportFilters.Item(2), eMasterType.MC) & " and ip.vchtype=4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=1) as tqty1"
+                    sSql &= " (select sum(SubQty) from vchitemref as ip where ip.rectype in(23) and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & EngGlobal.MasterName2Code(ReportFilters.Item(3), eMasterType.MC) & " and ip.vchtype<>4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=2) as qty1,"
+                    sSql &= " (select sum(SubQty) from vchitemref as ip where ip.rectype in(23) and ip.mccode=" & EngGlobal.MasterName2Code(ReportFilters.Item(3), eMasterType.MC) & " and ip.vchtype=4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=1) as tqty1"
                 End If
                 ' amt totals the vchtype 4, method 1 rows across the whole reference. It feeds the
                 ' Amount column and the proportional share.
-                sSql &= ",(select sum(amount) from vchitemref as ip where ip.rectype in(23) and ip.mccode=" & EngGlobal.MasterName2Code(ReportFilters.Item(2), eMasterType.MC) & " and ip.vchtype=4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=1) as amt"
+                sSql &= ",(select sum(amount) from vchitemref as ip where ip.rectype in(23) and ip.mccode=" & EngGlobal.MasterName2Code(ReportFilters.Item(3), eMasterType.MC) & " and ip.vchtype=4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=1) as amt"
                 ' The date range includes both ends. Val turns a non-numeric ref code into 0.
                 sSql &= "  from vchitemref where refcode=" & Val(ReportFilters.Item(4)) & " and rectype in(23) and  dated>=" & SqlDateValue(CDate(ReportFilters.Item(5)), 0, False) & "  and dated<=" & SqlDateValue(CDate(ReportFilters.Item(6)), 0, False) & " and itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & ""
                 ' The MC restriction goes on the outer rows only in this branch. In the other
                 ' branch it comes from correlating on mccode.
-                sSql &= " and mccode=" & EngGlobal.MasterName2Code(ReportFilters.Item(2), eMasterType.MC) & ""
+                sSql &= " and mccode=" & EngGlobal.MasterName2Code(ReportFilters.Item(3), eMasterType.MC) & ""
 
 
             Else
@@ -127,7 +127,7 @@ Partial Public Class MixReport2
                     sSql &= " (select sum(Mainqty) from vchitemref as ip where ip.rectype in(23) and ip.mccode=vchitemref.mccode and ip.vchtype=4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=1) as tqty1"
 
                 ElseIf ReportFilters.Item(8) = "Alternate" Then
-                    sSql &= " (select sum(AltQty) from vchitemref as ip where ip.rectype in(23) and ip.mccode=vchitemref.mccode and ip.vchtype<>4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=2) as qty1,"
+                    sSql &= " (select sum(AltQty) from vchitemref as ip where ip.rectype in(23) and ip.vchcode=vchitemref.vchcode  and ip.mccode=vchitemref.mccode and ip.vchtype<>4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=2) as qty1,"
                     sSql &= " (select sum(AltQty) from vchitemref as ip where ip.rectype in(23) and ip.mccode=vchitemref.mccode and ip.vchtype=4   and ip.refcode=" & Val(ReportFilters.Item(4)) & " and ip.itemcode=" & EngGlobal.MasterName2Code(ReportFilters.Item(1), eMasterType.Item) & " and ip.partycode=" & EngGlobal.MasterName2Code(ReportFilters.Item(0), eMasterType.PARTY) & " and ip.method=1) as tqty1"
 
                 ElseIf ReportFilters.Item(8) = "Sub" Then
@@ -143,6 +143,12 @@ Partial Public Class MixReport2
             sSql &= " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,mccode,partycode order by dated,vchcode,vchno,refcode"
             objRs = New ADODB.Recordset
             objRs = ExecQuery.RunSqlQueryReturn(sSql, 1)
+            Dim sQtyFld As String = "qty1"
+            Dim sTotFld As String = "tqty1"
+            If ReportFilters.Item(8) = "All" Then
+                sQtyFld = "mqty1"
+                sTotFld = "tmqty1"
+            End If
 
             i = 1
             While objRs.EOF = False
@@ -185,20 +191,22 @@ Partial Public Class MixReport2
                 ' joined as "no/type".
                 item(vslno) = Trim(objRs.Fields("vchno").Value) + "/" + EngGlobal.Vchtype2ShortName(objRs.Fields("vchtype").Value)
                 vslno = vslno + 1
-                If Not IsDBNull(objRs.Fields("qty1").Value) Then
-                    If CDbl(objRs.Fields("qty1").Value) < 0 Then
+                If Not IsDBNull(objRs.Fields(sQtyFld).Value) Then
+                    If CDbl(objRs.Fields(sQtyFld).Value) < 0 Then
                         item(vslno) = ""
                         vslno = vslno + 1
                         item(vslno) = ""
                         vslno = vslno + 1
+                    Else
+                        vslno = vslno + 2
                     End If
                 Else
-                    item(vslno) = format_qty(objRs.Fields("tqty1").Value, 2)
+                    item(vslno) = format_qty(objRs.Fields(sTotFld).Value, 2)
                     ' A blank footer slot is seeded with 0 before adding. The running total is
                     ' kept as a formatted string and converted back each row, for example "12.50"
                     ' plus 3.25 gives "15.75".
                     If Len(Trim(Throw_Total_Footer(vslno))) = 0 Then Throw_Total_Footer(vslno) = 0
-                    Throw_Total_Footer(vslno) = format_qty(Throw_Total_Footer(vslno) + CDbl(objRs.Fields("tqty1").Value), 2)
+                    Throw_Total_Footer(vslno) = format_qty(Throw_Total_Footer(vslno) + CDbl(objRs.Fields(sTotFld).Value), 2)
                     vslno = vslno + 1
                     item(vslno) = format_qty(objRs.Fields("Amt").Value, 2)
                     If Len(Trim(Throw_Total_Footer(vslno))) = 0 Then Throw_Total_Footer(vslno) = 0
@@ -206,25 +214,34 @@ Partial Public Class MixReport2
                     vslno = vslno + 1
                 End If
                 If ReportFilters.Item(8) = "All" Then
-                    ' Adjustment quantities are negated for display and totals. For example, mqty1
-                    ' of -4 shows as 4.00.
-                    item(vslno) = format_qty(objRs.Fields("mqty1").Value * (-1), 2)
-                    If Len(Trim(Throw_Total_Footer(vslno))) = 0 Then Throw_Total_Footer(vslno) = 0
-                    Throw_Total_Footer(vslno) = format_qty(Throw_Total_Footer(vslno) + CDbl(objRs.Fields("mqty1").Value * (-1)), 2)
-                    vslno = vslno + 1
-                    item(vslno) = format_qty(objRs.Fields("aqty1").Value * (-1), 2)
-                    If Len(Trim(Throw_Total_Footer(vslno))) = 0 Then Throw_Total_Footer(vslno) = 0
-                    Throw_Total_Footer(vslno) = format_qty(Throw_Total_Footer(vslno) + CDbl(objRs.Fields("aqty1").Value * (-1)), 2)
-                    vslno = vslno + 1
-                    item(vslno) = format_qty(objRs.Fields("sqty1").Value * (-1), 2)
-                    If Len(Trim(Throw_Total_Footer(vslno))) = 0 Then Throw_Total_Footer(vslno) = 0
-                    Throw_Total_Footer(vslno) = format_qty(Throw_Total_Footer(vslno) + CDbl(objRs.Fields("sqty1").Value * (-1)), 2)
-                    vslno = vslno + 1
-                    ' Shares the total amount in proportion to this voucher's main quantity. For
-                    ' example, amt 1000, tmqty1 50 and mqty1 -5 give -100, shown as 100. In All
-                    ' mode the share always comes from main quantities, even when alternate or sub
-                    ' quantities are present.
-                    iAmt = objRs.Fields("amt").Value / objRs.Fields("tmqty1").Value * objRs.Fields("mqty1").Value
+                    If Not IsDBNull(objRs.Fields("mqty1").Value) Then
+                        ' Adjustment quantities are negated for display and totals. For example, mqty1
+                        ' of -4 shows as 4.00.
+                        item(vslno) = format_qty(objRs.Fields("mqty1").Value * (-1), 2)
+                        If Len(Trim(Throw_Total_Footer(vslno))) = 0 Then Throw_Total_Footer(vslno) = 0
+                        Throw_Total_Footer(vslno) = format_qty(Throw_Total_Footer(vslno) + CDbl(objRs.Fields("mqty1").Value * (-1)), 2)
+                        vslno = vslno + 1
+                        item(vslno) = format_qty(objRs.Fields("aqty1").Value * (-1), 2)
+                        If Len(Trim(Throw_Total_Footer(vslno))) = 0 Then Throw_Total_Footer(vslno) = 0
+                        Throw_Total_Footer(vslno) = format_qty(Throw_Total_Footer(vslno) + CDbl(objRs.Fields("aqty1").Value * (-1)), 2)
+                        vslno = vslno + 1
+                        item(vslno) = format_qty(objRs.Fields("sqty1").Value * (-1), 2)
+                        If Len(Trim(Throw_Total_Footer(vslno))) = 0 Then Throw_Total_Footer(vslno) = 0
+                        Throw_Total_Footer(vslno) = format_qty(Throw_Total_Footer(vslno) + CDbl(objRs.Fields("sqty1").Value * (-1)), 2)
+                        vslno = vslno + 1
+                        ' Shares the total amount in proportion to this voucher's main quantity. For
+                        ' example, amt 1000, tmqty1 50 and mqty1 -5 give -100, shown as 100. In All
+                        ' mode the share always comes from main quantities, even when alternate or sub
+                        ' quantities are present.
+                        iAmt = objRs.Fields("amt").Value / objRs.Fields("tmqty1").Value * objRs.Fields("mqty1").Value
+                    Else
+                        For k As Integer = 1 To 3
+                            item(vslno) = ""
+                            If Len(Trim(Throw_Total_Footer(vslno))) = 0 Then Throw_Total_Footer(vslno) = 0
+                            vslno = vslno + 1
+                        Next
+                        iAmt = 0
+                    End If
                 Else
                     If Not IsDBNull(objRs.Fields("qty1").Value) Then
                         item(vslno) = format_qty(objRs.Fields("qty1").Value * (-1), 2)
@@ -268,6 +285,7 @@ Partial Public Class MixReport2
                 MastList.Items.Add(vitem)
                 objRs.MoveNext()
             End While
+            objRs.Close()
         End If
 
         ' This part runs after either branch, so the abort path also restores the view settings.
