@@ -210,8 +210,8 @@ Partial Public Class MixReport2
                     ItemV(mCol) = Trim(mrs1.Fields("vchno").Value) & " ; " & MasterSrv.Vchtype2ShortName(mrs1.Fields("vchtype").Value)
                     mCol = mCol + 1
                     If ReportFilters(9) = "Y" Then
-                        If Not IsDBNull(mrs.Fields("trackingid").Value) Then
-                            ItemV(mCol) = mrs.Fields("trackingid").Value
+                        If Not IsDBNull(mrs1.Fields("trackingid").Value) Then
+                            ItemV(mCol) = mrs1.Fields("trackingid").Value
                         End If
                         mCol = mCol + 1
                     End If
@@ -277,7 +277,7 @@ Partial Public Class MixReport2
                         mCol = mCol + 1
                     End If
 
-                    ItemV(mCol) = mrs1.Fields("remarks").Value
+                    ItemV(mCol) = mrs1.Fields("remarks").Value & ""
 
                     mCol = mCol + 1
                     lvitem = New ListViewItem(ItemV)
