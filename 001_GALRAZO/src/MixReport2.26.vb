@@ -91,6 +91,7 @@ Partial Public Class MixReport2
                 Lbl_Header2.Text = "Job Id : " & rsMast.Fields("jobid").Value
                 rsMast.MoveNext()
             Loop
+            If rsMast.State <> ADODB.ObjectStateEnum.adStateClosed Then rsMast.Close()
             ProcessWiseJobUpdateMethod = "select refcode,vchcode,vchtype,vchno,dated,jobid,trackingid"
             ProcessWiseJobUpdateMethod = ProcessWiseJobUpdateMethod & ",(select seriescode from tran1 where vchcode=vchjobdetails.vchcode) as scode "
             ProcessWiseJobUpdateMethod = ProcessWiseJobUpdateMethod & ",mastercode1,(select name from master1 where code=vchjobdetails.mastercode1) as ItemName "
@@ -327,8 +328,10 @@ Partial Public Class MixReport2
                     MastList.Items.Add(objItem)
                     rsTran.MoveNext()
                 Loop
+                If rsTran.State <> ADODB.ObjectStateEnum.adStateClosed Then rsTran.Close()
                 rsMast.MoveNext()
             Loop
+            If rsMast.State <> ADODB.ObjectStateEnum.adStateClosed Then rsMast.Close()
         End If
         ' Both branches end here, leaving reportAbort set and the progress bar hidden.
         AppGlobals.tmpentercnt = True
