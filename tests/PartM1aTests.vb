@@ -222,7 +222,7 @@ Public Class PartM1aTests
     ''' <summary>
     ''' The returnable material statement of MR/1's Shirt line (refcode 10, rectype 23): 3 received
     ''' for 1,350, 1 adjusted by P/1 for 450. The job work order statements list the order line and
-    ''' its adjustment, each row with the order's amount: out DN/1's 2 and MR/1's 1, in MR/1's 3
+    ''' its adjustment, each row with its own voucher's amount: out DN/1's 2 and MR/1's 1, in MR/1's 3
     ''' and P/1's 1. Another item shows nothing.
     ''' </summary>
     <Fact>
@@ -234,7 +234,7 @@ Public Class PartM1aTests
 
         L = Run("loadJobWorkOutStatementOrderdet", 0, "Ram Traders", 1, "Shirt", 2, "12", 3, F, 4, T, 5, "name", 6, "All", 7, "Y", 8, "Dated", 9, "Finished")
         Assert.Equal("Date|Party Name|Vch.No./Type|Main Ord. Qty.|Alt. Ord. Qty.|Sub. Ord. Qty.|Main Adj. Qty.|Alt. Adj. Qty.|Sub. Adj. Qty.|Amount|Remarks", Columns(L))
-        Assert.Equal({"18-06-2024|Ram Traders|DN/1/|2.00|0.00|0.00||||1,200.00|", "18-06-2024|Ram Traders|MR/1/||||1.00|0.00|0.00|1,200.00|"}, Rows(L))
+        Assert.Equal({"18-06-2024|Ram Traders|DN/1/|2.00|0.00|0.00||||1,200.00|", "18-06-2024|Ram Traders|MR/1/||||1.00|0.00|0.00|600.00|"}, Rows(L))
         L = Run("loadJobWorkInStatementOrderdet", 0, "Shyam and Sons", 1, "Shirt", 2, "13", 3, F, 4, T, 5, "name", 6, "All", 7, "Y", 8, "Dated", 9, "Finished")
         Assert.Equal({"15-06-2024|Shyam and Sons|P/1/||||1.00|0.00|0.00|1,350.00|", "18-06-2024|Shyam and Sons|MR/1/|3.00|0.00|0.00||||1,350.00|"}, Rows(L))
         Assert.Equal("|||3.00|0.00|0.00|1.00|0.00|0.00|2,700.00|", Totals(L))

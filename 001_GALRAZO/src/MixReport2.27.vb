@@ -98,24 +98,24 @@ Partial Public Class MixReport2
                 ElseIf ReportFilters.Item(6) = "Sub" Then
                     MySql = MySql & " (select sum(v13) from vchjobdetails as ip where ip.rectype in (" & 800 & ") and ip.vchcode=vchjobdetails.vchcode  and ip.vchtype=11   and ip.refcode=" & ReportFilters.Item(2) & " and ip.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=1" & TrueDateFilter & ") as tqty1"
                 End If
-                MySql = MySql & ",(select sum(v15) from vchjobdetails as ip where ip.rectype in (" & 800 & ") and ip.vchtype in(11,4,13,39)   and ip.refcode=" & ReportFilters.Item(2) & " and ip.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=1" & TrueDateFilter & ") as amt"
+                MySql = MySql & ",(select sum(v15) from vchjobdetails as ip where ip.rectype in (" & 800 & ") and ip.vchtype in(11,4,13,39) and ip.vchcode=vchjobdetails.vchcode  and ip.refcode=" & ReportFilters.Item(2) & " and ip.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=1" & TrueDateFilter & ") as amt"
                 MySql = MySql & "  from vchjobdetails where method=1 and refcode=" & ReportFilters.Item(2) & " and rectype in (" & 800 & ")" & DueDateFilter & " and mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and mastercode2=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
-                MySql = MySql & " group by mastercode1,refcode,jobid,vchcode,vchno,vchtype,duedated,dated,method,mastercode2 order by dated,vchcode,vchno,refcode"
+                MySql = MySql & " group by mastercode1,refcode,jobid,vchcode,vchno,vchtype,duedated,dated,method,mastercode2"
                 MySql = MySql & " union all "
                 MySql = MySql & " select dated,vchno,vchtype,refcode,method,jobid,duedated,mastercode1,mastercode2,(select " & ReportFilters.Item(5) & " from master1 as m where m.code=vchjobdetails.mastercode2 and m.mastertype=2) as pname,vchcode,(select seriescode from tran1 as t where t.vchcode=vchjobdetails.vchcode) as series,"
                 If ReportFilters.Item(6) = "All" Then
-                    MySql = MySql & " (select sum(v3) from vchjobdetails as ip where ip.rectype in (" & 800 & ") and ip.vchtype in(11,4,13,39)   and ip.refcode=" & ReportFilters.Item(2) & " and ip.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2" & TrueDateFilter & ") as tmqty1,"
-                    MySql = MySql & " (select sum(v8) from vchjobdetails as ip where ip.rectype in (" & 800 & ") and ip.vchtype in(11,4,13,39)   and ip.refcode=" & ReportFilters.Item(2) & " and ip.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2" & TrueDateFilter & ") as taqty1,"
-                    MySql = MySql & " (select sum(v13) from vchjobdetails as ip where ip.rectype in (" & 800 & ") and ip.vchtype in(11,4,13,39)   and ip.refcode=" & ReportFilters.Item(2) & " and ip.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2" & TrueDateFilter & ") as tsqty1"
+                    MySql = MySql & " (select sum(v3) from vchjobdetails as ip where ip.rectype in (" & 800 & ") and ip.vchtype in(11,4,13,39) and ip.vchcode=vchjobdetails.vchcode  and ip.refcode=" & ReportFilters.Item(2) & " and ip.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2" & TrueDateFilter & ") as tmqty1,"
+                    MySql = MySql & " (select sum(v8) from vchjobdetails as ip where ip.rectype in (" & 800 & ") and ip.vchtype in(11,4,13,39) and ip.vchcode=vchjobdetails.vchcode  and ip.refcode=" & ReportFilters.Item(2) & " and ip.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2" & TrueDateFilter & ") as taqty1,"
+                    MySql = MySql & " (select sum(v13) from vchjobdetails as ip where ip.rectype in (" & 800 & ") and ip.vchtype in(11,4,13,39) and ip.vchcode=vchjobdetails.vchcode  and ip.refcode=" & ReportFilters.Item(2) & " and ip.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2" & TrueDateFilter & ") as tsqty1"
                 ElseIf ReportFilters.Item(6) = "Main" Then
-                    MySql = MySql & " (select sum(v3) from vchjobdetails as ip where ip.rectype in (" & 800 & ") and ip.vchtype in(11,4,13,39)   and ip.refcode=" & ReportFilters.Item(2) & " and ip.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2" & TrueDateFilter & ") as tqty1"
+                    MySql = MySql & " (select sum(v3) from vchjobdetails as ip where ip.rectype in (" & 800 & ") and ip.vchtype in(11,4,13,39) and ip.vchcode=vchjobdetails.vchcode  and ip.refcode=" & ReportFilters.Item(2) & " and ip.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2" & TrueDateFilter & ") as tqty1"
                 ElseIf ReportFilters.Item(6) = "Alternate" Then
-                    MySql = MySql & " (select sum(v8) from vchjobdetails as ip where ip.rectype in (" & 800 & ") and ip.vchtype in(11,4,13,39)   and ip.refcode=" & ReportFilters.Item(2) & " and ip.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2" & TrueDateFilter & ") as tqty1"
+                    MySql = MySql & " (select sum(v8) from vchjobdetails as ip where ip.rectype in (" & 800 & ") and ip.vchtype in(11,4,13,39) and ip.vchcode=vchjobdetails.vchcode  and ip.refcode=" & ReportFilters.Item(2) & " and ip.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2" & TrueDateFilter & ") as tqty1"
                 ElseIf ReportFilters.Item(6) = "Sub" Then
-                    MySql = MySql & " (select sum(v13) from vchjobdetails as ip where ip.rectype in (" & 800 & ") and ip.vchtype in(11,4,13,39)   and ip.refcode=" & ReportFilters.Item(2) & " and ip.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2" & TrueDateFilter & ") as tqty1"
+                    MySql = MySql & " (select sum(v13) from vchjobdetails as ip where ip.rectype in (" & 800 & ") and ip.vchtype in(11,4,13,39) and ip.vchcode=vchjobdetails.vchcode  and ip.refcode=" & ReportFilters.Item(2) & " and ip.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2" & TrueDateFilter & ") as tqty1"
                 End If
 
-                MySql = MySql & ",(select sum(v15) from vchjobdetails as ip where ip.rectype in (" & 800 & ") and ip.vchtype in(11,4,13,39)   and ip.refcode=" & ReportFilters.Item(2) & " and ip.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=1" & TrueDateFilter & ") as amt"
+                MySql = MySql & ",(select sum(v15) from vchjobdetails as ip where ip.rectype in (" & 800 & ") and ip.vchtype in(11,4,13,39) and ip.vchcode=vchjobdetails.vchcode  and ip.refcode=" & ReportFilters.Item(2) & " and ip.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2" & TrueDateFilter & ") as amt"
                 MySql = MySql & "  from vchjobdetails where vchtype<>11 and method=2 and refcode=" & ReportFilters.Item(2) & " and rectype in (" & 800 & ")" & DueDateFilter & " and mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and mastercode2=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
                 MySql = MySql & " group by mastercode1,refcode,jobid,vchcode,vchno,vchtype,duedated,dated,method,mastercode2 order by dated,vchcode,vchno,refcode"
             Else
@@ -131,24 +131,24 @@ Partial Public Class MixReport2
                 ElseIf ReportFilters.Item(6) = "Sub" Then
                     MySql = MySql & " (select sum(subqty) from vchitemref as ip where ip.rectype in (" & 20 & ") and ip.vchcode=vchitemref.vchcode    and ip.refcode=" & ReportFilters.Item(2) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=1" & TrueDateFilter & ") as tqty1"
                 End If
-                MySql = MySql & ",(select sum(amount) from vchitemref as ip where ip.rectype in (" & 20 & ") and ip.vchtype in(11,4,13,39)   and ip.refcode=" & ReportFilters.Item(2) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=1" & TrueDateFilter & ") as amt"
+                MySql = MySql & ",(select sum(amount) from vchitemref as ip where ip.rectype in (" & 20 & ") and ip.vchtype in(11,4,13,39) and ip.vchcode=vchitemref.vchcode  and ip.refcode=" & ReportFilters.Item(2) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=1" & TrueDateFilter & ") as amt"
                 MySql = MySql & "  from vchitemref where method=1 and refcode=" & ReportFilters.Item(2) & " and rectype in (" & 20 & ")" & DueDateFilter & " and itemcode=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and partycode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
-                MySql = MySql & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,method,partycode order by dated,vchcode,vchno,refcode"
+                MySql = MySql & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,method,partycode"
                 MySql = MySql & " union all "
                 MySql = MySql & " select dated,vchno,vchtype,refcode,method,refno,duedate,itemcode,partycode,(select " & ReportFilters.Item(5) & " from master1 as m where m.code=vchitemref.partycode and m.mastertype=2) as pname,vchcode,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,"
                 If ReportFilters.Item(6) = "All" Then
-                    MySql = MySql & " (select sum(mainqty) from vchitemref as ip where ip.rectype in (" & 20 & ") and ip.vchtype in(11,4,13,39)   and ip.refcode=" & ReportFilters.Item(2) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2" & TrueDateFilter & ") as tmqty1,"
-                    MySql = MySql & " (select sum(altqty) from vchitemref as ip where ip.rectype in (" & 20 & ") and ip.vchtype in(11,4,13,39)   and ip.refcode=" & ReportFilters.Item(2) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2" & TrueDateFilter & ") as taqty1,"
-                    MySql = MySql & " (select sum(subqty) from vchitemref as ip where ip.rectype in (" & 20 & ") and ip.vchtype in(11,4,13,39)   and ip.refcode=" & ReportFilters.Item(2) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2" & TrueDateFilter & ") as tsqty1"
+                    MySql = MySql & " (select sum(mainqty) from vchitemref as ip where ip.rectype in (" & 20 & ") and ip.vchtype in(11,4,13,39) and ip.vchcode=vchitemref.vchcode  and ip.refcode=" & ReportFilters.Item(2) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2" & TrueDateFilter & ") as tmqty1,"
+                    MySql = MySql & " (select sum(altqty) from vchitemref as ip where ip.rectype in (" & 20 & ") and ip.vchtype in(11,4,13,39) and ip.vchcode=vchitemref.vchcode  and ip.refcode=" & ReportFilters.Item(2) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2" & TrueDateFilter & ") as taqty1,"
+                    MySql = MySql & " (select sum(subqty) from vchitemref as ip where ip.rectype in (" & 20 & ") and ip.vchtype in(11,4,13,39) and ip.vchcode=vchitemref.vchcode  and ip.refcode=" & ReportFilters.Item(2) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2" & TrueDateFilter & ") as tsqty1"
                 ElseIf ReportFilters.Item(6) = "Main" Then
-                    MySql = MySql & " (select sum(mainqty) from vchitemref as ip where ip.rectype in (" & 20 & ") and ip.vchtype in(11,4,13,39)   and ip.refcode=" & ReportFilters.Item(2) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2" & TrueDateFilter & ") as tqty1"
+                    MySql = MySql & " (select sum(mainqty) from vchitemref as ip where ip.rectype in (" & 20 & ") and ip.vchtype in(11,4,13,39) and ip.vchcode=vchitemref.vchcode  and ip.refcode=" & ReportFilters.Item(2) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2" & TrueDateFilter & ") as tqty1"
                 ElseIf ReportFilters.Item(6) = "Alternate" Then
-                    MySql = MySql & " (select sum(altqty) from vchitemref as ip where ip.rectype in (" & 20 & ") and ip.vchtype in(11,4,13,39)   and ip.refcode=" & ReportFilters.Item(2) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2" & TrueDateFilter & ") as tqty1"
+                    MySql = MySql & " (select sum(altqty) from vchitemref as ip where ip.rectype in (" & 20 & ") and ip.vchtype in(11,4,13,39) and ip.vchcode=vchitemref.vchcode  and ip.refcode=" & ReportFilters.Item(2) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2" & TrueDateFilter & ") as tqty1"
                 ElseIf ReportFilters.Item(6) = "Sub" Then
-                    MySql = MySql & " (select sum(subqty) from vchitemref as ip where ip.rectype in (" & 20 & ") and ip.vchtype in(11,4,13,39)   and ip.refcode=" & ReportFilters.Item(2) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2" & TrueDateFilter & ") as tqty1"
+                    MySql = MySql & " (select sum(subqty) from vchitemref as ip where ip.rectype in (" & 20 & ") and ip.vchtype in(11,4,13,39) and ip.vchcode=vchitemref.vchcode  and ip.refcode=" & ReportFilters.Item(2) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2" & TrueDateFilter & ") as tqty1"
                 End If
 
-                MySql = MySql & ",(select sum(amount) from vchitemref as ip where ip.rectype in (" & 20 & ") and ip.vchtype in(11,4,13,39)   and ip.refcode=" & ReportFilters.Item(2) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=1" & TrueDateFilter & ") as amt"
+                MySql = MySql & ",(select sum(amount) from vchitemref as ip where ip.rectype in (" & 20 & ") and ip.vchtype in(11,4,13,39) and ip.vchcode=vchitemref.vchcode  and ip.refcode=" & ReportFilters.Item(2) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.method=2" & TrueDateFilter & ") as amt"
                 MySql = MySql & "  from vchitemref where method=2 and refcode=" & ReportFilters.Item(2) & " and rectype in (" & 20 & ")" & DueDateFilter & " and itemcode=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and partycode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
                 MySql = MySql & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,method,partycode order by dated,vchcode,vchno,refcode"
 
@@ -202,7 +202,7 @@ Partial Public Class MixReport2
                         If IsDBNull(rs.Fields("tmqty1").Value) Then
                             loopcnt(ind) = ""
                             ind = ind + 1
-                            salamt = rs.Fields("amt").Value
+                            salamt = If(IsDBNull(rs.Fields("amt").Value), 0, CDbl(rs.Fields("amt").Value))
                         Else
                             loopcnt(ind) = RoundFormat(rs.Fields("tmqty1").Value, 2)
                             If Len(Trim(Throw_Total_Footer(ind))) = 0 Then
@@ -211,7 +211,7 @@ Partial Public Class MixReport2
                             Throw_Total_Footer(ind) = RoundFormat(Throw_Total_Footer(ind) + CDbl(rs.Fields("tmqty1").Value), 2)
 
                             ind = ind + 1
-                            salamt = rs.Fields("amt").Value
+                            salamt = If(IsDBNull(rs.Fields("amt").Value), 0, CDbl(rs.Fields("amt").Value))
                         End If
 
                         If IsDBNull(rs.Fields("taqty1").Value) Then
@@ -243,7 +243,7 @@ Partial Public Class MixReport2
                         If IsDBNull(rs.Fields("tqty1").Value) Then
                             loopcnt(ind) = ""
                             ind = ind + 1
-                            salamt = rs.Fields("amt").Value
+                            salamt = If(IsDBNull(rs.Fields("amt").Value), 0, CDbl(rs.Fields("amt").Value))
                         Else
                             loopcnt(ind) = RoundFormat(rs.Fields("tqty1").Value, 2)
                             If Len(Trim(Throw_Total_Footer(ind))) = 0 Then
@@ -252,7 +252,7 @@ Partial Public Class MixReport2
                             Throw_Total_Footer(ind) = RoundFormat(Throw_Total_Footer(ind) + CDbl(rs.Fields("tqty1").Value), 2)
 
                             ind = ind + 1
-                            salamt = rs.Fields("amt").Value
+                            salamt = If(IsDBNull(rs.Fields("amt").Value), 0, CDbl(rs.Fields("amt").Value))
                         End If
 
                     End If
@@ -276,7 +276,7 @@ Partial Public Class MixReport2
                         If IsDBNull(rs.Fields("tmqty1").Value) Then
                             loopcnt(ind) = ""
                             ind = ind + 1
-                            salamt = rs.Fields("amt").Value
+                            salamt = If(IsDBNull(rs.Fields("amt").Value), 0, CDbl(rs.Fields("amt").Value))
                         Else
                             loopcnt(ind) = RoundFormat(rs.Fields("tmqty1").Value * -1, 2)
                             If Len(Trim(Throw_Total_Footer(ind))) = 0 Then
@@ -285,7 +285,7 @@ Partial Public Class MixReport2
                             Throw_Total_Footer(ind) = RoundFormat(Throw_Total_Footer(ind) + CDbl(rs.Fields("tmqty1").Value * -1), 2)
 
                             ind = ind + 1
-                            salamt = rs.Fields("amt").Value
+                            salamt = If(IsDBNull(rs.Fields("amt").Value), 0, CDbl(rs.Fields("amt").Value))
                         End If
 
                         If IsDBNull(rs.Fields("taqty1").Value) Then
@@ -317,7 +317,7 @@ Partial Public Class MixReport2
                         If IsDBNull(rs.Fields("tqty1").Value) Then
                             loopcnt(ind) = ""
                             ind = ind + 1
-                            salamt = rs.Fields("amt").Value
+                            salamt = If(IsDBNull(rs.Fields("amt").Value), 0, CDbl(rs.Fields("amt").Value))
                         Else
                             loopcnt(ind) = RoundFormat(rs.Fields("tqty1").Value * -1, 2)
                             If Len(Trim(Throw_Total_Footer(ind))) = 0 Then
@@ -326,7 +326,7 @@ Partial Public Class MixReport2
                             Throw_Total_Footer(ind) = RoundFormat(Throw_Total_Footer(ind) + CDbl(rs.Fields("tqty1").Value * -1), 2)
 
                             ind = ind + 1
-                            salamt = rs.Fields("amt").Value
+                            salamt = If(IsDBNull(rs.Fields("amt").Value), 0, CDbl(rs.Fields("amt").Value))
                         End If
                     End If
                 Else
