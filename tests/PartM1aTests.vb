@@ -223,7 +223,7 @@ Public Class PartM1aTests
     ''' The returnable material statement of MR/1's Shirt line (refcode 10, rectype 23): 3 received
     ''' for 1,350, 1 adjusted by P/1 for 450. The job work order statements list the order line and
     ''' its adjustment, each row with its own voucher's amount: out DN/1's 2 and MR/1's 1, in MR/1's 3
-    ''' and P/1's 1. Another item shows nothing.
+    ''' (1,350) and P/1's 1 (450). Another item shows nothing.
     ''' </summary>
     <Fact>
     Public Sub AdjustmentStatementsListTheReferenceAndWhatAdjustedIt()
@@ -236,8 +236,8 @@ Public Class PartM1aTests
         Assert.Equal("Date|Party Name|Vch.No./Type|Main Ord. Qty.|Alt. Ord. Qty.|Sub. Ord. Qty.|Main Adj. Qty.|Alt. Adj. Qty.|Sub. Adj. Qty.|Amount|Remarks", Columns(L))
         Assert.Equal({"18-06-2024|Ram Traders|DN/1/|2.00|0.00|0.00||||1,200.00|", "18-06-2024|Ram Traders|MR/1/||||1.00|0.00|0.00|600.00|"}, Rows(L))
         L = Run("loadJobWorkInStatementOrderdet", 0, "Shyam and Sons", 1, "Shirt", 2, "13", 3, F, 4, T, 5, "name", 6, "All", 7, "Y", 8, "Dated", 9, "Finished")
-        Assert.Equal({"15-06-2024|Shyam and Sons|P/1/||||1.00|0.00|0.00|1,350.00|", "18-06-2024|Shyam and Sons|MR/1/|3.00|0.00|0.00||||1,350.00|"}, Rows(L))
-        Assert.Equal("|||3.00|0.00|0.00|1.00|0.00|0.00|2,700.00|", Totals(L))
+        Assert.Equal({"15-06-2024|Shyam and Sons|P/1/||||1.00|0.00|0.00|450.00|", "18-06-2024|Shyam and Sons|MR/1/|3.00|0.00|0.00||||1,350.00|"}, Rows(L))
+        Assert.Equal("|||3.00|0.00|0.00|1.00|0.00|0.00|1,800.00|", Totals(L))
 
         L = Run("loadMaterialReceiptNoteStatementdet", 0, "Shyam and Sons", 1, "Trouser", 2, "Main Store", 4, "10", 5, F, 6, T, 7, "name", 8, "Main", 9, "Y")
         Assert.Empty(Rows(L))
