@@ -190,7 +190,7 @@ Partial Public Class MixReport2
                     End If
                     Row = Row + 1 : SelFields(Row) = Trim(rsParentTmp.Fields("vchno").Value) & " ; " & MasterSrv.Vchtype2ShortName(rsParentTmp.Fields("vchtype").Value) : Row = Row + 1
                     If ReportFilters(14) = "Y" Then
-                        If IsDBNull(rsTmp.Fields("trackingid").Value) = False Then SelFields(Row) = rsTmp.Fields("trackingid").Value
+                        If IsDBNull(rsParentTmp.Fields("trackingid").Value) = False Then SelFields(Row) = rsParentTmp.Fields("trackingid").Value
                         Row = Row + 1
                     End If
                     If IsDBNull(rsParentTmp.Fields("PartyName").Value) = False Then SelFields(Row) = rsParentTmp.Fields("PartyName").Value
