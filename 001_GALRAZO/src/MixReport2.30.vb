@@ -270,7 +270,7 @@ Partial Public Class MixReport2
                             itmindex = itmindex + 1
                         End If
                     End If
-                    StrarWrd(itmindex) = RsTmp2.Fields("remarks").Value
+                    If Not IsDBNull(RsTmp2.Fields("remarks").Value) Then StrarWrd(itmindex) = RsTmp2.Fields("remarks").Value
                     itmindex = itmindex + 1
                     lvi = New ListViewItem(StrarWrd)
                     ' The colour marks return rows apart from the delivery row above them.
