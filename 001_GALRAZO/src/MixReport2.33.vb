@@ -233,7 +233,7 @@ Partial Public Class MixReport2
 
 
         ' Each result row is one distinct combination of these grouped fields.
-        query = query + " group by dated,refcode,jobid,duedate,mccode,method,seriescode,partycode,processcode,vchcode,vchno,vchtype order by dated,jobid,method"
+        query = query + " group by dated,refcode,jobid,duedate,mccode,method,seriescode,partycode,processcode,vchcode,vchno,vchtype"
 
 #End Region
 
@@ -675,7 +675,7 @@ Partial Public Class MixReport2
                     End If
                     If inqty2 < 0 Then
                         inqty2 = inqty2 * (-1)
-                        tmpsize(count) = FormatNumber(inqty2 * -1, 2)
+                        tmpsize(count) = FormatNumber(inqty2, 2)
                         count = count + 1
                     Else
                         tmpsize(count) = FormatNumber(inqty2, 2)
@@ -796,6 +796,7 @@ Partial Public Class MixReport2
             Table.MoveNext()
 
         End While
+        Table.Close()
 
         End If
 
