@@ -116,12 +116,11 @@ Partial Public Class MixReport2
             QrySTR = QrySTR & "seriescode as series,(select name from master1 as m where m.code=trackfinishgoods.itemcode)as Iname,"
             QrySTR = QrySTR & "(select name from master1 as m where m.code=trackfinishgoods.partycode)as pname,"
             If ReportFilters(6) = "All" Then
-                ' This order-side sum is matched to the outer row only by item. Every order row
-                ' therefore shows the total over all order rows of the item in the date window,
-                ' not the quantity of its own voucher.
+                ' This order-side sum is matched to the outer row by item and voucher, so every
+                ' order row shows the quantity of its own voucher.
                 QrySTR = QrySTR & " (select sum(v1) from trackfinishgoods as ip where " & _
                           " ip.rectype = " & recTypeSql & " " & _
-                          " and ip.itemcode=trackfinishgoods.itemcode " & _
+                          " and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & _
                           " and ip.vchtype<>0 " & _
                           "    and ip.refcode=" & refCodeSql & " " & _
                           " and ip.method=1 " & dateFilter & ") as mqty1,"
@@ -135,7 +134,7 @@ Partial Public Class MixReport2
 
                 QrySTR = QrySTR & " (select sum(v2) from trackfinishgoods as ip where " & _
                           " ip.rectype = " & recTypeSql & " " & _
-                          " and ip.itemcode=trackfinishgoods.itemcode " & _
+                          " and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & _
                           " and ip.vchtype<>0 " & _
                           "    and ip.refcode=" & refCodeSql & " " & _
                           " and ip.method=1 " & dateFilter & ") as aqty1,"
@@ -144,7 +143,7 @@ Partial Public Class MixReport2
 
                 QrySTR = QrySTR & " (select sum(v3) from trackfinishgoods as ip where " & _
                          " ip.rectype = " & recTypeSql & " " & _
-                         " and ip.itemcode=trackfinishgoods.itemcode " & _
+                         " and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & _
                          " and ip.vchtype<>0 " & _
                          "    and ip.refcode=" & refCodeSql & " " & _
                          " and ip.method=1 " & dateFilter & ") as sqty1,"
@@ -153,7 +152,7 @@ Partial Public Class MixReport2
             ElseIf ReportFilters(6) = "Main" Then
                 QrySTR = QrySTR & " (select sum(v1) from trackfinishgoods as ip where " & _
                           " ip.rectype = " & recTypeSql & " " & _
-                          " and ip.itemcode=trackfinishgoods.itemcode " & _
+                          " and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & _
                           " and ip.vchtype<>0 " & _
                           "    and ip.refcode=" & refCodeSql & " " & _
                           " and ip.method=1 " & dateFilter & ") as qty1,"
@@ -162,7 +161,7 @@ Partial Public Class MixReport2
             ElseIf ReportFilters(6) = "Alternate" Then
                 QrySTR = QrySTR & " (select sum(v2) from trackfinishgoods as ip where " & _
                           " ip.rectype = " & recTypeSql & " " & _
-                          " and ip.itemcode=trackfinishgoods.itemcode " & _
+                          " and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & _
                           " and ip.vchtype<>0 " & _
                           "    and ip.refcode=" & refCodeSql & " " & _
                           " and ip.method=1 " & dateFilter & ") as qty1,"
@@ -171,7 +170,7 @@ Partial Public Class MixReport2
             ElseIf ReportFilters(6) = "Sub" Then
                 QrySTR = QrySTR & " (select sum(v3) from trackfinishgoods as ip where " & _
                           " ip.rectype = " & recTypeSql & " " & _
-                          " and ip.itemcode=trackfinishgoods.itemcode " & _
+                          " and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & _
                           " and ip.vchtype<>0 " & _
                           "    and ip.refcode=" & refCodeSql & " " & _
                           " and ip.method=1 " & dateFilter & ") as qty1,"
@@ -182,7 +181,7 @@ Partial Public Class MixReport2
             ' their absolute value.
             QrySTR = QrySTR & " (select sum(v11) from trackfinishgoods as ip where " & _
                           " ip.rectype = " & recTypeSql & " " & _
-                          " and ip.itemcode=trackfinishgoods.itemcode " & _
+                          " and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & _
                           " and ip.vchtype<>0 " & _
                           "    and ip.refcode=" & refCodeSql & " " & _
                           " and ip.method=1 " & dateFilter & ") as amt,0 as tlamt"
@@ -208,7 +207,7 @@ Partial Public Class MixReport2
             QrySTR = QrySTR & " and jobid = '" & Replace(ReportFilters(1) & "", "'", "''") & "' and refcode = " & refCodeSql & "  and rectype = " & recTypeSql & ""
             ' Grouping by voucher and process collapses repeated tracking rows into one list row
             ' per voucher.
-            QrySTR = QrySTR & " group by dated,refcode,jobid,duedate,itemcode,method,seriescode,partycode,processcode,vchcode,vchno,vchtype order by dated,jobid,method"
+            QrySTR = QrySTR & " group by dated,refcode,jobid,duedate,itemcode,method,seriescode,partycode,processcode,vchcode,vchno,vchtype"
 
             ' The column list from here must match the first half by position: unit-mode quantity,
             ' total, per-voucher value, unit name, then amt and tlamt.
@@ -665,7 +664,7 @@ Partial Public Class MixReport2
                         If ReportFilters(7) = "Y" Then
                             ' The price on adjustment rows is the average over all orders in the
                             ' window, not the price of the adjustment voucher.
-                            rowItems(colCnt) = modGetQtyPercision(tlamt1 / rsCnt.Fields("tlmqty1").Value, 2)
+                            rowItems(colCnt) = modGetQtyPercision(tlamt1 / tlMQty, 2)
                             colCnt = colCnt + 1
                         End If
                         rowItems(colCnt) = rsCnt.Fields("aunit").Value
@@ -712,7 +711,7 @@ Partial Public Class MixReport2
                             colCnt = colCnt + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            rowItems(colCnt) = modGetQtyPercision(tlamt1 / rsCnt.Fields("tlaqty1").Value, 2)
+                            rowItems(colCnt) = modGetQtyPercision(tlamt1 / tlAQty, 2)
                             colCnt = colCnt + 1
                         End If
 
@@ -759,15 +758,15 @@ Partial Public Class MixReport2
                             colCnt = colCnt + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            rowItems(colCnt) = modGetQtyPercision(tlamt1 / rsCnt.Fields("tlsqty1").Value, 2)
+                            rowItems(colCnt) = modGetQtyPercision(tlamt1 / tlSQty, 2)
                             colCnt = colCnt + 1
                             ' In "All" mode the amount always uses the main unit. Price is the
                             ' total ordered amount over the total ordered main quantity, and
                             ' amount is that price times the current main pending. With tlamt
                             ' 5000, tlmqty1 100 and pending 70, price is 50 and amount is 3500.
-                            rowItems(colCnt) = modGetQtyPercision(((tlamt1 / rsCnt.Fields("tlmqty1").Value) * pmqty1), 2)
+                            rowItems(colCnt) = modGetQtyPercision(((tlamt1 / tlMQty) * pmqty1), 2)
                             If Len(Trim(Throw_Total_Footer(colCnt))) = 0 Then Throw_Total_Footer(colCnt) = CStr(0)
-                            Throw_Total_Footer(colCnt) = modGetQtyPercision(Throw_Total_Footer(colCnt) + CDbl((tlamt1 / rsCnt.Fields("tlmqty1").Value) * pmqty1), 2)
+                            Throw_Total_Footer(colCnt) = modGetQtyPercision(Throw_Total_Footer(colCnt) + CDbl((tlamt1 / tlMQty) * pmqty1), 2)
                             colCnt = colCnt + 1
                         End If
                     Else
@@ -818,14 +817,14 @@ Partial Public Class MixReport2
 
                         If ReportFilters(7) = "Y" Then
 
-                            rowItems(colCnt) = modGetQtyPercision(tlamt1 / rsCnt.Fields("tlqty1").Value, 2)
+                            rowItems(colCnt) = modGetQtyPercision(tlamt1 / tlQty, 2)
                             colCnt = colCnt + 1
                             ' Amount is the average ordered price times the running pending
                             ' quantity. With tlamt 1200, tlqty1 40 and pending 25, price is 30 and
                             ' amount is 750.
-                            rowItems(colCnt) = modGetQtyPercision(((tlamt1 / rsCnt.Fields("tlqty1").Value) * rQty1), 2)
+                            rowItems(colCnt) = modGetQtyPercision(((tlamt1 / tlQty) * rQty1), 2)
                             If Len(Trim(Throw_Total_Footer(colCnt))) = 0 Then Throw_Total_Footer(colCnt) = CStr(0)
-                            Throw_Total_Footer(colCnt) = modGetQtyPercision(Throw_Total_Footer(colCnt) + CDbl((tlamt1 / rsCnt.Fields("tlqty1").Value) * rQty1), 2)
+                            Throw_Total_Footer(colCnt) = modGetQtyPercision(Throw_Total_Footer(colCnt) + CDbl((tlamt1 / tlQty) * rQty1), 2)
                             colCnt = colCnt + 1
                         End If
                     End If
@@ -835,6 +834,7 @@ Partial Public Class MixReport2
                 End If
                 rsCnt.MoveNext()
             End While
+            rsCnt.Close()
         End If
         ' These settings and the flag resets run on both paths, including when the fill stops
         ' early or is skipped.
