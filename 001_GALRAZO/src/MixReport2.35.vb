@@ -153,7 +153,7 @@ Partial Public Class MixReport2
             ' literal. ReportFilters(8) and (9) are inserted without quotes, so they must hold
             ' numbers.
             temprec = temprec & " and refno = '" & Replace(ReportFilters(1) & "", "'", "''") & "' and refcode = " & ReportFilters(8) & "  and rectype = " & ReportFilters(9) & ""
-            temprec = temprec & " group by dated,refcode,refno,duedate,mccode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
+            temprec = temprec & " group by dated,refcode,refno,duedate,mccode,method,partycode,vchcode,vchno,vchtype"
             temprec = temprec & " union all "
             temprec = temprec & " select dated,refcode,refno,duedate,mccode,method,partycode,vchcode,vchno,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.mccode)as Iname,"
             temprec = temprec & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
@@ -514,7 +514,7 @@ Partial Public Class MixReport2
 
                         If TotalAqty1 < 0 Then
                             TotalAqty1 = TotalAqty1 * -1
-                            Vfields(vidx) = funcGetRateDecimal(TotalAqty1 * -1, 2)
+                            Vfields(vidx) = funcGetRateDecimal(TotalAqty1, 2)
                             vidx = vidx + 1
                         Else
                             Vfields(vidx) = funcGetRateDecimal(TotalAqty1, 2)
