@@ -114,11 +114,11 @@ Partial Public Class MixReport2
             ' query without the unit and quantity columns the loop reads.
             If ReportFilters(6) = "All" Then
 
-                ' These totals cover every method 1 row of the item with this refcode and rectype
-                ' in the date range. They are not limited to the current row's voucher, party or
-                ' reference, so every original row carries the same figures.
+                ' These totals cover the method 1 rows of the item in the current row's voucher with
+                ' this refcode and rectype in the date range. They are not limited to the row's party
+                ' or reference.
                 strqrygrp = strqrygrp & " (select sum(mainqty) from vchitemref as ip where  ip.rectype = " & rectypeval & " " & _
-                                                " and ip.itemcode=vchitemref.itemcode " & _
+                                                " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " & _
                                                 " and ip.vchtype<>0 " & _
                                                 "    and ip.refcode=" & refcodeval & " " & _
                                                 " and ip.method=1 " & _
@@ -128,7 +128,7 @@ Partial Public Class MixReport2
                 strqrygrp = strqrygrp & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode " & _
                                               " and m.mastertype=6))as munit, "
                 strqrygrp = strqrygrp & " (select sum(altqty) from vchitemref as ip where  ip.rectype = " & rectypeval & " " & _
-                                                " and ip.itemcode=vchitemref.itemcode " & _
+                                                " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " & _
                                                 " and ip.vchtype<>0 " & _
                                                 "    and ip.refcode=" & refcodeval & " " & _
                                                 " and ip.method=1 " _
@@ -136,7 +136,7 @@ Partial Public Class MixReport2
                 strqrygrp = strqrygrp & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode " & _
                                               " and m.mastertype=6))as aunit, "
                 strqrygrp = strqrygrp & " (select sum(subqty) from vchitemref as ip where  ip.rectype = " & rectypeval & " " & _
-                                                " and ip.itemcode=vchitemref.itemcode " & _
+                                                " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " & _
                                                 " and ip.vchtype<>0 " & _
                                                 "    and ip.refcode=" & refcodeval & " " & _
                                                 " and ip.method=1 " _
@@ -145,7 +145,7 @@ Partial Public Class MixReport2
                                               " and m.mastertype=6))as sunit, "
             ElseIf ReportFilters(6) = "Main" Then
                 strqrygrp = strqrygrp & " (select sum(mainqty) from vchitemref as ip where  ip.rectype = " & rectypeval & " " & _
-                                                " and ip.itemcode=vchitemref.itemcode " & _
+                                                " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " & _
                                                 " and ip.vchtype<>0 " & _
                                                 "    and ip.refcode=" & refcodeval & " " & _
                                                 " and ip.method=1 " _
@@ -154,7 +154,7 @@ Partial Public Class MixReport2
                                               " and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Alternate" Then
                 strqrygrp = strqrygrp & " (select sum(altqty) from vchitemref as ip where  ip.rectype = " & rectypeval & " " & _
-                                                " and ip.itemcode=vchitemref.itemcode " & _
+                                                " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " & _
                                                 " and ip.vchtype<>0 " & _
                                                 "    and ip.refcode=" & refcodeval & " " & _
                                                 " and ip.method=1 " _
@@ -163,7 +163,7 @@ Partial Public Class MixReport2
                                               " and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Sub" Then
                 strqrygrp = strqrygrp & " (select sum(subqty) from vchitemref as ip where  ip.rectype = " & rectypeval & " " & _
-                                               " and ip.itemcode=vchitemref.itemcode " & _
+                                               " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " & _
                                                " and ip.vchtype<>0 " & _
                                                "    and ip.refcode=" & refcodeval & " " & _
                                                " and ip.method=1 " _
@@ -175,7 +175,7 @@ Partial Public Class MixReport2
             ' The amount total has the same scope as the quantity totals above. tlamt is 0 here
             ' because original rows read amt.
             strqrygrp = strqrygrp & " (select sum(amount) from vchitemref as ip where  ip.rectype = " & rectypeval & " " & _
-                                                " and ip.itemcode=vchitemref.itemcode " & _
+                                                " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " & _
                                                 " and ip.vchtype<>0 " & _
                                                 "    and ip.refcode=" & refcodeval & " " & _
                                                 " and ip.method=1 " _
@@ -195,7 +195,7 @@ Partial Public Class MixReport2
             ' Subqueries correlate only on grouped columns (itemcode, vchcode), which lets them
             ' sit beside the group by. The result is one row per distinct date, reference, voucher
             ' and type.
-            strqrygrp = strqrygrp & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
+            strqrygrp = strqrygrp & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,vchtype"
 
             ' Both halves must return the same columns in the same order, so each unit branch adds
             ' matching aliases in the first and second half.
@@ -650,7 +650,7 @@ Partial Public Class MixReport2
                             ' Adjustment rows show the price of the whole original entry, total
                             ' amount over total quantity, not a price of the adjustment. For
                             ' example, 1500 over 100 gives 15.00.
-                            prefix_str(J) = Fn(amt / RS.Fields("tlmqty1").Value, 2)
+                            prefix_str(J) = Fn(amt / tlmqty1, 2)
                             J = J + 1
                         End If
 
@@ -703,7 +703,7 @@ Partial Public Class MixReport2
                             J = J + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            prefix_str(J) = Fn(amt / RS.Fields("tlaqty1").Value, 2)
+                            prefix_str(J) = Fn(amt / tlaqty, 2)
                             J = J + 1
                         End If
 
@@ -752,17 +752,17 @@ Partial Public Class MixReport2
                             J = J + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            prefix_str(J) = Fn(amt / RS.Fields("tlsqty1").Value, 2)
+                            prefix_str(J) = Fn(amt / tlsqty, 2)
                             J = J + 1
                             ' Amount is the original price per main unit times the current main
                             ' pending balance. An original 1500 over 100 main units gives a price
                             ' of 15, and a pending 70 gives 1050.00, which also goes into the
                             ' footer.
-                            prefix_str(J) = Fn((amt / RS.Fields("tlmqty1").Value) * mqty1, 2)
+                            prefix_str(J) = Fn((amt / tlmqty1) * mqty1, 2)
                             If Len(Trim(Throw_Total_Footer(J))) = 0 Then
                                 Throw_Total_Footer(J) = 0
                             End If
-                            Throw_Total_Footer(J) = Fn(CDbl(Throw_Total_Footer(J)) + CDbl((amt / RS.Fields("tlmqty1").Value) * mqty1), 2)
+                            Throw_Total_Footer(J) = Fn(CDbl(Throw_Total_Footer(J)) + CDbl((amt / tlmqty1) * mqty1), 2)
                             J = J + 1
 
                         End If
@@ -814,15 +814,15 @@ Partial Public Class MixReport2
                             J = J + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            prefix_str(J) = Fn(amt / RS.Fields("tlqty1").Value, 2)
+                            prefix_str(J) = Fn(amt / tlqty, 2)
                             J = J + 1
                             ' Amount is the original price times the pending balance. For example,
                             ' 1500 over 100 units is 15, and a pending 70 gives 1050.00.
-                            prefix_str(J) = Fn((amt / RS.Fields("tlqty1").Value) * qty1, 2)
+                            prefix_str(J) = Fn((amt / tlqty) * qty1, 2)
                             If Len(Trim(Throw_Total_Footer(J))) = 0 Then
                                 Throw_Total_Footer(J) = 0
                             End If
-                            Throw_Total_Footer(J) = Fn(CDbl(Throw_Total_Footer(J)) + CDbl((amt / RS.Fields("tlqty1").Value) * qty1), 2)
+                            Throw_Total_Footer(J) = Fn(CDbl(Throw_Total_Footer(J)) + CDbl((amt / tlqty) * qty1), 2)
                             J = J + 1
 
                         End If
