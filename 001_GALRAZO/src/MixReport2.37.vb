@@ -486,7 +486,7 @@ Partial Public Class MixReport2
                             ' The price on adjustment rows is the total order amount divided by
                             ' the total ordered quantity. Example: 500 / 100 = 5.00, the same on
                             ' every adjustment row.
-                            result(pp) = FormatDecimal(Tprev / RSet("tlmqty1").Value, 2)
+                            If Not IsDBNull(RSet("tlmqty1").Value) Then result(pp) = FormatDecimal(Tprev / RSet("tlmqty1").Value, 2)
                             pp = pp + 1
                         End If
                         If Not IsDBNull(RSet("aunit").Value) Then
@@ -524,7 +524,6 @@ Partial Public Class MixReport2
                             Aprev = Atotal4
                         End If
                         If Aprev < 0 Then
-                            Aprev = Aprev * -1
                             result(pp) = FormatDecimal(Aprev * -1, 2)
                             pp = pp + 1
                         Else
@@ -532,7 +531,7 @@ Partial Public Class MixReport2
                             pp = pp + 1
                         End If
                         If ReportFilters.Item(7) = "Y" Then
-                            result(pp) = FormatDecimal(Tprev / RSet("tlaqty1").Value, 2)
+                            If Not IsDBNull(RSet("tlaqty1").Value) Then result(pp) = FormatDecimal(Tprev / RSet("tlaqty1").Value, 2)
                             pp = pp + 1
                         End If
                         If Not IsDBNull(RSet("sunit").Value) Then
@@ -570,24 +569,23 @@ Partial Public Class MixReport2
                             Sprev = Stotal4
                         End If
                         If Sprev < 0 Then
-                            Sprev = Sprev * -1
-                            result(pp) = FormatDecimal(Sprev, 2)
+                            result(pp) = FormatDecimal(Sprev * -1, 2)
                             pp = pp + 1
                         Else
                             result(pp) = FormatDecimal(Sprev, 2)
                             pp = pp + 1
                         End If
                         If ReportFilters.Item(7) = "Y" Then
-                            result(pp) = FormatDecimal(Tprev / RSet("tlsqty1").Value, 2)
+                            If Not IsDBNull(RSet("tlsqty1").Value) Then result(pp) = FormatDecimal(Tprev / RSet("tlsqty1").Value, 2)
                             pp = pp + 1
                             ' The pending amount uses the main-unit rate and main-unit balance,
                             ' even when all three unit groups are shown. Example: 500 / 100 * 70 =
                             ' 350.00.
-                            result(pp) = FormatDecimal((Tprev / RSet("tlmqty1").Value) * Mprev, 2)
+                            If Not IsDBNull(RSet("tlmqty1").Value) Then result(pp) = FormatDecimal((Tprev / RSet("tlmqty1").Value) * Mprev, 2)
                             If Len(Trim(Throw_Total_Footer(pp))) = 0 Then
                                 Throw_Total_Footer(pp) = 0
                             End If
-                            Throw_Total_Footer(pp) = FormatDecimal(Throw_Total_Footer(pp) + CDbl((Tprev / RSet("tlmqty1").Value) * Mprev), 2)
+                            If Not IsDBNull(RSet("tlmqty1").Value) Then Throw_Total_Footer(pp) = FormatDecimal(Throw_Total_Footer(pp) + CDbl((Tprev / RSet("tlmqty1").Value) * Mprev), 2)
                             pp = pp + 1
                         End If
                     Else
@@ -628,12 +626,11 @@ Partial Public Class MixReport2
                             total2 = total3
                         End If
                         If total2 < 0 Then
-                            total2 = total2 * -1
-                            result(pp) = FormatDecimal(total2, 2)
+                            result(pp) = FormatDecimal(total2 * -1, 2)
                             If Len(Trim(Throw_Total_Footer(pp))) = 0 Then
                                 Throw_Total_Footer(pp) = 0
                             End If
-                            Throw_Total_Footer(pp) = FormatDecimal(Throw_Total_Footer(pp) + CDbl(total2), 2)
+                            Throw_Total_Footer(pp) = FormatDecimal(Throw_Total_Footer(pp) + CDbl(total2 * -1), 2)
                             pp = pp + 1
                         Else
                             result(pp) = FormatDecimal(total2, 2)
@@ -644,13 +641,13 @@ Partial Public Class MixReport2
                             pp = pp + 1
                         End If
                         If ReportFilters.Item(7) = "Y" Then
-                            result(pp) = FormatDecimal(Tprev / RSet("tlqty1").Value, 2)
+                            If Not IsDBNull(RSet("tlqty1").Value) Then result(pp) = FormatDecimal(Tprev / RSet("tlqty1").Value, 2)
                             pp = pp + 1
-                            result(pp) = FormatDecimal((Tprev / RSet("tlqty1").Value) * total2, 2)
+                            If Not IsDBNull(RSet("tlqty1").Value) Then result(pp) = FormatDecimal((Tprev / RSet("tlqty1").Value) * total2, 2)
                             If Len(Trim(Throw_Total_Footer(pp))) = 0 Then
                                 Throw_Total_Footer(pp) = 0
                             End If
-                            Throw_Total_Footer(pp) = FormatDecimal(Throw_Total_Footer(pp) + CDbl((Tprev / RSet("tlqty1").Value) * total2), 2)
+                            If Not IsDBNull(RSet("tlqty1").Value) Then Throw_Total_Footer(pp) = FormatDecimal(Throw_Total_Footer(pp) + CDbl((Tprev / RSet("tlqty1").Value) * total2), 2)
                             pp = pp + 1
                         End If
                     End If
@@ -661,6 +658,7 @@ Partial Public Class MixReport2
                 End If
                 RSet.MoveNext()
             End While
+            RSet.Close()
         End If
 
         ' This runs on both paths, including the abort path.
