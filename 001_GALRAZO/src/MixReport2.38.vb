@@ -48,7 +48,7 @@ Partial Public Class MixReport2
             ' The columns added here must match, one for one, the order in which the row loop
             ' advances x. Footer totals are stored by the same index, so any column added or
             ' removed here must also be added or removed in both row branches below.
-            If ReportFilters(6) = "ALL" Then
+            If ReportFilters(6) = "All" Then
                 MastList.Columns.Add("Main Unit", 70, HorizontalAlignment.Left)
                 MastList.Columns.Add("Main Ord. Qty", 80, HorizontalAlignment.Right)
                 MastList.Columns.Add("Main Adj. Qty", 80, HorizontalAlignment.Right)
@@ -145,8 +145,8 @@ Partial Public Class MixReport2
                 SqlQuery = SqlQuery & "  from vchitemref where  method=1 and rectype = " & RecTypeNo & "  and dated>=" & CStr(ISODateTime(CDate(ReportFilters(3)), 0, False)) & "  and dated<=" & CStr(ISODateTime(CDate(ReportFilters(4)), 0, False)) & ""
             End If
 
-            ' Only the ordered half is restricted to the chosen item. The adjustment half further
-            ' down matches on party, ref no., refcode, rectype and date only.
+            ' Both halves are restricted to the chosen item. The adjustment half further down
+            ' also matches on party, ref no., refcode, rectype and date.
             SqlQuery = SqlQuery & " and itemcode = " & MasterNo_Temp.MasterName2Code(ReportFilters(2), 6, 0) & "  "
             SqlQuery = SqlQuery & " and partycode = " & MasterNo_Temp.MasterName2Code(ReportFilters(0), 2, 0) & ""
             ' Doubling single quotes keeps a ref no. containing an apostrophe inside the string
@@ -156,7 +156,7 @@ Partial Public Class MixReport2
             ' 10.
             SqlQuery = SqlQuery & " and vchcode in(select vchcode from tran1 as t where t.matissrectype in(10))"
             ' Rows that share all the grouped columns collapse into one report row.
-            SqlQuery = SqlQuery & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
+            SqlQuery = SqlQuery & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,vchtype"
             SqlQuery = SqlQuery & " union all "
             ' The second half returns the adjustment lines (method=2) for the same ref no. and
             ' party.
@@ -168,39 +168,39 @@ Partial Public Class MixReport2
                 ' negated. The loop flips its sign again before displaying it.
                 SqlQuery = SqlQuery & " (select sum(mainqty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeNo & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=2 " & dtstr & ") as mqty1,"
                 ' tlmqty1 is the ordered total for this refcode and rectype in the date range. It
-                ' has no item or voucher condition. It seeds the running pending quantity and is
-                ' the divisor for the price.
-                SqlQuery = SqlQuery & " (select sum(mainqty) from vchitemref as ip where ip.rectype = " & RecTypeNo & " and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=1 " & dtstr & ") as tlmqty1,"
+                ' is limited to the row's item and party, with no voucher condition. It seeds the
+                ' running pending quantity and is the divisor for the price.
+                SqlQuery = SqlQuery & " (select sum(mainqty) from vchitemref as ip where ip.rectype = " & RecTypeNo & " and ip.itemcode=vchitemref.itemcode and ip.partycode=vchitemref.partycode and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=1 " & dtstr & ") as tlmqty1,"
                 SqlQuery = SqlQuery & " (select sum(mainqty) from vchitemref as ip where ip.rectype = " & RecTypeNo & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & ") as pmqty1,"
                 SqlQuery = SqlQuery & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
                 SqlQuery = SqlQuery & " (select sum(altqty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeNo & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=2 " & dtstr & ") as aqty1,"
-                SqlQuery = SqlQuery & " (select sum(altqty) from vchitemref as ip where ip.rectype = " & RecTypeNo & " and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=1 " & dtstr & ") as tlaqty1,"
+                SqlQuery = SqlQuery & " (select sum(altqty) from vchitemref as ip where ip.rectype = " & RecTypeNo & " and ip.itemcode=vchitemref.itemcode and ip.partycode=vchitemref.partycode and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=1 " & dtstr & ") as tlaqty1,"
                 SqlQuery = SqlQuery & " (select sum(altqty) from vchitemref as ip where ip.rectype = " & RecTypeNo & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & ") as paqty1,"
                 SqlQuery = SqlQuery & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
                 SqlQuery = SqlQuery & " (select sum(subqty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeNo & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=2 " & dtstr & ") as sqty1,"
-                SqlQuery = SqlQuery & " (select sum(subqty) from vchitemref as ip where ip.rectype = " & RecTypeNo & " and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=1 " & dtstr & ") as tlsqty1,"
+                SqlQuery = SqlQuery & " (select sum(subqty) from vchitemref as ip where ip.rectype = " & RecTypeNo & " and ip.itemcode=vchitemref.itemcode and ip.partycode=vchitemref.partycode and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=1 " & dtstr & ") as tlsqty1,"
                 SqlQuery = SqlQuery & " (select sum(subqty) from vchitemref as ip where ip.rectype = " & RecTypeNo & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & ") as psqty1,"
                 SqlQuery = SqlQuery & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
             ElseIf ReportFilters(6) = "Main" Then
                 SqlQuery = SqlQuery & " (select sum(mainqty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeNo & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=2 " & dtstr & ") as qty1,"
-                SqlQuery = SqlQuery & " (select sum(mainqty) from vchitemref as ip where ip.rectype = " & RecTypeNo & " and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=1 " & dtstr & ") as tlqty1,"
+                SqlQuery = SqlQuery & " (select sum(mainqty) from vchitemref as ip where ip.rectype = " & RecTypeNo & " and ip.itemcode=vchitemref.itemcode and ip.partycode=vchitemref.partycode and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=1 " & dtstr & ") as tlqty1,"
                 SqlQuery = SqlQuery & " (select sum(mainqty) from vchitemref as ip where ip.rectype = " & RecTypeNo & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & ") as pqty1,"
                 SqlQuery = SqlQuery & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Alternate" Then
                 SqlQuery = SqlQuery & " (select sum(altqty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeNo & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=2 " & dtstr & ") as qty1,"
-                SqlQuery = SqlQuery & " (select sum(altqty) from vchitemref as ip where ip.rectype = " & RecTypeNo & " and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=1 " & dtstr & ") as tlqty1,"
+                SqlQuery = SqlQuery & " (select sum(altqty) from vchitemref as ip where ip.rectype = " & RecTypeNo & " and ip.itemcode=vchitemref.itemcode and ip.partycode=vchitemref.partycode and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=1 " & dtstr & ") as tlqty1,"
                 SqlQuery = SqlQuery & " (select sum(altqty) from vchitemref as ip where ip.rectype = " & RecTypeNo & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & ") as pqty1,"
                 SqlQuery = SqlQuery & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Sub" Then
                 SqlQuery = SqlQuery & " (select sum(subqty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeNo & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=2 " & dtstr & ") as qty1,"
-                SqlQuery = SqlQuery & " (select sum(subqty) from vchitemref as ip where ip.rectype = " & RecTypeNo & " and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=1 " & dtstr & ") as tlqty1,"
+                SqlQuery = SqlQuery & " (select sum(subqty) from vchitemref as ip where ip.rectype = " & RecTypeNo & " and ip.itemcode=vchitemref.itemcode and ip.partycode=vchitemref.partycode and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=1 " & dtstr & ") as tlqty1,"
                 SqlQuery = SqlQuery & " (select sum(subqty) from vchitemref as ip where ip.rectype = " & RecTypeNo & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & ") as pqty1,"
                 SqlQuery = SqlQuery & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             End If
             ' The adjustment value is negated like the quantities. tlamt on the next line is the
             ' ordered value that, together with tl*qty1, gives the price on adjustment rows.
             SqlQuery = SqlQuery & " (select sum(MarkupPrice)*-1 from vchitemref as ip where ip.rectype = " & RecTypeNo & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=2 " & dtstr & ") as amt,"
-            SqlQuery = SqlQuery & " (select sum(MarkupPrice) from vchitemref as ip where ip.rectype = " & RecTypeNo & " and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=1 " & dtstr & ") as tlamt"
+            SqlQuery = SqlQuery & " (select sum(MarkupPrice) from vchitemref as ip where ip.rectype = " & RecTypeNo & " and ip.itemcode=vchitemref.itemcode and ip.partycode=vchitemref.partycode and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=1 " & dtstr & ") as tlamt"
 
             If ReportFilters(5) = "Due" Then
                 SqlQuery = SqlQuery & "  from vchitemref where method=2 and rectype = " & RecTypeNo & "  and duedate>=" & CStr(ISODateTime(CDate(ReportFilters(3)), 0, False)) & "  and duedate<=" & CStr(ISODateTime(CDate(ReportFilters(4)), 0, False)) & ""
@@ -208,6 +208,7 @@ Partial Public Class MixReport2
                 SqlQuery = SqlQuery & "  from vchitemref where method=2 and rectype = " & RecTypeNo & " and dated>=" & CStr(ISODateTime(CDate(ReportFilters(3)), 0, False)) & "  and dated<=" & CStr(ISODateTime(CDate(ReportFilters(4)), 0, False)) & ""
             End If
 
+            SqlQuery = SqlQuery & " and itemcode = " & MasterNo_Temp.MasterName2Code(ReportFilters(2), 6, 0) & "  "
             SqlQuery = SqlQuery & " and partycode = " & MasterNo_Temp.MasterName2Code(ReportFilters(0), 2, 0) & ""
             SqlQuery = SqlQuery & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & RefCodeNo & "  and rectype = " & RecTypeNo & ""
             SqlQuery = SqlQuery & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
@@ -495,10 +496,8 @@ Partial Public Class MixReport2
                             NSaleQtyTmp = NSaleQty + objRecordSet.Fields("mqty1").Value
                             NSaleQty = NSaleQtyTmp
                         End If
-                        ' In this main-unit block only the display is made positive, and NSaleQty
-                        ' keeps its sign for the next row and for the amount. The alternate-unit,
-                        ' sub-unit and single-unit blocks below store the absolute value back into
-                        ' their running figure.
+                        ' Only the display is made positive, and NSaleQty keeps its sign for the
+                        ' next row and for the amount, as the running figures of the other units do.
                         If NSaleQty < 0 Then
                             Param_Str1(x) = RoundStr(NSaleQty * -1, 2)
                             x += 1
@@ -551,10 +550,7 @@ Partial Public Class MixReport2
                             NSaleQtyAlt = NSaleAltQtyTmp
                         End If
                         If NSaleQtyAlt < 0 Then
-                            ' The running alternate figure itself is made positive here, so the
-                            ' next row continues from the absolute value.
-                            NSaleQtyAlt = NSaleQtyAlt * -1
-                            Param_Str1(x) = RoundStr(NSaleQtyAlt, 2)
+                            Param_Str1(x) = RoundStr(NSaleQtyAlt * -1, 2)
                             x += 1
                         Else
                             Param_Str1(x) = RoundStr(NSaleQtyAlt, 2)
@@ -600,10 +596,7 @@ Partial Public Class MixReport2
                             NSaleQtySub = NSaleSubQtyTmp
                         End If
                         If NSaleQtySub < 0 Then
-                            ' The running sub figure is made positive here, which affects the next
-                            ' adjustment row.
-                            NSaleQtySub = NSaleQtySub * -1
-                            Param_Str1(x) = RoundStr(NSaleQtySub, 2)
+                            Param_Str1(x) = RoundStr(NSaleQtySub * -1, 2)
                             x += 1
                         Else
                             Param_Str1(x) = RoundStr(NSaleQtySub, 2)
@@ -663,10 +656,9 @@ Partial Public Class MixReport2
                             NSalePendQty = NSalePendQtyTmp
                         End If
                         If NSalePendQty < 0 Then
-                            ' The running pending figure is stored as its absolute value before
-                            ' the next row adds to it.
-                            NSalePendQty = NSalePendQty * -1
-                            Param_Str1(x) = RoundStr(NSalePendQty, 2)
+                            ' Only the display is made positive. The running pending figure
+                            ' keeps its sign for the next row.
+                            Param_Str1(x) = RoundStr(NSalePendQty * -1, 2)
                             x += 1
                         Else
                             Param_Str1(x) = RoundStr(NSalePendQty, 2)
