@@ -433,7 +433,7 @@ Partial Public Class MixReport2
                         End If
 
 
-                        StrArr(inc) = mlist.Fields("aunit").Value
+                        StrArr(inc) = If(IsDBNull(mlist.Fields("aunit").Value), "", mlist.Fields("aunit").Value)
                         inc = inc + 1
                         If IsDBNull(mlist.Fields("aqty1").Value) Then
                             StrArr(inc) = ""
@@ -472,7 +472,7 @@ Partial Public Class MixReport2
 
                         End If
 
-                        StrArr(inc) = mlist.Fields("sunit").Value
+                        StrArr(inc) = If(IsDBNull(mlist.Fields("sunit").Value), "", mlist.Fields("sunit").Value)
                         inc = inc + 1
                         If IsDBNull(mlist.Fields("sqty1").Value) Then
                             StrArr(inc) = ""
@@ -673,7 +673,7 @@ Partial Public Class MixReport2
 
                         End If
 
-                        StrArr(inc) = mlist.Fields("aunit").Value
+                        StrArr(inc) = If(IsDBNull(mlist.Fields("aunit").Value), "", mlist.Fields("aunit").Value)
                         inc = inc + 1
 
 
@@ -723,7 +723,7 @@ Partial Public Class MixReport2
 
                         End If
 
-                        StrArr(inc) = mlist.Fields("sunit").Value
+                        StrArr(inc) = If(IsDBNull(mlist.Fields("sunit").Value), "", mlist.Fields("sunit").Value)
                         inc = inc + 1
 
                         StrArr(inc) = ""
