@@ -48,10 +48,12 @@ Partial Public Class MixReport
                 MastList.Columns.Add("Amount", 140, HorizontalAlignment.Right)
             End If
 
-            If Comp_GSTType <> "VAT" Then
-                MastList.Columns.Add("GST Amt.", 140, HorizontalAlignment.Right)
-            Else
-                MastList.Columns.Add("VAT Amt.", 140, HorizontalAlignment.Right)
+            If ReportFilters(15) = "Y" Then
+                If Comp_GSTType <> "VAT" Then
+                    MastList.Columns.Add("GST Amt.", 140, HorizontalAlignment.Right)
+                Else
+                    MastList.Columns.Add("VAT Amt.", 140, HorizontalAlignment.Right)
+                End If
             End If
 
             MastList.View = View.Details
@@ -161,7 +163,7 @@ Partial Public Class MixReport
             ElseIf ReportFilters(1) = "SELECTED" Then
                 DataRowSql = DataRowSql & " and  vchcode in (select vchcode  from tran1 where v1 in (" & TempSelectedAccount & ")) "
             ElseIf ReportFilters(1) = "CATEGORY" Then
-                DataRowSql = DataRowSql & " and  vchcode in (select mastercode from mastercategory where catecode=" & MasterServiceObj.MasterName2Code(ReportFilters(3), 101, 0) & ") "
+                DataRowSql = DataRowSql & " and  vchcode in (select vchcode  from tran1 where v1 in (select mastercode from mastercategory where catecode=" & MasterServiceObj.MasterName2Code(ReportFilters(3), 101, 0) & ")) "
 
             End If
 
@@ -243,7 +245,7 @@ Partial Public Class MixReport
                 End If
                 If ReportFilters(15) = "Y" Then
                     Dim RSGettax As Double = 0.0
-                    RSGettax = CDbl(rs1.Fields("igst").Value) + CDbl(rs1.Fields("cgst").Value) + CDbl(rs1.Fields("sgst").Value) + CDbl(rs1.Fields("VIgst").Value) + CDbl(rs1.Fields("VCgst").Value) + CDbl(rs1.Fields("VSgst").Value)
+                    RSGettax = CDbl(rs1.Fields("igst").Value) + CDbl(rs1.Fields("cgst").Value) + CDbl(rs1.Fields("sgst").Value) + Val(rs1.Fields("VIgst").Value & "") + Val(rs1.Fields("VCgst").Value & "") + Val(rs1.Fields("VSgst").Value & "")
                     DataArr(Indx) = ConvDToSt_ND(RSGettax)
                     If Len(Trim(Throw_Total_Footer(Indx))) = 0 Then Throw_Total_Footer(Indx) = 0
                     Throw_Total_Footer(Indx) = ConvDToSt_ND(CDbl(Throw_Total_Footer(Indx)) + RSGettax)
