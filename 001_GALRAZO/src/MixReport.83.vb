@@ -107,8 +107,8 @@ Partial Public Class MixReport
             End If
 
 
-            ' Date-Wise reads its range from filters 9 and 11. The other mode reads filters 8 and
-            ' 10, also converting them as dates.
+            ' Date-Wise reads its range from filters 9 and 11. The other mode shows filters 8 and
+            ' 10 as they are.
             If ReportFilters(7) = "Date-Wise" Then
                 If AppGlobals.Comp_CompanyDateType = DateTypeShortDate Then
                     Lbl_Header5.Text = "Date From : " & ShortDateIndianFormat(CDate(ReportFilters(9))) & " To : " & ShortDateIndianFormat(CDate(ReportFilters(11)))
@@ -311,7 +311,7 @@ Partial Public Class MixReport
                         ' Tax is the sum of the voucher's IGST, CGST and SGST for the matched
                         ' item, read from GSTSummary, and it is shown and totalled negated. For
                         ' example, igst 0, cgst -45 and sgst -45 show 90.00.
-                        tmpGst = rsTran.Fields("igst").Value + rsTran.Fields("cgst").Value + rsTran.Fields("sgst").Value
+                        tmpGst = Val(rsTran.Fields("igst").Value & "") + Val(rsTran.Fields("cgst").Value & "") + Val(rsTran.Fields("sgst").Value & "")
                         ItemInfo(z) = FormatAmount(tmpGst * -1, 2)
 
                         If Len(Trim(Throw_Total_Footer(z))) = 0 Then Throw_Total_Footer(z) = 0
@@ -468,7 +468,7 @@ Partial Public Class MixReport
 
                     If ReportFilters(15) = "Y" Then
                         Dim tmpGst As Object
-                        tmpGst = rsTran.Fields("igst").Value + rsTran.Fields("cgst").Value + rsTran.Fields("sgst").Value
+                        tmpGst = Val(rsTran.Fields("igst").Value & "") + Val(rsTran.Fields("cgst").Value & "") + Val(rsTran.Fields("sgst").Value & "")
                         ItemInfo(z) = FormatAmount(tmpGst * -1, 2)
 
                         If Len(Trim(Throw_Total_Footer(z))) = 0 Then Throw_Total_Footer(z) = 0
@@ -623,7 +623,7 @@ Partial Public Class MixReport
                     End If
                     If ReportFilters(15) = "Y" Then
                         Dim tmpGst As Object
-                        tmpGst = rsTran.Fields("igst").Value + rsTran.Fields("cgst").Value + rsTran.Fields("sgst").Value
+                        tmpGst = Val(rsTran.Fields("igst").Value & "") + Val(rsTran.Fields("cgst").Value & "") + Val(rsTran.Fields("sgst").Value & "")
                         ItemInfo(z) = FormatAmount(tmpGst * -1, 2)
 
                         If Len(Trim(Throw_Total_Footer(z))) = 0 Then Throw_Total_Footer(z) = 0
@@ -829,7 +829,7 @@ Partial Public Class MixReport
                     End If
                     If ReportFilters(15) = "Y" Then
                         Dim tmpGst As Object
-                        tmpGst = rsTran.Fields("igst").Value + rsTran.Fields("cgst").Value + rsTran.Fields("sgst").Value
+                        tmpGst = Val(rsTran.Fields("igst").Value & "") + Val(rsTran.Fields("cgst").Value & "") + Val(rsTran.Fields("sgst").Value & "")
                         ItemInfo(z) = FormatAmount(tmpGst * -1, 2)
 
                         If Len(Trim(Throw_Total_Footer(z))) = 0 Then Throw_Total_Footer(z) = 0
