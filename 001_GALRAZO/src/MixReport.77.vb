@@ -151,6 +151,7 @@ Partial Public Class MixReport
                             tmpRecordset.MoveNext()
                         Loop
                     End If
+                    tmpRecordset.Close()
 
                     ' IntRows is still 1 when the salesman had no items. Then no Total or blank
                     ' row is added, and that salesman does not appear at all.
