@@ -955,3 +955,45 @@ Public Class PartKPartyReturningMoreTests
         Assert.Equal({"Ram Traders|6.00|5,600.00|||||||6.00|5,600.00", "Gita Stores|2.00|1,400.00|||||||2.00|1,400.00", "Ravi|-3.00|3,500.00|||||||-3.00|3,500.00"}, Rows(L))
     End Sub
 End Class
+
+''' <summary>A purchase in another unit from a party of an account category, and a sale to a party with two salesmen, on PartKCompany.</summary>
+Public Class PartKOtherUnitCategoryAndSecondSalesmanTests
+    Implements IClassFixture(Of PartKCompany)
+    Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    <Fact>
+    Public Sub PurchasesInAnotherUnitAndOfACategory()
+        ' On 20-Jun P/3 of 2 Trouser in Dozen at 800 from Hari Mills, of account category Mills.
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, PURCHASE, "P/3", #6/20/2024#, Co.Code("Hari Mills"), Co.Code("GST Purchase"), {New Object() {Co.Code("Trouser"), 2.0, 800.0}}, Nothing)
+        H.GridInfo(0).MainUnit = Co.Code("Dozen")
+        Call New InventryVoucherUDT().SaveInvVoucher(H, PURCHASE, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        Assert.Equal("Saved", Co.Config.SetGeneralMaster(New MasterConfig.udtMasterGeneral With {.Name = "Mills", .PrintName = "Mills", .MasterType = MasterConfig.eMasterType.AccountCategory}, "Admin"))
+        DatabaseHandles.Connection2.Execute("INSERT INTO MasterCategory (MasterCode, SNo, CateCode) VALUES (" & Co.Code("Hari Mills") & ", 1, " & Co.Config.AfterSaveMasterCode & ")")
+        ' June's Trouser in one row: P/1 10 for 8000, P/2 5 for 3750, P/3 2 for 1600.
+        Dim L = R.Run("MixReport", "loadPurchaseItemGroupWiseStandardMonthly2", 0, "N", 2, "GROUP", 3, "Garments", 5, "Y")
+        Assert.Equal({"Shirt|||||20.00|9,000.00", "Trouser|||||17.00|13,350.00"}, Rows(L).Select(Function(X) String.Join("|", X.Split("|"c).Take(7))).ToArray())
+        ' Hari Mills' purchases of Trouser: P/3, then P/2.
+        L = R.Run("MixReport", "loadDateVchItemTransPurc", 0, "Trouser", 1, "CATEGORY", 3, "Mills", 4, "ALL", 7, "Date-Wise", 9, #6/1/2024#, 11, #6/30/2024#, 12, "Name", 13, "Main", 14, "Y", 15, "Y")
+        Assert.Equal({"20-06-2024|Hari Mills|P/3|Dozen|2.00|800.00|1,600.00", "24-06-2024|Hari Mills|P/2|Pcs|5.00|750.00|3,750.00"}, Rows(L).Select(Function(X) X.Substring(0, X.LastIndexOf("|"c))).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub ASecondSalesmanOfAVoucherStaysUnderHisColumns()
+        ' Veena Stores' salesmen: Mohan at 2.5% and Sohan at 1%; on 26-Jun S/4 of 2 Shirt at 700 to it.
+        Assert.Equal("Saved", Co.Config.SetSaleManMaster(New MasterConfig.udtMasterSalesMan With {.Name = "Sohan", .PrintName = "Sohan", .Commision = 1}, "Admin"))
+        Dim Acc As New NewMasterService.udtMasterAcc With {.Name = "Veena Stores", .PrintName = "Veena Stores", .UnderGrp = Co.Code("Local Debtors")}
+        Acc.udtSalemanDetails.SalesmanName1 = Co.Code("Mohan") : Acc.udtSalemanDetails.Commission1 = 2.5
+        Acc.udtSalemanDetails.SalesmanName2 = Co.Config.AfterSaveMasterCode : Acc.udtSalemanDetails.Commission2 = 1
+        Assert.Equal("Saved", Co.Config.SetAccountMaster(Acc, "Admin"))
+        VoucherFixture.SaveInv(Co, SALE, "S/4", #6/26/2024#, Co.Config.AfterSaveMasterCode, Co.Code("GST Sale"), {New Object() {Co.Code("Shirt"), 2.0, 700.0}}, Nothing)
+        Dim L = R.Run("MixReport", "loadOnEntersalesmanitemwisedetails", 0, "ALL", 2, #6/26/2024#, 3, #6/26/2024#, 4, "Y", 5, "Y", 6, "Main", 7, Co.Code("Shirt"), 8, "ALL", 9, "ALL")
+        Assert.Equal({"26-06-2024||S/4|Veena Stores|Shirt", "||||"}, Rows(L).Select(Function(X) String.Join("|", X.Split("|"c).Take(5))).ToArray())
+        Assert.Equal({"Mohan|Saleman1", "Sohan|Saleman2"}, Rows(L).Select(Function(X) String.Join("|", X.Split("|"c).Skip(6).Take(2))).ToArray())
+    End Sub
+End Class
