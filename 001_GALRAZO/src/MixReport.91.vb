@@ -202,6 +202,7 @@ Partial Public Class MixReport
             ' This value marks that no party has been read yet, so the first row neither flushes a
             ' row nor matches a party.
             CurrentVchcode = 3333333333333333333
+            RsTempTable.Close()
             RsTempTable = New ADODB.Recordset
             RsTempTable = QueryExec.RunSqlQueryReturn(tsql, 1)
 
@@ -211,6 +212,7 @@ Partial Public Class MixReport
                     ' Checked on every row. On abort, rows already added stay in the list, and the
                     ' pending party row is dropped.
                     If GlobalVars.reportAbort Then
+                        RsTempTable.Close()
                         GoTo label
                     End If
                     ' tmpcnt starts at 1, so the last row reaches 100. For example, 3 of 8 gives
@@ -331,6 +333,7 @@ Partial Public Class MixReport
                         End If
                         tmprec.MoveNext()
                     Loop
+                    tmprec.Close()
                     If ReportFilters(12) = "Y" Then
                         Index = MastList.Columns.Count - 2
                     Else
@@ -367,6 +370,7 @@ Partial Public Class MixReport
                     IT(J) = ""
                 Next
             End If
+            RsTempTable.Close()
 
         End If
 ' Both the cancel path and a finished build end here, which hides the progress bar.
