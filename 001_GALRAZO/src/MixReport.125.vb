@@ -118,7 +118,7 @@ Partial Public Class MixReport
                 Dim lvSRow As New ListViewItem
                 Dim strSql As String
                 'first grid will show the all items and all party wise only purchase type vouchers , we cant take the 
-                strSql = "select mastercode1,(select name from master1 as m where m.code=tran2.mastercode1) as Iname,mastercode2, sum(v145) as mqty,"
+                strSql = "select mastercode1,(select name from master1 as m where m.code=tran2.mastercode1) as Iname,max(mastercode2) as mc, sum(v145) as mqty,"
                 strSql = strSql & "(select name from master1 as ms where ms.code in (select v4 from tran2 as t where t.mastercode1=tran2.mastercode1)) as unit,"
                 strSql = strSql & "sum(v146) as aqty,sum(v147) as sqty, sum(v19) as amount,v150 from tran2 where trantype=1"
                 strSql = strSql & " and dated>=" & FormatDateTime(ReportFilters.Item(8), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & " and dated<=" & FormatDateTime(ReportFilters.Item(9), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & " "
@@ -164,7 +164,7 @@ Partial Public Class MixReport
                 If ReportFilters.Item(6) = "Y" Then
                     strSql = strSql & " and mastercode2 in (" & MasterServices.MasterName2Code(ReportFilters.Item(7), 11, 0) & ")"
                 End If
-                strSql = strSql & "  group by mastercode1,mastercode2,v150"
+                strSql = strSql & "  group by mastercode1,v150"
                 ' Adds opening-stock items for the MC with zero figures, so items without
                 ' purchases still get a row. The second select must keep the same nine columns
                 ' in the same order, with v150 as 0. The ORDER BY applies to the whole union.

@@ -111,7 +111,7 @@ Partial Public Class MixReport
             Dim SubTotLcntr As Integer = 0
             Dim tempItem As New ListViewItem
             Dim Sql1 As String
-            Sql1 = "select mastercode1,(select name from master1 as m where m.code=tran2.mastercode1) as Iname,mastercode2, sum(v145) as mqty,"
+            Sql1 = "select mastercode1,(select name from master1 as m where m.code=tran2.mastercode1) as Iname,max(mastercode2) as mc, sum(v145) as mqty,"
             Sql1 = Sql1 & "(select name from master1 as ms where ms.code in (select v4 from tran2 as t where t.mastercode1=tran2.mastercode1)) as unit,"
             ' Rows whose voucher appears in tran1 with adjrectype 25 or 8 and vchtype 2 or 9 are
             ' left out; the per-item totals below apply the same exclusion.
@@ -162,7 +162,7 @@ Partial Public Class MixReport
             If ReportFilters(6) = "Y" Then
                 Sql1 = Sql1 & " and mastercode2 in (" & MasterSvc.MasterName2Code((ReportFilters(7)), 11, 0) & ")"
             End If
-            Sql1 = Sql1 & "  group by mastercode1,mastercode2,v150"
+            Sql1 = Sql1 & "  group by mastercode1,v150"
             If ReportFilters(13) = "Y" Then
                 Sql1 = Sql1 & " union all"
                 ' Adds a zero row for each opening item of the chosen MC so such items still get a

@@ -105,7 +105,7 @@ Partial Public Class MixReport
             ReDim ItemTotalArr(ColCaption.Length + 10)
             K = 0
             ListItm = New ListViewItem
-            query = "select mastercode1,(select name from master1 as m where m.code=tran2.mastercode1) as Iname,mastercode2, sum(v145) as mqty,"
+            query = "select mastercode1,(select name from master1 as m where m.code=tran2.mastercode1) as Iname,max(mastercode2) as mc, sum(v145) as mqty,"
             query = query & "(select name from master1 as ms where ms.code in (select v4 from tran2 as t where t.mastercode1=tran2.mastercode1)) as unit,"
             ' Vouchers whose tran1 entry has adjrectype 25 or 8 and vchtype 2 or 9 are left out,
             ' both here and in the item total below.
@@ -151,7 +151,7 @@ Partial Public Class MixReport
             End If
             ' Grouping by item, MC and supplier gives one row per combination, and the loop merges
             ' these rows per item.
-            query = query & "  group by mastercode1,mastercode2,v150"
+            query = query & "  group by mastercode1,v150"
             '=====================================================
             ' Union with output item..only quantity is displayed ...rate and amount is 0
             '=======================================

@@ -104,7 +104,7 @@ Partial Public Class MixReport
             '*****************Filling Items
             Dim TmpItem As New ListViewItem
             Dim sql As String
-            sql = "select mastercode1,(select name from master1 as m where m.code=tran2.mastercode1) as Iname,mastercode2, sum(v145) as mqty,"
+            sql = "select mastercode1,(select name from master1 as m where m.code=tran2.mastercode1) as Iname,max(mastercode2) as mc, sum(v145) as mqty,"
             sql = sql & "(select name from master1 as ms where ms.code in (select v4 from tran2 as t where t.mastercode1=tran2.mastercode1)) as unit,"
             sql = sql & "sum(v146) as aqty,sum(v147) as sqty, sum(v151) as amount,v150 from tran2 where trantype=1 and vchcode not in(select vchcode from tran1 as t where t.adjrectype in(25,8) and t.vchtype in(2,9))"
             'Filtering CriteriaItems
@@ -149,7 +149,7 @@ Partial Public Class MixReport
             End If
 
             'Output
-            sql = sql & "  group by mastercode1,mastercode2,v150"
+            sql = sql & "  group by mastercode1,v150"
 
             If CStr(ReportFilters.Item(13)) = "Y" Then
 
