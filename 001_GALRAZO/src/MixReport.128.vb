@@ -86,9 +86,9 @@ Partial Public Class MixReport
         If ReportFilters.Item(4) = "Y" Then Lbl_Header4.Text = "MC : " & ReportFilters.Item(5) Else Lbl_Header4.Text = "All MCs"
         If ReportFilters.Item(6) = "Voucher-Wise" Then
             If gAppState.Comp_CompanyDateType = CompDate_Computer Then
-                Lbl_Header5.Text = "Date From : " & Common_Procedures.ConvertDateSqlToDDMMYYYY(ReportFilters.Item(7)) & " To : " & Common_Procedures.ConvertDateSqlToDDMMYYYY(ReportFilters.Item(9))
+                Lbl_Header5.Text = "Voucher From : " & ReportFilters.Item(7) & " To : " & ReportFilters.Item(9)
             Else
-                Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters.Item(7)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(9)), "dd-MM-yyyy")
+                Lbl_Header5.Text = "Voucher From : " & ReportFilters.Item(7) & " To : " & ReportFilters.Item(9)
             End If
         Else
             If gAppState.Comp_CompanyDateType = CompDate_Computer Then

@@ -116,9 +116,9 @@ Partial Public Class MixReport
 
             If ReportFilters(6) = "Voucher-Wise" Then
                 If ReportGlobals.Session.Comp_CompanyDateType = ReportGlobals.AltDateType Then
-                    Lbl_Header5.Text = "Vchno. From : " & DateUtil.ToAltDateString(CDate(ReportFilters(7))) & " To : " & DateUtil.ToAltDateString(CDate(ReportFilters(9)))
+                    Lbl_Header5.Text = "Vchno. From : " & ReportFilters(7) & " To : " & ReportFilters(9)
                 Else
-                    Lbl_Header5.Text = "Vchno. From : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(9)), "dd-MM-yyyy")
+                    Lbl_Header5.Text = "Vchno. From : " & ReportFilters(7) & " To : " & ReportFilters(9)
                 End If
             Else
                 If ReportGlobals.Session.Comp_CompanyDateType = ReportGlobals.AltDateType Then
