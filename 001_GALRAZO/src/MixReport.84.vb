@@ -411,7 +411,7 @@ Partial Public Class MixReport
             Throw_Total_Footer(2) = NumDecimals(Throw_Total_Footer(2) + tmpRset.Fields("qty").Value, 2)
 
             If ReportFilters(2) = "Main" Then
-                HD(3) = tmpRset.Fields("unit").Value
+                HD(3) = tmpRset.Fields("unit").Value & ""
 
             End If
 

@@ -222,7 +222,7 @@ Partial Public Class MixReport
                             End If
 
                         End If
-                        SubTotal(1) = rsTemp.Fields("unit").Value
+                        SubTotal(1) = rsTemp.Fields("unit").Value & ""
                         If ReportFilters(12) = "Y" Then
                             ' Stops at Count - 2 because col + 1 is the Amount column after each
                             ' supplier and the last two columns are the totals.

@@ -223,7 +223,7 @@ Partial Public Class MixReport
 
                     End If
 
-                    SQLRows(1) = CStr(rs.Fields("unit").Value)
+                    SQLRows(1) = rs.Fields("unit").Value & ""
 
                     If ReportFilters(12) = "Y" Then
                         ' Stops at the Total Qty column so j+1 can reach at most Total Amount.

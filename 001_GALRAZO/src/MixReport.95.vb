@@ -255,7 +255,7 @@ Partial Public Class MixReport
                         End If
 
                         If Not IsDBNull(rsQty.Fields("unit").Value) Then
-                            arrCol(1) = rsQty.Fields("unit").Value
+                            arrCol(1) = rsQty.Fields("unit").Value & ""
                         Else
                             arrCol(1) = ""
                         End If

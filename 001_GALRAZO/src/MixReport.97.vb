@@ -217,7 +217,7 @@ Partial Public Class MixReport
                             End If
                         End If
 
-                        MainArr(1) = rsRegDet.Fields("unit").Value
+                        MainArr(1) = rsRegDet.Fields("unit").Value & ""
                         If CStr(ReportFilters.Item(12)) = "Y" Then
                             For g = 2 To MastList.Columns.Count - 2
                                 ' Supplier columns are matched by header text against the account
