@@ -414,6 +414,7 @@ Partial Public Class MixReport
                     MastList.Items.Add(Lvi)
                     RsData.MoveNext()
                 End While
+                RsData.Close()
                 RSMaster.MoveNext()
             End While
         End If
