@@ -997,3 +997,26 @@ Public Class PartKOtherUnitCategoryAndSecondSalesmanTests
         Assert.Equal({"Mohan|Saleman1", "Sohan|Saleman2"}, Rows(L).Select(Function(X) String.Join("|", X.Split("|"c).Skip(6).Take(2))).ToArray())
     End Sub
 End Class
+
+''' <summary>A party's purchase analysis without item details and its sale analysis in the alternate unit, on PartKCompany.</summary>
+Public Class PartKPartyAnalysisLayoutTests
+    Implements IClassFixture(Of PartKCompany)
+    Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    <Fact>
+    Public Sub OneRowAVoucherAndTheAmountUnderItsColumn()
+        ' Without item details P/1 (Shirt 9000, Trouser 8000) is one row of 17000.
+        Dim L = R.Run("MixReport", "loadPartyPurchaseTrans", 0, "Shyam and Sons", 1, "ALL", 4, "ALL", 7, #6/1/2024#, 8, #6/30/2024#, 10, "Main", 12, "N")
+        Assert.Equal({"15-06-2024|P/1|17,000.00", "17-06-2024|PR/1|800.00"}, Rows(L))
+        ' No Unit column in the alternate unit: S/1's 5000 and SR/1's -600 stand under Amount.
+        L = R.Run("MixReport", "loadParty_GroupTransaction_Sales", 0, #6/1/2024#, 1, #6/30/2024#, 2, "Alternate", 3, "Y", 4, Co.Code("Ram Traders"))
+        Assert.Equal({"16-06-2024|S/1|7.00|5,000.00", "17-06-2024|SR/1|-1.00|-600.00"}, Rows(L))
+        Assert.Equal("4,400.00", R.Footer(3))
+    End Sub
+End Class
