@@ -919,3 +919,33 @@ Public Class ItemGeneratedBySizeTests
         End Try
     End Sub
 End Class
+
+''' <summary>
+''' The purchase columnar analyses by account group and with opening items, on PartKCompany, with
+''' P/3 (24-Jun) of 2 Trouser at 750 from Hari Mills into Shop, beside P/2's 5 into Main Store.
+''' </summary>
+Public Class PartLPurchaseColumnarTwoStoresTests
+    Implements IClassFixture(Of PartKCompany)
+    Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    <Fact>
+    Public Sub ASuppliersCellAddsUpBothStores()
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, PURCHASE, "P/3", #6/24/2024#, Co.Code("Hari Mills"), Co.Code("GST Purchase"), {New Object() {Co.Code("Trouser"), 2.0, 750.0}}, Nothing)
+        H.MatCent = Co.Code("Shop") : H.GridInfo(0).MatCentCode = H.MatCent : H.GridInfo(0).udtVchItemMCBinRef(0).MCCode = H.MatCent
+        Call New InventryVoucherUDT().SaveInvVoucher(H, PURCHASE, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        DatabaseHandles.Connection2.Execute("UPDATE Tran2 SET V150 = V80 WHERE TranType = 1")
+        ' Hari Mills, the one supplier of Sundry Creditors: 5 + 2 Trouser.
+        Dim L = R.Run("MixReport", "loadPurchaseItemWiseColumnar1", 0, "ALL", 3, "GROUP", 4, "Sundry Creditors", 8, #6/1/2024#, 9, #6/30/2024#, 11, "Main", 12, "N", 14, "Nett Purchase")
+        Assert.Equal({"Trouser|Pcs|7.00"}, Rows(L).Select(Function(X) String.Join("|", X.Split("|"c).Take(3))).ToArray())
+        ' By item group, opening items asked for too.
+        L = R.Run("MixReport", "loadPurchaseItemGroupWiseColumnarAutoconfigured", 0, "ALL", 2, "ALL", 6, "Date", 8, #6/1/2024#, 10, #6/30/2024#, 11, "Main", 12, "N", 13, "Y", 14, "Nett Purchase")
+        ' Garments' Shirt: 20 from Shyam and Sons (P/1); Trouser: 10 - 1 (PR/1) from Shyam and Sons, 5 + 2 from Hari Mills.
+        Assert.Equal({"Garments|Pcs|20.00||20.00", "Garments|Pcs|9.00|7.00|16.00"}, Rows(L))
+    End Sub
+End Class
