@@ -91,7 +91,7 @@ Partial Public Class MixReport2
                 ElseIf ReportFilters(0) = "ALL" Then
                     strSQLQuery = strSQLQuery & " "
                 ElseIf ReportFilters(0) = "GROUP" Then
-                    strSQLQuery = strSQLQuery & " and mastercode1 in (" & I_MasterService.MasterName2Code(ReportFilters(1), 5, 0) & ")"
+                    strSQLQuery = strSQLQuery & " and mastercode1 in (select code from master1 as m where m.parentgrp=" & I_MasterService.MasterName2Code(ReportFilters(1), 5, 0) & ")"
                 ElseIf ReportFilters(0) = "SELECTED" Then
                     ' SelectedMaster(1) is placed into the SQL text as it stands, so it has to be
                     ' a comma-separated list of codes.
@@ -164,7 +164,7 @@ Partial Public Class MixReport2
                         End If
                         itemData(1) = Trim(RsTemp.Fields("vchno").Value)
                         itemData(2) = I_MasterService.Vchtype2ShortName(CLng(RsTemp.Fields("vchtype").Value))
-                        itemData(3) = RsTemp.Fields("AccountName").Value
+                        If Not IsDBNull(RsTemp.Fields("AccountName").Value) Then itemData(3) = RsTemp.Fields("AccountName").Value
                         itemindex = 4
                         itemData(itemindex) = RsTemp.Fields("Iname").Value
                         itemindex = itemindex + 1
@@ -396,7 +396,7 @@ Partial Public Class MixReport2
                         ElseIf ReportFilters(0) = "ALL" Then
                             strSQLQuery = strSQLQuery & " "
                         ElseIf ReportFilters(0) = "GROUP" Then
-                            strSQLQuery = strSQLQuery & " and itemcode in (" & I_MasterService.MasterName2Code(ReportFilters(1), 5, 0) & ")"
+                            strSQLQuery = strSQLQuery & " and itemcode in (select code from master1 as m where m.parentgrp=" & I_MasterService.MasterName2Code(ReportFilters(1), 5, 0) & ")"
                         ElseIf ReportFilters(0) = "SELECTED" Then
                             strSQLQuery = strSQLQuery & " and itemcode in (" & SelectedMaster(1) & ")"
                         ElseIf ReportFilters(0) = "CATEGORY" Then
@@ -438,7 +438,7 @@ Partial Public Class MixReport2
                                 End If
                                 itemData(1) = Trim(Rs1.Fields("vchno").Value)
                                 itemData(2) = I_MasterService.Vchtype2ShortName(CLng(Rs1.Fields("vchtype").Value))
-                                itemData(3) = Rs1.Fields("AccountName").Value
+                                If Not IsDBNull(Rs1.Fields("AccountName").Value) Then itemData(3) = Rs1.Fields("AccountName").Value
                                 itemindex = 4
                                 itemData(itemindex) = Rs1.Fields("Iname").Value
                                 itemindex = itemindex + 1
