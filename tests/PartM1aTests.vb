@@ -426,3 +426,37 @@ Public Class PartM1aTests
         Assert.Empty(Rows(Run("loadPurcChallanParadet", 0, "Shyam and Sons", 1, "N", 2, "Shyam and Sons", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Kurta", 8, "Y", 9, "23", 10, "Blue")))
     End Sub
 End Class
+
+''' <summary>
+''' On part K's company with PartM1aTests' references and job work types: PO/1's Shirt line
+''' (refcode 3, rectype 18), which the order screen saves as 20 for +9,000, shows its order row at
+''' +450 and +9,000 with the price column on, like MR/1's 3 adjusted at 450; job work in and out
+''' by item group (Shirt's group) list the challans' lines of the group's items.
+''' </summary>
+Public Class PendingOrderPriceAndJobWorkGroupTests
+    Implements IClassFixture(Of PartKCompany)
+    Private ReadOnly R As New ReportRunner(Filler:="", Count:=40, FooterCells:=60)
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Call New PartM1aTests(Fixture).Dispose()
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    <Fact>
+    Public Sub PendingPurchaseOrderShowsTheOrderAtAPositivePrice()
+        Dim L = R.Run("MixReport2", "loadPurcOrderItemWiseDet", 0, "Shyam and Sons", 1, "PO/1", 2, "Shirt", 3, "01-06-2024", 4, "30-06-2024", 5, "Dated", 6, "Main", 7, "Y", 8, "3", 9, "18", 10, "Main Store")
+        Assert.Equal({"PO/1|18-06-2024|MR/1||Shyam and Sons|Pcs||3.00|17.00|450.00|1,350.00", "PO/1|20-06-2024|PO/1||Shyam and Sons|Pcs|20.00|||450.00|9,000.00"}, Rows(L))
+        Assert.Equal("||||||20.00|3.00|||10,350.00", String.Join("|", R.Footer.Take(L.Columns.Count)))
+    End Sub
+
+    <Fact>
+    Public Sub JobWorkByItemGroupListsTheGroupsLines()
+        Dim Group As String = CStr(MastersFixture.ReadValue("SELECT g.Name FROM Master1 AS g, Master1 AS i WHERE i.Code = " & Co.Code("Shirt") & " AND g.Code = i.ParentGrp"))
+        Dim L = R.Run("MixReport2", "loadJobworkin", 0, "GROUP", 1, Group, 3, "--All Series--", 4, "01-06-2024", 5, "30-06-2024", 7, "Y", 8, "Y", 9, "N")
+        Assert.Equal({"18-06-2024|MR/1||Shyam and Sons|Shirt|3.00|Pcs|450.00|1,350.00", "||||Trouser|3.00|Pcs|800.00|2,400.00"}, Rows(L))
+        L = R.Run("MixReport2", "loadJobworkout", 0, "GROUP", 1, Group, 3, "--All Series--", 4, "01-06-2024", 5, "30-06-2024", 7, "Y", 8, "Y", 9, "N")
+        Assert.Equal({"18-06-2024|DN/1||Ram Traders|Shirt|2.00|Pcs|600.00|1,200.00", "||||Trouser|1.00|Pcs|1,000.00|1,000.00"}, Rows(L))
+    End Sub
+End Class
