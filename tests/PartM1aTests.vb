@@ -460,3 +460,33 @@ Public Class PendingOrderPriceAndJobWorkGroupTests
         Assert.Equal({"18-06-2024|DN/1||Ram Traders|Shirt|2.00|Pcs|600.00|1,200.00", "||||Trouser|1.00|Pcs|1,000.00|1,000.00"}, Rows(L))
     End Sub
 End Class
+
+''' <summary>
+''' The adjustment statements a pending challan row opens, whose tag gives filter 2 "Y" and filter
+''' 3 the material centre, in all three units: DN/1's Shirt line (refcode 20) of 2 at 600, S/1
+''' adjusting 1 (600); MR/1's (refcode 10, rectype 23) of 3 for 1,350, P/1 adjusting 1 (450). The
+''' challan's own row has no adjustment, so its unit cells stay blank.
+''' </summary>
+Public Class DrilledAdjustmentStatementsKeepTheMcAndShowAllUnits
+    Implements IClassFixture(Of PartKCompany), IDisposable
+    ' Puts in part M1's reference lines and the en-IN culture; Dispose gives the culture back.
+    Private ReadOnly Part As PartM1aTests
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Part = New PartM1aTests(Fixture)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Part.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub DeliveryNoteAndRgpStatementsOfMainStore()
+        Dim R As New ReportRunner("", 40, 60)
+        Dim L = R.Run("MixReport2", "loadDeliveryNoteStatementdet", 0, "Ram Traders", 1, "Shirt", 2, "Y", 3, "Main Store", 4, "20", 5, "01-06-2024", 6, "30-06-2024", 7, "name", 8, "All", 9, "Y")
+        Assert.Equal({"16-06-2024|Ram Traders|S/1/|1.00|0.00|0.00|600.00|", "18-06-2024|Ram Traders|DN/1/||||0.00|"}, Rows(L))
+        L = R.Run("MixReport2", "loadMaterialReceiptNoteStatementdet", 0, "Shyam and Sons", 1, "Shirt", 2, "Y", 3, "Main Store", 4, "10", 5, "01-06-2024", 6, "30-06-2024", 7, "name", 8, "All", 9, "Y")
+        Assert.Equal({"15-06-2024|Shyam and Sons|P/1/|||1.00|0.00|0.00|450.00|", "18-06-2024|Shyam and Sons|MR/1/|3.00|1,350.00|||||"}, Rows(L))
+        Assert.Equal("|||3.00|1,350.00|1.00|0.00|0.00|450.00|", String.Join("|", R.Footer.Take(L.Columns.Count)))
+    End Sub
+End Class
