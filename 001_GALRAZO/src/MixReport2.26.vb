@@ -242,9 +242,8 @@ Partial Public Class MixReport2
                     Fld(intItemCnt) = Trim(rsTran.Fields("vchno").Value) & " ; " & objMaster.Vchtype2ShortName((rsTran.Fields("vchtype").Value))
                     intItemCnt = intItemCnt + 1
                     If ReportFilters(9) = "Y" Then
-                        ' Clearance rows show the tracking ID of the outward row they clear.
-                        If Not IsDBNull(rsMast.Fields("trackingid").Value) Then
-                            Fld(intItemCnt) = rsMast.Fields("trackingid").Value
+                        If Not IsDBNull(rsTran.Fields("trackingid").Value) Then
+                            Fld(intItemCnt) = rsTran.Fields("trackingid").Value
                         End If
                         intItemCnt = intItemCnt + 1
                     End If
