@@ -218,9 +218,7 @@ Partial Public Class MixReport2
                     StrarWrd(itmindex) = Trim(RsTmp2.Fields("vchno").Value) & " ; " & MasterSrv.Vchtype2ShortName(CLng(RsTmp2.Fields("vchtype").Value))
                     itmindex = itmindex + 1
                     If ReportFilters(14) = "Y" Then
-                        ' The tracking ID on a return row comes from its parent delivery, not from
-                        ' the return record.
-                        If Not IsDBNull(RsTmp.Fields("trackingid").Value) Then StrarWrd(itmindex) = RsTmp.Fields("trackingid").Value
+                        If Not IsDBNull(RsTmp2.Fields("trackingid").Value) Then StrarWrd(itmindex) = RsTmp2.Fields("trackingid").Value
                         itmindex = itmindex + 1
                     End If
                     If Not IsDBNull(RsTmp2.Fields("PartyName").Value) Then StrarWrd(itmindex) = RsTmp2.Fields("PartyName").Value
