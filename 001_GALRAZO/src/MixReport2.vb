@@ -212,7 +212,7 @@ Partial Public Class MixReport2
             ' Grouping on every plain column gives one row per distinct voucher line key, so a
             ' voucher with several matching lines appears once. All quantities come from the
             ' subqueries, not from the grouped rows.
-            Qry = Qry & " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
+            Qry = Qry & " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype"
             Qry = Qry & " union all "
             ' Adjustment select. Unlike the order select it has no vchtype filter on the outer
             ' rows, so adjustments from any voucher type carrying this refcode are listed.
