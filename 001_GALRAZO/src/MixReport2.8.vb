@@ -223,7 +223,7 @@ Partial Public Class MixReport2
                 End If
                 ParaMastName = ParaMastName & parastr1 & " and partycode = " & objMasterService.MasterName2Code(ReportFilters.Item(0), 2) & ""
                 ParaMastName = ParaMastName & " and refno = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and refcode =" & ReportFilters.Item(8) & " " & " and rectype = " & ReportFilters.Item(9) & ""
-                ParaMastName = ParaMastName & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,para1,para2,para3,para4,para5,vchcode,vchno,vchtype order by dated,vchcode,itemsrno,srno,refcode"
+                ParaMastName = ParaMastName & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,para1,para2,para3,para4,para5,vchcode,vchno,vchtype"
                 ParaMastName = ParaMastName & " union all "
                 ParaMastName = ParaMastName & " select dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,para1,para2,para3,para4,para5,vchcode,vchno,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
                 ParaMastName = ParaMastName & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
