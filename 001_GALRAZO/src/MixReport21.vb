@@ -274,7 +274,7 @@ Partial Public Class MixReport2
             ' and rectype go in as numbers after CLng.
             sql_fld = sql_fld & prmfilter & "  and refno = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and refcode = " & RefCodeNo & "  and rectype = " & RecTypeNo & ""
 
-            sql_fld = sql_fld + " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,para1,para2,para3,para4,para5 order by dated,refno,method"
+            sql_fld = sql_fld + " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,para1,para2,para3,para4,para5"
             sql_fld = sql_fld + " union all "
             ' This is the second half and returns the method=2 rows. It is limited only by
             ' rectype, refcode and the date range, not by item, MC, bin, party or parameters.
