@@ -490,3 +490,30 @@ Public Class DrilledAdjustmentStatementsKeepTheMcAndShowAllUnits
         Assert.Equal("|||3.00|1,350.00|1.00|0.00|0.00|450.00|", String.Join("|", R.Footer.Take(L.Columns.Count)))
     End Sub
 End Class
+
+''' <summary>
+''' The job work order out statement for raw material (VchJobDetails rectype 800, V3 the quantity,
+''' V15 the amount, rows the job work screens keep): DN/1 orders 10 Shirt for 4,500 to Ram Traders,
+''' MR/1 adjusts 4 (1,800) and PO/1 2 (900). Each row shows its own voucher's quantity and amount.
+''' </summary>
+Public Class PartM1aJobWorkOutOrderRowsTests
+    Implements IClassFixture(Of PartKCompany)
+    Private ReadOnly R As New ReportRunner("")
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        If CLng(MastersFixture.ReadValue("SELECT COUNT(*) FROM VchJobDetails WHERE RecType = 800")) > 0 Then Return
+        Dim Co As MastersFixture.MastersCompany = Fixture.Co
+        For Each J As Object() In {New Object() {"DN/1", 1, 10, 4500}, New Object() {"MR/1", 2, -4, -1800}, New Object() {"PO/1", 2, -2, -900}}
+            AccountingVoucherUDT.RunParamQuery("INSERT INTO VchJobDetails (RefCode, RecType, VchCode, VchType, VchNo, Dated, DueDated, Method, JobID, SrNo, MasterCode1, MasterCode2, V2, V3, V15) SELECT 40, 800, VchCode, VchType, VchNo, Dated, Dated, ?, 'JW-7', 1, ?, ?, ?, ?, ? FROM Tran1 WHERE VchCode = ?",
+                New Object() {J(1), Co.Code("Shirt"), Co.Code("Ram Traders"), Co.Code("Pcs"), J(2), J(3), Co.Code(J(0))})
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub RawMaterialRowsShowTheirOwnQuantityAndAmount()
+        Dim L = R.Run("MixReport2", "loadJobWorkOutStatementOrderdet", 0, "Ram Traders", 1, "Shirt", 2, "40", 3, "01-06-2024", 4, "30-06-2024", 5, "name", 6, "Main", 7, "Y", 8, "Dated", 9, "Raw Material")
+        Assert.Equal({"18-06-2024|Ram Traders|DN/1/|10.00||4,500.00|", "18-06-2024|Ram Traders|MR/1/||4.00|1,800.00|", "20-06-2024|Ram Traders|PO/1/||2.00|900.00|"}, Rows(L))
+        Assert.Equal("|||10.00|6.00|7,200.00|", String.Join("|", R.Footer.Take(L.Columns.Count)))
+    End Sub
+End Class
