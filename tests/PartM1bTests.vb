@@ -200,3 +200,18 @@ Public Class PartM1bTests
         Assert.Empty(Run("loadJobChargesChallansSaleSStatement", 0, "ONE", 2, "Shyam and Sons"))
     End Sub
 End Class
+
+''' <summary>
+''' Pending job charges challan JC-1 in all units (filter 6 "All"): the columns are those of all
+''' units, and the rows fill them, PR/1's 6 Trouser at 800 and P/2 adjusting 2, 4 pending (3,200).
+''' </summary>
+Public Class PendingJobChargesChallansInAllUnits
+    Implements IClassFixture(Of PartM1bCompany)
+
+    <Fact>
+    Public Sub ColumnsAndRowsAreThoseOfAllUnits()
+        Dim L = New ReportRunner("", 40).Run("MixReport2", "loadPendingJobChargesChallansdet", 0, "Shyam and Sons", 1, "JC-1", 2, "Trouser", 3, "2024-06-01", 4, "2024-06-30", 5, "Dated", 6, "All", 7, "Y", 8, "9", 9, "3")
+        Assert.Equal(22, L.Columns.Count)
+        Assert.Equal("JC-1|24-06-2024|27-06-2024|P/2||Shyam and Sons|Pcs||2.00|4.00|800.00|Box||0.00|0.00|0.00|Box||0.00|0.00|0.00|3,200.00", Row(L, 1))
+    End Sub
+End Class
