@@ -243,7 +243,7 @@ Partial Public Class MixReport2
             End If
             ' One output row per voucher, date, reference and parameter combination. The subquery
             ' totals repeat on every row that shares their correlation.
-            Cmd = Cmd & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,refno,method"
+            Cmd = Cmd & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype"
 
             ' UNION ALL needs both selects to have the same number and order of columns. Column
             ' names come from the first select, so the loop reads mqty1, qty1, unit and so on by
@@ -300,6 +300,7 @@ Partial Public Class MixReport2
             Else
                 Cmd = Cmd & "  from vchitemref where method=2 and rectype = " & ReportFilters.Item(9) & " and dated>=" & DateConvFunction(CDate(ReportFilters.Item(3)), 0, False) & "  and dated<=" & DateConvFunction(CDate(ReportFilters.Item(4)), 0, False) & ""
             End If
+            Cmd = Cmd & " and itemcode = " & master2.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
             Cmd = Cmd & " and partycode =  " & master2.MasterName2Code(ReportFilters.Item(0), 2, 0) & "" & ""
             Cmd = Cmd & " and refno = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and refcode = " & ReportFilters.Item(8) & "  and rectype = " & ReportFilters.Item(9) & ""
             If Mastertype.ParameterConfigType = 0 Then
