@@ -179,7 +179,7 @@ Partial Public Class MixReport2
                     End If
                 End If
             End If
-            sqlStr += " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,refno,method"
+            sqlStr += " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype"
             sqlStr += " union all "
             sqlStr += " select dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,para1,para2,para3,para4,para5,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
             sqlStr += "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
@@ -219,6 +219,7 @@ Partial Public Class MixReport2
             Else
                 sqlStr += "  from vchitemref where method=2 and rectype = " & ReportFilters(9) & " and dated>=" & FormatDateTime(CDate(ReportFilters(3)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & " " & " and dated<=" & FormatDateTime(CDate(ReportFilters(4)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & ""
             End If
+            sqlStr += " and itemcode = " & MasterObj.MasterName2Code(ReportFilters(2), 6, 0) & "  " '' item code----
             sqlStr += " and partycode =  " & MasterObj.MasterName2Code(ReportFilters(0), 2, 0) & "" '' party code
             sqlStr += " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & ReportFilters(8) & "  and rectype = " & ReportFilters(9) & ""
             ''_______________________________________ WhereClause ______________________________________________
