@@ -699,12 +699,10 @@ Partial Public Class MixReport2
                             anbal = paqty1 + rsCnt.Fields("aqty1").Value
                             paqty1 = anbal
                         End If
-                        ' Unlike the main-unit path, a negative alternate balance is flipped in
-                        ' place. Later rows then carry on from the positive value, not from the
-                        ' signed one.
+                        ' As on the main-unit path, only the displayed alternate balance is made
+                        ' positive. paqty1 keeps its sign for the next row.
                         If paqty1 < 0 Then
-                            paqty1 = paqty1 * -1
-                            rowItems(colCnt) = modGetQtyPercision(paqty1, 2)
+                            rowItems(colCnt) = modGetQtyPercision(paqty1 * -1, 2)
                             colCnt = colCnt + 1
                         Else
                             rowItems(colCnt) = modGetQtyPercision(paqty1, 2)
@@ -747,11 +745,10 @@ Partial Public Class MixReport2
                             snbal = psqty1 + rsCnt.Fields("sqty1").Value
                             psqty1 = snbal
                         End If
-                        ' As with the alternate unit, a negative sub balance is stored back as
-                        ' positive before the next row adds to it.
+                        ' As with the alternate unit, only the displayed sub balance is made
+                        ' positive.
                         If psqty1 < 0 Then
-                            psqty1 = psqty1 * -1
-                            rowItems(colCnt) = modGetQtyPercision(psqty1, 2)
+                            rowItems(colCnt) = modGetQtyPercision(psqty1 * -1, 2)
                             colCnt = colCnt + 1
                         Else
                             rowItems(colCnt) = modGetQtyPercision(psqty1, 2)
@@ -803,11 +800,10 @@ Partial Public Class MixReport2
                             nbal = rQty1 + rsCnt.Fields("qty1").Value
                             rQty1 = nbal
                         End If
-                        ' Single-unit mode flips a negative running balance in place, so the next
-                        ' row continues from the positive value.
+                        ' Only the displayed balance is made positive. rQty1 keeps its sign for
+                        ' the next row and the amount.
                         If rQty1 < 0 Then
-                            rQty1 = rQty1 * -1
-                            rowItems(colCnt) = modGetQtyPercision(rQty1, 2)
+                            rowItems(colCnt) = modGetQtyPercision(rQty1 * -1, 2)
 
                             colCnt = colCnt + 1
                         Else
