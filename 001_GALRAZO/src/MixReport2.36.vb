@@ -692,11 +692,10 @@ Partial Public Class MixReport2
                             tlaqty1 = aqty1 + RS.Fields("aqty1").Value
                             aqty1 = tlaqty1
                         End If
-                        ' The balance itself is replaced by its absolute value, so the next
-                        ' adjustment row continues from the positive figure.
+                        ' Only the displayed figure is made positive. aqty1 keeps its sign for the
+                        ' next row.
                         If aqty1 < 0 Then
-                            aqty1 = aqty1 * -1
-                            prefix_str(J) = Fn(aqty1, 2)
+                            prefix_str(J) = Fn(aqty1 * -1, 2)
                             J = J + 1
                         Else
                             prefix_str(J) = Fn(aqty1, 2)
@@ -741,11 +740,10 @@ Partial Public Class MixReport2
                             tlsqty1 = sqty1 + RS.Fields("sqty1").Value
                             sqty1 = tlsqty1
                         End If
-                        ' As with the alternate balance, the stored sub balance becomes positive
-                        ' and the next row continues from it.
+                        ' As with the alternate balance, only the displayed figure is made
+                        ' positive.
                         If sqty1 < 0 Then
-                            sqty1 = sqty1 * -1
-                            prefix_str(J) = Fn(sqty1, 2)
+                            prefix_str(J) = Fn(sqty1 * -1, 2)
                             J = J + 1
                         Else
                             prefix_str(J) = Fn(sqty1, 2)
@@ -803,11 +801,10 @@ Partial Public Class MixReport2
                             tlqty1 = qty1 + RS.Fields("qty1").Value
                             qty1 = tlqty1
                         End If
-                        ' The stored balance becomes positive here, so the next row and the amount
-                        ' column use the positive figure.
+                        ' Only the displayed figure is made positive. qty1 keeps its sign for the
+                        ' next row and the amount column.
                         If qty1 < 0 Then
-                            qty1 = qty1 * -1
-                            prefix_str(J) = Fn(qty1, 2)
+                            prefix_str(J) = Fn(qty1 * -1, 2)
                             J = J + 1
                         Else
                             prefix_str(J) = Fn(qty1, 2)
