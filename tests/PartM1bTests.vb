@@ -215,3 +215,56 @@ Public Class PendingJobChargesChallansInAllUnits
         Assert.Equal("JC-1|24-06-2024|27-06-2024|P/2||Shyam and Sons|Pcs||2.00|4.00|800.00|Box||0.00|0.00|0.00|Box||0.00|0.00|0.00|3,200.00", Row(L, 1))
     End Sub
 End Class
+
+''' <summary>
+''' The pending internal challan and job work out reports on a second order and on an order
+''' outside the range: each order row shows its own voucher; the adjustment row still loads.
+''' </summary>
+Public Class PendingReportsShowEachOrderAndLoadWithoutIt
+    Implements IClassFixture(Of PartM1bCompany)
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly R As New ReportRunner("", 40, 60)
+
+    Public Sub New(ByVal Fixture As PartM1bCompany)
+        Co = Fixture.Co
+        R.Defaults("LableHading") = New Windows.Forms.Label
+    End Sub
+
+    Private Function Run(ByVal Proc As String, ByVal From As String, ByVal ParamArray Filters() As Object) As String()
+        Dim Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        Try
+            Return Rows(R.Run("MixReport2", Proc, New Object() {3, From, 4, "30-06-2024", 5, "Dated", 6, "Main", 7, "Y"}.Concat(Filters).ToArray()))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Culture
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Challan IC-5 (refcode 14): 10 Shirt at 450 on DN/1 and 5 at 400 on MR/1, each row its own
+    ''' figures (15 ordered, not 30).
+    ''' </summary>
+    <Fact>
+    Public Sub EachOrderRowShowsItsOwnVoucher()
+        For Each T As Object() In {New Object() {"DN/1", 11, #6/18/2024#, 10, 4500}, New Object() {"MR/1", 4, #6/20/2024#, 5, 2000}}
+            AccountingVoucherUDT.RunParamQuery("INSERT INTO VchItemRef (RefCode, RecType, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, MCCode, ItemSrNo, SrNo, Dated, DueDate, RefNo, MainQty, AltQty, SubQty, Amount, MarkupPrice, Para1, Para2, Para3, Para4, Para5, PostApprovalStatus) VALUES (14, 3, 1, ?, ?, ?, ?, ?, ?, 1, 1, ?, #6/25/2024#, 'IC-5', ?, 0, 0, ?, ?, '', '', '', '', '', 1)",
+                New Object() {Co.Code(T(0)), T(0), T(1), Co.Code("Shop"), Co.Code("Shirt"), Co.Code("Main Store"), T(2), T(3), T(4), T(4)})
+        Next
+        Assert.Equal({"IC-5|18-06-2024|25-06-2024|DN/1||Shop|Pcs|10.00|||450.00|4,500.00", "IC-5|20-06-2024|25-06-2024|MR/1||Shop|Pcs|5.00|||400.00|2,000.00"},
+                     Run("loadPendingInternalChallanItemwisedet", "01-06-2024", 0, "Shop", 1, "IC-5", 2, "Shirt", 8, "14", 9, "3"))
+        Assert.Equal("15.00", R.Footer(7))
+    End Sub
+
+    ''' <summary>
+    ''' From 20-Jun the orders of 18-Jun (DN/1) fall outside: the adjustment MR/1 of 4 still loads,
+    ''' with prices on, as 4 adjusted and 4 pending over (shown as a magnitude).
+    ''' </summary>
+    <Fact>
+    Public Sub AdjustmentLoadsWithItsOrderOutsideTheRange()
+        Assert.Equal("IC-2|20-06-2024|25-06-2024|MR/1||Shop|Pcs||4.00|4.00|0.00|0.00",
+                     Assert.Single(Run("loadPendingInternalChallanItemwisedet", "20-06-2024", 0, "Shop", 1, "IC-2", 2, "Shirt", 8, "8", 9, "3")))
+        Assert.Equal("JW-1|20-06-2024|25-06-2024|MR/1||Ram Traders|Pcs||4.00|4.00||",
+                     Assert.Single(Run("loadPendingJobWorkOutItemwisedet", "20-06-2024", 0, "Ram Traders", 1, "JW-1", 2, "Shirt", 8, "1", 9, "3")))
+    End Sub
+End Class
