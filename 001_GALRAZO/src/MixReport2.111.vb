@@ -17,6 +17,7 @@ Partial Public Class MixReport2
         Else
             ReportReload = True
             Dim Amnt As Double = 0
+            Dim LastRowAmt As Double
             Dim Qty As Double = 0
 
             Dim x, y As System.DateTime
@@ -185,6 +186,7 @@ Partial Public Class MixReport2
                     TotQty = rs.Fields("tqty1").Value
                     AvgRat = Amnt / TotQty
                 End If
+                LastRowAmt = Math.Abs(Amnt)
                 If ReportFilters(9) = "Y" Then
                     If Amnt < 0 Then
                         item(i) = NumFormat(Amnt * -1, 2)
@@ -296,12 +298,14 @@ Partial Public Class MixReport2
                         If TotgQty < 0 Then
                             item(i) = NumFormat(TotgQty * -1, 2)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                            Throw_Total_Footer(i) = NumFormat(CDbl(Throw_Total_Footer(i)) + TotgQty * -1, 2)
+                            Throw_Total_Footer(i) = NumFormat(CDbl(Throw_Total_Footer(i)) + TotgQty * -1 - LastRowAmt, 2)
+                            LastRowAmt = TotgQty * -1
                             i = i + 1
                         Else
                             item(i) = NumFormat(TotgQty, 2)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                            Throw_Total_Footer(i) = NumFormat(CDbl(Throw_Total_Footer(i)) + TotgQty, 2)
+                            Throw_Total_Footer(i) = NumFormat(CDbl(Throw_Total_Footer(i)) + TotgQty - LastRowAmt, 2)
+                            LastRowAmt = TotgQty
                             i = i + 1
                         End If
                     End If
