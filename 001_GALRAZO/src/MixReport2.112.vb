@@ -31,6 +31,7 @@ Partial Public Class MixReport2
         Dim VQtyFt As Double
         Dim RateCalc As Double
         Dim TotalQtyNum As Double
+        Dim LastRowAmt As Double
 
         ' A checked refresh box with a report already loaded skips the rebuild and only resets the
         ' flags and progress bar. The first pass through the Else branch sets ReportReload, so
@@ -287,6 +288,7 @@ Partial Public Class MixReport2
 
                 ' Amounts are shown and totalled as magnitudes. A row amount of -500 displays as
                 ' 500 and adds 500 to the footer.
+                LastRowAmt = Math.Abs(tAmt)
                 If ReportFilters.Item(9) = "Y" Then
                     If tAmt < 0 Then
                         orderstmt_data(cnt) = NumFormat(tAmt * -1, 2)
@@ -456,7 +458,8 @@ Partial Public Class MixReport2
                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then
                                 Throw_Total_Footer(cnt) = 0
                             End If
-                            Throw_Total_Footer(cnt) = NumFormat(CDbl(Throw_Total_Footer(cnt)) + (TotalQtyNum * -1), 2)
+                            Throw_Total_Footer(cnt) = NumFormat(CDbl(Throw_Total_Footer(cnt)) + (TotalQtyNum * -1) - LastRowAmt, 2)
+                            LastRowAmt = TotalQtyNum * -1
                             cnt = cnt + 1
 
                         Else
@@ -464,7 +467,8 @@ Partial Public Class MixReport2
                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then
                                 Throw_Total_Footer(cnt) = 0
                             End If
-                            Throw_Total_Footer(cnt) = NumFormat(CDbl(Throw_Total_Footer(cnt)) + TotalQtyNum, 2)
+                            Throw_Total_Footer(cnt) = NumFormat(CDbl(Throw_Total_Footer(cnt)) + TotalQtyNum - LastRowAmt, 2)
+                            LastRowAmt = TotalQtyNum
                             cnt = cnt + 1
 
                         End If
