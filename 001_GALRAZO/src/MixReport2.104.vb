@@ -9,6 +9,7 @@ Partial Public Class MixReport2
             ReportReload = True
             Dim amt As Double = 0
             Dim rate As Double = 0
+            Dim LastRowAmt As Double
             LableHading.Text = "Pending Purchase Order Statements - Adjustment Details"
             MastList.Items.Clear()
             MastList.Columns.Clear()
@@ -169,6 +170,7 @@ Partial Public Class MixReport2
                     puresqty = rsFill.Fields("tqty1").Value
                     If puresqty <> 0 Then rowrate = amt / puresqty
                 End If
+                LastRowAmt = Math.Abs(amt)
                 If ReportFilters(9) = "Y" Then
                     If amt < 0 Then
                         p(j) = FormatDecimal(amt * -1, 2.0)
@@ -280,12 +282,14 @@ Partial Public Class MixReport2
                         If azfd < 0 Then
                             p(j) = FormatDecimal(azfd * -1, 2.0)
                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
-                            Throw_Total_Footer(j) = FormatDecimal(CDbl(Throw_Total_Footer(j)) + (azfd * -1), 2.0)
+                            Throw_Total_Footer(j) = FormatDecimal(CDbl(Throw_Total_Footer(j)) + (azfd * -1) - LastRowAmt, 2.0)
+                            LastRowAmt = azfd * -1
                             j = j + 1
                         Else
                             p(j) = FormatDecimal(azfd, 2.0)
                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
-                            Throw_Total_Footer(j) = FormatDecimal(CDbl(Throw_Total_Footer(j)) + (azfd), 2.0)
+                            Throw_Total_Footer(j) = FormatDecimal(CDbl(Throw_Total_Footer(j)) + (azfd) - LastRowAmt, 2.0)
+                            LastRowAmt = azfd
                             j = j + 1
                         End If
                     End If
