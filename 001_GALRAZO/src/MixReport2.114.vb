@@ -179,6 +179,7 @@ Partial Public Class MixReport2
         Dim penqty As Double = 0
         Dim rate As Double = 0
         Dim rate1 As Double = 0
+        Dim LastRowAmt As Double
         Dim tmQty As Double = 0
         Dim taQty As Double = 0
         Dim tsQty As Double = 0
@@ -266,6 +267,7 @@ Partial Public Class MixReport2
                 Qnty = rsMain.Fields("tqty1").Value
                 If Qnty <> 0 Then rate = amnt / Qnty
             End If
+            LastRowAmt = Math.Abs(amnt)
             If ReportFilters(9) = "Y" Then
                 If amnt < 0 Then
                     mylist(y) = Val2(amnt * -1, 2)
@@ -376,11 +378,13 @@ Partial Public Class MixReport2
                     If rate1 < 0 Then
                         mylist(y) = Val2(rate1 * -1, 2)
                         If Len(Trim(Throw_Total_Footer(y))) = 0 Then Throw_Total_Footer(y) = 0
-                        Throw_Total_Footer(y) = Val2(CDbl(Throw_Total_Footer(y)) + (rate1 * -1), 2)
+                        Throw_Total_Footer(y) = Val2(CDbl(Throw_Total_Footer(y)) + (rate1 * -1) - LastRowAmt, 2)
+                        LastRowAmt = rate1 * -1
                     Else
                         mylist(y) = Val2(rate1, 2)
                         If Len(Trim(Throw_Total_Footer(y))) = 0 Then Throw_Total_Footer(y) = 0
-                        Throw_Total_Footer(y) = Val2(CDbl(Throw_Total_Footer(y)) + (rate1), 2)
+                        Throw_Total_Footer(y) = Val2(CDbl(Throw_Total_Footer(y)) + (rate1) - LastRowAmt, 2)
+                        LastRowAmt = rate1
                     End If
 
                     y = y + 1
