@@ -214,10 +214,11 @@ Public Class PartM2Tests
 
         For Each Proc As String In {"loadSalesOrderdet", "loadSalesOrderParadet1", "loadSalesOrderParadet"}
             Dim Name As String = If(Proc = "loadSalesOrderParadet1", "Shirt", "Ram Traders")
-            L = Run(Proc, 0, "Ram Traders", 1, "Shirt", 2, "Main Store", 3, "", 4, Co.Code("SO/1"), 5, F, 6, T, 7, "Name", 8, "All", 9, "Y", 10, "3", 15, "1")
+            ' Filter 10 is the rec type of loadSalesOrderdet, but the first parameter of loadSalesOrderParadet (SO/1's line has none).
+            L = Run(Proc, 0, "Ram Traders", 1, "Shirt", 2, "Main Store", 3, "", 4, Co.Code("SO/1"), 5, F, 6, T, 7, "Name", 8, "All", 9, "Y", 10, If(Proc = "loadSalesOrderParadet", "", "3"), 15, "1")
             Assert.Equal({"20-06-2024|SO/1|" & Name & "|SO/1/|20.00|||0.00|||0.00|||9,000.00|",
                           "18-06-2024|SO/1|" & Name & "|DN/1/||2.00|18.00||0.00|0.00||0.00|0.00|8,100.00|"}, Rows(L))
-            Assert.Equal("||||20.00|2.00||0.00|0.00||0.00|0.00||17,100.00|", Totals(L))
+            Assert.Equal("||||20.00|2.00||0.00|0.00||0.00|0.00||8,100.00|", Totals(L))
         Next
 
         ' An order reference nothing holds: the list keeps its columns and no rows.
