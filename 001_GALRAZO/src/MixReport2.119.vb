@@ -78,7 +78,7 @@ Partial Public Class MixReport2
             Qstring = Qstring & "left Join Master1 AS p ON p.Code = vr.PartyCode ) "
             Qstring = Qstring & "	Left Join Master1 AS i ON i.Code = vr.ItemCode  ) Left Join VchItemRef AS a ON a.VchCode = vr.VchCode and a.ItemSrNo = vr.ItemSrNo And a.AdjRecType = 66 And a.Method = 2  And vr.Method = 1) "
             Qstring = Qstring & "Left Join VchItemRef AS c ON c.RefCode = a.RefCode And c.Method = 1 "
-            Qstring = Qstring & "Left Join VchItemRef AS ExistsRef ON ExistsRef.RefCode = vr.RefCode And ExistsRef.Method = 2 "
+            Qstring = Qstring & "Left Join (Select Distinct RefCode From VchItemRef Where Method = 2) AS ExistsRef ON ExistsRef.RefCode = vr.RefCode "
             ' BETWEEN includes both the from date and the to date.
             Qstring = Qstring & "WHERE vr.AdjRecType = 67 and vr.Dated between  " & funcStringForDBDateSR(CDate(ReportFilters(6)), 0, False) & " and " & funcStringForDBDateSR(CDate(ReportFilters(7)), 0, False)
             ' ONE matches a single party code and GROUP matches the parties whose parent group is
