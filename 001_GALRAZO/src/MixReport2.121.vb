@@ -164,7 +164,7 @@ Partial Public Class MixReport2
                 colIndex = colIndex + 1
 
                 If IsDBNull(rsTmp.Fields("MainQty").Value) = False Then
-                    itm(colIndex) = rsTmp.Fields("Unit_name").Value
+                    itm(colIndex) = If(IsDBNull(rsTmp.Fields("Unit_name").Value), "", rsTmp.Fields("Unit_name").Value)
                     colIndex = colIndex + 1
 
                     ' Positive quantities go to Ref. Qty (column 6). Negative quantities go to
