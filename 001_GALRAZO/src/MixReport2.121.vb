@@ -113,6 +113,7 @@ Partial Public Class MixReport2
                 ' starts at 1, so the last row reaches 100.
                 PrgressBar.Value = (cnt / rsTmp.RecordCount) * 100
                 cnt = cnt + 1
+                Application.DoEvents()
                 ' itm is reused for every row. Clearing it stops the previous row's values showing
                 ' in columns this row leaves blank, such as when MainQty is null.
                 itm(0) = ""
