@@ -122,30 +122,30 @@ Partial Public Class MixReport2
             tstr = "select dated,refcode,jobid,duedate,itemcode,method,partycode,vchcode,vchno,para1,para2,para3,para4,para5,vchtype,processcode,seriescode as series,(select name from master1 as m where m.code=trackfinishgoods.itemcode)as Iname,"
             tstr = tstr & "(select name from master1 as m where m.code=trackfinishgoods.partycode)as pname,"
             If ReportFilters(6) = "All" Then
-                ' In the issue half, mqty1 sums v1 over every method=1 row of the item in the
-                ' range with the same five parameters, not only this voucher, so each issue row
-                ' shows that same total. The tl and p columns are zero placeholders. UNION ALL
+                ' In the issue half, mqty1 sums v1 over the method=1 rows of the item and this
+                ' voucher in the range with the same five parameters, so each issue row shows its
+                ' own quantity. The tl and p columns are zero placeholders. UNION ALL
                 ' pairs columns by position, so both halves must list the same columns in the same
                 ' order.
-                tstr = tstr & " (select sum(v1) from trackfinishgoods as ip where  ip.rectype = " & RecTypeNo & "  and ip.itemcode=trackfinishgoods.itemcode  and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=1 " & Filter1 & ") as mqty1,0 as tlmqty1,0 as pmqty1,"
+                tstr = tstr & " (select sum(v1) from trackfinishgoods as ip where  ip.rectype = " & RecTypeNo & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=1 " & Filter1 & ") as mqty1,0 as tlmqty1,0 as pmqty1,"
                 ' The item's master record (mastertype 6) holds the main, alternate and sub unit
                 ' codes in v1, v4 and v8. Each code's name is read back from master1.
                 tstr = tstr & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as munit, "
-                tstr = tstr & " (select sum(v2) from trackfinishgoods as ip where  ip.rectype = " & RecTypeNo & "  and ip.itemcode=trackfinishgoods.itemcode  and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=1 " & Filter1 & ") as aqty1,0 as tlaqty1,0 as paqty1,"
+                tstr = tstr & " (select sum(v2) from trackfinishgoods as ip where  ip.rectype = " & RecTypeNo & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=1 " & Filter1 & ") as aqty1,0 as tlaqty1,0 as paqty1,"
                 tstr = tstr & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as aunit, "
-                tstr = tstr & " (select sum(v3) from trackfinishgoods as ip where  ip.rectype = " & RecTypeNo & "  and ip.itemcode=trackfinishgoods.itemcode  and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=1 " & Filter1 & ") as sqty1,0 as tlsqty1,0 as psqty1,"
+                tstr = tstr & " (select sum(v3) from trackfinishgoods as ip where  ip.rectype = " & RecTypeNo & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=1 " & Filter1 & ") as sqty1,0 as tlsqty1,0 as psqty1,"
                 tstr = tstr & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as sunit, "
             ElseIf ReportFilters(6) = "Main" Then
-                tstr = tstr & " (select sum(v1) from trackfinishgoods as ip where  ip.rectype = " & RecTypeNo & "  and ip.itemcode=trackfinishgoods.itemcode  and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=1 " & Filter1 & ") as qty1,0 as tlqty1,0 as pqty1,"
+                tstr = tstr & " (select sum(v1) from trackfinishgoods as ip where  ip.rectype = " & RecTypeNo & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=1 " & Filter1 & ") as qty1,0 as tlqty1,0 as pqty1,"
                 tstr = tstr & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Alternate" Then
-                tstr = tstr & " (select sum(v2) from trackfinishgoods as ip where  ip.rectype = " & RecTypeNo & "  and ip.itemcode=trackfinishgoods.itemcode  and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=1 " & Filter1 & ") as qty1,0 as tlqty1,0 as pqty1,"
+                tstr = tstr & " (select sum(v2) from trackfinishgoods as ip where  ip.rectype = " & RecTypeNo & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=1 " & Filter1 & ") as qty1,0 as tlqty1,0 as pqty1,"
                 tstr = tstr & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Sub" Then
-                tstr = tstr & " (select sum(v3) from trackfinishgoods as ip where  ip.rectype = " & RecTypeNo & "  and ip.itemcode=trackfinishgoods.itemcode  and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=1 " & Filter1 & ") as qty1,0 as tlqty1,0 as pqty1,"
+                tstr = tstr & " (select sum(v3) from trackfinishgoods as ip where  ip.rectype = " & RecTypeNo & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=1 " & Filter1 & ") as qty1,0 as tlqty1,0 as pqty1,"
                 tstr = tstr & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
             End If
-            tstr = tstr & " (select sum(v11) from trackfinishgoods as ip where  ip.rectype = " & RecTypeNo & "  and ip.itemcode=trackfinishgoods.itemcode  and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=1 " & Filter1 & ") as amt,0 as tlamt"
+            tstr = tstr & " (select sum(v11) from trackfinishgoods as ip where  ip.rectype = " & RecTypeNo & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0     and ip.refcode=" & RefCodeNo & "  and ip.method=1 " & Filter1 & ") as amt,0 as tlamt"
             If ReportFilters(5) = "Due" Then
                 tstr = tstr & "  from trackfinishgoods where  method=1 and rectype = " & RecTypeNo & "  and vchtype in(" & VchStr & ")  and duedate>=" & Convert2YMD(CDate(ReportFilters(3)), 0, False) & "  and duedate<=" & Convert2YMD(CDate(ReportFilters(4)), 0, False) & ""
             Else
