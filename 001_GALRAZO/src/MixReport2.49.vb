@@ -256,45 +256,46 @@ Partial Public Class MixReport2
                 ' voucher only, negated by *-1. The loop shows it as a positive figure in the Adj.
                 ' column.
                 Cmd = Cmd + " (select sum(mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=2 " & Vdue_con & ") as mqty1,"
-                ' This sum has no itemcode or vchcode condition. It covers every method-1 row with
-                ' this rectype and refcode inside the date window and with the outer row's five
-                ' parameters. The loop uses it as the opening order quantity.
-                Cmd = Cmd + " (select sum(mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1 " & Vdue_con & ") as tlmqty1,"
+                ' This sum is limited to the row's item and party, with no vchcode condition. It
+                ' covers every method-1 row with this rectype and refcode inside the date window
+                ' and with the outer row's five parameters. The loop uses it as the opening order
+                ' quantity.
+                Cmd = Cmd + " (select sum(mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " and ip.itemcode=vchitemref.itemcode and ip.partycode=vchitemref.partycode  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1 " & Vdue_con & ") as tlmqty1,"
                 Cmd = Cmd + " (select sum(mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & ") as pmqty1,"
                 Cmd = Cmd & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
 
                 Cmd = Cmd + " (select sum(altqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=2 " & Vdue_con & ") as aqty1,"
-                Cmd = Cmd + " (select sum(altqty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1 " & Vdue_con & ") as tlaqty1,"
+                Cmd = Cmd + " (select sum(altqty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " and ip.itemcode=vchitemref.itemcode and ip.partycode=vchitemref.partycode  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1 " & Vdue_con & ") as tlaqty1,"
                 Cmd = Cmd + " (select sum(altqty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & ") as paqty1,"
                 Cmd = Cmd & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
 
                 Cmd = Cmd + " (select sum(subqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=2 " & Vdue_con & ") as sqty1,"
-                Cmd = Cmd + " (select sum(subqty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1 " & Vdue_con & ") as tlsqty1,"
+                Cmd = Cmd + " (select sum(subqty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " and ip.itemcode=vchitemref.itemcode and ip.partycode=vchitemref.partycode  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1 " & Vdue_con & ") as tlsqty1,"
                 Cmd = Cmd + " (select sum(subqty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & ") as psqty1,"
                 Cmd = Cmd & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
 
             ElseIf ReportFilters.Item(6) = "Main" Then
                 Cmd = Cmd + " (select sum(mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=2 " & Vdue_con & ") as qty1,"
-                Cmd = Cmd + " (select sum(mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1 " & Vdue_con & ") as tlqty1,"
+                Cmd = Cmd + " (select sum(mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " and ip.itemcode=vchitemref.itemcode and ip.partycode=vchitemref.partycode  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1 " & Vdue_con & ") as tlqty1,"
                 Cmd = Cmd + " (select sum(mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & ") as pqty1,"
                 Cmd = Cmd & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
 
             ElseIf ReportFilters.Item(6) = "Alternate" Then
                 Cmd = Cmd + " (select sum(altqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=2 " & Vdue_con & ") as qty1,"
-                Cmd = Cmd + " (select sum(altqty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1 " & Vdue_con & ") as tlqty1,"
+                Cmd = Cmd + " (select sum(altqty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " and ip.itemcode=vchitemref.itemcode and ip.partycode=vchitemref.partycode  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1 " & Vdue_con & ") as tlqty1,"
                 Cmd = Cmd + " (select sum(altqty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & ") as pqty1,"
                 Cmd = Cmd & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
             ElseIf ReportFilters.Item(6) = "Sub" Then
                 Cmd = Cmd + " (select sum(subqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=2 " & Vdue_con & ") as qty1,"
-                Cmd = Cmd + " (select sum(subqty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1 " & Vdue_con & ") as tlqty1,"
+                Cmd = Cmd + " (select sum(subqty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " and ip.itemcode=vchitemref.itemcode and ip.partycode=vchitemref.partycode  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1 " & Vdue_con & ") as tlqty1,"
                 Cmd = Cmd + " (select sum(subqty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & ") as pqty1,"
                 Cmd = Cmd & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
             End If
             Cmd = Cmd + " (select sum(MarkupPrice)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=2 " & Vdue_con & ") as amt,"
-            Cmd = Cmd + " (select sum(MarkupPrice) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1 " & Vdue_con & ") as tlamt"
+            Cmd = Cmd + " (select sum(MarkupPrice) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " and ip.itemcode=vchitemref.itemcode and ip.partycode=vchitemref.partycode  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1 " & Vdue_con & ") as tlamt"
             If ReportFilters.Item(5) = "Due" Then
                 Cmd = Cmd & "  from vchitemref where method=2 and rectype = " & ReportFilters.Item(9) & "  and duedate>=" & DateConvFunction(CDate(ReportFilters.Item(3)), 0, False) & "  and duedate<=" & DateConvFunction(CDate(ReportFilters.Item(4)), 0, False) & ""
             Else
@@ -717,8 +718,7 @@ Partial Public Class MixReport2
                             AdjustmentAmt21 = AdjustmentAmt22
                         End If
                         If AdjustmentAmt21 < 0 Then
-                            AdjustmentAmt21 = AdjustmentAmt21 * -1
-                            arr(I) = FRound(AdjustmentAmt21, 2)
+                            arr(I) = FRound(AdjustmentAmt21 * -1, 2)
                             I = I + 1
                         Else
                             arr(I) = FRound(AdjustmentAmt21, 2)
@@ -761,8 +761,7 @@ Partial Public Class MixReport2
                             AdjustmentAmt3 = FinalValue3
                         End If
                         If AdjustmentAmt3 < 0 Then
-                            AdjustmentAmt3 = AdjustmentAmt3 * -1
-                            arr(I) = FRound(AdjustmentAmt3, 2)
+                            arr(I) = FRound(AdjustmentAmt3 * -1, 2)
                             I = I + 1
 
                         Else
@@ -821,9 +820,10 @@ Partial Public Class MixReport2
                             PendingTemp = PendingQty + rs.Fields("qty1").Value
                             PendingQty = PendingTemp
                         End If
+                        ' Only the display is made positive. PendingQty keeps its sign for the
+                        ' next row and for the amount.
                         If PendingQty < 0 Then
-                            PendingQty = PendingQty * -1
-                            arr(I) = FRound(PendingQty, 2)
+                            arr(I) = FRound(PendingQty * -1, 2)
                             I = I + 1
 
                         Else
@@ -834,7 +834,7 @@ Partial Public Class MixReport2
                             arr(I) = FRound(OrderAmount / rs.Fields("tlqty1").Value, 2)
                             I = I + 1
 
-                            ' The amount is the order unit price times the displayed pending
+                            ' The amount is the order unit price times the running pending
                             ' quantity. For example, OrderAmount 1200 over tlqty1 40 gives 30, and
                             ' with 25 pending the amount is 750.
                             arr(I) = FRound((OrderAmount / rs.Fields("tlqty1").Value) * PendingQty, 2)
