@@ -185,35 +185,35 @@ Partial Public Class MixReport2
             sqlStr += "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
             If ReportFilters(6) = "All" Then
                 sqlStr += " (select sum(mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.vchcode=vchitemref.vchcode " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=2 " & JoinStr & ") as mqty1,"
-                sqlStr += " (select sum(mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1 " & JoinStr & ") as tlmqty1,"
+                sqlStr += " (select sum(mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.itemcode=vchitemref.itemcode and ip.partycode=vchitemref.partycode " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1 " & JoinStr & ") as tlmqty1,"
                 sqlStr += " (select sum(mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.vchcode=vchitemref.vchcode " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & ") as pmqty1,"
                 sqlStr += "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
                 sqlStr += " (select sum(altqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.vchcode=vchitemref.vchcode " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=2 " & JoinStr & ") as aqty1,"
-                sqlStr += " (select sum(altqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1 " & JoinStr & ") as tlaqty1,"
+                sqlStr += " (select sum(altqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.itemcode=vchitemref.itemcode and ip.partycode=vchitemref.partycode " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1 " & JoinStr & ") as tlaqty1,"
                 sqlStr += " (select sum(altqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.vchcode=vchitemref.vchcode " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & ") as paqty1,"
                 sqlStr += "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
                 sqlStr += " (select sum(subqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.vchcode=vchitemref.vchcode " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=2 " & JoinStr & ") as sqty1,"
-                sqlStr += " (select sum(subqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1 " & JoinStr & ") as tlsqty1,"
+                sqlStr += " (select sum(subqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.itemcode=vchitemref.itemcode and ip.partycode=vchitemref.partycode " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1 " & JoinStr & ") as tlsqty1,"
                 sqlStr += " (select sum(subqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.vchcode=vchitemref.vchcode " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & ") as psqty1,"
                 sqlStr += "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
             ElseIf ReportFilters(6) = "Main" Then
                 sqlStr += " (select sum(mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.vchcode=vchitemref.vchcode " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=2 " & JoinStr & ") as qty1,"
-                sqlStr += " (select sum(mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1 " & JoinStr & ") as tlqty1,"
+                sqlStr += " (select sum(mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.itemcode=vchitemref.itemcode and ip.partycode=vchitemref.partycode " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1 " & JoinStr & ") as tlqty1,"
                 sqlStr += " (select sum(mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.vchcode=vchitemref.vchcode " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & ") as pqty1,"
                 sqlStr += "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Alternate" Then
                 sqlStr += " (select sum(altqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.vchcode=vchitemref.vchcode " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=2 " & JoinStr & ") as qty1,"
-                sqlStr += " (select sum(altqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1 " & JoinStr & ") as tlqty1,"
+                sqlStr += " (select sum(altqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.itemcode=vchitemref.itemcode and ip.partycode=vchitemref.partycode " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1 " & JoinStr & ") as tlqty1,"
                 sqlStr += " (select sum(altqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.vchcode=vchitemref.vchcode " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & ") as pqty1,"
                 sqlStr += "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Sub" Then
                 sqlStr += " (select sum(subqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.vchcode=vchitemref.vchcode " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=2 " & JoinStr & ") as qty1,"
-                sqlStr += " (select sum(subqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1 " & JoinStr & ") as tlqty1,"
+                sqlStr += " (select sum(subqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.itemcode=vchitemref.itemcode and ip.partycode=vchitemref.partycode " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1 " & JoinStr & ") as tlqty1,"
                 sqlStr += " (select sum(subqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.vchcode=vchitemref.vchcode " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & ") as pqty1,"
                 sqlStr += "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             End If
             sqlStr += " (select sum(MarkupPrice)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.vchcode=vchitemref.vchcode " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=2 " & JoinStr & ") as amt,"
-            sqlStr += " (select sum(MarkupPrice) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1 " & JoinStr & ") as tlamt"
+            sqlStr += " (select sum(MarkupPrice) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.itemcode=vchitemref.itemcode and ip.partycode=vchitemref.partycode " & " and ip.vchtype<>0  " & "   and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1 " & JoinStr & ") as tlamt"
             If ReportFilters(5) = "Due" Then
                 sqlStr += "  from vchitemref where method=2 and rectype = " & ReportFilters(9) & " " & " and duedate>=" & FormatDateTime(CDate(ReportFilters(3)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & " " & " and duedate<=" & FormatDateTime(CDate(ReportFilters(4)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & ""
             Else
@@ -439,7 +439,7 @@ Partial Public Class MixReport2
                         If IsDBNull(rsTmpReg.Fields("tlaqty1").Value) Then TmpTotalAltQty = 0 Else TmpTotalAltQty = rsTmpReg.Fields("tlaqty1").Value
                         rsTmpReg.Fields("aqty1").Value = rsTmpReg.Fields("aqty1").Value * -1
                         If TmpAltQty1 = 0 Then TmpLastAltPrice = TmpTotalAltQty + rsTmpReg.Fields("aqty1").Value : TmpAltQty1 = 1 Else TmpTotalAltPrice = TmpLastAltPrice + rsTmpReg.Fields("aqty1").Value : TmpLastAltPrice = TmpTotalAltPrice
-                        If TmpLastAltPrice < 0 Then TmpLastAltPrice = TmpLastAltPrice * -1 : VchItemRefRecord(cntColumn) = FormatNumber(TmpLastAltPrice, 2) : cntColumn = cntColumn + 1 Else VchItemRefRecord(cntColumn) = FormatNumber(TmpLastAltPrice, 2) : cntColumn = cntColumn + 1
+                        If TmpLastAltPrice < 0 Then VchItemRefRecord(cntColumn) = FormatNumber(TmpLastAltPrice * -1, 2) : cntColumn = cntColumn + 1 Else VchItemRefRecord(cntColumn) = FormatNumber(TmpLastAltPrice, 2) : cntColumn = cntColumn + 1
                         If ReportFilters(7) = "Y" Then VchItemRefRecord(cntColumn) = FormatNumber(TmpTotalAmt / rsTmpReg.Fields("tlaqty1").Value, 2) : cntColumn = cntColumn + 1
                         If Not IsDBNull(rsTmpReg.Fields("sunit").Value) Then VchItemRefRecord(cntColumn) = rsTmpReg.Fields("sunit").Value
                         cntColumn = cntColumn + 1
@@ -456,7 +456,7 @@ Partial Public Class MixReport2
                         If IsDBNull(rsTmpReg.Fields("tlsqty1").Value) Then TmpTotalSubQty = 0 Else TmpTotalSubQty = rsTmpReg.Fields("tlsqty1").Value
                         rsTmpReg.Fields("sqty1").Value = rsTmpReg.Fields("sqty1").Value * -1
                         If TmpSubQty1 = 0 Then TmpLastSubPrice = TmpTotalSubQty + rsTmpReg.Fields("sqty1").Value : TmpSubQty1 = 1 Else TmpTotalSubPrice = TmpLastSubPrice + rsTmpReg.Fields("sqty1").Value : TmpLastSubPrice = TmpTotalSubPrice
-                        If TmpLastSubPrice < 0 Then TmpLastSubPrice = TmpLastSubPrice * -1 : VchItemRefRecord(cntColumn) = FormatNumber(TmpLastSubPrice, 2) : cntColumn = cntColumn + 1 Else VchItemRefRecord(cntColumn) = FormatNumber(TmpLastSubPrice, 2) : cntColumn = cntColumn + 1
+                        If TmpLastSubPrice < 0 Then VchItemRefRecord(cntColumn) = FormatNumber(TmpLastSubPrice * -1, 2) : cntColumn = cntColumn + 1 Else VchItemRefRecord(cntColumn) = FormatNumber(TmpLastSubPrice, 2) : cntColumn = cntColumn + 1
                         If ReportFilters(7) = "Y" Then VchItemRefRecord(cntColumn) = FormatNumber(TmpTotalAmt / rsTmpReg.Fields("tlsqty1").Value, 2) : cntColumn = cntColumn + 1
                         VchItemRefRecord(cntColumn) = FormatNumber((TmpTotalAmt / rsTmpReg.Fields("tlmqty1").Value) * TmpLastMainPrice, 2) : If Len(Trim(Throw_Total_Footer(cntColumn))) = 0 Then Throw_Total_Footer(cntColumn) = 0
                         Throw_Total_Footer(cntColumn) = FormatNumber(CDbl(Throw_Total_Footer(cntColumn)) + CDbl((TmpTotalAmt / rsTmpReg.Fields("tlmqty1").Value) * TmpLastMainPrice), 2)
@@ -477,7 +477,7 @@ Partial Public Class MixReport2
                         If IsDBNull(rsTmpReg.Fields("tlqty1").Value) Then TmpTotalQty = 0 Else TmpTotalQty = rsTmpReg.Fields("tlqty1").Value
                         rsTmpReg.Fields("qty1").Value = rsTmpReg.Fields("qty1").Value * -1
                         If TmpQty1 = 0 Then TmpLastPrice = TmpTotalQty + rsTmpReg.Fields("qty1").Value : TmpQty1 = 1 Else TmpTotalPrice = TmpLastPrice + rsTmpReg.Fields("qty1").Value : TmpLastPrice = TmpTotalPrice
-                        If TmpLastPrice < 0 Then TmpLastPrice = TmpLastPrice * -1 : VchItemRefRecord(cntColumn) = FormatNumber(TmpLastPrice, 2) : cntColumn = cntColumn + 1 Else VchItemRefRecord(cntColumn) = FormatNumber(TmpLastPrice, 2) : cntColumn = cntColumn + 1
+                        If TmpLastPrice < 0 Then VchItemRefRecord(cntColumn) = FormatNumber(TmpLastPrice * -1, 2) : cntColumn = cntColumn + 1 Else VchItemRefRecord(cntColumn) = FormatNumber(TmpLastPrice, 2) : cntColumn = cntColumn + 1
                         If ReportFilters(7) = "Y" Then VchItemRefRecord(cntColumn) = FormatNumber(TmpTotalAmt / rsTmpReg.Fields("tlqty1").Value, 2) : cntColumn = cntColumn + 1
                         If ReportFilters(7) = "Y" Then
                             VchItemRefRecord(cntColumn) = FormatNumber((TmpTotalAmt / rsTmpReg.Fields("tlqty1").Value) * TmpLastPrice, 2) : If Len(Trim(Throw_Total_Footer(cntColumn))) = 0 Then Throw_Total_Footer(cntColumn) = 0
