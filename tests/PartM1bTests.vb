@@ -268,3 +268,38 @@ Public Class PendingReportsShowEachOrderAndLoadWithoutIt
                      Assert.Single(Run("loadPendingJobWorkOutItemwisedet", "20-06-2024", 0, "Ram Traders", 1, "JW-1", 2, "Shirt", 8, "1", 9, "3")))
     End Sub
 End Class
+
+''' <summary>
+''' Pending job charges challans with parameters (MixReport2.49) and for sale (MixReport2.50): 6
+''' Trouser at 800 ordered on JC-5 and 10 Shirt of another party on JC-6 under the same refcode;
+''' adjustments of 8 and then 1 leave 2 and then 3 over, still priced at 800.
+''' </summary>
+Public Class PendingJobChargesChallansKeepTheirOwnOrderAndSign
+    Implements IClassFixture(Of PartM1bCompany)
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartM1bCompany)
+        Co = Fixture.Co
+    End Sub
+
+    <Fact>
+    Public Sub PendingRunsFromTheItemsOrderAndKeepsItsSign()
+        Dim Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        Try
+            For Each P As Object() In {New Object() {"loadPendingJobChargesChallansParadet", 15, "PR/1"}, New Object() {"loadPendingJobChargesChallansSaleParadet", 16, "SR/1"}}
+                For Each T As Object() In {New Object() {1, P(2), "Shyam and Sons", "Trouser", #6/17/2024#, "JC-5", 6, 4800}, New Object() {1, P(2), "Ram Traders", "Shirt", #6/17/2024#, "JC-6", 10, 3000},
+                                           New Object() {2, "P/2", "Shyam and Sons", "Trouser", #6/24/2024#, "JC-5", -8, -6400}, New Object() {2, "S/2", "Shyam and Sons", "Trouser", #6/25/2024#, "JC-5", -1, -800}}
+                    AccountingVoucherUDT.RunParamQuery("INSERT INTO VchItemRef (RefCode, RecType, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, MCCode, ItemSrNo, SrNo, Dated, DueDate, RefNo, MainQty, AltQty, SubQty, Amount, MarkupPrice, Para1, Para2, Para3, Para4, Para5, PostApprovalStatus) VALUES (?, 3, ?, ?, ?, 9, ?, ?, ?, 1, 1, ?, #6/27/2024#, ?, ?, 0, 0, ?, ?, '', '', '', '', '', 1)",
+                        New Object() {P(1), T(0), Co.Code(T(1)), T(1), Co.Code(T(2)), Co.Code(T(3)), Co.Code("Main Store"), T(4), T(5), T(6), T(7), T(7)})
+                Next
+                Dim L = New ReportRunner("", 40).Run("MixReport2", P(0), 0, "Shyam and Sons", 1, "JC-5", 2, "Trouser", 3, "01-06-2024", 4, "30-06-2024", 5, "Dated", 6, "Main", 7, "Y", 8, CStr(P(1)), 9, "3")
+                Assert.Equal({"JC-5|24-06-2024|27-06-2024|P/2||Shyam and Sons|Pcs||8.00|2.00|800.00|-1,600.00",
+                              "JC-5|25-06-2024|27-06-2024|S/2||Shyam and Sons|Pcs||1.00|3.00|800.00|-2,400.00"}, Rows(L).Skip(1).ToArray())
+            Next
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Culture
+        End Try
+    End Sub
+End Class
