@@ -674,8 +674,7 @@ Partial Public Class MixReport2
                         inqty2 = cumqty2
                     End If
                     If inqty2 < 0 Then
-                        inqty2 = inqty2 * (-1)
-                        tmpsize(count) = FormatNumber(inqty2, 2)
+                        tmpsize(count) = FormatNumber(inqty2 * -1, 2)
                         count = count + 1
                     Else
                         tmpsize(count) = FormatNumber(inqty2, 2)
@@ -714,11 +713,9 @@ Partial Public Class MixReport2
                         inqty3 = cumqty3
                     End If
                     If inqty3 < 0 Then
-                        ' The stored balance itself is made positive, so the next outward row
-                        ' continues from the absolute value. A balance of -10 becomes 10, and a
-                        ' flipped quantity of -5 then gives 5.
-                        inqty3 = inqty3 * (-1)
-                        tmpsize(count) = FormatNumber(inqty3, 2)
+                        ' Only the displayed value is made positive. inqty3 keeps its sign for
+                        ' the next outward row.
+                        tmpsize(count) = FormatNumber(inqty3 * -1, 2)
                         count = count + 1
                     Else
                         tmpsize(count) = FormatNumber(inqty3, 2)
@@ -767,11 +764,9 @@ Partial Public Class MixReport2
                         inqty1 = cumqty1
                     End If
                     If inqty1 < 0 Then
-                        ' The stored balance itself is made positive, so the next outward row
-                        ' continues from the absolute value. A balance of -10 becomes 10, and a
-                        ' flipped quantity of -5 then gives 5.
-                        inqty1 = inqty1 * (-1)
-                        tmpsize(count) = FormatNumber(inqty1, 2)
+                        ' Only the displayed value is made positive. inqty1 keeps its sign for
+                        ' the next outward row and the amount.
+                        tmpsize(count) = FormatNumber(inqty1 * -1, 2)
                         count = count + 1
                     Else
                         tmpsize(count) = FormatNumber(inqty1, 2)
