@@ -513,8 +513,7 @@ Partial Public Class MixReport2
                         End If
 
                         If TotalAqty1 < 0 Then
-                            TotalAqty1 = TotalAqty1 * -1
-                            Vfields(vidx) = funcGetRateDecimal(TotalAqty1, 2)
+                            Vfields(vidx) = funcGetRateDecimal(TotalAqty1 * -1, 2)
                             vidx = vidx + 1
                         Else
                             Vfields(vidx) = funcGetRateDecimal(TotalAqty1, 2)
@@ -561,8 +560,7 @@ Partial Public Class MixReport2
                             TotalSqty1 = TempSqty
                         End If
                         If TotalSqty1 < 0 Then
-                            TotalSqty1 = TotalSqty1 * -1
-                            Vfields(vidx) = funcGetRateDecimal(TotalSqty1, 2)
+                            Vfields(vidx) = funcGetRateDecimal(TotalSqty1 * -1, 2)
                             vidx = vidx + 1
                         Else
                             Vfields(vidx) = funcGetRateDecimal(TotalSqty1, 2)
@@ -616,8 +614,7 @@ Partial Public Class MixReport2
                             TotalQty = TempQty
                         End If
                         If TotalQty < 0 Then
-                            TotalQty = TotalQty * -1
-                            Vfields(vidx) = funcGetRateDecimal(TotalQty, 2)
+                            Vfields(vidx) = funcGetRateDecimal(TotalQty * -1, 2)
 
                             vidx = vidx + 1
                         Else
