@@ -583,13 +583,10 @@ Partial Public Class MixReport2
                             LNAmountForLooping = LNPriceForLooping + rsEntry!aqty1
                             LNPriceForLooping = LNAmountForLooping
                         End If
-                        ' Unlike the main-unit block, the running value itself is replaced by
-                        ' its absolute value here, so the next row continues from the positive
-                        ' figure. Example: a running -10 followed by a row adding -5 gives 5
-                        ' here. The main-unit block keeps -15 and shows 15.
+                        ' As in the main-unit block, only the shown figure is made positive, and
+                        ' the running value keeps its sign for the next row.
                         If LNPriceForLooping < 0 Then
-                            LNPriceForLooping = LNPriceForLooping * -1
-                            columnsArray(currentcolumn) = ConvToString((LNPriceForLooping), 2)
+                            columnsArray(currentcolumn) = ConvToString((LNPriceForLooping * -1), 2)
                             currentcolumn = currentcolumn + 1
                         Else
                             columnsArray(currentcolumn) = ConvToString((LNPriceForLooping), 2)
@@ -634,8 +631,7 @@ Partial Public Class MixReport2
                             SNPriceForLooping = SNAmountForLooping
                         End If
                         If SNPriceForLooping < 0 Then
-                            SNPriceForLooping = SNPriceForLooping * -1
-                            columnsArray(currentcolumn) = ConvToString(SNPriceForLooping, 2)
+                            columnsArray(currentcolumn) = ConvToString(SNPriceForLooping * -1, 2)
                             currentcolumn = currentcolumn + 1
                         Else
                             columnsArray(currentcolumn) = ConvToString(SNPriceForLooping, 2)
@@ -690,11 +686,10 @@ Partial Public Class MixReport2
                             NAmount = NPrice + rsEntry!qty1
                             NPrice = NAmount
                         End If
-                        ' Here NPrice itself is made positive before it is shown and used for
-                        ' the amount, so later rows continue from the absolute value.
+                        ' Only the shown figure is made positive. NPrice keeps its sign for the
+                        ' next row and the amount.
                         If NPrice < 0 Then
-                            NPrice = NPrice * -1
-                            columnsArray(currentcolumn) = ConvToString(NPrice, 2)
+                            columnsArray(currentcolumn) = ConvToString(NPrice * -1, 2)
                             currentcolumn = currentcolumn + 1
                         Else
                             columnsArray(currentcolumn) = ConvToString(NPrice, 2)
