@@ -339,7 +339,6 @@ Partial Public Class MixReport2
                             Opaqty1 = ClosingAqty
                         End If
                         If Opaqty1 < 0 Then
-                            Opaqty1 = Opaqty1 * -1
                             ArrStrData(COLi) = RoundOff(Opaqty1 * -1, 2)
                             COLi = COLi + 1
                         Else
@@ -372,8 +371,7 @@ Partial Public Class MixReport2
                             Opsqty1 = ClosingSqty
                         End If
                         If Opsqty1 < 0 Then
-                            Opsqty1 = Opsqty1 * -1
-                            ArrStrData(COLi) = RoundOff(Opsqty1, 2)
+                            ArrStrData(COLi) = RoundOff(Opsqty1 * -1, 2)
                             COLi = COLi + 1
                         Else
                             ArrStrData(COLi) = RoundOff(Opsqty1, 2)
@@ -407,8 +405,7 @@ Partial Public Class MixReport2
                             Opqty1 = ClosingQty
                         End If
                         If Opqty1 < 0 Then
-                            Opqty1 = Opqty1 * -1
-                            ArrStrData(COLi) = RoundOff(Opqty1, 2)
+                            ArrStrData(COLi) = RoundOff(Opqty1 * -1, 2)
                             COLi = COLi + 1
                         Else
                             ArrStrData(COLi) = RoundOff(Opqty1, 2)
