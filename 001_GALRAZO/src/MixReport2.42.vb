@@ -502,11 +502,10 @@ Partial Public Class MixReport2
                             Aqty1balClose = Aqty1balsum + Dispatchrs.Fields("aqty1").Value
                             Aqty1balsum = Aqty1balClose
                         End If
-                        ' Here the running sum itself is turned positive, not just the text. The
-                        ' next adjustment row therefore starts from the absolute value.
+                        ' As for the main unit, only the text is made positive. Aqty1balsum keeps
+                        ' its sign for the next adjustment row.
                         If Aqty1balsum < 0 Then
-                            Aqty1balsum = Aqty1balsum * -1
-                            arr_str(col_index) = FormatAmount(Aqty1balsum, 2)
+                            arr_str(col_index) = FormatAmount((Aqty1balsum * -1), 2)
                             col_index = col_index + 1
                         Else
                             arr_str(col_index) = FormatAmount(Aqty1balsum, 2)
@@ -543,11 +542,9 @@ Partial Public Class MixReport2
                             Sqty1balClose = Sqty1balsum + Dispatchrs.Fields("sqty1").Value
                             Sqty1balsum = Sqty1balClose
                         End If
-                        ' As in the alternate block, the stored sub balance is made positive
-                        ' before the next row adds to it.
+                        ' As in the alternate block, only the shown sub balance is made positive.
                         If Sqty1balsum < 0 Then
-                            Sqty1balsum = Sqty1balsum * -1
-                            arr_str(col_index) = FormatAmount(Sqty1balsum, 2)
+                            arr_str(col_index) = FormatAmount((Sqty1balsum * -1), 2)
                             col_index = col_index + 1
                         Else
                             arr_str(col_index) = FormatAmount(Sqty1balsum, 2)
@@ -585,11 +582,10 @@ Partial Public Class MixReport2
                             qty1balClose = qty1balsum + Dispatchrs.Fields("qty1").Value
                             qty1balsum = qty1balClose
                         End If
-                        ' The single-unit balance follows the alternate rule: a negative sum is
-                        ' stored back as its absolute value.
+                        ' The single-unit balance follows the same rule: only the shown figure is
+                        ' made positive.
                         If qty1balsum < 0 Then
-                            qty1balsum = qty1balsum * -1
-                            arr_str(col_index) = FormatAmount(qty1balsum, 2)
+                            arr_str(col_index) = FormatAmount((qty1balsum * -1), 2)
                             col_index = col_index + 1
                         Else
                             arr_str(col_index) = FormatAmount(qty1balsum, 2)
