@@ -503,7 +503,6 @@ Partial Public Class MixReport2
                             TotalPurchaseQty21 = tTRunningBal21
                         End If
                         If TotalPurchaseQty21 < 0 Then
-                            TotalPurchaseQty21 = TotalPurchaseQty21 * -1
                             Fields(gridsr) = FormatAmount(TotalPurchaseQty21 * -1, 2)
                             gridsr += 1
                         Else
@@ -548,8 +547,7 @@ Partial Public Class MixReport2
                             TotalPurchaseQty22 = tTRunningBal22
                         End If
                         If TotalPurchaseQty22 < 0 Then
-                            TotalPurchaseQty22 = TotalPurchaseQty22 * -1
-                            Fields(gridsr) = FormatAmount(TotalPurchaseQty22, 2)
+                            Fields(gridsr) = FormatAmount(TotalPurchaseQty22 * -1, 2)
                             gridsr += 1
                         Else
                             Fields(gridsr) = FormatAmount(TotalPurchaseQty22, 2)
@@ -601,8 +599,7 @@ Partial Public Class MixReport2
                             TotalPurchaseQty20 = tTRunningBal20
                         End If
                         If TotalPurchaseQty20 < 0 Then
-                            TotalPurchaseQty20 = TotalPurchaseQty20 * -1
-                            Fields(gridsr) = FormatAmount(TotalPurchaseQty20, 2)
+                            Fields(gridsr) = FormatAmount(TotalPurchaseQty20 * -1, 2)
                             gridsr += 1
                         Else
 
