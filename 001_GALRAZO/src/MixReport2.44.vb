@@ -806,7 +806,6 @@ Partial Public Class MixReport2
                     End If
 
                     If patlqty1 < 0 Then
-                        patlqty1 = patlqty1 * -1
                         master(y) = ccur((patlqty1 * -1))
                         y = y + 1
                     Else
@@ -859,8 +858,7 @@ Partial Public Class MixReport2
                     End If
 
                     If psatlqty1 < 0 Then
-                        psatlqty1 = psatlqty1 * -1
-                        master(y) = ccur(psatlqty1)
+                        master(y) = ccur((psatlqty1 * -1))
                         y = y + 1
                     Else
                         master(y) = ccur(psatlqty1)
@@ -925,8 +923,7 @@ Partial Public Class MixReport2
                     End If
 
                     If pqty11 < 0 Then
-                        pqty11 = pqty11 * -1
-                        master(y) = ccur(pqty11)
+                        master(y) = ccur((pqty11 * -1))
                         y = y + 1
                     Else
                         master(y) = ccur(pqty11)
