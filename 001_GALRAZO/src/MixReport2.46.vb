@@ -866,8 +866,6 @@ Partial Public Class MixReport2
                             ForColss1 = TmpColss1
                         End If
                         If ForColss1 < 0 Then
-                            ForColss1 = ForColss1 * -1
-
                             PItemArr(NoofColumn) = GetQtyDecimalFormat_Challan((ForColss1 * -1), 2)
                             NoofColumn = NoofColumn + 1
                         Else
@@ -922,9 +920,7 @@ Partial Public Class MixReport2
                             ForColss2 = TmpColss2
                         End If
                         If ForColss2 < 0 Then
-                            ForColss2 = ForColss2 * -1
-
-                            PItemArr(NoofColumn) = GetQtyDecimalFormat_Challan(ForColss2, 2)
+                            PItemArr(NoofColumn) = GetQtyDecimalFormat_Challan((ForColss2 * -1), 2)
                             NoofColumn = NoofColumn + 1
                         Else
                             PItemArr(NoofColumn) = GetQtyDecimalFormat_Challan(ForColss2, 2)
@@ -995,8 +991,7 @@ Partial Public Class MixReport2
                             ForCols1 = TmpCol1
                         End If
                         If ForCols1 < 0 Then
-                            ForCols1 = ForCols1 * -1
-                            PItemArr(NoofColumn) = GetQtyDecimalFormat_Challan((ForCols1), 2)
+                            PItemArr(NoofColumn) = GetQtyDecimalFormat_Challan((ForCols1 * -1), 2)
                             NoofColumn = NoofColumn + 1
                         Else
                             PItemArr(NoofColumn) = GetQtyDecimalFormat_Challan((ForCols1), 2)
@@ -1008,8 +1003,7 @@ Partial Public Class MixReport2
                             NoofColumn = NoofColumn + 1
 
                             ' Pending amount is the ordered amount over the ordered quantity times
-                            ' the pending shown: 500 / 100 * 70 gives 350. ForCols1 is not
-                            ' negative here because a negative value was made positive just above.
+                            ' the signed pending: 500 / 100 * 70 gives 350.
                             PItemArr(NoofColumn) = GetQtyDecimalFormat_Challan((lastcolamt1 / TmpRs.Fields("tlqty1").Value) * ForCols1, 2)
 
                             If Len(Trim(Throw_Total_Footer(NoofColumn))) = 0 Then
