@@ -755,12 +755,10 @@ Partial Public Class MixReport2
                             asum1 = atlsum1 + rs("aqty1").Value
                             atlsum1 = asum1
                         End If
-                        ' Unlike the main-unit balance, a negative alternate balance is made
-                        ' positive and stored back into atlsum1, so the next row adds onto the
-                        ' positive figure.
+                        ' As with the main-unit balance, only the shown alternate balance is made
+                        ' positive. atlsum1 keeps its sign for the next row.
                         If atlsum1 < 0 Then
-                            atlsum1 = atlsum1 * -1
-                            colList(j) = FormatRound(atlsum1, 2)
+                            colList(j) = FormatRound(atlsum1 * -1, 2)
                             j = j + 1
                         Else
                             colList(j) = FormatRound(atlsum1, 2)
@@ -810,11 +808,9 @@ Partial Public Class MixReport2
                             stlsum1 = stlsum + rs("sqty1").Value
                             stlsum = stlsum1
                         End If
-                        ' As with the alternate unit, a negative sub balance is stored back as
-                        ' positive and carried into later rows.
+                        ' As with the alternate unit, only the shown sub balance is made positive.
                         If stlsum < 0 Then
-                            stlsum = stlsum * -1
-                            colList(j) = FormatRound(stlsum, 2)
+                            colList(j) = FormatRound(stlsum * -1, 2)
                             j = j + 1
                         Else
                             colList(j) = FormatRound(stlsum, 2)
@@ -874,11 +870,10 @@ Partial Public Class MixReport2
                             tlsum1 = tlsum + rs("qty1").Value
                             tlsum = tlsum1
                         End If
-                        ' A negative single-unit balance is stored back as positive, so later rows
-                        ' continue from the positive figure.
+                        ' Only the shown single-unit balance is made positive. tlsum keeps its sign
+                        ' for the next row and the amount.
                         If tlsum < 0 Then
-                            tlsum = tlsum * -1
-                            colList(j) = FormatRound(tlsum, 2)
+                            colList(j) = FormatRound(tlsum * -1, 2)
                             j = j + 1
                         Else
                             colList(j) = FormatRound(tlsum, 2)
