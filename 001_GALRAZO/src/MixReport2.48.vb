@@ -777,7 +777,6 @@ Partial Public Class MixReport2
                             Sum_aqty = Sum_atqty
                         End If
                         If Sum_aqty < 0 Then
-                            Sum_aqty = Sum_aqty * -1
                             str(Cnt) = ReverseSignValue(Sum_aqty * -1, 2)
                             Cnt = Cnt + 1
                         Else
@@ -827,8 +826,7 @@ Partial Public Class MixReport2
                             Suniq_rqty1 = tempamount
                         End If
                         If Suniq_rqty1 < 0 Then
-                            Suniq_rqty1 = Suniq_rqty1 * -1
-                            str(Cnt) = ReverseSignValue(Suniq_rqty1, 2)
+                            str(Cnt) = ReverseSignValue(Suniq_rqty1 * -1, 2)
                             Cnt = Cnt + 1
                         Else
                             str(Cnt) = ReverseSignValue(Suniq_rqty1, 2)
@@ -885,8 +883,7 @@ Partial Public Class MixReport2
                             Sum_qty = Sum_tqty
                         End If
                         If Sum_qty < 0 Then
-                            Sum_qty = Sum_qty * -1
-                            str(Cnt) = ReverseSignValue(Sum_qty, 2)
+                            str(Cnt) = ReverseSignValue(Sum_qty * -1, 2)
                             Cnt = Cnt + 1
                         Else
                             str(Cnt) = ReverseSignValue(Sum_qty, 2)
