@@ -712,8 +712,7 @@ Partial Public Class MixReport2
                         End If
 
                         If newordqty < 0 Then
-                            newordqty = newordqty * (-1)
-                            itemArr(col) = FormatDecimal((newordqty), 2)
+                            itemArr(col) = FormatDecimal((newordqty * (-1)), 2)
                             col = col + 1
                         Else
                             itemArr(col) = FormatDecimal((newordqty), 2)
