@@ -660,8 +660,7 @@ Partial Public Class MixReport2
                     End If
 
                     If Tqty2 < 0 Then
-                        Tqty2 = Tqty2 * -1
-                        Throw_Array(Throwrow) = ReplaceNumericWithCurrency(Tqty2, 2)
+                        Throw_Array(Throwrow) = ReplaceNumericWithCurrency(Tqty2 * -1, 2)
                         Throwrow = Throwrow + 1
                     Else
                         Throw_Array(Throwrow) = ReplaceNumericWithCurrency(Tqty2, 2)
@@ -710,8 +709,7 @@ Partial Public Class MixReport2
                     End If
 
                     If Tqty3 < 0 Then
-                        Tqty3 = Tqty3 * -1
-                        Throw_Array(Throwrow) = ReplaceNumericWithCurrency((Tqty3), 2)
+                        Throw_Array(Throwrow) = ReplaceNumericWithCurrency((Tqty3 * -1), 2)
                         Throwrow = Throwrow + 1
                     Else
                         Throw_Array(Throwrow) = ReplaceNumericWithCurrency((Tqty3), 2)
@@ -778,10 +776,9 @@ Partial Public Class MixReport2
                     End If
 
                     If Tqty < 0 Then
-                        ' A negative running pending is turned positive and stored, so the next
-                        ' adjustment row adds to the absolute value.
-                        Tqty = Tqty * -1
-                        Throw_Array(Throwrow) = ReplaceNumericWithCurrency((Tqty), 2)
+                        ' Only the shown pending is made positive. Tqty keeps its sign for the
+                        ' next adjustment row and the amount.
+                        Throw_Array(Throwrow) = ReplaceNumericWithCurrency((Tqty * -1), 2)
                         Throwrow = Throwrow + 1
                     Else
                         Throw_Array(Throwrow) = ReplaceNumericWithCurrency((Tqty), 2)
