@@ -303,3 +303,30 @@ Public Class PendingJobChargesChallansKeepTheirOwnOrderAndSign
         End Try
     End Sub
 End Class
+
+''' <summary>
+''' Challan IC-7 (refcode 15): 5 Shirt to Shop at 450, 7 back on MR/1 (2 over) and 1 more on S/2,
+''' so 3 over on S/2's row, not 1: the running pending keeps its sign from row to row.
+''' </summary>
+Public Class PendingChallansCarryANegativePendingBalance
+    Implements IClassFixture(Of PartM1bCompany)
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartM1bCompany)
+        Co = Fixture.Co
+    End Sub
+
+    <Fact>
+    Public Sub LaterRowsContinueFromTheSignedBalance()
+        For Each T As Object() In {New Object() {1, "DN/1", 11, #6/18/2024#, 5}, New Object() {2, "MR/1", 4, #6/20/2024#, -7}, New Object() {2, "S/2", 9, #6/22/2024#, -1}}
+            AccountingVoucherUDT.RunParamQuery("INSERT INTO VchItemRef (RefCode, RecType, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, MCCode, ItemSrNo, SrNo, Dated, DueDate, RefNo, MainQty, AltQty, SubQty, Amount, MarkupPrice, Para1, Para2, Para3, Para4, Para5, PostApprovalStatus) VALUES (15, 3, ?, ?, ?, ?, ?, ?, ?, 1, 1, ?, #6/25/2024#, 'IC-7', ?, 0, 0, ?, ?, '', '', '', '', '', 1)",
+                New Object() {T(0), Co.Code(T(1)), T(1), T(2), Co.Code("Shop"), Co.Code("Shirt"), Co.Code("Main Store"), T(3), T(4), T(4) * 450, T(4) * 450})
+        Next
+        For Each P As String In {"loadPendingInternalChallanItemwiseParadet", "loadPendingInternalChallanMCwisedet", "loadPendingInternalChallanMCwiseParadet"}
+            Dim L = New ReportRunner("", 40).Run("MixReport2", P, 0, "Shop", 1, "IC-7", 2, "Shirt", 3, "2024-06-01", 4, "2024-06-30", 5, "Dated", 6, "Main", 7, "Y", 8, "15", 9, "3")
+            Assert.Contains("||7.00|2.00|450.00|", Row(L, 1))
+            Assert.Contains("||1.00|3.00|450.00|", Row(L, 2))
+        Next
+    End Sub
+End Class
