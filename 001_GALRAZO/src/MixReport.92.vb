@@ -280,7 +280,13 @@ Partial Public Class MixReport
                     ' amount become 0.
                     While rsTempAmount.EOF = False
                         If Not IsDBNull(rsTempAmount.Fields("mqty").Value) And Not IsDBNull(rsTempAmount.Fields("amount").Value) Then
-                            qty = rsTempAmount.Fields("mqty").Value
+                            If ReportFilters(11) = "Alternate" Then
+                                qty = rsTempAmount.Fields("aqty").Value
+                            ElseIf ReportFilters(11) = "Sub" Then
+                                qty = rsTempAmount.Fields("sqty").Value
+                            Else
+                                qty = rsTempAmount.Fields("mqty").Value
+                            End If
                             Amount = rsTempAmount.Fields("amount").Value
                         Else
                             qty = 0
