@@ -268,7 +268,13 @@ Partial Public Class MixReport
                         ' SUM over no rows returns NULL. If either sum is NULL, both values fall
                         ' back to 0. Only the last row read is kept.
                         If IsDBNull(rsclosing.Fields("mqty").Value) = False And IsDBNull(rsclosing.Fields("amount").Value) = False Then
-                            SQty = rsclosing.Fields("mqty").Value
+                            If ReportFilters.Item(11) = "Alternate" Then
+                                SQty = rsclosing.Fields("aqty").Value
+                            ElseIf ReportFilters.Item(11) = "Sub" Then
+                                SQty = rsclosing.Fields("sqty").Value
+                            Else
+                                SQty = rsclosing.Fields("mqty").Value
+                            End If
                             SAmount = rsclosing.Fields("amount").Value
                         Else
                             SQty = 0
