@@ -269,10 +269,15 @@ Partial Public Class MixReport
                     Dim tempcrecr As Double, tempdrdr As Double
                     Do Until TRs.EOF
                         ' Sums without GROUP BY return one row; when the item has no matching rows
-                        ' they are DBNull and the totals fall back to 0. Total Qty always uses the
-                        ' main quantity (v145), whatever unit Item(11) chooses.
+                        ' they are DBNull and the totals fall back to 0.
                         If Not IsDBNull(TRs.Fields("mqty").Value) And Not IsDBNull(TRs.Fields("amount").Value) Then
-                            tempcrecr = TRs.Fields("mqty").Value
+                            If CStr(ReportFilters.Item(11)) = "Alternate" Then
+                                tempcrecr = TRs.Fields("aqty").Value
+                            ElseIf CStr(ReportFilters.Item(11)) = "Sub" Then
+                                tempcrecr = TRs.Fields("sqty").Value
+                            Else
+                                tempcrecr = TRs.Fields("mqty").Value
+                            End If
                             tempdrdr = TRs.Fields("amount").Value
                         Else
                             tempcrecr = 0
