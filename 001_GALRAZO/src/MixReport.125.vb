@@ -269,8 +269,8 @@ Partial Public Class MixReport
                             End If
                         End If
                         ' Runs once per result row. The total covers all suppliers and MCs for
-                        ' the item within the dates and voucher types, and always uses the
-                        ' main quantity, so it need not equal the sum of the shown columns.
+                        ' the item within the dates and voucher types, so it need not equal the
+                        ' sum of the shown columns.
                         Dim strsql1 As String
                         strsql1 = "select sum(v145) as mqty,sum(v146) as aqty,sum(v147) as sqty, sum(v19) as amount from tran2"
                         strsql1 = strsql1 & " where trantype=1 and mastercode1=" & rsmastBal.Fields("mastercode1").Value & " "
@@ -297,7 +297,13 @@ Partial Public Class MixReport
                         ' either value is NULL, both quantity and amount become 0.
                         While Not rsmastBal_Bal.EOF
                             If Not IsDBNull(rsmastBal_Bal.Fields("mqty").Value) And Not IsDBNull(rsmastBal_Bal.Fields("amount").Value) Then
-                                iMastQty = rsmastBal_Bal.Fields("mqty").Value
+                                If ReportFilters.Item(11) = "Alternate" Then
+                                    iMastQty = rsmastBal_Bal.Fields("aqty").Value
+                                ElseIf ReportFilters.Item(11) = "Sub" Then
+                                    iMastQty = rsmastBal_Bal.Fields("sqty").Value
+                                Else
+                                    iMastQty = rsmastBal_Bal.Fields("mqty").Value
+                                End If
                                 iMastAmount = rsmastBal_Bal.Fields("amount").Value
                             Else
                                 iMastQty = 0
