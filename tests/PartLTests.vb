@@ -949,3 +949,32 @@ Public Class PartLPurchaseColumnarTwoStoresTests
         Assert.Equal({"Garments|Pcs|20.00||20.00", "Garments|Pcs|9.00|7.00|16.00"}, Rows(L))
     End Sub
 End Class
+
+''' <summary>
+''' The purchase columnar analyses in the alternate unit, on PartKCompany, with P/3 (24-Jun) of 2
+''' Trouser (0.2 Box) at 750 from Hari Mills.
+''' </summary>
+Public Class PartLPurchaseColumnarAlternateUnitTests
+    Implements IClassFixture(Of PartKCompany)
+    Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    <Fact>
+    Public Sub TotalQtyIsInTheChosenUnit()
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, PURCHASE, "P/3", #6/24/2024#, Co.Code("Hari Mills"), Co.Code("GST Purchase"), {New Object() {Co.Code("Trouser"), 2.0, 750.0}}, Nothing)
+        H.GridInfo(0).AltUnit = Co.Code("Box") : H.GridInfo(0).AltQty = 0.2 : H.GridInfo(0).udtVchItemMCBinRef(0).AltQty = 0.2
+        Call New InventryVoucherUDT().SaveInvVoucher(H, PURCHASE, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        ' Of Trouser's purchases only P/3 is stored in Box (0.2); in Pcs the total is 9 + 5 + 2.
+        ' Item, Shyam and Sons, Hari Mills, Total Qty.
+        Dim L = R.Run("MixReport", "loadPurchaseItemWiseColumnarAutoConfigured", 0, "ALL", 3, "ALL", 8, #6/1/2024#, 9, #6/30/2024#, 11, "Alternate", 12, "Y", 13, "Y", 14, "Nett Purchase")
+        Assert.Equal("Trouser|0.00|0.20|0.20", String.Join("|", RowOf(L, "Trouser").Split("|"c).Where(Function(C, i) i Mod 2 = 0)))
+        ' Item, Hari Mills, Total Qty.
+        L = R.Run("MixReport", "loadPurchaseItemWiseColumnarforone", 0, "ONE", 2, "Trouser", 3, "ONE", 5, "Hari Mills", 8, #6/1/2024#, 9, #6/30/2024#, 11, "Alternate", 12, "Y", 14, "Nett Purchase")
+        Assert.Equal("Trouser|0.20|0.20", String.Join("|", RowOf(L, "Trouser").Split("|"c).Where(Function(C, i) i Mod 2 = 0)))
+    End Sub
+End Class
