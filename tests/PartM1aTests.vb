@@ -389,14 +389,14 @@ Public Class PartM1aTests
     ''' <summary>
     ''' Pending indent IN-1 (refcode 28, rectype 10, voucher type 31) of Main Store for 10 Shirt
     ''' at 450, MR/1 taking 4: 10 indented, 4 adjusted at 450, 6 pending. The indent row shows its
-    ''' stored amount negated, as the pending purchase order report does. A May range shows nothing.
+    ''' stored amount, as the pending purchase order report does. A May range shows nothing.
     ''' </summary>
     <Fact>
     Public Sub PendingIndentShowsOrderedAdjustedAndPending()
         Dim L = Run("loadSaleOrderItemWiseDet", 0, "Main Store", 1, "IN-1", 2, "Shirt", 3, F, 4, T, 5, "Dated", 6, "Main", 7, "Y", 8, "28", 9, "10", 10, "Main Store")
         Assert.Equal("Ref. No.|Date|Vch. No.|Type|Particulars|Units|Ord. Qty|Adj. Qty|Pending Qty|Price|Amount", Columns(L))
-        Assert.Equal({"IN-1|18-06-2024|DN/1||Main Store|Pcs|10.00|||-450.00|-4,500.00", "IN-1|18-06-2024|MR/1||Main Store|Pcs||4.00|6.00|450.00|1,800.00"}, Rows(L))
-        Assert.Equal("||||||10.00|4.00|||-2,700.00", Totals(L))
+        Assert.Equal({"IN-1|18-06-2024|DN/1||Main Store|Pcs|10.00|||450.00|4,500.00", "IN-1|18-06-2024|MR/1||Main Store|Pcs||4.00|6.00|450.00|1,800.00"}, Rows(L))
+        Assert.Equal("||||||10.00|4.00|||6,300.00", Totals(L))
 
         L = Run("loadSaleOrderItemWiseDet", 0, "Main Store", 1, "IN-1", 2, "Shirt", 3, "01-05-2024", 4, "31-05-2024", 5, "Dated", 6, "Main", 7, "Y", 8, "28", 9, "10", 10, "Main Store")
         Assert.Empty(Rows(L))

@@ -167,7 +167,7 @@ Partial Public Class MixReport2
                 sql_fld = sql_fld & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 sql_fld = sql_fld & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             End If
-            sql_fld = sql_fld & " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=1) as amt,0 as tlamt"
+            sql_fld = sql_fld & " (select sum(amount)*-1 from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=1) as amt,0 as tlamt"
 
             ' "Due" filters on duedate and anything else filters on the voucher date. Both bounds
             ' are inclusive.
