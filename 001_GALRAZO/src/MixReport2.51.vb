@@ -630,11 +630,10 @@ Partial Public Class MixReport2
                         TAqty1 = Pendaqty1 + RS.Fields("aqty1").Value
                         Pendaqty1 = TAqty1
                     End If
-                    ' Here the alternate balance itself is negated, so the next row continues from
-                    ' the absolute value.
+                    ' As with the main-unit balance, only the shown alternate balance is made
+                    ' positive. Pendaqty1 keeps its sign for the next row.
                     If Pendaqty1 < 0 Then
-                        Pendaqty1 = Pendaqty1 * -1
-                        tstring(para) = mynumFormatter(Pendaqty1, 2)
+                        tstring(para) = mynumFormatter(Pendaqty1 * -1, 2)
                         para = para + 1
                     Else
                         tstring(para) = mynumFormatter(Pendaqty1, 2)
@@ -667,11 +666,9 @@ Partial Public Class MixReport2
                         TSqty1 = Pendsqty1 + RS.Fields("sqty1").Value
                         Pendsqty1 = TSqty1
                     End If
-                    ' As with the alternate unit, the sub balance is negated in place and carried
-                    ' forward unsigned.
+                    ' As with the alternate unit, only the shown sub balance is made positive.
                     If Pendsqty1 < 0 Then
-                        Pendsqty1 = Pendsqty1 * -1
-                        tstring(para) = mynumFormatter(Pendsqty1, 2)
+                        tstring(para) = mynumFormatter(Pendsqty1 * -1, 2)
                         para = para + 1
                     Else
                         tstring(para) = mynumFormatter(Pendsqty1, 2)
@@ -717,11 +714,10 @@ Partial Public Class MixReport2
                         Pendqty1 = TQty1 - RS.Fields("qty1").Value
                         TQty1 = Pendqty1
                     End If
-                    ' A negative balance is negated in place, so later rows continue from the
-                    ' absolute value.
+                    ' Only the shown balance is made positive. TQty1 keeps its sign for the next
+                    ' row.
                     If TQty1 < 0 Then
-                        TQty1 = TQty1 * -1
-                        tstring(para) = mynumFormatter(TQty1, 2)
+                        tstring(para) = mynumFormatter(TQty1 * -1, 2)
                         para = para + 1
                     Else
                         tstring(para) = mynumFormatter(TQty1, 2)
