@@ -799,7 +799,6 @@ Partial Public Class MixReport2
                         End If
 
                         If paqty < 0 Then
-                            paqty = paqty * -1
                             MList(i1) = roundOff(paqty * -1, 2)
                             i1 = i1 + 1
                         Else
@@ -838,11 +837,10 @@ Partial Public Class MixReport2
                             psqty1 = psqty + rsSaleVch.Fields("sqty1").Value
                             psqty = psqty1
                         End If
-                        ' psqty itself is replaced by its magnitude here, so the next
-                        ' adjustment row adds to the positive value instead of the signed one.
+                        ' Only the displayed value is made positive. psqty keeps its sign for
+                        ' the next row.
                         If psqty < 0 Then
-                            psqty = psqty * -1
-                            MList(i1) = roundOff(psqty, 2)
+                            MList(i1) = roundOff(psqty * -1, 2)
                             i1 = i1 + 1
 
                         Else
@@ -890,11 +888,10 @@ Partial Public Class MixReport2
                         End If
 
 
-                        ' mqty itself is replaced by its magnitude here, so the next
-                        ' adjustment row adds to the positive value instead of the signed one.
+                        ' Only the displayed value is made positive. mqty keeps its sign for
+                        ' the next row.
                         If mqty < 0 Then
-                            mqty = mqty * -1
-                            MList(i1) = roundOff(mqty, 2)
+                            MList(i1) = roundOff(mqty * -1, 2)
                             i1 = i1 + 1
                         Else
                             MList(i1) = roundOff(mqty, 2)
