@@ -721,7 +721,6 @@ Partial Public Class MixReport2
                             aWise_totPrice1 = aWise_Amt1
                         End If
                         If aWise_totPrice1 < 0 Then
-                            aWise_totPrice1 = aWise_totPrice1 * -1
                             strMaster(k2) = FF(aWise_totPrice1 * -1, 2)
                             k2 = k2 + 1
                         Else
@@ -764,11 +763,10 @@ Partial Public Class MixReport2
                             sWise_Amt1 = sWise_totPrice1 + rst.Fields("sqty1").Value
                             sWise_totPrice1 = sWise_Amt1
                         End If
-                        ' Here a negative sub balance is stored back as its magnitude, so the next
-                        ' receipt adds to the positive figure.
+                        ' As with the main balance, only the displayed sub balance is made
+                        ' positive. sWise_totPrice1 keeps its sign for the next receipt.
                         If sWise_totPrice1 < 0 Then
-                            sWise_totPrice1 = sWise_totPrice1 * -1
-                            strMaster(k2) = FF(sWise_totPrice1, 2)
+                            strMaster(k2) = FF(sWise_totPrice1 * -1, 2)
                             k2 = k2 + 1
                         Else
                             strMaster(k2) = FF(sWise_totPrice1, 2)
@@ -822,11 +820,10 @@ Partial Public Class MixReport2
                             mWise_Amt1 = mWise_totPrice1 + rst.Fields("qty1").Value
                             mWise_totPrice1 = mWise_Amt1
                         End If
-                        ' As with the sub balance, a negative value is stored back as its
-                        ' magnitude before display and before the amount uses it.
+                        ' As in All mode, only the displayed balance is made positive.
+                        ' mWise_totPrice1 keeps its sign for the next receipt and the amount.
                         If mWise_totPrice1 < 0 Then
-                            mWise_totPrice1 = mWise_totPrice1 * -1
-                            strMaster(k2) = FF(mWise_totPrice1, 2)
+                            strMaster(k2) = FF(mWise_totPrice1 * -1, 2)
                             k2 = k2 + 1
                         Else
                             strMaster(k2) = FF(mWise_totPrice1, 2)
