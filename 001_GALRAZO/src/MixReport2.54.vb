@@ -692,7 +692,6 @@ Partial Public Class MixReport2
                             TmpARemQty = TmpADiff
                         End If
                         If TmpARemQty < 0 Then
-                            TmpARemQty = TmpARemQty * -1
                             ListArray(lc) = FormatDecimal(TmpARemQty * -1, 2)
                             lc = lc + 1
                         Else
@@ -743,8 +742,7 @@ Partial Public Class MixReport2
                             TmpSRemQty = TmpSDiff
                         End If
                         If TmpSRemQty < 0 Then
-                            TmpSRemQty = TmpSRemQty * -1
-                            ListArray(lc) = FormatDecimal(TmpSRemQty, 2)
+                            ListArray(lc) = FormatDecimal(TmpSRemQty * -1, 2)
                             lc = lc + 1
                         Else
                             ListArray(lc) = FormatDecimal(TmpSRemQty, 2)
@@ -805,13 +803,12 @@ Partial Public Class MixReport2
                             TmpBDiff = tmp_NewQty
                         End If
                         If TmpBDiff < 0 Then
-                            TmpBDiff = TmpBDiff * -1
-                            ListArray(lc) = FormatDecimal(TmpBDiff, 2)
+                            ListArray(lc) = FormatDecimal(TmpBDiff * -1, 2)
 
                             If Len(Trim(Throw_Total_Footer(lc))) = 0 Then
                                 Throw_Total_Footer(lc) = 0
                             End If
-                            Throw_Total_Footer(lc) = FormatDecimal(Throw_Total_Footer(lc) + TmpBDiff, 2)
+                            Throw_Total_Footer(lc) = FormatDecimal(Throw_Total_Footer(lc) + TmpBDiff * -1, 2)
                             lc = lc + 1
                         Else
                             ListArray(lc) = FormatDecimal(TmpBDiff, 2)
