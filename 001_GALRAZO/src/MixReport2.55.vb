@@ -482,7 +482,6 @@ Partial Public Class MixReport2
                         End If
 
                         If paqty < 0 Then
-                            paqty = paqty * -1
                             Report_Fields(i) = Val2(paqty * -1, 2)
                             i = i + 1
                         Else
@@ -523,8 +522,7 @@ Partial Public Class MixReport2
                             psqty = psqty1
                         End If
                         If psqty < 0 Then
-                            psqty = psqty * -1
-                            Report_Fields(i) = Val2(psqty, 2)
+                            Report_Fields(i) = Val2(psqty * -1, 2)
                             i = i + 1
                         Else
                             Report_Fields(i) = Val2((psqty), 2)
@@ -571,11 +569,10 @@ Partial Public Class MixReport2
                             pqty1 = pqty + (OK1.Fields("qty1").Value * -1)
                             pqty = pqty1
                         End If
-                        ' Here pqty itself becomes positive, so the next return carries on from
-                        ' the absolute balance.
+                        ' Only the displayed value is made positive. pqty keeps its sign for the
+                        ' next return and the amount.
                         If pqty < 0 Then
-                            pqty = pqty * -1
-                            Report_Fields(i) = Val2(pqty, 2)
+                            Report_Fields(i) = Val2(pqty * -1, 2)
                             i = i + 1
                         Else
                             Report_Fields(i) = Val2(pqty, 2)
