@@ -580,8 +580,7 @@ Partial Public Class MixReport2
 
 
                         If Amt2 < 0 Then
-                            Amt2 = Amt2 * -1
-                            MS(MCnt) = FormatNum(Amt2, 2)
+                            MS(MCnt) = FormatNum(Amt2 * -1, 2)
                             MCnt = MCnt + 1
                         Else
                             MS(MCnt) = FormatNum(Amt2, 2)
@@ -629,8 +628,7 @@ Partial Public Class MixReport2
 
 
                         If Amtsbqty1 < 0 Then
-                            Amtsbqty1 = Amtsbqty1 * -1
-                            MS(MCnt) = FormatNum(Amtsbqty1, 2)
+                            MS(MCnt) = FormatNum(Amtsbqty1 * -1, 2)
                             MCnt = MCnt + 1
                         Else
                             MS(MCnt) = FormatNum(Amtsbqty1, 2)
@@ -680,8 +678,7 @@ Partial Public Class MixReport2
                             oqty = ClAmt
                         End If
                         If oqty < 0 Then
-                            oqty = oqty * -1
-                            MS(MCnt) = FormatNum(oqty, 2)
+                            MS(MCnt) = FormatNum(oqty * -1, 2)
                             MCnt = MCnt + 1
                         Else
                             MS(MCnt) = FormatNum(oqty, 2)
