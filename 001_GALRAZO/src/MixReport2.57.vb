@@ -654,7 +654,6 @@ Partial Public Class MixReport2
                             aadjqty = apendingqty
                         End If
                         If aadjqty < 0 Then
-                            aadjqty = aadjqty * -1
                             Master(Cnt2) = FormatAmount(aadjqty * -1, 2)
                             Cnt2 = Cnt2 + 1
                         Else
@@ -697,8 +696,7 @@ Partial Public Class MixReport2
                             sadjqty = spendingqty
                         End If
                         If sadjqty < 0 Then
-                            sadjqty = sadjqty * -1
-                            Master(Cnt2) = FormatAmount(sadjqty, 2)
+                            Master(Cnt2) = FormatAmount(sadjqty * -1, 2)
                             Cnt2 = Cnt2 + 1
                         Else
                             Master(Cnt2) = FormatAmount(sadjqty, 2)
@@ -752,8 +750,7 @@ Partial Public Class MixReport2
                             adjqty = pendingqty
                         End If
                         If adjqty < 0 Then
-                            adjqty = adjqty * -1
-                            Master(Cnt2) = FormatAmount(adjqty, 2)
+                            Master(Cnt2) = FormatAmount(adjqty * -1, 2)
                             Cnt2 = Cnt2 + 1
                         Else
                             Master(Cnt2) = FormatAmount(adjqty, 2)
