@@ -763,13 +763,11 @@ Partial Public Class MixReport2
                             Totala = Daaqty1 + Rs.fields("aqty1").value
                             Daaqty1 = Totala
                         End If
-                        ' Unlike the main-unit running value, the absolute value is stored back
-                        ' into Daaqty1 here. The next row therefore accumulates from the positive
-                        ' figure.
+                        ' As with the main-unit running value, only the shown value is made
+                        ' positive. Daaqty1 keeps its sign for the next row.
                         If Daaqty1 < 0 Then
 
-                            Daaqty1 = Daaqty1 * -1
-                            ColoumArray(pos) = Math5(Daaqty1, 2)
+                            ColoumArray(pos) = Math5(Daaqty1 * -1, 2)
                             pos = pos + 1
 
 
@@ -822,12 +820,10 @@ Partial Public Class MixReport2
                             totals = Dasqty1 + Rs.fields("sqty1").value
                             Dasqty1 = totals
                         End If
-                        ' As with the alternate unit, the absolute value is stored back into
-                        ' Dasqty1, so later rows accumulate from the positive figure.
+                        ' As with the alternate unit, only the shown value is made positive.
                         If Dasqty1 < 0 Then
 
-                            Dasqty1 = Dasqty1 * -1
-                            ColoumArray(pos) = Math5(Dasqty1, 2)
+                            ColoumArray(pos) = Math5(Dasqty1 * -1, 2)
                             pos = pos + 1
 
 
@@ -896,8 +892,7 @@ Partial Public Class MixReport2
 
                         If Daqty < 0 Then
 
-                            Daqty = Daqty * -1
-                            ColoumArray(pos) = Math5(Daqty, 2)
+                            ColoumArray(pos) = Math5(Daqty * -1, 2)
                             pos = pos + 1
 
                         Else
