@@ -726,12 +726,10 @@ Partial Public Class MixReport2
                             asch1 = sec1 + gobjRsAdo.Fields("aqty1").Value
                             sec1 = asch1
                         End If
-                        ' Unlike pri1, sec1 itself is made positive here, and the next adjustment
-                        ' row continues from that positive value. A balance of -5 becomes 5, and a
-                        ' following raw sum of -2 then gives 3 rather than -7.
+                        ' As with pri1, only the shown value is made positive. sec1 keeps its sign,
+                        ' so a balance of -5 and a following raw sum of -2 give -7, shown as 7.
                         If sec1 < 0 Then
-                            sec1 = sec1 * -1
-                            Throw_Values(cntc) = variant_round(sec1, 2)
+                            Throw_Values(cntc) = variant_round(sec1 * -1, 2)
                             cntc = cntc + 1
                         Else
                             Throw_Values(cntc) = variant_round(sec1, 2)
@@ -776,11 +774,9 @@ Partial Public Class MixReport2
                             ach1 = pcntr12 + gobjRsAdo.Fields("sqty1").Value
                             pcntr12 = ach1
                         End If
-                        ' pcntr12 is made positive in place, as sec1 is, so the sub-unit running
-                        ' balance continues from its magnitude on the next row.
+                        ' As with sec1, only the shown sub-unit balance is made positive.
                         If pcntr12 < 0 Then
-                            pcntr12 = pcntr12 * -1
-                            Throw_Values(cntc) = variant_round(pcntr12, 2)
+                            Throw_Values(cntc) = variant_round(pcntr12 * -1, 2)
                             cntc = cntc + 1
                         Else
                             Throw_Values(cntc) = variant_round(pcntr12, 2)
@@ -838,11 +834,10 @@ Partial Public Class MixReport2
                             Rectype1 = NewVar1Value - gobjRsAdo.Fields("qty1").Value
                             NewVar1Value = Rectype1
                         End If
-                        ' NewVar1Value is made positive in place, so the next row and the amount
-                        ' below continue from its magnitude.
+                        ' Only the shown value is made positive. NewVar1Value keeps its sign for
+                        ' the next row and the amount below.
                         If NewVar1Value < 0 Then
-                            NewVar1Value = NewVar1Value * -1
-                            Throw_Values(cntc) = variant_round(NewVar1Value, 2)
+                            Throw_Values(cntc) = variant_round(NewVar1Value * -1, 2)
                             cntc = cntc + 1
                         Else
                             Throw_Values(cntc) = variant_round(NewVar1Value, 2)
