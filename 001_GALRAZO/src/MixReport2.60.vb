@@ -731,7 +731,6 @@ Partial Public Class MixReport2
                         End If
 
                         If WholePend_Qty2 < 0 Then
-                            WholePend_Qty2 = WholePend_Qty2 * -1
                             Ditem(ColIndex) = g(WholePend_Qty2 * -1, 2)
                             ColIndex = ColIndex + 1
                         Else
@@ -777,11 +776,10 @@ Partial Public Class MixReport2
                             WholePend_Qty3 = TotalAdjQty3
                         End If
 
-                        ' The flipped value stays in the variable, so the next row's sub balance
-                        ' builds on the positive figure.
+                        ' As with the main balance, only the displayed sub balance is made
+                        ' positive. WholePend_Qty3 keeps its sign for the next row.
                         If WholePend_Qty3 < 0 Then
-                            WholePend_Qty3 = WholePend_Qty3 * -1
-                            Ditem(ColIndex) = g(WholePend_Qty3, 2)
+                            Ditem(ColIndex) = g(WholePend_Qty3 * -1, 2)
                             ColIndex = ColIndex + 1
                         Else
                             Ditem(ColIndex) = g(WholePend_Qty3, 2)
@@ -842,11 +840,10 @@ Partial Public Class MixReport2
                             WholeOrd_Qty1 = TotalOrdQty1
                         End If
 
-                        ' As with the sub balance, a negative value is flipped in the variable
-                        ' itself and carries into the next row.
+                        ' As with the sub balance, only the displayed value is made positive.
+                        ' WholeOrd_Qty1 keeps its sign for the next row and the amount.
                         If WholeOrd_Qty1 < 0 Then
-                            WholeOrd_Qty1 = WholeOrd_Qty1 * -1
-                            Ditem(ColIndex) = g(WholeOrd_Qty1, 2)
+                            Ditem(ColIndex) = g(WholeOrd_Qty1 * -1, 2)
                             ColIndex = ColIndex + 1
                         Else
                             Ditem(ColIndex) = g(WholeOrd_Qty1, 2)
