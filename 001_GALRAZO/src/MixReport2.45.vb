@@ -249,7 +249,7 @@ Partial Public Class MixReport2
             ' Grouping collapses several trackfinishgoods lines that share voucher, process and
             ' parameters into one report row. Quantities come from the subqueries, so the grouped
             ' columns only decide how many rows appear.
-            tstr = tstr & " group by dated,refcode,jobid,duedate,itemcode,method,partycode,processcode,seriescode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,jobid,method"
+            tstr = tstr & " group by dated,refcode,jobid,duedate,itemcode,method,partycode,processcode,seriescode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype"
             ' UNION ALL keeps every row from both halves. The loop tells the halves apart by
             ' method: 1 marks an issue, 2 an adjustment.
             tstr = tstr & " union all "
