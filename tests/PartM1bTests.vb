@@ -330,3 +330,39 @@ Public Class PendingChallansCarryANegativePendingBalance
         Next
     End Sub
 End Class
+
+''' <summary>
+''' Job JW-8 of Ram Traders: 5 at 450 out on DN/1 (18-Jun), 7 back on MR/1 (20-Jun, 2 over) and 1
+''' more on S/2 (22-Jun), as job work out and finished goods of Trouser and as job work in of Shirt,
+''' so 3 over on S/2's row, not 1, in each pending report with one unit chosen.
+''' </summary>
+Public Class PendingJobWorkCarriesANegativePendingBalance
+    Implements IClassFixture(Of PartM1bCompany)
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartM1bCompany)
+        Co = Fixture.Co
+    End Sub
+
+    <Fact>
+    Public Sub LaterRowsContinueFromTheSignedBalance()
+        For Each T As Object() In {New Object() {"DN/1", 11, #6/18/2024#, 1, 5}, New Object() {"MR/1", 4, #6/20/2024#, 2, -7}, New Object() {"S/2", 4, #6/22/2024#, 2, -1}}
+            For Each R As Object() In {New Object() {1, 3, "Trouser"}, New Object() {2, 11, "Shirt"}}
+                AccountingVoucherUDT.RunParamQuery("INSERT INTO VchJobDetails (RefCode, VchCode, VchType, VchNo, Dated, DueDated, Method, JobID, SrNo, MasterCode1, MasterCode2, V3, V6, V8, V11, V13, V15, V17, V18, RecType) VALUES (?, ?, ?, ?, ?, #6/25/2024#, ?, 'JW-8', 1, ?, ?, ?, 0, 0, 0, 0, ?, 0, 0, ?)",
+                    New Object() {R(0), Co.Code(T(0)), T(1), T(0), T(2), T(3), Co.Code(R(2)), Co.Code("Ram Traders"), T(4), T(4) * 450, R(1)})
+            Next
+            AccountingVoucherUDT.RunParamQuery("INSERT INTO TrackFinishGoods (Srno, vchcode, JobId, Method, DueDated, Dated, RecType, vchtype, PartyCode, ItemCode, v1, v2, v3, v10, v11, RefCode, MCCode) VALUES (1, ?, 'JW-8', ?, #6/25/2024#, ?, 3, ?, ?, ?, ?, 0, 0, ?, ?, 1, ?)",
+                New Object() {Co.Code(T(0)), T(3), T(2), T(1), Co.Code("Ram Traders"), Co.Code("Trouser"), T(4), T(4) * 450, T(4) * 450, Co.Code("Main Store")})
+        Next
+        For Each P As Object() In {New Object() {"loadPendingJobWorkOutPartywisedet", "Y", "1", "3"}, New Object() {"loadPendingJobWorkOutPartywiseParadet", "Y", "1", "3"},
+                                   New Object() {"loadPendingJobWorkInItemwiseParadet", "Y", "2", "11"}, New Object() {"loadPendingJobWorkInPartywisedet", "Y", "2", "11"},
+                                   New Object() {"loadPendingfinishgoodsoutItemwiseParadet", "3", "", ""}, New Object() {"loadPendingfinishgoodsItemwiseParadet", "3", "", ""},
+                                   New Object() {"loadPendingfinishgoodsOutPartywisedet", "Y", "3", ""}, New Object() {"loadPendingfinishgoodsPartywisedet", "Y", "3", ""},
+                                   New Object() {"loadPendingfinishgoodsOutPartywiseParadet", "Y", "3", ""}, New Object() {"loadPendingfinishgoodsPartywiseParadet", "Y", "3", ""}}
+            Dim R() As String = Rows(New ReportRunner("", 40).Run("MixReport2", P(0), 0, "Ram Traders", 1, "JW-8", 2, If(P(3) = "11", "Shirt", "Trouser"), 3, "2024-06-01", 4, "2024-06-30", 5, "Dated", 6, "Main", 7, P(1), 8, P(2), 9, P(3))).Reverse().ToArray()
+            Assert.Contains("||7.00|2.00", R(1))
+            Assert.Contains("||1.00|3.00", R(0))
+        Next
+    End Sub
+End Class
