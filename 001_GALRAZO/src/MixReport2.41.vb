@@ -108,25 +108,24 @@ Partial Public Class MixReport2
             sqlqry = "select dated,jobid,duedated,itemcode,method,partycode,vchcode,vchtype,(select seriescode from tran1 as t where t.vchcode=trackfinishgoods.vchcode) as series,(select name from master1 as m where m.code=trackfinishgoods.itemcode)as Iname,"
             sqlqry = sqlqry & "(select name from master1 as m where m.code=trackfinishgoods.partycode)as pname,"
             If ReportFilters(6) = "All" Then
-                ' Ordered quantity is a sum over all method=1 rows of the item in the range,
-                ' filtered only by voucher type, rectype and dates. Every order row of the item
-                ' therefore shows the same total, not its own voucher's amount. The constant 0
-                ' columns keep this SELECT aligned by position with the adjustment SELECT, as
-                ' UNION ALL requires.
-                sqlqry = sqlqry & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & Vouchertype & ")  and ip.rectype = " & ReportFilters(7) & "  and ip.itemcode=trackfinishgoods.itemcode  and ip.vchtype<>0    and ip.method=1 " & sqlwhr & ") as mqty1,0 as tlmqty1,0 as pmqty1,"
+                ' Ordered quantity is a sum over the method=1 rows of the item and this voucher in
+                ' the range, filtered by voucher type, rectype and dates, so every order row shows
+                ' its own voucher's quantity. The constant 0 columns keep this SELECT aligned by
+                ' position with the adjustment SELECT, as UNION ALL requires.
+                sqlqry = sqlqry & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & Vouchertype & ")  and ip.rectype = " & ReportFilters(7) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0    and ip.method=1 " & sqlwhr & ") as mqty1,0 as tlmqty1,0 as pmqty1,"
                 sqlqry = sqlqry & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as munit, "
-                sqlqry = sqlqry & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & Vouchertype & ")  and ip.rectype = " & ReportFilters(7) & "  and ip.itemcode=trackfinishgoods.itemcode  and ip.vchtype<>0    and ip.method=1 " & sqlwhr & ") as aqty1,0 as tlaqty1,0 as paqty1,"
+                sqlqry = sqlqry & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & Vouchertype & ")  and ip.rectype = " & ReportFilters(7) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0    and ip.method=1 " & sqlwhr & ") as aqty1,0 as tlaqty1,0 as paqty1,"
                 sqlqry = sqlqry & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as aunit, "
-                sqlqry = sqlqry & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & Vouchertype & ")  and ip.rectype = " & ReportFilters(7) & "  and ip.itemcode=trackfinishgoods.itemcode  and ip.vchtype<>0    and ip.method=1 " & sqlwhr & ") as sqty1,0 as tlsqty1,0 as psqty1,"
+                sqlqry = sqlqry & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & Vouchertype & ")  and ip.rectype = " & ReportFilters(7) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0    and ip.method=1 " & sqlwhr & ") as sqty1,0 as tlsqty1,0 as psqty1,"
                 sqlqry = sqlqry & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as sunit "
             ElseIf ReportFilters(6) = "Main" Then
-                sqlqry = sqlqry & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & Vouchertype & ")  and ip.rectype = " & ReportFilters(7) & "  and ip.itemcode=trackfinishgoods.itemcode  and ip.vchtype<>0    and ip.method=1 " & sqlwhr & ") as qty1,0 as tlqty1,0 as pqty1,"
+                sqlqry = sqlqry & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & Vouchertype & ")  and ip.rectype = " & ReportFilters(7) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0    and ip.method=1 " & sqlwhr & ") as qty1,0 as tlqty1,0 as pqty1,"
                 sqlqry = sqlqry & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit "
             ElseIf ReportFilters(6) = "Alternate" Then
-                sqlqry = sqlqry & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & Vouchertype & ")  and ip.rectype = " & ReportFilters(7) & "  and ip.itemcode=trackfinishgoods.itemcode  and ip.vchtype<>0    and ip.method=1 " & sqlwhr & ") as qty1,0 as tlqty1,0 as pqty1,"
+                sqlqry = sqlqry & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & Vouchertype & ")  and ip.rectype = " & ReportFilters(7) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0    and ip.method=1 " & sqlwhr & ") as qty1,0 as tlqty1,0 as pqty1,"
                 sqlqry = sqlqry & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit "
             ElseIf ReportFilters(6) = "Sub" Then
-                sqlqry = sqlqry & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & Vouchertype & ")  and ip.rectype = " & ReportFilters(7) & "  and ip.itemcode=trackfinishgoods.itemcode  and ip.vchtype<>0    and ip.method=1 " & sqlwhr & ") as qty1,0 as tlqty1,0 as pqty1,"
+                sqlqry = sqlqry & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & Vouchertype & ")  and ip.rectype = " & ReportFilters(7) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0    and ip.method=1 " & sqlwhr & ") as qty1,0 as tlqty1,0 as pqty1,"
                 sqlqry = sqlqry & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit "
             End If
 
@@ -151,8 +150,8 @@ Partial Public Class MixReport2
             If ReportFilters(6) = "All" Then
 
                 ' Each adjustment row sums method=2 entries of its own voucher and item within the
-                ' date range, negated. tlmqty1 repeats the item's ordered total from the first
-                ' SELECT. pmqty1 sums every entry of the voucher with no method or date filter,
+                ' date range, negated. tlmqty1 is the item's ordered total over all its order
+                ' vouchers. pmqty1 sums every entry of the voucher with no method or date filter,
                 ' and the loop here never reads it.
                 sqlqry = sqlqry & " (select sum(v1)*-1 from trackfinishgoods as ip where ip.rectype = " & ReportFilters(7) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0    and ip.method=2 " & sqlwhr & ") as mqty1,"
                 sqlqry = sqlqry & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & Vouchertype & ")  and ip.rectype = " & ReportFilters(7) & "  and ip.itemcode=trackfinishgoods.itemcode  and ip.vchtype<>0    and ip.method=1 " & sqlwhr & ") as tlmqty1,"
