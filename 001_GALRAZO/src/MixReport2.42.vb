@@ -85,26 +85,25 @@ Partial Public Class MixReport2
             str = "select dated,jobid,duedated,itemcode,method,partycode,vchcode,vchtype,(select seriescode from tran1 as t where t.vchcode=trackfinishgoods.vchcode) as series,(select name from master1 as m where m.code=trackfinishgoods.itemcode)as Iname,"
             str = str & "(select name from master1 as m where m.code=trackfinishgoods.partycode)as pname,"
             If ReportFilters.Item(6) = "All" Then
-                ' This sum spans every method=1 row of the item in the range for the voucher types
-                ' and rectype. It is not limited to this row's voucher, party or job. The outer
-                ' row itself falls inside it, so the sum covers at least that row. The literal 0
-                ' columns hold the places of tl and p so both halves of the union have equal
-                ' column counts.
+                ' This sum spans the method=1 rows of the item and this row's voucher in the range
+                ' for the voucher types and rectype, so each order row shows its own quantity. The
+                ' literal 0 columns hold the places of tl and p so both halves of the union have
+                ' equal column counts.
                 str = str & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & vou_type & ") " & _
                             " and ip.rectype = " & ReportFilters.Item(7) & " " & _
-                            " and ip.itemcode=trackfinishgoods.itemcode " & _
+                            " and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & _
                             " and ip.vchtype<>0    and ip.method=1 " & VDdateStr & ") as mqty1,0 as tlmqty1,0 as pmqty1,"
                 ' Unit names come from the item master: v1 holds the main unit, v4 the alternate
                 ' and v8 the sub unit. Quantities use v1, v2 and v3 in the same order.
                 str = str & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as munit, "
                 str = str & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & vou_type & ") " & _
                             " and ip.rectype = " & ReportFilters.Item(7) & " " & _
-                            " and ip.itemcode=trackfinishgoods.itemcode " & _
+                            " and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & _
                             " and ip.vchtype<>0    and ip.method=1 " & VDdateStr & ") as aqty1,0 as tlaqty1,0 as paqty1,"
                 str = str & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as aunit, "
                 str = str & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & vou_type & ") " & _
                             " and ip.rectype = " & ReportFilters.Item(7) & " " & _
-                            " and ip.itemcode=trackfinishgoods.itemcode " & _
+                            " and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & _
                             " and ip.vchtype<>0    and ip.method=1 " & VDdateStr & ") as sqty1,0 as tlsqty1,0 as psqty1,"
                 str = str & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as sunit "
             ElseIf ReportFilters.Item(6) = "Main" Then
@@ -113,19 +112,19 @@ Partial Public Class MixReport2
                 ' not "All".
                 str = str & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & vou_type & ") " & _
                             " and ip.rectype = " & ReportFilters.Item(7) & " " & _
-                            " and ip.itemcode=trackfinishgoods.itemcode " & _
+                            " and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & _
                             " and ip.vchtype<>0    and ip.method=1 " & VDdateStr & ") as qty1,0 as tlqty1,0 as pqty1,"
                 str = str & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit "
             ElseIf ReportFilters.Item(6) = "Alternate" Then
                 str = str & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & vou_type & ") " & _
                             " and ip.rectype = " & ReportFilters.Item(7) & " " & _
-                            " and ip.itemcode=trackfinishgoods.itemcode " & _
+                            " and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & _
                             " and ip.vchtype<>0    and ip.method=1 " & VDdateStr & ") as qty1,0 as tlqty1,0 as pqty1,"
                 str = str & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit "
             ElseIf ReportFilters.Item(6) = "Sub" Then
                 str = str & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & vou_type & ") " & _
                             " and ip.rectype = " & ReportFilters.Item(7) & " " & _
-                            " and ip.itemcode=trackfinishgoods.itemcode " & _
+                            " and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & _
                             " and ip.vchtype<>0    and ip.method=1 " & VDdateStr & ") as qty1,0 as tlqty1,0 as pqty1,"
                 str = str & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit "
             End If
@@ -155,8 +154,8 @@ Partial Public Class MixReport2
             str = str & "(select name from master1 as m where m.code=trackfinishgoods.partycode)as pname,"
             If ReportFilters.Item(6) = "All" Then
                 ' Adjustment rows: qty is minus the sum of v1 over method=2 rows for this item and
-                ' voucher within the range. tl is the item's total ordered quantity, the same sum
-                ' the order rows show. Each column keeps the same position as in the first part so
+                ' voucher within the range. tl is the item's total ordered quantity over all its
+                ' order vouchers. Each column keeps the same position as in the first part so
                 ' UNION ALL lines them up.
                 str = str & " (select sum(v1)*-1 from trackfinishgoods as ip where ip.rectype = " & ReportFilters.Item(7) & " " & _
                             " and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & _
