@@ -131,26 +131,26 @@ Partial Public Class MixReport2
         Sql = Sql + "(select name from master1 as m where m.code=trackfinishgoods.partycode)as pname,"
 
         If ReportFilters.Item(6) = "All" Then
-            ' The ordered quantity is summed over every order row for this item and parameter set
-            ' in the range, not only this voucher, and not limited by job or party. The zero
-            ' columns keep the column list the same as the second half, which UNION ALL requires.
-            Sql = Sql + " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode  and ip.vchtype<>0  and ip.method=1 " & ParaFilter & ") as mqty1,0 as tlmqty1,0 as pmqty1,"
+            ' The ordered quantity is summed over the order rows of this item, voucher and
+            ' parameter set in the range. The zero columns keep the column list the same as the
+            ' second half, which UNION ALL requires.
+            Sql = Sql + " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0  and ip.method=1 " & ParaFilter & ") as mqty1,0 as tlmqty1,0 as pmqty1,"
             ' Unit names come from the item master row: v1 for main, v4 for alternate, v8 for sub.
             Sql = Sql + "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as munit, "
-            Sql = Sql + " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode  and ip.vchtype<>0  and ip.method=1 " & ParaFilter & ") as aqty1,0 as tlaqty1,0 as paqty1,"
+            Sql = Sql + " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0  and ip.method=1 " & ParaFilter & ") as aqty1,0 as tlaqty1,0 as paqty1,"
             Sql = Sql + "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as aunit, "
-            Sql = Sql + " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode  and ip.vchtype<>0  and ip.method=1 " & ParaFilter & ") as sqty1,0 as tlsqty1,0 as psqty1,"
+            Sql = Sql + " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0  and ip.method=1 " & ParaFilter & ") as sqty1,0 as tlsqty1,0 as psqty1,"
             Sql = Sql + "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as sunit "
         ElseIf ReportFilters.Item(6) = "Main" Then
             ' Single-unit modes use the names qty1, tlqty1, pqty1 and unit, so the fill loop reads
             ' the same fields whichever unit was chosen.
-            Sql = Sql + " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode  and ip.vchtype<>0  and ip.method=1 " & ParaFilter & ") as qty1,0 as tlqty1,0 as pqty1,"
+            Sql = Sql + " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0  and ip.method=1 " & ParaFilter & ") as qty1,0 as tlqty1,0 as pqty1,"
             Sql = Sql + "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit "
         ElseIf ReportFilters.Item(6) = "Alternate" Then
-            Sql = Sql + " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode  and ip.vchtype<>0  and ip.method=1 " & ParaFilter & ") as qty1,0 as tlqty1,0 as pqty1,"
+            Sql = Sql + " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0  and ip.method=1 " & ParaFilter & ") as qty1,0 as tlqty1,0 as pqty1,"
             Sql = Sql + "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit "
         ElseIf ReportFilters.Item(6) = "Sub" Then
-            Sql = Sql + " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode  and ip.vchtype<>0  and ip.method=1 " & ParaFilter & ") as qty1,0 as tlqty1,0 as pqty1,"
+            Sql = Sql + " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0  and ip.method=1 " & ParaFilter & ") as qty1,0 as tlqty1,0 as pqty1,"
             Sql = Sql + "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit "
         End If
 
@@ -279,8 +279,8 @@ Partial Public Class MixReport2
             ' The voucher's own v1 sum, times -1. Unlike the ordered total, it is per voucher
             ' (vchcode matches the outer row).
             Sql = Sql + " (select sum(v1)*-1 from trackfinishgoods as ip where ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0  and ip.method=2 " & ParaFilter & ") as mqty1,"
-            ' The ordered total, as in the first half. It seeds the running pending balance on the
-            ' first adjustment row.
+            ' The item's ordered total over all its order vouchers. It seeds the running pending
+            ' balance on the first adjustment row.
             Sql = Sql + " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode  and ip.vchtype<>0  and ip.method=1 " & ParaFilter & ") as tlmqty1,"
             Sql = Sql + " (select sum(v1) from trackfinishgoods as ip where ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0 ) as pmqty1,"
             Sql = Sql + "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as munit, "
