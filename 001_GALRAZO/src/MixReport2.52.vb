@@ -134,9 +134,9 @@ Partial Public Class MixReport2
             ' Only these branches select those fields.
             If ReportFilters(6) = "All" Then
                 Sql = Sql + " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & VchType & ") " & " and ip.rectype = "
-                ' This total is limited by item, vchtype, rectype, method, date window and
-                ' parameters only. It is not narrowed by party, job or voucher.
-                Sql = Sql & Val(ReportFilters(7)) & "  and ip.itemcode=trackfinishgoods.itemcode " & " and ip.vchtype<>0 " & " and ip.method=1 "
+                ' This total is limited by item, voucher, vchtype, rectype, method, date window
+                ' and parameters, so each order row shows its own voucher's quantity.
+                Sql = Sql & Val(ReportFilters(7)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & " and ip.vchtype<>0 " & " and ip.method=1 "
                 ' The zero placeholders give this half the same column count and order as the
                 ' adjustment half, because UNION ALL pairs columns by position. Here the loop
                 ' reads only mqty1 and munit.
@@ -146,13 +146,13 @@ Partial Public Class MixReport2
 
 
                 Sql = Sql + " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & VchType & ") " & " and ip.rectype = "
-                Sql = Sql & Val(ReportFilters(7)) & "  and ip.itemcode=trackfinishgoods.itemcode " & " and ip.vchtype<>0 " & " and ip.method=1 "
+                Sql = Sql & Val(ReportFilters(7)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & " and ip.vchtype<>0 " & " and ip.method=1 "
                 Sql = Sql + TMPTRANExists + ") as aqty1,0 as tlaqty1,0 as paqty1,"
 
                 Sql = Sql + "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=trackfinishgoods.itemcode " & " and m.mastertype=6))as aunit, "
 
                 Sql = Sql + " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & VchType & ") " & " and ip.rectype = "
-                Sql = Sql & Val(ReportFilters(7)) & "  and ip.itemcode=trackfinishgoods.itemcode " & " and ip.vchtype<>0 " & " and ip.method=1 "
+                Sql = Sql & Val(ReportFilters(7)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & " and ip.vchtype<>0 " & " and ip.method=1 "
                 Sql = Sql + TMPTRANExists + ") as sqty1,0 as tlsqty1,0 as psqty1,"
 
                 Sql = Sql + "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode " & " and m.mastertype=6))as sunit "
@@ -160,7 +160,7 @@ Partial Public Class MixReport2
             ElseIf ReportFilters(6) = "Main" Then
 
                 Sql = Sql + " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & VchType & ") " & " and ip.rectype = "
-                Sql = Sql & Val(ReportFilters(7)) & "  and ip.itemcode=trackfinishgoods.itemcode " & " and ip.vchtype<>0 " & " and ip.method=1 "
+                Sql = Sql & Val(ReportFilters(7)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & " and ip.vchtype<>0 " & " and ip.method=1 "
                 Sql = Sql + TMPTRANExists + ") as qty1,0 as tlqty1,0 as pqty1,"
 
                 Sql = Sql + "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode " & " and m.mastertype=6))as unit "
@@ -168,7 +168,7 @@ Partial Public Class MixReport2
 
 
                 Sql = Sql + " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & VchType & ") " & " and ip.rectype = "
-                Sql = Sql & Val(ReportFilters(7)) & "  and ip.itemcode=trackfinishgoods.itemcode " & " and ip.vchtype<>0 " & " and ip.method=1 "
+                Sql = Sql & Val(ReportFilters(7)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & " and ip.vchtype<>0 " & " and ip.method=1 "
                 Sql = Sql + TMPTRANExists + ") as qty1,0 as tlqty1,0 as pqty1,"
 
 
@@ -177,7 +177,7 @@ Partial Public Class MixReport2
             ElseIf ReportFilters(6) = "Sub" Then
 
                 Sql = Sql + " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & VchType & ") " & " and ip.rectype = "
-                Sql = Sql & Val(ReportFilters(7)) & "  and ip.itemcode=trackfinishgoods.itemcode " & " and ip.vchtype<>0 " & " and ip.method=1 "
+                Sql = Sql & Val(ReportFilters(7)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & " and ip.vchtype<>0 " & " and ip.method=1 "
                 Sql = Sql + TMPTRANExists + ") as qty1,0 as tlqty1,0 as pqty1,"
 
                 Sql = Sql + "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode " & " and m.mastertype=6))as unit "
