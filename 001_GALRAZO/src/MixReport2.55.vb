@@ -93,27 +93,26 @@ Partial Public Class MixReport2
             qry1 = "select dated,jobid,duedated,itemcode,method,partycode,vchcode,vchtype,(select seriescode from tran1 as t where t.vchcode=trackfinishgoods.vchcode) as series,(select name from master1 as m where m.code=trackfinishgoods.itemcode)as Iname,"
             qry1 = qry1 & "(select name from master1 as m where m.code=trackfinishgoods.partycode)as pname,"
             If ReportFilters.Item(6) = "All" Then
-                ' This sum is not tied to the row's vchcode, party or job. Every issue row
-                ' therefore shows the total issued for the item over the whole range with this
-                ' rectype.
-                qry1 = qry1 & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & vchtype1 & ")  and ip.rectype = " & ReportFilters.Item(8) & "  and ip.itemcode=trackfinishgoods.itemcode " & strdatebetween1 & "  and ip.vchtype<>0    and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
+                ' This sum is tied to the row's item and vchcode, so every issue row shows the
+                ' quantity of its own voucher.
+                qry1 = qry1 & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & vchtype1 & ")  and ip.rectype = " & ReportFilters.Item(8) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & strdatebetween1 & "  and ip.vchtype<>0    and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
                 qry1 = qry1 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as munit, "
-                qry1 = qry1 & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & vchtype1 & ")  and ip.rectype = " & ReportFilters.Item(8) & "  and ip.itemcode=trackfinishgoods.itemcode " & strdatebetween1 & "  and ip.vchtype<>0    and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
+                qry1 = qry1 & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & vchtype1 & ")  and ip.rectype = " & ReportFilters.Item(8) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & strdatebetween1 & "  and ip.vchtype<>0    and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
                 qry1 = qry1 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as aunit, "
-                qry1 = qry1 & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & vchtype1 & ")  and ip.rectype = " & ReportFilters.Item(8) & "  and ip.itemcode=trackfinishgoods.itemcode " & strdatebetween1 & "  and ip.vchtype<>0    and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
+                qry1 = qry1 & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & vchtype1 & ")  and ip.rectype = " & ReportFilters.Item(8) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & strdatebetween1 & "  and ip.vchtype<>0    and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
                 qry1 = qry1 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as sunit, "
             ElseIf ReportFilters.Item(6) = "Main" Then
-                qry1 = qry1 & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & vchtype1 & ")  and ip.rectype = " & ReportFilters.Item(8) & "  and ip.itemcode=trackfinishgoods.itemcode " & strdatebetween1 & "  and ip.vchtype<>0    and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                qry1 = qry1 & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & vchtype1 & ")  and ip.rectype = " & ReportFilters.Item(8) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & strdatebetween1 & "  and ip.vchtype<>0    and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 qry1 = qry1 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters.Item(6) = "Alternate" Then
-                qry1 = qry1 & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & vchtype1 & ")  and ip.rectype = " & ReportFilters.Item(8) & "  and ip.itemcode=trackfinishgoods.itemcode " & strdatebetween1 & "  and ip.vchtype<>0    and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                qry1 = qry1 & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & vchtype1 & ")  and ip.rectype = " & ReportFilters.Item(8) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & strdatebetween1 & "  and ip.vchtype<>0    and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 qry1 = qry1 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters.Item(6) = "Sub" Then
-                qry1 = qry1 & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & vchtype1 & ")  and ip.rectype = " & ReportFilters.Item(8) & "  and ip.itemcode=trackfinishgoods.itemcode " & strdatebetween1 & "  and ip.vchtype<>0    and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                qry1 = qry1 & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & vchtype1 & ")  and ip.rectype = " & ReportFilters.Item(8) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & strdatebetween1 & "  and ip.vchtype<>0    and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 qry1 = qry1 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
             End If
 
-            qry1 = qry1 & " (select sum(v10) from trackfinishgoods as ip where ip.vchtype in(" & vchtype1 & ")  and ip.rectype = " & ReportFilters.Item(8) & "  and ip.itemcode=trackfinishgoods.itemcode " & strdatebetween1 & "  and ip.vchtype<>0    and ip.method=1) as amt,0 as tlamt"
+            qry1 = qry1 & " (select sum(v10) from trackfinishgoods as ip where ip.vchtype in(" & vchtype1 & ")  and ip.rectype = " & ReportFilters.Item(8) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & strdatebetween1 & "  and ip.vchtype<>0    and ip.method=1) as amt,0 as tlamt"
 
             If ReportFilters.Item(5) = "Due" Then
                 qry1 = qry1 & "  from trackfinishgoods where  method=1 and rectype = " & ReportFilters.Item(8) & "  and vchtype in(" & vchtype1 & ")  and duedated>=" & convertdatevariable(ReportFilters.Item(3), 0, 0) & "  and duedated<=" & convertdatevariable(ReportFilters.Item(4), 0, 0) & ""
