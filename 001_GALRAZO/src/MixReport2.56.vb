@@ -130,29 +130,28 @@ Partial Public Class MixReport2
             sSQL = sSQL & "(select name from master1 as m where m.code=trackfinishgoods.partycode)as pname,"
 
             If ReportFilters.Item(6) = "All" Then
-                ' This sum is correlated on item code only. Every open row therefore carries
-                ' the item's total over all open-order rows in the date range, not the
-                ' quantity of its own voucher.
-                sSQL = sSQL & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
+                ' This sum is correlated on item code and voucher, so every open row carries
+                ' the quantity of its own voucher.
+                sSQL = sSQL & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
                 ' The item master's v1, v4 and v8 hold the codes of its main, alternate and
                 ' sub unit masters. These lookups turn the codes into names.
                 sSQL = sSQL & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as munit, "
-                sSQL = sSQL & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
+                sSQL = sSQL & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
                 sSQL = sSQL & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as aunit, "
-                sSQL = sSQL & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
+                sSQL = sSQL & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
                 sSQL = sSQL & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as sunit, "
             ElseIf ReportFilters.Item(6) = "Main" Then
-                sSQL = sSQL & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                sSQL = sSQL & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 sSQL = sSQL & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters.Item(6) = "Alternate" Then
-                sSQL = sSQL & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                sSQL = sSQL & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 sSQL = sSQL & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters.Item(6) = "Sub" Then
-                sSQL = sSQL & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                sSQL = sSQL & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 sSQL = sSQL & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
             End If
-            ' amt sums v10 over the item's open rows; tlamt is only padding for the union.
-            sSQL = sSQL & " (select sum(v10) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as amt,0 as tlamt"
+            ' amt sums v10 over the same open rows; tlamt is only padding for the union.
+            sSQL = sSQL & " (select sum(v10) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as amt,0 as tlamt"
 
             ' The outer filter must use the same date field as SubStringQy, or the rows listed
             ' and the totals they carry would cover different periods.
