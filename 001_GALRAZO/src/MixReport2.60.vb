@@ -145,38 +145,38 @@ Partial Public Class MixReport2
 
             If ReportFilters.Item(6) = "All" Then
 
-                ' On order rows the quantity is not for this voucher alone. It sums v1 over every
-                ' method 1 row of the item within the date window and with the same five parameter
-                ' values, with no vchcode, party or jobid condition. The constant columns
+                ' On order rows the quantity is for this voucher alone. It sums v1 over the method 1
+                ' rows of the item and voucher within the date window and with the same five
+                ' parameter values. The constant columns
                 ' `tlmqty1` and `pmqty1` (0) keep the column list aligned with the adjustment
                 ' half, because UNION ALL matches columns by position and count.
-                QryCmd = QryCmd & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
+                QryCmd = QryCmd & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
                 ' The item's master row (mastertype 6) holds the unit codes in v1, v4 and v8,
                 ' which are read as the main, alternate and sub unit. This lookup turns the code
                 ' into its name.
                 QryCmd = QryCmd & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as munit, "
-                QryCmd = QryCmd & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
+                QryCmd = QryCmd & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
                 QryCmd = QryCmd & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as aunit, "
-                QryCmd = QryCmd & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
+                QryCmd = QryCmd & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
                 QryCmd = QryCmd & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as sunit, "
             ElseIf ReportFilters.Item(6) = "Main" Then
 
-                QryCmd = QryCmd & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                QryCmd = QryCmd & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 QryCmd = QryCmd & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
 
             ElseIf ReportFilters.Item(6) = "Alternate" Then
 
-                QryCmd = QryCmd & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                QryCmd = QryCmd & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 QryCmd = QryCmd & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
 
             ElseIf ReportFilters.Item(6) = "Sub" Then
 
-                QryCmd = QryCmd & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                QryCmd = QryCmd & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 QryCmd = QryCmd & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
             End If
             ' The amount is the v10 sum over the same order rows as the quantity, and `tlamt` is a
             ' 0 placeholder to match the adjustment half.
-            QryCmd = QryCmd & " (select sum(v10) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as amt,0 as tlamt"
+            QryCmd = QryCmd & " (select sum(v10) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as amt,0 as tlamt"
             If ReportFilters.Item(5) = "Due" Then
                 QryCmd = QryCmd & "  from trackfinishgoods where  method=1 and rectype = " & Val(ReportFilters.Item(8)) & "  and vchtype in(" & VchHead & ")  and duedated>=" & Cdate2SqlDateString(CDate(ReportFilters.Item(3)), 0, False) & "  and duedated<=" & Cdate2SqlDateString(CDate(ReportFilters.Item(4)), 0, False) & ""
             Else
