@@ -366,3 +366,34 @@ Public Class PendingJobWorkCarriesANegativePendingBalance
         Next
     End Sub
 End Class
+
+''' <summary>
+''' The pending finished goods reports (MixReport2.41, 2.42, 2.51, 2.52, 2.55, 2.56, 2.59, 2.60) on
+''' job JW-7 (rectype 7) of Ram Traders: 10 Shirt ordered on DN/1 and 5 on SR/1, 4 adjusted on S/2.
+''' Each order row shows its own voucher (10 and 5, footer 15, not 15 twice and 30); 11 pending.
+''' </summary>
+Public Class PendingFinishedGoodsShowEachOrderVoucher
+    Implements IClassFixture(Of PartM1bCompany)
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartM1bCompany)
+        Co = Fixture.Co
+    End Sub
+
+    <Fact>
+    Public Sub EachOrderRowShowsItsOwnQuantity()
+        For Each T As Object() In {New Object() {"DN/1", 11, #6/18/2024#, 1, 10}, New Object() {"SR/1", 11, #6/19/2024#, 1, 5}, New Object() {"S/2", 9, #6/20/2024#, 2, -4}}
+            AccountingVoucherUDT.RunParamQuery("INSERT INTO TrackFinishGoods (Srno, vchcode, JobId, Method, DueDated, Dated, RecType, vchtype, PartyCode, ItemCode, v1, v2, v3, v10, v11, RefCode, MCCode) VALUES (1, ?, 'JW-7', ?, #6/25/2024#, ?, 7, ?, ?, ?, ?, 0, 0, ?, ?, 1, ?)",
+                New Object() {Co.Code(T(0)), T(3), T(2), T(1), Co.Code("Ram Traders"), Co.Code("Shirt"), T(4), T(4) * 450, T(4) * 450, Co.Code("Main Store")})
+        Next
+        For Each P As String In {"loadPendingfinishgoodsoutItemwisedet", "loadPendingfinishgoodsItemwisedet", "loadPendingfinishgoodsoutItemwiseParadet", "loadPendingfinishgoodsItemwiseParadet",
+                                 "loadPendingfinishgoodsOutPartywisedet", "loadPendingfinishgoodsPartywisedet", "loadPendingfinishgoodsOutPartywiseParadet", "loadPendingfinishgoodsPartywiseParadet"}
+            Dim R As New ReportRunner("", 40, 60)
+            Dim L = R.Run("MixReport2", P, New Object() {0, "Ram Traders", 1, "JW-7", 2, "Shirt", 3, "2024-06-01", 4, "2024-06-30", 5, "Dated", 6, "Main"}.Concat(If(P.Contains("Partywise"), {7, "Y", 8, "7"}, {7, "7"})).ToArray())
+            Assert.Equal({"10.00", "5.00", ""}, Rows(L).Select(Function(S) S.Split("|"c)(6)).ToArray())
+            Assert.Contains("|4.00|11.00", Row(L, 2))
+            Assert.Equal("15.00", R.Footer(6))
+        Next
+    End Sub
+End Class
