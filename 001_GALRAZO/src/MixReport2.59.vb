@@ -39,7 +39,7 @@ Partial Public Class MixReport2
             MastList.Columns.Add("Item Details", 200, HorizontalAlignment.Left)
             ' The columns added here must match, in number and order, the cells the row loop
             ' writes to Throw_Values. Price columns belong only when ReportFilters(7) is "Y".
-            If ReportFilters(6) = "ALL" Then
+            If ReportFilters(6) = "All" Then
                 MastList.Columns.Add("Main Unit", 70, HorizontalAlignment.Left)
                 MastList.Columns.Add("Main Ord. Qty", 80, HorizontalAlignment.Right)
                 MastList.Columns.Add("Main Adj. Qty", 80, HorizontalAlignment.Right)
