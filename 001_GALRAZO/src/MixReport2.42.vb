@@ -148,7 +148,7 @@ Partial Public Class MixReport2
             str = str & " and jobid = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and rectype = " & ReportFilters.Item(7) & ""
             ' Rows are grouped per voucher, so one voucher gives one list row per date, job and
             ' due date.
-            str = str & " group by dated,jobid,duedated,itemcode,method,partycode,vchcode,vchtype order by dated,jobid,method"
+            str = str & " group by dated,jobid,duedated,itemcode,method,partycode,vchcode,vchtype"
             str = str & " union all "
             str = str & " select dated,jobid,duedated,itemcode,method,partycode,vchcode,vchtype,(select seriescode from tran1 as t where t.vchcode=trackfinishgoods.vchcode) as series,(select name from master1 as m where m.code=trackfinishgoods.itemcode)as Iname,"
             str = str & "(select name from master1 as m where m.code=trackfinishgoods.partycode)as pname,"

@@ -316,7 +316,7 @@ Partial Public Class MixReport2
 
             End If
 
-            Sql = Sql + TMPPStockQRY & " group by dated,jobid,duedated,itemcode,method,partycode,vchcode,par1,par2,par3,par4,par5,vchtype order by dated,jobid,method"
+            Sql = Sql + TMPPStockQRY & " group by dated,jobid,duedated,itemcode,method,partycode,vchcode,par1,par2,par3,par4,par5,vchtype"
 
             ' The first half returns order rows (method 1) and the second half returns
             ' adjustment rows (method 2). The loop tells them apart by the method field.

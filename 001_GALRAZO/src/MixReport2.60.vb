@@ -250,7 +250,7 @@ Partial Public Class MixReport2
 
             ' Rows are grouped on every plain column so that each voucher's row appears once per
             ' parameter combination. They are sorted by date, job and method.
-            QryCmd = QryCmd & ParaSearch & " group by dated,jobid,duedated,itemcode,method,partycode,vchcode,par1,par2,par3,par4,par5,vchcode,vchtype order by dated,jobid,method"
+            QryCmd = QryCmd & ParaSearch & " group by dated,jobid,duedated,itemcode,method,partycode,vchcode,par1,par2,par3,par4,par5,vchcode,vchtype"
 
             ' The second half returns adjustment rows (method 2). It must produce the same columns
             ' in the same order as the first half.
