@@ -129,28 +129,28 @@ Partial Public Class MixReport2
                   "(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
             qry = qry & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
             If ReportFilters.Item(6) = "All" Then
-                ' First half: rows with method=1. The quantity sums all method=1 rows of the
-                ' same item for this refcode and rectype in the date range, so it is not
-                ' limited to this voucher. The zero tl and p columns are there only so both
+                ' First half: rows with method=1. The quantity sums this voucher's method=1
+                ' rows of the same item for this refcode and rectype in the date range. The
+                ' zero tl and p columns are there only so both
                 ' halves of the union all return the same columns in the same order. Add or
                 ' remove a column in both halves together.
-                qry = qry & " (select sum(mainqty) from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1 " & Where & ") as mqty1,0 as tlmqty1,0 as pmqty1,"
+                qry = qry & " (select sum(mainqty) from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1 " & Where & ") as mqty1,0 as tlmqty1,0 as pmqty1,"
                 qry = qry & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
-                qry = qry & " (select sum(altqty) from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1 " & Where & ") as aqty1,0 as tlaqty1,0 as paqty1,"
+                qry = qry & " (select sum(altqty) from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1 " & Where & ") as aqty1,0 as tlaqty1,0 as paqty1,"
                 qry = qry & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
-                qry = qry & " (select sum(subqty) from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1 " & Where & ") as sqty1,0 as tlsqty1,0 as psqty1,"
+                qry = qry & " (select sum(subqty) from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1 " & Where & ") as sqty1,0 as tlsqty1,0 as psqty1,"
                 qry = qry & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
             ElseIf ReportFilters.Item(6) = "Main" Then
-                qry = qry & " (select sum(mainqty) from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1 " & Where & ") as qty1,0 as tlqty1,0 as pqty1,"
+                qry = qry & " (select sum(mainqty) from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1 " & Where & ") as qty1,0 as tlqty1,0 as pqty1,"
                 qry = qry & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters.Item(6) = "Alternate" Then
-                qry = qry & " (select sum(altqty) from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1 " & Where & ") as qty1,0 as tlqty1,0 as pqty1,"
+                qry = qry & " (select sum(altqty) from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1 " & Where & ") as qty1,0 as tlqty1,0 as pqty1,"
                 qry = qry & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters.Item(6) = "Sub" Then
-                qry = qry & " (select sum(subqty) from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1 " & Where & ") as qty1,0 as tlqty1,0 as pqty1,"
+                qry = qry & " (select sum(subqty) from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1 " & Where & ") as qty1,0 as tlqty1,0 as pqty1,"
                 qry = qry & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             End If
-            qry = qry & " (select sum(MarkupPrice) from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1 " & Where & ") as amt,0 as tlamt"
+            qry = qry & " (select sum(MarkupPrice) from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1 " & Where & ") as amt,0 as tlamt"
             '---------------------
             If ReportFilters.Item(5) = "Due" Then
                 qry = qry & "  from vchitemref where  method=1 and rectype = " & recType & "  and duedate>=" & GetSQLDate(CDate(ReportFilters.Item(3)), 0, False) & "  and duedate<=" & GetSQLDate(CDate(ReportFilters.Item(4)), 0, False) & ""
@@ -170,7 +170,7 @@ Partial Public Class MixReport2
             ' Rows sharing all of these columns collapse into one. The select list holds only
             ' grouped columns and subqueries, so every quantity and amount shown comes from
             ' the subqueries.
-            qry = qry & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
+            qry = qry & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,vchtype"
             qry = qry & " union all "
             qry = qry & " select dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,vchtype," & _
                        "(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series," & _
@@ -329,7 +329,7 @@ Partial Public Class MixReport2
                 If rsEntry!method = 1 Then
                     ' A null amount counts as 0 and a negative one is made positive, so Amt1
                     ' is never negative.
-                    If IsDBNull(rsEntry!amt) Then
+                    If IsDBNull(rsEntry!amt.Value) Then
                         Amt1 = 0
                     Else
                         If rsEntry!amt < 0 Then
@@ -452,7 +452,7 @@ Partial Public Class MixReport2
                 Else
                     ' Amt2 comes from tlamt, the summed method=1 amount for the whole refcode,
                     ' and is made non-negative the same way as Amt1.
-                    If IsDBNull(rsEntry!tlamt) Then
+                    If IsDBNull(rsEntry!tlamt.Value) Then
                         Amt2 = 0
                     Else
                         If rsEntry!tlamt < 0 Then
@@ -511,7 +511,7 @@ Partial Public Class MixReport2
 
                         ' With no method=1 rows in range, tlmqty1 is null and the pending
                         ' figure starts from 0.
-                        If IsDBNull(rsEntry!tlmqty1) Then
+                        If IsDBNull(rsEntry!tlmqty1.Value) Then
                             MainQtyPrevious = 0
                         Else
                             MainQtyPrevious = rsEntry!tlmqty1
@@ -546,7 +546,7 @@ Partial Public Class MixReport2
                         If ReportFilters.Item(7) = "Y" Then
                             ' The rate uses the refcode-wide totals, so every adjustment row
                             ' of a run shows the same main-unit price.
-                            columnsArray(currentcolumn) = ConvToString((Amt2 / rsEntry!tlmqty1), 2)
+                            If Not IsDBNull(rsEntry!tlmqty1.Value) Then columnsArray(currentcolumn) = ConvToString((Amt2 / rsEntry!tlmqty1), 2)
                             currentcolumn = currentcolumn + 1
                         End If
                         '-----------
@@ -570,7 +570,7 @@ Partial Public Class MixReport2
                             Throw_Total_Footer(currentcolumn) = ConvToString(Throw_Total_Footer(currentcolumn) + CDbl(rsEntry!aqty1), 2)
                             currentcolumn = currentcolumn + 1
                         End If
-                        If IsDBNull(rsEntry!tlaqty1) Then
+                        If IsDBNull(rsEntry!tlaqty1.Value) Then
                             AltunitRatePrevious = 0
                         Else
                             AltunitRatePrevious = rsEntry!tlaqty1
@@ -594,7 +594,7 @@ Partial Public Class MixReport2
                         End If
 
                         If ReportFilters.Item(7) = "Y" Then
-                            columnsArray(currentcolumn) = ConvToString(Amt2 / rsEntry!tlaqty1, 2)
+                            If Not IsDBNull(rsEntry!tlaqty1.Value) Then columnsArray(currentcolumn) = ConvToString(Amt2 / rsEntry!tlaqty1, 2)
                             currentcolumn = currentcolumn + 1
                         End If
                         '-----------------
@@ -617,7 +617,7 @@ Partial Public Class MixReport2
                             Throw_Total_Footer(currentcolumn) = ConvToString(Throw_Total_Footer(currentcolumn) + CDbl(rsEntry!sqty1), 2)
                             currentcolumn = currentcolumn + 1
                         End If
-                        If IsDBNull(rsEntry!tlsqty1) Then
+                        If IsDBNull(rsEntry!tlsqty1.Value) Then
                             SubQtyPrevious = 0
                         Else
                             SubQtyPrevious = rsEntry!tlsqty1
@@ -638,18 +638,20 @@ Partial Public Class MixReport2
                             currentcolumn = currentcolumn + 1
                         End If
                         If ReportFilters.Item(7) = "Y" Then
-                            columnsArray(currentcolumn) = ConvToString(Amt2 / rsEntry!tlsqty1, 2)
+                            If Not IsDBNull(rsEntry!tlsqty1.Value) Then columnsArray(currentcolumn) = ConvToString(Amt2 / rsEntry!tlsqty1, 2)
                             currentcolumn = currentcolumn + 1
                         End If
                         ' Amount is the main-unit rate times the running main pending figure,
                         ' whose sign is kept. Example: tlamt 5000 and tlmqty1 100 give a rate
                         ' of 50, and a pending figure of 70 gives 3500.
-                        columnsArray(currentcolumn) = ConvToString(((Amt2 / rsEntry!tlmqty1) * NPriceForLooping), 2)
-                        If Len(Trim(Throw_Total_Footer(currentcolumn))) = 0 Then
-                            Throw_Total_Footer(currentcolumn) = 0
+                        If ReportFilters.Item(7) = "Y" Then
+                            If Not IsDBNull(rsEntry!tlmqty1.Value) Then columnsArray(currentcolumn) = ConvToString(((Amt2 / rsEntry!tlmqty1) * NPriceForLooping), 2)
+                            If Len(Trim(Throw_Total_Footer(currentcolumn))) = 0 Then
+                                Throw_Total_Footer(currentcolumn) = 0
+                            End If
+                            If Not IsDBNull(rsEntry!tlmqty1.Value) Then Throw_Total_Footer(currentcolumn) = ConvToString(Throw_Total_Footer(currentcolumn) + CDbl((Amt2 / rsEntry!tlmqty1) * NPriceForLooping), 2)
+                            currentcolumn = currentcolumn + 1
                         End If
-                        Throw_Total_Footer(currentcolumn) = ConvToString(Throw_Total_Footer(currentcolumn) + CDbl((Amt2 / rsEntry!tlmqty1) * NPriceForLooping), 2)
-                        currentcolumn = currentcolumn + 1
 
                     Else
                         If Not IsDBNull(rsEntry!unit.Value) Then columnsArray(currentcolumn) = rsEntry!unit
@@ -671,7 +673,7 @@ Partial Public Class MixReport2
                             Throw_Total_Footer(currentcolumn) = ConvToString(Throw_Total_Footer(currentcolumn) + CDbl(rsEntry!qty1), 2)
                             currentcolumn = currentcolumn + 1
                         End If
-                        If IsDBNull(rsEntry!tlqty1) Then
+                        If IsDBNull(rsEntry!tlqty1.Value) Then
                             MainQtyPrevious = 0
                         Else
                             MainQtyPrevious = rsEntry!tlqty1
@@ -696,15 +698,15 @@ Partial Public Class MixReport2
                             currentcolumn = currentcolumn + 1
                         End If
                         If ReportFilters.Item(7) = "Y" Then
-                            columnsArray(currentcolumn) = ConvToString((Amt2 / rsEntry!tlqty1), 2)
+                            If Not IsDBNull(rsEntry!tlqty1.Value) Then columnsArray(currentcolumn) = ConvToString((Amt2 / rsEntry!tlqty1), 2)
                             currentcolumn = currentcolumn + 1
                             ' Example: tlamt 900 over tlqty1 30 gives a rate of 30.00, and
                             ' with 12 pending the amount is 360.00.
-                            columnsArray(currentcolumn) = ConvToString((Amt2 / rsEntry!tlqty1) * NPrice, 2)
+                            If Not IsDBNull(rsEntry!tlqty1.Value) Then columnsArray(currentcolumn) = ConvToString((Amt2 / rsEntry!tlqty1) * NPrice, 2)
                             If Len(Trim(Throw_Total_Footer(currentcolumn))) = 0 Then
                                 Throw_Total_Footer(currentcolumn) = 0
                             End If
-                            Throw_Total_Footer(currentcolumn) = ConvToString(Throw_Total_Footer(currentcolumn) + CDbl((Amt2 / rsEntry!tlqty1) * NPrice), 2)
+                            If Not IsDBNull(rsEntry!tlqty1.Value) Then Throw_Total_Footer(currentcolumn) = ConvToString(Throw_Total_Footer(currentcolumn) + CDbl((Amt2 / rsEntry!tlqty1) * NPrice), 2)
 
                             currentcolumn = currentcolumn + 1
                         End If
