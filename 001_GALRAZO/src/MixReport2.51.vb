@@ -676,10 +676,12 @@ Partial Public Class MixReport2
                     End If
 
 
-                    tstring(para) = mynumFormatter((MQty1 / RS.Fields("tlmqty1").Value * Pendmqty1), 2)
-                    If Len(Trim(Throw_Total_Footer(para))) = 0 Then Throw_Total_Footer(para) = CStr(0)
-                    Throw_Total_Footer(para) = mynumFormatter(CDbl(Throw_Total_Footer(para)) + CDbl(MQty1 / RS.Fields("tlmqty1").Value * Pendmqty1), 2)
-                    para = para + 1
+                    If para < MastList.Columns.Count AndAlso Not IsDBNull(RS.Fields("tlmqty1").Value) Then
+                        tstring(para) = mynumFormatter((MQty1 / RS.Fields("tlmqty1").Value * Pendmqty1), 2)
+                        If Len(Trim(Throw_Total_Footer(para))) = 0 Then Throw_Total_Footer(para) = CStr(0)
+                        Throw_Total_Footer(para) = mynumFormatter(CDbl(Throw_Total_Footer(para)) + CDbl(MQty1 / RS.Fields("tlmqty1").Value * Pendmqty1), 2)
+                        para = para + 1
+                    End If
 
 
                 Else
@@ -735,6 +737,7 @@ Partial Public Class MixReport2
 
             RS.MoveNext()
         Loop
+        RS.Close()
 
         End If
         ' Set after filling, so the view shows in detail mode with the columns added above.
