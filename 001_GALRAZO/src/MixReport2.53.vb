@@ -253,7 +253,7 @@ Partial Public Class MixReport2
             ' Every non-aggregate column and every column the correlated subqueries reference is
             ' in the group by. Detail rows of one voucher with the same parameters therefore
             ' collapse into one report row.
-            queryStr = queryStr & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,jobid,method"
+            queryStr = queryStr & fltrString & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,para1,para2,para3,para4,para5,vchno,vchtype"
 
             queryStr = queryStr & " union all "
 
@@ -400,7 +400,7 @@ Partial Public Class MixReport2
                     End If
                 End If
             End If
-            queryStr = queryStr & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,jobid,method"
+            queryStr = queryStr & fltrString & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,jobid,method"
 
             amt = 0
             amt1 = 0
