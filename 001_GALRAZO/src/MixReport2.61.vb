@@ -330,7 +330,7 @@ Partial Public Class MixReport2
             ' conditionstring1 applies the parameter filters to the outer rows of the sent-out
             ' half. Grouping on every plain selected column gives one row per voucher and
             ' parameter set. The quantities come from the subqueries, not from this grouping.
-            SQLQuery = SQLQuery & "" & conditionstring1 & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,jobid,method"
+            SQLQuery = SQLQuery & "" & conditionstring1 & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,para1,para2,para3,para4,para5,vchno,vchtype"
             SQLQuery = SQLQuery & " union all "
             SQLQuery = SQLQuery & " select dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,vchno,para1,para2,para3,para4,para5,vchtype,(select seriescode from tran1 as t where t.vchcode=vchjobdetails.vchcode) as series,(select name from master1 as m where m.code=vchjobdetails.mastercode1)as Iname,"
             SQLQuery = SQLQuery & "(select name from master1 as m where m.code=vchjobdetails.mastercode2)as pname,"
@@ -817,7 +817,7 @@ Partial Public Class MixReport2
                             ' Average price is the total sent-out amount divided by the total
                             ' sent-out main quantity, for example 500 / 100 = 5.00. The alternate
                             ' and sub prices below divide the same amount by their own totals.
-                            REPORTHEADERS(col) = (FormatDecimal(wasulfcqty / Rs1.Fields("tlmqty1").Value, 2))
+                            If Not IsDBNull(Rs1.Fields("tlmqty1").Value) Then REPORTHEADERS(col) = (FormatDecimal(wasulfcqty / Rs1.Fields("tlmqty1").Value, 2))
                             col = col + 1
                         End If
 
@@ -866,7 +866,7 @@ Partial Public Class MixReport2
                             col = col + 1
                         End If
                         If ReportFilters.Item(7) = "Y" Then
-                            REPORTHEADERS(col) = (FormatDecimal(wasulfcqty / Rs1.Fields("tlaqty1").Value, 2))
+                            If Not IsDBNull(Rs1.Fields("tlaqty1").Value) Then REPORTHEADERS(col) = (FormatDecimal(wasulfcqty / Rs1.Fields("tlaqty1").Value, 2))
                             col = col + 1
                         End If
 
@@ -913,15 +913,17 @@ Partial Public Class MixReport2
                             col = col + 1
                         End If
                         If ReportFilters.Item(7) = "Y" Then
-                            REPORTHEADERS(col) = (FormatDecimal(wasulfcqty / Rs1.Fields("tlsqty1").Value, 2))
+                            If Not IsDBNull(Rs1.Fields("tlsqty1").Value) Then REPORTHEADERS(col) = (FormatDecimal(wasulfcqty / Rs1.Fields("tlsqty1").Value, 2))
                             col = col + 1
                         End If
                         ' Pending amount is the average main price times the signed running main
                         ' pending figure. For example, 500 / 100 × 70 = 350.00. This cell and its
                         ' footer are written whatever filter 7 holds.
-                        REPORTHEADERS(col) = (FormatDecimal(wasulfcqty / Rs1.Fields("tlmqty1").Value * grandpartyrealqty, 2))
-                        If Len(Trim(Throw_Total_Footer(col))) = 0 Then Throw_Total_Footer(col) = 0
-                        Throw_Total_Footer(col) = FormatDecimal(Throw_Total_Footer(col) + CDbl(wasulfcqty / Rs1.Fields("tlmqty1").Value * grandpartyrealqty), 2)
+                        If Not IsDBNull(Rs1.Fields("tlmqty1").Value) Then
+                            REPORTHEADERS(col) = (FormatDecimal(wasulfcqty / Rs1.Fields("tlmqty1").Value * grandpartyrealqty, 2))
+                            If Len(Trim(Throw_Total_Footer(col))) = 0 Then Throw_Total_Footer(col) = 0
+                            Throw_Total_Footer(col) = FormatDecimal(Throw_Total_Footer(col) + CDbl(wasulfcqty / Rs1.Fields("tlmqty1").Value * grandpartyrealqty), 2)
+                        End If
                         col = col + 1
 
                     Else
@@ -972,14 +974,14 @@ Partial Public Class MixReport2
                         End If
 
                         If ReportFilters.Item(7) = "Y" Then
-                            REPORTHEADERS(col) = (FormatDecimal(wasulfcqty / Rs1.Fields("tlqty1").Value, 2))
+                            If Not IsDBNull(Rs1.Fields("tlqty1").Value) Then REPORTHEADERS(col) = (FormatDecimal(wasulfcqty / Rs1.Fields("tlqty1").Value, 2))
                             col = col + 1
 
                             ' Pending amount is price times the running pending figure, for
                             ' example 5.00 × 70 = 350.00, and it is added to that column's footer.
-                            REPORTHEADERS(col) = (FormatDecimal(wasulfcqty / Rs1.Fields("tlqty1").Value * grandpartyrealqtym, 2))
+                            If Not IsDBNull(Rs1.Fields("tlqty1").Value) Then REPORTHEADERS(col) = (FormatDecimal(wasulfcqty / Rs1.Fields("tlqty1").Value * grandpartyrealqtym, 2))
                             If Len(Trim(Throw_Total_Footer(col))) = 0 Then Throw_Total_Footer(col) = 0
-                            Throw_Total_Footer(col) = FormatDecimal(Throw_Total_Footer(col) + CDbl(wasulfcqty / Rs1.Fields("tlqty1").Value * grandpartyrealqtym), 2)
+                            If Not IsDBNull(Rs1.Fields("tlqty1").Value) Then Throw_Total_Footer(col) = FormatDecimal(Throw_Total_Footer(col) + CDbl(wasulfcqty / Rs1.Fields("tlqty1").Value * grandpartyrealqtym), 2)
                             col = col + 1
                         End If
                     End If
