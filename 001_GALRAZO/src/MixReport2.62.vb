@@ -180,7 +180,7 @@ Partial Public Class MixReport2
                 ' Order rows are limited to vouchers whose tran1 header has matissrectype 4 or 3,
                 ' or matissrectype 12 with type 11.
                 WrkString = WrkString & " and vchcode in(select vchcode from tran1 as t where t.matissrectype in(4,3) or (t.matissrectype=12 and t.type=11))"
-                WrkString = WrkString & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,vchno,vchtype order by dated,jobid,method"
+                WrkString = WrkString & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,vchno,vchtype"
                 ' Both halves come back in one recordset. The loop separates order rows from
                 ' adjustment rows only by the method column, 1 for orders and anything else for
                 ' adjustments.
@@ -288,7 +288,7 @@ Partial Public Class MixReport2
                 ' Finished-item branch on vchitemref with rectype 20. refno, itemcode and
                 ' partycode are aliased to jobid, mastercode1 and mastercode2 so the loop reads
                 ' the same field names for both branches.
-                WrkString = "select dated,refcode,refno as jobid,duedate as duedate,itemcode as mastercode1,method,partycode as mastercode2,vchcode,vchno,vchtype," &
+                WrkString = "select dated,refcode,refno as jobid,duedate as duedated,itemcode as mastercode1,method,partycode as mastercode2,vchcode,vchno,vchtype," &
                 "(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
                 WrkString = WrkString & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
                 If ReportFilters(6) = "All" Then
@@ -334,13 +334,13 @@ Partial Public Class MixReport2
                 End If
                 WrkString = WrkString & " and itemcode = " & gMasterService.MasterName2Code(CStr(ReportFilters(2)), 6, 0) & "  "
                 WrkString = WrkString & " and partycode = " & gMasterService.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & ""
-                WrkString = WrkString & " and jobid = '" & Replace(ReportFilters(1) & "", "'", "''") & "' and refcode = " & ReportFilters(8) & "  and rectype in(20)"
+                WrkString = WrkString & " and refno = '" & Replace(ReportFilters(1) & "", "'", "''") & "' and refcode = " & ReportFilters(8) & "  and rectype in(20)"
                 WrkString = WrkString & " and vchcode in(select vchcode from tran1 as t where t.matissrectype in(4,3) or (t.matissrectype=12 and t.type=11))"
                 ' GROUP BY lists the underlying column names because a select-list alias cannot be
                 ' referenced there.
-                WrkString = WrkString & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
+                WrkString = WrkString & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,vchtype"
                 WrkString = WrkString & " union all "
-                WrkString = WrkString & " select dated,refcode,refno as jobid,duedate as duedate,itemcode as mastercode1,method,partycode as mastercode2,vchcode,vchno,vchtype," &
+                WrkString = WrkString & " select dated,refcode,refno as jobid,duedate as duedated,itemcode as mastercode1,method,partycode as mastercode2,vchcode,vchno,vchtype," &
                 "(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
                 WrkString = WrkString & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
                 If ReportFilters(6) = "All" Then
@@ -423,7 +423,7 @@ Partial Public Class MixReport2
                 End If
                 WrkString = WrkString & " and itemcode = " & gMasterService.MasterName2Code(CStr(ReportFilters(2)), 6, 0) & "  "
                 WrkString = WrkString & " and partycode = " & gMasterService.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & ""
-                WrkString = WrkString & " and jobid = '" & Replace(ReportFilters(1) & "", "'", "''") & "' and refcode = " & ReportFilters(8) & "  and rectype in(20)"
+                WrkString = WrkString & " and refno = '" & Replace(ReportFilters(1) & "", "'", "''") & "' and refcode = " & ReportFilters(8) & "  and rectype in(20)"
                 WrkString = WrkString & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
             End If
             ' These live outside the loop because they carry the running pending balances from one
@@ -716,7 +716,7 @@ Partial Public Class MixReport2
                             TopTotal_AltQty1 = Grand_Total_Alt_Pmqty1
                         End If
                         ' Only the displayed text drops the sign here. TopTotal_AltQty1 itself
-                        ' keeps it, unlike the alternate and sub balances below, and the amount
+                        ' keeps it, like the alternate and sub balances below, and the amount
                         ' column later multiplies by this signed value.
                         If TopTotal_AltQty1 < 0 Then
                             ArrStrata(sno) = currencyformat(CDbl(TopTotal_AltQty1 * -1), 2)
@@ -730,7 +730,7 @@ Partial Public Class MixReport2
                             ' Adjustment-row prices divide the item's ordered amount by its
                             ' ordered quantity in the same unit, the basis the order rows use. For
                             ' example, 500 over 100 main units prints 5.00 on every row.
-                            ArrStrata(sno) = currencyformat(CDbl(Grand_Total_Alt_Bas_Amt / rs.Fields("tlmqty1").Value), 2)
+                            If Not IsDBNull(rs.Fields("tlmqty1").Value) Then ArrStrata(sno) = currencyformat(CDbl(Grand_Total_Alt_Bas_Amt / rs.Fields("tlmqty1").Value), 2)
                             sno = sno + 1
                         End If
 
@@ -768,19 +768,18 @@ Partial Public Class MixReport2
                             TopTotal_AltAdjQty1 = Grand_Total_Alt_Paqty1
                         End If
                         If TopTotal_AltAdjQty1 < 0 Then
-                            ' The alternate balance is stored back as its absolute value, so the
-                            ' next row continues from the positive figure. For example, a balance
-                            ' of -5 followed by a raw adjustment of -3 gives 5 + (-3) = 2. The sub
-                            ' and single-unit balances below do the same.
-                            TopTotal_AltAdjQty1 = TopTotal_AltAdjQty1 * -1
-                            ArrStrata(sno) = currencyformat(CDbl(TopTotal_AltAdjQty1), 2)
+                            ' Only the displayed text drops the sign, so the next row continues
+                            ' from the signed balance. For example, a balance of -5 followed by a
+                            ' raw adjustment of -3 gives -8. The sub and single-unit balances
+                            ' below do the same.
+                            ArrStrata(sno) = currencyformat(CDbl(TopTotal_AltAdjQty1 * -1), 2)
                             sno = sno + 1
                         Else
                             ArrStrata(sno) = currencyformat(CDbl(TopTotal_AltAdjQty1), 2)
                             sno = sno + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            ArrStrata(sno) = currencyformat(CDbl(Grand_Total_Alt_Bas_Amt / rs.Fields("tlaqty1").Value), 2)
+                            If Not IsDBNull(rs.Fields("tlaqty1").Value) Then ArrStrata(sno) = currencyformat(CDbl(Grand_Total_Alt_Bas_Amt / rs.Fields("tlaqty1").Value), 2)
                             sno = sno + 1
                         End If
                         If Not IsDBNull(rs.Fields("sunit").Value) Then
@@ -814,8 +813,7 @@ Partial Public Class MixReport2
                             TopTotal_AltSubQty1 = Grand_Total_Alt_Psqty1
                         End If
                         If TopTotal_AltSubQty1 < 0 Then
-                            TopTotal_AltSubQty1 = TopTotal_AltSubQty1 * -1
-                            ArrStrata(sno) = currencyformat(CDbl(TopTotal_AltSubQty1), 2)
+                            ArrStrata(sno) = currencyformat(CDbl(TopTotal_AltSubQty1 * -1), 2)
                             sno = sno + 1
                         Else
                             ArrStrata(sno) = currencyformat(CDbl(TopTotal_AltSubQty1), 2)
@@ -823,17 +821,19 @@ Partial Public Class MixReport2
                         End If
 
                         If ReportFilters(7) = "Y" Then
-                            ArrStrata(sno) = currencyformat(CDbl(Grand_Total_Alt_Bas_Amt / rs.Fields("tlsqty1").Value), 2)
+                            If Not IsDBNull(rs.Fields("tlsqty1").Value) Then ArrStrata(sno) = currencyformat(CDbl(Grand_Total_Alt_Bas_Amt / rs.Fields("tlsqty1").Value), 2)
                             sno = sno + 1
                         End If
                         ' The amount on an adjustment row values the main pending balance at the
                         ' ordered main price: 500 / 100 × 70 = 350. It lands in the last column
                         ' after the sub price, so that footer slot sums order-row amounts and
                         ' adjustment-row pending values together.
-                        ArrStrata(sno) = currencyformat(CDbl((Grand_Total_Alt_Bas_Amt / rs.Fields("tlmqty1").Value) * TopTotal_AltQty1), 2)
-                        If Len(Trim(Throw_Total_Footer(sno))) = 0 Then Throw_Total_Footer(sno) = 0
-                        Throw_Total_Footer(sno) = currencyformat(Throw_Total_Footer(sno) + CDbl((Grand_Total_Alt_Bas_Amt / rs.Fields("tlmqty1").Value) * TopTotal_AltQty1), 2)
-                        sno = sno + 1
+                        If ReportFilters(7) = "Y" Then
+                            If Not IsDBNull(rs.Fields("tlmqty1").Value) Then ArrStrata(sno) = currencyformat(CDbl((Grand_Total_Alt_Bas_Amt / rs.Fields("tlmqty1").Value) * TopTotal_AltQty1), 2)
+                            If Len(Trim(Throw_Total_Footer(sno))) = 0 Then Throw_Total_Footer(sno) = 0
+                            If Not IsDBNull(rs.Fields("tlmqty1").Value) Then Throw_Total_Footer(sno) = currencyformat(Throw_Total_Footer(sno) + CDbl((Grand_Total_Alt_Bas_Amt / rs.Fields("tlmqty1").Value) * TopTotal_AltQty1), 2)
+                            sno = sno + 1
+                        End If
                     Else
                         If Not IsDBNull(rs.Fields("unit").Value) Then
                             ArrStrata(sno) = rs.Fields("unit").Value
@@ -868,24 +868,23 @@ Partial Public Class MixReport2
                             Grand_Total_pqty1 = TopTotal_SubQty1 + rs.Fields("qty1").Value
                             TopTotal_SubQty1 = Grand_Total_pqty1
                         End If
-                        ' The single-unit balance is stored back as its absolute value, so the
-                        ' following rows continue from the positive figure.
+                        ' Only the displayed text drops the sign of the single-unit balance, so
+                        ' the following rows continue from the signed figure.
                         If TopTotal_SubQty1 < 0 Then
-                            TopTotal_SubQty1 = TopTotal_SubQty1 * -1
-                            ArrStrata(sno) = currencyformat(CDbl(TopTotal_SubQty1), 2)
+                            ArrStrata(sno) = currencyformat(CDbl(TopTotal_SubQty1 * -1), 2)
                             sno = sno + 1
                         Else
                             ArrStrata(sno) = currencyformat(CDbl(TopTotal_SubQty1), 2)
                             sno = sno + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            ArrStrata(sno) = currencyformat(CDbl(Grand_Total_Alt_Bas_Amt / rs.Fields("tlqty1").Value), 2)
+                            If Not IsDBNull(rs.Fields("tlqty1").Value) Then ArrStrata(sno) = currencyformat(CDbl(Grand_Total_Alt_Bas_Amt / rs.Fields("tlqty1").Value), 2)
                             sno = sno + 1
-                            ' Single-unit amount = ordered price × pending balance, which was made
-                            ' non-negative just above. For example, 500 / 100 × 50 = 250.
-                            ArrStrata(sno) = currencyformat(CDbl((Grand_Total_Alt_Bas_Amt / rs.Fields("tlqty1").Value) * TopTotal_SubQty1), 2)
+                            ' Single-unit amount = ordered price × signed pending balance. For
+                            ' example, 500 / 100 × 50 = 250.
+                            If Not IsDBNull(rs.Fields("tlqty1").Value) Then ArrStrata(sno) = currencyformat(CDbl((Grand_Total_Alt_Bas_Amt / rs.Fields("tlqty1").Value) * TopTotal_SubQty1), 2)
                             If Len(Trim(Throw_Total_Footer(sno))) = 0 Then Throw_Total_Footer(sno) = 0
-                            Throw_Total_Footer(sno) = currencyformat(Throw_Total_Footer(sno) + CDbl((Grand_Total_Alt_Bas_Amt / rs.Fields("tlqty1").Value) * TopTotal_SubQty1), 2)
+                            If Not IsDBNull(rs.Fields("tlqty1").Value) Then Throw_Total_Footer(sno) = currencyformat(Throw_Total_Footer(sno) + CDbl((Grand_Total_Alt_Bas_Amt / rs.Fields("tlqty1").Value) * TopTotal_SubQty1), 2)
                             sno = sno + 1
                         End If
                     End If
