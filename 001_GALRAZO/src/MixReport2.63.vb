@@ -361,7 +361,7 @@ Partial Public Class MixReport2
                 End If
                 ' ParaSql is appended here, in the order half's WHERE clause, so its conditions
                 ' narrow the order rows.
-                Sql1 = Sql1 & ParaSql & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,jobid,method"
+                Sql1 = Sql1 & ParaSql & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,para1,para2,para3,para4,para5,vchno,vchtype"
                 Sql1 = Sql1 & " union all "
                 ' The adjustment half lists method 2 rows. Its qty1 is the negated method 2 sum
                 ' for this row's own voucher (matched on vchcode). Its tlqty1 uses the same
@@ -624,11 +624,12 @@ Partial Public Class MixReport2
                         End If
                     End If
                 End If
-                Sql1 = Sql1 & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,jobid,method"
+                Sql1 = Sql1 & ParaSql & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,jobid,method"
 
             Else
 
                 'Job work Issue get voucher
+                VchSql = Replace(Replace(VchSql, "ip.duedated", "ip.duedate"), "vchjobdetails.", "vchitemref.")
                 Sql1 = "select dated,refcode,refno as jobid,duedate as duedated,itemcode as mastercode1,method,partycode as mastercode2,vchcode,vchno,para1,para2,para3,para4,para5,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname," & _
                 "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
 
@@ -825,7 +826,7 @@ Partial Public Class MixReport2
                 End If
                 ' Parameter conditions are appended in the order half's WHERE clause, narrowing
                 ' the order rows.
-                Sql1 = Sql1 & ParaSql & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,refno,method"
+                Sql1 = Sql1 & ParaSql & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype"
                 Sql1 = Sql1 & " union all "
                 Sql1 = Sql1 & " select dated,refcode,refno as jobid,duedate as duedated,itemcode as mastercode1,method,partycode as mastercode2,vchcode,vchno,para1,para2,para3,para4,para5,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname," & _
                 "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
@@ -1076,7 +1077,7 @@ Partial Public Class MixReport2
                     End If
 
                 End If
-                Sql1 = Sql1 & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,refno,method"
+                Sql1 = Sql1 & ParaSql & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,refno,method"
             End If
             '==================================================pend by job======================================
             Dim tlmqty, tlpmqty, tlaqty, tlpaqty, tlsqty, tlpsqty, tpmqty, tpaqty, tpsqty As Double
@@ -1310,7 +1311,7 @@ Partial Public Class MixReport2
                 Else
                     ' Adjustment rows use tlamt, the ordered amount made positive, rather than
                     ' this voucher's own amount.
-                    If IsDBNull(rsitem!tlamt) Then
+                    If IsDBNull(rsitem!tlamt.Value) Then
                         tlamt = 0
                     Else
                         If rsitem!tlamt < 0 Then
@@ -1371,7 +1372,7 @@ Partial Public Class MixReport2
                         End If
 
                         ' A null ordered total counts as 0 when the balance is started.
-                        If IsDBNull(rsitem!tlmqty1) Then
+                        If IsDBNull(rsitem!tlmqty1.Value) Then
                             tlmqty = 0
                         Else
                             tlmqty = rsitem!tlmqty1
@@ -1405,7 +1406,7 @@ Partial Public Class MixReport2
                         If ReportFilters(7) = "Y" Then
                             ' The pending price is the ordered rate: the ordered amount over the
                             ' ordered total in the same unit.
-                            ThroughtQty(tmpsel) = Val2Str((tlamt / rsitem!tlmqty1), 2)
+                            If Not IsDBNull(rsitem!tlmqty1.Value) Then ThroughtQty(tmpsel) = Val2Str((tlamt / rsitem!tlmqty1), 2)
                             tmpsel = tmpsel + 1
                         End If
 
@@ -1431,7 +1432,7 @@ Partial Public Class MixReport2
                             tmpsel = tmpsel + 1
                         End If
 
-                        If IsDBNull(rsitem!tlaqty1) Then
+                        If IsDBNull(rsitem!tlaqty1.Value) Then
                             tlaqty = 0
                         Else
                             tlaqty = rsitem!tlaqty1
@@ -1445,15 +1446,14 @@ Partial Public Class MixReport2
                             tlpaqty = tpqty1
                         End If
                         If tlpaqty < 0 Then
-                            tlpaqty = tlpaqty * -1
-                            ThroughtQty(tmpsel) = Val2Str(tlpaqty, 2)
+                            ThroughtQty(tmpsel) = Val2Str(tlpaqty * -1, 2)
                             tmpsel = tmpsel + 1
                         Else
                             ThroughtQty(tmpsel) = Val2Str(tlpaqty, 2)
                             tmpsel = tmpsel + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            ThroughtQty(tmpsel) = Val2Str((tlamt / rsitem!tlaqty1), 2)
+                            If Not IsDBNull(rsitem!tlaqty1.Value) Then ThroughtQty(tmpsel) = Val2Str((tlamt / rsitem!tlaqty1), 2)
                             tmpsel = tmpsel + 1
                         End If
 
@@ -1478,7 +1478,7 @@ Partial Public Class MixReport2
                             Throw_Total_Footer(tmpsel) = Val2Str(CDbl(Throw_Total_Footer(tmpsel)) + CDbl(rsitem!sqty1), 2)
                             tmpsel = tmpsel + 1
                         End If
-                        If IsDBNull(rsitem!tlsqty1) Then
+                        If IsDBNull(rsitem!tlsqty1.Value) Then
                             tlsqty = 0
                         Else
                             tlsqty = rsitem!tlsqty1
@@ -1492,26 +1492,27 @@ Partial Public Class MixReport2
                             tlpsqty = tpqty1
                         End If
                         If tlpsqty < 0 Then
-                            tlpsqty = tlpsqty * -1
-                            ThroughtQty(tmpsel) = Val2Str(tlpsqty, 2)
+                            ThroughtQty(tmpsel) = Val2Str(tlpsqty * -1, 2)
                             tmpsel = tmpsel + 1
                         Else
                             ThroughtQty(tmpsel) = Val2Str(tlpsqty, 2)
                             tmpsel = tmpsel + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            ThroughtQty(tmpsel) = Val2Str((tlamt / rsitem!tlsqty1), 2)
+                            If Not IsDBNull(rsitem!tlsqty1.Value) Then ThroughtQty(tmpsel) = Val2Str((tlamt / rsitem!tlsqty1), 2)
                             tmpsel = tmpsel + 1
                         End If
                         ' The pending amount is the ordered rate in main units times the main
                         ' pending balance. For example, 5000 / 100 × 70 = 3500. The alternate and
                         ' sub balances do not affect it.
-                        ThroughtQty(tmpsel) = Val2Str(((tlamt / rsitem!tlmqty1) * tlpmqty), 2)
-                        If Len(Trim(Throw_Total_Footer(tmpsel))) = 0 Then
-                            Throw_Total_Footer(tmpsel) = 0
+                        If ReportFilters(7) = "Y" Then
+                            If Not IsDBNull(rsitem!tlmqty1.Value) Then ThroughtQty(tmpsel) = Val2Str(((tlamt / rsitem!tlmqty1) * tlpmqty), 2)
+                            If Len(Trim(Throw_Total_Footer(tmpsel))) = 0 Then
+                                Throw_Total_Footer(tmpsel) = 0
+                            End If
+                            If Not IsDBNull(rsitem!tlmqty1.Value) Then Throw_Total_Footer(tmpsel) = Val2Str(CDbl(Throw_Total_Footer(tmpsel)) + CDbl((tlamt / rsitem!tlmqty1) * tlpmqty), 2)
+                            tmpsel = tmpsel + 1
                         End If
-                        Throw_Total_Footer(tmpsel) = Val2Str(CDbl(Throw_Total_Footer(tmpsel)) + CDbl((tlamt / rsitem!tlmqty1) * tlpmqty), 2)
-                        tmpsel = tmpsel + 1
 
                     Else
                         ' This is the same layout as one "All" block, using the single-unit
@@ -1539,7 +1540,7 @@ Partial Public Class MixReport2
                         End If
 
                         ' A null ordered total counts as 0 when the balance is started.
-                        If IsDBNull(rsitem!tlqty1) Then
+                        If IsDBNull(rsitem!tlqty1.Value) Then
                             tlqty = 0
                         Else
                             tlqty = rsitem!tlqty1
@@ -1556,8 +1557,7 @@ Partial Public Class MixReport2
                             tlpqty = tpqty1
                         End If
                         If tlpqty < 0 Then
-                            tlpqty = tlpqty * -1
-                            ThroughtQty(tmpsel) = Val2Str(tlpqty, 2)
+                            ThroughtQty(tmpsel) = Val2Str(tlpqty * -1, 2)
                             tmpsel = tmpsel + 1
                         Else
                             ThroughtQty(tmpsel) = Val2Str(tlpqty, 2)
@@ -1566,16 +1566,16 @@ Partial Public Class MixReport2
                         ' The price column and the pending amount appear only when prices are
                         ' shown.
                         If ReportFilters(7) = "Y" Then
-                            ThroughtQty(tmpsel) = Val2Str((tlamt / rsitem!tlqty1), 2)
+                            If Not IsDBNull(rsitem!tlqty1.Value) Then ThroughtQty(tmpsel) = Val2Str((tlamt / rsitem!tlqty1), 2)
                             tmpsel = tmpsel + 1
                             ' The pending amount is the ordered rate times the pending balance of
                             ' the chosen unit. For example, 5000 / 100 × 50 = 2500. It is added to
                             ' the Amount footer.
-                            ThroughtQty(tmpsel) = Val2Str(((tlamt / rsitem!tlqty1) * tlpqty), 2)
+                            If Not IsDBNull(rsitem!tlqty1.Value) Then ThroughtQty(tmpsel) = Val2Str(((tlamt / rsitem!tlqty1) * tlpqty), 2)
                             If Len(Trim(Throw_Total_Footer(tmpsel))) = 0 Then
                                 Throw_Total_Footer(tmpsel) = 0
                             End If
-                            Throw_Total_Footer(tmpsel) = Val2Str(CDbl(Throw_Total_Footer(tmpsel)) + CDbl((tlamt / rsitem!tlqty1) * tlpqty), 2)
+                            If Not IsDBNull(rsitem!tlqty1.Value) Then Throw_Total_Footer(tmpsel) = Val2Str(CDbl(Throw_Total_Footer(tmpsel)) + CDbl((tlamt / rsitem!tlqty1) * tlpqty), 2)
                             tmpsel = tmpsel + 1
                         End If
                     End If
@@ -1588,6 +1588,7 @@ Partial Public Class MixReport2
                 ' MoveNext stays at the end of the loop; leaving on abort skips it.
                 rsitem.MoveNext()
             End While
+            rsitem.Close()
         End If
 
 
