@@ -76,6 +76,7 @@ Partial Public Class MixReport2
                 ' on the same date field, so the subtotals cover the same period as the listed
                 ' rows. Both bounds are inclusive.
                 Datestr = " and ip.duedated>=" & DateToSql(CDate(ReportFilters.Item(3)), 0, False) & " and ip.duedated<=" & DateToSql(CDate(ReportFilters.Item(4)), 0, False) & ""
+                If ReportFilters.Item(10) <> "Raw Material" Then Datestr = Replace(Datestr, "ip.duedated", "ip.duedate")
             Else
                 Datestr = " and ip.dated>=" & DateToSql(CDate(ReportFilters.Item(3)), 0, False) & " and ip.dated<=" & DateToSql(CDate(ReportFilters.Item(4)), 0, False) & ""
             End If
@@ -191,7 +192,7 @@ Partial Public Class MixReport2
                 ' Grouping on every selected key column collapses repeated detail lines of one
                 ' voucher into one report row. The quantities come from the correlated subqueries,
                 ' not from the grouping, so the number of detail lines does not change them.
-                Query = Query & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,vchno,vchtype order by dated,jobid,method"
+                Query = Query & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,vchno,vchtype"
                 Query = Query & " union all "
                 Query += " select dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,vchno,vchtype,(select seriescode from tran1 as t where t.vchcode=vchjobdetails.vchcode) as series,(select name from master1 as m where m.code=vchjobdetails.mastercode1)as Iname,"
                 Query += "(select name from master1 as m where m.code=vchjobdetails.mastercode2)as pname,"
@@ -413,8 +414,8 @@ Partial Public Class MixReport2
                 If ReportFilters.Item(5) = "Due" Then
                     Query = Query + "  from vchitemref where  method=1 and rectype in(" & 803 & "," & 4 & ") " & _
                     " and vchtype in(" & Throw_Vch_Type & ") " & _
-                    " and duedated>=" & DateToSql(CDate(ReportFilters.Item(3)), 0, False) & " " & _
-                    " and duedated<=" & DateToSql(CDate(ReportFilters.Item(4)), 0, False) & ""
+                    " and duedate>=" & DateToSql(CDate(ReportFilters.Item(3)), 0, False) & " " & _
+                    " and duedate<=" & DateToSql(CDate(ReportFilters.Item(4)), 0, False) & ""
                 Else
                     Query = Query + "  from vchitemref where  method=1 and rectype in(" & 803 & "," & 4 & ") " & _
                     " and vchtype in(" & Throw_Vch_Type & ") " & _
@@ -423,9 +424,9 @@ Partial Public Class MixReport2
                 End If
                 Query = Query & " and itemcode = " & Masters.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
                 Query = Query & " and partycode = " & Masters.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
-                Query = Query & " and jobid = '" & Replace(CStr(ReportFilters.Item(1)), "'", "''") & "' and refcode = " & ReportFilters.Item(8) & "  and rectype in(" & 803 & "," & 4 & ")"
+                Query = Query & " and refno = '" & Replace(CStr(ReportFilters.Item(1)), "'", "''") & "' and refcode = " & ReportFilters.Item(8) & "  and rectype in(" & 803 & "," & 4 & ")"
                 Query = Query & " and vchcode in(select vchcode from tran1 as t where t.matissrectype in(4) or (t.matissrectype=12 and t.type=11))"
-                Query = Query & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
+                Query = Query & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,vchtype"
                 Query = Query & " union all "
                 Query += " select dated,refcode,refno as jobid,duedate as duedated,itemcode as mastercode1,method,partycode as mastercode2,vchcode,vchno,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
                 Query += "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
@@ -556,8 +557,8 @@ Partial Public Class MixReport2
 
                 If ReportFilters.Item(5) = "Due" Then
                     Query = Query + "  from vchitemref where method=2 and rectype in(" & 803 & "," & 4 & ") " & _
-                    " and duedated>=" & DateToSql(CDate(ReportFilters.Item(3)), 0, False) & " " & _
-                    " and duedated<=" & DateToSql(CDate(ReportFilters.Item(4)), 0, False) & ""
+                    " and duedate>=" & DateToSql(CDate(ReportFilters.Item(3)), 0, False) & " " & _
+                    " and duedate<=" & DateToSql(CDate(ReportFilters.Item(4)), 0, False) & ""
                 Else
                     Query = Query + "  from vchitemref where method=2 and rectype in(" & 803 & "," & 4 & ")" & _
                     " and dated>=" & DateToSql(CDate(ReportFilters.Item(3)), 0, False) & " " & _
@@ -565,7 +566,7 @@ Partial Public Class MixReport2
                 End If
                 Query = Query & " and itemcode = " & Masters.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
                 Query = Query & " and partycode = " & Masters.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
-                Query = Query & " and jobid = '" & Replace(CStr(ReportFilters.Item(1)), "'", "''") & "' and refcode = " & ReportFilters.Item(8) & "  and rectype in(" & 803 & "," & 4 & ")"
+                Query = Query & " and refno = '" & Replace(CStr(ReportFilters.Item(1)), "'", "''") & "' and refcode = " & ReportFilters.Item(8) & "  and rectype in(" & 803 & "," & 4 & ")"
                 Query = Query & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
 
             End If
@@ -734,7 +735,7 @@ Partial Public Class MixReport2
                             ' The price on an adjustment row is the average order price: the
                             ' absolute ordered amount over the ordered total for this unit.
                             ' Example: 1000 over 50 gives 20.
-                            If ReportFilters.Item(7) = "Y" Then Throw_Str_Vch(Throw_Cnt) = FormatQty(Mjobwork_form14no / .Fields("tlmqty1").Value, 2) : Throw_Cnt += 1
+                            If ReportFilters.Item(7) = "Y" Then Throw_Str_Vch(Throw_Cnt) = If(IsDBNull(.Fields("tlmqty1").Value), "", FormatQty(Mjobwork_form14no / .Fields("tlmqty1").Value, 2)) : Throw_Cnt += 1
                             If Not IsDBNull(.Fields("aunit").Value) Then Throw_Str_Vch(Throw_Cnt) = .Fields("aunit").Value
                             Throw_Cnt += 1 : Throw_Str_Vch(Throw_Cnt) = ""
                             Throw_Cnt += 1 : If (.Fields("aqty1").Value) < 0 Then
@@ -753,8 +754,8 @@ Partial Public Class MixReport2
                             Else
                                 Monly_actual = QryTot_GrandQty2 + (.Fields("aqty1").Value) : QryTot_GrandQty2 = Monly_actual
                             End If
-                            If (QryTot_GrandQty2) < 0 Then QryTot_GrandQty2 = (QryTot_GrandQty2) * -1 : Throw_Str_Vch(Throw_Cnt) = FormatQty((QryTot_GrandQty2) * -1, 2) : Throw_Cnt += 1 Else Throw_Str_Vch(Throw_Cnt) = FormatQty(QryTot_GrandQty2, 2) : Throw_Cnt += 1
-                            If ReportFilters.Item(7) = "Y" Then Throw_Str_Vch(Throw_Cnt) = FormatQty(Mjobwork_form14no / .Fields("tlaqty1").Value, 2) : Throw_Cnt += 1
+                            If (QryTot_GrandQty2) < 0 Then Throw_Str_Vch(Throw_Cnt) = FormatQty((QryTot_GrandQty2) * -1, 2) : Throw_Cnt += 1 Else Throw_Str_Vch(Throw_Cnt) = FormatQty(QryTot_GrandQty2, 2) : Throw_Cnt += 1
+                            If ReportFilters.Item(7) = "Y" Then Throw_Str_Vch(Throw_Cnt) = If(IsDBNull(.Fields("tlaqty1").Value), "", FormatQty(Mjobwork_form14no / .Fields("tlaqty1").Value, 2)) : Throw_Cnt += 1
                             If Not IsDBNull(.Fields("sunit").Value) Then Throw_Str_Vch(Throw_Cnt) = .Fields("sunit").Value
                             Throw_Cnt += 1 : Throw_Str_Vch(Throw_Cnt) = ""
                             Throw_Cnt += 1 : If (.Fields("sqty1").Value) < 0 Then
@@ -777,13 +778,15 @@ Partial Public Class MixReport2
                             ' before it is shown. The next adjustment row then builds on the
                             ' absolute value; for example, -5 becomes 5.
                             If (QryTot_GrandQty3) < 0 Then QryTot_GrandQty3 = (QryTot_GrandQty3) * -1 : Throw_Str_Vch(Throw_Cnt) = FormatQty((QryTot_GrandQty3), 2) : Throw_Cnt += 1 Else Throw_Str_Vch(Throw_Cnt) = FormatQty(QryTot_GrandQty3, 2) : Throw_Cnt += 1
-                            If ReportFilters.Item(7) = "Y" Then Throw_Str_Vch(Throw_Cnt) = FormatQty(Mjobwork_form14no / .Fields("tlsqty1").Value, 2) : Throw_Cnt += 1
+                            If ReportFilters.Item(7) = "Y" Then Throw_Str_Vch(Throw_Cnt) = If(IsDBNull(.Fields("tlsqty1").Value), "", FormatQty(Mjobwork_form14no / .Fields("tlsqty1").Value, 2)) : Throw_Cnt += 1
                             ' The pending amount uses the main-unit average order price times the
                             ' running main balance, even though alternate and sub balances are
                             ' also shown. Example: 1000 over 50 is 20, and 20 times a balance of
                             ' 30 gives 600.
-                            Throw_Str_Vch(Throw_Cnt) = FormatQty((Mjobwork_form14no / .Fields("tlmqty1").Value) * QryTot_GrandQty1, 2) : If Len(Trim(Throw_Total_Footer(Throw_Cnt))) = 0 Then Throw_Total_Footer(Throw_Cnt) = 0
-                            Throw_Total_Footer(Throw_Cnt) = FormatQty(CDbl(Throw_Total_Footer(Throw_Cnt)) + CDbl((Mjobwork_form14no / .Fields("tlmqty1").Value) * QryTot_GrandQty1), 2) : Throw_Cnt += 1
+                            If ReportFilters.Item(7) = "Y" Then
+                                Throw_Str_Vch(Throw_Cnt) = If(IsDBNull(.Fields("tlmqty1").Value), "", FormatQty((Mjobwork_form14no / .Fields("tlmqty1").Value) * QryTot_GrandQty1, 2)) : If Len(Trim(Throw_Total_Footer(Throw_Cnt))) = 0 Then Throw_Total_Footer(Throw_Cnt) = 0
+                                Throw_Total_Footer(Throw_Cnt) = FormatQty(CDbl(Throw_Total_Footer(Throw_Cnt)) + If(IsDBNull(.Fields("tlmqty1").Value), 0, CDbl((Mjobwork_form14no / .Fields("tlmqty1").Value) * QryTot_GrandQty1)), 2) : Throw_Cnt += 1
+                            End If
                         Else
                             If Not IsDBNull(.Fields("unit").Value) Then Throw_Str_Vch(Throw_Cnt) = .Fields("unit").Value
                             Throw_Cnt += 1 : Throw_Str_Vch(Throw_Cnt) = ""
@@ -811,9 +814,9 @@ Partial Public Class MixReport2
                                 ' times the running balance. Example: 1000 over 50, times 30,
                                 ' gives 600. This cell sits in the same Amount column, and adds to
                                 ' the same footer, as the order amount on method 1 rows.
-                                Throw_Str_Vch(Throw_Cnt) = FormatQty(Mjobwork_form14no / .Fields("tlqty1").Value, 2) : Throw_Cnt += 1 : Throw_Str_Vch(Throw_Cnt) = FormatQty((Mjobwork_form14no / .Fields("tlqty1").Value) * QryTot_GrandQty4, 2)
+                                Throw_Str_Vch(Throw_Cnt) = If(IsDBNull(.Fields("tlqty1").Value), "", FormatQty(Mjobwork_form14no / .Fields("tlqty1").Value, 2)) : Throw_Cnt += 1 : Throw_Str_Vch(Throw_Cnt) = If(IsDBNull(.Fields("tlqty1").Value), "", FormatQty((Mjobwork_form14no / .Fields("tlqty1").Value) * QryTot_GrandQty4, 2))
                                 If Len(Trim(Throw_Total_Footer(Throw_Cnt))) = 0 Then Throw_Total_Footer(Throw_Cnt) = 0
-                                Throw_Total_Footer(Throw_Cnt) = FormatQty(CDbl(Throw_Total_Footer(Throw_Cnt)) + CDbl((Mjobwork_form14no / .Fields("tlqty1").Value) * QryTot_GrandQty4), 2) : Throw_Cnt += 1
+                                Throw_Total_Footer(Throw_Cnt) = FormatQty(CDbl(Throw_Total_Footer(Throw_Cnt)) + If(IsDBNull(.Fields("tlqty1").Value), 0, CDbl((Mjobwork_form14no / .Fields("tlqty1").Value) * QryTot_GrandQty4)), 2) : Throw_Cnt += 1
                             End If
                         End If
                         Dim itmx As New System.Windows.Forms.ListViewItem(Throw_Str_Vch)
