@@ -122,7 +122,7 @@ Partial Public Class MixReport2
 
             ' ChildQryStr is appended to each correlated subquery. It limits the inner rows to the
             ' same inclusive date range, on the same date column the outer query uses. It also
-            ' matches their para1 to para5 values against the vchjobdetails row, so each total is
+            ' matches their para1 to para5 values against the outer row, so each total is
             ' per parameter combination.
             If ReportFilters(5) = "Due" Then
                 ChildQryStr = " and ip.duedated>=" & ConvertDate2SqlStr(CDate(ReportFilters(3)), 0, False) & " and ip.duedated<=" & ConvertDate2SqlStr(CDate(ReportFilters(4)), 0, False) & " and ip.para1=vchjobdetails.para1 and ip.para2=vchjobdetails.para2 and ip.para3=vchjobdetails.para3 and ip.para4=vchjobdetails.para4 and ip.para5=vchjobdetails.para5"
@@ -140,35 +140,35 @@ Partial Public Class MixReport2
                 ' In vchjobdetails, v3, v8 and v13 hold the main, alternate and sub quantities,
                 ' and v15 holds the amount. "All" returns one quantity and unit name per unit.
                 If ReportFilters(6) = "All" Then
-                    ' This subquery has no ip.vchcode term, so every order row shows the total of
-                    ' all method=1 rows for this item in the date range with the same para1 to
-                    ' para5 values, not just its own voucher's quantity. The trailing "0 as
+                    ' This subquery is limited by ip.vchcode, so each order row shows its own
+                    ' voucher's quantity of the method=1 rows for this item in the date range with
+                    ' the same para1 to para5 values. The trailing "0 as
                     ' tlmqty1, 0 as pmqty1" give this half the same columns, in the same order, as
                     ' the adjustment half, which union all lines up by position.
-                    BifurcatedQryStr = BifurcatedQryStr & " (select sum(v3) from vchjobdetails as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(802)  and ip.mastercode1=vchjobdetails.mastercode1  " & ChildQryStr & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
+                    BifurcatedQryStr = BifurcatedQryStr & " (select sum(v3) from vchjobdetails as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(802)  and ip.mastercode1=vchjobdetails.mastercode1  " & ChildQryStr & " and ip.vchcode=vchjobdetails.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
                     ' Unit names come from the item's master1 row (mastertype 6): v1 holds the
                     ' main unit code, v4 the alternate and v8 the sub unit.
                     BifurcatedQryStr = BifurcatedQryStr & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as munit, "
-                    BifurcatedQryStr = BifurcatedQryStr & " (select sum(v8) from vchjobdetails as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(802)  and ip.mastercode1=vchjobdetails.mastercode1  " & ChildQryStr & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
+                    BifurcatedQryStr = BifurcatedQryStr & " (select sum(v8) from vchjobdetails as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(802)  and ip.mastercode1=vchjobdetails.mastercode1  " & ChildQryStr & " and ip.vchcode=vchjobdetails.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
                     BifurcatedQryStr = BifurcatedQryStr & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as aunit, "
-                    BifurcatedQryStr = BifurcatedQryStr & " (select sum(v13) from vchjobdetails as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(802)  and ip.mastercode1=vchjobdetails.mastercode1  " & ChildQryStr & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
+                    BifurcatedQryStr = BifurcatedQryStr & " (select sum(v13) from vchjobdetails as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(802)  and ip.mastercode1=vchjobdetails.mastercode1  " & ChildQryStr & " and ip.vchcode=vchjobdetails.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
                     BifurcatedQryStr = BifurcatedQryStr & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as sunit, "
                 ElseIf ReportFilters(6) = "Main" Then
                     ' In single-unit mode, the chosen unit's quantity and name come back as qty1
                     ' and unit. These are the names the row loop reads when ReportFilters(6) is
                     ' not "All". ReportFilters(6) is expected to be All, Main, Alternate or Sub.
-                    BifurcatedQryStr = BifurcatedQryStr & " (select sum(v3) from vchjobdetails as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(802)  and ip.mastercode1=vchjobdetails.mastercode1  " & ChildQryStr & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                    BifurcatedQryStr = BifurcatedQryStr & " (select sum(v3) from vchjobdetails as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(802)  and ip.mastercode1=vchjobdetails.mastercode1  " & ChildQryStr & " and ip.vchcode=vchjobdetails.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                     BifurcatedQryStr = BifurcatedQryStr & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as unit, "
                 ElseIf ReportFilters(6) = "Alternate" Then
-                    BifurcatedQryStr = BifurcatedQryStr & " (select sum(v8) from vchjobdetails as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(802)  and ip.mastercode1=vchjobdetails.mastercode1  " & ChildQryStr & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                    BifurcatedQryStr = BifurcatedQryStr & " (select sum(v8) from vchjobdetails as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(802)  and ip.mastercode1=vchjobdetails.mastercode1  " & ChildQryStr & " and ip.vchcode=vchjobdetails.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                     BifurcatedQryStr = BifurcatedQryStr & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as unit, "
                 ElseIf ReportFilters(6) = "Sub" Then
-                    BifurcatedQryStr = BifurcatedQryStr & " (select sum(v13) from vchjobdetails as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(802)  and ip.mastercode1=vchjobdetails.mastercode1  " & ChildQryStr & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                    BifurcatedQryStr = BifurcatedQryStr & " (select sum(v13) from vchjobdetails as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(802)  and ip.mastercode1=vchjobdetails.mastercode1  " & ChildQryStr & " and ip.vchcode=vchjobdetails.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                     BifurcatedQryStr = BifurcatedQryStr & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as unit, "
 
 
                 End If
-                BifurcatedQryStr = BifurcatedQryStr & " (select sum(v15) from vchjobdetails as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(802)  and ip.mastercode1=vchjobdetails.mastercode1  " & ChildQryStr & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as amt,0 as tlamt"
+                BifurcatedQryStr = BifurcatedQryStr & " (select sum(v15) from vchjobdetails as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(802)  and ip.mastercode1=vchjobdetails.mastercode1  " & ChildQryStr & " and ip.vchcode=vchjobdetails.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as amt,0 as tlamt"
                 ' "Due" filters on duedated, and any other value filters on dated. Both ends of
                 ' the range are inclusive.
                 If ReportFilters(5) = "Due" Then
@@ -281,7 +281,7 @@ Partial Public Class MixReport2
                 ' Grouping on vchcode and the para columns gives one line per voucher and
                 ' parameter combination; repeated detail rows of a voucher collapse into that
                 ' line.
-                BifurcatedQryStr = BifurcatedQryStr & ParaID1 & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,jobid,method"
+                BifurcatedQryStr = BifurcatedQryStr & ParaID1 & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,para1,para2,para3,para4,para5,vchno,vchtype"
                 BifurcatedQryStr = BifurcatedQryStr & " union all "
                 ' The adjustment half begins with the same leading columns as the order half,
                 ' because union all matches columns by position.
@@ -326,7 +326,7 @@ Partial Public Class MixReport2
                 ' The adjustment amount is negated like the quantities. tlamt is the order amount
                 ' total the loop uses for prices.
                 BifurcatedQryStr = BifurcatedQryStr & " (select sum(v15)*-1 from vchjobdetails as ip where ip.rectype in(802)  and ip.mastercode1=vchjobdetails.mastercode1  " & ChildQryStr & " and ip.vchcode=vchjobdetails.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=2) as amt,"
-                BifurcatedQryStr = BifurcatedQryStr & " (select sum(v15) from vchjobdetails as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(803,802)  and ip.mastercode1=vchjobdetails.mastercode1  " & ChildQryStr & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as tlamt"
+                BifurcatedQryStr = BifurcatedQryStr & " (select sum(v15) from vchjobdetails as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(802)  and ip.mastercode1=vchjobdetails.mastercode1  " & ChildQryStr & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as tlamt"
                 If ReportFilters(5) = "Due" Then
                     ' This half selects method=2 rows with rectype 802. It has no vchtype or tran1
                     ' condition.
@@ -422,34 +422,35 @@ Partial Public Class MixReport2
                     End If
                 End If
 
-                BifurcatedQryStr = BifurcatedQryStr & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,jobid,method"
+                BifurcatedQryStr = BifurcatedQryStr & ParaID1 & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,jobid,method"
             Else
                 ' vchitemref columns are aliased to the vchjobdetails names (jobid, duedated,
                 ' mastercode1, mastercode2), so the row loop reads one set of field names for both
                 ' sources.
+                ChildQryStr = Replace(Replace(ChildQryStr, "vchjobdetails.", "vchitemref."), "ip.duedated", "ip.duedate")
                 BifurcatedQryStr = "select dated,refcode,refno as jobid,duedate as duedated,itemcode as mastercode1,method,partycode as mastercode2,vchcode,vchno,para1,para2,para3,para4,para5,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
 
                 BifurcatedQryStr = BifurcatedQryStr & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
                 If ReportFilters(6) = "All" Then
                     ' mainqty, altqty and subqty take the place of v3, v8 and v13, amount replaces
                     ' v15, and rectype 803 and 4 replace 802.
-                    BifurcatedQryStr = BifurcatedQryStr & " (select sum(mainqty) from vchitemref as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(803,4)  and ip.itemcode=vchitemref.itemcode  " & ChildQryStr & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
+                    BifurcatedQryStr = BifurcatedQryStr & " (select sum(mainqty) from vchitemref as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(803,4)  and ip.itemcode=vchitemref.itemcode  " & ChildQryStr & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
                     BifurcatedQryStr = BifurcatedQryStr & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
-                    BifurcatedQryStr = BifurcatedQryStr & " (select sum(altqty) from vchitemref as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(803,4)  and ip.itemcode=vchitemref.itemcode  " & ChildQryStr & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
+                    BifurcatedQryStr = BifurcatedQryStr & " (select sum(altqty) from vchitemref as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(803,4)  and ip.itemcode=vchitemref.itemcode  " & ChildQryStr & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
                     BifurcatedQryStr = BifurcatedQryStr & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
-                    BifurcatedQryStr = BifurcatedQryStr & " (select sum(subqty) from vchitemref as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(803,4)  and ip.itemcode=vchitemref.itemcode  " & ChildQryStr & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
+                    BifurcatedQryStr = BifurcatedQryStr & " (select sum(subqty) from vchitemref as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(803,4)  and ip.itemcode=vchitemref.itemcode  " & ChildQryStr & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
                     BifurcatedQryStr = BifurcatedQryStr & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
                 ElseIf ReportFilters(6) = "Main" Then
-                    BifurcatedQryStr = BifurcatedQryStr & " (select sum(mainqty) from vchitemref as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(803,4)  and ip.itemcode=vchitemref.itemcode  " & ChildQryStr & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                    BifurcatedQryStr = BifurcatedQryStr & " (select sum(mainqty) from vchitemref as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(803,4)  and ip.itemcode=vchitemref.itemcode  " & ChildQryStr & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                     BifurcatedQryStr = BifurcatedQryStr & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
                 ElseIf ReportFilters(6) = "Alternate" Then
-                    BifurcatedQryStr = BifurcatedQryStr & " (select sum(altqty) from vchitemref as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(803,4)  and ip.itemcode=vchitemref.itemcode  " & ChildQryStr & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                    BifurcatedQryStr = BifurcatedQryStr & " (select sum(altqty) from vchitemref as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(803,4)  and ip.itemcode=vchitemref.itemcode  " & ChildQryStr & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                     BifurcatedQryStr = BifurcatedQryStr & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
                 ElseIf ReportFilters(6) = "Sub" Then
-                    BifurcatedQryStr = BifurcatedQryStr & " (select sum(subqty) from vchitemref as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(803,4)  and ip.itemcode=vchitemref.itemcode  " & ChildQryStr & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                    BifurcatedQryStr = BifurcatedQryStr & " (select sum(subqty) from vchitemref as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(803,4)  and ip.itemcode=vchitemref.itemcode  " & ChildQryStr & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                     BifurcatedQryStr = BifurcatedQryStr & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
                 End If
-                BifurcatedQryStr = BifurcatedQryStr & " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(803,4)  and ip.itemcode=vchitemref.itemcode  " & ChildQryStr & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as amt,0 as tlamt"
+                BifurcatedQryStr = BifurcatedQryStr & " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(803,4)  and ip.itemcode=vchitemref.itemcode  " & ChildQryStr & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as amt,0 as tlamt"
                 If ReportFilters(5) = "Due" Then
                     BifurcatedQryStr = BifurcatedQryStr & "  from vchitemref where  method=1 and rectype in(803,4)  and vchtype in(" & VchtypeStr & ")  and duedated>=" & ConvertDate2SqlStr(CDate(ReportFilters(3)), 0, False) & "  and duedated<=" & ConvertDate2SqlStr(CDate(ReportFilters(4)), 0, False) & ""
                 Else
@@ -544,7 +545,7 @@ Partial Public Class MixReport2
                     End If
                 End If
 
-                BifurcatedQryStr = BifurcatedQryStr & ParaID1 & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,refno,method"
+                BifurcatedQryStr = BifurcatedQryStr & ParaID1 & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype"
                 BifurcatedQryStr = BifurcatedQryStr & " union all "
                 BifurcatedQryStr = BifurcatedQryStr & " select dated,refcode,refno as jobid,duedate as duedated,itemcode as mastercode1,method,partycode as mastercode2,vchcode,vchno,para1,para2,para3,para4,para5,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
                 BifurcatedQryStr = BifurcatedQryStr & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
@@ -676,7 +677,7 @@ Partial Public Class MixReport2
                     End If
                 End If
 
-                BifurcatedQryStr = BifurcatedQryStr & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,refno,method"
+                BifurcatedQryStr = BifurcatedQryStr & ParaID1 & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,refno,method"
             End If
             ' Each flag (MainTotal1, AlterTotal1, SubTotal1, MainFinTotal1) at 0 means no
             ' adjustment row has been seen yet in this load. The next adjustment row then seeds
@@ -1057,7 +1058,6 @@ Partial Public Class MixReport2
                             AlterFinTotal = AlterFinTotal1
                         End If
                         If AlterFinTotal < 0 Then
-                            AlterFinTotal = AlterFinTotal * -1
                             Itemvat(Colcnt) = CurrenyFormat(AlterFinTotal * (-1.0#), 2)
                             Colcnt = Colcnt + 1
                         Else
@@ -1114,8 +1114,7 @@ Partial Public Class MixReport2
 
 
                         If SubFinTotal < 0 Then
-                            SubFinTotal = SubFinTotal * -1
-                            Itemvat(Colcnt) = CurrenyFormat(SubFinTotal, 2)
+                            Itemvat(Colcnt) = CurrenyFormat(SubFinTotal * (-1.0#), 2)
                             Colcnt = Colcnt + 1
                         Else
                             Itemvat(Colcnt) = CurrenyFormat(SubFinTotal, 2)
@@ -1178,9 +1177,7 @@ Partial Public Class MixReport2
                             AlterFinTotal8 = AlterFinTotal9
                         End If
                         If AlterFinTotal8 < 0 Then
-                            AlterFinTotal8 = AlterFinTotal8 * -1
-
-                            Itemvat(Colcnt) = CurrenyFormat(AlterFinTotal8, 2)
+                            Itemvat(Colcnt) = CurrenyFormat(AlterFinTotal8 * (-1.0#), 2)
                             Colcnt = Colcnt + 1
                         Else
                             Itemvat(Colcnt) = CurrenyFormat(AlterFinTotal8, 2)
@@ -1208,6 +1205,7 @@ Partial Public Class MixReport2
                 End If
                 rs1.MoveNext()
             End While
+            rs1.Close()
         End If
         ' This runs after both branches, including the path that skips the load, so the view
         ' settings and the flags below are always applied.
