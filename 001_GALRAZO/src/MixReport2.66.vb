@@ -179,7 +179,7 @@ Partial Public Class MixReport2
                 mQrySql1 = mQrySql1 & " and vchcode in(select vchcode from tran1 as t where t.matissrectype in(4,3) or (t.matissrectype=12 and t.type=11))"
                 ' Grouping on voucher, item, party, job and dates collapses several detail lines
                 ' of one voucher into a single list row.
-                mQrySql1 = mQrySql1 & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,vchno,vchtype order by dated,jobid,method"
+                mQrySql1 = mQrySql1 & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,vchno,vchtype"
 
                 ' Everything after this line builds the adjustment half. Unlike the order half, it
                 ' does not restrict vchtype to mVchtype and has no tran1 voucher filter.
@@ -265,7 +265,7 @@ Partial Public Class MixReport2
                 mQrySql1 = mQrySql1 & " and jobid = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and refcode = " & mRefCode & "  and rectype in(" & VchType.OrderForm & "," & 20 & ")"
 
                 mQrySql1 = mQrySql1 & " and vchcode in(select vchcode from tran1 as t where t.matissrectype in(4,3) or (t.matissrectype=12 and t.type=11))"
-                mQrySql1 = mQrySql1 & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
+                mQrySql1 = mQrySql1 & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,vchtype"
 
                 mQrySql1 = mQrySql1 & " union all "
                 mQrySql1 = mQrySql1 & " select dated,refcode,refno as jobid,duedate as duedated,itemcode,method,partycode,vchcode,vchno,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
@@ -310,7 +310,7 @@ Partial Public Class MixReport2
                 mQrySql1 = mQrySql1 & " and partycode = " & FuncObj.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
                 mQrySql1 = mQrySql1 & " and jobid = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and refcode = " & mRefCode & "  and rectype in(" & VchType.OrderForm & "," & 20 & ")"
 
-                mQrySql1 = mQrySql1 & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
+                mQrySql1 = mQrySql1 & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,vchtype order by dated,jobid,method"
             End If
 
             ' Every running balance and first-row flag is reset once per load, not per voucher.
@@ -748,6 +748,7 @@ Partial Public Class MixReport2
                 End If
                 mrsTemp.MoveNext()
             Loop
+            mrsTemp.Close()
         End If
         MastList.View = View.Details
         MastList.GridLines = True
