@@ -37,7 +37,7 @@ Partial Public Class MixReport2
             MastList.Columns.Add("Particulars", 200, HorizontalAlignment.Left)
             ' The row loop must add cells in exactly this column order for each mode, including
             ' the optional Price and Amount columns. Otherwise values land under the wrong header.
-            If ReportFilters.Item(6) = "ALL" Then
+            If ReportFilters.Item(6) = "All" Then
                 MastList.Columns.Add("Main Unit", 70, HorizontalAlignment.Left)
                 MastList.Columns.Add("Main Ord. Qty", 80, HorizontalAlignment.Right)
                 MastList.Columns.Add("Main Adj. Qty", 80, HorizontalAlignment.Right)
@@ -172,7 +172,7 @@ Partial Public Class MixReport2
                 ' Only the order half restricts vouchers through tran1.matissrectype. Adjustment
                 ' rows are not filtered this way.
                 Query = Query + " and vchcode in(select vchcode from tran1 as t where t.matissrectype in(4) or (t.matissrectype=12 and t.type=11))"
-                Query = Query + " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,vchno,vchtype order by dated,jobid,method"
+                Query = Query + " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,vchno,vchtype"
                 ' UNION ALL needs both halves to return the same columns in the same order. The
                 ' constant zero columns in the order half, such as tlmqty1 and pmqty1, exist only
                 ' to line up with the adjustment half.
@@ -291,7 +291,7 @@ Partial Public Class MixReport2
 
                 Query = Query & " and jobid = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and refcode = " & RefCode & "  and rectype in(" & 803 & "," & 4 & ")"
                 Query = Query + " and vchcode in(select vchcode from tran1 as t where t.matissrectype in(4) or (t.matissrectype=12 and t.type=11))"
-                Query = Query + " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
+                Query = Query + " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,vchtype"
                 Query = Query + " union all "
                 Query = Query + " select dated,refcode,refno as jobid,duedate as duedated,itemcode,method,partycode,vchcode,vchno,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
                 Query = Query + "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
@@ -726,7 +726,6 @@ Partial Public Class MixReport2
                             D11 = D13
                         End If
                         If D11 < 0 Then
-                            D11 = D11 * -1
                             a(ColCount) = Numerals(D11 * -1, 2)
                             ColCount = ColCount + 1
                         Else
@@ -868,6 +867,7 @@ Partial Public Class MixReport2
 
                 Rsmf.MoveNext()
             End While
+            Rsmf.Close()
 
         End If
         ' The view settings, the flags and the hidden progress bar apply on both the load path and
