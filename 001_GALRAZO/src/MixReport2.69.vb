@@ -259,7 +259,7 @@ Partial Public Class MixReport2
                 ' Grouping collapses detail lines that share the voucher, dates, reference and
                 ' parameter set into one report row. Each row's quantities come from the
                 ' subqueries, not from the grouped lines.
-                tmpdt = tmpdt + lotPWiseFilter & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,jobid,method"
+                tmpdt = tmpdt + lotPWiseFilter & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,para1,para2,para3,para4,para5,vchno,vchtype"
                 ' UNION ALL needs both halves to return the same number of columns in the same
                 ' order. That is why the order half pads the tl and p columns with literal zeros.
                 ' A column added to one half must be added to the other at the same position.
@@ -409,8 +409,9 @@ Partial Public Class MixReport2
                         End If
                     End If
                 End If
-                tmpdt = tmpdt & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,jobid,method"
+                tmpdt = tmpdt + lotPWiseFilter & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,jobid,method"
             Else
+                t_para = Replace(t_para, "vchjobdetails.", "vchitemref.") & " "
                 ' refno is aliased as jobid and duedate as duedated, so the loop reads both
                 ' branches with the same field names.
                 tmpdt = "select dated,refcode,refno as jobid,duedate as duedated,itemcode,method,partycode,vchcode,vchno,para1,para2,para3,para4,para5,vchtype,"
@@ -538,7 +539,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                 End If
-                tmpdt = tmpdt + lotPWiseFilter & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,refno,method"
+                tmpdt = tmpdt + lotPWiseFilter & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype"
 
                 tmpdt = tmpdt & " union all "
                 tmpdt = tmpdt & " select dated,refcode,refno as jobid,duedate as duedated,itemcode,method,partycode,vchcode,vchno,para1,para2,para3,para4,para5,vchtype,"
@@ -677,7 +678,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                 End If
-                tmpdt = tmpdt & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,refno,method"
+                tmpdt = tmpdt + lotPWiseFilter & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,jobid,method"
             End If
             Dim tqty2 As Double = 0
             Dim tqty1 As Double = 0
@@ -990,7 +991,7 @@ Partial Public Class MixReport2
                             If ReportFilters(7) = "Y" Then
                                 ' Price on an adjustment row comes from the order totals (tlamt
                                 ' over tlmqty1), not from this voucher's own amount.
-                                Rowdata(j) = FormatValue((tlamt / rsPartyBook.Fields("tlmqty1").Value), 2)
+                                If Not IsDBNull(rsPartyBook.Fields("tlmqty1").Value) Then Rowdata(j) = FormatValue((tlamt / rsPartyBook.Fields("tlmqty1").Value), 2)
                                 j = j + 1
                             End If
 
@@ -1030,15 +1031,14 @@ Partial Public Class MixReport2
                                 taqty2 = tmpAqty
                             End If
                             If taqty2 < 0 Then
-                                taqty2 = taqty2 * -1
-                                Rowdata(j) = FormatValue((taqty2 * -1), 2)
+                                Rowdata(j) = FormatValue(taqty2 * -1, 2)
                                 j = j + 1
                             Else
                                 Rowdata(j) = FormatValue(taqty2, 2)
                                 j = j + 1
                             End If
                             If ReportFilters(7) = "Y" Then
-                                Rowdata(j) = FormatValue((tlamt / rsPartyBook.Fields("tlaqty1").Value), 2)
+                                If Not IsDBNull(rsPartyBook.Fields("tlaqty1").Value) Then Rowdata(j) = FormatValue((tlamt / rsPartyBook.Fields("tlaqty1").Value), 2)
                                 j = j + 1
                             End If
                             If IsDBNull(rsPartyBook.Fields("sunit").Value) = False Then Rowdata(j) = rsPartyBook.Fields("sunit").Value
@@ -1090,7 +1090,7 @@ Partial Public Class MixReport2
                                 j = j + 1
                             End If
                             If ReportFilters(7) = "Y" Then
-                                Rowdata(j) = FormatValue((tlamt / rsPartyBook.Fields("tlsqty1").Value), 2)
+                                If Not IsDBNull(rsPartyBook.Fields("tlsqty1").Value) Then Rowdata(j) = FormatValue((tlamt / rsPartyBook.Fields("tlsqty1").Value), 2)
                                 j = j + 1
                             End If
                             ' The pending amount is the average order price (total ordered amount
@@ -1098,11 +1098,11 @@ Partial Public Class MixReport2
                             ' balance. Example: tlamt 1000, tlmqty1 100 and maqty2 70 give 700.00.
                             ' The footer adds this figure for every adjustment row, so it is a sum
                             ' of running balances rather than one closing value.
-                            Rowdata(j) = FormatValue(((tlamt / rsPartyBook.Fields("tlmqty1").Value) * maqty2), 2)
+                            If Not IsDBNull(rsPartyBook.Fields("tlmqty1").Value) Then Rowdata(j) = FormatValue(((tlamt / rsPartyBook.Fields("tlmqty1").Value) * maqty2), 2)
                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then
                                 Throw_Total_Footer(j) = 0
                             End If
-                            Throw_Total_Footer(j) = FormatValue(CDbl(Throw_Total_Footer(j)) + CDbl((tlamt / rsPartyBook.Fields("tlmqty1").Value) * maqty2), 2)
+                            If Not IsDBNull(rsPartyBook.Fields("tlmqty1").Value) Then Throw_Total_Footer(j) = FormatValue(CDbl(Throw_Total_Footer(j)) + CDbl((tlamt / rsPartyBook.Fields("tlmqty1").Value) * maqty2), 2)
                             j = j + 1
                         Else
                             If IsDBNull(rsPartyBook.Fields("unit").Value) = False Then Rowdata(j) = rsPartyBook.Fields("unit").Value
@@ -1152,16 +1152,16 @@ Partial Public Class MixReport2
                                 j = j + 1
                             End If
                             If ReportFilters(7) = "Y" Then
-                                Rowdata(j) = FormatValue((tlamt / rsPartyBook.Fields("tlqty1").Value), 2)
+                                If Not IsDBNull(rsPartyBook.Fields("tlqty1").Value) Then Rowdata(j) = FormatValue((tlamt / rsPartyBook.Fields("tlqty1").Value), 2)
                                 j = j + 1
                                 ' The amount is the average order price times the running balance
                                 ' after the sign change above. Example: tlamt 400, tlqty1 50 and
                                 ' tqty2 40 give 320.00.
-                                Rowdata(j) = FormatValue(((tlamt / rsPartyBook.Fields("tlqty1").Value) * tqty2), 2)
+                                If Not IsDBNull(rsPartyBook.Fields("tlqty1").Value) Then Rowdata(j) = FormatValue(((tlamt / rsPartyBook.Fields("tlqty1").Value) * tqty2), 2)
                                 If Len(Trim(Throw_Total_Footer(j))) = 0 Then
                                     Throw_Total_Footer(j) = 0
                                 End If
-                                Throw_Total_Footer(j) = FormatValue(CDbl(Throw_Total_Footer(j)) + CDbl((tlamt / rsPartyBook.Fields("tlqty1").Value) * tqty2), 2)
+                                If Not IsDBNull(rsPartyBook.Fields("tlqty1").Value) Then Throw_Total_Footer(j) = FormatValue(CDbl(Throw_Total_Footer(j)) + CDbl((tlamt / rsPartyBook.Fields("tlqty1").Value) * tqty2), 2)
                                 j = j + 1
                             End If
                         End If
