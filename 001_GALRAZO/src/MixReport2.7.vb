@@ -177,42 +177,33 @@ Partial Public Class MixReport2
             ' single-unit columns, but the SQL then has no qty1 or unit field. Reading them below
             ' raises an ADO error.
             If ReportFilters(6) = "ALL" Then
-                ' Each quantity and amount subquery sums every vchitemref row with this refcode,
-                ' whatever its method, item or date. The value is a reference-wide total, not the
-                ' row's own quantity. The query is limited to one refcode, so every row of the
-                ' result carries the same totals.
-                ComponentItem_where = ComponentItem_where + " (select sum(Mainqty) from vchitemref as ip where  " & _
-                                                               " ip.refcode= vchitemref.refcode) as mqty1,0 as tlmqty1,0 as pmqty1,"
+                ' Each quantity and amount sums the vchitemref rows merged into this line by the
+                ' group by below, so the value is the row's own quantity.
+                ComponentItem_where = ComponentItem_where + " sum(Mainqty) as mqty1,0 as tlmqty1,0 as pmqty1,"
                 ' The unit name is the master1 row whose code is held in v1 (main), v4 (alternate)
                 ' or v8 (sub) of the item's own master1 row. The item row must have mastertype 6.
                 ComponentItem_where = ComponentItem_where + "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode " & _
                                                              " and m.mastertype=6))as munit, "
-                ComponentItem_where = ComponentItem_where + " (select sum(AltQty) from vchitemref as ip where  " & _
-                                                                 " ip.refcode= vchitemref.refcode ) as aqty1,0 as tlaqty1,0 as paqty1,"
+                ComponentItem_where = ComponentItem_where + " sum(AltQty) as aqty1,0 as tlaqty1,0 as paqty1,"
                 ComponentItem_where = ComponentItem_where + "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode " & _
                                                              " and m.mastertype=6))as aunit, "
-                ComponentItem_where = ComponentItem_where + " (select sum(SubQty) from vchitemref as ip where  " & _
-                                                                 " ip.refcode= vchitemref.refcode   ) as sqty1,0 as tlsqty1,0 as psqty1,"
+                ComponentItem_where = ComponentItem_where + " sum(SubQty) as sqty1,0 as tlsqty1,0 as psqty1,"
                 ComponentItem_where = ComponentItem_where + "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode " & _
                                                              " and m.mastertype=6))as sunit, "
             ElseIf ReportFilters(6) = "Main" Then
-                ComponentItem_where = ComponentItem_where + " (select sum(Mainqty) from vchitemref as ip where  " & _
-                                                             " ip.refcode= vchitemref.refcode   ) as qty1,0 as tlqty1,0 as pqty1,"
+                ComponentItem_where = ComponentItem_where + " sum(Mainqty) as qty1,0 as tlqty1,0 as pqty1,"
                 ComponentItem_where = ComponentItem_where + "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode " & _
                                                             " and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Alternate" Then
-                ComponentItem_where = ComponentItem_where + " (select sum(AltQty) from vchitemref as ip where  " & _
-                                                              " ip.refcode= vchitemref.refcode   ) as qty1,0 as tlqty1,0 as pqty1,"
+                ComponentItem_where = ComponentItem_where + " sum(AltQty) as qty1,0 as tlqty1,0 as pqty1,"
                 ComponentItem_where = ComponentItem_where + "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode " & _
                                                            " and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Sub" Then
-                ComponentItem_where = ComponentItem_where + " (select sum(SubQty) from vchitemref as ip where  " & _
-                                                     " ip.refcode= vchitemref.refcode   ) as qty1,0 as tlqty1,0 as pqty1,"
+                ComponentItem_where = ComponentItem_where + " sum(SubQty) as qty1,0 as tlqty1,0 as pqty1,"
                 ComponentItem_where = ComponentItem_where + "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode " & _
                                                             " and m.mastertype=6))as unit, "
             End If
-            ComponentItem_where = ComponentItem_where + " (select sum(amount) from vchitemref as ip where  " & _
-                                                               " ip.refcode= vchitemref.refcode   ) as amt,0 as tlamt"
+            ComponentItem_where = ComponentItem_where + " sum(amount) as amt,0 as tlamt"
             ' "Due" filters on duedate, anything else on dated. Both bounds are inclusive. The
             ' return half below applies the same choice.
             If ReportFilters(5) = "Due" Then
@@ -239,36 +230,30 @@ Partial Public Class MixReport2
             ComponentItem_where = ComponentItem_where + "(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
             ComponentItem_where = ComponentItem_where + "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
             If ReportFilters(6) = "ALL" Then
-                ' In the return half, mqty1 is the reference total negated, while tlmqty1 and
-                ' pmqty1 hold the same total positive. The row code uses mqty1 as the adjusted
-                ' quantity and tlmqty1 to seed the balance.
-                ComponentItem_where = ComponentItem_where + " (select sum(Mainqty)*-1 from vchitemref as ip where  " & _
-                                                               " ip.refcode= vchitemref.refcode    " & _
-                                                               " ) as mqty1,"
+                ' In the return half, mqty1 is the row's own quantity, stored negative, tlmqty1 the
+                ' total of the reference's issue rows, and pmqty1 the reference total positive. The
+                ' row code uses mqty1 as the adjusted quantity and tlmqty1 to seed the balance.
+                ComponentItem_where = ComponentItem_where + " sum(Mainqty) as mqty1,"
                 ComponentItem_where = ComponentItem_where + " (select sum(Mainqty) from vchitemref as ip where  " & _
-                                                               " ip.refcode= vchitemref.refcode  " & _
+                                                               " ip.refcode= vchitemref.refcode and ip.method=1 " & _
                                                                " ) as tlmqty1,"
                 ComponentItem_where = ComponentItem_where + " (select sum(Mainqty) from vchitemref as ip where  " & _
                                                                 " ip.refcode= vchitemref.refcode  " & _
                                                                 " ) as pmqty1,"
                 ComponentItem_where = ComponentItem_where + "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode " & _
                                                            " and m.mastertype=6))as munit, "
-                ComponentItem_where = ComponentItem_where + " (select sum(AltQty)*-1 from vchitemref as ip where  " & _
-                                                               " ip.refcode= vchitemref.refcode " & _
-                                                               " ) as aqty1,"
+                ComponentItem_where = ComponentItem_where + " sum(AltQty) as aqty1,"
                 ComponentItem_where = ComponentItem_where + " (select sum(AltQty) from vchitemref as ip where  " & _
-                                                                "    ip.refcode= vchitemref.refcode " & _
+                                                                "    ip.refcode= vchitemref.refcode and ip.method=1 " & _
                                                                 " ) as tlaqty1,"
                 ComponentItem_where = ComponentItem_where + " (select sum(AltQty) from vchitemref as ip where  " & _
                                                                   "    ip.refcode= vchitemref.refcode  " & _
                                                                   " ) as paqty1,"
                 ComponentItem_where = ComponentItem_where + "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode " & _
                                                            " and m.mastertype=6))as aunit, "
-                ComponentItem_where = ComponentItem_where + " (select sum(SubQty)*-1 from vchitemref as ip where  " & _
-                                                                " ip.refcode= vchitemref.refcode " & _
-                                                                ") as sqty1,"
+                ComponentItem_where = ComponentItem_where + " sum(SubQty) as sqty1,"
                 ComponentItem_where = ComponentItem_where + " (select sum(SubQty) from vchitemref as ip where  " & _
-                                                                 "    ip.refcode= vchitemref.refcode " & _
+                                                                 "    ip.refcode= vchitemref.refcode and ip.method=1 " & _
                                                                  ") as tlsqty1,"
                 ComponentItem_where = ComponentItem_where + " (select sum(SubQty) from vchitemref as ip where  " & _
                                                                 "    ip.refcode= vchitemref.refcode " & _
@@ -277,11 +262,9 @@ Partial Public Class MixReport2
                                                        " and m.mastertype=6))as sunit, "
 
             ElseIf ReportFilters(6) = "Main" Then
-                ComponentItem_where = ComponentItem_where + " (select sum(Mainqty)*-1 from vchitemref as ip where  " & _
-                                                                " ip.refcode= vchitemref.refcode " & _
-                                                                ") as qty1,"
+                ComponentItem_where = ComponentItem_where + " sum(Mainqty) as qty1,"
                 ComponentItem_where = ComponentItem_where + " (select sum(Mainqty) from vchitemref as ip where  " & _
-                                                                "    ip.refcode= vchitemref.refcode " & _
+                                                                "    ip.refcode= vchitemref.refcode and ip.method=1 " & _
                                                                 ") as tlqty1,"
                 ComponentItem_where = ComponentItem_where + " (select sum(Mainqty) from vchitemref as ip where  " & _
                                                                 "    ip.refcode= vchitemref.refcode " & _
@@ -290,11 +273,9 @@ Partial Public Class MixReport2
                                                            " and m.mastertype=6))as unit, "
 
             ElseIf ReportFilters(6) = "Alternate" Then
-                ComponentItem_where = ComponentItem_where + " (select sum(AltQty)*-1 from vchitemref as ip where  " & _
-                                                               " ip.refcode= vchitemref.refcode " & _
-                                                               ") as qty1,"
+                ComponentItem_where = ComponentItem_where + " sum(AltQty) as qty1,"
                 ComponentItem_where = ComponentItem_where + " (select sum(AltQty) from vchitemref as ip where  " & _
-                                                                "    ip.refcode= vchitemref.refcode " & _
+                                                                "    ip.refcode= vchitemref.refcode and ip.method=1 " & _
                                                                 ") as tlqty1,"
                 ComponentItem_where = ComponentItem_where + " (select sum(AltQty) from vchitemref as ip where  " & _
                                                                 "    ip.refcode= vchitemref.refcode " & _
@@ -303,11 +284,9 @@ Partial Public Class MixReport2
                                                            " and m.mastertype=6))as unit, "
 
             ElseIf ReportFilters(6) = "Sub" Then
-                ComponentItem_where = ComponentItem_where + " (select sum(SubQty)*-1 from vchitemref as ip where  " & _
-                                                                " ip.refcode= vchitemref.refcode " & _
-                                                                ") as qty1,"
+                ComponentItem_where = ComponentItem_where + " sum(SubQty) as qty1,"
                 ComponentItem_where = ComponentItem_where + " (select sum(SubQty) from vchitemref as ip where  " & _
-                                                                "    ip.refcode= vchitemref.refcode " & _
+                                                                "    ip.refcode= vchitemref.refcode and ip.method=1 " & _
                                                                 ") as tlqty1,"
                 ComponentItem_where = ComponentItem_where + " (select sum(SubQty) from vchitemref as ip where  " & _
                                                                 "    ip.refcode= vchitemref.refcode " & _
@@ -315,13 +294,13 @@ Partial Public Class MixReport2
                 ComponentItem_where = ComponentItem_where + "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode " & _
                                                            " and m.mastertype=6))as unit, "
             End If
-            ' The return amt is the reference amount negated and tlamt the same amount positive,
-            ' matching the quantity columns.
+            ' The return amt is the reference amount negated and tlamt the amount of the
+            ' reference's issue rows, matching the quantity columns.
             ComponentItem_where = ComponentItem_where + " (select sum(amount)*-1 from vchitemref as ip where  " & _
                                                            " ip.refcode= vchitemref.refcode " & _
                                                            ") as amt,"
             ComponentItem_where = ComponentItem_where + " (select sum(amount) from vchitemref as ip where  " & _
-                                                           "    ip.refcode= vchitemref.refcode " & _
+                                                           "    ip.refcode= vchitemref.refcode and ip.method=1 " & _
                                                            ") as tlamt"
             If ReportFilters(5) = "Due" Then
                 ComponentItem_where = ComponentItem_where + "  from vchitemref where " & _
@@ -510,7 +489,7 @@ Partial Public Class MixReport2
                         ReportData(Nval) = ""
                         Nval = Nval + 1
                         If ReportFilters(7) = "Y" Then
-                            ' On an issue row, the price is the reference amount over the quantity
+                            ' On an issue row, the price is the row amount over the quantity
                             ' in this unit: 600 over 12 gives 50.00. In ALL mode the same amt is
                             ' divided by each unit's own quantity. The full amt is also added to
                             ' each unit group's Amount footer.
@@ -674,8 +653,8 @@ Partial Public Class MixReport2
                         Nval = Nval + 1
                         ReportData(Nval) = ""
                         Nval = Nval + 1
-                        ' mqty1 on return rows comes from sum(Mainqty)*-1, so it is normally
-                        ' negative. Both branches add the magnitude, so the Adj. footer sums
+                        ' mqty1 on return rows is the row's sum(Mainqty), stored negative, so it is
+                        ' normally negative. Both branches add the magnitude, so the Adj. footer sums
                         ' absolute values: rows of -4 and 3 total 7.00.
                         If NComponentItem.Fields("mqty1").Value < 0 Then
                             ReportData(Nval) = FormatAmount(NComponentItem.Fields("mqty1").Value * -1, 2)
@@ -766,9 +745,11 @@ Partial Public Class MixReport2
                         If ReportFilters(7) = "Y" Then
                             ReportData(Nval) = FormatAmount(NComponentItem.Fields("tlamt").Value / NComponentItem.Fields("tlaqty1").Value, 2)
                             Nval = Nval + 1
-                            ReportData(Nval) = FormatAmount(NComponentItem.Fields("tlamt").Value / NComponentItem.Fields("tlaqty1").Value * (NComponentItem.Fields("aqty1").Value * -1), 2)
-                            If Len(Trim(Throw_Total_Footer(Nval))) = 0 Then Throw_Total_Footer(Nval) = 0
-                            Throw_Total_Footer(Nval) = FormatAmount(CDbl(Throw_Total_Footer(Nval)) + CDbl(NComponentItem.Fields("tlamt").Value / NComponentItem.Fields("tlaqty1").Value * (NComponentItem.Fields("aqty1").Value * -1)), 2)
+                            If Alt_Item_challan_wise <> 0 Then
+                                ReportData(Nval) = FormatAmount(NComponentItem.Fields("tlamt").Value / NComponentItem.Fields("tlaqty1").Value * (NComponentItem.Fields("aqty1").Value * -1), 2)
+                                If Len(Trim(Throw_Total_Footer(Nval))) = 0 Then Throw_Total_Footer(Nval) = 0
+                                Throw_Total_Footer(Nval) = FormatAmount(CDbl(Throw_Total_Footer(Nval)) + CDbl(NComponentItem.Fields("tlamt").Value / NComponentItem.Fields("tlaqty1").Value * (NComponentItem.Fields("aqty1").Value * -1)), 2)
+                            End If
                             Nval = Nval + 1
                         End If
                         ReportData(Nval) = NComponentItem.Fields("sunit").Value
@@ -808,9 +789,11 @@ Partial Public Class MixReport2
                         If ReportFilters(7) = "Y" Then
                             ReportData(Nval) = FormatAmount(NComponentItem.Fields("tlamt").Value / NComponentItem.Fields("tlsqty1").Value, 2)
                             Nval = Nval + 1
-                            ReportData(Nval) = FormatAmount(NComponentItem.Fields("tlamt").Value / NComponentItem.Fields("tlsqty1").Value * (NComponentItem.Fields("sqty1").Value * -1), 2)
-                            If Len(Trim(Throw_Total_Footer(Nval))) = 0 Then Throw_Total_Footer(Nval) = 0
-                            Throw_Total_Footer(Nval) = FormatAmount(CDbl(Throw_Total_Footer(Nval)) + CDbl(NComponentItem.Fields("tlamt").Value / NComponentItem.Fields("tlsqty1").Value * (NComponentItem.Fields("sqty1").Value * -1)), 2)
+                            If Sub_Item_challan_wise <> 0 Then
+                                ReportData(Nval) = FormatAmount(NComponentItem.Fields("tlamt").Value / NComponentItem.Fields("tlsqty1").Value * (NComponentItem.Fields("sqty1").Value * -1), 2)
+                                If Len(Trim(Throw_Total_Footer(Nval))) = 0 Then Throw_Total_Footer(Nval) = 0
+                                Throw_Total_Footer(Nval) = FormatAmount(CDbl(Throw_Total_Footer(Nval)) + CDbl(NComponentItem.Fields("tlamt").Value / NComponentItem.Fields("tlsqty1").Value * (NComponentItem.Fields("sqty1").Value * -1)), 2)
+                            End If
                             Nval = Nval + 1
                         End If
                     Else
