@@ -143,7 +143,7 @@ Partial Public Class MixReport2
                 Mastqrystr &= "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             End If
 
-            Mastqrystr &= " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & sno & ")  and ip.rectype = " & ReportFilters.Item(9) & "  and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & GST1.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & GST1.MasterName2Code(ReportFilters.Item(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1) as amt,0 as tlamt"
+            Mastqrystr &= " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & sno & ")  and ip.rectype = " & ReportFilters.Item(9) & "  and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & GST1.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & GST1.MasterName2Code(ReportFilters.Item(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1 and ip.VchCode = VchItemRef.VchCode) as amt,0 as tlamt"
 
 
             ' "Due" applies the date range to the due date and any other value to the voucher
@@ -522,7 +522,6 @@ Partial Public Class MixReport2
                             TPqty = TmpAqty
                         End If
                         If TPqty < 0 Then
-                            TPqty = TPqty * -1
                             CFeedColumn(ColumnCount) = Format_Number(TPqty * -1, 2)
                             ColumnCount += 1
                         Else
@@ -559,8 +558,7 @@ Partial Public Class MixReport2
                             TPSqty = TmpSqty
                         End If
                         If TPSqty < 0 Then
-                            TPSqty = TPSqty * -1
-                            CFeedColumn(ColumnCount) = Format_Number(TPSqty, 2)
+                            CFeedColumn(ColumnCount) = Format_Number(TPSqty * -1, 2)
                             ColumnCount += 1
                         Else
                             CFeedColumn(ColumnCount) = Format_Number(TPSqty, 2)
@@ -615,8 +613,7 @@ Partial Public Class MixReport2
                         End If
 
                         If TPUqty < 0 Then
-                            TPUqty = TPUqty * -1
-                            CFeedColumn(ColumnCount) = Format_Number(TPUqty, 2)
+                            CFeedColumn(ColumnCount) = Format_Number(TPUqty * -1, 2)
                             ColumnCount += 1
                         Else
                             CFeedColumn(ColumnCount) = Format_Number(TPUqty, 2)
