@@ -156,7 +156,7 @@ Partial Public Class MixReport2
                 tmp = tmp & " and partycode = " & MasterSvc.MasterName2Code(ReportFilters(0), 2, 0) & "" & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode =" & ReportFilters(8) & "  and rectype = " & ReportFilters(9) & ""
             End If
             ' Grouping on all these columns gives one row per voucher for the item.
-            tmp = tmp & " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
+            tmp = tmp & " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype"
 
             tmp = tmp & " union all "
 
