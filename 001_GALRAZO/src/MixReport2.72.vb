@@ -132,13 +132,14 @@ Partial Public Class MixReport2
             SqlStr1 = SqlStr1 & " (select sum(amount)*-1  from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.refcode=" & ReportFilters(8) & "  and ip.method=2 " & tmpcriteria & "  and ip.vchcode=vchitemref.vchcode) as amt,"
             SqlStr1 = SqlStr1 & " (select sum(amount) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & OBJMASTER.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & OBJMASTER.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1" & tmpcriteria & ") as tlamt"
             If ReportFilters(5) = "Due" Then
-                ' The adjustment half filters only on method, rectype, refcode and the date
-                ' window.
+                ' The adjustment half filters on method, rectype, refcode, item, party and the
+                ' date window.
                 SqlStr1 = SqlStr1 & "  from vchitemref where method=2 and rectype = " & ReportFilters(9) & "  and duedate>=" & ConvertDateToString(CDate(ReportFilters(3)), 0, False) & "  and duedate<=" & ConvertDateToString(CDate(ReportFilters(4)), 0, False) & ""
             Else
                 SqlStr1 = SqlStr1 & "  from vchitemref where method=2 and rectype = " & ReportFilters(9) & "  and dated>=" & ConvertDateToString(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & ConvertDateToString(CDate(ReportFilters(4)), 0, False) & ""
             End If
             SqlStr1 = SqlStr1 & " and refcode =" & ReportFilters(8) & "  and rectype = " & ReportFilters(9) & ""
+            SqlStr1 = SqlStr1 & " and itemcode = " & OBJMASTER.MasterName2Code(ReportFilters(2), 6, 0) & " and partycode = " & OBJMASTER.MasterName2Code(ReportFilters(0), 2, 0) & ""
             ' This ORDER BY applies to the whole UNION ALL, so order and adjustment rows
             ' interleave by date and voucher. The running pending balance in the loop depends on
             ' this order, so changing it changes every pending figure after the first adjustment
@@ -243,7 +244,7 @@ Partial Public Class MixReport2
                     MastList.Items.Add(tmprow)
                 Else
                     ' tlamt is made positive in the field before it is used for price and amount.
-                    If MasterRes.Fields("tlamt").Value < 0 Then
+                    If Not IsDBNull(MasterRes.Fields("tlamt").Value) AndAlso MasterRes.Fields("tlamt").Value < 0 Then
                         MasterRes.Fields("tlamt").Value = MasterRes.Fields("tlamt").Value * -1
                     End If
                     tmparr(I) = MasterRes.Fields("refno").Value : I = I + 1
@@ -298,8 +299,10 @@ Partial Public Class MixReport2
                             ' quantity. Amount is that price times the signed running balance. For
                             ' example, 5000 over 100 gives 50.00, and a balance of 70 then gives
                             ' 3500.00.
-                            tmparr(I) = ConvDBL(MasterRes.Fields("tlamt").Value / MasterRes.Fields("tlmqty1").Value, 2) : I = I + 1
-                            tmparr(I) = ConvDBL((MasterRes.Fields("tlamt").Value / MasterRes.Fields("tlmqty1").Value) * pmqty, 2) : I = I + 1
+                            If Not IsDBNull(MasterRes.Fields("tlmqty1").Value) Then tmparr(I) = ConvDBL(MasterRes.Fields("tlamt").Value / MasterRes.Fields("tlmqty1").Value, 2)
+                            I = I + 1
+                            If Not IsDBNull(MasterRes.Fields("tlmqty1").Value) Then tmparr(I) = ConvDBL((MasterRes.Fields("tlamt").Value / MasterRes.Fields("tlmqty1").Value) * pmqty, 2)
+                            I = I + 1
                         End If
                         tmparr(I) = MasterRes.Fields("aunit").Value : I = I + 1
                         tmparr(I) = "" : I = I + 1
@@ -324,8 +327,10 @@ Partial Public Class MixReport2
                             tmparr(I) = ConvDBL(paqty, 2) : I = I + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            tmparr(I) = ConvDBL(MasterRes.Fields("tlamt").Value / MasterRes.Fields("tlaqty1").Value, 2) : I = I + 1
-                            tmparr(I) = ConvDBL((MasterRes.Fields("tlamt").Value / MasterRes.Fields("tlaqty1").Value) * paqty, 2) : I = I + 1
+                            If Not IsDBNull(MasterRes.Fields("tlaqty1").Value) Then tmparr(I) = ConvDBL(MasterRes.Fields("tlamt").Value / MasterRes.Fields("tlaqty1").Value, 2)
+                            I = I + 1
+                            If Not IsDBNull(MasterRes.Fields("tlaqty1").Value) Then tmparr(I) = ConvDBL((MasterRes.Fields("tlamt").Value / MasterRes.Fields("tlaqty1").Value) * paqty, 2)
+                            I = I + 1
                         End If
                         tmparr(I) = MasterRes.Fields("sunit").Value : I = I + 1
                         tmparr(I) = "" : I = I + 1
@@ -350,8 +355,10 @@ Partial Public Class MixReport2
                             tmparr(I) = ConvDBL(psqty, 2) : I = I + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            tmparr(I) = ConvDBL(MasterRes.Fields("tlamt").Value / MasterRes.Fields("tlsqty1").Value, 2) : I = I + 1
-                            tmparr(I) = ConvDBL((MasterRes.Fields("tlamt").Value / MasterRes.Fields("tlsqty1").Value) * psqty, 2) : I = I + 1
+                            If Not IsDBNull(MasterRes.Fields("tlsqty1").Value) Then tmparr(I) = ConvDBL(MasterRes.Fields("tlamt").Value / MasterRes.Fields("tlsqty1").Value, 2)
+                            I = I + 1
+                            If Not IsDBNull(MasterRes.Fields("tlsqty1").Value) Then tmparr(I) = ConvDBL((MasterRes.Fields("tlamt").Value / MasterRes.Fields("tlsqty1").Value) * psqty, 2)
+                            I = I + 1
                         End If
                     Else
                         tmparr(I) = MasterRes.Fields("unit").Value : I = I + 1
@@ -377,8 +384,10 @@ Partial Public Class MixReport2
                             tmparr(I) = ConvDBL(pqty, 2) : I = I + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            tmparr(I) = ConvDBL(MasterRes.Fields("tlamt").Value / MasterRes.Fields("tlqty1").Value, 2) : I = I + 1
-                            tmparr(I) = ConvDBL((MasterRes.Fields("tlamt").Value / MasterRes.Fields("tlqty1").Value) * pqty, 2) : I = I + 1
+                            If Not IsDBNull(MasterRes.Fields("tlqty1").Value) Then tmparr(I) = ConvDBL(MasterRes.Fields("tlamt").Value / MasterRes.Fields("tlqty1").Value, 2)
+                            I = I + 1
+                            If Not IsDBNull(MasterRes.Fields("tlqty1").Value) Then tmparr(I) = ConvDBL((MasterRes.Fields("tlamt").Value / MasterRes.Fields("tlqty1").Value) * pqty, 2)
+                            I = I + 1
                         End If
                     End If
                     tmprow = New ListViewItem(tmparr)
@@ -388,6 +397,7 @@ Partial Public Class MixReport2
                 End If
                 MasterRes.MoveNext()
             Loop
+            MasterRes.Close()
         End If
         MastList.View = View.Details : MastList.GridLines = True : MastList.FullRowSelect = True
         ' Saved widths are applied after the columns exist, so they replace the widths given in
