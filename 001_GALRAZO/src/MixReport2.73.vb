@@ -158,7 +158,7 @@ Partial Public Class MixReport2
             sql = sql & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode =" & refCodeValue & "  and rectype = " & recTypeValue & ""
             ' Grouping on the voucher fields collapses several matching lines of one voucher into
             ' a single row.
-            sql = sql & " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
+            sql = sql & " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype"
 
             ' union all keeps every row from both halves: ordering lines from the first half,
             ' adjustment lines from the second.
@@ -499,11 +499,11 @@ Partial Public Class MixReport2
                             ' multiplying by -1 restores the value the query returned. With tlamt
                             ' = 5000, tlmqty1 = 100 and a returned mqty1 of 30, the price is 50.00
                             ' and the amount 1500.00.
-                            MstName(pos) = NumberUtils.FormatNum(rs.Fields("tlamt").Value / rs.Fields("tlmqty1").Value, 2)
+                            If Not IsDBNull(rs.Fields("tlmqty1").Value) Then MstName(pos) = NumberUtils.FormatNum(rs.Fields("tlamt").Value / rs.Fields("tlmqty1").Value, 2)
                             pos = pos + 1
-                            MstName(pos) = NumberUtils.FormatNum((rs.Fields("tlamt").Value / rs.Fields("tlmqty1").Value) * (rs.Fields("mqty1").Value * -1), 2)
+                            If Not IsDBNull(rs.Fields("tlmqty1").Value) Then MstName(pos) = NumberUtils.FormatNum((rs.Fields("tlamt").Value / rs.Fields("tlmqty1").Value) * (rs.Fields("mqty1").Value * -1), 2)
                             If Len(Trim(Throw_Total_Footer(pos))) = 0 Then Throw_Total_Footer(pos) = 0
-                            Throw_Total_Footer(pos) = NumberUtils.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl((rs.Fields("tlamt").Value / rs.Fields("tlmqty1").Value) * (rs.Fields("mqty1").Value * -1)), 2)
+                            If Not IsDBNull(rs.Fields("tlmqty1").Value) Then Throw_Total_Footer(pos) = NumberUtils.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl((rs.Fields("tlamt").Value / rs.Fields("tlmqty1").Value) * (rs.Fields("mqty1").Value * -1)), 2)
                             pos = pos + 1
                         End If
 
@@ -548,11 +548,11 @@ Partial Public Class MixReport2
                             pos = pos + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            MstName(pos) = NumberUtils.FormatNum(rs.Fields("tlamt").Value / rs.Fields("tlaqty1").Value, 2)
+                            If Not IsDBNull(rs.Fields("tlaqty1").Value) Then MstName(pos) = NumberUtils.FormatNum(rs.Fields("tlamt").Value / rs.Fields("tlaqty1").Value, 2)
                             pos = pos + 1
-                            MstName(pos) = NumberUtils.FormatNum((rs.Fields("tlamt").Value / rs.Fields("tlaqty1").Value) * (rs.Fields("aqty1").Value * -1), 2)
+                            If Not IsDBNull(rs.Fields("tlaqty1").Value) Then MstName(pos) = NumberUtils.FormatNum((rs.Fields("tlamt").Value / rs.Fields("tlaqty1").Value) * (rs.Fields("aqty1").Value * -1), 2)
                             If Len(Trim(Throw_Total_Footer(pos))) = 0 Then Throw_Total_Footer(pos) = 0
-                            Throw_Total_Footer(pos) = NumberUtils.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl((rs.Fields("tlamt").Value / rs.Fields("tlaqty1").Value) * (rs.Fields("aqty1").Value * -1)), 2)
+                            If Not IsDBNull(rs.Fields("tlaqty1").Value) Then Throw_Total_Footer(pos) = NumberUtils.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl((rs.Fields("tlamt").Value / rs.Fields("tlaqty1").Value) * (rs.Fields("aqty1").Value * -1)), 2)
                             pos = pos + 1
                         End If
 
@@ -597,11 +597,11 @@ Partial Public Class MixReport2
                             pos = pos + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            MstName(pos) = NumberUtils.FormatNum(rs.Fields("tlamt").Value / rs.Fields("tlsqty1").Value, 2)
+                            If Not IsDBNull(rs.Fields("tlsqty1").Value) Then MstName(pos) = NumberUtils.FormatNum(rs.Fields("tlamt").Value / rs.Fields("tlsqty1").Value, 2)
                             pos = pos + 1
-                            MstName(pos) = NumberUtils.FormatNum((rs.Fields("tlamt").Value / rs.Fields("tlsqty1").Value) * (rs.Fields("sqty1").Value * -1), 2)
+                            If Not IsDBNull(rs.Fields("tlsqty1").Value) Then MstName(pos) = NumberUtils.FormatNum((rs.Fields("tlamt").Value / rs.Fields("tlsqty1").Value) * (rs.Fields("sqty1").Value * -1), 2)
                             If Len(Trim(Throw_Total_Footer(pos))) = 0 Then Throw_Total_Footer(pos) = 0
-                            Throw_Total_Footer(pos) = NumberUtils.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl((rs.Fields("tlamt").Value / rs.Fields("tlsqty1").Value) * (rs.Fields("sqty1").Value * -1)), 2)
+                            If Not IsDBNull(rs.Fields("tlsqty1").Value) Then Throw_Total_Footer(pos) = NumberUtils.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl((rs.Fields("tlamt").Value / rs.Fields("tlsqty1").Value) * (rs.Fields("sqty1").Value * -1)), 2)
                             pos = pos + 1
                         End If
 
@@ -645,11 +645,11 @@ Partial Public Class MixReport2
                             pos = pos + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            MstName(pos) = NumberUtils.FormatNum(rs.Fields("tlamt").Value / rs.Fields("tlqty1").Value, 2)
+                            If Not IsDBNull(rs.Fields("tlqty1").Value) Then MstName(pos) = NumberUtils.FormatNum(rs.Fields("tlamt").Value / rs.Fields("tlqty1").Value, 2)
                             pos = pos + 1
-                            MstName(pos) = NumberUtils.FormatNum((rs.Fields("tlamt").Value / rs.Fields("tlqty1").Value) * (rs.Fields("qty1").Value * -1), 2)
+                            If Not IsDBNull(rs.Fields("tlqty1").Value) Then MstName(pos) = NumberUtils.FormatNum((rs.Fields("tlamt").Value / rs.Fields("tlqty1").Value) * (rs.Fields("qty1").Value * -1), 2)
                             If Len(Trim(Throw_Total_Footer(pos))) = 0 Then Throw_Total_Footer(pos) = 0
-                            Throw_Total_Footer(pos) = NumberUtils.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl((rs.Fields("tlamt").Value / rs.Fields("tlqty1").Value) * (rs.Fields("qty1").Value * -1)), 2)
+                            If Not IsDBNull(rs.Fields("tlqty1").Value) Then Throw_Total_Footer(pos) = NumberUtils.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl((rs.Fields("tlamt").Value / rs.Fields("tlqty1").Value) * (rs.Fields("qty1").Value * -1)), 2)
                             pos = pos + 1
                         End If
                     End If
@@ -660,6 +660,7 @@ Partial Public Class MixReport2
                 rs.MoveNext()
 
             End While
+            rs.Close()
         End If
 
         ' This block runs after both branches. It sets the list to a gridded detail view, sets
