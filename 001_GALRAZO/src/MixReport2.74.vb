@@ -101,27 +101,27 @@ Partial Public Class MixReport2
             str = str & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
             'Current Order Qty
             If ReportFilters.Item(6) = "ALL" Then
-                ' The ordered quantity is summed over all order lines of this item, MC, bin,
-                ' refcode and rectype in the date range. It is not limited to this row's party,
+                ' The ordered quantity is summed over all order lines of this item, party, MC,
+                ' bin, refcode and rectype in the date range. It is not limited to this row's
                 ' refno or voucher.
-                str = str & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(12)  and ip.rectype = " & ReportFilters.Item(9) & "   and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1" & DueStr & ") as mqty1,0 as tlmqty1,0 as pmqty1,"
+                str = str & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(12)  and ip.rectype = " & ReportFilters.Item(9) & "   and ip.itemcode=vchitemref.itemcode and ip.partycode=vchitemref.partycode   and ip.mccode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1" & DueStr & ") as mqty1,0 as tlmqty1,0 as pmqty1,"
                 str = str & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
-                str = str & " (select sum(AltQty)from vchitemref as ip where ip.vchtype in(12)  and ip.rectype = " & ReportFilters.Item(9) & "   and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1" & DueStr & ") as aqty1,0 as tlaqty1,0 as paqty1,"
+                str = str & " (select sum(AltQty)from vchitemref as ip where ip.vchtype in(12)  and ip.rectype = " & ReportFilters.Item(9) & "   and ip.itemcode=vchitemref.itemcode and ip.partycode=vchitemref.partycode   and ip.mccode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1" & DueStr & ") as aqty1,0 as tlaqty1,0 as paqty1,"
                 str = str & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
-                str = str & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(12)  and ip.rectype = " & ReportFilters.Item(9) & "   and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1" & DueStr & ") as sqty1,0 as tlsqty1,0 as psqty1,"
+                str = str & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(12)  and ip.rectype = " & ReportFilters.Item(9) & "   and ip.itemcode=vchitemref.itemcode and ip.partycode=vchitemref.partycode   and ip.mccode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1" & DueStr & ") as sqty1,0 as tlsqty1,0 as psqty1,"
                 str = str & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
             ElseIf ReportFilters.Item(6) = "Main" Then
-                str = str & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(12)  and ip.rectype = " & ReportFilters.Item(9) & "   and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1" & DueStr & ") as qty1,0 as tlqty1,0 as pqty1,"
+                str = str & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(12)  and ip.rectype = " & ReportFilters.Item(9) & "   and ip.itemcode=vchitemref.itemcode and ip.partycode=vchitemref.partycode   and ip.mccode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1" & DueStr & ") as qty1,0 as tlqty1,0 as pqty1,"
                 str = str & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters.Item(6) = "Alternate" Then
-                str = str & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(12)  and ip.rectype = " & ReportFilters.Item(9) & "   and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1" & DueStr & ") as qty1,0 as tlqty1,0 as pqty1,"
+                str = str & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(12)  and ip.rectype = " & ReportFilters.Item(9) & "   and ip.itemcode=vchitemref.itemcode and ip.partycode=vchitemref.partycode   and ip.mccode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1" & DueStr & ") as qty1,0 as tlqty1,0 as pqty1,"
                 str = str & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters.Item(6) = "Sub" Then
-                str = str & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(12)  and ip.rectype = " & ReportFilters.Item(9) & "   and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1" & DueStr & ") as qty1,0 as tlqty1,0 as pqty1,"
+                str = str & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(12)  and ip.rectype = " & ReportFilters.Item(9) & "   and ip.itemcode=vchitemref.itemcode and ip.partycode=vchitemref.partycode   and ip.mccode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1" & DueStr & ") as qty1,0 as tlqty1,0 as pqty1,"
                 str = str & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             End If
             ' Order amount summed with the same conditions as the ordered quantity above.
-            str = str & " (select sum(amount) from vchitemref as ip where ip.vchtype in(12)  and ip.rectype = " & ReportFilters.Item(9) & "   and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1" & DueStr & ") as amt,0 as tlamt"
+            str = str & " (select sum(amount) from vchitemref as ip where ip.vchtype in(12)  and ip.rectype = " & ReportFilters.Item(9) & "   and ip.itemcode=vchitemref.itemcode and ip.partycode=vchitemref.partycode   and ip.mccode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1" & DueStr & ") as amt,0 as tlamt"
             If ReportFilters.Item(5) = "Due" Then
                 str = str & "  from vchitemref where  method=1 and rectype = " & ReportFilters.Item(9) & "  and vchtype in(12)"
                 str = str & " and duedate >= " & CreateDateString(CDate(ReportFilters.Item(3)), 0, False) & "  and duedate <= " & CreateDateString(CDate(ReportFilters.Item(4)), 0, False) & " "
@@ -184,8 +184,8 @@ Partial Public Class MixReport2
             str = str & " (select sum(amount)*-1  from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & "  and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=2 " & DueStr & "  and ip.vchcode=vchitemref.vchcode) as amt,"
             str = str & " (select sum(amount) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMasterService.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=1" & DueStr & ") as tlamt"
             If ReportFilters.Item(5) = "Due" Then
-                ' The adjustment half filters only by method, rectype, refcode and the date range.
-                ' It has no item, party or refno condition.
+                ' The adjustment half filters by method, rectype, refcode, item, party and the
+                ' date range. It has no refno condition.
                 str = str & "  from vchitemref where method=2 and rectype = " & ReportFilters.Item(9) & ""
                 str = str & " and duedate >= " & CreateDateString(CDate(ReportFilters.Item(3)), 0, False) & "  and duedate <= " & CreateDateString(CDate(ReportFilters.Item(4)), 0, False) & " "
             Else
@@ -193,6 +193,7 @@ Partial Public Class MixReport2
                 str = str & " and dated >= " & CreateDateString(CDate(ReportFilters.Item(3)), 0, False) & "  and dated <= " & CreateDateString(CDate(ReportFilters.Item(4)), 0, False) & " "
             End If
             str = str & " and refcode =" & ReportFilters.Item(8) & "  and rectype = " & ReportFilters.Item(9) & ""
+            str = str & " and itemcode = " & objMasterService.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0) & " and partycode = " & objMasterService.MasterName2Code(CStr(ReportFilters.Item(0)), 2, 0) & ""
             ' This order by applies to the whole union, so order rows and adjustment rows
             ' interleave by date and voucher. The running pending balances in the loop depend on
             ' this order.
@@ -416,7 +417,7 @@ Partial Public Class MixReport2
                     Else
                         ' The total ordered amount is made positive before the price and amount
                         ' are worked out from it.
-                        If RSet.Fields("tlamt").Value < 0 Then
+                        If Not IsDBNull(RSet.Fields("tlamt").Value) AndAlso RSet.Fields("tlamt").Value < 0 Then
                             RSet.Fields("tlamt").Value = RSet.Fields("tlamt").Value * -1
                         End If
                         tmpArr(irow) = RSet.Fields("refno").Value
@@ -501,13 +502,13 @@ Partial Public Class MixReport2
                             If ReportFilters.Item(7) = "Y" Then
                                 ' Price here is the average over all ordered lines for the item.
                                 ' For example, tlamt 5000 / tlmqty1 100 = 50.
-                                tmpArr(irow) = FormatNum(RSet.Fields("tlamt").Value / RSet.Fields("tlmqty1").Value, 2)
+                                If Not IsDBNull(RSet.Fields("tlmqty1").Value) Then tmpArr(irow) = FormatNum(RSet.Fields("tlamt").Value / RSet.Fields("tlmqty1").Value, 2)
                                 irow = irow + 1
 
                                 ' Amount is the average price times the signed running balance,
                                 ' not the displayed absolute value. With price 50 and balance 70,
                                 ' it gives 3500.
-                                tmpArr(irow) = FormatNum((RSet.Fields("tlamt").Value / RSet.Fields("tlmqty1").Value) * tpmqty, 2)
+                                If Not IsDBNull(RSet.Fields("tlmqty1").Value) Then tmpArr(irow) = FormatNum((RSet.Fields("tlamt").Value / RSet.Fields("tlmqty1").Value) * tpmqty, 2)
                                 irow = irow + 1
                             End If
 
@@ -552,10 +553,10 @@ Partial Public Class MixReport2
                                 irow = irow + 1
                             End If
                             If ReportFilters.Item(7) = "Y" Then
-                                tmpArr(irow) = FormatNum(RSet.Fields("tlamt").Value / RSet.Fields("tlaqty1").Value, 2)
+                                If Not IsDBNull(RSet.Fields("tlaqty1").Value) Then tmpArr(irow) = FormatNum(RSet.Fields("tlamt").Value / RSet.Fields("tlaqty1").Value, 2)
                                 irow = irow + 1
 
-                                tmpArr(irow) = FormatNum((RSet.Fields("tlamt").Value / RSet.Fields("tlaqty1").Value) * tpaqty, 2)
+                                If Not IsDBNull(RSet.Fields("tlaqty1").Value) Then tmpArr(irow) = FormatNum((RSet.Fields("tlamt").Value / RSet.Fields("tlaqty1").Value) * tpaqty, 2)
                                 irow = irow + 1
                             End If
 
@@ -602,10 +603,10 @@ Partial Public Class MixReport2
                                 irow = irow + 1
                             End If
                             If ReportFilters.Item(7) = "Y" Then
-                                tmpArr(irow) = FormatNum(RSet.Fields("tlamt").Value / RSet.Fields("tlsqty1").Value, 2)
+                                If Not IsDBNull(RSet.Fields("tlsqty1").Value) Then tmpArr(irow) = FormatNum(RSet.Fields("tlamt").Value / RSet.Fields("tlsqty1").Value, 2)
                                 irow = irow + 1
 
-                                tmpArr(irow) = FormatNum((RSet.Fields("tlamt").Value / RSet.Fields("tlsqty1").Value) * tpsqty, 2)
+                                If Not IsDBNull(RSet.Fields("tlsqty1").Value) Then tmpArr(irow) = FormatNum((RSet.Fields("tlamt").Value / RSet.Fields("tlsqty1").Value) * tpsqty, 2)
                                 irow = irow + 1
                             End If
                         Else
@@ -652,10 +653,10 @@ Partial Public Class MixReport2
                                 irow = irow + 1
                             End If
                             If ReportFilters.Item(7) = "Y" Then
-                                tmpArr(irow) = FormatNum(RSet.Fields("tlamt").Value / RSet.Fields("tlqty1").Value, 2)
+                                If Not IsDBNull(RSet.Fields("tlqty1").Value) Then tmpArr(irow) = FormatNum(RSet.Fields("tlamt").Value / RSet.Fields("tlqty1").Value, 2)
                                 irow = irow + 1
 
-                                tmpArr(irow) = FormatNum((RSet.Fields("tlamt").Value / RSet.Fields("tlqty1").Value) * tpqty, 2)
+                                If Not IsDBNull(RSet.Fields("tlqty1").Value) Then tmpArr(irow) = FormatNum((RSet.Fields("tlamt").Value / RSet.Fields("tlqty1").Value) * tpqty, 2)
                                 irow = irow + 1
                             End If
                         End If
