@@ -154,9 +154,9 @@ Partial Public Class MixReport2
             Str3 = Str3 & " select dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
             Str3 = Str3 & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
             If ReportFilters(6) = "ALL" Then
-                ' The adjusted quantity is the sum of method 2 rows on this same voucher with this
+                ' The adjusted quantity is the sum of method 2 rows on this same voucher line with this
                 ' refcode and date range. It is not restricted by item, bin or paras.
-                Str3 = Str3 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & SqlRecType & "  and ip.refcode=" & SqlRefCode & " and ip.method=2 " & DateConStr & "  and ip.vchcode=vchitemref.vchcode) as mqty1,"
+                Str3 = Str3 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & SqlRecType & "  and ip.refcode=" & SqlRefCode & " and ip.method=2 " & DateConStr & "  and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as mqty1,"
                 ' This is the order total, built with the same filter as mqty1 in the first half.
                 ' That way the seed of the running balance matches the ordered figure shown on
                 ' order rows.
@@ -164,26 +164,26 @@ Partial Public Class MixReport2
                 ' This is the negated sum over every method on this voucher with this refcode.
                 Str3 = Str3 & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & SqlRecType & " and ip.refcode=" & SqlRefCode & "" & DateConStr & " and ip.vchcode=vchitemref.vchcode) as pmqty1,"
                 Str3 = Str3 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
-                Str3 = Str3 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & SqlRecType & "  and ip.refcode=" & SqlRefCode & " and ip.method=2 " & DateConStr & "  and ip.vchcode=vchitemref.vchcode) as aqty1,"
+                Str3 = Str3 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & SqlRecType & "  and ip.refcode=" & SqlRefCode & " and ip.method=2 " & DateConStr & "  and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as aqty1,"
                 Str3 = Str3 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & SqlRecType & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & mas.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & mas.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & SqlRefCode & " and ip.para1='" & SqlPara1 & "' and ip.para2='" & SqlPara2 & "' and ip.para3='" & SqlPara3 & "' and ip.para4='" & SqlPara4 & "' and ip.para5='" & SqlPara5 & "'  and ip.method=1 " & DateConStr & " ) as tlaqty1,"
                 Str3 = Str3 & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & SqlRecType & "  and ip.refcode=" & SqlRefCode & "" & DateConStr & " and ip.vchcode=vchitemref.vchcode) as paqty1,"
                 Str3 = Str3 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
-                Str3 = Str3 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & SqlRecType & "  and ip.refcode=" & SqlRefCode & " and ip.method=2 " & DateConStr & "  and ip.vchcode=vchitemref.vchcode) as sqty1,"
+                Str3 = Str3 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & SqlRecType & "  and ip.refcode=" & SqlRefCode & " and ip.method=2 " & DateConStr & "  and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as sqty1,"
                 Str3 = Str3 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & SqlRecType & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & mas.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & mas.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & SqlRefCode & " and ip.para1='" & SqlPara1 & "' and ip.para2='" & SqlPara2 & "' and ip.para3='" & SqlPara3 & "' and ip.para4='" & SqlPara4 & "' and ip.para5='" & SqlPara5 & "'  and ip.method=1 " & DateConStr & " ) as tlsqty1,"
                 Str3 = Str3 & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & SqlRecType & "  and ip.refcode=" & SqlRefCode & "" & DateConStr & " and ip.vchcode=vchitemref.vchcode) as psqty1,"
                 Str3 = Str3 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
             ElseIf ReportFilters(6) = "Main" Then
-                Str3 = Str3 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & SqlRecType & "  and ip.refcode=" & SqlRefCode & " and ip.method=2 " & DateConStr & " and ip.vchcode=vchitemref.vchcode ) as qty1,"
+                Str3 = Str3 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & SqlRecType & "  and ip.refcode=" & SqlRefCode & " and ip.method=2 " & DateConStr & " and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno ) as qty1,"
                 Str3 = Str3 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & SqlRecType & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & mas.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & mas.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & SqlRefCode & " and ip.para1='" & SqlPara1 & "' and ip.para2='" & SqlPara2 & "' and ip.para3='" & SqlPara3 & "' and ip.para4='" & SqlPara4 & "' and ip.para5='" & SqlPara5 & "'  and ip.method=1 " & DateConStr & " ) as tlqty1,"
                 Str3 = Str3 & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & SqlRecType & "  and ip.refcode=" & SqlRefCode & "" & DateConStr & " and ip.vchcode=vchitemref.vchcode) as pqty1,"
                 Str3 = Str3 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Alternate" Then
-                Str3 = Str3 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & SqlRecType & "  and ip.refcode=" & SqlRefCode & " and ip.method=2 " & DateConStr & " and ip.vchcode=vchitemref.vchcode ) as qty1,"
+                Str3 = Str3 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & SqlRecType & "  and ip.refcode=" & SqlRefCode & " and ip.method=2 " & DateConStr & " and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno ) as qty1,"
                 Str3 = Str3 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & SqlRecType & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & mas.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & mas.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & SqlRefCode & " and ip.para1='" & SqlPara1 & "' and ip.para2='" & SqlPara2 & "' and ip.para3='" & SqlPara3 & "' and ip.para4='" & SqlPara4 & "' and ip.para5='" & SqlPara5 & "'  and ip.method=1 " & DateConStr & " ) as tlqty1,"
                 Str3 = Str3 & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & SqlRecType & "  and ip.refcode=" & SqlRefCode & "" & DateConStr & " and ip.vchcode=vchitemref.vchcode) as pqty1,"
                 Str3 = Str3 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Sub" Then
-                Str3 = Str3 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & SqlRecType & "  and ip.refcode=" & SqlRefCode & " and ip.method=2 " & DateConStr & " and ip.vchcode=vchitemref.vchcode ) as qty1,"
+                Str3 = Str3 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & SqlRecType & "  and ip.refcode=" & SqlRefCode & " and ip.method=2 " & DateConStr & " and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno ) as qty1,"
                 Str3 = Str3 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & SqlRecType & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & mas.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & mas.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & SqlRefCode & " and ip.para1='" & SqlPara1 & "' and ip.para2='" & SqlPara2 & "' and ip.para3='" & SqlPara3 & "' and ip.para4='" & SqlPara4 & "' and ip.para5='" & SqlPara5 & "'  and ip.method=1 " & DateConStr & " ) as tlqty1,"
                 Str3 = Str3 & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & SqlRecType & " and ip.refcode=" & SqlRefCode & "" & DateConStr & " and ip.vchcode=vchitemref.vchcode) as pqty1,"
                 Str3 = Str3 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
@@ -312,7 +312,7 @@ Partial Public Class MixReport2
                     MastList.Items.Add(itmp)
                 Else
                     ' tlamt is made positive before it is used for the price on adjustment rows.
-                    If tmprs.Fields("tlamt").Value < 0 Then tmprs.Fields("tlamt").Value = tmprs.Fields("tlamt").Value * (-1)
+                    If IsDBNull(tmprs.Fields("tlamt").Value) = False AndAlso tmprs.Fields("tlamt").Value < 0 Then tmprs.Fields("tlamt").Value = tmprs.Fields("tlamt").Value * (-1)
                     tmpStrArr(j) = tmprs.Fields("refno").Value : j = j + 1
                     If GlobalVars.Comp_CompanyDateType = ADCompDateType Then
                         tmpStrArr(j) = FormatCompanyDate(CDate(tmprs.Fields("dated").Value))
@@ -371,8 +371,10 @@ Partial Public Class MixReport2
                             ' that price times the signed balance mtoq, not the displayed absolute
                             ' value. For example, tlamt 5000 and tlmqty1 100 give price 50; a
                             ' balance of 70 gives 3500.
-                            tmpStrArr(j) = RoundFmt((tmprs.Fields("tlamt").Value) / (tmprs.Fields("tlmqty1").Value), 2) : j = j + 1
-                            tmpStrArr(j) = RoundFmt((tmprs.Fields("tlamt").Value) / (tmprs.Fields("tlmqty1").Value) * (mtoq), 2) : j = j + 1
+                            If Not IsDBNull(tmprs.Fields("tlmqty1").Value) Then tmpStrArr(j) = RoundFmt((tmprs.Fields("tlamt").Value) / (tmprs.Fields("tlmqty1").Value), 2)
+                            j = j + 1
+                            If Not IsDBNull(tmprs.Fields("tlmqty1").Value) Then tmpStrArr(j) = RoundFmt((tmprs.Fields("tlamt").Value) / (tmprs.Fields("tlmqty1").Value) * (mtoq), 2)
+                            j = j + 1
                         End If
                         tmpStrArr(j) = tmprs.Fields("aunit").Value : j = j + 1
                         tmpStrArr(j) = ""
@@ -408,8 +410,10 @@ Partial Public Class MixReport2
                             tmpStrArr(j) = RoundFmt(ltoq, 2) : j = j + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            tmpStrArr(j) = RoundFmt((tmprs.Fields("tlamt").Value) / (tmprs.Fields("tlaqty1").Value), 2) : j = j + 1
-                            tmpStrArr(j) = RoundFmt((tmprs.Fields("tlamt").Value) / (tmprs.Fields("tlaqty1").Value) * (ltoq), 2) : j = j + 1
+                            If Not IsDBNull(tmprs.Fields("tlaqty1").Value) Then tmpStrArr(j) = RoundFmt((tmprs.Fields("tlamt").Value) / (tmprs.Fields("tlaqty1").Value), 2)
+                            j = j + 1
+                            If Not IsDBNull(tmprs.Fields("tlaqty1").Value) Then tmpStrArr(j) = RoundFmt((tmprs.Fields("tlamt").Value) / (tmprs.Fields("tlaqty1").Value) * (ltoq), 2)
+                            j = j + 1
                         End If
                         tmpStrArr(j) = tmprs.Fields("sunit").Value : j = j + 1
                         tmpStrArr(j) = ""
@@ -445,8 +449,10 @@ Partial Public Class MixReport2
                             tmpStrArr(j) = RoundFmt(tstoq, 2) : j = j + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            tmpStrArr(j) = RoundFmt((tmprs.Fields("tlamt").Value) / (tmprs.Fields("tlsqty1").Value), 2) : j = j + 1
-                            tmpStrArr(j) = RoundFmt((tmprs.Fields("tlamt").Value) / (tmprs.Fields("tlsqty1").Value) * (tstoq), 2) : j = j + 1
+                            If Not IsDBNull(tmprs.Fields("tlsqty1").Value) Then tmpStrArr(j) = RoundFmt((tmprs.Fields("tlamt").Value) / (tmprs.Fields("tlsqty1").Value), 2)
+                            j = j + 1
+                            If Not IsDBNull(tmprs.Fields("tlsqty1").Value) Then tmpStrArr(j) = RoundFmt((tmprs.Fields("tlamt").Value) / (tmprs.Fields("tlsqty1").Value) * (tstoq), 2)
+                            j = j + 1
                         End If
                     Else
                         tmpStrArr(j) = tmprs.Fields("unit").Value : j = j + 1
@@ -483,8 +489,10 @@ Partial Public Class MixReport2
                             tmpStrArr(j) = RoundFmt(toq, 2) : j = j + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            tmpStrArr(j) = RoundFmt((tmprs.Fields("tlamt").Value) / (tmprs.Fields("tlqty1").Value), 2) : j = j + 1
-                            tmpStrArr(j) = RoundFmt((tmprs.Fields("tlamt").Value) / (tmprs.Fields("tlqty1").Value) * (toq), 2) : j = j + 1
+                            If Not IsDBNull(tmprs.Fields("tlqty1").Value) Then tmpStrArr(j) = RoundFmt((tmprs.Fields("tlamt").Value) / (tmprs.Fields("tlqty1").Value), 2)
+                            j = j + 1
+                            If Not IsDBNull(tmprs.Fields("tlqty1").Value) Then tmpStrArr(j) = RoundFmt((tmprs.Fields("tlamt").Value) / (tmprs.Fields("tlqty1").Value) * (toq), 2)
+                            j = j + 1
                         End If
                     End If
                     ' The ListViewItem is built from the whole array. Slots beyond the column
@@ -495,6 +503,7 @@ Partial Public Class MixReport2
                 End If
                 tmprs.MoveNext()
             Loop
+            tmprs.Close()
         End If
         ' This runs after both branches, so an aborted refresh also ends with the list view
         ' settings applied and the flags raised.
