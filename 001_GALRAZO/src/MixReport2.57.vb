@@ -108,13 +108,12 @@ Partial Public Class MixReport2
             SQLstring = "select dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,vchno,vchtype,(select seriescode from tran1 as t where t.vchcode=vchjobdetails.vchcode) as series,(select name from master1 as m where m.code=vchjobdetails.mastercode1)as Iname,"
             SQLstring = SQLstring + "(select name from master1 as m where m.code=vchjobdetails.mastercode2)as pname,"
             If ReportFilters(6) = "All" Then
-                ' This subquery is tied to the outer row only by item. Every method 1 row
-                ' therefore carries the same quantity total for the whole range, not the quantity
-                ' of its own voucher.
+                ' This subquery is tied to the outer row by item, voucher, job id and party, so
+                ' every method 1 row carries the quantity of its own voucher.
                 SQLstring = SQLstring + " (select sum(v3+(v17*-1)) from vchjobdetails as ip where ip.vchtype in(" & vchtypes & ") " &
                                         " and ip.rectype = " & ReportFilters(9) &
                                         "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLAdd2 &
-                                        "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
+                                        " and ip.vchcode=vchjobdetails.vchcode and ip.jobid=vchjobdetails.jobid and ip.mastercode2=vchjobdetails.mastercode2  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
                                         "  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
                 ' The item's master1 row holds the main unit code in v1, and this looks up its
                 ' name. Alternate and sub units read v4 and v8 the same way.
@@ -124,14 +123,14 @@ Partial Public Class MixReport2
                 SQLstring = SQLstring + " (select sum(v8+(v17*-1))*v6 from vchjobdetails as ip where ip.vchtype in(" & vchtypes & ") " &
                                         " and ip.rectype = " & ReportFilters(9) &
                                         "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLAdd2 &
-                                        "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
+                                        " and ip.vchcode=vchjobdetails.vchcode and ip.jobid=vchjobdetails.jobid and ip.mastercode2=vchjobdetails.mastercode2  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
                                         "  and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
                 SQLstring = SQLstring + "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchjobdetails.mastercode1 " &
                                         " and m.mastertype=6))as aunit, "
                 SQLstring = SQLstring + " (select sum(v13+(v17*-1))*v11 from vchjobdetails as ip where ip.vchtype in(" & vchtypes & ") " &
                                         " and ip.rectype = " & ReportFilters(9) &
                                         "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLAdd2 &
-                                        "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
+                                        " and ip.vchcode=vchjobdetails.vchcode and ip.jobid=vchjobdetails.jobid and ip.mastercode2=vchjobdetails.mastercode2  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
                                         "  and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
                 SQLstring = SQLstring + "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchjobdetails.mastercode1 " &
                                         " and m.mastertype=6))as sunit, "
@@ -139,7 +138,7 @@ Partial Public Class MixReport2
                 SQLstring = SQLstring + " (select sum(v3+(v17*-1)) from vchjobdetails as ip where ip.vchtype in(" & vchtypes & ") " &
                                         " and ip.rectype = " & ReportFilters(9) &
                                         "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLAdd2 &
-                                        "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
+                                        " and ip.vchcode=vchjobdetails.vchcode and ip.jobid=vchjobdetails.jobid and ip.mastercode2=vchjobdetails.mastercode2  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
                                         "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 SQLstring = SQLstring + "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchjobdetails.mastercode1 " &
                                         " and m.mastertype=6))as unit, "
@@ -147,7 +146,7 @@ Partial Public Class MixReport2
                 SQLstring = SQLstring + " (select sum(v8+(v17*-1))*v6 from vchjobdetails as ip where ip.vchtype in(" & vchtypes & ") " &
                                         " and ip.rectype = " & ReportFilters(9) &
                                         "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLAdd2 &
-                                        "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
+                                        " and ip.vchcode=vchjobdetails.vchcode and ip.jobid=vchjobdetails.jobid and ip.mastercode2=vchjobdetails.mastercode2  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
                                         "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 SQLstring = SQLstring + "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchjobdetails.mastercode1 " &
                                         " and m.mastertype=6))as unit, "
@@ -155,18 +154,18 @@ Partial Public Class MixReport2
                 SQLstring = SQLstring + " (select sum(v13+(v17*-1))*v11 from vchjobdetails as ip where ip.vchtype in(" & vchtypes & ") " &
                                         " and ip.rectype = " & ReportFilters(9) &
                                         "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLAdd2 &
-                                        "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
+                                        " and ip.vchcode=vchjobdetails.vchcode and ip.jobid=vchjobdetails.jobid and ip.mastercode2=vchjobdetails.mastercode2  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
                                         "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 SQLstring = SQLstring + "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchjobdetails.mastercode1 " &
                                         " and m.mastertype=6))as unit, "
             End If
 
-            ' Likewise, amt is the total of v15+v18 over all method 1 rows of the item in the
+            ' Likewise, amt is the total of v15+v18 over this voucher's method 1 rows in the
             ' range.
             SQLstring = SQLstring + " (select sum(v15+v18) from vchjobdetails as ip where ip.vchtype in(" & vchtypes & ") " &
                                         " and ip.rectype = " & ReportFilters(9) &
                                         "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLAdd2 &
-                                        "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
+                                        " and ip.vchcode=vchjobdetails.vchcode and ip.jobid=vchjobdetails.jobid and ip.mastercode2=vchjobdetails.mastercode2  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
                                         "  and ip.method=1) as amt,0 as tlamt"
             ' Same date column choice as SQLAdd2, so the outer rows and the subquery totals agree.
             If ReportFilters(5) = "Due" Then
@@ -212,13 +211,13 @@ Partial Public Class MixReport2
                                         "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLAdd2 &
                                         " and ip.vchcode=vchjobdetails.vchcode  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
                                         "  and ip.method=2) as mqty1,"
-                ' tlmqty1 is the total method 1 quantity of the item over the whole date range,
-                ' not of this voucher. The loop uses it as the starting pending balance and as the
-                ' divisor for the rate.
+                ' tlmqty1 is the total method 1 quantity of the item, job id and party over the
+                ' whole date range, not of this voucher. The loop uses it as the starting pending
+                ' balance and as the divisor for the rate.
                 SQLstring = SQLstring + " (select sum(v3+(v17*-1)) from vchjobdetails as ip where ip.vchtype in(" & vchtypes & ") " &
                                         " and ip.rectype = " & ReportFilters(9) &
                                         "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLAdd2 &
-                                        "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
+                                        " and ip.jobid=vchjobdetails.jobid and ip.mastercode2=vchjobdetails.mastercode2  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
                                         "  and ip.method=1) as tlmqty1,"
                 SQLstring = SQLstring + " (select sum(v3+(v17*-1)) from vchjobdetails as ip where ip.rectype = " & ReportFilters(9) &
                                         "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLAdd2 &
@@ -233,7 +232,7 @@ Partial Public Class MixReport2
                 SQLstring = SQLstring + " (select sum(v8+(v17*-1))*v6 from vchjobdetails as ip where ip.vchtype in(" & vchtypes & ") " &
                                         " and ip.rectype = " & ReportFilters(9) &
                                         "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLAdd2 &
-                                        "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
+                                        " and ip.jobid=vchjobdetails.jobid and ip.mastercode2=vchjobdetails.mastercode2  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
                                         "  and ip.method=1) as tlaqty1,"
                 SQLstring = SQLstring + " (select sum(v8+(v17*-1))*v6 from vchjobdetails as ip where ip.rectype = " & ReportFilters(9) &
                                         "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLAdd2 &
@@ -247,7 +246,7 @@ Partial Public Class MixReport2
                 SQLstring = SQLstring + " (select sum(v13+(v17*-1))*v11 from vchjobdetails as ip where ip.vchtype in(" & vchtypes & ") " &
                                         " and ip.rectype = " & ReportFilters(9) &
                                         "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLAdd2 &
-                                        "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
+                                        " and ip.jobid=vchjobdetails.jobid and ip.mastercode2=vchjobdetails.mastercode2  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
                                         "  and ip.method=1) as tlsqty1,"
                 SQLstring = SQLstring + " (select sum(v13+(v17*-1))*v11 from vchjobdetails as ip where ip.rectype = " & ReportFilters(9) &
                                         "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLAdd2 &
@@ -263,7 +262,7 @@ Partial Public Class MixReport2
                 SQLstring = SQLstring + " (select sum(v3+(v17*-1)) from vchjobdetails as ip where ip.vchtype in(" & vchtypes & ") " &
                                         " and ip.rectype = " & ReportFilters(9) &
                                         "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLAdd2 &
-                                        "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
+                                        " and ip.jobid=vchjobdetails.jobid and ip.mastercode2=vchjobdetails.mastercode2  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
                                         "  and ip.method=1) as tlqty1,"
                 SQLstring = SQLstring + " (select sum(v3+(v17*-1)) from vchjobdetails as ip where ip.rectype = " & ReportFilters(9) &
                                         "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLAdd2 &
@@ -278,7 +277,7 @@ Partial Public Class MixReport2
                 SQLstring = SQLstring + " (select sum(v8+(v17*-1))*v6 from vchjobdetails as ip where ip.vchtype in(" & vchtypes & ") " &
                                         " and ip.rectype = " & ReportFilters(9) &
                                         "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLAdd2 &
-                                        "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
+                                        " and ip.jobid=vchjobdetails.jobid and ip.mastercode2=vchjobdetails.mastercode2  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
                                         "  and ip.method=1) as tlqty1,"
                 SQLstring = SQLstring + " (select sum(v8+(v17*-1))*v6 from vchjobdetails as ip where ip.rectype = " & ReportFilters(9) &
                                         "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLAdd2 &
@@ -293,7 +292,7 @@ Partial Public Class MixReport2
                 SQLstring = SQLstring + " (select sum(v13+(v17*-1))*v11 from vchjobdetails as ip where ip.vchtype in(" & vchtypes & ") " &
                                         " and ip.rectype = " & ReportFilters(9) &
                                         "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLAdd2 &
-                                        "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
+                                        " and ip.jobid=vchjobdetails.jobid and ip.mastercode2=vchjobdetails.mastercode2  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
                                         "  and ip.method=1) as tlqty1,"
                 SQLstring = SQLstring + " (select sum(v13+(v17*-1))*v11 from vchjobdetails as ip where ip.rectype = " & ReportFilters(9) &
                                         "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLAdd2 &
@@ -305,12 +304,12 @@ Partial Public Class MixReport2
                                         "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLAdd2 &
                                         " and ip.vchcode=vchjobdetails.vchcode  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
                                         "  and ip.method=2) as amt,"
-            ' tlamt is the total method 1 amount over the range. The loop divides it by the total
-            ' ordered quantity to get an average rate.
+            ' tlamt is the total method 1 amount of the job id and party over the range. The loop
+            ' divides it by the total ordered quantity to get an average rate.
             SQLstring = SQLstring + " (select sum(v15+v18) from vchjobdetails as ip where ip.vchtype in(" & vchtypes & ") " &
                                         " and ip.rectype = " & ReportFilters(9) &
                                         "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLAdd2 &
-                                        "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
+                                        " and ip.jobid=vchjobdetails.jobid and ip.mastercode2=vchjobdetails.mastercode2  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) &
                                         "  and ip.method=1) as tlamt"
             If ReportFilters(5) = "Due" Then
                 SQLstring = SQLstring + " " &
@@ -619,7 +618,7 @@ Partial Public Class MixReport2
                             ' Rate is the total method 1 amount divided by the total ordered
                             ' quantity, so every method 2 row shows the same average rate for the
                             ' range.
-                            Master(Cnt2) = FormatAmount(Tlamt / rs2.Fields("tlmqty1").Value, 2)
+                            If Not IsDBNull(rs2.Fields("tlmqty1").Value) Then Master(Cnt2) = FormatAmount(Tlamt / rs2.Fields("tlmqty1").Value, 2)
                             Cnt2 = Cnt2 + 1
                         End If
                         If Not IsDBNull(rs2.Fields("aunit").Value) Then
@@ -661,7 +660,7 @@ Partial Public Class MixReport2
                             Cnt2 = Cnt2 + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            Master(Cnt2) = FormatAmount(Tlamt / rs2.Fields("tlaqty1").Value, 2)
+                            If Not IsDBNull(rs2.Fields("tlaqty1").Value) Then Master(Cnt2) = FormatAmount(Tlamt / rs2.Fields("tlaqty1").Value, 2)
                             Cnt2 = Cnt2 + 1
                         End If
 
@@ -703,15 +702,17 @@ Partial Public Class MixReport2
                             Cnt2 = Cnt2 + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            Master(Cnt2) = FormatAmount(Tlamt / rs2.Fields("tlsqty1").Value, 2)
+                            If Not IsDBNull(rs2.Fields("tlsqty1").Value) Then Master(Cnt2) = FormatAmount(Tlamt / rs2.Fields("tlsqty1").Value, 2)
                             Cnt2 = Cnt2 + 1
                         End If
                         ' Amount is the main-unit average rate times the main pending balance.
                         ' Example: 5000 over 100 ordered gives 50, and 70 pending gives 3500.
-                        Master(Cnt2) = FormatAmount(Tlamt / rs2.Fields("tlmqty1").Value * madjqty, 2)
-                        If Len(Trim(Throw_Total_Footer(Cnt2))) = 0 Then Throw_Total_Footer(Cnt2) = 0
-                        Throw_Total_Footer(Cnt2) = FormatAmount(Throw_Total_Footer(Cnt2) + CDbl(Tlamt / rs2.Fields("tlmqty1").Value * madjqty), 2)
-                        Cnt2 = Cnt2 + 1
+                        If ReportFilters(7) = "Y" Then
+                            If Not IsDBNull(rs2.Fields("tlmqty1").Value) Then Master(Cnt2) = FormatAmount(Tlamt / rs2.Fields("tlmqty1").Value * madjqty, 2)
+                            If Len(Trim(Throw_Total_Footer(Cnt2))) = 0 Then Throw_Total_Footer(Cnt2) = 0
+                            If Not IsDBNull(rs2.Fields("tlmqty1").Value) Then Throw_Total_Footer(Cnt2) = FormatAmount(Throw_Total_Footer(Cnt2) + CDbl(Tlamt / rs2.Fields("tlmqty1").Value * madjqty), 2)
+                            Cnt2 = Cnt2 + 1
+                        End If
                     Else
 
                         If Not IsDBNull(rs2.Fields("unit").Value) Then
@@ -758,13 +759,13 @@ Partial Public Class MixReport2
                         End If
 
                         If ReportFilters(7) = "Y" Then
-                            Master(Cnt2) = FormatAmount(Tlamt / rs2.Fields("tlqty1").Value, 2)
+                            If Not IsDBNull(rs2.Fields("tlqty1").Value) Then Master(Cnt2) = FormatAmount(Tlamt / rs2.Fields("tlqty1").Value, 2)
                             Cnt2 = Cnt2 + 1
                             ' Amount is the average rate times the pending balance. With Tlamt
                             ' 5000, tlqty1 100 and 70 pending, it is 3500.
-                            Master(Cnt2) = FormatAmount(Tlamt / rs2.Fields("tlqty1").Value * adjqty, 2)
+                            If Not IsDBNull(rs2.Fields("tlqty1").Value) Then Master(Cnt2) = FormatAmount(Tlamt / rs2.Fields("tlqty1").Value * adjqty, 2)
                             If Len(Trim(Throw_Total_Footer(Cnt2))) = 0 Then Throw_Total_Footer(Cnt2) = 0
-                            Throw_Total_Footer(Cnt2) = FormatAmount(Throw_Total_Footer(Cnt2) + CDbl(Tlamt / rs2.Fields("tlqty1").Value * adjqty), 2)
+                            If Not IsDBNull(rs2.Fields("tlqty1").Value) Then Throw_Total_Footer(Cnt2) = FormatAmount(Throw_Total_Footer(Cnt2) + CDbl(Tlamt / rs2.Fields("tlqty1").Value * adjqty), 2)
                             Cnt2 = Cnt2 + 1
                         End If
 
@@ -776,6 +777,7 @@ Partial Public Class MixReport2
                 End If
                 rs2.MoveNext()
             End While
+            rs2.Close()
         End If
 
         ' Runs after both branches, so the list view settings, abort flags and hidden progress bar
