@@ -130,32 +130,32 @@ Partial Public Class MixReport2
             SQLquery = "select dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,vchno,para1,para2,para3,para4,para5,vchtype,(select seriescode from tran1 as t where t.vchcode=vchjobdetails.vchcode) as series,(select name from master1 as m where m.code=vchjobdetails.mastercode1)as Iname,"
             SQLquery = SQLquery & "(select name from master1 as m where m.code=vchjobdetails.mastercode2)as pname,"
             If ReportFilters(6) = "All" Then
-                ' In the issue half, each quantity total sums all method 1 rows for the item and
-                ' the matching parameters in the date range. It is not limited to this voucher,
-                ' job id or party. The literal zero columns pad this half so its column count and
-                ' order match the return half of the union all.
-                SQLquery = SQLquery & " (select sum(v3) from vchjobdetails as ip where ip.vchtype in(" & vchtyp & ")  and ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
+                ' In the issue half, each quantity total sums this voucher's method 1 rows for the
+                ' item, job id, party and the matching parameters in the date range. The literal
+                ' zero columns pad this half so its column count and order match the return half
+                ' of the union all.
+                SQLquery = SQLquery & " (select sum(v3) from vchjobdetails as ip where ip.vchtype in(" & vchtyp & ")  and ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & " and ip.vchcode=vchjobdetails.vchcode and ip.jobid=vchjobdetails.jobid and ip.mastercode2=vchjobdetails.mastercode2  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
                 ' Unit names come from the item's master1 row. v1, v4 and v8 hold the main,
                 ' alternate and sub unit codes, and each is looked up by name. The quantity
                 ' columns read are v3, v8 and v13, and the amount is v15.
                 SQLquery = SQLquery & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as munit, "
-                SQLquery = SQLquery & " (select sum(v8) from vchjobdetails as ip where ip.vchtype in(" & vchtyp & ")  and ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
+                SQLquery = SQLquery & " (select sum(v8) from vchjobdetails as ip where ip.vchtype in(" & vchtyp & ")  and ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & " and ip.vchcode=vchjobdetails.vchcode and ip.jobid=vchjobdetails.jobid and ip.mastercode2=vchjobdetails.mastercode2  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
                 SQLquery = SQLquery & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as aunit, "
-                SQLquery = SQLquery & " (select sum(v13) from vchjobdetails as ip where ip.vchtype in(" & vchtyp & ")  and ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
+                SQLquery = SQLquery & " (select sum(v13) from vchjobdetails as ip where ip.vchtype in(" & vchtyp & ")  and ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & " and ip.vchcode=vchjobdetails.vchcode and ip.jobid=vchjobdetails.jobid and ip.mastercode2=vchjobdetails.mastercode2  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
                 SQLquery = SQLquery & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as sunit, "
             ElseIf ReportFilters(6) = "Main" Then
-                SQLquery = SQLquery & " (select sum(v3) from vchjobdetails as ip where ip.vchtype in(" & vchtyp & ")  and ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                SQLquery = SQLquery & " (select sum(v3) from vchjobdetails as ip where ip.vchtype in(" & vchtyp & ")  and ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & " and ip.vchcode=vchjobdetails.vchcode and ip.jobid=vchjobdetails.jobid and ip.mastercode2=vchjobdetails.mastercode2  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 SQLquery = SQLquery & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Alternate" Then
-                SQLquery = SQLquery & " (select sum(v8) from vchjobdetails as ip where ip.vchtype in(" & vchtyp & ")  and ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                SQLquery = SQLquery & " (select sum(v8) from vchjobdetails as ip where ip.vchtype in(" & vchtyp & ")  and ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & " and ip.vchcode=vchjobdetails.vchcode and ip.jobid=vchjobdetails.jobid and ip.mastercode2=vchjobdetails.mastercode2  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 SQLquery = SQLquery & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Sub" Then
-                SQLquery = SQLquery & " (select sum(v13) from vchjobdetails as ip where ip.vchtype in(" & vchtyp & ")  and ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                SQLquery = SQLquery & " (select sum(v13) from vchjobdetails as ip where ip.vchtype in(" & vchtyp & ")  and ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & " and ip.vchcode=vchjobdetails.vchcode and ip.jobid=vchjobdetails.jobid and ip.mastercode2=vchjobdetails.mastercode2  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 SQLquery = SQLquery & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as unit, "
             End If
             ' The amount is summed the same way as the quantities. The issue half pads tlamt with
             ' 0 to keep the union columns aligned.
-            SQLquery = SQLquery & " (select sum(v15) from vchjobdetails as ip where ip.vchtype in(" & vchtyp & ")  and ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as amt,0 as tlamt"
+            SQLquery = SQLquery & " (select sum(v15) from vchjobdetails as ip where ip.vchtype in(" & vchtyp & ")  and ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & " and ip.vchcode=vchjobdetails.vchcode and ip.jobid=vchjobdetails.jobid and ip.mastercode2=vchjobdetails.mastercode2  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as amt,0 as tlamt"
 
             If ReportFilters(5) = "Due" Then
                 SQLquery = SQLquery & "  from vchjobdetails where  method=1 and rectype = " & Val(ReportFilters(9)) & "  and vchtype in(" & vchtyp & ")  and duedated>=" & universalDateFun(CDate(ReportFilters(3)), 0, False) & "  and duedated<=" & universalDateFun(CDate(ReportFilters(4)), 0, False) & ""
@@ -274,38 +274,39 @@ Partial Public Class MixReport2
             SQLquery = SQLquery & "(select name from master1 as m where m.code=vchjobdetails.mastercode2)as pname,"
             If ReportFilters(6) = "All" Then
                 ' In the return half, the adjusted quantity sums only this voucher's method 2 rows
-                ' and is negated. The tl* column repeats the whole-range issue total so each
-                ' return row can work out pending without looking back at the issue rows.
+                ' and is negated. The tl* column repeats this party and job id's whole-range
+                ' issue total so each return row can work out pending without looking back at the
+                ' issue rows.
                 SQLquery = SQLquery & " (select sum(v3)*-1 from vchjobdetails as ip where ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & " and ip.vchcode=vchjobdetails.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=2) as mqty1,"
-                SQLquery = SQLquery & " (select sum(v3) from vchjobdetails as ip where ip.vchtype in(" & vchtyp & ")  and ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as tlmqty1,"
+                SQLquery = SQLquery & " (select sum(v3) from vchjobdetails as ip where ip.vchtype in(" & vchtyp & ")  and ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & " and ip.jobid=vchjobdetails.jobid and ip.mastercode2=vchjobdetails.mastercode2  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as tlmqty1,"
                 SQLquery = SQLquery & " (select sum(v3) from vchjobdetails as ip where ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & " and ip.vchcode=vchjobdetails.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & ") as pmqty1,"
                 SQLquery = SQLquery & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as munit, "
                 SQLquery = SQLquery & " (select sum(v8)*-1 from vchjobdetails as ip where ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & " and ip.vchcode=vchjobdetails.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=2) as aqty1,"
-                SQLquery = SQLquery & " (select sum(v8) from vchjobdetails as ip where ip.vchtype in(" & vchtyp & ")  and ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as tlaqty1,"
+                SQLquery = SQLquery & " (select sum(v8) from vchjobdetails as ip where ip.vchtype in(" & vchtyp & ")  and ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & " and ip.jobid=vchjobdetails.jobid and ip.mastercode2=vchjobdetails.mastercode2  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as tlaqty1,"
                 SQLquery = SQLquery & " (select sum(v8) from vchjobdetails as ip where ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & " and ip.vchcode=vchjobdetails.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & ") as paqty1,"
                 SQLquery = SQLquery & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as aunit, "
                 SQLquery = SQLquery & " (select sum(v13)*-1 from vchjobdetails as ip where ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & " and ip.vchcode=vchjobdetails.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=2) as sqty1,"
-                SQLquery = SQLquery & " (select sum(v13) from vchjobdetails as ip where ip.vchtype in(" & vchtyp & ")  and ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as tlsqty1,"
+                SQLquery = SQLquery & " (select sum(v13) from vchjobdetails as ip where ip.vchtype in(" & vchtyp & ")  and ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & " and ip.jobid=vchjobdetails.jobid and ip.mastercode2=vchjobdetails.mastercode2  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as tlsqty1,"
                 SQLquery = SQLquery & " (select sum(v13) from vchjobdetails as ip where ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & " and ip.vchcode=vchjobdetails.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & ") as psqty1,"
                 SQLquery = SQLquery & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as sunit, "
             ElseIf ReportFilters(6) = "Main" Then
                 SQLquery = SQLquery & " (select sum(v3)*-1 from vchjobdetails as ip where ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & " and ip.vchcode=vchjobdetails.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=2) as qty1,"
-                SQLquery = SQLquery & " (select sum(v3) from vchjobdetails as ip where ip.vchtype in(" & vchtyp & ")  and ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as tlqty1,"
+                SQLquery = SQLquery & " (select sum(v3) from vchjobdetails as ip where ip.vchtype in(" & vchtyp & ")  and ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & " and ip.jobid=vchjobdetails.jobid and ip.mastercode2=vchjobdetails.mastercode2  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as tlqty1,"
                 SQLquery = SQLquery & " (select sum(v3) from vchjobdetails as ip where ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & " and ip.vchcode=vchjobdetails.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & ") as pqty1,"
                 SQLquery = SQLquery & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Alternate" Then
                 SQLquery = SQLquery & " (select sum(v8)*-1 from vchjobdetails as ip where ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & " and ip.vchcode=vchjobdetails.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=2) as qty1,"
-                SQLquery = SQLquery & " (select sum(v8) from vchjobdetails as ip where ip.vchtype in(" & vchtyp & ")  and ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as tlqty1,"
+                SQLquery = SQLquery & " (select sum(v8) from vchjobdetails as ip where ip.vchtype in(" & vchtyp & ")  and ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & " and ip.jobid=vchjobdetails.jobid and ip.mastercode2=vchjobdetails.mastercode2  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as tlqty1,"
                 SQLquery = SQLquery & " (select sum(v8) from vchjobdetails as ip where ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & " and ip.vchcode=vchjobdetails.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & ") as pqty1,"
                 SQLquery = SQLquery & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Sub" Then
                 SQLquery = SQLquery & " (select sum(v13)*-1 from vchjobdetails as ip where ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & " and ip.vchcode=vchjobdetails.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=2) as qty1,"
-                SQLquery = SQLquery & " (select sum(v13) from vchjobdetails as ip where ip.vchtype in(" & vchtyp & ")  and ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as tlqty1,"
+                SQLquery = SQLquery & " (select sum(v13) from vchjobdetails as ip where ip.vchtype in(" & vchtyp & ")  and ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & " and ip.jobid=vchjobdetails.jobid and ip.mastercode2=vchjobdetails.mastercode2  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as tlqty1,"
                 SQLquery = SQLquery & " (select sum(v13) from vchjobdetails as ip where ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & " and ip.vchcode=vchjobdetails.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & ") as pqty1,"
                 SQLquery = SQLquery & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as unit, "
             End If
             SQLquery = SQLquery & " (select sum(v15)*-1 from vchjobdetails as ip where ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & " and ip.vchcode=vchjobdetails.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=2) as amt,"
-            SQLquery = SQLquery & " (select sum(v15) from vchjobdetails as ip where ip.vchtype in(" & vchtyp & ")  and ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as tlamt"
+            SQLquery = SQLquery & " (select sum(v15) from vchjobdetails as ip where ip.vchtype in(" & vchtyp & ")  and ip.rectype = " & Val(ReportFilters(9)) & "  and ip.mastercode1=vchjobdetails.mastercode1 " & SQLPlus & " and ip.jobid=vchjobdetails.jobid and ip.mastercode2=vchjobdetails.mastercode2  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as tlamt"
             If ReportFilters(5) = "Due" Then
                 SQLquery = SQLquery & "  from vchjobdetails where method=2 and rectype = " & Val(ReportFilters(9)) & "  and duedated>=" & universalDateFun(CDate(ReportFilters(3)), 0, False) & "  and duedated<=" & universalDateFun(CDate(ReportFilters(4)), 0, False) & ""
             Else
@@ -426,9 +427,12 @@ Partial Public Class MixReport2
             Rs = New ADODB.Recordset
             Rs = AppExecuteQuery.RunSqlQueryReturn(SQLquery, 1)
             nocnt = 1
+            Err.Clear()
             ' The loop exits as soon as GlobalVars.reportAbort is True. This method only ever sets
             ' it to True, so the caller must clear it before calling, or no rows are listed.
+            ' It also exits when evaluating the loop condition raised an error.
             Do While Not Rs.EOF
+                If Err.Number <> 0 Then Exit Do
                 If GlobalVars.reportAbort = True Then Exit Do
                 ' The progress value is this row's position over RecordCount, scaled to 100. nocnt
                 ' starts at 1, so the first row already reports progress.
@@ -841,12 +845,14 @@ Partial Public Class MixReport2
                         ' Amount is the issue price per main unit times the running main-unit
                         ' pending. Example: tlamt 500, tlmqty1 100 and pending 70 give 5 x 70 =
                         ' 350.00. The footer total adds the same figure.
-                        ColoumArray(pos) = Math5(ptsamt / Rs.fields("tlmqty1").value * dmqty1, 2)
-                        If Len(Trim(Throw_Total_Footer(pos))) = 0 Then
-                            Throw_Total_Footer(pos) = 0
+                        If ReportFilters(7) = "Y" Then
+                            ColoumArray(pos) = Math5(ptsamt / Rs.fields("tlmqty1").value * dmqty1, 2)
+                            If Len(Trim(Throw_Total_Footer(pos))) = 0 Then
+                                Throw_Total_Footer(pos) = 0
+                            End If
+                            Throw_Total_Footer(pos) = Math5(Throw_Total_Footer(pos) + ptsamt / Rs.fields("tlmqty1").value * dmqty1, 2)
+                            pos = pos + 1
                         End If
-                        Throw_Total_Footer(pos) = Math5(Throw_Total_Footer(pos) + ptsamt / Rs.fields("tlmqty1").value * dmqty1, 2)
-                        pos = pos + 1
                     Else
                         If Not IsDBNull(Rs.fields("unit").value) Then
                             ColoumArray(pos) = Rs.fields("unit").value
@@ -922,7 +928,9 @@ Partial Public Class MixReport2
                 End If
 
                 Rs.MoveNext()
+                Err.Clear()
             Loop
+            Rs.Close()
         End If
         ' This runs on both paths, so view settings, the abort flag and the hidden progress bar
         ' end up the same whether the load finished, was aborted or was skipped.
