@@ -105,25 +105,25 @@ Partial Public Class MixReport2
             Dim OpeningStockQuery1 As String = "select dated,jobid,duedated,itemcode,method,partycode,vchcode,par1,par2,par3,par4,par5,vchtype,(select seriescode from tran1 as t where t.vchcode=trackfinishgoods.vchcode) as series,(select name from master1 as m where m.code=trackfinishgoods.itemcode)as Iname,"
             OpeningStockQuery1 = OpeningStockQuery1 & "(select name from master1 as m where m.code=trackfinishgoods.partycode)as pname,"
             If ReportFilters(6) = "All" Then
-                ' The order-side sums are matched on item and ip.vchcode, so each order row shows
-                ' the quantity of its own voucher with the same parameters.
-                OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & Vch_Jobbing & ")  and ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & dttypedecesion & "  and ip.vchtype<>0  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
+                ' The order-side sums are matched on item, ip.vchcode, party and job, so each order
+                ' row shows the quantity of its own voucher with the same parameters.
+                OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & Vch_Jobbing & ")  and ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & dttypedecesion & "  and ip.vchtype<>0  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
                 OpeningStockQuery1 = OpeningStockQuery1 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as munit, "
-                OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & Vch_Jobbing & ")  and ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & dttypedecesion & "  and ip.vchtype<>0  and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
+                OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & Vch_Jobbing & ")  and ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & dttypedecesion & "  and ip.vchtype<>0  and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
                 OpeningStockQuery1 = OpeningStockQuery1 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as aunit, "
-                OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & Vch_Jobbing & ")  and ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & dttypedecesion & "  and ip.vchtype<>0  and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
+                OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & Vch_Jobbing & ")  and ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & dttypedecesion & "  and ip.vchtype<>0  and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
                 OpeningStockQuery1 = OpeningStockQuery1 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as sunit, "
             ElseIf ReportFilters(6) = "Main" Then
-                OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & Vch_Jobbing & ")  and ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & dttypedecesion & "  and ip.vchtype<>0  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & Vch_Jobbing & ")  and ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & dttypedecesion & "  and ip.vchtype<>0  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 OpeningStockQuery1 = OpeningStockQuery1 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Alternate" Then
-                OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & Vch_Jobbing & ")  and ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & dttypedecesion & "  and ip.vchtype<>0  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & Vch_Jobbing & ")  and ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & dttypedecesion & "  and ip.vchtype<>0  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 OpeningStockQuery1 = OpeningStockQuery1 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Sub" Then
-                OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & Vch_Jobbing & ")  and ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & dttypedecesion & "  and ip.vchtype<>0  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & Vch_Jobbing & ")  and ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & dttypedecesion & "  and ip.vchtype<>0  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 OpeningStockQuery1 = OpeningStockQuery1 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
             End If
-            OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v10) from trackfinishgoods as ip where ip.vchtype in(" & Vch_Jobbing & ")  and ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & dttypedecesion & "  and ip.vchtype<>0  and ip.method=1) as amt,0 as tlamt"
+            OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v10) from trackfinishgoods as ip where ip.vchtype in(" & Vch_Jobbing & ")  and ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & dttypedecesion & "  and ip.vchtype<>0  and ip.method=1) as amt,0 as tlamt"
             If ReportFilters(5) = "Due" Then
                 ' Order rows come only from the voucher types in Vch_Jobbing and use the same date
                 ' basis as the subqueries.
@@ -239,38 +239,38 @@ Partial Public Class MixReport2
             OpeningStockQuery1 = OpeningStockQuery1 & "(select name from master1 as m where m.code=trackfinishgoods.partycode)as pname,"
             If ReportFilters(6) = "All" Then
                 ' On adjustment rows the first sum is limited to this voucher and method 2, and
-                ' negated. The tl sum is the item-wide ordered total from the jobbing voucher
-                ' types. The p sum covers every method on this voucher.
+                ' negated. The tl sum is the item's ordered total for this party and job from the
+                ' jobbing voucher types. The p sum covers every method on this voucher.
                 OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v1)*-1 from trackfinishgoods as ip where ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode " & dttypedecesion & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0  and ip.method=2) as mqty1,"
-                OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & Vch_Jobbing & ")  and ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode " & dttypedecesion & "  and ip.vchtype<>0  and ip.method=1) as tlmqty1,"
+                OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & Vch_Jobbing & ")  and ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & dttypedecesion & "  and ip.vchtype<>0  and ip.method=1) as tlmqty1,"
                 OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v1) from trackfinishgoods as ip where ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode " & dttypedecesion & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0 ) as pmqty1,"
                 OpeningStockQuery1 = OpeningStockQuery1 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as munit, "
                 OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v2)*-1 from trackfinishgoods as ip where ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode " & dttypedecesion & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0  and ip.method=2) as aqty1,"
-                OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & Vch_Jobbing & ")  and ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode " & dttypedecesion & "  and ip.vchtype<>0  and ip.method=1) as tlaqty1,"
+                OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & Vch_Jobbing & ")  and ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & dttypedecesion & "  and ip.vchtype<>0  and ip.method=1) as tlaqty1,"
                 OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v2) from trackfinishgoods as ip where ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode " & dttypedecesion & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0 ) as paqty1,"
                 OpeningStockQuery1 = OpeningStockQuery1 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as aunit, "
                 OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v3)*-1 from trackfinishgoods as ip where ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode " & dttypedecesion & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0  and ip.method=2) as sqty1,"
-                OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & Vch_Jobbing & ")  and ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode " & dttypedecesion & "  and ip.vchtype<>0  and ip.method=1) as tlsqty1,"
+                OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & Vch_Jobbing & ")  and ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & dttypedecesion & "  and ip.vchtype<>0  and ip.method=1) as tlsqty1,"
                 OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v3) from trackfinishgoods as ip where ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode " & dttypedecesion & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0 ) as psqty1,"
                 OpeningStockQuery1 = OpeningStockQuery1 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as sunit, "
             ElseIf ReportFilters(6) = "Main" Then
                 OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v1)*-1 from trackfinishgoods as ip where ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode " & dttypedecesion & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0  and ip.method=2) as qty1,"
-                OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & Vch_Jobbing & ")  and ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode " & dttypedecesion & "  and ip.vchtype<>0  and ip.method=1) as tlqty1,"
+                OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & Vch_Jobbing & ")  and ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & dttypedecesion & "  and ip.vchtype<>0  and ip.method=1) as tlqty1,"
                 OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v1) from trackfinishgoods as ip where ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode " & dttypedecesion & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0 ) as pqty1,"
                 OpeningStockQuery1 = OpeningStockQuery1 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Alternate" Then
                 OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v2)*-1 from trackfinishgoods as ip where ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode " & dttypedecesion & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0  and ip.method=2) as qty1,"
-                OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & Vch_Jobbing & ")  and ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode " & dttypedecesion & "  and ip.vchtype<>0  and ip.method=1) as tlqty1,"
+                OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & Vch_Jobbing & ")  and ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & dttypedecesion & "  and ip.vchtype<>0  and ip.method=1) as tlqty1,"
                 OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v2) from trackfinishgoods as ip where ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode " & dttypedecesion & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0 ) as pqty1,"
                 OpeningStockQuery1 = OpeningStockQuery1 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Sub" Then
                 OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v3)*-1 from trackfinishgoods as ip where ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode " & dttypedecesion & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0  and ip.method=2) as qty1,"
-                OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & Vch_Jobbing & ")  and ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode " & dttypedecesion & "  and ip.vchtype<>0  and ip.method=1) as tlqty1,"
+                OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & Vch_Jobbing & ")  and ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & dttypedecesion & "  and ip.vchtype<>0  and ip.method=1) as tlqty1,"
                 OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v3) from trackfinishgoods as ip where ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode " & dttypedecesion & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0 ) as pqty1,"
                 OpeningStockQuery1 = OpeningStockQuery1 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
             End If
             OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v10)*-1 from trackfinishgoods as ip where ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode " & dttypedecesion & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0  and ip.method=2) as amt,"
-            OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v10) from trackfinishgoods as ip where ip.vchtype in(" & Vch_Jobbing & ")  and ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode " & dttypedecesion & "  and ip.vchtype<>0  and ip.method=1) as tlamt"
+            OpeningStockQuery1 = OpeningStockQuery1 & " (select sum(v10) from trackfinishgoods as ip where ip.vchtype in(" & Vch_Jobbing & ")  and ip.rectype = " & ReportFilters(8) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & dttypedecesion & "  and ip.vchtype<>0  and ip.method=1) as tlamt"
             If ReportFilters(5) = "Due" Then
                 ' Adjustment rows are not limited to the Vch_Jobbing voucher types. Any voucher
                 ' type for this item, party and job counts.
@@ -684,7 +684,7 @@ Partial Public Class MixReport2
                         If ReportFilters(7) = "Y" Then
                             ' Price on adjustment rows comes from the ordered totals, not from
                             ' this voucher. tlamt 1000 over tlmqty1 100 gives 10.
-                            Throw_Values(cntc) = variant_round(tlamt_dif1 / gobjRsAdo.Fields("tlmqty1").Value, 2)
+                            If Not IsDBNull(gobjRsAdo.Fields("tlmqty1").Value) Then Throw_Values(cntc) = variant_round(tlamt_dif1 / gobjRsAdo.Fields("tlmqty1").Value, 2)
                             cntc = cntc + 1
                         End If
                         If IsDBNull(gobjRsAdo.Fields("aunit").Value) Then
@@ -735,7 +735,7 @@ Partial Public Class MixReport2
                             cntc = cntc + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            Throw_Values(cntc) = variant_round(tlamt_dif1 / gobjRsAdo.Fields("tlaqty1").Value, 2)
+                            If Not IsDBNull(gobjRsAdo.Fields("tlaqty1").Value) Then Throw_Values(cntc) = variant_round(tlamt_dif1 / gobjRsAdo.Fields("tlaqty1").Value, 2)
                             cntc = cntc + 1
                         End If
                         If IsDBNull(gobjRsAdo.Fields("sunit").Value) Then
@@ -782,18 +782,20 @@ Partial Public Class MixReport2
                             cntc = cntc + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            Throw_Values(cntc) = variant_round(tlamt_dif1 / gobjRsAdo.Fields("tlsqty1").Value, 2)
+                            If Not IsDBNull(gobjRsAdo.Fields("tlsqty1").Value) Then Throw_Values(cntc) = variant_round(tlamt_dif1 / gobjRsAdo.Fields("tlsqty1").Value, 2)
                             cntc = cntc + 1
                         End If
                         ' Amount values the signed main pending balance at the ordered average
                         ' price: 1000 / 100 × 70 = 700. It is added to the footer with the same
                         ' sign.
-                        Throw_Values(cntc) = variant_round((tlamt_dif1 / gobjRsAdo.Fields("tlmqty1").Value) * pri1, 2)
-                        If Len(Trim(Throw_Total_Footer(cntc))) = 0 Then
-                            Throw_Total_Footer(cntc) = 0
+                        If ReportFilters(7) = "Y" Then
+                            If Not IsDBNull(gobjRsAdo.Fields("tlmqty1").Value) Then Throw_Values(cntc) = variant_round((tlamt_dif1 / gobjRsAdo.Fields("tlmqty1").Value) * pri1, 2)
+                            If Len(Trim(Throw_Total_Footer(cntc))) = 0 Then
+                                Throw_Total_Footer(cntc) = 0
+                            End If
+                            If Not IsDBNull(gobjRsAdo.Fields("tlmqty1").Value) Then Throw_Total_Footer(cntc) = variant_round(CDbl(Throw_Total_Footer(cntc)) + CDbl((tlamt_dif1 / gobjRsAdo.Fields("tlmqty1").Value) * pri1), 2)
+                            cntc = cntc + 1
                         End If
-                        Throw_Total_Footer(cntc) = variant_round(CDbl(Throw_Total_Footer(cntc)) + CDbl((tlamt_dif1 / gobjRsAdo.Fields("tlmqty1").Value) * pri1), 2)
-                        cntc = cntc + 1
                     Else
                         If IsDBNull(gobjRsAdo.Fields("unit").Value) Then
                         Else
@@ -846,13 +848,13 @@ Partial Public Class MixReport2
                         If ReportFilters(7) = "Y" Then
                             ' As in the all-units branch, price comes from the ordered totals, and
                             ' the amount is that price times the running balance.
-                            Throw_Values(cntc) = variant_round(tlamt_dif1 / gobjRsAdo.Fields("tlqty1").Value, 2)
+                            If Not IsDBNull(gobjRsAdo.Fields("tlqty1").Value) Then Throw_Values(cntc) = variant_round(tlamt_dif1 / gobjRsAdo.Fields("tlqty1").Value, 2)
                             cntc = cntc + 1
-                            Throw_Values(cntc) = variant_round((tlamt_dif1 / gobjRsAdo.Fields("tlqty1").Value) * NewVar1Value, 2)
+                            If Not IsDBNull(gobjRsAdo.Fields("tlqty1").Value) Then Throw_Values(cntc) = variant_round((tlamt_dif1 / gobjRsAdo.Fields("tlqty1").Value) * NewVar1Value, 2)
                             If Len(Trim(Throw_Total_Footer(cntc))) = 0 Then
                                 Throw_Total_Footer(cntc) = 0
                             End If
-                            Throw_Total_Footer(cntc) = variant_round(CDbl(Throw_Total_Footer(cntc)) + CDbl((tlamt_dif1 / gobjRsAdo.Fields("tlqty1").Value) * NewVar1Value), 2)
+                            If Not IsDBNull(gobjRsAdo.Fields("tlqty1").Value) Then Throw_Total_Footer(cntc) = variant_round(CDbl(Throw_Total_Footer(cntc)) + CDbl((tlamt_dif1 / gobjRsAdo.Fields("tlqty1").Value) * NewVar1Value), 2)
                             cntc = cntc + 1
                         End If
                     End If
@@ -864,6 +866,7 @@ Partial Public Class MixReport2
                 gobjRsAdo.MoveNext()
 
             Loop
+            gobjRsAdo.Close()
         End If
         ' These list settings are applied on both the build path and the stop path.
         MastList.View = View.Details
