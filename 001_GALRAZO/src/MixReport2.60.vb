@@ -146,37 +146,37 @@ Partial Public Class MixReport2
             If ReportFilters.Item(6) = "All" Then
 
                 ' On order rows the quantity is for this voucher alone. It sums v1 over the method 1
-                ' rows of the item and voucher within the date window and with the same five
-                ' parameter values. The constant columns
+                ' rows of the item, voucher, party and job within the date window and with the
+                ' same five parameter values. The constant columns
                 ' `tlmqty1` and `pmqty1` (0) keep the column list aligned with the adjustment
                 ' half, because UNION ALL matches columns by position and count.
-                QryCmd = QryCmd & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
+                QryCmd = QryCmd & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
                 ' The item's master row (mastertype 6) holds the unit codes in v1, v4 and v8,
                 ' which are read as the main, alternate and sub unit. This lookup turns the code
                 ' into its name.
                 QryCmd = QryCmd & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as munit, "
-                QryCmd = QryCmd & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
+                QryCmd = QryCmd & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
                 QryCmd = QryCmd & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as aunit, "
-                QryCmd = QryCmd & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
+                QryCmd = QryCmd & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
                 QryCmd = QryCmd & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as sunit, "
             ElseIf ReportFilters.Item(6) = "Main" Then
 
-                QryCmd = QryCmd & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                QryCmd = QryCmd & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 QryCmd = QryCmd & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
 
             ElseIf ReportFilters.Item(6) = "Alternate" Then
 
-                QryCmd = QryCmd & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                QryCmd = QryCmd & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 QryCmd = QryCmd & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
 
             ElseIf ReportFilters.Item(6) = "Sub" Then
 
-                QryCmd = QryCmd & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                QryCmd = QryCmd & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 QryCmd = QryCmd & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
             End If
             ' The amount is the v10 sum over the same order rows as the quantity, and `tlamt` is a
             ' 0 placeholder to match the adjustment half.
-            QryCmd = QryCmd & " (select sum(v10) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as amt,0 as tlamt"
+            QryCmd = QryCmd & " (select sum(v10) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as amt,0 as tlamt"
             If ReportFilters.Item(5) = "Due" Then
                 QryCmd = QryCmd & "  from trackfinishgoods where  method=1 and rectype = " & Val(ReportFilters.Item(8)) & "  and vchtype in(" & VchHead & ")  and duedated>=" & Cdate2SqlDateString(CDate(ReportFilters.Item(3)), 0, False) & "  and duedated<=" & Cdate2SqlDateString(CDate(ReportFilters.Item(4)), 0, False) & ""
             Else
@@ -259,48 +259,48 @@ Partial Public Class MixReport2
                      "(select name from master1 as m where m.code=trackfinishgoods.partycode)as pname,"
 
             ' In the adjustment half, each quantity column is the negated sum for this voucher
-            ' only (`ip.vchcode` correlated, method 2). The `tl` columns repeat the order half's
-            ' whole-range order total, which becomes the starting point for the pending balance
+            ' only (`ip.vchcode` correlated, method 2). The `tl` columns are the whole-range order
+            ' total of the party and job, which becomes the starting point for the pending balance
             ' and the divisor for the price.
             If ReportFilters.Item(6) = "All" Then
                 'Qty1
                 QryCmd = QryCmd & " (select sum(v1)*-1 from trackfinishgoods as ip where ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode " & RefParaSearch & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0  and ip.method=2) as mqty1,"
                 'Total Qty1
-                QryCmd = QryCmd & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as tlmqty1,"
+                QryCmd = QryCmd & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as tlmqty1,"
                 'Pend qty1
                 QryCmd = QryCmd & " (select sum(v1) from trackfinishgoods as ip where ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode " & RefParaSearch & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0 ) as pmqty1,"
                 QryCmd = QryCmd & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as munit, "
 
                 QryCmd = QryCmd & " (select sum(v2)*-1 from trackfinishgoods as ip where ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode " & RefParaSearch & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0  and ip.method=2) as aqty1,"
 
-                QryCmd = QryCmd & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as tlaqty1,"
+                QryCmd = QryCmd & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as tlaqty1,"
 
                 QryCmd = QryCmd & " (select sum(v2) from trackfinishgoods as ip where ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode " & RefParaSearch & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0 ) as paqty1,"
                 QryCmd = QryCmd & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as aunit, "
 
                 QryCmd = QryCmd & " (select sum(v3)*-1 from trackfinishgoods as ip where ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode " & RefParaSearch & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0  and ip.method=2) as sqty1,"
 
-                QryCmd = QryCmd & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as tlsqty1,"
+                QryCmd = QryCmd & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as tlsqty1,"
 
                 QryCmd = QryCmd & " (select sum(v3) from trackfinishgoods as ip where ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode " & RefParaSearch & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0 ) as psqty1,"
                 QryCmd = QryCmd & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as sunit, "
             ElseIf ReportFilters.Item(6) = "Main" Then
                 QryCmd = QryCmd & " (select sum(v1)*-1 from trackfinishgoods as ip where ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode " & RefParaSearch & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0  and ip.method=2) as qty1,"
-                QryCmd = QryCmd & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as tlqty1,"
+                QryCmd = QryCmd & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as tlqty1,"
 
                 QryCmd = QryCmd & " (select sum(v1) from trackfinishgoods as ip where ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode " & RefParaSearch & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0 ) as pqty1,"
                 QryCmd = QryCmd & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
 
             ElseIf ReportFilters.Item(6) = "Alternate" Then
                 QryCmd = QryCmd & " (select sum(v2)*-1 from trackfinishgoods as ip where ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode " & RefParaSearch & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0  and ip.method=2) as qty1,"
-                QryCmd = QryCmd & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as tlqty1,"
+                QryCmd = QryCmd & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as tlqty1,"
 
                 QryCmd = QryCmd & " (select sum(v2) from trackfinishgoods as ip where ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode " & RefParaSearch & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0 ) as pqty1,"
                 QryCmd = QryCmd & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
 
             ElseIf ReportFilters.Item(6) = "Sub" Then
                 QryCmd = QryCmd & " (select sum(v3)*-1 from trackfinishgoods as ip where ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode " & RefParaSearch & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0  and ip.method=2) as qty1,"
-                QryCmd = QryCmd & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as tlqty1,"
+                QryCmd = QryCmd & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as tlqty1,"
 
                 QryCmd = QryCmd & " (select sum(v3) from trackfinishgoods as ip where ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode " & RefParaSearch & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0 ) as pqty1,"
                 QryCmd = QryCmd & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
@@ -308,7 +308,7 @@ Partial Public Class MixReport2
             ' Adjustment amounts are negated in the same way as the quantities. `tlamt` is the
             ' order amount for the whole range, matching the `tl` quantity columns.
             QryCmd = QryCmd & " (select sum(v10)*-1 from trackfinishgoods as ip where ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode " & RefParaSearch & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0  and ip.method=2) as amt,"
-            QryCmd = QryCmd & " (select sum(v10) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as tlamt"
+            QryCmd = QryCmd & " (select sum(v10) from trackfinishgoods as ip where ip.vchtype in(" & VchHead & ")  and ip.rectype = " & Val(ReportFilters.Item(8)) & "  and ip.itemcode=trackfinishgoods.itemcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & RefParaSearch & "  and ip.vchtype<>0  and ip.method=1) as tlamt"
             If ReportFilters.Item(5) = "Due" Then
                 ' The adjustment half does not apply the VchHead list to its outer rows. It is
                 ' limited only by method 2, rectype, the date window, item, party, job and
@@ -690,7 +690,7 @@ Partial Public Class MixReport2
                         If ReportFilters.Item(7) = "Y" Then
                             ' The price is the order amount divided by the order quantity for the
                             ' whole range. For example, 1200 / 40 gives 30.
-                            Ditem(ColIndex) = g(TotalAmt / RecSet.Fields("tlmqty1").Value, 2)
+                            If Not IsDBNull(RecSet.Fields("tlmqty1").Value) Then Ditem(ColIndex) = g(TotalAmt / RecSet.Fields("tlmqty1").Value, 2)
                             ColIndex = ColIndex + 1
                         End If
 
@@ -739,7 +739,7 @@ Partial Public Class MixReport2
                         End If
 
                         If ReportFilters.Item(7) = "Y" Then
-                            Ditem(ColIndex) = g(TotalAmt / RecSet.Fields("tlaqty1").Value, 2)
+                            If Not IsDBNull(RecSet.Fields("tlaqty1").Value) Then Ditem(ColIndex) = g(TotalAmt / RecSet.Fields("tlaqty1").Value, 2)
                             ColIndex = ColIndex + 1
                         End If
 
@@ -787,7 +787,7 @@ Partial Public Class MixReport2
                         End If
 
                         If ReportFilters.Item(7) = "Y" Then
-                            Ditem(ColIndex) = g(TotalAmt / RecSet.Fields("tlsqty1").Value, 2)
+                            If Not IsDBNull(RecSet.Fields("tlsqty1").Value) Then Ditem(ColIndex) = g(TotalAmt / RecSet.Fields("tlsqty1").Value, 2)
                             ColIndex = ColIndex + 1
 
                         End If
@@ -795,10 +795,12 @@ Partial Public Class MixReport2
                         ' The pending amount is the order price multiplied by the signed main
                         ' pending balance. For example, a price of 30 with 70 pending gives 2100.
                         ' This value is also added to the footer at the same column.
-                        Ditem(ColIndex) = g(TotalAmt / RecSet.Fields("tlmqty1").Value * WholePend_Qty1, 2)
-                        If Len(Trim(Throw_Total_Footer(ColIndex))) = 0 Then Throw_Total_Footer(ColIndex) = 0
-                        Throw_Total_Footer(ColIndex) = g(CDbl(Throw_Total_Footer(ColIndex)) + CDbl(TotalAmt / RecSet.Fields("tlmqty1").Value * WholePend_Qty1), 2)
-                        ColIndex = ColIndex + 1
+                        If ReportFilters.Item(7) = "Y" Then
+                            If Not IsDBNull(RecSet.Fields("tlmqty1").Value) Then Ditem(ColIndex) = g(TotalAmt / RecSet.Fields("tlmqty1").Value * WholePend_Qty1, 2)
+                            If Len(Trim(Throw_Total_Footer(ColIndex))) = 0 Then Throw_Total_Footer(ColIndex) = 0
+                            If Not IsDBNull(RecSet.Fields("tlmqty1").Value) Then Throw_Total_Footer(ColIndex) = g(CDbl(Throw_Total_Footer(ColIndex)) + CDbl(TotalAmt / RecSet.Fields("tlmqty1").Value * WholePend_Qty1), 2)
+                            ColIndex = ColIndex + 1
+                        End If
                     Else
 
                         If Not IsDBNull(RecSet.Fields("unit").Value) Then Ditem(ColIndex) = RecSet.Fields("unit").Value
@@ -850,13 +852,13 @@ Partial Public Class MixReport2
                             ColIndex = ColIndex + 1
                         End If
                         If ReportFilters.Item(7) = "Y" Then
-                            Ditem(ColIndex) = g(TotalAmt / RecSet.Fields("tlqty1").Value, 2)
+                            If Not IsDBNull(RecSet.Fields("tlqty1").Value) Then Ditem(ColIndex) = g(TotalAmt / RecSet.Fields("tlqty1").Value, 2)
                             ColIndex = ColIndex + 1
                             ' The pending amount is the order price multiplied by the pending
                             ' balance, and it is totalled in the footer.
-                            Ditem(ColIndex) = g(TotalAmt / RecSet.Fields("tlqty1").Value * WholeOrd_Qty1, 2)
+                            If Not IsDBNull(RecSet.Fields("tlqty1").Value) Then Ditem(ColIndex) = g(TotalAmt / RecSet.Fields("tlqty1").Value * WholeOrd_Qty1, 2)
                             If Len(Trim(Throw_Total_Footer(ColIndex))) = 0 Then Throw_Total_Footer(ColIndex) = 0
-                            Throw_Total_Footer(ColIndex) = g(CDbl(Throw_Total_Footer(ColIndex)) + CDbl(TotalAmt / RecSet.Fields("tlqty1").Value * WholeOrd_Qty1), 2)
+                            If Not IsDBNull(RecSet.Fields("tlqty1").Value) Then Throw_Total_Footer(ColIndex) = g(CDbl(Throw_Total_Footer(ColIndex)) + CDbl(TotalAmt / RecSet.Fields("tlqty1").Value * WholeOrd_Qty1), 2)
                             ColIndex = ColIndex + 1
 
                         End If
@@ -870,6 +872,7 @@ Partial Public Class MixReport2
 
                 RecSet.MoveNext()
             End While
+            RecSet.Close()
         End If
 
         ' These settings are applied on both paths, including when the abort path skipped the
