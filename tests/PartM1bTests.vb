@@ -397,3 +397,32 @@ Public Class PendingFinishedGoodsShowEachOrderVoucher
         Next
     End Sub
 End Class
+
+''' <summary>
+''' The party-wise pending job work reports on another party's job of the same item and refcode:
+''' JW-4 of Shyam and Sons, 23 Shirt out on SR/1 (MixReport2.58), and JW-5 of Ram Traders, 20
+''' Trouser in on SR/1 (MixReport2.57). JW-1 still shows its own 10 sent and 6 pending, not 33 and
+''' 29; JW-2 its own 8 received and 5 pending, not 28 and 25.
+''' </summary>
+Public Class PendingJobWorkPartywiseShowsOnlyItsPartyAndJob
+    Implements IClassFixture(Of PartM1bCompany)
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartM1bCompany)
+        Co = Fixture.Co
+    End Sub
+
+    <Fact>
+    Public Sub OrderedAndPendingAreThoseOfThePartysJob()
+        For Each J As Object() In {New Object() {1, 3, "JW-4", "Shirt", "Shyam and Sons", 23, 10350}, New Object() {2, 11, "JW-5", "Trouser", "Ram Traders", 20, 16000}}
+            AccountingVoucherUDT.RunParamQuery("INSERT INTO VchJobDetails (RefCode, VchCode, VchType, VchNo, Dated, DueDated, Method, JobID, SrNo, MasterCode1, MasterCode2, V3, V6, V8, V11, V13, V15, V17, V18, RecType) VALUES (?, ?, 11, 'SR/1', #6/19/2024#, #6/26/2024#, 1, ?, 1, ?, ?, ?, 0, 0, 0, 0, ?, 0, 0, ?)",
+                New Object() {J(0), Co.Code("SR/1"), J(2), Co.Code(J(3)), Co.Code(J(4)), J(5), J(6), J(1)})
+        Next
+        Dim F As Object() = {3, "2024-06-01", 4, "2024-06-30", 5, "Dated", 6, "Main", 7, "Y"}
+        Assert.Equal({"JW-1|18-06-2024|25-06-2024|DN/1||Shirt|Pcs|10.00|||450.00|4,500.00", "JW-1|20-06-2024|25-06-2024|MR/1||Shirt|Pcs||4.00|6.00|450.00|2,700.00"},
+                     Rows(New ReportRunner("", 40).Run("MixReport2", "loadPendingJobWorkOutPartywiseParadet", F.Concat({0, "Ram Traders", 1, "JW-1", 2, "Shirt", 8, "1", 9, "3"}).ToArray())))
+        Assert.Equal({"JW-2|19-06-2024|26-06-2024|ST/1||Trouser|Pcs|8.00|||800.00|6,400.00", "JW-2|21-06-2024|26-06-2024|SJ/1||Trouser|Pcs||3.00|5.00|800.00|4,000.00"},
+                     Rows(New ReportRunner("", 40).Run("MixReport2", "loadPendingJobWorkInPartywisedet", F.Concat({0, "Shyam and Sons", 1, "JW-2", 2, "Trouser", 8, "2", 9, "11"}).ToArray())))
+    End Sub
+End Class
