@@ -854,12 +854,10 @@ Partial Public Class MixReport2
                             totalulamt = grandpartyrealqtya + Rs1.Fields("aqty1").Value
                             grandpartyrealqtya = totalulamt
                         End If
-                        ' Here the absolute value is written back into grandpartyrealqtya, so
-                        ' later alternate-unit rows continue from the positive figure.
+                        ' Only the displayed value is made positive, so later alternate-unit
+                        ' rows continue from the signed figure.
                         If grandpartyrealqtya < 0 Then
-                            grandpartyrealqtya = grandpartyrealqtya * -1
-
-                            REPORTHEADERS(col) = (FormatDecimal(grandpartyrealqtya, 2))
+                            REPORTHEADERS(col) = (FormatDecimal(grandpartyrealqtya * -1, 2))
                             col = col + 1
                         Else
                             REPORTHEADERS(col) = (FormatDecimal(grandpartyrealqtya, 2))
@@ -902,11 +900,9 @@ Partial Public Class MixReport2
                             totalulamt = grandpartyrealqtys + Rs1.Fields("sqty1").Value
                             grandpartyrealqtys = totalulamt
                         End If
-                        ' As with the alternate unit, the absolute value is stored back into
-                        ' grandpartyrealqtys before it is shown.
+                        ' As with the alternate unit, only the displayed value is made positive.
                         If grandpartyrealqtys < 0 Then
-                            grandpartyrealqtys = grandpartyrealqtys * -1
-                            REPORTHEADERS(col) = (FormatDecimal(grandpartyrealqtys, 2))
+                            REPORTHEADERS(col) = (FormatDecimal(grandpartyrealqtys * -1, 2))
                             col = col + 1
                         Else
                             REPORTHEADERS(col) = (FormatDecimal(grandpartyrealqtys, 2))
@@ -965,8 +961,7 @@ Partial Public Class MixReport2
                         End If
                         If grandpartyrealqtym < 0 Then
 
-                            grandpartyrealqtym = grandpartyrealqtym * -1
-                            REPORTHEADERS(col) = (FormatDecimal(grandpartyrealqtym, 2))
+                            REPORTHEADERS(col) = (FormatDecimal(grandpartyrealqtym * -1, 2))
                             col = col + 1
                         Else
                             REPORTHEADERS(col) = (FormatDecimal(grandpartyrealqtym, 2))

@@ -774,10 +774,9 @@ Partial Public Class MixReport2
                             Else
                                 Mdayproduction_only = QryTot_GrandQty3 + (.Fields("sqty1").Value) : QryTot_GrandQty3 = Mdayproduction_only
                             End If
-                            ' Here a negative balance is made positive in QryTot_GrandQty3 itself
-                            ' before it is shown. The next adjustment row then builds on the
-                            ' absolute value; for example, -5 becomes 5.
-                            If (QryTot_GrandQty3) < 0 Then QryTot_GrandQty3 = (QryTot_GrandQty3) * -1 : Throw_Str_Vch(Throw_Cnt) = FormatQty((QryTot_GrandQty3), 2) : Throw_Cnt += 1 Else Throw_Str_Vch(Throw_Cnt) = FormatQty(QryTot_GrandQty3, 2) : Throw_Cnt += 1
+                            ' As for the main balance, only the displayed value is made positive,
+                            ' and the next adjustment row builds on the signed figure.
+                            If (QryTot_GrandQty3) < 0 Then Throw_Str_Vch(Throw_Cnt) = FormatQty((QryTot_GrandQty3) * -1, 2) : Throw_Cnt += 1 Else Throw_Str_Vch(Throw_Cnt) = FormatQty(QryTot_GrandQty3, 2) : Throw_Cnt += 1
                             If ReportFilters.Item(7) = "Y" Then Throw_Str_Vch(Throw_Cnt) = If(IsDBNull(.Fields("tlsqty1").Value), "", FormatQty(Mjobwork_form14no / .Fields("tlsqty1").Value, 2)) : Throw_Cnt += 1
                             ' The pending amount uses the main-unit average order price times the
                             ' running main balance, even though alternate and sub balances are
@@ -806,9 +805,9 @@ Partial Public Class MixReport2
                             Else
                                 Monorm_only = QryTot_GrandQty4 + (.Fields("qty1").Value) : QryTot_GrandQty4 = Monorm_only
                             End If
-                            ' A negative QryTot_GrandQty4 is likewise stored as its absolute value
-                            ' before it is shown, and later rows build on that.
-                            If (QryTot_GrandQty4) < 0 Then QryTot_GrandQty4 = (QryTot_GrandQty4) * -1 : Throw_Str_Vch(Throw_Cnt) = FormatQty(QryTot_GrandQty4, 2) : Throw_Cnt += 1 Else Throw_Str_Vch(Throw_Cnt) = FormatQty(QryTot_GrandQty4, 2) : Throw_Cnt += 1
+                            ' A negative QryTot_GrandQty4 is likewise shown as its absolute value,
+                            ' and later rows build on the signed figure.
+                            If (QryTot_GrandQty4) < 0 Then Throw_Str_Vch(Throw_Cnt) = FormatQty((QryTot_GrandQty4) * -1, 2) : Throw_Cnt += 1 Else Throw_Str_Vch(Throw_Cnt) = FormatQty(QryTot_GrandQty4, 2) : Throw_Cnt += 1
                             If ReportFilters.Item(7) = "Y" Then
                                 ' Uses the same valuation for a single unit: average order price
                                 ' times the running balance. Example: 1000 over 50, times 30,
