@@ -914,8 +914,8 @@ Partial Public Class MixReport2
                         End If
                         ' Pending amount is the average main price times the signed running main
                         ' pending figure. For example, 500 / 100 × 70 = 350.00. This cell and its
-                        ' footer are written whatever filter 7 holds.
-                        If Not IsDBNull(Rs1.Fields("tlmqty1").Value) Then
+                        ' footer are written only when filter 7 shows the Amount column.
+                        If ReportFilters.Item(7) = "Y" AndAlso Not IsDBNull(Rs1.Fields("tlmqty1").Value) Then
                             REPORTHEADERS(col) = (FormatDecimal(wasulfcqty / Rs1.Fields("tlmqty1").Value * grandpartyrealqty, 2))
                             If Len(Trim(Throw_Total_Footer(col))) = 0 Then Throw_Total_Footer(col) = 0
                             Throw_Total_Footer(col) = FormatDecimal(Throw_Total_Footer(col) + CDbl(wasulfcqty / Rs1.Fields("tlmqty1").Value * grandpartyrealqty), 2)
