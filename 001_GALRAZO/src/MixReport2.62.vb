@@ -108,6 +108,7 @@ Partial Public Class MixReport2
                 ' The subqueries reuse this clause under the ip alias so their sums cover the same
                 ' date window and basis as the outer rows.
                 WrkStringMain = " and ip.duedated>=" & FormatDateField(CDate(ReportFilters(3)), 0, False) & " and ip.duedated<=" & FormatDateField(CDate(ReportFilters(4)), 0, False) & ""
+                If ReportFilters(10) <> "Raw Material" Then WrkStringMain = Replace(WrkStringMain, "ip.duedated", "ip.duedate")
             Else
                 WrkStringMain = " and ip.dated>=" & FormatDateField(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & FormatDateField(CDate(ReportFilters(4)), 0, False) & ""
             End If
@@ -325,8 +326,8 @@ Partial Public Class MixReport2
                 "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.method=1) as amt,0 as tlamt"
                 If ReportFilters(5) = "Due" Then
                     WrkString = WrkString & "  from vchitemref where  method=1 and rectype in(20)  and vchtype in(" & vchtype &
-                    ")  and duedated>=" & FormatDateField(CDate(ReportFilters(3)), 0, False) &
-                    "  and duedated<=" & FormatDateField(CDate(ReportFilters(4)), 0, False) & ""
+                    ")  and duedate>=" & FormatDateField(CDate(ReportFilters(3)), 0, False) &
+                    "  and duedate<=" & FormatDateField(CDate(ReportFilters(4)), 0, False) & ""
                 Else
                     WrkString = WrkString & "  from vchitemref where  method=1 and rectype in(20)  and vchtype in(" & vchtype &
                     ")  and dated>=" & FormatDateField(CDate(ReportFilters(3)), 0, False) &
@@ -415,8 +416,8 @@ Partial Public Class MixReport2
                 "  and ip.itemcode=vchitemref.itemcode  " & WrkStringMain &
                 "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.method=1) as tlamt"
                 If ReportFilters(5) = "Due" Then
-                    WrkString = WrkString & "  from vchitemref where method=2 and rectype in(20)  and duedated>=" & FormatDateField(CDate(ReportFilters(3)), 0, False) &
-                    "  and duedated<=" & FormatDateField(CDate(ReportFilters(4)), 0, False) & ""
+                    WrkString = WrkString & "  from vchitemref where method=2 and rectype in(20)  and duedate>=" & FormatDateField(CDate(ReportFilters(3)), 0, False) &
+                    "  and duedate<=" & FormatDateField(CDate(ReportFilters(4)), 0, False) & ""
                 Else
                     WrkString = WrkString & "  from vchitemref where method=2 and rectype in(20) and dated>=" & FormatDateField(CDate(ReportFilters(3)), 0, False) &
                     "  and dated<=" & FormatDateField(CDate(ReportFilters(4)), 0, False) & ""
