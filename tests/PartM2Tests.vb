@@ -538,3 +538,35 @@ Public Class PartM2Tests
         Return String.Join("|", Footer.Take(List.Columns.Count))
     End Function
 End Class
+
+''' <summary>
+''' Pending job work out of finished goods (MixReport2.62, its reference lines in VchItemRef under
+''' rectype 20): JW/1 sends Shyam and Sons 10 Shirt worth 4,500 (refcode 31), MR/5 brings 4 back, so 6
+''' stay pending (2,700). And job work in with parameters (MixReport2.61) over a period that starts
+''' after JI/2 was taken in: DN/9's return of 2 shows with no ordered total, so no price or amount.
+''' </summary>
+Public Class PendingJobWorkOutOfFinishedGoodsLoads
+    Implements IClassFixture(Of PartM2Company)
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartM2Company)
+        Co = Fixture.Co
+    End Sub
+
+    <Fact>
+    Public Sub FinishedGoodsShowSentReturnedAndPending()
+        For Each V As Object() In {New Object() {1, "JW/1", MATERIAL_ISSUE, 10.0, 4500.0}, New Object() {2, "MR/5", MATERIAL_RECEIPT, -4.0, -1800.0}}
+            AccountingVoucherUDT.RunParamQuery("INSERT INTO VchItemRef (RefCode, RecType, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, MCCode, BinCode, ItemSrNo, SrNo, Dated, DueDate, RefNo, MainQty, Amount, PostApprovalStatus) VALUES (31, 20, ?, ?, ?, ?, ?, ?, ?, 0, 1, 1, ?, #6/30/2024#, 'JW/1', ?, ?, 1)",
+                New Object() {V(0), Co.Code(V(1)), V(1), V(2), Co.Code("Shyam and Sons"), Co.Code("Shirt"), Co.Code("Main Store"), MastersFixture.ReadValue("SELECT Dated FROM Tran1 WHERE VchCode = " & Co.Code(V(1))), V(3), V(4)})
+        Next
+        Dim L = New ReportRunner("", 40, 60).Run("MixReport2", "loadPendingJobWorkOutPartywiseOrderdet", 0, "Shyam and Sons", 1, "JW/1", 2, "Shirt", 3, "2024-06-01", 4, "2024-06-30", 5, "Dated", 6, "Main", 7, "Y", 8, "31", 10, "Finished Goods")
+        Assert.Equal({"JW/1|23-06-2024|30-06-2024|JW/1||Shirt|Pcs|10.00|||450.00|4,500.00", "JW/1|28-06-2024|30-06-2024|MR/5||Shirt|Pcs||4.00|6.00|450.00|2,700.00"}, Rows(L))
+    End Sub
+
+    <Fact>
+    Public Sub AReturnWithoutItsOrderInThePeriodLoads()
+        Dim L = New ReportRunner("", 40, 60).Run("MixReport2", "loadPendingJobWorkInPartywiseParadet", 0, "Ram Traders", 1, "JI/2", 2, "Shirt", 3, "2024-06-26", 4, "2024-06-30", 5, "Dated", 6, "Main", 7, "Y", 8, "21", 9, "802")
+        Assert.Equal({"JI/2|29-06-2024|30-06-2024|DN/9||Shirt|Pcs||2.00|2.00||"}, Rows(L))
+    End Sub
+End Class
