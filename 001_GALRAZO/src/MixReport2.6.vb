@@ -552,9 +552,11 @@ Partial Public Class MixReport2
                         If (ReportFilters(7) = "Y") Then
                             Total_Footer(Fld_Cnt) = FormatDecimal(CDbl(rsreport.Fields("tlamt").Value / rsreport.Fields("tlaqty1").Value), 2)
                             Fld_Cnt += 1
-                            Total_Footer(Fld_Cnt) = FormatDecimal(CDbl((rsreport.Fields("tlamt").Value / rsreport.Fields("tlaqty1").Value) * (rsreport.Fields("aqty1").Value * -1)), 2)
-                            If (Len(Trim(Throw_Total_Footer(Fld_Cnt))) = 0) Then Throw_Total_Footer(Fld_Cnt) = 0
-                            Throw_Total_Footer(Fld_Cnt) = FormatDecimal(CDbl(Throw_Total_Footer(Fld_Cnt)) + CDbl((rsreport.Fields("tlamt").Value / rsreport.Fields("tlaqty1").Value) * (rsreport.Fields("aqty1").Value * -1)), 2)
+                            If (paltotqty1 <> 0) Then
+                                Total_Footer(Fld_Cnt) = FormatDecimal(CDbl((rsreport.Fields("tlamt").Value / rsreport.Fields("tlaqty1").Value) * (rsreport.Fields("aqty1").Value * -1)), 2)
+                                If (Len(Trim(Throw_Total_Footer(Fld_Cnt))) = 0) Then Throw_Total_Footer(Fld_Cnt) = 0
+                                Throw_Total_Footer(Fld_Cnt) = FormatDecimal(CDbl(Throw_Total_Footer(Fld_Cnt)) + CDbl((rsreport.Fields("tlamt").Value / rsreport.Fields("tlaqty1").Value) * (rsreport.Fields("aqty1").Value * -1)), 2)
+                            End If
                             Fld_Cnt += 1
                         End If
 
@@ -601,9 +603,11 @@ Partial Public Class MixReport2
                         If (ReportFilters(7) = "Y") Then
                             Total_Footer(Fld_Cnt) = FormatDecimal(CDbl(rsreport.Fields("tlamt").Value / rsreport.Fields("tlsqty1").Value), 2)
                             Fld_Cnt += 1
-                            Total_Footer(Fld_Cnt) = FormatDecimal(CDbl((rsreport.Fields("tlamt").Value / rsreport.Fields("tlsqty1").Value) * (rsreport.Fields("sqty1").Value * -1)), 2)
-                            If (Len(Trim(Throw_Total_Footer(Fld_Cnt))) = 0) Then Throw_Total_Footer(Fld_Cnt) = 0
-                            Throw_Total_Footer(Fld_Cnt) = FormatDecimal(CDbl(Throw_Total_Footer(Fld_Cnt)) + CDbl((rsreport.Fields("tlamt").Value / rsreport.Fields("tlsqty1").Value) * (rsreport.Fields("sqty1").Value * -1)), 2)
+                            If (pstotqty1 <> 0) Then
+                                Total_Footer(Fld_Cnt) = FormatDecimal(CDbl((rsreport.Fields("tlamt").Value / rsreport.Fields("tlsqty1").Value) * (rsreport.Fields("sqty1").Value * -1)), 2)
+                                If (Len(Trim(Throw_Total_Footer(Fld_Cnt))) = 0) Then Throw_Total_Footer(Fld_Cnt) = 0
+                                Throw_Total_Footer(Fld_Cnt) = FormatDecimal(CDbl(Throw_Total_Footer(Fld_Cnt)) + CDbl((rsreport.Fields("tlamt").Value / rsreport.Fields("tlsqty1").Value) * (rsreport.Fields("sqty1").Value * -1)), 2)
+                            End If
                             Fld_Cnt += 1
                         End If
 
