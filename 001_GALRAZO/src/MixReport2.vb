@@ -7,7 +7,7 @@ Partial Public Class MixReport2
     ''' <summary>
     ''' Fills MastList with pending orders or indents for one item, party, reference, MC and bin.
     ''' ReportFilters is read by index: 0 party, 1 ref no, 2 item, 3 and 4 from and to date, 5 "Due"
-    ''' to filter on due date, 6 unit mode (ALL, Main, Alternate or Sub), 7 "Y" for price and amount
+    ''' to filter on due date, 6 unit mode (All, Main, Alternate or Sub), 7 "Y" for price and amount
     ''' columns, 8 refcode, 9 rectype, 10 MC, 11 bin. Throw_Total_Footer receives one running total
     ''' per column index.
     ''' </summary>
@@ -55,11 +55,11 @@ Partial Public Class MixReport2
             MastList.Columns.Add("Vch. No.", 100, HorizontalAlignment.Left)
             MastList.Columns.Add("Type", 80, HorizontalAlignment.Left)
             MastList.Columns.Add("Particulars", 200, HorizontalAlignment.Left)
-            ' In ALL mode each unit gets its own block of unit, ordered, adjusted and pending
+            ' In All mode each unit gets its own block of unit, ordered, adjusted and pending
             ' columns, plus price and amount when filter 7 is "Y". That gives 6 + 3 × 6 = 24
             ' columns with price and 6 + 3 × 4 = 18 without. The other modes use one block, for 10
             ' or 12 columns.
-            If ReportFilters(6) = "ALL" Then
+            If ReportFilters(6) = "All" Then
                 MastList.Columns.Add("Main Unit", 70, HorizontalAlignment.Left)
                 MastList.Columns.Add("Main Ord. Qty", 80, HorizontalAlignment.Right)
                 MastList.Columns.Add("Main Adj. Qty", 80, HorizontalAlignment.Right)
@@ -109,9 +109,9 @@ Partial Public Class MixReport2
             ' each one pads with constant zeros for the columns that only the other computes.
             Dim Qry As String = "select dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
             Qry = Qry & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
-            ' Filter 6 must be ALL, Main, Alternate or Sub, because the loop reads the field names
+            ' Filter 6 must be All, Main, Alternate or Sub, because the loop reads the field names
             ' these branches add (mqty1, aqty1 and sqty1, or qty1 and unit).
-            If ReportFilters(6) = "ALL" Then
+            If ReportFilters(6) = "All" Then
                 ' Ordered quantity is summed over every method-1 row of this voucher type for the
                 ' item, MC, bin and refcode, not only the current voucher. Each order row
                 ' therefore shows the reference's full ordered quantity.
@@ -218,7 +218,7 @@ Partial Public Class MixReport2
             ' rows, so adjustments from any voucher type carrying this refcode are listed.
             Qry = Qry & " select dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
             Qry = Qry & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
-            If ReportFilters(6) = "ALL" Then
+            If ReportFilters(6) = "All" Then
                 ' The adjusted quantity is summed only within the current voucher (ip.vchcode) and
                 ' negated here. The loop negates it back before adding it to the running pending
                 ' figure.
@@ -445,7 +445,7 @@ Partial Public Class MixReport2
                     Str(j) = Trim(rs.Fields("vchno").Value) : j = j + 1
                     Str(j) = AppServices.Master.Vchtype2ShortName(rs.Fields("vchtype").Value) : j = j + 1
                     Str(j) = rs.Fields("pname").Value : j = j + 1
-                    If ReportFilters(6) = "ALL" Then
+                    If ReportFilters(6) = "All" Then
                         Str(j) = rs.Fields("munit").Value : j = j + 1
                         Str(j) = NumberUtil.FormatDecimal(rs.Fields("mqty1").Value, 2)
                         ' An empty footer cell starts at 0. The total is kept as the string
@@ -530,7 +530,7 @@ Partial Public Class MixReport2
                     Str(j) = Trim(rs.Fields("vchno").Value) : j = j + 1
                     Str(j) = AppServices.Master.Vchtype2ShortName(rs.Fields("vchtype").Value) : j = j + 1
                     Str(j) = rs.Fields("pname").Value : j = j + 1
-                    If ReportFilters(6) = "ALL" Then
+                    If ReportFilters(6) = "All" Then
                         Str(j) = rs.Fields("munit").Value : j = j + 1
                         Str(j) = ""
                         j = j + 1
