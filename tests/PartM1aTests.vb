@@ -517,3 +517,43 @@ Public Class PartM1aJobWorkOutOrderRowsTests
         Assert.Equal("|||10.00|6.00|7,200.00|", String.Join("|", R.Footer.Take(L.Columns.Count)))
     End Sub
 End Class
+
+''' <summary>
+''' The pending sale challan party-wise reports, with parameters (MixReport2.7) and without
+''' (MixReport2.6), of a challan reference (refcode 41, rectype 8) with two issue lines of Red
+''' Kurta, DN/1's 4 for 2,000 and S/2's 2 for 1,000, and S/1 taking 1 back for 500: each issue
+''' row shows its own quantity and amount; the return row shows 1 adjusted, 5 of the 6 pending,
+''' at the issue price of 500, so the amounts total 3,500.
+''' </summary>
+Public Class PendingSaleChallanWithParametersShowsEachLine
+    Implements IClassFixture(Of PartKCompany)
+    Private ReadOnly R As New ReportRunner("", 40, 60)
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        If CLng(MastersFixture.ReadValue("SELECT COUNT(*) FROM VchItemRef WHERE RefCode = 41")) > 0 Then Return
+        Dim Co As MastersFixture.MastersCompany = Fixture.Co
+        For Each L As Object() In {New Object() {"DN/1", 1, MATERIAL_ISSUE, 4, 2000}, New Object() {"S/2", 1, MATERIAL_ISSUE, 2, 1000}, New Object() {"S/1", 2, SALE, -1, -500}}
+            AccountingVoucherUDT.RunParamQuery("INSERT INTO VchItemRef (RefCode, RecType, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, MCCode, BinCode, ItemSrNo, SrNo, Dated, DueDate, RefNo, MainQty, AltQty, SubQty, Amount, PostApprovalStatus, Para1, Para2, Para3, Para4, Para5) SELECT 41, 8, ?, VchCode, VchNo, ?, ?, ?, ?, 0, 1, 1, Dated, Dated, 'DN/1', ?, 0, 0, ?, 1, 'Red', '', '', '', '' FROM Tran1 WHERE VchCode = ?",
+                New Object() {L(1), L(2), Co.Code("Ram Traders"), Co.Code("Kurta"), Co.Code("Main Store"), L(3), L(4), Co.Code(L(0))})
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub WithParametersEachRowShowsItsOwnLineAndThePending()
+        Dim L = R.Run("MixReport2", "loadSaleChallanPartywiseParadet", 0, "Ram Traders", 1, "DN/1", 2, "Kurta", 3, "01-06-2024", 4, "30-06-2024", 5, "Dated", 6, "Main", 7, "Y", 8, "41", 9, "8", 10, "Main Store")
+        Assert.Equal({"DN/1|16-06-2024|16-06-2024|S/1||Kurta|Red|Pcs||1.00|5.00|500.00|500.00",
+                      "DN/1|18-06-2024|18-06-2024|DN/1||Kurta|Red|Pcs|4.00|||500.00|2,000.00",
+                      "DN/1|22-06-2024|22-06-2024|S/2||Kurta|Red|Pcs|2.00|||500.00|1,000.00"}, Rows(L))
+        Assert.Equal("||||||||6.00|1.00|||3,500.00", String.Join("|", R.Footer.Take(L.Columns.Count)))
+    End Sub
+
+    <Fact>
+    Public Sub WithoutParametersEachIssueRowShowsItsOwnVoucher()
+        Dim L = R.Run("MixReport2", "loadSaleChallanPartywisedet", 0, "Ram Traders", 1, "DN/1", 2, "Kurta", 3, "01-06-2024", 4, "30-06-2024", 5, "Dated", 6, "Main", 7, "Y", 8, "41", 9, "8", 10, "Main Store")
+        Assert.Equal({"DN/1|16-06-2024|16-06-2024|S/1||Kurta|Pcs||1.00|5.00|500.00|500.00",
+                      "DN/1|18-06-2024|18-06-2024|DN/1||Kurta|Pcs|4.00|||500.00|2,000.00",
+                      "DN/1|22-06-2024|22-06-2024|S/2||Kurta|Pcs|2.00|||500.00|1,000.00"}, Rows(L))
+        Assert.Equal("|||||||6.00|1.00|||3,500.00", String.Join("|", R.Footer.Take(L.Columns.Count)))
+    End Sub
+End Class
