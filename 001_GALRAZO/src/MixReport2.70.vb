@@ -570,21 +570,23 @@ Partial Public Class MixReport2
                         End If
 
                         'Main
-                        CFeedColumn(ColumnCount) = Format_Number((QryTmpSqty / Mastrec.Fields("tlmqty1").Value) * TPMqty, 2)
-                        ' The amount cell has already been written with the positive value.
-                        ' QryTmpSqty is negated only for the footer, so the footer receives
-                        ' the negative of what the row shows. Example: total amount 5000 over
-                        ' 100 ordered, with 70 pending, shows 3500.00 in the row but adds
-                        ' -3500.00 to the footer.
-                        If QryTmpSqty > 0 Then
-                            QryTmpSqty = QryTmpSqty * -1
-                        Else
-                            QryTmpSqty = QryTmpSqty
-                        End If
+                        If ReportFilters.Item(7) = "Y" Then
+                            CFeedColumn(ColumnCount) = Format_Number((QryTmpSqty / Mastrec.Fields("tlmqty1").Value) * TPMqty, 2)
+                            ' The amount cell has already been written with the positive value.
+                            ' QryTmpSqty is negated only for the footer, so the footer receives
+                            ' the negative of what the row shows. Example: total amount 5000 over
+                            ' 100 ordered, with 70 pending, shows 3500.00 in the row but adds
+                            ' -3500.00 to the footer.
+                            If QryTmpSqty > 0 Then
+                                QryTmpSqty = QryTmpSqty * -1
+                            Else
+                                QryTmpSqty = QryTmpSqty
+                            End If
 
-                        If Len(Trim(Throw_Total_Footer(ColumnCount))) = 0 Then Throw_Total_Footer(ColumnCount) = 0
-                        Throw_Total_Footer(ColumnCount) = Format_Number(CDbl(Throw_Total_Footer(ColumnCount)) + CDbl((QryTmpSqty / Mastrec.Fields("tlmqty1").Value) * TPMqty), 2)
-                        ColumnCount += 1
+                            If Len(Trim(Throw_Total_Footer(ColumnCount))) = 0 Then Throw_Total_Footer(ColumnCount) = 0
+                            Throw_Total_Footer(ColumnCount) = Format_Number(CDbl(Throw_Total_Footer(ColumnCount)) + CDbl((QryTmpSqty / Mastrec.Fields("tlmqty1").Value) * TPMqty), 2)
+                            ColumnCount += 1
+                        End If
                     Else
                         CFeedColumn(ColumnCount) = Mastrec.Fields("unit").Value
                         ColumnCount += 1
