@@ -46,7 +46,7 @@ Partial Public Class MixReport2
             MastList.Columns.Add("Vch. No.", 100, HorizontalAlignment.Left)
             MastList.Columns.Add("Type", 80, HorizontalAlignment.Left)
             MastList.Columns.Add("Particulars", 200, HorizontalAlignment.Left)
-            If ReportFilters(6) = "ALL" Then
+            If ReportFilters(6) = "All" Then
                 MastList.Columns.Add("Main Unit", 70, HorizontalAlignment.Left)
                 MastList.Columns.Add("Main Ord. Qty", 80, HorizontalAlignment.Right)
                 MastList.Columns.Add("Main Adj. Qty", 80, HorizontalAlignment.Right)
@@ -106,7 +106,7 @@ Partial Public Class MixReport2
             ' In the order half, the qty and amount columns sum every method 1, vchtype 13 row for
             ' the item, MC, bin and refcode, not only this voucher. The tl and p columns are zero
             ' placeholders that keep the column list equal to the receipt half.
-            If ReportFilters(6) = "ALL" Then
+            If ReportFilters(6) = "All" Then
                 'Purchase Pending Orders
                 tmp = tmp & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(13)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & _
                   "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
@@ -166,7 +166,7 @@ Partial Public Class MixReport2
             ' In the receipt half, qty and amt are this voucher's method 2 sums negated. The tl
             ' columns repeat the order totals used to seed pending and to derive price, and the p
             ' columns sum every method for this voucher.
-            If ReportFilters(6) = "ALL" Then
+            If ReportFilters(6) = "All" Then
                 'Purchase Fully Received Orders
                 tmp = tmp & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & _
                   "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.method=2) as mqty1,"
@@ -309,7 +309,7 @@ Partial Public Class MixReport2
                     colindex += 1
                     Records(colindex) = dt.Fields("pname").Value
                     colindex += 1
-                    If ReportFilters(6) = "ALL" Then
+                    If ReportFilters(6) = "All" Then
 
                         Records(colindex) = dt.Fields("munit").Value
                         colindex += 1
@@ -432,7 +432,7 @@ Partial Public Class MixReport2
                     colindex += 1
                     Records(colindex) = dt.Fields("pname").Value
                     colindex += 1
-                    If ReportFilters(6) = "ALL" Then
+                    If ReportFilters(6) = "All" Then
                         Records(colindex) = dt.Fields("munit").Value
                         colindex += 1
                         Records(colindex) = ""

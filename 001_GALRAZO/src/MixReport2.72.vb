@@ -19,10 +19,10 @@ Partial Public Class MixReport2
             makeHeaderEmpty(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             makeHeaderEmpty(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             MastList.Columns.Add("Ref. No.", 80, HorizontalAlignment.Left) : MastList.Columns.Add("Date", 100, HorizontalAlignment.Left) : MastList.Columns.Add("Due Date", 100, HorizontalAlignment.Left) : MastList.Columns.Add("Vch. No.", 100, HorizontalAlignment.Left) : MastList.Columns.Add("Type", 80, HorizontalAlignment.Left) : MastList.Columns.Add("Item Name", 330, HorizontalAlignment.Left)
-            ' The layout depends on the unit filter. "ALL" gives three blocks (main, alternate,
+            ' The layout depends on the unit filter. "All" gives three blocks (main, alternate,
             ' sub) of unit, ordered, adjusted and pending, and each block gets Price and Amount
             ' only when ReportFilters(7) is "Y". The loop below fills cells in exactly this order.
-            If ReportFilters(6) = "ALL" Then
+            If ReportFilters(6) = "All" Then
                 MastList.Columns.Add("Main Unit", 70, HorizontalAlignment.Left) : MastList.Columns.Add("Main Ord. Qty", 80, HorizontalAlignment.Right) : MastList.Columns.Add("Main Adj. Qty", 80, HorizontalAlignment.Right) : MastList.Columns.Add("Main Pending Qty", 80, HorizontalAlignment.Right)
                 If ReportFilters(7) = "Y" Then MastList.Columns.Add("Price", 80, HorizontalAlignment.Right) : MastList.Columns.Add("Amount", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Alt Unit", 70, HorizontalAlignment.Left) : MastList.Columns.Add("Alt Ord. Qty", 80, HorizontalAlignment.Right) : MastList.Columns.Add("Alt Adj. Qty", 80, HorizontalAlignment.Right) : MastList.Columns.Add("Alt Pending Qty", 80, HorizontalAlignment.Right)
@@ -58,7 +58,7 @@ Partial Public Class MixReport2
             ' needs a matching column in the other.
             SqlStr1 = "select dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
             SqlStr1 = SqlStr1 & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
-            If ReportFilters(6) = "ALL" Then
+            If ReportFilters(6) = "All" Then
                 ' The ordered quantity sums every method=1 line in the date window for this item,
                 ' MC, bin and refcode. The tl and p columns are zero here only so that this half
                 ' has the same shape as the adjustment half.
@@ -95,7 +95,7 @@ Partial Public Class MixReport2
             SqlStr1 = SqlStr1 & " union all "
             SqlStr1 = SqlStr1 & " select dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
             SqlStr1 = SqlStr1 & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
-            If ReportFilters(6) = "ALL" Then
+            If ReportFilters(6) = "All" Then
                 ' In the adjustment half, qty1-style columns sum method=2 quantities for the same
                 ' voucher (vchcode). The tl columns repeat the ordered total from the first half,
                 ' so each adjustment row carries the total it is measured against.
@@ -188,7 +188,7 @@ Partial Public Class MixReport2
                     End If
                     tmparr(I) = OBJMASTER.Vchtype2ShortName(MasterRes.Fields("vchtype").Value) : I = I + 1
                     tmparr(I) = MasterRes.Fields("Iname").Value : I = I + 1
-                    If ReportFilters(6) = "ALL" Then
+                    If ReportFilters(6) = "All" Then
                         tmparr(I) = MasterRes.Fields("munit").Value : I = I + 1
                         ' Footer totals are indexed by the same position as the list column, so
                         ' the column layout built above and the fill order here must stay in step.
@@ -259,7 +259,7 @@ Partial Public Class MixReport2
                     End If
                     tmparr(I) = OBJMASTER.Vchtype2ShortName(MasterRes.Fields("vchtype").Value) : I = I + 1
                     tmparr(I) = MasterRes.Fields("Iname").Value : I = I + 1
-                    If ReportFilters(6) = "ALL" Then
+                    If ReportFilters(6) = "All" Then
                         tmparr(I) = MasterRes.Fields("munit").Value : I = I + 1
                         ' Adjustment rows leave the ordered cell blank.
                         tmparr(I) = "" : I = I + 1

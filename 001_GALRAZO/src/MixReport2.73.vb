@@ -4,7 +4,7 @@ Partial Public Class MixReport2
     ''' Fills MastList with the lines of one purchase order reference, with footer totals in
     ''' Throw_Total_Footer. There is one row per ordering voucher (method 1) and per adjusting
     ''' voucher (method 2). ReportFilters holds, by index: 0 party name, 1 reference number, 2 item
-    ''' name, 3 and 4 from and to dates, 5 date basis, 6 unit mode ("ALL", "Main", "Alternate" or
+    ''' name, 3 and 4 from and to dates, 5 date basis, 6 unit mode ("All", "Main", "Alternate" or
     ''' "Sub"), 7 "Y" to show price and amount, 8 refcode, 9 rectype, 10 MC name, 11 bin name.
     ''' Throw_Total_Footer needs a slot for every column index the chosen layout uses, up to 23.
     ''' </summary>
@@ -44,7 +44,7 @@ Partial Public Class MixReport2
             ' removed or reordered here needs the same change in both row branches. In ALL mode
             ' with prices, the main, alt and sub ordered-quantity columns sit at 7, 13 and 19 and
             ' their amounts at 11, 17 and 23. Without prices the ordered columns are 7, 11 and 15.
-            If ReportFilters(6) = "ALL" Then
+            If ReportFilters(6) = "All" Then
                 MastList.Columns.Add("Main Unit", 70, HorizontalAlignment.Left)
                 MastList.Columns.Add("Main Ord. Qty", 80, HorizontalAlignment.Right)
                 MastList.Columns.Add("Main Adj. Qty", 80, HorizontalAlignment.Right)
@@ -116,7 +116,7 @@ Partial Public Class MixReport2
             ' columns in the same order as its twin in the second half of the query: three
             ' quantity columns, then the unit name, with amt and tlamt after. The first half
             ' returns 0 for the tl and p columns to keep that shape.
-            If ReportFilters(6) = "ALL" Then
+            If ReportFilters(6) = "All" Then
                 ' These sums are not limited to the current voucher. Every order row therefore
                 ' shows the total ordered on the reference for this item, MC and bin across all
                 ' method 1 lines.
@@ -166,7 +166,7 @@ Partial Public Class MixReport2
             sql = sql & " select dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
             sql = sql + "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
 
-            If ReportFilters(6) = "ALL" Then
+            If ReportFilters(6) = "All" Then
                 ' For adjustment rows, mqty1 is this voucher's method 2 quantity negated. tlmqty1
                 ' is the reference's total ordered quantity across method 1 lines, and pmqty1 is
                 ' this voucher's quantity over every method. The same pattern repeats for alt, sub
@@ -319,7 +319,7 @@ Partial Public Class MixReport2
                     pos = pos + 1
                     MstName(pos) = rs.Fields("Iname").Value
                     pos = pos + 1
-                    If ReportFilters(6) = "ALL" Then
+                    If ReportFilters(6) = "All" Then
                         MstName(pos) = rs.Fields("munit").Value
                         pos = pos + 1
                         MstName(pos) = NumberUtils.FormatNum(rs.Fields("mqty1").Value, 2)
@@ -436,7 +436,7 @@ Partial Public Class MixReport2
                     pos = pos + 1
                     MstName(pos) = rs.Fields("Iname").Value
                     pos = pos + 1
-                    If ReportFilters(6) = "ALL" Then
+                    If ReportFilters(6) = "All" Then
                         MstName(pos) = rs.Fields("munit").Value
                         pos = pos + 1
                         ' Adjustment rows leave the ordered cell blank.

@@ -33,7 +33,7 @@ Partial Public Class MixReport2
             MastList.Columns.Add("Item Name", 330, HorizontalAlignment.Left)
             ' ALL shows main, alternate and sub units side by side, each with ordered, adjusted
             ' and pending qty, plus price and amount when item 7 is "Y".
-            If ReportFilters.Item(6) = "ALL" Then
+            If ReportFilters.Item(6) = "All" Then
                 MastList.Columns.Add("Main Unit", 70, HorizontalAlignment.Left)
                 MastList.Columns.Add("Main Ord. Qty", 80, HorizontalAlignment.Right)
                 MastList.Columns.Add("Main Adj. Qty", 80, HorizontalAlignment.Right)
@@ -100,7 +100,7 @@ Partial Public Class MixReport2
             str = "select dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
             str = str & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
             'Current Order Qty
-            If ReportFilters.Item(6) = "ALL" Then
+            If ReportFilters.Item(6) = "All" Then
                 ' The ordered quantity is summed over all order lines of this item, party, MC,
                 ' bin, refcode and rectype in the date range. It is not limited to this row's
                 ' refno or voucher.
@@ -146,7 +146,7 @@ Partial Public Class MixReport2
             ' This half lists the adjustment lines (method=2) of the same refcode and rectype.
             str = str & " select dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
             str = str & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
-            If ReportFilters.Item(6) = "ALL" Then
+            If ReportFilters.Item(6) = "All" Then
                 ' On adjustment rows, qty1-style columns are the method=2 quantity summed over
                 ' this row's whole voucher (same vchcode), not over the single line.
                 str = str & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & "  and ip.refcode=" & ReportFilters.Item(8) & "  and ip.method=2 " & DueStr & "  and ip.vchcode=vchitemref.vchcode) as mqty1,"
@@ -319,7 +319,7 @@ Partial Public Class MixReport2
                         irow = irow + 1
                         tmpArr(irow) = RSet.Fields("Iname").Value
                         irow = irow + 1
-                        If ReportFilters.Item(6) = "ALL" Then
+                        If ReportFilters.Item(6) = "All" Then
                             tmpArr(irow) = RSet.Fields("munit").Value
                             irow = irow + 1
                             tmpArr(irow) = FormatNum(RSet.Fields("mqty1").Value, 2)
@@ -446,7 +446,7 @@ Partial Public Class MixReport2
                         irow = irow + 1
                         tmpArr(irow) = RSet.Fields("Iname").Value
                         irow = irow + 1
-                        If ReportFilters.Item(6) = "ALL" Then
+                        If ReportFilters.Item(6) = "All" Then
                             tmpArr(irow) = RSet.Fields("munit").Value
                             irow = irow + 1
                             ' On adjustment rows the ordered-qty cell stays blank and the

@@ -34,7 +34,7 @@ Partial Public Class MixReport2
             MastList.Columns.Add("Vch. No.", 100, HorizontalAlignment.Left)
             MastList.Columns.Add("Type", 80, HorizontalAlignment.Left)
             MastList.Columns.Add("Item Name", 330, HorizontalAlignment.Left)
-            If ReportFilters(6) = "ALL" Then
+            If ReportFilters(6) = "All" Then
                 MastList.Columns.Add("Main Unit", 70, HorizontalAlignment.Left)
                 MastList.Columns.Add("Main Ord. Qty", 80, HorizontalAlignment.Right)
                 MastList.Columns.Add("Main Adj. Qty", 80, HorizontalAlignment.Right)
@@ -114,7 +114,7 @@ Partial Public Class MixReport2
             ' UNION halves are sorted together.
             Str3 = "(select dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
             Str3 = Str3 & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
-            If ReportFilters(6) = "ALL" Then
+            If ReportFilters(6) = "All" Then
                 ' This sum is not tied to the current voucher. Every method 1 row of this item,
                 ' mc, bin, refcode and para set within the range shows the same ordered total.
                 Str3 = Str3 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in (13)  and ip.rectype = " & SqlRecType & "   and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & mas.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & mas.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & SqlRefCode & " and ip.para1='" & SqlPara1 & "' and ip.para2='" & SqlPara2 & "' and ip.para3='" & SqlPara3 & "' and ip.para4='" & SqlPara4 & "' and ip.para5='" & SqlPara5 & "'  and ip.method=1 " & DateConStr & " ) as mqty1,0 as tlmqty1,0 as pmqty1,"
@@ -153,7 +153,7 @@ Partial Public Class MixReport2
             Str3 = Str3 & " union all "
             Str3 = Str3 & " select dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
             Str3 = Str3 & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
-            If ReportFilters(6) = "ALL" Then
+            If ReportFilters(6) = "All" Then
                 ' The adjusted quantity is the sum of method 2 rows on this same voucher line with this
                 ' refcode and date range. It is not restricted by item, bin or paras.
                 Str3 = Str3 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & SqlRecType & "  and ip.refcode=" & SqlRefCode & " and ip.method=2 " & DateConStr & "  and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as mqty1,"
@@ -257,7 +257,7 @@ Partial Public Class MixReport2
                     End If
                     tmpStrArr(j) = mas.Vchtype2ShortName(CLng(tmprs.Fields("vchtype").Value)) : j = j + 1
                     tmpStrArr(j) = tmprs.Fields("Iname").Value : j = j + 1
-                    If ReportFilters(6) = "ALL" Then
+                    If ReportFilters(6) = "All" Then
                         tmpStrArr(j) = tmprs.Fields("munit").Value : j = j + 1
                         ' Footer totals are indexed by the same j as the cell, so each total sits
                         ' under its own column. An empty slot is set to 0 before adding, because
@@ -327,7 +327,7 @@ Partial Public Class MixReport2
                     End If
                     tmpStrArr(j) = mas.Vchtype2ShortName(CLng(tmprs.Fields("vchtype").Value)) : j = j + 1
                     tmpStrArr(j) = tmprs.Fields("Iname").Value : j = j + 1
-                    If ReportFilters(6) = "ALL" Then
+                    If ReportFilters(6) = "All" Then
                         tmpStrArr(j) = tmprs.Fields("munit").Value : j = j + 1
                         ' The ordered cell is blank on adjustment rows, so nothing is added to its
                         ' footer total here.

@@ -40,7 +40,7 @@ Partial Public Class MixReport2
             ' The columns added here must match, position by position, the ListArr slots the loop
             ' fills and the Throw_Total_Footer indexes. ALL gives 5 fixed columns plus three unit
             ' blocks of 4, or 6 with price: 17 or 23 columns. Any other mode gives 9 or 11.
-            If ReportFilters(6) = "ALL" Then
+            If ReportFilters(6) = "All" Then
                 MastList.Columns.Add("Main Unit", 70, HorizontalAlignment.Left)
                 MastList.Columns.Add("Main Ord. Qty", 80, HorizontalAlignment.Right)
                 MastList.Columns.Add("Main Adj. Qty", 80, HorizontalAlignment.Right)
@@ -119,7 +119,7 @@ Partial Public Class MixReport2
             Query = Query & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
             ' Only ALL, Main, Alternate and Sub add the quantity and unit columns. With any other
             ' value the query lacks qty1 and unit, which the loop reads by name.
-            If ReportFilters(6) = "ALL" Then
+            If ReportFilters(6) = "All" Then
                 ' The ordered quantity of an order row is summed over every matching method 1 row
                 ' of the item (same MC, bin, reference code, Para1 to Para5 and date range), not
                 ' only over this voucher line.
@@ -166,7 +166,7 @@ Partial Public Class MixReport2
 
             Query = Query & " select dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
             Query = Query & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
-            If ReportFilters(6) = "ALL" Then
+            If ReportFilters(6) = "All" Then
                 ' Adjustment quantity is the sum of the method 2 rows on the same voucher under
                 ' the reference code, with no item filter.
                 Query = Query & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & RecTypeFilter & "  and ip.refcode=" & RefCodeFilter & " and ip.method=2 " & DueDatefilter & "  and ip.vchcode=vchitemref.vchcode) as mqty1,"
@@ -339,7 +339,7 @@ Partial Public Class MixReport2
                     ColCntr = ColCntr + 1
                     ListArr(ColCntr) = RS.Fields("Iname").Value
                     ColCntr = ColCntr + 1
-                    If ReportFilters(6) = "ALL" Then
+                    If ReportFilters(6) = "All" Then
                         ListArr(ColCntr) = RS.Fields("munit").Value
                         ColCntr = ColCntr + 1
                         ListArr(ColCntr) = Value2Amount(RS.Fields("mqty1").Value, 2)
@@ -454,7 +454,7 @@ Partial Public Class MixReport2
                     ColCntr = ColCntr + 1
                     ListArr(ColCntr) = RS.Fields("Iname").Value
                     ColCntr = ColCntr + 1
-                    If ReportFilters(6) = "ALL" Then
+                    If ReportFilters(6) = "All" Then
                         ListArr(ColCntr) = RS.Fields("munit").Value
                         ColCntr = ColCntr + 1
                         ListArr(ColCntr) = ""

@@ -52,7 +52,7 @@ Partial Public Class MixReport2
             ' fill in the loop. ALL uses munit, mqty1 and the like; the other modes use unit and
             ' qty1. ReportFilters(6) must be ALL, Main, Alternate or Sub. Any other value gets the
             ' single-unit columns but no qty1 or unit column in the query.
-            If ReportFilters(6) = "ALL" Then
+            If ReportFilters(6) = "All" Then
                 MastList.Columns.Add("Main Unit", 70, HorizontalAlignment.Left)
                 MastList.Columns.Add("Main Ord. Qty", 80, HorizontalAlignment.Right)
                 MastList.Columns.Add("Main Adj. Qty", 80, HorizontalAlignment.Right)
@@ -124,7 +124,7 @@ Partial Public Class MixReport2
             sql = "select dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
             sql = sql & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
 
-            If ReportFilters(6) = "ALL" Then
+            If ReportFilters(6) = "All" Then
 
                 sql = sql & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(12) " & _
                 " and ip.rectype = " & ReportFilters(9) & " " & _
@@ -242,7 +242,7 @@ Partial Public Class MixReport2
             ' tl subqueries total every method=1 line for the reference.
             sql = sql & " select dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
             sql = sql & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
-            If ReportFilters(6) = "ALL" Then
+            If ReportFilters(6) = "All" Then
                 ' Negated sum of this voucher's method=2 lines; the loop flips it back before
                 ' adding it to the running balance.
                 sql = sql & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & _
@@ -526,7 +526,7 @@ Partial Public Class MixReport2
                     MyRow(c) = Q1("Iname").Value
                     c = c + 1
 
-                    If ReportFilters(6) = "ALL" Then
+                    If ReportFilters(6) = "All" Then
 
                         MyRow(c) = Q1("munit").Value
                         c = c + 1
@@ -670,7 +670,7 @@ Partial Public Class MixReport2
                     MyRow(c) = Q1("Iname").Value
                     c = c + 1
 
-                    If ReportFilters(6) = "ALL" Then
+                    If ReportFilters(6) = "All" Then
 
                         MyRow(c) = Q1("munit").Value
                         c = c + 1
