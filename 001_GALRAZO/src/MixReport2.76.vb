@@ -432,7 +432,7 @@ Partial Public Class MixReport2
                 Else
                     ' tlamt is made positive in place, so the average rate and pending amount
                     ' start from a non-negative total amount.
-                    If RS.Fields("tlamt").Value < 0 Then
+                    If Not IsDBNull(RS.Fields("tlamt").Value) AndAlso RS.Fields("tlamt").Value < 0 Then
                         RS.Fields("tlamt").Value = RS.Fields("tlamt").Value * -1
                     End If
                     ListArr(ColCntr) = RS.Fields("refno").Value
@@ -508,11 +508,11 @@ Partial Public Class MixReport2
                         ' tlamt 5000 and tlmqty1 100 the price reads 50.00, and a pending of 70
                         ' gives 3500.00.
                         If ReportFilters(7) = "Y" Then
-                            ListArr(ColCntr) = Value2Amount(RS.Fields("tlamt").Value / RS.Fields("tlmqty1").Value, 2)
+                            If Not IsDBNull(RS.Fields("tlmqty1").Value) Then ListArr(ColCntr) = Value2Amount(RS.Fields("tlamt").Value / RS.Fields("tlmqty1").Value, 2)
                             ColCntr = ColCntr + 1
                             ' Amount uses the signed running figure, not the absolute value shown
                             ' in the pending column.
-                            ListArr(ColCntr) = Value2Amount(RS.Fields("tlamt").Value / RS.Fields("tlmqty1").Value * TOQTY, 2)
+                            If Not IsDBNull(RS.Fields("tlmqty1").Value) Then ListArr(ColCntr) = Value2Amount(RS.Fields("tlamt").Value / RS.Fields("tlmqty1").Value * TOQTY, 2)
                             ColCntr = ColCntr + 1
                         End If
                         ListArr(ColCntr) = RS.Fields("aunit").Value
@@ -556,9 +556,9 @@ Partial Public Class MixReport2
 
                             ' The same total amount is divided by the alternate ordered quantity,
                             ' so this price is per alternate unit.
-                            ListArr(ColCntr) = Value2Amount(RS.Fields("tlamt").Value / RS.Fields("tlaqty1").Value, 2)
+                            If Not IsDBNull(RS.Fields("tlaqty1").Value) Then ListArr(ColCntr) = Value2Amount(RS.Fields("tlamt").Value / RS.Fields("tlaqty1").Value, 2)
                             ColCntr = ColCntr + 1
-                            ListArr(ColCntr) = Value2Amount(RS.Fields("tlamt").Value / RS.Fields("tlaqty1").Value * ORAQTY, 2)
+                            If Not IsDBNull(RS.Fields("tlaqty1").Value) Then ListArr(ColCntr) = Value2Amount(RS.Fields("tlamt").Value / RS.Fields("tlaqty1").Value * ORAQTY, 2)
                             ColCntr = ColCntr + 1
                         End If
                         ListArr(ColCntr) = RS.Fields("sunit").Value
@@ -600,9 +600,9 @@ Partial Public Class MixReport2
                             ColCntr = ColCntr + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            ListArr(ColCntr) = Value2Amount(RS.Fields("tlamt").Value / RS.Fields("tlsqty1").Value, 2)
+                            If Not IsDBNull(RS.Fields("tlsqty1").Value) Then ListArr(ColCntr) = Value2Amount(RS.Fields("tlamt").Value / RS.Fields("tlsqty1").Value, 2)
                             ColCntr = ColCntr + 1
-                            ListArr(ColCntr) = Value2Amount(RS.Fields("tlamt").Value / RS.Fields("tlsqty1").Value * ORSQTY, 2)
+                            If Not IsDBNull(RS.Fields("tlsqty1").Value) Then ListArr(ColCntr) = Value2Amount(RS.Fields("tlamt").Value / RS.Fields("tlsqty1").Value * ORSQTY, 2)
                             ColCntr = ColCntr + 1
                         End If
                     Else
@@ -644,9 +644,9 @@ Partial Public Class MixReport2
                             ColCntr = ColCntr + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            ListArr(ColCntr) = Value2Amount(RS.Fields("tlamt").Value / RS.Fields("tlqty1").Value, 2)
+                            If Not IsDBNull(RS.Fields("tlqty1").Value) Then ListArr(ColCntr) = Value2Amount(RS.Fields("tlamt").Value / RS.Fields("tlqty1").Value, 2)
                             ColCntr = ColCntr + 1
-                            ListArr(ColCntr) = Value2Amount(RS.Fields("tlamt").Value / RS.Fields("tlqty1").Value * TMPDBL1, 2)
+                            If Not IsDBNull(RS.Fields("tlqty1").Value) Then ListArr(ColCntr) = Value2Amount(RS.Fields("tlamt").Value / RS.Fields("tlqty1").Value * TMPDBL1, 2)
                             ColCntr = ColCntr + 1
                         End If
                     End If

@@ -732,15 +732,15 @@ Partial Public Class MixReport2
                         ' Price on adjustment rows is the reference's ordered amount divided by
                         ' its ordered quantity.
                         If ReportFilters(7) = "Y" Then
-                            MyRow(c) = D5(Q1("tlamt").Value / Q1("tlmqty1").Value, 2)
+                            If Not IsDBNull(Q1("tlmqty1").Value) Then MyRow(c) = D5(Q1("tlamt").Value / Q1("tlmqty1").Value, 2)
                             c = c + 1
 
                             ' Amount is the reference's average ordered price times this row's
                             ' adjusted quantity. With tlamt 1000 and tlmqty1 100 the price is 10;
                             ' a method=2 sum of -30 (mqty1 now -30, times -1) gives 300.
-                            MyRow(c) = D5(Q1("tlamt").Value / Q1("tlmqty1").Value * (Q1("mqty1").Value * -1), 2)
+                            If Not IsDBNull(Q1("tlmqty1").Value) Then MyRow(c) = D5(Q1("tlamt").Value / Q1("tlmqty1").Value * (Q1("mqty1").Value * -1), 2)
                             If Len(Trim(Throw_Total_Footer(c))) = 0 Then Throw_Total_Footer(c) = 0
-                            Throw_Total_Footer(c) = D5(CDbl(Throw_Total_Footer(c)) + CDbl(Q1("tlamt").Value / Q1("tlmqty1").Value * (Q1("mqty1").Value * -1)), 2)
+                            If Not IsDBNull(Q1("tlmqty1").Value) Then Throw_Total_Footer(c) = D5(CDbl(Throw_Total_Footer(c)) + CDbl(Q1("tlamt").Value / Q1("tlmqty1").Value * (Q1("mqty1").Value * -1)), 2)
                             c = c + 1
                         End If
 
@@ -791,12 +791,12 @@ Partial Public Class MixReport2
                         End If
 
                         If ReportFilters(7) = "Y" Then
-                            MyRow(c) = D5(Q1("tlamt").Value / Q1("tlaqty1").Value, 2)
+                            If Not IsDBNull(Q1("tlaqty1").Value) Then MyRow(c) = D5(Q1("tlamt").Value / Q1("tlaqty1").Value, 2)
                             c = c + 1
 
-                            MyRow(c) = D5(Q1("tlamt").Value / Q1("tlaqty1").Value * (Q1("aqty1").Value * -1), 2)
+                            If Not IsDBNull(Q1("tlaqty1").Value) Then MyRow(c) = D5(Q1("tlamt").Value / Q1("tlaqty1").Value * (Q1("aqty1").Value * -1), 2)
                             If Len(Trim(Throw_Total_Footer(c))) = 0 Then Throw_Total_Footer(c) = 0
-                            Throw_Total_Footer(c) = D5(CDbl(Throw_Total_Footer(c)) + CDbl(Q1("tlamt").Value / Q1("tlaqty1").Value * (Q1("aqty1").Value * -1)), 2)
+                            If Not IsDBNull(Q1("tlaqty1").Value) Then Throw_Total_Footer(c) = D5(CDbl(Throw_Total_Footer(c)) + CDbl(Q1("tlamt").Value / Q1("tlaqty1").Value * (Q1("aqty1").Value * -1)), 2)
                             c = c + 1
                         End If
 
@@ -847,12 +847,12 @@ Partial Public Class MixReport2
                         End If
 
                         If ReportFilters(7) = "Y" Then
-                            MyRow(c) = D5(Q1("tlamt").Value / Q1("tlsqty1").Value, 2)
+                            If Not IsDBNull(Q1("tlsqty1").Value) Then MyRow(c) = D5(Q1("tlamt").Value / Q1("tlsqty1").Value, 2)
                             c = c + 1
 
-                            MyRow(c) = D5(Q1("tlamt").Value / Q1("tlsqty1").Value * (Q1("sqty1").Value * -1), 2)
+                            If Not IsDBNull(Q1("tlsqty1").Value) Then MyRow(c) = D5(Q1("tlamt").Value / Q1("tlsqty1").Value * (Q1("sqty1").Value * -1), 2)
                             If Len(Trim(Throw_Total_Footer(c))) = 0 Then Throw_Total_Footer(c) = 0
-                            Throw_Total_Footer(c) = D5(CDbl(Throw_Total_Footer(c)) + CDbl(Q1("tlamt").Value / Q1("tlsqty1").Value * (Q1("sqty1").Value * -1)), 2)
+                            If Not IsDBNull(Q1("tlsqty1").Value) Then Throw_Total_Footer(c) = D5(CDbl(Throw_Total_Footer(c)) + CDbl(Q1("tlamt").Value / Q1("tlsqty1").Value * (Q1("sqty1").Value * -1)), 2)
                             c = c + 1
                         End If
 
@@ -904,14 +904,14 @@ Partial Public Class MixReport2
                         End If
 
                         If ReportFilters(7) = "Y" Then
-                            MyRow(c) = D5(Q1("tlamt").Value / Q1("tlqty1").Value, 2)
+                            If Not IsDBNull(Q1("tlqty1").Value) Then MyRow(c) = D5(Q1("tlamt").Value / Q1("tlqty1").Value, 2)
                             c = c + 1
 
                             ' Same average-price times adjusted-quantity rule as in the ALL
                             ' layout.
-                            MyRow(c) = D5(Q1("tlamt").Value / Q1("tlqty1").Value * (Q1("qty1").Value * -1), 2)
+                            If Not IsDBNull(Q1("tlqty1").Value) Then MyRow(c) = D5(Q1("tlamt").Value / Q1("tlqty1").Value * (Q1("qty1").Value * -1), 2)
                             If Len(Trim(Throw_Total_Footer(c))) = 0 Then Throw_Total_Footer(c) = 0
-                            Throw_Total_Footer(c) = D5(CDbl(Throw_Total_Footer(c)) + CDbl(Q1("tlamt").Value / Q1("tlqty1").Value * (Q1("qty1").Value * -1)), 2)
+                            If Not IsDBNull(Q1("tlqty1").Value) Then Throw_Total_Footer(c) = D5(CDbl(Throw_Total_Footer(c)) + CDbl(Q1("tlamt").Value / Q1("tlqty1").Value * (Q1("qty1").Value * -1)), 2)
                             c = c + 1
                         End If
 
