@@ -158,7 +158,7 @@ Partial Public Class MixReport2
             Query = Query & " and partycode = " & MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & " and para1='" & Para1Filter & "' and para2='" & Para2Filter & "' and para3='" & Para3Filter & "' and para4='" & Para4Filter & "' and para5='" & Para5Filter & "'" & ""
             Query = Query & " and refno = '" & RefNoFilter & "' and refcode =" & RefCodeFilter & "  and rectype = " & RecTypeFilter & "" & ""
 
-            Query = Query & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,para1,para2,para3,para4,para5 order by dated,vchcode,itemsrno,srno,refcode"
+            Query = Query & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,para1,para2,para3,para4,para5"
 
             ' Both halves must list the same columns in the same order. The order half fills the
             ' tl and p columns with zeros, and the adjustment half computes them.

@@ -231,7 +231,7 @@ Partial Public Class MixReport2
 
             ' The group by lists every plain selected column, so a voucher with several lines for
             ' the item gives one row, and its quantities come only from the subqueries.
-            sql = sql & " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
+            sql = sql & " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype"
 
             ' Both selects must return the same columns in the same order. The order half supplies
             ' 0 for the tl and p columns that only the adjustment half computes.
