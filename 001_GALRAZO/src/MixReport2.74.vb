@@ -668,6 +668,7 @@ Partial Public Class MixReport2
                     RSet.MoveNext()
                 End While
             End If
+            RSet.Close()
         End If
 
         ' These settings and the layout save run on both paths, including the refresh-only path.

@@ -658,6 +658,7 @@ Partial Public Class MixReport2
                 End If
                 RS.MoveNext()
             End While
+            RS.Close()
         End If
 
         ' These settings and the flag reset run after both the stop path and a full load.

@@ -925,6 +925,7 @@ Partial Public Class MixReport2
 
 
             Loop
+            Q1.Close()
         End If
 
 
