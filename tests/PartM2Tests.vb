@@ -570,3 +570,57 @@ Public Class PendingJobWorkOutOfFinishedGoodsLoads
         Assert.Equal({"JI/2|29-06-2024|30-06-2024|DN/9||Shirt|Pcs||2.00|2.00||"}, Rows(L))
     End Sub
 End Class
+
+''' <summary>
+''' The party-wise pending purchase order reports (MixReport2.72, and 2.75 with parameters) on PO/1's
+''' Shirt line (refcode 3, rectype 18: 20 ordered at 450, MR/1 received 3) after P/2 of 24-Jun
+''' received 2 and 1 more in two lines: each line shows its own quantity, not the voucher's 3 twice,
+''' so 15 (6,750) and then 14 (6,300) stay pending, and 6 in all are adjusted.
+''' </summary>
+Public Class PendingOrdersAdjustedInSeveralLines
+    Implements IClassFixture(Of PartM2Company)
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartM2Company)
+        Co = Fixture.Co
+    End Sub
+
+    <Fact>
+    Public Sub EachLineShowsItsOwnQuantity()
+        For Each Ln As Object() In {New Object() {1, 2.0}, New Object() {2, 1.0}}
+            AccountingVoucherUDT.RunParamQuery("INSERT INTO VchItemRef (RefCode, RecType, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, MCCode, BinCode, ItemSrNo, SrNo, Dated, DueDate, RefNo, MainQty, Amount, PostApprovalStatus) VALUES (3, 18, 2, ?, 'P/2', ?, ?, ?, ?, 0, ?, 1, ?, ?, 'PO/1', ?, ?, 1)",
+                New Object() {Co.Code("P/2"), PURCHASE, Co.Code("Shyam and Sons"), Co.Code("Shirt"), Co.Code("Main Store"), Ln(0), #6/24/2024#, #6/24/2024#, -Ln(1), -Ln(1) * 450})
+        Next
+        For Each P As String In {"loadPurcOrdersPartyWiseDet", "loadPurcOrdersPartyParaWisedet"}
+            Dim R As New ReportRunner("", 40, 60)
+            Dim L = R.Run("MixReport2", P, 0, "Shyam and Sons", 1, "PO/1", 2, "Shirt", 3, "2024-06-01", 4, "2024-06-30", 5, "Dated", 6, "Main", 7, "Y", 8, "3", 9, "18", 10, "Main Store")
+            Assert.Equal({"2.00|15.00|450.00|6,750.00", "1.00|14.00|450.00|6,300.00"}, Rows(L).Where(Function(S) S.Contains("|P/2|")).Select(Function(S) String.Join("|", S.Split("|"c).Skip(L.Columns.Count - 4))).ToArray())
+            Assert.Equal("6.00", R.Footer(L.Columns.Count - 4))
+        Next
+    End Sub
+End Class
+
+''' <summary>
+''' The pending order reports MixReport2.71 to 2.77 in every unit ("All", as the report window
+''' hands it over) over 1 to 19 June, which holds MR/1's and DN/1's adjustments but not PO/1 and SO/1
+''' of 20-Jun themselves: each loads the every-unit columns and the adjustment row.
+''' </summary>
+Public Class PendingReportsInAllUnitsLoadWithoutTheirOrder
+    Implements IClassFixture(Of PartM2Company)
+
+    Public Sub New(ByVal Fixture As PartM2Company)
+    End Sub
+
+    <Fact>
+    Public Sub EveryUnitLoadsTheAdjustmentRow()
+        For Each P As String In {"loadPurcOrdersItemWiseOpendet", "loadPurcOrdersPartyWiseDet", "loadPurcOrdersPartyWiseOpenDet", "loadSaleOrdersPartyWiseDet",
+                                 "loadPurcOrdersPartyParaWisedet", "loadSaleOrdersPartyParaWiseDet", "loadSaleOrdersPartyWiseOpenDet"}
+            Dim Sale As Boolean = P.StartsWith("loadSale")
+            Dim L = New ReportRunner("", 40, 60).Run("MixReport2", P, 0, If(Sale, "Ram Traders", "Shyam and Sons"), 1, If(Sale, "SO/1", "PO/1"), 2, "Shirt", 3, "2024-06-01", 4, "2024-06-19", 5, "Dated", 6, "All", 7, "Y", 8, If(Sale, "1", "3"), 9, If(Sale, "3", "18"), 10, "Main Store")
+            Assert.Equal(If(P.Contains("Para"), 23, 24), L.Columns.Count)
+            Assert.Contains(If(Sale, "|DN/1|", "|MR/1|"), Assert.Single(Rows(L)))
+            Assert.Contains("|Pcs||" & If(Sale, "2.00", "3.00") & "|", Row(L, 0))
+        Next
+    End Sub
+End Class
