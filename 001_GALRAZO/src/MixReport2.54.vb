@@ -651,7 +651,7 @@ Partial Public Class MixReport2
                         End If
 
                         If ReportFilters.Item(7) = "Y" Then
-                            ListArray(lc) = FormatDecimal(TmpBBDft / rsmix.Fields("tlmqty1").Value, 2)
+                            If Not IsDBNull(rsmix.Fields("tlmqty1").Value) Then ListArray(lc) = FormatDecimal(TmpBBDft / rsmix.Fields("tlmqty1").Value, 2)
                             lc = lc + 1
                         End If
 
@@ -700,7 +700,7 @@ Partial Public Class MixReport2
                         End If
 
                         If ReportFilters.Item(7) = "Y" Then
-                            ListArray(lc) = FormatDecimal(TmpBBDft / rsmix.Fields("tlaqty1").Value, 2)
+                            If Not IsDBNull(rsmix.Fields("tlaqty1").Value) Then ListArray(lc) = FormatDecimal(TmpBBDft / rsmix.Fields("tlaqty1").Value, 2)
                             lc = lc + 1
                         End If
 
@@ -749,19 +749,21 @@ Partial Public Class MixReport2
                             lc = lc + 1
                         End If
                         If ReportFilters.Item(7) = "Y" Then
-                            ListArray(lc) = FormatDecimal(TmpBBDft / rsmix.Fields("tlsqty1").Value, 2)
+                            If Not IsDBNull(rsmix.Fields("tlsqty1").Value) Then ListArray(lc) = FormatDecimal(TmpBBDft / rsmix.Fields("tlsqty1").Value, 2)
                             lc = lc + 1
                         End If
 
                         ' This amount values the main pending balance at the period price.
                         ' Example: tlamt = 500, tlmqty1 = 100 and a pending balance of 70 give 5 *
                         ' 70 = 350.00.
-                        ListArray(lc) = FormatDecimal(((TmpBBDft / rsmix.Fields("tlmqty1").Value) * TmpMRemQty), 2)
-                        If Len(Trim(Throw_Total_Footer(lc))) = 0 Then
-                            Throw_Total_Footer(lc) = 0
+                        If ReportFilters.Item(7) = "Y" Then
+                            If Not IsDBNull(rsmix.Fields("tlmqty1").Value) Then ListArray(lc) = FormatDecimal(((TmpBBDft / rsmix.Fields("tlmqty1").Value) * TmpMRemQty), 2)
+                            If Len(Trim(Throw_Total_Footer(lc))) = 0 Then
+                                Throw_Total_Footer(lc) = 0
+                            End If
+                            If Not IsDBNull(rsmix.Fields("tlmqty1").Value) Then Throw_Total_Footer(lc) = FormatDecimal(Throw_Total_Footer(lc) + CDbl((TmpBBDft / rsmix.Fields("tlmqty1").Value) * TmpMRemQty), 2)
+                            lc = lc + 1
                         End If
-                        Throw_Total_Footer(lc) = FormatDecimal(Throw_Total_Footer(lc) + CDbl((TmpBBDft / rsmix.Fields("tlmqty1").Value) * TmpMRemQty), 2)
-                        lc = lc + 1
                     Else
                         If Not IsDBNull(rsmix.Fields("unit").Value) Then
                             ListArray(lc) = rsmix.Fields("unit").Value
@@ -820,16 +822,16 @@ Partial Public Class MixReport2
                         End If
 
                         If ReportFilters.Item(7) = "Y" Then
-                            ListArray(lc) = FormatDecimal(TmpBBDft / rsmix.Fields("tlqty1").Value, 2)
+                            If Not IsDBNull(rsmix.Fields("tlqty1").Value) Then ListArray(lc) = FormatDecimal(TmpBBDft / rsmix.Fields("tlqty1").Value, 2)
                             lc = lc + 1
 
                             ' Pending amount is the period price times the pending quantity
                             ' TmpBDiff, for example 500 / 100 * 70 = 350.00.
-                            ListArray(lc) = FormatDecimal((((TmpBBDft / rsmix.Fields("tlqty1").Value) * TmpBDiff)), 2)
+                            If Not IsDBNull(rsmix.Fields("tlqty1").Value) Then ListArray(lc) = FormatDecimal((((TmpBBDft / rsmix.Fields("tlqty1").Value) * TmpBDiff)), 2)
                             If Len(Trim(Throw_Total_Footer(lc))) = 0 Then
                                 Throw_Total_Footer(lc) = 0
                             End If
-                            Throw_Total_Footer(lc) = FormatDecimal(Throw_Total_Footer(lc) + CDbl(((TmpBBDft / rsmix.Fields("tlqty1").Value) * TmpBDiff)), 2)
+                            If Not IsDBNull(rsmix.Fields("tlqty1").Value) Then Throw_Total_Footer(lc) = FormatDecimal(Throw_Total_Footer(lc) + CDbl(((TmpBBDft / rsmix.Fields("tlqty1").Value) * TmpBDiff)), 2)
 
                             lc = lc + 1
                         End If
@@ -841,6 +843,7 @@ Partial Public Class MixReport2
                 End If
                 rsmix.MoveNext()
             End While
+            rsmix.Close()
         End If
 
         MastList.View = View.Details
