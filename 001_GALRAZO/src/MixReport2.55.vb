@@ -534,10 +534,12 @@ Partial Public Class MixReport2
 
                         ' The return's amount values the main-unit pending balance at the average
                         ' issue rate, e.g. 5.00 × 70 = 350.00.
-                        Report_Fields(i) = Val2(((tlamt1 / OK1.Fields("tlmqty1").Value) * (pmqty)), 2)
-                        If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        Throw_Total_Footer(i) = Val2(Throw_Total_Footer(i) + CDbl((tlamt1 / OK1.Fields("tlmqty1").Value) * (pmqty)), 2)
-                        i = i + 1
+                        If ReportFilters.Item(7) = "Y" Then
+                            Report_Fields(i) = Val2(((tlamt1 / OK1.Fields("tlmqty1").Value) * (pmqty)), 2)
+                            If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                            Throw_Total_Footer(i) = Val2(Throw_Total_Footer(i) + CDbl((tlamt1 / OK1.Fields("tlmqty1").Value) * (pmqty)), 2)
+                            i = i + 1
+                        End If
                     Else
                         If Not IsDBNull(OK1.Fields("unit").Value) Then Report_Fields(i) = OK1.Fields("unit").Value
                         i = i + 1
