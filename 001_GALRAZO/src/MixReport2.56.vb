@@ -130,28 +130,28 @@ Partial Public Class MixReport2
             sSQL = sSQL & "(select name from master1 as m where m.code=trackfinishgoods.partycode)as pname,"
 
             If ReportFilters.Item(6) = "All" Then
-                ' This sum is correlated on item code and voucher, so every open row carries
-                ' the quantity of its own voucher.
-                sSQL = sSQL & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
+                ' This sum is correlated on item code, voucher, party and job, so every open
+                ' row carries the quantity of its own voucher.
+                sSQL = sSQL & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
                 ' The item master's v1, v4 and v8 hold the codes of its main, alternate and
                 ' sub unit masters. These lookups turn the codes into names.
                 sSQL = sSQL & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as munit, "
-                sSQL = sSQL & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
+                sSQL = sSQL & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
                 sSQL = sSQL & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as aunit, "
-                sSQL = sSQL & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
+                sSQL = sSQL & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
                 sSQL = sSQL & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as sunit, "
             ElseIf ReportFilters.Item(6) = "Main" Then
-                sSQL = sSQL & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                sSQL = sSQL & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 sSQL = sSQL & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters.Item(6) = "Alternate" Then
-                sSQL = sSQL & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                sSQL = sSQL & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 sSQL = sSQL & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters.Item(6) = "Sub" Then
-                sSQL = sSQL & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                sSQL = sSQL & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 sSQL = sSQL & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
             End If
             ' amt sums v10 over the same open rows; tlamt is only padding for the union.
-            sSQL = sSQL & " (select sum(v10) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as amt,0 as tlamt"
+            sSQL = sSQL & " (select sum(v10) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode and ip.vchcode=trackfinishgoods.vchcode and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as amt,0 as tlamt"
 
             ' The outer filter must use the same date field as SubStringQy, or the rows listed
             ' and the totals they carry would cover different periods.
@@ -187,40 +187,40 @@ Partial Public Class MixReport2
                 ' This sum is correlated on vchcode as well as item, so it is the closing
                 ' quantity of this voucher alone, returned negated.
                 sSQL = sSQL & " (select sum(v1)*-1 from trackfinishgoods as ip where ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0    and ip.method=2) as mqty1,"
-                ' This is the same item-level open total the open half computes. Every closing
+                ' This is the item's open total for this party and job. Every closing
                 ' row carries the identical value, and it seeds the running balance.
-                sSQL = sSQL & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as tlmqty1,"
+                sSQL = sSQL & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & "  and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid  and ip.vchtype<>0    and ip.method=1) as tlmqty1,"
                 sSQL = sSQL & " (select sum(v1) from trackfinishgoods as ip where ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0  ) as pmqty1,"
                 sSQL = sSQL & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as munit, "
                 sSQL = sSQL & " (select sum(v2)*-1 from trackfinishgoods as ip where ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0    and ip.method=2) as aqty1,"
-                sSQL = sSQL & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as tlaqty1,"
+                sSQL = sSQL & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & "  and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid  and ip.vchtype<>0    and ip.method=1) as tlaqty1,"
                 sSQL = sSQL & " (select sum(v2) from trackfinishgoods as ip where ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0  ) as paqty1,"
                 sSQL = sSQL & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as aunit, "
                 sSQL = sSQL & " (select sum(v3)*-1 from trackfinishgoods as ip where ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0    and ip.method=2) as sqty1,"
-                sSQL = sSQL & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as tlsqty1,"
+                sSQL = sSQL & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & "  and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid  and ip.vchtype<>0    and ip.method=1) as tlsqty1,"
                 sSQL = sSQL & " (select sum(v3) from trackfinishgoods as ip where ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0  ) as psqty1,"
                 sSQL = sSQL & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as sunit, "
 
             ElseIf ReportFilters.Item(6) = "Main" Then
                 sSQL = sSQL & " (select sum(v1)*-1 from trackfinishgoods as ip where ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0    and ip.method=2) as qty1,"
-                sSQL = sSQL & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as tlqty1,"
+                sSQL = sSQL & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & "  and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid  and ip.vchtype<>0    and ip.method=1) as tlqty1,"
                 sSQL = sSQL & " (select sum(v1) from trackfinishgoods as ip where ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0  ) as pqty1,"
                 sSQL = sSQL & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters.Item(6) = "Alternate" Then
                 sSQL = sSQL & " (select sum(v2)*-1 from trackfinishgoods as ip where ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0    and ip.method=2) as qty1,"
-                sSQL = sSQL & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as tlqty1,"
+                sSQL = sSQL & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & "  and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid  and ip.vchtype<>0    and ip.method=1) as tlqty1,"
                 sSQL = sSQL & " (select sum(v2) from trackfinishgoods as ip where ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0  ) as pqty1,"
                 sSQL = sSQL & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters.Item(6) = "Sub" Then
                 sSQL = sSQL & " (select sum(v3)*-1 from trackfinishgoods as ip where ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0    and ip.method=2) as qty1,"
-                sSQL = sSQL & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as tlqty1,"
+                sSQL = sSQL & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & "  and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid  and ip.vchtype<>0    and ip.method=1) as tlqty1,"
                 sSQL = sSQL & " (select sum(v3) from trackfinishgoods as ip where ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0  ) as pqty1,"
                 sSQL = sSQL & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6))as unit, "
             End If
             ' This is the closing amount of this voucher, negated. tlamt is the item's open
-            ' amount total, the same on every closing row.
+            ' amount total for this party and job, the same on every closing row.
             sSQL = sSQL & " (select sum(v10)*-1 from trackfinishgoods as ip where ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & " and ip.vchcode=trackfinishgoods.vchcode  and ip.vchtype<>0    and ip.method=2) as amt,"
-            sSQL = sSQL & " (select sum(v10) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & "  and ip.vchtype<>0    and ip.method=1) as tlamt"
+            sSQL = sSQL & " (select sum(v10) from trackfinishgoods as ip where ip.vchtype in(" & KeyMst & ")  and ip.rectype = " & RecType & "  and ip.itemcode=trackfinishgoods.itemcode " & SubStringQy & "  and ip.partycode=trackfinishgoods.partycode and ip.jobid=trackfinishgoods.jobid  and ip.vchtype<>0    and ip.method=1) as tlamt"
 
             If ReportFilters.Item(5) = "Due" Then
                 ' Unlike the open half, closing rows are not limited to the KeyMst voucher
@@ -538,7 +538,7 @@ Partial Public Class MixReport2
                         If ReportFilters.Item(7) = "Y" Then
                             ' This is the average open price per main unit; for example, 500
                             ' over 100 gives 5.00.
-                            MS(MCnt) = FormatNum(tlamt / rst("tlmqty1").Value, 2)
+                            If Not IsDBNull(rst("tlmqty1").Value) Then MS(MCnt) = FormatNum(tlamt / rst("tlmqty1").Value, 2)
                             MCnt = MCnt + 1
                         End If
                         If Not IsDBNull(rst("aunit").Value) Then MS(MCnt) = rst("aunit").Value
@@ -587,7 +587,7 @@ Partial Public Class MixReport2
                         End If
 
                         If ReportFilters.Item(7) = "Y" Then
-                            MS(MCnt) = FormatNum(tlamt / rst("tlaqty1").Value, 2)
+                            If Not IsDBNull(rst("tlaqty1").Value) Then MS(MCnt) = FormatNum(tlamt / rst("tlaqty1").Value, 2)
                             MCnt = MCnt + 1
                         End If
                         If Not IsDBNull(rst("sunit").Value) Then MS(MCnt) = rst("sunit").Value
@@ -635,16 +635,18 @@ Partial Public Class MixReport2
                         End If
 
                         If ReportFilters.Item(7) = "Y" Then
-                            MS(MCnt) = FormatNum(tlamt / rst("tlsqty1").Value, 2)
+                            If Not IsDBNull(rst("tlsqty1").Value) Then MS(MCnt) = FormatNum(tlamt / rst("tlsqty1").Value, 2)
                             MCnt = MCnt + 1
                         End If
                         ' Amount is the average open price times the signed pending main
                         ' balance. Example: tlamt 500, tlmqty1 100 and clqty3 70 give 350.00.
                         ' It is added to the footer total at this column index.
-                        MS(MCnt) = FormatNum(tlamt / rst("tlmqty1").Value * clqty3, 2)
-                        If Len(Trim(Throw_Total_Footer(MCnt))) = 0 Then Throw_Total_Footer(MCnt) = 0
-                        Throw_Total_Footer(MCnt) = FormatNum(Throw_Total_Footer(MCnt) + CDbl(tlamt / rst("tlmqty1").Value * clqty3), 2)
-                        MCnt = MCnt + 1
+                        If ReportFilters.Item(7) = "Y" Then
+                            If Not IsDBNull(rst("tlmqty1").Value) Then MS(MCnt) = FormatNum(tlamt / rst("tlmqty1").Value * clqty3, 2)
+                            If Len(Trim(Throw_Total_Footer(MCnt))) = 0 Then Throw_Total_Footer(MCnt) = 0
+                            If Not IsDBNull(rst("tlmqty1").Value) Then Throw_Total_Footer(MCnt) = FormatNum(Throw_Total_Footer(MCnt) + CDbl(tlamt / rst("tlmqty1").Value * clqty3), 2)
+                            MCnt = MCnt + 1
+                        End If
                     Else
                         If Not IsDBNull(rst("unit").Value) Then MS(MCnt) = rst("unit").Value
                         MCnt = MCnt + 1
@@ -688,11 +690,11 @@ Partial Public Class MixReport2
                             ' Price is the total open amount over the total open quantity, and
                             ' Amount is that price times the pending balance. Example: 500
                             ' over 100, times 70, gives 350.00.
-                            MS(MCnt) = FormatNum(tlamt / rst("tlqty1").Value, 2)
+                            If Not IsDBNull(rst("tlqty1").Value) Then MS(MCnt) = FormatNum(tlamt / rst("tlqty1").Value, 2)
                             MCnt = MCnt + 1
-                            MS(MCnt) = FormatNum(tlamt / rst("tlqty1").Value * oqty, 2)
+                            If Not IsDBNull(rst("tlqty1").Value) Then MS(MCnt) = FormatNum(tlamt / rst("tlqty1").Value * oqty, 2)
                             If Len(Trim(Throw_Total_Footer(MCnt))) = 0 Then Throw_Total_Footer(MCnt) = 0
-                            Throw_Total_Footer(MCnt) = FormatNum(Throw_Total_Footer(MCnt) + CDbl(tlamt / rst("tlqty1").Value * oqty), 2)
+                            If Not IsDBNull(rst("tlqty1").Value) Then Throw_Total_Footer(MCnt) = FormatNum(Throw_Total_Footer(MCnt) + CDbl(tlamt / rst("tlqty1").Value * oqty), 2)
                             MCnt = MCnt + 1
                         End If
                     End If
