@@ -686,7 +686,7 @@ Partial Public Class MixReport2
                         If ReportFilters(7) = "Y" Then
                             ' Receipt-row price uses the item-level issued amount and quantity, so
                             ' it is the same on every receipt row.
-                            strMaster(k2) = FF((amt1 / rst.Fields("tlmqty1").Value), 2)
+                            If Not IsDBNull(rst.Fields("tlmqty1").Value) Then strMaster(k2) = FF((amt1 / rst.Fields("tlmqty1").Value), 2)
                             k2 = k2 + 1
                         End If
 
@@ -728,7 +728,7 @@ Partial Public Class MixReport2
                             k2 = k2 + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            strMaster(k2) = FF((amt1 / rst.Fields("tlaqty1").Value), 2)
+                            If Not IsDBNull(rst.Fields("tlaqty1").Value) Then strMaster(k2) = FF((amt1 / rst.Fields("tlaqty1").Value), 2)
                             k2 = k2 + 1
                         End If
 
@@ -773,7 +773,7 @@ Partial Public Class MixReport2
                             k2 = k2 + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            strMaster(k2) = FF((amt1 / rst.Fields("tlsqty1").Value), 2)
+                            If Not IsDBNull(rst.Fields("tlsqty1").Value) Then strMaster(k2) = FF((amt1 / rst.Fields("tlsqty1").Value), 2)
                             k2 = k2 + 1
                         End If
 
@@ -781,9 +781,9 @@ Partial Public Class MixReport2
                         ' item-level issued amount over the item-level issued main quantity.
                         ' Example: tlamt 1000 and tlmqty1 100 give a rate of 10, and a main
                         ' balance of 70 gives 700.00.
-                        strMaster(k2) = FF(((amt1 / rst.Fields("tlmqty1").Value) * mWise_totPrice1), 2)
+                        If Not IsDBNull(rst.Fields("tlmqty1").Value) Then strMaster(k2) = FF(((amt1 / rst.Fields("tlmqty1").Value) * mWise_totPrice1), 2)
                         If Len(Trim(Throw_Total_Footer(k2))) = 0 Then Throw_Total_Footer(k2) = 0
-                        Throw_Total_Footer(k2) = FF((Throw_Total_Footer(k2) + CDbl((amt1 / rst.Fields("tlmqty1").Value) * mWise_totPrice1)), 2)
+                        If Not IsDBNull(rst.Fields("tlmqty1").Value) Then Throw_Total_Footer(k2) = FF((Throw_Total_Footer(k2) + CDbl((amt1 / rst.Fields("tlmqty1").Value) * mWise_totPrice1)), 2)
                         k2 = k2 + 1
                     Else
                         If IsDBNull(rst.Fields("unit").Value) = False Then
@@ -830,11 +830,11 @@ Partial Public Class MixReport2
                             k2 = k2 + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            strMaster(k2) = FF((amt1 / rst.Fields("tlqty1").Value), 2)
+                            If Not IsDBNull(rst.Fields("tlqty1").Value) Then strMaster(k2) = FF((amt1 / rst.Fields("tlqty1").Value), 2)
                             k2 = k2 + 1
-                            strMaster(k2) = FF(((amt1 / rst.Fields("tlqty1").Value) * mWise_totPrice1), 2)
+                            If Not IsDBNull(rst.Fields("tlqty1").Value) Then strMaster(k2) = FF(((amt1 / rst.Fields("tlqty1").Value) * mWise_totPrice1), 2)
                             If Len(Trim(Throw_Total_Footer(k2))) = 0 Then Throw_Total_Footer(k2) = 0
-                            Throw_Total_Footer(k2) = FF((Throw_Total_Footer(k2) + CDbl((amt1 / rst.Fields("tlqty1").Value) * mWise_totPrice1)), 2)
+                            If Not IsDBNull(rst.Fields("tlqty1").Value) Then Throw_Total_Footer(k2) = FF((Throw_Total_Footer(k2) + CDbl((amt1 / rst.Fields("tlqty1").Value) * mWise_totPrice1)), 2)
                             k2 = k2 + 1
 
                         End If

@@ -449,7 +449,7 @@ Partial Public Class MixReport2
                         If ReportFilters.Item(7) = "Y" Then
                             ' This is the average issue rate per main unit: total issue amount
                             ' over total issued quantity, e.g. 500 / 100 = 5.00.
-                            Report_Fields(i) = Val2((tlamt1 / OK1.Fields("tlmqty1").Value), 2)
+                            If Not IsDBNull(OK1.Fields("tlmqty1").Value) Then Report_Fields(i) = Val2((tlamt1 / OK1.Fields("tlmqty1").Value), 2)
                             i = i + 1
                         End If
 
@@ -488,7 +488,7 @@ Partial Public Class MixReport2
                             i = i + 1
                         End If
                         If ReportFilters.Item(7) = "Y" Then
-                            Report_Fields(i) = Val2((tlamt1 / OK1.Fields("tlaqty1").Value), 2)
+                            If Not IsDBNull(OK1.Fields("tlaqty1").Value) Then Report_Fields(i) = Val2((tlamt1 / OK1.Fields("tlaqty1").Value), 2)
                             i = i + 1
                         End If
 
@@ -528,16 +528,16 @@ Partial Public Class MixReport2
                             i = i + 1
                         End If
                         If ReportFilters.Item(7) = "Y" Then
-                            Report_Fields(i) = Val2((tlamt1 / OK1.Fields("tlsqty1").Value), 2)
+                            If Not IsDBNull(OK1.Fields("tlsqty1").Value) Then Report_Fields(i) = Val2((tlamt1 / OK1.Fields("tlsqty1").Value), 2)
                             i = i + 1
                         End If
 
                         ' The return's amount values the main-unit pending balance at the average
                         ' issue rate, e.g. 5.00 × 70 = 350.00.
                         If ReportFilters.Item(7) = "Y" Then
-                            Report_Fields(i) = Val2(((tlamt1 / OK1.Fields("tlmqty1").Value) * (pmqty)), 2)
+                            If Not IsDBNull(OK1.Fields("tlmqty1").Value) Then Report_Fields(i) = Val2(((tlamt1 / OK1.Fields("tlmqty1").Value) * (pmqty)), 2)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                            Throw_Total_Footer(i) = Val2(Throw_Total_Footer(i) + CDbl((tlamt1 / OK1.Fields("tlmqty1").Value) * (pmqty)), 2)
+                            If Not IsDBNull(OK1.Fields("tlmqty1").Value) Then Throw_Total_Footer(i) = Val2(Throw_Total_Footer(i) + CDbl((tlamt1 / OK1.Fields("tlmqty1").Value) * (pmqty)), 2)
                             i = i + 1
                         End If
                     Else
@@ -580,13 +580,13 @@ Partial Public Class MixReport2
                             i = i + 1
                         End If
                         If ReportFilters.Item(7) = "Y" Then
-                            Report_Fields(i) = Val2((tlamt1 / OK1.Fields("tlqty1").Value), 2)
+                            If Not IsDBNull(OK1.Fields("tlqty1").Value) Then Report_Fields(i) = Val2((tlamt1 / OK1.Fields("tlqty1").Value), 2)
                             i = i + 1
                             ' Amount is the average issue rate times pending, e.g. (500 / 100) ×
                             ' 70 = 350.00, and it is added to the Amount total.
-                            Report_Fields(i) = Val2(((tlamt1 / OK1.Fields("tlqty1").Value) * pqty), 2)
+                            If Not IsDBNull(OK1.Fields("tlqty1").Value) Then Report_Fields(i) = Val2(((tlamt1 / OK1.Fields("tlqty1").Value) * pqty), 2)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                            Throw_Total_Footer(i) = Val2(Throw_Total_Footer(i) + CDbl((tlamt1 / OK1.Fields("tlqty1").Value) * pqty), 2)
+                            If Not IsDBNull(OK1.Fields("tlqty1").Value) Then Throw_Total_Footer(i) = Val2(Throw_Total_Footer(i) + CDbl((tlamt1 / OK1.Fields("tlqty1").Value) * pqty), 2)
                             i = i + 1
                         End If
                     End If
