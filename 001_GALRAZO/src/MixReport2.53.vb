@@ -781,10 +781,12 @@ Partial Public Class MixReport2
                         ' item-level issued amount over the item-level issued main quantity.
                         ' Example: tlamt 1000 and tlmqty1 100 give a rate of 10, and a main
                         ' balance of 70 gives 700.00.
-                        If Not IsDBNull(rst.Fields("tlmqty1").Value) Then strMaster(k2) = FF(((amt1 / rst.Fields("tlmqty1").Value) * mWise_totPrice1), 2)
-                        If Len(Trim(Throw_Total_Footer(k2))) = 0 Then Throw_Total_Footer(k2) = 0
-                        If Not IsDBNull(rst.Fields("tlmqty1").Value) Then Throw_Total_Footer(k2) = FF((Throw_Total_Footer(k2) + CDbl((amt1 / rst.Fields("tlmqty1").Value) * mWise_totPrice1)), 2)
-                        k2 = k2 + 1
+                        If ReportFilters(7) = "Y" Then
+                            If Not IsDBNull(rst.Fields("tlmqty1").Value) Then strMaster(k2) = FF(((amt1 / rst.Fields("tlmqty1").Value) * mWise_totPrice1), 2)
+                            If Len(Trim(Throw_Total_Footer(k2))) = 0 Then Throw_Total_Footer(k2) = 0
+                            If Not IsDBNull(rst.Fields("tlmqty1").Value) Then Throw_Total_Footer(k2) = FF((Throw_Total_Footer(k2) + CDbl((amt1 / rst.Fields("tlmqty1").Value) * mWise_totPrice1)), 2)
+                            k2 = k2 + 1
+                        End If
                     Else
                         If IsDBNull(rst.Fields("unit").Value) = False Then
                             strMaster(k2) = rst.Fields("unit").Value
