@@ -907,6 +907,7 @@ Partial Public Class MixReport2
                 End If
                 rsSaleVch.MoveNext()
             Loop
+            rsSaleVch.Close()
 
         End If
 

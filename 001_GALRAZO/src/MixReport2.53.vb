@@ -847,6 +847,7 @@ Partial Public Class MixReport2
                 End If
                 rst.MoveNext()
             End While
+            rst.Close()
         End If
         ' These view settings and the flag resets run on both branches, including the abort path.
         MastList.View = View.Details

@@ -596,6 +596,7 @@ Partial Public Class MixReport2
                 End If
                 OK1.MoveNext()
             Loop
+            OK1.Close()
         End If
 
         MastList.View = View.Details

@@ -709,6 +709,7 @@ Partial Public Class MixReport2
 
                 rst.MoveNext()
             Loop
+            rst.Close()
         End If
 
 
