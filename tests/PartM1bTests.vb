@@ -426,3 +426,32 @@ Public Class PendingJobWorkPartywiseShowsOnlyItsPartyAndJob
                      Rows(New ReportRunner("", 40).Run("MixReport2", "loadPendingJobWorkInPartywisedet", F.Concat({0, "Shyam and Sons", 1, "JW-2", 2, "Trouser", 8, "2", 9, "11"}).ToArray())))
     End Sub
 End Class
+
+''' <summary>
+''' Job JW-5 of Ram Traders (rectype 6): 10 Shirt at 450 on DN/1, which also holds 3 for job JW-6,
+''' and 4 closed on MR/1; Shyam and Sons has 20 on SR/1 under JW-5. In the party-wise pending
+''' finished goods reports (MixReport2.55, 2.56) the order row shows JW-5's own 10 (not 13) and the
+''' closing row 6 pending (not 29), 2,700.00.
+''' </summary>
+Public Class PendingFinishedGoodsKeepToTheirPartyAndJob
+    Implements IClassFixture(Of PartM1bCompany)
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartM1bCompany)
+        Co = Fixture.Co
+    End Sub
+
+    <Fact>
+    Public Sub OrderedAndPendingAreThoseOfThePartyAndJob()
+        For Each T As Object() In {New Object() {"DN/1", 11, #6/18/2024#, 1, "JW-5", "Ram Traders", 10}, New Object() {"DN/1", 11, #6/18/2024#, 1, "JW-6", "Ram Traders", 3},
+                                   New Object() {"SR/1", 11, #6/19/2024#, 1, "JW-5", "Shyam and Sons", 20}, New Object() {"MR/1", 4, #6/20/2024#, 2, "JW-5", "Ram Traders", -4}}
+            AccountingVoucherUDT.RunParamQuery("INSERT INTO TrackFinishGoods (Srno, vchcode, JobId, Method, DueDated, Dated, RecType, vchtype, PartyCode, ItemCode, v1, v2, v3, v10, v11, RefCode, MCCode) VALUES (1, ?, ?, ?, #6/25/2024#, ?, 6, ?, ?, ?, ?, 0, 0, ?, ?, 1, ?)",
+                New Object() {Co.Code(T(0)), T(4), T(3), T(2), T(1), Co.Code(T(5)), Co.Code("Shirt"), T(6), T(6) * 450, T(6) * 450, Co.Code("Main Store")})
+        Next
+        For Each P As String In {"loadPendingfinishgoodsOutPartywisedet", "loadPendingfinishgoodsPartywisedet"}
+            Dim L = New ReportRunner("", 40).Run("MixReport2", P, 0, "Ram Traders", 1, "JW-5", 2, "Shirt", 3, "2024-06-01", 4, "2024-06-30", 5, "Dated", 6, "Main", 7, "Y", 8, "6")
+            Assert.Equal({"JW-5|18-06-2024|25-06-2024||Shirt|Pcs|10.00|||450.00|4,500.00", "JW-5|20-06-2024|25-06-2024||Shirt|Pcs||4.00|6.00|450.00|2,700.00"}, Rows(L))
+        Next
+    End Sub
+End Class
