@@ -455,3 +455,20 @@ Public Class PendingFinishedGoodsKeepToTheirPartyAndJob
         Next
     End Sub
 End Class
+
+''' <summary>
+''' From 20-Jun the order of JW-1 (DN/1, 18-Jun) falls outside: the party-wise pending job work
+''' out and finished goods reports (MixReport2.54, 2.55, 2.56) still load MR/1's 4 with prices on,
+''' 4 pending over, price and amount left blank.
+''' </summary>
+Public Class PendingPartywiseReportsLoadWithTheOrderOutsideTheRange
+    Implements IClassFixture(Of PartM1bCompany)
+
+    <Fact>
+    Public Sub ClosingRowLoadsWithoutItsOrder()
+        For Each P As Object() In {New Object() {"loadPendingJobWorkOutPartywisedet", "1", "3", "MR/1|"}, New Object() {"loadPendingfinishgoodsOutPartywisedet", "3", "", ""}, New Object() {"loadPendingfinishgoodsPartywisedet", "3", "", ""}}
+            Dim L = New ReportRunner("", 40).Run("MixReport2", P(0), 0, "Ram Traders", 1, "JW-1", 2, "Shirt", 3, "2024-06-20", 4, "2024-06-30", 5, "Dated", 6, "Main", 7, "Y", 8, P(1), 9, P(2))
+            Assert.Equal({"JW-1|20-06-2024|25-06-2024|" & P(3) & "|Shirt|Pcs||4.00|4.00||"}, Rows(L))
+        Next
+    End Sub
+End Class
