@@ -116,35 +116,35 @@ Partial Public Class MixReport2
                 Query = Query + "(select name from master1 as m where m.code=vchjobdetails.mastercode2)as pname,"
 
                 If ReportFilters.Item(6) = "All" Then
-                    ' In the order half the quantity and amount subqueries are not tied to the
-                    ' row's voucher. Every order row therefore carries the total over all matching
-                    ' orders for this item and reference code in the date range.
-                    Query = Query & " (select sum(v3) from vchjobdetails as ip where ip.vchtype in(" + VoucherType + ")  and ip.rectype in(" + CStr(802) + ") and ip.mastercode1=vchjobdetails.mastercode1  " & DateFilterString & " and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
+                    ' In the order half the quantity and amount subqueries are tied to the row's
+                    ' voucher. Every order row therefore carries its own voucher's quantity for
+                    ' this item and reference code in the date range.
+                    Query = Query & " (select sum(v3) from vchjobdetails as ip where ip.vchtype in(" + VoucherType + ")  and ip.rectype in(" + CStr(802) + ") and ip.mastercode1=vchjobdetails.mastercode1  " & DateFilterString & " and ip.vchcode=vchjobdetails.vchcode and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
                     ' Unit names come from the item's master1 record with mastertype=6: v1 is
                     ' main, v4 alternate and v8 sub. Quantities come from v3, v8 and v13, and the
                     ' amount from v15.
                     Query = Query & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as munit, "
 
-                    Query = Query & " (select sum(v8) from vchjobdetails as ip where ip.vchtype in(" + VoucherType + ")  and ip.rectype in(" + CStr(802) + ") and ip.mastercode1=vchjobdetails.mastercode1  " & DateFilterString & " and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
+                    Query = Query & " (select sum(v8) from vchjobdetails as ip where ip.vchtype in(" + VoucherType + ")  and ip.rectype in(" + CStr(802) + ") and ip.mastercode1=vchjobdetails.mastercode1  " & DateFilterString & " and ip.vchcode=vchjobdetails.vchcode and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
                     Query = Query & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as aunit, "
 
-                    Query = Query & " (select sum(v13) from vchjobdetails as ip where ip.vchtype in(" + VoucherType + ")  and ip.rectype in(" + CStr(802) + ") and ip.mastercode1=vchjobdetails.mastercode1  " & DateFilterString & " and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
+                    Query = Query & " (select sum(v13) from vchjobdetails as ip where ip.vchtype in(" + VoucherType + ")  and ip.rectype in(" + CStr(802) + ") and ip.mastercode1=vchjobdetails.mastercode1  " & DateFilterString & " and ip.vchcode=vchjobdetails.vchcode and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
                     Query = Query & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as sunit, "
 
                 ElseIf ReportFilters.Item(6) = "Main" Then
-                    Query = Query & " (select sum(v3) from vchjobdetails as ip where ip.vchtype in(" + VoucherType + ")  and ip.rectype in(" + CStr(802) + ") and ip.mastercode1=vchjobdetails.mastercode1  " & DateFilterString & " and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                    Query = Query & " (select sum(v3) from vchjobdetails as ip where ip.vchtype in(" + VoucherType + ")  and ip.rectype in(" + CStr(802) + ") and ip.mastercode1=vchjobdetails.mastercode1  " & DateFilterString & " and ip.vchcode=vchjobdetails.vchcode and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                     Query = Query & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as unit, "
 
                 ElseIf ReportFilters.Item(6) = "Alternate" Then
-                    Query = Query & " (select sum(v8) from vchjobdetails as ip where ip.vchtype in(" + VoucherType + ")  and ip.rectype in(" + CStr(802) + ") and ip.mastercode1=vchjobdetails.mastercode1  " & DateFilterString & " and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                    Query = Query & " (select sum(v8) from vchjobdetails as ip where ip.vchtype in(" + VoucherType + ")  and ip.rectype in(" + CStr(802) + ") and ip.mastercode1=vchjobdetails.mastercode1  " & DateFilterString & " and ip.vchcode=vchjobdetails.vchcode and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                     Query = Query & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as unit, "
 
                 ElseIf ReportFilters.Item(6) = "Sub" Then
-                    Query = Query & " (select sum(v13) from vchjobdetails as ip where ip.vchtype in(" + VoucherType + ")  and ip.rectype in(" + CStr(802) + ") and ip.mastercode1=vchjobdetails.mastercode1  " & DateFilterString & " and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                    Query = Query & " (select sum(v13) from vchjobdetails as ip where ip.vchtype in(" + VoucherType + ")  and ip.rectype in(" + CStr(802) + ") and ip.mastercode1=vchjobdetails.mastercode1  " & DateFilterString & " and ip.vchcode=vchjobdetails.vchcode and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                     Query = Query & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as unit, "
 
                 End If
-                Query = Query & " (select sum(v15) from vchjobdetails as ip where ip.vchtype in(" + VoucherType + ")  and ip.rectype in(" + CStr(802) + ") and ip.mastercode1=vchjobdetails.mastercode1  " & DateFilterString & " and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as amt,0 as tlamt"
+                Query = Query & " (select sum(v15) from vchjobdetails as ip where ip.vchtype in(" + VoucherType + ")  and ip.rectype in(" + CStr(802) + ") and ip.mastercode1=vchjobdetails.mastercode1  " & DateFilterString & " and ip.vchcode=vchjobdetails.vchcode and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as amt,0 as tlamt"
                 If ReportFilters.Item(5) = "Due" Then
                     Query = Query & "  from vchjobdetails where  method=1 and rectype in(" + CStr(802) + ") and vchtype in(" + VoucherType + ")  and duedated>="
 
@@ -250,29 +250,29 @@ Partial Public Class MixReport2
                 If ReportFilters.Item(6) = "All" Then
                     ' This source sums mainqty, altqty, subqty and amount, with rectype 803 and 4
                     ' in place of 802.
-                    Query = Query & " (select sum(mainqty) from vchitemref as ip where ip.rectype in(" + CStr(803) + "," + CStr(4) + ") and ip.itemcode=vchitemref.itemcode  " & DateFilterString & " and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
+                    Query = Query & " (select sum(mainqty) from vchitemref as ip where ip.rectype in(" + CStr(803) + "," + CStr(4) + ") and ip.itemcode=vchitemref.itemcode  " & DateFilterString & " and ip.vchcode=vchitemref.vchcode and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
                     Query = Query & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
 
-                    Query = Query & " (select sum(altqty) from vchitemref as ip where ip.rectype in(" + CStr(803) + "," + CStr(4) + ") and ip.itemcode=vchitemref.itemcode  " & DateFilterString & " and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
+                    Query = Query & " (select sum(altqty) from vchitemref as ip where ip.rectype in(" + CStr(803) + "," + CStr(4) + ") and ip.itemcode=vchitemref.itemcode  " & DateFilterString & " and ip.vchcode=vchitemref.vchcode and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
                     Query = Query & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
 
-                    Query = Query & " (select sum(subqty) from vchitemref as ip where ip.rectype in(" + CStr(803) + "," + CStr(4) + ") and ip.itemcode=vchitemref.itemcode  " & DateFilterString & " and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
+                    Query = Query & " (select sum(subqty) from vchitemref as ip where ip.rectype in(" + CStr(803) + "," + CStr(4) + ") and ip.itemcode=vchitemref.itemcode  " & DateFilterString & " and ip.vchcode=vchitemref.vchcode and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
                     Query = Query & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
 
                 ElseIf ReportFilters.Item(6) = "Main" Then
-                    Query = Query & " (select sum(mainqty) from vchitemref as ip where ip.rectype in(" + CStr(803) + "," + CStr(4) + ") and ip.itemcode=vchitemref.itemcode  " & DateFilterString & " and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                    Query = Query & " (select sum(mainqty) from vchitemref as ip where ip.rectype in(" + CStr(803) + "," + CStr(4) + ") and ip.itemcode=vchitemref.itemcode  " & DateFilterString & " and ip.vchcode=vchitemref.vchcode and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                     Query = Query & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
                 ElseIf ReportFilters.Item(6) = "Alternate" Then
-                    Query = Query & " (select sum(altqty) from vchitemref as ip where ip.rectype in(" + CStr(803) + "," + CStr(4) + ") and ip.itemcode=vchitemref.itemcode  " & DateFilterString & " and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                    Query = Query & " (select sum(altqty) from vchitemref as ip where ip.rectype in(" + CStr(803) + "," + CStr(4) + ") and ip.itemcode=vchitemref.itemcode  " & DateFilterString & " and ip.vchcode=vchitemref.vchcode and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                     Query = Query & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
                 ElseIf ReportFilters.Item(6) = "Sub" Then
-                    Query = Query & " (select sum(subqty) from vchitemref as ip where ip.rectype in(" + CStr(803) + "," + CStr(4) + ") and ip.itemcode=vchitemref.itemcode  " & DateFilterString & " and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                    Query = Query & " (select sum(subqty) from vchitemref as ip where ip.rectype in(" + CStr(803) + "," + CStr(4) + ") and ip.itemcode=vchitemref.itemcode  " & DateFilterString & " and ip.vchcode=vchitemref.vchcode and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                     Query = Query & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
                 End If
-                Query = Query & " (select sum(amount) from vchitemref as ip where ip.rectype in(" + CStr(803) + "," + CStr(4) + ") and ip.itemcode=vchitemref.itemcode  " & DateFilterString & " and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as amt,0 as tlamt"
+                Query = Query & " (select sum(amount) from vchitemref as ip where ip.rectype in(" + CStr(803) + "," + CStr(4) + ") and ip.itemcode=vchitemref.itemcode  " & DateFilterString & " and ip.vchcode=vchitemref.vchcode and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as amt,0 as tlamt"
                 If ReportFilters.Item(5) = "Due" Then
                     Query = Query & "  from vchitemref where  method=1 and rectype in(" + CStr(803) + "," + CStr(4) + ") and vchtype in(" + VoucherType + ")  and duedated>="
 

@@ -136,38 +136,38 @@ Partial Public Class MixReport2
                 columnname = "select dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,vchno,para1,para2,para3,para4,para5,vchtype,(select seriescode from tran1 as t where t.vchcode=vchjobdetails.vchcode) as series,(select name from master1 as m where m.code=vchjobdetails.mastercode1)as Iname,"
                 columnname = columnname & "(select name from master1 as m where m.code=vchjobdetails.mastercode2)as pname,"
                 If ReportFilters(6) = "All" Then
-                    ' The order half reads method=1 rows. The quantity is summed over all order
-                    ' rows for the item and reference in the date window, not just this voucher.
+                    ' The order half reads method=1 rows. The quantity is summed over this
+                    ' voucher's order rows for the item and reference in the date window.
                     ' The zeros for the tl and p columns keep the column list the same as in the
                     ' adjustment half, which UNION ALL needs. The loop also reads both halves by
                     ' the same field names.
-                    columnname = columnname & " (select sum(v3) from vchjobdetails as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 800 & ") and ip.mastercode1=vchjobdetails.mastercode1  " & duedtcond & " and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
+                    columnname = columnname & " (select sum(v3) from vchjobdetails as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 800 & ") and ip.mastercode1=vchjobdetails.mastercode1  " & duedtcond & " and ip.vchcode=vchjobdetails.vchcode and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
                     ' The unit names come from the item record's v1, v4 and v8, read here as the
                     ' main, alternate and sub unit codes, and then turned into names through
                     ' master1.
                     columnname = columnname & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as munit, "
 
-                    columnname = columnname & " (select sum(v8) from vchjobdetails as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 800 & ") and ip.mastercode1=vchjobdetails.mastercode1  " & duedtcond & " and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
+                    columnname = columnname & " (select sum(v8) from vchjobdetails as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 800 & ") and ip.mastercode1=vchjobdetails.mastercode1  " & duedtcond & " and ip.vchcode=vchjobdetails.vchcode and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
                     columnname = columnname & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as aunit, "
 
-                    columnname = columnname & " (select sum(v13) from vchjobdetails as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 800 & ") and ip.mastercode1=vchjobdetails.mastercode1  " & duedtcond & " and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
+                    columnname = columnname & " (select sum(v13) from vchjobdetails as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 800 & ") and ip.mastercode1=vchjobdetails.mastercode1  " & duedtcond & " and ip.vchcode=vchjobdetails.vchcode and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
                     columnname = columnname & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as sunit, "
                 ElseIf ReportFilters(6) = "Main" Then
                     ' In single-unit modes the quantity and unit are aliased as qty1 and unit
                     ' whichever unit is chosen. The loop therefore reads the same fields for
                     ' "Main", "Alternate" and "Sub".
-                    columnname = columnname & " (select sum(v3) from vchjobdetails as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 800 & ") and ip.mastercode1=vchjobdetails.mastercode1  " & duedtcond & " and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                    columnname = columnname & " (select sum(v3) from vchjobdetails as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 800 & ") and ip.mastercode1=vchjobdetails.mastercode1  " & duedtcond & " and ip.vchcode=vchjobdetails.vchcode and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                     columnname = columnname & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as unit, "
                 ElseIf ReportFilters(6) = "Alternate" Then
-                    columnname = columnname & " (select sum(v8) from vchjobdetails as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 800 & ") and ip.mastercode1=vchjobdetails.mastercode1  " & duedtcond & " and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                    columnname = columnname & " (select sum(v8) from vchjobdetails as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 800 & ") and ip.mastercode1=vchjobdetails.mastercode1  " & duedtcond & " and ip.vchcode=vchjobdetails.vchcode and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                     columnname = columnname & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as unit, "
                 ElseIf ReportFilters(6) = "Sub" Then
-                    columnname = columnname & " (select sum(v13) from vchjobdetails as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 800 & ") and ip.mastercode1=vchjobdetails.mastercode1  " & duedtcond & " and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                    columnname = columnname & " (select sum(v13) from vchjobdetails as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 800 & ") and ip.mastercode1=vchjobdetails.mastercode1  " & duedtcond & " and ip.vchcode=vchjobdetails.vchcode and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                     columnname = columnname & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchjobdetails.mastercode1  and m.mastertype=6))as unit, "
                 End If
                 ' The order amount is the sum of v15 over the same rows as the quantities. For
                 ' vchitemref it is the sum of amount.
-                columnname = columnname & " (select sum(v15) from vchjobdetails as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 800 & ") and ip.mastercode1=vchjobdetails.mastercode1  " & duedtcond & " and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as amt,0 as tlamt"
+                columnname = columnname & " (select sum(v15) from vchjobdetails as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 800 & ") and ip.mastercode1=vchjobdetails.mastercode1  " & duedtcond & " and ip.vchcode=vchjobdetails.vchcode and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as amt,0 as tlamt"
                 If ReportFilters(5) = "Due" Then
                     columnname = columnname & "  from vchjobdetails where  method=1 and rectype in(" & 801 & "," & 800 & ") and vchtype in(" & vchfilter & ")  and duedated>=" & ADJustDate(CDate(ReportFilters(3)), 0, False) & "  and duedated<=" & ADJustDate(CDate(ReportFilters(4)), 0, False) & ""
                 Else
@@ -430,25 +430,25 @@ Partial Public Class MixReport2
                 columnname = "select dated,refcode,refno as jobid,duedate as duedated,itemcode as mastercode1,method,partycode as mastercode2,vchcode,vchno,para1,para2,para3,para4,para5,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
                 columnname = columnname & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
                 If ReportFilters(6) = "All" Then
-                    columnname = columnname & " (select sum(mainqty) from vchitemref as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 20 & ") and ip.itemcode=vchitemref.itemcode  " & duedtcond & " and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
+                    columnname = columnname & " (select sum(mainqty) from vchitemref as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 20 & ") and ip.itemcode=vchitemref.itemcode  " & duedtcond & " and ip.vchcode=vchitemref.vchcode and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
                     columnname = columnname & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
 
-                    columnname = columnname & " (select sum(altqty) from vchitemref as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 20 & ") and ip.itemcode=vchitemref.itemcode  " & duedtcond & " and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
+                    columnname = columnname & " (select sum(altqty) from vchitemref as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 20 & ") and ip.itemcode=vchitemref.itemcode  " & duedtcond & " and ip.vchcode=vchitemref.vchcode and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
                     columnname = columnname & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
 
-                    columnname = columnname & " (select sum(subqty) from vchitemref as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 20 & ") and ip.itemcode=vchitemref.itemcode  " & duedtcond & " and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
+                    columnname = columnname & " (select sum(subqty) from vchitemref as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 20 & ") and ip.itemcode=vchitemref.itemcode  " & duedtcond & " and ip.vchcode=vchitemref.vchcode and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
                     columnname = columnname & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
                 ElseIf ReportFilters(6) = "Main" Then
-                    columnname = columnname & " (select sum(mainqty) from vchitemref as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 20 & ") and ip.itemcode=vchitemref.itemcode  " & duedtcond & " and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                    columnname = columnname & " (select sum(mainqty) from vchitemref as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 20 & ") and ip.itemcode=vchitemref.itemcode  " & duedtcond & " and ip.vchcode=vchitemref.vchcode and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                     columnname = columnname & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
                 ElseIf ReportFilters(6) = "Alternate" Then
-                    columnname = columnname & " (select sum(altqty) from vchitemref as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 20 & ") and ip.itemcode=vchitemref.itemcode  " & duedtcond & " and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                    columnname = columnname & " (select sum(altqty) from vchitemref as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 20 & ") and ip.itemcode=vchitemref.itemcode  " & duedtcond & " and ip.vchcode=vchitemref.vchcode and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                     columnname = columnname & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
                 ElseIf ReportFilters(6) = "Sub" Then
-                    columnname = columnname & " (select sum(subqty) from vchitemref as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 20 & ") and ip.itemcode=vchitemref.itemcode  " & duedtcond & " and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                    columnname = columnname & " (select sum(subqty) from vchitemref as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 20 & ") and ip.itemcode=vchitemref.itemcode  " & duedtcond & " and ip.vchcode=vchitemref.vchcode and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                     columnname = columnname & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
                 End If
-                columnname = columnname & " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 20 & ") and ip.itemcode=vchitemref.itemcode  " & duedtcond & " and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as amt,0 as tlamt"
+                columnname = columnname & " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 20 & ") and ip.itemcode=vchitemref.itemcode  " & duedtcond & " and ip.vchcode=vchitemref.vchcode and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as amt,0 as tlamt"
                 If ReportFilters(5) = "Due" Then
                     columnname = columnname & "  from vchitemref where  method=1 and rectype in(" & 801 & "," & 20 & ") and vchtype in(" & vchfilter & ")  and duedated>=" & ADJustDate(CDate(ReportFilters(3)), 0, False) & "  and duedated<=" & ADJustDate(CDate(ReportFilters(4)), 0, False) & ""
                 Else
