@@ -620,11 +620,10 @@ Partial Public Class MixReport2
                             maqty1 = (mmqty2 + mrsTemp!aqty1)
                             mmqty2 = maqty1
                         End If
-                        ' Unlike the main balance, mmqty2 itself is replaced by its absolute
-                        ' value. The next row's sum then starts from the positive figure.
+                        ' As with the main balance, only the display is made positive. mmqty2
+                        ' keeps its sign for the next row.
                         If mmqty2 < 0 Then
-                            mmqty2 = mmqty2 * -1
-                            Rowdata(mArrPos) = UprRound(mmqty2, 2)
+                            Rowdata(mArrPos) = UprRound(mmqty2 * -1, 2)
                             mArrPos = mArrPos + 1
                         Else
                             Rowdata(mArrPos) = UprRound(mmqty2, 2)
@@ -666,11 +665,9 @@ Partial Public Class MixReport2
                             mpsqty1 = (msbal + mrsTemp!sqty1)
                             msbal = mpsqty1
                         End If
-                        ' msbal is made positive in place, so the next row adds to the absolute
-                        ' value, as with mmqty2.
+                        ' Only the shown msbal is made positive, as with mmqty2.
                         If msbal < 0 Then
-                            msbal = msbal * -1
-                            Rowdata(mArrPos) = UprRound(msbal, 2)
+                            Rowdata(mArrPos) = UprRound(msbal * -1, 2)
                             mArrPos = mArrPos + 1
                         Else
                             Rowdata(mArrPos) = UprRound(msbal, 2)
@@ -720,11 +717,10 @@ Partial Public Class MixReport2
                             mpaqty1 = (mballance + mrsTemp!qty1)
                             mballance = mpaqty1
                         End If
-                        ' mballance is made positive in place. The next row adds to the absolute
-                        ' value, and the amount below uses that positive figure.
+                        ' Only the shown mballance is made positive. It keeps its sign for the
+                        ' next row and the amount below.
                         If mballance < 0 Then
-                            mballance = mballance * -1
-                            Rowdata(mArrPos) = UprRound(mballance, 2)
+                            Rowdata(mArrPos) = UprRound(mballance * -1, 2)
                             mArrPos = mArrPos + 1
                         Else
                             Rowdata(mArrPos) = UprRound(mballance, 2)
@@ -733,8 +729,8 @@ Partial Public Class MixReport2
                         If ReportFilters.Item(7) = "Y" Then
                             Rowdata(mArrPos) = UprRound(mdebit / mrsTemp!tlqty1, 2)
                             mArrPos = mArrPos + 1
-                            ' The amount is the average rate times the pending balance. mballance
-                            ' is already positive here, so the amount is never negative.
+                            ' The amount is the average rate times the signed pending balance
+                            ' mballance.
                             Rowdata(mArrPos) = UprRound(mdebit / mrsTemp!tlqty1 * mballance, 2)
                             If Len(Trim(Throw_Total_Footer(mArrPos))) = 0 Then Throw_Total_Footer(mArrPos) = 0
                             Throw_Total_Footer(mArrPos) = UprRound(CDbl(Throw_Total_Footer(mArrPos)) + CDbl(mdebit / mrsTemp!tlqty1 * mballance), 2)

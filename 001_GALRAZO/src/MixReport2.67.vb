@@ -775,11 +775,10 @@ Partial Public Class MixReport2
                             D16 = D10 + Rsmf.Fields("sqty1").Value
                             D10 = D16
                         End If
-                        ' Taking the absolute value here also replaces the carried balance, so the
-                        ' next row adds to the positive figure.
+                        ' Only the shown balance is made positive; D10 keeps its sign for the next
+                        ' row.
                         If D10 < 0 Then
-                            D10 = D10 * -1
-                            a(ColCount) = Numerals(D10, 2)
+                            a(ColCount) = Numerals(D10 * -1, 2)
                             ColCount = ColCount + 1
                         Else
                             a(ColCount) = Numerals(D10, 2)
@@ -835,11 +834,10 @@ Partial Public Class MixReport2
                             D3 = D1 + Rsmf.Fields("qty1").Value
                             D1 = D3
                         End If
-                        ' Taking the absolute value here also replaces the carried balance D1, so
-                        ' the next row adds to the positive figure.
+                        ' Only the shown balance is made positive; D1 keeps its sign for the next
+                        ' row.
                         If D1 < 0 Then
-                            D1 = D1 * -1
-                            a(ColCount) = Numerals(D1, 2)
+                            a(ColCount) = Numerals(D1 * -1, 2)
                             ColCount = ColCount + 1
                         Else
                             a(ColCount) = Numerals(D1, 2)
@@ -849,7 +847,7 @@ Partial Public Class MixReport2
                         If ReportFilters.Item(7) = "Y" Then
                             a(ColCount) = Numerals(CDbl(D5 / Rsmf.Fields("tlqty1").Value), 2)
                             ColCount = ColCount + 1
-                            ' Amount is the rate times the balance D1 after its absolute value.
+                            ' Amount is the rate times the signed balance D1.
                             ' Example: a rate of 50.00 with 70 pending gives 3500.00.
                             a(ColCount) = Numerals(CDbl((D5 / Rsmf.Fields("tlqty1").Value) * D1), 2)
                             If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0

@@ -1004,8 +1004,7 @@ Partial Public Class MixReport2
                             fbalqty2 = tmpbal2
                         End If
                         If fbalqty2 < 0 Then
-                            fbalqty2 = fbalqty2 * -1
-                            RowData(i) = GetNumeral((fbalqty2 * -1), 2)
+                            RowData(i) = GetNumeral(fbalqty2 * -1, 2)
                             i = i + 1
                         Else
                             RowData(i) = GetNumeral(fbalqty2, 2)
@@ -1046,8 +1045,7 @@ Partial Public Class MixReport2
                             fbalqty3 = tmpbal3
                         End If
                         If fbalqty3 < 0 Then
-                            fbalqty3 = fbalqty3 * -1
-                            RowData(i) = GetNumeral(fbalqty3, 2)
+                            RowData(i) = GetNumeral(fbalqty3 * -1, 2)
                             i = i + 1
                         Else
                             RowData(i) = GetNumeral(fbalqty3, 2)
@@ -1099,8 +1097,7 @@ Partial Public Class MixReport2
                             fbalqty1 = tmpbal1
                         End If
                         If fbalqty1 < 0 Then
-                            fbalqty1 = fbalqty1 * -1
-                            RowData(i) = GetNumeral(fbalqty1, 2)
+                            RowData(i) = GetNumeral(fbalqty1 * -1, 2)
                             i = i + 1
                         Else
                             RowData(i) = GetNumeral(fbalqty1, 2)

@@ -1076,13 +1076,10 @@ Partial Public Class MixReport2
                                 tmpSqty = tsqty2 + rsPartyBook.Fields("sqty1").Value
                                 tsqty2 = tmpSqty
                             End If
-                            ' A negative sub-unit balance is stored back as its absolute value
-                            ' before it is displayed. The next adjustment row therefore continues
-                            ' from the positive figure, unlike the main-unit balance, which keeps
-                            ' its sign.
+                            ' Only the shown sub-unit balance is made positive. tsqty2 keeps its
+                            ' sign for the next adjustment row, as the main-unit balance does.
                             If tsqty2 < 0 Then
-                                tsqty2 = tsqty2 * -1
-                                Rowdata(j) = FormatValue((tsqty2), 2)
+                                Rowdata(j) = FormatValue(tsqty2 * -1, 2)
                                 j = j + 1
                             Else
                                 Rowdata(j) = FormatValue((tsqty2), 2)
@@ -1139,12 +1136,10 @@ Partial Public Class MixReport2
                                 tmpqty = tqty2 + rsPartyBook.Fields("qty1").Value
                                 tqty2 = tmpqty
                             End If
-                            ' A negative balance is stored back as its absolute value, so later
-                            ' rows and the amount at the end of this branch use the positive
-                            ' figure.
+                            ' Only the shown balance is made positive. tqty2 keeps its sign for
+                            ' later rows and the amount at the end of this branch.
                             If tqty2 < 0 Then
-                                tqty2 = tqty2 * -1
-                                Rowdata(j) = FormatValue((tqty2), 2)
+                                Rowdata(j) = FormatValue(tqty2 * -1, 2)
                                 j = j + 1
                             Else
                                 Rowdata(j) = FormatValue((tqty2), 2)
