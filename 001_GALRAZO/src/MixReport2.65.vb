@@ -1012,7 +1012,7 @@ Partial Public Class MixReport2
                             ' This is the average price over all order rows, taken from abs(tlamt)
                             ' and the raw tlmqty1 field, not from the null-checked TotalAmount
                             ' copy. Example: tlamt -2000 and tlmqty1 100 give 20.00.
-                            Itemvat(Colcnt) = CurrenyFormat(TotalAmount3 / rs1.Fields("tlmqty1").Value, 2)
+                            If Not IsDBNull(rs1.Fields("tlmqty1").Value) Then Itemvat(Colcnt) = CurrenyFormat(TotalAmount3 / rs1.Fields("tlmqty1").Value, 2)
                             Colcnt = Colcnt + 1
                         End If
 
@@ -1065,7 +1065,7 @@ Partial Public Class MixReport2
                             Colcnt = Colcnt + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            Itemvat(Colcnt) = CurrenyFormat(TotalAmount3 / rs1.Fields("tlaqty1").Value, 2)
+                            If Not IsDBNull(rs1.Fields("tlaqty1").Value) Then Itemvat(Colcnt) = CurrenyFormat(TotalAmount3 / rs1.Fields("tlaqty1").Value, 2)
                             Colcnt = Colcnt + 1
                         End If
                         If Not IsDBNull(rs1.Fields("sunit").Value) Then
@@ -1121,18 +1121,18 @@ Partial Public Class MixReport2
                             Colcnt = Colcnt + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            Itemvat(Colcnt) = CurrenyFormat(TotalAmount3 / rs1.Fields("tlsqty1").Value, 2)
+                            If Not IsDBNull(rs1.Fields("tlsqty1").Value) Then Itemvat(Colcnt) = CurrenyFormat(TotalAmount3 / rs1.Fields("tlsqty1").Value, 2)
                             Colcnt = Colcnt + 1
                         End If
                         ' This is the pending value at the average order price: abs(tlamt) /
                         ' tlmqty1 * MainTotal. With tlamt 2000, tlmqty1 100 and a running
                         ' MainTotal of 70, the cell shows 1400.00. The same figure is added to the
                         ' footer at this column index.
-                        Itemvat(Colcnt) = CurrenyFormat(TotalAmount3 / rs1.Fields("tlmqty1").Value * MainTotal, 2)
+                        If Not IsDBNull(rs1.Fields("tlmqty1").Value) Then Itemvat(Colcnt) = CurrenyFormat(TotalAmount3 / rs1.Fields("tlmqty1").Value * MainTotal, 2)
                         If Len(Trim(Throw_Total_Footer(Colcnt))) = 0 Then
                             Throw_Total_Footer(Colcnt) = 0
                         End If
-                        Throw_Total_Footer(Colcnt) = CurrenyFormat(CDbl(Throw_Total_Footer(Colcnt)) + (TotalAmount3 / rs1.Fields("tlmqty1").Value * MainTotal), 2)
+                        If Not IsDBNull(rs1.Fields("tlmqty1").Value) Then Throw_Total_Footer(Colcnt) = CurrenyFormat(CDbl(Throw_Total_Footer(Colcnt)) + (TotalAmount3 / rs1.Fields("tlmqty1").Value * MainTotal), 2)
                         Colcnt = Colcnt + 1
                     Else
                         If Not IsDBNull(rs1.Fields("unit").Value) Then
@@ -1187,13 +1187,13 @@ Partial Public Class MixReport2
                             ' Price is abs(tlamt) over tlqty1, and the pending amount is that
                             ' price times AlterFinTotal8. With tlamt 900, tlqty1 30 and a pending
                             ' quantity of 10, this gives 30.00 and 300.00.
-                            Itemvat(Colcnt) = CurrenyFormat(TotalAmount3 / rs1.Fields("tlqty1").Value, 2)
+                            If Not IsDBNull(rs1.Fields("tlqty1").Value) Then Itemvat(Colcnt) = CurrenyFormat(TotalAmount3 / rs1.Fields("tlqty1").Value, 2)
                             Colcnt = Colcnt + 1
-                            Itemvat(Colcnt) = CurrenyFormat(TotalAmount3 / rs1.Fields("tlqty1").Value * AlterFinTotal8, 2)
+                            If Not IsDBNull(rs1.Fields("tlqty1").Value) Then Itemvat(Colcnt) = CurrenyFormat(TotalAmount3 / rs1.Fields("tlqty1").Value * AlterFinTotal8, 2)
                             If Len(Trim(Throw_Total_Footer(Colcnt))) = 0 Then
                                 Throw_Total_Footer(Colcnt) = 0
                             End If
-                            Throw_Total_Footer(Colcnt) = CurrenyFormat(CDbl(Throw_Total_Footer(Colcnt)) + (TotalAmount3 / rs1.Fields("tlqty1").Value * AlterFinTotal8), 2)
+                            If Not IsDBNull(rs1.Fields("tlqty1").Value) Then Throw_Total_Footer(Colcnt) = CurrenyFormat(CDbl(Throw_Total_Footer(Colcnt)) + (TotalAmount3 / rs1.Fields("tlqty1").Value * AlterFinTotal8), 2)
                             Colcnt = Colcnt + 1
                         End If
                     End If

@@ -373,7 +373,7 @@ Partial Public Class MixReport2
 
                     ' A missing amount counts as 0. Otherwise only the magnitude is kept, so price
                     ' and amount columns are never negative.
-                    If IsDBNull(mrsTemp!amt) Then
+                    If IsDBNull(mrsTemp!amt.Value) Then
                         mmbal = 0
                     Else
                         If mrsTemp!amt < 0 Then
@@ -406,7 +406,7 @@ Partial Public Class MixReport2
                     mArrPos = mArrPos + 1
 
                     If ReportFilters.Item(6) = "All" Then
-                        If Not IsDBNull(mrsTemp!munit) Then
+                        If Not IsDBNull(mrsTemp!munit.Value) Then
                             Rowdata(mArrPos) = mrsTemp!munit
                         End If
                         mArrPos = mArrPos + 1
@@ -428,7 +428,7 @@ Partial Public Class MixReport2
                             Rowdata(mArrPos) = UprRound(mmbal / mrsTemp!mqty1, 2)
                             mArrPos = mArrPos + 1
                         End If
-                        If Not IsDBNull(mrsTemp!aunit) Then
+                        If Not IsDBNull(mrsTemp!aunit.Value) Then
                             Rowdata(mArrPos) = mrsTemp!aunit
                         End If
                         mArrPos = mArrPos + 1
@@ -445,7 +445,7 @@ Partial Public Class MixReport2
                             Rowdata(mArrPos) = UprRound(mmbal / mrsTemp!aqty1, 2)
                             mArrPos = mArrPos + 1
                         End If
-                        If Not IsDBNull(mrsTemp!sunit) Then
+                        If Not IsDBNull(mrsTemp!sunit.Value) Then
                             Rowdata(mArrPos) = mrsTemp!sunit
                         End If
                         mArrPos = mArrPos + 1
@@ -468,7 +468,7 @@ Partial Public Class MixReport2
 
                         End If
                     Else
-                        If Not IsDBNull(mrsTemp!unit) Then
+                        If Not IsDBNull(mrsTemp!unit.Value) Then
                             Rowdata(mArrPos) = mrsTemp!unit
                         End If
                         mArrPos = mArrPos + 1
@@ -501,7 +501,7 @@ Partial Public Class MixReport2
                     ' mdebit is the item-wide ordered amount (tlamt), not this voucher's amount.
                     ' Prices on adjustment rows are therefore an average rate over all orders in
                     ' the window.
-                    If IsDBNull(mrsTemp!tlamt) Then
+                    If IsDBNull(mrsTemp!tlamt.Value) Then
                         mdebit = 0
                     Else
                         If mrsTemp!tlamt < 0 Then
@@ -533,7 +533,7 @@ Partial Public Class MixReport2
                     mArrPos = mArrPos + 1
 
                     If ReportFilters.Item(6) = "All" Then
-                        If Not IsDBNull(mrsTemp!munit) Then
+                        If Not IsDBNull(mrsTemp!munit.Value) Then
                             Rowdata(mArrPos) = mrsTemp!munit
                         End If
                         mArrPos = mArrPos + 1
@@ -552,7 +552,7 @@ Partial Public Class MixReport2
                             Throw_Total_Footer(mArrPos) = UprRound(CDbl(Throw_Total_Footer(mArrPos)) + CDbl(mrsTemp!mqty1), 2)
                             mArrPos = mArrPos + 1
                         End If
-                        If IsDBNull(mrsTemp!tlmqty1) Then
+                        If IsDBNull(mrsTemp!tlmqty1.Value) Then
                             maqty2 = 0
                         Else
                             maqty2 = mrsTemp!tlmqty1
@@ -585,10 +585,10 @@ Partial Public Class MixReport2
                         If ReportFilters.Item(7) = "Y" Then
                             ' Example: a total ordered amount of 5000 over a total ordered
                             ' quantity of 100 gives a price of 50.
-                            Rowdata(mArrPos) = UprRound(mdebit / mrsTemp!tlmqty1, 2)
+                            If Not IsDBNull(mrsTemp!tlmqty1.Value) Then Rowdata(mArrPos) = UprRound(mdebit / mrsTemp!tlmqty1, 2)
                             mArrPos = mArrPos + 1
                         End If
-                        If Not IsDBNull(mrsTemp!aunit) Then
+                        If Not IsDBNull(mrsTemp!aunit.Value) Then
                             Rowdata(mArrPos) = mrsTemp!aunit
                         End If
                         mArrPos = mArrPos + 1
@@ -605,7 +605,7 @@ Partial Public Class MixReport2
                             Throw_Total_Footer(mArrPos) = UprRound(CDbl(Throw_Total_Footer(mArrPos)) + CDbl(mrsTemp!aqty1), 2)
                             mArrPos = mArrPos + 1
                         End If
-                        If IsDBNull(mrsTemp!tlaqty1) Then
+                        If IsDBNull(mrsTemp!tlaqty1.Value) Then
                             mpmqty2 = 0
                         Else
                             mpmqty2 = mrsTemp!tlaqty1
@@ -630,10 +630,10 @@ Partial Public Class MixReport2
                             mArrPos = mArrPos + 1
                         End If
                         If ReportFilters.Item(7) = "Y" Then
-                            Rowdata(mArrPos) = UprRound(mdebit / mrsTemp!tlaqty1, 2)
+                            If Not IsDBNull(mrsTemp!tlaqty1.Value) Then Rowdata(mArrPos) = UprRound(mdebit / mrsTemp!tlaqty1, 2)
                             mArrPos = mArrPos + 1
                         End If
-                        If Not IsDBNull(mrsTemp!sunit) Then
+                        If Not IsDBNull(mrsTemp!sunit.Value) Then
                             Rowdata(mArrPos) = mrsTemp!sunit
                         End If
                         mArrPos = mArrPos + 1
@@ -650,7 +650,7 @@ Partial Public Class MixReport2
                             Throw_Total_Footer(mArrPos) = UprRound(CDbl(Throw_Total_Footer(mArrPos)) + CDbl(mrsTemp!sqty1), 2)
                             mArrPos = mArrPos + 1
                         End If
-                        If IsDBNull(mrsTemp!tlsqty1) Then
+                        If IsDBNull(mrsTemp!tlsqty1.Value) Then
                             mpsqty2 = 0
                         Else
                             mpsqty2 = mrsTemp!tlsqty1
@@ -674,18 +674,18 @@ Partial Public Class MixReport2
                             mArrPos = mArrPos + 1
                         End If
                         If ReportFilters.Item(7) = "Y" Then
-                            Rowdata(mArrPos) = UprRound(mdebit / mrsTemp!tlsqty1, 2)
+                            If Not IsDBNull(mrsTemp!tlsqty1.Value) Then Rowdata(mArrPos) = UprRound(mdebit / mrsTemp!tlsqty1, 2)
                             mArrPos = mArrPos + 1
                         End If
                         ' The pending amount is always priced in the main unit: average rate times
                         ' the signed main balance mabal. Example: 5000 / 100 × 70 = 3500. The
                         ' footer adds the same unrounded product.
-                        Rowdata(mArrPos) = UprRound(mdebit / mrsTemp!tlmqty1 * mabal, 2)
+                        If Not IsDBNull(mrsTemp!tlmqty1.Value) Then Rowdata(mArrPos) = UprRound(mdebit / mrsTemp!tlmqty1 * mabal, 2)
                         If Len(Trim(Throw_Total_Footer(mArrPos))) = 0 Then Throw_Total_Footer(mArrPos) = 0
-                        Throw_Total_Footer(mArrPos) = UprRound(CDbl(Throw_Total_Footer(mArrPos)) + CDbl(mdebit / mrsTemp!tlmqty1 * mabal), 2)
+                        If Not IsDBNull(mrsTemp!tlmqty1.Value) Then Throw_Total_Footer(mArrPos) = UprRound(CDbl(Throw_Total_Footer(mArrPos)) + CDbl(mdebit / mrsTemp!tlmqty1 * mabal), 2)
                         mArrPos = mArrPos + 1
                     Else
-                        If Not IsDBNull(mrsTemp!unit) Then
+                        If Not IsDBNull(mrsTemp!unit.Value) Then
                             Rowdata(mArrPos) = mrsTemp!unit
                         End If
                         mArrPos = mArrPos + 1
@@ -702,7 +702,7 @@ Partial Public Class MixReport2
                             Throw_Total_Footer(mArrPos) = UprRound(CDbl(Throw_Total_Footer(mArrPos)) + CDbl(mrsTemp!qty1), 2)
                             mArrPos = mArrPos + 1
                         End If
-                        If IsDBNull(mrsTemp!tlqty1) Then
+                        If IsDBNull(mrsTemp!tlqty1.Value) Then
                             mmqty1 = 0
                         Else
                             mmqty1 = mrsTemp!tlqty1
@@ -727,13 +727,13 @@ Partial Public Class MixReport2
                             mArrPos = mArrPos + 1
                         End If
                         If ReportFilters.Item(7) = "Y" Then
-                            Rowdata(mArrPos) = UprRound(mdebit / mrsTemp!tlqty1, 2)
+                            If Not IsDBNull(mrsTemp!tlqty1.Value) Then Rowdata(mArrPos) = UprRound(mdebit / mrsTemp!tlqty1, 2)
                             mArrPos = mArrPos + 1
                             ' The amount is the average rate times the signed pending balance
                             ' mballance.
-                            Rowdata(mArrPos) = UprRound(mdebit / mrsTemp!tlqty1 * mballance, 2)
+                            If Not IsDBNull(mrsTemp!tlqty1.Value) Then Rowdata(mArrPos) = UprRound(mdebit / mrsTemp!tlqty1 * mballance, 2)
                             If Len(Trim(Throw_Total_Footer(mArrPos))) = 0 Then Throw_Total_Footer(mArrPos) = 0
-                            Throw_Total_Footer(mArrPos) = UprRound(CDbl(Throw_Total_Footer(mArrPos)) + CDbl(mdebit / mrsTemp!tlqty1 * mballance), 2)
+                            If Not IsDBNull(mrsTemp!tlqty1.Value) Then Throw_Total_Footer(mArrPos) = UprRound(CDbl(Throw_Total_Footer(mArrPos)) + CDbl(mdebit / mrsTemp!tlqty1 * mballance), 2)
                             mArrPos = mArrPos + 1
                         End If
 

@@ -685,7 +685,7 @@ Partial Public Class MixReport2
                         If ReportFilters.Item(7) = "Y" Then
                             ' The rate is the period's total order amount over the total ordered
                             ' quantity in this unit, not this voucher's own figures.
-                            a(ColCount) = Numerals(CDbl(D5 / Rsmf.Fields("tlmqty1").Value), 2)
+                            If Not IsDBNull(Rsmf.Fields("tlmqty1").Value) Then a(ColCount) = Numerals(CDbl(D5 / Rsmf.Fields("tlmqty1").Value), 2)
                             ColCount = ColCount + 1
                         End If
 
@@ -734,7 +734,7 @@ Partial Public Class MixReport2
                         End If
 
                         If ReportFilters.Item(7) = "Y" Then
-                            a(ColCount) = Numerals(CDbl(D5 / Rsmf.Fields("tlaqty1").Value), 2)
+                            If Not IsDBNull(Rsmf.Fields("tlaqty1").Value) Then a(ColCount) = Numerals(CDbl(D5 / Rsmf.Fields("tlaqty1").Value), 2)
                             ColCount = ColCount + 1
                         End If
 
@@ -787,15 +787,15 @@ Partial Public Class MixReport2
 
                         If ReportFilters.Item(7) = "Y" Then
 
-                            a(ColCount) = Numerals(CDbl(D5 / Rsmf.Fields("tlsqty1").Value), 2)
+                            If Not IsDBNull(Rsmf.Fields("tlsqty1").Value) Then a(ColCount) = Numerals(CDbl(D5 / Rsmf.Fields("tlsqty1").Value), 2)
                             ColCount = ColCount + 1
                         End If
                         ' Amount is the main-unit rate times the main-unit pending balance D6,
                         ' even in this sub-unit position. Example: 5000 over 100 ordered is 50.00,
                         ' and with 70 pending the cell shows 3500.00.
-                        a(ColCount) = Numerals(CDbl((D5 / Rsmf.Fields("tlmqty1").Value) * D6), 2)
+                        If Not IsDBNull(Rsmf.Fields("tlmqty1").Value) Then a(ColCount) = Numerals(CDbl((D5 / Rsmf.Fields("tlmqty1").Value) * D6), 2)
                         If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                        Throw_Total_Footer(ColCount) = Numerals((CDbl(Throw_Total_Footer(ColCount)) + CDbl((D5 / Rsmf.Fields("tlmqty1").Value) * CDbl(D6))), 2)
+                        If Not IsDBNull(Rsmf.Fields("tlmqty1").Value) Then Throw_Total_Footer(ColCount) = Numerals((CDbl(Throw_Total_Footer(ColCount)) + CDbl((D5 / Rsmf.Fields("tlmqty1").Value) * CDbl(D6))), 2)
 
                         ColCount = ColCount + 1
                     Else
@@ -845,13 +845,13 @@ Partial Public Class MixReport2
                         End If
 
                         If ReportFilters.Item(7) = "Y" Then
-                            a(ColCount) = Numerals(CDbl(D5 / Rsmf.Fields("tlqty1").Value), 2)
+                            If Not IsDBNull(Rsmf.Fields("tlqty1").Value) Then a(ColCount) = Numerals(CDbl(D5 / Rsmf.Fields("tlqty1").Value), 2)
                             ColCount = ColCount + 1
                             ' Amount is the rate times the signed balance D1.
                             ' Example: a rate of 50.00 with 70 pending gives 3500.00.
-                            a(ColCount) = Numerals(CDbl((D5 / Rsmf.Fields("tlqty1").Value) * D1), 2)
+                            If Not IsDBNull(Rsmf.Fields("tlqty1").Value) Then a(ColCount) = Numerals(CDbl((D5 / Rsmf.Fields("tlqty1").Value) * D1), 2)
                             If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                            Throw_Total_Footer(ColCount) = Numerals((CDbl(Throw_Total_Footer(ColCount)) + CDbl((D5 / Rsmf.Fields("tlqty1").Value) * CDbl(D1))), 2)
+                            If Not IsDBNull(Rsmf.Fields("tlqty1").Value) Then Throw_Total_Footer(ColCount) = Numerals((CDbl(Throw_Total_Footer(ColCount)) + CDbl((D5 / Rsmf.Fields("tlqty1").Value) * CDbl(D1))), 2)
 
                             ColCount = ColCount + 1
                         End If

@@ -751,7 +751,7 @@ Partial Public Class MixReport2
                 If Runsql!method = 1 Then
                     ' primAmt is the absolute summed amount, so the price and amount columns never
                     ' show a negative figure. A null amount becomes 0.
-                    If IsDBNull(Runsql!amt) Then
+                    If IsDBNull(Runsql!amt.Value) Then
                         primAmt = 0
                     Else
                         If Runsql!amt < 0 Then
@@ -783,7 +783,7 @@ Partial Public Class MixReport2
                     RowData(i) = Runsql!pname
                     i = i + 1
                     If ReportFilters(6) = "All" Then
-                        If Not IsDBNull(Runsql!munit) Then
+                        If Not IsDBNull(Runsql!munit.Value) Then
                             RowData(i) = Runsql!munit
                         End If
                         i = i + 1
@@ -810,7 +810,7 @@ Partial Public Class MixReport2
                             RowData(i) = GetNumeral(primAmt / Runsql!mqty1, 2)
                             i = i + 1
                         End If
-                        If Not IsDBNull(Runsql!aunit) Then
+                        If Not IsDBNull(Runsql!aunit.Value) Then
                             RowData(i) = Runsql!aunit
                         End If
                         i = i + 1
@@ -827,7 +827,7 @@ Partial Public Class MixReport2
                             RowData(i) = GetNumeral(primAmt / Runsql!aqty1, 2)
                             i = i + 1
                         End If
-                        If Not IsDBNull(Runsql!sunit) Then
+                        If Not IsDBNull(Runsql!sunit.Value) Then
                             RowData(i) = Runsql!sunit
                         End If
                         i = i + 1
@@ -850,7 +850,7 @@ Partial Public Class MixReport2
                             i = i + 1
                         End If
                     Else
-                        If Not IsDBNull(Runsql!unit) Then
+                        If Not IsDBNull(Runsql!unit.Value) Then
                             RowData(i) = Runsql!unit
                         End If
                         i = i + 1
@@ -882,7 +882,7 @@ Partial Public Class MixReport2
                 Else
                     ' tlqty3 holds the absolute total order amount, not a quantity. A null becomes
                     ' 0, which makes the rate and amount columns 0 for this row.
-                    If IsDBNull(Runsql!tlamt) Then
+                    If IsDBNull(Runsql!tlamt.Value) Then
                         tlqty3 = 0
                     Else
                         If Runsql!tlamt < 0 Then
@@ -912,7 +912,7 @@ Partial Public Class MixReport2
                     RowData(i) = Runsql!pname
                     i = i + 1
                     If ReportFilters(6) = "All" Then
-                        If Not IsDBNull(Runsql!munit) Then
+                        If Not IsDBNull(Runsql!munit.Value) Then
                             RowData(i) = Runsql!munit
                         End If
                         i = i + 1
@@ -935,7 +935,7 @@ Partial Public Class MixReport2
 
                         ' A null ordered total gives a balance that starts at 0. The first
                         ' adjustment then shows only its own quantity.
-                        If IsDBNull(Runsql!tlmqty1) Then
+                        If IsDBNull(Runsql!tlmqty1.Value) Then
                             balqty1 = 0
                         Else
                             balqty1 = (Runsql!tlmqty1)
@@ -970,10 +970,10 @@ Partial Public Class MixReport2
                             ' The rate is the total order amount divided by the total ordered
                             ' quantity, not this voucher's own amount. For example, 500 over 20
                             ' gives 25.00, which is the same on every adjustment row.
-                            RowData(i) = GetNumeral(tlqty3 / Runsql!tlmqty1, 2)
+                            If Not IsDBNull(Runsql!tlmqty1.Value) Then RowData(i) = GetNumeral(tlqty3 / Runsql!tlmqty1, 2)
                             i = i + 1
                         End If
-                        If Not IsDBNull(Runsql!aunit) Then
+                        If Not IsDBNull(Runsql!aunit.Value) Then
                             RowData(i) = Runsql!aunit
                         End If
                         i = i + 1
@@ -990,7 +990,7 @@ Partial Public Class MixReport2
                             Throw_Total_Footer(i) = GetNumeral(CDbl(Throw_Total_Footer(i)) + CDbl(Runsql!aqty1), 2)
                             i = i + 1
                         End If
-                        If IsDBNull(Runsql!tlaqty1) Then
+                        If IsDBNull(Runsql!tlaqty1.Value) Then
                             balqty2 = 0
                         Else
                             balqty2 = (Runsql!tlaqty1)
@@ -1011,10 +1011,10 @@ Partial Public Class MixReport2
                             i = i + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            RowData(i) = GetNumeral(tlqty3 / Runsql!tlaqty1, 2)
+                            If Not IsDBNull(Runsql!tlaqty1.Value) Then RowData(i) = GetNumeral(tlqty3 / Runsql!tlaqty1, 2)
                             i = i + 1
                         End If
-                        If Not IsDBNull(Runsql!sunit) Then
+                        If Not IsDBNull(Runsql!sunit.Value) Then
                             RowData(i) = Runsql!sunit
                         End If
                         i = i + 1
@@ -1031,7 +1031,7 @@ Partial Public Class MixReport2
                             Throw_Total_Footer(i) = GetNumeral(CDbl(Throw_Total_Footer(i)) + CDbl(Runsql!sqty1), 2)
                             i = i + 1
                         End If
-                        If IsDBNull(Runsql!tlsqty1) Then
+                        If IsDBNull(Runsql!tlsqty1.Value) Then
                             balqty3 = 0
                         Else
                             balqty3 = (Runsql!tlsqty1)
@@ -1052,19 +1052,19 @@ Partial Public Class MixReport2
                             i = i + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            RowData(i) = GetNumeral(tlqty3 / Runsql!tlsqty1, 2)
+                            If Not IsDBNull(Runsql!tlsqty1.Value) Then RowData(i) = GetNumeral(tlqty3 / Runsql!tlsqty1, 2)
                             i = i + 1
                         End If
                         ' In "All" mode the amount always comes from main units: the order rate
                         ' times the signed main pending balance. For example, an order total of
                         ' 500 over 20 main units is a rate of 25.00, and a balance of 12 gives
                         ' 300.00. The footer for this column adds the same product.
-                        RowData(i) = GetNumeral(((tlqty3 / Runsql!tlmqty1) * fbalqty1), 2)
+                        If Not IsDBNull(Runsql!tlmqty1.Value) Then RowData(i) = GetNumeral(((tlqty3 / Runsql!tlmqty1) * fbalqty1), 2)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        Throw_Total_Footer(i) = GetNumeral(CDbl(Throw_Total_Footer(i)) + CDbl((tlqty3 / Runsql!tlmqty1) * fbalqty1), 2)
+                        If Not IsDBNull(Runsql!tlmqty1.Value) Then Throw_Total_Footer(i) = GetNumeral(CDbl(Throw_Total_Footer(i)) + CDbl((tlqty3 / Runsql!tlmqty1) * fbalqty1), 2)
                         i = i + 1
                     Else
-                        If Not IsDBNull(Runsql!unit) Then
+                        If Not IsDBNull(Runsql!unit.Value) Then
                             RowData(i) = Runsql!unit
                         End If
                         i = i + 1
@@ -1083,7 +1083,7 @@ Partial Public Class MixReport2
                         End If
                         ' Single-unit balances follow the same seeding rule as the main balance in
                         ' "All" mode.
-                        If IsDBNull(Runsql!tlqty1) Then
+                        If IsDBNull(Runsql!tlqty1.Value) Then
                             balqty1 = 0
                         Else
                             balqty1 = (Runsql!tlqty1)
@@ -1104,15 +1104,15 @@ Partial Public Class MixReport2
                             i = i + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            RowData(i) = GetNumeral(tlqty3 / Runsql!tlqty1, 2)
+                            If Not IsDBNull(Runsql!tlqty1.Value) Then RowData(i) = GetNumeral(tlqty3 / Runsql!tlqty1, 2)
                             i = i + 1
 
                             ' In single-unit mode the pending amount uses that unit's balance and
                             ' total. For example, a total amount of 500 over 20 units is a rate of
                             ' 25.00, and a balance of 8 gives 200.00.
-                            RowData(i) = GetNumeral(((tlqty3 / Runsql!tlqty1) * fbalqty1), 2)
+                            If Not IsDBNull(Runsql!tlqty1.Value) Then RowData(i) = GetNumeral(((tlqty3 / Runsql!tlqty1) * fbalqty1), 2)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                            Throw_Total_Footer(i) = GetNumeral(CDbl(Throw_Total_Footer(i)) + CDbl((tlqty3 / Runsql!tlqty1) * fbalqty1), 2)
+                            If Not IsDBNull(Runsql!tlqty1.Value) Then Throw_Total_Footer(i) = GetNumeral(CDbl(Throw_Total_Footer(i)) + CDbl((tlqty3 / Runsql!tlqty1) * fbalqty1), 2)
                             i = i + 1
                         End If
 
