@@ -1123,17 +1123,17 @@ Partial Public Class MixReport2
                         If ReportFilters(7) = "Y" Then
                             If Not IsDBNull(rs1.Fields("tlsqty1").Value) Then Itemvat(Colcnt) = CurrenyFormat(TotalAmount3 / rs1.Fields("tlsqty1").Value, 2)
                             Colcnt = Colcnt + 1
+                            ' This is the pending value at the average order price: abs(tlamt) /
+                            ' tlmqty1 * MainTotal. With tlamt 2000, tlmqty1 100 and a running
+                            ' MainTotal of 70, the cell shows 1400.00. The same figure is added to the
+                            ' footer at this column index.
+                            If Not IsDBNull(rs1.Fields("tlmqty1").Value) Then Itemvat(Colcnt) = CurrenyFormat(TotalAmount3 / rs1.Fields("tlmqty1").Value * MainTotal, 2)
+                            If Len(Trim(Throw_Total_Footer(Colcnt))) = 0 Then
+                                Throw_Total_Footer(Colcnt) = 0
+                            End If
+                            If Not IsDBNull(rs1.Fields("tlmqty1").Value) Then Throw_Total_Footer(Colcnt) = CurrenyFormat(CDbl(Throw_Total_Footer(Colcnt)) + (TotalAmount3 / rs1.Fields("tlmqty1").Value * MainTotal), 2)
+                            Colcnt = Colcnt + 1
                         End If
-                        ' This is the pending value at the average order price: abs(tlamt) /
-                        ' tlmqty1 * MainTotal. With tlamt 2000, tlmqty1 100 and a running
-                        ' MainTotal of 70, the cell shows 1400.00. The same figure is added to the
-                        ' footer at this column index.
-                        If Not IsDBNull(rs1.Fields("tlmqty1").Value) Then Itemvat(Colcnt) = CurrenyFormat(TotalAmount3 / rs1.Fields("tlmqty1").Value * MainTotal, 2)
-                        If Len(Trim(Throw_Total_Footer(Colcnt))) = 0 Then
-                            Throw_Total_Footer(Colcnt) = 0
-                        End If
-                        If Not IsDBNull(rs1.Fields("tlmqty1").Value) Then Throw_Total_Footer(Colcnt) = CurrenyFormat(CDbl(Throw_Total_Footer(Colcnt)) + (TotalAmount3 / rs1.Fields("tlmqty1").Value * MainTotal), 2)
-                        Colcnt = Colcnt + 1
                     Else
                         If Not IsDBNull(rs1.Fields("unit").Value) Then
                             Itemvat(Colcnt) = rs1.Fields("unit").Value

@@ -676,14 +676,14 @@ Partial Public Class MixReport2
                         If ReportFilters.Item(7) = "Y" Then
                             If Not IsDBNull(mrsTemp!tlsqty1.Value) Then Rowdata(mArrPos) = UprRound(mdebit / mrsTemp!tlsqty1, 2)
                             mArrPos = mArrPos + 1
+                            ' The pending amount is always priced in the main unit: average rate times
+                            ' the signed main balance mabal. Example: 5000 / 100 × 70 = 3500. The
+                            ' footer adds the same unrounded product.
+                            If Not IsDBNull(mrsTemp!tlmqty1.Value) Then Rowdata(mArrPos) = UprRound(mdebit / mrsTemp!tlmqty1 * mabal, 2)
+                            If Len(Trim(Throw_Total_Footer(mArrPos))) = 0 Then Throw_Total_Footer(mArrPos) = 0
+                            If Not IsDBNull(mrsTemp!tlmqty1.Value) Then Throw_Total_Footer(mArrPos) = UprRound(CDbl(Throw_Total_Footer(mArrPos)) + CDbl(mdebit / mrsTemp!tlmqty1 * mabal), 2)
+                            mArrPos = mArrPos + 1
                         End If
-                        ' The pending amount is always priced in the main unit: average rate times
-                        ' the signed main balance mabal. Example: 5000 / 100 × 70 = 3500. The
-                        ' footer adds the same unrounded product.
-                        If Not IsDBNull(mrsTemp!tlmqty1.Value) Then Rowdata(mArrPos) = UprRound(mdebit / mrsTemp!tlmqty1 * mabal, 2)
-                        If Len(Trim(Throw_Total_Footer(mArrPos))) = 0 Then Throw_Total_Footer(mArrPos) = 0
-                        If Not IsDBNull(mrsTemp!tlmqty1.Value) Then Throw_Total_Footer(mArrPos) = UprRound(CDbl(Throw_Total_Footer(mArrPos)) + CDbl(mdebit / mrsTemp!tlmqty1 * mabal), 2)
-                        mArrPos = mArrPos + 1
                     Else
                         If Not IsDBNull(mrsTemp!unit.Value) Then
                             Rowdata(mArrPos) = mrsTemp!unit

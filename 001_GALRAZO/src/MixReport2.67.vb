@@ -789,15 +789,15 @@ Partial Public Class MixReport2
 
                             If Not IsDBNull(Rsmf.Fields("tlsqty1").Value) Then a(ColCount) = Numerals(CDbl(D5 / Rsmf.Fields("tlsqty1").Value), 2)
                             ColCount = ColCount + 1
-                        End If
-                        ' Amount is the main-unit rate times the main-unit pending balance D6,
-                        ' even in this sub-unit position. Example: 5000 over 100 ordered is 50.00,
-                        ' and with 70 pending the cell shows 3500.00.
-                        If Not IsDBNull(Rsmf.Fields("tlmqty1").Value) Then a(ColCount) = Numerals(CDbl((D5 / Rsmf.Fields("tlmqty1").Value) * D6), 2)
-                        If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                        If Not IsDBNull(Rsmf.Fields("tlmqty1").Value) Then Throw_Total_Footer(ColCount) = Numerals((CDbl(Throw_Total_Footer(ColCount)) + CDbl((D5 / Rsmf.Fields("tlmqty1").Value) * CDbl(D6))), 2)
+                            ' Amount is the main-unit rate times the main-unit pending balance D6,
+                            ' even in this sub-unit position. Example: 5000 over 100 ordered is 50.00,
+                            ' and with 70 pending the cell shows 3500.00.
+                            If Not IsDBNull(Rsmf.Fields("tlmqty1").Value) Then a(ColCount) = Numerals(CDbl((D5 / Rsmf.Fields("tlmqty1").Value) * D6), 2)
+                            If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
+                            If Not IsDBNull(Rsmf.Fields("tlmqty1").Value) Then Throw_Total_Footer(ColCount) = Numerals((CDbl(Throw_Total_Footer(ColCount)) + CDbl((D5 / Rsmf.Fields("tlmqty1").Value) * CDbl(D6))), 2)
 
-                        ColCount = ColCount + 1
+                            ColCount = ColCount + 1
+                        End If
                     Else
 
                         If Not IsDBNull(Rsmf.Fields("unit").Value) Then

@@ -1054,15 +1054,15 @@ Partial Public Class MixReport2
                         If ReportFilters(7) = "Y" Then
                             If Not IsDBNull(Runsql!tlsqty1.Value) Then RowData(i) = GetNumeral(tlqty3 / Runsql!tlsqty1, 2)
                             i = i + 1
+                            ' In "All" mode the amount always comes from main units: the order rate
+                            ' times the signed main pending balance. For example, an order total of
+                            ' 500 over 20 main units is a rate of 25.00, and a balance of 12 gives
+                            ' 300.00. The footer for this column adds the same product.
+                            If Not IsDBNull(Runsql!tlmqty1.Value) Then RowData(i) = GetNumeral(((tlqty3 / Runsql!tlmqty1) * fbalqty1), 2)
+                            If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                            If Not IsDBNull(Runsql!tlmqty1.Value) Then Throw_Total_Footer(i) = GetNumeral(CDbl(Throw_Total_Footer(i)) + CDbl((tlqty3 / Runsql!tlmqty1) * fbalqty1), 2)
+                            i = i + 1
                         End If
-                        ' In "All" mode the amount always comes from main units: the order rate
-                        ' times the signed main pending balance. For example, an order total of
-                        ' 500 over 20 main units is a rate of 25.00, and a balance of 12 gives
-                        ' 300.00. The footer for this column adds the same product.
-                        If Not IsDBNull(Runsql!tlmqty1.Value) Then RowData(i) = GetNumeral(((tlqty3 / Runsql!tlmqty1) * fbalqty1), 2)
-                        If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        If Not IsDBNull(Runsql!tlmqty1.Value) Then Throw_Total_Footer(i) = GetNumeral(CDbl(Throw_Total_Footer(i)) + CDbl((tlqty3 / Runsql!tlmqty1) * fbalqty1), 2)
-                        i = i + 1
                     Else
                         If Not IsDBNull(Runsql!unit.Value) Then
                             RowData(i) = Runsql!unit

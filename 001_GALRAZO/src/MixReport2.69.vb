@@ -1088,18 +1088,18 @@ Partial Public Class MixReport2
                             If ReportFilters(7) = "Y" Then
                                 If Not IsDBNull(rsPartyBook.Fields("tlsqty1").Value) Then Rowdata(j) = FormatValue((tlamt / rsPartyBook.Fields("tlsqty1").Value), 2)
                                 j = j + 1
+                                ' The pending amount is the average order price (total ordered amount
+                                ' over total ordered main quantity) times the running main-unit
+                                ' balance. Example: tlamt 1000, tlmqty1 100 and maqty2 70 give 700.00.
+                                ' The footer adds this figure for every adjustment row, so it is a sum
+                                ' of running balances rather than one closing value.
+                                If Not IsDBNull(rsPartyBook.Fields("tlmqty1").Value) Then Rowdata(j) = FormatValue(((tlamt / rsPartyBook.Fields("tlmqty1").Value) * maqty2), 2)
+                                If Len(Trim(Throw_Total_Footer(j))) = 0 Then
+                                    Throw_Total_Footer(j) = 0
+                                End If
+                                If Not IsDBNull(rsPartyBook.Fields("tlmqty1").Value) Then Throw_Total_Footer(j) = FormatValue(CDbl(Throw_Total_Footer(j)) + CDbl((tlamt / rsPartyBook.Fields("tlmqty1").Value) * maqty2), 2)
+                                j = j + 1
                             End If
-                            ' The pending amount is the average order price (total ordered amount
-                            ' over total ordered main quantity) times the running main-unit
-                            ' balance. Example: tlamt 1000, tlmqty1 100 and maqty2 70 give 700.00.
-                            ' The footer adds this figure for every adjustment row, so it is a sum
-                            ' of running balances rather than one closing value.
-                            If Not IsDBNull(rsPartyBook.Fields("tlmqty1").Value) Then Rowdata(j) = FormatValue(((tlamt / rsPartyBook.Fields("tlmqty1").Value) * maqty2), 2)
-                            If Len(Trim(Throw_Total_Footer(j))) = 0 Then
-                                Throw_Total_Footer(j) = 0
-                            End If
-                            If Not IsDBNull(rsPartyBook.Fields("tlmqty1").Value) Then Throw_Total_Footer(j) = FormatValue(CDbl(Throw_Total_Footer(j)) + CDbl((tlamt / rsPartyBook.Fields("tlmqty1").Value) * maqty2), 2)
-                            j = j + 1
                         Else
                             If IsDBNull(rsPartyBook.Fields("unit").Value) = False Then Rowdata(j) = rsPartyBook.Fields("unit").Value
                             j = j + 1
