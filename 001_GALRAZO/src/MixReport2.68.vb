@@ -280,7 +280,7 @@ Partial Public Class MixReport2
                 End If
                 ' Grouping collapses repeated detail lines of one voucher with identical
                 ' parameters into a single row. The correlated subqueries supply the sums.
-                columnname = columnname & paraIncond & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,jobid,method"
+                columnname = columnname & paraIncond & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,para1,para2,para3,para4,para5,vchno,vchtype"
                 ' UNION ALL keeps order and adjustment rows that happen to be identical, so
                 ' neither side is merged away.
                 columnname = columnname & " union all "
@@ -542,7 +542,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                 End If
-                columnname = columnname & paraIncond & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,refno,method"
+                columnname = columnname & paraIncond & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype"
                 columnname = columnname & " union all "
                 columnname = columnname & " select dated,refcode,refno as jobid,duedate as duedated,itemcode as mastercode1,method,partycode as mastercode2,vchcode,vchno,para1,para2,para3,para4,para5,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
                 columnname = columnname & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
