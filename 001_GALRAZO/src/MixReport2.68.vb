@@ -421,9 +421,10 @@ Partial Public Class MixReport2
                         End If
                     End If
                 End If
-                columnname = columnname & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,jobid,method"
+                columnname = columnname & paraIncond & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,jobid,method"
 
             Else
+                duedtcond = Replace(duedtcond, "vchjobdetails.", "vchitemref.")
 
                 ' vchitemref counts rectype 801 or 20, where vchjobdetails uses 801 or 800. The
                 ' outer filters still name jobid and duedated directly on this table.
@@ -671,7 +672,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                 End If
-                columnname = columnname & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,refno,method"
+                columnname = columnname & paraIncond & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,refno,method"
             End If
 
             ' The running balances and the first-row flags start fresh on each rebuild. The
