@@ -452,13 +452,13 @@ Partial Public Class MixReport2
                 End If
                 BifurcatedQryStr = BifurcatedQryStr & " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(803,4)  and ip.itemcode=vchitemref.itemcode  " & ChildQryStr & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as amt,0 as tlamt"
                 If ReportFilters(5) = "Due" Then
-                    BifurcatedQryStr = BifurcatedQryStr & "  from vchitemref where  method=1 and rectype in(803,4)  and vchtype in(" & VchtypeStr & ")  and duedated>=" & ConvertDate2SqlStr(CDate(ReportFilters(3)), 0, False) & "  and duedated<=" & ConvertDate2SqlStr(CDate(ReportFilters(4)), 0, False) & ""
+                    BifurcatedQryStr = BifurcatedQryStr & "  from vchitemref where  method=1 and rectype in(803,4)  and vchtype in(" & VchtypeStr & ")  and duedate>=" & ConvertDate2SqlStr(CDate(ReportFilters(3)), 0, False) & "  and duedate<=" & ConvertDate2SqlStr(CDate(ReportFilters(4)), 0, False) & ""
                 Else
                     BifurcatedQryStr = BifurcatedQryStr & "  from vchitemref where  method=1 and rectype in(803,4)  and vchtype in(" & VchtypeStr & ")  and dated>=" & ConvertDate2SqlStr(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & ConvertDate2SqlStr(CDate(ReportFilters(4)), 0, False) & ""
                 End If
                 BifurcatedQryStr = BifurcatedQryStr & " and itemcode = " & MasterSrv.MasterName2Code(ReportFilters(2), 6) & "  "
                 BifurcatedQryStr = BifurcatedQryStr & " and partycode = " & MasterSrv.MasterName2Code(ReportFilters(0), 2) & ""
-                BifurcatedQryStr = BifurcatedQryStr & " and jobid = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & Val(ReportFilters(8)) & "  and rectype in(803,4)"
+                BifurcatedQryStr = BifurcatedQryStr & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & Val(ReportFilters(8)) & "  and rectype in(803,4)"
                 BifurcatedQryStr = BifurcatedQryStr & " and vchcode in(select vchcode from tran1 as t where t.matissrectype in(4) or (t.matissrectype=12 and t.type=11))"
                 If ParameterConfigType.ParameterConfigType = 0 Then
                     If ReportFilters(10) <> "" Then
@@ -583,13 +583,13 @@ Partial Public Class MixReport2
                 BifurcatedQryStr = BifurcatedQryStr & " (select sum(amount)*-1 from vchitemref as ip where ip.rectype in(803,4)  and ip.itemcode=vchitemref.itemcode  " & ChildQryStr & " and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=2) as amt,"
                 BifurcatedQryStr = BifurcatedQryStr & " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & VchtypeStr & ")  and ip.rectype in(803,4)  and ip.itemcode=vchitemref.itemcode  " & ChildQryStr & "  and ip.vchtype<>0     and ip.refcode=" & Val(ReportFilters(8)) & "  and ip.method=1) as tlamt"
                 If ReportFilters(5) = "Due" Then
-                    BifurcatedQryStr = BifurcatedQryStr & "  from vchitemref where method=2 and rectype in(803,4)  and duedated>=" & ConvertDate2SqlStr(CDate(ReportFilters(3)), 0, False) & "  and duedated<=" & ConvertDate2SqlStr(CDate(ReportFilters(4)), 0, False) & ""
+                    BifurcatedQryStr = BifurcatedQryStr & "  from vchitemref where method=2 and rectype in(803,4)  and duedate>=" & ConvertDate2SqlStr(CDate(ReportFilters(3)), 0, False) & "  and duedate<=" & ConvertDate2SqlStr(CDate(ReportFilters(4)), 0, False) & ""
                 Else
                     BifurcatedQryStr = BifurcatedQryStr & "  from vchitemref where method=2 and rectype in(803,4) and dated>=" & ConvertDate2SqlStr(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & ConvertDate2SqlStr(CDate(ReportFilters(4)), 0, False) & ""
                 End If
                 BifurcatedQryStr = BifurcatedQryStr & " and itemcode = " & MasterSrv.MasterName2Code(ReportFilters(2), 6) & "  "
                 BifurcatedQryStr = BifurcatedQryStr & " and partycode = " & MasterSrv.MasterName2Code(ReportFilters(0), 2) & ""
-                BifurcatedQryStr = BifurcatedQryStr & " and jobid = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & Val(ReportFilters(8)) & "  and rectype in(803,4)"
+                BifurcatedQryStr = BifurcatedQryStr & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & Val(ReportFilters(8)) & "  and rectype in(803,4)"
 
 
                 If ParameterConfigType.ParameterConfigType = 0 Then

@@ -231,6 +231,7 @@ Partial Public Class MixReport2
                 mQrySql1 = mQrySql1 & " and jobid = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and refcode = " & mRefCode & "  and rectype in(" & VchType.OrderForm & "," & StockValuationReport.Option800 & ")"
                 mQrySql1 = mQrySql1 & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,vchno,vchtype order by dated,jobid,method"
             Else
+                mqrysql = Replace(mqrysql, "ip.duedated", "ip.duedate")
                 ' Aliasing refno as jobid and duedate as duedated lets the loop read the same
                 ' field names for both source tables.
                 mQrySql1 = "select dated,refcode,refno as jobid,duedate as duedated,itemcode,method,partycode,vchcode,vchno,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
@@ -256,13 +257,13 @@ Partial Public Class MixReport2
                 End If
                 mQrySql1 = mQrySql1 & " (select sum(amount) from vchitemref as ip where ip.rectype in(" & VchType.OrderForm & "," & 20 & ") and ip.itemcode=vchitemref.itemcode  " & mqrysql & " and ip.vchcode=vchitemref.vchcode and ip.vchtype<>0     and ip.refcode=" & mRefCode & "  and ip.method=" & 1 & ") as amt,0 as tlamt"
                 If ReportFilters.Item(5) = "Due" Then
-                    mQrySql1 = mQrySql1 & "  from vchitemref where  method=" & 1 & " and rectype in(" & VchType.OrderForm & "," & 20 & ") and vchtype in(" & mVchtype & ")  and duedated>=" & FormatDateTime(CDate(ReportFilters.Item(3)), 0, False) & "  and duedated<=" & FormatDateTime(CDate(ReportFilters.Item(4)), 0, False) & ""
+                    mQrySql1 = mQrySql1 & "  from vchitemref where  method=" & 1 & " and rectype in(" & VchType.OrderForm & "," & 20 & ") and vchtype in(" & mVchtype & ")  and duedate>=" & FormatDateTime(CDate(ReportFilters.Item(3)), 0, False) & "  and duedate<=" & FormatDateTime(CDate(ReportFilters.Item(4)), 0, False) & ""
                 Else
                     mQrySql1 = mQrySql1 & "  from vchitemref where  method=" & 1 & " and rectype in(" & VchType.OrderForm & "," & 20 & ") and vchtype in(" & mVchtype & ")  and dated>=" & FormatDateTime(CDate(ReportFilters.Item(3)), 0, False) & "  and dated<=" & FormatDateTime(CDate(ReportFilters.Item(4)), 0, False) & ""
                 End If
                 mQrySql1 = mQrySql1 & " and itemcode = " & FuncObj.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
                 mQrySql1 = mQrySql1 & " and partycode = " & FuncObj.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
-                mQrySql1 = mQrySql1 & " and jobid = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and refcode = " & mRefCode & "  and rectype in(" & VchType.OrderForm & "," & 20 & ")"
+                mQrySql1 = mQrySql1 & " and refno = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and refcode = " & mRefCode & "  and rectype in(" & VchType.OrderForm & "," & 20 & ")"
 
                 mQrySql1 = mQrySql1 & " and vchcode in(select vchcode from tran1 as t where t.matissrectype in(4,3) or (t.matissrectype=12 and t.type=11))"
                 mQrySql1 = mQrySql1 & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,vchtype"
@@ -302,13 +303,13 @@ Partial Public Class MixReport2
                 mQrySql1 = mQrySql1 & " (select sum(amount)*-1 from vchitemref as ip where ip.rectype in(" & VchType.OrderForm & "," & 20 & ") and ip.itemcode=vchitemref.itemcode  " & mqrysql & "and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & mRefCode & "  and ip.method=" & 2 & ") as amt,"
                 mQrySql1 = mQrySql1 & " (select sum(amount) from vchitemref as ip where ip.rectype in(" & VchType.OrderForm & "," & 20 & ") and ip.itemcode=vchitemref.itemcode  " & mqrysql & " and ip.vchtype<>0     and ip.refcode=" & mRefCode & "  and ip.method=" & 1 & ") as tlamt"
                 If ReportFilters.Item(5) = "Due" Then
-                    mQrySql1 = mQrySql1 & "  from vchitemref where method=" & 2 & " and rectype in(" & VchType.OrderForm & "," & 20 & ") and duedated>=" & FormatDateTime(CDate(ReportFilters.Item(3)), 0, False) & "  and duedated<=" & FormatDateTime(CDate(ReportFilters.Item(4)), 0, False) & ""
+                    mQrySql1 = mQrySql1 & "  from vchitemref where method=" & 2 & " and rectype in(" & VchType.OrderForm & "," & 20 & ") and duedate>=" & FormatDateTime(CDate(ReportFilters.Item(3)), 0, False) & "  and duedate<=" & FormatDateTime(CDate(ReportFilters.Item(4)), 0, False) & ""
                 Else
                     mQrySql1 = mQrySql1 & "  from vchitemref where method=" & 2 & " and rectype in(" & VchType.OrderForm & "," & 20 & ") and dated>=" & FormatDateTime(CDate(ReportFilters.Item(3)), 0, False) & "  and dated<=" & FormatDateTime(CDate(ReportFilters.Item(4)), 0, False) & ""
                 End If
                 mQrySql1 = mQrySql1 & " and itemcode = " & FuncObj.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
                 mQrySql1 = mQrySql1 & " and partycode = " & FuncObj.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
-                mQrySql1 = mQrySql1 & " and jobid = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and refcode = " & mRefCode & "  and rectype in(" & VchType.OrderForm & "," & 20 & ")"
+                mQrySql1 = mQrySql1 & " and refno = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and refcode = " & mRefCode & "  and rectype in(" & VchType.OrderForm & "," & 20 & ")"
 
                 mQrySql1 = mQrySql1 & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,vchtype order by dated,jobid,method"
             End If

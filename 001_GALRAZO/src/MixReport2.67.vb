@@ -241,6 +241,7 @@ Partial Public Class MixReport2
                 Query = Query & " and jobid = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and refcode = " & RefCode & "  and rectype in(" & 802 & ")"
                 Query = Query + " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,vchno,vchtype order by dated,jobid,method"
             Else
+                DateFilterString = Replace(DateFilterString, "ip.duedated", "ip.duedate")
 
                 ' The columns are aliased to the vchjobdetails names (refno as jobid, duedate as
                 ' duedated), so the row loop reads either source with the same field names.
@@ -274,9 +275,9 @@ Partial Public Class MixReport2
                 End If
                 Query = Query & " (select sum(amount) from vchitemref as ip where ip.rectype in(" + CStr(803) + "," + CStr(4) + ") and ip.itemcode=vchitemref.itemcode  " & DateFilterString & " and ip.vchcode=vchitemref.vchcode and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as amt,0 as tlamt"
                 If ReportFilters.Item(5) = "Due" Then
-                    Query = Query & "  from vchitemref where  method=1 and rectype in(" + CStr(803) + "," + CStr(4) + ") and vchtype in(" + VoucherType + ")  and duedated>="
+                    Query = Query & "  from vchitemref where  method=1 and rectype in(" + CStr(803) + "," + CStr(4) + ") and vchtype in(" + VoucherType + ")  and duedate>="
 
-                    Query += CDateToString(CDate(ReportFilters.Item(3)), 0, False) + "" & "  and duedated<=" + CDateToString(CDate(ReportFilters.Item(4)), 0, False) + ""
+                    Query += CDateToString(CDate(ReportFilters.Item(3)), 0, False) + "" & "  and duedate<=" + CDateToString(CDate(ReportFilters.Item(4)), 0, False) + ""
 
                 Else
                     Query = Query & "  from vchitemref where  method=1 and rectype in(" + CStr(803) + "," + CStr(4) + ") and vchtype in(" + VoucherType + ")  and dated>="
@@ -289,7 +290,7 @@ Partial Public Class MixReport2
 
                 Query = Query & " and partycode = " & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
 
-                Query = Query & " and jobid = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and refcode = " & RefCode & "  and rectype in(" & 803 & "," & 4 & ")"
+                Query = Query & " and refno = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and refcode = " & RefCode & "  and rectype in(" & 803 & "," & 4 & ")"
                 Query = Query + " and vchcode in(select vchcode from tran1 as t where t.matissrectype in(4) or (t.matissrectype=12 and t.type=11))"
                 Query = Query + " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,vchtype"
                 Query = Query + " union all "
@@ -333,9 +334,9 @@ Partial Public Class MixReport2
                 Query = Query & " (select sum(amount)*-1 from vchitemref as ip where ip.rectype in(" + CStr(803) + "," + CStr(4) + ") and ip.itemcode=vchitemref.itemcode  " & DateFilterString & "and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=2) as amt,"
                 Query = Query & " (select sum(amount) from vchitemref as ip where ip.rectype in(" + CStr(803) + "," + CStr(4) + ") and ip.itemcode=vchitemref.itemcode  " & DateFilterString & " and ip.vchtype<>0     and ip.refcode=" & RefCode & "  and ip.method=1) as tlamt"
                 If ReportFilters.Item(5) = "Due" Then
-                    Query = Query & "  from vchitemref where method=2 and rectype in(" + CStr(803) + "," + CStr(4) + ") and duedated>="
+                    Query = Query & "  from vchitemref where method=2 and rectype in(" + CStr(803) + "," + CStr(4) + ") and duedate>="
 
-                    Query += CDateToString(CDate(ReportFilters.Item(3)), 0, False) + "" & "  and duedated<=" + CDateToString(CDate(ReportFilters.Item(4)), 0, False) + ""
+                    Query += CDateToString(CDate(ReportFilters.Item(3)), 0, False) + "" & "  and duedate<=" + CDateToString(CDate(ReportFilters.Item(4)), 0, False) + ""
 
                 Else
                     Query = Query & "  from vchitemref where method=2 and rectype in(" + CStr(803) + "," + CStr(4) + ") and dated>="
@@ -348,7 +349,7 @@ Partial Public Class MixReport2
 
                 Query = Query & " and partycode = " & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
 
-                Query = Query & " and jobid = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and refcode = " & RefCode & "  and rectype in(" & 803 & "," & 4 & ")"
+                Query = Query & " and refno = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and refcode = " & RefCode & "  and rectype in(" & 803 & "," & 4 & ")"
                 Query = Query + " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
             End If
 

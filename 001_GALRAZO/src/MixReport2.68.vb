@@ -424,10 +424,10 @@ Partial Public Class MixReport2
                 columnname = columnname & paraIncond & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,jobid,method"
 
             Else
-                duedtcond = Replace(duedtcond, "vchjobdetails.", "vchitemref.")
+                duedtcond = Replace(Replace(duedtcond, "vchjobdetails.", "vchitemref."), "ip.duedated", "ip.duedate")
 
                 ' vchitemref counts rectype 801 or 20, where vchjobdetails uses 801 or 800. The
-                ' outer filters still name jobid and duedated directly on this table.
+                ' outer filters name this table's own refno and duedate.
                 columnname = "select dated,refcode,refno as jobid,duedate as duedated,itemcode as mastercode1,method,partycode as mastercode2,vchcode,vchno,para1,para2,para3,para4,para5,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
                 columnname = columnname & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
                 If ReportFilters(6) = "All" Then
@@ -451,13 +451,13 @@ Partial Public Class MixReport2
                 End If
                 columnname = columnname & " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 20 & ") and ip.itemcode=vchitemref.itemcode  " & duedtcond & " and ip.vchcode=vchitemref.vchcode and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as amt,0 as tlamt"
                 If ReportFilters(5) = "Due" Then
-                    columnname = columnname & "  from vchitemref where  method=1 and rectype in(" & 801 & "," & 20 & ") and vchtype in(" & vchfilter & ")  and duedated>=" & ADJustDate(CDate(ReportFilters(3)), 0, False) & "  and duedated<=" & ADJustDate(CDate(ReportFilters(4)), 0, False) & ""
+                    columnname = columnname & "  from vchitemref where  method=1 and rectype in(" & 801 & "," & 20 & ") and vchtype in(" & vchfilter & ")  and duedate>=" & ADJustDate(CDate(ReportFilters(3)), 0, False) & "  and duedate<=" & ADJustDate(CDate(ReportFilters(4)), 0, False) & ""
                 Else
                     columnname = columnname & "  from vchitemref where  method=1 and rectype in(" & 801 & "," & 20 & ") and vchtype in(" & vchfilter & ")  and dated>=" & ADJustDate(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & ADJustDate(CDate(ReportFilters(4)), 0, False) & ""
                 End If
                 columnname = columnname & " and itemcode = " & objMaster.MasterName2Code(ReportFilters(2), 6, 0) & "  "
                 columnname = columnname & " and partycode = " & objMaster.MasterName2Code(ReportFilters(0), 2, 0) & ""
-                columnname = columnname & " and jobid = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & refcodeCond & "  and rectype in(" & 801 & "," & 20 & ")"
+                columnname = columnname & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & refcodeCond & "  and rectype in(" & 801 & "," & 20 & ")"
                 columnname = columnname & " and vchcode in(select vchcode from tran1 as t where t.matissrectype in(4,3) or (t.matissrectype=12 and t.type=11))"
                 If MastConfig.ParameterConfigType = 0 Then
                     If ReportFilters(10) <> "" Then
@@ -581,13 +581,13 @@ Partial Public Class MixReport2
                 columnname = columnname & " (select sum(amount)*-1 from vchitemref as ip where ip.rectype in(" & 801 & "," & 20 & ") and ip.itemcode=vchitemref.itemcode  " & duedtcond & "and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=2) as amt,"
                 columnname = columnname & " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & vchfilter & ")  and ip.rectype in(" & 801 & "," & 20 & ") and ip.itemcode=vchitemref.itemcode  " & duedtcond & " and ip.vchtype<>0     and ip.refcode=" & refcodeCond & "  and ip.method=1) as tlamt"
                 If ReportFilters(5) = "Due" Then
-                    columnname = columnname & "  from vchitemref where method=2 and rectype in(" & 801 & "," & 20 & ") and duedated>=" & ADJustDate(CDate(ReportFilters(3)), 0, False) & "  and duedated<=" & ADJustDate(CDate(ReportFilters(4)), 0, False) & ""
+                    columnname = columnname & "  from vchitemref where method=2 and rectype in(" & 801 & "," & 20 & ") and duedate>=" & ADJustDate(CDate(ReportFilters(3)), 0, False) & "  and duedate<=" & ADJustDate(CDate(ReportFilters(4)), 0, False) & ""
                 Else
                     columnname = columnname & "  from vchitemref where method=2 and rectype in(" & 801 & "," & 20 & ") and dated>=" & ADJustDate(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & ADJustDate(CDate(ReportFilters(4)), 0, False) & ""
                 End If
                 columnname = columnname & " and itemcode = " & objMaster.MasterName2Code(ReportFilters(2), 6, 0) & "  "
                 columnname = columnname & " and partycode = " & objMaster.MasterName2Code(ReportFilters(0), 2, 0) & ""
-                columnname = columnname & " and jobid = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & refcodeCond & "  and rectype in(" & 801 & "," & 20 & ")"
+                columnname = columnname & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & refcodeCond & "  and rectype in(" & 801 & "," & 20 & ")"
                 If MastConfig.ParameterConfigType = 0 Then
                     If ReportFilters(10) <> "" Then
                         parano = objMaster.MasterParaName2Code(ReportFilters(10), 1, 0, -1)

@@ -410,7 +410,7 @@ Partial Public Class MixReport2
                 End If
                 tmpdt = tmpdt + lotPWiseFilter & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,jobid,method"
             Else
-                t_para = Replace(t_para, "vchjobdetails.", "vchitemref.") & " "
+                t_para = Replace(Replace(t_para, "vchjobdetails.", "vchitemref."), "ip.duedated", "ip.duedate") & " "
                 ' refno is aliased as jobid and duedate as duedated, so the loop reads both
                 ' branches with the same field names.
                 tmpdt = "select dated,refcode,refno as jobid,duedate as duedated,itemcode,method,partycode,vchcode,vchno,para1,para2,para3,para4,para5,vchtype,"
@@ -438,13 +438,13 @@ Partial Public Class MixReport2
                 End If
                 tmpdt = tmpdt & " (select sum(amount) from vchitemref as ip where ip.rectype in(" & vchNatureType.Material_Issue & "," & vchNatureType.Material_Issue & "," & vchNatureType.VchPurcExp & ") and ip.itemcode=vchitemref.itemcode  " & t_para & " and ip.vchcode=vchitemref.vchcode and ip.vchtype<>0     and ip.refcode=" & refCodeFilter & "  and ip.method=1) as amt,0 as tlamt"
                 If ReportFilters(5) = "Due" Then
-                    tmpdt = tmpdt & "  from vchitemref where  method=1 and rectype in(" & vchNatureType.Material_Issue & "," & vchNatureType.Material_Issue & "," & vchNatureType.VchPurcExp & ") and vchtype in(" & allvchType & ")  and duedated>=" & Get_DateForDB(CDate(ReportFilters(3)), 0, False) & "  and duedated<=" & Get_DateForDB(CDate(ReportFilters(4)), 0, False) & ""
+                    tmpdt = tmpdt & "  from vchitemref where  method=1 and rectype in(" & vchNatureType.Material_Issue & "," & vchNatureType.Material_Issue & "," & vchNatureType.VchPurcExp & ") and vchtype in(" & allvchType & ")  and duedate>=" & Get_DateForDB(CDate(ReportFilters(3)), 0, False) & "  and duedate<=" & Get_DateForDB(CDate(ReportFilters(4)), 0, False) & ""
                 Else
                     tmpdt = tmpdt & "  from vchitemref where  method=1 and rectype in(" & vchNatureType.Material_Issue & "," & vchNatureType.Material_Issue & "," & vchNatureType.VchPurcExp & ") and vchtype in(" & allvchType & ")  and dated>=" & Get_DateForDB(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & Get_DateForDB(CDate(ReportFilters(4)), 0, False) & ""
                 End If
                 tmpdt = tmpdt + " and itemcode = " & mbapp.MasterService.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0) & "  "
                 tmpdt = tmpdt + " and partycode = " & mbapp.MasterService.MasterName2Code(CStr(ReportFilters.Item(0)), 2, 0) & ""
-                tmpdt = tmpdt & " and jobid = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & refCodeFilter & "  and rectype in(" & vchNatureType.Material_Issue & "," & vchNatureType.Material_Issue & "," & vchNatureType.VchPurcExp & ")"
+                tmpdt = tmpdt & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & refCodeFilter & "  and rectype in(" & vchNatureType.Material_Issue & "," & vchNatureType.Material_Issue & "," & vchNatureType.VchPurcExp & ")"
                 tmpdt = tmpdt & " and vchcode in(select vchcode from tran1 as t where t.matissrectype in(" & vchNatureType.Material_Issue & ",4) or (t.matissrectype=12 and t.type=11))"
                 If ParaConfig.ParameterConfigType = MasterConfig.udtMasterItemGrp.ParameterConfigTypes.Normal Then
                     If CStr(ReportFilters.Item(10)) <> "" Then
@@ -577,14 +577,14 @@ Partial Public Class MixReport2
                 tmpdt = tmpdt & " (select sum(amount)*-1 from vchitemref as ip where ip.rectype in(" & vchNatureType.Material_Issue & "," & vchNatureType.Material_Issue & "," & vchNatureType.VchPurcExp & ") and ip.itemcode=vchitemref.itemcode  " & t_para & "and ip.vchcode=vchitemref.vchcode  and ip.vchtype<>0     and ip.refcode=" & refCodeFilter & "  and ip.method=2) as amt,"
                 tmpdt = tmpdt & " (select sum(amount) from vchitemref as ip where ip.rectype in(" & vchNatureType.Material_Issue & "," & vchNatureType.Material_Issue & "," & vchNatureType.VchPurcExp & ") and ip.itemcode=vchitemref.itemcode  " & t_para & " and ip.vchtype<>0     and ip.refcode=" & refCodeFilter & "  and ip.method=1) as tlamt"
                 If ReportFilters(5) = "Due" Then
-                    tmpdt = tmpdt & "  from vchitemref where method=2 and rectype in(" & vchNatureType.Material_Issue & "," & vchNatureType.Material_Issue & "," & vchNatureType.VchPurcExp & ") and duedated>=" & Get_DateForDB(CDate(ReportFilters(3)), 0, False) & "  and duedated<=" & Get_DateForDB(CDate(ReportFilters(4)), 0, False) & ""
+                    tmpdt = tmpdt & "  from vchitemref where method=2 and rectype in(" & vchNatureType.Material_Issue & "," & vchNatureType.Material_Issue & "," & vchNatureType.VchPurcExp & ") and duedate>=" & Get_DateForDB(CDate(ReportFilters(3)), 0, False) & "  and duedate<=" & Get_DateForDB(CDate(ReportFilters(4)), 0, False) & ""
                 Else
                     tmpdt = tmpdt & "  from vchitemref where method=2 and rectype in(" & vchNatureType.Material_Issue & "," & vchNatureType.Material_Issue & "," & vchNatureType.VchPurcExp & ") and dated>=" & Get_DateForDB(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & Get_DateForDB(CDate(ReportFilters(4)), 0, False) & ""
                 End If
 
                 tmpdt = tmpdt + " and itemcode = " & mbapp.MasterService.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0) & "  "
                 tmpdt = tmpdt + " and partycode = " & mbapp.MasterService.MasterName2Code(CStr(ReportFilters.Item(0)), 2, 0) & ""
-                tmpdt = tmpdt & " and jobid = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & refCodeFilter & "  and rectype in(" & vchNatureType.Material_Issue & "," & vchNatureType.Material_Issue & "," & vchNatureType.VchPurcExp & ")"
+                tmpdt = tmpdt & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & refCodeFilter & "  and rectype in(" & vchNatureType.Material_Issue & "," & vchNatureType.Material_Issue & "," & vchNatureType.VchPurcExp & ")"
                 If ParaConfig.ParameterConfigType = MasterConfig.udtMasterItemGrp.ParameterConfigTypes.Normal Then
                     If CStr(ReportFilters.Item(10)) <> "" Then
                         paraid = mbapp.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(10)), 1, 0, -1)
