@@ -624,3 +624,49 @@ Public Class PendingReportsInAllUnitsLoadWithoutTheirOrder
         Next
     End Sub
 End Class
+
+''' <summary>
+''' The pending job work reports on their own job lines, on PartM2Company: job work in JI-3 of Ram
+''' Traders read from the reference lines (VchItemRef, refcode 31, rectype 803): 15 Shirt at 450
+''' taken on JI/1, 6 sent back on S/1; job work out JW-9 of Shyam and Sons (VchJobDetails, refcode
+''' 32, rectype 800): 10 Shirt sent on JW/1 and 6 on MR/5, 4 back on DN/5.
+''' </summary>
+Public Class PendingJobWorkOrderParametersLoadFromTheOrders
+    Implements IClassFixture(Of PartM2Company)
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartM2Company)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    ''' <summary>With any source but raw material the parameter lists read the reference lines: 9 pending at 450 after S/1.</summary>
+    <Fact>
+    Public Sub ReferenceLinesLoadWithTheirAdjustment()
+        For Each T As Object() In {New Object() {"JI/1", 1, 15}, New Object() {"S/1", 2, -6}}
+            AccountingVoucherUDT.RunParamQuery("INSERT INTO VchItemRef (RefCode, RecType, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, MCCode, BinCode, ItemSrNo, SrNo, Dated, DueDate, RefNo, MainQty, Amount, PostApprovalStatus) SELECT 31, 803, ?, VchCode, VchNo, VchType, ?, ?, ?, 0, 1, 1, Dated, #6/30/2024#, 'JI-3', ?, ?, 1 FROM Tran1 WHERE VchCode = ?",
+                New Object() {T(1), Co.Code("Ram Traders"), Co.Code("Shirt"), Co.Code("Main Store"), T(2), T(2) * 450, Co.Code(T(0))})
+        Next
+        For Each P As String() In {New String() {"loadPendingJobWorkInPartywiseOrderParadet", "Shirt"}, New String() {"loadPendingJobWorkInItemwiseOrderParadet", "Ram Traders"}}
+            Dim L = New ReportRunner("", 40, 60).Run("MixReport2", P(0), 0, "Ram Traders", 1, "JI-3", 2, "Shirt", 3, "01-06-2024", 4, "30-06-2024", 5, "Dated", 6, "Main", 7, "Y", 8, "31", 15, "Item")
+            Assert.Contains("|S/1||" & P(1) & "|Pcs||6.00|9.00|450.00|4,050.00", String.Join(Chr(10), Rows(L)))
+        Next
+    End Sub
+
+    ''' <summary>Each order row shows its own voucher: 10 and 6 (footer 16, not 16 twice and 32), 12 pending.</summary>
+    <Fact>
+    Public Sub EachOrderRowShowsItsOwnVoucher()
+        For Each T As Object() In {New Object() {"JW/1", 1, 10}, New Object() {"MR/5", 1, 6}, New Object() {"DN/5", 2, -4}}
+            AccountingVoucherUDT.RunParamQuery("INSERT INTO VchJobDetails (RefCode, VchCode, VchType, VchNo, Dated, DueDated, Method, JobID, SrNo, ItemSrNo, MasterCode1, MasterCode2, V3, V15, RecType) SELECT 32, VchCode, VchType, VchNo, Dated, #6/30/2024#, ?, 'JW-9', 1, 1, ?, ?, ?, ?, 800 FROM Tran1 WHERE VchCode = ?",
+                New Object() {T(1), Co.Code("Shirt"), Co.Code("Shyam and Sons"), T(2), T(2) * 450, Co.Code(T(0))})
+        Next
+        For Each P As String() In {New String() {"loadPendingJobWorkOutItemwiseOrderdet", "10"}, New String() {"loadPendingJobWorkOutItemwiseOrderParadet", "15"}}
+            Dim R As New ReportRunner("", 40, 60)
+            Dim L = R.Run("MixReport2", P(0), 0, "Shyam and Sons", 1, "JW-9", 2, "Shirt", 3, "01-06-2024", 4, "30-06-2024", 5, "Dated", 6, "Main", 7, "Y", 8, "32", CInt(P(1)), "Raw Material")
+            Assert.Equal({"10.00", "6.00", ""}, Rows(L).Select(Function(S) S.Split("|"c)(7)).ToArray())
+            Assert.EndsWith("|DN/5||Shyam and Sons|Pcs||4.00|12.00|450.00|5,400.00", Row(L, 2))
+            Assert.Equal("16.00", R.Footer(7))
+        Next
+    End Sub
+End Class
