@@ -276,7 +276,7 @@ Partial Public Class MixReport2
 
             End If
 
-            SELECTQUERY1 = SELECTQUERY1 & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,para1,para2,para3,para4,para5,vchno,vchtype "
+            SELECTQUERY1 = SELECTQUERY1 & tmPara1 & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,para1,para2,para3,para4,para5,vchno,vchtype "
 
             SELECTQUERY1 = SELECTQUERY1 & " union all "
 
@@ -452,7 +452,7 @@ Partial Public Class MixReport2
                 End If
             End If
 
-            SELECTQUERY1 = SELECTQUERY1 & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,jobid,method"
+            SELECTQUERY1 = SELECTQUERY1 & tmPara1 & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,jobid,method"
             Sum_qty = 0
             unique_qty = 0
             Sum_tqty = 0
@@ -737,7 +737,7 @@ Partial Public Class MixReport2
 
                         If ReportFilters.Item(7) = "Y" Then
 
-                            str(Cnt) = ReverseSignValue(tmpsamt / Rs1.Fields("tlmqty1").Value, 2)
+                            If Not IsDBNull(Rs1.Fields("tlmqty1").Value) Then str(Cnt) = ReverseSignValue(tmpsamt / Rs1.Fields("tlmqty1").Value, 2)
                             Cnt = Cnt + 1
 
                         End If
@@ -785,7 +785,7 @@ Partial Public Class MixReport2
                         End If
                         If ReportFilters.Item(7) = "Y" Then
 
-                            str(Cnt) = ReverseSignValue(tmpsamt / Rs1.Fields("tlaqty1").Value, 2)
+                            If Not IsDBNull(Rs1.Fields("tlaqty1").Value) Then str(Cnt) = ReverseSignValue(tmpsamt / Rs1.Fields("tlaqty1").Value, 2)
                             Cnt = Cnt + 1
 
                         End If
@@ -835,18 +835,17 @@ Partial Public Class MixReport2
 
                         If ReportFilters.Item(7) = "Y" Then
 
-                            str(Cnt) = ReverseSignValue(tmpsamt / Rs1.Fields("tlsqty1").Value, 2)
+                            If Not IsDBNull(Rs1.Fields("tlsqty1").Value) Then str(Cnt) = ReverseSignValue(tmpsamt / Rs1.Fields("tlsqty1").Value, 2)
                             Cnt = Cnt + 1
 
-                        End If
+                            If Not IsDBNull(Rs1.Fields("tlmqty1").Value) Then str(Cnt) = ReverseSignValue(tmpsamt / Rs1.Fields("tlmqty1").Value * Sum_mqty, 2)
 
-                        str(Cnt) = ReverseSignValue(tmpsamt / Rs1.Fields("tlmqty1").Value * Sum_mqty, 2)
-
-                        If Len(Trim(Throw_Total_Footer(Cnt))) = 0 Then
-                            Throw_Total_Footer(Cnt) = 0
+                            If Len(Trim(Throw_Total_Footer(Cnt))) = 0 Then
+                                Throw_Total_Footer(Cnt) = 0
+                            End If
+                            If Not IsDBNull(Rs1.Fields("tlmqty1").Value) Then Throw_Total_Footer(Cnt) = ReverseSignValue(Throw_Total_Footer(Cnt) + CDbl(tmpsamt / Rs1.Fields("tlmqty1").Value * Sum_mqty), 2)
+                            Cnt = Cnt + 1
                         End If
-                        Throw_Total_Footer(Cnt) = ReverseSignValue(Throw_Total_Footer(Cnt) + CDbl(tmpsamt / Rs1.Fields("tlmqty1").Value * Sum_mqty), 2)
-                        Cnt = Cnt + 1
 
                     Else
                         If Not IsDBNull(Rs1.Fields("unit").Value) Then
@@ -891,14 +890,14 @@ Partial Public Class MixReport2
                         End If
                         If ReportFilters.Item(7) = "Y" Then
 
-                            str(Cnt) = ReverseSignValue(tmpsamt / Rs1.Fields("tlqty1").Value, 2)
+                            If Not IsDBNull(Rs1.Fields("tlqty1").Value) Then str(Cnt) = ReverseSignValue(tmpsamt / Rs1.Fields("tlqty1").Value, 2)
                             Cnt = Cnt + 1
-                            str(Cnt) = ReverseSignValue(tmpsamt / Rs1.Fields("tlqty1").Value * Sum_qty, 2)
+                            If Not IsDBNull(Rs1.Fields("tlqty1").Value) Then str(Cnt) = ReverseSignValue(tmpsamt / Rs1.Fields("tlqty1").Value * Sum_qty, 2)
 
                             If Len(Trim(Throw_Total_Footer(Cnt))) = 0 Then
                                 Throw_Total_Footer(Cnt) = 0
                             End If
-                            Throw_Total_Footer(Cnt) = ReverseSignValue(Throw_Total_Footer(Cnt) + CDbl(tmpsamt / Rs1.Fields("tlqty1").Value * Sum_qty), 2)
+                            If Not IsDBNull(Rs1.Fields("tlqty1").Value) Then Throw_Total_Footer(Cnt) = ReverseSignValue(Throw_Total_Footer(Cnt) + CDbl(tmpsamt / Rs1.Fields("tlqty1").Value * Sum_qty), 2)
 
                             Cnt = Cnt + 1
 
@@ -912,6 +911,7 @@ Partial Public Class MixReport2
                 End If
                 Rs1.MoveNext()
             End While
+            Rs1.Close()
         End If
         MastList.View = View.Details
         MastList.GridLines = True
