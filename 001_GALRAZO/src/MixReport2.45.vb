@@ -249,7 +249,7 @@ Partial Public Class MixReport2
             ' Grouping collapses several trackfinishgoods lines that share voucher, process and
             ' parameters into one report row. Quantities come from the subqueries, so the grouped
             ' columns only decide how many rows appear.
-            tstr = tstr & " group by dated,refcode,jobid,duedate,itemcode,method,partycode,processcode,seriescode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype"
+            tstr = tstr & strFilter & " group by dated,refcode,jobid,duedate,itemcode,method,partycode,processcode,seriescode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype"
             ' UNION ALL keeps every row from both halves. The loop tells the halves apart by
             ' method: 1 marks an issue, 2 an adjustment.
             tstr = tstr & " union all "
@@ -391,7 +391,7 @@ Partial Public Class MixReport2
 
             ' The loop builds running pending balances in the order the rows arrive. Changing this
             ' ordering changes the pending figures shown, not just the row order.
-            tstr = tstr & " group by dated,refcode,jobid,duedate,itemcode,method,partycode,processcode,seriescode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,jobid,method"
+            tstr = tstr & strFilter & " group by dated,refcode,jobid,duedate,itemcode,method,partycode,processcode,seriescode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,jobid,method"
 
             ' All running balances and first-row flags start at zero, so the first adjustment row
             ' of each unit seeds its balance from the issue total.
@@ -697,7 +697,7 @@ Partial Public Class MixReport2
                             ' On adjustment rows the price is the average over all issues: total
                             ' issue amount divided by total issued main quantity. It is not this
                             ' voucher's own rate. Example: 500 / 50 = 10.00.
-                            ord(upc) = FormatQty(mTotOrder / RS5.Fields("tlmqty1").Value, 2)
+                            If Not IsDBNull(RS5.Fields("tlmqty1").Value) Then ord(upc) = FormatQty(mTotOrder / RS5.Fields("tlmqty1").Value, 2)
                             upc = upc + 1
                         End If
                         ord(upc) = RS5.Fields("aunit").Value
@@ -735,7 +735,6 @@ Partial Public Class MixReport2
                             mOrdQty1 = mOrdQty2
                         End If
                         If mOrdQty1 < 0 Then
-                            mOrdQty1 = mOrdQty1 * -1
                             ord(upc) = FormatQty(mOrdQty1 * -1, 2)
                             upc = upc + 1
                         Else
@@ -743,7 +742,7 @@ Partial Public Class MixReport2
                             upc = upc + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            ord(upc) = FormatQty(mTotOrder / RS5.Fields("tlaqty1").Value, 2)
+                            If Not IsDBNull(RS5.Fields("tlaqty1").Value) Then ord(upc) = FormatQty(mTotOrder / RS5.Fields("tlaqty1").Value, 2)
                             upc = upc + 1
                         End If
                         ord(upc) = RS5.Fields("sunit").Value
@@ -782,25 +781,24 @@ Partial Public Class MixReport2
                             mOrdQty3 = mOrdQty5
                         End If
                         If mOrdQty3 < 0 Then
-                            mOrdQty3 = mOrdQty3 * -1
-                            ord(upc) = FormatQty(mOrdQty3, 2)
+                            ord(upc) = FormatQty(mOrdQty3 * -1, 2)
                             upc = upc + 1
                         Else
                             ord(upc) = FormatQty(mOrdQty3, 2)
                             upc = upc + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            ord(upc) = FormatQty(mTotOrder / RS5.Fields("tlsqty1").Value, 2)
+                            If Not IsDBNull(RS5.Fields("tlsqty1").Value) Then ord(upc) = FormatQty(mTotOrder / RS5.Fields("tlsqty1").Value, 2)
                             upc = upc + 1
                         End If
                         ' The amount is the average issue price times the current main pending
                         ' quantity. Example: 500 issued over 50 units with 30 pending gives 10 ×
                         ' 30 = 300.00.
-                        ord(upc) = FormatQty(mTotOrder / RS5.Fields("tlmqty1").Value * OrdQty1, 2)
+                        If Not IsDBNull(RS5.Fields("tlmqty1").Value) Then ord(upc) = FormatQty(mTotOrder / RS5.Fields("tlmqty1").Value * OrdQty1, 2)
                         If Len(Trim(Throw_Total_Footer(upc))) = 0 Then
                             Throw_Total_Footer(upc) = 0
                         End If
-                        Throw_Total_Footer(upc) = FormatQty(Throw_Total_Footer(upc) + CDbl(mTotOrder / RS5.Fields("tlmqty1").Value * OrdQty1), 2)
+                        If Not IsDBNull(RS5.Fields("tlmqty1").Value) Then Throw_Total_Footer(upc) = FormatQty(Throw_Total_Footer(upc) + CDbl(mTotOrder / RS5.Fields("tlmqty1").Value * OrdQty1), 2)
                         upc = upc + 1
                     Else
                         ord(upc) = RS5.Fields("unit").Value
@@ -839,24 +837,23 @@ Partial Public Class MixReport2
                             mTotOrdQty2 = mTotOrdQty4
                         End If
                         If mTotOrdQty2 < 0 Then
-                            mTotOrdQty2 = mTotOrdQty2 * -1
-                            ord(upc) = FormatQty(mTotOrdQty2, 2)
+                            ord(upc) = FormatQty(mTotOrdQty2 * -1, 2)
                             upc = upc + 1
                         Else
                             ord(upc) = FormatQty(mTotOrdQty2, 2)
                             upc = upc + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            ord(upc) = FormatQty(mTotOrder / RS5.Fields("tlqty1").Value, 2)
+                            If Not IsDBNull(RS5.Fields("tlqty1").Value) Then ord(upc) = FormatQty(mTotOrder / RS5.Fields("tlqty1").Value, 2)
                             upc = upc + 1
                             ' Amount is the average issue price times the pending quantity in the
                             ' selected unit. Example: 500 / 50 = 10 per unit, times 30 pending,
                             ' gives 300.00.
-                            ord(upc) = FormatQty(mTotOrder / RS5.Fields("tlqty1").Value * mTotOrdQty2, 2)
+                            If Not IsDBNull(RS5.Fields("tlqty1").Value) Then ord(upc) = FormatQty(mTotOrder / RS5.Fields("tlqty1").Value * mTotOrdQty2, 2)
                             If Len(Trim(Throw_Total_Footer(upc))) = 0 Then
                                 Throw_Total_Footer(upc) = 0
                             End If
-                            Throw_Total_Footer(upc) = FormatQty(Throw_Total_Footer(upc) + CDbl(mTotOrder / RS5.Fields("tlqty1").Value * mTotOrdQty2), 2)
+                            If Not IsDBNull(RS5.Fields("tlqty1").Value) Then Throw_Total_Footer(upc) = FormatQty(Throw_Total_Footer(upc) + CDbl(mTotOrder / RS5.Fields("tlqty1").Value * mTotOrdQty2), 2)
                             upc = upc + 1
                         End If
                     End If
