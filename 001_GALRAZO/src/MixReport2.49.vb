@@ -243,7 +243,7 @@ Partial Public Class MixReport2
             End If
             ' One output row per voucher, date, reference and parameter combination. The subquery
             ' totals repeat on every row that shares their correlation.
-            Cmd = Cmd & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype"
+            Cmd = Cmd & paraCon & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype"
 
             ' UNION ALL needs both selects to have the same number and order of columns. Column
             ' names come from the first select, so the loop reads mqty1, qty1, unit and so on by
@@ -389,7 +389,7 @@ Partial Public Class MixReport2
                 End If
             End If
 
-            Cmd = Cmd & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,refno,method"
+            Cmd = Cmd & paraCon & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,refno,method"
 
             'Main Loop
             'single unit
@@ -682,7 +682,7 @@ Partial Public Class MixReport2
                             I = I + 1
                         End If
                         If ReportFilters.Item(7) = "Y" Then
-                            arr(I) = FRound(OrderAmount / rs.Fields("tlmqty1").Value, 2)
+                            If Not IsDBNull(rs.Fields("tlmqty1").Value) Then arr(I) = FRound(OrderAmount / rs.Fields("tlmqty1").Value, 2)
                             I = I + 1
                         End If
 
@@ -725,7 +725,7 @@ Partial Public Class MixReport2
                             I = I + 1
                         End If
                         If ReportFilters.Item(7) = "Y" Then
-                            arr(I) = FRound(OrderAmount / rs.Fields("tlaqty1").Value, 2)
+                            If Not IsDBNull(rs.Fields("tlaqty1").Value) Then arr(I) = FRound(OrderAmount / rs.Fields("tlaqty1").Value, 2)
                             I = I + 1
                         End If
 
@@ -769,17 +769,17 @@ Partial Public Class MixReport2
                             I = I + 1
                         End If
                         If ReportFilters.Item(7) = "Y" Then
-                            arr(I) = FRound(OrderAmount / rs.Fields("tlsqty1").Value, 2)
+                            If Not IsDBNull(rs.Fields("tlsqty1").Value) Then arr(I) = FRound(OrderAmount / rs.Fields("tlsqty1").Value, 2)
+                            I = I + 1
+                            ' The amount is the order price per main unit times the signed main
+                            ' balance. For example, OrderAmount 5000 over tlmqty1 100 gives 50, and
+                            ' with a balance of 70 the amount is 3500.
+                            If Not IsDBNull(rs.Fields("tlmqty1").Value) Then arr(I) = FRound((OrderAmount / rs.Fields("tlmqty1").Value) * AdjustmentAmt, 2)
+                            If Len(Trim(Throw_Total_Footer(I))) = 0 Then Throw_Total_Footer(I) = 0
+
+                            If Not IsDBNull(rs.Fields("tlmqty1").Value) Then Throw_Total_Footer(I) = FRound(Throw_Total_Footer(I) + CDbl((OrderAmount / rs.Fields("tlmqty1").Value) * AdjustmentAmt), 2)
                             I = I + 1
                         End If
-                        ' The amount is the order price per main unit times the signed main
-                        ' balance. For example, OrderAmount 5000 over tlmqty1 100 gives 50, and
-                        ' with a balance of 70 the amount is 3500.
-                        arr(I) = FRound((OrderAmount / rs.Fields("tlmqty1").Value) * AdjustmentAmt, 2)
-                        If Len(Trim(Throw_Total_Footer(I))) = 0 Then Throw_Total_Footer(I) = 0
-
-                        Throw_Total_Footer(I) = FRound(Throw_Total_Footer(I) + CDbl((OrderAmount / rs.Fields("tlmqty1").Value) * AdjustmentAmt), 2)
-                        I = I + 1
 
                     Else
                         If Not IsDBNull(rs.Fields("unit").Value) Then arr(I) = rs.Fields("unit").Value
@@ -831,15 +831,15 @@ Partial Public Class MixReport2
                             I = I + 1
                         End If
                         If ReportFilters.Item(7) = "Y" Then
-                            arr(I) = FRound(OrderAmount / rs.Fields("tlqty1").Value, 2)
+                            If Not IsDBNull(rs.Fields("tlqty1").Value) Then arr(I) = FRound(OrderAmount / rs.Fields("tlqty1").Value, 2)
                             I = I + 1
 
                             ' The amount is the order unit price times the running pending
                             ' quantity. For example, OrderAmount 1200 over tlqty1 40 gives 30, and
                             ' with 25 pending the amount is 750.
-                            arr(I) = FRound((OrderAmount / rs.Fields("tlqty1").Value) * PendingQty, 2)
+                            If Not IsDBNull(rs.Fields("tlqty1").Value) Then arr(I) = FRound((OrderAmount / rs.Fields("tlqty1").Value) * PendingQty, 2)
                             If Len(Trim(Throw_Total_Footer(I))) = 0 Then Throw_Total_Footer(I) = 0
-                            Throw_Total_Footer(I) = FRound(Throw_Total_Footer(I) + CDbl((OrderAmount / rs.Fields("tlqty1").Value) * PendingQty), 2)
+                            If Not IsDBNull(rs.Fields("tlqty1").Value) Then Throw_Total_Footer(I) = FRound(Throw_Total_Footer(I) + CDbl((OrderAmount / rs.Fields("tlqty1").Value) * PendingQty), 2)
                             I = I + 1
                         End If
                     End If
