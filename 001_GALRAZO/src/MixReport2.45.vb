@@ -790,16 +790,16 @@ Partial Public Class MixReport2
                         If ReportFilters(7) = "Y" Then
                             If Not IsDBNull(RS5.Fields("tlsqty1").Value) Then ord(upc) = FormatQty(mTotOrder / RS5.Fields("tlsqty1").Value, 2)
                             upc = upc + 1
+                            ' The amount is the average issue price times the current main pending
+                            ' quantity. Example: 500 issued over 50 units with 30 pending gives 10 ×
+                            ' 30 = 300.00.
+                            If Not IsDBNull(RS5.Fields("tlmqty1").Value) Then ord(upc) = FormatQty(mTotOrder / RS5.Fields("tlmqty1").Value * OrdQty1, 2)
+                            If Len(Trim(Throw_Total_Footer(upc))) = 0 Then
+                                Throw_Total_Footer(upc) = 0
+                            End If
+                            If Not IsDBNull(RS5.Fields("tlmqty1").Value) Then Throw_Total_Footer(upc) = FormatQty(Throw_Total_Footer(upc) + CDbl(mTotOrder / RS5.Fields("tlmqty1").Value * OrdQty1), 2)
+                            upc = upc + 1
                         End If
-                        ' The amount is the average issue price times the current main pending
-                        ' quantity. Example: 500 issued over 50 units with 30 pending gives 10 ×
-                        ' 30 = 300.00.
-                        If Not IsDBNull(RS5.Fields("tlmqty1").Value) Then ord(upc) = FormatQty(mTotOrder / RS5.Fields("tlmqty1").Value * OrdQty1, 2)
-                        If Len(Trim(Throw_Total_Footer(upc))) = 0 Then
-                            Throw_Total_Footer(upc) = 0
-                        End If
-                        If Not IsDBNull(RS5.Fields("tlmqty1").Value) Then Throw_Total_Footer(upc) = FormatQty(Throw_Total_Footer(upc) + CDbl(mTotOrder / RS5.Fields("tlmqty1").Value * OrdQty1), 2)
-                        upc = upc + 1
                     Else
                         ord(upc) = RS5.Fields("unit").Value
                         upc = upc + 1

@@ -458,9 +458,11 @@ Partial Public Class MixReport2
                         If TmpSubQty1 = 0 Then TmpLastSubPrice = TmpTotalSubQty + rsTmpReg.Fields("sqty1").Value : TmpSubQty1 = 1 Else TmpTotalSubPrice = TmpLastSubPrice + rsTmpReg.Fields("sqty1").Value : TmpLastSubPrice = TmpTotalSubPrice
                         If TmpLastSubPrice < 0 Then VchItemRefRecord(cntColumn) = FormatNumber(TmpLastSubPrice * -1, 2) : cntColumn = cntColumn + 1 Else VchItemRefRecord(cntColumn) = FormatNumber(TmpLastSubPrice, 2) : cntColumn = cntColumn + 1
                         If ReportFilters(7) = "Y" Then VchItemRefRecord(cntColumn) = FormatNumber(TmpTotalAmt / rsTmpReg.Fields("tlsqty1").Value, 2) : cntColumn = cntColumn + 1
-                        VchItemRefRecord(cntColumn) = FormatNumber((TmpTotalAmt / rsTmpReg.Fields("tlmqty1").Value) * TmpLastMainPrice, 2) : If Len(Trim(Throw_Total_Footer(cntColumn))) = 0 Then Throw_Total_Footer(cntColumn) = 0
-                        Throw_Total_Footer(cntColumn) = FormatNumber(CDbl(Throw_Total_Footer(cntColumn)) + CDbl((TmpTotalAmt / rsTmpReg.Fields("tlmqty1").Value) * TmpLastMainPrice), 2)
-                        cntColumn = cntColumn + 1
+                        If ReportFilters(7) = "Y" Then
+                            VchItemRefRecord(cntColumn) = FormatNumber((TmpTotalAmt / rsTmpReg.Fields("tlmqty1").Value) * TmpLastMainPrice, 2) : If Len(Trim(Throw_Total_Footer(cntColumn))) = 0 Then Throw_Total_Footer(cntColumn) = 0
+                            Throw_Total_Footer(cntColumn) = FormatNumber(CDbl(Throw_Total_Footer(cntColumn)) + CDbl((TmpTotalAmt / rsTmpReg.Fields("tlmqty1").Value) * TmpLastMainPrice), 2)
+                            cntColumn = cntColumn + 1
+                        End If
                     Else
                         If Not IsDBNull(rsTmpReg.Fields("unit").Value) Then VchItemRefRecord(cntColumn) = rsTmpReg.Fields("unit").Value
                         cntColumn = cntColumn + 1
