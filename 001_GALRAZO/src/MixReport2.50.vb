@@ -423,7 +423,7 @@ Partial Public Class MixReport2
                         rsTmpReg.Fields("mqty1").Value = rsTmpReg.Fields("mqty1").Value * -1
                         If TmpMainQty1 = 0 Then TmpLastMainPrice = TmpTotalMainQty + rsTmpReg.Fields("mqty1").Value : TmpMainQty1 = 1 Else TmpTotalMainPrice = TmpLastMainPrice + rsTmpReg.Fields("mqty1").Value : TmpLastMainPrice = TmpTotalMainPrice
                         If TmpLastMainPrice < 0 Then VchItemRefRecord(cntColumn) = FormatNumber(TmpLastMainPrice * -1, 2) : cntColumn = cntColumn + 1 Else VchItemRefRecord(cntColumn) = FormatNumber(TmpLastMainPrice, 2) : cntColumn = cntColumn + 1
-                        If ReportFilters(7) = "Y" Then VchItemRefRecord(cntColumn) = FormatNumber(TmpTotalAmt / rsTmpReg.Fields("tlmqty1").Value, 2) : cntColumn = cntColumn + 1
+                        If ReportFilters(7) = "Y" Then VchItemRefRecord(cntColumn) = If(IsDBNull(rsTmpReg.Fields("tlmqty1").Value), "", FormatNumber(TmpTotalAmt / rsTmpReg.Fields("tlmqty1").Value, 2)) : cntColumn = cntColumn + 1
                         If Not IsDBNull(rsTmpReg.Fields("aunit").Value) Then VchItemRefRecord(cntColumn) = rsTmpReg.Fields("aunit").Value
                         cntColumn = cntColumn + 1
                         VchItemRefRecord(cntColumn) = "" : cntColumn = cntColumn + 1 '' for qty adjustment 
@@ -440,7 +440,7 @@ Partial Public Class MixReport2
                         rsTmpReg.Fields("aqty1").Value = rsTmpReg.Fields("aqty1").Value * -1
                         If TmpAltQty1 = 0 Then TmpLastAltPrice = TmpTotalAltQty + rsTmpReg.Fields("aqty1").Value : TmpAltQty1 = 1 Else TmpTotalAltPrice = TmpLastAltPrice + rsTmpReg.Fields("aqty1").Value : TmpLastAltPrice = TmpTotalAltPrice
                         If TmpLastAltPrice < 0 Then VchItemRefRecord(cntColumn) = FormatNumber(TmpLastAltPrice * -1, 2) : cntColumn = cntColumn + 1 Else VchItemRefRecord(cntColumn) = FormatNumber(TmpLastAltPrice, 2) : cntColumn = cntColumn + 1
-                        If ReportFilters(7) = "Y" Then VchItemRefRecord(cntColumn) = FormatNumber(TmpTotalAmt / rsTmpReg.Fields("tlaqty1").Value, 2) : cntColumn = cntColumn + 1
+                        If ReportFilters(7) = "Y" Then VchItemRefRecord(cntColumn) = If(IsDBNull(rsTmpReg.Fields("tlaqty1").Value), "", FormatNumber(TmpTotalAmt / rsTmpReg.Fields("tlaqty1").Value, 2)) : cntColumn = cntColumn + 1
                         If Not IsDBNull(rsTmpReg.Fields("sunit").Value) Then VchItemRefRecord(cntColumn) = rsTmpReg.Fields("sunit").Value
                         cntColumn = cntColumn + 1
                         VchItemRefRecord(cntColumn) = "" : cntColumn = cntColumn + 1 '' for qty adjustment 
@@ -457,10 +457,10 @@ Partial Public Class MixReport2
                         rsTmpReg.Fields("sqty1").Value = rsTmpReg.Fields("sqty1").Value * -1
                         If TmpSubQty1 = 0 Then TmpLastSubPrice = TmpTotalSubQty + rsTmpReg.Fields("sqty1").Value : TmpSubQty1 = 1 Else TmpTotalSubPrice = TmpLastSubPrice + rsTmpReg.Fields("sqty1").Value : TmpLastSubPrice = TmpTotalSubPrice
                         If TmpLastSubPrice < 0 Then VchItemRefRecord(cntColumn) = FormatNumber(TmpLastSubPrice * -1, 2) : cntColumn = cntColumn + 1 Else VchItemRefRecord(cntColumn) = FormatNumber(TmpLastSubPrice, 2) : cntColumn = cntColumn + 1
-                        If ReportFilters(7) = "Y" Then VchItemRefRecord(cntColumn) = FormatNumber(TmpTotalAmt / rsTmpReg.Fields("tlsqty1").Value, 2) : cntColumn = cntColumn + 1
+                        If ReportFilters(7) = "Y" Then VchItemRefRecord(cntColumn) = If(IsDBNull(rsTmpReg.Fields("tlsqty1").Value), "", FormatNumber(TmpTotalAmt / rsTmpReg.Fields("tlsqty1").Value, 2)) : cntColumn = cntColumn + 1
                         If ReportFilters(7) = "Y" Then
-                            VchItemRefRecord(cntColumn) = FormatNumber((TmpTotalAmt / rsTmpReg.Fields("tlmqty1").Value) * TmpLastMainPrice, 2) : If Len(Trim(Throw_Total_Footer(cntColumn))) = 0 Then Throw_Total_Footer(cntColumn) = 0
-                            Throw_Total_Footer(cntColumn) = FormatNumber(CDbl(Throw_Total_Footer(cntColumn)) + CDbl((TmpTotalAmt / rsTmpReg.Fields("tlmqty1").Value) * TmpLastMainPrice), 2)
+                            VchItemRefRecord(cntColumn) = If(IsDBNull(rsTmpReg.Fields("tlmqty1").Value), "", FormatNumber((TmpTotalAmt / rsTmpReg.Fields("tlmqty1").Value) * TmpLastMainPrice, 2)) : If Len(Trim(Throw_Total_Footer(cntColumn))) = 0 Then Throw_Total_Footer(cntColumn) = 0
+                            Throw_Total_Footer(cntColumn) = FormatNumber(CDbl(Throw_Total_Footer(cntColumn)) + If(IsDBNull(rsTmpReg.Fields("tlmqty1").Value), 0, CDbl((TmpTotalAmt / rsTmpReg.Fields("tlmqty1").Value) * TmpLastMainPrice)), 2)
                             cntColumn = cntColumn + 1
                         End If
                     Else
@@ -480,10 +480,10 @@ Partial Public Class MixReport2
                         rsTmpReg.Fields("qty1").Value = rsTmpReg.Fields("qty1").Value * -1
                         If TmpQty1 = 0 Then TmpLastPrice = TmpTotalQty + rsTmpReg.Fields("qty1").Value : TmpQty1 = 1 Else TmpTotalPrice = TmpLastPrice + rsTmpReg.Fields("qty1").Value : TmpLastPrice = TmpTotalPrice
                         If TmpLastPrice < 0 Then VchItemRefRecord(cntColumn) = FormatNumber(TmpLastPrice * -1, 2) : cntColumn = cntColumn + 1 Else VchItemRefRecord(cntColumn) = FormatNumber(TmpLastPrice, 2) : cntColumn = cntColumn + 1
-                        If ReportFilters(7) = "Y" Then VchItemRefRecord(cntColumn) = FormatNumber(TmpTotalAmt / rsTmpReg.Fields("tlqty1").Value, 2) : cntColumn = cntColumn + 1
+                        If ReportFilters(7) = "Y" Then VchItemRefRecord(cntColumn) = If(IsDBNull(rsTmpReg.Fields("tlqty1").Value), "", FormatNumber(TmpTotalAmt / rsTmpReg.Fields("tlqty1").Value, 2)) : cntColumn = cntColumn + 1
                         If ReportFilters(7) = "Y" Then
-                            VchItemRefRecord(cntColumn) = FormatNumber((TmpTotalAmt / rsTmpReg.Fields("tlqty1").Value) * TmpLastPrice, 2) : If Len(Trim(Throw_Total_Footer(cntColumn))) = 0 Then Throw_Total_Footer(cntColumn) = 0
-                            Throw_Total_Footer(cntColumn) = FormatNumber(CDbl(Throw_Total_Footer(cntColumn)) + CDbl((TmpTotalAmt / rsTmpReg.Fields("tlqty1").Value) * TmpLastPrice), 2)
+                            VchItemRefRecord(cntColumn) = If(IsDBNull(rsTmpReg.Fields("tlqty1").Value), "", FormatNumber((TmpTotalAmt / rsTmpReg.Fields("tlqty1").Value) * TmpLastPrice, 2)) : If Len(Trim(Throw_Total_Footer(cntColumn))) = 0 Then Throw_Total_Footer(cntColumn) = 0
+                            Throw_Total_Footer(cntColumn) = FormatNumber(CDbl(Throw_Total_Footer(cntColumn)) + If(IsDBNull(rsTmpReg.Fields("tlqty1").Value), 0, CDbl((TmpTotalAmt / rsTmpReg.Fields("tlqty1").Value) * TmpLastPrice)), 2)
                             cntColumn = cntColumn + 1
                         End If
                     End If
