@@ -494,6 +494,7 @@ Partial Public Class MixReport2
                 End If
                 rsTmpReg.MoveNext()
             Loop
+            rsTmpReg.Close()
         End If
         MastList.View = View.Details
         MastList.GridLines = True
