@@ -179,7 +179,7 @@ Partial Public Class MixReport2
                     End If
                 End If
             End If
-            sqlStr += " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype"
+            sqlStr += WhereClause & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype"
             sqlStr += " union all "
             sqlStr += " select dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,para1,para2,para3,para4,para5,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
             sqlStr += "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
@@ -304,7 +304,7 @@ Partial Public Class MixReport2
                     End If
                 End If
             End If
-            sqlStr += " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,refno,method"
+            sqlStr += WhereClause & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,refno,method"
             TmpLastPrice = 0 : TmpQty1 = 0 : TmpTotalPrice = 0 : TmpTotalQty = 0 : TmpTotalAmt = 0 : TmpAmt1 = 0
             TmpLastMainPrice = 0 : TmpMainQty1 = 0 : TmpTotalMainPrice = 0 : TmpTotalMainQty = 0
             TmpLastAltPrice = 0 : TmpAltQty1 = 0 : TmpTotalAltPrice = 0 : TmpTotalAltQty = 0
