@@ -472,3 +472,35 @@ Public Class PendingPartywiseReportsLoadWithTheOrderOutsideTheRange
         Next
     End Sub
 End Class
+
+''' <summary>
+''' Job JW-10 of Ram Traders, Shirt of size L and XL: 10 L out on DN/1 (18-Jun), 6 XL on MR/1
+''' (19-Jun), 4 L back on S/2 (22-Jun). Job work out with parameters (MixReport2.48) for size L
+''' shows DN/1 and S/2 only (6 pending), not XL's MR/1.
+''' </summary>
+Public Class PendingJobWorkOutKeepsItsParameters
+    Implements IClassFixture(Of PartM1bCompany)
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartM1bCompany)
+        Co = Fixture.Co
+    End Sub
+
+    <Fact>
+    Public Sub OnlyRowsOfTheChosenParameterShow()
+        For Each T As Object() In {New Object() {"DN/1", 11, #6/18/2024#, 1, 10, "L"}, New Object() {"MR/1", 4, #6/19/2024#, 1, 6, "XL"}, New Object() {"S/2", 9, #6/22/2024#, 2, -4, "L"}}
+            AccountingVoucherUDT.RunParamQuery("INSERT INTO VchJobDetails (RefCode, VchCode, VchType, VchNo, Dated, DueDated, Method, JobID, SrNo, MasterCode1, MasterCode2, V3, V6, V8, V11, V13, V15, V17, V18, RecType, Para1, Para2, Para3, Para4, Para5) VALUES (1, ?, ?, ?, ?, #6/25/2024#, ?, 'JW-10', 1, ?, ?, ?, 0, 0, 0, 0, ?, 0, 0, 3, ?, '', '', '', '')",
+                New Object() {Co.Code(T(0)), T(1), T(0), T(2), T(3), Co.Code("Shirt"), Co.Code("Ram Traders"), T(4), T(4) * 450, T(5)})
+        Next
+        Dim Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        Try
+            Dim L = New ReportRunner("", 40).Run("MixReport2", "loadPendingJobWorkOutItemwiseParadet", 0, "Ram Traders", 1, "JW-10", 2, "Shirt", 3, "01-06-2024", 4, "30-06-2024", 5, "Dated", 6, "Main", 7, "Y", 8, "1", 9, "3", 10, "L")
+            Assert.Equal({"JW-10|18-06-2024|25-06-2024|DN/1||Ram Traders|Pcs|10.00|||450.00|4,500.00",
+                          "JW-10|22-06-2024|25-06-2024|S/2||Ram Traders|Pcs||4.00|6.00|450.00|2,700.00"}, Rows(L))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Culture
+        End Try
+    End Sub
+End Class
