@@ -265,7 +265,7 @@ Partial Public Class MixReport2
             ' Grouping collapses several lines of one voucher with the same parameters into one
             ' report row. The correlated subqueries give the quantities, so grouping does not
             ' change the sums.
-            sql = sql & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,refno,method"
+            sql = sql & Cond & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype"
 
             ' This second half lists adjustment rows (method=2). qty1, aqty1 and sqty1 are the
             ' negated sums of this voucher's method-2 quantities. tl* repeats the total ordered
@@ -434,7 +434,7 @@ Partial Public Class MixReport2
                     End If
                 End If
             End If
-            sql = sql & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,refno,method"
+            sql = sql & Cond & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,refno,method"
             ' Pending balances below accumulate in the order rows are read, so the row order of
             ' the recordset decides each row's balance. The flags purprice, mpurprice, apurprice
             ' and spurprice are not prices. They stay 0 until the first adjustment row of their
@@ -715,7 +715,7 @@ Partial Public Class MixReport2
                             ' On adjustment rows, price is the total ordered amount over the total
                             ' ordered quantity, not this voucher's own figures. Example: 500 / 100
                             ' = 5.00.
-                            colList(j) = FormatRound(tlamt / rs("tlmqty1").Value, 2)
+                            If IsDBNull(rs("tlmqty1").Value) = False Then colList(j) = FormatRound(tlamt / rs("tlmqty1").Value, 2)
                             j = j + 1
                         End If
 
@@ -766,7 +766,7 @@ Partial Public Class MixReport2
                         End If
 
                         If ReportFilters(7) = "Y" Then
-                            colList(j) = FormatRound(tlamt / rs("tlaqty1").Value, 2)
+                            If IsDBNull(rs("tlaqty1").Value) = False Then colList(j) = FormatRound(tlamt / rs("tlaqty1").Value, 2)
                             j = j + 1
                         End If
 
@@ -818,21 +818,23 @@ Partial Public Class MixReport2
                         End If
 
                         If ReportFilters(7) = "Y" Then
-                            colList(j) = FormatRound(tlamt / rs("tlsqty1").Value, 2)
+                            If IsDBNull(rs("tlsqty1").Value) = False Then colList(j) = FormatRound(tlamt / rs("tlsqty1").Value, 2)
                             j = j + 1
                         End If
 
                         ' Pending amount is valued at the average ordered rate times the main
                         ' pending balance. Example: tlamt 500, tlmqty1 100, atlsum 70 gives
                         ' 350.00. It is also added to the footer at the same index.
-                        colList(j) = FormatRound(tlamt / rs("tlmqty1").Value * atlsum, 2)
-                        If Len(Trim(Throw_Total_Footer(j))) = 0 Then
-                            Throw_Total_Footer(j) = 0
+                        If ReportFilters(7) = "Y" Then
+                            If IsDBNull(rs("tlmqty1").Value) = False Then colList(j) = FormatRound(tlamt / rs("tlmqty1").Value * atlsum, 2)
+                            If Len(Trim(Throw_Total_Footer(j))) = 0 Then
+                                Throw_Total_Footer(j) = 0
+                            End If
+
+
+                            If IsDBNull(rs("tlmqty1").Value) = False Then Throw_Total_Footer(j) = FormatRound(Throw_Total_Footer(j) + CDbl(tlamt / rs("tlmqty1").Value * atlsum), 2)
+                            j = j + 1
                         End If
-
-
-                        Throw_Total_Footer(j) = FormatRound(Throw_Total_Footer(j) + CDbl(tlamt / rs("tlmqty1").Value * atlsum), 2)
-                        j = j + 1
                     Else
                         If IsDBNull(rs("unit").Value) = False Then
                             colList(j) = rs("unit").Value
@@ -881,17 +883,17 @@ Partial Public Class MixReport2
                         End If
 
                         If ReportFilters(7) = "Y" Then
-                            colList(j) = FormatRound(tlamt / rs("tlqty1").Value, 2)
+                            If IsDBNull(rs("tlqty1").Value) = False Then colList(j) = FormatRound(tlamt / rs("tlqty1").Value, 2)
                             j = j + 1
 
                             ' Pending amount is the average ordered rate times the running
                             ' balance. Example: 500 / 100 * 50 = 250.00.
-                            colList(j) = FormatRound(tlamt / rs("tlqty1").Value * tlsum, 2)
+                            If IsDBNull(rs("tlqty1").Value) = False Then colList(j) = FormatRound(tlamt / rs("tlqty1").Value * tlsum, 2)
                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then
                                 Throw_Total_Footer(j) = 0
                             End If
 
-                            Throw_Total_Footer(j) = FormatRound(Throw_Total_Footer(j) + CDbl(tlamt / rs("tlqty1").Value * tlsum), 2)
+                            If IsDBNull(rs("tlqty1").Value) = False Then Throw_Total_Footer(j) = FormatRound(Throw_Total_Footer(j) + CDbl(tlamt / rs("tlqty1").Value * tlsum), 2)
                             j = j + 1
                         End If
                     End If
@@ -905,6 +907,7 @@ Partial Public Class MixReport2
 
                 rs.MoveNext()
             Loop
+            rs.Close()
         End If
 
         ' The detail view, grid lines and full-row selection are applied on both paths, including
