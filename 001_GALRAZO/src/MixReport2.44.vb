@@ -51,7 +51,7 @@ Partial Public Class MixReport2
 
         ' This config decides below whether parameter names are looked up globally or within the
         ' item's parameter group.
-        REP_MASTER_CONFIG = mastconfig.LoadItemGrpMaster(msmaster.MasterCode2ParGrpCode(msmaster.MasterName2Code(ReportFilters.Item(2), 11)))
+        REP_MASTER_CONFIG = mastconfig.LoadItemGrpMaster(msmaster.MasterCode2ParGrpCode(msmaster.MasterName2Code(ReportFilters.Item(2), 6)))
         MastList.Columns.Add("Ref. No.", 80, HorizontalAlignment.Left)
         MastList.Columns.Add("Date", 100, HorizontalAlignment.Left)
         MastList.Columns.Add("Due Date", 100, HorizontalAlignment.Left)
@@ -64,7 +64,7 @@ Partial Public Class MixReport2
         ' columns exist only when filter 7 is Y. Footer totals use the same positions. For
         ' example, single-unit mode without prices puts Units at 7, Ord at 8, Adj at 9 and Pending
         ' at 10; with prices, Price is 11 and the value column is 12.
-        If ReportFilters.Item(6) = "ALL" Then
+        If ReportFilters.Item(6) = "All" Then
 
             MastList.Columns.Add("Main Unit", 70, HorizontalAlignment.Left)
             MastList.Columns.Add("Main Ord. Qty", 80, HorizontalAlignment.Right)
@@ -228,7 +228,7 @@ Partial Public Class MixReport2
         Else
             ' A non-zero ParameterConfigType scopes each name lookup to the parameter group
             ' resolved from filter 2.
-            pargrpcode = msmaster.MasterCode2ParGrpCode(msmaster.MasterName2Code(ReportFilters.Item(2), 11))
+            pargrpcode = msmaster.MasterCode2ParGrpCode(msmaster.MasterName2Code(ReportFilters.Item(2), 6))
             If ReportFilters.Item(10) <> "" Then
                 noy = msmaster.MasterParaName2Code(ReportFilters.Item(10), 1, 0, pargrpcode)
                 If noy = 0 Then
@@ -276,7 +276,7 @@ Partial Public Class MixReport2
             End If
         End If
 
-        qrystr = qrystr & " group by dated,refcode,jobid,duedate,mccode,method,partycode,processcode,seriescode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,jobid,method"
+        qrystr = qrystr & parafilter & " group by dated,refcode,jobid,duedate,mccode,method,partycode,processcode,seriescode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype"
         'Pending Qty 
         qrystr = qrystr & " union all "
         qrystr = qrystr & " select dated,refcode,jobid,duedate,mccode,method,partycode,vchcode,vchno,para1,para2,para3,para4,para5,vchtype,processcode,seriescode as series,(select name from master1 as m where m.code=trackfinishgoods.mccode)as Iname,"
@@ -382,7 +382,7 @@ Partial Public Class MixReport2
             End If
 
         Else
-            pargrpcode = msmaster.MasterCode2ParGrpCode(msmaster.MasterName2Code(ReportFilters.Item(2), 11))
+            pargrpcode = msmaster.MasterCode2ParGrpCode(msmaster.MasterName2Code(ReportFilters.Item(2), 6))
             If ReportFilters.Item(10) <> "" Then
                 noy = msmaster.MasterParaName2Code(ReportFilters.Item(10), 1, 0, pargrpcode)
                 If noy = 0 Then
@@ -430,7 +430,7 @@ Partial Public Class MixReport2
             End If
 
         End If
-        qrystr = qrystr & " group by dated,refcode,jobid,duedate,mccode,method,partycode,processcode,seriescode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,jobid,method"
+        qrystr = qrystr & parafilter & " group by dated,refcode,jobid,duedate,mccode,method,partycode,processcode,seriescode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,jobid,method"
 
         ' All running pendings and first-row flags start at zero once per load, so pending is
         ' carried across every row of this result but never from one call to the next.
@@ -761,7 +761,7 @@ Partial Public Class MixReport2
                     If ReportFilters.Item(7) = "Y" Then
                         ' Price on adjustment rows is the machine's total value divided by its
                         ' total ordered quantity, not this voucher's own figure.
-                        master(y) = ccur(tlamt / rs.Fields("tlmqty1").Value)
+                        If Not IsDBNull(rs.Fields("tlmqty1").Value) Then master(y) = ccur(tlamt / rs.Fields("tlmqty1").Value)
                         y = y + 1
                     End If
 
@@ -814,7 +814,7 @@ Partial Public Class MixReport2
                     End If
 
                     If ReportFilters.Item(7) = "Y" Then
-                        master(y) = ccur(tlamt / rs.Fields("tlaqty1").Value)
+                        If Not IsDBNull(rs.Fields("tlaqty1").Value) Then master(y) = ccur(tlamt / rs.Fields("tlaqty1").Value)
                         y = y + 1
                     End If
 
@@ -866,19 +866,21 @@ Partial Public Class MixReport2
                     End If
 
                     If ReportFilters.Item(7) = "Y" Then
-                        master(y) = ccur(tlamt / rs.Fields("tlsqty1").Value)
+                        If Not IsDBNull(rs.Fields("tlsqty1").Value) Then master(y) = ccur(tlamt / rs.Fields("tlsqty1").Value)
                         y = y + 1
                     End If
 
                     ' Value of what is still pending is the price per main unit times the running
                     ' main pending. With tlamt 1000, tlmqty1 100 and a pending of 70, this gives
                     ' 700.
-                    master(y) = ccur((tlamt / rs.Fields("tlmqty1").Value) * pmtlqty1)
-                    If Len(Trim(Throw_Total_Footer(y))) = 0 Then
-                        Throw_Total_Footer(y) = 0
+                    If ReportFilters.Item(7) = "Y" Then
+                        If Not IsDBNull(rs.Fields("tlmqty1").Value) Then master(y) = ccur((tlamt / rs.Fields("tlmqty1").Value) * pmtlqty1)
+                        If Len(Trim(Throw_Total_Footer(y))) = 0 Then
+                            Throw_Total_Footer(y) = 0
+                        End If
+                        If Not IsDBNull(rs.Fields("tlmqty1").Value) Then Throw_Total_Footer(y) = ccur(CDbl(Throw_Total_Footer(y)) + CDbl((tlamt / rs.Fields("tlmqty1").Value) * pmtlqty1))
+                        y = y + 1
                     End If
-                    Throw_Total_Footer(y) = ccur(CDbl(Throw_Total_Footer(y)) + CDbl((tlamt / rs.Fields("tlmqty1").Value) * pmtlqty1))
-                    y = y + 1
 
                 Else
                     master(y) = rs.Fields("unit").Value
@@ -931,15 +933,15 @@ Partial Public Class MixReport2
                     End If
 
                     If ReportFilters.Item(7) = "Y" Then
-                        master(y) = ccur(tlamt / rs.Fields("tlqty1").Value)
+                        If Not IsDBNull(rs.Fields("tlqty1").Value) Then master(y) = ccur(tlamt / rs.Fields("tlqty1").Value)
                         y = y + 1
                         ' Pending value in single-unit mode, priced the same way as above; with
                         ' tlamt 1000, tlqty1 100 and a pending of 70, this gives 700.
-                        master(y) = ccur((tlamt / rs.Fields("tlqty1").Value) * pqty11)
+                        If Not IsDBNull(rs.Fields("tlqty1").Value) Then master(y) = ccur((tlamt / rs.Fields("tlqty1").Value) * pqty11)
                         If Len(Trim(Throw_Total_Footer(y))) = 0 Then
                             Throw_Total_Footer(y) = 0
                         End If
-                        Throw_Total_Footer(y) = ccur(CDbl(Throw_Total_Footer(y)) + CDbl((tlamt / rs.Fields("tlqty1").Value) * pqty11))
+                        If Not IsDBNull(rs.Fields("tlqty1").Value) Then Throw_Total_Footer(y) = ccur(CDbl(Throw_Total_Footer(y)) + CDbl((tlamt / rs.Fields("tlqty1").Value) * pqty11))
                         y = y + 1
                     End If
 
@@ -951,6 +953,7 @@ Partial Public Class MixReport2
             End If
             rs.MoveNext()
         Loop
+        rs.Close()
 
 ' Common exit for both the skipped load and the full load. It sets the list view mode, raises both
 ' CompInfo flags and hides the progress bar; DoEvents lets the form repaint before control
