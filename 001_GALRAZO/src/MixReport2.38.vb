@@ -509,7 +509,7 @@ Partial Public Class MixReport2
                         If ReportFilters(7) = "Y" Then
                             ' Main price equals the ordered value over the ordered main total. For
                             ' example, tlamt 1000 over tlmqty1 100 gives 10.00.
-                            Param_Str1(x) = RoundStr(NSaleValue1 / objRecordSet.Fields("tlmqty1").Value, 2)
+                            If Not IsDBNull(objRecordSet.Fields("tlmqty1").Value) Then Param_Str1(x) = RoundStr(NSaleValue1 / objRecordSet.Fields("tlmqty1").Value, 2)
                             x += 1
                         End If
                         If Not IsDBNull(objRecordSet.Fields("aunit").Value) Then
@@ -557,7 +557,7 @@ Partial Public Class MixReport2
                             x += 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            Param_Str1(x) = RoundStr(NSaleValue1 / objRecordSet.Fields("tlaqty1").Value, 2)
+                            If Not IsDBNull(objRecordSet.Fields("tlaqty1").Value) Then Param_Str1(x) = RoundStr(NSaleValue1 / objRecordSet.Fields("tlaqty1").Value, 2)
                             x += 1
                         End If
                         If Not IsDBNull(objRecordSet.Fields("sunit").Value) Then
@@ -603,20 +603,21 @@ Partial Public Class MixReport2
                             x += 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            Param_Str1(x) = RoundStr(NSaleValue1 / objRecordSet.Fields("tlsqty1").Value, 2)
+                            If Not IsDBNull(objRecordSet.Fields("tlsqty1").Value) Then Param_Str1(x) = RoundStr(NSaleValue1 / objRecordSet.Fields("tlsqty1").Value, 2)
                             x += 1
                         End If
                         'Value
-                        Param_Str1(x) = RoundStr(NSaleValue1 / objRecordSet.Fields("tlmqty1").Value * NSaleQty, 2)
-                        ' The amount just placed in this column is the main price times the
-                        ' pending main quantity, and the footer adds the same product. For
-                        ' example, 1000 / 100 × 70 gives 700.00. In "All" mode this column is
-                        ' written whether or not ReportFilters(7) is "Y".
-                        If Len(Trim(Throw_Total_Footer(x))) = 0 Then
-                            Throw_Total_Footer(x) = CStr(0)
+                        If ReportFilters(7) = "Y" Then
+                            If Not IsDBNull(objRecordSet.Fields("tlmqty1").Value) Then Param_Str1(x) = RoundStr(NSaleValue1 / objRecordSet.Fields("tlmqty1").Value * NSaleQty, 2)
+                            ' The amount just placed in this column is the main price times the
+                            ' pending main quantity, and the footer adds the same product. For
+                            ' example, 1000 / 100 × 70 gives 700.00.
+                            If Len(Trim(Throw_Total_Footer(x))) = 0 Then
+                                Throw_Total_Footer(x) = CStr(0)
+                            End If
+                            If Not IsDBNull(objRecordSet.Fields("tlmqty1").Value) Then Throw_Total_Footer(x) = RoundStr(CDbl(Throw_Total_Footer(x)) + CDbl(NSaleValue1 / objRecordSet.Fields("tlmqty1").Value * NSaleQty), 2)
+                            x += 1
                         End If
-                        Throw_Total_Footer(x) = RoundStr(CDbl(Throw_Total_Footer(x)) + CDbl(NSaleValue1 / objRecordSet.Fields("tlmqty1").Value * NSaleQty), 2)
-                        x += 1
                     Else
                         'Qty
                         If Not IsDBNull(objRecordSet.Fields("unit").Value) Then
@@ -665,16 +666,16 @@ Partial Public Class MixReport2
                             x += 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            Param_Str1(x) = RoundStr(NSaleValue1 / objRecordSet.Fields("tlqty1").Value, 2)
+                            If Not IsDBNull(objRecordSet.Fields("tlqty1").Value) Then Param_Str1(x) = RoundStr(NSaleValue1 / objRecordSet.Fields("tlqty1").Value, 2)
                             x += 1
                             'Value
-                            Param_Str1(x) = RoundStr(NSaleValue1 / objRecordSet.Fields("tlqty1").Value * NSalePendQty, 2)
+                            If Not IsDBNull(objRecordSet.Fields("tlqty1").Value) Then Param_Str1(x) = RoundStr(NSaleValue1 / objRecordSet.Fields("tlqty1").Value * NSalePendQty, 2)
                             ' The amount is the price times the pending quantity. For example,
                             ' tlamt 600 over tlqty1 60 gives 10, and 10 × 45 pending gives 450.00.
                             If Len(Trim(Throw_Total_Footer(x))) = 0 Then
                                 Throw_Total_Footer(x) = CStr(0)
                             End If
-                            Throw_Total_Footer(x) = RoundStr(CDbl(Throw_Total_Footer(x)) + CDbl(NSaleValue1 / objRecordSet.Fields("tlqty1").Value * NSalePendQty), 2)
+                            If Not IsDBNull(objRecordSet.Fields("tlqty1").Value) Then Throw_Total_Footer(x) = RoundStr(CDbl(Throw_Total_Footer(x)) + CDbl(NSaleValue1 / objRecordSet.Fields("tlqty1").Value * NSalePendQty), 2)
                             x += 1
                         End If
                     End If

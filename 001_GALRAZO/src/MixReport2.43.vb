@@ -465,7 +465,7 @@ Partial Public Class MixReport2
                         If ReportFilters(7) = "Y" Then
                             ' The price on received rows is the average of the sent range. For
                             ' example, tlamt 5000 over tlmqty1 100 gives 50.
-                            Fields(gridsr) = FormatAmount(TotalPurchaseAmt2 / rsTmp.Fields("tlmqty1").Value, 2)
+                            If Not IsDBNull(rsTmp.Fields("tlmqty1").Value) Then Fields(gridsr) = FormatAmount(TotalPurchaseAmt2 / rsTmp.Fields("tlmqty1").Value, 2)
                             gridsr += 1
                         End If
 
@@ -510,7 +510,7 @@ Partial Public Class MixReport2
                             gridsr += 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            Fields(gridsr) = FormatAmount(TotalPurchaseAmt2 / rsTmp.Fields("tlaqty1").Value, 2)
+                            If Not IsDBNull(rsTmp.Fields("tlaqty1").Value) Then Fields(gridsr) = FormatAmount(TotalPurchaseAmt2 / rsTmp.Fields("tlaqty1").Value, 2)
                             gridsr += 1
                         End If
 
@@ -554,16 +554,18 @@ Partial Public Class MixReport2
                             gridsr += 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            Fields(gridsr) = FormatAmount(TotalPurchaseAmt2 / rsTmp.Fields("tlsqty1").Value, 2)
+                            If Not IsDBNull(rsTmp.Fields("tlsqty1").Value) Then Fields(gridsr) = FormatAmount(TotalPurchaseAmt2 / rsTmp.Fields("tlsqty1").Value, 2)
                             gridsr += 1
                         End If
 
                         ' The amount of what is still pending is that average price times the main
                         ' pending balance. For example, 50 × 40 gives 2000.
-                        Fields(gridsr) = FormatAmount(TotalPurchaseAmt2 / rsTmp.Fields("tlmqty1").Value * TotalPurchaseQty2, 2)
-                        If Len(Trim(Throw_Total_Footer(gridsr))) = 0 Then Throw_Total_Footer(gridsr) = 0
-                        Throw_Total_Footer(gridsr) = FormatAmount(Throw_Total_Footer(gridsr) + TotalPurchaseAmt2 / rsTmp.Fields("tlmqty1").Value * TotalPurchaseQty2, 2)
-                        gridsr += 1
+                        If ReportFilters(7) = "Y" Then
+                            If Not IsDBNull(rsTmp.Fields("tlmqty1").Value) Then Fields(gridsr) = FormatAmount(TotalPurchaseAmt2 / rsTmp.Fields("tlmqty1").Value * TotalPurchaseQty2, 2)
+                            If Len(Trim(Throw_Total_Footer(gridsr))) = 0 Then Throw_Total_Footer(gridsr) = 0
+                            If Not IsDBNull(rsTmp.Fields("tlmqty1").Value) Then Throw_Total_Footer(gridsr) = FormatAmount(Throw_Total_Footer(gridsr) + TotalPurchaseAmt2 / rsTmp.Fields("tlmqty1").Value * TotalPurchaseQty2, 2)
+                            gridsr += 1
+                        End If
 
                     Else
                         If Not IsDBNull(rsTmp.Fields("unit").Value) Then
@@ -607,13 +609,13 @@ Partial Public Class MixReport2
                             gridsr += 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            Fields(gridsr) = FormatAmount(TotalPurchaseAmt2 / rsTmp.Fields("tlqty1").Value, 2)
+                            If Not IsDBNull(rsTmp.Fields("tlqty1").Value) Then Fields(gridsr) = FormatAmount(TotalPurchaseAmt2 / rsTmp.Fields("tlqty1").Value, 2)
                             gridsr += 1
                             ' This applies the same rule on the single unit: the average sent
                             ' price times the pending balance.
-                            Fields(gridsr) = FormatAmount(TotalPurchaseAmt2 / rsTmp.Fields("tlqty1").Value * TotalPurchaseQty20, 2)
+                            If Not IsDBNull(rsTmp.Fields("tlqty1").Value) Then Fields(gridsr) = FormatAmount(TotalPurchaseAmt2 / rsTmp.Fields("tlqty1").Value * TotalPurchaseQty20, 2)
                             If Len(Trim(Throw_Total_Footer(gridsr))) = 0 Then Throw_Total_Footer(gridsr) = 0
-                            Throw_Total_Footer(gridsr) = FormatAmount(Throw_Total_Footer(gridsr) + TotalPurchaseAmt2 / rsTmp.Fields("tlqty1").Value * TotalPurchaseQty20, 2)
+                            If Not IsDBNull(rsTmp.Fields("tlqty1").Value) Then Throw_Total_Footer(gridsr) = FormatAmount(Throw_Total_Footer(gridsr) + TotalPurchaseAmt2 / rsTmp.Fields("tlqty1").Value * TotalPurchaseQty20, 2)
                             gridsr += 1
                         End If
                     End If

@@ -820,7 +820,7 @@ Partial Public Class MixReport2
                         If ReportFilters(7) = "Y" Then
                             ' The pending price comes from the ordered totals: an amount of 500
                             ' over an ordered main quantity of 100 gives 5.
-                            PItemArr(NoofColumn) = GetQtyDecimalFormat_Challan(lastcolamt1 / TmpRs.Fields("tlmqty1").Value, 2)
+                            If IsDBNull(TmpRs.Fields("tlmqty1").Value) = False Then PItemArr(NoofColumn) = GetQtyDecimalFormat_Challan(lastcolamt1 / TmpRs.Fields("tlmqty1").Value, 2)
 
                             NoofColumn = NoofColumn + 1
                         End If
@@ -874,7 +874,7 @@ Partial Public Class MixReport2
                         End If
 
                         If ReportFilters(7) = "Y" Then
-                            PItemArr(NoofColumn) = GetQtyDecimalFormat_Challan(lastcolamt1 / TmpRs.Fields("tlaqty1").Value, 2)
+                            If IsDBNull(TmpRs.Fields("tlaqty1").Value) = False Then PItemArr(NoofColumn) = GetQtyDecimalFormat_Challan(lastcolamt1 / TmpRs.Fields("tlaqty1").Value, 2)
 
                             NoofColumn = NoofColumn + 1
                         End If
@@ -928,7 +928,7 @@ Partial Public Class MixReport2
                         End If
 
                         If ReportFilters(7) = "Y" Then
-                            PItemArr(NoofColumn) = GetQtyDecimalFormat_Challan(lastcolamt1 / TmpRs.Fields("tlsqty1").Value, 2)
+                            If IsDBNull(TmpRs.Fields("tlsqty1").Value) = False Then PItemArr(NoofColumn) = GetQtyDecimalFormat_Challan(lastcolamt1 / TmpRs.Fields("tlsqty1").Value, 2)
 
                             NoofColumn = NoofColumn + 1
                         End If
@@ -937,14 +937,16 @@ Partial Public Class MixReport2
                         ' The pending amount is the main unit price from the ordered totals times
                         ' the signed main pending. With a price of 5 and 70 pending it is 350. It
                         ' goes into the footer at the same index.
-                        PItemArr(NoofColumn) = GetQtyDecimalFormat_Challan((lastcolamt1 / TmpRs.Fields("tlmqty1").Value) * ForColsp1, 2)
+                        If ReportFilters(7) = "Y" Then
+                            If IsDBNull(TmpRs.Fields("tlmqty1").Value) = False Then PItemArr(NoofColumn) = GetQtyDecimalFormat_Challan((lastcolamt1 / TmpRs.Fields("tlmqty1").Value) * ForColsp1, 2)
 
-                        If Len(Trim(Throw_Total_Footer(NoofColumn))) = 0 Then
-                            Throw_Total_Footer(NoofColumn) = 0
+                            If Len(Trim(Throw_Total_Footer(NoofColumn))) = 0 Then
+                                Throw_Total_Footer(NoofColumn) = 0
+                            End If
+                            If IsDBNull(TmpRs.Fields("tlmqty1").Value) = False Then Throw_Total_Footer(NoofColumn) = GetQtyDecimalFormat_Challan(CDbl(Throw_Total_Footer(NoofColumn)) + CDbl((lastcolamt1 / TmpRs.Fields("tlmqty1").Value) * ForColsp1), 2)
+
+                            NoofColumn = NoofColumn + 1
                         End If
-                        Throw_Total_Footer(NoofColumn) = GetQtyDecimalFormat_Challan(CDbl(Throw_Total_Footer(NoofColumn)) + CDbl((lastcolamt1 / TmpRs.Fields("tlmqty1").Value) * ForColsp1), 2)
-
-                        NoofColumn = NoofColumn + 1
                     Else
                         If Not IsDBNull(TmpRs.Fields("unit").Value) Then PItemArr(NoofColumn) = TmpRs.Fields("unit").Value
 
@@ -998,19 +1000,19 @@ Partial Public Class MixReport2
                             NoofColumn = NoofColumn + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            PItemArr(NoofColumn) = GetQtyDecimalFormat_Challan(lastcolamt1 / TmpRs.Fields("tlqty1").Value, 2)
+                            If IsDBNull(TmpRs.Fields("tlqty1").Value) = False Then PItemArr(NoofColumn) = GetQtyDecimalFormat_Challan(lastcolamt1 / TmpRs.Fields("tlqty1").Value, 2)
 
                             NoofColumn = NoofColumn + 1
 
                             ' Pending amount is the ordered amount over the ordered quantity times
                             ' the signed pending: 500 / 100 * 70 gives 350.
-                            PItemArr(NoofColumn) = GetQtyDecimalFormat_Challan((lastcolamt1 / TmpRs.Fields("tlqty1").Value) * ForCols1, 2)
+                            If IsDBNull(TmpRs.Fields("tlqty1").Value) = False Then PItemArr(NoofColumn) = GetQtyDecimalFormat_Challan((lastcolamt1 / TmpRs.Fields("tlqty1").Value) * ForCols1, 2)
 
                             If Len(Trim(Throw_Total_Footer(NoofColumn))) = 0 Then
                                 Throw_Total_Footer(NoofColumn) = 0
                             End If
 
-                            Throw_Total_Footer(NoofColumn) = GetQtyDecimalFormat_Challan(CDbl(Throw_Total_Footer(NoofColumn)) + CDbl((lastcolamt1 / TmpRs.Fields("tlqty1").Value) * ForCols1), 2)
+                            If IsDBNull(TmpRs.Fields("tlqty1").Value) = False Then Throw_Total_Footer(NoofColumn) = GetQtyDecimalFormat_Challan(CDbl(Throw_Total_Footer(NoofColumn)) + CDbl((lastcolamt1 / TmpRs.Fields("tlqty1").Value) * ForCols1), 2)
 
                             NoofColumn = NoofColumn + 1
                         End If
