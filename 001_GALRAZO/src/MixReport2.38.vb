@@ -687,6 +687,7 @@ Partial Public Class MixReport2
                 End If
                 objRecordSet.MoveNext()
             Loop
+            objRecordSet.Close()
         End If
 
         ' Applied on both paths, including the early refresh branch.

@@ -717,6 +717,7 @@ Partial Public Class MixReport2
                 End If
                 rsEntry.MoveNext()
             End While
+            rsEntry.Close()
         End If
 
         ' These lines run after both branches, including the abort branch, so the list

@@ -417,6 +417,7 @@ Partial Public Class MixReport2
                 End If
                 rs.MoveNext()
             Loop
+            rs.Close()
         End If
         ' These run on both the load and the abort paths, so the grid style and hidden progress
         ' bar are the same either way.

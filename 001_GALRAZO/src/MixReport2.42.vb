@@ -597,6 +597,7 @@ Partial Public Class MixReport2
                 End If
                 Dispatchrs.MoveNext()
             Loop
+            Dispatchrs.Close()
         End If
         ' Runs on both branches, so the list is always left in detail view with grid lines.
         MastList.View = View.Details

@@ -625,6 +625,7 @@ Partial Public Class MixReport2
                 End If
                 rsTmp.MoveNext()
             Loop
+            rsTmp.Close()
         End If
         ' These lines run on both branches, so the list view is set up and the abort flags are
         ' raised even when no rows were loaded.

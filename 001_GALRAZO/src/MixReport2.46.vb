@@ -1025,6 +1025,7 @@ Partial Public Class MixReport2
                 End If
                 TmpRs.MoveNext()
             Loop
+            TmpRs.Close()
 
         End If
 
