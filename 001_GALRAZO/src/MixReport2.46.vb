@@ -311,7 +311,7 @@ Partial Public Class MixReport2
 
             ' Grouping collapses repeated lines of one voucher with the same parameter values into
             ' one report row.
-            SqlString = SqlString & " group by dated,refcode,refno,duedate,mccode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype"
+            SqlString = SqlString & ParaFilter & " group by dated,refcode,refno,duedate,mccode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype"
             SqlString = SqlString + " union all "
 
 
@@ -482,7 +482,7 @@ Partial Public Class MixReport2
                 End If
             End If
 
-            SqlString = SqlString & " group by dated,refcode,refno,duedate,mccode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,refno,method"
+            SqlString = SqlString & ParaFilter & " group by dated,refcode,refno,duedate,mccode,method,partycode,vchcode,para1,para2,para3,para4,para5,vchno,vchtype order by dated,refno,method"
 
             ForCols1 = 0
             OqQty = 0
