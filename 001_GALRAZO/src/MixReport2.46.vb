@@ -55,7 +55,7 @@ Partial Public Class MixReport2
                                         , Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
 
-            ItemGrpConfig = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters(2), 11, 0)))
+            ItemGrpConfig = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters(2), 6, 0)))
 
             ' Cells and footer totals below are placed by position, so this column order must
             ' match the order they are written into PItemArr.
@@ -262,7 +262,7 @@ Partial Public Class MixReport2
                     End If
                 End If
             Else
-                ParaGroupCode1 = objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters(2), 11, 0))
+                ParaGroupCode1 = objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters(2), 6, 0))
                 If ReportFilters(10) <> "" Then
                     ParaType = objMasterService.MasterParaName2Code(ReportFilters(10), 1, 0, ParaGroupCode1)
                     If ParaType = 0 Then
@@ -435,7 +435,7 @@ Partial Public Class MixReport2
                     End If
                 End If
             Else
-                ParaGroupCode1 = objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters(2), 11, 0))
+                ParaGroupCode1 = objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters(2), 6, 0))
                 If ReportFilters(10) <> "" Then
                     ParaType = objMasterService.MasterParaName2Code(ReportFilters(10), 1, 0, ParaGroupCode1)
                     If ParaType = 0 Then
