@@ -504,3 +504,55 @@ Public Class PendingJobWorkOutKeepsItsParameters
         End Try
     End Sub
 End Class
+
+''' <summary>
+''' Challan IC-8 (refcode 17) of Shirt to Shop: 10 at 450 of size L on DN/1, 5 of size M on MR/1,
+''' 4 of size L back on S/2. With size L chosen (MixReport2.47) only the L rows show: 10 ordered,
+''' 4 adjusted, 6 pending (2,700), not MR/1's M as well.
+''' </summary>
+Public Class PendingChallansWithParametersKeepToTheChosenOnes
+    Implements IClassFixture(Of PartM1bCompany)
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartM1bCompany)
+        Co = Fixture.Co
+    End Sub
+
+    <Fact>
+    Public Sub OnlyTheChosenParametersRowsShow()
+        For Each T As Object() In {New Object() {1, "DN/1", 11, #6/18/2024#, 10, "L"}, New Object() {1, "MR/1", 4, #6/19/2024#, 5, "M"}, New Object() {2, "S/2", 9, #6/20/2024#, -4, "L"}}
+            AccountingVoucherUDT.RunParamQuery("INSERT INTO VchItemRef (RefCode, RecType, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, MCCode, ItemSrNo, SrNo, Dated, DueDate, RefNo, MainQty, AltQty, SubQty, Amount, MarkupPrice, Para1, Para2, Para3, Para4, Para5, PostApprovalStatus) VALUES (17, 3, ?, ?, ?, ?, ?, ?, ?, 1, 1, ?, #6/25/2024#, 'IC-8', ?, 0, 0, ?, ?, ?, 'Blue', '', '', '', 1)",
+                New Object() {T(0), Co.Code(T(1)), T(1), T(2), Co.Code("Shop"), Co.Code("Shirt"), Co.Code("Main Store"), T(3), T(4), T(4) * 450, T(4) * 450, T(5)})
+        Next
+        Dim Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        Try
+            Dim L = New ReportRunner("", 40).Run("MixReport2", "loadPendingInternalChallanItemwiseParadet", 0, "Shop", 1, "IC-8", 2, "Shirt", 3, "01-06-2024", 4, "30-06-2024", 5, "Dated", 6, "Main", 7, "Y", 8, "17", 9, "3", 10, "L")
+            Assert.Equal({"IC-8|18-06-2024|25-06-2024|DN/1||Shop|Pcs|10.00|||450.00|4,500.00",
+                          "IC-8|20-06-2024|25-06-2024|S/2||Shop|Pcs||4.00|6.00|450.00|2,700.00"}, Rows(L))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Culture
+        End Try
+    End Sub
+End Class
+
+''' <summary>
+''' Job work for sale JS-1 (MixReport2.40) from 20-Jun: its order SR/1 of 17-Jun falls outside, so
+''' the ordered total is null; S/2's adjustment of 2 still loads, 2 pending over, with no price.
+''' </summary>
+Public Class PendingJobChargesChallansForSaleLoadWithoutTheirOrder
+    Implements IClassFixture(Of PartM1bCompany)
+
+    <Fact>
+    Public Sub AdjustmentLoadsWithItsOrderOutsideTheRange()
+        Dim Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        Try
+            Dim L = New ReportRunner("", 40).Run("MixReport2", "loadPendingJobChargesChallansSaledet", 0, "Ram Traders", 1, "JS-1", 2, "Shirt", 3, "20-06-2024", 4, "30-06-2024", 5, "Dated", 6, "Main", 7, "Y", 8, "10", 9, "3")
+            Assert.Equal("JS-1|22-06-2024|27-06-2024|S/2||Ram Traders|Pcs||2.00|2.00||", Assert.Single(Rows(L)))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Culture
+        End Try
+    End Sub
+End Class
