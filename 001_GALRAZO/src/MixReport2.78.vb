@@ -179,9 +179,9 @@ Partial Public Class MixReport2
                         gdMainQuoQty = gdMainQuoQty - adoQuery.Fields("tmqty1").Value
                         ArrColHdrs(ItmIndx) = FormatValue(gdMainQuoQty, 2)
                         ItmIndx = ItmIndx + 1
-                        ArrColHdrs(ItmIndx) = ""
-                        ItmIndx = ItmIndx + 1
                         If Depends.AltQtyDecimal = -1 Then
+                            ArrColHdrs(ItmIndx) = ""
+                            ItmIndx = ItmIndx + 1
                             ArrColHdrs(ItmIndx) = FormatValue(adoQuery.Fields("taqty1").Value, 2)
                             If Len(Trim(Throw_Total_Footer(ItmIndx))) = 0 Then Throw_Total_Footer(ItmIndx) = 0
                             Throw_Total_Footer(ItmIndx) = FormatValue(CDbl(Throw_Total_Footer(ItmIndx)) + CDbl(adoQuery.Fields("taqty1").Value), 2)
@@ -189,10 +189,10 @@ Partial Public Class MixReport2
                             gdAltQuoQty = gdAltQuoQty - adoQuery.Fields("taqty1").Value
                             ArrColHdrs(ItmIndx) = FormatValue(gdAltQuoQty, 2)
                             ItmIndx = ItmIndx + 1
-                            ArrColHdrs(ItmIndx) = ""
-                            ItmIndx = ItmIndx + 1
                         End If
                         If Depends.SubUnitDecimal = -1 Then
+                            ArrColHdrs(ItmIndx) = ""
+                            ItmIndx = ItmIndx + 1
                             ArrColHdrs(ItmIndx) = FormatValue(adoQuery.Fields("tsqty1").Value, 2)
                             If Len(Trim(Throw_Total_Footer(ItmIndx))) = 0 Then Throw_Total_Footer(ItmIndx) = 0
                             Throw_Total_Footer(ItmIndx) = FormatValue(CDbl(Throw_Total_Footer(ItmIndx)) + CDbl(adoQuery.Fields("tsqty1").Value), 2)
@@ -200,8 +200,8 @@ Partial Public Class MixReport2
                             gdSubQuoQty = gdSubQuoQty - adoQuery.Fields("tsqty1").Value
                             ArrColHdrs(ItmIndx) = FormatValue(gdSubQuoQty, 2)
                             ItmIndx = ItmIndx + 1
-                            TotEditQty = (dblRate * gdMainQuoQty)
                         End If
+                        TotEditQty = (dblRate * gdMainQuoQty)
                     Else
                         ArrColHdrs(ItmIndx) = ""
                         ItmIndx = ItmIndx + 1
@@ -233,9 +233,11 @@ Partial Public Class MixReport2
                     adoQuery.MoveNext()
 
                 Loop
+                adoQuery.Close()
                 adotemp.MoveNext()
 
             Loop
+            adotemp.Close()
         End If
         MastList.View = View.Details : MastList.GridLines = True : MastList.FullRowSelect = True : ApplyListSettings("PurcQuotationdet", MastList) : gobjAppStatus.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
     End Sub
