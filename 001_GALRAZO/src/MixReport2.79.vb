@@ -76,7 +76,7 @@ Partial Public Class MixReport2
             End If
             strQuery += ",(select sum(amount) from vchitemref as ip where ip.rectype = " & 2 & "  and ip.bincode=" & MasterService.MasterName2Code(ReportFilters(3), 130, 0) & " and ip.mccode=" & MasterService.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.vchtype=26   and ip.refcode=" & ReportFilters(4) & " and ip.itemcode=" & MasterService.MasterName2Code(ReportFilters(1), 6, 0) & " and ip.partycode=" & MasterService.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.method=1 " & tmpfromdate & ") as amt"
             strQuery += "  from vchitemref where method=1 and refcode=" & ReportFilters(4) & " and rectype = " & 2 & " and dated>=" & PlainSQLDate(CDate(ReportFilters(5)), 0, False) & "  and dated<=" & PlainSQLDate(CDate(ReportFilters(6)), 0, False) & " and itemcode=" & MasterService.MasterName2Code(ReportFilters(1), 6, 0) & " and partycode=" & MasterService.MasterName2Code(ReportFilters(0), 2, 0) & " and mccode=" & MasterService.MasterName2Code(ReportFilters(2), 11, 0) & " and bincode=" & MasterService.MasterName2Code(ReportFilters(3), 130, 0) & ""
-            strQuery += " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,method,partycode order by dated,vchcode,vchno,refcode"
+            strQuery += " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,method,partycode"
             strQuery += " union all"
 
             strQuery += " select dated,vchno,vchtype,refcode,refno,duedate,itemcode,bincode,mccode,partycode,method,(select " & ReportFilters(7) & " from master1 as m where m.code=vchitemref.partycode and m.mastertype=2) as pname,vchcode,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,"
@@ -195,14 +195,14 @@ Partial Public Class MixReport2
                         Throw_Total_Footer(Index) = Round(Throw_Total_Footer(Index) + CDbl(Rs.Fields("sqty1").Value * -1), 2)
 
                         Index = Index + 1
-                        amount = ((Rs.Fields("amt").Value / Rs.Fields("tmqty1").Value) * Rs.Fields("mqty1").Value)
+                        If IsDBNull(Rs.Fields("amt").Value) OrElse IsDBNull(Rs.Fields("tmqty1").Value) OrElse Rs.Fields("tmqty1").Value = 0 Then amount = 0 Else amount = ((Rs.Fields("amt").Value / Rs.Fields("tmqty1").Value) * Rs.Fields("mqty1").Value)
                     Else
                         itemdet(Index) = Round(Rs.Fields("qty1").Value * -1, 2)
                         If Len(Trim(Throw_Total_Footer(Index))) = 0 Then Throw_Total_Footer(Index) = CStr(0)
                         Throw_Total_Footer(Index) = Round(Throw_Total_Footer(Index) + CDbl(Rs.Fields("qty1").Value * -1), 2)
 
                         Index = Index + 1
-                        amount = ((Rs.Fields("amt").Value / Rs.Fields("tqty1").Value) * Rs.Fields("qty1").Value)
+                        If IsDBNull(Rs.Fields("amt").Value) OrElse IsDBNull(Rs.Fields("tqty1").Value) OrElse Rs.Fields("tqty1").Value = 0 Then amount = 0 Else amount = ((Rs.Fields("amt").Value / Rs.Fields("tqty1").Value) * Rs.Fields("qty1").Value)
 
                     End If
                 Else
