@@ -81,7 +81,7 @@ Partial Public Class MixReport2
             CmdStr = CmdStr + "  from vchitemref where method=1 and refcode=" & ReportFilters.Item(4) & " and rectype = " & 17 & ""
             CmdStr = CmdStr + " and dated>=" + FormatDateTime(CDate(ReportFilters.Item(5)), 0, False) + "  and dated<=" + FormatDateTime(CDate(ReportFilters.Item(6)), 0, False) + ""
             CmdStr = CmdStr + " and itemcode=" & MasterServiceObj.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and partycode=" & MasterServiceObj.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and mccode=" & MasterServiceObj.MasterName2Code(ReportFilters.Item(2), 11, 0) & " and bincode=" & MasterServiceObj.MasterName2Code(ReportFilters.Item(3), 130, 0) & ""
-            CmdStr = CmdStr + " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,method,partycode order by dated,vchcode,vchno,refcode"
+            CmdStr = CmdStr + " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,method,partycode"
             CmdStr = CmdStr + " union all"
             CmdStr = CmdStr + " select dated,vchno,vchtype,refcode,refno,duedate,itemcode,bincode,mccode,partycode,method,(select " & ReportFilters.Item(7) & " from master1 as m where m.code=vchitemref.partycode and m.mastertype=2) as pname,vchcode,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,"
             If ReportFilters.Item(8) = "All" Then
@@ -199,14 +199,22 @@ Partial Public Class MixReport2
                         If Len(Trim(Throw_Total_Footer(LineItems))) = 0 Then Throw_Total_Footer(LineItems) = 0
                         Throw_Total_Footer(LineItems) = FormatDecimal(CDbl(Throw_Total_Footer(LineItems)) + CDbl(Mrs.Fields!sqty1.Value * -1), 2)
                         LineItems = LineItems + 1
-                        GrandAmount = (Mrs.Fields!amt.Value / Mrs.Fields!tmqty1.Value * Mrs.Fields!mqty1.Value)
+                        If IsDBNull(Mrs.Fields!tmqty1.Value) OrElse CDbl(Mrs.Fields!tmqty1.Value) = 0 Then
+                            GrandAmount = 0
+                        Else
+                            GrandAmount = (Mrs.Fields!amt.Value / Mrs.Fields!tmqty1.Value * Mrs.Fields!mqty1.Value)
+                        End If
 
                     Else
                         LItem(LineItems) = FormatDecimal(Mrs.Fields!qty1.Value * -1, 2)
                         If Len(Trim(Throw_Total_Footer(LineItems))) = 0 Then Throw_Total_Footer(LineItems) = 0
                         Throw_Total_Footer(LineItems) = FormatDecimal(CDbl(Throw_Total_Footer(LineItems)) + CDbl(Mrs.Fields!qty1.Value * -1), 2)
                         LineItems = LineItems + 1
-                        GrandAmount = (Mrs.Fields!amt.Value / Mrs.Fields!tqty1.Value * Mrs.Fields!qty1.Value)
+                        If IsDBNull(Mrs.Fields!tqty1.Value) OrElse CDbl(Mrs.Fields!tqty1.Value) = 0 Then
+                            GrandAmount = 0
+                        Else
+                            GrandAmount = (Mrs.Fields!amt.Value / Mrs.Fields!tqty1.Value * Mrs.Fields!qty1.Value)
+                        End If
                     End If
                 Else
                     If ReportFilters.Item(8) = "All" Then
