@@ -208,6 +208,7 @@ Partial Public Class MixReport2
                     If fp1 Then
                         If Not IsDBNull(rs.Fields("Para1").Value) Then
                             para1 = rs.Fields("Para1").Value
+                            masterrec(selqty) = para1
                         End If
                         selqty = selqty + 1
                     End If
@@ -215,18 +216,21 @@ Partial Public Class MixReport2
                     If fp2 Then
                         If Not IsDBNull(rs.Fields("Para2").Value) Then
                             para2 = rs.Fields("Para2").Value
+                            masterrec(selqty) = para2
                         End If
                         selqty = selqty + 1
                     End If
                     If fp3 Then
                         If Not IsDBNull(rs.Fields("Para3").Value) Then
                             para3 = rs.Fields("Para3").Value
+                            masterrec(selqty) = para3
                         End If
                         selqty = selqty + 1
                     End If
                     If fp4 Then
                         If Not IsDBNull(rs.Fields("Para4").Value) Then
                             para4 = rs.Fields("Para4").Value
+                            masterrec(selqty) = para4
                         End If
                         selqty = selqty + 1
                     End If
@@ -234,6 +238,7 @@ Partial Public Class MixReport2
                     If fp5 Then
                         If Not IsDBNull(rs.Fields("Para5").Value) Then
                             para5 = rs.Fields("Para5").Value
+                            masterrec(selqty) = para5
                         End If
                         selqty = selqty + 1
                     End If
@@ -378,6 +383,7 @@ Partial Public Class MixReport2
                         If fp1 Then
                             If Not IsDBNull(rs2.Fields("Para1").Value) Then
                                 para1 = rs2.Fields("Para1").Value
+                                masterrec(selqty) = para1
                             End If
                             selqty = selqty + 1
                         End If
@@ -385,18 +391,21 @@ Partial Public Class MixReport2
                         If fp2 Then
                             If Not IsDBNull(rs2.Fields("Para2").Value) Then
                                 para2 = rs2.Fields("Para2").Value
+                                masterrec(selqty) = para2
                             End If
                             selqty = selqty + 1
                         End If
                         If fp3 Then
                             If Not IsDBNull(rs2.Fields("Para3").Value) Then
                                 para3 = rs2.Fields("Para3").Value
+                                masterrec(selqty) = para3
                             End If
                             selqty = selqty + 1
                         End If
                         If fp4 Then
                             If Not IsDBNull(rs2.Fields("Para4").Value) Then
                                 para4 = rs2.Fields("Para4").Value
+                                masterrec(selqty) = para4
                             End If
                             selqty = selqty + 1
                         End If
@@ -404,6 +413,7 @@ Partial Public Class MixReport2
                         If fp5 Then
                             If Not IsDBNull(rs2.Fields("Para5").Value) Then
                                 para5 = rs2.Fields("Para5").Value
+                                masterrec(selqty) = para5
                             End If
                             selqty = selqty + 1
                         End If
@@ -470,7 +480,7 @@ Partial Public Class MixReport2
                         amt1 = prate * cgvchqty
                     End If
                     If ReportFilters(9) = "Y" Then
-                        masterrec(selqty) = FormatDecimal(rs2.Fields("amt").Value / rs2.Fields("tqty1").Value, 2)
+                        masterrec(selqty) = FormatDecimal(rs2.Fields("amt").Value / rs2.Fields(If(ReportFilters(8) = "All", "tmqty1", "tqty1")).Value, 2)
                         selqty = selqty + 1
                         If amt1 < 0 Then
                             masterrec(selqty) = FormatDecimal(amt1 * -1, 2)
