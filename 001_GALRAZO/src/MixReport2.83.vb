@@ -208,6 +208,7 @@ Partial Public Class MixReport2
 
 
             End If
+            ParaCmd = ParaCmd & ParaStr
             ParaCmd = ParaCmd & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,method,para1,para2,para3,para4,para5,partycode order by dated,vchcode,vchno,refcode"
 
             mastset = New ADODB.Recordset
