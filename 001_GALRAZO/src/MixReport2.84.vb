@@ -131,6 +131,7 @@ Partial Public Class MixReport2
             End If
 
 
+            sqString &= INR
             sqString &= " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,method,para1,para2,para3,para4,para5,partycode order by dated,vchcode,vchno,refcode"
             Dim Reco As New Recordset
             Reco = QueryExec.RunSqlQueryReturn(sqString, 1)
@@ -214,7 +215,7 @@ Partial Public Class MixReport2
                     tq = Reco.Fields("taqty1").Value
                     taq = Reco.Fields("tsqty1").Value
 
-                    btau = amt / tq1
+                    If tq1 <> 0 Then btau = amt / tq1 Else btau = 0
 
                 Else
                     RecArr(Z) = NumFmt(Reco.Fields("tqty1").Value, 2)
@@ -228,7 +229,7 @@ Partial Public Class MixReport2
                     Z = Z + 1
                     amt = Reco.Fields("amt").Value
                     Qty = Reco.Fields("tqty1").Value
-                    btau = amt / Qty
+                    If Qty <> 0 Then btau = amt / Qty Else btau = 0
                 End If
 
                 If ReportFilters.Item(9) = "Y" Then
@@ -367,11 +368,13 @@ Partial Public Class MixReport2
                     MastList.Items.Add(Item1)
                     Reco1.MoveNext()
                 End While
+                Reco1.Close()
 
                 Reco.MoveNext()
 
 
             End While
+            Reco.Close()
         End If
         MastList.View = View.Details
         MastList.GridLines = True
