@@ -287,7 +287,11 @@ Partial Public Class MixReport2
                             End If
 
                             If Comp_UnitManagement.SubUnit = True Then
-                                If ReportFilters(2) = "ALL" Then
+                                If Comp_UnitManagement.AltUnit = True Then
+                                    ' The main-unit fields are already selected above, so only the
+                                    ' separator is added before the sub-unit fields.
+                                    SQLQuery = SQLQuery & ","
+                                ElseIf ReportFilters(2) = "ALL" Then
                                     SQLQuery = SQLQuery & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(11) and ip.rectype = 64    and ip.itemcode=" & AccessToMaster.MasterName2Code(ReportFilters(1), 6, 0) & " and ip.partycode=" & AccessToMaster.MasterName2Code(ReportFilters(0), 2, 0) & "  and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as mqty1,"
                                     SQLQuery = SQLQuery & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = 64    and ip.itemcode=" & AccessToMaster.MasterName2Code(ReportFilters(1), 6, 0) & " and ip.partycode=" & AccessToMaster.MasterName2Code(ReportFilters(0), 2, 0) & "  and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as mpqty1,"
                                     SQLQuery = SQLQuery & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as munit "
@@ -398,10 +402,9 @@ Partial Public Class MixReport2
                             ' the real row count of the recordset.
                             PrgressBar.Value = (i / ITmRecordSet.RecordCount) * 100
                             i = i + 1
-                            ' Only slots 0 to 15 are blanked for each row. Item_Array_Column has
-                            ' 41 slots, and slots 16 and above keep the previous row's text unless
-                            ' this row writes them again. With five parameters, "All" mode and
-                            ' prices, a row reaches index 19.
+                            ' Slots 0 to 15 are blanked one by one and slots 16 and above in the
+                            ' loop after them, so no slot keeps the previous row's text. With five
+                            ' parameters, "All" mode and prices, a row reaches index 19.
                             Item_Array_Column(0) = ""
                             Item_Array_Column(1) = ""
                             Item_Array_Column(2) = ""
@@ -418,6 +421,9 @@ Partial Public Class MixReport2
                             Item_Array_Column(13) = ""
                             Item_Array_Column(14) = ""
                             Item_Array_Column(15) = ""
+                            For k As Integer = 16 To UBound(Item_Array_Column)
+                                Item_Array_Column(k) = ""
+                            Next
 
                             cnt = 0
                             ' The reference number is printed only on the first row of each
@@ -530,7 +536,7 @@ Partial Public Class MixReport2
                                 If ReportFilters(7) = "Y" Then
                                     ' Price is amount divided by the ordered quantity of the same
                                     ' row.
-                                    Item_Array_Column(cnt) = FormatDecimal(ITmRecordSet.Fields("amt").Value / ITmRecordSet.Fields("mqty1").Value, 2)
+                                    Item_Array_Column(cnt) = FormatDecimal(ITmRecordSet.Fields("mamt").Value / ITmRecordSet.Fields("mqty1").Value, 2)
                                     cnt = cnt + 1
                                 End If
 
@@ -565,7 +571,7 @@ Partial Public Class MixReport2
                                 End If
 
                                 If ReportFilters(7) = "Y" Then
-                                    Item_Array_Column(cnt) = FormatDecimal(ITmRecordSet.Fields("amt").Value / ITmRecordSet.Fields("aqty1").Value, 2)
+                                    Item_Array_Column(cnt) = FormatDecimal(ITmRecordSet.Fields("aamt").Value / ITmRecordSet.Fields("aqty1").Value, 2)
                                     cnt = cnt + 1
                                 End If
 
@@ -600,7 +606,7 @@ Partial Public Class MixReport2
                                 End If
 
                                 If ReportFilters(7) = "Y" Then
-                                    Item_Array_Column(cnt) = FormatDecimal(ITmRecordSet.Fields("amt").Value / ITmRecordSet.Fields("sqty1").Value, 2)
+                                    Item_Array_Column(cnt) = FormatDecimal(ITmRecordSet.Fields("samt").Value / ITmRecordSet.Fields("sqty1").Value, 2)
                                     cnt = cnt + 1
                                 End If
 
@@ -638,7 +644,7 @@ Partial Public Class MixReport2
                                     End If
 
                                     If ReportFilters(7) = "Y" Then
-                                        Item_Array_Column(cnt) = FormatDecimal(ITmRecordSet.Fields("amt").Value / ITmRecordSet.Fields("mqty1").Value, 2)
+                                        Item_Array_Column(cnt) = FormatDecimal(ITmRecordSet.Fields("mamt").Value / ITmRecordSet.Fields("mqty1").Value, 2)
                                         cnt = cnt + 1
                                     End If
 
@@ -673,7 +679,7 @@ Partial Public Class MixReport2
                                     End If
 
                                     If ReportFilters(7) = "Y" Then
-                                        Item_Array_Column(cnt) = FormatDecimal(ITmRecordSet.Fields("amt").Value / ITmRecordSet.Fields("aqty1").Value, 2)
+                                        Item_Array_Column(cnt) = FormatDecimal(ITmRecordSet.Fields("aamt").Value / ITmRecordSet.Fields("aqty1").Value, 2)
                                         cnt = cnt + 1
                                     End If
                                 End If
@@ -711,7 +717,7 @@ Partial Public Class MixReport2
                                     End If
 
                                     If ReportFilters(7) = "Y" Then
-                                        Item_Array_Column(cnt) = FormatDecimal(ITmRecordSet.Fields("amt").Value / ITmRecordSet.Fields("mqty1").Value, 2)
+                                        Item_Array_Column(cnt) = FormatDecimal(ITmRecordSet.Fields("mamt").Value / ITmRecordSet.Fields("mqty1").Value, 2)
                                         cnt = cnt + 1
                                     End If
 
@@ -746,7 +752,7 @@ Partial Public Class MixReport2
                                     End If
 
                                     If ReportFilters(7) = "Y" Then
-                                        Item_Array_Column(cnt) = FormatDecimal(ITmRecordSet.Fields("amt").Value / ITmRecordSet.Fields("sqty1").Value, 2)
+                                        Item_Array_Column(cnt) = FormatDecimal(ITmRecordSet.Fields("samt").Value / ITmRecordSet.Fields("sqty1").Value, 2)
                                         cnt = cnt + 1
                                     End If
                                 End If
@@ -794,9 +800,10 @@ Partial Public Class MixReport2
                             If ReportFilters(7) = "Y" Then
                                 ' Amount is summed into the footer as it stands, with no sign
                                 ' flip, unlike the quantities above.
-                                Item_Array_Column(cnt) = FormatDecimal(ITmRecordSet.Fields("amt").Value, 2)
+                                Dim AmtField As String = If(CStr(ReportFilters(9)) = "All" OrElse CStr(ReportFilters(9)) = "Both", "mamt", "amt")
+                                Item_Array_Column(cnt) = FormatDecimal(ITmRecordSet.Fields(AmtField).Value, 2)
                                 If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                                Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + CDbl(ITmRecordSet.Fields("amt").Value), 2)
+                                Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + CDbl(ITmRecordSet.Fields(AmtField).Value), 2)
                                 cnt = cnt + 1
                             End If
 
