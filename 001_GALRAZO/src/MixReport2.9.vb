@@ -161,7 +161,7 @@ Partial Public Class MixReport2
         ' Single quotes in the reference number are doubled so it stays inside the SQL string
         ' literal. rectype and refcode are inserted unquoted, so they must be numeric text.
         sql = sql & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode =" & ReportFilters(8) & "  and rectype = " & ReportFilters(9) & ""
-        sql = sql & " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
+        sql = sql & " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype"
         ' UNION ALL matches columns by position and takes names from the first half. Both halves
         ' must list the same columns in the same order for every unit mode, or the names read in
         ' the loop point at the wrong data.
@@ -728,6 +728,7 @@ Partial Public Class MixReport2
             End If
             rs.MoveNext()
         Loop
+        rs.Close()
         End If
         ' This runs after both the rebuild path and the refresh-skip path.
         MastList.View = View.Details : MastList.GridLines = True : MastList.FullRowSelect = True
