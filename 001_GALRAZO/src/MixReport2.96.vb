@@ -98,45 +98,45 @@ Partial Public Class MixReport2
             ' what follows Iname. All yields recmqty1, recaqty1 and recsqty1 with munit, aunit and
             ' sunit. The others yield recqty1 and unit. The row loop reads exactly these names.
             If ReportFilters(5) = "All" Then
-                ' These sums do not refer to the outer row. Every row of this half gets the same
-                ' totals over the whole item, cost centre, refcode and date filter. Unlike the
+                ' These sums are limited to the outer row's voucher, so each row gets its own
+                ' totals within the item, cost centre, refcode and date filter. Unlike the
                 ' outer WHERE, they also leave out vchtype 0.
                 SqlStr += " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
                 SqlStr += "  and ip.dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-                SqlStr += "  and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & ")as recmqty1,"
+                SqlStr += "  and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recmqty1,"
                 ' The item's own master row supplies the unit codes: v1 for the main unit, v4 for
                 ' the alternate and v8 for the sub unit.
                 SqlStr += "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as munit, "
                 SqlStr += " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
                 SqlStr += "  and ip.dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-                SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & ")as recaqty1,"
+                SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recaqty1,"
                 SqlStr += "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as aunit, "
 
                 SqlStr += " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
                 SqlStr += "  and ip.dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-                SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & ")as recsqty1,"
+                SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recsqty1,"
                 SqlStr += "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as sunit "
             ElseIf ReportFilters(5) = "Main" Then
                 SqlStr += " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
                 SqlStr += "  and ip.dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-                SqlStr += "  and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & ")as recqty1,"
+                SqlStr += "  and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recqty1,"
                 SqlStr += "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
 
             ElseIf ReportFilters(5) = "Alternate" Then
                 SqlStr += " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
                 SqlStr += "  and ip.dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-                SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & ")as recqty1,"
+                SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recqty1,"
                 SqlStr += "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
             ElseIf ReportFilters(5) = "Sub" Then
                 SqlStr += " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
                 SqlStr += "  and ip.dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-                SqlStr += "  and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & ")as recqty1,"
+                SqlStr += "  and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recqty1,"
 
                 SqlStr += "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
             End If
             SqlStr += ",(select sum(amount) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
             SqlStr += "  and ip.dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-            SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & ")as recamt"
+            SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recamt"
             SqlStr += "  from vchitemref where method=1 and rectype = " & 38 & " and itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and refcode=" & RefCodeValue & " "
             SqlStr += "  and dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
             SqlStr += " and itemcode = " & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & ""
@@ -151,38 +151,38 @@ Partial Public Class MixReport2
             If ReportFilters(5) = "All" Then
                 SqlStr += " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & ""
                 SqlStr += "  and ip.dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-                SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & ")as recmqty1,"
+                SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recmqty1,"
                 SqlStr += "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as munit, "
 
                 SqlStr += " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
                 SqlStr += "  and ip.dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-                SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & ")as recaqty1,"
+                SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recaqty1,"
                 SqlStr += "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as aunit, "
 
                 SqlStr += " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & ""
                 SqlStr += "  and ip.dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-                SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & ")as recsqty1,"
+                SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recsqty1,"
                 SqlStr += "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as sunit "
             ElseIf ReportFilters(5) = "Main" Then
                 SqlStr += " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & ""
                 SqlStr += "  and ip.dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-                SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & ")as recqty1,"
+                SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recqty1,"
                 SqlStr += "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
             ElseIf ReportFilters(5) = "Alternate" Then
                 SqlStr += " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & ""
                 SqlStr += "  and ip.dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-                SqlStr += "  and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & ")as recqty1,"
+                SqlStr += "  and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recqty1,"
                 SqlStr += "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
             ElseIf ReportFilters(5) = "Sub" Then
                 SqlStr += " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
                 SqlStr += "  and ip.dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-                SqlStr += "  and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & ")as recqty1,"
+                SqlStr += "  and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recqty1,"
 
                 SqlStr += "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
             End If
             SqlStr += ",(select sum(amount) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & ""
             SqlStr += "  and ip.dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-            SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & ")as recamt"
+            SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recamt"
             SqlStr += "  from vchitemref where method=2 and rectype = " & 38 & " and itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and refcode=" & RefCodeValue & " "
             SqlStr += "  and dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
             SqlStr += " and itemcode = " & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & ""
@@ -245,7 +245,7 @@ Partial Public Class MixReport2
                     ' Either way i moves on by two, which keeps every later cell under its
                     ' heading. Example: -5 gives "" and "5.00".
                     If rs.Fields("recmqty1").Value >= 0 Then
-                        RecvRate = rs.Fields("recamt").Value / rs.Fields("recmqty1").Value
+                        If rs.Fields("recmqty1").Value <> 0 Then RecvRate = rs.Fields("recamt").Value / rs.Fields("recmqty1").Value
                         MyStr(i) = NumberFunctions.DecimalPoint(rs.Fields("recmqty1").Value, 2)
                         ' Footer totals use the same column position i as the cell. An empty slot
                         ' is set to 0 first because CDbl on an empty string throws. The running
@@ -266,10 +266,10 @@ Partial Public Class MixReport2
                         MyStr(i) = ""
                         i = i + 1
                     End If
-                    MyStr(i) = rs.Fields("aunit").Value
+                    MyStr(i) = rs.Fields("aunit").Value & ""
                     i = i + 1
                     If rs.Fields("recaqty1").Value >= 0 Then
-                        UsageRate = rs.Fields("recamt").Value / rs.Fields("recaqty1").Value
+                        If rs.Fields("recaqty1").Value <> 0 Then UsageRate = rs.Fields("recamt").Value / rs.Fields("recaqty1").Value
                         MyStr(i) = NumberFunctions.DecimalPoint(rs.Fields("recaqty1").Value, 2)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                         Throw_Total_Footer(i) = NumberFunctions.DecimalPoint(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("recaqty1").Value), 2)
@@ -288,10 +288,10 @@ Partial Public Class MixReport2
                         MyStr(i) = ""
                         i = i + 1
                     End If
-                    MyStr(i) = rs.Fields("sunit").Value
+                    MyStr(i) = rs.Fields("sunit").Value & ""
                     i = i + 1
                     If rs.Fields("recsqty1").Value >= 0 Then
-                        AvgRate = rs.Fields("recamt").Value / rs.Fields("recsqty1").Value
+                        If rs.Fields("recsqty1").Value <> 0 Then AvgRate = rs.Fields("recamt").Value / rs.Fields("recsqty1").Value
                         MyStr(i) = NumberFunctions.DecimalPoint(rs.Fields("recsqty1").Value, 2)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                         Throw_Total_Footer(i) = NumberFunctions.DecimalPoint(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("recsqty1").Value), 2)
@@ -337,7 +337,7 @@ Partial Public Class MixReport2
                     MyStr(i) = rs.Fields("unit").Value
                     i = i + 1
                     If rs.Fields("recqty1").Value >= 0 Then
-                        RecvRate = rs.Fields("recamt").Value / rs.Fields("recqty1").Value
+                        If rs.Fields("recqty1").Value <> 0 Then RecvRate = rs.Fields("recamt").Value / rs.Fields("recqty1").Value
                         MyStr(i) = NumberFunctions.DecimalPoint(rs.Fields("recqty1").Value, 2)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                         Throw_Total_Footer(i) = NumberFunctions.DecimalPoint(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("recqty1").Value), 2)
@@ -382,6 +382,7 @@ Partial Public Class MixReport2
                 MastList.Items.Add(Lst)
                 rs.MoveNext()
             End While
+            rs.Close()
         End If
         ' These lines run after both branches. The cancel path therefore also ends with the
         ' progress bar hidden and reportAbort True.
