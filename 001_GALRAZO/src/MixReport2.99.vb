@@ -196,8 +196,8 @@ Partial Public Class MixReport2
                 Else
                     Details(i) = Format(ReportTable.Fields("dated").Value, "dd-MM-yyyy")
                 End If
-                i = i + 1
             End If
+            i = i + 1
             If IsDBNull(ReportTable.Fields("vchno").Value) = False Then
                 Details(i) = Trim(ReportTable.Fields("vchno").Value)
             End If
@@ -276,7 +276,8 @@ Partial Public Class MixReport2
                     SubP = ReportTable.Fields("SubQty").Value
                 End If
                 Details(i) = General_Project.Rounding(SubP, 2)
-                Throw_Total_Footer(i) = Val(Throw_Total_Footer(i)) + SubP
+                If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + SubP, 2)
                 i = i + 1
             ElseIf ReportFilters.Item(6) = "Both" Then
                 If IsDBNull(ReportTable.Fields("MUnitName").Value) = False Then
@@ -439,8 +440,8 @@ Partial Public Class MixReport2
                     Else
                         Details(i) = Format(AllDetails1.Fields("dated").Value, "dd-MM-yyyy")
                     End If
-                    i = i + 1
                 End If
+                i = i + 1
                 If IsDBNull(AllDetails1.Fields("vchno").Value) = False Then
                     Details(i) = Trim(AllDetails1.Fields("vchno").Value)
                 End If
