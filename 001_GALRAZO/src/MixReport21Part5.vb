@@ -283,10 +283,10 @@ Partial Public Class MixReport2
                         J = J + 1
                     End If
                 Else
-                    ' Here ReportFilters(9) chooses the unit for the three quantity columns. If it
+                    ' Here ReportFilters(4) chooses the unit for the three quantity columns. If it
                     ' is not Main, Alternate or Sub, those columns stay blank and no footer total
                     ' is added.
-                    If ReportFilters(9) = "Main" Then
+                    If ReportFilters(4) = "Main" Then
                         BrkVal(J) = New_Fn(Rs("mainqty").Value, 2)
                         mainqty = Rs("mainqty").Value
 
@@ -300,7 +300,7 @@ Partial Public Class MixReport2
                         If Len(Trim(Throw_Total_Footer(J))) = 0 Then Throw_Total_Footer(J) = 0
                         Throw_Total_Footer(J) = New_Fn((Throw_Total_Footer(J)) + mainqty, 2) 'MainQty
                         J = J + 1
-                    ElseIf ReportFilters(9) = "Alternate" Then
+                    ElseIf ReportFilters(4) = "Alternate" Then
                         BrkVal(J) = New_Fn(Rs("AltQty").Value, 2)
                         altqty = Rs("AltQty").Value
 
@@ -314,7 +314,7 @@ Partial Public Class MixReport2
                         If Len(Trim(Throw_Total_Footer(J))) = 0 Then Throw_Total_Footer(J) = 0
                         Throw_Total_Footer(J) = New_Fn((Throw_Total_Footer(J)) + altqty, 2) 'AltQty
                         J = J + 1
-                    ElseIf ReportFilters(9) = "Sub" Then
+                    ElseIf ReportFilters(4) = "Sub" Then
                         BrkVal(J) = New_Fn(Rs("SubQty").Value, 2)
                         subqty = Rs("SubQty").Value
 
@@ -470,7 +470,7 @@ Partial Public Class MixReport2
                             J = J + 1
                         End If
                     Else
-                        If ReportFilters(9) = "Main" Then
+                        If ReportFilters(4) = "Main" Then
                             BrkVal(J) = ""
                             J = J + 1
                             BrkVal(J) = New_Fn(Rs4("mainqty").Value * -1, 2)
@@ -485,7 +485,7 @@ Partial Public Class MixReport2
                             If Len(Trim(Throw_Total_Footer(J))) = 0 Then Throw_Total_Footer(J) = 0
                             Throw_Total_Footer(J) = New_Fn((Throw_Total_Footer(J)) + CDbl(Rs4("mainqty").Value), 2) 'MainQty
                             J = J + 1
-                        ElseIf ReportFilters(9) = "Alternate" Then
+                        ElseIf ReportFilters(4) = "Alternate" Then
                             BrkVal(J) = ""
                             J = J + 1
                             BrkVal(J) = New_Fn(Rs4("AltQty").Value * -1, 2)
@@ -499,7 +499,7 @@ Partial Public Class MixReport2
                             If Len(Trim(Throw_Total_Footer(J))) = 0 Then Throw_Total_Footer(J) = 0
                             Throw_Total_Footer(J) = New_Fn((Throw_Total_Footer(J)) + CDbl(Rs4("AltQty").Value), 2) 'AltQty
                             J = J + 1
-                        ElseIf ReportFilters(9) = "Sub" Then
+                        ElseIf ReportFilters(4) = "Sub" Then
                             BrkVal(J) = ""
                             J = J + 1
                             BrkVal(J) = New_Fn(Rs4("SubQty").Value * -1, 2)
