@@ -37,14 +37,14 @@ Partial Public Class MixReport3
         Dim dbl_OpenBalMain As Double = 0
         Dim dbl_OpenBalAlt As Double = 0
         Dim dbl_OpenBalSub As Double = 0
-        Dim int_ClsBal As Integer = 0
+        Dim int_ClsBal As Double = 0
         Dim int_OpenBal As Integer = 0
-        Dim int_TmpClsBal As Integer = 0
-        Dim int_ClsBalMain As Integer = 0
+        Dim int_TmpClsBal As Double = 0
+        Dim int_ClsBalMain As Double = 0
         Dim int_OpenBalMain As Integer = 0
-        Dim int_ClsBalAlt As Integer = 0
+        Dim int_ClsBalAlt As Double = 0
         Dim int_OpenBalAlt As Integer = 0
-        Dim int_ClsBalSub As Integer = 0
+        Dim int_ClsBalSub As Double = 0
         Dim int_OpenBalSub As Integer = 0
         Dim str_Sql As String
         Dim rsTemp As ADODB.Recordset
@@ -574,11 +574,11 @@ Partial Public Class MixReport3
 
             ' This lookup and the query below run once per record. Lbl_Header3 ends up holding the
             ' values from the last config row and the last record.
-            With g.av.LoadItemGrpMaster(g.[as].MasterCode2ParGrpCode(g.[as].MasterName2Code(ReportFilters(0), 6, 0)))
+            With g.av.LoadItemGrpMaster(g.[as].MasterCode2ParGrpCode(rsTemp.Fields("itemcode").Value))
                 If .ParameterConfigType = enuParameterConfig.Comp Then
                     con_Query = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                 Else
-                    con_Query = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(" & g.[as].MasterCode2ParGrpCode(g.[as].MasterName2Code(ReportFilters(0), 6, 0)) & ")"
+                    con_Query = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(" & g.[as].MasterCode2ParGrpCode(rsTemp.Fields("itemcode").Value) & ")"
                 End If
             End With
             Dim rsTemp3 As ADODB.Recordset = New ADODB.Recordset
@@ -620,6 +620,7 @@ Partial Public Class MixReport3
                 rsTemp3.MoveNext()
 
             Loop
+            rsTemp3.Close()
 
             'To set Header Values
 
@@ -653,6 +654,7 @@ Partial Public Class MixReport3
             rsTemp.MoveNext()
 
         End While
+        rsTemp.Close()
 
         ' The same flags are set whether the loop finished or was aborted. ReportReload is not
         ' cleared here, so a later call with RefreshReport checked takes the early exit unless the
