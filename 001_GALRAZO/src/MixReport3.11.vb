@@ -174,17 +174,17 @@ Partial Public Class MixReport3
             Dim TotalOPACbalAmt As Double
             Dim TotalOPSCbalAmt As Double
 
-            Dim TotalOPCUMSum As Integer
-            Dim O As Integer
+            Dim TotalOPCUMSum As Double
+            Dim O As Double
             Dim OV As Integer
-            Dim TotalOPMCCUMSum As Integer
+            Dim TotalOPMCCUMSum As Double
             Dim OMC As Integer
-            Dim OVMC As Integer
-            Dim TotalOPACCUMSum As Integer
-            Dim OAC As Integer
+            Dim OVMC As Double
+            Dim TotalOPACCUMSum As Double
+            Dim OAC As Double
             Dim OVAC As Integer
-            Dim TotalOPSCCUMSum As Integer
-            Dim OSC As Integer
+            Dim TotalOPSCCUMSum As Double
+            Dim OSC As Double
             Dim OVSC As Integer
             Dim Sno As Integer
             Dim ssql As String
@@ -807,11 +807,11 @@ Partial Public Class MixReport3
                     ' the last row's parameter values. ParameterConfigType 0 reads the config row
                     ' stored under itemgrpcode -1; any other type reads the row for the parent
                     ' group.
-                    If MasterCfg.LoadItemGrpMaster(MasterServ.MasterCode2ParGrpCode(MasterServ.MasterName2Code(ReportFilters(0), 6))).ParameterConfigType = 0 Then
+                    If MasterCfg.LoadItemGrpMaster(MasterServ.MasterCode2ParGrpCode(pmrs("itemcode").Value)).ParameterConfigType = 0 Then
                         ssql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
                         ssql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(" & _
-                                    MasterServ.MasterCode2ParGrpCode(MasterServ.MasterName2Code(ReportFilters(0), 6)) & ")"
+                                    MasterServ.MasterCode2ParGrpCode(pmrs("itemcode").Value) & ")"
                     End If
 
                     Dim rsc As New ADODB.Recordset
@@ -856,6 +856,7 @@ Partial Public Class MixReport3
 
                         rsc.MoveNext()
                     End While
+                    rsc.Close()
 
                     If ReportFilters(0) = "ALL" Then
                         Lbl_Header4.Text = "All Items"
@@ -891,6 +892,7 @@ Partial Public Class MixReport3
                     pmrs.MoveNext()
                 End While
             End If
+            pmrs.Close()
 
             ' A finished load and an aborted one both end in the same state as the stop branch at
             ' the top.
