@@ -125,6 +125,7 @@ Partial Public Class MixReport3
 
             Dim repeatheader As Boolean = False
             Do While MRec.EOF = False
+                System.Windows.Forms.Application.DoEvents()
                 ' Checked once per row. On abort the rows already added stay in the list.
                 If ReportVars.reportAbort = True Then
                     Exit Do
@@ -284,6 +285,7 @@ Partial Public Class MixReport3
 
                 MRec.MoveNext()
             Loop
+            MRec.Close()
 
             ' Same end state as the stop branch, whether the loop finished or was aborted.
             ReportVars.tmpentercnt = True
