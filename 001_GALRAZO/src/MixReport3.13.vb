@@ -249,25 +249,25 @@ Partial Public Class MixReport3
 
         ElseIf OpeningVchCode = 0 Then
             If UCase(ReportFilters(6)) = "ALL" Then
-                ' With OpeningVchCode 0, these ALL-mode subqueries match only on reference code,
-                ' method and date; they set no item, MC, bin or record type condition.
-                strsql1 = strsql1 & " (select sum(Mainqty) from vchitemref as ip where  ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as mqty1,0 as tlmqty1,0 as pmqty1,"
+                ' With OpeningVchCode 0, these ALL-mode subqueries match only on item, reference
+                ' code, method and date; they set no MC, bin or record type condition.
+                strsql1 = strsql1 & " (select sum(Mainqty) from vchitemref as ip where  ip.itemcode=vchitemref.itemcode and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as mqty1,0 as tlmqty1,0 as pmqty1,"
                 strsql1 = strsql1 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
-                strsql1 = strsql1 & " (select sum(AltQty)from vchitemref as ip where  ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as aqty1,0 as tlaqty1,0 as paqty1,"
+                strsql1 = strsql1 & " (select sum(AltQty)from vchitemref as ip where  ip.itemcode=vchitemref.itemcode and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as aqty1,0 as tlaqty1,0 as paqty1,"
                 strsql1 = strsql1 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
-                strsql1 = strsql1 & " (select sum(SubQty) from vchitemref as ip where  ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as sqty1,0 as tlsqty1,0 as psqty1,"
+                strsql1 = strsql1 & " (select sum(SubQty) from vchitemref as ip where  ip.itemcode=vchitemref.itemcode and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as sqty1,0 as tlsqty1,0 as psqty1,"
                 strsql1 = strsql1 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
             ElseIf ReportFilters(6) = "Main" Then
-                strsql1 = strsql1 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as qty1,0 as tlqty1,0 as pqty1,"
+                strsql1 = strsql1 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as qty1,0 as tlqty1,0 as pqty1,"
                 strsql1 = strsql1 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Alternate" Then
-                strsql1 = strsql1 & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "   and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as qty1,0 as tlqty1,0 as pqty1,"
+                strsql1 = strsql1 & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode   and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as qty1,0 as tlqty1,0 as pqty1,"
                 strsql1 = strsql1 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Sub" Then
-                strsql1 = strsql1 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as qty1,0 as tlqty1,0 as pqty1,"
+                strsql1 = strsql1 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as qty1,0 as tlqty1,0 as pqty1,"
                 strsql1 = strsql1 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             End If
-            strsql1 = strsql1 & " (select sum(amount) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as amt,0 as tlamt"
+            strsql1 = strsql1 & " (select sum(amount) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as amt,0 as tlamt"
             If ReportFilters(5) = "Due" Then
                 strsql1 = strsql1 & "  from vchitemref where  method=1 and rectype = " & ReportFilters(9) & "  and vchtype in(27)  and duedate>=" & DateToSql(CDate(ReportFilters(3)), 0, False) & "  and duedate<=" & DateToSql(CDate(ReportFilters(4)), 0, False) & ""
             Else
@@ -679,57 +679,56 @@ Partial Public Class MixReport3
 
                     End If
                 Else
-                    If Not IsDBNull(RecItemMove.Fields("munit").Value) Then
-                        DispLInel(CNCNT) = RecItemMove.Fields("munit").Value
+                    If Not IsDBNull(RecItemMove.Fields("unit").Value) Then
+                        DispLInel(CNCNT) = RecItemMove.Fields("unit").Value
                     End If
                     CNCNT = CNCNT + 1
                     DispLInel(CNCNT) = "" : CNCNT = CNCNT + 1
-                    If Not IsDBNull(RecItemMove.Fields("mqty1").Value) Then
-                        If RecItemMove.Fields("mqty1").Value < 0 Then
-                            DispLInel(CNCNT) = FormatNum(RecItemMove.Fields("mqty1").Value * -1, 2)
+                    If Not IsDBNull(RecItemMove.Fields("qty1").Value) Then
+                        If RecItemMove.Fields("qty1").Value < 0 Then
+                            DispLInel(CNCNT) = FormatNum(RecItemMove.Fields("qty1").Value * -1, 2)
                             If Len(Trim(Throw_Total_Footer(CNCNT))) = 0 Then Throw_Total_Footer(CNCNT) = 0
-                            Throw_Total_Footer(CNCNT) = FormatNum(CDbl(Throw_Total_Footer(CNCNT)) + CDbl(RecItemMove.Fields("mqty1").Value * -1), 2)
+                            Throw_Total_Footer(CNCNT) = FormatNum(CDbl(Throw_Total_Footer(CNCNT)) + CDbl(RecItemMove.Fields("qty1").Value * -1), 2)
                             CNCNT = CNCNT + 1
                         Else
-                            DispLInel(CNCNT) = FormatNum(RecItemMove.Fields("mqty1").Value, 2)
+                            DispLInel(CNCNT) = FormatNum(RecItemMove.Fields("qty1").Value, 2)
                             If Len(Trim(Throw_Total_Footer(CNCNT))) = 0 Then Throw_Total_Footer(CNCNT) = 0
-                            Throw_Total_Footer(CNCNT) = FormatNum(CDbl(Throw_Total_Footer(CNCNT)) + CDbl(RecItemMove.Fields("mqty1").Value), 2)
+                            Throw_Total_Footer(CNCNT) = FormatNum(CDbl(Throw_Total_Footer(CNCNT)) + CDbl(RecItemMove.Fields("qty1").Value), 2)
                             CNCNT = CNCNT + 1
                         End If
+                    Else
                         CNCNT = CNCNT + 1
                     End If
 
-                    If IsDBNull(RecItemMove.Fields("tlmqty1").Value) Then
+                    If IsDBNull(RecItemMove.Fields("tlqty1").Value) Then
                         TLQty = 0
                     Else
-                        TLQty = CDbl(RecItemMove.Fields("tlmqty1").Value)
+                        TLQty = CDbl(RecItemMove.Fields("tlqty1").Value)
                     End If
                     If Total = 0 Then
-                        If Not IsDBNull(RecItemMove.Fields("mqty1").Value) Then
-                            TotalQty = TLQty + RecItemMove.Fields("mqty1").Value
+                        If Not IsDBNull(RecItemMove.Fields("qty1").Value) Then
+                            TotalQty = TLQty + RecItemMove.Fields("qty1").Value
                         End If
                         Total = 1
                     Else
-                        If Not IsDBNull(RecItemMove.Fields("mqty1").Value) Then
-                            PTotalQty = TotalQty + RecItemMove.Fields("mqty1").Value
+                        If Not IsDBNull(RecItemMove.Fields("qty1").Value) Then
+                            PTotalQty = TotalQty + RecItemMove.Fields("qty1").Value
                         End If
                         TotalQty = PTotalQty
                     End If
                     If TotalQty < 0 Then
                         DispLInel(CNCNT) = FormatNum(TotalQty * -1, 2) : CNCNT = CNCNT + 1
                     Else
-                        DispLInel(CNCNT) = FormatNum(RecItemMove.Fields("tlamt").Value / RecItemMove.Fields("tlaqty1").Value, 2) : CNCNT = CNCNT + 1
+                        DispLInel(CNCNT) = FormatNum(TotalQty, 2) : CNCNT = CNCNT + 1
                     End If
 
                     If ReportFilters(7) = "Y" Then
-                        DispLInel(CNCNT) = FormatNum((RecItemMove.Fields("tlamt").Value / RecItemMove.Fields("tlaqty1").Value) * TotalQty, 2)
-                        If Len(Trim(Throw_Total_Footer(CNCNT))) = 0 Then Throw_Total_Footer(CNCNT) = 0
-                        Throw_Total_Footer(CNCNT) = FormatNum(CDbl(Throw_Total_Footer(CNCNT)) + CDbl((RecItemMove.Fields("tlamt").Value / RecItemMove.Fields("tlaqty1").Value) * TotalQty), 2)
+                        DispLInel(CNCNT) = FormatNum((RecItemMove.Fields("tlamt").Value / RecItemMove.Fields("tlqty1").Value), 2)
                         CNCNT = CNCNT + 1
 
-                        DispLInel(CNCNT) = FormatNum((RecItemMove.Fields("tlamt").Value / RecItemMove.Fields("tlmqty1").Value), 2)
+                        DispLInel(CNCNT) = FormatNum((RecItemMove.Fields("tlamt").Value / RecItemMove.Fields("tlqty1").Value) * TotalQty, 2)
                         If Len(Trim(Throw_Total_Footer(CNCNT))) = 0 Then Throw_Total_Footer(CNCNT) = 0
-                        Throw_Total_Footer(CNCNT) = FormatNum(CDbl(Throw_Total_Footer(CNCNT)) + CDbl((RecItemMove.Fields("tlamt").Value / RecItemMove.Fields("tlmqty1").Value)), 2)
+                        Throw_Total_Footer(CNCNT) = FormatNum(CDbl(Throw_Total_Footer(CNCNT)) + CDbl((RecItemMove.Fields("tlamt").Value / RecItemMove.Fields("tlqty1").Value) * TotalQty), 2)
                         CNCNT = CNCNT + 1
                     End If
                 End If
