@@ -129,7 +129,7 @@ Partial Public Class MixReport3
             StrQuery = StrQuery & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & " "
             StrQuery = StrQuery & " and partycode = " & MasterSvc.MasterName2Code(ReportFilters(0), 2, 0) & " and para1='" & mPara1 & "' and para2='" & mPara2 & "' and para3='" & mPara3 & "' and para4='" & mPara4 & "' and para5='" & mPara5 & "'"
             StrQuery = StrQuery & " and refno = '" & mRefNo & "' and refcode =" & ReportFilters(8) & "  and rectype = " & ReportFilters(9) & ""
-            StrQuery = StrQuery & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,para1,para2,para3,para4,para5,vchtype order by dated,vchcode,itemsrno,srno,refcode"
+            StrQuery = StrQuery & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,para1,para2,para3,para4,para5,vchtype"
 
 
             StrQuery = StrQuery & " union all "
@@ -213,6 +213,7 @@ Partial Public Class MixReport3
 
 
             RowCounter = 1
+            Try
             Do While RsTemp.EOF = False
                 If GlobalVars.reportAbort Then Exit Do
                 PrgressBar.Value = CInt(RowCounter / RsTemp.RecordCount * 100)
@@ -361,7 +362,7 @@ Partial Public Class MixReport3
                     LvItem.Tag = RsTemp.Fields("vchcode").Value & ";" & RsTemp.Fields("series").Value & ";" & RsTemp.Fields("vchtype").Value & ";"
                     MastList.Items.Add(LvItem)
                 Else
-                    If RsTemp.Fields("tlamt").Value < 0 Then
+                    If Not IsDBNull(RsTemp.Fields("tlamt").Value) AndAlso RsTemp.Fields("tlamt").Value < 0 Then
                         RsTemp.Fields("tlamt").Value = RsTemp.Fields("tlamt").Value * -1
                     End If
                     strArr(I) = RsTemp.Fields("refno").Value
@@ -415,7 +416,9 @@ Partial Public Class MixReport3
                             I = I + 1
                         End If
 
-                        If ReportFilters(7) = "Y" Then
+                        If ReportFilters(7) = "Y" AndAlso IsDBNull(RsTemp.Fields("tlmqty1").Value) Then
+                            I = I + 2
+                        ElseIf ReportFilters(7) = "Y" Then
                             strArr(I) = FormatDecimal(RsTemp.Fields("tlamt").Value / RsTemp.Fields("tlmqty1").Value, 2)
                             I = I + 1
                             strArr(I) = FormatDecimal(RsTemp.Fields("tlamt").Value / RsTemp.Fields("tlmqty1").Value * ActualCurrentQty4, 2)
@@ -464,7 +467,9 @@ Partial Public Class MixReport3
                                 I = I + 1
                             End If
 
-                            If ReportFilters(7) = "Y" Then
+                            If ReportFilters(7) = "Y" AndAlso IsDBNull(RsTemp.Fields("tlaqty1").Value) Then
+                                I = I + 2
+                            ElseIf ReportFilters(7) = "Y" Then
                                 strArr(I) = FormatDecimal(RsTemp.Fields("tlamt").Value / RsTemp.Fields("tlaqty1").Value, 2)
                                 I = I + 1
                                 strArr(I) = FormatDecimal(RsTemp.Fields("tlamt").Value / RsTemp.Fields("tlaqty1").Value * ActualCurrentAltQty1, 2)
@@ -515,7 +520,9 @@ Partial Public Class MixReport3
                                 I = I + 1
                             End If
 
-                            If ReportFilters(7) = "Y" Then
+                            If ReportFilters(7) = "Y" AndAlso IsDBNull(RsTemp.Fields("tlsqty1").Value) Then
+                                I = I + 2
+                            ElseIf ReportFilters(7) = "Y" Then
                                 strArr(I) = FormatDecimal(RsTemp.Fields("tlamt").Value / RsTemp.Fields("tlsqty1").Value, 2)
                                 I = I + 1
                                 strArr(I) = FormatDecimal(RsTemp.Fields("tlamt").Value / RsTemp.Fields("tlsqty1").Value * ActualCurrentSubQty1, 2)
@@ -566,7 +573,9 @@ Partial Public Class MixReport3
                             I = I + 1
                         End If
 
-                        If ReportFilters(7) = "Y" Then
+                        If ReportFilters(7) = "Y" AndAlso IsDBNull(RsTemp.Fields("tlqty1").Value) Then
+                            I = I + 2
+                        ElseIf ReportFilters(7) = "Y" Then
                             strArr(I) = FormatDecimal(RsTemp.Fields("tlamt").Value / RsTemp.Fields("tlqty1").Value, 2)
                             I = I + 1
                             strArr(I) = FormatDecimal(RsTemp.Fields("tlamt").Value / RsTemp.Fields("tlqty1").Value * ActualCurrentQty1, 2)
@@ -582,6 +591,9 @@ Partial Public Class MixReport3
                 End If
                 RsTemp.MoveNext()
             Loop
+            Finally
+                If RsTemp IsNot Nothing AndAlso RsTemp.State = ADODB.ObjectStateEnum.adStateOpen Then RsTemp.Close()
+            End Try
             MastList.View = View.Details
             MastList.GridLines = True
             MastList.FullRowSelect = True
