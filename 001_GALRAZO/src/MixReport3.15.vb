@@ -131,10 +131,9 @@ Partial Public Class MixReport3
             whereshtcode = " and ip.dated>=" & Chk_Date(CDate(ReportFilters(3)), 0, False) & "  and ip.dated<=" & Chk_Date(CDate(ReportFilters(4)), 0, False) & ""
         End If
         ' First half of the UNION ALL: quotation lines (method 1, vchtype 27). Their quantity and
-        ' amount subqueries are not correlated on vchcode. Every such row therefore carries the
-        ' total over all matching method 1 lines in the date range, not the quantity of its own
-        ' line. The tl and p columns are fixed at 0 here only so both halves have the same column
-        ' list in the same positions.
+        ' amount subqueries are correlated on vchcode, itemsrno and srno, so every such row
+        ' carries the quantity and amount of its own line. The tl and p columns are fixed at 0
+        ' here only so both halves have the same column list in the same positions.
         sp = "select dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
         sp = sp & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
         ' ReportFilters(6) must be one of ALL, Main, Alternate or Sub. The loop reads qty1 and
@@ -142,33 +141,33 @@ Partial Public Class MixReport3
         ' query. Every branch here must stay in step with the matching branch in the second half,
         ' because UNION ALL pairs columns by position.
         If ReportFilters(6) = "ALL" Then
-            sp = sp & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & ") as mqty1,"
+            sp = sp & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & " and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as mqty1,"
             sp = sp & "0 as tlmqty1,0 as pmqty1,"
             ' The main unit name is read through v1 of the item's master1 row (mastertype 6), then
             ' looked up again in master1 by that code. The alternate unit uses v4 and the sub unit
             ' uses v8 in the same way.
             sp = sp & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
-            sp = sp & " (select sum(AltQty)from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & ") as aqty1,"
+            sp = sp & " (select sum(AltQty)from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & " and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as aqty1,"
             sp = sp & "0 as tlaqty1,0 as paqty1,"
             sp = sp & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
-            sp = sp & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & ") as sqty1,"
+            sp = sp & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & " and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as sqty1,"
             sp = sp & "0 as tlsqty1,0 as psqty1,"
             sp = sp & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
         ElseIf ReportFilters(6) = "Main" Then
-            sp = sp & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & ") as qty1,"
+            sp = sp & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & " and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as qty1,"
             sp = sp & "0 as tlqty1,0 as pqty1,"
             sp = sp & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
         ElseIf ReportFilters(6) = "Alternate" Then
-            sp = sp & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & ") as qty1,"
+            sp = sp & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & " and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as qty1,"
             sp = sp & "0 as tlqty1,0 as pqty1,"
             sp = sp & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
         ElseIf ReportFilters(6) = "Sub" Then
-            sp = sp & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & ") as qty1,"
+            sp = sp & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & " and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as qty1,"
             sp = sp & "0 as tlqty1,0 as pqty1,"
             sp = sp & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
         End If
 
-        sp = sp & " (select sum(amount) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & ") as amt,0 as tlamt"
+        sp = sp & " (select sum(amount) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & " and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as amt,0 as tlamt"
         If ReportFilters(5) = "Due" Then
             sp = sp & "  from vchitemref where  method=1 and rectype = " & ReportFilters(9) & "  and vchtype in(27)  and duedate>=" & Chk_Date(CDate(ReportFilters(3)), 0, False) & "  and duedate<=" & Chk_Date(CDate(ReportFilters(4)), 0, False) & ""
         Else
@@ -180,10 +179,11 @@ Partial Public Class MixReport3
         ' Each half is grouped on all its key columns, so vchitemref rows that share every key
         ' become one report row. Rows are ordered by date, voucher and serial numbers, and the
         ' running balances in the loop follow that order.
-        sp = sp & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,para1,para2,para3,para4,para5,vchtype order by dated,vchcode,itemsrno,srno,refcode"
+        sp = sp & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,para1,para2,para3,para4,para5,vchtype"
         ' Second half: adjustment rows (method 2) of any voucher type. qty1 and amt are the method
-        ' 2 sums for this voucher alone, correlated on vchcode, with amt negated. tlqty1 and tlamt
-        ' repeat the method 1 totals, so any adjustment row can seed the running balance and the
+        ' 2 sums for this voucher line alone, correlated on vchcode, itemsrno and srno, with amt
+        ' negated. tlqty1 and tlamt repeat the method 1 totals, so any adjustment row can seed the
+        ' running balance and the
         ' average price. The loop adds qty1 to the quoted total, so a reduction has to arrive as a
         ' negative value.
         sp = sp & " union all "
@@ -191,35 +191,35 @@ Partial Public Class MixReport3
         sp = sp & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
 
         If ReportFilters(6) = "ALL" Then
-            sp = sp & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=2 " & whereshtcode & "  and ip.vchcode=vchitemref.vchcode) as mqty1,"
+            sp = sp & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=2 " & whereshtcode & "  and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as mqty1,"
             sp = sp & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & ") as tlmqty1,"
             sp = sp & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.vchcode=vchitemref.vchcode" & whereshtcode & ") as pmqty1,"
             sp = sp & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
-            sp = sp & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=2 " & whereshtcode & "  and ip.vchcode=vchitemref.vchcode) as aqty1,"
+            sp = sp & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=2 " & whereshtcode & "  and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as aqty1,"
             sp = sp & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=1 " & whereshtcode & ") as tlaqty1,"
             sp = sp & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.vchcode=vchitemref.vchcode" & whereshtcode & ") as paqty1,"
             sp = sp & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
-            sp = sp & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=2 " & whereshtcode & "  and ip.vchcode=vchitemref.vchcode) as sqty1,"
+            sp = sp & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=2 " & whereshtcode & "  and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as sqty1,"
             sp = sp & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & ") as tlsqty1,"
             sp = sp & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.vchcode=vchitemref.vchcode" & whereshtcode & ") as psqty1,"
             sp = sp & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
         ElseIf ReportFilters(6) = "Main" Then
-            sp = sp & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=2 " & whereshtcode & "  and ip.vchcode=vchitemref.vchcode) as qty1,"
+            sp = sp & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=2 " & whereshtcode & "  and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as qty1,"
             sp = sp & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=1 " & whereshtcode & ") as tlqty1,"
             sp = sp & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.vchcode=vchitemref.vchcode" & whereshtcode & ") as pqty1,"
             sp = sp & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
         ElseIf ReportFilters(6) = "Alternate" Then
-            sp = sp & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=2 " & whereshtcode & "  and ip.vchcode=vchitemref.vchcode) as qty1,"
+            sp = sp & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=2 " & whereshtcode & "  and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as qty1,"
             sp = sp & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=1 " & whereshtcode & ") as tlqty1,"
             sp = sp & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.vchcode=vchitemref.vchcode" & whereshtcode & ") as pqty1,"
             sp = sp & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
         ElseIf ReportFilters(6) = "Sub" Then
-            sp = sp & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=2 " & whereshtcode & "  and ip.vchcode=vchitemref.vchcode) as qty1,"
+            sp = sp & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=2 " & whereshtcode & "  and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as qty1,"
             sp = sp & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=1 " & whereshtcode & ") as tlqty1,"
             sp = sp & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.vchcode=vchitemref.vchcode" & whereshtcode & ") as pqty1,"
             sp = sp & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
         End If
-        sp = sp & " (select sum(amount)*-1  from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=2 " & whereshtcode & "  and ip.vchcode=vchitemref.vchcode) as amt,"
+        sp = sp & " (select sum(amount)*-1  from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=2 " & whereshtcode & "  and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as amt,"
         sp = sp & " (select sum(amount) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=1 " & whereshtcode & ") as tlamt"
         If ReportFilters(5) = "Due" Then
             sp = sp & "  from vchitemref where method=2 and rectype = " & ReportFilters(9) & " and duedate>=" & Chk_Date(CDate(ReportFilters(3)), 0, False) & "  and duedate<=" & Chk_Date(CDate(ReportFilters(4)), 0, False) & ""
@@ -338,7 +338,7 @@ Partial Public Class MixReport3
                     DispCol = DispCol + 1
 
                     If ReportFilters(7) = "Y" Then
-                        ' Price on a method 1 row is the total quoted amount divided by the total
+                        ' Price on a method 1 row is the line's quoted amount divided by its
                         ' quoted quantity in this unit, e.g. 5000 / 100 = 50.00. Adj. Qty and
                         ' Pending Qty stay blank on these rows.
                         DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("amt").Value / dbrnew.Fields("mqty1").Value, 2)
@@ -432,7 +432,7 @@ Partial Public Class MixReport3
             Else
                 ' tlamt is made positive so the average price on adjustment rows is never negative
                 ' from the amount side.
-                If dbrnew.Fields("tlamt").Value < 0 Then dbrnew.Fields("tlamt").Value = dbrnew.Fields("tlamt").Value * (-1)
+                If Not IsDBNull(dbrnew.Fields("tlamt").Value) AndAlso dbrnew.Fields("tlamt").Value < 0 Then dbrnew.Fields("tlamt").Value = dbrnew.Fields("tlamt").Value * (-1)
                 DispString(DispCol) = dbrnew.Fields("refno").Value
                 DispCol = DispCol + 1
                 DispString(DispCol) = Format(dbrnew.Fields("dated").Value, "dd-MM-yyyy")
@@ -506,13 +506,13 @@ Partial Public Class MixReport3
                     ' tlmqty1 100 and a balance of 70 give a price of 50.00 and an amount of
                     ' 3500.00. Method 1 rows add their quoted amount to the same footer slot.
                     If ReportFilters(7) = "Y" Then
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlmqty1").Value, 2)
+                        If Not IsDBNull(dbrnew.Fields("tlmqty1").Value) Then DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlmqty1").Value, 2)
                         DispCol = DispCol + 1
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlmqty1").Value * runtot3, 2)
+                        If Not IsDBNull(dbrnew.Fields("tlmqty1").Value) Then DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlmqty1").Value * runtot3, 2)
                         If Len(Trim(Throw_Total_Footer(DispCol))) = 0 Then
                             Throw_Total_Footer(DispCol) = 0
                         End If
-                        Throw_Total_Footer(DispCol) = ModNumericFunction.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlmqty1").Value * runtot3), 2)
+                        If Not IsDBNull(dbrnew.Fields("tlmqty1").Value) Then Throw_Total_Footer(DispCol) = ModNumericFunction.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlmqty1").Value * runtot3), 2)
                         DispCol = DispCol + 1
                     End If
                     DispString(DispCol) = dbrnew.Fields("aunit").Value
@@ -560,13 +560,13 @@ Partial Public Class MixReport3
                     End If
 
                     If ReportFilters(7) = "Y" Then
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlaqty1").Value, 2)
+                        If Not IsDBNull(dbrnew.Fields("tlaqty1").Value) Then DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlaqty1").Value, 2)
                         DispCol = DispCol + 1
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlaqty1").Value * Pp1, 2)
+                        If Not IsDBNull(dbrnew.Fields("tlaqty1").Value) Then DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlaqty1").Value * Pp1, 2)
                         If Len(Trim(Throw_Total_Footer(DispCol))) = 0 Then
                             Throw_Total_Footer(DispCol) = 0
                         End If
-                        Throw_Total_Footer(DispCol) = ModNumericFunction.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlaqty1").Value * Pp1), 2)
+                        If Not IsDBNull(dbrnew.Fields("tlaqty1").Value) Then Throw_Total_Footer(DispCol) = ModNumericFunction.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlaqty1").Value * Pp1), 2)
                         DispCol = DispCol + 1
                     End If
                     DispString(DispCol) = dbrnew.Fields("sunit").Value
@@ -615,13 +615,13 @@ Partial Public Class MixReport3
                     End If
 
                     If ReportFilters(7) = "Y" Then
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlsqty1").Value, 2)
+                        If Not IsDBNull(dbrnew.Fields("tlsqty1").Value) Then DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlsqty1").Value, 2)
                         DispCol = DispCol + 1
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlsqty1").Value * Qt3, 2)
+                        If Not IsDBNull(dbrnew.Fields("tlsqty1").Value) Then DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlsqty1").Value * Qt3, 2)
                         If Len(Trim(Throw_Total_Footer(DispCol))) = 0 Then
                             Throw_Total_Footer(DispCol) = 0
                         End If
-                        Throw_Total_Footer(DispCol) = ModNumericFunction.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlsqty1").Value * Qt3), 2)
+                        If Not IsDBNull(dbrnew.Fields("tlsqty1").Value) Then Throw_Total_Footer(DispCol) = ModNumericFunction.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlsqty1").Value * Qt3), 2)
                         DispCol = DispCol + 1
                     End If
                 Else
@@ -675,13 +675,13 @@ Partial Public Class MixReport3
                     End If
 
                     If ReportFilters(7) = "Y" Then
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlqty1").Value, 2)
+                        If Not IsDBNull(dbrnew.Fields("tlqty1").Value) Then DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlqty1").Value, 2)
                         DispCol = DispCol + 1
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlqty1").Value * runtot2, 2)
+                        If Not IsDBNull(dbrnew.Fields("tlqty1").Value) Then DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlqty1").Value * runtot2, 2)
                         If Len(Trim(Throw_Total_Footer(DispCol))) = 0 Then
                             Throw_Total_Footer(DispCol) = 0
                         End If
-                        Throw_Total_Footer(DispCol) = ModNumericFunction.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlqty1").Value * runtot2), 2)
+                        If Not IsDBNull(dbrnew.Fields("tlqty1").Value) Then Throw_Total_Footer(DispCol) = ModNumericFunction.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlqty1").Value * runtot2), 2)
                         DispCol = DispCol + 1
                     End If
                 End If
@@ -691,6 +691,7 @@ Partial Public Class MixReport3
             End If
             dbrnew.MoveNext()
         Loop
+        dbrnew.Close()
         ' Columns added above are shown only in Details view.
         MastList.View = View.Details
         MastList.GridLines = True
