@@ -57,7 +57,7 @@ Partial Public Class MixReport3
         MastList.Columns.Add("Particulars", 200, HorizontalAlignment.Left)
         ' Columns are added in the exact order the row loop fills Srec. Each optional Price or
         ' Amount column shifts every later slot, so both places must change together.
-        If ReportFilters(6) = "ALL" Then
+        If ReportFilters(6) = "All" Then
             MastList.Columns.Add("Main Unit", 70, HorizontalAlignment.Left)
             MastList.Columns.Add("Main Qty", 80, HorizontalAlignment.Right)
             MastList.Columns.Add("Main Adj. Qty", 80, HorizontalAlignment.Right)
@@ -165,7 +165,7 @@ Partial Public Class MixReport3
         ' T1 comes from the record-type branch above. An unresolved party name filters on code 0.
         tmps = tmps & " and partycode = " & T1 & " and para1='" & SqlFilters(12) & "' and para2='" & SqlFilters(13) & "' and para3='" & SqlFilters(14) & "' and para4='" & SqlFilters(15) & "' and para5='" & SqlFilters(16) & "'"
         tmps = tmps & " and refno = '" & SqlFilters(1) & "' and refcode =" & SqlFilters(8) & "  and rectype = " & SqlFilters(9) & ""
-        tmps = tmps & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,para1,para2,para3,para4,para5 order by dated,vchcode,itemsrno,srno,refcode"
+        tmps = tmps & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,para1,para2,para3,para4,para5"
         ' UNION ALL matches columns by position, and the field names come from the first SELECT.
         ' Both halves must keep the same aliases in the same order for each unit mode.
         tmps = tmps & " union all "
@@ -248,6 +248,7 @@ Partial Public Class MixReport3
         ' and 100. An empty recordset never enters the loop, so the count is never divided by
         ' zero.
         tmpcnt = 1
+        Try
         Do While Not mrsdb.EOF
             ' reportAbort is not cleared at the start of this method and is left True at the end.
             ' The caller must reset it before a run, or the loop stops on the first row.
@@ -518,11 +519,10 @@ Partial Public Class MixReport3
                         adjapurcorderqty = papriorderqty + mrsdb.Fields("aqty1").Value
                         papriorderqty = adjapurcorderqty
                     End If
-                    ' Unlike the main unit, the running alternate figure itself is made positive
-                    ' here. The next adjustment is added to the positive value.
+                    ' As with the main unit, only the displayed alternate figure is made positive.
+                    ' The next adjustment is added to the signed value.
                     If papriorderqty < 0 Then
-                        papriorderqty = papriorderqty * -1
-                        Srec(i) = RoundFormat(papriorderqty, 2)
+                        Srec(i) = RoundFormat(papriorderqty * -1, 2)
                         i = i + 1
                     Else
                         Srec(i) = RoundFormat(papriorderqty, 2)
@@ -576,9 +576,9 @@ Partial Public Class MixReport3
                     End If
                     ' The amount is the pending main quantity at the original rate. For example,
                     ' 5000 / 100 × 70 = 3500. It uses the signed apriorderqty.
-                    Srec(i) = RoundFormat((a5 / mrsdb.Fields("tlmqty1").Value) * apriorderqty, 2)
+                    If Not IsDBNull(mrsdb.Fields("tlmqty1").Value) Then Srec(i) = RoundFormat((a5 / mrsdb.Fields("tlmqty1").Value) * apriorderqty, 2)
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                    Throw_Total_Footer(i) = RoundFormat(CDbl(Throw_Total_Footer(i)) + CDbl((a5 / mrsdb.Fields("tlmqty1").Value) * apriorderqty), 2)
+                    If Not IsDBNull(mrsdb.Fields("tlmqty1").Value) Then Throw_Total_Footer(i) = RoundFormat(CDbl(Throw_Total_Footer(i)) + CDbl((a5 / mrsdb.Fields("tlmqty1").Value) * apriorderqty), 2)
                     i = i + 1
                 Else
                     Srec(i) = mrsdb.Fields("unit").Value
@@ -615,11 +615,10 @@ Partial Public Class MixReport3
                         adjpquotat = pquotat + mrsdb.Fields("qty1").Value
                         pquotat = adjpquotat
                     End If
-                    ' pquotat is made positive in place. Later rows and the amount below use the
-                    ' positive value.
+                    ' Only the displayed pquotat is made positive. Later rows and the amount below
+                    ' use the signed value.
                     If pquotat < 0 Then
-                        pquotat = pquotat * -1
-                        Srec(i) = RoundFormat(pquotat, 2)
+                        Srec(i) = RoundFormat(pquotat * -1, 2)
                         i = i + 1
                     Else
                         Srec(i) = RoundFormat(pquotat, 2)
@@ -642,6 +641,9 @@ Partial Public Class MixReport3
             End If
             mrsdb.MoveNext()
         Loop
+        Finally
+            mrsdb.Close()
+        End Try
         ' Detail view, grid lines and full-row select are set after loading and apply to the list
         ' as filled.
         MastList.View = View.Details
