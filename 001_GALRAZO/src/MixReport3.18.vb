@@ -156,7 +156,7 @@ Partial Public Class MixReport3
         ' literal. With refno and refcode both fixed, every row belongs to one reference, which
         ' the single running pending balance in the loop relies on.
         Refsql = Refsql & " and refno = '" & Replace(ReportFilters(1), "'", "''") & "' and refcode =" & refcodeNo & "  and rectype = " & rectypeNo & ""
-        Refsql = Refsql & " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
+        Refsql = Refsql & " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype"
 
         Refsql = Refsql & " union all "
 
