@@ -143,7 +143,7 @@ Partial Public Class MixReport3
             ' end the SQL string literal early.
             Query1 = Query1 & " and refno = '" & Replace(ReportFilters(1), "'", "''") & "' and refcode =" & RefCodeValue & "  and rectype = " & RecTypeValue & ""
             ' Rows with identical values in all grouped fields collapse into one list row.
-            Query1 = Query1 & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype order by dated,vchcode,itemsrno,srno,refcode"
+            Query1 = Query1 & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype"
             ' UNION ALL keeps the ordered rows and the adjustment rows even where they repeat.
             Query1 = Query1 & " union all "
             ' The second branch returns adjustment rows (method=2). Its outer WHERE has no
@@ -354,7 +354,7 @@ Partial Public Class MixReport3
                         If PendingFlag3 = 0 Then PendingQty3 = TotalMixedPendQty3 + ResultSet.Fields("aqty1").Value : PendingFlag3 = 1 Else MixedPendQty3 = PendingQty3 + ResultSet.Fields("aqty1").Value : PendingQty3 = MixedPendQty3
                         If PendingQty3 < 0 Then
                             PendingQty3 = PendingQty3 * -1
-                            SelectedItemsArray(SetCounter) = FormatDecimal(PendingQty3 * -1, 2) : SetCounter = SetCounter + 1 'PendingQty3
+                            SelectedItemsArray(SetCounter) = FormatDecimal(PendingQty3, 2) : SetCounter = SetCounter + 1 'PendingQty3
                         Else
                             SelectedItemsArray(SetCounter) = FormatDecimal(PendingQty3, 2) : SetCounter = SetCounter + 1 'PendingQty3
                         End If
