@@ -331,10 +331,10 @@ Partial Public Class MixReport3
         ' Applied after all columns exist and before any row is added, so the saved grid settings
         ' act on the final layout.
         ListGridSetting("MRPDetailed", MastList)
-        ' New String(40) gives 41 slots, indexes 0 to 40. Only the first 20 are blanked each row.
+        ' New String(44) gives 45 slots, indexes 0 to 44. Only the first 20 are blanked each row.
         ' Every later slot the loop reaches is written on every path, so no value carries over
         ' from the previous row.
-        Dim Vals() As String = New String(40) {}
+        Dim Vals() As String = New String(44) {}
         Dim ListLine As ListViewItem
         Dim Incr As Long
         Dim rs As ADODB.Recordset
@@ -365,6 +365,9 @@ Partial Public Class MixReport3
         End If
         ' Opening comes from rows with vchcode 0 inside the same from/to range, not from rows
         ' dated before the start date.
+        If GotAdditionalFld = True Then
+            Adsql = Adsql & "   and  imrp.bcn=itemmrpwisedetails.bcn "
+        End If
         Adsql = Adsql & " and imrp.dated>=" & ConvDateToDBType3(CDate(ReportFilters(9)), 0, False) & " and imrp.dated<=" & ConvDateToDBType3(CDate(ReportFilters(10)), 0, False) & " ) as opnamt"
         '*****************
         'For closing
@@ -468,6 +471,9 @@ Partial Public Class MixReport3
             End If
             If SalePriceFld3 = True Then
                 Adsql = Adsql & " and imrp.saleprice3=itemmrpwisedetails.saleprice3 "
+            End If
+            If GotAdditionalFld = True Then
+                Adsql = Adsql & "   and  imrp.bcn=itemmrpwisedetails.bcn "
             End If
             Adsql = Adsql & " and imrp.dated>=" & ConvDateToDBType3(CDate(ReportFilters(9)), 0, False) & " and imrp.dated<=" & ConvDateToDBType3(CDate(ReportFilters(10)), 0, False) & " )as apqty"
             Adsql = Adsql & " ,(select sum(AltQty) from itemmrpwisedetails as imrp where imrp.vchcode<>0 and imrp.mainqty<0 and imrp." & conditionstr1
@@ -605,6 +611,9 @@ Partial Public Class MixReport3
             Adsql = Adsql & " and imrp.saleprice3=itemmrpwisedetails.saleprice3 "
         End If
 
+        If GotAdditionalFld = True Then
+            Adsql = Adsql & "   and  imrp.bcn=itemmrpwisedetails.bcn "
+        End If
         Adsql = Adsql & "  and imrp.dated>=" & ConvDateToDBType3(CDate(ReportFilters(9)), 0, False) & " and imrp.dated<=" & ConvDateToDBType3(CDate(ReportFilters(10)), 0, False) & " )as pamt"
         Adsql = Adsql & " ,(select sum(v3) from itemmrpwisedetails as imrp where imrp.vchcode<>0 and imrp.mainqty<0 and imrp." & conditionstr1
         Adsql = Adsql & " and imrp.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(" & CStr(25) & "," & CStr(8) & ") and t.vchtype in(" & CStr(9) & "," & CStr(2) & "))"
@@ -1086,7 +1095,7 @@ Partial Public Class MixReport3
 
                 If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
 
-                Throw_Total_Footer(cnt) = FormatNumber(CDbl(Throw_Total_Footer(cnt)) + CDbl(rs.Fields("aclqty").Value), 2)
+                Throw_Total_Footer(cnt) = FormatNumber(CDbl(Throw_Total_Footer(cnt)) + aclqty, 2)
                 cnt = cnt + 1
                 If aclqty = 0 Then clqty = 0
                 If ReportFilters(12) = "Y" Then
@@ -1201,7 +1210,7 @@ Partial Public Class MixReport3
 
                 If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
 
-                Throw_Total_Footer(cnt) = FormatNumber(CDbl(Throw_Total_Footer(cnt)) + CDbl(rs.Fields("sclqty").Value), 2)
+                Throw_Total_Footer(cnt) = FormatNumber(CDbl(Throw_Total_Footer(cnt)) + sclqty, 2)
                 cnt = cnt + 1
                 If sclqty = 0 Then clqty = 0
                 If ReportFilters(12) = "Y" Then
