@@ -157,7 +157,7 @@ Partial Public Class MixReport3
         queryStr = queryStr & " and partycode = " & objMaster.MasterName2Code(ReportFilters(0), 2, 0) & ""
         ' Single quotes in the ref no are doubled so the text stays one SQL string literal.
         queryStr = queryStr & " and refno = '" & Replace(ReportFilters(1), "'", "''") & "' and refcode =" & RefCodeStr & "  and rectype = " & RecTypeStr & ""
-        queryStr = queryStr & " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
+        queryStr = queryStr & " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype"
         queryStr = queryStr & " union all "
         queryStr = queryStr & " select dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
         queryStr = queryStr & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
