@@ -180,7 +180,7 @@ Partial Public Class MixReport3
         qry = qry & " and refno = '" & SqlQuoteText(ReportFilters(1)) & "' and refcode =" & SqlNumber(ReportFilters(8)) & "  and rectype = " & SqlNumber(ReportFilters(9)) & " and para1='" & SqlQuoteText(ReportFilters(12)) & "' and para2='" & SqlQuoteText(ReportFilters(13)) & "' and para3='" & SqlQuoteText(ReportFilters(14)) & "' and para4='" & SqlQuoteText(ReportFilters(15)) & "' and para5='" & SqlQuoteText(ReportFilters(16)) & "' "
         ' Each distinct combination of the grouped columns becomes one report row. series, Iname,
         ' pname and the sums are per-row subqueries, so they need no grouping.
-        qry = qry & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,para1,para2,para3,para4,para5,vchtype order by dated,vchcode,itemsrno,srno,refcode"
+        qry = qry & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,para1,para2,para3,para4,para5,vchtype"
 
         ' Union all query: adjustment entries
         qry = qry & " union all "
@@ -685,6 +685,7 @@ Partial Public Class MixReport3
             End If
             rs.MoveNext()
         End While
+        rs.Close()
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
