@@ -212,7 +212,7 @@ Partial Public Class MixReport3
             VchFilter = VchFilter & " and refno = '" & sqlRefNo & "' and refcode =" & sqlRefCode & "  and rectype = " & sqlRecType & " and para1='" & sqlPara1 & "' and para2='" & sqlPara2 & "' and para3='" & sqlPara3 & "' and para4='" & sqlPara4 & "' and para5='" & sqlPara5 & "' "
             ' Grouping on every listed field merges lines that share a date, voucher, serial
             ' numbers, item and parameter set into one report row.
-            VchFilter = VchFilter & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,para1,para2,para3,para4,para5,vchtype order by dated,vchcode,itemsrno,srno,refcode"
+            VchFilter = VchFilter & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,para1,para2,para3,para4,para5,vchtype"
             VchFilter = VchFilter & " union all "
             VchFilter = VchFilter & " select dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
             VchFilter = VchFilter + "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
@@ -609,7 +609,7 @@ Partial Public Class MixReport3
                         End If
                         If tmpbalrate4 < 0 Then
                             tmpbalrate4 = tmpbalrate4 * -1
-                            tmps(tmpCount) = RoundText(tmpbalrate4 * -1, 2)
+                            tmps(tmpCount) = RoundText(tmpbalrate4, 2)
                             tmpCount = tmpCount + 1
                         Else
                             tmps(tmpCount) = RoundText(tmpbalrate4, 2)
@@ -745,6 +745,7 @@ Partial Public Class MixReport3
 
                 tmpRs.MoveNext()
             Loop
+            tmpRs.Close()
             MastList.View = View.Details
             MastList.GridLines = True
             MastList.FullRowSelect = True
