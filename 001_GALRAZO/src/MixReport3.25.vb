@@ -180,7 +180,7 @@ Partial Public Class MixReport3
         ' Single quotes in the reference number are doubled so the value stays one SQL string
         ' literal.
         Selectstr = Selectstr & " and refno = '" & Replace(CStr(ReportFilters.Item(1)), "'", "''") & "' and refcode =" & RefCodeSql & "  and rectype = " & RecTypeSql & ""
-        Selectstr = Selectstr & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype order by dated,vchcode,itemsrno,srno,refcode"
+        Selectstr = Selectstr & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype"
 
 
         ' Second half: adjustment rows (method 2). Here the quantity columns hold this row's
@@ -191,9 +191,8 @@ Partial Public Class MixReport3
         Selectstr = Selectstr & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
 
         If ReportFilters.Item(6) = "ALL" Then
-            ' Sums method 2 quantities over the whole voucher (vchcode), so every row of one
-            ' adjustment voucher shows the same figure.
-            Selectstr = Selectstr & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.refcode=" & RefCodeSql & "  and ip.method=2 " & pendingFilter & "  and ip.vchcode=vchitemref.vchcode) as mqty1,"
+            ' Sums method 2 quantities for this row's own adjustment line only.
+            Selectstr = Selectstr & " sum(Mainqty) as mqty1,"
             Selectstr = Selectstr & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterServ.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterServ.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as tlmqty1,"
             ' Negated total over every method for this voucher.
             Selectstr = Selectstr & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.refcode=" & RefCodeSql & "" & pendingFilter & " and ip.vchcode=vchitemref.vchcode ) as pmqty1,"
@@ -238,14 +237,16 @@ Partial Public Class MixReport3
         Selectstr = Selectstr & " (select sum(amount)*-1  from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.refcode=" & RefCodeSql & "  and ip.method=2 " & pendingFilter & "  and ip.vchcode=vchitemref.vchcode) as amt,"
         Selectstr = Selectstr & " (select sum(amount) from vchitemref as ip where ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterServ.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterServ.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as tlamt"
         If ReportFilters.Item(5) = "Due" Then
-            ' Item, party and reference number are filtered in the first half but not here. This
-            ' half is scoped by method, rectype, refcode and the date window.
+            ' This half is scoped by method, rectype, refcode and the date window, and by item,
+            ' party and reference number below.
             Selectstr = Selectstr & "  from vchitemref where method=2 and rectype = " & RecTypeSql & "  and duedate>=" & ConvDateForVch(CDate(ReportFilters.Item(3)), 0, False) & "  and duedate<=" & ConvDateForVch(CDate(ReportFilters.Item(4)), 0, False) & ""
         Else
             Selectstr = Selectstr & "  from vchitemref where method=2 and rectype = " & RecTypeSql & "  and dated>=" & ConvDateForVch(CDate(ReportFilters.Item(3)), 0, False) & "  and dated<=" & ConvDateForVch(CDate(ReportFilters.Item(4)), 0, False) & ""
         End If
 
         Selectstr = Selectstr & " and refcode =" & RefCodeSql & "  and rectype = " & RecTypeSql & ""
+        Selectstr = Selectstr & " and itemcode = " & MasterServ.MasterName2Code(ReportFilters.Item(2), 6, 0) & " and partycode = " & MasterServ.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
+        Selectstr = Selectstr & " and refno = '" & Replace(CStr(ReportFilters.Item(1)), "'", "''") & "'"
         Selectstr = Selectstr & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype order by dated,vchcode,itemsrno,srno,refcode"
 
 
@@ -436,7 +437,7 @@ Partial Public Class MixReport3
                 Else
                     ' tlamt is made positive so a negative quotation total amount does not flip
                     ' the sign of the derived price.
-                    If .Fields("tlamt").Value < 0 Then .Fields("tlamt").Value = (.Fields("tlamt").Value * -1)
+                    If Not IsDBNull(.Fields("tlamt").Value) AndAlso .Fields("tlamt").Value < 0 Then .Fields("tlamt").Value = (.Fields("tlamt").Value * -1)
                     Details(CntId) = .Fields("refno").Value
                     CntId = CntId + 1
                     Details(CntId) = Format(.Fields("dated").Value, "dd-MM-yyyy")
@@ -506,10 +507,17 @@ Partial Public Class MixReport3
                             ' and the amount is that price times the running pending quantity. For
                             ' example, tlamt 5000 over tlmqty1 100 gives 50, and a pending 70
                             ' gives 3500.
-                            Details(CntId) = DecimalFormat(.Fields("tlamt").Value / .Fields("tlmqty1").Value, 2)
-                            CntId = CntId + 1
-                            Details(CntId) = DecimalFormat((.Fields("tlamt").Value / .Fields("tlmqty1").Value) * tmpqty, 2)
-                            CntId = CntId + 1
+                            If IsDBNull(.Fields("tlamt").Value) Or IsDBNull(.Fields("tlmqty1").Value) Then
+                                Details(CntId) = ""
+                                CntId = CntId + 1
+                                Details(CntId) = ""
+                                CntId = CntId + 1
+                            Else
+                                Details(CntId) = DecimalFormat(.Fields("tlamt").Value / .Fields("tlmqty1").Value, 2)
+                                CntId = CntId + 1
+                                Details(CntId) = DecimalFormat((.Fields("tlamt").Value / .Fields("tlmqty1").Value) * tmpqty, 2)
+                                CntId = CntId + 1
+                            End If
                         End If
 
                         If CompanyInfo.AltQtyDecimal = -1 Then
