@@ -177,7 +177,7 @@ Partial Public Class MixReport3
         mfltr = mquery
         mquery = mfltr & " and partycode = " & MasterSvc.MasterName2Code(ReportFilters(0), 2, 0) & " and para1='" & mPara1 & "' and para2='" & mPara2 & "' and para3='" & mPara3 & "' and para4='" & mPara4 & "' and para5='" & mPara5 & "'"
         mquery = mquery & " and refno = '" & mRefNo & "' and refcode =" & ReportFilters(8) & "  and rectype = " & ReportFilters(9) & ""
-        mquery = mquery & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,para1,para2,para3,para4,para5 order by dated,vchcode,itemsrno,srno,refcode"
+        mquery = mquery & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,para1,para2,para3,para4,para5"
         ' UNION ALL keeps every row from both halves; nothing is de-duplicated between orders and
         ' adjustments.
         mquery = mquery & " union all "
