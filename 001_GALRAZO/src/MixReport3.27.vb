@@ -168,7 +168,7 @@ Partial Public Class MixReport3
             str = str & " and itemcode = " & MasterName2Code(ReportFilters(2), 6) & " and mccode = " & MasterName2Code(ReportFilters(10), 11) & " and bincode=" & MasterName2Code(ReportFilters(11), 130) & " "
             str = str & " and partycode = " & MasterName2Code(ReportFilters(0), 2) & " and para1='" & Para1Text & "' and para2='" & Para2Text & "' and para3='" & Para3Text & "' and para4='" & Para4Text & "' and para5='" & Para5Text & "'"
             str = str & " and refno = '" & RefNoText & "' and refcode =" & ReportFilters(8) & "  and rectype = " & ReportFilters(9) & ""
-            str = str & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,para1,para2,para3,para4,para5 order by dated,vchcode,itemsrno,srno,refcode"
+            str = str & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,para1,para2,para3,para4,para5"
 
             str = str & " union all "
             str = str & " select dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
@@ -320,6 +320,7 @@ Partial Public Class MixReport3
             Dim RecordGoods As ADODB.Recordset
             RecordGoods = New ADODB.Recordset
             RecordGoods = Cn.RunSqlQueryReturn(str, 1)
+            Try
             tmp = 1
             Do While RecordGoods.EOF = False
                 If reportAbort = True Then Exit Do
@@ -468,7 +469,7 @@ Partial Public Class MixReport3
                     lvitem.Tag = RecordGoods.Fields("vchcode").Value & ";" & RecordGoods.Fields("series").Value & ";" & RecordGoods.Fields("vchtype").Value & ";"
                     MastList.Items.Add(lvitem)
                 Else
-                    If RecordGoods.Fields("tlamt").Value < 0 Then RecordGoods.Fields("tlamt").Value = RecordGoods.Fields("tlamt").Value * (-1)
+                    If Not IsDBNull(RecordGoods.Fields("tlamt").Value) AndAlso RecordGoods.Fields("tlamt").Value < 0 Then RecordGoods.Fields("tlamt").Value = RecordGoods.Fields("tlamt").Value * (-1)
                     BlankCaption(I2) = RecordGoods.Fields("refno").Value
                     I2 = I2 + 1
                     BlankCaption(I2) = Format(RecordGoods.Fields("dated").Value, "dd-MM-yyyy")
@@ -511,11 +512,11 @@ Partial Public Class MixReport3
                             I2 = I2 + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            BlankCaption(I2) = ToDoubleRoundMaster(RecordGoods.Fields("tlamt").Value / RecordGoods.Fields("tlmqty1").Value, 2)
+                            If Not IsDBNull(RecordGoods.Fields("tlmqty1").Value) Then BlankCaption(I2) = ToDoubleRoundMaster(RecordGoods.Fields("tlamt").Value / RecordGoods.Fields("tlmqty1").Value, 2)
                             I2 = I2 + 1
-                            BlankCaption(I2) = ToDoubleRoundMaster((RecordGoods.Fields("tlamt").Value / RecordGoods.Fields("tlmqty1").Value) * Qty1, 2)
+                            If Not IsDBNull(RecordGoods.Fields("tlmqty1").Value) Then BlankCaption(I2) = ToDoubleRoundMaster((RecordGoods.Fields("tlamt").Value / RecordGoods.Fields("tlmqty1").Value) * Qty1, 2)
                             If Len(Trim(Throw_Total_Footer(I2))) = 0 Then Throw_Total_Footer(I2) = 0
-                            Throw_Total_Footer(I2) = ToDoubleRoundMaster(CDbl(Throw_Total_Footer(I2)) + CDbl((RecordGoods.Fields("tlamt").Value / RecordGoods.Fields("tlmqty1").Value) * Qty1), 2)
+                            If Not IsDBNull(RecordGoods.Fields("tlmqty1").Value) Then Throw_Total_Footer(I2) = ToDoubleRoundMaster(CDbl(Throw_Total_Footer(I2)) + CDbl((RecordGoods.Fields("tlamt").Value / RecordGoods.Fields("tlmqty1").Value) * Qty1), 2)
                             I2 = I2 + 1
                         End If
 
@@ -611,11 +612,11 @@ Partial Public Class MixReport3
                             I2 = I2 + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            BlankCaption(I2) = ToDoubleRoundMaster(RecordGoods.Fields("tlamt").Value / RecordGoods.Fields("tlqty1").Value, 2)
+                            If Not IsDBNull(RecordGoods.Fields("tlqty1").Value) Then BlankCaption(I2) = ToDoubleRoundMaster(RecordGoods.Fields("tlamt").Value / RecordGoods.Fields("tlqty1").Value, 2)
                             I2 = I2 + 1
-                            BlankCaption(I2) = ToDoubleRoundMaster((RecordGoods.Fields("tlamt").Value / RecordGoods.Fields("tlqty1").Value) * Qty1, 2)
+                            If Not IsDBNull(RecordGoods.Fields("tlqty1").Value) Then BlankCaption(I2) = ToDoubleRoundMaster((RecordGoods.Fields("tlamt").Value / RecordGoods.Fields("tlqty1").Value) * Qty1, 2)
                             If Len(Trim(Throw_Total_Footer(I2))) = 0 Then Throw_Total_Footer(I2) = 0
-                            Throw_Total_Footer(I2) = ToDoubleRoundMaster(CDbl(Throw_Total_Footer(I2)) + CDbl((RecordGoods.Fields("tlamt").Value / RecordGoods.Fields("tlqty1").Value) * Qty1), 2)
+                            If Not IsDBNull(RecordGoods.Fields("tlqty1").Value) Then Throw_Total_Footer(I2) = ToDoubleRoundMaster(CDbl(Throw_Total_Footer(I2)) + CDbl((RecordGoods.Fields("tlamt").Value / RecordGoods.Fields("tlqty1").Value) * Qty1), 2)
                             I2 = I2 + 1
                         End If
                     End If
@@ -626,6 +627,9 @@ Partial Public Class MixReport3
                 End If
                 RecordGoods.MoveNext()
             Loop
+            Finally
+                RecordGoods.Close()
+            End Try
             MastList.View = View.Details
             MastList.GridLines = True
             MastList.FullRowSelect = True
