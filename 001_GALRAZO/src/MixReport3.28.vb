@@ -58,17 +58,17 @@ Partial Public Class MixReport3
             ' shows the party of the last purchase row before it. This relies on the "order by
             ' t2.vchtype" sort; if no purchase rows come first, adjustment rows show a blank
             ' party.
-            If rsVchData.Fields("vchtype").Value = 2 Then tmpItem = "" : tmpItem = rsVchData.Fields("pname").Value
+            If rsVchData.Fields("vchtype").Value = 2 Then tmpItem = "" : tmpItem = rsVchData.Fields("pname").Value & ""
             Items(0) = Format(rsVchData.Fields("ndate").Value, "dd-MM-yyyy")
             Items(1) = gStock.Vchtype2ShortName(rsVchData.Fields("vchtype").Value)
             Items(2) = Format(rsVchData.Fields("edate").Value, "dd-MM-yyyy")
-            Items(3) = Trim(rsVchData.Fields("vchnum").Value)
-            Items(4) = rsVchData.Fields("tname").Value
-            Items(5) = rsVchData.Fields("LRno").Value
-            Items(6) = rsVchData.Fields("mcname").Value
+            Items(3) = Trim(rsVchData.Fields("vchnum").Value & "")
+            Items(4) = rsVchData.Fields("tname").Value & ""
+            Items(5) = rsVchData.Fields("LRno").Value & ""
+            Items(6) = rsVchData.Fields("mcname").Value & ""
             Items(7) = tmpItem
-            Items(8) = rsVchData.Fields("iname").Value
-            Items(9) = rsVchData.Fields("bale").Value
+            Items(8) = rsVchData.Fields("iname").Value & ""
+            Items(9) = rsVchData.Fields("bale").Value & ""
             If Not IsDBNull(rsVchData.Fields("qty").Value) Then
                 If rsVchData.Fields("vchtype").Value = 2 Then
                     Items(10) = Format2(rsVchData.Fields("qty").Value, gItemtype.QtyDecimal)
@@ -92,6 +92,7 @@ Partial Public Class MixReport3
             rsVchData.MoveNext()
         Loop
         MastList.EndUpdate()
+        rsVchData.Close()
         rpt.tmpentercnt = True : rpt.reportAbort = True : PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
