@@ -112,7 +112,7 @@ Partial Public Class MixReport3
 
         If ReportFilters(1) = "Y" Then Sql = Sql & "and m.ParentGrp in(" & Get_Group_SubGroup_List(ReportFilters(11), False) & " -1)"
         If ReportFilters(8) = "Y" Then Sql = Sql & "and tt1.Narration1 = " & FormatText(ReportFilters(42))
-        If ReportFilters(9) = "Y" Then Sql = Sql & "and tt1.Narration1 = " & FormatText(ReportFilters(43))
+        If ReportFilters(9) = "Y" Then Sql = Sql & "and tt1.Narration2 = " & FormatText(ReportFilters(43))
 
         If ReportFilters(39) = "Single Account" Then
             If ReportFilters(4) = "Y" Then
@@ -221,9 +221,9 @@ Partial Public Class MixReport3
             End If
             InitialVal = rs.Fields("vchcode").Value
             If ReportFilters(1) = "Y" And ReportFilters(39) <> "Single Account" Then
-                Colwid(colCnt) = rs.Fields("Acc_Name1").Value
+                Colwid(colCnt) = rs.Fields("Acc_Name1").Value & ""
             Else
-                Colwid(colCnt) = rs.Fields("Acc_Name").Value
+                Colwid(colCnt) = rs.Fields("Acc_Name").Value & ""
             End If
             colCnt = colCnt + 1
             If rs.Fields("Amount").Value < 0 Then
@@ -239,7 +239,7 @@ Partial Public Class MixReport3
                 colCnt = colCnt + 1
             End If
 
-            Colwid(colCnt) = rs.Fields("narration").Value
+            Colwid(colCnt) = rs.Fields("narration").Value & ""
             colCnt = colCnt + 1
 
 
@@ -250,6 +250,7 @@ Partial Public Class MixReport3
             rs.MoveNext()
         Loop
         MastList.EndUpdate()
+        rs.Close()
         ReportFlags.tmpentercnt = True
         ReportFlags.reportAbort = True
         PrgressBar.Visible = False
