@@ -203,7 +203,7 @@ Partial Public Class MixReport3
             ' Unlike the quantity sums, the opening amount is always matched on the row's MRP,
             ' whatever filter 9 says, and takes only vchtype 0 rows. With batch codes on it is
             ' also matched on bcn.
-            Str = Str & "(select sum(v3) from itemmrpwisedetails as imrp where imrp." & StkLedgerFilter & " and imrp.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(" & 25 & "," & 8 & ") and t.vchtype in(" & 9 & "," & 2 & ")) and imrp.vchtype=0 and imrp.mrp=itemmrpwisedetails.mrp"
+            Str = Str & "(select sum(v3) from itemmrpwisedetails as imrp where imrp." & StkLedgerFilter & " and imrp.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(" & 25 & "," & 8 & ") and t.vchtype in(" & 9 & "," & 2 & ")) and imrp.vchtype=0 and imrp.mrp=itemmrpwisedetails.mrp and imrp.itemcode=itemmrpwisedetails.itemcode"
             If UBC = True Then Str = Str & "   and  imrp.bcn=itemmrpwisedetails.bcn "
             Str = Str & ") as opamt,"
 
@@ -262,7 +262,7 @@ Partial Public Class MixReport3
             ElseIf ReportFilters(13) = "Sub" Then
                 Str = Str & " group by vchno,vchdate,vchcode,vchtype,rectype,dated,itemcode,itemsrno,mrp,saleprice1,Subqty,v3 "
             End If
-            If UBC = True Then Str = Str & ",bcn"
+            If UBC = True And ReportFilters(13) <> "All" Then Str = Str & ",bcn"
             ' Rows come back ordered by date, then voucher type. The running balances below are
             ' built by adding each row to the one before it, so changing this order changes every
             ' balance shown.
@@ -271,10 +271,10 @@ Partial Public Class MixReport3
             Dim OpQty As Double, OpAmt As Double
             ' Each Condition flag is 0 until the first row seeds its balance, then stays 1 for the
             ' rest of the call.
-            Dim Openingqty As Integer, OpQtyCondition As Integer, ClQty As Integer, OpeningAmount As Integer, OpAmtCondition As Integer, ClAmt As Integer
-            Dim MOpeningQty As Integer, MOpQtyCondition As Integer, MClosingQty As Integer, MOpeningAmount As Integer, MOpAmtCondition As Integer, MClosingAmount As Integer
-            Dim AOpeningQty As Integer, AOpQtyCondition As Integer, AClosingQty As Integer, AOpeningAmount As Integer, AOpAmtCondition As Integer, AClosingAmount As Integer
-            Dim SOpeningQty As Integer, SOpQtyCondition As Integer, SClosingQty As Integer, SOpeningAmount As Integer, SOpAmtCondition As Integer, SClosingAmount As Integer
+            Dim Openingqty As Double, OpQtyCondition As Integer, ClQty As Double, OpeningAmount As Double, OpAmtCondition As Integer, ClAmt As Double
+            Dim MOpeningQty As Double, MOpQtyCondition As Integer, MClosingQty As Double, MOpeningAmount As Double, MOpAmtCondition As Integer, MClosingAmount As Double
+            Dim AOpeningQty As Double, AOpQtyCondition As Integer, AClosingQty As Double, AOpeningAmount As Double, AOpAmtCondition As Integer, AClosingAmount As Double
+            Dim SOpeningQty As Double, SOpQtyCondition As Integer, SClosingQty As Double, SOpeningAmount As Double, SOpAmtCondition As Integer, SClosingAmount As Double
 
             srno = 0
             OpQty = 0 : OpAmt = 0
@@ -753,7 +753,7 @@ Partial Public Class MixReport3
                         End If
                     End If
                     If IsDBNull(oRs.Fields("mrp").Value) Then
-                        MRP = ""
+                        MRP = 0
                     Else
                         MRP = oRs.Fields("mrp").Value
                     End If
@@ -846,9 +846,9 @@ Partial Public Class MixReport3
             mrs = objExecuteQuery.RunSqlQueryReturn(bstr, 1)
             Do While Not mrs.EOF
                 If ReportFilters(13) = "All" Then
-                    XMainUnit = mrs.Fields("munit").Value
-                    XAltUnit = mrs.Fields("aunit").Value
-                    XSubUnit = mrs.Fields("sunit").Value
+                    If IsDBNull(mrs.Fields("munit").Value) Then XMainUnit = "" Else XMainUnit = mrs.Fields("munit").Value
+                    If IsDBNull(mrs.Fields("aunit").Value) Then XAltUnit = "" Else XAltUnit = mrs.Fields("aunit").Value
+                    If IsDBNull(mrs.Fields("sunit").Value) Then XSubUnit = "" Else XSubUnit = mrs.Fields("sunit").Value
                 Else
                     XltUlcd = mrs.Fields("unit").Value
                 End If
