@@ -130,10 +130,10 @@ Partial Public Class MixReport3
             Sql = Sql + ",t1.v145 as qty "
             Sql = Sql + ",(select name from master1 where code = t1.v4)as unit  "
         ElseIf ReportFilters.Item(109) = "Alternate" Then
-            Sql = Sql + ",t1.v146 as aqty "
+            Sql = Sql + ",t1.v146 as aqty,t1.v145 as qty "
             Sql = Sql + ",(select name from master1 where code = t1.v7)as aunit  "
         ElseIf ReportFilters.Item(109) = "Sub" Then
-            Sql = Sql + ",t1.v147 as sqty "
+            Sql = Sql + ",t1.v147 as sqty,t1.v145 as qty "
             Sql = Sql + ",(select name from master1 where code = t1.v10)as sunit  "
         End If
         ' Both totals add absolute values over all lines of the voucher, so inward and outward
@@ -479,6 +479,7 @@ Partial Public Class MixReport3
         Dim tmprecordcnt As Integer
         tmprecordcnt = 0
         records = ObjExecuteQuery.RunSqlQueryReturn(Sql, 1)
+        Try
         ProgressCounter = 1
 
         ' BeginUpdate stops the list from redrawing for each added row until EndUpdate.
@@ -517,8 +518,8 @@ Partial Public Class MixReport3
                     tmprecordcnt = tmprecordcnt + 1
                     If (IsDBNull(records.Fields("partyname").Value) = False) Then
                         Item(tmprecordcnt) = records.Fields("partyname").Value
-                        tmprecordcnt = tmprecordcnt + 1
                     End If
+                    tmprecordcnt = tmprecordcnt + 1
 
                     If ReportFilters.Item(78) = "Y" Then
 
@@ -532,9 +533,10 @@ Partial Public Class MixReport3
 
                     End If
                 Else
-                    ' A later line of the same voucher skips the four leading cells, which stay
+                    ' A later line of the same voucher skips the leading cells, which stay
                     ' blank.
                     tmprecordcnt = 4
+                    If ReportFilters.Item(78) = "Y" Then tmprecordcnt = 5
                 End If
 
                 j = records.Fields("vchcode").Value
@@ -548,16 +550,19 @@ Partial Public Class MixReport3
                 tmprecordcnt = tmprecordcnt + 1
                 If (IsDBNull(records.Fields("partyname").Value) = False) Then
                     Item(tmprecordcnt) = records.Fields("partyname").Value
-                    tmprecordcnt = tmprecordcnt + 1
                 End If
+                tmprecordcnt = tmprecordcnt + 1
                 If ReportFilters.Item(78) = "Y" Then
 
                     Item(tmprecordcnt) = Rupee(records.Fields("Grandamt").Value, ObjCurrency.CurrencyDecimalPlace)
-                    If Len(Trim(Throw_Total_Footer(tmprecordcnt))) = 0 Then Throw_Total_Footer(tmprecordcnt) = 0
-                    Throw_Total_Footer(tmprecordcnt) = Rupee(CDbl(Throw_Total_Footer(tmprecordcnt)) + CDbl(records.Fields("Grandamt").Value), ObjCurrency.CurrencyDecimalPlace)
+                    If j <> records.Fields("vchcode").Value Then
+                        If Len(Trim(Throw_Total_Footer(tmprecordcnt))) = 0 Then Throw_Total_Footer(tmprecordcnt) = 0
+                        Throw_Total_Footer(tmprecordcnt) = Rupee(CDbl(Throw_Total_Footer(tmprecordcnt)) + CDbl(records.Fields("Grandamt").Value), ObjCurrency.CurrencyDecimalPlace)
+                    End If
                     tmprecordcnt = tmprecordcnt + 1
 
                 End If
+                j = records.Fields("vchcode").Value
             End If
             Item(tmprecordcnt) = records.Fields("Item_name").Value
             tmprecordcnt = tmprecordcnt + 1
@@ -581,8 +586,8 @@ Partial Public Class MixReport3
                 End If
                 If (IsDBNull(records.Fields("unit").Value) = False) Then
                     Item(tmprecordcnt) = records.Fields("unit").Value
-                    tmprecordcnt = tmprecordcnt + 1
                 End If
+                tmprecordcnt = tmprecordcnt + 1
             ElseIf ReportFilters.Item(109) = "Alternate" Then
                 If records.Fields("aqty").Value > 0 Then
                     Item(tmprecordcnt) = Qty2Text(records.Fields("aqty").Value, ObjQtySetting.QtyDecimal)
@@ -600,8 +605,8 @@ Partial Public Class MixReport3
                 End If
                 If (IsDBNull(records.Fields("aunit").Value) = False) Then
                     Item(tmprecordcnt) = records.Fields("aunit").Value
-                    tmprecordcnt = tmprecordcnt + 1
                 End If
+                tmprecordcnt = tmprecordcnt + 1
             ElseIf ReportFilters.Item(109) = "Sub" Then
                 If records.Fields("sqty").Value > 0 Then
                     Item(tmprecordcnt) = Qty2Text(records.Fields("sqty").Value, ObjQtySetting.QtyDecimal)
@@ -620,8 +625,8 @@ Partial Public Class MixReport3
                 End If
                 If (IsDBNull(records.Fields("sunit").Value) = False) Then
                     Item(tmprecordcnt) = records.Fields("sunit").Value
-                    tmprecordcnt = tmprecordcnt + 1
                 End If
+                tmprecordcnt = tmprecordcnt + 1
             End If
 
             If ReportFilters.Item(78) = "Y" Then
@@ -659,6 +664,9 @@ Partial Public Class MixReport3
             records.MoveNext()
         End While
         MastList.EndUpdate()
+        Finally
+            If records.State = ADODB.ObjectStateEnum.adStateOpen Then records.Close()
+        End Try
 
         ' Leaves the same end state as the early exit, so both paths finish with the report marked
         ' done and the progress bar hidden.
