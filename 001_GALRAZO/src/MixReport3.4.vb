@@ -78,7 +78,7 @@ Partial Public Class MixReport3
         ' With ReportFilters.Item(5) equal to 0, item quantity and amount come from masteropnitem.
         ' Otherwise they come from tran2 for that voucher code.
         If ReportFilters.Item(5) = 0 Then
-            query = "select dated,(select seriescode from tran1 where vchcode=1) as series,vchtype,vchno,vchcode,mastercode1,mastercode2,batchno,(select name from master1 where code = " & _
+            query = "select dated,(select seriescode from tran1 where tran1.vchcode=batchdetails.vchcode) as series,vchtype,vchno,vchcode,mastercode1,mastercode2,batchno,(select name from master1 where code = " & _
             "" & objMasterService.MasterName2Code(ReportFilters.Item(2), 6, 0) & ") as Iname,srno,(select name from master1 as m where m.code in(select v1 from tran1 as t where t.vchcode=" & Val(ReportFilters.Item(5)) & "))as party,"
             ' ReportFilters.Item(3) must be Main, Alternate or Sub. Only these branches select the
             ' batchqty and itemqty columns that the loop reads.
@@ -98,11 +98,11 @@ Partial Public Class MixReport3
             ' Both date bounds are inclusive.
             query &= " and dated >=" + DateToQueryString(CDate(ReportFilters.Item(0)), 0, False) + _
             "  and dated <=" + DateToQueryString(CDate(ReportFilters.Item(1)), 0, False) + ""
-            query &= " group by dated,vchtype,vchno,mastercode1,srno,vchcode,mastercode2,mainqty,v3,batchno order by dated"
+            query &= " group by dated,vchtype,vchno,mastercode1,srno,vchcode,mastercode2," & IIf(ReportFilters.Item(3) = "Alternate", "altqty", IIf(ReportFilters.Item(3) = "Sub", "subqty", "mainqty")) & ",v3,batchno order by dated"
 
         Else
 
-            query = "select dated,(select seriescode from tran1 where vchcode=1) as series,vchtype,vchno,vchcode,mastercode1,mastercode2,batchno,(select name from master1 where code = " & _
+            query = "select dated,(select seriescode from tran1 where tran1.vchcode=batchdetails.vchcode) as series,vchtype,vchno,vchcode,mastercode1,mastercode2,batchno,(select name from master1 where code = " & _
             "" & objMasterService.MasterName2Code(ReportFilters.Item(2), 6, 0) & ") as Iname,srno,(select name from master1 as m where m.code in(select v1 from tran1 as t where t.vchcode=" & Val(ReportFilters.Item(5)) & "))as party,"
             If ReportFilters.Item(3) = "Main" Then
                 query = query & " mainqty as batchqty,"
@@ -119,7 +119,7 @@ Partial Public Class MixReport3
             " from batchdetails where  " & VchTypeFilter & " and mastercode2=" & objMasterService.MasterName2Code(ReportFilters.Item(2), 6, 0) & " and vchcode=" & Val(ReportFilters.Item(5)) & " and mastercode1=" & objMasterService.MasterName2Code(ReportFilters.Item(4), 11, 0) & ""
             query &= " and dated >=" + DateToQueryString(CDate(ReportFilters.Item(0)), 0, False) + _
             "  and dated <=" + DateToQueryString(CDate(ReportFilters.Item(1)), 0, False) + ""
-            query &= " group by dated,vchtype,vchno,mastercode1,srno,vchcode,mastercode2,mainqty,v3,batchno order by dated"
+            query &= " group by dated,vchtype,vchno,mastercode1,srno,vchcode,mastercode2," & IIf(ReportFilters.Item(3) = "Alternate", "altqty", IIf(ReportFilters.Item(3) = "Sub", "subqty", "mainqty")) & ",v3,batchno order by dated"
         End If
 
         RS = New Recordset
@@ -297,6 +297,7 @@ Partial Public Class MixReport3
             MastList.Items.Add(Lc)
             RS.MoveNext()
         Loop
+        RS.Close()
 
         ' This runs whether the loop finished or was aborted. It leaves both flags set and hides
         ' the progress bar.
