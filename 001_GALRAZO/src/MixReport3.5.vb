@@ -109,6 +109,7 @@ Partial Public Class MixReport3
             RsPrint.MoveNext()
 
         Loop
+        RsPrint.Close()
 
         ' Both flags are set on every exit, whether the loop finished or was aborted.
         udtEntryGr1.tmpentercnt = True
@@ -406,6 +407,7 @@ Partial Public Class MixReport3
                 RsPrint.MoveNext()
             Loop
         End If
+        RsPrint.Close()
 
         udtEntryGr1.tmpentercnt = True
         udtEntryGr1.reportAbort = True
