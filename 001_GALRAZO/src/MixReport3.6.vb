@@ -158,8 +158,8 @@ Partial Public Class MixReport3
         ' columns.
         Dim mrow(40) As String
 
-        ' bvchtype3 applies only to the item-side tran2 sums. Voucher type 39 is counted there
-        ' only when job-work transfer quantity is enabled.
+        ' bvchtype3 applies to the item-side tran2 sums and the parameter-side sums. Voucher
+        ' type 39 is counted there only when job-work transfer quantity is enabled.
         If CompanyConfig.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
             bvchtype3 = " and vchtype not in (12,13,26,27,30,31,32,2,9,36)"
         End If
@@ -338,23 +338,23 @@ Partial Public Class MixReport3
                 jquery01 = ""
                 ' One row comes back per parameter combination for this item and location. Adding
                 ' the rows gives the parameter-side totals, and each row is costed separately. The
-                ' voucher list is written out here, not taken from bvchtype3.
+                ' voucher list is taken from bvchtype3, as on the item side.
                 jquery01 = " select itemcode,mastercode1" & tstr1 & ""
-                jquery01 = jquery01 & ",(select isnull(sum(ip1.mainqty),0) from ItemParameterDetails as ip1 where ip1.itemcode=ItemParameterDetails.itemcode  and ip1.mastercode1 = ItemParameterDetails.mastercode1 " & tstr2 & " and vchtype not in (12,13,26,27,30,31,32,39,2,9)  and rectype<>16  "
+                jquery01 = jquery01 & ",(select isnull(sum(ip1.mainqty),0) from ItemParameterDetails as ip1 where ip1.itemcode=ItemParameterDetails.itemcode  and ip1.mastercode1 = ItemParameterDetails.mastercode1 " & tstr2 & " " & bvchtype3 & "  and rectype<>16  "
                 jquery01 = jquery01 & " and vchdate<= " & SqlDate(CDate(ReportFilters.Item(6)), 0, False) & ""
                 jquery01 = jquery01 & " ) as MTranQty"
                 jquery01 = jquery01 & ",(select isnull(sum(ip1.mainqty),0) from ItemParameterDetails as ip1 where ip1.itemcode=ItemParameterDetails.itemcode  and ip1.mastercode1 = ItemParameterDetails.mastercode1 " & tstr2 & " and vchtype in (2,9) and adjrectype not in (25,8) and rectype<>16  "
                 jquery01 = jquery01 & " and vchdate<= " & SqlDate(CDate(ReportFilters.Item(6)), 0, False) & ""
                 jquery01 = jquery01 & " ) as MTranQty1"
 
-                jquery01 = jquery01 & ",(select isnull(sum(ip1.altqty),0)  from ItemParameterDetails as ip1 where ip1.itemcode=ItemParameterDetails.itemcode  and ip1.mastercode1 = ItemParameterDetails.mastercode1 " & tstr2 & " and vchtype not in (12,13,26,27,30,31,32,39,2,9)  and rectype<>16  "
+                jquery01 = jquery01 & ",(select isnull(sum(ip1.altqty),0)  from ItemParameterDetails as ip1 where ip1.itemcode=ItemParameterDetails.itemcode  and ip1.mastercode1 = ItemParameterDetails.mastercode1 " & tstr2 & " " & bvchtype3 & "  and rectype<>16  "
                 jquery01 = jquery01 & " and vchdate<= " & SqlDate(CDate(ReportFilters.Item(6)), 0, False) & " "
                 jquery01 = jquery01 & ") as ATranQty"
                 jquery01 = jquery01 & ",(select isnull(sum(ip1.altqty),0)  from ItemParameterDetails as ip1 where ip1.itemcode=ItemParameterDetails.itemcode  and ip1.mastercode1 = ItemParameterDetails.mastercode1 " & tstr2 & " and vchtype in (2,9) and adjrectype not in (25,8) and rectype<>16 "
                 jquery01 = jquery01 & " and vchdate<= " & SqlDate(CDate(ReportFilters.Item(6)), 0, False) & " "
                 jquery01 = jquery01 & ") as ATranQty1"
 
-                jquery01 = jquery01 & ",(select isnull(sum(ip1.subqty),0)  from ItemParameterDetails as ip1 where ip1.itemcode=ItemParameterDetails.itemcode  and ip1.mastercode1 = ItemParameterDetails.mastercode1 " & tstr2 & " and vchtype not in (12,13,26,27,30,31,32,39,2,9)  and rectype<>16  "
+                jquery01 = jquery01 & ",(select isnull(sum(ip1.subqty),0)  from ItemParameterDetails as ip1 where ip1.itemcode=ItemParameterDetails.itemcode  and ip1.mastercode1 = ItemParameterDetails.mastercode1 " & tstr2 & " " & bvchtype3 & "  and rectype<>16  "
                 jquery01 = jquery01 & " and vchdate<= " & SqlDate(CDate(ReportFilters.Item(6)), 0, False) & " "
                 jquery01 = jquery01 & ") as STranQty"
                 jquery01 = jquery01 & ",(select isnull(sum(ip1.subqty),0)  from ItemParameterDetails as ip1 where ip1.itemcode=ItemParameterDetails.itemcode  and ip1.mastercode1 = ItemParameterDetails.mastercode1 " & tstr2 & " and vchtype in (2,9) and adjrectype not in (25,8) and rectype<>16 "
