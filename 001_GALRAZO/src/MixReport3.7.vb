@@ -363,8 +363,8 @@ Partial Public Class MixReport3
                         End If
                         Str = Str & " group by para1,para2,para3,para4,para5,mrp" & MCQuery & ""
                     Else
-                        CostingDate = CDate(ReportFilters(9))
-                        Str = "select para1,para2,para3,para4,para5,mrp" & MCQuery & ",saleprice11,saleprice21,saleprice31 from(select para1,para2,para3,para4,para5,mrp" & MCQuery & ",first_value(saleprice1) over (order by para1,para2,para3,para4,para5,mrp) as saleprice11,first_value(saleprice2) over (order by para1,para2,para3,para4,para5,mrp) as saleprice21,first_value(saleprice3) over (order by para1,para2,para3,para4,para5,mrp) as saleprice31 from itemparameterdetails where " & gsqlMatchVchTypeInGodwnOS & " and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(" & 25 & "," & 8 & ") and t.vchtype in(" & 9 & "," & 2 & ")) and itemcode=" & rsI.Fields("code").Value & " "
+                        CostingDate = CDate(ReportFilters(10))
+                        Str = "select para1,para2,para3,para4,para5,mrp" & MCQuery & ",saleprice11,saleprice21,saleprice31 from(select para1,para2,para3,para4,para5,mrp" & MCQuery & ",first_value(saleprice1) over (partition by para1,para2,para3,para4,para5,mrp" & MCQuery & " order by para1,para2,para3,para4,para5,mrp) as saleprice11,first_value(saleprice2) over (partition by para1,para2,para3,para4,para5,mrp" & MCQuery & " order by para1,para2,para3,para4,para5,mrp) as saleprice21,first_value(saleprice3) over (partition by para1,para2,para3,para4,para5,mrp" & MCQuery & " order by para1,para2,para3,para4,para5,mrp) as saleprice31 from itemparameterdetails where " & gsqlMatchVchTypeInGodwnOS & " and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(" & 25 & "," & 8 & ") and t.vchtype in(" & 9 & "," & 2 & ")) and itemcode=" & rsI.Fields("code").Value & " "
                         Str = Str & " and vchdate>=" & GetDateFormat(CDate(ReportFilters(9)), 0, False) & " and vchdate<=" & GetDateFormat(CDate(ReportFilters(10)), 0, False) & ""
                         If gSettings.EnableBin = True Then
                             If ReportFilters(6) = "ALL" Then
@@ -385,7 +385,7 @@ Partial Public Class MixReport3
                         ElseIf ReportFilters(3) = "SELECTED" Then
                             Str = Str & " and mastercode1 in (" & gGlobalVars.TempSelectedMC & ")"
                         End If
-                        Str = Str & " group by para1,para2,para3,para4,para5,mrp" & MCQuery & ",saleprice1,saleprice2,saleprice3) as v group by para1,para2,para3,para4,para5,mrp,saleprice11,saleprice21,saleprice31"
+                        Str = Str & " group by para1,para2,para3,para4,para5,mrp" & MCQuery & ",saleprice1,saleprice2,saleprice3) as v group by para1,para2,para3,para4,para5,mrp" & MCQuery & ",saleprice11,saleprice21,saleprice31"
                     End If
 
 
@@ -418,6 +418,8 @@ Partial Public Class MixReport3
                         A_Cl_Qty = 0
                         S_Cl_Qty = 0
                         Cl_Qty = 0
+
+                        CostingValue = 0
 
                         OpAmt = 0
                         InAmt = 0
@@ -520,6 +522,9 @@ Partial Public Class MixReport3
                                     OutAmt = rsT2com2.Fields.Item("amtin").Value
                                 End If
                             End If
+                            rsT2com.Close()
+                            rsT2com1.Close()
+                            rsT2com2.Close()
 
                             M_Cl_Qty = M_Op_Qty + M_Qty_In + M_Qty_Out
                             A_Cl_Qty = A_Op_Qty + A_Qty_In + A_Qty_Out
@@ -559,7 +564,7 @@ Partial Public Class MixReport3
                                     If Not IsDBNull(rsT2com.Fields.Item("amtin").Value) Then
                                         OpAmt = rsT2com.Fields.Item("amtin").Value
                                     End If
-                                    CostingValue = CostingValue + gMaster.ItemParamCostingValue(CLng(rsI.Fields("code").Value), CLng(rsP.Fields("mastercode1").Value), CostingDate, 0, CStr(rsP.Fields("para1").Value), CStr(rsP.Fields("para2").Value), CStr(rsP.Fields("para3").Value), CStr(rsP.Fields("para4").Value), CStr(rsP.Fields("para5").Value), 0, "", "", "", "", "", "", "", "", "", "")
+                                    CostingValue = gMaster.ItemParamCostingValue(CLng(rsI.Fields("code").Value), CLng(rsP.Fields("mastercode1").Value), CostingDate, 0, CStr(rsP.Fields("para1").Value), CStr(rsP.Fields("para2").Value), CStr(rsP.Fields("para3").Value), CStr(rsP.Fields("para4").Value), CStr(rsP.Fields("para5").Value), 0, "", "", "", "", "", "", "", "", "", "")
                                     rsT2com.MoveNext()
                                 Loop
                             End If
@@ -594,7 +599,7 @@ Partial Public Class MixReport3
                                     If Not IsDBNull(rsT2com1.Fields.Item("amtin").Value) Then
                                         InAmt = rsT2com1.Fields.Item("amtin").Value
                                     End If
-                                    CostingValue = CostingValue + gMaster.ItemParamCostingValue(CLng(rsI.Fields("code").Value), CLng(rsP.Fields("mastercode1").Value), CostingDate, 0, CStr(rsP.Fields("para1").Value), CStr(rsP.Fields("para2").Value), CStr(rsP.Fields("para3").Value), CStr(rsP.Fields("para4").Value), CStr(rsP.Fields("para5").Value), 0, "", "", "", "", "", "", "", "", "", "")
+                                    CostingValue = gMaster.ItemParamCostingValue(CLng(rsI.Fields("code").Value), CLng(rsP.Fields("mastercode1").Value), CostingDate, 0, CStr(rsP.Fields("para1").Value), CStr(rsP.Fields("para2").Value), CStr(rsP.Fields("para3").Value), CStr(rsP.Fields("para4").Value), CStr(rsP.Fields("para5").Value), 0, "", "", "", "", "", "", "", "", "", "")
                                     rsT2com1.MoveNext()
                                 Loop
                             End If
@@ -630,10 +635,13 @@ Partial Public Class MixReport3
                                     If Not IsDBNull(rsT1com1.Fields.Item("amtin").Value) Then
                                         OutAmt = rsT1com1.Fields.Item("amtin").Value
                                     End If
-                                    CostingValue = CostingValue + gMaster.ItemParamCostingValue(CLng(rsI.Fields("code").Value), CLng(rsP.Fields("mastercode1").Value), CostingDate, 0, CStr(rsP.Fields("para1").Value), CStr(rsP.Fields("para2").Value), CStr(rsP.Fields("para3").Value), CStr(rsP.Fields("para4").Value), CStr(rsP.Fields("para5").Value), 0, "", "", "", "", "", "", "", "", "", "")
+                                    CostingValue = gMaster.ItemParamCostingValue(CLng(rsI.Fields("code").Value), CLng(rsP.Fields("mastercode1").Value), CostingDate, 0, CStr(rsP.Fields("para1").Value), CStr(rsP.Fields("para2").Value), CStr(rsP.Fields("para3").Value), CStr(rsP.Fields("para4").Value), CStr(rsP.Fields("para5").Value), 0, "", "", "", "", "", "", "", "", "", "")
                                     rsT1com1.MoveNext()
                                 Loop
                             End If
+                            rsT2com.Close()
+                            rsT2com1.Close()
+                            rsT1com1.Close()
 
                             M_Cl_Qty = M_Op_Qty + M_Qty_In + M_Qty_Out
                             A_Cl_Qty = A_Op_Qty + A_Qty_In + A_Qty_Out
