@@ -409,12 +409,13 @@ Partial Public Class MixReport3
                 Dim c22 As Double = 0
                 Dim itemparameterCount As Long
                 ' The row buffer is sized from the split-column count plus 10 slots for every
-                ' other column. Example with five parameters, amount on and an Item Details
+                ' other column, or from Columns.Count when that is larger. Example with five
+                ' parameters, amount on and an Item Details
                 ' column: 4 leading + 4 fixed parameter + 6 split + Total Qty + Total Amt = 16
                 ' columns, and the bounds are 0..16. The clearing loops run j up to Columns.Count
-                ' inclusive, so 16 is reached exactly. Any further fixed column would push them
-                ' past the array.
-                itemparameterCount = itempara22 + 10
+                ' inclusive, so 16 is reached exactly. Later passes add columns, so the bound then
+                ' follows Columns.Count.
+                itemparameterCount = Math.Max(itempara22 + 10, MastList.Columns.Count)
                 ReDim itemcolhead(itemparameterCount)
 
                 ' With the company date type set to DD_MM_YYYY, the date goes through attodate.
@@ -539,7 +540,7 @@ Partial Public Class MixReport3
                     ' amount are not added to the footer. Starting at -1 means the first row
                     ' always counts as a new item.
                     If iid <> Itemrs.Fields("itemcode").Value Then
-                        If ReportFilters(0) = "ALL" Or ReportFilters(0) = "GROUP" Or ReportFilters(0) = "SELECTED" Then
+                        If ReportFilters(0) = "ALL" Or ReportFilters(0) = "GROUP" Or ReportFilters(0) = "SELECTED" Or ReportFilters(0) = "CATEGORY" Then
                             itemcolhead(i) = Itemrs.Fields("Iname").Value
                             i = i + 1
                         End If
@@ -620,8 +621,6 @@ Partial Public Class MixReport3
                                     itemcolhead(j) = ""
                                 Next
                             End If
-                            itemcolhead(i) = ap.MasterParameterCode2Name(rs3.Fields("para2").Value)
-                            i = i + 1
                             strQuery11 = "select  para1,para2,para3,para4,para5,sum(mainqty) as qty1 from itemparameterdetails"
                             strQuery11 = "" & strQuery11 & " where para2='" & rs3.Fields("para2").Value & "' and para5='" & rs3.Fields("para5").Value & "' and para3='" & rs3.Fields("para3").Value & "' and para4='" & rs3.Fields("para4").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " "
                             strQuery11 = strQuery11 & " and vchdate<=" & CDate2String(ReportFilters(6)) & " "
@@ -685,7 +684,7 @@ Partial Public Class MixReport3
                         ' Rows per distinct para2 for this item, quantities split by para1. Pairs
                         ' with the two-parameter header branch that fixes p2.
                         Dim strquery1, strquery2 As String
-                        strquery1 = "select para1 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para1"
+                        strquery1 = "select para1 from itemparameterdetails group by para1"
                         strquery2 = "select para2 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para2"
                         Dim rs1 As New ADODB.Recordset
                         Dim rs2 As New ADODB.Recordset
@@ -739,26 +738,31 @@ Partial Public Class MixReport3
                             ' Parameter values are compared as quoted text and the item code as an
                             ' unquoted number. The spliced values are not escaped here, so a
                             ' parameter value containing a single quote changes the statement.
-                            strQuery11 = "" & strQuery11 & " where para2='" & rs2.Fields("para2").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " "
+                            strQuery11 = "" & strQuery11 & " where para2='" & rs2.Fields("para2").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " and " & vouchertype & " and adjrectype not in (25,8) and rectype<>16 "
+                            If ReportFilters(3) <> "ALL" Then
+                                strQuery11 = strQuery11 & " and mastercode1=" & Itemrs.Fields("mastercode1").Value & " "
+                            End If
                             strQuery11 = "" & strQuery11 & "  and vchdate<=" & CDate2String(ReportFilters(6)) & ""
                             strQuery11 = strQuery11 & "  group by para1,para2 order by para1,para2"
                             c = 0
+                            c22 = 0
+                            Dim splitStart As Integer = i
                             Dim rs11 As New ADODB.Recordset
                             rs11 = RunSqlQueryReturn(strQuery11, 1)
                             Do While rs11.EOF = False
                                 For m As Integer = 0 To itempara.Length - 1
-                                    ' itempara holds this item's distinct split values, so an rs11
-                                    ' row matches at most one of its filled slots. Each match
-                                    ' writes its quantity to the next cell and adds it to this
-                                    ' row's total c and to the footer for that cell.
+                                    ' itempara holds every distinct split value in header order, so
+                                    ' an rs11 row matches at most one of its filled slots. Each
+                                    ' match writes its quantity to the cell under that value's
+                                    ' header and adds it to this row's total c and to the footer
+                                    ' for that cell.
                                     If itempara(m) = rs11.Fields("para1").Value Then
-                                        itemcolhead(i) = FormatDecimal(rs11.Fields("qty1").Value, 2)
+                                        itemcolhead(splitStart + m) = FormatDecimal(rs11.Fields("qty1").Value, 2)
                                         c = c + rs11.Fields("qty1").Value
-                                        If Len(Trim(Throw_Total_Footer(i))) = 0 Then
-                                            Throw_Total_Footer(i) = 0
+                                        If Len(Trim(Throw_Total_Footer(splitStart + m))) = 0 Then
+                                            Throw_Total_Footer(splitStart + m) = 0
                                         End If
-                                        Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + CDbl(rs11.Fields("qty1").Value), 2)
-                                        i = i + 1
+                                        Throw_Total_Footer(splitStart + m) = FormatDecimal(Throw_Total_Footer(splitStart + m) + CDbl(rs11.Fields("qty1").Value), 2)
                                     End If
                                 Next
                                 ' The costing call with a material centre is used only when
@@ -771,10 +775,10 @@ Partial Public Class MixReport3
                                 End If
                                 rs11.MoveNext()
                             Loop
+                            i = splitStart + itempara1
                             ' Both branches write the same two cells, total quantity c and then
-                            ' c22, and add both to the footer. c22 is reset only when a new item
-                            ' row starts, not per parameter row, so it carries on across all rows
-                            ' of the same item.
+                            ' c22, and add both to the footer. c22 is reset for each parameter
+                            ' row, so it holds only that row's amount.
                             If ReportFilters(10) = "Y" Then
                                 itemcolhead(i) = FormatDecimal(c, 2)
                                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then
