@@ -215,7 +215,7 @@ Partial Public Class MixReport3
             If part7 = True Then
                 strsql += "  ,bcn"
             End If
-            strsql += " ,(select sum(mainqty) from itemmrpwisedetails as imrp where imrp." & bkstkcond
+            strsql += " ,(select sum(mainqty) from itemmrpwisedetails as imrp where imrp." & bkstkcond & " and imrp.mastercode1=itemmrpwisedetails.mastercode1 and imrp.bincode=itemmrpwisedetails.bincode "
 
             strsql += " and imrp.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(" & VchType.ItemLocTransfer & "," & VchType.BomAdj & ") and t.vchtype in(" & VchType.Purchase & "," & VchType.SaleInvoice & "))  and imrp.itemcode=itemmrpwisedetails.itemcode  and  imrp.mrp=itemmrpwisedetails.mrp "
             If part1 = True Then
@@ -237,7 +237,7 @@ Partial Public Class MixReport3
 
             strsql += " ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=itemmrpwisedetails.itemcode))as munit "
 
-            strsql += " ,(select sum(AltQty) from itemmrpwisedetails as imrp where imrp." & bkstkcond & " and imrp.vchcode "
+            strsql += " ,(select sum(AltQty) from itemmrpwisedetails as imrp where imrp." & bkstkcond & " and imrp.mastercode1=itemmrpwisedetails.mastercode1 and imrp.bincode=itemmrpwisedetails.bincode and imrp.vchcode "
             strsql += " not in(select vchcode from tran2 as t where t.adjrectype in(" & VchType.ItemLocTransfer & "," & VchType.BomAdj & ") and t.vchtype in(" & VchType.Purchase & "," & VchType.SaleInvoice & ")) and imrp.itemcode=itemmrpwisedetails.itemcode and  imrp.mrp=itemmrpwisedetails.mrp"
             If part1 = True Then
                 strsql += " and  imrp.saleprice1=itemmrpwisedetails.saleprice1 "
@@ -257,7 +257,7 @@ Partial Public Class MixReport3
             strsql += " and dated<=" &
                               CDt1(CDate(ReportFilters(9)), 0, False) & " ) as aclqty "
             strsql += " ,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=itemmrpwisedetails.itemcode))as aunit "
-            strsql += " ,(select sum(SubQty) from itemmrpwisedetails as imrp where imrp." & bkstkcond & "  and imrp.vchcode "
+            strsql += " ,(select sum(SubQty) from itemmrpwisedetails as imrp where imrp." & bkstkcond & " and imrp.mastercode1=itemmrpwisedetails.mastercode1 and imrp.bincode=itemmrpwisedetails.bincode  and imrp.vchcode "
             strsql += "  not in (select vchcode from tran2 as t where t.adjrectype in(" & VchType.ItemLocTransfer & "," & VchType.BomAdj & ") and t.vchtype in(" & VchType.Purchase & "," & VchType.SaleInvoice & ")) and imrp.itemcode=itemmrpwisedetails.itemcode  and  imrp.mrp=itemmrpwisedetails.mrp "
             If part1 = True Then
                 strsql += " and  imrp.saleprice1=itemmrpwisedetails.saleprice1 "
@@ -280,7 +280,7 @@ Partial Public Class MixReport3
 
             strsql += " ,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=itemmrpwisedetails.itemcode))as sunit "
 
-            strsql += " ,(select sum(v3) from itemmrpwisedetails as imrp where imrp." & bkstkcond
+            strsql += " ,(select sum(v3) from itemmrpwisedetails as imrp where imrp." & bkstkcond & " and imrp.mastercode1=itemmrpwisedetails.mastercode1 and imrp.bincode=itemmrpwisedetails.bincode "
             strsql += " and imrp.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(" & VchType.ItemLocTransfer & "," & VchType.BomAdj & ") and t.vchtype in(" & VchType.Purchase & "," & VchType.SaleInvoice & "))  and imrp.itemcode=itemmrpwisedetails.itemcode  and  imrp.mrp=itemmrpwisedetails.mrp "
             If part1 = True Then
                 strsql += " and  imrp.saleprice1=itemmrpwisedetails.saleprice1 "
@@ -550,6 +550,8 @@ Partial Public Class MixReport3
                 PrintArray(17) = ""
                 PrintArray(18) = ""
                 PrintArray(19) = ""
+                MainQty = 0 : AltQty = 0 : SubQty = 0
+                sbamount = 0
                 If IsDBNull(rs.Fields("mclqty").Value) = False Then
                     MainQty = rs.Fields("mclqty").Value
                 End If
