@@ -102,6 +102,7 @@ Partial Public Class MixReport
 
             Dim RSData As New Recordset
             RSData = ExQuery.RunSqlQueryReturn(sql1, 1)
+            Try
 
             Dim ColumnNo As Integer = 0
 
@@ -199,6 +200,9 @@ Partial Public Class MixReport
                 MastList.Items.Add(itemlist)
                 RSData.MoveNext()
             Loop
+            Finally
+                If RSData.State <> ObjectStateEnum.adStateClosed Then RSData.Close()
+            End Try
         End If
 
         ' Both branches end here, so reportAbort is always left True when this method returns.
