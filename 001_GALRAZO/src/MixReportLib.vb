@@ -166,6 +166,7 @@ Partial Public Class MixReport
                         ")"
                 End If
                 rs = rs & " group by month(tran2.dated)) as v where v.qty<>0"
+                If LedgLed.State = ADODB.ObjectStateEnum.adStateOpen Then LedgLed.Close()
                 LedgLed = ExeQuery.RunSqlQueryReturn(rs, 1)
 
                 Dim month As String = ""
@@ -344,6 +345,8 @@ Partial Public Class MixReport
 ' Every path ends here: finished, aborted or cancelled. reportAbort is left True, so a later
 ' cancelling click finds nothing running. DoEvents lets the hidden progress bar repaint.
 EndLn:
+        If LedgLed IsNot Nothing AndAlso LedgLed.State = ADODB.ObjectStateEnum.adStateOpen Then LedgLed.Close()
+        If Sourcerecord IsNot Nothing AndAlso Sourcerecord.State = ADODB.ObjectStateEnum.adStateOpen Then Sourcerecord.Close()
         bkj.tmpentercnt = True
         bkj.reportAbort = True
         PrgressBar.Visible = False
