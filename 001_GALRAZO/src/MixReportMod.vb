@@ -109,6 +109,7 @@ Partial Public Class MixReport
             Do While TmpRecordset.EOF = False
                 ' Checked once per party, so an abort takes effect only between parties, never
                 ' inside one party's query.
+                Application.DoEvents()
                 If AppState.reportAbort = True Then
                     Exit Do
                 End If
@@ -264,6 +265,7 @@ Partial Public Class MixReport
                     End If
                     tmprs_.MoveNext()
                 Loop
+                tmprs_.Close()
                 ' With "Y" every party gets a row, even one with no sales, whose figure cells stay
                 ' blank. The other branch lists only parties with a non-zero year total.
                 If ReportFilters(3) = "Y" Then
@@ -773,6 +775,7 @@ Partial Public Class MixReport
                 ' ends the loop early.
                 TmpRecordset.MoveNext()
             Loop
+            TmpRecordset.Close()
         End If
         ' Both paths finish here, and reportAbort is left True. It must be cleared elsewhere
         ' before the next build reaches the party loop, or that loop exits on its first pass and
