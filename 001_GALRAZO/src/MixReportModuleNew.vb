@@ -162,6 +162,7 @@ Partial Public Class MixReport
                     rs.MoveNext()
                 End If
             End While
+            If rs.State = ADODB.ObjectStateEnum.adStateOpen Then rs.Close()
         End If
 
 
