@@ -167,6 +167,7 @@ Partial Public Class MixReport
 
                 rs1.MoveNext()
             Loop
+            rs1.Close()
         End If
         ' Runs after both paths, so reportAbort is always left True when this method returns.
         mdlPublicVars.tmpentercnt = True
