@@ -148,7 +148,7 @@ Partial Public Class MixReport
                 End If
             ElseIf ReportFilters(0) = "GROUP" Then
                 'Add the Account Group Restriction in the Query
-                strSqlQuery = strSqlQuery & " and v1 in (" & AddMasterCodeOfSubGrouped(ReportFilters(2), False) & "-1)"
+                strSqlQuery = strSqlQuery & " and v1 in (" & GetGroupMemberCodes(ReportFilters(1), False) & "-1)"
                 If ReportFilters(3) = "ONE" Then
                     strSqlQuery = strSqlQuery & " and v3 in (" & MasterSrv.MasterName2Code(ReportFilters(4), 14, 0) & ")"
                 End If
@@ -243,7 +243,9 @@ Partial Public Class MixReport
                             othloopi = 0
                             ' othadd is the absolute value of OtherAmt, so a negative sum is
                             ' subtracted the same way as a positive one.
-                            If tmprsgstlist.Fields("OtherAmt").value > 0 Then
+                            If IsDBNull(tmprsgstlist.Fields("OtherAmt").value) Then
+                                othadd = 0
+                            ElseIf tmprsgstlist.Fields("OtherAmt").value > 0 Then
                                 othadd = tmprsgstlist.Fields("OtherAmt").value
                             Else
                                 othadd = tmprsgstlist.Fields("OtherAmt").value * (-1)
