@@ -572,7 +572,9 @@ Partial Public Class MixReport3
                         DispLInel(CNCNT) = FormatNum(ItemQty, 2) : CNCNT = CNCNT + 1
                     End If
 
-                    If ReportFilters(7) = "Y" Then
+                    If ReportFilters(7) = "Y" AndAlso IsDBNull(RecItemMove.Fields("tlmqty1").Value) Then
+                        CNCNT = CNCNT + 2
+                    ElseIf ReportFilters(7) = "Y" Then
                         ' Price is the quoted amount over the quoted quantity, and Amount is that
                         ' price times the signed running balance. With tlamt 2500 and tlmqty1 100
                         ' the price is 25.00, and a balance of 20 gives 500.00. The quantity cell
@@ -621,7 +623,9 @@ Partial Public Class MixReport3
                             DispLInel(CNCNT) = FormatNum(ItemAQty, 2) : CNCNT = CNCNT + 1
                         End If
 
-                        If ReportFilters(7) = "Y" Then
+                        If ReportFilters(7) = "Y" AndAlso IsDBNull(RecItemMove.Fields("tlaqty1").Value) Then
+                            CNCNT = CNCNT + 2
+                        ElseIf ReportFilters(7) = "Y" Then
                             ' The alternate price divides the same quoted amount by the quoted
                             ' alternate quantity.
                             DispLInel(CNCNT) = FormatNum(RecItemMove.Fields("tlamt").Value / RecItemMove.Fields("tlaqty1").Value, 2)
@@ -668,7 +672,9 @@ Partial Public Class MixReport3
                             DispLInel(CNCNT) = FormatNum(ItemSQty, 2) : CNCNT = CNCNT + 1
                         End If
 
-                        If ReportFilters(7) = "Y" Then
+                        If ReportFilters(7) = "Y" AndAlso IsDBNull(RecItemMove.Fields("tlsqty1").Value) Then
+                            CNCNT = CNCNT + 2
+                        ElseIf ReportFilters(7) = "Y" Then
                             DispLInel(CNCNT) = FormatNum(RecItemMove.Fields("tlamt").Value / RecItemMove.Fields("tlsqty1").Value, 2)
                             CNCNT = CNCNT + 1
                             DispLInel(CNCNT) = FormatNum((RecItemMove.Fields("tlamt").Value / RecItemMove.Fields("tlsqty1").Value) * ItemSQty, 2)
@@ -722,7 +728,9 @@ Partial Public Class MixReport3
                         DispLInel(CNCNT) = FormatNum(TotalQty, 2) : CNCNT = CNCNT + 1
                     End If
 
-                    If ReportFilters(7) = "Y" Then
+                    If ReportFilters(7) = "Y" AndAlso IsDBNull(RecItemMove.Fields("tlqty1").Value) Then
+                        CNCNT = CNCNT + 2
+                    ElseIf ReportFilters(7) = "Y" Then
                         DispLInel(CNCNT) = FormatNum((RecItemMove.Fields("tlamt").Value / RecItemMove.Fields("tlqty1").Value), 2)
                         CNCNT = CNCNT + 1
 
