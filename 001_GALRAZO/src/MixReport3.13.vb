@@ -129,6 +129,7 @@ Partial Public Class MixReport3
         If RecTmp.RecordCount > 0 Then
             OpeningVchCode = RecTmp.Fields("Openvch").Value
         End If
+        RecTmp.Close()
 
         ' One buffer serves every record. Its 41 slots are more than the 23 cells the widest
         ' layout writes, and the loop clears slots 0 to 37.
@@ -746,6 +747,7 @@ Partial Public Class MixReport3
             End If
             RecItemMove.MoveNext()
         Loop
+        RecItemMove.Close()
         ' Details view is what makes the added columns and subitems visible.
         MastList.View = View.Details
         MastList.GridLines = True
