@@ -435,3 +435,73 @@ Public Class PartNTests
         Assert.Equal({"Pcs|13.00||6.00||10,400.00|5,400.00"}, Rows(L))
     End Sub
 End Class
+
+''' <summary>
+''' PartNCompany plus barcode BC-FR of Shirt (Green, S) in fractional quantities, 2.5 in on P/1
+''' and 1.25 out on S/1, at 450, and quotation reference Q-11 of PQ/1 quoting two items, 10
+''' Shirt at 450 and 3 Trouser at 800 (lines as the voucher screen keeps them).
+''' </summary>
+Public Class PartNFractionCompany
+    Inherits PartNCompany
+
+    Public Sub New()
+        Para("P/1", Co.Code("Shirt"), "Green", "S", 2.5, 450, "L-9", "BC-FR")
+        Para("S/1", Co.Code("Shirt"), "Green", "S", -1.25, 450, "L-9", "BC-FR")
+        For Each L As Object() In {New Object() {1, "Shirt", 10.0, 4500.0}, New Object() {2, "Trouser", 3.0, 2400.0}}
+            AccountingVoucherUDT.RunParamQuery("INSERT INTO VchItemRef (RefCode, RecType, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, MCCode, ItemSrNo, SrNo, Dated, DueDate, RefNo, MainQty, Amount, PostApprovalStatus) " &
+                "SELECT 11, 16, 1, VchCode, VchNo, ?, ?, ?, ?, ?, 1, Dated, ?, 'Q-11', ?, ?, 1 FROM Tran1 WHERE VchNo = 'PQ/1'",
+                New Object() {PURCHASE_QUOTATION, Co.Code("Shyam and Sons"), Co.Code(L(1)), Co.Code("Main Store"), L(0), #6/30/2024#, L(2), L(3)})
+        Next
+    End Sub
+End Class
+
+Public Class PartNTestsQuotationsAndBarcodes
+    Implements IClassFixture(Of PartNFractionCompany), IDisposable
+
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly Runner As New ReportRunner(Count:=160, FooterCells:=100, LabelsOnly:=True)
+    Private Shared ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
+
+    Public Sub New(ByVal Fixture As PartNFractionCompany)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub BarcodeDailyBalanceKeepsFractions()
+        ' BC-FR: 2.5 in, 1.25 out, leaving 1.25.
+        Dim L = Runner.Run("MixReport3", "loadQueryOnBarCode", 0, "ALL", 3, "ALL", 6, "ALL", 9, T, 10, "Name", 11, "Main", 13, "Y", 14, "BC-FR", 15, "", 16, "", 17, "", 18, "", 19, "")
+        Assert.Equal({"2.50", "1.25"}, Rows(L).Select(Function(R) R.Split("|"c)(10)).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub BarcodeDailyBalanceForMISKeepsFractions()
+        Dim L = Runner.Run("MixReport3", "loadQueryOnBarCodeforMIS", 0, "ALL", 3, "ALL", 6, "ALL", 9, T, 10, "Name", 11, "Main", 13, "Y", 14, "BC-FR", 15, F)
+        Assert.Equal({"2.50", "1.25"}, Rows(L).Select(Function(R) R.Split("|"c)(10)).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub PendingQuotationInMainUnitListsItsAdjustment()
+        ' PQ/1 quoted 10 Shirt at 450 under Q-5, P/1 took 4: 6 pending, worth 2,700.
+        Dim L = Runner.Run("MixReport3", "loadPurcQuotationsPartyWiseDet", 0, "Shyam and Sons", 1, "Q-5", 2, "Shirt", 3, F, 4, T, 5, "Voucher", 6, "Main", 7, "Y", 8, 5, 9, 16, 10, "Main Store", 11, "")
+        Assert.Equal({"Q-5|10-06-2024|PQ/1||Shirt|Pcs|10.00|||450.00|4,500.00", "Q-5|15-06-2024|P/1||Shirt|Pcs||4.00|6.00|450.00|2,700.00"}, Rows(L))
+    End Sub
+
+    <Fact>
+    Public Sub QuotedItemsOfOneReferenceShowTheirOwnLines()
+        Dim L = Runner.Run("MixReport3", "loadPurcQuotationsPartyWiseDet", 0, "Shyam and Sons", 1, "Q-11", 2, "Shirt", 3, F, 4, T, 5, "Voucher", 6, "ALL", 7, "Y", 8, 11, 9, 16, 10, "Main Store", 11, "")
+        Assert.Equal({"Q-11|10-06-2024|PQ/1||Shirt|Pcs|10.00|||450.00|4,500.00", "Q-11|10-06-2024|PQ/1||Trouser|Pcs|3.00|||800.00|2,400.00"}, Rows(L))
+    End Sub
+
+    <Fact>
+    Public Sub AdjustmentWithoutQuotationInThePeriodLeavesPriceBlank()
+        ' From 12-Jun PQ/1 (10-Jun) falls outside; P/1's 4 stand alone, with no quoted price.
+        Dim L = Runner.Run("MixReport3", "loadPurcQuotationsPartyParaWiseDet", 0, "Shyam and Sons", 1, "Q-5", 2, "Shirt", 3, #6/12/2024#, 4, T, 5, "Voucher", 6, "Main", 7, "Y", 8, 5, 9, 16, 10, "Main Store", 11, "", 12, "Red", 13, "M", 14, "", 15, "", 16, "")
+        Assert.Equal({"Q-5|15-06-2024|P/1||Shirt|Pcs||4.00|4.00||"}, Rows(L))
+        L = Runner.Run("MixReport3", "loadPurcQuotationsPartyWiseDet", 0, "Shyam and Sons", 1, "Q-5", 2, "Shirt", 3, #6/12/2024#, 4, T, 5, "Voucher", 6, "Main", 7, "Y", 8, 5, 9, 16, 10, "Main Store", 11, "")
+        Assert.Equal({"Q-5|15-06-2024|P/1||Shirt|Pcs||4.00|4.00||"}, Rows(L))
+    End Sub
+End Class
