@@ -430,12 +430,12 @@ Partial Public Class MixReport2
                         cgvchmqty = cgvchmqty - rs2.Fields("tmqty1").Value
                         masterrec(selqty) = FormatDecimal(cgvchmqty, 2)
                         selqty = selqty + 1
-                        masterrec(selqty) = ""
-                        selqty = selqty + 1
                         If ReportFilters(9) = "Y" Then
                             masterrec(selqty) = FormatDecimal(rs2.Fields("amt").Value / rs2.Fields("tmqty1").Value, 2)
                             selqty = selqty + 1
                         End If
+                        masterrec(selqty) = ""
+                        selqty = selqty + 1
                         masterrec(selqty) = FormatDecimal(rs2.Fields("taqty1").Value, 2)
                         If Len(Trim(Throw_Total_Footer(selqty))) = 0 Then
                             Throw_Total_Footer(selqty) = 0
@@ -445,12 +445,12 @@ Partial Public Class MixReport2
                         cgvchaqty = cgvchaqty - rs2.Fields("taqty1").Value
                         masterrec(selqty) = FormatDecimal(cgvchaqty, 2)
                         selqty = selqty + 1
-                        masterrec(selqty) = ""
-                        selqty = selqty + 1
                         If ReportFilters(9) = "Y" Then
                             masterrec(selqty) = FormatDecimal(rs2.Fields("amt").Value / rs2.Fields("taqty1").Value, 2)
                             selqty = selqty + 1
                         End If
+                        masterrec(selqty) = ""
+                        selqty = selqty + 1
                         masterrec(selqty) = FormatDecimal(rs2.Fields("tsqty1").Value, 2)
                         If Len(Trim(Throw_Total_Footer(selqty))) = 0 Then
                             Throw_Total_Footer(selqty) = 0
