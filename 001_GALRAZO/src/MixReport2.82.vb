@@ -290,7 +290,7 @@ Partial Public Class MixReport2
                     cgvchmqty = rs.Fields("tmqty1").Value
                     cgvchaqty = rs.Fields("taqty1").Value
                     cgvchsqty = rs.Fields("tsqty1").Value
-                    prate = selAmt / cgvchmqty
+                    If cgvchmqty <> 0 Then prate = selAmt / cgvchmqty Else prate = 0
 
                 Else
                     masterrec(selqty) = FormatDecimal(rs.Fields("tqty1").Value, 2)
@@ -305,7 +305,7 @@ Partial Public Class MixReport2
                     selqty = selqty + 1
                     selAmt = rs.Fields("amt").Value
                     cgvchqty = rs.Fields("tqty1").Value
-                    prate = selAmt / cgvchqty
+                    If cgvchqty <> 0 Then prate = selAmt / cgvchqty Else prate = 0
 
                 End If
 

@@ -321,7 +321,7 @@ Partial Public Class MixReport2
                     MainOrderSum = mastset!tmqty1.Value
                     AltOrderSum = mastset!taqty1.Value
                     SubOrderSum = mastset!tsqty1.Value
-                    AmtRate = TransAmount / MainOrderSum
+                    If MainOrderSum <> 0 Then AmtRate = TransAmount / MainOrderSum Else AmtRate = 0
                 Else
 
                     FOData(p) = cFrmt(mastset!tqty1.Value, 2)
@@ -339,7 +339,7 @@ Partial Public Class MixReport2
                     p = p + 1
                     TransAmount = mastset!amt.Value
                     ParaQty1 = mastset!tqty1.Value
-                    AmtRate = TransAmount / ParaQty1
+                    If ParaQty1 <> 0 Then AmtRate = TransAmount / ParaQty1 Else AmtRate = 0
                 End If
 
                 If ReportFilters(9) = "Y" Then
