@@ -242,6 +242,7 @@ Partial Public Class MixReport2
                 MastList.Items.Add(MastItem)
                 Rs.MoveNext()
             End While
+            Rs.Close()
         End If
         MastList.View = View.Details
         MastList.GridLines = True

@@ -257,6 +257,7 @@ Partial Public Class MixReport2
 
                 Mrs.MoveNext()
             End While
+            Mrs.Close()
 
 
         End If

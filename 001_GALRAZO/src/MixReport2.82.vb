@@ -503,9 +503,11 @@ Partial Public Class MixReport2
                     MastList.Items.Add(lvi)
                     rs2.MoveNext()
                 End While
+                rs2.Close()
                 rs.MoveNext()
 
             End While
+            rs.Close()
         End If
 
         MastList.View = View.Details

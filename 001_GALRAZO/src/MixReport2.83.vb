@@ -508,8 +508,10 @@ Partial Public Class MixReport2
                     MastList.Items.Add(mastlist4)
                     mastset2.MoveNext()
                 Loop
+                mastset2.Close()
                 mastset.MoveNext()
             Loop
+            mastset.Close()
 
         End If
 
