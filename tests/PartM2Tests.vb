@@ -670,3 +670,60 @@ Public Class PendingJobWorkOrderParametersLoadFromTheOrders
         Next
     End Sub
 End Class
+
+''' <summary>
+''' The quotation reports MixReport2.78 to 2.84 on PQ/1 (10 Shirt quoted at 440, PO/1 took 4, 6 pending,
+''' 2,640) and SQ/1 (5 Shirt at 600, SO/1 took 2): in every unit the adjustment row's pending amount
+''' stands under Amount; over a period that starts after the quotation, its adjustment still loads;
+''' in the alternate unit, which Shirt lacks, the footer keeps the quoted amount; and a parameter
+''' filter no line carries lists nothing.
+''' </summary>
+Public Class PartM2QuotationAdjustmentsLoadInEveryUnit
+    Implements IClassFixture(Of PartM2Company)
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartM2Company)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    <Fact>
+    Public Sub EveryUnitShowsThePendingAmountUnderAmount()
+        Dim R As New ReportRunner("", 40, 60)
+        Dim L = R.Run("MixReport2", "loadPurcQuotationdet", 0, "Shyam and Sons", 1, "Shirt", 2, "Main Store", 3, "", 4, Co.Code("PQ/1"), 5, "01-06-2024", 6, "30-06-2024", 7, "Name", 8, "All", 9, "Y", 10, "17")
+        Assert.Equal({"11-06-2024|PQ/1|Shyam and Sons|PQ/1/|10.00|||4,400.00|", "20-06-2024|PO/1|Shyam and Sons|PO/1/||4.00|6.00|2,640.00|"}, Rows(L))
+        Assert.Equal("7,040.00", R.Footer(7))
+        ' With prices, each unit's cells stand under their own heads: the ordered columns stay blank.
+        L = R.Run("MixReport2", "loadPurchaseQuotationdet", 0, "Shyam and Sons", 1, "Shirt", 2, "Main Store", 3, "", 4, Co.Code("PQ/1"), 5, "01-06-2024", 6, "30-06-2024", 7, "Name", 8, "All", 9, "Y", 10, "17", 11, "N")
+        Dim Adj() As String = Row(L, 1).Split("|"c)
+        Assert.Equal({"", "4.00", "6.00"}, Adj.Skip(4).Take(3).ToArray())
+        Assert.Equal({"", "", "2,640.00"}, {Adj(8), Adj(12), Adj(17)})
+    End Sub
+
+    <Fact>
+    Public Sub AnAdjustmentWithoutItsQuotationInThePeriodLoads()
+        Dim L = New ReportRunner("", 40, 60).Run("MixReport2", "loadOpenSalesQuotationdet", 0, "Ram Traders", 1, "Shirt", 2, "Main Store", 3, "", 4, "5", 5, "15-06-2024", 6, "30-06-2024", 7, "Name", 8, "Main", 9, "Y")
+        Assert.Equal({"20-06-2024|Ram Traders|SO/1/||2|0|"}, Rows(L))
+        L = New ReportRunner("", 40, 60).Run("MixReport2", "loadOpenPurcQuotationdet", 0, "Shyam and Sons", 1, "Shirt", 2, "Main Store", 3, "", 4, "12", 5, "15-06-2024", 6, "30-06-2024", 7, "Name", 8, "Main", 9, "Y")
+        Assert.Equal({"20-06-2024|Shyam and Sons|PO/1/||4.00|0.00|"}, Rows(L))
+    End Sub
+
+    <Fact>
+    Public Sub AUnitTheItemLacksKeepsTheQuotedAmountInTheFooter()
+        For Each P As String() In {New String() {"loadPurcQuotationParadet", "Shyam and Sons", "PQ/1", "17", "4,400.00"}, New String() {"loadSalesQuotationParadet", "Ram Traders", "SQ/1", "2", "3,000.00"}}
+            Dim R As New ReportRunner("", 40, 60)
+            Dim L = R.Run("MixReport2", P(0), 0, P(1), 1, "Shirt", 2, "Main Store", 3, "", 4, Co.Code(P(2)), 5, "01-06-2024", 6, "30-06-2024", 7, "Name", 8, "Alternate", 9, "Y", 15, P(3))
+            Assert.EndsWith("|0.00|0.00|0.00|", Row(L, 1))
+            Assert.Equal(P(4), R.Footer(7))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub AParameterNoLineCarriesListsNothing()
+        For Each P As String() In {New String() {"loadPurcQuotationParadet", "Shyam and Sons", "PQ/1", "17"}, New String() {"loadSalesQuotationParadet", "Ram Traders", "SQ/1", "2"}}
+            Dim L = New ReportRunner("", 40, 60).Run("MixReport2", P(0), 0, P(1), 1, "Shirt", 2, "Main Store", 3, "", 4, Co.Code(P(2)), 5, "01-06-2024", 6, "30-06-2024", 7, "Name", 8, "Main", 9, "Y", 10, "Red", 15, P(3))
+            Assert.Empty(Rows(L))
+        Next
+    End Sub
+End Class
