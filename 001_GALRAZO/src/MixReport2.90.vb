@@ -398,6 +398,9 @@ Partial Public Class MixReport2
                             FilterString(13) = ""
                             FilterString(14) = ""
                             FilterString(15) = ""
+                            For k As Integer = 16 To UBound(FilterString)
+                                FilterString(k) = ""
+                            Next
 
                             TotRow = 0
                             ' The ref. no. appears only on the first row of each reference. Later
