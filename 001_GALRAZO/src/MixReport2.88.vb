@@ -957,10 +957,9 @@ Partial Public Class MixReport2
                             ' Val of an empty string is 0, so an empty slot becomes "0", the same
                             ' result the other sites get by assigning 0.
                             If Len(Trim(Throw_Total_Footer(rowno))) = 0 Then Throw_Total_Footer(rowno) = CStr(Val(Throw_Total_Footer(rowno)))
-                            ' Val reads the stored total only up to the first character it cannot
-                            ' parse, while the other sites use CDbl, which throws instead. Total
-                            ' text that Val stops early on would be added short here.
-                            Throw_Total_Footer(rowno) = FormatDecimal(Val(Throw_Total_Footer(rowno)) + CDbl(ItemName.Fields("qty1").Value), 2)
+                            ' CDbl reads the stored total whole, group and decimal separators included,
+                            ' as at the other sites.
+                            Throw_Total_Footer(rowno) = FormatDecimal(CDbl(Throw_Total_Footer(rowno)) + CDbl(ItemName.Fields("qty1").Value), 2)
                             rowno = rowno + 1
                         Else
                             Item_Array_Column(rowno) = FormatDecimal(ItemName.Fields("qty1").Value * (-1), 2)
