@@ -727,3 +727,82 @@ Public Class PartM2QuotationAdjustmentsLoadInEveryUnit
         Next
     End Sub
 End Class
+
+''' <summary>
+''' The pending returnable lists with parameters (MixReport2.88 rent out, 2.90 taken in to give back)
+''' in every unit and, with alternate and sub units on, in both units, as the report window hands
+''' them over, on PartM2Company (Garments' parameter setting as the setup screens write it): DN/7
+''' rents out 2 Trouser for 2,000, 1 still out; MR/6 takes in 6 Shirt for 2,700, 4 still held.
+''' </summary>
+Public Class ReturnableListsWithParametersShowPriceAndAmountInEveryUnit
+    Implements IClassFixture(Of PartM2Company), IDisposable
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly Alt As Boolean = AppGlobals.InventorySettings.AltUnit, SubUnit As Boolean = AppGlobals.InventorySettings.SubUnit
+
+    Public Sub New(ByVal Fixture As PartM2Company)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO ParameterConfig (ItemGrpCode, NumberOfParameter, P1, P2, P3, P4, P5) VALUES (?, 0, '', '', '', '', '')", New Object() {Co.Code("Garments")})
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        AppGlobals.InventorySettings.AltUnit = Alt : AppGlobals.InventorySettings.SubUnit = SubUnit
+        DatabaseHandles.Connection2.Execute("DELETE FROM ParameterConfig")
+    End Sub
+
+    ''' <summary>Rent out: main price 2,000 / 2 = 1,000, amount 2,000 (the main group twice in both units).</summary>
+    <Fact>
+    Public Sub RentOutShowsThePriceAndAmount()
+        For Each U As String In {"All", "Both"}
+            AppGlobals.InventorySettings.AltUnit = (U = "Both") : AppGlobals.InventorySettings.SubUnit = (U = "Both")
+            Dim R As New ReportRunner("", 40, 60)
+            Dim L = R.Run("MixReport2", "loadReturnableRentOut", 0, "Ram Traders", 1, "Trouser", 2, "ALL", 4, "Main Store", 5, "01-06-2024", 6, "30-06-2024", 7, "Y", 8, "Y", 9, U)
+            Assert.StartsWith("DN/7|Trouser|Pcs|2.00|1.00|1,000.00|", Assert.Single(Rows(L)))
+            Assert.EndsWith(If(U = "Both", "|Pcs|2.00|1.00|1,000.00|Box|0.00|0.00|0.00|2,000.00", "|2,000.00"), Row(L, 0))
+            Assert.Equal("2,000.00", R.Footer(L.Columns.Count - 1))
+        Next
+    End Sub
+
+    ''' <summary>Taken in: main price 2,700 / 6 = 450, amount 2,700 (the main group twice in both units).</summary>
+    <Fact>
+    Public Sub TakenInShowsThePriceAndAmount()
+        For Each U As String In {"All", "Both"}
+            AppGlobals.InventorySettings.AltUnit = (U = "Both") : AppGlobals.InventorySettings.SubUnit = (U = "Both")
+            Dim R As New ReportRunner("", 40, 60)
+            Dim L = R.Run("MixReport2", "loadReturnableMaterialRcvdt", 0, "Shyam and Sons", 1, "Shirt", 2, "ALL", 4, "Main Store", 5, "01-06-2024", 6, "30-06-2024", 7, "Y", 8, "Y", 9, U)
+            Assert.StartsWith("MR/6|Shirt|Pcs|6.00|4.00|450.00|", Assert.Single(Rows(L)))
+            Assert.EndsWith(If(U = "Both", "|Pcs|6.00|4.00|450.00|Box|0.00|0.00|0.00|2,700.00", "|2,700.00"), Row(L, 0))
+            Assert.Equal("2,700.00", R.Footer(L.Columns.Count - 1))
+        Next
+    End Sub
+End Class
+
+''' <summary>
+''' The pending rent out list without parameters (MixReport2.88) over ordered totals past 1,000: DN/7
+''' rents out Ram Traders 2 Trouser (refcode 16), and on two more references 1,200 and 300 (refcodes
+''' 40 and 41, no returns): the ordered footer is 2 + 1,200 + 300 = 1,502.
+''' </summary>
+Public Class RentOutOrderedTotalPastAThousand
+    Implements IClassFixture(Of PartM2Company)
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartM2Company)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    <Fact>
+    Public Sub OrderedFooterAddsEveryReference()
+        For Each T As Object() In {New Object() {40, 1200}, New Object() {41, 300}}
+            AccountingVoucherUDT.RunParamQuery("INSERT INTO VchItemRef (RefCode, RecType, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, MCCode, BinCode, ItemSrNo, SrNo, Dated, DueDate, RefNo, MainQty, Amount, PostApprovalStatus) SELECT ?, 64, 1, VchCode, VchNo, VchType, ?, ?, ?, 0, 1, 1, Dated, #6/30/2024#, 'DN/7', ?, ?, 1 FROM Tran1 WHERE VchCode = ?",
+                New Object() {T(0), Co.Code("Ram Traders"), Co.Code("Trouser"), Co.Code("Main Store"), T(1), T(1) * 1000, Co.Code("DN/7")})
+        Next
+        Dim R As New ReportRunner("", 40, 60)
+        Dim L = R.Run("MixReport2", "loadReturnableRentOut", 0, "Ram Traders", 1, "Trouser", 2, "ALL", 4, "Main Store", 5, "01-06-2024", 6, "30-06-2024", 7, "Y", 8, "N", 9, "All")
+        Assert.Equal("Ref. No.|Item Name|Unit|Ord. Qty.|Pen. Qty|Price|Amount", Columns(L))
+        Assert.Equal({"2.00", "1,200.00", "300.00"}, Rows(L).Select(Function(S) S.Split("|"c)(3)).ToArray())
+        Assert.Equal("1,502.00", R.Footer(3))
+    End Sub
+End Class
