@@ -281,10 +281,10 @@ Partial Public Class MixReport2
             sql_fld = sql_fld + " select dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
             sql_fld = sql_fld + "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
             If ReportFilters.Item(6) = "ALL" Then
-                ' mqty1 is the negated sum of method=2 quantities for the refcode across every
-                ' voucher type of this rectype. The tl columns come from the PIID voucher type and
+                ' mqty1 is the negated sum of method=2 quantities for the refcode within the
+                ' row's voucher of this rectype. The tl columns come from the PIID voucher type and
                 ' seed the pending balance in the loop.
-                sql_fld = sql_fld & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeNo & "  and ip.refcode=" & RefCodeNo & "  and ip.method=2) as mqty1,"
+                sql_fld = sql_fld & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeNo & "  and ip.refcode=" & RefCodeNo & "  and ip.method=2 and ip.vchcode=vchitemref.vchcode) as mqty1,"
                 sql_fld = sql_fld & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=1) as tlmqty1,"
                 sql_fld = sql_fld & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & RecTypeNo & "  and ip.refcode=" & RefCodeNo & ") as pmqty1,"
 
@@ -583,12 +583,17 @@ Partial Public Class MixReport2
                             ' Price comes from the totals, so tlamt 1000 over tlmqty1 20 gives 50.
                             ' A query mqty1 of 4, flipped to -4 above, gives an amount of 50 * 4 =
                             ' 200.
-                            MST(colno) = FormatAmount(AdoRs.Fields("tlamt").Value / AdoRs.Fields("tlmqty1").Value, 2)
-                            colno = colno + 1
-                            MST(colno) = FormatAmount((AdoRs.Fields("tlamt").Value / AdoRs.Fields("tlmqty1").Value * (AdoRs.Fields("mqty1").Value * -1)), 2)
-                            If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                            Throw_Total_Footer(colno) = FormatAmount(CDbl(Throw_Total_Footer(colno)) + CDbl(AdoRs.Fields("tlamt").Value / AdoRs.Fields("tlmqty1").Value * (AdoRs.Fields("mqty1").Value * -1)), 2)
-                            colno = colno + 1
+                            If IsDBNull(AdoRs.Fields("tlmqty1").Value) = True Then
+                                colno = colno + 1
+                                colno = colno + 1
+                            Else
+                                MST(colno) = FormatAmount(AdoRs.Fields("tlamt").Value / AdoRs.Fields("tlmqty1").Value, 2)
+                                colno = colno + 1
+                                MST(colno) = FormatAmount((AdoRs.Fields("tlamt").Value / AdoRs.Fields("tlmqty1").Value * (AdoRs.Fields("mqty1").Value * -1)), 2)
+                                If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
+                                Throw_Total_Footer(colno) = FormatAmount(CDbl(Throw_Total_Footer(colno)) + CDbl(AdoRs.Fields("tlamt").Value / AdoRs.Fields("tlmqty1").Value * (AdoRs.Fields("mqty1").Value * -1)), 2)
+                                colno = colno + 1
+                            End If
                         End If
 
                         MST(colno) = AdoRs.Fields("aunit").Value
@@ -735,6 +740,7 @@ Partial Public Class MixReport2
                 End If
                 AdoRs.MoveNext()
             Loop
+            AdoRs.Close()
         End If
         ' This runs on both paths, so the list is in details view even when the rebuild is
         ' skipped.
