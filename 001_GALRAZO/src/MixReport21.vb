@@ -290,30 +290,30 @@ Partial Public Class MixReport2
 
                 sql_fld = sql_fld + "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
 
-                sql_fld = sql_fld & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeNo & "  and ip.refcode=" & RefCodeNo & "  and ip.method=2) as aqty1,"
+                sql_fld = sql_fld & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeNo & "  and ip.refcode=" & RefCodeNo & "  and ip.method=2 and ip.vchcode=vchitemref.vchcode) as aqty1,"
                 sql_fld = sql_fld & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=1) as tlaqty1,"
                 sql_fld = sql_fld & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & RecTypeNo & "  and ip.refcode=" & RefCodeNo & ") as paqty1,"
 
                 sql_fld = sql_fld + "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
 
-                sql_fld = sql_fld & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeNo & "  and ip.refcode=" & RefCodeNo & "  and ip.method=2) as sqty1,"
+                sql_fld = sql_fld & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeNo & "  and ip.refcode=" & RefCodeNo & "  and ip.method=2 and ip.vchcode=vchitemref.vchcode) as sqty1,"
                 sql_fld = sql_fld & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=1) as tlsqty1,"
                 sql_fld = sql_fld & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & RecTypeNo & "  and ip.refcode=" & RefCodeNo & ") as psqty1,"
 
                 sql_fld = sql_fld + "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
 
             ElseIf ReportFilters.Item(6) = "Main" Then
-                sql_fld = sql_fld & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeNo & "  and ip.refcode=" & RefCodeNo & "  and ip.method=2) as qty1,"
+                sql_fld = sql_fld & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeNo & "  and ip.refcode=" & RefCodeNo & "  and ip.method=2 and ip.vchcode=vchitemref.vchcode) as qty1,"
                 sql_fld = sql_fld & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=1) as tlqty1,"
                 sql_fld = sql_fld & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & RecTypeNo & "  and ip.refcode=" & RefCodeNo & ") as pqty1,"
                 sql_fld = sql_fld + "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters.Item(6) = "Alternate" Then
-                sql_fld = sql_fld & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeNo & "  and ip.refcode=" & RefCodeNo & "  and ip.method=2) as qty1,"
+                sql_fld = sql_fld & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeNo & "  and ip.refcode=" & RefCodeNo & "  and ip.method=2 and ip.vchcode=vchitemref.vchcode) as qty1,"
                 sql_fld = sql_fld & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=1) as tlqty1,"
                 sql_fld = sql_fld & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & RecTypeNo & "  and ip.refcode=" & RefCodeNo & ") as pqty1,"
                 sql_fld = sql_fld + "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters.Item(6) = "Sub" Then
-                sql_fld = sql_fld & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeNo & "  and ip.refcode=" & RefCodeNo & "  and ip.method=2) as qty1,"
+                sql_fld = sql_fld & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeNo & "  and ip.refcode=" & RefCodeNo & "  and ip.method=2 and ip.vchcode=vchitemref.vchcode) as qty1,"
                 sql_fld = sql_fld & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & PIID & ")  and ip.refcode=" & RefCodeNo & "  and ip.method=1) as tlqty1,"
                 sql_fld = sql_fld & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & RecTypeNo & "  and ip.refcode=" & RefCodeNo & ") as pqty1,"
                 sql_fld = sql_fld + "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
@@ -635,12 +635,17 @@ Partial Public Class MixReport2
                         End If
 
                         If ReportFilters.Item(7) = "Y" Then
-                            MST(colno) = FormatAmount(AdoRs.Fields("tlamt").Value / AdoRs.Fields("tlaqty1").Value, 2)
-                            colno = colno + 1
-                            MST(colno) = FormatAmount((AdoRs.Fields("tlamt").Value / AdoRs.Fields("tlaqty1").Value * (AdoRs.Fields("aqty1").Value * -1)), 2)
-                            If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                            Throw_Total_Footer(colno) = FormatAmount(CDbl(Throw_Total_Footer(colno)) + CDbl(AdoRs.Fields("tlamt").Value / AdoRs.Fields("tlaqty1").Value * (AdoRs.Fields("aqty1").Value * -1)), 2)
-                            colno = colno + 1
+                            If IsDBNull(AdoRs.Fields("tlaqty1").Value) = True Then
+                                colno = colno + 1
+                                colno = colno + 1
+                            Else
+                                MST(colno) = FormatAmount(AdoRs.Fields("tlamt").Value / AdoRs.Fields("tlaqty1").Value, 2)
+                                colno = colno + 1
+                                MST(colno) = FormatAmount((AdoRs.Fields("tlamt").Value / AdoRs.Fields("tlaqty1").Value * (AdoRs.Fields("aqty1").Value * -1)), 2)
+                                If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
+                                Throw_Total_Footer(colno) = FormatAmount(CDbl(Throw_Total_Footer(colno)) + CDbl(AdoRs.Fields("tlamt").Value / AdoRs.Fields("tlaqty1").Value * (AdoRs.Fields("aqty1").Value * -1)), 2)
+                                colno = colno + 1
+                            End If
                         End If
                         MST(colno) = AdoRs.Fields("sunit").Value
                         colno = colno + 1
@@ -680,12 +685,17 @@ Partial Public Class MixReport2
                         End If
 
                         If ReportFilters.Item(7) = "Y" Then
-                            MST(colno) = FormatAmount(AdoRs.Fields("tlamt").Value / AdoRs.Fields("tlsqty1").Value, 2)
-                            colno = colno + 1
-                            MST(colno) = FormatAmount((AdoRs.Fields("tlamt").Value / AdoRs.Fields("tlsqty1").Value * (AdoRs.Fields("sqty1").Value * -1)), 2)
-                            If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                            Throw_Total_Footer(colno) = FormatAmount(CDbl(Throw_Total_Footer(colno)) + CDbl(AdoRs.Fields("tlamt").Value / AdoRs.Fields("tlsqty1").Value * (AdoRs.Fields("sqty1").Value * -1)), 2)
-                            colno = colno + 1
+                            If IsDBNull(AdoRs.Fields("tlsqty1").Value) = True Then
+                                colno = colno + 1
+                                colno = colno + 1
+                            Else
+                                MST(colno) = FormatAmount(AdoRs.Fields("tlamt").Value / AdoRs.Fields("tlsqty1").Value, 2)
+                                colno = colno + 1
+                                MST(colno) = FormatAmount((AdoRs.Fields("tlamt").Value / AdoRs.Fields("tlsqty1").Value * (AdoRs.Fields("sqty1").Value * -1)), 2)
+                                If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
+                                Throw_Total_Footer(colno) = FormatAmount(CDbl(Throw_Total_Footer(colno)) + CDbl(AdoRs.Fields("tlamt").Value / AdoRs.Fields("tlsqty1").Value * (AdoRs.Fields("sqty1").Value * -1)), 2)
+                                colno = colno + 1
+                            End If
                         End If
                     Else
                         MST(colno) = AdoRs.Fields("unit").Value
@@ -725,12 +735,17 @@ Partial Public Class MixReport2
                             colno = colno + 1
                         End If
                         If ReportFilters.Item(7) = "Y" Then
-                            MST(colno) = FormatAmount(AdoRs.Fields("tlamt").Value / AdoRs.Fields("tlqty1").Value, 2)
-                            colno = colno + 1
-                            MST(colno) = FormatAmount((AdoRs.Fields("tlamt").Value / AdoRs.Fields("tlqty1").Value * (AdoRs.Fields("qty1").Value * -1)), 2)
-                            If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                            Throw_Total_Footer(colno) = FormatAmount(CDbl(Throw_Total_Footer(colno)) + CDbl(AdoRs.Fields("tlamt").Value / AdoRs.Fields("tlqty1").Value * (AdoRs.Fields("qty1").Value * -1)), 2)
-                            colno = colno + 1
+                            If IsDBNull(AdoRs.Fields("tlqty1").Value) = True Then
+                                colno = colno + 1
+                                colno = colno + 1
+                            Else
+                                MST(colno) = FormatAmount(AdoRs.Fields("tlamt").Value / AdoRs.Fields("tlqty1").Value, 2)
+                                colno = colno + 1
+                                MST(colno) = FormatAmount((AdoRs.Fields("tlamt").Value / AdoRs.Fields("tlqty1").Value * (AdoRs.Fields("qty1").Value * -1)), 2)
+                                If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
+                                Throw_Total_Footer(colno) = FormatAmount(CDbl(Throw_Total_Footer(colno)) + CDbl(AdoRs.Fields("tlamt").Value / AdoRs.Fields("tlqty1").Value * (AdoRs.Fields("qty1").Value * -1)), 2)
+                                colno = colno + 1
+                            End If
                         End If
                     End If
 
