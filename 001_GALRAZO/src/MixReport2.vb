@@ -713,6 +713,7 @@ Partial Public Class MixReport2
                 End If
                 rs.MoveNext()
             Loop
+            rs.Close()
         End If
         ' Runs on both paths, including the refresh-only one, so the list keeps the details view
         ' and the bar is hidden either way.

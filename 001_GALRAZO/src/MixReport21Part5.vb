@@ -527,8 +527,10 @@ Partial Public Class MixReport2
                     MastList.Items.Add(lvt)
                     Rs4.MoveNext()
                 End While
+                Rs4.Close()
                 Rs.MoveNext()
             End While
+            Rs.Close()
         End If
         ' Both branches leave reportAbort True. The row loop exits on its first row unless the
         ' flag is cleared before the next build.

@@ -434,6 +434,7 @@ Partial Public Class MixReport3
                 End If
                 ResultSet.MoveNext()
             Loop
+            ResultSet.Close()
             ' Detail view, grid lines and full-row select are set once, after all rows are
             ' added.
             MastList.View = View.Details : MastList.GridLines = True : MastList.FullRowSelect = True
