@@ -200,6 +200,7 @@ Partial Public Class MixReport2
             ' False on entry or no rows are added. This method only ever sets it to True, both at
             ' the end and on the cancel path.
             While rs.EOF = False
+                Application.DoEvents()
                 If CurrentSession.reportAbort = True Then Exit While
                 ' The percentage relies on RecordCount being the real row count. ReportRowNo
                 ' starts at 1, so with 12 rows the bar shows 8, 17 and so on up to 100.

@@ -419,6 +419,7 @@ Partial Public Class MixReport2
             rs = AppServices.Query.RunSqlQueryReturn(Qry, 1)
             rowno = 1
             Do While Not rs.EOF
+                Application.DoEvents()
                 ' Stops between rows when reportAbort is set, leaving the rows added so far in the
                 ' list.
                 If Common.Session.reportAbort = True Then Exit Do

@@ -361,6 +361,7 @@ Partial Public Class MixReport2
             ' * 100 = 25.
             tmp_enter_cnt = 1
             Do While AdoRs.EOF = False
+                Application.DoEvents()
                 ' Rows stop being added as soon as reportAbort is True. This method sets it True
                 ' on every exit and never clears it, so it must be False when the loop starts or
                 ' the list stays empty.

@@ -154,6 +154,7 @@ Partial Public Class MixReport2
             Dim subqty As Double = 0
 
             While Not Rs.EOF
+                Application.DoEvents()
                 ' The abort flag is checked once per order, so a stop takes effect between orders,
                 ' not inside one order's adjustments.
                 If CompanyInfo.reportAbort = True Then Exit While

@@ -208,6 +208,7 @@ Partial Public Class MixReport3
             ' The pending columns are running figures, so what each row shows depends on the
             ' order in which rows arrive.
             Do While Not ResultSet.EOF
+                Application.DoEvents()
                 ' Rows are processed only while GlobalVars.reportAbort is False. This method
                 ' only ever sets it True, at the end and in the stop branch, so it has to be
                 ' False before a build starts.
