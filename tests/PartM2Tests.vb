@@ -806,3 +806,31 @@ Public Class RentOutOrderedTotalPastAThousand
         Assert.Equal("1,502.00", R.Footer(3))
     End Sub
 End Class
+
+''' <summary>
+''' The indent-wise statement to purchase (MixReport2.96) of IN/1's line to purchase (refcode 10,
+''' rectype 38: 6 Shirt for 2,700, PO/1 ordered 2) after P/2 of 24-Jun ordered 1 more: each
+''' adjustment row shows its own voucher's quantity and amount at the indent's 450 (2 for 900, 1
+''' for 450), not both vouchers' 3 for 1,350 twice, so 3 are adjusted and 4,050 is the amount.
+''' </summary>
+Public Class IndentwiseStatementAdjustmentRowsShowTheirOwnVoucher
+    Implements IClassFixture(Of PartM2Company)
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As PartM2Company)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    <Fact>
+    Public Sub EachAdjustmentRowShowsItsOwnQuantity()
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO VchItemRef (RefCode, RecType, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, MCCode, BinCode, ItemSrNo, SrNo, Dated, DueDate, RefNo, MainQty, Amount, PostApprovalStatus) VALUES (10, 38, 2, ?, 'P/2', ?, ?, ?, ?, 0, 1, 1, ?, ?, 'IN/1', -1, -450, 1)",
+            New Object() {Co.Code("P/2"), PURCHASE, Co.Code("Shyam and Sons"), Co.Code("Shirt"), Co.Code("Main Store"), #6/24/2024#, #6/30/2024#})
+        Dim R As New ReportRunner("", 40, 60)
+        Dim L = R.Run("MixReport2", "loadIndentwiseStatementReportPurReqdet", 0, "Shirt", 1, "Main Store", 2, "10", 3, "01-06-2024", 4, "30-06-2024", 5, "Main", 6, "Y")
+        Assert.Equal("12-06-2024|IN/1||Shirt|Pcs|6.00||2,700.00|", Row(L, 0))
+        Assert.Equal({"20-06-2024|PO/1|2.00|900.00", "24-06-2024|P/2|1.00|450.00"}, Rows(L).Skip(1).Select(Function(S) S.Split("|"c)).Select(Function(C) String.Join("|", C(0), C(1), C(6), C(7))).OrderBy(Function(S) S).ToArray())
+        Assert.Equal("|||||6.00|3.00|4,050.00|", String.Join("|", R.Footer.Take(L.Columns.Count)))
+    End Sub
+End Class
