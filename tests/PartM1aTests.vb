@@ -557,3 +557,32 @@ Public Class PendingSaleChallanWithParametersShowsEachLine
         Assert.Equal("|||||||6.00|1.00|||3,500.00", String.Join("|", R.Footer.Take(L.Columns.Count)))
     End Sub
 End Class
+
+''' <summary>
+''' Pending indent IN-1 (MixReport21.vb; refcode 28, rectype 10) of 10 Shirt at 450 after PO/1 of
+''' 20-Jun took 2 more besides MR/1's 4: each adjustment row shows its own voucher's quantity,
+''' 4 and then 2, and the pending falls from 10 to 6 and then 4, not by both vouchers' 6 twice.
+''' In the single units and in every unit alike.
+''' </summary>
+Public Class PendingIndentAdjustedInTwoVouchersShowsEachVoucher
+    Implements IClassFixture(Of PartKCompany)
+    Private ReadOnly R As New ReportRunner("", 40, 60)
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Call New PartM1aTests(Fixture).Dispose()
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        If CLng(MastersFixture.ReadValue("SELECT COUNT(*) FROM VchItemRef WHERE RefCode = 28")) > 2 Then Return
+        Dim Co As MastersFixture.MastersCompany = Fixture.Co
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO VchItemRef (RefCode, RecType, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, MCCode, BinCode, ItemSrNo, SrNo, Dated, DueDate, RefNo, MainQty, AltQty, SubQty, Amount, PostApprovalStatus, Para1, Para2, Para3, Para4, Para5) SELECT 28, 10, 2, VchCode, VchNo, ?, ?, ?, ?, 0, 1, 1, Dated, Dated, 'IN-1', -2, 0, 0, -900, 1, '', '', '', '', '' FROM Tran1 WHERE VchCode = ?",
+            New Object() {PURCHASE_ORDER, Co.Code("Main Store"), Co.Code("Shirt"), Co.Code("Main Store"), Co.Code("PO/1")})
+    End Sub
+
+    <Fact>
+    Public Sub EachAdjustmentRowShowsItsOwnVoucher()
+        Dim L = R.Run("MixReport2", "loadSaleOrderItemWiseDet", 0, "Main Store", 1, "IN-1", 2, "Shirt", 3, "01-06-2024", 4, "30-06-2024", 5, "Dated", 6, "Main", 7, "Y", 8, "28", 9, "10", 10, "Main Store")
+        Assert.Equal({"IN-1|18-06-2024|DN/1||Main Store|Pcs|10.00|||450.00|4,500.00", "IN-1|18-06-2024|MR/1||Main Store|Pcs||4.00|6.00|450.00|1,800.00", "IN-1|20-06-2024|PO/1||Main Store|Pcs||2.00|4.00|450.00|900.00"}, Rows(L))
+        Assert.Equal("||||||10.00|6.00|||7,200.00", String.Join("|", R.Footer.Take(L.Columns.Count)))
+        L = R.Run("MixReport2", "loadSaleOrderItemWiseDet", 0, "Main Store", 1, "IN-1", 2, "Shirt", 3, "01-06-2024", 4, "30-06-2024", 5, "Dated", 6, "ALL", 7, "Y", 8, "28", 9, "10", 10, "Main Store")
+        Assert.Equal({"4.00|6.00", "2.00|4.00"}, Rows(L).Skip(1).Select(Function(S) String.Join("|", S.Split("|"c).Skip(7).Take(2))).ToArray())
+    End Sub
+End Class
