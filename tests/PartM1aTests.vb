@@ -586,3 +586,25 @@ Public Class PendingIndentAdjustedInTwoVouchersShowsEachVoucher
         Assert.Equal({"4.00|6.00", "2.00|4.00"}, Rows(L).Skip(1).Select(Function(S) String.Join("|", S.Split("|"c).Skip(7).Take(2))).ToArray())
     End Sub
 End Class
+
+''' <summary>
+''' Pending production order PD-1 (MixReport21Part5.vb; refcode 24, rectype 39) of 10 Shirt in the
+''' main unit alone (filter 4): 10 ordered, MR/1's 4 adjusted, 6 pending, with their totals.
+''' </summary>
+Public Class PendingProductionOrderInOneUnitShowsItsQuantities
+    Implements IClassFixture(Of PartKCompany)
+    Private ReadOnly R As New ReportRunner("", 40, 60)
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Call New PartM1aTests(Fixture).Dispose()
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    <Fact>
+    Public Sub MainUnitShowsOrderedAdjustedAndPending()
+        Dim L = R.Run("MixReport2", "loadPendingIndentReportPrdOrdParadet", 0, "Ram Traders", 1, "Shirt", 2, "01-06-2024", 3, "30-06-2024", 4, "Main", 6, "N")
+        Assert.Equal("Date|Vch. No.|VchType|Ref. No.|Indent Qty|Adjust Qty|Pending Qty", Columns(L))
+        Assert.Equal({"18-06-2024|DN/1|Prod. Orders (PO) |PD-1|10.00||10.00", "18-06-2024|MR/1|Receipts|PD-1||4.00|6.00"}, Rows(L))
+        Assert.Equal("||||10.00|4.00|6.00", String.Join("|", R.Footer.Take(L.Columns.Count)))
+    End Sub
+End Class
