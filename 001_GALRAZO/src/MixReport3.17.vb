@@ -560,11 +560,10 @@ Partial Public Class MixReport3
                         adjpaprioderqty = paprioderqty + mrsdb.Fields("sqty1").Value
                         paprioderqty = adjpaprioderqty
                     End If
-                    ' The running sub-unit figure is also made positive here before it carries to
-                    ' the next row.
+                    ' Only the displayed sub-unit figure is made positive. The next adjustment is
+                    ' added to the signed value.
                     If paprioderqty < 0 Then
-                        paprioderqty = paprioderqty * -1
-                        Srec(i) = RoundFormat(paprioderqty, 2)
+                        Srec(i) = RoundFormat(paprioderqty * -1, 2)
                         i = i + 1
                     Else
                         Srec(i) = RoundFormat(paprioderqty, 2)

@@ -558,11 +558,10 @@ Partial Public Class MixReport3
                             ta_q_c = contra + rs.Fields("aqty1").Value
                             contra = ta_q_c
                         End If
-                        ' Unlike the main balance, contra itself is replaced by its absolute value
-                        ' here. The following adjustment is then added to the unsigned figure.
+                        ' As with the main balance, only the displayed contra is made positive. The
+                        ' following adjustment is added to the signed figure.
                         If contra < 0 Then
-                            contra = contra * -1
-                            rowData(i) = FormatDecimal(contra, 2)
+                            rowData(i) = FormatDecimal(contra * -1, 2)
                             i = i + 1
                         Else
                             rowData(i) = FormatDecimal(contra, 2)
@@ -602,11 +601,10 @@ Partial Public Class MixReport3
                             sa_q_c = sa_q + rs.Fields("sqty1").Value
                             sa_q = sa_q_c
                         End If
-                        ' As with contra, sa_q is overwritten with its absolute value, so the next
-                        ' row continues from the unsigned figure.
+                        ' As with contra, only the displayed sa_q is made positive, so the next row
+                        ' continues from the signed figure.
                         If sa_q < 0 Then
-                            sa_q = sa_q * -1
-                            rowData(i) = FormatDecimal(sa_q, 2)
+                            rowData(i) = FormatDecimal(sa_q * -1, 2)
                             i = i + 1
                         Else
                             rowData(i) = FormatDecimal(sa_q, 2)
@@ -656,11 +654,10 @@ Partial Public Class MixReport3
                         tmg_m = tm_gm + rs.Fields("qty1").Value
                         tm_gm = tmg_m
                     End If
-                    ' tm_gm is overwritten with its absolute value, so later rows continue from
-                    ' the unsigned figure. The amount below also uses that value.
+                    ' Only the displayed tm_gm is made positive, so later rows continue from the
+                    ' signed figure. The amount below also uses the signed value.
                     If tm_gm < 0 Then
-                        tm_gm = tm_gm * -1
-                        rowData(i) = FormatDecimal(tm_gm, 2)
+                        rowData(i) = FormatDecimal(tm_gm * -1, 2)
                         i = i + 1
                     Else
                         rowData(i) = FormatDecimal(tm_gm, 2)

@@ -608,8 +608,7 @@ Partial Public Class MixReport3
                             tmpbalrate4 = tmppamount
                         End If
                         If tmpbalrate4 < 0 Then
-                            tmpbalrate4 = tmpbalrate4 * -1
-                            tmps(tmpCount) = RoundText(tmpbalrate4, 2)
+                            tmps(tmpCount) = RoundText(tmpbalrate4 * -1, 2)
                             tmpCount = tmpCount + 1
                         Else
                             tmps(tmpCount) = RoundText(tmpbalrate4, 2)
@@ -658,8 +657,7 @@ Partial Public Class MixReport3
                             tmpbalrate2 = tmppamount
                         End If
                         If tmpbalrate2 < 0 Then
-                            tmpbalrate2 = tmpbalrate2 * -1
-                            tmps(tmpCount) = RoundText(tmpbalrate2, 2)
+                            tmps(tmpCount) = RoundText(tmpbalrate2 * -1, 2)
                             tmpCount = tmpCount + 1
                         Else
                             tmps(tmpCount) = RoundText(tmpbalrate2, 2)
@@ -718,8 +716,7 @@ Partial Public Class MixReport3
                             totalbalrate = tmppamount
                         End If
                         If totalbalrate < 0 Then
-                            totalbalrate = totalbalrate * -1
-                            tmps(tmpCount) = RoundText(totalbalrate, 2)
+                            tmps(tmpCount) = RoundText(totalbalrate * -1, 2)
                             tmpCount = tmpCount + 1
                         Else
                             tmps(tmpCount) = RoundText(totalbalrate, 2)
