@@ -488,7 +488,7 @@ Partial Public Class MixReport3
                     If ReportFilters(7) = "Y" Then
                         ' The rate is the original amount divided by the original total quantity.
                         ' If tlmqty1 is null this division uses the field directly and not a2.
-                        Srec(i) = RoundFormat(a5 / mrsdb.Fields("tlmqty1").Value, 2)
+                        If Not IsDBNull(mrsdb.Fields("tlmqty1").Value) Then Srec(i) = RoundFormat(a5 / mrsdb.Fields("tlmqty1").Value, 2)
                         i = i + 1
                     End If
                     Srec(i) = mrsdb.Fields("aunit").Value
@@ -529,7 +529,7 @@ Partial Public Class MixReport3
                         i = i + 1
                     End If
                     If ReportFilters(7) = "Y" Then
-                        Srec(i) = RoundFormat(a5 / mrsdb.Fields("tlaqty1").Value, 2)
+                        If Not IsDBNull(mrsdb.Fields("tlaqty1").Value) Then Srec(i) = RoundFormat(a5 / mrsdb.Fields("tlaqty1").Value, 2)
                         i = i + 1
                     End If
                     Srec(i) = mrsdb.Fields("sunit").Value
@@ -570,7 +570,7 @@ Partial Public Class MixReport3
                         i = i + 1
                     End If
                     If ReportFilters(7) = "Y" Then
-                        Srec(i) = RoundFormat(a5 / mrsdb.Fields("tlsqty1").Value, 2)
+                        If Not IsDBNull(mrsdb.Fields("tlsqty1").Value) Then Srec(i) = RoundFormat(a5 / mrsdb.Fields("tlsqty1").Value, 2)
                         i = i + 1
                     End If
                     ' The amount is the pending main quantity at the original rate. For example,
@@ -624,13 +624,13 @@ Partial Public Class MixReport3
                         i = i + 1
                     End If
                     If ReportFilters(7) = "Y" Then
-                        Srec(i) = RoundFormat(a5 / mrsdb.Fields("tlqty1").Value, 2)
+                        If Not IsDBNull(mrsdb.Fields("tlqty1").Value) Then Srec(i) = RoundFormat(a5 / mrsdb.Fields("tlqty1").Value, 2)
                         i = i + 1
                         ' The pending amount is the original average rate times the pending
                         ' quantity. For example, 5000 / 100 × 50 = 2500.
-                        Srec(i) = RoundFormat((a5 / mrsdb.Fields("tlqty1").Value) * pquotat, 2)
+                        If Not IsDBNull(mrsdb.Fields("tlqty1").Value) Then Srec(i) = RoundFormat((a5 / mrsdb.Fields("tlqty1").Value) * pquotat, 2)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        Throw_Total_Footer(i) = RoundFormat(CDbl(Throw_Total_Footer(i)) + CDbl((a5 / mrsdb.Fields("tlqty1").Value) * pquotat), 2)
+                        If Not IsDBNull(mrsdb.Fields("tlqty1").Value) Then Throw_Total_Footer(i) = RoundFormat(CDbl(Throw_Total_Footer(i)) + CDbl((a5 / mrsdb.Fields("tlqty1").Value) * pquotat), 2)
                         i = i + 1
                     End If
                 End If

@@ -524,7 +524,7 @@ Partial Public Class MixReport3
                     If ReportFilters(7) = "Y" Then
                         ' The adjustment row's price comes from the whole ordered total and
                         ' amount, not from the adjustment's own amount.
-                        rowData(i) = FormatDecimal(tla_amt / rs.Fields("tlmqty1").Value, 2)
+                        If Not IsDBNull(rs.Fields("tlmqty1").Value) Then rowData(i) = FormatDecimal(tla_amt / rs.Fields("tlmqty1").Value, 2)
                         i = i + 1
                     End If
                     If CompanySetup.AltQtyDecimal = -1 Then
@@ -568,7 +568,7 @@ Partial Public Class MixReport3
                             i = i + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            rowData(i) = FormatDecimal(tla_amt / rs.Fields("tlaqty1").Value, 2)
+                            If Not IsDBNull(rs.Fields("tlaqty1").Value) Then rowData(i) = FormatDecimal(tla_amt / rs.Fields("tlaqty1").Value, 2)
                             i = i + 1
                         End If
                     End If
@@ -611,16 +611,16 @@ Partial Public Class MixReport3
                             i = i + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            rowData(i) = FormatDecimal(tla_amt / rs.Fields("tlsqty1").Value, 2)
+                            If Not IsDBNull(rs.Fields("tlsqty1").Value) Then rowData(i) = FormatDecimal(tla_amt / rs.Fields("tlsqty1").Value, 2)
                             i = i + 1
                         End If
                     End If
                     ' This is the pending main quantity priced at the average rate of the whole
                     ' ordered total. Example: tlamt 5000 over tlmqty1 100 with tmalt 40 gives
                     ' 2000. It uses the signed tmalt, not the displayed absolute value.
-                    rowData(i) = FormatDecimal(tla_amt / rs.Fields("tlmqty1").Value * tmalt, 2) ' amount on the pending main qty
+                    If Not IsDBNull(rs.Fields("tlmqty1").Value) Then rowData(i) = FormatDecimal(tla_amt / rs.Fields("tlmqty1").Value * tmalt, 2) ' amount on the pending main qty
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                    Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + CDbl(tla_amt / rs.Fields("tlmqty1").Value * tmalt), 2)
+                    If Not IsDBNull(rs.Fields("tlmqty1").Value) Then Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + CDbl(tla_amt / rs.Fields("tlmqty1").Value * tmalt), 2)
                     i = i + 1
                 Else
                     rowData(i) = rs.Fields("unit").Value
@@ -664,14 +664,14 @@ Partial Public Class MixReport3
                         i = i + 1
                     End If
                     If ReportFilters(7) = "Y" Then
-                        rowData(i) = FormatDecimal(tla_amt / rs.Fields("tlqty1").Value, 2)
+                        If Not IsDBNull(rs.Fields("tlqty1").Value) Then rowData(i) = FormatDecimal(tla_amt / rs.Fields("tlqty1").Value, 2)
                         i = i + 1
 
                         ' This is the amount on the pending quantity: ordered amount 5000 over 100
                         ' ordered, times 70 pending, gives 3500.
-                        rowData(i) = FormatDecimal(tla_amt / rs.Fields("tlqty1").Value * tm_gm, 2) ' amount on the pending qty
+                        If Not IsDBNull(rs.Fields("tlqty1").Value) Then rowData(i) = FormatDecimal(tla_amt / rs.Fields("tlqty1").Value * tm_gm, 2) ' amount on the pending qty
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + CDbl(tla_amt / rs.Fields("tlqty1").Value * tm_gm), 2)
+                        If Not IsDBNull(rs.Fields("tlqty1").Value) Then Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + CDbl(tla_amt / rs.Fields("tlqty1").Value * tm_gm), 2)
                         i = i + 1
                     End If
                 End If

@@ -566,7 +566,7 @@ Partial Public Class MixReport3
                             ' Adjustment rows show the opening price, which is the total opening
                             ' amount over the total opening quantity in that unit, not a price
                             ' taken from the adjustment itself.
-                            tmps(tmpCount) = RoundText(tlamount / tmpRs("tlmqty1").Value, 2)
+                            If Not IsDBNull(tmpRs("tlmqty1").Value) Then tmps(tmpCount) = RoundText(tlamount / tmpRs("tlmqty1").Value, 2)
                             tmpCount = tmpCount + 1
                         End If
 
@@ -616,7 +616,7 @@ Partial Public Class MixReport3
                         End If
 
                         If ReportFilters(7) = "Y" Then
-                            tmps(tmpCount) = RoundText(tlamount / tmpRs("tlaqty1").Value, 2)
+                            If Not IsDBNull(tmpRs("tlaqty1").Value) Then tmps(tmpCount) = RoundText(tlamount / tmpRs("tlaqty1").Value, 2)
                             tmpCount = tmpCount + 1
                         End If
 
@@ -664,18 +664,18 @@ Partial Public Class MixReport3
                             tmpCount = tmpCount + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            tmps(tmpCount) = RoundText(tlamount / tmpRs("tlsqty1").Value, 2)
+                            If Not IsDBNull(tmpRs("tlsqty1").Value) Then tmps(tmpCount) = RoundText(tlamount / tmpRs("tlsqty1").Value, 2)
                             tmpCount = tmpCount + 1
                         End If
                         ' The pending value is the opening price times the signed main pending
                         ' balance. An opening amount of 1000 over 40 gives a price of 25, and a
                         ' balance of 30 gives 750.00. The value is also added to the Amount footer
                         ' total.
-                        tmps(tmpCount) = RoundText(tlamount / tmpRs("tlmqty1").Value * totalbalamount, 2)
+                        If Not IsDBNull(tmpRs("tlmqty1").Value) Then tmps(tmpCount) = RoundText(tlamount / tmpRs("tlmqty1").Value * totalbalamount, 2)
                         If Len(Trim(Throw_Total_Footer(tmpCount))) = 0 Then
                             Throw_Total_Footer(tmpCount) = 0
                         End If
-                        Throw_Total_Footer(tmpCount) = RoundText(CDbl(Throw_Total_Footer(tmpCount)) + CDbl(tlamount / tmpRs("tlmqty1").Value * totalbalamount), 2)
+                        If Not IsDBNull(tmpRs("tlmqty1").Value) Then Throw_Total_Footer(tmpCount) = RoundText(CDbl(Throw_Total_Footer(tmpCount)) + CDbl(tlamount / tmpRs("tlmqty1").Value * totalbalamount), 2)
                         tmpCount = tmpCount + 1
                     Else
 
@@ -723,15 +723,15 @@ Partial Public Class MixReport3
                             tmpCount = tmpCount + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            tmps(tmpCount) = RoundText(tlamount / tmpRs("tlqty1").Value, 2)
+                            If Not IsDBNull(tmpRs("tlqty1").Value) Then tmps(tmpCount) = RoundText(tlamount / tmpRs("tlqty1").Value, 2)
                             tmpCount = tmpCount + 1
                             ' This uses the same formula as the All-mode pending value: the
                             ' opening price of the chosen unit times the running balance.
-                            tmps(tmpCount) = RoundText(tlamount / tmpRs("tlqty1").Value * totalbalrate, 2)
+                            If Not IsDBNull(tmpRs("tlqty1").Value) Then tmps(tmpCount) = RoundText(tlamount / tmpRs("tlqty1").Value * totalbalrate, 2)
                             If Len(Trim(Throw_Total_Footer(tmpCount))) = 0 Then
                                 Throw_Total_Footer(tmpCount) = 0
                             End If
-                            Throw_Total_Footer(tmpCount) = RoundText(CDbl(Throw_Total_Footer(tmpCount)) + CDbl(tlamount / tmpRs("tlqty1").Value * totalbalrate), 2)
+                            If Not IsDBNull(tmpRs("tlqty1").Value) Then Throw_Total_Footer(tmpCount) = RoundText(CDbl(Throw_Total_Footer(tmpCount)) + CDbl(tlamount / tmpRs("tlqty1").Value * totalbalrate), 2)
                             tmpCount = tmpCount + 1
                         End If
                     End If
