@@ -505,3 +505,29 @@ Public Class PartNTestsQuotationsAndBarcodes
         Assert.Equal({"Q-5|15-06-2024|P/1||Shirt|Pcs||4.00|4.00||"}, Rows(L))
     End Sub
 End Class
+
+''' <summary>
+''' An adjustment whose quotation lies before the from-date: the quoted totals are null, and the
+''' open quotation report lists the adjustment with its price and amount left blank.
+''' </summary>
+Public Class PartNQuotedTotalOutsideTheRangeTests
+    Implements IClassFixture(Of PartNCompany), IDisposable
+
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly Runner As New ReportRunner(Count:=160, FooterCells:=100, LabelsOnly:=True)
+
+    Public Sub New(ByVal Fixture As PartNCompany)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub AdjustmentIsListedWithoutItsQuotation()
+        ' PQ/1 (10-Jun) quoted 10 Shirt, P/1 (15-Jun) took 4; from 12-Jun only P/1 is in range.
+        Dim L = Runner.Run("MixReport3", "loadPurcQuotationPartyParaWiseOpenDet", 0, "Shyam and Sons", 1, "Q-5", 2, "Shirt", 3, #6/12/2024#, 4, #6/30/2024#, 5, "Voucher", 6, "Main", 7, "Y", 8, 5, 9, 16, 10, "Main Store", 11, "", 12, "Red", 13, "M", 14, "", 15, "", 16, "")
+        Assert.Equal({"Q-5|15-06-2024|P/1||Shirt|Pcs||4.00|4.00||"}, Rows(L))
+    End Sub
+End Class
