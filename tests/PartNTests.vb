@@ -531,3 +531,46 @@ Public Class PartNQuotedTotalOutsideTheRangeTests
         Assert.Equal({"Q-5|15-06-2024|P/1||Shirt|Pcs||4.00|4.00||"}, Rows(L))
     End Sub
 End Class
+
+''' <summary>
+''' A reference quoted on two lines of its voucher and cleared on two lines of another: each
+''' quoted row shows its own line, each adjustment row takes off its own line.
+''' </summary>
+Public Class PartNTwoQuotedLinesTests
+    Implements IClassFixture(Of PartNCompany), IDisposable
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly Runner As New ReportRunner(Count:=160, FooterCells:=100, LabelsOnly:=True)
+
+    Public Sub New(ByVal Fixture As PartNCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub EachLineShowsItsOwnQuantity()
+        ' Second lines (item line 2, Red/M) beside the fixture's: IN/1 asks 4 more Shirt at 500,
+        ' PO/1 orders 1 of them; SQ/1 quotes 3 more at 700, S/1 takes 1 of them.
+        For Each R As Object() In {New Object() {7, 10, 1, "IN/1", INDENT, "Shop", 4.0, 2000.0}, New Object() {7, 10, 2, "PO/1", PURCHASE_ORDER, "Shop", -1.0, -500.0},
+                                   New Object() {6, 1, 1, "SQ/1", SALE_QUOTATION, "Ram Traders", 3.0, 2100.0}, New Object() {6, 1, 2, "S/1", SALE, "Ram Traders", -1.0, -700.0}}
+            AccountingVoucherUDT.RunParamQuery("INSERT INTO VchItemRef (RefCode, RecType, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, MCCode, ItemSrNo, SrNo, Dated, DueDate, RefNo, MainQty, Amount, Para1, Para2, PostApprovalStatus) " &
+                "SELECT ?, ?, ?, VchCode, VchNo, ?, ?, ?, ?, 2, 1, Dated, ?, ?, ?, ?, 'Red', 'M', 1 FROM Tran1 WHERE VchNo = ?",
+                New Object() {R(0), R(1), R(2), R(4), Co.Code(R(5)), Co.Code("Shirt"), Co.Code("Main Store"), #6/30/2024#, "Q-" & R(0), R(6), R(7), R(3)})
+        Next
+        ' IN/1: 6 at 450 and 4 at 500 (10 for 4700, 470 each); PO/1 takes 6, then 1: 4, then 3 pending.
+        Dim L = Runner.Run("MixReport3", "loadPurcQuotationItemParaWiseOpenDet", 0, "Shop", 1, "Q-7", 2, "Shirt", 3, #6/1/2024#, 4, #6/30/2024#, 5, "Voucher", 6, "Main", 7, "Y", 8, 7, 9, 10, 10, "Main Store", 11, "", 12, "Red", 13, "M", 14, "", 15, "", 16, "")
+        Assert.Equal({"Q-7|11-06-2024|IN/1||Shop|Pcs|6.00|||450.00|2,700.00", "Q-7|11-06-2024|IN/1||Shop|Pcs|4.00|||500.00|2,000.00",
+                      "Q-7|20-06-2024|PO/1||Shop|Pcs||6.00|4.00|470.00|1,880.00", "Q-7|20-06-2024|PO/1||Shop|Pcs||1.00|3.00|470.00|1,410.00"}, Rows(L))
+        ' SQ/1: 8 at 600 and 3 at 700 (11 for 6900); S/1 takes 5, then 1: 6, then 5 pending.
+        For Each P In {"loadSaleQuotationsItemParaWiseDet", "loadSaleQuotationItemParaWiseOpenDet"}
+            L = Runner.Run("MixReport3", P, 0, "Ram Traders", 1, "Q-6", 2, "Shirt", 3, #6/1/2024#, 4, #6/30/2024#, 5, "Voucher", 6, "Main", 7, "Y", 8, 6, 9, 1, 10, "Main Store", 11, "", 12, "Red", 13, "M", 14, "", 15, "", 16, "")
+            Assert.Equal({"Q-6|10-06-2024|SQ/1||Ram Traders|Pcs|8.00|||600.00|4,800.00", "Q-6|10-06-2024|SQ/1||Ram Traders|Pcs|3.00|||700.00|2,100.00",
+                          "Q-6|16-06-2024|S/1||Ram Traders|Pcs||5.00|6.00|627.27|3,763.64", "Q-6|16-06-2024|S/1||Ram Traders|Pcs||1.00|5.00|627.27|3,136.36"}, Rows(L))
+        Next
+    End Sub
+End Class
