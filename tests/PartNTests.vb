@@ -574,3 +574,81 @@ Public Class PartNTwoQuotedLinesTests
         Next
     End Sub
 End Class
+
+''' <summary>
+''' MixReport3.7's closing stock by parameter filtered to one material centre (Main Store, where
+''' every Shirt line is): each row is costed once, at its own closing value, as without the filter.
+''' </summary>
+Public Class PartNParameterClosingOfOneCentreCostsEachRowOnce
+    Implements IClassFixture(Of PartNCompany), IDisposable
+
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+
+    Public Sub New(ByVal Fixture As PartNCompany)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub EachRowShowsItsOwnClosingValue()
+        ' Blue/L 7, Blue/M 2, Red/L 1 and Red/M 9 left in Main Store, all at 450.
+        Dim L = New ReportRunner(Count:=160, FooterCells:=100, LabelsOnly:=True).Run("MixReport3", "loadClDetailed22", 0, "ALL", 3, "ONE", 5, "Main Store", 6, "ALL", 9, #6/1/2024#, 10, #6/30/2024#, 11, "Name", 12, "Main", 13, "Y", 14, "Y")
+        Assert.Equal({"7.00|450.00|3,150.00", "2.00|450.00|900.00", "1.00|450.00|450.00", "9.00|450.00|4,050.00"},
+                     Rows(L).Select(Function(R) String.Join("|", R.Split("|"c).Skip(13))).ToArray())
+    End Sub
+End Class
+
+''' <summary>
+''' MixReport3.3's MRP-wise stock ledger of Kurta: PD/1 of 5-Sep made 4 at MRP 500 costing 1,601.50
+''' (its MRP line put in as PartNCompany.Mrp does), and the balance keeps the paise.
+''' </summary>
+Public Class PartNMrpLedgerKeepsThePaise
+    Implements IClassFixture(Of PartNCompany), IDisposable
+
+    Private ReadOnly Fixture As PartNCompany
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+
+    Public Sub New(ByVal Fixture As PartNCompany)
+        Me.Fixture = Fixture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub TheBalanceKeepsItsPaise()
+        Fixture.Mrp("PD/1", Fixture.Co.Code("Kurta"), 4, 500, 1601.5)
+        Dim L = New ReportRunner(Count:=160, FooterCells:=100, LabelsOnly:=True).Run("MixReport3", "loadMRPWiseStockLedger", 0, "Kurta", 1, "ALL", 4, "ALL", 7, #9/1/2024#, 8, #9/30/2024#, 12, "Y", 13, "Main")
+        Assert.Equal({"05-09-2024||PD/1||500.00|4.00|1,601.50|||4.00|1,601.50"}, Rows(L))
+    End Sub
+End Class
+
+''' <summary>
+''' MixReport3.3's MRP-wise stock ledger of Shirt in every unit with the batch code column on: it
+''' loads P/1, S/1 and MR/1 (their MRP lines carry no batch code).
+''' </summary>
+Public Class PartNMrpLedgerInEveryUnitWithBatchCodes
+    Implements IClassFixture(Of PartNCompany), IDisposable
+
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+
+    Public Sub New(ByVal Fixture As PartNCompany)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub TheLedgerLoads()
+        Dim L = New ReportRunner(Count:=160, FooterCells:=100, LabelsOnly:=True).Run("MixReport3", "loadMRPWiseStockLedger", 0, "Shirt", 1, "ALL", 4, "ALL", 7, #6/1/2024#, 8, #6/30/2024#, 12, "Y", 13, "All", 14, "Y")
+        Assert.Equal({"P/1", "S/1", "MR/1"}, Rows(L).Select(Function(R) R.Split("|"c)(2)).ToArray())
+        Assert.Equal({"20.00", "15.00", "18.00"}, Rows(L).Select(Function(R) R.Split("|"c)(10)).ToArray())
+    End Sub
+End Class
