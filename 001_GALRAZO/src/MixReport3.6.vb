@@ -403,6 +403,7 @@ Partial Public Class MixReport3
                         lRs1.MoveNext()
                     End While
                 End If
+                lRs1.Close()
 
 
                 ' Slots beyond the ones refilled below would otherwise keep values from the
