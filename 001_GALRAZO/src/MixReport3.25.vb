@@ -558,9 +558,9 @@ Partial Public Class MixReport3
                                 CntId = CntId + 1
                             End If
                             If ReportFilters.Item(7) = "Y" Then
-                                Details(CntId) = DecimalFormat(.Fields("tlamt").Value / .Fields("tlaqty1").Value, 2)
+                                If Not IsDBNull(.Fields("tlaqty1").Value) Then Details(CntId) = DecimalFormat(.Fields("tlamt").Value / .Fields("tlaqty1").Value, 2)
                                 CntId = CntId + 1
-                                Details(CntId) = DecimalFormat((.Fields("tlamt").Value / .Fields("tlaqty1").Value) * tmppaqty, 2)
+                                If Not IsDBNull(.Fields("tlaqty1").Value) Then Details(CntId) = DecimalFormat((.Fields("tlamt").Value / .Fields("tlaqty1").Value) * tmppaqty, 2)
                                 CntId = CntId + 1
                             End If
                         End If
@@ -602,9 +602,9 @@ Partial Public Class MixReport3
                                 CntId = CntId + 1
                             End If
                             If ReportFilters.Item(7) = "Y" Then
-                                Details(CntId) = DecimalFormat(.Fields("tlamt").Value / .Fields("tlsqty1").Value, 2)
+                                If Not IsDBNull(.Fields("tlsqty1").Value) Then Details(CntId) = DecimalFormat(.Fields("tlamt").Value / .Fields("tlsqty1").Value, 2)
                                 CntId = CntId + 1
-                                Details(CntId) = DecimalFormat((.Fields("tlamt").Value / .Fields("tlsqty1").Value) * tmpsqty, 2)
+                                If Not IsDBNull(.Fields("tlsqty1").Value) Then Details(CntId) = DecimalFormat((.Fields("tlamt").Value / .Fields("tlsqty1").Value) * tmpsqty, 2)
                                 CntId = CntId + 1
                             End If
                         End If
@@ -647,9 +647,9 @@ Partial Public Class MixReport3
                             CntId = CntId + 1
                         End If
                         If ReportFilters.Item(7) = "Y" Then
-                            Details(CntId) = DecimalFormat(.Fields("tlamt").Value / .Fields("tlqty1").Value, 2)
+                            If Not IsDBNull(.Fields("tlqty1").Value) Then Details(CntId) = DecimalFormat(.Fields("tlamt").Value / .Fields("tlqty1").Value, 2)
                             CntId = CntId + 1
-                            Details(CntId) = DecimalFormat((.Fields("tlamt").Value / .Fields("tlqty1").Value) * tmpqty1, 2)
+                            If Not IsDBNull(.Fields("tlqty1").Value) Then Details(CntId) = DecimalFormat((.Fields("tlamt").Value / .Fields("tlqty1").Value) * tmpqty1, 2)
                             CntId = CntId + 1
                         End If
                     End If
