@@ -414,7 +414,7 @@ Partial Public Class MixReport3
             Else
                 ' tlamt is made positive in the field before the price and amount calculations
                 ' read it.
-                If oRecordset.Fields("tlamt").Value < 0 Then
+                If Not IsDBNull(oRecordset.Fields("tlamt").Value) AndAlso oRecordset.Fields("tlamt").Value < 0 Then
                     oRecordset.Fields("tlamt").Value = oRecordset.Fields("tlamt").Value * -1
                 End If
                 Throw_Display(ColCount) = oRecordset.Fields("refno").Value
@@ -478,9 +478,9 @@ Partial Public Class MixReport3
                         ' tlmqty1 100 gives 50.00, and a balance of 70 gives 3500.00. A negative
                         ' balance yields a negative amount, while the pending column shows it
                         ' unsigned.
-                        Throw_Display(ColCount) = RoundFormat(oRecordset.Fields("tlamt").Value / oRecordset.Fields("tlmqty1").Value, 2)
+                        If Not IsDBNull(oRecordset.Fields("tlmqty1").Value) Then Throw_Display(ColCount) = RoundFormat(oRecordset.Fields("tlamt").Value / oRecordset.Fields("tlmqty1").Value, 2)
                         ColCount = ColCount + 1
-                        Throw_Display(ColCount) = RoundFormat((oRecordset.Fields("tlamt").Value / oRecordset.Fields("tlmqty1").Value) * nAlt, 2)
+                        If Not IsDBNull(oRecordset.Fields("tlmqty1").Value) Then Throw_Display(ColCount) = RoundFormat((oRecordset.Fields("tlamt").Value / oRecordset.Fields("tlmqty1").Value) * nAlt, 2)
                         ColCount = ColCount + 1
                     End If
                     If BusinessDefault.AltQtyDecimal = True Then
@@ -517,9 +517,9 @@ Partial Public Class MixReport3
                             ColCount = ColCount + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            Throw_Display(ColCount) = RoundFormat(oRecordset.Fields("tlamt").Value / oRecordset.Fields("tlaqty1").Value, 2)
+                            If Not IsDBNull(oRecordset.Fields("tlaqty1").Value) Then Throw_Display(ColCount) = RoundFormat(oRecordset.Fields("tlamt").Value / oRecordset.Fields("tlaqty1").Value, 2)
                             ColCount = ColCount + 1
-                            Throw_Display(ColCount) = RoundFormat((oRecordset.Fields("tlamt").Value / oRecordset.Fields("tlaqty1").Value) * nSub, 2)
+                            If Not IsDBNull(oRecordset.Fields("tlaqty1").Value) Then Throw_Display(ColCount) = RoundFormat((oRecordset.Fields("tlamt").Value / oRecordset.Fields("tlaqty1").Value) * nSub, 2)
                             ColCount = ColCount + 1
                         End If
                     End If
@@ -557,9 +557,9 @@ Partial Public Class MixReport3
                             ColCount = ColCount + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            Throw_Display(ColCount) = RoundFormat(oRecordset.Fields("tlamt").Value / oRecordset.Fields("tlsqty1").Value, 2)
+                            If Not IsDBNull(oRecordset.Fields("tlsqty1").Value) Then Throw_Display(ColCount) = RoundFormat(oRecordset.Fields("tlamt").Value / oRecordset.Fields("tlsqty1").Value, 2)
                             ColCount = ColCount + 1
-                            Throw_Display(ColCount) = RoundFormat((oRecordset.Fields("tlamt").Value / oRecordset.Fields("tlsqty1").Value) * nsAmt, 2)
+                            If Not IsDBNull(oRecordset.Fields("tlsqty1").Value) Then Throw_Display(ColCount) = RoundFormat((oRecordset.Fields("tlamt").Value / oRecordset.Fields("tlsqty1").Value) * nsAmt, 2)
                             ColCount = ColCount + 1
                         End If
                     End If
@@ -597,9 +597,9 @@ Partial Public Class MixReport3
                         ColCount = ColCount + 1
                     End If
                     If ReportFilters(7) = "Y" Then
-                        Throw_Display(ColCount) = RoundFormat(oRecordset.Fields("tlamt").Value / oRecordset.Fields("tlqty1").Value, 2)
+                        If Not IsDBNull(oRecordset.Fields("tlqty1").Value) Then Throw_Display(ColCount) = RoundFormat(oRecordset.Fields("tlamt").Value / oRecordset.Fields("tlqty1").Value, 2)
                         ColCount = ColCount + 1
-                        Throw_Display(ColCount) = RoundFormat((oRecordset.Fields("tlamt").Value / oRecordset.Fields("tlqty1").Value) * nQty, 2)
+                        If Not IsDBNull(oRecordset.Fields("tlqty1").Value) Then Throw_Display(ColCount) = RoundFormat((oRecordset.Fields("tlamt").Value / oRecordset.Fields("tlqty1").Value) * nQty, 2)
                         ColCount = ColCount + 1
                     End If
                 End If
