@@ -545,11 +545,11 @@ Partial Public Class MixReport3
                             I2 = I2 + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            BlankCaption(I2) = ToDoubleRoundMaster(RecordGoods.Fields("tlamt").Value / RecordGoods.Fields("tlaqty1").Value, 2)
+                            If Not IsDBNull(RecordGoods.Fields("tlaqty1").Value) Then BlankCaption(I2) = ToDoubleRoundMaster(RecordGoods.Fields("tlamt").Value / RecordGoods.Fields("tlaqty1").Value, 2)
                             I2 = I2 + 1
-                            BlankCaption(I2) = ToDoubleRoundMaster((RecordGoods.Fields("tlamt").Value / RecordGoods.Fields("tlaqty1").Value) * AltQty1, 2)
+                            If Not IsDBNull(RecordGoods.Fields("tlaqty1").Value) Then BlankCaption(I2) = ToDoubleRoundMaster((RecordGoods.Fields("tlamt").Value / RecordGoods.Fields("tlaqty1").Value) * AltQty1, 2)
                             If Len(Trim(Throw_Total_Footer(I2))) = 0 Then Throw_Total_Footer(I2) = 0
-                            Throw_Total_Footer(I2) = ToDoubleRoundMaster(CDbl(Throw_Total_Footer(I2)) + CDbl((RecordGoods.Fields("tlamt").Value / RecordGoods.Fields("tlaqty1").Value) * AltQty1), 2)
+                            If Not IsDBNull(RecordGoods.Fields("tlaqty1").Value) Then Throw_Total_Footer(I2) = ToDoubleRoundMaster(CDbl(Throw_Total_Footer(I2)) + CDbl((RecordGoods.Fields("tlamt").Value / RecordGoods.Fields("tlaqty1").Value) * AltQty1), 2)
                             I2 = I2 + 1
                         End If
 
@@ -578,11 +578,11 @@ Partial Public Class MixReport3
                             I2 = I2 + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            BlankCaption(I2) = ToDoubleRoundMaster(RecordGoods.Fields("tlamt").Value / RecordGoods.Fields("tlsqty1").Value, 2)
+                            If Not IsDBNull(RecordGoods.Fields("tlsqty1").Value) Then BlankCaption(I2) = ToDoubleRoundMaster(RecordGoods.Fields("tlamt").Value / RecordGoods.Fields("tlsqty1").Value, 2)
                             I2 = I2 + 1
-                            BlankCaption(I2) = ToDoubleRoundMaster((RecordGoods.Fields("tlamt").Value / RecordGoods.Fields("tlsqty1").Value) * SubQty1, 2)
+                            If Not IsDBNull(RecordGoods.Fields("tlsqty1").Value) Then BlankCaption(I2) = ToDoubleRoundMaster((RecordGoods.Fields("tlamt").Value / RecordGoods.Fields("tlsqty1").Value) * SubQty1, 2)
                             If Len(Trim(Throw_Total_Footer(I2))) = 0 Then Throw_Total_Footer(I2) = 0
-                            Throw_Total_Footer(I2) = ToDoubleRoundMaster(CDbl(Throw_Total_Footer(I2)) + CDbl((RecordGoods.Fields("tlamt").Value / RecordGoods.Fields("tlsqty1").Value) * SubQty1), 2)
+                            If Not IsDBNull(RecordGoods.Fields("tlsqty1").Value) Then Throw_Total_Footer(I2) = ToDoubleRoundMaster(CDbl(Throw_Total_Footer(I2)) + CDbl((RecordGoods.Fields("tlamt").Value / RecordGoods.Fields("tlsqty1").Value) * SubQty1), 2)
                             I2 = I2 + 1
                         End If
                     Else
