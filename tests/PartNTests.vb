@@ -652,3 +652,55 @@ Public Class PartNMrpLedgerInEveryUnitWithBatchCodes
         Assert.Equal({"20.00", "15.00", "18.00"}, Rows(L).Select(Function(R) R.Split("|"c)(10)).ToArray())
     End Sub
 End Class
+
+Public Class PartNTestsQuotationTotalOutsideThePeriod
+    Implements IClassFixture(Of PartNCompany), IDisposable
+
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly Runner As New ReportRunner(Count:=160, FooterCells:=100, LabelsOnly:=True)
+
+    Public Sub New(ByVal Fixture As PartNCompany)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub TheAdjustmentRowLeavesItsPriceBlank()
+        ' From 15-Jun SQ/1 (10-Jun) lies outside the period, S/1 (16-Jun) took 5 of it: the
+        ' quotation total is NULL, so price and amount stay blank.
+        Dim L = Runner.Run("MixReport3", "loadSaleQuotationsPartyWiseDet", 0, "Ram Traders", 1, "Q-6", 2, "Shirt", 3, #6/15/2024#, 4, #6/30/2024#, 5, "Voucher", 6, "Main", 7, "Y", 8, 6, 9, 1, 10, "Main Store", 11, "")
+        Assert.Equal({"Q-6|16-06-2024|30-06-2024|S/1||Shirt|Pcs||5.00|5.00||"}, Rows(L))
+        L = Runner.Run("MixReport3", "loadSaleQuotationPartyParaWiseOpenDet", 0, "Ram Traders", 1, "Q-6", 2, "Shirt", 3, #6/15/2024#, 4, #6/30/2024#, 5, "Voucher", 6, "Main", 7, "Y", 8, 6, 9, 1, 10, "Main Store", 11, "", 12, "Red", 13, "M", 14, "", 15, "", 16, "")
+        Assert.Equal({"Q-6|16-06-2024|S/1||Shirt|Pcs||5.00|5.00||"}, Rows(L))
+    End Sub
+End Class
+
+Public Class PartNTestsInventorySearchAmounts
+    Implements IClassFixture(Of PartNCompany), IDisposable
+
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly Runner As New ReportRunner(Count:=160, FooterCells:=100, LabelsOnly:=True)
+
+    Public Sub New(ByVal Fixture As PartNCompany)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub AlternateUnitsWithAmountsPriceTheLine()
+        ' July's S/3: 1 Trouser at 1000 to Ram Traders (saved without an alternate quantity), in
+        ' alternate units with gross amount: the price is the amount over the main quantity.
+        Dim Inv As New List(Of Object) From {0, "Y", 20, "Ram Traders", 22, "<<---None--->>", 32, "<<---None--->>", 74, "Name", 75, "Name", 76, #6/1/2024#, 77, #7/31/2024#, 78, "Y", 109, "Alternate"}
+        For i As Integer = 0 To 11
+            Inv.AddRange({50 + i, i = 3, 62 + i, "--All Series--"})
+        Next
+        Dim L = Runner.Run("MixReport3", "LoadQuickSearchInventoryVch", Inv.ToArray())
+        Assert.Equal({"02-07-2024|S/3||Ram Traders|1,000.00|Trouser||0.00||1,000.00|1,000.00"}, Rows(L))
+    End Sub
+End Class
