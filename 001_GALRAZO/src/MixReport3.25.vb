@@ -199,34 +199,34 @@ Partial Public Class MixReport3
             Selectstr = Selectstr & "(select name from master1 as m where m.code in(select v1" & _
             " from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
 
-            Selectstr = Selectstr & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.refcode=" & RefCodeSql & "  and ip.method=2 " & pendingFilter & " and ip.vchcode=vchitemref.vchcode ) as aqty1,"
+            Selectstr = Selectstr & " sum(AltQty) as aqty1,"
             Selectstr = Selectstr & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterServ.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterServ.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as tlaqty1,"
             Selectstr = Selectstr & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.refcode=" & RefCodeSql & pendingFilter & "  and ip.vchcode=vchitemref.vchcode) as paqty1,"
             Selectstr = Selectstr & "(select name from master1 as m where m.code in(select v4" & _
             " from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
 
-            Selectstr = Selectstr & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.refcode=" & RefCodeSql & "  and ip.method=2 " & pendingFilter & "  and ip.vchcode=vchitemref.vchcode) as sqty1,"
+            Selectstr = Selectstr & " sum(SubQty) as sqty1,"
             Selectstr = Selectstr & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterServ.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterServ.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as tlsqty1,"
             Selectstr = Selectstr & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.refcode=" & RefCodeSql & "" & pendingFilter & "  and ip.vchcode=vchitemref.vchcode) as psqty1,"
             Selectstr = Selectstr & "(select name from master1 as m where m.code in(select v8" & _
         " from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
 
         ElseIf ReportFilters.Item(6) = "Main" Then
-            Selectstr = Selectstr & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.refcode=" & RefCodeSql & "  and ip.method=2 " & pendingFilter & "  and ip.vchcode=vchitemref.vchcode) as qty1,"
+            Selectstr = Selectstr & " sum(Mainqty) as qty1,"
             Selectstr = Selectstr & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterServ.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterServ.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as tlqty1,"
             Selectstr = Selectstr & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & " and ip.refcode=" & RefCodeSql & "" & pendingFilter & "  and ip.vchcode=vchitemref.vchcode) as pqty1,"
             Selectstr = Selectstr & "(select name from master1 as m where m.code in(select v1" & _
         " from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
         ElseIf ReportFilters.Item(6) = "Alternate" Then
-            Selectstr = Selectstr & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.refcode=" & RefCodeSql & "  and ip.method=2 " & pendingFilter & " and ip.vchcode=vchitemref.vchcode ) as qty1,"
+            Selectstr = Selectstr & " sum(AltQty) as qty1,"
             Selectstr = Selectstr & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterServ.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterServ.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as tlqty1,"
             Selectstr = Selectstr & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.refcode=" & RefCodeSql & "" & pendingFilter & "  and ip.vchcode=vchitemref.vchcode) as pqty1,"
             Selectstr = Selectstr & "(select name from master1 as m where m.code in(select v4" & _
         " from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
         ElseIf ReportFilters.Item(6) = "Sub" Then
-            Selectstr = Selectstr & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.refcode=" & RefCodeSql & "  and ip.method=2 " & pendingFilter & " and ip.vchcode=vchitemref.vchcode ) as qty1,"
+            Selectstr = Selectstr & " sum(SubQty) as qty1,"
             Selectstr = Selectstr & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterServ.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterServ.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as tlqty1,"
             Selectstr = Selectstr & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.refcode=" & RefCodeSql & "" & pendingFilter & "  and ip.vchcode=vchitemref.vchcode) as pqty1,"
             Selectstr = Selectstr & "(select name from master1 as m where m.code in(select v8" & _

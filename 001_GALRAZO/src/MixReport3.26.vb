@@ -182,39 +182,39 @@ Partial Public Class MixReport3
         ' adjustments.
         mquery = mquery & " union all "
         ' Second half: adjustment rows (method 2). qty1 (or mqty1/aqty1/sqty1) sums the method-2
-        ' quantities of the same voucher. tl* repeats the first half's order total so each
+        ' quantities of this row's own line. tl* repeats the first half's order total so each
         ' adjustment row carries it, and p* is the negated sum of all rows of that voucher. Each
         ' unit-mode branch must emit the same column names, in the same order, as the matching
         ' branch of the first half.
         mquery = mquery & " select dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
         mquery = mquery & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
         If ReportFilters(6) = "ALL" Then
-            mquery = mquery & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.refcode=" & ReportFilters(8) & " and ip.method=2 " & mfilter & "  and ip.vchcode=vchitemref.vchcode) as mqty1,"
+            mquery = mquery & " sum(Mainqty) as mqty1,"
             mquery = mquery & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & mPara1 & "' and ip.para2='" & mPara2 & "' and ip.para3='" & mPara3 & "' and ip.para4='" & mPara4 & "' and ip.para5='" & mPara5 & "'  and ip.method=1 " & mfilter & " ) as tlmqty1,"
             mquery = mquery & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.refcode=" & ReportFilters(8) & "" & mfilter & " and ip.vchcode=vchitemref.vchcode) as pmqty1,"
             mquery = mquery & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
-            mquery = mquery & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.refcode=" & ReportFilters(8) & " and ip.method=2 " & mfilter & "  and ip.vchcode=vchitemref.vchcode) as aqty1,"
+            mquery = mquery & " sum(AltQty) as aqty1,"
             mquery = mquery & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & mPara1 & "' and ip.para2='" & mPara2 & "' and ip.para3='" & mPara3 & "' and ip.para4='" & mPara4 & "' and ip.para5='" & mPara5 & "'  and ip.method=1 " & mfilter & " ) as tlaqty1,"
             mquery = mquery & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.refcode=" & ReportFilters(8) & "" & mfilter & " and ip.vchcode=vchitemref.vchcode) as paqty1,"
             mquery = mquery & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
-            mquery = mquery & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.refcode=" & ReportFilters(8) & " and ip.method=2 " & mfilter & "  and ip.vchcode=vchitemref.vchcode) as sqty1,"
+            mquery = mquery & " sum(SubQty) as sqty1,"
             mquery = mquery & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & mPara1 & "' and ip.para2='" & mPara2 & "' and ip.para3='" & mPara3 & "' and ip.para4='" & mPara4 & "' and ip.para5='" & mPara5 & "'  and ip.method=1 " & mfilter & " ) as tlsqty1,"
             mquery = mquery & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.refcode=" & ReportFilters(8) & "" & mfilter & " and ip.vchcode=vchitemref.vchcode) as psqty1,"
             mquery = mquery & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
         ElseIf ReportFilters(6) = "Main" Then
-            mquery = mquery & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.refcode=" & ReportFilters(8) & " and ip.method=2 " & mfilter & " and ip.vchcode=vchitemref.vchcode ) as qty1,"
+            mquery = mquery & " sum(Mainqty) as qty1,"
             mquery = mquery & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & mPara1 & "' and ip.para2='" & mPara2 & "' and ip.para3='" & mPara3 & "' and ip.para4='" & mPara4 & "' and ip.para5='" & mPara5 & "'  and ip.method=1 " & mfilter & " ) as tlqty1,"
             mquery = mquery & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.refcode=" & ReportFilters(8) & "" & mfilter & " and ip.vchcode=vchitemref.vchcode) as pqty1,"
             mquery = mquery & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
         ElseIf ReportFilters(6) = "Alternate" Then
-            mquery = mquery & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.refcode=" & ReportFilters(8) & " and ip.method=2 " & mfilter & " and ip.vchcode=vchitemref.vchcode ) as qty1,"
+            mquery = mquery & " sum(AltQty) as qty1,"
             mquery = mquery & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & mPara1 & "' and ip.para2='" & mPara2 & "' and ip.para3='" & mPara3 & "' and ip.para4='" & mPara4 & "' and ip.para5='" & mPara5 & "'  and ip.method=1 " & mfilter & " ) as tlqty1,"
             mquery = mquery & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.refcode=" & ReportFilters(8) & "" & mfilter & " and ip.vchcode=vchitemref.vchcode) as pqty1,"
             mquery = mquery & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
         ElseIf ReportFilters(6) = "Sub" Then
-            mquery = mquery & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.refcode=" & ReportFilters(8) & " and ip.method=2 " & mfilter & " and ip.vchcode=vchitemref.vchcode ) as qty1,"
+            mquery = mquery & " sum(SubQty) as qty1,"
             mquery = mquery & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & mPara1 & "' and ip.para2='" & mPara2 & "' and ip.para3='" & mPara3 & "' and ip.para4='" & mPara4 & "' and ip.para5='" & mPara5 & "'  and ip.method=1 " & mfilter & " ) as tlqty1,"
             mquery = mquery & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.refcode=" & ReportFilters(8) & "" & mfilter & " and ip.vchcode=vchitemref.vchcode) as pqty1,"
             mquery = mquery & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "

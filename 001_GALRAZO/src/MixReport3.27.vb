@@ -174,12 +174,7 @@ Partial Public Class MixReport3
             str = str & " select dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
             str = str & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
             If ReportFilters(6) = "ALL" Then
-                str = str & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  " & _
-                            " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterName2Code(ReportFilters(11), 130) & " " & _
-                            " and ip.vchtype<>0    " & _
-                            " and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Text & "' and ip.para2='" & Para2Text & "' and ip.para3='" & Para3Text & "' and ip.para4='" & Para4Text & "' and ip.para5='" & Para5Text & "' " & _
-                            " and ip.method=2 " & VchDateCondition & " " & _
-                            "  and ip.vchcode=vchitemref.vchcode) as mqty1,"
+                str = str & " sum(Mainqty) as mqty1,"
                 str = str & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  " & _
                             " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterName2Code(ReportFilters(11), 130) & " " & _
                             " and ip.vchtype<>0    " & _
@@ -193,12 +188,7 @@ Partial Public Class MixReport3
                 str = str & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode " & _
                            " and m.mastertype=" & 6 & "))as munit, "
 
-                str = str & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  " & _
-                           " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterName2Code(ReportFilters(11), 130) & " " & _
-                           " and ip.vchtype<>0    " & _
-                           " and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Text & "' and ip.para2='" & Para2Text & "' and ip.para3='" & Para3Text & "' and ip.para4='" & Para4Text & "' and ip.para5='" & Para5Text & "' " & _
-                           " and ip.method=2 " & VchDateCondition & " " & _
-                           "  and ip.vchcode=vchitemref.vchcode) as aqty1,"
+                str = str & " sum(AltQty) as aqty1,"
                 str = str & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  " & _
                             " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterName2Code(ReportFilters(11), 130) & " " & _
                             " and ip.vchtype<>0    " & _
@@ -212,12 +202,7 @@ Partial Public Class MixReport3
                 str = str & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode " & _
                            " and m.mastertype=" & 6 & "))as aunit, "
 
-                str = str & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  " & _
-                           " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterName2Code(ReportFilters(11), 130) & " " & _
-                           " and ip.vchtype<>0    " & _
-                           " and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Text & "' and ip.para2='" & Para2Text & "' and ip.para3='" & Para3Text & "' and ip.para4='" & Para4Text & "' and ip.para5='" & Para5Text & "' " & _
-                           " and ip.method=2 " & VchDateCondition & " " & _
-                           "  and ip.vchcode=vchitemref.vchcode) as sqty1,"
+                str = str & " sum(SubQty) as sqty1,"
                 str = str & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  " & _
                            " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterName2Code(ReportFilters(11), 130) & " " & _
                            " and ip.vchtype<>0    " & _
@@ -231,12 +216,7 @@ Partial Public Class MixReport3
                 str = str & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode " & _
                            " and m.mastertype=" & 6 & "))as sunit, "
             ElseIf ReportFilters(6) = "Main" Then
-                str = str & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  " & _
-                            " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterName2Code(ReportFilters(11), 130) & " " & _
-                            " and ip.vchtype<>0    " & _
-                            " and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Text & "' and ip.para2='" & Para2Text & "' and ip.para3='" & Para3Text & "' and ip.para4='" & Para4Text & "' and ip.para5='" & Para5Text & "' " & _
-                            " and ip.method=2 " & VchDateCondition & " " & _
-                            "  and ip.vchcode=vchitemref.vchcode) as qty1,"
+                str = str & " sum(Mainqty) as qty1,"
                 str = str & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  " & _
                             " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterName2Code(ReportFilters(11), 130) & " " & _
                             " and ip.vchtype<>0    " & _
@@ -250,12 +230,7 @@ Partial Public Class MixReport3
                 str = str & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode " & _
                           " and m.mastertype=" & 6 & "))as unit, "
             ElseIf ReportFilters(6) = "Alternate" Then
-                str = str & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  " & _
-                            " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterName2Code(ReportFilters(11), 130) & " " & _
-                            " and ip.vchtype<>0    " & _
-                            " and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Text & "' and ip.para2='" & Para2Text & "' and ip.para3='" & Para3Text & "' and ip.para4='" & Para4Text & "' and ip.para5='" & Para5Text & "' " & _
-                            " and ip.method=2 " & VchDateCondition & " " & _
-                            "  and ip.vchcode=vchitemref.vchcode) as qty1,"
+                str = str & " sum(AltQty) as qty1,"
                 str = str & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  " & _
                             " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterName2Code(ReportFilters(11), 130) & " " & _
                             " and ip.vchtype<>0    " & _
@@ -269,12 +244,7 @@ Partial Public Class MixReport3
                 str = str & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode " & _
                   " and m.mastertype=" & 6 & "))as unit, "
             ElseIf ReportFilters(6) = "Sub" Then
-                str = str & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  " & _
-                           " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterName2Code(ReportFilters(11), 130) & " " & _
-                           " and ip.vchtype<>0    " & _
-                           " and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Text & "' and ip.para2='" & Para2Text & "' and ip.para3='" & Para3Text & "' and ip.para4='" & Para4Text & "' and ip.para5='" & Para5Text & "' " & _
-                           " and ip.method=2 " & VchDateCondition & " " & _
-                           "  and ip.vchcode=vchitemref.vchcode) as qty1,"
+                str = str & " sum(SubQty) as qty1,"
                 str = str & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  " & _
                            " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterName2Code(ReportFilters(11), 130) & " " & _
                            " and ip.vchtype<>0    " & _
