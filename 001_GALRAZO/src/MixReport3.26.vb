@@ -610,6 +610,7 @@ Partial Public Class MixReport3
             End If
             oRecordset.MoveNext()
         End While
+        oRecordset.Close()
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
