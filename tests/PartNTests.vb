@@ -704,3 +704,42 @@ Public Class PartNTestsInventorySearchAmounts
         Assert.Equal({"02-07-2024|S/3||Ram Traders|1,000.00|Trouser||0.00||1,000.00|1,000.00"}, Rows(L))
     End Sub
 End Class
+
+Public Class PartNTestsTwoLinesAgainstOneQuotation
+    Implements IClassFixture(Of PartNCompany), IDisposable
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly Runner As New ReportRunner(Count:=160, FooterCells:=100, LabelsOnly:=True)
+
+    Public Sub New(ByVal Fixture As PartNCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub EachAdjustingLineShowsItsOwnQuantity()
+        ' On 12-Jun fixed sale quotation SQ/2 quotes Shyam and Sons 10 Shirt at 600; on 20-Jun sale
+        ' S/9 takes 3 and then 2 of them on two lines: each line shows its own quantity, pending 7
+        ' (4200 at 600), then 5 (3000).
+        Dim Q As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, SALE_QUOTATION, "SQ/2", #6/12/2024#, Co.Code("Shyam and Sons"), Co.Code("GST Sale"), {New Object() {Co.Code("Shirt"), 10.0, 600.0}}, Nothing)
+        Q.Rectype = GetVchRectypeID(SALE_QUOTATION, "Fixed Mode", "").newRectypeID
+        Dim Code As Long = New InventryVoucherUDT().SaveInvVoucher(Q, SALE_QUOTATION)
+        Dim S As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, SALE, "S/9", #6/20/2024#, Co.Code("Shyam and Sons"), Co.Code("GST Sale"), {New Object() {Co.Code("Shirt"), 3.0, 600.0}, New Object() {Co.Code("Shirt"), 2.0, 600.0}}, Nothing)
+        S.RectypeAdjustID = Q.Rectype
+        Call New InventryVoucherUDT().SaveInvVoucher(S, SALE)
+        Dim RefCode As Long = CLng(MastersFixture.ReadValue("SELECT RefCode FROM VchItemRef WHERE Method = 1 AND VchCode = " & Code))
+        Dim L = Runner.Run("MixReport3", "loadSaleQuotationsPartyWiseDet", 0, "Shyam and Sons", 1, "SQ/2", 2, "Shirt", 3, #6/1/2024#, 4, #6/30/2024#, 5, "Voucher", 6, "Main", 7, "Y", 8, RefCode, 9, Q.Rectype, 10, "Main Store", 11, "")
+        Assert.Equal({"SQ/2|12-06-2024|12-06-2024|SQ/2||Shirt|Pcs|10.00|||600.00|6,000.00", "SQ/2|20-06-2024|20-06-2024|S/9||Shirt|Pcs||3.00|7.00|600.00|4,200.00",
+                      "SQ/2|20-06-2024|20-06-2024|S/9||Shirt|Pcs||2.00|5.00|600.00|3,000.00"}, Rows(L))
+        L = Runner.Run("MixReport3", "loadSaleQuotationsPartyParaWiseDet", 0, "Shyam and Sons", 1, "SQ/2", 2, "Shirt", 3, #6/1/2024#, 4, #6/30/2024#, 5, "Voucher", 6, "Main", 7, "Y", 8, RefCode, 9, Q.Rectype, 10, "Main Store", 11, "", 12, "", 13, "", 14, "", 15, "", 16, "")
+        Dim Expected As String() = {"SQ/2|12-06-2024|SQ/2||Shirt|Pcs|10.00|||600.00|6,000.00", "SQ/2|20-06-2024|S/9||Shirt|Pcs||3.00|7.00|600.00|4,200.00", "SQ/2|20-06-2024|S/9||Shirt|Pcs||2.00|5.00|600.00|3,000.00"}
+        Assert.Equal(Expected, Rows(L))
+        L = Runner.Run("MixReport3", "loadSaleQuotationPartyParaWiseOpenDet", 0, "Shyam and Sons", 1, "SQ/2", 2, "Shirt", 3, #6/1/2024#, 4, #6/30/2024#, 5, "Voucher", 6, "Main", 7, "Y", 8, RefCode, 9, Q.Rectype, 10, "Main Store", 11, "", 12, "", 13, "", 14, "", 15, "", 16, "")
+        Assert.Equal(Expected, Rows(L))
+    End Sub
+End Class
