@@ -587,7 +587,7 @@ Partial Public Class MixReport3
                     iid = Itemrs.Fields("itemcode").Value
                     If udtInvParameterDet.NumberofParameter = 1 And (ReportFilters(7) = 1 Or ReportFilters(7) = 0 Or ReportFilters(7) = 2 Or ReportFilters(7) = 3 Or ReportFilters(7) = 4 Or ReportFilters(7) = 5) Then
                         Dim strquery1, strquery2 As String
-                        strquery1 = "select para1 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para1"
+                        strquery1 = "select para1 from itemparameterdetails group by para1"
                         strquery2 = "select para2,para3,para4,para5 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para2,para3,para4,para5"
                         Dim rs2 As New ADODB.Recordset
                         Dim rs3 As New ADODB.Recordset
@@ -622,22 +622,26 @@ Partial Public Class MixReport3
                                 Next
                             End If
                             strQuery11 = "select  para1,para2,para3,para4,para5,sum(mainqty) as qty1 from itemparameterdetails"
-                            strQuery11 = "" & strQuery11 & " where para2='" & rs3.Fields("para2").Value & "' and para5='" & rs3.Fields("para5").Value & "' and para3='" & rs3.Fields("para3").Value & "' and para4='" & rs3.Fields("para4").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " "
+                            strQuery11 = "" & strQuery11 & " where para2='" & rs3.Fields("para2").Value & "' and para5='" & rs3.Fields("para5").Value & "' and para3='" & rs3.Fields("para3").Value & "' and para4='" & rs3.Fields("para4").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " and " & vouchertype & " and adjrectype not in (25,8) and rectype<>16 "
+                            If ReportFilters(3) <> "ALL" Then
+                                strQuery11 = strQuery11 & " and mastercode1=" & Itemrs.Fields("mastercode1").Value & " "
+                            End If
                             strQuery11 = strQuery11 & " and vchdate<=" & CDate2String(ReportFilters(6)) & " "
                             strQuery11 = strQuery11 & " group by para1,para2,para3,para4,para5 order by para1,para2,para3,para4,para5"
                             c = 0
+                            c22 = 0
+                            Dim splitStart As Integer = i
                             Dim rs11 As New ADODB.Recordset
                             rs11 = RunSqlQueryReturn(strQuery11, 1)
                             Do While rs11.EOF = False
                                 For m As Integer = 0 To itempara.Length - 1
                                     If itempara(m) = rs11.Fields("para1").Value Then
-                                        itemcolhead(i) = FormatDecimal(rs11.Fields("qty1").Value, 2)
+                                        itemcolhead(splitStart + m) = FormatDecimal(rs11.Fields("qty1").Value, 2)
                                         c = c + rs11.Fields("qty1").Value
-                                        If Len(Trim(Throw_Total_Footer(i))) = 0 Then
-                                            Throw_Total_Footer(i) = 0
+                                        If Len(Trim(Throw_Total_Footer(splitStart + m))) = 0 Then
+                                            Throw_Total_Footer(splitStart + m) = 0
                                         End If
-                                        Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + CDbl(rs11.Fields("qty1").Value), 2)
-                                        i = i + 1
+                                        Throw_Total_Footer(splitStart + m) = FormatDecimal(Throw_Total_Footer(splitStart + m) + CDbl(rs11.Fields("qty1").Value), 2)
                                     End If
                                 Next
                                 If ReportFilters(3) <> "ALL" Then
@@ -647,6 +651,7 @@ Partial Public Class MixReport3
                                 End If
                                 rs11.MoveNext()
                             Loop
+                            i = splitStart + itempara1
                             If ReportFilters(10) = "Y" Then
                                 itemcolhead(i) = FormatDecimal(c, 2)
                                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then
@@ -819,7 +824,7 @@ Partial Public Class MixReport3
                         ' Rows per distinct para1, quantities split by para2. Pairs with the
                         ' header branch that fixes p1.
                         Dim strquery1, strquery2 As String
-                        strquery1 = "select para2 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para2"
+                        strquery1 = "select para2 from itemparameterdetails group by para2"
                         strquery2 = "select para1 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para1"
                         Dim rs1 As New ADODB.Recordset
                         Dim rs2 As New ADODB.Recordset
@@ -856,22 +861,26 @@ Partial Public Class MixReport3
                             itemcolhead(i) = ap.MasterParameterCode2Name(rs2.Fields("para1").Value)
                             i = i + 1
                             strQuery11 = "select  para1,para2,sum(mainqty) as qty1 from itemparameterdetails"
-                            strQuery11 = "" & strQuery11 & " where para1='" & rs2.Fields("para1").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " "
+                            strQuery11 = "" & strQuery11 & " where para1='" & rs2.Fields("para1").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " and " & vouchertype & " and adjrectype not in (25,8) and rectype<>16 "
+                            If ReportFilters(3) <> "ALL" Then
+                                strQuery11 = strQuery11 & " and mastercode1=" & Itemrs.Fields("mastercode1").Value & " "
+                            End If
                             strQuery11 = "" & strQuery11 & " and vchdate<=" & CDate2String(ReportFilters(6)) & ""
                             strQuery11 = strQuery11 & "  group by para1,para2 order by para1,para2"
                             c = 0
+                            c22 = 0
+                            Dim splitStart As Integer = i
                             Dim rs11 As New ADODB.Recordset
                             rs11 = RunSqlQueryReturn(strQuery11, 1)
                             Do While rs11.EOF = False
                                 For m As Integer = 0 To itempara.Length - 1
                                     If itempara(m) = rs11.Fields("para2").Value Then
-                                        itemcolhead(i) = FormatDecimal(rs11.Fields("qty1").Value, 2)
+                                        itemcolhead(splitStart + m) = FormatDecimal(rs11.Fields("qty1").Value, 2)
                                         c = c + rs11.Fields("qty1").Value
-                                        If Len(Trim(Throw_Total_Footer(i))) = 0 Then
-                                            Throw_Total_Footer(i) = 0
+                                        If Len(Trim(Throw_Total_Footer(splitStart + m))) = 0 Then
+                                            Throw_Total_Footer(splitStart + m) = 0
                                         End If
-                                        Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + CDbl(rs11.Fields("qty1").Value), 2)
-                                        i = i + 1
+                                        Throw_Total_Footer(splitStart + m) = FormatDecimal(Throw_Total_Footer(splitStart + m) + CDbl(rs11.Fields("qty1").Value), 2)
                                     End If
                                 Next
                                 If ReportFilters(3) <> "ALL" Then
@@ -881,6 +890,7 @@ Partial Public Class MixReport3
                                 End If
                                 rs11.MoveNext()
                             Loop
+                            i = splitStart + itempara1
                             If ReportFilters(10) = "Y" Then
                                 itemcolhead(i) = FormatDecimal(c, 2)
                                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then
@@ -917,7 +927,7 @@ Partial Public Class MixReport3
                     ElseIf udtInvParameterDet.NumberofParameter = 3 And (ReportFilters(7) = 1 Or ReportFilters(7) = 0 Or ReportFilters(7) = 4 Or ReportFilters(7) = 5) Then
                         ' Rows per para2 and para3 combination, split by para1.
                         Dim strquery1, strquery2 As String
-                        strquery1 = "select para1 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para1"
+                        strquery1 = "select para1 from itemparameterdetails group by para1"
                         strquery2 = "select para2,para3 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para2,para3"
                         Dim rs1 As New ADODB.Recordset
                         Dim rs2 As New ADODB.Recordset
@@ -956,22 +966,26 @@ Partial Public Class MixReport3
                             itemcolhead(i) = ap.MasterParameterCode2Name(rs2.Fields("para3").Value)
                             i = i + 1
                             strQuery11 = "select  para1,para2,para3,sum(mainqty) as qty1 from itemparameterdetails"
-                            strQuery11 = "" & strQuery11 & " where para2='" & rs2.Fields("para2").Value & "' and para3='" & rs2.Fields("para3").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " "
+                            strQuery11 = "" & strQuery11 & " where para2='" & rs2.Fields("para2").Value & "' and para3='" & rs2.Fields("para3").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " and " & vouchertype & " and adjrectype not in (25,8) and rectype<>16 "
+                            If ReportFilters(3) <> "ALL" Then
+                                strQuery11 = strQuery11 & " and mastercode1=" & Itemrs.Fields("mastercode1").Value & " "
+                            End If
                             strQuery11 = "" & strQuery11 & " and vchdate<=" & CDate2String(ReportFilters(6)) & " "
                             strQuery11 = strQuery11 & "group by para1,para2,para3 order by para1,para2,para3"
                             c = 0
+                            c22 = 0
+                            Dim splitStart As Integer = i
                             Dim rs11 As New ADODB.Recordset
                             rs11 = RunSqlQueryReturn(strQuery11, 1)
                             Do While rs11.EOF = False
                                 For m As Integer = 0 To itempara.Length - 1
                                     If itempara(m) = rs11.Fields("para1").Value Then
-                                        itemcolhead(i) = FormatDecimal(rs11.Fields("qty1").Value, 2)
+                                        itemcolhead(splitStart + m) = FormatDecimal(rs11.Fields("qty1").Value, 2)
                                         c = c + rs11.Fields("qty1").Value
-                                        If Len(Trim(Throw_Total_Footer(i))) = 0 Then
-                                            Throw_Total_Footer(i) = 0
+                                        If Len(Trim(Throw_Total_Footer(splitStart + m))) = 0 Then
+                                            Throw_Total_Footer(splitStart + m) = 0
                                         End If
-                                        Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + CDbl(rs11.Fields("qty1").Value), 2)
-                                        i = i + 1
+                                        Throw_Total_Footer(splitStart + m) = FormatDecimal(Throw_Total_Footer(splitStart + m) + CDbl(rs11.Fields("qty1").Value), 2)
                                     End If
                                 Next
                                 If ReportFilters(3) <> "ALL" Then
@@ -981,6 +995,7 @@ Partial Public Class MixReport3
                                 End If
                                 rs11.MoveNext()
                             Loop
+                            i = splitStart + itempara1
                             If ReportFilters(10) = "Y" Then
                                 itemcolhead(i) = FormatDecimal(c, 2)
                                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then
@@ -1017,7 +1032,7 @@ Partial Public Class MixReport3
                     ElseIf udtInvParameterDet.NumberofParameter = 3 And ReportFilters(7) = 2 Then
                         ' Rows per para1 and para3 combination, split by para2.
                         Dim strquery1, strquery2 As String
-                        strquery1 = "select para2 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para2"
+                        strquery1 = "select para2 from itemparameterdetails group by para2"
                         strquery2 = "select para1,para3 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para1,para3"
                         Dim rs1 As New ADODB.Recordset
                         Dim rs2 As New ADODB.Recordset
@@ -1056,22 +1071,26 @@ Partial Public Class MixReport3
                             itemcolhead(i) = ap.MasterParameterCode2Name(rs2.Fields("para3").Value)
                             i = i + 1
                             strQuery11 = "select  para1,para2,para3,sum(mainqty) as qty1 from itemparameterdetails"
-                            strQuery11 = "" & strQuery11 & " where para1='" & rs2.Fields("para1").Value & "' and para3='" & rs2.Fields("para3").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " "
+                            strQuery11 = "" & strQuery11 & " where para1='" & rs2.Fields("para1").Value & "' and para3='" & rs2.Fields("para3").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " and " & vouchertype & " and adjrectype not in (25,8) and rectype<>16 "
+                            If ReportFilters(3) <> "ALL" Then
+                                strQuery11 = strQuery11 & " and mastercode1=" & Itemrs.Fields("mastercode1").Value & " "
+                            End If
                             strQuery11 = "" & strQuery11 & " and vchdate<=" & CDate2String(ReportFilters(6)) & " "
                             strQuery11 = strQuery11 & "group by para1,para2,para3 order by para1,para2,para3"
                             c = 0
+                            c22 = 0
+                            Dim splitStart As Integer = i
                             Dim rs11 As New ADODB.Recordset
                             rs11 = RunSqlQueryReturn(strQuery11, 1)
                             Do While rs11.EOF = False
                                 For m As Integer = 0 To itempara.Length - 1
                                     If itempara(m) = rs11.Fields("para2").Value Then
-                                        itemcolhead(i) = FormatDecimal(rs11.Fields("qty1").Value, 2)
+                                        itemcolhead(splitStart + m) = FormatDecimal(rs11.Fields("qty1").Value, 2)
                                         c = c + rs11.Fields("qty1").Value
-                                        If Len(Trim(Throw_Total_Footer(i))) = 0 Then
-                                            Throw_Total_Footer(i) = 0
+                                        If Len(Trim(Throw_Total_Footer(splitStart + m))) = 0 Then
+                                            Throw_Total_Footer(splitStart + m) = 0
                                         End If
-                                        Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + CDbl(rs11.Fields("qty1").Value), 2)
-                                        i = i + 1
+                                        Throw_Total_Footer(splitStart + m) = FormatDecimal(Throw_Total_Footer(splitStart + m) + CDbl(rs11.Fields("qty1").Value), 2)
                                     End If
                                 Next
                                 If ReportFilters(3) <> "ALL" Then
@@ -1081,6 +1100,7 @@ Partial Public Class MixReport3
                                 End If
                                 rs11.MoveNext()
                             Loop
+                            i = splitStart + itempara1
                             If ReportFilters(10) = "Y" Then
                                 itemcolhead(i) = FormatDecimal(c, 2)
                                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then
@@ -1117,7 +1137,7 @@ Partial Public Class MixReport3
                     ElseIf udtInvParameterDet.NumberofParameter = 3 And ReportFilters(7) = 3 Then
                         ' Rows per para1 and para2 combination, split by para3.
                         Dim strquery1, strquery2 As String
-                        strquery1 = "select para3 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para3"
+                        strquery1 = "select para3 from itemparameterdetails group by para3"
                         strquery2 = "select para1,para2 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para1,para2"
                         Dim rs1 As New ADODB.Recordset
                         Dim rs2 As New ADODB.Recordset
@@ -1156,22 +1176,26 @@ Partial Public Class MixReport3
                             itemcolhead(i) = ap.MasterParameterCode2Name(rs2.Fields("para2").Value)
                             i = i + 1
                             strQuery11 = "select  para1,para2,para3,sum(mainqty) as qty1 from itemparameterdetails"
-                            strQuery11 = "" & strQuery11 & " where para1='" & rs2.Fields("para1").Value & "' and para2='" & rs2.Fields("para2").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " "
+                            strQuery11 = "" & strQuery11 & " where para1='" & rs2.Fields("para1").Value & "' and para2='" & rs2.Fields("para2").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " and " & vouchertype & " and adjrectype not in (25,8) and rectype<>16 "
+                            If ReportFilters(3) <> "ALL" Then
+                                strQuery11 = strQuery11 & " and mastercode1=" & Itemrs.Fields("mastercode1").Value & " "
+                            End If
                             strQuery11 = strQuery11 & " and vchdate<=" & CDate2String(ReportFilters(6)) & ""
                             strQuery11 = strQuery11 & "  group by para1,para2,para3 order by para1,para2,para3"
                             c = 0
+                            c22 = 0
+                            Dim splitStart As Integer = i
                             Dim rs11 As New ADODB.Recordset
                             rs11 = RunSqlQueryReturn(strQuery11, 1)
                             Do While rs11.EOF = False
                                 For m As Integer = 0 To itempara.Length - 1
                                     If itempara(m) = rs11.Fields("para3").Value Then
-                                        itemcolhead(i) = FormatDecimal(rs11.Fields("qty1").Value, 2)
+                                        itemcolhead(splitStart + m) = FormatDecimal(rs11.Fields("qty1").Value, 2)
                                         c = c + rs11.Fields("qty1").Value
-                                        If Len(Trim(Throw_Total_Footer(i))) = 0 Then
-                                            Throw_Total_Footer(i) = 0
+                                        If Len(Trim(Throw_Total_Footer(splitStart + m))) = 0 Then
+                                            Throw_Total_Footer(splitStart + m) = 0
                                         End If
-                                        Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + CDbl(rs11.Fields("qty1").Value), 2)
-                                        i = i + 1
+                                        Throw_Total_Footer(splitStart + m) = FormatDecimal(Throw_Total_Footer(splitStart + m) + CDbl(rs11.Fields("qty1").Value), 2)
                                     End If
                                 Next
                                 If ReportFilters(3) <> "ALL" Then
@@ -1181,6 +1205,7 @@ Partial Public Class MixReport3
                                 End If
                                 rs11.MoveNext()
                             Loop
+                            i = splitStart + itempara1
                             If ReportFilters(10) = "Y" Then
                                 itemcolhead(i) = FormatDecimal(c, 2)
                                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then
@@ -1217,7 +1242,7 @@ Partial Public Class MixReport3
                     ElseIf udtInvParameterDet.NumberofParameter = 4 And (ReportFilters(7) = 1 Or ReportFilters(7) = 0 Or ReportFilters(7) = 5) Then
                         ' Rows per para2 to para4 combination, split by para1.
                         Dim strquery1, strquery2 As String
-                        strquery1 = "select para1 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para1"
+                        strquery1 = "select para1 from itemparameterdetails group by para1"
                         strquery2 = "select para2,para3,para4 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para2,para3,para4"
                         Dim rs1 As New ADODB.Recordset
                         Dim rs2 As New ADODB.Recordset
@@ -1258,22 +1283,26 @@ Partial Public Class MixReport3
                             itemcolhead(i) = ap.MasterParameterCode2Name(rs2.Fields("para4").Value)
                             i = i + 1
                             strQuery11 = "select  para1,para2,para3,para4,sum(mainqty) as qty1 from itemparameterdetails"
-                            strQuery11 = "" & strQuery11 & " where para2='" & rs2.Fields("para2").Value & "' and para3='" & rs2.Fields("para3").Value & "' and para4='" & rs2.Fields("para4").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " "
+                            strQuery11 = "" & strQuery11 & " where para2='" & rs2.Fields("para2").Value & "' and para3='" & rs2.Fields("para3").Value & "' and para4='" & rs2.Fields("para4").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " and " & vouchertype & " and adjrectype not in (25,8) and rectype<>16 "
+                            If ReportFilters(3) <> "ALL" Then
+                                strQuery11 = strQuery11 & " and mastercode1=" & Itemrs.Fields("mastercode1").Value & " "
+                            End If
                             strQuery11 = "" & strQuery11 & " and vchdate<=" & CDate2String(ReportFilters(6)) & " "
                             strQuery11 = strQuery11 & " group by para1,para2,para3,para4 order by para1,para2,para3,para4"
                             c = 0
+                            c22 = 0
+                            Dim splitStart As Integer = i
                             Dim rs11 As New ADODB.Recordset
                             rs11 = RunSqlQueryReturn(strQuery11, 1)
                             Do While rs11.EOF = False
                                 For m As Integer = 0 To itempara.Length - 1
                                     If itempara(m) = rs11.Fields("para1").Value Then
-                                        itemcolhead(i) = FormatDecimal(rs11.Fields("qty1").Value, 2)
+                                        itemcolhead(splitStart + m) = FormatDecimal(rs11.Fields("qty1").Value, 2)
                                         c = c + rs11.Fields("qty1").Value
-                                        If Len(Trim(Throw_Total_Footer(i))) = 0 Then
-                                            Throw_Total_Footer(i) = 0
+                                        If Len(Trim(Throw_Total_Footer(splitStart + m))) = 0 Then
+                                            Throw_Total_Footer(splitStart + m) = 0
                                         End If
-                                        Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + CDbl(rs11.Fields("qty1").Value), 2)
-                                        i = i + 1
+                                        Throw_Total_Footer(splitStart + m) = FormatDecimal(Throw_Total_Footer(splitStart + m) + CDbl(rs11.Fields("qty1").Value), 2)
                                     End If
                                 Next
                                 If ReportFilters(3) <> "ALL" Then
@@ -1283,6 +1312,7 @@ Partial Public Class MixReport3
                                 End If
                                 rs11.MoveNext()
                             Loop
+                            i = splitStart + itempara1
                             If ReportFilters(10) = "Y" Then
                                 itemcolhead(i) = FormatDecimal(c, 2)
                                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then
@@ -1319,7 +1349,7 @@ Partial Public Class MixReport3
                     ElseIf udtInvParameterDet.NumberofParameter = 4 And ReportFilters(7) = 2 Then
                         ' Rows per para1, para3 and para4 combination, split by para2.
                         Dim strquery1, strquery2 As String
-                        strquery1 = "select para2 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para2"
+                        strquery1 = "select para2 from itemparameterdetails group by para2"
                         strquery2 = "select para1,para3,para4 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para1,para3,para4"
                         Dim rs1 As New ADODB.Recordset
                         Dim rs2 As New ADODB.Recordset
@@ -1360,22 +1390,26 @@ Partial Public Class MixReport3
                             itemcolhead(i) = ap.MasterParameterCode2Name(rs2.Fields("para4").Value)
                             i = i + 1
                             strQuery11 = "select  para1,para2,para3,para4,sum(mainqty) as qty1 from itemparameterdetails"
-                            strQuery11 = "" & strQuery11 & " where para1='" & rs2.Fields("para1").Value & "' and para3='" & rs2.Fields("para3").Value & "' and para4='" & rs2.Fields("para4").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " "
+                            strQuery11 = "" & strQuery11 & " where para1='" & rs2.Fields("para1").Value & "' and para3='" & rs2.Fields("para3").Value & "' and para4='" & rs2.Fields("para4").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " and " & vouchertype & " and adjrectype not in (25,8) and rectype<>16 "
+                            If ReportFilters(3) <> "ALL" Then
+                                strQuery11 = strQuery11 & " and mastercode1=" & Itemrs.Fields("mastercode1").Value & " "
+                            End If
                             strQuery11 = "" & strQuery11 & " and vchdate<=" & CDate2String(ReportFilters(6)) & " "
                             strQuery11 = strQuery11 & "group by para1,para2,para3,para4 order by para1,para2,para3,para4"
                             c = 0
+                            c22 = 0
+                            Dim splitStart As Integer = i
                             Dim rs11 As New ADODB.Recordset
                             rs11 = RunSqlQueryReturn(strQuery11, 1)
                             Do While rs11.EOF = False
                                 For m As Integer = 0 To itempara.Length - 1
                                     If itempara(m) = rs11.Fields("para2").Value Then
-                                        itemcolhead(i) = FormatDecimal(rs11.Fields("qty1").Value, 2)
+                                        itemcolhead(splitStart + m) = FormatDecimal(rs11.Fields("qty1").Value, 2)
                                         c = c + rs11.Fields("qty1").Value
-                                        If Len(Trim(Throw_Total_Footer(i))) = 0 Then
-                                            Throw_Total_Footer(i) = 0
+                                        If Len(Trim(Throw_Total_Footer(splitStart + m))) = 0 Then
+                                            Throw_Total_Footer(splitStart + m) = 0
                                         End If
-                                        Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + CDbl(rs11.Fields("qty1").Value), 2)
-                                        i = i + 1
+                                        Throw_Total_Footer(splitStart + m) = FormatDecimal(Throw_Total_Footer(splitStart + m) + CDbl(rs11.Fields("qty1").Value), 2)
                                     End If
                                 Next
                                 If ReportFilters(3) <> "ALL" Then
@@ -1385,6 +1419,7 @@ Partial Public Class MixReport3
                                 End If
                                 rs11.MoveNext()
                             Loop
+                            i = splitStart + itempara1
                             If ReportFilters(10) = "Y" Then
                                 itemcolhead(i) = FormatDecimal(c, 2)
                                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then
@@ -1421,7 +1456,7 @@ Partial Public Class MixReport3
                     ElseIf udtInvParameterDet.NumberofParameter = 4 And ReportFilters(7) = 3 Then
                         ' Rows per para1, para2 and para4 combination, split by para3.
                         Dim strquery1, strquery2 As String
-                        strquery1 = "select para3 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para3"
+                        strquery1 = "select para3 from itemparameterdetails group by para3"
                         strquery2 = "select para1,para2,para4 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para1,para2,para4"
                         Dim rs1 As New ADODB.Recordset
                         Dim rs2 As New ADODB.Recordset
@@ -1462,22 +1497,26 @@ Partial Public Class MixReport3
                             itemcolhead(i) = ap.MasterParameterCode2Name(rs2.Fields("para4").Value)
                             i = i + 1
                             strQuery11 = "select  para1,para2,para3,para4,sum(mainqty) as qty1 from itemparameterdetails"
-                            strQuery11 = "" & strQuery11 & " where para2='" & rs2.Fields("para2").Value & "' and para1='" & rs2.Fields("para1").Value & "' and para4='" & rs2.Fields("para4").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " "
+                            strQuery11 = "" & strQuery11 & " where para2='" & rs2.Fields("para2").Value & "' and para1='" & rs2.Fields("para1").Value & "' and para4='" & rs2.Fields("para4").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " and " & vouchertype & " and adjrectype not in (25,8) and rectype<>16 "
+                            If ReportFilters(3) <> "ALL" Then
+                                strQuery11 = strQuery11 & " and mastercode1=" & Itemrs.Fields("mastercode1").Value & " "
+                            End If
                             strQuery11 = "" & strQuery11 & " and vchdate<=" & CDate2String(ReportFilters(6)) & " "
                             strQuery11 = strQuery11 & " group by para1,para2,para3,para4 order by para1,para2,para3,para4"
                             c = 0
+                            c22 = 0
+                            Dim splitStart As Integer = i
                             Dim rs11 As New ADODB.Recordset
                             rs11 = RunSqlQueryReturn(strQuery11, 1)
                             Do While rs11.EOF = False
                                 For m As Integer = 0 To itempara.Length - 1
                                     If itempara(m) = rs11.Fields("para3").Value Then
-                                        itemcolhead(i) = FormatDecimal(rs11.Fields("qty1").Value, 2)
+                                        itemcolhead(splitStart + m) = FormatDecimal(rs11.Fields("qty1").Value, 2)
                                         c = c + rs11.Fields("qty1").Value
-                                        If Len(Trim(Throw_Total_Footer(i))) = 0 Then
-                                            Throw_Total_Footer(i) = 0
+                                        If Len(Trim(Throw_Total_Footer(splitStart + m))) = 0 Then
+                                            Throw_Total_Footer(splitStart + m) = 0
                                         End If
-                                        Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + CDbl(rs11.Fields("qty1").Value), 2)
-                                        i = i + 1
+                                        Throw_Total_Footer(splitStart + m) = FormatDecimal(Throw_Total_Footer(splitStart + m) + CDbl(rs11.Fields("qty1").Value), 2)
                                     End If
                                 Next
                                 If ReportFilters(3) <> "ALL" Then
@@ -1487,6 +1526,7 @@ Partial Public Class MixReport3
                                 End If
                                 rs11.MoveNext()
                             Loop
+                            i = splitStart + itempara1
                             If ReportFilters(10) = "Y" Then
                                 itemcolhead(i) = FormatDecimal(c, 2)
                                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then
@@ -1523,7 +1563,7 @@ Partial Public Class MixReport3
                     ElseIf udtInvParameterDet.NumberofParameter = 4 And ReportFilters(7) = 4 Then
                         ' Rows per para1 to para3 combination, split by para4.
                         Dim strquery1, strquery2 As String
-                        strquery1 = "select para4 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para4"
+                        strquery1 = "select para4 from itemparameterdetails group by para4"
                         strquery2 = "select para1,para2,para3 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para1,para2,para3"
                         Dim rs1 As New ADODB.Recordset
                         Dim rs2 As New ADODB.Recordset
@@ -1564,22 +1604,26 @@ Partial Public Class MixReport3
                             itemcolhead(i) = ap.MasterParameterCode2Name(rs2.Fields("para3").Value)
                             i = i + 1
                             strQuery11 = "select  para1,para2,para3,para4,sum(mainqty) as qty1 from itemparameterdetails"
-                            strQuery11 = "" & strQuery11 & " where para2='" & rs2.Fields("para2").Value & "' and para3='" & rs2.Fields("para3").Value & "' and para1='" & rs2.Fields("para1").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " "
+                            strQuery11 = "" & strQuery11 & " where para2='" & rs2.Fields("para2").Value & "' and para3='" & rs2.Fields("para3").Value & "' and para1='" & rs2.Fields("para1").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " and " & vouchertype & " and adjrectype not in (25,8) and rectype<>16 "
+                            If ReportFilters(3) <> "ALL" Then
+                                strQuery11 = strQuery11 & " and mastercode1=" & Itemrs.Fields("mastercode1").Value & " "
+                            End If
                             strQuery11 = "" & strQuery11 & " and vchdate<=" & CDate2String(ReportFilters(6)) & ""
                             strQuery11 = strQuery11 & "  group by para1,para2,para3,para4 order by para1,para2,para3,para4"
                             c = 0
+                            c22 = 0
+                            Dim splitStart As Integer = i
                             Dim rs11 As New ADODB.Recordset
                             rs11 = RunSqlQueryReturn(strQuery11, 1)
                             Do While rs11.EOF = False
                                 For m As Integer = 0 To itempara.Length - 1
                                     If itempara(m) = rs11.Fields("para4").Value Then
-                                        itemcolhead(i) = FormatDecimal(rs11.Fields("qty1").Value, 2)
+                                        itemcolhead(splitStart + m) = FormatDecimal(rs11.Fields("qty1").Value, 2)
                                         c = c + rs11.Fields("qty1").Value
-                                        If Len(Trim(Throw_Total_Footer(i))) = 0 Then
-                                            Throw_Total_Footer(i) = 0
+                                        If Len(Trim(Throw_Total_Footer(splitStart + m))) = 0 Then
+                                            Throw_Total_Footer(splitStart + m) = 0
                                         End If
-                                        Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + CDbl(rs11.Fields("qty1").Value), 2)
-                                        i = i + 1
+                                        Throw_Total_Footer(splitStart + m) = FormatDecimal(Throw_Total_Footer(splitStart + m) + CDbl(rs11.Fields("qty1").Value), 2)
                                     End If
                                 Next
                                 If ReportFilters(3) <> "ALL" Then
@@ -1589,6 +1633,7 @@ Partial Public Class MixReport3
                                 End If
                                 rs11.MoveNext()
                             Loop
+                            i = splitStart + itempara1
                             If ReportFilters(10) = "Y" Then
                                 itemcolhead(i) = FormatDecimal(c, 2)
                                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then
@@ -1625,7 +1670,7 @@ Partial Public Class MixReport3
                     ElseIf udtInvParameterDet.NumberofParameter = 5 And (ReportFilters(7) = 1 Or ReportFilters(7) = 0) Then
                         ' Rows per para2 to para5 combination, split by para1.
                         Dim strquery1, strquery2 As String
-                        strquery1 = "select para1 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para1"
+                        strquery1 = "select para1 from itemparameterdetails group by para1"
                         strquery2 = "select para2,para3,para4,para5 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para2,para3,para4,para5"
                         Dim rs1 As New ADODB.Recordset
                         Dim rs2 As New ADODB.Recordset
@@ -1668,22 +1713,26 @@ Partial Public Class MixReport3
                             itemcolhead(i) = ap.MasterParameterCode2Name(rs2.Fields("para5").Value)
                             i = i + 1
                             strQuery11 = "select  para1,para2,para3,para4,para5,sum(mainqty) as qty1 from itemparameterdetails"
-                            strQuery11 = "" & strQuery11 & " where para2='" & rs2.Fields("para2").Value & "' and para3='" & rs2.Fields("para3").Value & "' and para4='" & rs2.Fields("para4").Value & "' and para5='" & rs2.Fields("para5").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " "
+                            strQuery11 = "" & strQuery11 & " where para2='" & rs2.Fields("para2").Value & "' and para3='" & rs2.Fields("para3").Value & "' and para4='" & rs2.Fields("para4").Value & "' and para5='" & rs2.Fields("para5").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " and " & vouchertype & " and adjrectype not in (25,8) and rectype<>16 "
+                            If ReportFilters(3) <> "ALL" Then
+                                strQuery11 = strQuery11 & " and mastercode1=" & Itemrs.Fields("mastercode1").Value & " "
+                            End If
                             strQuery11 = strQuery11 & " and vchdate<=" & CDate2String(ReportFilters(6)) & ""
                             strQuery11 = strQuery11 & "  group by para1,para2,para3,para4,para5 order by para1,para2,para3,para4,para5"
                             c = 0
+                            c22 = 0
+                            Dim splitStart As Integer = i
                             Dim rs11 As New ADODB.Recordset
                             rs11 = RunSqlQueryReturn(strQuery11, 1)
                             Do While rs11.EOF = False
                                 For m As Integer = 0 To itempara.Length - 1
                                     If itempara(m) = rs11.Fields("para1").Value Then
-                                        itemcolhead(i) = FormatDecimal(rs11.Fields("qty1").Value, 2)
+                                        itemcolhead(splitStart + m) = FormatDecimal(rs11.Fields("qty1").Value, 2)
                                         c = c + rs11.Fields("qty1").Value
-                                        If Len(Trim(Throw_Total_Footer(i))) = 0 Then
-                                            Throw_Total_Footer(i) = 0
+                                        If Len(Trim(Throw_Total_Footer(splitStart + m))) = 0 Then
+                                            Throw_Total_Footer(splitStart + m) = 0
                                         End If
-                                        Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + CDbl(rs11.Fields("qty1").Value), 2)
-                                        i = i + 1
+                                        Throw_Total_Footer(splitStart + m) = FormatDecimal(Throw_Total_Footer(splitStart + m) + CDbl(rs11.Fields("qty1").Value), 2)
                                     End If
                                 Next
                                 If ReportFilters(3) <> "ALL" Then
@@ -1693,6 +1742,7 @@ Partial Public Class MixReport3
                                 End If
                                 rs11.MoveNext()
                             Loop
+                            i = splitStart + itempara1
                             If ReportFilters(10) = "Y" Then
                                 itemcolhead(i) = FormatDecimal(c, 2)
                                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then
@@ -1729,7 +1779,7 @@ Partial Public Class MixReport3
                     ElseIf udtInvParameterDet.NumberofParameter = 5 And ReportFilters(7) = 2 Then
                         ' Rows per para1, para3, para4 and para5 combination, split by para2.
                         Dim strquery1, strquery2 As String
-                        strquery1 = "select para2 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para2"
+                        strquery1 = "select para2 from itemparameterdetails group by para2"
                         strquery2 = "select para1,para3,para4,para5 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para1,para3,para4,para5"
                         Dim rs1 As New ADODB.Recordset
                         Dim rs2 As New ADODB.Recordset
@@ -1772,22 +1822,26 @@ Partial Public Class MixReport3
                             itemcolhead(i) = ap.MasterParameterCode2Name(rs2.Fields("para5").Value)
                             i = i + 1
                             strQuery11 = "select  para1,para2,para3,para4,para5,sum(mainqty) as qty1 from itemparameterdetails"
-                            strQuery11 = "" & strQuery11 & " where para1='" & rs2.Fields("para1").Value & "' and para3='" & rs2.Fields("para3").Value & "' and para4='" & rs2.Fields("para4").Value & "' and para5='" & rs2.Fields("para5").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " "
+                            strQuery11 = "" & strQuery11 & " where para1='" & rs2.Fields("para1").Value & "' and para3='" & rs2.Fields("para3").Value & "' and para4='" & rs2.Fields("para4").Value & "' and para5='" & rs2.Fields("para5").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " and " & vouchertype & " and adjrectype not in (25,8) and rectype<>16 "
+                            If ReportFilters(3) <> "ALL" Then
+                                strQuery11 = strQuery11 & " and mastercode1=" & Itemrs.Fields("mastercode1").Value & " "
+                            End If
                             strQuery11 = "" & strQuery11 & " and vchdate<=" & CDate2String(ReportFilters(6)) & " "
                             strQuery11 = strQuery11 & " group by para1,para2,para3,para4,para5 order by para1,para2,para3,para4,para5"
                             c = 0
+                            c22 = 0
+                            Dim splitStart As Integer = i
                             Dim rs11 As New ADODB.Recordset
                             rs11 = RunSqlQueryReturn(strQuery11, 1)
                             Do While rs11.EOF = False
                                 For m As Integer = 0 To itempara.Length - 1
                                     If itempara(m) = rs11.Fields("para2").Value Then
-                                        itemcolhead(i) = FormatDecimal(rs11.Fields("qty1").Value, 2)
+                                        itemcolhead(splitStart + m) = FormatDecimal(rs11.Fields("qty1").Value, 2)
                                         c = c + rs11.Fields("qty1").Value
-                                        If Len(Trim(Throw_Total_Footer(i))) = 0 Then
-                                            Throw_Total_Footer(i) = 0
+                                        If Len(Trim(Throw_Total_Footer(splitStart + m))) = 0 Then
+                                            Throw_Total_Footer(splitStart + m) = 0
                                         End If
-                                        Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + CDbl(rs11.Fields("qty1").Value), 2)
-                                        i = i + 1
+                                        Throw_Total_Footer(splitStart + m) = FormatDecimal(Throw_Total_Footer(splitStart + m) + CDbl(rs11.Fields("qty1").Value), 2)
                                     End If
                                 Next
                                 If ReportFilters(3) <> "ALL" Then
@@ -1797,6 +1851,7 @@ Partial Public Class MixReport3
                                 End If
                                 rs11.MoveNext()
                             Loop
+                            i = splitStart + itempara1
                             If ReportFilters(10) = "Y" Then
                                 itemcolhead(i) = FormatDecimal(c, 2)
                                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then
@@ -1833,7 +1888,7 @@ Partial Public Class MixReport3
                     ElseIf udtInvParameterDet.NumberofParameter = 5 And ReportFilters(7) = 3 Then
                         ' Rows per para1, para2, para4 and para5 combination, split by para3.
                         Dim strquery1, strquery2 As String
-                        strquery1 = "select para3 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para3"
+                        strquery1 = "select para3 from itemparameterdetails group by para3"
                         strquery2 = "select para1,para2,para4,para5 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para1,para2,para4,para5"
                         Dim rs1 As New ADODB.Recordset
                         Dim rs2 As New ADODB.Recordset
@@ -1876,22 +1931,26 @@ Partial Public Class MixReport3
                             itemcolhead(i) = ap.MasterParameterCode2Name(rs2.Fields("para5").Value)
                             i = i + 1
                             strQuery11 = "select  para1,para2,para3,para4,para5,sum(mainqty) as qty1 from itemparameterdetails"
-                            strQuery11 = "" & strQuery11 & " where para2='" & rs2.Fields("para2").Value & "' and para1='" & rs2.Fields("para1").Value & "' and para4='" & rs2.Fields("para4").Value & "' and para5='" & rs2.Fields("para5").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " "
+                            strQuery11 = "" & strQuery11 & " where para2='" & rs2.Fields("para2").Value & "' and para1='" & rs2.Fields("para1").Value & "' and para4='" & rs2.Fields("para4").Value & "' and para5='" & rs2.Fields("para5").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " and " & vouchertype & " and adjrectype not in (25,8) and rectype<>16 "
+                            If ReportFilters(3) <> "ALL" Then
+                                strQuery11 = strQuery11 & " and mastercode1=" & Itemrs.Fields("mastercode1").Value & " "
+                            End If
                             strQuery11 = strQuery11 & " and vchdate<=" & CDate2String(ReportFilters(6)) & ""
                             strQuery11 = strQuery11 & " group by para1,para2,para3,para4,para5 order by para1,para2,para3,para4,para5"
                             c = 0
+                            c22 = 0
+                            Dim splitStart As Integer = i
                             Dim rs11 As New ADODB.Recordset
                             rs11 = RunSqlQueryReturn(strQuery11, 1)
                             Do While rs11.EOF = False
                                 For m As Integer = 0 To itempara.Length - 1
                                     If itempara(m) = rs11.Fields("para3").Value Then
-                                        itemcolhead(i) = FormatDecimal(rs11.Fields("qty1").Value, 2)
+                                        itemcolhead(splitStart + m) = FormatDecimal(rs11.Fields("qty1").Value, 2)
                                         c = c + rs11.Fields("qty1").Value
-                                        If Len(Trim(Throw_Total_Footer(i))) = 0 Then
-                                            Throw_Total_Footer(i) = 0
+                                        If Len(Trim(Throw_Total_Footer(splitStart + m))) = 0 Then
+                                            Throw_Total_Footer(splitStart + m) = 0
                                         End If
-                                        Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + CDbl(rs11.Fields("qty1").Value), 2)
-                                        i = i + 1
+                                        Throw_Total_Footer(splitStart + m) = FormatDecimal(Throw_Total_Footer(splitStart + m) + CDbl(rs11.Fields("qty1").Value), 2)
                                     End If
                                 Next
                                 If ReportFilters(3) <> "ALL" Then
@@ -1901,6 +1960,7 @@ Partial Public Class MixReport3
                                 End If
                                 rs11.MoveNext()
                             Loop
+                            i = splitStart + itempara1
                             If ReportFilters(10) = "Y" Then
                                 itemcolhead(i) = FormatDecimal(c, 2)
                                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then
@@ -1937,7 +1997,7 @@ Partial Public Class MixReport3
                     ElseIf udtInvParameterDet.NumberofParameter = 5 And ReportFilters(7) = 4 Then
                         ' Rows per para1, para2, para3 and para5 combination, split by para4.
                         Dim strquery1, strquery2 As String
-                        strquery1 = "select para4 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para4"
+                        strquery1 = "select para4 from itemparameterdetails group by para4"
                         strquery2 = "select para1,para2,para3,para5 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para1,para2,para3,para5"
                         Dim rs1 As New ADODB.Recordset
                         Dim rs2 As New ADODB.Recordset
@@ -1980,22 +2040,26 @@ Partial Public Class MixReport3
                             itemcolhead(i) = ap.MasterParameterCode2Name(rs2.Fields("para5").Value)
                             i = i + 1
                             strQuery11 = "select  para1,para2,para3,para4,para5,sum(mainqty) as qty1 from itemparameterdetails"
-                            strQuery11 = "" & strQuery11 & " where para2='" & rs2.Fields("para2").Value & "' and para3='" & rs2.Fields("para3").Value & "' and para1='" & rs2.Fields("para1").Value & "' and para5='" & rs2.Fields("para5").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " "
+                            strQuery11 = "" & strQuery11 & " where para2='" & rs2.Fields("para2").Value & "' and para3='" & rs2.Fields("para3").Value & "' and para1='" & rs2.Fields("para1").Value & "' and para5='" & rs2.Fields("para5").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " and " & vouchertype & " and adjrectype not in (25,8) and rectype<>16 "
+                            If ReportFilters(3) <> "ALL" Then
+                                strQuery11 = strQuery11 & " and mastercode1=" & Itemrs.Fields("mastercode1").Value & " "
+                            End If
                             strQuery11 = "" & strQuery11 & " and vchdate<=" & CDate2String(ReportFilters(6)) & ""
                             strQuery11 = strQuery11 & "  group by para1,para2,para3,para4,para5 order by para1,para2,para3,para4,para5"
                             c = 0
+                            c22 = 0
+                            Dim splitStart As Integer = i
                             Dim rs11 As New ADODB.Recordset
                             rs11 = RunSqlQueryReturn(strQuery11, 1)
                             Do While rs11.EOF = False
                                 For m As Integer = 0 To itempara.Length - 1
                                     If itempara(m) = rs11.Fields("para4").Value Then
-                                        itemcolhead(i) = FormatDecimal(rs11.Fields("qty1").Value, 2)
+                                        itemcolhead(splitStart + m) = FormatDecimal(rs11.Fields("qty1").Value, 2)
                                         c = c + rs11.Fields("qty1").Value
-                                        If Len(Trim(Throw_Total_Footer(i))) = 0 Then
-                                            Throw_Total_Footer(i) = 0
+                                        If Len(Trim(Throw_Total_Footer(splitStart + m))) = 0 Then
+                                            Throw_Total_Footer(splitStart + m) = 0
                                         End If
-                                        Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + CDbl(rs11.Fields("qty1").Value), 2)
-                                        i = i + 1
+                                        Throw_Total_Footer(splitStart + m) = FormatDecimal(Throw_Total_Footer(splitStart + m) + CDbl(rs11.Fields("qty1").Value), 2)
                                     End If
                                 Next
                                 If ReportFilters(3) <> "ALL" Then
@@ -2005,6 +2069,7 @@ Partial Public Class MixReport3
                                 End If
                                 rs11.MoveNext()
                             Loop
+                            i = splitStart + itempara1
                             If ReportFilters(10) = "Y" Then
                                 itemcolhead(i) = FormatDecimal(c, 2)
                                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then
@@ -2041,7 +2106,7 @@ Partial Public Class MixReport3
                     ElseIf udtInvParameterDet.NumberofParameter = 5 And ReportFilters(7) = 5 Then
                         ' Rows per para1 to para4 combination, split by para5.
                         Dim strquery1, strquery2 As String
-                        strquery1 = "select para5 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para5"
+                        strquery1 = "select para5 from itemparameterdetails group by para5"
                         strquery2 = "select para1,para2,para3,para4 from itemparameterdetails where itemcode=" & Itemrs.Fields("itemcode").Value & " group by para1,para2,para3,para4"
                         Dim rs1 As New ADODB.Recordset
                         Dim rs2 As New ADODB.Recordset
@@ -2084,22 +2149,26 @@ Partial Public Class MixReport3
                             itemcolhead(i) = ap.MasterParameterCode2Name(rs2.Fields("para4").Value)
                             i = i + 1
                             strQuery11 = "select  para1,para2,para3,para4,para5,sum(mainqty) as qty1 from itemparameterdetails"
-                            strQuery11 = "" & strQuery11 & " where para2='" & rs2.Fields("para2").Value & "' and para3='" & rs2.Fields("para3").Value & "' and para4='" & rs2.Fields("para4").Value & "' and para1='" & rs2.Fields("para1").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " "
+                            strQuery11 = "" & strQuery11 & " where para2='" & rs2.Fields("para2").Value & "' and para3='" & rs2.Fields("para3").Value & "' and para4='" & rs2.Fields("para4").Value & "' and para1='" & rs2.Fields("para1").Value & "' and itemcode=" & Itemrs.Fields("itemcode").Value & " and " & vouchertype & " and adjrectype not in (25,8) and rectype<>16 "
+                            If ReportFilters(3) <> "ALL" Then
+                                strQuery11 = strQuery11 & " and mastercode1=" & Itemrs.Fields("mastercode1").Value & " "
+                            End If
                             strQuery11 = strQuery11 & " and vchdate<=" & CDate2String(ReportFilters(6)) & " "
                             strQuery11 = strQuery11 & " group by para1,para2,para3,para4,para5 order by para1,para2,para3,para4,para5"
                             c = 0
+                            c22 = 0
+                            Dim splitStart As Integer = i
                             Dim rs11 As New ADODB.Recordset
                             rs11 = RunSqlQueryReturn(strQuery11, 1)
                             Do While rs11.EOF = False
                                 For m As Integer = 0 To itempara.Length - 1
                                     If itempara(m) = rs11.Fields("para5").Value Then
-                                        itemcolhead(i) = FormatDecimal(rs11.Fields("qty1").Value, 2)
+                                        itemcolhead(splitStart + m) = FormatDecimal(rs11.Fields("qty1").Value, 2)
                                         c = c + rs11.Fields("qty1").Value
-                                        If Len(Trim(Throw_Total_Footer(i))) = 0 Then
-                                            Throw_Total_Footer(i) = 0
+                                        If Len(Trim(Throw_Total_Footer(splitStart + m))) = 0 Then
+                                            Throw_Total_Footer(splitStart + m) = 0
                                         End If
-                                        Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + CDbl(rs11.Fields("qty1").Value), 2)
-                                        i = i + 1
+                                        Throw_Total_Footer(splitStart + m) = FormatDecimal(Throw_Total_Footer(splitStart + m) + CDbl(rs11.Fields("qty1").Value), 2)
                                     End If
                                 Next
                                 If ReportFilters(3) <> "ALL" Then
@@ -2109,6 +2178,7 @@ Partial Public Class MixReport3
                                 End If
                                 rs11.MoveNext()
                             Loop
+                            i = splitStart + itempara1
                             If ReportFilters(10) = "Y" Then
                                 itemcolhead(i) = FormatDecimal(c, 2)
                                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then
