@@ -739,6 +739,7 @@ Partial Public Class MixReport3
                 rs.MoveNext()
 
             Loop
+            rs.Close()
 
             GlobalInfo.tmpentercnt = True
             GlobalInfo.reportAbort = True

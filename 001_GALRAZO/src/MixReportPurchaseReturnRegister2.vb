@@ -543,6 +543,7 @@ Partial Public Class MixReport
                             End If
                             tmprsgstlist.MoveNext()
                         End While
+                        tmprsgstlist.Close()
 
                     Else
                         ' Cancelled vouchers show one row with "Cancelled" in the party column.
@@ -597,6 +598,7 @@ Partial Public Class MixReport
                                 ''MOVE THE RECORD POINTER
                                 tmpNarration.MoveNext()
                             End While
+                            tmpNarration.Close()
                             ''ASSIGN THE VALUE AND ADD THE ITEM
                             TmpItems(2) = tmpNarrationValue
                             ' Narration goes in the Party Name column, in green.
@@ -609,6 +611,7 @@ Partial Public Class MixReport
                     tmpRs.MoveNext()
                 End While
             End If
+            tmpRs.Close()
         End If
         ' Both flags are left True after every run, including one that finished. reportAbort must
         ' be reset before the next build, or the record loop stops at its first voucher.
