@@ -2214,8 +2214,10 @@ Partial Public Class MixReport3
                     End If
                     Itemrs.MoveNext()
                 Loop
+                Itemrs.Close()
                 rs.MoveNext()
             Loop
+            rs.Close()
 
             ' View settings are applied after all columns and rows exist. Both exits of this
             ' method end by setting the same two flags and hiding the progress bar.
