@@ -525,6 +525,7 @@ Partial Public Class MixReport3
 
             UFPB = 1
             Do While Not rs.EOF
+                Application.DoEvents()
                 If GlobalInfo.reportAbort = True Then Exit Do
                 PrgressBar.Value = CInt((UFPB / rs.RecordCount) * 100)
 

@@ -110,6 +110,7 @@ Partial Public Class MixReport
             Do While RSData.EOF = False
                 ' The flag is checked on every row, so rows already added stay in the list when a
                 ' load stops partway.
+                Application.DoEvents()
                 If CompInfo.reportAbort = True Then Exit Do
                 ' The counter starts at 1, so the last row reaches 100. For example, row 50 of 200
                 ' shows 25.

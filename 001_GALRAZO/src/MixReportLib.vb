@@ -102,6 +102,7 @@ Partial Public Class MixReport
             While Not Sourcerecord.EOF
                 ' The abort flag is checked once per party and once per month row, so a cancel
                 ' stops within one row.
+                System.Windows.Forms.Application.DoEvents()
                 If bkj.reportAbort = True Then
                     GoTo EndLn
                 End If

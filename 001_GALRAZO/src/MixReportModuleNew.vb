@@ -116,6 +116,7 @@ Partial Public Class MixReport
             partyCode = "" : Sch_Amt = 0
             staticint = 1
             While Not rs.EOF
+                Application.DoEvents()
                 If DenComp.reportAbort = True Then
                     Exit While
                 Else

@@ -101,6 +101,7 @@ Partial Public Class MixReport
             pub_Count_of_Records = 1
             Do While rs1.EOF = False
                 ' Rows already added stay in the list when the load is aborted.
+                System.Windows.Forms.Application.DoEvents()
                 If mdlPublicVars.reportAbort = True Then Exit Do
                 PrgressBar.Value = pub_Count_of_Records / rs1.RecordCount * 100
                 pub_Count_of_Records = pub_Count_of_Records + 1

@@ -181,6 +181,7 @@ Partial Public Class MixReport
             If tmpRs.RecordCount > 0 Then
                 While tmpRs.EOF = False
                     ' Rows and footer totals added before the abort remain.
+                    System.Windows.Forms.Application.DoEvents()
                     If AppGlobals.reportAbort Then Exit While
                     ''UPDATE THE PROGRESS BAR
                     PrgressBar.Value = (tmprow / tmpRs.RecordCount) * 100
