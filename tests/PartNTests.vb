@@ -743,3 +743,30 @@ Public Class PartNTestsTwoLinesAgainstOneQuotation
         Assert.Equal(Expected, Rows(L))
     End Sub
 End Class
+
+''' <summary>
+''' The parameterized closing columnar with amounts, on PartNCompany: each size row's Total Amt
+''' is that row's own stock value, not a running sum over the item's rows.
+''' </summary>
+Public Class PartNClAutoConfiguredAmountTests
+    Implements IClassFixture(Of PartNCompany), IDisposable
+
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly Runner As New ReportRunner(Count:=160, FooterCells:=100, LabelsOnly:=True)
+
+    Public Sub New(ByVal Fixture As PartNCompany)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub EachSizeRowShowsItsOwnTotalAmount()
+        ' As on 30-Jun, all at 450: L holds 7 Blue and 1 Red (3,600), M 2 Blue and 9 Red (4,950).
+        Dim L = Runner.Run("MixReport3", "loadClAutoConfigured1", 0, "ALL", 3, "ALL", 6, #6/30/2024#, 7, 1, 10, "Y")
+        Assert.Equal({"L|8.00|3,600.00", "M|11.00|4,950.00"}, Rows(L).Select(Function(R) String.Join("|", R.Split("|"c).Where(Function(C, i) i = 4 Or i >= 7))).ToArray())
+        Assert.Equal("8,550.00", Runner.Footer(8))
+    End Sub
+End Class
