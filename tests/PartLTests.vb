@@ -978,3 +978,25 @@ Public Class PartLPurchaseColumnarAlternateUnitTests
         Assert.Equal("Trouser|0.20|0.20", String.Join("|", RowOf(L, "Trouser").Split("|"c).Where(Function(C, i) i Mod 2 = 0)))
     End Sub
 End Class
+
+''' <summary>
+''' The purchase return register by account group, on PartKCompany: PR/1 (17-Jun, 896) is Shyam
+''' and Sons', an account of Local Debtors, a group under Sundry Debtors.
+''' </summary>
+Public Class PartLPurchaseReturnRegisterGroupTests
+    Implements IClassFixture(Of PartKCompany)
+    Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
+
+    Public Sub New(ByVal Fixture As PartKCompany)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    <Fact>
+    Public Sub AGroupListsTheReturnsOfItsAccounts()
+        Dim Row As String = "17-06-2024|PR/1|Shyam and Sons|07AAACR1234A1Z5|GST Purchase|896.00"
+        Assert.Equal({Row}, Rows(R.Run("MixReport", "loadPurchaseReturnRegister2", 0, "GROUP", 1, "Local Debtors", 3, "ALL", 5, "--All Series--", 6, #6/1/2024#, 7, #6/30/2024#, 8, "Name", 9, "Y", 17, "N")))
+        ' The accounts of the groups under the chosen one count too; Sundry Creditors has none of them.
+        Assert.Equal({Row}, Rows(R.Run("MixReport", "loadPurchaseReturnRegister2", 0, "GROUP", 1, "Sundry Debtors", 3, "ALL", 5, "--All Series--", 6, #6/1/2024#, 7, #6/30/2024#, 8, "Name", 9, "Y", 17, "N")))
+        Assert.Empty(Rows(R.Run("MixReport", "loadPurchaseReturnRegister2", 0, "GROUP", 1, "Sundry Creditors", 3, "ALL", 5, "--All Series--", 6, #6/1/2024#, 7, #6/30/2024#, 8, "Name", 9, "Y", 17, "N")))
+    End Sub
+End Class
